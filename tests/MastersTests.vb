@@ -297,7 +297,7 @@ Public Class MastersTests
 
     ''' <summary>An amount as the list shows it, in the company's currency decimals.</summary>
     Private Shared Function Amt(ByVal Value As Double) As String
-        Return FormatNumber(Value, CInt(Val(AppGlobals.CompanySetting.CurrencyDecimalPlace)))
+        Return FormatNumber(Value, CInt(Val(AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)))
     End Function
 
     <Fact>

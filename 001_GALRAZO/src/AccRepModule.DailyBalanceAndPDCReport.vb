@@ -50,14 +50,14 @@ Partial Public Class AccRepModule
         ' date. For example, 1000 plus earlier entries totalling -250 gives 750. SUM skips the
         ' NULL row when there are no earlier entries, so v12 alone is used then.
         S = "select sum(v12) as opn from(select v12 from master1 where code= " & _
-                                                     Masters.MasterName2Code(ReportFilters.Item(0), 2, 0) & " "
+                                                     MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & " "
 
         S = S & " union all select sum(v3) from tran2 where mastercode1= " & _
-                                                     Masters.MasterName2Code(ReportFilters.Item(0), 2, 0) & " "
+                                                     MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & " "
         S = S & " and dated < " & FormatDate(CDate(ReportFilters.Item(1)), 0, False) & " "
         S = S & " ) as v"
         RsOpen = New ADODB.Recordset
-        RsOpen = QueryExecutor2.RunSqlQueryReturn(S, 1)
+        RsOpen = QueryExecutor.RunSqlQueryReturn(S, 1)
         ' The outer SUM returns a single row, so this sets the label once.
         Do While Not RsOpen.EOF
             Lbl_Header5.Text = "Opening Balance   : " & Amount2StringDr_Cr(RsOpen.Fields("opn").Value, Label11)
@@ -69,12 +69,12 @@ Partial Public Class AccRepModule
         Dim strClosingDate As String = "select stkupdatedated " _
                                       & "from tran2 as t " _
                                       & "where t.trantype=1 and t.vchtype not in(12,13,26,27,30,31,32) and t.mastercode1=" _
-                                      & Masters.MasterName2Code(ReportFilters.Item(0), 6, 0) & " "
+                                      & MasterData.MasterName2Code(ReportFilters.Item(0), 6, 0) & " "
 
         strClosingDate = strClosingDate & " and t.stkupdatedated >= " & FormatDate(CDate(ReportFilters.Item(1)), 0, False) & " and t.stkupdatedated <= " & FormatDate(CDate(ReportFilters.Item(2)), 0, False) & ""
         strClosingDate = strClosingDate & "  group by stkupdatedated order by stkupdatedated"
 
-        rsDailyClosing = QueryExecutor2.RunSqlQueryReturn(strClosingDate, 1)
+        rsDailyClosing = QueryExecutor.RunSqlQueryReturn(strClosingDate, 1)
 
         Dim rsDailybal As ADODB.Recordset
 
@@ -84,7 +84,7 @@ Partial Public Class AccRepModule
         S88 = S88 & " ,(select v6 from master1 where code=tran2.mastercode1) as DrCr "
         S88 = S88 & " from tran2 "
         S88 = S88 & " where mastercode1= " & _
-                                                     Masters.MasterName2Code( _
+                                                     MasterData.MasterName2Code( _
  ReportFilters.Item(0), 2, 0) & "  "
         ' Both ends are inclusive. Entries on the from date fall here and not in the opening
         ' balance, because that query uses "<".
@@ -92,7 +92,7 @@ Partial Public Class AccRepModule
         S88 = S88 & " group by dated,mastercode1"
 
         rsDailybal = New ADODB.Recordset
-        rsDailybal = QueryExecutor2.RunSqlQueryReturn(S88, 1)
+        rsDailybal = QueryExecutor.RunSqlQueryReturn(S88, 1)
 
         Lbl_Header2.Text = "Account Name : " & ReportFilters.Item(0)
 
@@ -231,7 +231,7 @@ Partial Public Class AccRepModule
         strMast = strMast & " order by dated,vchcode"
 
         rsmast = New ADODB.Recordset
-        rsmast = QueryExecutor2.RunSqlQueryReturn(strMast, 1)
+        rsmast = QueryExecutor.RunSqlQueryReturn(strMast, 1)
 
         ProgressCounter = 1
         ' A voucher with no tran2 lines adds no rows.
@@ -248,7 +248,7 @@ Partial Public Class AccRepModule
                 strtran = "SELECT vchcode,(select name from master1 where code=tran2.mastercode1) as pname,v1 as deb,v2 as cre from tran2 where vchcode=" & rsmast.Fields("vchcode").Value & " order by srno"
 
                 rstran = New ADODB.Recordset
-                rstran = QueryExecutor2.RunSqlQueryReturn(strtran, 1)
+                rstran = QueryExecutor.RunSqlQueryReturn(strtran, 1)
 
                 If rstran.RecordCount > 0 Then
                     Do While Not rstran.EOF
@@ -277,7 +277,7 @@ Partial Public Class AccRepModule
                             End If
 
 
-                            TmpStr(2) = Masters.Vchtype2ShortName(CLng(rsmast.Fields("vchtype").Value))
+                            TmpStr(2) = MasterData.Vchtype2ShortName(CLng(rsmast.Fields("vchtype").Value))
                             TmpStr(3) = Trim(rsmast.Fields("vchno").Value)
                         Else
                             TmpStr(0) = ""

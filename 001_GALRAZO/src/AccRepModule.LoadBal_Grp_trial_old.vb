@@ -461,7 +461,7 @@ Partial Public Class AccRepModule
                     ' positive total in Credit. A total of -1500 shows 1500 under Debit and adds
                     ' 1500 to footer slot 1. Exactly zero shows "--" in both columns.
                     If MastListTotal < 0 Then
-                        List_Entries(1) = NumberToWords.FormatAmount(CDbl(MastListTotal * (-1)), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                        List_Entries(1) = NumberToWords.FormatAmount(CDbl(MastListTotal * (-1)), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         ' Footer totals are kept as text, seeded with 0 when blank, and re-parsed
                         ' with CDbl on every row. The output of FormatAmount must therefore stay
                         ' parseable. Footer totals use 2 decimals, while rows use the company's
@@ -470,7 +470,7 @@ Partial Public Class AccRepModule
                         Throw_Total_Footer(1) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(1)) + CDbl(MastListTotal * (-1)), 2)
                     Else
                         If MastListTotal > 0 Then
-                            List_Entries(2) = NumberToWords.FormatAmount(CDbl(MastListTotal), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                            List_Entries(2) = NumberToWords.FormatAmount(CDbl(MastListTotal), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                             Throw_Total_Footer(2) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(2)) + CDbl(MastListTotal), 2)
                         Else
@@ -491,12 +491,12 @@ Partial Public Class AccRepModule
             Else
                 List_Entries(0) = mastrecset.Fields("name").Value
                 If MastListTotal < 0 Then
-                    List_Entries(1) = NumberToWords.FormatAmount(CDbl(MastListTotal * (-1)), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                    List_Entries(1) = NumberToWords.FormatAmount(CDbl(MastListTotal * (-1)), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
                     Throw_Total_Footer(1) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(1)) + CDbl(MastListTotal * (-1)), 2)
                 Else
                     If MastListTotal > 0 Then
-                        List_Entries(2) = NumberToWords.FormatAmount(CDbl(MastListTotal), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                        List_Entries(2) = NumberToWords.FormatAmount(CDbl(MastListTotal), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                         Throw_Total_Footer(2) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(2)) + CDbl(MastListTotal), 2)
                     Else

@@ -88,7 +88,7 @@ Partial Public Class AccRepModule
                 SQLString = SQLString & " 0 AS Level"
                 SQLString = SQLString & " FROM master1 as m WHERE "
                 If ReportFilters(0) = "GROUP" Then
-                    SQLString = SQLString & "    m.code =  " & AppGlobals.Masters.MasterName2Code(CStr(ReportFilters(1)), 1, 0L)
+                    SQLString = SQLString & "    m.code =  " & AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters(1)), 1, 0L)
                 Else
                     SQLString = SQLString & "         (ParentGrp = 0 Or ParentGrp Is NULL)"
                 End If
@@ -116,7 +116,7 @@ Partial Public Class AccRepModule
             Dim SPCE As String = ""
             Master_RecordSet = New ADODB.Recordset
             Master_RecordSet2 = New ADODB.Recordset
-            Master_RecordSet = AppGlobals.QueryExecutor2.RunSqlQueryReturn(SQLString, 1)
+            Master_RecordSet = AppGlobals.QueryExecutor.RunSqlQueryReturn(SQLString, 1)
 
             ProgressCounter = 1
 
@@ -164,7 +164,7 @@ Partial Public Class AccRepModule
                         Debit = MastSplit(2)
                         Credit = MastSplit(3)
                     End If
-                    If ReportFilters(7) = "N" AndAlso NumberToWords.FormatAmount2(Closing, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) = 0 AndAlso NumberToWords.FormatAmount2(Debit, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) = 0 AndAlso NumberToWords.FormatAmount2(Credit, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) = 0 Then
+                    If ReportFilters(7) = "N" AndAlso NumberToWords.FormatAmount2(Closing, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) = 0 AndAlso NumberToWords.FormatAmount2(Debit, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) = 0 AndAlso NumberToWords.FormatAmount2(Credit, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) = 0 Then
                         GoTo CHK
                     End If
                 Else
@@ -173,7 +173,7 @@ Partial Public Class AccRepModule
                     Opening = MastSplit(1)
                     Debit = MastSplit(2)
                     Credit = MastSplit(3)
-                    If ReportFilters(6) = "N" AndAlso NumberToWords.FormatAmount2(Closing, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) = 0 AndAlso NumberToWords.FormatAmount2(Debit, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) = 0 AndAlso NumberToWords.FormatAmount2(Credit, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) = 0 Then
+                    If ReportFilters(6) = "N" AndAlso NumberToWords.FormatAmount2(Closing, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) = 0 AndAlso NumberToWords.FormatAmount2(Debit, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) = 0 AndAlso NumberToWords.FormatAmount2(Credit, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) = 0 Then
                         GoTo CHK2
                     End If
                 End If
@@ -182,28 +182,28 @@ Partial Public Class AccRepModule
                 If ReportFilters(5) = "Y" Then
                     If Master_RecordSet.Fields("mastertype").Value = 1 Then
                         If ReportFilters(11) = "N" Then
-                            If NumberToWords.FormatAmount2(Opening, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) < 0 Then
-                                Master_Details(List_Index) = NumberToWords.FormatAmount2(Opening * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                            If NumberToWords.FormatAmount2(Opening, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) < 0 Then
+                                Master_Details(List_Index) = NumberToWords.FormatAmount2(Opening * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 List_Index = List_Index + 2
                             Else
                                 List_Index = List_Index + 1
-                                Master_Details(List_Index) = NumberToWords.FormatAmount2(Opening, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)  ' Opening
+                                Master_Details(List_Index) = NumberToWords.FormatAmount2(Opening, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)  ' Opening
                                 List_Index = List_Index + 1
                             End If
                         Else
                             List_Index = List_Index + 2
                         End If
                     Else
-                        If NumberToWords.FormatAmount2(Opening, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) < 0 Then
-                            Master_Details(List_Index) = NumberToWords.FormatAmount2(Opening * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                        If NumberToWords.FormatAmount2(Opening, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) < 0 Then
+                            Master_Details(List_Index) = NumberToWords.FormatAmount2(Opening * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(List_Index))) = 0 Then Throw_Total_Footer(List_Index) = 0
-                            Throw_Total_Footer(List_Index) = NumberToWords.FormatAmount2(Throw_Total_Footer(List_Index) + (Opening * -1), AppGlobals.CompanyInfo2.CurrencyDecimalPlace) ' total
+                            Throw_Total_Footer(List_Index) = NumberToWords.FormatAmount2(Throw_Total_Footer(List_Index) + (Opening * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) ' total
                             List_Index = List_Index + 2
                         Else
                             List_Index = List_Index + 1
-                            Master_Details(List_Index) = NumberToWords.FormatAmount2(Opening, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) ' Opening
+                            Master_Details(List_Index) = NumberToWords.FormatAmount2(Opening, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) ' Opening
                             If Len(Trim(Throw_Total_Footer(List_Index))) = 0 Then Throw_Total_Footer(List_Index) = 0
-                            Throw_Total_Footer(List_Index) = NumberToWords.FormatAmount2(Throw_Total_Footer(List_Index) + Opening, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) ' total
+                            Throw_Total_Footer(List_Index) = NumberToWords.FormatAmount2(Throw_Total_Footer(List_Index) + Opening, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) ' total
                             List_Index = List_Index + 1
                         End If
                     End If
@@ -218,47 +218,47 @@ Partial Public Class AccRepModule
                     Else
                         Master_Details(List_Index) = AccountRepLoadCrDr(Opening, Label11)  ' Opening 
                         If Len(Trim(Throw_Total_Footer(List_Index))) = 0 Then Throw_Total_Footer(List_Index) = 0
-                        Throw_Total_Footer(List_Index) = NumberToWords.FormatAmount2(Throw_Total_Footer(List_Index) + Opening, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) ' total
+                        Throw_Total_Footer(List_Index) = NumberToWords.FormatAmount2(Throw_Total_Footer(List_Index) + Opening, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) ' total
                         List_Index = List_Index + 1
                     End If
                 End If
-                Master_Details(List_Index) = NumberToWords.FormatAmount2(Credit, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                Master_Details(List_Index) = NumberToWords.FormatAmount2(Credit, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                 If Master_RecordSet.Fields("mastertype").Value = 2 Then ' cr 
                     If Len(Trim(Throw_Total_Footer(List_Index))) = 0 Then Throw_Total_Footer(List_Index) = 0
-                    Throw_Total_Footer(List_Index) = NumberToWords.FormatAmount2(Throw_Total_Footer(List_Index) + Credit, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) ' total
+                    Throw_Total_Footer(List_Index) = NumberToWords.FormatAmount2(Throw_Total_Footer(List_Index) + Credit, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) ' total
                 End If
                 List_Index = List_Index + 1
-                Master_Details(List_Index) = NumberToWords.FormatAmount2(Debit, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                Master_Details(List_Index) = NumberToWords.FormatAmount2(Debit, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                 If Master_RecordSet.Fields("mastertype").Value = 2 Then ' dr 
                     If Len(Trim(Throw_Total_Footer(List_Index))) = 0 Then Throw_Total_Footer(List_Index) = 0
-                    Throw_Total_Footer(List_Index) = NumberToWords.FormatAmount2(Throw_Total_Footer(List_Index) + Debit, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) ' total
+                    Throw_Total_Footer(List_Index) = NumberToWords.FormatAmount2(Throw_Total_Footer(List_Index) + Debit, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) ' total
                 End If
                 List_Index = List_Index + 1
                 If ReportFilters(5) = "Y" Then
                     If Master_RecordSet.Fields("mastertype").Value = 1 Then
                         If ReportFilters(11) = "N" Then
-                            If NumberToWords.FormatAmount2(Closing, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) < 0 Then
-                                Master_Details(List_Index) = NumberToWords.FormatAmount2(Closing * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) ' closing
+                            If NumberToWords.FormatAmount2(Closing, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) < 0 Then
+                                Master_Details(List_Index) = NumberToWords.FormatAmount2(Closing * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) ' closing
                                 List_Index = List_Index + 2
                             Else
                                 List_Index = List_Index + 1
-                                Master_Details(List_Index) = NumberToWords.FormatAmount2(Closing, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) ' closing
+                                Master_Details(List_Index) = NumberToWords.FormatAmount2(Closing, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) ' closing
                                 List_Index = List_Index + 1
                             End If
                         Else
                             List_Index = List_Index + 2
                         End If
                     Else
-                        If NumberToWords.FormatAmount2(Closing, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) < 0 Then
-                            Master_Details(List_Index) = NumberToWords.FormatAmount2(Closing * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) ' closing
+                        If NumberToWords.FormatAmount2(Closing, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) < 0 Then
+                            Master_Details(List_Index) = NumberToWords.FormatAmount2(Closing * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) ' closing
                             If Len(Trim(Throw_Total_Footer(List_Index))) = 0 Then Throw_Total_Footer(List_Index) = 0
-                            Throw_Total_Footer(List_Index) = NumberToWords.FormatAmount2(Throw_Total_Footer(List_Index) + (Closing * -1), AppGlobals.CompanyInfo2.CurrencyDecimalPlace) ' total
+                            Throw_Total_Footer(List_Index) = NumberToWords.FormatAmount2(Throw_Total_Footer(List_Index) + (Closing * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) ' total
                             List_Index = List_Index + 2
                         Else
                             List_Index = List_Index + 1
-                            Master_Details(List_Index) = NumberToWords.FormatAmount2(Closing, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) ' closing
+                            Master_Details(List_Index) = NumberToWords.FormatAmount2(Closing, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) ' closing
                             If Len(Trim(Throw_Total_Footer(List_Index))) = 0 Then Throw_Total_Footer(List_Index) = 0
-                            Throw_Total_Footer(List_Index) = NumberToWords.FormatAmount2(Throw_Total_Footer(List_Index) + Closing, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) ' total
+                            Throw_Total_Footer(List_Index) = NumberToWords.FormatAmount2(Throw_Total_Footer(List_Index) + Closing, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) ' total
                             List_Index = List_Index + 1
                         End If
                     End If
@@ -273,7 +273,7 @@ Partial Public Class AccRepModule
                     Else
                         Master_Details(List_Index) = AccountRepLoadCrDr(Closing, Label11) ' closing
                         If Len(Trim(Throw_Total_Footer(List_Index))) = 0 Then Throw_Total_Footer(List_Index) = 0
-                        Throw_Total_Footer(List_Index) = NumberToWords.FormatAmount2(Throw_Total_Footer(List_Index) + Closing, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) ' total
+                        Throw_Total_Footer(List_Index) = NumberToWords.FormatAmount2(Throw_Total_Footer(List_Index) + Closing, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) ' total
                         List_Index = List_Index + 1
                     End If
                 End If
@@ -301,7 +301,7 @@ Partial Public Class AccRepModule
                     SQLString = SQLString & "  WHERE (ParentGrp = 0 OR ParentGrp IS NULL)        AND MasterType = 1    UNION ALL    SELECT         m.Code,        m.Name,        m.ParentGrp, CAST(h.FullPath + ' > ' + m.Name AS VARCHAR(MAX)),        h.Level + 1    FROM master1 m    INNER JOIN HierarchyCTE h ON m.ParentGrp = h.Code  "
                     SQLString = SQLString & "  WHERE m.MasterType IN (1,2))SELECT     h.FullPath,    h.Level,    h.Code,    h.Name,    f.opening AS TrailTotal,    f.bal AS TrailTotal2 FROM HierarchyCTE h INNER JOIN FilteredData f ON h.Code = f.pcode1 ORDER BY h.FullPath, h.Level, h.Code;"
 
-                    Master_RecordSet2 = AppGlobals.QueryExecutor2.RunSqlQueryReturn(SQLString, 1)
+                    Master_RecordSet2 = AppGlobals.QueryExecutor.RunSqlQueryReturn(SQLString, 1)
                     If Master_RecordSet2.RecordCount > 0 Then
                         While Not Master_RecordSet2.EOF
                             If Master_RecordSet2.Fields("TrailTotal").Value < 0 Then

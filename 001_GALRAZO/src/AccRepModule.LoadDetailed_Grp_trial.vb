@@ -73,7 +73,7 @@ Partial Public Class AccRepModule
                 ' puts groups before accounts.
                 Selectgrp1 = " select m1.code,parentgrp,m1.mastertype, name from master1 as m1 " & _
                                             " left join master2 on  master2.code = m1.code where m1.mastertype " & Mastertypeflt & _
-                                            "  and master2.v16 =0  and parentgrp = " & Masters.MasterName2Code(ReportFilters(7), 1, 0) & _
+                                            "  and master2.v16 =0  and parentgrp = " & MasterData.MasterName2Code(ReportFilters(7), 1, 0) & _
                                             "  order by mastertype,name"
             Else
                 If ReportFilters(5) = "Only Primary Group" Then
@@ -83,7 +83,7 @@ Partial Public Class AccRepModule
                     Selectgrp1 = " select code,parentgrp,mastertype, name from master1 where mastertype=1  order by name"
                 End If
             End If
-            Recordset1 = QueryExecutor2.RunSqlQueryReturn(Selectgrp1, 1)
+            Recordset1 = QueryExecutor.RunSqlQueryReturn(Selectgrp1, 1)
             ProgressCounter = 1
             Dim d_Datef, d_DateT As Date
             If ReportFilters(0) = "Date-Wise" Then
@@ -161,22 +161,22 @@ Partial Public Class AccRepModule
                     ' The running total is stored as a formatted string, so it is rounded to
                     ' CurrencyDecimalPlace after every addition. With 2 places, 0.005 + 0.005
                     ' gives 0.01 + 0.005, not 0.01.
-                    Throw_Total_Footer(cntindex) = FormatAmount2(Throw_Total_Footer(cntindex) + debitcurrency, CompanyInfo2.CurrencyDecimalPlace)
+                    Throw_Total_Footer(cntindex) = FormatAmount2(Throw_Total_Footer(cntindex) + debitcurrency, DefaultInfoSettings.CurrencyDecimalPlace)
                     cntindex += 1
 
-                    D2(cntindex) = FormatAmount2(creditcurrency, CompanyInfo2.CurrencyDecimalPlace)
+                    D2(cntindex) = FormatAmount2(creditcurrency, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(cntindex))) = 0 Then Throw_Total_Footer(cntindex) = 0
-                    Throw_Total_Footer(cntindex) = FormatAmount2(Throw_Total_Footer(cntindex) + creditcurrency, CompanyInfo2.CurrencyDecimalPlace)
+                    Throw_Total_Footer(cntindex) = FormatAmount2(Throw_Total_Footer(cntindex) + creditcurrency, DefaultInfoSettings.CurrencyDecimalPlace)
                     cntindex += 1
 
-                    D2(cntindex) = FormatAmount2(debitbasecurrency, CompanyInfo2.CurrencyDecimalPlace)
+                    D2(cntindex) = FormatAmount2(debitbasecurrency, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(cntindex))) = 0 Then Throw_Total_Footer(cntindex) = 0
-                    Throw_Total_Footer(cntindex) = FormatAmount2(Throw_Total_Footer(cntindex) + debitbasecurrency, CompanyInfo2.CurrencyDecimalPlace)
+                    Throw_Total_Footer(cntindex) = FormatAmount2(Throw_Total_Footer(cntindex) + debitbasecurrency, DefaultInfoSettings.CurrencyDecimalPlace)
                     cntindex += 1
 
                     D2(cntindex) = UpdateDoubleValues(creditbasecurrency, Label11)
                     If Len(Trim(Throw_Total_Footer(cntindex))) = 0 Then Throw_Total_Footer(cntindex) = 0
-                    Throw_Total_Footer(cntindex) = FormatAmount2(Throw_Total_Footer(cntindex) + creditbasecurrency, CompanyInfo2.CurrencyDecimalPlace)
+                    Throw_Total_Footer(cntindex) = FormatAmount2(Throw_Total_Footer(cntindex) + creditbasecurrency, DefaultInfoSettings.CurrencyDecimalPlace)
 
                     cntindex += 1
 

@@ -304,15 +304,15 @@ Partial Public Class AccRepModule
                         Credit_Amt = 0
                         ' Each value is rounded to the company's currency decimals before it is
                         ' added. A NULL sub-query sum, meaning no rows matched, counts as 0.
-                        bal_forWard = NumberToWords.FormatAmount(RSt1.Fields("v12").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                        bal_forWard = NumberToWords.FormatAmount(RSt1.Fields("v12").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         If Not IsDBNull(RSt1.Fields("bal").Value) Then
-                            bal_forWard = bal_forWard + NumberToWords.FormatAmount(RSt1.Fields("bal").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                            bal_forWard = bal_forWard + NumberToWords.FormatAmount(RSt1.Fields("bal").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         End If
                         If Not IsDBNull(RSt1.Fields("debit").Value) Then
-                            Debit_Amt = NumberToWords.FormatAmount(RSt1.Fields("debit").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                            Debit_Amt = NumberToWords.FormatAmount(RSt1.Fields("debit").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         End If
                         If Not IsDBNull(RSt1.Fields("credit").Value) Then
-                            Credit_Amt = NumberToWords.FormatAmount(RSt1.Fields("credit").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                            Credit_Amt = NumberToWords.FormatAmount(RSt1.Fields("credit").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         End If
 
                         Balance_Forward_DB = Balance_Forward_DB + bal_forWard
@@ -428,7 +428,7 @@ Partial Public Class AccRepModule
                 ' debit plus credit of every ledger.
                 While RSt1.EOF <> True
 
-                    If Not IsDBNull(RSt1.Fields("bal").Value) Then bal_forWard = NumberToWords.FormatAmount(RSt1.Fields("bal").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) Else bal_forWard = 0
+                    If Not IsDBNull(RSt1.Fields("bal").Value) Then bal_forWard = NumberToWords.FormatAmount(RSt1.Fields("bal").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) Else bal_forWard = 0
 
                     If Not IsDBNull(RSt1.Fields("debit").Value) Then D = RSt1.Fields("debit").Value Else D = 0
 
@@ -464,14 +464,14 @@ Partial Public Class AccRepModule
                 If Debit_Side <> 0 Then
                     ' Debit is shown with its sign flipped, so -300 appears as 300, and the footer
                     ' adds the flipped value.
-                    lst(2) = NumberToWords.FormatAmount(CDbl(Debit_Side * -1), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                    lst(2) = NumberToWords.FormatAmount(CDbl(Debit_Side * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                     Throw_Total_Footer(2) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(2)) + CDbl(Debit_Side * -1), 2)
                 Else
                     lst(2) = "--"
                 End If
                 If Credit_Side <> 0 Then
-                    lst(3) = NumberToWords.FormatAmount(CDbl(Credit_Side), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                    lst(3) = NumberToWords.FormatAmount(CDbl(Credit_Side), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
                     Throw_Total_Footer(3) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(3)) + CDbl(Credit_Side), 2)
                 Else
@@ -512,14 +512,14 @@ Partial Public Class AccRepModule
                         lst(1) = "--"
                     End If
                     If Debit_Side <> 0 Then
-                        lst(2) = NumberToWords.FormatAmount(CDbl(Debit_Side * -1), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                        lst(2) = NumberToWords.FormatAmount(CDbl(Debit_Side * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                         Throw_Total_Footer(2) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(2)) + CDbl(Debit_Side * -1), 2)
                     Else
                         lst(2) = "--"
                     End If
                     If Credit_Side <> 0 Then
-                        lst(3) = NumberToWords.FormatAmount(CDbl(Credit_Side), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                        lst(3) = NumberToWords.FormatAmount(CDbl(Credit_Side), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
                         Throw_Total_Footer(3) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(3)) + CDbl(Credit_Side), 2)
                     Else

@@ -94,7 +94,7 @@ Partial Public Class AccRepModule
         ElseIf ReportFilters(0) = "SELECTED" Then
             sql = sql & "   and code in (" & ReportState.TempSelectedAccount & ") "
         ElseIf ReportFilters(0) = "CATEGORY" Then
-            sql = sql & "   and code in (select mastercode from mastercategory where catecode=" & Masters.MasterName2Code(ReportFilters(2), 101, 0) & ") "
+            sql = sql & "   and code in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters(2), 101, 0) & ") "
         End If
         sql = sql & " ) as vv "
         If ReportFilters(12) = "N" Then
@@ -106,7 +106,7 @@ Partial Public Class AccRepModule
 
         RecPost = New Recordset
 
-        RecPost = QueryExecutor2.RunSqlQueryReturn(sql, 1)
+        RecPost = QueryExecutor.RunSqlQueryReturn(sql, 1)
 
         ProgressCounter = 1
         If RecPost.RecordCount > 0 Then
@@ -180,71 +180,71 @@ Partial Public Class AccRepModule
                     If ReportFilters(7) = "Y" Then
                         If crsum1 < 0 Then
 
-                            strarr(cntr) = FormatAmount2((crsum1 * -1), CompanyInfo2.CurrencyDecimalPlace)
+                            strarr(cntr) = FormatAmount2((crsum1 * -1), DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(cntr))) = 0 Then Throw_Total_Footer(cntr) = 0
 
-                            Throw_Total_Footer(cntr) = FormatAmount2(Throw_Total_Footer(cntr) + CDbl(crsum1 * -1), CompanyInfo2.CurrencyDecimalPlace)
+                            Throw_Total_Footer(cntr) = FormatAmount2(Throw_Total_Footer(cntr) + CDbl(crsum1 * -1), DefaultInfoSettings.CurrencyDecimalPlace)
                             cntr = cntr + 2
                         Else
                             cntr = cntr + 1
-                            strarr(cntr) = FormatAmount2((crsum1), CompanyInfo2.CurrencyDecimalPlace)
+                            strarr(cntr) = FormatAmount2((crsum1), DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(cntr))) = 0 Then Throw_Total_Footer(cntr) = 0
 
-                            Throw_Total_Footer(cntr) = FormatAmount2(Throw_Total_Footer(cntr) + CDbl(crsum1), CompanyInfo2.CurrencyDecimalPlace)
+                            Throw_Total_Footer(cntr) = FormatAmount2(Throw_Total_Footer(cntr) + CDbl(crsum1), DefaultInfoSettings.CurrencyDecimalPlace)
                             cntr = cntr + 1
                         End If
                     Else
                         If crsum1 < 0 Then
-                            strarr(cntr) = FormatAmount2((crsum1 * -1), CompanyInfo2.CurrencyDecimalPlace) & " Dr."
+                            strarr(cntr) = FormatAmount2((crsum1 * -1), DefaultInfoSettings.CurrencyDecimalPlace) & " Dr."
                             If Len(Trim(Throw_Total_Footer(cntr))) = 0 Then Throw_Total_Footer(cntr) = 0
-                            Throw_Total_Footer(cntr) = FormatAmount2(Throw_Total_Footer(cntr) + CDbl(crsum1), CompanyInfo2.CurrencyDecimalPlace)
+                            Throw_Total_Footer(cntr) = FormatAmount2(Throw_Total_Footer(cntr) + CDbl(crsum1), DefaultInfoSettings.CurrencyDecimalPlace)
                             cntr = cntr + 1
                         Else
-                            strarr(cntr) = FormatAmount2((crsum1), CompanyInfo2.CurrencyDecimalPlace) & " Cr."
+                            strarr(cntr) = FormatAmount2((crsum1), DefaultInfoSettings.CurrencyDecimalPlace) & " Cr."
                             If Len(Trim(Throw_Total_Footer(cntr))) = 0 Then Throw_Total_Footer(cntr) = 0
-                            Throw_Total_Footer(cntr) = FormatAmount2(Throw_Total_Footer(cntr) + CDbl(crsum1), CompanyInfo2.CurrencyDecimalPlace)
+                            Throw_Total_Footer(cntr) = FormatAmount2(Throw_Total_Footer(cntr) + CDbl(crsum1), DefaultInfoSettings.CurrencyDecimalPlace)
                             cntr = cntr + 1
                         End If
                         TotDrSum2 = TotDrSum2 + crsum1
                     End If
 
                     'Total Debit movement
-                    strarr(cntr) = FormatAmount2(crsum2, CompanyInfo2.CurrencyDecimalPlace)
+                    strarr(cntr) = FormatAmount2(crsum2, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(cntr))) = 0 Then Throw_Total_Footer(cntr) = 0
-                    Throw_Total_Footer(cntr) = FormatAmount2(Throw_Total_Footer(cntr) + CDbl(crsum2), CompanyInfo2.CurrencyDecimalPlace)
+                    Throw_Total_Footer(cntr) = FormatAmount2(Throw_Total_Footer(cntr) + CDbl(crsum2), DefaultInfoSettings.CurrencyDecimalPlace)
                     cntr = cntr + 1
 
 
                     'total credit movement
-                    strarr(cntr) = FormatAmount2(drsum2, CompanyInfo2.CurrencyDecimalPlace)
+                    strarr(cntr) = FormatAmount2(drsum2, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(cntr))) = 0 Then Throw_Total_Footer(cntr) = 0
-                    Throw_Total_Footer(cntr) = FormatAmount2(Throw_Total_Footer(cntr) + CDbl(drsum2), CompanyInfo2.CurrencyDecimalPlace)
+                    Throw_Total_Footer(cntr) = FormatAmount2(Throw_Total_Footer(cntr) + CDbl(drsum2), DefaultInfoSettings.CurrencyDecimalPlace)
                     cntr = cntr + 1
 
 
                     If ReportFilters(7) = "Y" Then
                         If drsum1 < 0 Then
-                            strarr(cntr) = FormatAmount2((drsum1 * -1), CompanyInfo2.CurrencyDecimalPlace)
+                            strarr(cntr) = FormatAmount2((drsum1 * -1), DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(cntr))) = 0 Then Throw_Total_Footer(cntr) = 0
-                            Throw_Total_Footer(cntr) = FormatAmount2(Throw_Total_Footer(cntr) + CDbl(drsum1 * -1), CompanyInfo2.CurrencyDecimalPlace)
+                            Throw_Total_Footer(cntr) = FormatAmount2(Throw_Total_Footer(cntr) + CDbl(drsum1 * -1), DefaultInfoSettings.CurrencyDecimalPlace)
                             cntr = cntr + 2
                         Else
                             cntr = cntr + 1
-                            strarr(cntr) = FormatAmount2((drsum1), CompanyInfo2.CurrencyDecimalPlace)
+                            strarr(cntr) = FormatAmount2((drsum1), DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(cntr))) = 0 Then Throw_Total_Footer(cntr) = 0
-                            Throw_Total_Footer(cntr) = FormatAmount2(Throw_Total_Footer(cntr) + CDbl(drsum1), CompanyInfo2.CurrencyDecimalPlace)
+                            Throw_Total_Footer(cntr) = FormatAmount2(Throw_Total_Footer(cntr) + CDbl(drsum1), DefaultInfoSettings.CurrencyDecimalPlace)
                             cntr = cntr + 1
                         End If
                     Else
                         If drsum1 < 0 Then
-                            strarr(cntr) = FormatAmount2((drsum1 * -1), CompanyInfo2.CurrencyDecimalPlace) & " Dr."
+                            strarr(cntr) = FormatAmount2((drsum1 * -1), DefaultInfoSettings.CurrencyDecimalPlace) & " Dr."
                             If Len(Trim(Throw_Total_Footer(cntr))) = 0 Then Throw_Total_Footer(cntr) = 0
-                            Throw_Total_Footer(cntr) = FormatAmount2(Throw_Total_Footer(cntr) + CDbl(drsum1), CompanyInfo2.CurrencyDecimalPlace)
+                            Throw_Total_Footer(cntr) = FormatAmount2(Throw_Total_Footer(cntr) + CDbl(drsum1), DefaultInfoSettings.CurrencyDecimalPlace)
                             cntr = cntr + 1
                         Else
-                            strarr(cntr) = FormatAmount2((drsum1), CompanyInfo2.CurrencyDecimalPlace) & " Cr."
+                            strarr(cntr) = FormatAmount2((drsum1), DefaultInfoSettings.CurrencyDecimalPlace) & " Cr."
                             If Len(Trim(Throw_Total_Footer(cntr))) = 0 Then Throw_Total_Footer(cntr) = 0
-                            Throw_Total_Footer(cntr) = FormatAmount2(Throw_Total_Footer(cntr) + CDbl(drsum1), CompanyInfo2.CurrencyDecimalPlace)
+                            Throw_Total_Footer(cntr) = FormatAmount2(Throw_Total_Footer(cntr) + CDbl(drsum1), DefaultInfoSettings.CurrencyDecimalPlace)
                             cntr = cntr + 1
                         End If
                         TotDrTotA = TotDrTotA + drsum1
@@ -280,15 +280,15 @@ Partial Public Class AccRepModule
                             "   AND dated <= '" & Format(CDate(ReportFilters(4)), "dd-MMM-yyyy") & "'  AND (t3 NOT LIKE 'PDC' OR t3 IS NULL)  AND mastercode1 IN   ( SELECT code  FROM master1 WHERE mastertype =2      AND parentgrp NOT IN (122,123,124,126,125,127,115,108,-1)    )   "
                         sql = sql & " GROUP BY v24    ) AS vv1   GROUP BY pcode1) AS vv LEFT JOIN master1 AS mm1 ON mm1.code = vv.pcode1  "
                         sql = sql & "  ORDER BY mm1.name"
-                        RecPost2 = QueryExecutor2.RunSqlQueryReturn(sql, 1)
+                        RecPost2 = QueryExecutor.RunSqlQueryReturn(sql, 1)
 
                         If RecPost2.RecordCount > 0 Then
 
                             While Not RecPost2.EOF
                                 If RecPost2.Fields("TrailTotal").Value < 0 Then
-                                    strarr(0) = RecPost2.Fields("pname").Value & " : " & FormatAmount2(CDbl(RecPost2.Fields("TrailTotal").Value) * -1, CompanyInfo2.CurrencyDecimalPlace)
+                                    strarr(0) = RecPost2.Fields("pname").Value & " : " & FormatAmount2(CDbl(RecPost2.Fields("TrailTotal").Value) * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                 ElseIf RecPost2.Fields("TrailTotal").Value > 0 Then
-                                    strarr(0) = RecPost2.Fields("pname").Value & " : " & FormatAmount2(RecPost2.Fields("TrailTotal").Value, CompanyInfo2.CurrencyDecimalPlace)
+                                    strarr(0) = RecPost2.Fields("pname").Value & " : " & FormatAmount2(RecPost2.Fields("TrailTotal").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 Else
                                     strarr(0) = ""
                                 End If
@@ -316,20 +316,20 @@ Partial Public Class AccRepModule
             If ReportFilters(7) <> "Y" Then
                 If TotDrSum2 < 0 Then
                     If Len(Trim(Throw_Total_Footer(cntr))) = 0 Then Throw_Total_Footer(cntr) = 0
-                    Throw_Total_Footer(cntr) = FormatAmount2((TotDrSum2 * -1), CompanyInfo2.CurrencyDecimalPlace) & " Dr."
+                    Throw_Total_Footer(cntr) = FormatAmount2((TotDrSum2 * -1), DefaultInfoSettings.CurrencyDecimalPlace) & " Dr."
                 Else
                     If Len(Trim(Throw_Total_Footer(cntr))) = 0 Then Throw_Total_Footer(cntr) = 0
-                    Throw_Total_Footer(cntr) = FormatAmount2((TotDrSum2), CompanyInfo2.CurrencyDecimalPlace) & " Cr."
+                    Throw_Total_Footer(cntr) = FormatAmount2((TotDrSum2), DefaultInfoSettings.CurrencyDecimalPlace) & " Cr."
                 End If
                 cntr = cntr + 3
             End If
             If ReportFilters(7) <> "Y" Then
                 If TotDrTotA < 0 Then
                     If Len(Trim(Throw_Total_Footer(cntr))) = 0 Then Throw_Total_Footer(cntr) = 0
-                    Throw_Total_Footer(cntr) = FormatAmount2((TotDrTotA * -1), CompanyInfo2.CurrencyDecimalPlace) & " Dr."
+                    Throw_Total_Footer(cntr) = FormatAmount2((TotDrTotA * -1), DefaultInfoSettings.CurrencyDecimalPlace) & " Dr."
                 Else
                     If Len(Trim(Throw_Total_Footer(cntr))) = 0 Then Throw_Total_Footer(cntr) = 0
-                    Throw_Total_Footer(cntr) = FormatAmount2((TotDrTotA), CompanyInfo2.CurrencyDecimalPlace) & " Cr."
+                    Throw_Total_Footer(cntr) = FormatAmount2((TotDrTotA), DefaultInfoSettings.CurrencyDecimalPlace) & " Cr."
                 End If
             End If
             Throw_Total_Footer = CalculateFooterTotals(MastList, Throw_Total_Footer)

@@ -91,10 +91,10 @@ Partial Public Class AccRepModule
         ' its Enable flag is False. With the setting off, the clause reads " and Vchtype not
         ' in (27,26,36 ,11,4,5 ) ".
         Debit_Credit = " and Vchtype not in (" & 27 & "," & 26 & ",36 "
-        If AppSettings.AccountingPureInventoryVch Then
-            If AppSettings.udtInvPureInventoryDet.EnablePureInvMatIssue = False Then Debit_Credit = Debit_Credit & "," & 11
-            If AppSettings.udtInvPureInventoryDet.EnablePureInvMatRece = False Then Debit_Credit = Debit_Credit & "," & 4
-            If AppSettings.udtInvPureInventoryDet.EnablePureInvStkTrans = False Then Debit_Credit = Debit_Credit & "," & 5
+        If InventorySettings.AccountingPureInventoryVch Then
+            If InventorySettings.udtInvPureInventoryDet.EnablePureInvMatIssue = False Then Debit_Credit = Debit_Credit & "," & 11
+            If InventorySettings.udtInvPureInventoryDet.EnablePureInvMatRece = False Then Debit_Credit = Debit_Credit & "," & 4
+            If InventorySettings.udtInvPureInventoryDet.EnablePureInvStkTrans = False Then Debit_Credit = Debit_Credit & "," & 5
         Else
             Debit_Credit = Debit_Credit & "," & 11 & "," & 4 & "," & 5
         End If
@@ -104,8 +104,8 @@ Partial Public Class AccRepModule
         If ReportFilters(6) = "All Groups" Then
             ' This branch lists only the direct children with mastertype 2. The other branch
             ' lists every direct child, groups included.
-            Dim OpFieldc As String = "Select code,parentgrp,mastertype,name from master1 where  mastertype=2 and parentgrp in (" & Masters.MasterName2Code(ReportFilters(0), 1, 0) & ")"
-            objrs = QueryExecutor2.RunSqlQueryReturn(OpFieldc, 1)
+            Dim OpFieldc As String = "Select code,parentgrp,mastertype,name from master1 where  mastertype=2 and parentgrp in (" & MasterData.MasterName2Code(ReportFilters(0), 1, 0) & ")"
+            objrs = QueryExecutor.RunSqlQueryReturn(OpFieldc, 1)
             Dim closingPurchDebit As Double = 0, closingPurchCredit As Double = 0, OpAmt As Double = 0
             ProgressCounter = 1
 
@@ -221,7 +221,7 @@ Partial Public Class AccRepModule
                         Openwhere1 = Openwhere1 & " from master1 where mastertype=2 and code in (" & objrs.Fields("code").Value & ")"
                     End If
                     Openwhere1 = Openwhere1 & " ) as v "
-                    adorstmpcal = QueryExecutor2.RunSqlQueryReturn(Openwhere1, 1)
+                    adorstmpcal = QueryExecutor.RunSqlQueryReturn(Openwhere1, 1)
 
                     closingAmt = 0
                     ' The query selects one master by code, so this loop sees at most one row.
@@ -233,9 +233,9 @@ Partial Public Class AccRepModule
                         ' Every figure passes through FormatAmount2 with the company's decimal
                         ' places before it is added, so the totals are built from the same
                         ' values the cells show.
-                        If Not IsDBNull(adorstmpcal.Fields("bal").Value) = True Then OpAmt = OpAmt + CDbl(FormatAmount2(CDbl(adorstmpcal.Fields("bal").Value), CompanyInfo2.CurrencyDecimalPlace))
-                        If Not IsDBNull(adorstmpcal.Fields("debit").Value) = True Then closingPurchDebit = CDbl(FormatAmount2(CDbl(adorstmpcal.Fields("debit").Value), CompanyInfo2.CurrencyDecimalPlace)) Else closingPurchDebit = 0
-                        If Not IsDBNull(adorstmpcal.Fields("credit").Value) = True Then closingPurchCredit = CDbl(FormatAmount2(CDbl(adorstmpcal.Fields("credit").Value), CompanyInfo2.CurrencyDecimalPlace)) Else closingPurchCredit = 0
+                        If Not IsDBNull(adorstmpcal.Fields("bal").Value) = True Then OpAmt = OpAmt + CDbl(FormatAmount2(CDbl(adorstmpcal.Fields("bal").Value), DefaultInfoSettings.CurrencyDecimalPlace))
+                        If Not IsDBNull(adorstmpcal.Fields("debit").Value) = True Then closingPurchDebit = CDbl(FormatAmount2(CDbl(adorstmpcal.Fields("debit").Value), DefaultInfoSettings.CurrencyDecimalPlace)) Else closingPurchDebit = 0
+                        If Not IsDBNull(adorstmpcal.Fields("credit").Value) = True Then closingPurchCredit = CDbl(FormatAmount2(CDbl(adorstmpcal.Fields("credit").Value), DefaultInfoSettings.CurrencyDecimalPlace)) Else closingPurchCredit = 0
                         adorstmpcal.MoveNext()
                     Loop
                     ' The debit sum is negative, so adding it reduces the balance. For
@@ -255,14 +255,14 @@ Partial Public Class AccRepModule
                         ' string.
                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                         ' Footer totals always use 2 decimals, while the row cells use
-                        ' CompanyInfo2.CurrencyDecimalPlace.
+                        ' DefaultInfoSettings.CurrencyDecimalPlace.
                         Throw_Total_Footer(2) = FormatAmount2(CDbl(Throw_Total_Footer(2)) + OpAmt, 2)
 
                         ' Debits are stored negative and are negated here so the Debit column
                         ' shows a positive figure; a -200 sum prints as 200.
-                        records(3) = FormatAmount2(closingPurchDebit * -1, CompanyInfo2.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
+                        records(3) = FormatAmount2(closingPurchDebit * -1, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
                         Throw_Total_Footer(3) = FormatAmount2(CDbl(Throw_Total_Footer(3)) + (closingPurchDebit * -1), 2)
-                        records(4) = FormatAmount2(closingPurchCredit, CompanyInfo2.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
+                        records(4) = FormatAmount2(closingPurchCredit, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                         Throw_Total_Footer(4) = FormatAmount2(CDbl(Throw_Total_Footer(4)) + closingPurchCredit, 2)
                         records(5) = GetAmntWithSymb(closingAmt, Label11)
                         If Len(Trim(Throw_Total_Footer(5))) = 0 Then Throw_Total_Footer(5) = 0
@@ -356,7 +356,7 @@ Partial Public Class AccRepModule
                         Openwhere1 = Openwhere1 & " from master1 where mastertype=2 and parentgrp in (" & SubGroupCodes(objrs.Fields("code").Value) & " -1)"
                     End If
                     Openwhere1 = Openwhere1 & " ) as v "
-                    adorstmpcal = QueryExecutor2.RunSqlQueryReturn(Openwhere1, 1)
+                    adorstmpcal = QueryExecutor.RunSqlQueryReturn(Openwhere1, 1)
                     OpAmt = 0
                     closingPurchDebit = 0
                     closingPurchCredit = 0
@@ -367,9 +367,9 @@ Partial Public Class AccRepModule
                     While adorstmpcal.EOF = False
                         OpAmt = OpAmt + adorstmpcal.Fields("v12").Value
 
-                        If Not IsDBNull(adorstmpcal.Fields("bal").Value) = True Then OpAmt = OpAmt + CDbl(FormatAmount2(CDbl(adorstmpcal.Fields("bal").Value), CompanyInfo2.CurrencyDecimalPlace))
-                        If Not IsDBNull(adorstmpcal.Fields("debit").Value) = True Then closingPurchDebit = closingPurchDebit + CDbl(FormatAmount2(CDbl(adorstmpcal.Fields("debit").Value), CompanyInfo2.CurrencyDecimalPlace))
-                        If Not IsDBNull(adorstmpcal.Fields("credit").Value) = True Then closingPurchCredit = closingPurchCredit + CDbl(FormatAmount2(CDbl(adorstmpcal.Fields("credit").Value), CompanyInfo2.CurrencyDecimalPlace))
+                        If Not IsDBNull(adorstmpcal.Fields("bal").Value) = True Then OpAmt = OpAmt + CDbl(FormatAmount2(CDbl(adorstmpcal.Fields("bal").Value), DefaultInfoSettings.CurrencyDecimalPlace))
+                        If Not IsDBNull(adorstmpcal.Fields("debit").Value) = True Then closingPurchDebit = closingPurchDebit + CDbl(FormatAmount2(CDbl(adorstmpcal.Fields("debit").Value), DefaultInfoSettings.CurrencyDecimalPlace))
+                        If Not IsDBNull(adorstmpcal.Fields("credit").Value) = True Then closingPurchCredit = closingPurchCredit + CDbl(FormatAmount2(CDbl(adorstmpcal.Fields("credit").Value), DefaultInfoSettings.CurrencyDecimalPlace))
 
                         adorstmpcal.MoveNext()
                     End While
@@ -383,9 +383,9 @@ Partial Public Class AccRepModule
                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                         Throw_Total_Footer(2) = FormatAmount2(CDbl(Throw_Total_Footer(2)) + OpAmt, 2)
 
-                        records(3) = FormatAmount2(closingPurchDebit * -1, CompanyInfo2.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
+                        records(3) = FormatAmount2(closingPurchDebit * -1, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
                         Throw_Total_Footer(3) = FormatAmount2(CDbl(Throw_Total_Footer(3)) + (closingPurchDebit * -1), 2)
-                        records(4) = FormatAmount2(closingPurchCredit, CompanyInfo2.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
+                        records(4) = FormatAmount2(closingPurchCredit, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                         Throw_Total_Footer(4) = FormatAmount2(CDbl(Throw_Total_Footer(4)) + closingPurchCredit, 2)
                         records(5) = GetAmntWithSymb(closingAmt, Label11)
                         If Len(Trim(Throw_Total_Footer(5))) = 0 Then Throw_Total_Footer(5) = 0
@@ -406,8 +406,8 @@ Partial Public Class AccRepModule
         Else
             ' The per-row logic below repeats the All Groups branch, differing only in this
             ' query. Changes to either branch have to be made in both.
-            Dim OpFieldc As String = "Select code,parentgrp,mastertype,name from master1 where  parentgrp in (" & Masters.MasterName2Code(ReportFilters(0), 1, 0) & ")"
-            objrs = QueryExecutor2.RunSqlQueryReturn(OpFieldc, 1)
+            Dim OpFieldc As String = "Select code,parentgrp,mastertype,name from master1 where  parentgrp in (" & MasterData.MasterName2Code(ReportFilters(0), 1, 0) & ")"
+            objrs = QueryExecutor.RunSqlQueryReturn(OpFieldc, 1)
             Dim closingPurchDebit As Double = 0, closingPurchCredit As Double = 0, OpAmt As Double = 0
             ProgressCounter = 1
 
@@ -495,16 +495,16 @@ Partial Public Class AccRepModule
                         Openwhere1 = Openwhere1 & " from master1 where mastertype=2 and code in (" & objrs.Fields("code").Value & ")"
                     End If
                     Openwhere1 = Openwhere1 & " ) as v "
-                    adorstmpcal = QueryExecutor2.RunSqlQueryReturn(Openwhere1, 1)
+                    adorstmpcal = QueryExecutor.RunSqlQueryReturn(Openwhere1, 1)
 
                     closingAmt = 0
                     Do Until adorstmpcal.EOF = True
                         OpAmt = 0 : closingPurchDebit = 0 : closingPurchCredit = 0 : closingAmt = 0
 
                         OpAmt = adorstmpcal.Fields("v12").Value
-                        If Not IsDBNull(adorstmpcal.Fields("bal").Value) = True Then OpAmt = OpAmt + CDbl(FormatAmount2(CDbl(adorstmpcal.Fields("bal").Value), CompanyInfo2.CurrencyDecimalPlace))
-                        If Not IsDBNull(adorstmpcal.Fields("debit").Value) = True Then closingPurchDebit = CDbl(FormatAmount2(CDbl(adorstmpcal.Fields("debit").Value), CompanyInfo2.CurrencyDecimalPlace))
-                        If Not IsDBNull(adorstmpcal.Fields("credit").Value) = True Then closingPurchCredit = CDbl(FormatAmount2(CDbl(adorstmpcal.Fields("credit").Value), CompanyInfo2.CurrencyDecimalPlace))
+                        If Not IsDBNull(adorstmpcal.Fields("bal").Value) = True Then OpAmt = OpAmt + CDbl(FormatAmount2(CDbl(adorstmpcal.Fields("bal").Value), DefaultInfoSettings.CurrencyDecimalPlace))
+                        If Not IsDBNull(adorstmpcal.Fields("debit").Value) = True Then closingPurchDebit = CDbl(FormatAmount2(CDbl(adorstmpcal.Fields("debit").Value), DefaultInfoSettings.CurrencyDecimalPlace))
+                        If Not IsDBNull(adorstmpcal.Fields("credit").Value) = True Then closingPurchCredit = CDbl(FormatAmount2(CDbl(adorstmpcal.Fields("credit").Value), DefaultInfoSettings.CurrencyDecimalPlace))
                         adorstmpcal.MoveNext()
                     Loop
                     closingAmt = OpAmt + closingPurchDebit + closingPurchCredit
@@ -517,9 +517,9 @@ Partial Public Class AccRepModule
                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                         Throw_Total_Footer(2) = FormatAmount2(CDbl(Throw_Total_Footer(2)) + OpAmt, 2)
 
-                        records(3) = FormatAmount2(closingPurchDebit * -1, CompanyInfo2.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
+                        records(3) = FormatAmount2(closingPurchDebit * -1, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
                         Throw_Total_Footer(3) = FormatAmount2(CDbl(Throw_Total_Footer(3)) + (closingPurchDebit * -1), 2)
-                        records(4) = FormatAmount2(closingPurchCredit, CompanyInfo2.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
+                        records(4) = FormatAmount2(closingPurchCredit, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                         Throw_Total_Footer(4) = FormatAmount2(CDbl(Throw_Total_Footer(4)) + closingPurchCredit, 2)
                         records(5) = GetAmntWithSymb(closingAmt, Label11)
                         If Len(Trim(Throw_Total_Footer(5))) = 0 Then Throw_Total_Footer(5) = 0
@@ -603,7 +603,7 @@ Partial Public Class AccRepModule
                         Openwhere1 = Openwhere1 & " from master1 where mastertype=2 and parentgrp in (" & SubGroupCodes(objrs.Fields("code").Value) & " -1)"
                     End If
                     Openwhere1 = Openwhere1 & " ) as v "
-                    adorstmpcal = QueryExecutor2.RunSqlQueryReturn(Openwhere1, 1)
+                    adorstmpcal = QueryExecutor.RunSqlQueryReturn(Openwhere1, 1)
                     OpAmt = 0
                     closingPurchDebit = 0
                     closingPurchCredit = 0
@@ -611,9 +611,9 @@ Partial Public Class AccRepModule
                     While adorstmpcal.EOF = False
                         OpAmt = OpAmt + adorstmpcal.Fields("v12").Value
 
-                        If Not IsDBNull(adorstmpcal.Fields("bal").Value) = True Then OpAmt = OpAmt + CDbl(FormatAmount2(CDbl(adorstmpcal.Fields("bal").Value), CompanyInfo2.CurrencyDecimalPlace))
-                        If Not IsDBNull(adorstmpcal.Fields("debit").Value) = True Then closingPurchDebit = closingPurchDebit + CDbl(FormatAmount2(CDbl(adorstmpcal.Fields("debit").Value), CompanyInfo2.CurrencyDecimalPlace))
-                        If Not IsDBNull(adorstmpcal.Fields("credit").Value) = True Then closingPurchCredit = closingPurchCredit + CDbl(FormatAmount2(CDbl(adorstmpcal.Fields("credit").Value), CompanyInfo2.CurrencyDecimalPlace))
+                        If Not IsDBNull(adorstmpcal.Fields("bal").Value) = True Then OpAmt = OpAmt + CDbl(FormatAmount2(CDbl(adorstmpcal.Fields("bal").Value), DefaultInfoSettings.CurrencyDecimalPlace))
+                        If Not IsDBNull(adorstmpcal.Fields("debit").Value) = True Then closingPurchDebit = closingPurchDebit + CDbl(FormatAmount2(CDbl(adorstmpcal.Fields("debit").Value), DefaultInfoSettings.CurrencyDecimalPlace))
+                        If Not IsDBNull(adorstmpcal.Fields("credit").Value) = True Then closingPurchCredit = closingPurchCredit + CDbl(FormatAmount2(CDbl(adorstmpcal.Fields("credit").Value), DefaultInfoSettings.CurrencyDecimalPlace))
 
                         adorstmpcal.MoveNext()
                     End While
@@ -627,9 +627,9 @@ Partial Public Class AccRepModule
                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                         Throw_Total_Footer(2) = FormatAmount2(CDbl(Throw_Total_Footer(2)) + OpAmt, 2)
 
-                        records(3) = FormatAmount2(closingPurchDebit * -1, CompanyInfo2.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
+                        records(3) = FormatAmount2(closingPurchDebit * -1, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
                         Throw_Total_Footer(3) = FormatAmount2(CDbl(Throw_Total_Footer(3)) + (closingPurchDebit * -1), 2)
-                        records(4) = FormatAmount2(closingPurchCredit, CompanyInfo2.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
+                        records(4) = FormatAmount2(closingPurchCredit, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                         Throw_Total_Footer(4) = FormatAmount2(CDbl(Throw_Total_Footer(4)) + closingPurchCredit, 2)
                         records(5) = GetAmntWithSymb(closingAmt, Label11)
                         If Len(Trim(Throw_Total_Footer(5))) = 0 Then Throw_Total_Footer(5) = 0

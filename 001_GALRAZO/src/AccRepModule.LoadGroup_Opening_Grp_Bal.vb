@@ -136,7 +136,7 @@ Partial Public Class AccRepModule
                 strSQL = strSQL & " from master1 where mastertype=2 and parentgrp in (select code from master1 where mastertype=1 and (name='" & Replace(CStr(ReportFilters.Item(0)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters.Item(0)), "'", "''") & "' ))"
                 ' The parentgrp 117 exclusion applies only when this config flag is on and filter
                 ' 6 is not "Y". When the flag is off, filter 6 has no effect.
-                If AccountConfig.CreditBalUnderCrGrp = True Then
+                If AccountSettings.CreditBalUnderCrGrp = True Then
                     If ReportFilters.Item(6) = "Y" Then
                         strSQL = strSQL + " "
                     Else
@@ -144,14 +144,14 @@ Partial Public Class AccRepModule
                     End If
                 End If
                 ' The same rule applies to parentgrp 116, using DebitBalUnderDrGrp and filter 7.
-                If AccountConfig.DebitBalUnderDrGrp = True Then
+                If AccountSettings.DebitBalUnderDrGrp = True Then
                     If ReportFilters.Item(7) = "Y" Then
                         strSQL = strSQL + " "
                     Else
                         strSQL = strSQL + " and parentgrp not in(116)"
                     End If
                 End If
-                MasterRs = QueryExecutor2.RunSqlQueryReturn(strSQL, 1)
+                MasterRs = QueryExecutor.RunSqlQueryReturn(strSQL, 1)
                 ProgressCounter = 1
                 Do While Not MasterRs.EOF
                     If ReportState.reportAbort = True Then
@@ -172,7 +172,7 @@ Partial Public Class AccRepModule
                     ' The subquery gives NULL when no transaction matches, and that is read as a
                     ' zero movement.
                     If IsDBNull(MasterRs.Fields("bal").Value) = False Then
-                        TempValueClose = (FormatAmount2(MasterRs.Fields("bal").Value, CompanyInfo2.CurrencyDecimalPlace))
+                        TempValueClose = (FormatAmount2(MasterRs.Fields("bal").Value, DefaultInfoSettings.CurrencyDecimalPlace))
                     Else
                         TempValueClose = (0)
                     End If
@@ -187,13 +187,13 @@ Partial Public Class AccRepModule
                         ' give -300, shown as Debit 300. A zero total leaves both amount cells
                         ' blank.
                         If TotalAmountClosing < 0 Then
-                            BrokenArray(2) = FormatAmount2(TotalAmountClosing * -1, CompanyInfo2.CurrencyDecimalPlace)
+                            BrokenArray(2) = FormatAmount2(TotalAmountClosing * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                             ' A blank footer cell is read as 0 before adding. The running totals
                             ' are always rounded to 2 places, whatever CurrencyDecimalPlace is.
                             If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                             Throw_Total_Footer(2) = FormatAmount2(CDbl(Throw_Total_Footer(2)) + CDbl(TotalAmountClosing * -1), 2)
                         ElseIf TotalAmountClosing > 0 Then
-                            BrokenArray(3) = FormatAmount2(TotalAmountClosing, CompanyInfo2.CurrencyDecimalPlace)
+                            BrokenArray(3) = FormatAmount2(TotalAmountClosing, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
                             Throw_Total_Footer(3) = FormatAmount2(CDbl(Throw_Total_Footer(3)) + CDbl(TotalAmountClosing), 2)
                         End If
@@ -214,11 +214,11 @@ Partial Public Class AccRepModule
                             BrokenArray(0) = (MasterRs.Fields("name").Value)
                             BrokenArray(1) = ("Acc")
                             If TotalAmountClosing < 0 Then
-                                BrokenArray(2) = FormatAmount2(TotalAmountClosing * -1, CompanyInfo2.CurrencyDecimalPlace)
+                                BrokenArray(2) = FormatAmount2(TotalAmountClosing * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                                 Throw_Total_Footer(2) = FormatAmount2(CDbl(Throw_Total_Footer(2)) + CDbl(TotalAmountClosing * -1), 2)
                             ElseIf TotalAmountClosing > 0 Then
-                                BrokenArray(3) = FormatAmount2(TotalAmountClosing, CompanyInfo2.CurrencyDecimalPlace)
+                                BrokenArray(3) = FormatAmount2(TotalAmountClosing, DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
                                 Throw_Total_Footer(3) = FormatAmount2(CDbl(Throw_Total_Footer(3)) + CDbl(TotalAmountClosing), 2)
                             End If
@@ -240,7 +240,7 @@ Partial Public Class AccRepModule
                 ' under the chosen group.
                 strSQL = "Select code,name"
                 strSQL = strSQL & " from master1 where mastertype=1 and parentgrp in (select code from master1 where mastertype=1 and (name='" & Replace(CStr(ReportFilters.Item(0)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters.Item(0)), "'", "''") & "' ))"
-                MasterRs = QueryExecutor2.RunSqlQueryReturn(strSQL, 1)
+                MasterRs = QueryExecutor.RunSqlQueryReturn(strSQL, 1)
                 TotalAmountClosing = 0
                 ProgressCounter = 1
                 Do While Not MasterRs.EOF
@@ -285,14 +285,14 @@ Partial Public Class AccRepModule
                     ' IN list. The -1 keeps the list valid when the sub-group has no child groups.
                     ChildsSQL = ChildsSQL & " from master1 where mastertype=2 and parentgrp in (" & strConditionSQL & " -1)"
 
-                    If AccountConfig.CreditBalUnderCrGrp = True Then
+                    If AccountSettings.CreditBalUnderCrGrp = True Then
                         If ReportFilters.Item(6) = "Y" Then
                             ChildsSQL = ChildsSQL & " "
                         Else
                             ChildsSQL = ChildsSQL & " and parentgrp not in(117)"
                         End If
                     End If
-                    If AccountConfig.DebitBalUnderDrGrp = True Then
+                    If AccountSettings.DebitBalUnderDrGrp = True Then
                         If ReportFilters.Item(7) = "Y" Then
                             ChildsSQL = ChildsSQL & " "
                         Else
@@ -301,7 +301,7 @@ Partial Public Class AccRepModule
                     End If
 
 
-                    ChildRS = QueryExecutor2.RunSqlQueryReturn(ChildsSQL, 1)
+                    ChildRS = QueryExecutor.RunSqlQueryReturn(ChildsSQL, 1)
                     Do While Not ChildRS.EOF
                         If IsDBNull(ChildRS.Fields("bal").Value) = False Then
                             ChildBal = ChildRS.Fields("bal").Value
@@ -322,11 +322,11 @@ Partial Public Class AccRepModule
                         BrokenArray(0) = (MasterRs.Fields("name").Value)
                         BrokenArray(1) = ("Grp")
                         If TotalAmountClosing < 0 Then
-                            BrokenArray(2) = FormatAmount2(TotalAmountClosing * -1, CompanyInfo2.CurrencyDecimalPlace)
+                            BrokenArray(2) = FormatAmount2(TotalAmountClosing * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                             Throw_Total_Footer(2) = FormatAmount2(CDbl(Throw_Total_Footer(2)) + CDbl(TotalAmountClosing * -1), 2)
                         ElseIf TotalAmountClosing > 0 Then
-                            BrokenArray(3) = FormatAmount2(TotalAmountClosing, CompanyInfo2.CurrencyDecimalPlace)
+                            BrokenArray(3) = FormatAmount2(TotalAmountClosing, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
                             Throw_Total_Footer(3) = FormatAmount2(CDbl(Throw_Total_Footer(3)) + CDbl(TotalAmountClosing), 2)
                         End If
@@ -347,11 +347,11 @@ Partial Public Class AccRepModule
                             BrokenArray(0) = (MasterRs.Fields("name").Value)
                             BrokenArray(1) = ("Grp")
                             If TotalAmountClosing < 0 Then
-                                BrokenArray(2) = FormatAmount2(TotalAmountClosing * -1, CompanyInfo2.CurrencyDecimalPlace)
+                                BrokenArray(2) = FormatAmount2(TotalAmountClosing * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                                 Throw_Total_Footer(2) = FormatAmount2(CDbl(Throw_Total_Footer(2)) + CDbl(TotalAmountClosing * -1), 2)
                             ElseIf TotalAmountClosing > 0 Then
-                                BrokenArray(3) = FormatAmount2(TotalAmountClosing, CompanyInfo2.CurrencyDecimalPlace)
+                                BrokenArray(3) = FormatAmount2(TotalAmountClosing, DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
                                 Throw_Total_Footer(3) = FormatAmount2(CDbl(Throw_Total_Footer(3)) + CDbl(TotalAmountClosing), 2)
                             End If
@@ -389,14 +389,14 @@ Partial Public Class AccRepModule
                     End If
                 End If
                 strSQL = strSQL & " from master1 where mastertype=2"
-                If AccountConfig.CreditBalUnderCrGrp = True Then
+                If AccountSettings.CreditBalUnderCrGrp = True Then
                     If ReportFilters.Item(6) = "Y" Then
                         strSQL = strSQL + " "
                     Else
                         strSQL = strSQL + " and parentgrp not in(117)"
                     End If
                 End If
-                If AccountConfig.DebitBalUnderDrGrp = True Then
+                If AccountSettings.DebitBalUnderDrGrp = True Then
                     If ReportFilters.Item(7) = "Y" Then
                         strSQL = strSQL + " "
                     Else
@@ -407,7 +407,7 @@ Partial Public Class AccRepModule
                 ' This uses the same name-or-alias match as the sub-group query, so both passes
                 ' look under the same group.
                 strSQL = strSQL & " and parentgrp in (select code from master1 where mastertype=1 and (name='" & Replace(CStr(ReportFilters.Item(0)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters.Item(0)), "'", "''") & "' ))"
-                MasterRs = QueryExecutor2.RunSqlQueryReturn(strSQL, 1)
+                MasterRs = QueryExecutor.RunSqlQueryReturn(strSQL, 1)
                 Do While Not MasterRs.EOF
                     BrokenArray(0) = ""
                     BrokenArray(1) = ""
@@ -415,7 +415,7 @@ Partial Public Class AccRepModule
                     BrokenArray(3) = ""
                     BrokenArray(4) = ""
                     If IsDBNull(MasterRs.Fields("bal").Value) = False Then
-                        TempBalClose = (FormatAmount2(MasterRs.Fields("bal").Value, CompanyInfo2.CurrencyDecimalPlace))
+                        TempBalClose = (FormatAmount2(MasterRs.Fields("bal").Value, DefaultInfoSettings.CurrencyDecimalPlace))
                     Else
                         TempBalClose = (0)
                     End If
@@ -427,11 +427,11 @@ Partial Public Class AccRepModule
                         BrokenArray(0) = (MasterRs.Fields("name").Value)
                         BrokenArray(1) = ("Acc")
                         If TotalAmountClosing < 0 Then
-                            BrokenArray(2) = FormatAmount2(TotalAmountClosing * -1, CompanyInfo2.CurrencyDecimalPlace)
+                            BrokenArray(2) = FormatAmount2(TotalAmountClosing * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                             Throw_Total_Footer(2) = FormatAmount2(CDbl(Throw_Total_Footer(2)) + CDbl(TotalAmountClosing * -1), 2)
                         ElseIf TotalAmountClosing > 0 Then
-                            BrokenArray(3) = FormatAmount2(TotalAmountClosing, CompanyInfo2.CurrencyDecimalPlace)
+                            BrokenArray(3) = FormatAmount2(TotalAmountClosing, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
                             Throw_Total_Footer(3) = FormatAmount2(CDbl(Throw_Total_Footer(3)) + CDbl(TotalAmountClosing), 2)
                         End If
@@ -447,11 +447,11 @@ Partial Public Class AccRepModule
                             BrokenArray(0) = (MasterRs.Fields("name").Value)
                             BrokenArray(1) = ("Acc")
                             If TotalAmountClosing < 0 Then
-                                BrokenArray(2) = FormatAmount2(TotalAmountClosing * -1, CompanyInfo2.CurrencyDecimalPlace)
+                                BrokenArray(2) = FormatAmount2(TotalAmountClosing * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                                 Throw_Total_Footer(2) = FormatAmount2(CDbl(Throw_Total_Footer(2)) + CDbl(TotalAmountClosing * -1), 2)
                             ElseIf TotalAmountClosing > 0 Then
-                                BrokenArray(3) = FormatAmount2(TotalAmountClosing, CompanyInfo2.CurrencyDecimalPlace)
+                                BrokenArray(3) = FormatAmount2(TotalAmountClosing, DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
                                 Throw_Total_Footer(3) = FormatAmount2(CDbl(Throw_Total_Footer(3)) + CDbl(TotalAmountClosing), 2)
                             End If

@@ -64,7 +64,7 @@ Partial Public Class AccRepModule
         TmpQry = TmpQry & " where mastertype=1 and parentgrp in (select code from master1 where mastertype=1 and (name='" & Replace(CStr(ReportFilters.Item(0)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters.Item(0)), "'", "''") & "') )"
 
 
-        rec1 = QueryExecutor2.RunSqlQueryReturn(TmpQry, 1)
+        rec1 = QueryExecutor.RunSqlQueryReturn(TmpQry, 1)
 
 
 
@@ -95,11 +95,11 @@ Partial Public Class AccRepModule
             TmpQry1 = TmpQry1 & " group by mastercode1 ) as bal "
             TmpQry1 = TmpQry1 & " from master1 "
             TmpQry1 = TmpQry1 & " where mastertype=2 and parentgrp in (" & GrpMastCode & " -1 )"
-            rec2 = QueryExecutor2.RunSqlQueryReturn(TmpQry1, 1)
+            rec2 = QueryExecutor.RunSqlQueryReturn(TmpQry1, 1)
 
             Do While Not rec2.EOF
                 If Not IsDBNull(rec2.Fields("bal").Value) Then
-                    curopandbal = FormatAmount2(rec2.Fields("bal").Value, CompanyInfo2.CurrencyDecimalPlace)
+                    curopandbal = FormatAmount2(rec2.Fields("bal").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                 Else
                     curopandbal = 0
                 End If
@@ -119,13 +119,13 @@ Partial Public Class AccRepModule
                 ' Negative totals go to the Debit column as positive figures, positive totals go
                 ' to Credit.
                 If Totbal < 0 Then
-                    RowContents(2) = FormatAmount2((Totbal * -1), CompanyInfo2.CurrencyDecimalPlace)
+                    RowContents(2) = FormatAmount2((Totbal * -1), DefaultInfoSettings.CurrencyDecimalPlace)
                     ' A blank footer is set to 0 first, because CDbl of an empty string throws.
                     ' Footer totals are kept at 2 decimals.
                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                     Throw_Total_Footer(2) = FormatAmount2(CDbl(Throw_Total_Footer(2)) + CDbl(Totbal * -1), 2) & ""
                 ElseIf Totbal > 0 Then
-                    RowContents(3) = FormatAmount2(Totbal, CompanyInfo2.CurrencyDecimalPlace)
+                    RowContents(3) = FormatAmount2(Totbal, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
                     Throw_Total_Footer(3) = FormatAmount2(CDbl(Throw_Total_Footer(3)) + CDbl(Totbal), 2) & ""
                 End If
@@ -139,11 +139,11 @@ Partial Public Class AccRepModule
                     RowContents(0) = rec1.Fields("name").Value
                     RowContents(1) = "Grp"
                     If Totbal < 0 Then
-                        RowContents(2) = FormatAmount2((Totbal * -1), CompanyInfo2.CurrencyDecimalPlace)
+                        RowContents(2) = FormatAmount2((Totbal * -1), DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                         Throw_Total_Footer(2) = FormatAmount2(CDbl(Throw_Total_Footer(2)) + CDbl(Totbal * -1), 2) & ""
                     ElseIf Totbal > 0 Then
-                        RowContents(3) = FormatAmount2(Totbal, CompanyInfo2.CurrencyDecimalPlace)
+                        RowContents(3) = FormatAmount2(Totbal, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
                         Throw_Total_Footer(3) = FormatAmount2(CDbl(Throw_Total_Footer(3)) + CDbl(Totbal), 2) & ""
                     End If
@@ -168,13 +168,13 @@ Partial Public Class AccRepModule
         ' subgroups are already counted in the group rows above.
         tmpquery2 = tmpquery2 & " where mastertype=2 and parentgrp in (select code from master1 where mastertype=1 and (name='" & Replace(CStr(ReportFilters.Item(0)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters.Item(0)), "'", "''") & "' ))"
 
-        rec3 = QueryExecutor2.RunSqlQueryReturn(tmpquery2, 1)
+        rec3 = QueryExecutor.RunSqlQueryReturn(tmpquery2, 1)
 
         Do While Not rec3.EOF
             RowContents(0) = "" : RowContents(1) = ""
             RowContents(2) = "" : RowContents(3) = "" : RowContents(4) = ""
             If Not IsDBNull(rec3.Fields("bal").Value) Then
-                accopandbal = FormatAmount2(rec3.Fields("bal").Value, CompanyInfo2.CurrencyDecimalPlace)
+                accopandbal = FormatAmount2(rec3.Fields("bal").Value, DefaultInfoSettings.CurrencyDecimalPlace)
             Else
                 accopandbal = 0
             End If
@@ -183,34 +183,34 @@ Partial Public Class AccRepModule
                 RowContents(0) = rec3.Fields("nam").Value
                 RowContents(1) = "Acc"
                 If Totbal2 < 0 Then
-                    RowContents(2) = FormatAmount2((Totbal2 * -1), CompanyInfo2.CurrencyDecimalPlace)
+                    RowContents(2) = FormatAmount2((Totbal2 * -1), DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                     Throw_Total_Footer(2) = FormatAmount2(CDbl(Throw_Total_Footer(2)) + CDbl(Totbal2 * -1), 2) & ""
                 ElseIf Totbal2 > 0 Then
-                    RowContents(3) = FormatAmount2(Totbal2, CompanyInfo2.CurrencyDecimalPlace)
+                    RowContents(3) = FormatAmount2(Totbal2, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
                     Throw_Total_Footer(3) = FormatAmount2(CDbl(Throw_Total_Footer(3)) + CDbl(Totbal2), 2) & ""
                 End If
                 LIstRow = New ListViewItem(RowContents)
                 ' Account rows drill into Rep5026 for the single account, with its trailing flags
                 ' all "N".
-                LIstRow.Tag = "Rep5026;" & Masters.MasterCode2Name(rec3.Fields("code").Value) & ";" & ReportFilters.Item(1) & ";" & ReportFilters.Item(2) & ";" & "Single Account (Auto)" & ";" & "N;N;N;N;N;N;"
+                LIstRow.Tag = "Rep5026;" & MasterData.MasterCode2Name(rec3.Fields("code").Value) & ";" & ReportFilters.Item(1) & ";" & ReportFilters.Item(2) & ";" & "Single Account (Auto)" & ";" & "N;N;N;N;N;N;"
                 MastList.Items.Add(LIstRow)
             Else
                 If Totbal2 <> 0 Then
                     RowContents(0) = rec3.Fields("nam").Value
                     RowContents(1) = "Acc"
                     If Totbal2 < 0 Then
-                        RowContents(2) = FormatAmount2((Totbal2 * -1), CompanyInfo2.CurrencyDecimalPlace)
+                        RowContents(2) = FormatAmount2((Totbal2 * -1), DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                         Throw_Total_Footer(2) = FormatAmount2(CDbl(Throw_Total_Footer(2)) + CDbl(Totbal2 * -1), 2) & ""
                     ElseIf Totbal2 > 0 Then
-                        RowContents(3) = FormatAmount2(Totbal2, CompanyInfo2.CurrencyDecimalPlace)
+                        RowContents(3) = FormatAmount2(Totbal2, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
                         Throw_Total_Footer(3) = FormatAmount2(CDbl(Throw_Total_Footer(3)) + CDbl(Totbal2), 2) & ""
                     End If
                     LIstRow = New ListViewItem(RowContents)
-                    LIstRow.Tag = "Rep5026;" & Masters.MasterCode2Name(rec3.Fields("code").Value) & ";" & ReportFilters.Item(1) & ";" & ReportFilters.Item(2) & ";" & "Single Account (Auto)" & ";" & "N;N;N;N;N;N;"
+                    LIstRow.Tag = "Rep5026;" & MasterData.MasterCode2Name(rec3.Fields("code").Value) & ";" & ReportFilters.Item(1) & ";" & ReportFilters.Item(2) & ";" & "Single Account (Auto)" & ";" & "N;N;N;N;N;N;"
                     MastList.Items.Add(LIstRow)
                 End If
             End If

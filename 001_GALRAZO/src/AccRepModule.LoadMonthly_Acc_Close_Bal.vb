@@ -86,19 +86,19 @@ Partial Public Class AccRepModule
 
             rat = "Select code,v12 from master1 where code in (select code from master1 where mastertype=2 and (name='" & AccName & "' or alias='" & AccName & "' ))"
 
-            RS2 = AppGlobals.QueryExecutor2.RunSqlQueryReturn(rat, 1)
+            RS2 = AppGlobals.QueryExecutor.RunSqlQueryReturn(rat, 1)
             RS3 = New Recordset
 
             Dim sef As String
 
             sef = "Select mastercode1,sum(v3) as bal from tran2 where mastercode1 in (select code from master1 where mastertype=2 and (name='" & AccName & "' or alias='" & AccName & "' )) and " & c & " group by mastercode1"
-            RS3 = AppGlobals.QueryExecutor2.RunSqlQueryReturn(sef, 1)
+            RS3 = AppGlobals.QueryExecutor.RunSqlQueryReturn(sef, 1)
 
             ' When nothing was posted before the start month, or the sum is null, the opening
             ' amount is 0.
             If RS3.RecordCount > 0 Then
                 If Not IsDBNull(RS3.Fields("bal").Value) Then
-                    hold_opening = NumberToWords.FormatAmount2(CDbl(RS3.Fields("bal").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                    hold_opening = NumberToWords.FormatAmount2(CDbl(RS3.Fields("bal").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                 Else
                     hold_opening = 0
                 End If
@@ -192,7 +192,7 @@ Partial Public Class AccRepModule
 
             SQLQuery = SQLQuery & " GROUP BY month(dated), mastercode1, dated ) as v group by m,mastercode1"
 
-            RS1 = AppGlobals.QueryExecutor2.RunSqlQueryReturn(SQLQuery, 1)
+            RS1 = AppGlobals.QueryExecutor.RunSqlQueryReturn(SQLQuery, 1)
 
             Dim LSec As Object
             itmcnt2 = 1
@@ -217,7 +217,7 @@ Partial Public Class AccRepModule
                 a(4) = ""   '' Blank.
 
                 If Not IsDBNull(RS1.Fields("balance").Value) Then
-                    LSec = NumberToWords.FormatAmount2(CDbl(RS1.Fields("balance").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                    LSec = NumberToWords.FormatAmount2(CDbl(RS1.Fields("balance").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                 Else
                     LSec = 0
                 End If
@@ -294,7 +294,7 @@ Partial Public Class AccRepModule
                 TotMast = New ListViewItem(a)
                 ' The Tag is one semicolon-separated string in which the month name fills two
                 ' consecutive fields.
-                TotMast.Tag = "Rep5026;" & AppGlobals.Masters.MasterCode2Name(CLng(RS1.Fields("mastercode1").Value)) & ";" & fld_name & ";" & fld_name & ";Name;Single Account (Auto);" & "N;N;N;N;N;N;" & "All Entries;N;N;N;N;N;"
+                TotMast.Tag = "Rep5026;" & AppGlobals.MasterData.MasterCode2Name(CLng(RS1.Fields("mastercode1").Value)) & ";" & fld_name & ";" & fld_name & ";Name;Single Account (Auto);" & "N;N;N;N;N;N;" & "All Entries;N;N;N;N;N;"
 
                 MastList.Items.Add(TotMast)
 

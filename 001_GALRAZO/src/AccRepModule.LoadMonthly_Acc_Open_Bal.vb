@@ -79,11 +79,11 @@ Partial Public Class AccRepModule
         ' literals below.
         AccFilter = Replace(ReportFilters(0) & "", "'", "''")
         sql2211 = "Select code,v12 from master1 where code in (select code from master1 where mastertype=2 and (name='" & AccFilter & "' or alias='" & AccFilter & "' ))"
-        rsMaster = QueryExecutor2.RunSqlQueryReturn(sql2211, 1)
+        rsMaster = QueryExecutor.RunSqlQueryReturn(sql2211, 1)
 
         rsCompany = New ADODB.Recordset
         sql221 = "Select mastercode1,sum(v3) as bal from tran2 where mastercode1 in (select code from master1 where mastertype=2 and (name='" & AccFilter & "' or alias='" & AccFilter & "' )) and " & BalDate & "   and trantype = 0 group by mastercode1"
-        rsCompany = QueryExecutor2.RunSqlQueryReturn(sql221, 1)
+        rsCompany = QueryExecutor.RunSqlQueryReturn(sql221, 1)
 
         If rsCompany.RecordCount > 0 Then
             If Not IsDBNull(rsCompany.Fields("bal").Value) Then
@@ -126,7 +126,7 @@ Partial Public Class AccRepModule
         sql = sql & " WHERE mastercode1 in (select code from master1 where mastertype=2 and (name='" & AccFilter & "' or alias='" & AccFilter & "' )) and " & BalDate & "  and trantype = 0 "
         sql = sql & " GROUP BY month(dated), mastercode1, dated "
 
-        rsTrial_day_Load_Balance = QueryExecutor2.RunSqlQueryReturn(sql, 1)
+        rsTrial_day_Load_Balance = QueryExecutor.RunSqlQueryReturn(sql, 1)
 
         Counter = 1
         CurrentBalance = 0
@@ -144,7 +144,7 @@ Partial Public Class AccRepModule
             ColumnDetails_RatioAnalysis(4) = ""
 
             If Not IsDBNull(rsTrial_day_Load_Balance.Fields("bal").Value) Then
-                OpenBal = FormatAmount2(rsTrial_day_Load_Balance.Fields("bal").Value, CompanyInfo2.CurrencyDecimalPlace)
+                OpenBal = FormatAmount2(rsTrial_day_Load_Balance.Fields("bal").Value, DefaultInfoSettings.CurrencyDecimalPlace)
             Else
                 OpenBal = 0
             End If
@@ -160,13 +160,13 @@ Partial Public Class AccRepModule
 
             If Not IsDBNull(rsTrial_day_Load_Balance.Fields("debitbal").Value) Then
                 ' Debits are stored negative and are negated here to display as positive amounts.
-                ColumnDetails_RatioAnalysis(1) = FormatAmount2(rsTrial_day_Load_Balance.Fields("debitbal").Value * -1, CompanyInfo2.CurrencyDecimalPlace)
+                ColumnDetails_RatioAnalysis(1) = FormatAmount2(rsTrial_day_Load_Balance.Fields("debitbal").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
             Else
                 ColumnDetails_RatioAnalysis(1) = FormatAmount2(0, 2)
             End If
 
             If Not IsDBNull(rsTrial_day_Load_Balance.Fields("creditbal").Value) Then
-                ColumnDetails_RatioAnalysis(2) = FormatAmount2(rsTrial_day_Load_Balance.Fields("creditbal").Value, CompanyInfo2.CurrencyDecimalPlace)
+                ColumnDetails_RatioAnalysis(2) = FormatAmount2(rsTrial_day_Load_Balance.Fields("creditbal").Value, DefaultInfoSettings.CurrencyDecimalPlace)
             Else
                 ColumnDetails_RatioAnalysis(2) = FormatAmount2(0, 2)
             End If
@@ -177,7 +177,7 @@ Partial Public Class AccRepModule
             AccName = MonthNameIntLatterConvert(rsTrial_day_Load_Balance.Fields(0).Value, False)
 
             Item = New System.Windows.Forms.ListViewItem(ColumnDetails_RatioAnalysis)
-            Item.Tag = "Rep5026;" & Masters.MasterCode2Name(rsTrial_day_Load_Balance.Fields("mastercode1").Value) & ";" & AccName & ";" & AccName & ";" & "Name" & ";Single Account (Auto);N;N;N;N;N;N;"
+            Item.Tag = "Rep5026;" & MasterData.MasterCode2Name(rsTrial_day_Load_Balance.Fields("mastercode1").Value) & ";" & AccName & ";" & AccName & ";" & "Name" & ";Single Account (Auto);N;N;N;N;N;N;"
             MastList.Items.Add(Item)
             rsTrial_day_Load_Balance.MoveNext()
             ' Setting this after the first row keeps the opening balance from being added again.

@@ -67,14 +67,14 @@ Partial Public Class AccRepModule
         DeptString = " and Vchtype not in (" & 12 & "," & 13 & "," & 27 & "," & 26 & ",36 "
         ' With pure inventory vouchers on, types 11, 4 and 5 are each left out only while their
         ' own option is off. With it off, all three are always left out.
-        If AppSettings.AccountingPureInventoryVch = True Then
-            If AppSettings.udtInvPureInventoryDet.EnablePureInvMatIssue = False Then
+        If InventorySettings.AccountingPureInventoryVch = True Then
+            If InventorySettings.udtInvPureInventoryDet.EnablePureInvMatIssue = False Then
                 DeptString = DeptString & "," & 11
             End If
-            If AppSettings.udtInvPureInventoryDet.EnablePureInvMatRece = False Then
+            If InventorySettings.udtInvPureInventoryDet.EnablePureInvMatRece = False Then
                 DeptString = DeptString & "," & 4
             End If
-            If AppSettings.udtInvPureInventoryDet.EnablePureInvStkTrans = False Then
+            If InventorySettings.udtInvPureInventoryDet.EnablePureInvStkTrans = False Then
                 DeptString = DeptString & "," & 5
             End If
         Else
@@ -88,7 +88,7 @@ Partial Public Class AccRepModule
 
             ' Only top-level groups, those with parentgrp 0, are read in this branch.
             sqlstring = " select code, name from master1 where mastertype=1 and parentgrp=0 order by name"
-            MasterRs = QueryExecutor2.RunSqlQueryReturn(sqlstring, 1)
+            MasterRs = QueryExecutor.RunSqlQueryReturn(sqlstring, 1)
             ProgressCounter = 1
             While Not MasterRs.EOF
                 ' An abort stops between groups. The rows added so far stay, and the final flag
@@ -123,7 +123,7 @@ Partial Public Class AccRepModule
                     balquery = balquery & " from master1 where mastertype=2 and parentgrp in (" & DeptMastTrackCode & "-1) "
                     ' When the config flag is on and filter 5 (or filter 6 for the debit side) is
                     ' not "Y", ledgers under parent 117 (or 116) are dropped from every group.
-                    If AccountConfig.CreditBalUnderCrGrp = True Then
+                    If AccountSettings.CreditBalUnderCrGrp = True Then
                         If ReportFilters(5) = "Y" Then
                             balquery = balquery & " "
                         Else
@@ -131,7 +131,7 @@ Partial Public Class AccRepModule
 
                         End If
                     End If
-                    If AccountConfig.DebitBalUnderDrGrp = True Then
+                    If AccountSettings.DebitBalUnderDrGrp = True Then
                         If ReportFilters(6) = "Y" Then
                             balquery = balquery & " "
                         Else
@@ -158,7 +158,7 @@ Partial Public Class AccRepModule
 
                     balquery = balquery & " ,(select sum(v3) from tran2  where  tran2.mastercode1=master1.code and " & BalDated & " " & DeptString & "  group by  mastercode1 ) as bal"
                     balquery = balquery & "  from master1 where mastertype=2 and parentgrp in (" & DeptMastTrackCode & "-1) "
-                    If AccountConfig.CreditBalUnderCrGrp = True Then
+                    If AccountSettings.CreditBalUnderCrGrp = True Then
                         If ReportFilters(5) = "Y" Then
                             balquery = balquery & " "
                         Else
@@ -166,7 +166,7 @@ Partial Public Class AccRepModule
 
                         End If
                     End If
-                    If AccountConfig.DebitBalUnderDrGrp = True Then
+                    If AccountSettings.DebitBalUnderDrGrp = True Then
                         If ReportFilters(6) = "Y" Then
                             balquery = balquery & " "
                         Else
@@ -176,7 +176,7 @@ Partial Public Class AccRepModule
                     End If
                 End If
 
-                DatRs = QueryExecutor2.RunSqlQueryReturn(balquery, 1)
+                DatRs = QueryExecutor.RunSqlQueryReturn(balquery, 1)
 
                 While Not DatRs.EOF
                     If Not IsDBNull(DatRs.Fields("bal").Value) Then
@@ -199,7 +199,7 @@ Partial Public Class AccRepModule
                     ' A negative balance goes under Debit Balance with its sign removed, and a
                     ' positive one goes under Credit Balance.
                     If Balance < 0 Then
-                        strings(1) = FormatAmount2(Balance * -1, CompanyInfo2.CurrencyDecimalPlace)
+                        strings(1) = FormatAmount2(Balance * -1, DefaultInfoSettings.CurrencyDecimalPlace)
 
                         ' The footer totals are kept as strings; a blank one is set to 0 before it
                         ' is converted and added to.
@@ -208,15 +208,15 @@ Partial Public Class AccRepModule
                         End If
 
                         ' The running total is formatted to CurrencyDecimalPlace, as the rows are.
-                        Throw_Total_Footer(1) = FormatAmount2(CDbl(Throw_Total_Footer(1)) + CDbl(Balance * -1), CompanyInfo2.CurrencyDecimalPlace)
+                        Throw_Total_Footer(1) = FormatAmount2(CDbl(Throw_Total_Footer(1)) + CDbl(Balance * -1), DefaultInfoSettings.CurrencyDecimalPlace)
 
 
                     ElseIf Balance > 0 Then
-                        strings(2) = FormatAmount2(Balance, CompanyInfo2.CurrencyDecimalPlace)
+                        strings(2) = FormatAmount2(Balance, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then
                             Throw_Total_Footer(2) = 0
                         End If
-                        Throw_Total_Footer(2) = FormatAmount2(CDbl(Throw_Total_Footer(2)) + CDbl(Balance), CompanyInfo2.CurrencyDecimalPlace)
+                        Throw_Total_Footer(2) = FormatAmount2(CDbl(Throw_Total_Footer(2)) + CDbl(Balance), DefaultInfoSettings.CurrencyDecimalPlace)
                     End If
                     item = New ListViewItem(strings)
                     ' The tag reads "GrpOpenGrpBal;<group name>;" followed by every report filter
@@ -234,21 +234,21 @@ Partial Public Class AccRepModule
 
                         strings(0) = MasterRs.Fields("name").Value
                         If Balance < 0 Then
-                            strings(1) = FormatAmount2(Balance * -1, CompanyInfo2.CurrencyDecimalPlace)
+                            strings(1) = FormatAmount2(Balance * -1, DefaultInfoSettings.CurrencyDecimalPlace)
 
                             If Len(Trim(Throw_Total_Footer(1))) = 0 Then
                                 Throw_Total_Footer(1) = 0
                             End If
 
-                            Throw_Total_Footer(1) = FormatAmount2(CDbl(Throw_Total_Footer(1)) + CDbl(Balance * -1), CompanyInfo2.CurrencyDecimalPlace)
+                            Throw_Total_Footer(1) = FormatAmount2(CDbl(Throw_Total_Footer(1)) + CDbl(Balance * -1), DefaultInfoSettings.CurrencyDecimalPlace)
 
 
                         ElseIf Balance > 0 Then
-                            strings(2) = FormatAmount2(Balance, CompanyInfo2.CurrencyDecimalPlace)
+                            strings(2) = FormatAmount2(Balance, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(2))) = 0 Then
                                 Throw_Total_Footer(2) = 0
                             End If
-                            Throw_Total_Footer(2) = FormatAmount2(CDbl(Throw_Total_Footer(2)) + CDbl(Balance), CompanyInfo2.CurrencyDecimalPlace)
+                            Throw_Total_Footer(2) = FormatAmount2(CDbl(Throw_Total_Footer(2)) + CDbl(Balance), DefaultInfoSettings.CurrencyDecimalPlace)
                         End If
                         item = New ListViewItem(strings)
                         item.Tag = "GrpOpenGrpBal;" & MasterRs.Fields("name").Value & ";"
@@ -272,7 +272,7 @@ Partial Public Class AccRepModule
             ' Here every group gets its own row, but only ledgers whose parentgrp is that group's
             ' code are added, so a sub-group's ledgers are not counted in its parent's row.
             sqlstring = " select code, name from master1 where mastertype=1  order by name"
-            MasterRs = QueryExecutor2.RunSqlQueryReturn(sqlstring, 1)
+            MasterRs = QueryExecutor.RunSqlQueryReturn(sqlstring, 1)
 
             ProgressCounter = 1
             While Not MasterRs.EOF
@@ -304,7 +304,7 @@ Partial Public Class AccRepModule
                     balquery = balquery & " and dated < " & FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                     balquery = balquery & "" & DeptString & " group by  mastercode1 ) as bal"
                     balquery = balquery & " from master1 where mastertype=2 and parentgrp in (" & MasterRs.Fields("code").Value & ") "
-                    If AccountConfig.CreditBalUnderCrGrp = True Then
+                    If AccountSettings.CreditBalUnderCrGrp = True Then
                         If ReportFilters(5) = "Y" Then
                             balquery = balquery & " "
                         Else
@@ -312,7 +312,7 @@ Partial Public Class AccRepModule
 
                         End If
                     End If
-                    If AccountConfig.DebitBalUnderDrGrp = True Then
+                    If AccountSettings.DebitBalUnderDrGrp = True Then
                         If ReportFilters(6) = "Y" Then
                             balquery = balquery & " "
                         Else
@@ -334,7 +334,7 @@ Partial Public Class AccRepModule
 
                     balquery = balquery & " ,(select sum(v3) from tran2  where tran2.mastercode1=master1.code and " & BalDated & "  " & DeptString & " group by  mastercode1 ) as bal"
                     balquery = balquery & "  from master1 where mastertype=2 and parentgrp in (" & MasterRs.Fields("code").Value & ") "
-                    If AccountConfig.CreditBalUnderCrGrp = True Then
+                    If AccountSettings.CreditBalUnderCrGrp = True Then
                         If ReportFilters(5) = "Y" Then
                             balquery = balquery & " "
                         Else
@@ -342,7 +342,7 @@ Partial Public Class AccRepModule
 
                         End If
                     End If
-                    If AccountConfig.DebitBalUnderDrGrp = True Then
+                    If AccountSettings.DebitBalUnderDrGrp = True Then
                         If ReportFilters(6) = "Y" Then
                             balquery = balquery & " "
                         Else
@@ -351,7 +351,7 @@ Partial Public Class AccRepModule
                     End If
                 End If
 
-                DatRs = QueryExecutor2.RunSqlQueryReturn(balquery, 1)
+                DatRs = QueryExecutor.RunSqlQueryReturn(balquery, 1)
 
                 While Not DatRs.EOF
                     If Not IsDBNull(DatRs.Fields("bal").Value) Then
@@ -372,21 +372,21 @@ Partial Public Class AccRepModule
                     strings(0) = MasterRs.Fields("name").Value
 
                     If Balance < 0 Then
-                        strings(1) = FormatAmount2(Balance * -1, CompanyInfo2.CurrencyDecimalPlace)
+                        strings(1) = FormatAmount2(Balance * -1, DefaultInfoSettings.CurrencyDecimalPlace)
 
                         If Len(Trim(Throw_Total_Footer(1))) = 0 Then
                             Throw_Total_Footer(1) = 0
                         End If
 
-                        Throw_Total_Footer(1) = FormatAmount2(CDbl(Throw_Total_Footer(1)) + CDbl(Balance * -1), CompanyInfo2.CurrencyDecimalPlace)
+                        Throw_Total_Footer(1) = FormatAmount2(CDbl(Throw_Total_Footer(1)) + CDbl(Balance * -1), DefaultInfoSettings.CurrencyDecimalPlace)
 
 
                     ElseIf Balance > 0 Then
-                        strings(2) = FormatAmount2(Balance, CompanyInfo2.CurrencyDecimalPlace)
+                        strings(2) = FormatAmount2(Balance, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then
                             Throw_Total_Footer(2) = 0
                         End If
-                        Throw_Total_Footer(2) = FormatAmount2(CDbl(Throw_Total_Footer(2)) + CDbl(Balance), CompanyInfo2.CurrencyDecimalPlace)
+                        Throw_Total_Footer(2) = FormatAmount2(CDbl(Throw_Total_Footer(2)) + CDbl(Balance), DefaultInfoSettings.CurrencyDecimalPlace)
                     End If
 
                     item = New ListViewItem(strings)
@@ -403,21 +403,21 @@ Partial Public Class AccRepModule
 
                         strings(0) = MasterRs.Fields("name").Value
                         If Balance < 0 Then
-                            strings(1) = FormatAmount2(Balance * -1, CompanyInfo2.CurrencyDecimalPlace)
+                            strings(1) = FormatAmount2(Balance * -1, DefaultInfoSettings.CurrencyDecimalPlace)
 
                             If Len(Trim(Throw_Total_Footer(1))) = 0 Then
                                 Throw_Total_Footer(1) = 0
                             End If
 
-                            Throw_Total_Footer(1) = FormatAmount2(CDbl(Throw_Total_Footer(1)) + CDbl(Balance * -1), CompanyInfo2.CurrencyDecimalPlace)
+                            Throw_Total_Footer(1) = FormatAmount2(CDbl(Throw_Total_Footer(1)) + CDbl(Balance * -1), DefaultInfoSettings.CurrencyDecimalPlace)
 
 
                         ElseIf Balance > 0 Then
-                            strings(2) = FormatAmount2(Balance, CompanyInfo2.CurrencyDecimalPlace)
+                            strings(2) = FormatAmount2(Balance, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(2))) = 0 Then
                                 Throw_Total_Footer(2) = 0
                             End If
-                            Throw_Total_Footer(2) = FormatAmount2(CDbl(Throw_Total_Footer(2)) + CDbl(Balance), CompanyInfo2.CurrencyDecimalPlace)
+                            Throw_Total_Footer(2) = FormatAmount2(CDbl(Throw_Total_Footer(2)) + CDbl(Balance), DefaultInfoSettings.CurrencyDecimalPlace)
                         End If
 
                         item = New ListViewItem(strings)

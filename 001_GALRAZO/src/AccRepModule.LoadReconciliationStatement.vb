@@ -63,13 +63,13 @@ Partial Public Class AccRepModule
         ' dated up to the period end. If both sums are null, mBnkAmount stays 0.
         QuryStr = "select sum(ledbal) as ledgerbal " & _
         " from (select sum(v12) as ledbal " & _
-        " from master1 where code=" & Masters.MasterName2Code(ReportFilters(0), 2, 0) & ""
-        QuryStr += " union all select sum(v8) as ledbal from tran2 where mastercode1=" & Masters.MasterName2Code(ReportFilters(0), 2, 0) & " and trantype = 0 " & _
+        " from master1 where code=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ""
+        QuryStr += " union all select sum(v8) as ledbal from tran2 where mastercode1=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and trantype = 0 " & _
         " and dated <= " & FormatDate(CDate(ReportFilters(2)), 0, False) & ""
         QuryStr += " ) as vv"
         Records = New ADODB.Recordset
 
-        Records = QueryExecutor2.RunSqlQueryReturn(QuryStr, 1)
+        Records = QueryExecutor.RunSqlQueryReturn(QuryStr, 1)
         ProgressCounter = 1
         mBnkAmount = 0.0
         If Records.RecordCount > 0 Then
@@ -119,9 +119,9 @@ Partial Public Class AccRepModule
         QuryStr2 += " from (select dps1,cDate,Cvch,DateDiff(" & SqlFindDateEnd & ", cDate, " & FormatDate(CDate(ReportFilters(2)), 0, False) & " ) AS IntervalResult "
         QuryStr2 += " from (select v8   as dps1,clrdated   as cDate,clrvch as cvch  from tran2 where vchtype in (9,14,19,15,16)  "
         QuryStr2 += " and dated >=  " & FormatDate(CDate(ReportFilters(1)), 0, False) & "   and dated <=  " & FormatDate(CDate(ReportFilters(2)), 0, False) & "  and trantype =  0 and mastercode1 = " & _
-        Masters.MasterName2Code(ReportFilters(0), 2, 0) & " and v8 < 0 ) as vv1) as vv2) as vv3"
+        MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and v8 < 0 ) as vv1) as vv2) as vv3"
 
-        Records = QueryExecutor2.RunSqlQueryReturn(QuryStr2, 1)
+        Records = QueryExecutor.RunSqlQueryReturn(QuryStr2, 1)
         If Records.RecordCount > 0 Then
             ' The aggregate returns a single row, so only the first record is read. A null sum
             ' leaves ChqAmount at 0.
@@ -131,10 +131,10 @@ Partial Public Class AccRepModule
         PrgressBar.Value = 25
 
         QuryStr11 = " select v1,type,status,cleardate "
-        QuryStr11 += " from bankrcopn where mastercode1=" & Masters.MasterName2Code(ReportFilters(0), 2, 0) & " and type=0 "
+        QuryStr11 += " from bankrcopn where mastercode1=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and type=0 "
         QuryStr11 += " and entrydate >= " & FormatDate(CDate(ReportFilters(1)), 0, False) & "  and entrydate <= " & FormatDate(CDate(ReportFilters(2)), 0, False) & ""
 
-        Records = QueryExecutor2.RunSqlQueryReturn(QuryStr11, 1)
+        Records = QueryExecutor.RunSqlQueryReturn(QuryStr11, 1)
         If Records.RecordCount > 0 Then
             While Not Records.EOF
                 ' Status -1 counts only with a non-null cleardate later than Todate. Status 0
@@ -193,13 +193,13 @@ Partial Public Class AccRepModule
         QuryStr4 += " from (select dps1,cDate,Cvch,DateDiff(" & SqlFindDateEnd & ", cDate, " & FormatDate(CDate(ReportFilters(2)), 0, False) & " ) AS IntervalResult "
         QuryStr4 += " from (select v8   as dps1,clrdated   as cDate,clrvch as cvch  from tran2 where vchtype in (9,14,19,15,16)  "
         QuryStr4 += "    and dated <  " & FormatDate(CDate(ReportFilters(1)), 0, False) & "  and trantype =  0 and mastercode1 = " & _
-        Masters.MasterName2Code(ReportFilters(0), 2, 0) & " and v8 < 0 ) as vv1) as vv2"
+        MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and v8 < 0 ) as vv1) as vv2"
 
         ' The union feeds the bankrcopn type 0 total (status 0 or -1, entered before the start)
         ' into the same outer sum. ChqBEAmt is therefore the tran2 part plus the bankrcopn part.
-        QuryStr4 += " union all select sum(v1) as dclear  from bankrcopn  where mastercode1= " & Masters.MasterName2Code(ReportFilters(0), 2, 0) & " and type=0   and Status in (0,-1)  and entrydate <  " & FormatDate(CDate(ReportFilters(1)), 0, False)
+        QuryStr4 += " union all select sum(v1) as dclear  from bankrcopn  where mastercode1= " & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and type=0   and Status in (0,-1)  and entrydate <  " & FormatDate(CDate(ReportFilters(1)), 0, False)
         QuryStr4 += " ) as vv3 "
-        Records = QueryExecutor2.RunSqlQueryReturn(QuryStr4, 1)
+        Records = QueryExecutor.RunSqlQueryReturn(QuryStr4, 1)
 
         If Records.RecordCount > 0 Then
             If Not IsDBNull(Records.Fields("deposit").Value) Then ChqBEAmt += Records.Fields("deposit").Value
@@ -248,8 +248,8 @@ Partial Public Class AccRepModule
         QuryStr1 += " from (select dps1,cDate,Cvch,DateDiff(" & SqlFindDateEnd & ", cDate, " & FormatDate(CDate(ReportFilters(2)), 0, False) & " ) AS IntervalResult "
         QuryStr1 += " from (select v8   as dps1,clrdated   as cDate,clrvch as cvch  from tran2 where vchtype in (9,14,19,15,16)  "
         QuryStr1 += " and dated >=  " & FormatDate(CDate(ReportFilters(1)), 0, False) & "   and dated <=  " & FormatDate(CDate(ReportFilters(2)), 0, False) & "  and trantype =  0 and mastercode1 = " & _
-        Masters.MasterName2Code(ReportFilters(0), 2, 0) & " and v8 > 0 ) as vv1) as vv2) as vv3"
-        Records = QueryExecutor2.RunSqlQueryReturn(QuryStr1, 1)
+        MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and v8 > 0 ) as vv1) as vv2) as vv3"
+        Records = QueryExecutor.RunSqlQueryReturn(QuryStr1, 1)
         If Records.RecordCount > 0 Then
             If Not IsDBNull(Records.Fields("withdrawls").Value) Then bnkAmount += Records.Fields("withdrawls").Value
         End If
@@ -257,7 +257,7 @@ Partial Public Class AccRepModule
         PrgressBar.Value = 75
 
         QuryStr5 = " select v1,type,status,cleardate "
-        QuryStr5 += " from bankrcopn where mastercode1=" & Masters.MasterName2Code(ReportFilters(0), 2, 0) & " and type=1 "
+        QuryStr5 += " from bankrcopn where mastercode1=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and type=1 "
         QuryStr5 += " and entrydate >= " & FormatDate(CDate(ReportFilters(1)), 0, False) & "  and entrydate <= " & FormatDate(CDate(ReportFilters(2)), 0, False) & ""
         ' Todate is rebuilt exactly as before, so the issue comparisons use the same date form as
         ' the deposit ones.
@@ -268,7 +268,7 @@ Partial Public Class AccRepModule
             Todate = ReportFilters(2)
         End If
 
-        Records = QueryExecutor2.RunSqlQueryReturn(QuryStr5, 1)
+        Records = QueryExecutor.RunSqlQueryReturn(QuryStr5, 1)
         If Records.RecordCount > 0 Then
             While Not Records.EOF
                 If Records.Fields("status").Value = -1 Then
@@ -324,10 +324,10 @@ Partial Public Class AccRepModule
         QuryStr3 += " from (select dps1,cDate,Cvch,DateDiff(" & SqlFindDateEnd & ", cDate, " & FormatDate(CDate(ReportFilters(2)), 0, False) & " ) AS IntervalResult "
         QuryStr3 += " from (select v8   as dps1,clrdated   as cDate,clrvch as cvch  from tran2 where vchtype in (9,14,19,15,16)  "
         QuryStr3 += " and dated <  " & FormatDate(CDate(ReportFilters(1)), 0, False) & "  and trantype =  0 and mastercode1 = " & _
-        Masters.MasterName2Code(ReportFilters(0), 2, 0) & " and v8 > 0 ) as vv1) as vv2 "
-        QuryStr3 += "  union all   select sum(v1) as dclear  from bankrcopn  where mastercode1=" & Masters.MasterName2Code(ReportFilters(0), 2, 0) & " and type=1   and Status in (0,-1)    and entrydate <  " & FormatDate(CDate(ReportFilters(1)), 0, False) & ""
+        MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and v8 > 0 ) as vv1) as vv2 "
+        QuryStr3 += "  union all   select sum(v1) as dclear  from bankrcopn  where mastercode1=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and type=1   and Status in (0,-1)    and entrydate <  " & FormatDate(CDate(ReportFilters(1)), 0, False) & ""
         QuryStr3 += " ) as vv3"
-        Records = QueryExecutor2.RunSqlQueryReturn(QuryStr3, 1)
+        Records = QueryExecutor.RunSqlQueryReturn(QuryStr3, 1)
         If Records.RecordCount > 0 Then
             If Not IsDBNull(Records.Fields("withdrawls").Value) Then BnkBEAmt += Records.Fields("withdrawls").Value
         End If

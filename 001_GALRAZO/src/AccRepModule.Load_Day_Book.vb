@@ -24,8 +24,8 @@ Partial Public Class AccRepModule
         MastList.Columns.Add("Type", 70, HorizontalAlignment.Center)
         MastList.Columns.Add("Vch No", 100, HorizontalAlignment.Center)
         MastList.Columns.Add("Account", 400, HorizontalAlignment.Left)
-        MastList.Columns.Add("Debit(" & AppGlobals.CompanyInfo2.CurrencySymbol & ")", 100, HorizontalAlignment.Right)
-        MastList.Columns.Add("Credit(" & AppGlobals.CompanyInfo2.CurrencySymbol & ")", 100, HorizontalAlignment.Right)
+        MastList.Columns.Add("Debit(" & AppGlobals.DefaultInfoSettings.CurrencySymbol & ")", 100, HorizontalAlignment.Right)
+        MastList.Columns.Add("Credit(" & AppGlobals.DefaultInfoSettings.CurrencySymbol & ")", 100, HorizontalAlignment.Right)
         MastList.Columns.Add("Short Narration", 260, HorizontalAlignment.Left)
 
         MastList.View = View.Details : MastList.GridLines = True : MastList.FullRowSelect = True

@@ -138,19 +138,19 @@ Partial Public Class AccRepModule
                 ' When v8 is zero or below, the amount goes to column 4 + s. Otherwise it goes to
                 ' column 5 + s, and each column has its own footer total.
                 If rs.Fields("v8").Value <= 0 Then
-                    BufferArray(4 + s) = FormatAmount(rs.Fields("amount").Value, CompanyInfo2.CurrencyDecimalPlace)
+                    BufferArray(4 + s) = FormatAmount(rs.Fields("amount").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     ' The footer total is kept as text and read back with CDbl on each row. A
                     ' blank entry is set to 0 first, because CDbl of an empty string throws.
                     If Len(Trim(Throw_Total_Footer(4 + s))) = 0 Then
                         Throw_Total_Footer(4 + s) = CDbl(0)
                     End If
-                    Throw_Total_Footer(4 + s) = FormatAmount(CDbl(Throw_Total_Footer(4 + s)) + CDbl(rs.Fields("amount").Value), CompanyInfo2.CurrencyDecimalPlace) 'amount
+                    Throw_Total_Footer(4 + s) = FormatAmount(CDbl(Throw_Total_Footer(4 + s)) + CDbl(rs.Fields("amount").Value), DefaultInfoSettings.CurrencyDecimalPlace) 'amount
                 Else
-                    BufferArray(5 + s) = FormatAmount(rs.Fields("amount").Value, CompanyInfo2.CurrencyDecimalPlace)
+                    BufferArray(5 + s) = FormatAmount(rs.Fields("amount").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(5 + s))) = 0 Then
                         Throw_Total_Footer(5 + s) = CDbl(0)
                     End If
-                    Throw_Total_Footer(5 + s) = FormatAmount(CDbl(Throw_Total_Footer(5 + s)) + CDbl(rs.Fields("amount").Value), CompanyInfo2.CurrencyDecimalPlace) 'amount
+                    Throw_Total_Footer(5 + s) = FormatAmount(CDbl(Throw_Total_Footer(5 + s)) + CDbl(rs.Fields("amount").Value), DefaultInfoSettings.CurrencyDecimalPlace) 'amount
                 End If
 
 
@@ -290,9 +290,9 @@ Partial Public Class AccRepModule
 
                     ' A zero or negative total is negated for display. For example, -6 shows as 6.
                     If rsTran1total.Fields("totalqty").Value > 0 Then
-                        BufferArray(3 + s) = "**** Total Qty = " & FormatQuantity(rsTran1total.Fields("totalqty").Value, InventorySettings.QtyDecimal) & " Unit : Amt. = " & FormatAmount(rsTran1total.Fields("amount").Value, CompanyInfo2.CurrencyDecimalPlace) & " **** "
+                        BufferArray(3 + s) = "**** Total Qty = " & FormatQuantity(rsTran1total.Fields("totalqty").Value, InventorySettings.QtyDecimal) & " Unit : Amt. = " & FormatAmount(rsTran1total.Fields("amount").Value, DefaultInfoSettings.CurrencyDecimalPlace) & " **** "
                     Else
-                        BufferArray(3 + s) = "**** Total Qty = " & FormatQuantity(rsTran1total.Fields("totalqty").Value * -1, InventorySettings.QtyDecimal) & " Unit : Amt. = " & FormatAmount(rsTran1total.Fields("amount").Value, CompanyInfo2.CurrencyDecimalPlace) & " **** "
+                        BufferArray(3 + s) = "**** Total Qty = " & FormatQuantity(rsTran1total.Fields("totalqty").Value * -1, InventorySettings.QtyDecimal) & " Unit : Amt. = " & FormatAmount(rsTran1total.Fields("amount").Value, DefaultInfoSettings.CurrencyDecimalPlace) & " **** "
                     End If
 
                     lvitems = New ListViewItem(BufferArray)
@@ -328,9 +328,9 @@ Partial Public Class AccRepModule
                     ' When dc is 1, the amount is marked Dr. When dc is 2, it is negated and
                     ' marked Cr, so -500 shows as 500 Cr. Any other dc leaves the amount as 0.
                     If rsChq.Fields("dc").Value = 1 Then
-                        amount = FormatAmount(rsChq.Fields("amount").Value, CompanyInfo2.CurrencyDecimalPlace) & " Dr."
+                        amount = FormatAmount(rsChq.Fields("amount").Value, DefaultInfoSettings.CurrencyDecimalPlace) & " Dr."
                     ElseIf rsChq.Fields("dc").Value = 2 Then
-                        amount = FormatAmount(rsChq.Fields("amount").Value * -1, CompanyInfo2.CurrencyDecimalPlace) & " Cr."
+                        amount = FormatAmount(rsChq.Fields("amount").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace) & " Cr."
                     End If
 
                     BufferArray(3 + s) = rsChq.Fields("method").Value & " :" & rsChq.Fields("refno").Value & "     Amt. " & amount & "     Due Date : " & Format(rsChq.Fields("duedate").Value, "dd-MM-yyyy")

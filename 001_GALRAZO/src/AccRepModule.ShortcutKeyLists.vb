@@ -41,7 +41,7 @@ Partial Public Class AccRepModule
         Dim mastrows(3) As String : Dim itmx As ListViewItem : Dim ctr As Integer
         Dim S As String = " select menuinfo,keycombination,basis from ShortcutKeys order by keycombination "
         Dim rs As ADODB.Recordset = New ADODB.Recordset
-        rs = cmd.RunSqlQueryReturn(S, 1)
+        rs = QueryExecutor.RunSqlQueryReturn(S, 1)
         ' ctr is the 1-based number of the record being shown and feeds the progress percentage.
         ctr = 1
         Do Until rs.EOF

@@ -72,54 +72,54 @@ Partial Public Class AccRepModule
             ' SQLFilter uses the t2 alias for the Tran2 part. SeriesFilter is unaliased for the
             ' cancelled-voucher part over tran1. Both must receive the same conditions so the two
             ' halves of the union cover the same series.
-            If ReportFilters.Item(5) <> "--All Series--" Then SQLFilter = " and t2.seriescode = " & AppGlobals.Masters.MasterSeriesName2Code(ReportFilters.Item(5), 10) & "  " 'SalesType
-            If ReportFilters.Item(5) <> "--All Series--" Then SeriesFilter = " and seriescode = " & AppGlobals.Masters.MasterSeriesName2Code(ReportFilters.Item(5), 10) & "  " 'SalesType
+            If ReportFilters.Item(5) <> "--All Series--" Then SQLFilter = " and t2.seriescode = " & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters.Item(5), 10) & "  " 'SalesType
+            If ReportFilters.Item(5) <> "--All Series--" Then SeriesFilter = " and seriescode = " & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters.Item(5), 10) & "  " 'SalesType
             TaxAccountFilter = " = 10 "
             ReportTitle = "Purchase Return "
             AmtSignSql = "* -1 "
             AmtSign = -1
             HdrRows = 14
-            _voucherSeriesConfig = AppGlobals.ConfigRepository.LoadVoucherSeriesConfig(AppGlobals.Masters.MasterSeriesName2Code(ReportFilters.Item(5), 10), "", 0)
+            _voucherSeriesConfig = AppGlobals.Configuration.LoadVoucherSeriesConfig(AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters.Item(5), 10), "", 0)
         ElseIf NewMasterType = "SalesRegister" Then
             ' With Item(23) = "Y", the sales register also takes vchtype 3 vouchers. The series
             ' name is resolved under both types, and both codes go into one IN list. A Vchtype
             ' column is added at 126 so the two kinds can be told apart.
             If ReportFilters.Item(23) = "N" Then
-                If ReportFilters.Item(5) <> "--All Series--" Then SQLFilter = " and t2.seriescode = " & AppGlobals.Masters.MasterSeriesName2Code(ReportFilters.Item(5), 9) & "  " 'SalesType
-                If ReportFilters.Item(5) <> "--All Series--" Then SeriesFilter = " and seriescode = " & AppGlobals.Masters.MasterSeriesName2Code(ReportFilters.Item(5), 9) & "  " 'SalesType
+                If ReportFilters.Item(5) <> "--All Series--" Then SQLFilter = " and t2.seriescode = " & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters.Item(5), 9) & "  " 'SalesType
+                If ReportFilters.Item(5) <> "--All Series--" Then SeriesFilter = " and seriescode = " & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters.Item(5), 9) & "  " 'SalesType
                 TaxAccountFilter = " = 9 "
             Else
-                If ReportFilters.Item(5) <> "--All Series--" Then SQLFilter = " and t2.seriescode  in ( " & AppGlobals.Masters.MasterSeriesName2Code(ReportFilters.Item(5), 9) & "," & AppGlobals.Masters.MasterSeriesName2Code(ReportFilters.Item(5), 3) & "  )  " 'SalesType
-                If ReportFilters.Item(5) <> "--All Series--" Then SeriesFilter = " and seriescode  in ( " & AppGlobals.Masters.MasterSeriesName2Code(ReportFilters.Item(5), 9) & "," & AppGlobals.Masters.MasterSeriesName2Code(ReportFilters.Item(5), 3) & "  )  " 'SalesType
+                If ReportFilters.Item(5) <> "--All Series--" Then SQLFilter = " and t2.seriescode  in ( " & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters.Item(5), 9) & "," & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters.Item(5), 3) & "  )  " 'SalesType
+                If ReportFilters.Item(5) <> "--All Series--" Then SeriesFilter = " and seriescode  in ( " & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters.Item(5), 9) & "," & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters.Item(5), 3) & "  )  " 'SalesType
                 TaxAccountFilter = " in ( 9,3 )"
             End If
             ReportTitle = "Sales "
             AmtSignSql = "* -1 "
             AmtSign = -1
             HdrRows = 13
-            _voucherSeriesConfig = AppGlobals.ConfigRepository.LoadVoucherSeriesConfig(AppGlobals.Masters.MasterSeriesName2Code(ReportFilters.Item(5), 9), "", 0)
+            _voucherSeriesConfig = AppGlobals.Configuration.LoadVoucherSeriesConfig(AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters.Item(5), 9), "", 0)
         ElseIf NewMasterType = "SalesReturnRegister" Then
-            If ReportFilters.Item(5) <> "--All Series--" Then SQLFilter = " and t2.seriescode = " & AppGlobals.Masters.MasterSeriesName2Code(ReportFilters.Item(5), 3) & "  " 'SalesType
-            If ReportFilters.Item(5) <> "--All Series--" Then SeriesFilter = " and seriescode = " & AppGlobals.Masters.MasterSeriesName2Code(ReportFilters.Item(5), 3) & "  " 'SalesType
+            If ReportFilters.Item(5) <> "--All Series--" Then SQLFilter = " and t2.seriescode = " & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters.Item(5), 3) & "  " 'SalesType
+            If ReportFilters.Item(5) <> "--All Series--" Then SeriesFilter = " and seriescode = " & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters.Item(5), 3) & "  " 'SalesType
             TaxAccountFilter = " = 3 "
             ReportTitle = "Sales Return "
             HdrRows = 13
-            _voucherSeriesConfig = AppGlobals.ConfigRepository.LoadVoucherSeriesConfig(AppGlobals.Masters.MasterSeriesName2Code(ReportFilters.Item(5), 3), "", 0)
+            _voucherSeriesConfig = AppGlobals.Configuration.LoadVoucherSeriesConfig(AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters.Item(5), 3), "", 0)
         ElseIf NewMasterType = "PurchaseRegister" Then
             ' With Item(23) = "Y", the purchase register also takes vchtype 10 vouchers, with the
             ' series name resolved under both types.
             If ReportFilters.Item(23) = "N" Then
-                If ReportFilters.Item(5) <> "--All Series--" Then SQLFilter = " and t2.seriescode = " & AppGlobals.Masters.MasterSeriesName2Code(ReportFilters.Item(5), 2) & "  " 'SalesType
-                If ReportFilters.Item(5) <> "--All Series--" Then SeriesFilter = " and seriescode = " & AppGlobals.Masters.MasterSeriesName2Code(ReportFilters.Item(5), 2) & "  " 'SalesType
+                If ReportFilters.Item(5) <> "--All Series--" Then SQLFilter = " and t2.seriescode = " & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters.Item(5), 2) & "  " 'SalesType
+                If ReportFilters.Item(5) <> "--All Series--" Then SeriesFilter = " and seriescode = " & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters.Item(5), 2) & "  " 'SalesType
                 TaxAccountFilter = " = 2 "
             Else
-                If ReportFilters.Item(5) <> "--All Series--" Then SQLFilter = " and t2.seriescode  in ( " & AppGlobals.Masters.MasterSeriesName2Code(ReportFilters.Item(5), 2) & "," & AppGlobals.Masters.MasterSeriesName2Code(ReportFilters.Item(5), 10) & "  )  " 'SalesType
-                If ReportFilters.Item(5) <> "--All Series--" Then SeriesFilter = " and seriescode  in ( " & AppGlobals.Masters.MasterSeriesName2Code(ReportFilters.Item(5), 2) & "," & AppGlobals.Masters.MasterSeriesName2Code(ReportFilters.Item(5), 10) & "  )  " 'SalesType
+                If ReportFilters.Item(5) <> "--All Series--" Then SQLFilter = " and t2.seriescode  in ( " & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters.Item(5), 2) & "," & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters.Item(5), 10) & "  )  " 'SalesType
+                If ReportFilters.Item(5) <> "--All Series--" Then SeriesFilter = " and seriescode  in ( " & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters.Item(5), 2) & "," & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters.Item(5), 10) & "  )  " 'SalesType
                 TaxAccountFilter = " in ( 2,10 )"
             End If
             HdrRows = 14
             ReportTitle = "Purchase "
-            _voucherSeriesConfig = AppGlobals.ConfigRepository.LoadVoucherSeriesConfig(AppGlobals.Masters.MasterSeriesName2Code(ReportFilters.Item(5), 2), "", 0)
+            _voucherSeriesConfig = AppGlobals.Configuration.LoadVoucherSeriesConfig(AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters.Item(5), 2), "", 0)
         End If
 
         LableHading.Text = ReportTitle & "Register"
@@ -208,8 +208,8 @@ Partial Public Class AccRepModule
             MastList.Columns.Add("Qty", 100, System.Windows.Forms.HorizontalAlignment.Right)
             If ReportFilters.Item(18) = "Y" Then MastList.Columns.Add("List Price", 100, System.Windows.Forms.HorizontalAlignment.Right)
             If ReportFilters.Item(19) = "Y" Then
-                If AppGlobals.AppSettings.EnableItemWiseDiscount = True Then MastList.Columns.Add("Comp. Discount", 100, System.Windows.Forms.HorizontalAlignment.Right)
-                If AppGlobals.AppSettings.EnableItemWiseMarkup = True Then MastList.Columns.Add("Comp. Markup", 100, System.Windows.Forms.HorizontalAlignment.Right)
+                If AppGlobals.InventorySettings.EnableItemWiseDiscount = True Then MastList.Columns.Add("Comp. Discount", 100, System.Windows.Forms.HorizontalAlignment.Right)
+                If AppGlobals.InventorySettings.EnableItemWiseMarkup = True Then MastList.Columns.Add("Comp. Markup", 100, System.Windows.Forms.HorizontalAlignment.Right)
             End If
             MastList.Columns.Add("Rate", 100, System.Windows.Forms.HorizontalAlignment.Right)
             MastList.Columns.Add("Item Amount", 100, System.Windows.Forms.HorizontalAlignment.Right)
@@ -230,8 +230,8 @@ Partial Public Class AccRepModule
                 MastList.Columns.Add("Taxable Amt", 140, System.Windows.Forms.HorizontalAlignment.Right)
                 MastList.Columns.Add("VAT Amt", 120, System.Windows.Forms.HorizontalAlignment.Right)
                 MastList.Columns.Add("Import Tax", 120, System.Windows.Forms.HorizontalAlignment.Right)
-                If ReportState.Comp_EnableCess = True Or AppGlobals.CompanyOptions.EnableCess = True Then MastList.Columns.Add("Cess Amt", 100, System.Windows.Forms.HorizontalAlignment.Right)
-                If ReportState.Comp_EnableACess = True Or AppGlobals.CompanyOptions.EnableAddCess = True Then MastList.Columns.Add("Acess Amt", 100, System.Windows.Forms.HorizontalAlignment.Right)
+                If ReportState.Comp_EnableCess = True Or AppGlobals.GstInfoSettings.EnableCess = True Then MastList.Columns.Add("Cess Amt", 100, System.Windows.Forms.HorizontalAlignment.Right)
+                If ReportState.Comp_EnableACess = True Or AppGlobals.GstInfoSettings.EnableAddCess = True Then MastList.Columns.Add("Acess Amt", 100, System.Windows.Forms.HorizontalAlignment.Right)
                 MastList.Columns.Add("Other Amt", 100, System.Windows.Forms.HorizontalAlignment.Right)
             Else
                 MastList.Columns.Add("Taxable Amount", 100, System.Windows.Forms.HorizontalAlignment.Right)
@@ -244,8 +244,8 @@ Partial Public Class AccRepModule
                 Else
                     MastList.Columns.Add("SGST Amt", 100, System.Windows.Forms.HorizontalAlignment.Right)
                 End If
-                If (ReportState.Comp_EnableCess = True Or AppGlobals.CompanyOptions.EnableCess = True) Then MastList.Columns.Add("Cess Amt", 100, System.Windows.Forms.HorizontalAlignment.Right)
-                If (ReportState.Comp_EnableACess = True Or AppGlobals.CompanyOptions.EnableAddCess = True) Then MastList.Columns.Add("Acess Amt", 100, System.Windows.Forms.HorizontalAlignment.Right)
+                If (ReportState.Comp_EnableCess = True Or AppGlobals.GstInfoSettings.EnableCess = True) Then MastList.Columns.Add("Cess Amt", 100, System.Windows.Forms.HorizontalAlignment.Right)
+                If (ReportState.Comp_EnableACess = True Or AppGlobals.GstInfoSettings.EnableAddCess = True) Then MastList.Columns.Add("Acess Amt", 100, System.Windows.Forms.HorizontalAlignment.Right)
                 MastList.Columns.Add("Other Amt", 100, System.Windows.Forms.HorizontalAlignment.Right)
             End If
         End If
@@ -300,7 +300,7 @@ Partial Public Class AccRepModule
                 ' a column. An empty caption falls back to the name of the configured account.
                 If _voucherSeriesConfig.udtConfigEnaSettle.EnableCash = True Then
                     If _voucherSeriesConfig.udtConfigEnaSettle.CaptionCash = "" Then
-                        MastList.Columns.Add("" & AppGlobals.Masters.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCash) & "", 138, System.Windows.Forms.HorizontalAlignment.Right)
+                        MastList.Columns.Add("" & AppGlobals.MasterData.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCash) & "", 138, System.Windows.Forms.HorizontalAlignment.Right)
                     Else
                         MastList.Columns.Add("" & _voucherSeriesConfig.udtConfigEnaSettle.CaptionCash & "", 138, System.Windows.Forms.HorizontalAlignment.Right)
                     End If
@@ -309,7 +309,7 @@ Partial Public Class AccRepModule
                 End If
                 If _voucherSeriesConfig.udtConfigEnaSettle.EnableCard1 = True Then
                     If _voucherSeriesConfig.udtConfigEnaSettle.CaptionCard1 = "" Then
-                        MastList.Columns.Add("" & AppGlobals.Masters.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCard1) & "", 138, System.Windows.Forms.HorizontalAlignment.Right)
+                        MastList.Columns.Add("" & AppGlobals.MasterData.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCard1) & "", 138, System.Windows.Forms.HorizontalAlignment.Right)
                     Else
                         MastList.Columns.Add("" & _voucherSeriesConfig.udtConfigEnaSettle.CaptionCard1 & "", 138, System.Windows.Forms.HorizontalAlignment.Right)
                     End If
@@ -318,7 +318,7 @@ Partial Public Class AccRepModule
                 End If
                 If _voucherSeriesConfig.udtConfigEnaSettle.EnableCard2 = True Then
                     If _voucherSeriesConfig.udtConfigEnaSettle.CaptionCard2 = "" Then
-                        MastList.Columns.Add("" & AppGlobals.Masters.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCard2) & "", 138, System.Windows.Forms.HorizontalAlignment.Right)
+                        MastList.Columns.Add("" & AppGlobals.MasterData.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCard2) & "", 138, System.Windows.Forms.HorizontalAlignment.Right)
                     Else
                         MastList.Columns.Add("" & _voucherSeriesConfig.udtConfigEnaSettle.CaptionCard2 & "", 138, System.Windows.Forms.HorizontalAlignment.Right)
                     End If
@@ -327,7 +327,7 @@ Partial Public Class AccRepModule
                 End If
                 If _voucherSeriesConfig.udtConfigEnaSettle.EnableCard3 = True Then
                     If _voucherSeriesConfig.udtConfigEnaSettle.CaptionCard3 = "" Then
-                        MastList.Columns.Add("" & AppGlobals.Masters.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCard3) & "", 138, System.Windows.Forms.HorizontalAlignment.Right)
+                        MastList.Columns.Add("" & AppGlobals.MasterData.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCard3) & "", 138, System.Windows.Forms.HorizontalAlignment.Right)
                     Else
                         MastList.Columns.Add("" & _voucherSeriesConfig.udtConfigEnaSettle.CaptionCard3 & "", 138, System.Windows.Forms.HorizontalAlignment.Right)
                     End If
@@ -336,7 +336,7 @@ Partial Public Class AccRepModule
                 End If
                 If _voucherSeriesConfig.udtConfigEnaSettle.EnableCard4 = True Then
                     If _voucherSeriesConfig.udtConfigEnaSettle.CaptionCard4 = "" Then
-                        MastList.Columns.Add("" & AppGlobals.Masters.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCard4) & "", 138, System.Windows.Forms.HorizontalAlignment.Right)
+                        MastList.Columns.Add("" & AppGlobals.MasterData.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCard4) & "", 138, System.Windows.Forms.HorizontalAlignment.Right)
                     Else
                         MastList.Columns.Add("" & _voucherSeriesConfig.udtConfigEnaSettle.CaptionCard4 & "", 138, System.Windows.Forms.HorizontalAlignment.Right)
                     End If
@@ -345,7 +345,7 @@ Partial Public Class AccRepModule
                 End If
                 If _voucherSeriesConfig.udtConfigEnaSettle.EnableCard5 = True Then
                     If _voucherSeriesConfig.udtConfigEnaSettle.CaptionCard5 = "" Then
-                        MastList.Columns.Add("" & AppGlobals.Masters.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCard5) & "", 138, System.Windows.Forms.HorizontalAlignment.Right)
+                        MastList.Columns.Add("" & AppGlobals.MasterData.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCard5) & "", 138, System.Windows.Forms.HorizontalAlignment.Right)
                     Else
                         MastList.Columns.Add("" & _voucherSeriesConfig.udtConfigEnaSettle.CaptionCard5 & "", 138, System.Windows.Forms.HorizontalAlignment.Right)
                     End If
@@ -354,7 +354,7 @@ Partial Public Class AccRepModule
                 End If
                 If _voucherSeriesConfig.udtConfigEnaSettle.EnableCard6 = True Then
                     If _voucherSeriesConfig.udtConfigEnaSettle.CaptionCard6 = "" Then
-                        MastList.Columns.Add("" & AppGlobals.Masters.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCard6) & "", 138, System.Windows.Forms.HorizontalAlignment.Right)
+                        MastList.Columns.Add("" & AppGlobals.MasterData.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCard6) & "", 138, System.Windows.Forms.HorizontalAlignment.Right)
                     Else
                         MastList.Columns.Add("" & _voucherSeriesConfig.udtConfigEnaSettle.CaptionCard6 & "", 138, System.Windows.Forms.HorizontalAlignment.Right)
                     End If
@@ -363,7 +363,7 @@ Partial Public Class AccRepModule
                 End If
                 If _voucherSeriesConfig.udtConfigEnaSettle.EnableCard7 = True Then
                     If _voucherSeriesConfig.udtConfigEnaSettle.CaptionCard7 = "" Then
-                        MastList.Columns.Add("" & AppGlobals.Masters.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCard7) & "", 138, System.Windows.Forms.HorizontalAlignment.Right)
+                        MastList.Columns.Add("" & AppGlobals.MasterData.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCard7) & "", 138, System.Windows.Forms.HorizontalAlignment.Right)
                     Else
                         MastList.Columns.Add("" & _voucherSeriesConfig.udtConfigEnaSettle.CaptionCard7 & "", 138, System.Windows.Forms.HorizontalAlignment.Right)
                     End If
@@ -372,7 +372,7 @@ Partial Public Class AccRepModule
                 End If
                 If _voucherSeriesConfig.udtConfigEnaSettle.EnableCard8 = True Then
                     If _voucherSeriesConfig.udtConfigEnaSettle.CaptionCard8 = "" Then
-                        MastList.Columns.Add("" & AppGlobals.Masters.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCard8) & "", 138, System.Windows.Forms.HorizontalAlignment.Right)
+                        MastList.Columns.Add("" & AppGlobals.MasterData.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCard8) & "", 138, System.Windows.Forms.HorizontalAlignment.Right)
                     Else
                         MastList.Columns.Add("" & _voucherSeriesConfig.udtConfigEnaSettle.CaptionCard8 & "", 138, System.Windows.Forms.HorizontalAlignment.Right)
                     End If
@@ -381,7 +381,7 @@ Partial Public Class AccRepModule
                 End If
                 If _voucherSeriesConfig.udtConfigEnaSettle.EnableCard9 = True Then
                     If _voucherSeriesConfig.udtConfigEnaSettle.CaptionCard9 = "" Then
-                        MastList.Columns.Add("" & AppGlobals.Masters.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCard9) & "", 138, System.Windows.Forms.HorizontalAlignment.Right)
+                        MastList.Columns.Add("" & AppGlobals.MasterData.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCard9) & "", 138, System.Windows.Forms.HorizontalAlignment.Right)
                     Else
                         MastList.Columns.Add("" & _voucherSeriesConfig.udtConfigEnaSettle.CaptionCard9 & "", 138, System.Windows.Forms.HorizontalAlignment.Right)
                     End If
@@ -390,7 +390,7 @@ Partial Public Class AccRepModule
                 End If
                 If _voucherSeriesConfig.udtConfigEnaSettle.EnableCard10 = True Then
                     If _voucherSeriesConfig.udtConfigEnaSettle.CaptionCard10 = "" Then
-                        MastList.Columns.Add("" & AppGlobals.Masters.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCard10) & "", 138, System.Windows.Forms.HorizontalAlignment.Right)
+                        MastList.Columns.Add("" & AppGlobals.MasterData.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCard10) & "", 138, System.Windows.Forms.HorizontalAlignment.Right)
                     Else
                         MastList.Columns.Add("" & _voucherSeriesConfig.udtConfigEnaSettle.CaptionCard10 & "", 138, System.Windows.Forms.HorizontalAlignment.Right)
                     End If
@@ -399,7 +399,7 @@ Partial Public Class AccRepModule
                 End If
                 If _voucherSeriesConfig.udtConfigEnaSettle.EnableCheque = True Then
                     If _voucherSeriesConfig.udtConfigEnaSettle.CaptionCheque = "" Then
-                        MastList.Columns.Add("" & AppGlobals.Masters.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCheque) & "", 138, System.Windows.Forms.HorizontalAlignment.Right)
+                        MastList.Columns.Add("" & AppGlobals.MasterData.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCheque) & "", 138, System.Windows.Forms.HorizontalAlignment.Right)
                     Else
                         MastList.Columns.Add("" & _voucherSeriesConfig.udtConfigEnaSettle.CaptionCheque & "", 138, System.Windows.Forms.HorizontalAlignment.Right)
                     End If
@@ -475,7 +475,7 @@ Partial Public Class AccRepModule
                 OptFld19Caption = "Op19"
                 OptFld20Caption = "Op20"
             Else
-                _voucherSeriesConfig = AppGlobals.ConfigRepository.LoadVoucherSeriesConfig(AppGlobals.Masters.MasterSeriesName2Code(ReportFilters.Item(5), 9), "OptionalWindow", 0)
+                _voucherSeriesConfig = AppGlobals.Configuration.LoadVoucherSeriesConfig(AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters.Item(5), 9), "OptionalWindow", 0)
 
                 ' OptFld N enables fields 1 through N. A value of 0 or above 20 enables none, so
                 ' no optional-field columns or SQL fields are added.
@@ -1000,7 +1000,7 @@ Partial Public Class AccRepModule
         If ReportFilters.Item(25) = "N" Then SQLReport = SQLReport & "  and ((t1.ApprovalStatus = 0) OR (t1.V40 <> 0)) "
         SQLReport = SQLReport & "  and t2.vchtype" & TaxAccountFilter & SQLFilter & "  " 'SalesType
         If ReportFilters.Item(0) = "ONE" Then
-            SQLReport = SQLReport & " and t2.V80 in (" & AppGlobals.Masters.MasterName2Code(ReportFilters.Item(2), 2, 0) & ")"
+            SQLReport = SQLReport & " and t2.V80 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(2), 2, 0) & ")"
         ElseIf ReportFilters.Item(0) = "ALL" Then
         ElseIf ReportFilters.Item(0) = "GROUP" Then
             ' The -1 follows the GroupFilterString result directly inside the IN list. That text
@@ -1012,10 +1012,10 @@ Partial Public Class AccRepModule
             ' comma-separated list of codes, since "in ()" is not valid SQL.
             SQLReport = SQLReport & " and t2.V80 in (" & ReportState.TempSelectedAccount & ")"
         ElseIf ReportFilters.Item(0) = "CATEGORY" Then
-            SQLReport = SQLReport & " and t2.V80 in (select mastercode from mastercategory where catecode=" & AppGlobals.Masters.MasterName2Code(ReportFilters.Item(2), 101, 0) & ")"
+            SQLReport = SQLReport & " and t2.V80 in (select mastercode from mastercategory where catecode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(2), 101, 0) & ")"
         End If
         If ReportFilters.Item(3) = "ONE" Then
-            SQLReport = SQLReport & " and t1.v3 in (" & AppGlobals.Masters.MasterName2Code(ReportFilters.Item(4), HdrRows, 0) & ") " 'SalesType
+            SQLReport = SQLReport & " and t1.v3 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(4), HdrRows, 0) & ") " 'SalesType
         End If
         If ReportFilters.Item(12) = "N" Then SQLReport = SQLReport & " and t2.srno = 1"
         SQLReport = SQLReport & "  group by t2.dated,t2.vchno,t2.vchcode,t2.srno,t2.VchType,t1.v40,t1.ApprovalStatus,t2.SeriesCode,t2.v80,ContactCode"
@@ -1113,7 +1113,7 @@ Partial Public Class AccRepModule
             If ReportFilters.Item(25) = "N" Then SQLReport = SQLReport & "  and (ApprovalStatus = 0 or v40 <> 0) "
             SQLReport = SQLReport & " and dated >= " & SqlFormatter.FormatDate(CDate(ReportFilters.Item(6)), 0, False) & "  and dated <= " & SqlFormatter.FormatDate(CDate(ReportFilters.Item(7)), 0, False) & SeriesFilter & "  " 'SalesType
             If ReportFilters.Item(0) = "ONE" Then
-                SQLReport = SQLReport & " and V1 in (" & AppGlobals.Masters.MasterName2Code(ReportFilters.Item(2), 2, 0) & ")"
+                SQLReport = SQLReport & " and V1 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(2), 2, 0) & ")"
             ElseIf ReportFilters.Item(0) = "ALL" Then
             ElseIf ReportFilters.Item(0) = "GROUP" Then
                 SQLReport = SQLReport & " and V1 in ( select code from master1 where parentgrp in (" & GroupFilterString(ReportFilters.Item(1), False) & "-1))"
@@ -1121,10 +1121,10 @@ Partial Public Class AccRepModule
             ElseIf ReportFilters.Item(0) = "SELECTED" Then
                 SQLReport = SQLReport & " and V1 in (" & ReportState.TempSelectedAccount & ")"
             ElseIf ReportFilters.Item(0) = "CATEGORY" Then
-                SQLReport = SQLReport & " and V1 in (select mastercode from mastercategory where catecode=" & AppGlobals.Masters.MasterName2Code(ReportFilters.Item(2), 101, 0) & ")"
+                SQLReport = SQLReport & " and V1 in (select mastercode from mastercategory where catecode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(2), 101, 0) & ")"
             End If
             If ReportFilters.Item(3) = "ONE" Then
-                SQLReport = SQLReport & " and v3 in (" & AppGlobals.Masters.MasterName2Code(ReportFilters.Item(4), HdrRows, 0) & ") " 'SalesType
+                SQLReport = SQLReport & " and v3 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(4), HdrRows, 0) & ") " 'SalesType
             End If
         End If
         ' The outer ORDER BY keeps all rows of one voucher next to each other, with srno
@@ -1225,10 +1225,10 @@ Partial Public Class AccRepModule
                     ' but the name shown is the last one read.
                     If ReportFilters.Item(13) = "Y" And RsReport.Fields.Item("Srno").Value = 1 Then
 
-                        If Not IsDBNull(RsReport.Fields.Item("OtherAmt5").Value) Then HdrOtherAmt = NumberToWords.FormatAmount2(RsReport.Fields.Item("OtherAmt5").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                        If Not IsDBNull(RsReport.Fields.Item("OtherAmt5").Value) Then HdrOtherAmt = NumberToWords.FormatAmount2(RsReport.Fields.Item("OtherAmt5").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
                         strQuery = "select mastercode1,(select name from master1 where code=tran2.mastercode1) as salesaccount,sum(v3)  as salesamt from tran2 where vchcode=" & RsReport.Fields.Item("vchcode").Value & "  and trantype=0 and mastercode1 in (select code from master1 where parentgrp =123)  group by mastercode1"
-                        OrderItemRs = AppGlobals.QueryExecutor2.RunSqlQueryReturn(strQuery, 1)
+                        OrderItemRs = AppGlobals.QueryExecutor.RunSqlQueryReturn(strQuery, 1)
 
 
                         If OrderItemRs.RecordCount > 0 Then
@@ -1242,7 +1242,7 @@ Partial Public Class AccRepModule
                         End If
 
                         strQuery = "select mastercode1,(select name from master1 where code=tran2.mastercode1) as taxaccount,sum(v3) as taxamount from tran2 where vchcode=" & RsReport.Fields.Item("vchcode").Value & "  and trantype=0 and mastercode1 in (select code from master1 where parentgrp =118) group by mastercode1"
-                        OrderItemRs = AppGlobals.QueryExecutor2.RunSqlQueryReturn(strQuery, 1)
+                        OrderItemRs = AppGlobals.QueryExecutor.RunSqlQueryReturn(strQuery, 1)
                         If OrderItemRs.RecordCount > 0 Then
                             Do While Not OrderItemRs.EOF
                                 If Not IsDBNull(OrderItemRs.Fields("taxaccount").Value) Then StoreTaxAccount = OrderItemRs.Fields("taxaccount").Value
@@ -1266,7 +1266,7 @@ Partial Public Class AccRepModule
                     fld(Srno) = Trim(RsReport.Fields.Item("vchno").Value)
                     Srno = Srno + 1
                     If ReportFilters.Item(23) = "Y" Then
-                        fld(Srno) = AppGlobals.Masters.Vchtype2ShortName(RsReport.Fields.Item("vchtype").Value)
+                        fld(Srno) = AppGlobals.MasterData.Vchtype2ShortName(RsReport.Fields.Item("vchtype").Value)
                         Srno = Srno + 1
                     End If
 
@@ -1314,7 +1314,7 @@ Partial Public Class AccRepModule
                     If ReportFilters.Item(27) = "Y" Then
                         ' The contact column holds Tran1.ContactCode, shown as its master name. A
                         ' null code leaves the cell blank.
-                        If Not IsDBNull(RsReport.Fields.Item("contact").Value) Then fld(Srno) = AppGlobals.Masters.MasterCode2Name(RsReport.Fields.Item("contact").Value)
+                        If Not IsDBNull(RsReport.Fields.Item("contact").Value) Then fld(Srno) = AppGlobals.MasterData.MasterCode2Name(RsReport.Fields.Item("contact").Value)
                         Srno = Srno + 1
                     End If
 
@@ -1338,7 +1338,7 @@ Partial Public Class AccRepModule
                             End If
                             
                             If DrCrDiffer = True Then
-                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("GrandTotal").Value * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("GrandTotal").Value * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 ' The footer gets a voucher's bill amount only on that voucher's
                                 ' first row. This holds even when Item(16) repeats the header on
                                 ' every line, so a three-line voucher still adds its total once.
@@ -1349,13 +1349,13 @@ Partial Public Class AccRepModule
                                     ' decimal places again. The footer array therefore needs a
                                     ' slot for every column index used here.
                                     If Len(Trim(Throw_Total_Footer(Srno))) = 0 Then Throw_Total_Footer(Srno) = CStr(0)
-                                    Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields.Item("GrandTotal").Value * -1), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                    Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields.Item("GrandTotal").Value * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 End If
                             Else
-                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("GrandTotal").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("GrandTotal").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If VchCodeCheck <> RsReport.Fields.Item("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(Srno))) = 0 Then Throw_Total_Footer(Srno) = CStr(0)
-                                    Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields.Item("GrandTotal").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                    Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields.Item("GrandTotal").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 End If
                             End If
                             Srno = Srno + 1
@@ -1371,16 +1371,16 @@ Partial Public Class AccRepModule
                         End If
 
                         If DrCrDiffer = True Then
-                            fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("GrandTotal").Value * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                            fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("GrandTotal").Value * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                             If VchCodeCheck <> RsReport.Fields.Item("Vchcode").Value Then
                                 If Len(Trim(Throw_Total_Footer(Srno))) = 0 Then Throw_Total_Footer(Srno) = CStr(0)
-                                Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields.Item("GrandTotal").Value * -1), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields.Item("GrandTotal").Value * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
                         Else
-                            fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("GrandTotal").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                            fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("GrandTotal").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                             If VchCodeCheck <> RsReport.Fields.Item("Vchcode").Value Then
                                 If Len(Trim(Throw_Total_Footer(Srno))) = 0 Then Throw_Total_Footer(Srno) = CStr(0)
-                                Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields.Item("GrandTotal").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields.Item("GrandTotal").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
                         End If
                         Srno = Srno + 1
@@ -1471,17 +1471,17 @@ Partial Public Class AccRepModule
                     ' Quantity is added to the footer on every row, because each row is a separate
                     ' item line. The cell uses QtyDecimal, while the footer total is formatted
                     ' with the currency decimal places.
-                    fld(Srno) = numFldProcess(RsReport.Fields.Item("qty").Value, AppGlobals.AppSettings.QtyDecimal)
+                    fld(Srno) = numFldProcess(RsReport.Fields.Item("qty").Value, AppGlobals.InventorySettings.QtyDecimal)
 
                     If Len(Trim(Throw_Total_Footer(Srno))) = 0 Then Throw_Total_Footer(Srno) = CStr(0)
-                    Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields.Item("qty").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                    Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields.Item("qty").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     Srno = Srno + 1
                     If ReportFilters.Item(18) = "Y" Then
-                        fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("price").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                        fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("price").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         Srno = Srno + 1
                     End If
                     If ReportFilters.Item(19) = "Y" Then
-                        If AppGlobals.AppSettings.EnableItemWiseDiscount = True Then
+                        If AppGlobals.InventorySettings.EnableItemWiseDiscount = True Then
                             If Not IsDBNull(RsReport.Fields.Item("disfields").Value) Then
                                 fld(Srno) = ""
                                 If Len(Trim(CStr(RsReport.Fields.Item("disfields").Value))) > 0 Then
@@ -1501,7 +1501,7 @@ Partial Public Class AccRepModule
                             End If
                             Srno = Srno + 1
                         End If
-                        If AppGlobals.AppSettings.EnableItemWiseMarkup = True Then
+                        If AppGlobals.InventorySettings.EnableItemWiseMarkup = True Then
 
                             If Not IsDBNull(RsReport.Fields.Item("markfields").Value) Then
                                 fld(Srno) = ""
@@ -1524,12 +1524,12 @@ Partial Public Class AccRepModule
                     End If
                     ' The Rate column shows netamount (v43). The List Price column shows price
                     ' (v2). Only Item Amount (v151) is totalled in the footer.
-                    fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("netamount").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                    fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("netamount").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     Srno = Srno + 1
-                    fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("itemamt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                    fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("itemamt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
                     If Len(Trim(Throw_Total_Footer(Srno))) = 0 Then Throw_Total_Footer(Srno) = CStr(0)
-                    Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields.Item("itemamt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                    Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields.Item("itemamt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     Srno = Srno + 1
                 End If
 
@@ -1539,18 +1539,18 @@ Partial Public Class AccRepModule
                     If ReportFilters.Item(11) = "Y" Then
                         If ReportState.Comp_Country = "Pakistan" Then
                             If Not IsDBNull(RsReport.Fields.Item("TotalTaxableAmt").Value) Then
-                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("TotalTaxableAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("TotalTaxableAmt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If VchCodeCheck <> RsReport.Fields.Item("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(Srno))) = 0 Then Throw_Total_Footer(Srno) = CStr(0)
-                                    Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields.Item("TotalTaxableAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                    Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields.Item("TotalTaxableAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 End If
                             End If
                             Srno = Srno + 1
                             If Not IsDBNull(RsReport.Fields.Item("TotalSgstAmt").Value) Then
-                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("TotalSgstAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("TotalSgstAmt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If VchCodeCheck <> RsReport.Fields.Item("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(Srno))) = 0 Then Throw_Total_Footer(Srno) = CStr(0)
-                                    Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields.Item("TotalSgstAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                    Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields.Item("TotalSgstAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 End If
                             End If
                             Srno = Srno + 1
@@ -1568,11 +1568,11 @@ Partial Public Class AccRepModule
                             If ActlTotalTaxableAmt < 0 Then
                                 ActlTotalTaxableAmt = ActlTotalTaxableAmt
                             End If
-                            fld(Srno) = NumberToWords.FormatAmount2(ActlTotalTaxableAmt, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                            fld(Srno) = NumberToWords.FormatAmount2(ActlTotalTaxableAmt, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
                             If VchCodeCheck <> RsReport.Fields.Item("Vchcode").Value Then
                                 If Len(Trim(Throw_Total_Footer(Srno))) = 0 Then Throw_Total_Footer(Srno) = CStr(0)
-                                Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + ActlTotalTaxableAmt, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + ActlTotalTaxableAmt, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
                             Srno = Srno + 1
                             ' In the Pakistan tax layout, only vchtype 3 vouchers have GrandTotal
@@ -1581,63 +1581,63 @@ Partial Public Class AccRepModule
                             ' 1) it stays 500. This rule differs from the DrCrDiffer rule used
                             ' when the tax columns are off.
                             If RsReport.Fields.Item("vchtype").Value = 3 Then
-                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("GrandTotal").Value * AmtSign, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("GrandTotal").Value * AmtSign, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If VchCodeCheck <> RsReport.Fields.Item("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(Srno))) = 0 Then Throw_Total_Footer(Srno) = CStr(0)
-                                    Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields.Item("GrandTotal").Value * AmtSign), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                    Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields.Item("GrandTotal").Value * AmtSign), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 End If
                             Else
-                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("GrandTotal").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("GrandTotal").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If VchCodeCheck <> RsReport.Fields.Item("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(Srno))) = 0 Then Throw_Total_Footer(Srno) = CStr(0)
-                                    Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields.Item("GrandTotal").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                    Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields.Item("GrandTotal").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 End If
                             End If
                             Srno = Srno + 1
                         ElseIf ReportState.Comp_Country <> "India" Then
 
                             If Not IsDBNull(RsReport.Fields.Item("TotalTaxableAmt").Value) Then
-                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("TotalTaxableAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("TotalTaxableAmt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If VchCodeCheck <> RsReport.Fields.Item("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(Srno))) = 0 Then Throw_Total_Footer(Srno) = CStr(0)
-                                    Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields.Item("TotalTaxableAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                    Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields.Item("TotalTaxableAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 End If
                             End If
                             Srno = Srno + 1
                             If Not IsDBNull(RsReport.Fields.Item("TotalSgstAmt").Value) Then
-                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("TotalSgstAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("TotalSgstAmt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If VchCodeCheck <> RsReport.Fields.Item("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(Srno))) = 0 Then Throw_Total_Footer(Srno) = CStr(0)
-                                    Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields.Item("TotalSgstAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                    Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields.Item("TotalSgstAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 End If
                             End If
                             Srno = Srno + 1
                             If Not IsDBNull(RsReport.Fields.Item("TotalIgstAmt").Value) Then
-                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("TotalIgstAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("TotalIgstAmt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If VchCodeCheck <> RsReport.Fields.Item("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(Srno))) = 0 Then Throw_Total_Footer(Srno) = CStr(0)
-                                    Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields.Item("TotalIgstAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                    Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields.Item("TotalIgstAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 End If
                             End If
                             Srno = Srno + 1
 
-                            If ReportState.Comp_EnableCess = True Or AppGlobals.CompanyOptions.EnableCess = True Then
+                            If ReportState.Comp_EnableCess = True Or AppGlobals.GstInfoSettings.EnableCess = True Then
                                 If Not IsDBNull(RsReport.Fields.Item("TotalCessAmt").Value) Then
-                                    fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("TotalCessAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                    fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("TotalCessAmt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                     If VchCodeCheck <> RsReport.Fields.Item("Vchcode").Value Then
                                         If Len(Trim(Throw_Total_Footer(Srno))) = 0 Then Throw_Total_Footer(Srno) = CStr(0)
-                                        Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields.Item("TotalCessAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                        Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields.Item("TotalCessAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                     End If
                                 End If
                                 Srno = Srno + 1
                             End If
 
-                            If ReportState.Comp_EnableACess = True Or AppGlobals.CompanyOptions.EnableAddCess = True Then
+                            If ReportState.Comp_EnableACess = True Or AppGlobals.GstInfoSettings.EnableAddCess = True Then
                                 If Not IsDBNull(RsReport.Fields.Item("TotalAcessAmt").Value) Then
-                                    fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("TotalAcessAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                    fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("TotalAcessAmt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                     If VchCodeCheck <> RsReport.Fields.Item("Vchcode").Value Then
                                         If Len(Trim(Throw_Total_Footer(Srno))) = 0 Then Throw_Total_Footer(Srno) = CStr(0)
-                                        Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields.Item("TotalAcessAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                        Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields.Item("TotalAcessAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                     End If
                                 End If
                                 Srno = Srno + 1
@@ -1655,63 +1655,63 @@ Partial Public Class AccRepModule
                             If ActlTotalTaxableAmt < 0 Then
                                 ActlTotalTaxableAmt = ActlTotalTaxableAmt
                             End If
-                            fld(Srno) = NumberToWords.FormatAmount2(ActlTotalTaxableAmt, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                            fld(Srno) = NumberToWords.FormatAmount2(ActlTotalTaxableAmt, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
                             If VchCodeCheck <> RsReport.Fields.Item("Vchcode").Value Then
                                 If Len(Trim(Throw_Total_Footer(Srno))) = 0 Then Throw_Total_Footer(Srno) = CStr(0)
-                                Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + ActlTotalTaxableAmt, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + ActlTotalTaxableAmt, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
                             Srno = Srno + 1
                         Else
                             If Not IsDBNull(RsReport.Fields.Item("TotalTaxableAmt").Value) Then
-                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("TotalTaxableAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("TotalTaxableAmt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If VchCodeCheck <> RsReport.Fields.Item("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(Srno))) = 0 Then Throw_Total_Footer(Srno) = CStr(0)
-                                    Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields.Item("TotalTaxableAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                    Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields.Item("TotalTaxableAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 End If
                             End If
                             Srno = Srno + 1
                             If Not IsDBNull(RsReport.Fields.Item("TotalIgstAmt").Value) Then
-                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("TotalIgstAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("TotalIgstAmt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If VchCodeCheck <> RsReport.Fields.Item("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(Srno))) = 0 Then Throw_Total_Footer(Srno) = CStr(0)
-                                    Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields.Item("TotalIgstAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                    Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields.Item("TotalIgstAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 End If
                             End If
                             Srno = Srno + 1
                             If Not IsDBNull(RsReport.Fields.Item("TotalCgstAmt").Value) Then
-                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("TotalCgstAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("TotalCgstAmt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If VchCodeCheck <> RsReport.Fields.Item("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(Srno))) = 0 Then Throw_Total_Footer(Srno) = CStr(0)
-                                    Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields.Item("TotalCgstAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                    Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields.Item("TotalCgstAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 End If
                             End If
                             Srno = Srno + 1
                             If Not IsDBNull(RsReport.Fields.Item("TotalSgstAmt").Value) Then
-                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("TotalSgstAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("TotalSgstAmt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If VchCodeCheck <> RsReport.Fields.Item("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(Srno))) = 0 Then Throw_Total_Footer(Srno) = CStr(0)
-                                    Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields.Item("TotalSgstAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                    Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields.Item("TotalSgstAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 End If
                             End If
                             Srno = Srno + 1
-                            If ReportState.Comp_EnableCess = True Or AppGlobals.CompanyOptions.EnableCess = True Then
+                            If ReportState.Comp_EnableCess = True Or AppGlobals.GstInfoSettings.EnableCess = True Then
                                 If Not IsDBNull(RsReport.Fields.Item("TotalCessAmt").Value) Then
-                                    fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("TotalCessAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                    fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("TotalCessAmt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                     If VchCodeCheck <> RsReport.Fields.Item("Vchcode").Value Then
                                         If Len(Trim(Throw_Total_Footer(Srno))) = 0 Then Throw_Total_Footer(Srno) = CStr(0)
-                                        Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields.Item("TotalCessAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                        Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields.Item("TotalCessAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                     End If
                                 End If
                                 Srno = Srno + 1
                             End If
 
-                            If ReportState.Comp_EnableACess = True Or AppGlobals.CompanyOptions.EnableAddCess = True Then
+                            If ReportState.Comp_EnableACess = True Or AppGlobals.GstInfoSettings.EnableAddCess = True Then
                                 If Not IsDBNull(RsReport.Fields.Item("TotalAcessAmt").Value) Then
-                                    fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("TotalAcessAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                    fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields.Item("TotalAcessAmt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                     If VchCodeCheck <> RsReport.Fields.Item("Vchcode").Value Then
                                         If Len(Trim(Throw_Total_Footer(Srno))) = 0 Then Throw_Total_Footer(Srno) = CStr(0)
-                                        Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields.Item("TotalAcessAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                        Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields.Item("TotalAcessAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                     End If
                                 End If
                                 Srno = Srno + 1
@@ -1729,11 +1729,11 @@ Partial Public Class AccRepModule
                             If ActlTotalTaxableAmt1 < 0 Then
                                 ActlTotalTaxableAmt1 = ActlTotalTaxableAmt1
                             End If
-                            fld(Srno) = NumberToWords.FormatAmount2(ActlTotalTaxableAmt1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                            fld(Srno) = NumberToWords.FormatAmount2(ActlTotalTaxableAmt1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
                             If VchCodeCheck <> RsReport.Fields.Item("Vchcode").Value Then
                                 If Len(Trim(Throw_Total_Footer(Srno))) = 0 Then Throw_Total_Footer(Srno) = CStr(0)
-                                Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + ActlTotalTaxableAmt1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + ActlTotalTaxableAmt1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
                             Srno = Srno + 1
                         End If
@@ -1750,9 +1750,9 @@ Partial Public Class AccRepModule
                             Srno = Srno + 1
                         End If
                         If Not IsDBNull(StoreSalesAmount) Then
-                            fld(Srno) = NumberToWords.FormatAmount2(StoreSalesAmount, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                            fld(Srno) = NumberToWords.FormatAmount2(StoreSalesAmount, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(Srno))) = 0 Then Throw_Total_Footer(Srno) = CStr(0)
-                            Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + StoreSalesAmount, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                            Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + StoreSalesAmount, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                             Srno = Srno + 1
                         Else
                             fld(Srno) = ""
@@ -1769,13 +1769,13 @@ Partial Public Class AccRepModule
                             ' Only the purchase register shows the tax account amount negated. The
                             ' other three registers show it as stored.
                             If NewMasterType = "PurchaseRegister" Then
-                                fld(Srno) = NumberToWords.FormatAmount2(StoreTaxAmount * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) 'SalesType
+                                fld(Srno) = NumberToWords.FormatAmount2(StoreTaxAmount * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) 'SalesType
                                 If Len(Trim(Throw_Total_Footer(Srno))) = 0 Then Throw_Total_Footer(Srno) = CStr(0)
-                                Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + StoreTaxAmount * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) 'SalesType
+                                Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + StoreTaxAmount * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) 'SalesType
                             Else
-                                fld(Srno) = NumberToWords.FormatAmount2(StoreTaxAmount, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) 'SalesType
+                                fld(Srno) = NumberToWords.FormatAmount2(StoreTaxAmount, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) 'SalesType
                                 If Len(Trim(Throw_Total_Footer(Srno))) = 0 Then Throw_Total_Footer(Srno) = CStr(0)
-                                Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + StoreTaxAmount, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) 'SalesType
+                                Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + StoreTaxAmount, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) 'SalesType
                             End If
                             Srno = Srno + 1
                         Else
@@ -1790,106 +1790,106 @@ Partial Public Class AccRepModule
                 If CCVchBoolean = True Then
                     If ReportFilters.Item(26) = "Y" Then
                         If ColChar(0) = True Then
-                            If Not IsDBNull(RsReport.Fields("cashamt_1").Value) AndAlso NumberToWords.FormatAmount2(RsReport.Fields("cashamt_1").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) <> 0 Then
-                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields("cashamt_1").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                            If Not IsDBNull(RsReport.Fields("cashamt_1").Value) AndAlso NumberToWords.FormatAmount2(RsReport.Fields("cashamt_1").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) <> 0 Then
+                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields("cashamt_1").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(Srno))) = 0 Then Throw_Total_Footer(Srno) = CStr(0)
-                                Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields("cashamt_1").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields("cashamt_1").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
                             Srno = Srno + 1
                         End If
                         If ColChar(1) = True Then
-                            If Not IsDBNull(RsReport.Fields("card1amt_1").Value) AndAlso NumberToWords.FormatAmount2(RsReport.Fields("card1amt_1").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) <> 0 Then
-                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields("card1amt_1").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                            If Not IsDBNull(RsReport.Fields("card1amt_1").Value) AndAlso NumberToWords.FormatAmount2(RsReport.Fields("card1amt_1").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) <> 0 Then
+                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields("card1amt_1").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(Srno))) = 0 Then Throw_Total_Footer(Srno) = CStr(0)
-                                Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields("card1amt_1").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields("card1amt_1").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
                             Srno = Srno + 1
                         End If
                         If ColChar(2) = True Then
-                            If Not IsDBNull(RsReport.Fields("card2amt_1").Value) AndAlso NumberToWords.FormatAmount2(RsReport.Fields("card2amt_1").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) <> 0 Then
-                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields("card2amt_1").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                            If Not IsDBNull(RsReport.Fields("card2amt_1").Value) AndAlso NumberToWords.FormatAmount2(RsReport.Fields("card2amt_1").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) <> 0 Then
+                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields("card2amt_1").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(Srno))) = 0 Then Throw_Total_Footer(Srno) = CStr(0)
-                                Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields("card2amt_1").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields("card2amt_1").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
                             Srno = Srno + 1
                         End If
                         If ColChar(3) = True Then
-                            If Not IsDBNull(RsReport.Fields("card3amt_1").Value) AndAlso NumberToWords.FormatAmount2(RsReport.Fields("card3amt_1").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) <> 0 Then
-                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields("card3amt_1").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                            If Not IsDBNull(RsReport.Fields("card3amt_1").Value) AndAlso NumberToWords.FormatAmount2(RsReport.Fields("card3amt_1").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) <> 0 Then
+                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields("card3amt_1").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(Srno))) = 0 Then Throw_Total_Footer(Srno) = CStr(0)
-                                Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields("card3amt_1").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields("card3amt_1").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
                             Srno = Srno + 1
                         End If
                         If ColChar(4) = True Then
-                            If Not IsDBNull(RsReport.Fields("card4amt_1").Value) AndAlso NumberToWords.FormatAmount2(RsReport.Fields("card4amt_1").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) <> 0 Then
-                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields("card4amt_1").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                            If Not IsDBNull(RsReport.Fields("card4amt_1").Value) AndAlso NumberToWords.FormatAmount2(RsReport.Fields("card4amt_1").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) <> 0 Then
+                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields("card4amt_1").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(Srno))) = 0 Then Throw_Total_Footer(Srno) = CStr(0)
-                                Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields("card4amt_1").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields("card4amt_1").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
                             Srno = Srno + 1
                         End If
                         If ColChar(5) = True Then
-                            If Not IsDBNull(RsReport.Fields("card5amt_1").Value) AndAlso NumberToWords.FormatAmount2(RsReport.Fields("card5amt_1").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) <> 0 Then
-                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields("card5amt_1").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                            If Not IsDBNull(RsReport.Fields("card5amt_1").Value) AndAlso NumberToWords.FormatAmount2(RsReport.Fields("card5amt_1").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) <> 0 Then
+                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields("card5amt_1").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(Srno))) = 0 Then Throw_Total_Footer(Srno) = CStr(0)
-                                Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields("card5amt_1").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields("card5amt_1").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
                             Srno = Srno + 1
                         End If
                         If ColChar(6) = True Then
-                            If Not IsDBNull(RsReport.Fields("card6amt_1").Value) AndAlso NumberToWords.FormatAmount2(RsReport.Fields("card6amt_1").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) <> 0 Then
-                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields("card6amt_1").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                            If Not IsDBNull(RsReport.Fields("card6amt_1").Value) AndAlso NumberToWords.FormatAmount2(RsReport.Fields("card6amt_1").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) <> 0 Then
+                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields("card6amt_1").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(Srno))) = 0 Then Throw_Total_Footer(Srno) = CStr(0)
-                                Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields("card6amt_1").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields("card6amt_1").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
                             Srno = Srno + 1
                         End If
                         If ColChar(7) = True Then
-                            If Not IsDBNull(RsReport.Fields("card7amt_1").Value) AndAlso NumberToWords.FormatAmount2(RsReport.Fields("card7amt_1").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) <> 0 Then
-                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields("card7amt_1").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                            If Not IsDBNull(RsReport.Fields("card7amt_1").Value) AndAlso NumberToWords.FormatAmount2(RsReport.Fields("card7amt_1").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) <> 0 Then
+                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields("card7amt_1").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(Srno))) = 0 Then Throw_Total_Footer(Srno) = CStr(0)
-                                Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields("card7amt_1").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields("card7amt_1").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
                             Srno = Srno + 1
                         End If
                         If ColChar(8) = True Then
-                            If Not IsDBNull(RsReport.Fields("card8amt_1").Value) AndAlso NumberToWords.FormatAmount2(RsReport.Fields("card8amt_1").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) <> 0 Then
-                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields("card8amt_1").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                            If Not IsDBNull(RsReport.Fields("card8amt_1").Value) AndAlso NumberToWords.FormatAmount2(RsReport.Fields("card8amt_1").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) <> 0 Then
+                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields("card8amt_1").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(Srno))) = 0 Then Throw_Total_Footer(Srno) = CStr(0)
-                                Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields("card8amt_1").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields("card8amt_1").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
                             Srno = Srno + 1
                         End If
                         If ColChar(9) = True Then
-                            If Not IsDBNull(RsReport.Fields("card9amt_1").Value) AndAlso NumberToWords.FormatAmount2(RsReport.Fields("card9amt_1").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) <> 0 Then
-                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields("card9amt_1").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                            If Not IsDBNull(RsReport.Fields("card9amt_1").Value) AndAlso NumberToWords.FormatAmount2(RsReport.Fields("card9amt_1").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) <> 0 Then
+                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields("card9amt_1").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(Srno))) = 0 Then Throw_Total_Footer(Srno) = CStr(0)
-                                Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields("card9amt_1").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields("card9amt_1").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
                             Srno = Srno + 1
                         End If
                         If ColChar(10) = True Then
-                            If Not IsDBNull(RsReport.Fields("card10amt_1").Value) AndAlso NumberToWords.FormatAmount2(RsReport.Fields("card10amt_1").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) <> 0 Then
-                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields("card10amt_1").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                            If Not IsDBNull(RsReport.Fields("card10amt_1").Value) AndAlso NumberToWords.FormatAmount2(RsReport.Fields("card10amt_1").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) <> 0 Then
+                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields("card10amt_1").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(Srno))) = 0 Then Throw_Total_Footer(Srno) = CStr(0)
-                                Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields("card10amt_1").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields("card10amt_1").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
                             Srno = Srno + 1
                         End If
                         If ColChar(11) = True Then
-                            If Not IsDBNull(RsReport.Fields("chequeamt_1").Value) AndAlso NumberToWords.FormatAmount2(RsReport.Fields("chequeamt_1").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) <> 0 Then
-                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields("chequeamt_1").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                            If Not IsDBNull(RsReport.Fields("chequeamt_1").Value) AndAlso NumberToWords.FormatAmount2(RsReport.Fields("chequeamt_1").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) <> 0 Then
+                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields("chequeamt_1").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(Srno))) = 0 Then Throw_Total_Footer(Srno) = CStr(0)
-                                Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields("chequeamt_1").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields("chequeamt_1").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
                             Srno = Srno + 1
                         End If
                         If ColChar(12) = True Then
-                            If Not IsDBNull(RsReport.Fields("partyamt_1").Value) AndAlso NumberToWords.FormatAmount2(RsReport.Fields("partyamt_1").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) <> 0 Then
-                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields("partyamt_1").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                            If Not IsDBNull(RsReport.Fields("partyamt_1").Value) AndAlso NumberToWords.FormatAmount2(RsReport.Fields("partyamt_1").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) <> 0 Then
+                                fld(Srno) = NumberToWords.FormatAmount2(RsReport.Fields("partyamt_1").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(Srno))) = 0 Then Throw_Total_Footer(Srno) = CStr(0)
-                                Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields("partyamt_1").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                Throw_Total_Footer(Srno) = NumberToWords.FormatAmount2(Throw_Total_Footer(Srno) + CDbl(RsReport.Fields("partyamt_1").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
                             Srno = Srno + 1
                         End If
@@ -1908,83 +1908,83 @@ Partial Public Class AccRepModule
                 ' through MasterOptFldCode2Name.
                 If ReportFilters.Item(14) = "Y" Then
                     If OptFld1 = True Then
-                        If Not IsDBNull(RsReport.Fields("opf1").Value) Then fld(Srno) = AppGlobals.Masters.MasterOptFldCode2Name(RsReport.Fields("opf1").Value)
+                        If Not IsDBNull(RsReport.Fields("opf1").Value) Then fld(Srno) = AppGlobals.MasterData.MasterOptFldCode2Name(RsReport.Fields("opf1").Value)
                         Srno = Srno + 1
                     End If
                     If OptFld2 = True Then
-                        If Not IsDBNull(RsReport.Fields("opf2").Value) Then fld(Srno) = AppGlobals.Masters.MasterOptFldCode2Name(RsReport.Fields("opf2").Value)
+                        If Not IsDBNull(RsReport.Fields("opf2").Value) Then fld(Srno) = AppGlobals.MasterData.MasterOptFldCode2Name(RsReport.Fields("opf2").Value)
                         Srno = Srno + 1
                     End If
                     If OptFld3 = True Then
-                        If Not IsDBNull(RsReport.Fields("opf3").Value) Then fld(Srno) = AppGlobals.Masters.MasterOptFldCode2Name(RsReport.Fields("opf3").Value)
+                        If Not IsDBNull(RsReport.Fields("opf3").Value) Then fld(Srno) = AppGlobals.MasterData.MasterOptFldCode2Name(RsReport.Fields("opf3").Value)
                         Srno = Srno + 1
                     End If
                     If OptFld4 = True Then
-                        If Not IsDBNull(RsReport.Fields("opf4").Value) Then fld(Srno) = AppGlobals.Masters.MasterOptFldCode2Name(RsReport.Fields("opf4").Value)
+                        If Not IsDBNull(RsReport.Fields("opf4").Value) Then fld(Srno) = AppGlobals.MasterData.MasterOptFldCode2Name(RsReport.Fields("opf4").Value)
                         Srno = Srno + 1
                     End If
                     If OptFld5 = True Then
-                        If Not IsDBNull(RsReport.Fields("opf5").Value) Then fld(Srno) = AppGlobals.Masters.MasterOptFldCode2Name(RsReport.Fields("opf5").Value)
+                        If Not IsDBNull(RsReport.Fields("opf5").Value) Then fld(Srno) = AppGlobals.MasterData.MasterOptFldCode2Name(RsReport.Fields("opf5").Value)
                         Srno = Srno + 1
                     End If
                     If OptFld6 = True Then
-                        If Not IsDBNull(RsReport.Fields("opf6").Value) Then fld(Srno) = AppGlobals.Masters.MasterOptFldCode2Name(RsReport.Fields("opf6").Value)
+                        If Not IsDBNull(RsReport.Fields("opf6").Value) Then fld(Srno) = AppGlobals.MasterData.MasterOptFldCode2Name(RsReport.Fields("opf6").Value)
                         Srno = Srno + 1
                     End If
                     If OptFld7 = True Then
-                        If Not IsDBNull(RsReport.Fields("opf7").Value) Then fld(Srno) = AppGlobals.Masters.MasterOptFldCode2Name(RsReport.Fields("opf7").Value)
+                        If Not IsDBNull(RsReport.Fields("opf7").Value) Then fld(Srno) = AppGlobals.MasterData.MasterOptFldCode2Name(RsReport.Fields("opf7").Value)
                         Srno = Srno + 1
                     End If
                     If OptFld8 = True Then
-                        If Not IsDBNull(RsReport.Fields("opf8").Value) Then fld(Srno) = AppGlobals.Masters.MasterOptFldCode2Name(RsReport.Fields("opf8").Value)
+                        If Not IsDBNull(RsReport.Fields("opf8").Value) Then fld(Srno) = AppGlobals.MasterData.MasterOptFldCode2Name(RsReport.Fields("opf8").Value)
                         Srno = Srno + 1
                     End If
                     If OptFld9 = True Then
-                        If Not IsDBNull(RsReport.Fields("opf9").Value) Then fld(Srno) = AppGlobals.Masters.MasterOptFldCode2Name(RsReport.Fields("opf9").Value)
+                        If Not IsDBNull(RsReport.Fields("opf9").Value) Then fld(Srno) = AppGlobals.MasterData.MasterOptFldCode2Name(RsReport.Fields("opf9").Value)
                         Srno = Srno + 1
                     End If
                     If OptFld10 = True Then
-                        If Not IsDBNull(RsReport.Fields("opf10").Value) Then fld(Srno) = AppGlobals.Masters.MasterOptFldCode2Name(RsReport.Fields("opf10").Value)
+                        If Not IsDBNull(RsReport.Fields("opf10").Value) Then fld(Srno) = AppGlobals.MasterData.MasterOptFldCode2Name(RsReport.Fields("opf10").Value)
                         Srno = Srno + 1
                     End If
                     If OptFld11 = True Then
-                        If Not IsDBNull(RsReport.Fields("opf11").Value) Then fld(Srno) = AppGlobals.Masters.MasterOptFldCode2Name(RsReport.Fields("opf11").Value)
+                        If Not IsDBNull(RsReport.Fields("opf11").Value) Then fld(Srno) = AppGlobals.MasterData.MasterOptFldCode2Name(RsReport.Fields("opf11").Value)
                         Srno = Srno + 1
                     End If
                     If OptFld12 = True Then
-                        If Not IsDBNull(RsReport.Fields("opf12").Value) Then fld(Srno) = AppGlobals.Masters.MasterOptFldCode2Name(RsReport.Fields("opf12").Value)
+                        If Not IsDBNull(RsReport.Fields("opf12").Value) Then fld(Srno) = AppGlobals.MasterData.MasterOptFldCode2Name(RsReport.Fields("opf12").Value)
                         Srno = Srno + 1
                     End If
                     If OptFld13 = True Then
-                        If Not IsDBNull(RsReport.Fields("opf13").Value) Then fld(Srno) = AppGlobals.Masters.MasterOptFldCode2Name(RsReport.Fields("opf13").Value)
+                        If Not IsDBNull(RsReport.Fields("opf13").Value) Then fld(Srno) = AppGlobals.MasterData.MasterOptFldCode2Name(RsReport.Fields("opf13").Value)
                         Srno = Srno + 1
                     End If
                     If OptFld14 = True Then
-                        If Not IsDBNull(RsReport.Fields("opf14").Value) Then fld(Srno) = AppGlobals.Masters.MasterOptFldCode2Name(RsReport.Fields("opf14").Value)
+                        If Not IsDBNull(RsReport.Fields("opf14").Value) Then fld(Srno) = AppGlobals.MasterData.MasterOptFldCode2Name(RsReport.Fields("opf14").Value)
                         Srno = Srno + 1
                     End If
                     If OptFld15 = True Then
-                        If Not IsDBNull(RsReport.Fields("opf15").Value) Then fld(Srno) = AppGlobals.Masters.MasterOptFldCode2Name(RsReport.Fields("opf15").Value)
+                        If Not IsDBNull(RsReport.Fields("opf15").Value) Then fld(Srno) = AppGlobals.MasterData.MasterOptFldCode2Name(RsReport.Fields("opf15").Value)
                         Srno = Srno + 1
                     End If
                     If OptFld16 = True Then
-                        If Not IsDBNull(RsReport.Fields("opf16").Value) Then fld(Srno) = AppGlobals.Masters.MasterOptFldCode2Name(RsReport.Fields("opf16").Value)
+                        If Not IsDBNull(RsReport.Fields("opf16").Value) Then fld(Srno) = AppGlobals.MasterData.MasterOptFldCode2Name(RsReport.Fields("opf16").Value)
                         Srno = Srno + 1
                     End If
                     If OptFld17 = True Then
-                        If Not IsDBNull(RsReport.Fields("opf17").Value) Then fld(Srno) = AppGlobals.Masters.MasterOptFldCode2Name(RsReport.Fields("opf17").Value)
+                        If Not IsDBNull(RsReport.Fields("opf17").Value) Then fld(Srno) = AppGlobals.MasterData.MasterOptFldCode2Name(RsReport.Fields("opf17").Value)
                         Srno = Srno + 1
                     End If
                     If OptFld18 = True Then
-                        If Not IsDBNull(RsReport.Fields("opf18").Value) Then fld(Srno) = AppGlobals.Masters.MasterOptFldCode2Name(RsReport.Fields("opf18").Value)
+                        If Not IsDBNull(RsReport.Fields("opf18").Value) Then fld(Srno) = AppGlobals.MasterData.MasterOptFldCode2Name(RsReport.Fields("opf18").Value)
                         Srno = Srno + 1
                     End If
                     If OptFld19 = True Then
-                        If Not IsDBNull(RsReport.Fields("opf19").Value) Then fld(Srno) = AppGlobals.Masters.MasterOptFldCode2Name(RsReport.Fields("opf19").Value)
+                        If Not IsDBNull(RsReport.Fields("opf19").Value) Then fld(Srno) = AppGlobals.MasterData.MasterOptFldCode2Name(RsReport.Fields("opf19").Value)
                         Srno = Srno + 1
                     End If
                     If OptFld20 = True Then
-                        If Not IsDBNull(RsReport.Fields("opf20").Value) Then fld(Srno) = AppGlobals.Masters.MasterOptFldCode2Name(RsReport.Fields("opf20").Value)
+                        If Not IsDBNull(RsReport.Fields("opf20").Value) Then fld(Srno) = AppGlobals.MasterData.MasterOptFldCode2Name(RsReport.Fields("opf20").Value)
                         Srno = Srno + 1
                     End If
 

@@ -49,7 +49,7 @@ Partial Public Class AccRepModule
         Dim GrpList As String = ""
         ' These exclusions apply only to the opening sum in the account query below, not to the
         ' voucher rows. Voucher type 39 is counted only when the job work transfer setting is on.
-        If AppGlobals.AppSettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+        If AppGlobals.InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
             amtflds = "and vchtype not in( 26,27,30,31,32,36)" 'JobWork_Out 
         Else
             amtflds = "and vchtype not in( 26,27,30,31,32,39,36)" 'JobWork_Out 
@@ -76,7 +76,7 @@ Partial Public Class AccRepModule
             statement = statement & " where parentgrp in (" & GrpList & " -1)   and mastertype = 2   order by name"
         End If
 
-        rsMast = AppGlobals.QueryExecutor2.RunSqlQueryReturn(statement, 1)
+        rsMast = AppGlobals.QueryExecutor.RunSqlQueryReturn(statement, 1)
 
         MastList.Columns.Add("Date", 100, HorizontalAlignment.Left)
         MastList.Columns.Add("Type", 80, HorizontalAlignment.Center)
@@ -119,9 +119,9 @@ Partial Public Class AccRepModule
                 If otherCol <> 0 Then
                     ' The balance is taken up to the to-date and its sign is flipped, so a balance
                     ' of -1500 prints as 1500.
-                    Lbl_Footer1.Text = Lbl_Footer1.Text & " , " & rsMast.Fields("Name").Value & " : " & NumberToWords.FormatAmount2(AppGlobals.Masters.GetAccountBalance(rsMast.Fields("code").Value, ReportFilters.Item(2), 0, True, False) * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                    Lbl_Footer1.Text = Lbl_Footer1.Text & " , " & rsMast.Fields("Name").Value & " : " & NumberToWords.FormatAmount2(AppGlobals.MasterData.GetAccountBalance(rsMast.Fields("code").Value, ReportFilters.Item(2), 0, True, False) * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                 Else
-                    Lbl_Footer1.Text = rsMast.Fields("Name").Value & " : " & NumberToWords.FormatAmount2(AppGlobals.Masters.GetAccountBalance(rsMast.Fields("code").Value, ReportFilters.Item(2), 0, True, False) * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                    Lbl_Footer1.Text = rsMast.Fields("Name").Value & " : " & NumberToWords.FormatAmount2(AppGlobals.MasterData.GetAccountBalance(rsMast.Fields("code").Value, ReportFilters.Item(2), 0, True, False) * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
 
                 otherCol = otherCol + 1
@@ -213,7 +213,7 @@ Partial Public Class AccRepModule
         " left join master1 as m2 on m2.code =  v.dracr) left join master1 as m3 on m3.code =  v.cracr) order by  v.dated, v.vchcode, v.vchno, v.vchtype"
 
         rsMast.Close()
-        rsMast = AppGlobals.QueryExecutor2.RunSqlQueryReturn(statement, 1)
+        rsMast = AppGlobals.QueryExecutor.RunSqlQueryReturn(statement, 1)
 
         ProgressCounter = 1
         Dim EntryCount As Integer = 0
@@ -262,7 +262,7 @@ Partial Public Class AccRepModule
                                 tmpinv(0) = Format(rsMast.Fields("dated").Value, "dd-MM-yyyy")
                             End If
 
-                            tmpinv(1) = AppGlobals.Masters.Vchtype2ShortName(rsMast.Fields("vchtype").Value)
+                            tmpinv(1) = AppGlobals.MasterData.Vchtype2ShortName(rsMast.Fields("vchtype").Value)
                             tmpinv(2) = Trim(rsMast.Fields("vchno").Value)
                             If IsDBNull(rsMast.Fields("pname").Value) = True Then
                                 ' Only the "ALL" branch replaces a null counter-party with "NA".
@@ -277,7 +277,7 @@ Partial Public Class AccRepModule
                                     ' column as a positive number, so -500 shows as 500. A zero
                                     ' amount fills neither column.
                                     If rsMast.Fields("VchAmt").Value < 0 Then
-                                        tmpinv(cnt) = NumberToWords.FormatAmount2(rsMast.Fields("VchAmt").Value * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                        tmpinv(cnt) = NumberToWords.FormatAmount2(rsMast.Fields("VchAmt").Value * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                         ' An empty total slot is seeded with 0 first, because CDbl
                                         ' cannot convert an empty string.
                                         If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then
@@ -286,18 +286,18 @@ Partial Public Class AccRepModule
                                         ' The running total is kept as formatted text and parsed
                                         ' again on each add, so it is rounded to
                                         ' CurrencyDecimalPlace at every step.
-                                        Throw_Total_Footer(cnt) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + (rsMast.Fields("VchAmt").Value * -1), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                        Throw_Total_Footer(cnt) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + (rsMast.Fields("VchAmt").Value * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                         Throw_to_Footer = cnt + 1
                                     End If
                                 ElseIf MastList.Columns(cnt).Text = rsMast.Fields("accname").Value & " Pymt." Then
                                     ' A positive line amount goes to the account's payment column
                                     ' as it is.
                                     If rsMast.Fields("VchAmt").Value > 0 Then
-                                        tmpinv(cnt) = NumberToWords.FormatAmount2(rsMast.Fields("VchAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                        tmpinv(cnt) = NumberToWords.FormatAmount2(rsMast.Fields("VchAmt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then
                                             Throw_Total_Footer(cnt) = 0
                                         End If
-                                        Throw_Total_Footer(cnt) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + rsMast.Fields("VchAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                        Throw_Total_Footer(cnt) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + rsMast.Fields("VchAmt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                         Throw_to_Footer = cnt + 1
                                     End If
                                 ElseIf MastList.Columns(cnt).Text = "Short Narration" Then
@@ -320,27 +320,27 @@ Partial Public Class AccRepModule
                                     tmpinv(0) = Format(rsMast.Fields("dated").Value, "dd-MM-yyyy")
                                 End If
 
-                                tmpinv(1) = AppGlobals.Masters.Vchtype2ShortName(rsMast.Fields("vchtype").Value)
+                                tmpinv(1) = AppGlobals.MasterData.Vchtype2ShortName(rsMast.Fields("vchtype").Value)
                                 tmpinv(2) = Trim(rsMast.Fields("vchno").Value)
                                 tmpinv(3) = Convert.ToString(rsMast.Fields("pname").Value)
                                 Throw_to_Footer = 4
                                 For cnt As Integer = 4 To MastList.Columns.Count - 1
                                     If MastList.Columns(cnt).Text = rsMast.Fields("accname").Value & " Rcpt." Then
                                         If rsMast.Fields("VchAmt").Value < 0 Then
-                                            tmpinv(cnt) = NumberToWords.FormatAmount2(rsMast.Fields("VchAmt").Value * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            tmpinv(cnt) = NumberToWords.FormatAmount2(rsMast.Fields("VchAmt").Value * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then
                                                 Throw_Total_Footer(cnt) = 0
                                             End If
-                                            Throw_Total_Footer(cnt) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + (rsMast.Fields("VchAmt").Value * -1), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            Throw_Total_Footer(cnt) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + (rsMast.Fields("VchAmt").Value * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             Throw_to_Footer = Throw_to_Footer + 1
                                         End If
                                     ElseIf MastList.Columns(cnt).Text = rsMast.Fields("accname").Value & " Pymt." Then
                                         If rsMast.Fields("VchAmt").Value > 0 Then
-                                            tmpinv(cnt) = NumberToWords.FormatAmount2(rsMast.Fields("VchAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            tmpinv(cnt) = NumberToWords.FormatAmount2(rsMast.Fields("VchAmt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then
                                                 Throw_Total_Footer(cnt) = 0
                                             End If
-                                            Throw_Total_Footer(cnt) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + rsMast.Fields("VchAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            Throw_Total_Footer(cnt) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + rsMast.Fields("VchAmt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             Throw_to_Footer = Throw_to_Footer + 1
                                         End If
                                     ElseIf MastList.Columns(cnt).Text = "Short Narration" Then
@@ -359,27 +359,27 @@ Partial Public Class AccRepModule
                                 Else
                                     tmpinv(0) = Format(rsMast.Fields("dated").Value, "dd-MM-yyyy")
                                 End If
-                                tmpinv(1) = AppGlobals.Masters.Vchtype2ShortName(rsMast.Fields("vchtype").Value)
+                                tmpinv(1) = AppGlobals.MasterData.Vchtype2ShortName(rsMast.Fields("vchtype").Value)
                                 tmpinv(2) = Trim(rsMast.Fields("vchno").Value)
                                 tmpinv(3) = Convert.ToString(rsMast.Fields("pname").Value)
                                 Throw_to_Footer = 4
                                 For cnt As Integer = 4 To MastList.Columns.Count - 1
                                     If MastList.Columns(cnt).Text = rsMast.Fields("accname").Value & " Rcpt." Then
                                         If rsMast.Fields("VchAmt").Value < 0 Then
-                                            tmpinv(cnt) = NumberToWords.FormatAmount2(rsMast.Fields("VchAmt").Value * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            tmpinv(cnt) = NumberToWords.FormatAmount2(rsMast.Fields("VchAmt").Value * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then
                                                 Throw_Total_Footer(cnt) = 0
                                             End If
-                                            Throw_Total_Footer(cnt) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + (rsMast.Fields("VchAmt").Value * -1), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            Throw_Total_Footer(cnt) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + (rsMast.Fields("VchAmt").Value * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             Throw_to_Footer = Throw_to_Footer + 1
                                         End If
                                     ElseIf MastList.Columns(cnt).Text = rsMast.Fields("accname").Value & " Pymt." Then
                                         If rsMast.Fields("VchAmt").Value > 0 Then
-                                            tmpinv(cnt) = NumberToWords.FormatAmount2(rsMast.Fields("VchAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            tmpinv(cnt) = NumberToWords.FormatAmount2(rsMast.Fields("VchAmt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then
                                                 Throw_Total_Footer(cnt) = 0
                                             End If
-                                            Throw_Total_Footer(cnt) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + rsMast.Fields("VchAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            Throw_Total_Footer(cnt) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + rsMast.Fields("VchAmt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             Throw_to_Footer = Throw_to_Footer + 1
                                         End If
                                     ElseIf MastList.Columns(cnt).Text = "Short Narration" Then
@@ -397,27 +397,27 @@ Partial Public Class AccRepModule
                                 Else
                                     tmpinv(0) = Format(rsMast.Fields("dated").Value, "dd-MM-yyyy")
                                 End If
-                                tmpinv(1) = AppGlobals.Masters.Vchtype2ShortName(rsMast.Fields("vchtype").Value)
+                                tmpinv(1) = AppGlobals.MasterData.Vchtype2ShortName(rsMast.Fields("vchtype").Value)
                                 tmpinv(2) = Trim(rsMast.Fields("vchno").Value)
                                 tmpinv(3) = Convert.ToString(rsMast.Fields("pname").Value)
                                 Throw_to_Footer = 4
                                 For cnt As Integer = 4 To MastList.Columns.Count - 1
                                     If MastList.Columns(cnt).Text = rsMast.Fields("accname").Value & " Rcpt." Then
                                         If rsMast.Fields("VchAmt").Value < 0 Then
-                                            tmpinv(cnt) = NumberToWords.FormatAmount2(rsMast.Fields("VchAmt").Value * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            tmpinv(cnt) = NumberToWords.FormatAmount2(rsMast.Fields("VchAmt").Value * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then
                                                 Throw_Total_Footer(cnt) = 0
                                             End If
-                                            Throw_Total_Footer(cnt) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + (rsMast.Fields("VchAmt").Value * -1), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            Throw_Total_Footer(cnt) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + (rsMast.Fields("VchAmt").Value * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             Throw_to_Footer = Throw_to_Footer + 1
                                         End If
                                     ElseIf MastList.Columns(cnt).Text = rsMast.Fields("accname").Value & " Pymt." Then
                                         If rsMast.Fields("VchAmt").Value > 0 Then
-                                            tmpinv(cnt) = NumberToWords.FormatAmount2(rsMast.Fields("VchAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            tmpinv(cnt) = NumberToWords.FormatAmount2(rsMast.Fields("VchAmt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then
                                                 Throw_Total_Footer(cnt) = 0
                                             End If
-                                            Throw_Total_Footer(cnt) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + rsMast.Fields("VchAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            Throw_Total_Footer(cnt) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + rsMast.Fields("VchAmt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             Throw_to_Footer = Throw_to_Footer + 1
                                         End If
                                     ElseIf MastList.Columns(cnt).Text = "Short Narration" Then

@@ -64,7 +64,7 @@ Partial Public Class AccRepModule
             tmpSelcttrandate = " select name as  PName,parentgrp,(select name from master1 where code =  m1.parentgrp) as GrpName,code   "
             tmpSelcttrandate = tmpSelcttrandate & " from master1 as m1 where mastertype=2 "
             If ReportFilters(0) = "ONE" Then
-                tmpSelcttrandate = tmpSelcttrandate & " and code=" & AppGlobals.Masters.MasterName2Code(CStr(ReportFilters(2)), 2, 0) & "  "
+                tmpSelcttrandate = tmpSelcttrandate & " and code=" & AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters(2)), 2, 0) & "  "
             ElseIf ReportFilters(0) = "GROUP" Then
                 AccountGroup = MultiSelectedAccountGroup(CStr(ReportFilters(1)), False)
                 ' The -1 closes the IN list. AccountGroup must therefore be empty or end with a
@@ -73,12 +73,12 @@ Partial Public Class AccRepModule
             ElseIf ReportFilters(0) = "SELECTED" Then
                 tmpSelcttrandate = tmpSelcttrandate & " and code in (" & ReportState.TempSelectedAccount & ")"
             ElseIf ReportFilters(0) = "CATEGORY" Then
-                tmpSelcttrandate = tmpSelcttrandate & " and code in (select mastercode from mastercategory where catecode=" & AppGlobals.Masters.MasterName2Code(CStr(ReportFilters(2)), 101, 0) & ")"
+                tmpSelcttrandate = tmpSelcttrandate & " and code in (select mastercode from mastercategory where catecode=" & AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters(2)), 101, 0) & ")"
             End If
             ' Rows come out in alphabetical order of account name.
             tmpSelcttrandate = tmpSelcttrandate & "    order by name"
             Dim RecSAccs As New Recordset
-            RecSAccs = AppGlobals.QueryExecutor2.RunSqlQueryReturn(tmpSelcttrandate, 1)
+            RecSAccs = AppGlobals.QueryExecutor.RunSqlQueryReturn(tmpSelcttrandate, 1)
             ProgressCounter = 1
             CreditAmount = 0.0
             DebitAmount = 0.0
@@ -143,7 +143,7 @@ Partial Public Class AccRepModule
                 RSAName(ParentIndx) = ChangeNumericData(TtlCreditTotal, Label11)
                 ParentIndx = ParentIndx + 1
 
-                RSAName(ParentIndx) = NumberToWords.FormatAmount2(PrintAmount, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                RSAName(ParentIndx) = NumberToWords.FormatAmount2(PrintAmount, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                 ' An empty footer slot is seeded with 0 first, because CDbl on a blank string
                 ' throws.
                 If Len(Trim(Throw_Total_Footer(ParentIndx))) = 0 Then
@@ -151,14 +151,14 @@ Partial Public Class AccRepModule
                 End If
                 ' The running total is kept as formatted text and parsed again on every row. The
                 ' output of FormatAmount2 must therefore read back with CDbl.
-                Throw_Total_Footer(ParentIndx) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(ParentIndx)) + PrintAmount, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                Throw_Total_Footer(ParentIndx) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(ParentIndx)) + PrintAmount, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                 ParentIndx = ParentIndx + 1
 
-                RSAName(ParentIndx) = NumberToWords.FormatAmount2(TtlDebitTotal, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                RSAName(ParentIndx) = NumberToWords.FormatAmount2(TtlDebitTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                 If Len(Trim(Throw_Total_Footer(ParentIndx))) = 0 Then
                     Throw_Total_Footer(ParentIndx) = 0
                 End If
-                Throw_Total_Footer(ParentIndx) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(ParentIndx)) + TtlDebitTotal, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                Throw_Total_Footer(ParentIndx) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(ParentIndx)) + TtlDebitTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                 ParentIndx = ParentIndx + 1
 
                 RSAName(ParentIndx) = ChangeNumericData(PrintAmt, Label11)

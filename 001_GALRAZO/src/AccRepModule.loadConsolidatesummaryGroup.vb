@@ -63,12 +63,12 @@ Partial Public Class AccRepModule
         End If
 
         If Len(Trim(newmastertype)) > 0 Then
-            Qr = " select code,parentgrp,mastertype, name,(select name from master1 where code = m1.parentgrp) as parentName from master1 as m1 where mastertype " & Qr & " and parentgrp = " & AppGlobals.MasterService.MasterName2Code(ReportFilters(10), 1, 0) & "  order by mastertype,name"
+            Qr = " select code,parentgrp,mastertype, name,(select name from master1 where code = m1.parentgrp) as parentName from master1 as m1 where mastertype " & Qr & " and parentgrp = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(10), 1, 0) & "  order by mastertype,name"
         Else
             If ReportFilters(5) = "Only Primary Group" Then
                 Qr = " select code,parentgrp,mastertype, name,(select name from master1 where code = m1.parentgrp) as parentName from master1  as m1  where mastertype=1 and parentgrp=0 order by name"
             ElseIf ReportFilters(5) = "GROUP" Then
-                Qr = " select code,parentgrp,mastertype, name,(select name from master1 where code = m1.parentgrp) as parentName from master1  as m1  where mastertype=1  and parentgrp = " & AppGlobals.MasterService.MasterName2Code(ReportFilters(6), 1, 0) & " order by name"
+                Qr = " select code,parentgrp,mastertype, name,(select name from master1 where code = m1.parentgrp) as parentName from master1  as m1  where mastertype=1  and parentgrp = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(6), 1, 0) & " order by name"
             Else
                 Qr = " select code,parentgrp,mastertype, name,(select name from master1 where code = m1.parentgrp) as parentName from master1  as m1  where mastertype=1  order by name"
             End If

@@ -84,7 +84,7 @@ Partial Public Class AccRepModule
             cursql = "select distinct dated from tran2 where "
             cursql = cursql & " dated >= " & SqlFormatter.FormatDate(CDate(ReportFilters(0)), 0, False) & " and dated <= " & SqlFormatter.FormatDate(CDate(ReportFilters(1)), 0, False) & ""
 
-            rs = AppGlobals.QueryExecutor2.RunSqlQueryReturn(cursql, 1)
+            rs = AppGlobals.QueryExecutor.RunSqlQueryReturn(cursql, 1)
 
             ProgressCounter = 1
             Dim TotColl1 As Double = 0
@@ -151,9 +151,9 @@ Partial Public Class AccRepModule
                 Sql = Sql & " ) as mm  ) as v group by dated order by dated"
 
                 rsTemp = New Recordset()
-                rsTemp = AppGlobals.QueryExecutor2.RunSqlQueryReturn(SqlTemp, 1)
+                rsTemp = AppGlobals.QueryExecutor.RunSqlQueryReturn(SqlTemp, 1)
                 Dim rs4 As New Recordset()
-                rs4 = AppGlobals.QueryExecutor2.RunSqlQueryReturn(Sql, 1)
+                rs4 = AppGlobals.QueryExecutor.RunSqlQueryReturn(Sql, 1)
 
                 Dim i1 As Integer = 0
                 Dim TotRecoResultLen As Long = 0
@@ -285,7 +285,7 @@ Partial Public Class AccRepModule
                 Sql = "select sum(opn) as opnamt from (select sum(v3) as opn  from tran2 where trantype=0 and vchcode in (select distinct vchcode from tran2 where mastercode1 in (select code from master1 where parentgrp in (" & tmpgrpcode & "-1))) and mastercode1 not in (select distinct code from master1 where mastertype=2 and parentgrp in (" & tmpgrpcode & "-1)) "
                 Sql = Sql & " and dated < " & SqlFormatter.FormatDate(CDate(rs.Fields("dated").Value), 0, False) & " "
                 Sql = Sql & " union all select sum(v12) from master1 where code in (select distinct code from master1 where mastertype=2 and parentgrp in (" & tmpgrpcode & "-1))) as v "
-                rs6 = AppGlobals.QueryExecutor2.RunSqlQueryReturn(Sql, 1)
+                rs6 = AppGlobals.QueryExecutor.RunSqlQueryReturn(Sql, 1)
                 If rs6.RecordCount > 0 Then
                     TotOpnBal = rs6.Fields("opnamt").Value * -1
                 End If
@@ -405,9 +405,9 @@ Partial Public Class AccRepModule
                 vchfield_dr = vchfield_dr & " ) as mm order by dated,vchtype,vchcode,srno"
 
                 rsTemp = New Recordset()
-                rsTemp = AppGlobals.QueryExecutor2.RunSqlQueryReturn(vchfield_cr, 1)
+                rsTemp = AppGlobals.QueryExecutor.RunSqlQueryReturn(vchfield_cr, 1)
                 resultgen = New Recordset()
-                resultgen = AppGlobals.QueryExecutor2.RunSqlQueryReturn(vchfield_dr, 1)
+                resultgen = AppGlobals.QueryExecutor.RunSqlQueryReturn(vchfield_dr, 1)
 
 
                 Dim i2 As Integer = 0
@@ -466,7 +466,7 @@ Partial Public Class AccRepModule
                         ArrVchtypeCredit = ArrVchtypeCredit + 1
 
                         If Not IsDBNull(rsTemp.Fields("vchtype").Value) Then
-                            ArrColHead(ArrVchtypeCredit) = AppGlobals.Masters.Vchtype2ShortName(rsTemp.Fields("vchtype").Value)
+                            ArrColHead(ArrVchtypeCredit) = AppGlobals.MasterData.Vchtype2ShortName(rsTemp.Fields("vchtype").Value)
                         Else
                             ArrColHead(ArrVchtypeCredit) = ""
                         End If
@@ -537,7 +537,7 @@ Partial Public Class AccRepModule
                         ArrVchtypeCredit = ArrVchtypeCredit + 1
 
                         If Not IsDBNull(resultgen.Fields("vchtype").Value) Then
-                            ArrColHead(ArrVchtypeCredit) = AppGlobals.Masters.Vchtype2ShortName(resultgen.Fields("vchtype").Value)
+                            ArrColHead(ArrVchtypeCredit) = AppGlobals.MasterData.Vchtype2ShortName(resultgen.Fields("vchtype").Value)
                         Else
                             ArrColHead(ArrVchtypeCredit) = ""
                         End If

@@ -45,7 +45,7 @@ Partial Public Class AccRepModule
             ' The literal -1 ends the IN list, so the helper's output must be empty or end
             ' with a comma.
             mastQuery = mastQuery & ",v26,v27 from master1 where parentGrp in (" & FetchIndirectExpGrp(104) & "-1) and mastertype=2 order by name "
-            mastRs = AppGlobals.g_dbRoutines.RunSqlQueryReturn(mastQuery, 1)
+            mastRs = AppGlobals.QueryExecutor.RunSqlQueryReturn(mastQuery, 1)
             tmpCntr = 1
             Dim srNo As Integer = 1
             Dim OpeningBalace, CurMonth_Inc, Nxt_Mon_Inc, Curyr_Dep_Amt, addition, Prev_Sold As Double
@@ -106,7 +106,7 @@ Partial Public Class AccRepModule
                     ' year later.
                     tmpQuery = tmpQuery & " and dated >= " & SqlFormatter.funcGetStartDate(ReportState.Comp_BooksFrom_Roman, 0, False) & " and dated < " & SqlFormatter.funcGetStartDate(DateAdd(DateInterval.Year, 1, ReportState.Comp_BooksFrom_Roman), 0, False) & ""
                     tmpQuery = tmpQuery & " and trantype=0 and vchcode not in (select t2.vchcode from tran2 as t2 where t2.mastercode1=1090 group by t2.vchcode) group by dated order by dated"
-                    tmpRs = AppGlobals.g_dbRoutines.RunSqlQueryReturn(tmpQuery, 1)
+                    tmpRs = AppGlobals.QueryExecutor.RunSqlQueryReturn(tmpQuery, 1)
                     While tmpRs.EOF = False
                         ' Debits dated before six months from the books' start count as
                         ' first-half additions. Later debits land in Prev_Sold, which fills
@@ -132,7 +132,7 @@ Partial Public Class AccRepModule
                     tmpQuery = " select sum(v8) as Dramt from tran2 where mastercode1=1090"
                     tmpQuery = tmpQuery & " and dated >= " & SqlFormatter.funcGetStartDate(ReportState.Comp_BooksFrom_Roman, 0, False) & " and dated < " & SqlFormatter.funcGetStartDate(DateAdd(DateInterval.Year, 1, ReportState.Comp_BooksFrom_Roman), 0, False) & ""
                     tmpQuery = tmpQuery & " and trantype=0 and vchcode in (select t2.vchcode from tran2 as t2 where t2.mastercode1=" & mastRs.Fields("code").Value & " group by t2.vchcode) group by dated order by dated"
-                    FaRs = AppGlobals.g_dbRoutines.RunSqlQueryReturn(tmpQuery, 1)
+                    FaRs = AppGlobals.QueryExecutor.RunSqlQueryReturn(tmpQuery, 1)
                     While FaRs.EOF = False
                         If Not IsDBNull(FaRs.Fields("Dramt").Value) Then
                             Curyr_Dep_Amt = Curyr_Dep_Amt + FaRs.Fields("Dramt").Value
@@ -143,41 +143,41 @@ Partial Public Class AccRepModule
                     row(0) = srNo
                     srNo = srNo + 1
                     row(1) = mastRs.Fields("Name").Value
-                    row(2) = NumberToWords.funcCurrformat(CurMonth_Inc, AppGlobals.CompanySettings.CurrencyDecimalPlace) & " %"
+                    row(2) = NumberToWords.funcCurrformat(CurMonth_Inc, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) & " %"
                     ' Sign is flipped before display, totals and the balance below, the same
                     ' as the charged amount above.
                     OpeningBalace = OpeningBalace * -1
-                    row(3) = NumberToWords.funcCurrformat(OpeningBalace, AppGlobals.CompanySettings.CurrencyDecimalPlace)
+                    row(3) = NumberToWords.funcCurrformat(OpeningBalace, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     ' Each footer total is kept as a formatted string and converted back to a
                     ' number when the next row is added. A blank slot starts at zero, and the
                     ' currency format must stay convertible to Double.
                     If Len(Trim(Throw_Total_Footer(3))) = 0 Then
                         Throw_Total_Footer(3) = 0
                     End If
-                    Throw_Total_Footer(3) = NumberToWords.funcCurrformat(Throw_Total_Footer(3) + OpeningBalace, AppGlobals.CompanySettings.CurrencyDecimalPlace)
-                    row(4) = NumberToWords.funcCurrformat(addition, AppGlobals.CompanySettings.CurrencyDecimalPlace)
+                    Throw_Total_Footer(3) = NumberToWords.funcCurrformat(Throw_Total_Footer(3) + OpeningBalace, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+                    row(4) = NumberToWords.funcCurrformat(addition, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(4))) = 0 Then
                         Throw_Total_Footer(4) = 0
                     End If
-                    Throw_Total_Footer(4) = NumberToWords.funcCurrformat(Throw_Total_Footer(4) + addition, AppGlobals.CompanySettings.CurrencyDecimalPlace)
-                    row(5) = NumberToWords.funcCurrformat(Prev_Sold, AppGlobals.CompanySettings.CurrencyDecimalPlace)
+                    Throw_Total_Footer(4) = NumberToWords.funcCurrformat(Throw_Total_Footer(4) + addition, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+                    row(5) = NumberToWords.funcCurrformat(Prev_Sold, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(5))) = 0 Then
                         Throw_Total_Footer(5) = 0
                     End If
-                    Throw_Total_Footer(5) = NumberToWords.funcCurrformat(Throw_Total_Footer(5) + Prev_Sold, AppGlobals.CompanySettings.CurrencyDecimalPlace)
-                    row(6) = NumberToWords.funcCurrformat(tot_sold, AppGlobals.CompanySettings.CurrencyDecimalPlace)
+                    Throw_Total_Footer(5) = NumberToWords.funcCurrformat(Throw_Total_Footer(5) + Prev_Sold, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+                    row(6) = NumberToWords.funcCurrformat(tot_sold, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(6))) = 0 Then
                         Throw_Total_Footer(6) = 0
                     End If
-                    Throw_Total_Footer(6) = NumberToWords.funcCurrformat(Throw_Total_Footer(6) + tot_sold, AppGlobals.CompanySettings.CurrencyDecimalPlace)
+                    Throw_Total_Footer(6) = NumberToWords.funcCurrformat(Throw_Total_Footer(6) + tot_sold, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     ' Balance uses the sign-flipped opening, e.g. 100000 + 20000 + 10000 -
                     ' 5000 = 125000.
                     tot_balance = OpeningBalace + addition + Prev_Sold - tot_sold
-                    row(7) = NumberToWords.funcCurrformat(tot_balance, AppGlobals.CompanySettings.CurrencyDecimalPlace)
+                    row(7) = NumberToWords.funcCurrformat(tot_balance, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(7))) = 0 Then
                         Throw_Total_Footer(7) = 0
                     End If
-                    Throw_Total_Footer(7) = NumberToWords.funcCurrformat(Throw_Total_Footer(7) + tot_balance, AppGlobals.CompanySettings.CurrencyDecimalPlace)
+                    Throw_Total_Footer(7) = NumberToWords.funcCurrformat(Throw_Total_Footer(7) + tot_balance, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     ' When opening balance plus first-half additions is nonzero, the full rate
                     ' applies to that sum less everything sold, e.g. (100000 + 20000 - 5000) *
                     ' 15% = 17250.
@@ -192,26 +192,26 @@ Partial Public Class AccRepModule
                     Else
                         tot_DepAmt = tot_DepAmt + (Prev_Sold * (Nxt_Mon_Inc / 100))
                     End If
-                    row(8) = NumberToWords.funcCurrformat(tot_DepAmt, AppGlobals.CompanySettings.CurrencyDecimalPlace)
+                    row(8) = NumberToWords.funcCurrformat(tot_DepAmt, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(8))) = 0 Then
                         Throw_Total_Footer(8) = 0
                     End If
-                    Throw_Total_Footer(8) = NumberToWords.funcCurrformat(Throw_Total_Footer(8) + tot_DepAmt, AppGlobals.CompanySettings.CurrencyDecimalPlace)
+                    Throw_Total_Footer(8) = NumberToWords.funcCurrformat(Throw_Total_Footer(8) + tot_DepAmt, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     ' Written-down value subtracts the computed depreciation, not the charged
                     ' amount, e.g. 125000 - 18000 = 107000.
                     tot_wdvbal = tot_balance - tot_DepAmt
                     ' Charged depreciation comes from the ledger and can differ from the
                     ' computed column.
-                    row(9) = NumberToWords.funcCurrformat(Curyr_Dep_Amt, AppGlobals.CompanySettings.CurrencyDecimalPlace)
+                    row(9) = NumberToWords.funcCurrformat(Curyr_Dep_Amt, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(9))) = 0 Then
                         Throw_Total_Footer(9) = 0
                     End If
-                    Throw_Total_Footer(9) = NumberToWords.funcCurrformat(Throw_Total_Footer(9) + Curyr_Dep_Amt, AppGlobals.CompanySettings.CurrencyDecimalPlace)
-                    row(10) = NumberToWords.funcCurrformat(tot_wdvbal, AppGlobals.CompanySettings.CurrencyDecimalPlace)
+                    Throw_Total_Footer(9) = NumberToWords.funcCurrformat(Throw_Total_Footer(9) + Curyr_Dep_Amt, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+                    row(10) = NumberToWords.funcCurrformat(tot_wdvbal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(10))) = 0 Then
                         Throw_Total_Footer(10) = 0
                     End If
-                    Throw_Total_Footer(10) = NumberToWords.funcCurrformat(Throw_Total_Footer(10) + tot_wdvbal, AppGlobals.CompanySettings.CurrencyDecimalPlace)
+                    Throw_Total_Footer(10) = NumberToWords.funcCurrformat(Throw_Total_Footer(10) + tot_wdvbal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     ListItm = New ListViewItem(row)
                     ' Tag carries the account name and a period from the books' start through
                     ' the day before the next year's start.

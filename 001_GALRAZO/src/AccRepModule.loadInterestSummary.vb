@@ -101,18 +101,18 @@ Partial Public Class AccRepModule
 
                 SqlStr = " select sum(bal) as opnBal from ("
 
-                SqlStr = SqlStr & " select v12 as bal from master1 where code=" & Masters.MasterName2Code(ReportFilters(2), 2, 0) & ""
+                SqlStr = SqlStr & " select v12 as bal from master1 where code=" & MasterData.MasterName2Code(ReportFilters(2), 2, 0) & ""
                 SqlStr = SqlStr & " union all select sum(v3) as bal from tran2 as t2 "
                 ' The opening balance is master1.v12 plus every tran2.v3 posting on or before the
                 ' From date. Postings count only when their voucher's tran1 row has Approvalstatus
                 ' 0 or a non-zero v40. The outer SUM merges the two UNION ALL rows into one, so
                 ' the loop below runs exactly once. SUM skips the NULL that sum(v3) gives when
                 ' there are no postings, which leaves opnBal as v12 alone.
-                SqlStr = SqlStr & " where   t2.dated <= " & FormatDate(CDate(ReportFilters(3)), 0, False) & " and mastercode1 = " & Masters.MasterName2Code(ReportFilters(2), 2, 0) & "  and t2.vchcode in (select vchcode from tran1 where  (Approvalstatus = 0 or v40 <> 0)) ) as v "
+                SqlStr = SqlStr & " where   t2.dated <= " & FormatDate(CDate(ReportFilters(3)), 0, False) & " and mastercode1 = " & MasterData.MasterName2Code(ReportFilters(2), 2, 0) & "  and t2.vchcode in (select vchcode from tran1 where  (Approvalstatus = 0 or v40 <> 0)) ) as v "
 
                 DbRs = New ADODB.Recordset
                 DbExecLib = New ADODB.Recordset
-                DbRs = QueryExecutor2.RunSqlQueryReturn(SqlStr, 1)
+                DbRs = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
                 DiffDays = 0
                 diff = 0
 
@@ -137,13 +137,13 @@ Partial Public Class AccRepModule
                         ' All posting dates are fetched, but only the first row is read. The order
                         ' by dated makes that row the earliest posting on or after the books
                         ' start.
-                        SqlStr = "select dated from tran2 where mastercode1=" & Masters.MasterName2Code(ReportFilters(2), 2, 0) & "  "
+                        SqlStr = "select dated from tran2 where mastercode1=" & MasterData.MasterName2Code(ReportFilters(2), 2, 0) & "  "
                         SqlStr = SqlStr & " and dated >= " & FormatDate(ReportState.Comp_BooksFrom_Roman, 0, False)
                         SqlStr = SqlStr & " group by dated order by dated "
 
                         debitinterest = ReportState.Comp_BooksFrom_Roman
 
-                        DbExecLib = QueryExecutor2.RunSqlQueryReturn(SqlStr, 1)
+                        DbExecLib = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
 
                         If DbExecLib.RecordCount > 0 Then
                             debitinterest = DbExecLib.Fields("dated").Value
@@ -171,9 +171,9 @@ Partial Public Class AccRepModule
                         ListRow(ColNo) = updateDateField(SysDate)
                         ColNo = ColNo + 1
                         If DbRs.Fields("opnBal").Value < 0 Then
-                            ListRow(ColNo) = FormatAmount2(DbRs.Fields("opnBal").Value * -1, AppSettings.ItemPriceDecimal) & " Dr"
+                            ListRow(ColNo) = FormatAmount2(DbRs.Fields("opnBal").Value * -1, InventorySettings.ItemPriceDecimal) & " Dr"
                         Else
-                            ListRow(ColNo) = FormatAmount2(DbRs.Fields("opnBal").Value, AppSettings.ItemPriceDecimal) & " Cr"
+                            ListRow(ColNo) = FormatAmount2(DbRs.Fields("opnBal").Value, InventorySettings.ItemPriceDecimal) & " Cr"
                         End If
                         ColNo = ColNo + 1
 
@@ -187,13 +187,13 @@ Partial Public Class AccRepModule
                         If AddDebit = True Then
                             If diff < 0 Then
                                 If ReportFilters(9) = "Not Reqd" Then
-                                    ListRow(ColNo) = FormatAmount2(diff * -1, AppSettings.ItemPriceDecimal)
+                                    ListRow(ColNo) = FormatAmount2(diff * -1, InventorySettings.ItemPriceDecimal)
                                     ' Footer totals are kept as formatted strings in
                                     ' Throw_Total_Footer. Each index matches the list column it
                                     ' totals. A blank slot is set to 0 before the addition because
                                     ' adding a number to an empty string fails the conversion.
                                     If Len(Trim(Throw_Total_Footer(ColNo))) = 0 Then Throw_Total_Footer(ColNo) = 0
-                                    Throw_Total_Footer(ColNo) = FormatAmount2(Throw_Total_Footer(ColNo) + (diff * -1), AppSettings.ItemPriceDecimal)
+                                    Throw_Total_Footer(ColNo) = FormatAmount2(Throw_Total_Footer(ColNo) + (diff * -1), InventorySettings.ItemPriceDecimal)
                                     ' DiffInt keeps the sign, so debit interest lowers it and
                                     ' credit interest raises it. The nett figure in the footer is
                                     ' therefore credit minus debit. The debit column and its
@@ -204,23 +204,23 @@ Partial Public Class AccRepModule
                                     ' 2.5 gives 2, 3.5 gives 4 and -2.5 gives -2. The rounded
                                     ' figure, not the raw one, goes into both the footer total and
                                     ' DiffInt.
-                                    ListRow(ColNo) = FormatAmount2(Math.Round(diff) * -1, AppSettings.ItemPriceDecimal)
+                                    ListRow(ColNo) = FormatAmount2(Math.Round(diff) * -1, InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(ColNo))) = 0 Then Throw_Total_Footer(ColNo) = 0
-                                    Throw_Total_Footer(ColNo) = FormatAmount2(Throw_Total_Footer(ColNo) + (Math.Round(diff) * -1), AppSettings.ItemPriceDecimal)
+                                    Throw_Total_Footer(ColNo) = FormatAmount2(Throw_Total_Footer(ColNo) + (Math.Round(diff) * -1), InventorySettings.ItemPriceDecimal)
                                     DiffInt += Math.Round(diff)
                                 ElseIf ReportFilters(9) = "Always Lower" Then
                                     ' For a debit amount, which is negative, Ceiling moves toward
                                     ' zero: -12.3 becomes -12 and is shown as 12.
-                                    ListRow(ColNo) = FormatAmount2(Math.Ceiling(diff) * -1, AppSettings.ItemPriceDecimal)
+                                    ListRow(ColNo) = FormatAmount2(Math.Ceiling(diff) * -1, InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(ColNo))) = 0 Then Throw_Total_Footer(ColNo) = 0
-                                    Throw_Total_Footer(ColNo) = FormatAmount2(Throw_Total_Footer(ColNo) + (Math.Ceiling(diff) * -1), AppSettings.ItemPriceDecimal)
+                                    Throw_Total_Footer(ColNo) = FormatAmount2(Throw_Total_Footer(ColNo) + (Math.Ceiling(diff) * -1), InventorySettings.ItemPriceDecimal)
                                     DiffInt += Math.Ceiling(diff)
                                 ElseIf ReportFilters(9) = "Always Upper" Then
                                     ' For a debit amount, Floor moves away from zero: -12.3
                                     ' becomes -13 and is shown as 13.
-                                    ListRow(ColNo) = FormatAmount2(Math.Floor(diff) * -1, AppSettings.ItemPriceDecimal)
+                                    ListRow(ColNo) = FormatAmount2(Math.Floor(diff) * -1, InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(ColNo))) = 0 Then Throw_Total_Footer(ColNo) = 0
-                                    Throw_Total_Footer(ColNo) = FormatAmount2(Throw_Total_Footer(ColNo) + (Math.Floor(diff) * -1), AppSettings.ItemPriceDecimal)
+                                    Throw_Total_Footer(ColNo) = FormatAmount2(Throw_Total_Footer(ColNo) + (Math.Floor(diff) * -1), InventorySettings.ItemPriceDecimal)
                                     DiffInt += Math.Floor(diff)
                                 End If
                             End If
@@ -231,28 +231,28 @@ Partial Public Class AccRepModule
                         If AddCredit = True Then
                             If diff > 0 Then
                                 If ReportFilters(9) = "Not Reqd" Then
-                                    ListRow(ColNo) = FormatAmount2(diff, AppSettings.ItemPriceDecimal)
+                                    ListRow(ColNo) = FormatAmount2(diff, InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(ColNo))) = 0 Then Throw_Total_Footer(ColNo) = 0
-                                    Throw_Total_Footer(ColNo) = FormatAmount2(Throw_Total_Footer(ColNo) + diff, AppSettings.ItemPriceDecimal)
+                                    Throw_Total_Footer(ColNo) = FormatAmount2(Throw_Total_Footer(ColNo) + diff, InventorySettings.ItemPriceDecimal)
                                     DiffInt += diff
                                 ElseIf ReportFilters(9) = "Automatic" Then
-                                    ListRow(ColNo) = FormatAmount2(Math.Round(diff), AppSettings.ItemPriceDecimal)
+                                    ListRow(ColNo) = FormatAmount2(Math.Round(diff), InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(ColNo))) = 0 Then Throw_Total_Footer(ColNo) = 0
-                                    Throw_Total_Footer(ColNo) = FormatAmount2(Throw_Total_Footer(ColNo) + Math.Round(diff), AppSettings.ItemPriceDecimal)
+                                    Throw_Total_Footer(ColNo) = FormatAmount2(Throw_Total_Footer(ColNo) + Math.Round(diff), InventorySettings.ItemPriceDecimal)
                                     DiffInt += Math.Round(diff)
                                 ElseIf ReportFilters(9) = "Always Upper" Then
                                     ' For a credit amount, Ceiling moves up to the next whole
                                     ' number: 12.3 becomes 13.
-                                    ListRow(ColNo) = FormatAmount2(Math.Ceiling(diff), AppSettings.ItemPriceDecimal)
+                                    ListRow(ColNo) = FormatAmount2(Math.Ceiling(diff), InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(ColNo))) = 0 Then Throw_Total_Footer(ColNo) = 0
-                                    Throw_Total_Footer(ColNo) = FormatAmount2(Throw_Total_Footer(ColNo) + Math.Ceiling(diff), AppSettings.ItemPriceDecimal)
+                                    Throw_Total_Footer(ColNo) = FormatAmount2(Throw_Total_Footer(ColNo) + Math.Ceiling(diff), InventorySettings.ItemPriceDecimal)
                                     DiffInt += Math.Ceiling(diff)
                                 ElseIf ReportFilters(9) = "Always Lower" Then
                                     ' For a credit amount, Floor drops the fraction: 12.3 becomes
                                     ' 12.
-                                    ListRow(ColNo) = FormatAmount2(Math.Floor(diff), AppSettings.ItemPriceDecimal)
+                                    ListRow(ColNo) = FormatAmount2(Math.Floor(diff), InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(ColNo))) = 0 Then Throw_Total_Footer(ColNo) = 0
-                                    Throw_Total_Footer(ColNo) = FormatAmount2(Throw_Total_Footer(ColNo) + Math.Floor(diff), AppSettings.ItemPriceDecimal)
+                                    Throw_Total_Footer(ColNo) = FormatAmount2(Throw_Total_Footer(ColNo) + Math.Floor(diff), InventorySettings.ItemPriceDecimal)
                                     DiffInt += Math.Floor(diff)
                                 End If
                             End If
@@ -277,14 +277,14 @@ Partial Public Class AccRepModule
                 ' Period starts are the distinct posting dates from From up to the day before To.
                 ' A posting on the To date starts no period and is covered by the last period's
                 ' end of To + 1.
-                SqlStr = "select dated from tran2 where mastercode1=" & Masters.MasterName2Code(ReportFilters(2), 2, 0) & "  "
+                SqlStr = "select dated from tran2 where mastercode1=" & MasterData.MasterName2Code(ReportFilters(2), 2, 0) & "  "
                 SqlStr = SqlStr & " and dated >= " & FormatDate(CDate(ReportFilters(3)), 0, False)
                 SqlStr = SqlStr & " and  dated < " & FormatDate(CDate(ReportFilters(4)), 0, False) & " " '--- Removed Equal to sign which makes last day start and last day end
                 SqlStr = SqlStr & " group by dated order by dated "
 
                 SqlStr = SqlStr & ""
 
-                DbRs = QueryExecutor2.RunSqlQueryReturn(SqlStr, 1)
+                DbRs = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
 
                 If DbRs.RecordCount > 0 Then
 
@@ -295,10 +295,10 @@ Partial Public Class AccRepModule
                         ' posting, the end is To + 1, so the last period runs through To
                         ' inclusive. For example, with postings on the 1st and the 10th and To on
                         ' the 31st, the periods are 9 and 22 days, together the whole 31.
-                        SqlStr = "select top 1 dated from tran2 where mastercode1=" & Masters.MasterName2Code(ReportFilters(2), 2, 0) & " and dated > " & Masters.getLongDate(DbRs.Fields("dated").Value) & " and dated < " & FormatDate(CDate(ReportFilters(4)), 0, False) & "  group by dated order by dated "
+                        SqlStr = "select top 1 dated from tran2 where mastercode1=" & MasterData.MasterName2Code(ReportFilters(2), 2, 0) & " and dated > " & MasterData.getLongDate(DbRs.Fields("dated").Value) & " and dated < " & FormatDate(CDate(ReportFilters(4)), 0, False) & "  group by dated order by dated "
 
                         DbExecLib1 = New ADODB.Recordset
-                        DbExecLib1 = QueryExecutor2.RunSqlQueryReturn(SqlStr, 1)
+                        DbExecLib1 = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
 
                         If DbExecLib1.RecordCount > 0 Then
                             ' Both ends of the period are kept as date values, so DateDiff reads
@@ -308,15 +308,15 @@ Partial Public Class AccRepModule
                             SysDate = CDate(ReportFilters(4)).AddDays(1)
                         End If
 
-                        SqlStr = " select sum(bal) as partybal from (select v12 as bal from master1 where code=" & Masters.MasterName2Code(ReportFilters(2), 2, 0) & "   "
+                        SqlStr = " select sum(bal) as partybal from (select v12 as bal from master1 where code=" & MasterData.MasterName2Code(ReportFilters(2), 2, 0) & "   "
                         ' This is the balance at the end of the period's first day: master1.v12
                         ' plus every tran2.v3 posting dated on or before it, so that day's own
                         ' postings are included. Unlike the opening balance query, this sum has no
                         ' tran1 approval condition. The outer SUM returns one row, so the loop
                         ' below runs once per period.
-                        SqlStr = SqlStr & " union all select sum(v3) as bal from tran2 where mastercode1=" & Masters.MasterName2Code(ReportFilters(2), 2, 0) & " and  dated <= " & Masters.getLongDate(DbRs.Fields("dated").Value) & " )  as v "
+                        SqlStr = SqlStr & " union all select sum(v3) as bal from tran2 where mastercode1=" & MasterData.MasterName2Code(ReportFilters(2), 2, 0) & " and  dated <= " & MasterData.getLongDate(DbRs.Fields("dated").Value) & " )  as v "
                         DbExecLib2 = New ADODB.Recordset
-                        DbExecLib2 = QueryExecutor2.RunSqlQueryReturn(SqlStr, 1)
+                        DbExecLib2 = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
 
                         ProgressCounter = 1
 
@@ -364,48 +364,48 @@ Partial Public Class AccRepModule
 
                                     If diff > 0 Then
                                         If ReportFilters(9) = "Not Reqd" Then
-                                            ListRow(4) = FormatAmount2(diff, AppSettings.ItemPriceDecimal)
+                                            ListRow(4) = FormatAmount2(diff, InventorySettings.ItemPriceDecimal)
                                             If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
-                                            Throw_Total_Footer(4) = FormatAmount2(Throw_Total_Footer(4) + diff, AppSettings.ItemPriceDecimal)
+                                            Throw_Total_Footer(4) = FormatAmount2(Throw_Total_Footer(4) + diff, InventorySettings.ItemPriceDecimal)
                                             DiffInt += diff
                                         ElseIf ReportFilters(9) = "Automatic" Then
-                                            ListRow(4) = FormatAmount2(Math.Round(diff), AppSettings.ItemPriceDecimal)
+                                            ListRow(4) = FormatAmount2(Math.Round(diff), InventorySettings.ItemPriceDecimal)
                                             If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
-                                            Throw_Total_Footer(4) = FormatAmount2(Throw_Total_Footer(4) + Math.Round(diff), AppSettings.ItemPriceDecimal)
+                                            Throw_Total_Footer(4) = FormatAmount2(Throw_Total_Footer(4) + Math.Round(diff), InventorySettings.ItemPriceDecimal)
                                             DiffInt += Math.Round(diff)
                                         ElseIf ReportFilters(9) = "Always Upper" Then
-                                            ListRow(4) = FormatAmount2(Math.Ceiling(diff), AppSettings.ItemPriceDecimal)
+                                            ListRow(4) = FormatAmount2(Math.Ceiling(diff), InventorySettings.ItemPriceDecimal)
                                             If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
-                                            Throw_Total_Footer(4) = FormatAmount2(Throw_Total_Footer(4) + Math.Ceiling(diff), AppSettings.ItemPriceDecimal)
+                                            Throw_Total_Footer(4) = FormatAmount2(Throw_Total_Footer(4) + Math.Ceiling(diff), InventorySettings.ItemPriceDecimal)
                                             DiffInt += Math.Ceiling(diff)
                                         ElseIf ReportFilters(9) = "Always Lower" Then
-                                            ListRow(4) = FormatAmount2(Math.Floor(diff), AppSettings.ItemPriceDecimal)
+                                            ListRow(4) = FormatAmount2(Math.Floor(diff), InventorySettings.ItemPriceDecimal)
                                             If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
-                                            Throw_Total_Footer(4) = FormatAmount2(Throw_Total_Footer(4) + Math.Floor(diff), AppSettings.ItemPriceDecimal)
+                                            Throw_Total_Footer(4) = FormatAmount2(Throw_Total_Footer(4) + Math.Floor(diff), InventorySettings.ItemPriceDecimal)
                                             DiffInt += Math.Floor(diff)
                                         End If
 
                                     Else
 
                                         If ReportFilters(9) = "Not Reqd" Then
-                                            ListRow(3) = FormatAmount2(diff * -1, AppSettings.ItemPriceDecimal)
+                                            ListRow(3) = FormatAmount2(diff * -1, InventorySettings.ItemPriceDecimal)
                                             If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                            Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (diff * -1), AppSettings.ItemPriceDecimal)
+                                            Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (diff * -1), InventorySettings.ItemPriceDecimal)
                                             DiffInt += diff
                                         ElseIf ReportFilters(9) = "Automatic" Then
-                                            ListRow(3) = FormatAmount2(Math.Round(diff) * -1, AppSettings.ItemPriceDecimal)
+                                            ListRow(3) = FormatAmount2(Math.Round(diff) * -1, InventorySettings.ItemPriceDecimal)
                                             If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                            Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (Math.Round(diff) * -1), AppSettings.ItemPriceDecimal)
+                                            Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (Math.Round(diff) * -1), InventorySettings.ItemPriceDecimal)
                                             DiffInt += Math.Round(diff)
                                         ElseIf ReportFilters(9) = "Always Lower" Then
-                                            ListRow(3) = FormatAmount2(Math.Ceiling(diff) * -1, AppSettings.ItemPriceDecimal)
+                                            ListRow(3) = FormatAmount2(Math.Ceiling(diff) * -1, InventorySettings.ItemPriceDecimal)
                                             If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                            Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (Math.Ceiling(diff) * -1), AppSettings.ItemPriceDecimal)
+                                            Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (Math.Ceiling(diff) * -1), InventorySettings.ItemPriceDecimal)
                                             DiffInt += Math.Ceiling(diff)
                                         ElseIf ReportFilters(9) = "Always Upper" Then
-                                            ListRow(3) = FormatAmount2(Math.Floor(diff) * -1, AppSettings.ItemPriceDecimal)
+                                            ListRow(3) = FormatAmount2(Math.Floor(diff) * -1, InventorySettings.ItemPriceDecimal)
                                             If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                            Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (Math.Floor(diff) * -1), AppSettings.ItemPriceDecimal)
+                                            Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (Math.Floor(diff) * -1), InventorySettings.ItemPriceDecimal)
                                             DiffInt += Math.Floor(diff)
                                         End If
 
@@ -424,48 +424,48 @@ Partial Public Class AccRepModule
 
                                         If diff > 0 Then
                                             If ReportFilters(9) = "Not Reqd" Then
-                                                ListRow(4) = FormatAmount2(diff, AppSettings.ItemPriceDecimal)
+                                                ListRow(4) = FormatAmount2(diff, InventorySettings.ItemPriceDecimal)
                                                 If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
-                                                Throw_Total_Footer(4) = FormatAmount2(Throw_Total_Footer(4) + diff, AppSettings.ItemPriceDecimal)
+                                                Throw_Total_Footer(4) = FormatAmount2(Throw_Total_Footer(4) + diff, InventorySettings.ItemPriceDecimal)
                                                 DiffInt += diff
                                             ElseIf ReportFilters(9) = "Automatic" Then
-                                                ListRow(4) = FormatAmount2(Math.Round(diff), AppSettings.ItemPriceDecimal)
+                                                ListRow(4) = FormatAmount2(Math.Round(diff), InventorySettings.ItemPriceDecimal)
                                                 If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
-                                                Throw_Total_Footer(4) = FormatAmount2(Throw_Total_Footer(4) + Math.Round(diff), AppSettings.ItemPriceDecimal)
+                                                Throw_Total_Footer(4) = FormatAmount2(Throw_Total_Footer(4) + Math.Round(diff), InventorySettings.ItemPriceDecimal)
                                                 DiffInt += Math.Round(diff)
                                             ElseIf ReportFilters(9) = "Always Upper" Then
-                                                ListRow(4) = FormatAmount2(Math.Ceiling(diff), AppSettings.ItemPriceDecimal)
+                                                ListRow(4) = FormatAmount2(Math.Ceiling(diff), InventorySettings.ItemPriceDecimal)
                                                 If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
-                                                Throw_Total_Footer(4) = FormatAmount2(Throw_Total_Footer(4) + Math.Ceiling(diff), AppSettings.ItemPriceDecimal)
+                                                Throw_Total_Footer(4) = FormatAmount2(Throw_Total_Footer(4) + Math.Ceiling(diff), InventorySettings.ItemPriceDecimal)
                                                 DiffInt += Math.Ceiling(diff)
                                             ElseIf ReportFilters(9) = "Always Lower" Then
-                                                ListRow(4) = FormatAmount2(Math.Floor(diff), AppSettings.ItemPriceDecimal)
+                                                ListRow(4) = FormatAmount2(Math.Floor(diff), InventorySettings.ItemPriceDecimal)
                                                 If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
-                                                Throw_Total_Footer(4) = FormatAmount2(Throw_Total_Footer(4) + Math.Floor(diff), AppSettings.ItemPriceDecimal)
+                                                Throw_Total_Footer(4) = FormatAmount2(Throw_Total_Footer(4) + Math.Floor(diff), InventorySettings.ItemPriceDecimal)
                                                 DiffInt += Math.Floor(diff)
                                             End If
 
                                         Else
 
                                             If ReportFilters(9) = "Not Reqd" Then
-                                                ListRow(3) = FormatAmount2(diff * -1, AppSettings.ItemPriceDecimal)
+                                                ListRow(3) = FormatAmount2(diff * -1, InventorySettings.ItemPriceDecimal)
                                                 If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                                Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (diff * -1), AppSettings.ItemPriceDecimal)
+                                                Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (diff * -1), InventorySettings.ItemPriceDecimal)
                                                 DiffInt += diff
                                             ElseIf ReportFilters(9) = "Automatic" Then
-                                                ListRow(3) = FormatAmount2(Math.Round(diff) * -1, AppSettings.ItemPriceDecimal)
+                                                ListRow(3) = FormatAmount2(Math.Round(diff) * -1, InventorySettings.ItemPriceDecimal)
                                                 If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                                Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (Math.Round(diff) * -1), AppSettings.ItemPriceDecimal)
+                                                Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (Math.Round(diff) * -1), InventorySettings.ItemPriceDecimal)
                                                 DiffInt += Math.Round(diff)
                                             ElseIf ReportFilters(9) = "Always Lower" Then
-                                                ListRow(3) = FormatAmount2(Math.Ceiling(diff) * -1, AppSettings.ItemPriceDecimal)
+                                                ListRow(3) = FormatAmount2(Math.Ceiling(diff) * -1, InventorySettings.ItemPriceDecimal)
                                                 If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                                Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (Math.Ceiling(diff) * -1), AppSettings.ItemPriceDecimal)
+                                                Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (Math.Ceiling(diff) * -1), InventorySettings.ItemPriceDecimal)
                                                 DiffInt += Math.Ceiling(diff)
                                             ElseIf ReportFilters(9) = "Always Upper" Then
-                                                ListRow(3) = FormatAmount2(Math.Floor(diff) * -1, AppSettings.ItemPriceDecimal)
+                                                ListRow(3) = FormatAmount2(Math.Floor(diff) * -1, InventorySettings.ItemPriceDecimal)
                                                 If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                                Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (Math.Floor(diff) * -1), AppSettings.ItemPriceDecimal)
+                                                Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (Math.Floor(diff) * -1), InventorySettings.ItemPriceDecimal)
                                                 DiffInt += Math.Floor(diff)
                                             End If
 
@@ -488,24 +488,24 @@ Partial Public Class AccRepModule
                                         ListRow(2) = DiffDays
 
                                         If ReportFilters(9) = "Not Reqd" Then
-                                            ListRow(3) = FormatAmount2(diff, AppSettings.ItemPriceDecimal)
+                                            ListRow(3) = FormatAmount2(diff, InventorySettings.ItemPriceDecimal)
                                             If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                            Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + diff, AppSettings.ItemPriceDecimal)
+                                            Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + diff, InventorySettings.ItemPriceDecimal)
                                             DiffInt += diff
                                         ElseIf ReportFilters(9) = "Automatic" Then
-                                            ListRow(3) = FormatAmount2(Math.Round(diff), AppSettings.ItemPriceDecimal)
+                                            ListRow(3) = FormatAmount2(Math.Round(diff), InventorySettings.ItemPriceDecimal)
                                             If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                            Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + Math.Round(diff), AppSettings.ItemPriceDecimal)
+                                            Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + Math.Round(diff), InventorySettings.ItemPriceDecimal)
                                             DiffInt += Math.Round(diff)
                                         ElseIf ReportFilters(9) = "Always Upper" Then
-                                            ListRow(3) = FormatAmount2(Math.Ceiling(diff), AppSettings.ItemPriceDecimal)
+                                            ListRow(3) = FormatAmount2(Math.Ceiling(diff), InventorySettings.ItemPriceDecimal)
                                             If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                            Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + Math.Ceiling(diff), AppSettings.ItemPriceDecimal)
+                                            Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + Math.Ceiling(diff), InventorySettings.ItemPriceDecimal)
                                             DiffInt += Math.Ceiling(diff)
                                         ElseIf ReportFilters(9) = "Always Lower" Then
-                                            ListRow(3) = FormatAmount2(Math.Floor(diff), AppSettings.ItemPriceDecimal)
+                                            ListRow(3) = FormatAmount2(Math.Floor(diff), InventorySettings.ItemPriceDecimal)
                                             If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                            Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + Math.Floor(diff), AppSettings.ItemPriceDecimal)
+                                            Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + Math.Floor(diff), InventorySettings.ItemPriceDecimal)
                                             DiffInt += Math.Floor(diff)
                                         End If
 
@@ -522,24 +522,24 @@ Partial Public Class AccRepModule
                                             ListRow(2) = DiffDays
 
                                             If ReportFilters(9) = "Not Reqd" Then
-                                                ListRow(3) = FormatAmount2(diff, AppSettings.ItemPriceDecimal)
+                                                ListRow(3) = FormatAmount2(diff, InventorySettings.ItemPriceDecimal)
                                                 If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                                Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + diff, AppSettings.ItemPriceDecimal)
+                                                Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + diff, InventorySettings.ItemPriceDecimal)
                                                 DiffInt += diff
                                             ElseIf ReportFilters(9) = "Automatic" Then
-                                                ListRow(3) = FormatAmount2(Math.Round(diff), AppSettings.ItemPriceDecimal)
+                                                ListRow(3) = FormatAmount2(Math.Round(diff), InventorySettings.ItemPriceDecimal)
                                                 If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                                Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + Math.Round(diff), AppSettings.ItemPriceDecimal)
+                                                Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + Math.Round(diff), InventorySettings.ItemPriceDecimal)
                                                 DiffInt += Math.Round(diff)
                                             ElseIf ReportFilters(9) = "Always Upper" Then
-                                                ListRow(3) = FormatAmount2(Math.Ceiling(diff), AppSettings.ItemPriceDecimal)
+                                                ListRow(3) = FormatAmount2(Math.Ceiling(diff), InventorySettings.ItemPriceDecimal)
                                                 If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                                Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + Math.Ceiling(diff), AppSettings.ItemPriceDecimal)
+                                                Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + Math.Ceiling(diff), InventorySettings.ItemPriceDecimal)
                                                 DiffInt += Math.Ceiling(diff)
                                             ElseIf ReportFilters(9) = "Always Lower" Then
-                                                ListRow(3) = FormatAmount2(Math.Floor(diff), AppSettings.ItemPriceDecimal)
+                                                ListRow(3) = FormatAmount2(Math.Floor(diff), InventorySettings.ItemPriceDecimal)
                                                 If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                                Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + Math.Floor(diff), AppSettings.ItemPriceDecimal)
+                                                Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + Math.Floor(diff), InventorySettings.ItemPriceDecimal)
                                                 DiffInt += Math.Floor(diff)
                                             End If
 
@@ -558,24 +558,24 @@ Partial Public Class AccRepModule
                                         ListRow(2) = DiffDays
 
                                         If ReportFilters(9) = "Not Reqd" Then
-                                            ListRow(3) = FormatAmount2(diff * -1, AppSettings.ItemPriceDecimal)
+                                            ListRow(3) = FormatAmount2(diff * -1, InventorySettings.ItemPriceDecimal)
                                             If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                            Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (diff * -1), AppSettings.ItemPriceDecimal)
+                                            Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (diff * -1), InventorySettings.ItemPriceDecimal)
                                             DiffInt += diff
                                         ElseIf ReportFilters(9) = "Automatic" Then
-                                            ListRow(3) = FormatAmount2(Math.Round(diff) * -1, AppSettings.ItemPriceDecimal)
+                                            ListRow(3) = FormatAmount2(Math.Round(diff) * -1, InventorySettings.ItemPriceDecimal)
                                             If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                            Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (Math.Round(diff) * -1), AppSettings.ItemPriceDecimal)
+                                            Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (Math.Round(diff) * -1), InventorySettings.ItemPriceDecimal)
                                             DiffInt += Math.Round(diff)
                                         ElseIf ReportFilters(9) = "Always Lower" Then
-                                            ListRow(3) = FormatAmount2(Math.Ceiling(diff) * -1, AppSettings.ItemPriceDecimal)
+                                            ListRow(3) = FormatAmount2(Math.Ceiling(diff) * -1, InventorySettings.ItemPriceDecimal)
                                             If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                            Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (Math.Ceiling(diff) * -1), AppSettings.ItemPriceDecimal)
+                                            Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (Math.Ceiling(diff) * -1), InventorySettings.ItemPriceDecimal)
                                             DiffInt += Math.Ceiling(diff)
                                         ElseIf ReportFilters(9) = "Always Upper" Then
-                                            ListRow(3) = FormatAmount2(Math.Floor(diff) * -1, AppSettings.ItemPriceDecimal)
+                                            ListRow(3) = FormatAmount2(Math.Floor(diff) * -1, InventorySettings.ItemPriceDecimal)
                                             If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                            Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (Math.Floor(diff) * -1), AppSettings.ItemPriceDecimal)
+                                            Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (Math.Floor(diff) * -1), InventorySettings.ItemPriceDecimal)
                                             DiffInt += Math.Floor(diff)
                                         End If
 
@@ -591,24 +591,24 @@ Partial Public Class AccRepModule
                                             ListRow(1) = curreny(DbExecLib2.Fields("partybal").Value, Label11)
                                             ListRow(2) = DiffDays
                                             If ReportFilters(9) = "Not Reqd" Then
-                                                ListRow(3) = FormatAmount2(diff * -1, AppSettings.ItemPriceDecimal)
+                                                ListRow(3) = FormatAmount2(diff * -1, InventorySettings.ItemPriceDecimal)
                                                 If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                                Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (diff * -1), AppSettings.ItemPriceDecimal)
+                                                Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (diff * -1), InventorySettings.ItemPriceDecimal)
                                                 DiffInt += diff
                                             ElseIf ReportFilters(9) = "Automatic" Then
-                                                ListRow(3) = FormatAmount2(Math.Round(diff) * -1, AppSettings.ItemPriceDecimal)
+                                                ListRow(3) = FormatAmount2(Math.Round(diff) * -1, InventorySettings.ItemPriceDecimal)
                                                 If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                                Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (Math.Round(diff) * -1), AppSettings.ItemPriceDecimal)
+                                                Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (Math.Round(diff) * -1), InventorySettings.ItemPriceDecimal)
                                                 DiffInt += Math.Round(diff)
                                             ElseIf ReportFilters(9) = "Always Lower" Then
-                                                ListRow(3) = FormatAmount2(Math.Ceiling(diff) * -1, AppSettings.ItemPriceDecimal)
+                                                ListRow(3) = FormatAmount2(Math.Ceiling(diff) * -1, InventorySettings.ItemPriceDecimal)
                                                 If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                                Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (Math.Ceiling(diff) * -1), AppSettings.ItemPriceDecimal)
+                                                Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (Math.Ceiling(diff) * -1), InventorySettings.ItemPriceDecimal)
                                                 DiffInt += Math.Ceiling(diff)
                                             ElseIf ReportFilters(9) = "Always Upper" Then
-                                                ListRow(3) = FormatAmount2(Math.Floor(diff) * -1, AppSettings.ItemPriceDecimal)
+                                                ListRow(3) = FormatAmount2(Math.Floor(diff) * -1, InventorySettings.ItemPriceDecimal)
                                                 If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                                Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (Math.Floor(diff) * -1), AppSettings.ItemPriceDecimal)
+                                                Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (Math.Floor(diff) * -1), InventorySettings.ItemPriceDecimal)
                                                 DiffInt += Math.Floor(diff)
                                             End If
                                             Lvi = New ListViewItem(ListRow)
@@ -630,9 +630,9 @@ Partial Public Class AccRepModule
 
                     ' Nett interest of exactly 0 is labelled Credit.
                     If DiffInt < 0 Then
-                        Lbl_Footer3.Text = "Nett. Interest : " & FormatAmount2(DiffInt * -1, CompanyInfo2.CurrencyDecimalPlace) & " (Debit)"
+                        Lbl_Footer3.Text = "Nett. Interest : " & FormatAmount2(DiffInt * -1, DefaultInfoSettings.CurrencyDecimalPlace) & " (Debit)"
                     Else
-                        Lbl_Footer3.Text = "Nett. Interest : " & FormatAmount2(DiffInt, CompanyInfo2.CurrencyDecimalPlace) & " (Credit)"
+                        Lbl_Footer3.Text = "Nett. Interest : " & FormatAmount2(DiffInt, DefaultInfoSettings.CurrencyDecimalPlace) & " (Credit)"
                     End If
 
                 Else
@@ -641,11 +641,11 @@ Partial Public Class AccRepModule
                     ' whole range. The balance here is master1.v12 plus every posting before From,
                     ' and its date is the From date.
                     SqlStr = " select sum(bal) as partybal from (select v12 as bal "
-                    SqlStr = SqlStr & " from master1 where code=" & Masters.MasterName2Code(ReportFilters(2), 2, 0) & " "
-                    SqlStr = SqlStr & " union all select sum(v3) as bal from tran2 where mastercode1=" & Masters.MasterName2Code(ReportFilters(2), 2, 0) & " and  dated < " & FormatDate(CDate(ReportFilters(3)), 0, False) & " )  as v "
+                    SqlStr = SqlStr & " from master1 where code=" & MasterData.MasterName2Code(ReportFilters(2), 2, 0) & " "
+                    SqlStr = SqlStr & " union all select sum(v3) as bal from tran2 where mastercode1=" & MasterData.MasterName2Code(ReportFilters(2), 2, 0) & " and  dated < " & FormatDate(CDate(ReportFilters(3)), 0, False) & " )  as v "
 
                     DbExecLib2 = New ADODB.Recordset
-                    DbExecLib2 = QueryExecutor2.RunSqlQueryReturn(SqlStr, 1)
+                    DbExecLib2 = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
 
                     ProgressCounter = 1
 
@@ -678,48 +678,48 @@ Partial Public Class AccRepModule
 
                                 If diff > 0 Then
                                     If ReportFilters(9) = "Not Reqd" Then
-                                        ListRow(4) = FormatAmount2(diff, AppSettings.ItemPriceDecimal)
+                                        ListRow(4) = FormatAmount2(diff, InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
-                                        Throw_Total_Footer(4) = FormatAmount2(Throw_Total_Footer(4) + diff, AppSettings.ItemPriceDecimal)
+                                        Throw_Total_Footer(4) = FormatAmount2(Throw_Total_Footer(4) + diff, InventorySettings.ItemPriceDecimal)
                                         DiffInt += diff
                                     ElseIf ReportFilters(9) = "Automatic" Then
-                                        ListRow(4) = FormatAmount2(Math.Round(diff), AppSettings.ItemPriceDecimal)
+                                        ListRow(4) = FormatAmount2(Math.Round(diff), InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
-                                        Throw_Total_Footer(4) = FormatAmount2(Throw_Total_Footer(4) + Math.Round(diff), AppSettings.ItemPriceDecimal)
+                                        Throw_Total_Footer(4) = FormatAmount2(Throw_Total_Footer(4) + Math.Round(diff), InventorySettings.ItemPriceDecimal)
                                         DiffInt += Math.Round(diff)
                                     ElseIf ReportFilters(9) = "Always Upper" Then
-                                        ListRow(4) = FormatAmount2(Math.Ceiling(diff), AppSettings.ItemPriceDecimal)
+                                        ListRow(4) = FormatAmount2(Math.Ceiling(diff), InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
-                                        Throw_Total_Footer(4) = FormatAmount2(Throw_Total_Footer(4) + Math.Ceiling(diff), AppSettings.ItemPriceDecimal)
+                                        Throw_Total_Footer(4) = FormatAmount2(Throw_Total_Footer(4) + Math.Ceiling(diff), InventorySettings.ItemPriceDecimal)
                                         DiffInt += Math.Ceiling(diff)
                                     ElseIf ReportFilters(9) = "Always Lower" Then
-                                        ListRow(4) = FormatAmount2(Math.Floor(diff), AppSettings.ItemPriceDecimal)
+                                        ListRow(4) = FormatAmount2(Math.Floor(diff), InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
-                                        Throw_Total_Footer(4) = FormatAmount2(Throw_Total_Footer(4) + Math.Floor(diff), AppSettings.ItemPriceDecimal)
+                                        Throw_Total_Footer(4) = FormatAmount2(Throw_Total_Footer(4) + Math.Floor(diff), InventorySettings.ItemPriceDecimal)
                                         DiffInt += Math.Floor(diff)
                                     End If
 
                                 Else
 
                                     If ReportFilters(9) = "Not Reqd" Then
-                                        ListRow(3) = FormatAmount2(diff * -1, AppSettings.ItemPriceDecimal)
+                                        ListRow(3) = FormatAmount2(diff * -1, InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                        Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (diff * -1), AppSettings.ItemPriceDecimal)
+                                        Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (diff * -1), InventorySettings.ItemPriceDecimal)
                                         DiffInt += diff
                                     ElseIf ReportFilters(9) = "Automatic" Then
-                                        ListRow(3) = FormatAmount2(Math.Round(diff * -1), AppSettings.ItemPriceDecimal)
+                                        ListRow(3) = FormatAmount2(Math.Round(diff * -1), InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                        Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + Math.Round(diff * -1), AppSettings.ItemPriceDecimal)
+                                        Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + Math.Round(diff * -1), InventorySettings.ItemPriceDecimal)
                                         DiffInt += Math.Round(diff)
                                     ElseIf ReportFilters(9) = "Always Lower" Then
-                                        ListRow(3) = FormatAmount2(Math.Ceiling(diff) * -1, AppSettings.ItemPriceDecimal)
+                                        ListRow(3) = FormatAmount2(Math.Ceiling(diff) * -1, InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                        Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (Math.Ceiling(diff) * -1), AppSettings.ItemPriceDecimal)
+                                        Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (Math.Ceiling(diff) * -1), InventorySettings.ItemPriceDecimal)
                                         DiffInt += Math.Ceiling(diff)
                                     ElseIf ReportFilters(9) = "Always Upper" Then
-                                        ListRow(3) = FormatAmount2(Math.Floor(diff) * -1, AppSettings.ItemPriceDecimal)
+                                        ListRow(3) = FormatAmount2(Math.Floor(diff) * -1, InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                        Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (Math.Floor(diff) * -1), AppSettings.ItemPriceDecimal)
+                                        Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (Math.Floor(diff) * -1), InventorySettings.ItemPriceDecimal)
                                         DiffInt += Math.Floor(diff)
                                     End If
 
@@ -739,24 +739,24 @@ Partial Public Class AccRepModule
                                     ListRow(2) = DiffDays
 
                                     If ReportFilters(9) = "Not Reqd" Then
-                                        ListRow(3) = FormatAmount2(diff, AppSettings.ItemPriceDecimal)
+                                        ListRow(3) = FormatAmount2(diff, InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                        Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + diff, AppSettings.ItemPriceDecimal)
+                                        Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + diff, InventorySettings.ItemPriceDecimal)
                                         DiffInt += diff
                                     ElseIf ReportFilters(9) = "Automatic" Then
-                                        ListRow(3) = FormatAmount2(Math.Round(diff), AppSettings.ItemPriceDecimal)
+                                        ListRow(3) = FormatAmount2(Math.Round(diff), InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                        Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + Math.Round(diff), AppSettings.ItemPriceDecimal)
+                                        Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + Math.Round(diff), InventorySettings.ItemPriceDecimal)
                                         DiffInt += Math.Round(diff)
                                     ElseIf ReportFilters(9) = "Always Upper" Then
-                                        ListRow(3) = FormatAmount2(Math.Ceiling(diff), AppSettings.ItemPriceDecimal)
+                                        ListRow(3) = FormatAmount2(Math.Ceiling(diff), InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                        Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + Math.Ceiling(diff), AppSettings.ItemPriceDecimal)
+                                        Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + Math.Ceiling(diff), InventorySettings.ItemPriceDecimal)
                                         DiffInt += Math.Ceiling(diff)
                                     ElseIf ReportFilters(9) = "Always Lower" Then
-                                        ListRow(3) = FormatAmount2(Math.Floor(diff), AppSettings.ItemPriceDecimal)
+                                        ListRow(3) = FormatAmount2(Math.Floor(diff), InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                        Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + Math.Floor(diff), AppSettings.ItemPriceDecimal)
+                                        Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + Math.Floor(diff), InventorySettings.ItemPriceDecimal)
                                         DiffInt += Math.Floor(diff)
                                     End If
 
@@ -776,24 +776,24 @@ Partial Public Class AccRepModule
 
 
                                     If ReportFilters(9) = "Not Reqd" Then
-                                        ListRow(3) = FormatAmount2(diff * -1, AppSettings.ItemPriceDecimal)
+                                        ListRow(3) = FormatAmount2(diff * -1, InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                        Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (diff * -1), AppSettings.ItemPriceDecimal)
+                                        Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (diff * -1), InventorySettings.ItemPriceDecimal)
                                         DiffInt += diff
                                     ElseIf ReportFilters(9) = "Automatic" Then
-                                        ListRow(3) = FormatAmount2(Math.Round(diff) * -1, AppSettings.ItemPriceDecimal)
+                                        ListRow(3) = FormatAmount2(Math.Round(diff) * -1, InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                        Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (Math.Round(diff) * -1), AppSettings.ItemPriceDecimal)
+                                        Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (Math.Round(diff) * -1), InventorySettings.ItemPriceDecimal)
                                         DiffInt += Math.Round(diff)
                                     ElseIf ReportFilters(9) = "Always Lower" Then
-                                        ListRow(3) = FormatAmount2(Math.Ceiling(diff) * -1, AppSettings.ItemPriceDecimal)
+                                        ListRow(3) = FormatAmount2(Math.Ceiling(diff) * -1, InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                        Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (Math.Ceiling(diff) * -1), AppSettings.ItemPriceDecimal)
+                                        Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (Math.Ceiling(diff) * -1), InventorySettings.ItemPriceDecimal)
                                         DiffInt += Math.Ceiling(diff)
                                     ElseIf ReportFilters(9) = "Always Upper" Then
-                                        ListRow(3) = FormatAmount2(Math.Floor(diff) * -1, AppSettings.ItemPriceDecimal)
+                                        ListRow(3) = FormatAmount2(Math.Floor(diff) * -1, InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                        Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (Math.Floor(diff) * -1), AppSettings.ItemPriceDecimal)
+                                        Throw_Total_Footer(3) = FormatAmount2(Throw_Total_Footer(3) + (Math.Floor(diff) * -1), InventorySettings.ItemPriceDecimal)
                                         DiffInt += Math.Floor(diff)
                                     End If
 
@@ -811,9 +811,9 @@ Partial Public Class AccRepModule
 
 
                     If DiffInt < 0 Then
-                        Lbl_Footer3.Text = "Nett. Interest : " & FormatAmount2(DiffInt * -1, CompanyInfo2.CurrencyDecimalPlace) & " (Debit)"
+                        Lbl_Footer3.Text = "Nett. Interest : " & FormatAmount2(DiffInt * -1, DefaultInfoSettings.CurrencyDecimalPlace) & " (Debit)"
                     Else
-                        Lbl_Footer3.Text = "Nett. Interest : " & FormatAmount2(DiffInt, CompanyInfo2.CurrencyDecimalPlace) & " (Credit)"
+                        Lbl_Footer3.Text = "Nett. Interest : " & FormatAmount2(DiffInt, DefaultInfoSettings.CurrencyDecimalPlace) & " (Credit)"
                     End If
 
                 End If
@@ -902,7 +902,7 @@ Partial Public Class AccRepModule
                 ElseIf ReportFilters(0) = "CATEGORY" Then
                     ' Category members are found through mastercategory, keyed by the category
                     ' code looked up from the name in ReportFilters(2).
-                    SqlStr = "Select code,name from master1 where mastertype=2 and code in (select mastercode from mastercategory where catecode=" & Masters.MasterName2Code(ReportFilters(2), 101, 0) & ") order by name"
+                    SqlStr = "Select code,name from master1 where mastertype=2 and code in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters(2), 101, 0) & ") order by name"
                 End If
 
 
@@ -910,7 +910,7 @@ Partial Public Class AccRepModule
                 DbRs1 = New ADODB.Recordset
                 DbRs2 = New ADODB.Recordset
 
-                DbRs = QueryExecutor2.RunSqlQueryReturn(SqlStr, 1)
+                DbRs = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
 
 
                 Days1 = 0
@@ -950,7 +950,7 @@ Partial Public Class AccRepModule
                     SqlStr = SqlStr & " and mastercode1 = " & DbRs.Fields("code").Value
                     SqlStr = SqlStr & "  and t2.vchcode in (select vchcode from tran1 where  (Approvalstatus = 0 or v40 <> 0)) ) as v "
 
-                    DbRs1 = QueryExecutor2.RunSqlQueryReturn(SqlStr, 1)
+                    DbRs1 = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
 
                     ' The SUM query always returns one row, so this test only checks that the
                     ' query ran.
@@ -963,7 +963,7 @@ Partial Public Class AccRepModule
                         SqlStr = SqlStr & " and dated >= " & FormatDate(ReportState.Comp_BooksFrom_Roman, 0, False)
                         SqlStr = SqlStr & " group by dated order by dated "
 
-                        DbRs2 = QueryExecutor2.RunSqlQueryReturn(SqlStr, 1)
+                        DbRs2 = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
 
                         If DbRs2.RecordCount > 0 Then
                             dbrs2debit = DbRs2.Fields("dated").Value
@@ -992,7 +992,7 @@ Partial Public Class AccRepModule
                     SqlStr = SqlStr & " group by dated order by dated "
 
                     Dim DbRs3 As New ADODB.Recordset
-                    DbRs3 = QueryExecutor2.RunSqlQueryReturn(SqlStr, 1)
+                    DbRs3 = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
 
                     If DbRs3.RecordCount > 0 Then
 
@@ -1000,10 +1000,10 @@ Partial Public Class AccRepModule
 
                             ' The period end rule is the same as in the single account report: the
                             ' next posting date before To, or To + 1 when there is none.
-                            SqlStr = "select top 1 dated from tran2 where mastercode1=" & DbRs.Fields("code").Value & " and dated > " & Masters.getLongDate(DbRs3.Fields("dated").Value) & " and dated < " & FormatDate(CDate(ReportFilters(4)), 0, False) & " group by dated order by dated "
+                            SqlStr = "select top 1 dated from tran2 where mastercode1=" & DbRs.Fields("code").Value & " and dated > " & MasterData.getLongDate(DbRs3.Fields("dated").Value) & " and dated < " & FormatDate(CDate(ReportFilters(4)), 0, False) & " group by dated order by dated "
 
                             DbRs2 = New ADODB.Recordset
-                            DbRs2 = QueryExecutor2.RunSqlQueryReturn(SqlStr, 1)
+                            DbRs2 = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
 
                             If DbRs2.RecordCount > 0 Then
                                 SysDate = CDate(DbRs2.Fields("dated").Value)
@@ -1012,10 +1012,10 @@ Partial Public Class AccRepModule
                             End If
 
                             SqlStr = " select sum(bal) as partybal from (select v12 as bal from master1 where code=" & DbRs.Fields("code").Value & "   "
-                            SqlStr = SqlStr & " union all select sum(v3) as bal from tran2 where mastercode1=" & DbRs.Fields("code").Value & " and  dated <= " & Masters.getLongDate(DbRs3.Fields("dated").Value) & " ) as v  "
+                            SqlStr = SqlStr & " union all select sum(v3) as bal from tran2 where mastercode1=" & DbRs.Fields("code").Value & " and  dated <= " & MasterData.getLongDate(DbRs3.Fields("dated").Value) & " ) as v  "
 
                             DbRs2 = New ADODB.Recordset
-                            DbRs2 = QueryExecutor2.RunSqlQueryReturn(SqlStr, 1)
+                            DbRs2 = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
 
                             Do While Not DbRs2.EOF
 
@@ -1057,7 +1057,7 @@ Partial Public Class AccRepModule
                         SqlStr = SqlStr & " union all select sum(v3) as bal from tran2 where mastercode1=" & DbRs.Fields("code").Value & " and  dated < " & FormatDate(CDate(ReportFilters(3)), 0, False) & " ) as v  "
 
                         Dim DbRs4 As New ADODB.Recordset
-                        DbRs4 = QueryExecutor2.RunSqlQueryReturn(SqlStr, 1)
+                        DbRs4 = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
 
                         Do While Not DbRs4.EOF
 
@@ -1100,50 +1100,50 @@ Partial Public Class AccRepModule
                             ' branch and shows 0 under Interest Debit.
                             If diff1 > 0 Then
                                 If ReportFilters(9) = "Not Reqd" Then
-                                    ListRow(2) = FormatAmount2(diff1, AppSettings.ItemPriceDecimal)
+                                    ListRow(2) = FormatAmount2(diff1, InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                    Throw_Total_Footer(2) = FormatAmount2(Throw_Total_Footer(2) + diff1, AppSettings.ItemPriceDecimal)
+                                    Throw_Total_Footer(2) = FormatAmount2(Throw_Total_Footer(2) + diff1, InventorySettings.ItemPriceDecimal)
                                     ' Here diff holds the signed nett interest over all listed
                                     ' accounts. It is shown once the loop ends.
                                     diff = diff + diff1
                                 ElseIf ReportFilters(9) = "Automatic" Then
-                                    ListRow(2) = FormatAmount2(Math.Round(diff1), AppSettings.ItemPriceDecimal)
+                                    ListRow(2) = FormatAmount2(Math.Round(diff1), InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                    Throw_Total_Footer(2) = FormatAmount2(Throw_Total_Footer(2) + Math.Round(diff1), AppSettings.ItemPriceDecimal)
+                                    Throw_Total_Footer(2) = FormatAmount2(Throw_Total_Footer(2) + Math.Round(diff1), InventorySettings.ItemPriceDecimal)
                                     diff = diff + Math.Round(diff1)
                                 ElseIf ReportFilters(9) = "Always Lower" Then
-                                    ListRow(2) = FormatAmount2(Math.Ceiling(diff1), AppSettings.ItemPriceDecimal)
+                                    ListRow(2) = FormatAmount2(Math.Ceiling(diff1), InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                    Throw_Total_Footer(2) = FormatAmount2(Throw_Total_Footer(2) + Math.Ceiling(diff1), AppSettings.ItemPriceDecimal)
+                                    Throw_Total_Footer(2) = FormatAmount2(Throw_Total_Footer(2) + Math.Ceiling(diff1), InventorySettings.ItemPriceDecimal)
                                     diff = diff + Math.Ceiling(diff1)
                                 ElseIf ReportFilters(9) = "Always Upper" Then
-                                    ListRow(2) = FormatAmount2(Math.Floor(diff1), AppSettings.ItemPriceDecimal)
+                                    ListRow(2) = FormatAmount2(Math.Floor(diff1), InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                    Throw_Total_Footer(2) = FormatAmount2(Throw_Total_Footer(2) + Math.Floor(diff1), AppSettings.ItemPriceDecimal)
+                                    Throw_Total_Footer(2) = FormatAmount2(Throw_Total_Footer(2) + Math.Floor(diff1), InventorySettings.ItemPriceDecimal)
                                     diff = diff + Math.Floor(diff1)
                                 End If
 
                             Else
 
                                 If ReportFilters(9) = "Not Reqd" Then
-                                    ListRow(1) = FormatAmount2(diff1 * -1, AppSettings.ItemPriceDecimal)
+                                    ListRow(1) = FormatAmount2(diff1 * -1, InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                    Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + (diff1 * -1), AppSettings.ItemPriceDecimal)
+                                    Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + (diff1 * -1), InventorySettings.ItemPriceDecimal)
                                     diff = diff + diff1
                                 ElseIf ReportFilters(9) = "Automatic" Then
-                                    ListRow(1) = FormatAmount2(Math.Round(diff1 * -1), AppSettings.ItemPriceDecimal)
+                                    ListRow(1) = FormatAmount2(Math.Round(diff1 * -1), InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                    Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + Math.Round(diff1 * -1), AppSettings.ItemPriceDecimal)
+                                    Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + Math.Round(diff1 * -1), InventorySettings.ItemPriceDecimal)
                                     diff = diff + Math.Round(diff1)
                                 ElseIf ReportFilters(9) = "Always Lower" Then
-                                    ListRow(1) = FormatAmount2(Math.Ceiling(diff1) * -1, AppSettings.ItemPriceDecimal)
+                                    ListRow(1) = FormatAmount2(Math.Ceiling(diff1) * -1, InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                    Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + (Math.Ceiling(diff1) * -1), AppSettings.ItemPriceDecimal)
+                                    Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + (Math.Ceiling(diff1) * -1), InventorySettings.ItemPriceDecimal)
                                     diff = diff + Math.Ceiling(diff1)
                                 ElseIf ReportFilters(9) = "Always Upper" Then
-                                    ListRow(1) = FormatAmount2(Math.Floor(diff1) * -1, AppSettings.ItemPriceDecimal)
+                                    ListRow(1) = FormatAmount2(Math.Floor(diff1) * -1, InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                    Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + (Math.Floor(diff1) * -1), AppSettings.ItemPriceDecimal)
+                                    Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + (Math.Floor(diff1) * -1), InventorySettings.ItemPriceDecimal)
                                     diff = diff + Math.Floor(diff1)
                                 End If
 
@@ -1166,48 +1166,48 @@ Partial Public Class AccRepModule
 
                                 If diff1 > 0 Then
                                     If ReportFilters(9) = "Not Reqd" Then
-                                        ListRow(2) = FormatAmount2(diff1, AppSettings.ItemPriceDecimal)
+                                        ListRow(2) = FormatAmount2(diff1, InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                        Throw_Total_Footer(2) = FormatAmount2(Throw_Total_Footer(2) + diff1, AppSettings.ItemPriceDecimal)
+                                        Throw_Total_Footer(2) = FormatAmount2(Throw_Total_Footer(2) + diff1, InventorySettings.ItemPriceDecimal)
                                         diff = diff + diff1
                                     ElseIf ReportFilters(9) = "Automatic" Then
-                                        ListRow(2) = FormatAmount2(Math.Round(diff1), AppSettings.ItemPriceDecimal)
+                                        ListRow(2) = FormatAmount2(Math.Round(diff1), InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                        Throw_Total_Footer(2) = FormatAmount2(Throw_Total_Footer(2) + Math.Round(diff1), AppSettings.ItemPriceDecimal)
+                                        Throw_Total_Footer(2) = FormatAmount2(Throw_Total_Footer(2) + Math.Round(diff1), InventorySettings.ItemPriceDecimal)
                                         diff = diff + Math.Round(diff1)
                                     ElseIf ReportFilters(9) = "Always Lower" Then
-                                        ListRow(2) = FormatAmount2(Math.Ceiling(diff1), AppSettings.ItemPriceDecimal)
+                                        ListRow(2) = FormatAmount2(Math.Ceiling(diff1), InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                        Throw_Total_Footer(2) = FormatAmount2(Throw_Total_Footer(2) + Math.Ceiling(diff1), AppSettings.ItemPriceDecimal)
+                                        Throw_Total_Footer(2) = FormatAmount2(Throw_Total_Footer(2) + Math.Ceiling(diff1), InventorySettings.ItemPriceDecimal)
                                         diff = diff + Math.Ceiling(diff1)
                                     ElseIf ReportFilters(9) = "Always Upper" Then
-                                        ListRow(2) = FormatAmount2(Math.Floor(diff1), AppSettings.ItemPriceDecimal)
+                                        ListRow(2) = FormatAmount2(Math.Floor(diff1), InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                        Throw_Total_Footer(2) = FormatAmount2(Throw_Total_Footer(2) + Math.Floor(diff1), AppSettings.ItemPriceDecimal)
+                                        Throw_Total_Footer(2) = FormatAmount2(Throw_Total_Footer(2) + Math.Floor(diff1), InventorySettings.ItemPriceDecimal)
                                         diff = diff + Math.Floor(diff1)
                                     End If
 
                                 Else
 
                                     If ReportFilters(9) = "Not Reqd" Then
-                                        ListRow(1) = FormatAmount2(diff1 * -1, AppSettings.ItemPriceDecimal)
+                                        ListRow(1) = FormatAmount2(diff1 * -1, InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                        Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + (diff1 * -1), AppSettings.ItemPriceDecimal)
+                                        Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + (diff1 * -1), InventorySettings.ItemPriceDecimal)
                                         diff = diff + diff1
                                     ElseIf ReportFilters(9) = "Automatic" Then
-                                        ListRow(1) = FormatAmount2(Math.Round(diff1 * -1), AppSettings.ItemPriceDecimal)
+                                        ListRow(1) = FormatAmount2(Math.Round(diff1 * -1), InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                        Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + Math.Round(diff1 * -1), AppSettings.ItemPriceDecimal)
+                                        Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + Math.Round(diff1 * -1), InventorySettings.ItemPriceDecimal)
                                         diff = diff + Math.Round(diff1)
                                     ElseIf ReportFilters(9) = "Always Lower" Then
-                                        ListRow(1) = FormatAmount2(Math.Ceiling(diff1) * -1, AppSettings.ItemPriceDecimal)
+                                        ListRow(1) = FormatAmount2(Math.Ceiling(diff1) * -1, InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                        Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + (Math.Ceiling(diff1) * -1), AppSettings.ItemPriceDecimal)
+                                        Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + (Math.Ceiling(diff1) * -1), InventorySettings.ItemPriceDecimal)
                                         diff = diff + Math.Ceiling(diff1)
                                     ElseIf ReportFilters(9) = "Always Upper" Then
-                                        ListRow(1) = FormatAmount2(Math.Floor(diff1) * -1, AppSettings.ItemPriceDecimal)
+                                        ListRow(1) = FormatAmount2(Math.Floor(diff1) * -1, InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                        Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + (Math.Floor(diff1) * -1), AppSettings.ItemPriceDecimal)
+                                        Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + (Math.Floor(diff1) * -1), InventorySettings.ItemPriceDecimal)
                                         diff = diff + Math.Floor(diff1)
                                     End If
 
@@ -1230,24 +1230,24 @@ Partial Public Class AccRepModule
                                 ListRow(0) = DbRs.Fields("name").Value
 
                                 If ReportFilters(9) = "Not Reqd" Then
-                                    ListRow(1) = FormatAmount2(diff1, AppSettings.ItemPriceDecimal)
+                                    ListRow(1) = FormatAmount2(diff1, InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                    Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + diff1, AppSettings.ItemPriceDecimal)
+                                    Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + diff1, InventorySettings.ItemPriceDecimal)
                                     diff = diff + diff1
                                 ElseIf ReportFilters(9) = "Automatic" Then
-                                    ListRow(1) = FormatAmount2(Math.Round(diff1), AppSettings.ItemPriceDecimal)
+                                    ListRow(1) = FormatAmount2(Math.Round(diff1), InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                    Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + Math.Round(diff1), AppSettings.ItemPriceDecimal)
+                                    Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + Math.Round(diff1), InventorySettings.ItemPriceDecimal)
                                     diff = diff + Math.Round(diff1)
                                 ElseIf ReportFilters(9) = "Always Lower" Then
-                                    ListRow(1) = FormatAmount2(Math.Ceiling(diff1), AppSettings.ItemPriceDecimal)
+                                    ListRow(1) = FormatAmount2(Math.Ceiling(diff1), InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                    Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + Math.Ceiling(diff1), AppSettings.ItemPriceDecimal)
+                                    Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + Math.Ceiling(diff1), InventorySettings.ItemPriceDecimal)
                                     diff = diff + Math.Ceiling(diff1)
                                 ElseIf ReportFilters(9) = "Always Upper" Then
-                                    ListRow(1) = FormatAmount2(Math.Floor(diff1), AppSettings.ItemPriceDecimal)
+                                    ListRow(1) = FormatAmount2(Math.Floor(diff1), InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                    Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + Math.Floor(diff1), AppSettings.ItemPriceDecimal)
+                                    Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + Math.Floor(diff1), InventorySettings.ItemPriceDecimal)
                                     diff = diff + Math.Floor(diff1)
                                 End If
 
@@ -1267,24 +1267,24 @@ Partial Public Class AccRepModule
                                     ListRow(0) = DbRs.Fields("name").Value
 
                                     If ReportFilters(9) = "Not Reqd" Then
-                                        ListRow(1) = FormatAmount2(diff1, AppSettings.ItemPriceDecimal)
+                                        ListRow(1) = FormatAmount2(diff1, InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                        Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + diff1, AppSettings.ItemPriceDecimal)
+                                        Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + diff1, InventorySettings.ItemPriceDecimal)
                                         diff = diff + diff1
                                     ElseIf ReportFilters(9) = "Automatic" Then
-                                        ListRow(1) = FormatAmount2(Math.Round(diff1), AppSettings.ItemPriceDecimal)
+                                        ListRow(1) = FormatAmount2(Math.Round(diff1), InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                        Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + Math.Round(diff1), AppSettings.ItemPriceDecimal)
+                                        Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + Math.Round(diff1), InventorySettings.ItemPriceDecimal)
                                         diff = diff + Math.Round(diff1)
                                     ElseIf ReportFilters(9) = "Always Lower" Then
-                                        ListRow(1) = FormatAmount2(Math.Ceiling(diff1), AppSettings.ItemPriceDecimal)
+                                        ListRow(1) = FormatAmount2(Math.Ceiling(diff1), InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                        Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + Math.Ceiling(diff1), AppSettings.ItemPriceDecimal)
+                                        Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + Math.Ceiling(diff1), InventorySettings.ItemPriceDecimal)
                                         diff = diff + Math.Ceiling(diff1)
                                     ElseIf ReportFilters(9) = "Always Upper" Then
-                                        ListRow(1) = FormatAmount2(Math.Floor(diff1), AppSettings.ItemPriceDecimal)
+                                        ListRow(1) = FormatAmount2(Math.Floor(diff1), InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                        Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + Math.Floor(diff1), AppSettings.ItemPriceDecimal)
+                                        Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + Math.Floor(diff1), InventorySettings.ItemPriceDecimal)
                                         diff = diff + Math.Floor(diff1)
                                     End If
 
@@ -1307,24 +1307,24 @@ Partial Public Class AccRepModule
                                 ListRow(0) = DbRs.Fields("name").Value
 
                                 If ReportFilters(9) = "Not Reqd" Then
-                                    ListRow(1) = FormatAmount2(diff1 * -1, AppSettings.ItemPriceDecimal)
+                                    ListRow(1) = FormatAmount2(diff1 * -1, InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                    Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + (diff1 * -1), AppSettings.ItemPriceDecimal)
+                                    Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + (diff1 * -1), InventorySettings.ItemPriceDecimal)
                                     diff = diff + diff1
                                 ElseIf ReportFilters(9) = "Automatic" Then
-                                    ListRow(1) = FormatAmount2(Math.Round(diff1) * -1, AppSettings.ItemPriceDecimal)
+                                    ListRow(1) = FormatAmount2(Math.Round(diff1) * -1, InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                    Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + (Math.Round(diff1) * -1), AppSettings.ItemPriceDecimal)
+                                    Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + (Math.Round(diff1) * -1), InventorySettings.ItemPriceDecimal)
                                     diff = diff + Math.Round(diff1)
                                 ElseIf ReportFilters(9) = "Always Lower" Then
-                                    ListRow(1) = FormatAmount2(Math.Ceiling(diff1) * -1, AppSettings.ItemPriceDecimal)
+                                    ListRow(1) = FormatAmount2(Math.Ceiling(diff1) * -1, InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                    Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + (Math.Ceiling(diff1) * -1), AppSettings.ItemPriceDecimal)
+                                    Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + (Math.Ceiling(diff1) * -1), InventorySettings.ItemPriceDecimal)
                                     diff = diff + Math.Ceiling(diff1)
                                 ElseIf ReportFilters(9) = "Always Upper" Then
-                                    ListRow(1) = FormatAmount2(Math.Floor(diff1) * -1, AppSettings.ItemPriceDecimal)
+                                    ListRow(1) = FormatAmount2(Math.Floor(diff1) * -1, InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                    Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + (Math.Floor(diff1) * -1), AppSettings.ItemPriceDecimal)
+                                    Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + (Math.Floor(diff1) * -1), InventorySettings.ItemPriceDecimal)
                                     diff = diff + Math.Floor(diff1)
                                 End If
 
@@ -1343,24 +1343,24 @@ Partial Public Class AccRepModule
                                     ListRow(0) = DbRs.Fields("name").Value
 
                                     If ReportFilters(9) = "Not Reqd" Then
-                                        ListRow(1) = FormatAmount2(diff1 * -1, AppSettings.ItemPriceDecimal)
+                                        ListRow(1) = FormatAmount2(diff1 * -1, InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                        Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + (diff1 * -1), AppSettings.ItemPriceDecimal)
+                                        Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + (diff1 * -1), InventorySettings.ItemPriceDecimal)
                                         diff = diff + diff1
                                     ElseIf ReportFilters(9) = "Automatic" Then
-                                        ListRow(1) = FormatAmount2(Math.Round(diff1) * -1, AppSettings.ItemPriceDecimal)
+                                        ListRow(1) = FormatAmount2(Math.Round(diff1) * -1, InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                        Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + (Math.Round(diff1) * -1), AppSettings.ItemPriceDecimal)
+                                        Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + (Math.Round(diff1) * -1), InventorySettings.ItemPriceDecimal)
                                         diff = diff + Math.Round(diff1)
                                     ElseIf ReportFilters(9) = "Always Lower" Then
-                                        ListRow(1) = FormatAmount2(Math.Ceiling(diff1) * -1, AppSettings.ItemPriceDecimal)
+                                        ListRow(1) = FormatAmount2(Math.Ceiling(diff1) * -1, InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                        Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + (Math.Ceiling(diff1) * -1), AppSettings.ItemPriceDecimal)
+                                        Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + (Math.Ceiling(diff1) * -1), InventorySettings.ItemPriceDecimal)
                                         diff = diff + Math.Ceiling(diff1)
                                     ElseIf ReportFilters(9) = "Always Upper" Then
-                                        ListRow(1) = FormatAmount2(Math.Floor(diff1) * -1, AppSettings.ItemPriceDecimal)
+                                        ListRow(1) = FormatAmount2(Math.Floor(diff1) * -1, InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                        Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + (Math.Floor(diff1) * -1), AppSettings.ItemPriceDecimal)
+                                        Throw_Total_Footer(1) = FormatAmount2(Throw_Total_Footer(1) + (Math.Floor(diff1) * -1), InventorySettings.ItemPriceDecimal)
                                         diff = diff + Math.Floor(diff1)
                                     End If
 

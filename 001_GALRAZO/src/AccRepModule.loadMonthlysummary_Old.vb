@@ -188,7 +188,7 @@ Partial Public Class AccRepModule
 
             ' With the job-work transfer setting on, voucher type 39 stays in the month figures.
             ' The other listed types are always left out.
-            If AppGlobals.AppSettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+            If AppGlobals.InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
                 ExclVchType = "vchtype not in(26,27,30,31,32,36)"
             Else
                 ExclVchType = "vchtype not in(26,27,30,31,32,39,36)"
@@ -305,7 +305,7 @@ Partial Public Class AccRepModule
             ' The balance queries also leave out types 12 and 13, which the month figures keep.
             ' This clause carries its own leading "and" and the t1 alias.
             ExclVchType_SuppressVchType = ""
-            If AppGlobals.AppSettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+            If AppGlobals.InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
                 ExclVchType_SuppressVchType = "and t1.vchtype not in(12,13,26,27,30,31,32,36)"
             Else
                 ExclVchType_SuppressVchType = "and t1.vchtype not in(12,13,26,27,30,31,32,39,36)"
@@ -347,7 +347,7 @@ Partial Public Class AccRepModule
             ' to the month rows, not the opening.
             str = str & " and t1.dated < " & SqlFormatter.FormatDate(fromdate, 0, False) & " "
             str = str & " " & ExclVchType_SuppressVchType & "  group by  t1.mastercode1) as bal "
-            str = str & " ,code from master1  where mastertype=2  and code=" & AppGlobals.Masters.MasterName2Code(ReportFilters(2), 2, 0) & ""
+            str = str & " ,code from master1  where mastertype=2  and code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 2, 0) & ""
             str = str & " and parentgrp not in (" & AllGroups & ") "
             str = str & " union all select v12 as opening "
             str = str & ", (select sum(v8) from tran2 as t1  where t1.mastercode1=master1.code "
@@ -355,13 +355,13 @@ Partial Public Class AccRepModule
             ' dates with no time part.
             str = str & "and t1.dated > " & SqlFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom_Roman), 0, False) & " and t1.dated < " & SqlFormatter.FormatDate(fromdate, 0, False) & " "
             str = str & " " & ExclVchType_SuppressVchType & "  group by  t1.mastercode1) as bal "
-            str = str & " ,code from master1  where mastertype=2  and code=" & AppGlobals.Masters.MasterName2Code(ReportFilters(2), 2, 0) & " "
+            str = str & " ,code from master1  where mastertype=2  and code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 2, 0) & " "
             str = str & " and parentgrp  in (" & BalanceGroups & ") "
             str = str & " union all select v12 as opening "
             str = str & ", (select sum(v8) from tran2 as t1  where t1.mastercode1=master1.code "
             str = str & "and t1.dated > " & SqlFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom_Roman), 0, False) & " and t1.dated < " & SqlFormatter.FormatDate(fromdate, 0, False) & " "
             str = str & " " & ExclVchType_SuppressVchType & "  group by  t1.mastercode1) as bal "
-            str = str & " ,code from master1  where mastertype=2  and code=" & AppGlobals.Masters.MasterName2Code(ReportFilters(2), 2, 0) & " "
+            str = str & " ,code from master1  where mastertype=2  and code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 2, 0) & " "
             str = str & " and parentgrp  in (" & Group8 & "-1) "
             str = str & " union all select  "
             ' v12 counts here only when Books_From_Date() returns the same dd-MM-yyyy text as
@@ -377,11 +377,11 @@ Partial Public Class AccRepModule
             str = str & " ,(select top 1 amount from ClosingStockValuenew  where "
             str = str & "  dated < " & SqlFormatter.FormatDate(ReportState.Comp_BooksFrom_Roman, 0, False) & "   "
             str = str & " and mastercode=master1.code  order by dated desc) as bal "
-            str = str & " ,code from master1  where mastertype=2  and code=" & AppGlobals.Masters.MasterName2Code(ReportFilters(2), 2, 0) & " "
+            str = str & " ,code from master1  where mastertype=2  and code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 2, 0) & " "
             str = str & " and parentgrp  in (" & Group7 & "-1) "
             str = str & " ) as v  "
 
-            clsRs_masteramount = AppGlobals.QueryExecutor2.RunSqlQueryReturn(str, 1)
+            clsRs_masteramount = AppGlobals.QueryExecutor.RunSqlQueryReturn(str, 1)
 
             MonthClosingValue = 0
 
@@ -404,19 +404,19 @@ Partial Public Class AccRepModule
             str = str & ", (select sum(v8) from tran2 as t1  where t1.mastercode1=master1.code  "
             str = str & " and t1.dated < " & SqlFormatter.FormatDate(todate, 0, False) & " "
             str = str & " " & ExclVchType_SuppressVchType & "  group by  t1.mastercode1) as bal "
-            str = str & " ,code from master1  where mastertype=2  and code=" & AppGlobals.Masters.MasterName2Code(ReportFilters(2), 2, 0) & ""
+            str = str & " ,code from master1  where mastertype=2  and code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 2, 0) & ""
             str = str & " and parentgrp not in (" & AllGroups & ") "
             str = str & " union all select v12 as opening "
             str = str & ", (select sum(v8) from tran2 as t1  where t1.mastercode1=master1.code "
             str = str & "and t1.dated > " & SqlFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom_Roman), 0, False) & " and t1.dated < " & SqlFormatter.FormatDate(todate, 0, False) & " "
             str = str & " " & ExclVchType_SuppressVchType & "  group by  t1.mastercode1) as bal "
-            str = str & " ,code from master1  where mastertype=2  and code=" & AppGlobals.Masters.MasterName2Code(ReportFilters(2), 2, 0) & " "
+            str = str & " ,code from master1  where mastertype=2  and code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 2, 0) & " "
             str = str & " and parentgrp  in (" & BalanceGroups & ") "
             str = str & " union all select v12 as opening "
             str = str & ", (select sum(v8) from tran2 as t1  where t1.mastercode1=master1.code "
             str = str & "and t1.dated > " & SqlFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom_Roman), 0, False) & " and t1.dated < " & SqlFormatter.FormatDate(todate, 0, False) & " "
             str = str & " " & ExclVchType_SuppressVchType & "  group by  t1.mastercode1) as bal "
-            str = str & " ,code from master1  where mastertype=2  and code=" & AppGlobals.Masters.MasterName2Code(ReportFilters(2), 2, 0) & " "
+            str = str & " ,code from master1  where mastertype=2  and code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 2, 0) & " "
             str = str & " and parentgrp  in (" & Group8 & "-1) "
             str = str & " union all select  "
             If Books_From_Date() = Format(ReportState.Comp_BooksFrom_Roman, "dd-MM-yyyy") Then
@@ -427,12 +427,12 @@ Partial Public Class AccRepModule
             str = str & " ,(select top 1 amount from ClosingStockValuenew  where "
             str = str & "  dated < " & SqlFormatter.FormatDate(ReportState.Comp_BooksFrom_Roman, 0, False) & "   "
             str = str & " and mastercode=master1.code  order by dated desc) as bal "
-            str = str & " ,code from master1  where mastertype=2  and code=" & AppGlobals.Masters.MasterName2Code(ReportFilters(2), 2, 0) & " "
+            str = str & " ,code from master1  where mastertype=2  and code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 2, 0) & " "
             str = str & " and parentgrp  in (" & Group7 & "-1) "
             str = str & " ) as v  "
 
             clsRs_closingbal = New Recordset
-            clsRs_closingbal = AppGlobals.QueryExecutor2.RunSqlQueryReturn(str, 1)
+            clsRs_closingbal = AppGlobals.QueryExecutor.RunSqlQueryReturn(str, 1)
             If clsRs_closingbal.RecordCount > 0 Then
                 While Not clsRs_closingbal.EOF
                     If Not IsDBNull(clsRs_closingbal.Fields("opening").Value) Then TotalOpDr = TotalOpDr + clsRs_closingbal.Fields("opening").Value
@@ -507,12 +507,12 @@ Partial Public Class AccRepModule
                 ElseIf ReportFilters(0) = "CATEGORY" Then
                     ' This resolves the category name in ReportFilters(2) and takes every account
                     ' linked to it in mastercategory.
-                    Selectcmd = Selectcmd & " and mastercode1 in(select mastercode from mastercategory where catecode in (" & AppGlobals.Masters.MasterName2Code(ReportFilters(2), 101, 0) & "))   "
+                    Selectcmd = Selectcmd & " and mastercode1 in(select mastercode from mastercategory where catecode in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 101, 0) & "))   "
 
                 End If
 
                 Selectcmd = Selectcmd & " group by mastercode1 ) as v1 order by pname  "
-                clsRs = AppGlobals.QueryExecutor2.RunSqlQueryReturn(Selectcmd, 1)
+                clsRs = AppGlobals.QueryExecutor.RunSqlQueryReturn(Selectcmd, 1)
 
                 ProgressCounter = 1
 
@@ -597,7 +597,7 @@ Partial Public Class AccRepModule
                     BroughtForward = BroughtForward & ",day(dated)"
                     BroughtForward = BroughtForward & " order by month(dated) "
 
-                    clsRs2 = AppGlobals.QueryExecutor2.RunSqlQueryReturn(BroughtForward, 1)
+                    clsRs2 = AppGlobals.QueryExecutor.RunSqlQueryReturn(BroughtForward, 1)
 
                     If clsRs2.RecordCount > 0 Then
 
@@ -1059,13 +1059,13 @@ Partial Public Class AccRepModule
                     ' comma-separated list of account codes.
                     Selectcmd = Selectcmd & " and mastercode1 in (" & ReportState.TempSelectedAccount & ")   "
                 ElseIf ReportFilters(0) = "CATEGORY" Then
-                    Selectcmd = Selectcmd & " and mastercode1 in(select mastercode from mastercategory where catecode in (" & AppGlobals.Masters.MasterName2Code(ReportFilters(2), 101, 0) & "))   "
+                    Selectcmd = Selectcmd & " and mastercode1 in(select mastercode from mastercategory where catecode in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 101, 0) & "))   "
 
                 End If
 
                 Selectcmd = Selectcmd & " group by mastercode1 ) as v1 order by pname  "
 
-                clsRs = AppGlobals.QueryExecutor2.RunSqlQueryReturn(Selectcmd, 1)
+                clsRs = AppGlobals.QueryExecutor.RunSqlQueryReturn(Selectcmd, 1)
 
 
                 ProgressCounter = 1
@@ -1125,7 +1125,7 @@ Partial Public Class AccRepModule
                     Cmd = Cmd & " and parentgrp  in (" & Group7 & "-1) "
                     Cmd = Cmd & " ) as v  "
 
-                    clsRs_masteramount2 = AppGlobals.QueryExecutor2.RunSqlQueryReturn(Cmd, 1)
+                    clsRs_masteramount2 = AppGlobals.QueryExecutor.RunSqlQueryReturn(Cmd, 1)
 
                     While Not clsRs_masteramount2.EOF
                         If Not IsDBNull(clsRs_masteramount2.Fields("opening").Value) Then MonthClosingValue = MonthClosingValue + clsRs_masteramount2.Fields("opening").Value
@@ -1173,7 +1173,7 @@ Partial Public Class AccRepModule
 
                     BroughtForward = BroughtForward & " group by month(dated) order by month(dated) "
 
-                    clsRs2 = AppGlobals.QueryExecutor2.RunSqlQueryReturn(BroughtForward, 1)
+                    clsRs2 = AppGlobals.QueryExecutor.RunSqlQueryReturn(BroughtForward, 1)
 
                     If clsRs2.RecordCount > 0 Then
                         While Not clsRs2.EOF
@@ -1359,8 +1359,8 @@ Partial Public Class AccRepModule
                                     ' Debit and Credit here use the quantity decimal setting
                                     ' through toamount. The ONE branch uses FormatAmount2 with 2
                                     ' places instead.
-                                    SubItem_Array(3) = toamount(DrAprAmt * -1, AppGlobals.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrAprAmt, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrAprAmt * -1, AppGlobals.InventorySettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrAprAmt, AppGlobals.InventorySettings.QtyDecimal)
                                     ' This is the running balance: the previous Balance
                                     ' (TmpClosingDr), plus this month's signed debit and credit,
                                     ' plus MonthClosingValue, which holds the opening only until
@@ -1378,88 +1378,88 @@ Partial Public Class AccRepModule
                                 ElseIf DurationArray(MonthIndex) = "Bhadra" Then
 
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrMayAmt * -1, AppGlobals.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrMayAmt, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrMayAmt * -1, AppGlobals.InventorySettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrMayAmt, AppGlobals.InventorySettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrMayAmt + CrMayAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
 
                                 ElseIf DurationArray(MonthIndex) = "Aswin" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrJunAmt * -1, AppGlobals.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrJunAmt, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrJunAmt * -1, AppGlobals.InventorySettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrJunAmt, AppGlobals.InventorySettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrJunAmt + CrJunAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
 
                                 ElseIf DurationArray(MonthIndex) = "Kartik" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrJulAmt * -1, AppGlobals.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrJulAmt, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrJulAmt * -1, AppGlobals.InventorySettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrJulAmt, AppGlobals.InventorySettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrJulAmt + CrJulAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
 
                                 ElseIf DurationArray(MonthIndex) = "Mansir" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrAugAmt * -1, AppGlobals.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrAugAmt, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrAugAmt * -1, AppGlobals.InventorySettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrAugAmt, AppGlobals.InventorySettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrAugAmt + CrAugAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
 
                                 ElseIf DurationArray(MonthIndex) = "Paush" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrSepAmt * -1, AppGlobals.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrSepAmt, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrSepAmt * -1, AppGlobals.InventorySettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrSepAmt, AppGlobals.InventorySettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrSepAmt + CrSepAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
 
                                 ElseIf DurationArray(MonthIndex) = "Magh" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrOctAmt * -1, AppGlobals.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrOctAmt, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrOctAmt * -1, AppGlobals.InventorySettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrOctAmt, AppGlobals.InventorySettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrOctAmt + CrOctAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
 
                                 ElseIf DurationArray(MonthIndex) = "Falgun" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrNovAmt * -1, AppGlobals.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrNovAmt, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrNovAmt * -1, AppGlobals.InventorySettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrNovAmt, AppGlobals.InventorySettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrNovAmt + CrNovAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
 
                                 ElseIf DurationArray(MonthIndex) = "Chaitra" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrDecAmt * -1, AppGlobals.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrDecAmt, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrDecAmt * -1, AppGlobals.InventorySettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrDecAmt, AppGlobals.InventorySettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrDecAmt + CrDecAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
 
                                 ElseIf DurationArray(MonthIndex) = "Baishakh" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrJanAmt * -1, AppGlobals.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrJanAmt, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrJanAmt * -1, AppGlobals.InventorySettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrJanAmt, AppGlobals.InventorySettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrJanAmt + CrJanAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
 
                                 ElseIf DurationArray(MonthIndex) = "Jestha" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrFebAmt * -1, AppGlobals.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrFebAmt, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrFebAmt * -1, AppGlobals.InventorySettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrFebAmt, AppGlobals.InventorySettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrFebAmt + CrFebAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
 
                                 ElseIf DurationArray(MonthIndex) = "Asar" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrMarAmt * -1, AppGlobals.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrMarAmt, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrMarAmt * -1, AppGlobals.InventorySettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrMarAmt, AppGlobals.InventorySettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrMarAmt + CrMarAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
@@ -1488,89 +1488,89 @@ Partial Public Class AccRepModule
                                 ' Nepali block above.
                                 If DurationArray(MonthIndex) = "April" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrAprAmt * -1, AppGlobals.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrAprAmt, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrAprAmt * -1, AppGlobals.InventorySettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrAprAmt, AppGlobals.InventorySettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrAprAmt + CrAprAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
                                 ElseIf DurationArray(MonthIndex) = "May" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrMayAmt * -1, AppGlobals.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrMayAmt, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrMayAmt * -1, AppGlobals.InventorySettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrMayAmt, AppGlobals.InventorySettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrMayAmt + CrMayAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
                                 ElseIf DurationArray(MonthIndex) = "June" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrJunAmt * -1, AppGlobals.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrJunAmt, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrJunAmt * -1, AppGlobals.InventorySettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrJunAmt, AppGlobals.InventorySettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrJunAmt + CrJunAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
                                 ElseIf DurationArray(MonthIndex) = "July" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrJulAmt * -1, AppGlobals.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrJulAmt, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrJulAmt * -1, AppGlobals.InventorySettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrJulAmt, AppGlobals.InventorySettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrJulAmt + CrJulAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
                                 ElseIf DurationArray(MonthIndex) = "August" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrAugAmt * -1, AppGlobals.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrAugAmt, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrAugAmt * -1, AppGlobals.InventorySettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrAugAmt, AppGlobals.InventorySettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrAugAmt + CrAugAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
 
                                 ElseIf DurationArray(MonthIndex) = "September" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrSepAmt * -1, AppGlobals.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrSepAmt, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrSepAmt * -1, AppGlobals.InventorySettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrSepAmt, AppGlobals.InventorySettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrSepAmt + CrSepAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
 
                                 ElseIf DurationArray(MonthIndex) = "October" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrOctAmt * -1, AppGlobals.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrOctAmt, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrOctAmt * -1, AppGlobals.InventorySettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrOctAmt, AppGlobals.InventorySettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrOctAmt + CrOctAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
                                 ElseIf DurationArray(MonthIndex) = "November" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrNovAmt * -1, AppGlobals.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrNovAmt, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrNovAmt * -1, AppGlobals.InventorySettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrNovAmt, AppGlobals.InventorySettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrNovAmt + CrNovAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
 
                                 ElseIf DurationArray(MonthIndex) = "December" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrDecAmt * -1, AppGlobals.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrDecAmt, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrDecAmt * -1, AppGlobals.InventorySettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrDecAmt, AppGlobals.InventorySettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrDecAmt + CrDecAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
 
                                 ElseIf DurationArray(MonthIndex) = "January" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrJanAmt * -1, AppGlobals.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrJanAmt, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrJanAmt * -1, AppGlobals.InventorySettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrJanAmt, AppGlobals.InventorySettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrJanAmt + CrJanAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
                                 ElseIf DurationArray(MonthIndex) = "February" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrFebAmt * -1, AppGlobals.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrFebAmt, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrFebAmt * -1, AppGlobals.InventorySettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrFebAmt, AppGlobals.InventorySettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrFebAmt + CrFebAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
                                 ElseIf DurationArray(MonthIndex) = "March" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrMarAmt * -1, AppGlobals.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrMarAmt, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrMarAmt * -1, AppGlobals.InventorySettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrMarAmt, AppGlobals.InventorySettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrMarAmt + CrMarAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0

@@ -51,16 +51,16 @@ Partial Public Class AccRepModule
             Dim blackListUser As Long
             Dim strBlacklistUsers As String = "Select v10 from config where mastercode=1"
             Dim rsBlackListUser As New ADODB.Recordset
-            rsBlackListUser = QueryExecutor2.RunSqlQueryReturn(strBlacklistUsers, 1)
+            rsBlackListUser = QueryExecutor.RunSqlQueryReturn(strBlacklistUsers, 1)
             If rsBlackListUser.RecordCount > 0 Then
                 blackListUser = rsBlackListUser.Fields("v10").Value
             End If
 
             ProcStkValueMethod = 0
-            ProcStkValueMethod = AppSettings.StkValueMethod
+            ProcStkValueMethod = InventorySettings.StkValueMethod
 
             Dim enableProcessingOnly As Boolean = False
-            enableProcessingOnly = AppSettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty
+            enableProcessingOnly = InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty
             ' The exclusion list is spliced as "T1." & AccStockStr into both the tran2 and
             ' masterbundle queries, so each table needs a vchtype column. Voucher type 39 is
             ' counted only when the job-work transfer setting is on.
@@ -190,12 +190,12 @@ Partial Public Class AccRepModule
                 ' filters.
                 rString15ms = rString15ms & " and M1.code in ( " & ReportState.TempSelectedItem & ") "
             ElseIf ReportFilters.Item(1) = "CATEGORY" Then
-                rString15ms = rString15ms & " and M1.code in (select mastercode from mastercategory where  catecode = " & Masters.MasterName2Code(ReportFilters.Item(3), 121, 0) & ")"
+                rString15ms = rString15ms & " and M1.code in (select mastercode from mastercategory where  catecode = " & MasterData.MasterName2Code(ReportFilters.Item(3), 121, 0) & ")"
             End If
             rString15ms = rString15ms + ")"
 
             If ReportFilters.Item(4) = "ONE" Then
-                rString15ms = rString15ms + " and (O1.mastercode2=" & Masters.MasterName2Code(ReportFilters.Item(6), 11, 0) & ")"
+                rString15ms = rString15ms + " and (O1.mastercode2=" & MasterData.MasterName2Code(ReportFilters.Item(6), 11, 0) & ")"
             ElseIf ReportFilters.Item(4) = "GROUP" Then
                 SubGrp = MaterialCenter(ReportFilters.Item(5))
                 rString15ms = rString15ms + " and (O1.mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & SubGrp & "-1))) "
@@ -206,7 +206,7 @@ Partial Public Class AccRepModule
             ' expression, must be covered here.
             rString15ms = rString15ms + " group by  M1.Name,M1.code,M1.v25,M1.parentgrp,M1.v1,M1.v4,M1.v8"
             rs = New ADODB.Recordset
-            rs = QueryExecutor2.RunSqlQueryReturn(rString15ms, 1)
+            rs = QueryExecutor.RunSqlQueryReturn(rString15ms, 1)
             ProgressCounter = 1
             While Not rs.EOF
                 ' The abort flag is checked once per item. Exiting here keeps the rows added so
@@ -232,7 +232,7 @@ Partial Public Class AccRepModule
                     ' date itself are not part of opening stock.
                     procSqlStr1 = procSqlStr1 & " and T1.dated < " & FormatDate(CDate(ReportFilters.Item(0)), 0, False) & ""
                     If ReportFilters.Item(4) = "ONE" Then
-                        procSqlStr1 = procSqlStr1 & " and T1.mastercode2=" & Masters.MasterName2Code(ReportFilters.Item(6), 11, 0) & ""
+                        procSqlStr1 = procSqlStr1 & " and T1.mastercode2=" & MasterData.MasterName2Code(ReportFilters.Item(6), 11, 0) & ""
                     ElseIf ReportFilters.Item(4) = "GROUP" Then
                         MC = MaterialCenter(ReportFilters.Item(5))
                         procSqlStr1 = procSqlStr1 & " and T1.mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & MC & "-1)) "
@@ -248,7 +248,7 @@ Partial Public Class AccRepModule
                     procSqlStr1 = procSqlStr1 & " T1." & AccStockStr & " and T1.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and T1.trantype=1 and T1.mastercode1=" & rs.Fields("code").Value & ""
                     procSqlStr1 = procSqlStr1 & " and T1.dated < " & FormatDate(CDate(ReportFilters.Item(0)), 0, False) & ""
                     If ReportFilters.Item(4) = "ONE" Then
-                        procSqlStr1 = procSqlStr1 & " and T1.mastercode2=" & Masters.MasterName2Code(ReportFilters.Item(6), 11, 0) & ""
+                        procSqlStr1 = procSqlStr1 & " and T1.mastercode2=" & MasterData.MasterName2Code(ReportFilters.Item(6), 11, 0) & ""
                     ElseIf ReportFilters.Item(4) = "GROUP" Then
                         MC = MaterialCenter(ReportFilters.Item(5))
                         procSqlStr1 = procSqlStr1 & " and T1.mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & MC & "-1)) "
@@ -266,7 +266,7 @@ Partial Public Class AccRepModule
                     procSqlStr1 = procSqlStr1 & " T1." & AccStockStr & " and T1.griditemcode=" & rs.Fields("code").Value & " and T1.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) "
                     procSqlStr1 = procSqlStr1 & " and T1.dated < " & FormatDate(CDate(ReportFilters.Item(0)), 0, False) & ""
                     If ReportFilters.Item(4) = "ONE" Then
-                        procSqlStr1 = procSqlStr1 & " and T1.mccode=" & Masters.MasterName2Code(ReportFilters.Item(6), 11, 0) & ""
+                        procSqlStr1 = procSqlStr1 & " and T1.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(6), 11, 0) & ""
                     ElseIf ReportFilters.Item(4) = "GROUP" Then
                         MC = MaterialCenter(ReportFilters.Item(5))
                         procSqlStr1 = procSqlStr1 & " and T1.mccode in (select code from master1 where mastertype=11 and parentgrp in (" & MC & "-1)) "
@@ -277,49 +277,49 @@ Partial Public Class AccRepModule
                 End If
 
                 rs1 = New ADODB.Recordset
-                rs1 = QueryExecutor2.RunSqlQueryReturn(procSqlStr1, 1)
+                rs1 = QueryExecutor.RunSqlQueryReturn(procSqlStr1, 1)
                 While Not rs1.EOF
                     price = 0 : altPrice = 0 : subPrice = 0
                     ' SUM over no matching rows gives NULL, so an item with no movement gets 0.
                     ' Non-null sums pass through FormatValue with that unit's decimals setting and
                     ' back to Double, so later totals use the formatted figures.
                     If Not IsDBNull(rs1.Fields("mainqty").Value) Then
-                        MainTotalQty = CDbl(FormatValue(rs1.Fields("mainqty").Value, AppSettings.QtyDecimal))
+                        MainTotalQty = CDbl(FormatValue(rs1.Fields("mainqty").Value, InventorySettings.QtyDecimal))
                     Else
                         MainTotalQty = 0
                     End If
                     If Not IsDBNull(rs1.Fields("altqty").Value) Then
-                        AltTotalQty = CDbl(FormatValue(rs1.Fields("altqty").Value, AppSettings.AltQtyDecimal))
+                        AltTotalQty = CDbl(FormatValue(rs1.Fields("altqty").Value, InventorySettings.AltQtyDecimal))
                     Else
                         AltTotalQty = 0
                     End If
                     If Not IsDBNull(rs1.Fields("subqty").Value) Then
-                        SubTotalQty = CDbl(FormatValue(rs1.Fields("subqty").Value, AppSettings.SubUnitDecimal))
+                        SubTotalQty = CDbl(FormatValue(rs1.Fields("subqty").Value, InventorySettings.SubUnitDecimal))
                     Else
                         SubTotalQty = 0
                     End If
                     If Not IsDBNull(rs.Fields("MainOpeningStock").Value) Then
-                        MainOP_Stock = CDbl(FormatValue(rs.Fields("MainOpeningStock").Value, AppSettings.QtyDecimal))
+                        MainOP_Stock = CDbl(FormatValue(rs.Fields("MainOpeningStock").Value, InventorySettings.QtyDecimal))
                     Else
                         MainOP_Stock = 0
                     End If
                     If Not IsDBNull(rs.Fields("AltOpeningStock").Value) Then
-                        AltOp_Stock = CDbl(FormatValue(rs.Fields("AltOpeningStock").Value, AppSettings.AltQtyDecimal))
+                        AltOp_Stock = CDbl(FormatValue(rs.Fields("AltOpeningStock").Value, InventorySettings.AltQtyDecimal))
                     Else
                         AltOp_Stock = 0
                     End If
                     If Not IsDBNull(rs.Fields("SubOpeningStock").Value) Then
-                        SubOP_Stock = CDbl(FormatValue(rs.Fields("SubOpeningStock").Value, AppSettings.SubUnitDecimal))
+                        SubOP_Stock = CDbl(FormatValue(rs.Fields("SubOpeningStock").Value, InventorySettings.SubUnitDecimal))
                     Else
                         SubOP_Stock = 0
                     End If
                     If Not IsDBNull(rs.Fields("OpeningValue").Value) Then
-                        tAmount = CDbl(FormatValue(rs.Fields("OpeningValue").Value, CompanyInfo2.CurrencyDecimalPlace))
+                        tAmount = CDbl(FormatValue(rs.Fields("OpeningValue").Value, DefaultInfoSettings.CurrencyDecimalPlace))
                     Else
                         tAmount = 0
                     End If
                     If Not IsDBNull(rs1.Fields("tAmt").Value) Then
-                        MainTAmount = FormatAmount2(rs1.Fields("tAmt").Value, CompanyInfo2.CurrencyDecimalPlace)
+                        MainTAmount = FormatAmount2(rs1.Fields("tAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     Else
                         MainTAmount = 0
                     End If
@@ -337,20 +337,20 @@ Partial Public Class AccRepModule
                     If opstk <> 0 Then
                         price = CurrentCurValue / opstk
                         If price < 0 Then
-                            price = FormatAmount2((price * -1), AppSettings.ItemPriceDecimal)
+                            price = FormatAmount2((price * -1), InventorySettings.ItemPriceDecimal)
                         End If
                     End If
                     If opstkAlt <> 0 Then
                         altPrice = CurrentCurValue / opstkAlt
                         If altPrice < 0 Then
-                            altPrice = FormatAmount2((altPrice * -1), AppSettings.ItemPriceDecimal)
+                            altPrice = FormatAmount2((altPrice * -1), InventorySettings.ItemPriceDecimal)
                         End If
                     End If
 
                     If opstkSub <> 0 Then
                         subPrice = CurrentCurValue / opstkSub
                         If subPrice < 0 Then
-                            subPrice = FormatAmount2((subPrice * -1), AppSettings.ItemPriceDecimal)
+                            subPrice = FormatAmount2((subPrice * -1), InventorySettings.ItemPriceDecimal)
                         End If
                     End If
                     'item group grouping
@@ -360,7 +360,7 @@ Partial Public Class AccRepModule
                     ' every store in scope, the item's costing value at EndingDate is added.
                     subgrupsql = "select code from master1 as m where m.mastertype=11 and m.b1=-1"
                     If ReportFilters.Item(4) = "ONE" Then
-                        subgrupsql = subgrupsql & " and code=" & Masters.MasterName2Code(ReportFilters.Item(6), 11, 0) & " "
+                        subgrupsql = subgrupsql & " and code=" & MasterData.MasterName2Code(ReportFilters.Item(6), 11, 0) & " "
                     ElseIf ReportFilters.Item(4) = "ALL" Then
                         subgrupsql = subgrupsql & " "
                     ElseIf ReportFilters.Item(4) = "GROUP" Then
@@ -370,7 +370,7 @@ Partial Public Class AccRepModule
                     End If
 
                     rs4 = New ADODB.Recordset
-                    rs4 = QueryExecutor2.RunSqlQueryReturn(subgrupsql, 1)
+                    rs4 = QueryExecutor.RunSqlQueryReturn(subgrupsql, 1)
                     ' ItemGroupkey starts at -1 for every item, so the first store replaces
                     ' TotvalueNew left from the previous item and later stores add to it. Stores
                     ' costed at 200 and 300 give 500.
@@ -379,7 +379,7 @@ Partial Public Class AccRepModule
                     ' movement amount worked out above.
                     If rs4.RecordCount > 0 Then
                         While Not rs4.EOF
-                            McCostValue = Masters.ItemCostingValue(rs.Fields("code").Value, rs4.Fields("code").Value, EndingDate)
+                            McCostValue = MasterData.ItemCostingValue(rs.Fields("code").Value, rs4.Fields("code").Value, EndingDate)
                             If ItemGroupkey <> rs.Fields("code").Value Then
                                 TotvalueNew = McCostValue
                             Else
@@ -395,20 +395,20 @@ Partial Public Class AccRepModule
                     If opstk <> 0 Then
                         price = CurrentCurValue / opstk
                         If price < 0 Then
-                            price = FormatAmount2((price * -1), AppSettings.ItemPriceDecimal)
+                            price = FormatAmount2((price * -1), InventorySettings.ItemPriceDecimal)
                         End If
                     End If
                     If opstkAlt <> 0 Then
                         altPrice = CurrentCurValue / opstkAlt
                         If altPrice < 0 Then
-                            altPrice = FormatAmount2((altPrice * -1), AppSettings.ItemPriceDecimal)
+                            altPrice = FormatAmount2((altPrice * -1), InventorySettings.ItemPriceDecimal)
                         End If
                     End If
 
                     If opstkSub <> 0 Then
                         subPrice = CurrentCurValue / opstkSub
                         If subPrice < 0 Then
-                            subPrice = FormatAmount2((subPrice * -1), AppSettings.ItemPriceDecimal)
+                            subPrice = FormatAmount2((subPrice * -1), InventorySettings.ItemPriceDecimal)
                         End If
                     End If
 
@@ -455,7 +455,7 @@ Partial Public Class AccRepModule
                             End If
                             If ReportFilters.Item(10) = "Y" And ReportFilters.Item(13) = "Y" Then
 
-                                ColHead(io) = FormatAmount2(opstk, CompanyInfo2.CurrencyDecimalPlace)
+                                ColHead(io) = FormatAmount2(opstk, DefaultInfoSettings.CurrencyDecimalPlace)
 
 
                                 If Len(Trim(Throw_Total_Footer(io))) = 0 Then
@@ -470,12 +470,12 @@ Partial Public Class AccRepModule
                                     ColHead(io) = ""
                                     io = io + 1
                                 End If
-                                ColHead(io) = FormatAmount2(price, AppSettings.ItemPriceDecimal)
+                                ColHead(io) = FormatAmount2(price, InventorySettings.ItemPriceDecimal)
                                 io = io + 1
 
                             ElseIf ReportFilters.Item(10) = "Y" Then
 
-                                ColHead(io) = FormatAmount2(opstk, CompanyInfo2.CurrencyDecimalPlace)
+                                ColHead(io) = FormatAmount2(opstk, DefaultInfoSettings.CurrencyDecimalPlace)
 
                                 If Len(Trim(Throw_Total_Footer(io))) = 0 Then
                                     Throw_Total_Footer(io) = 0
@@ -492,7 +492,7 @@ Partial Public Class AccRepModule
                             End If
 
                             If ReportFilters.Item(11) = "Y" And ReportFilters.Item(13) = "Y" Then
-                                ColHead(io) = FormatAmount2(opstkAlt, CompanyInfo2.CurrencyDecimalPlace)
+                                ColHead(io) = FormatAmount2(opstkAlt, DefaultInfoSettings.CurrencyDecimalPlace)
 
                                 If Len(Trim(Throw_Total_Footer(io))) = 0 Then
                                     Throw_Total_Footer(io) = 0
@@ -506,11 +506,11 @@ Partial Public Class AccRepModule
                                     ColHead(io) = ""
                                     io = io + 1
                                 End If
-                                ColHead(io) = FormatAmount2(altPrice, AppSettings.ItemPriceDecimal)
+                                ColHead(io) = FormatAmount2(altPrice, InventorySettings.ItemPriceDecimal)
                                 io = io + 1
 
                             ElseIf ReportFilters.Item(11) = "Y" Then
-                                ColHead(io) = FormatAmount2(opstkAlt, CompanyInfo2.CurrencyDecimalPlace)
+                                ColHead(io) = FormatAmount2(opstkAlt, DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(io))) = 0 Then
                                     Throw_Total_Footer(io) = 0
                                 End If
@@ -528,7 +528,7 @@ Partial Public Class AccRepModule
 
                             If ReportFilters.Item(12) = "Y" And ReportFilters.Item(13) = "Y" Then
 
-                                ColHead(io) = FormatAmount2(opstkSub, CompanyInfo2.CurrencyDecimalPlace)
+                                ColHead(io) = FormatAmount2(opstkSub, DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(io))) = 0 Then
                                     Throw_Total_Footer(io) = 0
                                 End If
@@ -541,10 +541,10 @@ Partial Public Class AccRepModule
                                     ColHead(io) = ""
                                     io = io + 1
                                 End If
-                                ColHead(io) = FormatAmount2(subPrice, AppSettings.ItemPriceDecimal)
+                                ColHead(io) = FormatAmount2(subPrice, InventorySettings.ItemPriceDecimal)
                                 io = io + 1
                             ElseIf ReportFilters.Item(12) = "Y" Then
-                                ColHead(io) = FormatAmount2(opstkSub, CompanyInfo2.CurrencyDecimalPlace)
+                                ColHead(io) = FormatAmount2(opstkSub, DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(io))) = 0 Then
                                     Throw_Total_Footer(io) = 0
                                 End If
@@ -558,7 +558,7 @@ Partial Public Class AccRepModule
                                     io = io + 1
                                 End If
                             End If
-                            ColHead(io) = FormatAmount2(CurrentCurValue, CompanyInfo2.CurrencyDecimalPlace)
+                            ColHead(io) = FormatAmount2(CurrentCurValue, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(io))) = 0 Then
                                 Throw_Total_Footer(io) = 0
                             End If
@@ -603,7 +603,7 @@ Partial Public Class AccRepModule
                             io = io + 1
                         End If
                         If ReportFilters.Item(10) = "Y" And ReportFilters.Item(13) = "Y" Then
-                            ColHead(io) = FormatAmount2(opstk, CompanyInfo2.CurrencyDecimalPlace)
+                            ColHead(io) = FormatAmount2(opstk, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(io))) = 0 Then
                                 Throw_Total_Footer(io) = 0
                             End If
@@ -616,10 +616,10 @@ Partial Public Class AccRepModule
                                 ColHead(io) = ""
                                 io = io + 1
                             End If
-                            ColHead(io) = FormatAmount2(price, AppSettings.ItemPriceDecimal)
+                            ColHead(io) = FormatAmount2(price, InventorySettings.ItemPriceDecimal)
                             io = io + 1
                         ElseIf ReportFilters.Item(10) = "Y" Then
-                            ColHead(io) = FormatAmount2(opstk, CompanyInfo2.CurrencyDecimalPlace)
+                            ColHead(io) = FormatAmount2(opstk, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(io))) = 0 Then
                                 Throw_Total_Footer(io) = 0
                             End If
@@ -634,7 +634,7 @@ Partial Public Class AccRepModule
                             End If
                         End If
                         If ReportFilters.Item(11) = "Y" And ReportFilters.Item(13) = "Y" Then
-                            ColHead(io) = FormatAmount2(opstkAlt, CompanyInfo2.CurrencyDecimalPlace)
+                            ColHead(io) = FormatAmount2(opstkAlt, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(io))) = 0 Then
                                 Throw_Total_Footer(io) = 0
                             End If
@@ -647,10 +647,10 @@ Partial Public Class AccRepModule
                                 ColHead(io) = ""
                                 io = io + 1
                             End If
-                            ColHead(io) = FormatAmount2(altPrice, AppSettings.ItemPriceDecimal)
+                            ColHead(io) = FormatAmount2(altPrice, InventorySettings.ItemPriceDecimal)
                             io = io + 1
                         ElseIf ReportFilters.Item(11) = "Y" Then
-                            ColHead(io) = FormatAmount2(opstkAlt, CompanyInfo2.CurrencyDecimalPlace)
+                            ColHead(io) = FormatAmount2(opstkAlt, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(io))) = 0 Then
                                 Throw_Total_Footer(io) = 0
                             End If
@@ -666,7 +666,7 @@ Partial Public Class AccRepModule
                         End If
 
                         If ReportFilters.Item(12) = "Y" And ReportFilters.Item(13) = "Y" Then
-                            ColHead(io) = FormatAmount2(opstkSub, CompanyInfo2.CurrencyDecimalPlace)
+                            ColHead(io) = FormatAmount2(opstkSub, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(io))) = 0 Then
                                 Throw_Total_Footer(io) = 0
                             End If
@@ -679,10 +679,10 @@ Partial Public Class AccRepModule
                                 ColHead(io) = ""
                                 io = io + 1
                             End If
-                            ColHead(io) = FormatAmount2(subPrice, AppSettings.ItemPriceDecimal)
+                            ColHead(io) = FormatAmount2(subPrice, InventorySettings.ItemPriceDecimal)
                             io = io + 1
                         ElseIf ReportFilters.Item(12) = "Y" Then
-                            ColHead(io) = FormatAmount2(opstkSub, CompanyInfo2.CurrencyDecimalPlace)
+                            ColHead(io) = FormatAmount2(opstkSub, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(io))) = 0 Then
                                 Throw_Total_Footer(io) = 0
                             End If
@@ -697,7 +697,7 @@ Partial Public Class AccRepModule
                             End If
                         End If
 
-                        ColHead(io) = FormatAmount2(CurrentCurValue, CompanyInfo2.CurrencyDecimalPlace)
+                        ColHead(io) = FormatAmount2(CurrentCurValue, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(io))) = 0 Then
                             Throw_Total_Footer(io) = 0
                         End If

@@ -94,10 +94,10 @@ Partial Public Class AccRepModule
                         Else
                             MastList.Columns.Add("SGST Amt", 120, HorizontalAlignment.Right)
                         End If
-                        If ReportState.Comp_EnableCess Or AppGlobals.CompanyOptions.EnableCess = True Then
+                        If ReportState.Comp_EnableCess Or AppGlobals.GstInfoSettings.EnableCess = True Then
                             MastList.Columns.Add("Cess Amt", 120, HorizontalAlignment.Right)
                         End If
-                        If ReportState.Comp_EnableACess Or AppGlobals.CompanyOptions.EnableAddCess = True Then
+                        If ReportState.Comp_EnableACess Or AppGlobals.GstInfoSettings.EnableAddCess = True Then
                             MastList.Columns.Add("Acess Amt", 120, HorizontalAlignment.Right)
                         End If
                         MastList.Columns.Add("Other Amt", 120, HorizontalAlignment.Right)
@@ -210,7 +210,7 @@ Partial Public Class AccRepModule
                     ' on the first N fields: OptFld 3 sets CheckCol5 to CheckCol7, i.e. Op1 to
                     ' Op3. A value outside 1 to 20 turns none on, and no optional columns are
                     ' added.
-                    _voucherSeriesConfig = AppGlobals.ConfigRepository.LoadVoucherSeriesConfig(AppGlobals.Masters.MasterSeriesName2Code(ReportFilters.Item(5), 2), "OptionalWindow", 0)
+                    _voucherSeriesConfig = AppGlobals.Configuration.LoadVoucherSeriesConfig(AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters.Item(5), 2), "OptionalWindow", 0)
                     If _voucherSeriesConfig.OptFld = 1 Then
                         CheckCol5 = True
                     ElseIf _voucherSeriesConfig.OptFld = 2 Then
@@ -838,7 +838,7 @@ Partial Public Class AccRepModule
                 If ReportFilters.Item(5) = "--All Series--" Then
                     qrystr = qrystr & ""
                 Else
-                    qrystr = qrystr & " and t2.seriescode = " & AppGlobals.Masters.MasterSeriesName2Code(ReportFilters.Item(5), 2) & "  "
+                    qrystr = qrystr & " and t2.seriescode = " & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters.Item(5), 2) & "  "
                 End If
             Else
                 qrystr = qrystr & "  and t2.vchtype in (10,2)  "
@@ -849,12 +849,12 @@ Partial Public Class AccRepModule
                     ' With item 18 Y the series name is looked up once per voucher type. The
                     ' lookup takes the type, so type 2 and type 10 vouchers of the same series can
                     ' yield different codes.
-                    qrystr = qrystr & " and t2.seriescode in ( " & AppGlobals.Masters.MasterSeriesName2Code(ReportFilters.Item(5), 2) & "," & AppGlobals.Masters.MasterSeriesName2Code(ReportFilters.Item(5), 10) & "  )  "
+                    qrystr = qrystr & " and t2.seriescode in ( " & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters.Item(5), 2) & "," & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters.Item(5), 10) & "  )  "
                 End If
             End If
 
             If ReportFilters.Item(0) = "ONE" Then
-                qrystr = qrystr & " and t2.V80 in (" & AppGlobals.Masters.MasterName2Code(ReportFilters.Item(2), 2, 0) & ")"
+                qrystr = qrystr & " and t2.V80 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(2), 2, 0) & ")"
             ElseIf ReportFilters.Item(0) = "ALL" Then
 
             ElseIf ReportFilters.Item(0) = "GROUP" Then
@@ -869,12 +869,12 @@ Partial Public Class AccRepModule
                 qrystr = qrystr & " and t2.V80 in (" & ReportState.TempSelectedAccount & ")"
 
             ElseIf ReportFilters.Item(0) = "CATEGORY" Then
-                qrystr = qrystr & " and t2.V80 in (select mastercode from mastercategory where catecode=" & AppGlobals.Masters.MasterName2Code(ReportFilters.Item(2), 101, 0) & ")"
+                qrystr = qrystr & " and t2.V80 in (select mastercode from mastercategory where catecode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(2), 101, 0) & ")"
 
             End If
 
             If ReportFilters.Item(3) = "ONE" Then
-                qrystr = qrystr & " and t1.v3 in (" & AppGlobals.Masters.MasterName2Code(ReportFilters.Item(4), 14, 0) & ") "
+                qrystr = qrystr & " and t1.v3 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(4), 14, 0) & ") "
             End If
 
             ' Without item lines, only srno 1 is kept, giving one row per voucher. With item lines
@@ -1052,13 +1052,13 @@ Partial Public Class AccRepModule
                         ' Here the series filter always takes both the type 2 and type 10 codes,
                         ' even when item 18 is N. In that case the vchtype test above has already
                         ' limited the rows to type 2.
-                        qrystr = qrystr & " and seriescode in ( " & AppGlobals.Masters.MasterSeriesName2Code(ReportFilters.Item(5), 2) & "," & AppGlobals.Masters.MasterSeriesName2Code(ReportFilters.Item(5), 10) & "  )  "
+                        qrystr = qrystr & " and seriescode in ( " & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters.Item(5), 2) & "," & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters.Item(5), 10) & "  )  "
                     End If
 
                 End If
 
                 If ReportFilters.Item(0) = "ONE" Then
-                    qrystr = qrystr & " and V1 in (" & AppGlobals.Masters.MasterName2Code(ReportFilters.Item(2), 2, 0) & ")"
+                    qrystr = qrystr & " and V1 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(2), 2, 0) & ")"
                 ElseIf ReportFilters.Item(0) = "ALL" Then
 
                 ElseIf ReportFilters.Item(0) = "GROUP" Then
@@ -1068,12 +1068,12 @@ Partial Public Class AccRepModule
                     qrystr = qrystr & " and V1 in (" & ReportState.TempSelectedAccount & ")"
 
                 ElseIf ReportFilters.Item(0) = "CATEGORY" Then
-                    qrystr = qrystr & " and V1 in (select mastercode from mastercategory where catecode=" & AppGlobals.Masters.MasterName2Code(ReportFilters.Item(2), 101, 0) & ")"
+                    qrystr = qrystr & " and V1 in (select mastercode from mastercategory where catecode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(2), 101, 0) & ")"
 
                 End If
 
                 If ReportFilters.Item(3) = "ONE" Then
-                    qrystr = qrystr & " and v3 in (" & AppGlobals.Masters.MasterName2Code(ReportFilters.Item(4), 14, 0) & ") "
+                    qrystr = qrystr & " and v3 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(4), 14, 0) & ") "
                 End If
 
             End If
@@ -1091,7 +1091,7 @@ Partial Public Class AccRepModule
             ' The loop relies on RecordCount being a real count. ADO reports -1 when the cursor
             ' cannot give one; then no rows are read and the list stays empty. The count also
             ' drives the progress bar.
-            rs = AppGlobals.QueryExecutor2.RunSqlQueryReturn(qrystr, 1)
+            rs = AppGlobals.QueryExecutor.RunSqlQueryReturn(qrystr, 1)
 
             ProgressCounter = 1
 
@@ -1205,7 +1205,7 @@ Partial Public Class AccRepModule
                         If ReportFilters.Item(13) = "Y" And rs.Fields("Srno").Value = 1 Then
 
                             If Not IsDBNull(rs.Fields("OtherAmt5").Value) Then
-                                otheramt = NumberToWords.FormatAmount2(rs.Fields("OtherAmt5").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                otheramt = NumberToWords.FormatAmount2(rs.Fields("OtherAmt5").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
 
                             ' Sums every trantype 0 line of this voucher whose account has
@@ -1215,7 +1215,7 @@ Partial Public Class AccRepModule
                             ' two accounts give othamount -1000 under a single account name.
                             BillSetlment = "select mastercode1,(select name from master1 where code=tran2.mastercode1) as salesaccount,sum(v3)  as salesamt from tran2 where vchcode=" & rs.Fields("vchcode").Value & "  and trantype=0 and mastercode1 in (select code from master1 where parentgrp =122)  group by mastercode1"
                             ' When item 13 is Y, two extra queries run for each voucher.
-                            rs2 = AppGlobals.QueryExecutor2.RunSqlQueryReturn(BillSetlment, 1)
+                            rs2 = AppGlobals.QueryExecutor.RunSqlQueryReturn(BillSetlment, 1)
                             If rs2.RecordCount > 0 Then
                                 While rs2.EOF = False
                                     If Not IsDBNull(rs2.Fields("salesaccount").Value) Then
@@ -1231,7 +1231,7 @@ Partial Public Class AccRepModule
                             ' Same pattern for accounts with parentgrp 118: taxaccount keeps the
                             ' last name returned and taxAmount the sum over all of them.
                             BillSetlment = "select mastercode1,(select name from master1 where code=tran2.mastercode1) as taxaccount,sum(v3) as taxamount from tran2 where vchcode=" & rs.Fields("vchcode").Value & "  and trantype=0 and mastercode1 in (select code from master1 where parentgrp =118) group by mastercode1"
-                            rs2 = AppGlobals.QueryExecutor2.RunSqlQueryReturn(BillSetlment, 1)
+                            rs2 = AppGlobals.QueryExecutor.RunSqlQueryReturn(BillSetlment, 1)
                             If rs2.RecordCount > 0 Then
                                 While rs2.EOF = False
                                     If Not IsDBNull(rs2.Fields("taxaccount").Value) Then
@@ -1417,7 +1417,7 @@ Partial Public Class AccRepModule
                         ' The SQL already returns qty as t2.v145 * -1. Negating it again here
                         ' shows and totals the value with v145's own sign: v145 = -5 gives qty 5
                         ' and displays -5.
-                        ItemArray(Colindex) = LRset(CStr(rs.Fields("qty").Value * -1), AppGlobals.AppSettings.QtyDecimal)
+                        ItemArray(Colindex) = LRset(CStr(rs.Fields("qty").Value * -1), AppGlobals.InventorySettings.QtyDecimal)
                         ' Quantity and amount totals are added on every row, not once per voucher,
                         ' because each row here is a separate item line.
                         If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then
@@ -1429,7 +1429,7 @@ Partial Public Class AccRepModule
 
                         ' The Rate column is filled from netamount (t2.v43), formatted to
                         ' ItemPriceDecimal.
-                        ItemArray(Colindex) = NumberToWords.FormatAmount2(rs.Fields("netamount").Value, AppGlobals.AppSettings.ItemPriceDecimal)
+                        ItemArray(Colindex) = NumberToWords.FormatAmount2(rs.Fields("netamount").Value, AppGlobals.InventorySettings.ItemPriceDecimal)
                         If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then
                             Throw_Total_Footer(Colindex) = 0
                         End If
@@ -1448,7 +1448,7 @@ Partial Public Class AccRepModule
 
                             If ReportState.Comp_Country = "Pakistan" Then
                                 If Not IsDBNull(rs.Fields("TotalTaxableAmt").Value) Then
-                                    ItemArray(Colindex) = NumberToWords.FormatAmount2(rs.Fields("TotalTaxableAmt").Value, AppGlobals.AppSettings.ItemPriceDecimal)
+                                    ItemArray(Colindex) = NumberToWords.FormatAmount2(rs.Fields("TotalTaxableAmt").Value, AppGlobals.InventorySettings.ItemPriceDecimal)
 
                                     If LastVoucher <> rs.Fields("Vchcode").Value Then
                                         If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then
@@ -1463,7 +1463,7 @@ Partial Public Class AccRepModule
                                 ' The Pakistan "Tax Amt" column shows the sgstamt sum; no other
                                 ' tax sum is shown for Pakistan.
                                 If Not IsDBNull(rs.Fields("TotalSgstAmt").Value) Then
-                                    ItemArray(Colindex) = NumberToWords.FormatAmount2(rs.Fields("TotalSgstAmt").Value, AppGlobals.AppSettings.ItemPriceDecimal)
+                                    ItemArray(Colindex) = NumberToWords.FormatAmount2(rs.Fields("TotalSgstAmt").Value, AppGlobals.InventorySettings.ItemPriceDecimal)
                                     If LastVoucher <> rs.Fields("Vchcode").Value Then
                                         If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then
                                             Throw_Total_Footer(Colindex) = 0
@@ -1480,7 +1480,7 @@ Partial Public Class AccRepModule
                                     OtherAmtFromArr = rs.Fields("otheramt5").Value
                                 End If
 
-                                ItemArray(Colindex) = NumberToWords.FormatAmount2(OtherAmtFromArr, AppGlobals.AppSettings.ItemPriceDecimal)
+                                ItemArray(Colindex) = NumberToWords.FormatAmount2(OtherAmtFromArr, AppGlobals.InventorySettings.ItemPriceDecimal)
 
 
                                 If LastVoucher <> rs.Fields("Vchcode").Value Then
@@ -1519,7 +1519,7 @@ Partial Public Class AccRepModule
                             Else
                                 If ReportState.Comp_Country <> "India" Then
                                     If Not IsDBNull(rs.Fields("TotalTaxableAmt").Value) Then
-                                        ItemArray(Colindex) = NumberToWords.FormatAmount2(rs.Fields("TotalTaxableAmt").Value, AppGlobals.AppSettings.ItemPriceDecimal)
+                                        ItemArray(Colindex) = NumberToWords.FormatAmount2(rs.Fields("TotalTaxableAmt").Value, AppGlobals.InventorySettings.ItemPriceDecimal)
 
                                         If LastVoucher <> rs.Fields("Vchcode").Value Then
                                             If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then
@@ -1534,7 +1534,7 @@ Partial Public Class AccRepModule
                                     ' VAT Amt and Import Tax. VAT Amt takes the sgstamt sum and
                                     ' Import Tax the igstamt sum.
                                     If Not IsDBNull(rs.Fields("TotalSgstAmt").Value) Then
-                                        ItemArray(Colindex) = NumberToWords.FormatAmount2(rs.Fields("TotalSgstAmt").Value, AppGlobals.AppSettings.ItemPriceDecimal)
+                                        ItemArray(Colindex) = NumberToWords.FormatAmount2(rs.Fields("TotalSgstAmt").Value, AppGlobals.InventorySettings.ItemPriceDecimal)
                                         If LastVoucher <> rs.Fields("Vchcode").Value Then
                                             If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then
                                                 Throw_Total_Footer(Colindex) = 0
@@ -1546,7 +1546,7 @@ Partial Public Class AccRepModule
                                     Colindex = Colindex + 1
 
                                     If Not IsDBNull(rs.Fields("TotalIgstAmt").Value) Then
-                                        ItemArray(Colindex) = NumberToWords.FormatAmount2(rs.Fields("TotalIgstAmt").Value, AppGlobals.AppSettings.ItemPriceDecimal)
+                                        ItemArray(Colindex) = NumberToWords.FormatAmount2(rs.Fields("TotalIgstAmt").Value, AppGlobals.InventorySettings.ItemPriceDecimal)
                                         If LastVoucher <> rs.Fields("Vchcode").Value Then
                                             If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then
                                                 Throw_Total_Footer(Colindex) = 0
@@ -1558,7 +1558,7 @@ Partial Public Class AccRepModule
 
                                 Else
                                     If Not IsDBNull(rs.Fields("TotalTaxableAmt").Value) Then
-                                        ItemArray(Colindex) = NumberToWords.FormatAmount2(rs.Fields("TotalTaxableAmt").Value, AppGlobals.AppSettings.ItemPriceDecimal)
+                                        ItemArray(Colindex) = NumberToWords.FormatAmount2(rs.Fields("TotalTaxableAmt").Value, AppGlobals.InventorySettings.ItemPriceDecimal)
 
                                         If LastVoucher <> rs.Fields("Vchcode").Value Then
                                             If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then
@@ -1570,7 +1570,7 @@ Partial Public Class AccRepModule
                                     Colindex = Colindex + 1
 
                                     If Not IsDBNull(rs.Fields("TotalIgstAmt").Value) Then
-                                        ItemArray(Colindex) = NumberToWords.FormatAmount2(rs.Fields("TotalIgstAmt").Value, AppGlobals.AppSettings.ItemPriceDecimal)
+                                        ItemArray(Colindex) = NumberToWords.FormatAmount2(rs.Fields("TotalIgstAmt").Value, AppGlobals.InventorySettings.ItemPriceDecimal)
                                         If LastVoucher <> rs.Fields("Vchcode").Value Then
                                             If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then
                                                 Throw_Total_Footer(Colindex) = 0
@@ -1580,7 +1580,7 @@ Partial Public Class AccRepModule
                                     End If
                                     Colindex = Colindex + 1
                                     If Not IsDBNull(rs.Fields("TotalCgstAmt").Value) Then
-                                        ItemArray(Colindex) = NumberToWords.FormatAmount2(rs.Fields("TotalCgstAmt").Value, AppGlobals.AppSettings.ItemPriceDecimal)
+                                        ItemArray(Colindex) = NumberToWords.FormatAmount2(rs.Fields("TotalCgstAmt").Value, AppGlobals.InventorySettings.ItemPriceDecimal)
 
                                         If LastVoucher <> rs.Fields("Vchcode").Value Then
                                             If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then
@@ -1592,7 +1592,7 @@ Partial Public Class AccRepModule
                                     Colindex = Colindex + 1
 
                                     If Not IsDBNull(rs.Fields("TotalSgstAmt").Value) Then
-                                        ItemArray(Colindex) = NumberToWords.FormatAmount2(rs.Fields("TotalSgstAmt").Value, AppGlobals.AppSettings.ItemPriceDecimal)
+                                        ItemArray(Colindex) = NumberToWords.FormatAmount2(rs.Fields("TotalSgstAmt").Value, AppGlobals.InventorySettings.ItemPriceDecimal)
                                         If LastVoucher <> rs.Fields("Vchcode").Value Then
                                             If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then
                                                 Throw_Total_Footer(Colindex) = 0
@@ -1605,9 +1605,9 @@ Partial Public Class AccRepModule
                                     ' Cess and additional cess are written only when enabled, and
                                     ' either the ReportState flag or the CompanyOptions flag is
                                     ' enough.
-                                    If ReportState.Comp_EnableCess Or AppGlobals.CompanyOptions.EnableCess = True Then
+                                    If ReportState.Comp_EnableCess Or AppGlobals.GstInfoSettings.EnableCess = True Then
                                         If Not IsDBNull(rs.Fields("TotalCessAmt").Value) Then
-                                            ItemArray(Colindex) = NumberToWords.FormatAmount2(rs.Fields("TotalCessAmt").Value, AppGlobals.AppSettings.ItemPriceDecimal)
+                                            ItemArray(Colindex) = NumberToWords.FormatAmount2(rs.Fields("TotalCessAmt").Value, AppGlobals.InventorySettings.ItemPriceDecimal)
                                             If LastVoucher <> rs.Fields("Vchcode").Value Then
                                                 If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then
                                                     Throw_Total_Footer(Colindex) = 0
@@ -1617,9 +1617,9 @@ Partial Public Class AccRepModule
                                         End If
                                         Colindex = Colindex + 1
                                     End If
-                                    If ReportState.Comp_EnableACess Or AppGlobals.CompanyOptions.EnableAddCess = True Then
+                                    If ReportState.Comp_EnableACess Or AppGlobals.GstInfoSettings.EnableAddCess = True Then
                                         If Not IsDBNull(rs.Fields("TotalAcessAmt").Value) Then
-                                            ItemArray(Colindex) = NumberToWords.FormatAmount2(rs.Fields("TotalAcessAmt").Value, AppGlobals.AppSettings.ItemPriceDecimal)
+                                            ItemArray(Colindex) = NumberToWords.FormatAmount2(rs.Fields("TotalAcessAmt").Value, AppGlobals.InventorySettings.ItemPriceDecimal)
                                             If LastVoucher <> rs.Fields("Vchcode").Value Then
                                                 If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then
                                                     Throw_Total_Footer(Colindex) = 0
@@ -1634,7 +1634,7 @@ Partial Public Class AccRepModule
                                         OtherAmtFromArr = rs.Fields("otheramt5").Value
                                     End If
 
-                                    ItemArray(Colindex) = NumberToWords.FormatAmount2(OtherAmtFromArr, AppGlobals.AppSettings.ItemPriceDecimal)
+                                    ItemArray(Colindex) = NumberToWords.FormatAmount2(OtherAmtFromArr, AppGlobals.InventorySettings.ItemPriceDecimal)
 
                                     If LastVoucher <> rs.Fields("Vchcode").Value Then
                                         If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then
@@ -1663,7 +1663,7 @@ Partial Public Class AccRepModule
                                 ' The sum is shown and totalled with its sign flipped, so an
                                 ' othamount of -1000 shows as 1000. The tax account amount below
                                 ' follows the same rule.
-                                ItemArray(Colindex) = NumberToWords.FormatAmount2(othamount * (-1), AppGlobals.AppSettings.ItemPriceDecimal)
+                                ItemArray(Colindex) = NumberToWords.FormatAmount2(othamount * (-1), AppGlobals.InventorySettings.ItemPriceDecimal)
                                 If LastVoucher <> rs.Fields("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then
                                         Throw_Total_Footer(Colindex) = 0
@@ -1686,7 +1686,7 @@ Partial Public Class AccRepModule
                             End If
 
                             If Not IsDBNull(taxAmount) Then
-                                ItemArray(Colindex) = NumberToWords.FormatAmount2(taxAmount * (-1), AppGlobals.AppSettings.ItemPriceDecimal)
+                                ItemArray(Colindex) = NumberToWords.FormatAmount2(taxAmount * (-1), AppGlobals.InventorySettings.ItemPriceDecimal)
                                 If LastVoucher <> rs.Fields("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then
                                         Throw_Total_Footer(Colindex) = 0
@@ -1709,10 +1709,10 @@ Partial Public Class AccRepModule
                                 Colindex = Colindex + 3
                             Else
                                 Colindex = Colindex + 5
-                                If ReportState.Comp_EnableCess Or AppGlobals.CompanyOptions.EnableCess = True Then
+                                If ReportState.Comp_EnableCess Or AppGlobals.GstInfoSettings.EnableCess = True Then
                                     Colindex = Colindex + 1
                                 End If
-                                If ReportState.Comp_EnableACess Or AppGlobals.CompanyOptions.EnableAddCess = True Then
+                                If ReportState.Comp_EnableACess Or AppGlobals.GstInfoSettings.EnableAddCess = True Then
                                     Colindex = Colindex + 1
                                 End If
                             End If
@@ -1727,140 +1727,140 @@ Partial Public Class AccRepModule
                     If ReportFilters.Item(14) = "Y" Then
                         If CheckCol5 = True Then
                             If Not IsDBNull(rs.Fields("opf1").Value) Then
-                                ItemArray(Colindex) = AppGlobals.Masters.MasterOptFldCode2Name(rs.Fields("opf1").Value)
+                                ItemArray(Colindex) = AppGlobals.MasterData.MasterOptFldCode2Name(rs.Fields("opf1").Value)
                             End If
                             Colindex = Colindex + 1
 
                         End If
                         If CheckCol6 = True Then
                             If Not IsDBNull(rs.Fields("opf2").Value) Then
-                                ItemArray(Colindex) = AppGlobals.Masters.MasterOptFldCode2Name(rs.Fields("opf2").Value)
+                                ItemArray(Colindex) = AppGlobals.MasterData.MasterOptFldCode2Name(rs.Fields("opf2").Value)
                             End If
                             Colindex = Colindex + 1
 
                         End If
                         If CheckCol7 = True Then
                             If Not IsDBNull(rs.Fields("opf3").Value) Then
-                                ItemArray(Colindex) = AppGlobals.Masters.MasterOptFldCode2Name(rs.Fields("opf3").Value)
+                                ItemArray(Colindex) = AppGlobals.MasterData.MasterOptFldCode2Name(rs.Fields("opf3").Value)
                             End If
                             Colindex = Colindex + 1
 
                         End If
                         If CheckCol8 = True Then
                             If Not IsDBNull(rs.Fields("opf4").Value) Then
-                                ItemArray(Colindex) = AppGlobals.Masters.MasterOptFldCode2Name(rs.Fields("opf4").Value)
+                                ItemArray(Colindex) = AppGlobals.MasterData.MasterOptFldCode2Name(rs.Fields("opf4").Value)
                             End If
                             Colindex = Colindex + 1
 
                         End If
                         If CheckCol9 = True Then
                             If Not IsDBNull(rs.Fields("opf5").Value) Then
-                                ItemArray(Colindex) = AppGlobals.Masters.MasterOptFldCode2Name(rs.Fields("opf5").Value)
+                                ItemArray(Colindex) = AppGlobals.MasterData.MasterOptFldCode2Name(rs.Fields("opf5").Value)
                             End If
                             Colindex = Colindex + 1
 
                         End If
                         If CheckCol10 = True Then
                             If Not IsDBNull(rs.Fields("opf6").Value) Then
-                                ItemArray(Colindex) = AppGlobals.Masters.MasterOptFldCode2Name(rs.Fields("opf6").Value)
+                                ItemArray(Colindex) = AppGlobals.MasterData.MasterOptFldCode2Name(rs.Fields("opf6").Value)
                             End If
                             Colindex = Colindex + 1
 
                         End If
                         If CheckCol11 = True Then
                             If Not IsDBNull(rs.Fields("opf7").Value) Then
-                                ItemArray(Colindex) = AppGlobals.Masters.MasterOptFldCode2Name(rs.Fields("opf7").Value)
+                                ItemArray(Colindex) = AppGlobals.MasterData.MasterOptFldCode2Name(rs.Fields("opf7").Value)
                             End If
                             Colindex = Colindex + 1
 
                         End If
                         If CheckCol12 = True Then
                             If Not IsDBNull(rs.Fields("opf8").Value) Then
-                                ItemArray(Colindex) = AppGlobals.Masters.MasterOptFldCode2Name(rs.Fields("opf8").Value)
+                                ItemArray(Colindex) = AppGlobals.MasterData.MasterOptFldCode2Name(rs.Fields("opf8").Value)
                             End If
                             Colindex = Colindex + 1
 
                         End If
                         If CheckCol13 = True Then
                             If Not IsDBNull(rs.Fields("opf9").Value) Then
-                                ItemArray(Colindex) = AppGlobals.Masters.MasterOptFldCode2Name(rs.Fields("opf9").Value)
+                                ItemArray(Colindex) = AppGlobals.MasterData.MasterOptFldCode2Name(rs.Fields("opf9").Value)
                             End If
                             Colindex = Colindex + 1
 
                         End If
                         If CheckCol14 = True Then
                             If Not IsDBNull(rs.Fields("opf10").Value) Then
-                                ItemArray(Colindex) = AppGlobals.Masters.MasterOptFldCode2Name(rs.Fields("opf10").Value)
+                                ItemArray(Colindex) = AppGlobals.MasterData.MasterOptFldCode2Name(rs.Fields("opf10").Value)
                             End If
                             Colindex = Colindex + 1
 
                         End If
                         If CheckCol15 = True Then
                             If Not IsDBNull(rs.Fields("opf11").Value) Then
-                                ItemArray(Colindex) = AppGlobals.Masters.MasterOptFldCode2Name(rs.Fields("opf11").Value)
+                                ItemArray(Colindex) = AppGlobals.MasterData.MasterOptFldCode2Name(rs.Fields("opf11").Value)
                             End If
                             Colindex = Colindex + 1
 
                         End If
                         If CheckCol16 = True Then
                             If Not IsDBNull(rs.Fields("opf12").Value) Then
-                                ItemArray(Colindex) = AppGlobals.Masters.MasterOptFldCode2Name(rs.Fields("opf12").Value)
+                                ItemArray(Colindex) = AppGlobals.MasterData.MasterOptFldCode2Name(rs.Fields("opf12").Value)
                             End If
                             Colindex = Colindex + 1
 
                         End If
                         If CheckCol17 = True Then
                             If Not IsDBNull(rs.Fields("opf13").Value) Then
-                                ItemArray(Colindex) = AppGlobals.Masters.MasterOptFldCode2Name(rs.Fields("opf13").Value)
+                                ItemArray(Colindex) = AppGlobals.MasterData.MasterOptFldCode2Name(rs.Fields("opf13").Value)
                             End If
                             Colindex = Colindex + 1
 
                         End If
                         If CheckCol18 = True Then
                             If Not IsDBNull(rs.Fields("opf14").Value) Then
-                                ItemArray(Colindex) = AppGlobals.Masters.MasterOptFldCode2Name(rs.Fields("opf14").Value)
+                                ItemArray(Colindex) = AppGlobals.MasterData.MasterOptFldCode2Name(rs.Fields("opf14").Value)
                             End If
                             Colindex = Colindex + 1
 
                         End If
                         If CheckCol19 = True Then
                             If Not IsDBNull(rs.Fields("opf15").Value) Then
-                                ItemArray(Colindex) = AppGlobals.Masters.MasterOptFldCode2Name(rs.Fields("opf15").Value)
+                                ItemArray(Colindex) = AppGlobals.MasterData.MasterOptFldCode2Name(rs.Fields("opf15").Value)
                             End If
                             Colindex = Colindex + 1
 
                         End If
                         If CheckCol20 = True Then
                             If Not IsDBNull(rs.Fields("opf16").Value) Then
-                                ItemArray(Colindex) = AppGlobals.Masters.MasterOptFldCode2Name(rs.Fields("opf16").Value)
+                                ItemArray(Colindex) = AppGlobals.MasterData.MasterOptFldCode2Name(rs.Fields("opf16").Value)
                             End If
                             Colindex = Colindex + 1
 
                         End If
                         If CheckCol21 = True Then
                             If Not IsDBNull(rs.Fields("opf17").Value) Then
-                                ItemArray(Colindex) = AppGlobals.Masters.MasterOptFldCode2Name(rs.Fields("opf17").Value)
+                                ItemArray(Colindex) = AppGlobals.MasterData.MasterOptFldCode2Name(rs.Fields("opf17").Value)
                             End If
                             Colindex = Colindex + 1
 
                         End If
                         If CheckCol22 = True Then
                             If Not IsDBNull(rs.Fields("opf18").Value) Then
-                                ItemArray(Colindex) = AppGlobals.Masters.MasterOptFldCode2Name(rs.Fields("opf18").Value)
+                                ItemArray(Colindex) = AppGlobals.MasterData.MasterOptFldCode2Name(rs.Fields("opf18").Value)
                             End If
                             Colindex = Colindex + 1
 
                         End If
                         If CheckCol23 = True Then
                             If Not IsDBNull(rs.Fields("opf19").Value) Then
-                                ItemArray(Colindex) = AppGlobals.Masters.MasterOptFldCode2Name(rs.Fields("opf19").Value)
+                                ItemArray(Colindex) = AppGlobals.MasterData.MasterOptFldCode2Name(rs.Fields("opf19").Value)
                             End If
                             Colindex = Colindex + 1
 
                         End If
                         If CheckCol24 = True Then
                             If Not IsDBNull(rs.Fields("opf20").Value) Then
-                                ItemArray(Colindex) = AppGlobals.Masters.MasterOptFldCode2Name(rs.Fields("opf20").Value)
+                                ItemArray(Colindex) = AppGlobals.MasterData.MasterOptFldCode2Name(rs.Fields("opf20").Value)
                             End If
                             Colindex = Colindex + 1
 

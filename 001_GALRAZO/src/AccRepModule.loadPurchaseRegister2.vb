@@ -109,38 +109,38 @@ Partial Public Class AccRepModule
             If ReportFilters.Item(5) = "--All Series--" Then
                 strsql = strsql & ""
             Else
-                strsql = strsql & " and seriescode = " & Masters.MasterSeriesName2Code(ReportFilters.Item(5), 2) & "  "
+                strsql = strsql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(5), 2) & "  "
             End If
             If ReportFilters.Item(0) = "ONE" Then
-                strsql = strsql & " and v1 in (" & Masters.MasterName2Code(ReportFilters.Item(2), 2, 0) & ")"
+                strsql = strsql & " and v1 in (" & MasterData.MasterName2Code(ReportFilters.Item(2), 2, 0) & ")"
                 If ReportFilters.Item(3) = "ONE" Then
-                    strsql = strsql & " and v3 in (" & Masters.MasterName2Code(ReportFilters.Item(4), 14, 0) & ")"
+                    strsql = strsql & " and v3 in (" & MasterData.MasterName2Code(ReportFilters.Item(4), 14, 0) & ")"
                 End If
             ElseIf ReportFilters.Item(0) = "ALL" Then
                 If ReportFilters.Item(3) = "ONE" Then
-                    strsql = strsql & " and v3 in (" & Masters.MasterName2Code(ReportFilters.Item(4), 14, 0) & ")"
+                    strsql = strsql & " and v3 in (" & MasterData.MasterName2Code(ReportFilters.Item(4), 14, 0) & ")"
                 End If
             ElseIf ReportFilters.Item(0) = "GROUP" Then
                 strsql = strsql & " and v1 in (" & replaceQuote(ReportFilters.Item(2), False) & "-1)"
                 If ReportFilters.Item(3) = "ONE" Then
-                    strsql = strsql & " and v3 in (" & Masters.MasterName2Code(ReportFilters.Item(4), 14, 0) & ")"
+                    strsql = strsql & " and v3 in (" & MasterData.MasterName2Code(ReportFilters.Item(4), 14, 0) & ")"
                 End If
             ElseIf ReportFilters.Item(0) = "SELECTED" Then
                 strsql = strsql & " and v1 in (" & ReportState.TempSelectedAccount & ")"
                 If ReportFilters.Item(3) = "ONE" Then
-                    strsql = strsql & " and v3 in (" & Masters.MasterName2Code(ReportFilters.Item(4), 14, 0) & ")"
+                    strsql = strsql & " and v3 in (" & MasterData.MasterName2Code(ReportFilters.Item(4), 14, 0) & ")"
                 End If
             ElseIf ReportFilters.Item(0) = "CATEGORY" Then
-                strsql = strsql & " and v1 in (select mastercode from mastercategory where catecode=" & Masters.MasterName2Code(ReportFilters.Item(2), 101, 0) & ")"
+                strsql = strsql & " and v1 in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters.Item(2), 101, 0) & ")"
                 If ReportFilters.Item(3) = "ONE" Then
-                    strsql = strsql & " and v3 in (" & Masters.MasterName2Code(ReportFilters.Item(4), 14, 0) & ")"
+                    strsql = strsql & " and v3 in (" & MasterData.MasterName2Code(ReportFilters.Item(4), 14, 0) & ")"
                 End If
             End If
             strsql = strsql & " and dated >= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(6)), 0, False) & " " & " and dated <= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters.Item(7)), 0, False) & "  "
             strsql = strsql & " ) as m order by dated,vchno,vchcode"
 
             Dim rsSale As New ADODB.Recordset
-            rsSale = QueryExecutor2.RunSqlQueryReturn(strsql, 1)
+            rsSale = QueryExecutor.RunSqlQueryReturn(strsql, 1)
             ProgressCounter = 1
             If rsSale.RecordCount > 0 Then
                 Do While Not rsSale.EOF
@@ -180,7 +180,7 @@ Partial Public Class AccRepModule
                         strqy = strqy & " from tran2 where vchtype=2 and mastercode2 > 0 and trantype=1 and vchcode=" & rsSale.Fields("vchcode").Value & " "
 
                         Dim rsItem As New ADODB.Recordset
-                        rsItem = QueryExecutor2.RunSqlQueryReturn(strqy, 1)
+                        rsItem = QueryExecutor.RunSqlQueryReturn(strqy, 1)
                         If rsItem.RecordCount > 0 And rsSale.Fields("Cancelled").Value = 0 Then
                             Do While Not rsItem.EOF
 
@@ -675,7 +675,7 @@ Partial Public Class AccRepModule
                     If ReportFilters.Item(14) = "Y" Then
                         Dim rsOthrInfoBK As New ADODB.Recordset
                         Dim strsqlOthrInfoBK As String = "select * ,(select v14 from master1 as m where m.code=" & rsSale.Fields("seriescode").Value & ") as noofop from vchotherinfo as m where m.vchcode=" & rsSale.Fields("vchcode").Value & ""
-                        rsOthrInfoBK = QueryExecutor2.RunSqlQueryReturn(strsqlOthrInfoBK, 1)
+                        rsOthrInfoBK = QueryExecutor.RunSqlQueryReturn(strsqlOthrInfoBK, 1)
                         Dim i As Integer = 0, j As Integer = 0 : Dim Str1 As String = ""
                         If rsOthrInfoBK.RecordCount > 0 Then
                             Do While Not rsOthrInfoBK.EOF
@@ -707,9 +707,9 @@ Partial Public Class AccRepModule
                                 j = rsOthrInfoBK.Fields("noofop").Value
                                 For i = 1 To j Step 1
                                     If i = 1 Then
-                                        Str1 = Masters.MasterOptFldCode2Name(rsOthrInfoBK.Fields("op" & i & "").Value)
+                                        Str1 = MasterData.MasterOptFldCode2Name(rsOthrInfoBK.Fields("op" & i & "").Value)
                                     Else
-                                        Str1 = Str1 & " , " & Masters.MasterOptFldCode2Name(rsOthrInfoBK.Fields("op" & i & "").Value)
+                                        Str1 = Str1 & " , " & MasterData.MasterOptFldCode2Name(rsOthrInfoBK.Fields("op" & i & "").Value)
                                     End If
                                 Next
                                 rsOthrInfoBK.MoveNext()

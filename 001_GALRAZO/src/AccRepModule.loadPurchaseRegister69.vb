@@ -85,8 +85,8 @@ Partial Public Class AccRepModule
                 MastList.Columns.Add("IGST Amt", 120, HorizontalAlignment.Right)
                 MastList.Columns.Add("CGST Amt", 120, HorizontalAlignment.Right)
                 If ReportState.Comp_UTState = True Then MastList.Columns.Add("UTGST Amt", 120, HorizontalAlignment.Right) Else MastList.Columns.Add("SGST Amt", 120, HorizontalAlignment.Right)
-                If ReportState.Comp_EnableCess = True Or CompanyOptions.EnableCess = True Then MastList.Columns.Add("Cess Amt", 120, HorizontalAlignment.Right)
-                If ReportState.Comp_EnableACess = True Or CompanyOptions.EnableAddCess = True Then MastList.Columns.Add("Acess Amt", 120, HorizontalAlignment.Right)
+                If ReportState.Comp_EnableCess = True Or GstInfoSettings.EnableCess = True Then MastList.Columns.Add("Cess Amt", 120, HorizontalAlignment.Right)
+                If ReportState.Comp_EnableACess = True Or GstInfoSettings.EnableAddCess = True Then MastList.Columns.Add("Acess Amt", 120, HorizontalAlignment.Right)
                 MastList.Columns.Add("Other Amt", 120, HorizontalAlignment.Right)
             End If
         End If
@@ -191,14 +191,14 @@ Partial Public Class AccRepModule
             If ReportFilters(5) = "--All Series--" Then
                 WSQLCommond = WSQLCommond & ""
             Else
-                WSQLCommond = WSQLCommond & " and seriescode = " & Masters.MasterSeriesName2Code(ReportFilters(5), 2) & "  "
+                WSQLCommond = WSQLCommond & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(5), 2) & "  "
             End If
         Else
             WSQLCommond = WSQLCommond & "  and vchtype in (2,10)  "
             If ReportFilters(5) = "--All Series--" Then
                 WSQLCommond = WSQLCommond & ""
             Else
-                WSQLCommond = WSQLCommond & " and seriescode in ( " & Masters.MasterSeriesName2Code(ReportFilters(5), 2) & "," & Masters.MasterSeriesName2Code(ReportFilters(5), 10) & "  )  "
+                WSQLCommond = WSQLCommond & " and seriescode in ( " & MasterData.MasterSeriesName2Code(ReportFilters(5), 2) & "," & MasterData.MasterSeriesName2Code(ReportFilters(5), 10) & "  )  "
             End If
         End If
 
@@ -206,18 +206,18 @@ Partial Public Class AccRepModule
         WSQLCommond = WSQLCommond & "  and dated >= " & FormatDate(CDate(ReportFilters(6)), 0, False) & " and dated <= " & FormatDate(CDate(ReportFilters(7)), 0, False) & ""
         'Get Account Code For Recordset Filtering on Account Name
         If ReportFilters(0) = "ONE" Then
-            WSQLCommond = WSQLCommond & " and V80 in (" & Masters.MasterName2Code(ReportFilters(2), 2, 0) & ")"
+            WSQLCommond = WSQLCommond & " and V80 in (" & MasterData.MasterName2Code(ReportFilters(2), 2, 0) & ")"
         ElseIf ReportFilters(0) = "ALL" Then
         ElseIf ReportFilters(0) = "GROUP" Then
             WSQLCommond = WSQLCommond & " and V80 in ( select code from master1 where parentgrp in (" & ReplaceSpace(ReportFilters(1), False) & "-1))"
         ElseIf ReportFilters(0) = "SELECTED" Then
             WSQLCommond = WSQLCommond & " and V80 in (" & ReportState.TempSelectedAccount & ")"
         ElseIf ReportFilters(0) = "CATEGORY" Then
-            WSQLCommond = WSQLCommond & " and V80 in (select mastercode from mastercategory where catecode=" & Masters.MasterName2Code(ReportFilters(2), 101, 0) & ")"
+            WSQLCommond = WSQLCommond & " and V80 in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters(2), 101, 0) & ")"
         End If
         'Get Purchase Type For Recordset Filtering
         If ReportFilters(3) = "ONE" Then
-            WSQLCommond = WSQLCommond & " and vchcode in (select vchcode from tran1 where  v3 in (" & Masters.MasterName2Code(ReportFilters(4), 14, 0) & ")) "
+            WSQLCommond = WSQLCommond & " and vchcode in (select vchcode from tran1 where  v3 in (" & MasterData.MasterName2Code(ReportFilters(4), 14, 0) & ")) "
         End If
         If ReportFilters(12) = "N" Then
             WSQLCommond = WSQLCommond & " and srno =1 "
@@ -229,7 +229,7 @@ Partial Public Class AccRepModule
         '=========================
 
         RecACM = New ADODB.Recordset
-        RecACM = QueryExecutor2.RunSqlQueryReturn(WSQLCommond, 1)
+        RecACM = QueryExecutor.RunSqlQueryReturn(WSQLCommond, 1)
 
         ProgressCounter = 1
 
@@ -288,9 +288,9 @@ Partial Public Class AccRepModule
                     End If
                     If ReportFilters(13) = "Y" And RecACM.Fields("Srno").Value = 1 Then
 
-                        If Not IsDBNull(RecACM.Fields("OtherAmt5").Value) Then OtherAmt = FormatAmount2(RecACM.Fields("OtherAmt5").Value, CompanyInfo2.CurrencyDecimalPlace)
+                        If Not IsDBNull(RecACM.Fields("OtherAmt5").Value) Then OtherAmt = FormatAmount2(RecACM.Fields("OtherAmt5").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         WSearchCriteria = "select mastercode1,(select name from master1 where code=tran2.mastercode1) as salesaccount,sum(v3)  as salesamt from tran2 where vchcode=" & RecACM.Fields("vchcode").Value & "  and trantype=0 and mastercode1 in (select code from master1 where parentgrp =122)  group by mastercode1"
-                        RecPur = QueryExecutor2.RunSqlQueryReturn(WSearchCriteria, 1)
+                        RecPur = QueryExecutor.RunSqlQueryReturn(WSearchCriteria, 1)
                         If RecPur.RecordCount > 0 Then
                             Do Until RecPur.EOF
                                 If Not IsDBNull(RecPur.Fields("salesaccount").Value) Then salacc = RecPur.Fields("salesaccount").Value
@@ -299,7 +299,7 @@ Partial Public Class AccRepModule
                             Loop
                         End If
                         WSearchCriteria = "select mastercode1,(select name from master1 where code=tran2.mastercode1) as taxaccount,sum(v3) as taxamount from tran2 where vchcode=" & RecACM.Fields("vchcode").Value & "  and trantype=0 and mastercode1 in (select code from master1 where parentgrp =118) group by mastercode1"
-                        RecPur = QueryExecutor2.RunSqlQueryReturn(WSearchCriteria, 1)
+                        RecPur = QueryExecutor.RunSqlQueryReturn(WSearchCriteria, 1)
                         If RecPur.RecordCount > 0 Then
                             Do Until RecPur.EOF
                                 If Not IsDBNull(RecPur.Fields("taxaccount").Value) Then taxacc = RecPur.Fields("taxaccount").Value
@@ -313,7 +313,7 @@ Partial Public Class AccRepModule
 
                     If ReportFilters(14) = "Y" Then
                         recvchotherinfo = New ADODB.Recordset
-                        recvchotherinfo = QueryExecutor2.RunSqlQueryReturn("select * ,(select v14 from master1 as m where m.code=" & prevseriescode & ") as noofop from vchotherinfo as m where m.vchcode=" & prevvchcode & "", 1)
+                        recvchotherinfo = QueryExecutor.RunSqlQueryReturn("select * ,(select v14 from master1 as m where m.code=" & prevseriescode & ") as noofop from vchotherinfo as m where m.vchcode=" & prevvchcode & "", 1)
                         cnt = 0
                         noofop = 0
                         opfield = ""
@@ -329,9 +329,9 @@ Partial Public Class AccRepModule
                                 For cnt = 1 To noofop
 
                                     If cnt = 1 Then
-                                        opfield = Masters.MasterOptFldCode2Name(recvchotherinfo.Fields("op" & cnt & "").Value)
+                                        opfield = MasterData.MasterOptFldCode2Name(recvchotherinfo.Fields("op" & cnt & "").Value)
                                     Else
-                                        opfield = opfield & " , " & Masters.MasterOptFldCode2Name(recvchotherinfo.Fields("op" & cnt & "").Value)
+                                        opfield = opfield & " , " & MasterData.MasterOptFldCode2Name(recvchotherinfo.Fields("op" & cnt & "").Value)
 
                                     End If
 
@@ -457,11 +457,11 @@ Partial Public Class AccRepModule
                     If Not IsDBNull(RecACM.Fields("MaterialCentre").Value) Then var(updpos) = RecACM.Fields("MaterialCentre").Value
                     updpos = updpos + 1
 
-                    var(updpos) = RoundQty2String(RecACM.Fields("qty").Value * -1, AppSettings.QtyDecimal)
+                    var(updpos) = RoundQty2String(RecACM.Fields("qty").Value * -1, InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(updpos))) = 0 Then Throw_Total_Footer(updpos) = 0
                     Throw_Total_Footer(updpos) = FormatAmount2(Throw_Total_Footer(updpos) + RecACM.Fields("qty").Value * -1, 2)
                     updpos = updpos + 1
-                    var(updpos) = FormatAmount2(RecACM.Fields("netamount").Value, AppSettings.ItemPriceDecimal)
+                    var(updpos) = FormatAmount2(RecACM.Fields("netamount").Value, InventorySettings.ItemPriceDecimal)
                     If Len(Trim(Throw_Total_Footer(updpos))) = 0 Then Throw_Total_Footer(updpos) = 0
                     Throw_Total_Footer(updpos) = FormatAmount2(Throw_Total_Footer(updpos) + RecACM.Fields("netamount").Value, 2)
                     updpos = updpos + 1
@@ -471,7 +471,7 @@ Partial Public Class AccRepModule
                     If ReportFilters(11) = "Y" Then
                         If ReportState.Comp_Country = "Pakistan" Then
                             If Not IsDBNull(RecACM.Fields("TotalTaxableAmt").Value) Then
-                                var(updpos) = FormatAmount2(RecACM.Fields("TotalTaxableAmt").Value, AppSettings.ItemPriceDecimal)
+                                var(updpos) = FormatAmount2(RecACM.Fields("TotalTaxableAmt").Value, InventorySettings.ItemPriceDecimal)
                                 If prevvchcode <> RecACM.Fields("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(updpos))) = 0 Then Throw_Total_Footer(updpos) = 0
                                     Throw_Total_Footer(updpos) = FormatAmount2(Throw_Total_Footer(updpos) + RecACM.Fields("TotalTaxableAmt").Value, 2)
@@ -479,7 +479,7 @@ Partial Public Class AccRepModule
                             End If
                             updpos = updpos + 1
                             If Not IsDBNull(RecACM.Fields("TotalSgstAmt").Value) Then
-                                var(updpos) = FormatAmount2(RecACM.Fields("TotalSgstAmt").Value, AppSettings.ItemPriceDecimal)
+                                var(updpos) = FormatAmount2(RecACM.Fields("TotalSgstAmt").Value, InventorySettings.ItemPriceDecimal)
                                 If prevvchcode <> RecACM.Fields("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(updpos))) = 0 Then Throw_Total_Footer(updpos) = 0
                                     Throw_Total_Footer(updpos) = FormatAmount2(Throw_Total_Footer(updpos) + RecACM.Fields("TotalSgstAmt").Value, 2)
@@ -495,7 +495,7 @@ Partial Public Class AccRepModule
                                 otheramtcess = otheramtcess
                             End If
 
-                            var(updpos) = FormatAmount2(otheramtcess, AppSettings.ItemPriceDecimal)
+                            var(updpos) = FormatAmount2(otheramtcess, InventorySettings.ItemPriceDecimal)
                             If prevvchcode <> RecACM.Fields("Vchcode").Value Then
                                 If Len(Trim(Throw_Total_Footer(updpos))) = 0 Then Throw_Total_Footer(updpos) = 0
                                 Throw_Total_Footer(updpos) = FormatAmount2(Throw_Total_Footer(updpos) + otheramtcess, 2)
@@ -518,7 +518,7 @@ Partial Public Class AccRepModule
                         Else
                             If ReportState.Comp_Country <> "India" Then
                                 If Not IsDBNull(RecACM.Fields("TotalTaxableAmt").Value) Then
-                                    var(updpos) = FormatAmount2(RecACM.Fields("TotalTaxableAmt").Value, AppSettings.ItemPriceDecimal)
+                                    var(updpos) = FormatAmount2(RecACM.Fields("TotalTaxableAmt").Value, InventorySettings.ItemPriceDecimal)
                                     If prevvchcode <> RecACM.Fields("Vchcode").Value Then
                                         If Len(Trim(Throw_Total_Footer(updpos))) = 0 Then Throw_Total_Footer(updpos) = 0
                                         Throw_Total_Footer(updpos) = FormatAmount2(Throw_Total_Footer(updpos) + RecACM.Fields("TotalTaxableAmt").Value, 2)
@@ -527,7 +527,7 @@ Partial Public Class AccRepModule
                                 updpos = updpos + 1
 
                                 If Not IsDBNull(RecACM.Fields("TotalSgstAmt").Value) Then
-                                    var(updpos) = FormatAmount2(RecACM.Fields("TotalSgstAmt").Value, AppSettings.ItemPriceDecimal)
+                                    var(updpos) = FormatAmount2(RecACM.Fields("TotalSgstAmt").Value, InventorySettings.ItemPriceDecimal)
                                     If prevvchcode <> RecACM.Fields("Vchcode").Value Then
                                         If Len(Trim(Throw_Total_Footer(updpos))) = 0 Then Throw_Total_Footer(updpos) = 0
                                         Throw_Total_Footer(updpos) = FormatAmount2(Throw_Total_Footer(updpos) + RecACM.Fields("TotalSgstAmt").Value, 2)
@@ -535,7 +535,7 @@ Partial Public Class AccRepModule
                                 End If
                                 updpos = updpos + 1
                                 If Not IsDBNull(RecACM.Fields("TotalIgstAmt").Value) Then
-                                    var(updpos) = FormatAmount2(RecACM.Fields("TotalIgstAmt").Value, AppSettings.ItemPriceDecimal)
+                                    var(updpos) = FormatAmount2(RecACM.Fields("TotalIgstAmt").Value, InventorySettings.ItemPriceDecimal)
                                     If prevvchcode <> RecACM.Fields("Vchcode").Value Then
                                         If Len(Trim(Throw_Total_Footer(updpos))) = 0 Then Throw_Total_Footer(updpos) = 0
                                         Throw_Total_Footer(updpos) = FormatAmount2(Throw_Total_Footer(updpos) + RecACM.Fields("TotalIgstAmt").Value, 2)
@@ -544,7 +544,7 @@ Partial Public Class AccRepModule
                                 updpos = updpos + 1
                             Else
                                 If Not IsDBNull(RecACM.Fields("TotalTaxableAmt").Value) Then
-                                    var(updpos) = FormatAmount2(RecACM.Fields("TotalTaxableAmt").Value, AppSettings.ItemPriceDecimal)
+                                    var(updpos) = FormatAmount2(RecACM.Fields("TotalTaxableAmt").Value, InventorySettings.ItemPriceDecimal)
                                     If prevvchcode <> RecACM.Fields("Vchcode").Value Then
                                         If Len(Trim(Throw_Total_Footer(updpos))) = 0 Then Throw_Total_Footer(updpos) = 0
                                         Throw_Total_Footer(updpos) = FormatAmount2(Throw_Total_Footer(updpos) + RecACM.Fields("TotalTaxableAmt").Value, 2)
@@ -553,7 +553,7 @@ Partial Public Class AccRepModule
                                 updpos = updpos + 1
 
                                 If Not IsDBNull(RecACM.Fields("TotalIgstAmt").Value) Then
-                                    var(updpos) = FormatAmount2(RecACM.Fields("TotalIgstAmt").Value, AppSettings.ItemPriceDecimal)
+                                    var(updpos) = FormatAmount2(RecACM.Fields("TotalIgstAmt").Value, InventorySettings.ItemPriceDecimal)
                                     If prevvchcode <> RecACM.Fields("Vchcode").Value Then
                                         If Len(Trim(Throw_Total_Footer(updpos))) = 0 Then Throw_Total_Footer(updpos) = 0
                                         Throw_Total_Footer(updpos) = FormatAmount2(Throw_Total_Footer(updpos) + RecACM.Fields("TotalIgstAmt").Value, 2)
@@ -562,7 +562,7 @@ Partial Public Class AccRepModule
                                 updpos = updpos + 1
 
                                 If Not IsDBNull(RecACM.Fields("TotalCgstAmt").Value) Then
-                                    var(updpos) = FormatAmount2(RecACM.Fields("TotalCgstAmt").Value, AppSettings.ItemPriceDecimal)
+                                    var(updpos) = FormatAmount2(RecACM.Fields("TotalCgstAmt").Value, InventorySettings.ItemPriceDecimal)
                                     If prevvchcode <> RecACM.Fields("Vchcode").Value Then
                                         If Len(Trim(Throw_Total_Footer(updpos))) = 0 Then Throw_Total_Footer(updpos) = 0
                                         Throw_Total_Footer(updpos) = FormatAmount2(Throw_Total_Footer(updpos) + RecACM.Fields("TotalCgstAmt").Value, 2)
@@ -571,16 +571,16 @@ Partial Public Class AccRepModule
                                 updpos = updpos + 1
 
                                 If Not IsDBNull(RecACM.Fields("TotalSgstAmt").Value) Then
-                                    var(updpos) = FormatAmount2(RecACM.Fields("TotalSgstAmt").Value, AppSettings.ItemPriceDecimal)
+                                    var(updpos) = FormatAmount2(RecACM.Fields("TotalSgstAmt").Value, InventorySettings.ItemPriceDecimal)
                                     If prevvchcode <> RecACM.Fields("Vchcode").Value Then
                                         If Len(Trim(Throw_Total_Footer(updpos))) = 0 Then Throw_Total_Footer(updpos) = 0
                                         Throw_Total_Footer(updpos) = FormatAmount2(Throw_Total_Footer(updpos) + RecACM.Fields("TotalSgstAmt").Value, 2)
                                     End If
                                 End If
                                 updpos = updpos + 1
-                                If ReportState.Comp_EnableCess = True Or CompanyOptions.EnableCess = True Then
+                                If ReportState.Comp_EnableCess = True Or GstInfoSettings.EnableCess = True Then
                                     If Not IsDBNull(RecACM.Fields("TotalCessAmt").Value) Then
-                                        var(updpos) = FormatAmount2(RecACM.Fields("TotalCessAmt").Value, AppSettings.ItemPriceDecimal)
+                                        var(updpos) = FormatAmount2(RecACM.Fields("TotalCessAmt").Value, InventorySettings.ItemPriceDecimal)
                                         If prevvchcode <> RecACM.Fields("Vchcode").Value Then
                                             If Len(Trim(Throw_Total_Footer(updpos))) = 0 Then Throw_Total_Footer(updpos) = 0
                                             Throw_Total_Footer(updpos) = FormatAmount2(Throw_Total_Footer(updpos) + RecACM.Fields("TotalCessAmt").Value, 2)
@@ -589,9 +589,9 @@ Partial Public Class AccRepModule
                                     updpos = updpos + 1
                                 End If
 
-                                If ReportState.Comp_EnableACess = True Or CompanyOptions.EnableAddCess = True Then
+                                If ReportState.Comp_EnableACess = True Or GstInfoSettings.EnableAddCess = True Then
                                     If Not IsDBNull(RecACM.Fields("TotalAcessAmt").Value) Then
-                                        var(updpos) = FormatAmount2(RecACM.Fields("TotalAcessAmt").Value, AppSettings.ItemPriceDecimal)
+                                        var(updpos) = FormatAmount2(RecACM.Fields("TotalAcessAmt").Value, InventorySettings.ItemPriceDecimal)
                                         If prevvchcode <> RecACM.Fields("Vchcode").Value Then
                                             If Len(Trim(Throw_Total_Footer(updpos))) = 0 Then Throw_Total_Footer(updpos) = 0
                                             Throw_Total_Footer(updpos) = FormatAmount2(Throw_Total_Footer(updpos) + RecACM.Fields("TotalAcessAmt").Value, 2)
@@ -608,7 +608,7 @@ Partial Public Class AccRepModule
                                     otheramtcess = otheramtcess
                                 End If
 
-                                var(updpos) = FormatAmount2(otheramtcess, AppSettings.ItemPriceDecimal)
+                                var(updpos) = FormatAmount2(otheramtcess, InventorySettings.ItemPriceDecimal)
                                 If prevvchcode <> RecACM.Fields("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(updpos))) = 0 Then Throw_Total_Footer(updpos) = 0
                                     Throw_Total_Footer(updpos) = FormatAmount2(Throw_Total_Footer(updpos) + otheramtcess, 2)
@@ -627,7 +627,7 @@ Partial Public Class AccRepModule
                             updpos = updpos + 1
                         End If
                         If Not IsDBNull(salamt) Then
-                            var(updpos) = FormatAmount2(salamt * -1, AppSettings.ItemPriceDecimal)
+                            var(updpos) = FormatAmount2(salamt * -1, InventorySettings.ItemPriceDecimal)
                             If prevvchcode <> RecACM.Fields("Vchcode").Value Then
                                 If Len(Trim(Throw_Total_Footer(updpos))) = 0 Then Throw_Total_Footer(updpos) = 0
                                 Throw_Total_Footer(updpos) = FormatAmount2(Throw_Total_Footer(updpos) + salamt * -1, 2)
@@ -646,7 +646,7 @@ Partial Public Class AccRepModule
                             updpos = updpos + 1
                         End If
                         If Not IsDBNull(taxamt) Then
-                            var(updpos) = FormatAmount2(taxamt * -1, AppSettings.ItemPriceDecimal)
+                            var(updpos) = FormatAmount2(taxamt * -1, InventorySettings.ItemPriceDecimal)
                             If prevvchcode <> RecACM.Fields("Vchcode").Value Then
                                 If Len(Trim(Throw_Total_Footer(updpos))) = 0 Then Throw_Total_Footer(updpos) = 0
                                 Throw_Total_Footer(updpos) = FormatAmount2(Throw_Total_Footer(updpos) + taxamt * -1, 2)
@@ -671,7 +671,7 @@ Partial Public Class AccRepModule
         End If
         If ReportFilters(14) = "Y" Then
             recvchotherinfo = New ADODB.Recordset
-            recvchotherinfo = QueryExecutor2.RunSqlQueryReturn("select * ,(select v14 from master1 as m where m.code=" & prevseriescode & ") as noofop from vchotherinfo as m where m.vchcode=" & prevvchcode & "", 1)
+            recvchotherinfo = QueryExecutor.RunSqlQueryReturn("select * ,(select v14 from master1 as m where m.code=" & prevseriescode & ") as noofop from vchotherinfo as m where m.vchcode=" & prevvchcode & "", 1)
             cnt = 0
             noofop = 0
             opfield = ""
@@ -687,9 +687,9 @@ Partial Public Class AccRepModule
                     For cnt = 1 To noofop
 
                         If cnt = 1 Then
-                            opfield = Masters.MasterOptFldCode2Name(recvchotherinfo.Fields("op" & cnt & "").Value)
+                            opfield = MasterData.MasterOptFldCode2Name(recvchotherinfo.Fields("op" & cnt & "").Value)
                         Else
-                            opfield = opfield & " , " & Masters.MasterOptFldCode2Name(recvchotherinfo.Fields("op" & cnt & "").Value)
+                            opfield = opfield & " , " & MasterData.MasterOptFldCode2Name(recvchotherinfo.Fields("op" & cnt & "").Value)
 
                         End If
 

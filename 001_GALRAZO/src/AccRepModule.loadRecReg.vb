@@ -92,7 +92,7 @@ ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lb
                 SqlStr = SqlStr & " and t3 <>'PDC' "
             End If
             If ReportFilters(0) <> "--All Series--" Then
-                SqlStr = SqlStr & " and seriescode = " & Masters2Code.MasterSeriesName2Code(ReportFilters(0), 14) & "  "
+                SqlStr = SqlStr & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(0), 14) & "  "
             End If
             If ReportFilters(5) <> "All" Then
                 SqlStr = SqlStr & "  and vchcode in (select vchcode from Tran1 where  t1= '" & Replace(CStr(ReportFilters(5)), "'", "''") & "'"
@@ -120,7 +120,7 @@ ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lb
                     SqlStr = SqlStr & " and (ApprovalStatus = 0 or v40 <> 0 ) "
                 End If
                 If ReportFilters(0) <> "--All Series--" Then
-                    SqlStr = SqlStr & " and seriescode = " & Masters2Code.MasterSeriesName2Code(ReportFilters(0), 14) & "  "
+                    SqlStr = SqlStr & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(0), 14) & "  "
                 End If
                 If ReportFilters(5) <> "All" Then
                     SqlStr = SqlStr & " and t1='" & Replace(CStr(ReportFilters(5)), "'", "''") & "'"

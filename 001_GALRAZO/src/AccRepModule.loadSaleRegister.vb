@@ -59,8 +59,8 @@ Partial Public Class AccRepModule
             MastList.Columns.Add("Qty", 100, HorizontalAlignment.Right)
             If ReportFilters(18) = "Y" Then MastList.Columns.Add("List Price", 100, HorizontalAlignment.Right)
             If ReportFilters(19) = "Y" Then
-                If AppSettings.EnableItemWiseDiscount = True Then MastList.Columns.Add("Comp. Discount", 100, HorizontalAlignment.Right)
-                If AppSettings.EnableItemWiseMarkup = True Then MastList.Columns.Add("Comp. Markup", 100, HorizontalAlignment.Right)
+                If InventorySettings.EnableItemWiseDiscount = True Then MastList.Columns.Add("Comp. Discount", 100, HorizontalAlignment.Right)
+                If InventorySettings.EnableItemWiseMarkup = True Then MastList.Columns.Add("Comp. Markup", 100, HorizontalAlignment.Right)
             End If
             MastList.Columns.Add("Rate", 100, HorizontalAlignment.Right)
         End If
@@ -74,8 +74,8 @@ Partial Public Class AccRepModule
                 MastList.Columns.Add("Taxable Amt", 140, HorizontalAlignment.Right)
                 MastList.Columns.Add("VAT Amt", 120, HorizontalAlignment.Right)
                 MastList.Columns.Add("Import Tax", 120, HorizontalAlignment.Right)
-                If ReportState.Comp_EnableCess Or CompanyOptions.EnableCess Then MastList.Columns.Add("Cess Amt", 100, HorizontalAlignment.Right)
-                If ReportState.Comp_EnableACess Or CompanyOptions.EnableAddCess Then MastList.Columns.Add("Acess Amt", 100, HorizontalAlignment.Right)
+                If ReportState.Comp_EnableCess Or GstInfoSettings.EnableCess Then MastList.Columns.Add("Cess Amt", 100, HorizontalAlignment.Right)
+                If ReportState.Comp_EnableACess Or GstInfoSettings.EnableAddCess Then MastList.Columns.Add("Acess Amt", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Other Amt", 100, HorizontalAlignment.Right)
             Else  '###### Only India
                 MastList.Columns.Add("Taxable Amount", 100, HorizontalAlignment.Right)
@@ -86,8 +86,8 @@ Partial Public Class AccRepModule
                 Else
                     MastList.Columns.Add("SGST Amt", 100, HorizontalAlignment.Right)
                 End If
-                If ReportState.Comp_EnableCess Or CompanyOptions.EnableCess Then MastList.Columns.Add("Cess Amt", 100, HorizontalAlignment.Right)
-                If ReportState.Comp_EnableACess Or CompanyOptions.EnableAddCess Then MastList.Columns.Add("Acess Amt", 100, HorizontalAlignment.Right)
+                If ReportState.Comp_EnableCess Or GstInfoSettings.EnableCess Then MastList.Columns.Add("Cess Amt", 100, HorizontalAlignment.Right)
+                If ReportState.Comp_EnableACess Or GstInfoSettings.EnableAddCess Then MastList.Columns.Add("Acess Amt", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Other Amt", 100, HorizontalAlignment.Right)
             End If
         End If
@@ -159,7 +159,7 @@ Partial Public Class AccRepModule
 
             Else
                 ' Custom field captions always come from the series as resolved under vchtype 9.
-                _voucherSeriesConfig = ConfigRepository.LoadVoucherSeriesConfig(Masters.MasterSeriesName2Code(ReportFilters(5), 9), "OptionalWindow", 0)
+                _voucherSeriesConfig = Configuration.LoadVoucherSeriesConfig(MasterData.MasterSeriesName2Code(ReportFilters(5), 9), "OptionalWindow", 0)
 
                 ' OptFld gives a count n and switches on the first n custom fields. A value
                 ' outside 1 to 20 switches on none. Field n takes its caption from index n - 1.
@@ -512,7 +512,7 @@ Partial Public Class AccRepModule
             If ReportFilters(5) = "--All Series--" Then
                 strQuery += ""
             Else
-                strQuery += " and t2.seriescode = " & Masters.MasterSeriesName2Code(ReportFilters(5), 9) & "  "
+                strQuery += " and t2.seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(5), 9) & "  "
             End If
         Else
             strQuery += "  and t2.vchtype in (9,3)  "
@@ -521,13 +521,13 @@ Partial Public Class AccRepModule
             Else
                 ' With credit notes included, the same series name is resolved once under type 9
                 ' and once under type 3, and both codes are allowed.
-                strQuery += " and t2.seriescode in ( " & Masters.MasterSeriesName2Code(ReportFilters(5), 9) & "," & Masters.MasterSeriesName2Code(ReportFilters(5), 3) & "  )  "
+                strQuery += " and t2.seriescode in ( " & MasterData.MasterSeriesName2Code(ReportFilters(5), 9) & "," & MasterData.MasterSeriesName2Code(ReportFilters(5), 3) & "  )  "
             End If
 
         End If
 
         If ReportFilters(0) = "ONE" Then
-            strQuery += " and t2.V80 in (" & Masters.MasterName2Code(ReportFilters(2), 2, 0) & ")"
+            strQuery += " and t2.V80 in (" & MasterData.MasterName2Code(ReportFilters(2), 2, 0) & ")"
         ElseIf ReportFilters(0) = "ALL" Then
         ElseIf ReportFilters(0) = "GROUP" Then
             ' GetAllIngroups output is placed directly before "-1". It must therefore be empty or
@@ -537,11 +537,11 @@ Partial Public Class AccRepModule
         ElseIf ReportFilters(0) = "SELECTED" Then
             strQuery += " and t2.V80 in (" & selectedAccountCodes & ")"
         ElseIf ReportFilters(0) = "CATEGORY" Then
-            strQuery += " and t2.V80 in (select mastercode from mastercategory where catecode=" & Masters.MasterName2Code(ReportFilters(2), 101, 0) & ")"
+            strQuery += " and t2.V80 in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters(2), 101, 0) & ")"
         End If
 
         If ReportFilters(3) = "ONE" Then
-            strQuery += " and t1.v3 in (" & Masters.MasterName2Code(ReportFilters(4), 13, 0) & ") "
+            strQuery += " and t1.v3 in (" & MasterData.MasterName2Code(ReportFilters(4), 13, 0) & ") "
         End If
 
         ' Without item detail, only the srno 1 row of each voucher is selected, which gives one
@@ -656,23 +656,23 @@ Partial Public Class AccRepModule
             If ReportFilters(5) = "--All Series--" Then
                 strQuery += ""
             Else
-                strQuery += " and seriescode = " & Masters.MasterSeriesName2Code(ReportFilters(5), 9) & "  "
+                strQuery += " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(5), 9) & "  "
             End If
 
             If ReportFilters(0) = "ONE" Then
-                strQuery += " and V1 in (" & Masters.MasterName2Code(ReportFilters(2), 2, 0) & ")"
+                strQuery += " and V1 in (" & MasterData.MasterName2Code(ReportFilters(2), 2, 0) & ")"
             ElseIf ReportFilters(0) = "ALL" Then
             ElseIf ReportFilters(0) = "GROUP" Then
                 strQuery += " and V1 in ( select code from master1 where parentgrp in (" & GetAllIngroups(ReportFilters(1), False) & "-1))"
             ElseIf ReportFilters(0) = "SELECTED" Then
                 strQuery += " and V1 in (" & selectedAccountCodes & ")"
             ElseIf ReportFilters(0) = "CATEGORY" Then
-                strQuery += " and V1 in (select mastercode from mastercategory where catecode=" & Masters.MasterName2Code(ReportFilters(2), 101, 0) & ")"
+                strQuery += " and V1 in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters(2), 101, 0) & ")"
             End If
 
 
             If ReportFilters(3) = "ONE" Then
-                strQuery += " and v3 in (" & Masters.MasterName2Code(ReportFilters(4), 13, 0) & ") "
+                strQuery += " and v3 in (" & MasterData.MasterName2Code(ReportFilters(4), 13, 0) & ") "
             End If
 
         End If
@@ -682,7 +682,7 @@ Partial Public Class AccRepModule
         strQuery += " ) as v order by dated,vchno,vchcode,vchtype,srno "
 
         Dim rssales As New ADODB.Recordset
-        rssales = QueryExecutor2.RunSqlQueryReturn(strQuery, 1)
+        rssales = QueryExecutor.RunSqlQueryReturn(strQuery, 1)
         ProgressCounter = 1
 
         Dim SalesMatRSal As String = ""
@@ -814,13 +814,13 @@ Partial Public Class AccRepModule
 
 
                     If ReportFilters(13) = "Y" And rssales.Fields("Srno").Value = 1 Then
-                        If Not IsDBNull(rssales.Fields("OtherAmt5").Value) Then OtherAmt5 = FormatAmount2(rssales.Fields("OtherAmt5").Value, CompanyInfo2.CurrencyDecimalPlace)
+                        If Not IsDBNull(rssales.Fields("OtherAmt5").Value) Then OtherAmt5 = FormatAmount2(rssales.Fields("OtherAmt5").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         ' Accounts under group code 123 fill the Sales Acc. columns, and those
                         ' under 118 fill the Tax Acc. columns. When several accounts match, the
                         ' name shown is the last one returned, while the amount is the sum across
                         ' all of them.
                         SalesMatRSal = "select mastercode1,(select name from master1 where code=tran2.mastercode1) as salesaccount,sum(v3)  as salesamt from tran2 where vchcode=" & rssales.Fields("vchcode").Value & "  and trantype=0 and mastercode1 in (select code from master1 where parentgrp =123)  group by mastercode1"
-                        rssales1 = QueryExecutor2.RunSqlQueryReturn(SalesMatRSal, 1)
+                        rssales1 = QueryExecutor.RunSqlQueryReturn(SalesMatRSal, 1)
                         If rssales1.RecordCount > 0 Then
                             Do While Not rssales1.EOF
                                 If Not IsDBNull(rssales1.Fields("salesaccount").Value) Then salesmasterName = rssales1.Fields("salesaccount").Value
@@ -832,7 +832,7 @@ Partial Public Class AccRepModule
 
 
                         SalesMatRSal = "select mastercode1,(select name from master1 where code=tran2.mastercode1) as taxaccount,sum(v3) as taxamount from tran2 where vchcode=" & rssales.Fields("vchcode").Value & "  and trantype=0 and mastercode1 in (select code from master1 where parentgrp =118) group by mastercode1"
-                        rssales1 = QueryExecutor2.RunSqlQueryReturn(SalesMatRSal, 1)
+                        rssales1 = QueryExecutor.RunSqlQueryReturn(SalesMatRSal, 1)
                         If rssales1.RecordCount > 0 Then
                             Do While Not rssales1.EOF
                                 If Not IsDBNull(rssales1.Fields("taxaccount").Value) Then TaxmasterName = rssales1.Fields("taxaccount").Value
@@ -985,7 +985,7 @@ Partial Public Class AccRepModule
                 If ReportFilters(12) = "Y" Then
                     fieldvalue(ColNo) = rssales.Fields("ItemName").Value
                     ColNo += 1
-                    fieldvalue(ColNo) = FormatQty(rssales.Fields("qty").Value, AppSettings.QtyDecimal)
+                    fieldvalue(ColNo) = FormatQty(rssales.Fields("qty").Value, InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(ColNo))) = 0 Then Throw_Total_Footer(ColNo) = 0
                     ' Quantity is totalled on every item row, because each row is a separate item
                     ' line.
@@ -996,7 +996,7 @@ Partial Public Class AccRepModule
                         ColNo += 1
                     End If
                     If ReportFilters(19) = "Y" Then
-                        If AppSettings.EnableItemWiseDiscount = True Then
+                        If InventorySettings.EnableItemWiseDiscount = True Then
                             ' disfields gives how many discount parts to show, from 1 to 5, joined
                             ' with " + ". For example, 2 with v22 = 10 and v23 = 5 gives "10 + 5".
                             ' Any other value leaves the cell blank.
@@ -1017,7 +1017,7 @@ Partial Public Class AccRepModule
                                 ColNo += 1
                             End If
                         End If
-                        If AppSettings.EnableItemWiseMarkup = True Then
+                        If InventorySettings.EnableItemWiseMarkup = True Then
                             ' This follows the same rule for markup, using v27 to v31.
                             If Not IsDBNull(rssales.Fields("markfields").Value) Then
                                 fieldvalue(ColNo) = ""
@@ -1037,7 +1037,7 @@ Partial Public Class AccRepModule
                             End If
                         End If
                     End If
-                    fieldvalue(ColNo) = FormatAmount2(rssales.Fields("netamount").Value, CompanyInfo2.CurrencyDecimalPlace)
+                    fieldvalue(ColNo) = FormatAmount2(rssales.Fields("netamount").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     ColNo += 1
                 End If
                 If newparty Then
@@ -1051,7 +1051,7 @@ Partial Public Class AccRepModule
                             ' Bill Amount. The Bill Amount column moves here only when tax
                             ' breakdown is on; otherwise it sits before the item columns.
                             If Not IsDBNull(rssales.Fields("TotalTaxableAmt").Value) Then
-                                fieldvalue(ColNo) = FormatAmount2(rssales.Fields("TotalTaxableAmt").Value, CompanyInfo2.CurrencyDecimalPlace)
+                                fieldvalue(ColNo) = FormatAmount2(rssales.Fields("TotalTaxableAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 If startvchcode <> rssales.Fields("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(ColNo))) = 0 Then Throw_Total_Footer(ColNo) = 0
                                     Throw_Total_Footer(ColNo) = FormatAmount2(CDbl(Throw_Total_Footer(ColNo)) + CDbl(rssales.Fields("TotalTaxableAmt").Value), 2)
@@ -1061,7 +1061,7 @@ Partial Public Class AccRepModule
 
 
                             If Not IsDBNull(rssales.Fields("TotalSgstAmt").Value) Then
-                                fieldvalue(ColNo) = FormatAmount2(rssales.Fields("TotalSgstAmt").Value, CompanyInfo2.CurrencyDecimalPlace)
+                                fieldvalue(ColNo) = FormatAmount2(rssales.Fields("TotalSgstAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 If startvchcode <> rssales.Fields("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(ColNo))) = 0 Then Throw_Total_Footer(ColNo) = 0
                                     Throw_Total_Footer(ColNo) = FormatAmount2(CDbl(Throw_Total_Footer(ColNo)) + CDbl(rssales.Fields("TotalSgstAmt").Value), 2)
@@ -1115,7 +1115,7 @@ Partial Public Class AccRepModule
                             ' Import Tax are always present. Cess and additional cess appear only
                             ' under the same switches that added their headers.
                             If Not IsDBNull(rssales.Fields("TotalTaxableAmt").Value) Then
-                                fieldvalue(ColNo) = FormatAmount2(rssales.Fields("TotalTaxableAmt").Value, CompanyInfo2.CurrencyDecimalPlace)
+                                fieldvalue(ColNo) = FormatAmount2(rssales.Fields("TotalTaxableAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 If startvchcode <> rssales.Fields("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(ColNo))) = 0 Then Throw_Total_Footer(ColNo) = 0
                                     Throw_Total_Footer(ColNo) = FormatAmount2(CDbl(Throw_Total_Footer(ColNo)) + CDbl(rssales.Fields("TotalTaxableAmt").Value), 2)
@@ -1124,7 +1124,7 @@ Partial Public Class AccRepModule
                             ColNo += 1
 
                             If Not IsDBNull(rssales.Fields("TotalSgstAmt").Value) Then
-                                fieldvalue(ColNo) = FormatAmount2(rssales.Fields("TotalSgstAmt").Value, CompanyInfo2.CurrencyDecimalPlace)
+                                fieldvalue(ColNo) = FormatAmount2(rssales.Fields("TotalSgstAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 If startvchcode <> rssales.Fields("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(ColNo))) = 0 Then Throw_Total_Footer(ColNo) = 0
                                     Throw_Total_Footer(ColNo) = FormatAmount2(CDbl(Throw_Total_Footer(ColNo)) + CDbl(rssales.Fields("TotalSgstAmt").Value), 2)
@@ -1133,7 +1133,7 @@ Partial Public Class AccRepModule
                             ColNo += 1
 
                             If Not IsDBNull(rssales.Fields("TotalIgstAmt").Value) Then
-                                fieldvalue(ColNo) = FormatAmount2(rssales.Fields("TotalIgstAmt").Value, CompanyInfo2.CurrencyDecimalPlace)
+                                fieldvalue(ColNo) = FormatAmount2(rssales.Fields("TotalIgstAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 If startvchcode <> rssales.Fields("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(ColNo))) = 0 Then Throw_Total_Footer(ColNo) = 0
                                     Throw_Total_Footer(ColNo) = FormatAmount2(CDbl(Throw_Total_Footer(ColNo)) + CDbl(rssales.Fields("TotalIgstAmt").Value), 2)
@@ -1141,9 +1141,9 @@ Partial Public Class AccRepModule
                             End If
                             ColNo += 1
 
-                            If ReportState.Comp_EnableCess Or CompanyOptions.EnableCess Then
+                            If ReportState.Comp_EnableCess Or GstInfoSettings.EnableCess Then
                                 If Not IsDBNull(rssales.Fields("TotalCessAmt").Value) Then
-                                    fieldvalue(ColNo) = FormatAmount2(rssales.Fields("TotalCessAmt").Value, CompanyInfo2.CurrencyDecimalPlace)
+                                    fieldvalue(ColNo) = FormatAmount2(rssales.Fields("TotalCessAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If startvchcode <> rssales.Fields("Vchcode").Value Then
                                         If Len(Trim(Throw_Total_Footer(ColNo))) = 0 Then Throw_Total_Footer(ColNo) = 0
                                         Throw_Total_Footer(ColNo) = FormatAmount2(CDbl(Throw_Total_Footer(ColNo)) + CDbl(rssales.Fields("TotalCessAmt").Value), 2)
@@ -1152,9 +1152,9 @@ Partial Public Class AccRepModule
                                 ColNo += 1
                             End If
 
-                            If ReportState.Comp_EnableACess Or CompanyOptions.EnableAddCess Then
+                            If ReportState.Comp_EnableACess Or GstInfoSettings.EnableAddCess Then
                                 If Not IsDBNull(rssales.Fields("TotalAcessAmt").Value) Then
-                                    fieldvalue(ColNo) = FormatAmount2(rssales.Fields("TotalAcessAmt").Value, CompanyInfo2.CurrencyDecimalPlace)
+                                    fieldvalue(ColNo) = FormatAmount2(rssales.Fields("TotalAcessAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If startvchcode <> rssales.Fields("Vchcode").Value Then
                                         If Len(Trim(Throw_Total_Footer(ColNo))) = 0 Then Throw_Total_Footer(ColNo) = 0
                                         Throw_Total_Footer(ColNo) = FormatAmount2(CDbl(Throw_Total_Footer(ColNo)) + CDbl(rssales.Fields("TotalAcessAmt").Value), 2)
@@ -1187,7 +1187,7 @@ Partial Public Class AccRepModule
                         Else
 
                             If Not IsDBNull(rssales.Fields("TotalTaxableAmt").Value) Then
-                                fieldvalue(ColNo) = FormatAmount2(rssales.Fields("TotalTaxableAmt").Value, CompanyInfo2.CurrencyDecimalPlace)
+                                fieldvalue(ColNo) = FormatAmount2(rssales.Fields("TotalTaxableAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 If startvchcode <> rssales.Fields("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(ColNo))) = 0 Then Throw_Total_Footer(ColNo) = 0
                                     Throw_Total_Footer(ColNo) = FormatAmount2(CDbl(Throw_Total_Footer(ColNo)) + CDbl(rssales.Fields("TotalTaxableAmt").Value), 2)
@@ -1196,7 +1196,7 @@ Partial Public Class AccRepModule
                             ColNo += 1
 
                             If Not IsDBNull(rssales.Fields("TotalIgstAmt").Value) Then
-                                fieldvalue(ColNo) = FormatAmount2(rssales.Fields("TotalIgstAmt").Value, CompanyInfo2.CurrencyDecimalPlace)
+                                fieldvalue(ColNo) = FormatAmount2(rssales.Fields("TotalIgstAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 If startvchcode <> rssales.Fields("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(ColNo))) = 0 Then Throw_Total_Footer(ColNo) = 0
                                     Throw_Total_Footer(ColNo) = FormatAmount2(CDbl(Throw_Total_Footer(ColNo)) + CDbl(rssales.Fields("TotalIgstAmt").Value), 2)
@@ -1205,7 +1205,7 @@ Partial Public Class AccRepModule
                             ColNo += 1
 
                             If Not IsDBNull(rssales.Fields("TotalCgstAmt").Value) Then
-                                fieldvalue(ColNo) = FormatAmount2(rssales.Fields("TotalCgstAmt").Value, CompanyInfo2.CurrencyDecimalPlace)
+                                fieldvalue(ColNo) = FormatAmount2(rssales.Fields("TotalCgstAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 If startvchcode <> rssales.Fields("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(ColNo))) = 0 Then Throw_Total_Footer(ColNo) = 0
                                     Throw_Total_Footer(ColNo) = FormatAmount2(CDbl(Throw_Total_Footer(ColNo)) + CDbl(rssales.Fields("TotalCgstAmt").Value), 2)
@@ -1216,7 +1216,7 @@ Partial Public Class AccRepModule
                             ' The SGST sum fills the fourth tax column whether the header reads
                             ' "UTGST Amt" or "SGST Amt".
                             If Not IsDBNull(rssales.Fields("TotalSgstAmt").Value) Then
-                                fieldvalue(ColNo) = FormatAmount2(rssales.Fields("TotalSgstAmt").Value, CompanyInfo2.CurrencyDecimalPlace)
+                                fieldvalue(ColNo) = FormatAmount2(rssales.Fields("TotalSgstAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 If startvchcode <> rssales.Fields("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(ColNo))) = 0 Then Throw_Total_Footer(ColNo) = 0
                                     Throw_Total_Footer(ColNo) = FormatAmount2(CDbl(Throw_Total_Footer(ColNo)) + CDbl(rssales.Fields("TotalSgstAmt").Value), 2)
@@ -1224,9 +1224,9 @@ Partial Public Class AccRepModule
                             End If
                             ColNo += 1
 
-                            If ReportState.Comp_EnableCess Or CompanyOptions.EnableCess Then
+                            If ReportState.Comp_EnableCess Or GstInfoSettings.EnableCess Then
                                 If Not IsDBNull(rssales.Fields("TotalCessAmt").Value) Then
-                                    fieldvalue(ColNo) = FormatAmount2(rssales.Fields("TotalCessAmt").Value, CompanyInfo2.CurrencyDecimalPlace)
+                                    fieldvalue(ColNo) = FormatAmount2(rssales.Fields("TotalCessAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If startvchcode <> rssales.Fields("Vchcode").Value Then
                                         If Len(Trim(Throw_Total_Footer(ColNo))) = 0 Then Throw_Total_Footer(ColNo) = 0
                                         Throw_Total_Footer(ColNo) = FormatAmount2(CDbl(Throw_Total_Footer(ColNo)) + CDbl(rssales.Fields("TotalCessAmt").Value), 2)
@@ -1235,9 +1235,9 @@ Partial Public Class AccRepModule
                                 ColNo += 1
                             End If
 
-                            If ReportState.Comp_EnableACess Or CompanyOptions.EnableAddCess Then
+                            If ReportState.Comp_EnableACess Or GstInfoSettings.EnableAddCess Then
                                 If Not IsDBNull(rssales.Fields("TotalAcessAmt").Value) Then
-                                    fieldvalue(ColNo) = FormatAmount2(rssales.Fields("TotalAcessAmt").Value, CompanyInfo2.CurrencyDecimalPlace)
+                                    fieldvalue(ColNo) = FormatAmount2(rssales.Fields("TotalAcessAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If startvchcode <> rssales.Fields("Vchcode").Value Then
                                         If Len(Trim(Throw_Total_Footer(ColNo))) = 0 Then Throw_Total_Footer(ColNo) = 0
                                         Throw_Total_Footer(ColNo) = FormatAmount2(CDbl(Throw_Total_Footer(ColNo)) + CDbl(rssales.Fields("TotalAcessAmt").Value), 2)
@@ -1277,7 +1277,7 @@ Partial Public Class AccRepModule
                         End If
 
                         If Not IsDBNull(salesmasterAmt) Then
-                            fieldvalue(ColNo) = FormatAmount2(salesmasterAmt, CompanyInfo2.CurrencyDecimalPlace)
+                            fieldvalue(ColNo) = FormatAmount2(salesmasterAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                             If startvchcode <> rssales.Fields("Vchcode").Value Then
                                 If Len(Trim(Throw_Total_Footer(ColNo))) = 0 Then Throw_Total_Footer(ColNo) = 0
                                 Throw_Total_Footer(ColNo) = FormatAmount2(CDbl(Throw_Total_Footer(ColNo)) + salesmasterAmt, 2)
@@ -1298,7 +1298,7 @@ Partial Public Class AccRepModule
                         End If
 
                         If Not IsDBNull(TaxmasterAmt) Then
-                            fieldvalue(ColNo) = FormatAmount2(TaxmasterAmt, CompanyInfo2.CurrencyDecimalPlace)
+                            fieldvalue(ColNo) = FormatAmount2(TaxmasterAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                             If startvchcode <> rssales.Fields("Vchcode").Value Then
                                 If Len(Trim(Throw_Total_Footer(ColNo))) = 0 Then Throw_Total_Footer(ColNo) = 0
                                 Throw_Total_Footer(ColNo) = FormatAmount2(CDbl(Throw_Total_Footer(ColNo)) + TaxmasterAmt, 2)
@@ -1317,8 +1317,8 @@ Partial Public Class AccRepModule
                         Else
                             ColNo += 4
                             If ReportState.Comp_Country = "India" Then ColNo += 1
-                            If ReportState.Comp_EnableCess Or CompanyOptions.EnableCess Then ColNo += 1
-                            If ReportState.Comp_EnableACess Or CompanyOptions.EnableAddCess Then ColNo += 1
+                            If ReportState.Comp_EnableCess Or GstInfoSettings.EnableCess Then ColNo += 1
+                            If ReportState.Comp_EnableACess Or GstInfoSettings.EnableAddCess Then ColNo += 1
                         End If
                     End If
                     If ReportFilters(13) = "Y" Then ColNo += 4
@@ -1338,83 +1338,83 @@ Partial Public Class AccRepModule
                 If ReportFilters(14) = "Y" Then
                     If op1 = True Then
                         ' The stored value is a code and is turned into its display name here.
-                        If Not IsDBNull(rssales.Fields("opf1").Value) Then fieldvalue(ColNo) = Masters.MasterOptFldCode2Name(rssales.Fields("opf1").Value)
+                        If Not IsDBNull(rssales.Fields("opf1").Value) Then fieldvalue(ColNo) = MasterData.MasterOptFldCode2Name(rssales.Fields("opf1").Value)
                         ColNo += 1
                     End If
                     If op2 = True Then
-                        If Not IsDBNull(rssales.Fields("opf2").Value) Then fieldvalue(ColNo) = Masters.MasterOptFldCode2Name(rssales.Fields("opf2").Value)
+                        If Not IsDBNull(rssales.Fields("opf2").Value) Then fieldvalue(ColNo) = MasterData.MasterOptFldCode2Name(rssales.Fields("opf2").Value)
                         ColNo += 1
                     End If
                     If op3 = True Then
-                        If Not IsDBNull(rssales.Fields("opf3").Value) Then fieldvalue(ColNo) = Masters.MasterOptFldCode2Name(rssales.Fields("opf3").Value)
+                        If Not IsDBNull(rssales.Fields("opf3").Value) Then fieldvalue(ColNo) = MasterData.MasterOptFldCode2Name(rssales.Fields("opf3").Value)
                         ColNo += 1
                     End If
                     If op4 = True Then
-                        If Not IsDBNull(rssales.Fields("opf4").Value) Then fieldvalue(ColNo) = Masters.MasterOptFldCode2Name(rssales.Fields("opf4").Value)
+                        If Not IsDBNull(rssales.Fields("opf4").Value) Then fieldvalue(ColNo) = MasterData.MasterOptFldCode2Name(rssales.Fields("opf4").Value)
                         ColNo += 1
                     End If
                     If op5 = True Then
-                        If Not IsDBNull(rssales.Fields("opf5").Value) Then fieldvalue(ColNo) = Masters.MasterOptFldCode2Name(rssales.Fields("opf5").Value)
+                        If Not IsDBNull(rssales.Fields("opf5").Value) Then fieldvalue(ColNo) = MasterData.MasterOptFldCode2Name(rssales.Fields("opf5").Value)
                         ColNo += 1
                     End If
                     If op6 = True Then
-                        If Not IsDBNull(rssales.Fields("opf6").Value) Then fieldvalue(ColNo) = Masters.MasterOptFldCode2Name(rssales.Fields("opf6").Value)
+                        If Not IsDBNull(rssales.Fields("opf6").Value) Then fieldvalue(ColNo) = MasterData.MasterOptFldCode2Name(rssales.Fields("opf6").Value)
                         ColNo += 1
                     End If
                     If op7 = True Then
-                        If Not IsDBNull(rssales.Fields("opf7").Value) Then fieldvalue(ColNo) = Masters.MasterOptFldCode2Name(rssales.Fields("opf7").Value)
+                        If Not IsDBNull(rssales.Fields("opf7").Value) Then fieldvalue(ColNo) = MasterData.MasterOptFldCode2Name(rssales.Fields("opf7").Value)
                         ColNo += 1
                     End If
                     If op8 = True Then
-                        If Not IsDBNull(rssales.Fields("opf8").Value) Then fieldvalue(ColNo) = Masters.MasterOptFldCode2Name(rssales.Fields("opf8").Value)
+                        If Not IsDBNull(rssales.Fields("opf8").Value) Then fieldvalue(ColNo) = MasterData.MasterOptFldCode2Name(rssales.Fields("opf8").Value)
                         ColNo += 1
                     End If
                     If op9 = True Then
-                        If Not IsDBNull(rssales.Fields("opf9").Value) Then fieldvalue(ColNo) = Masters.MasterOptFldCode2Name(rssales.Fields("opf9").Value)
+                        If Not IsDBNull(rssales.Fields("opf9").Value) Then fieldvalue(ColNo) = MasterData.MasterOptFldCode2Name(rssales.Fields("opf9").Value)
                         ColNo += 1
                     End If
                     If op10 = True Then
-                        If Not IsDBNull(rssales.Fields("opf10").Value) Then fieldvalue(ColNo) = Masters.MasterOptFldCode2Name(rssales.Fields("opf10").Value)
+                        If Not IsDBNull(rssales.Fields("opf10").Value) Then fieldvalue(ColNo) = MasterData.MasterOptFldCode2Name(rssales.Fields("opf10").Value)
                         ColNo += 1
                     End If
                     If op11 = True Then
-                        If Not IsDBNull(rssales.Fields("opf11").Value) Then fieldvalue(ColNo) = Masters.MasterOptFldCode2Name(rssales.Fields("opf11").Value)
+                        If Not IsDBNull(rssales.Fields("opf11").Value) Then fieldvalue(ColNo) = MasterData.MasterOptFldCode2Name(rssales.Fields("opf11").Value)
                         ColNo += 1
                     End If
                     If op12 = True Then
-                        If Not IsDBNull(rssales.Fields("opf12").Value) Then fieldvalue(ColNo) = Masters.MasterOptFldCode2Name(rssales.Fields("opf12").Value)
+                        If Not IsDBNull(rssales.Fields("opf12").Value) Then fieldvalue(ColNo) = MasterData.MasterOptFldCode2Name(rssales.Fields("opf12").Value)
                         ColNo += 1
                     End If
                     If op13 = True Then
-                        If Not IsDBNull(rssales.Fields("opf13").Value) Then fieldvalue(ColNo) = Masters.MasterOptFldCode2Name(rssales.Fields("opf13").Value)
+                        If Not IsDBNull(rssales.Fields("opf13").Value) Then fieldvalue(ColNo) = MasterData.MasterOptFldCode2Name(rssales.Fields("opf13").Value)
                         ColNo += 1
                     End If
                     If op14 = True Then
-                        If Not IsDBNull(rssales.Fields("opf14").Value) Then fieldvalue(ColNo) = Masters.MasterOptFldCode2Name(rssales.Fields("opf14").Value)
+                        If Not IsDBNull(rssales.Fields("opf14").Value) Then fieldvalue(ColNo) = MasterData.MasterOptFldCode2Name(rssales.Fields("opf14").Value)
                         ColNo += 1
                     End If
                     If op15 = True Then
-                        If Not IsDBNull(rssales.Fields("opf15").Value) Then fieldvalue(ColNo) = Masters.MasterOptFldCode2Name(rssales.Fields("opf15").Value)
+                        If Not IsDBNull(rssales.Fields("opf15").Value) Then fieldvalue(ColNo) = MasterData.MasterOptFldCode2Name(rssales.Fields("opf15").Value)
                         ColNo += 1
                     End If
                     If op16 = True Then
-                        If Not IsDBNull(rssales.Fields("opf16").Value) Then fieldvalue(ColNo) = Masters.MasterOptFldCode2Name(rssales.Fields("opf16").Value)
+                        If Not IsDBNull(rssales.Fields("opf16").Value) Then fieldvalue(ColNo) = MasterData.MasterOptFldCode2Name(rssales.Fields("opf16").Value)
                         ColNo += 1
                     End If
                     If op17 = True Then
-                        If Not IsDBNull(rssales.Fields("opf17").Value) Then fieldvalue(ColNo) = Masters.MasterOptFldCode2Name(rssales.Fields("opf17").Value)
+                        If Not IsDBNull(rssales.Fields("opf17").Value) Then fieldvalue(ColNo) = MasterData.MasterOptFldCode2Name(rssales.Fields("opf17").Value)
                         ColNo += 1
                     End If
                     If op18 = True Then
-                        If Not IsDBNull(rssales.Fields("opf18").Value) Then fieldvalue(ColNo) = Masters.MasterOptFldCode2Name(rssales.Fields("opf18").Value)
+                        If Not IsDBNull(rssales.Fields("opf18").Value) Then fieldvalue(ColNo) = MasterData.MasterOptFldCode2Name(rssales.Fields("opf18").Value)
                         ColNo += 1
                     End If
                     If op19 = True Then
-                        If Not IsDBNull(rssales.Fields("opf19").Value) Then fieldvalue(ColNo) = Masters.MasterOptFldCode2Name(rssales.Fields("opf19").Value)
+                        If Not IsDBNull(rssales.Fields("opf19").Value) Then fieldvalue(ColNo) = MasterData.MasterOptFldCode2Name(rssales.Fields("opf19").Value)
                         ColNo += 1
                     End If
                     If op20 = True Then
-                        If Not IsDBNull(rssales.Fields("opf20").Value) Then fieldvalue(ColNo) = Masters.MasterOptFldCode2Name(rssales.Fields("opf20").Value)
+                        If Not IsDBNull(rssales.Fields("opf20").Value) Then fieldvalue(ColNo) = MasterData.MasterOptFldCode2Name(rssales.Fields("opf20").Value)
                         ColNo += 1
                     End If
                 End If

@@ -85,8 +85,8 @@ Partial Public Class AccRepModule
                 ' A discount or markup column needs both filter 19 and the matching AppSettings
                 ' flag. The cell code at 1060 and 1074 checks the same pair, so the two places
                 ' must change together.
-                If AppSettings.EnableItemWiseDiscount Then MastList.Columns.Add("Comp. Discount", 100, HorizontalAlignment.Right)
-                If AppSettings.EnableItemWiseMarkup Then MastList.Columns.Add("Comp. Markup", 100, HorizontalAlignment.Right)
+                If InventorySettings.EnableItemWiseDiscount Then MastList.Columns.Add("Comp. Discount", 100, HorizontalAlignment.Right)
+                If InventorySettings.EnableItemWiseMarkup Then MastList.Columns.Add("Comp. Markup", 100, HorizontalAlignment.Right)
             End If
             MastList.Columns.Add("Rate", 100, HorizontalAlignment.Right)
         End If
@@ -102,8 +102,8 @@ Partial Public Class AccRepModule
                     MastList.Columns.Add("Taxable Amt", 140, HorizontalAlignment.Right)
                     MastList.Columns.Add("VAT Amt", 120, HorizontalAlignment.Right)
                     MastList.Columns.Add("Import Tax", 120, HorizontalAlignment.Right)
-                    If ReportState.Comp_EnableCess Or CompanyOptions.EnableCess Then MastList.Columns.Add("Cess Amt", 100, HorizontalAlignment.Right)
-                    If ReportState.Comp_EnableACess Or CompanyOptions.EnableAddCess Then MastList.Columns.Add("Acess Amt", 100, HorizontalAlignment.Right)
+                    If ReportState.Comp_EnableCess Or GstInfoSettings.EnableCess Then MastList.Columns.Add("Cess Amt", 100, HorizontalAlignment.Right)
+                    If ReportState.Comp_EnableACess Or GstInfoSettings.EnableAddCess Then MastList.Columns.Add("Acess Amt", 100, HorizontalAlignment.Right)
                     MastList.Columns.Add("Other Amt", 100, HorizontalAlignment.Right)
                 Else
                     MastList.Columns.Add("Taxable Amount", 100, HorizontalAlignment.Right)
@@ -116,8 +116,8 @@ Partial Public Class AccRepModule
                     Else
                         MastList.Columns.Add("SGST Amt", 100, HorizontalAlignment.Right)
                     End If
-                    If ReportState.Comp_EnableCess Or CompanyOptions.EnableCess Then MastList.Columns.Add("Cess Amt", 100, HorizontalAlignment.Right)
-                    If ReportState.Comp_EnableACess Or CompanyOptions.EnableAddCess Then MastList.Columns.Add("Acess Amt", 100, HorizontalAlignment.Right)
+                    If ReportState.Comp_EnableCess Or GstInfoSettings.EnableCess Then MastList.Columns.Add("Cess Amt", 100, HorizontalAlignment.Right)
+                    If ReportState.Comp_EnableACess Or GstInfoSettings.EnableAddCess Then MastList.Columns.Add("Acess Amt", 100, HorizontalAlignment.Right)
                     MastList.Columns.Add("Other Amt", 100, HorizontalAlignment.Right)
                 End If
 
@@ -225,7 +225,7 @@ Partial Public Class AccRepModule
             Else
                 ' The series name is resolved with voucher type 9, so the captions and field count
                 ' come from the sales series, even when returns are included.
-                _voucherSeriesConfig = ConfigRepository.LoadVoucherSeriesConfig(Masters.MasterSeriesName2Code(ReportFilters.Item(5), 9), "OptionalWindow", 0)
+                _voucherSeriesConfig = Configuration.LoadVoucherSeriesConfig(MasterData.MasterSeriesName2Code(ReportFilters.Item(5), 9), "OptionalWindow", 0)
                 If _voucherSeriesConfig.OptFld = 1 Then
                     BlnOpOne = True
                 ElseIf _voucherSeriesConfig.OptFld = 2 Then
@@ -662,20 +662,20 @@ Partial Public Class AccRepModule
             If ReportFilters.Item(5) = "--All Series--" Then
                 strSaleProfit = strSaleProfit & ""
             Else
-                strSaleProfit = strSaleProfit & " and seriescode = " & Masters.MasterSeriesName2Code(ReportFilters.Item(5), 9) & "  "
+                strSaleProfit = strSaleProfit & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(5), 9) & "  "
             End If
         Else
             strSaleProfit = strSaleProfit & "  and vchtype in (9,3)  "
             If ReportFilters.Item(5) = "--All Series--" Then
                 strSaleProfit = strSaleProfit & ""
             Else
-                strSaleProfit = strSaleProfit & " and seriescode in ( " & Masters.MasterSeriesName2Code(ReportFilters.Item(5), 9) & "," & Masters.MasterSeriesName2Code(ReportFilters.Item(5), 3) & "  )  "
+                strSaleProfit = strSaleProfit & " and seriescode in ( " & MasterData.MasterSeriesName2Code(ReportFilters.Item(5), 9) & "," & MasterData.MasterSeriesName2Code(ReportFilters.Item(5), 3) & "  )  "
             End If
 
         End If
 
         If ReportFilters.Item(0) = "ONE" Then
-            strSaleProfit = strSaleProfit & " and V80 in (" & Masters.MasterName2Code(ReportFilters.Item(2), 2, 0) & ")"
+            strSaleProfit = strSaleProfit & " and V80 in (" & MasterData.MasterName2Code(ReportFilters.Item(2), 2, 0) & ")"
         ElseIf ReportFilters.Item(0) = "ALL" Then
         ElseIf ReportFilters.Item(0) = "GROUP" Then
             ' The appended -1 ends the list returned by CheckGroup. If the group list is empty,
@@ -686,13 +686,13 @@ Partial Public Class AccRepModule
             ' comma-separated list of codes, or the query fails.
             strSaleProfit = strSaleProfit & " and V80 in (" & ReportState.TempSelectedAccount & ")"
         ElseIf ReportFilters.Item(0) = "CATEGORY" Then
-            strSaleProfit = strSaleProfit & " and V80 in (select mastercode from mastercategory where catecode=" & Masters.MasterName2Code(ReportFilters.Item(2), 101, 0) & ")"
+            strSaleProfit = strSaleProfit & " and V80 in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters.Item(2), 101, 0) & ")"
         End If
         If ReportFilters.Item(3) = "ONE" Then
             ' The sales type is matched on tran1.v3 through the voucher header, because tran2
             ' lines are filtered by vchcode here. The cancelled branch at 719 compares v3 on tran1
             ' directly.
-            strSaleProfit = strSaleProfit & " and vchcode in (select vchcode from tran1 where  v3 in (" & Masters.MasterName2Code(ReportFilters.Item(4), 13, 0) & ")) "
+            strSaleProfit = strSaleProfit & " and vchcode in (select vchcode from tran1 where  v3 in (" & MasterData.MasterName2Code(ReportFilters.Item(4), 13, 0) & ")) "
         End If
         If ReportFilters.Item(12) = "N" Then
             strSaleProfit = strSaleProfit & " and srno =1 "
@@ -777,10 +777,10 @@ Partial Public Class AccRepModule
             If ReportFilters.Item(5) = "--All Series--" Then
                 strSaleProfit = strSaleProfit & ""
             Else
-                strSaleProfit = strSaleProfit & " and seriescode = " & Masters.MasterSeriesName2Code(ReportFilters.Item(5), 9) & "  "
+                strSaleProfit = strSaleProfit & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(5), 9) & "  "
             End If
             If ReportFilters.Item(0) = "ONE" Then
-                strSaleProfit = strSaleProfit & " and V1 in (" & Masters.MasterName2Code(ReportFilters.Item(2), 2, 0) & ")"
+                strSaleProfit = strSaleProfit & " and V1 in (" & MasterData.MasterName2Code(ReportFilters.Item(2), 2, 0) & ")"
             ElseIf ReportFilters.Item(0) = "ALL" Then
             ElseIf ReportFilters.Item(0) = "GROUP" Then
                 ' The group clause here works the same way as the one at 623, but matches on
@@ -789,9 +789,9 @@ Partial Public Class AccRepModule
             ElseIf ReportFilters.Item(0) = "SELECTED" Then
                 strSaleProfit = strSaleProfit & " and V1 in (" & ReportState.TempSelectedAccount & ")"
             ElseIf ReportFilters.Item(0) = "CATEGORY" Then
-                strSaleProfit = strSaleProfit & " and V1 in (select mastercode from mastercategory where catecode=" & Masters.MasterName2Code(ReportFilters.Item(2), 101, 0) & ")"
+                strSaleProfit = strSaleProfit & " and V1 in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters.Item(2), 101, 0) & ")"
             End If
-            If ReportFilters.Item(3) = "ONE" Then strSaleProfit = strSaleProfit & " and v3 in (" & Masters.MasterName2Code(ReportFilters.Item(4), 13, 0) & ") "
+            If ReportFilters.Item(3) = "ONE" Then strSaleProfit = strSaleProfit & " and v3 in (" & MasterData.MasterName2Code(ReportFilters.Item(4), 13, 0) & ") "
         End If
         ' The ORDER BY keeps every row of one voucher adjacent and puts srno 1 before the other
         ' lines of that voucher. The loop below detects a new voucher only by comparing vchcode
@@ -801,7 +801,7 @@ Partial Public Class AccRepModule
         Dim DataSet As New ADODB.Recordset
         ' The loop and the progress bar rely on RecordCount being a real count. A cursor that
         ' reports -1 would skip every row.
-        DataSet = QueryExecutor2.RunSqlQueryReturn(strSaleProfit, 1)
+        DataSet = QueryExecutor.RunSqlQueryReturn(strSaleProfit, 1)
         ProgressCounter = 1
 
         stramt = ""
@@ -902,14 +902,14 @@ Partial Public Class AccRepModule
                     ' one read, while the amount is the sum of v3 over all of them.
                     If ReportFilters.Item(13) = "Y" And DataSet.Fields("Srno").Value = 1 Then
                         If Not IsDBNull(DataSet.Fields("OtherAmt5").Value) Then
-                            othamt = FormatAmount2(DataSet.Fields("OtherAmt5").Value, CompanyInfo2.CurrencyDecimalPlace)
+                            othamt = FormatAmount2(DataSet.Fields("OtherAmt5").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         End If
 
                         ' The vchcode comes from the recordset and is pasted into the SQL text as
                         ' a number.
                         stramt = "select mastercode1,(select name from master1 where code=tran2.mastercode1) as salesaccount,sum(v3)  as salesamt from tran2 where vchcode=" & DataSet.Fields("vchcode").Value & "  and trantype=0 and mastercode1 in (select code from master1 where parentgrp =123)  group by mastercode1"
 
-                        DataSetAcc = QueryExecutor2.RunSqlQueryReturn(stramt, 1)
+                        DataSetAcc = QueryExecutor.RunSqlQueryReturn(stramt, 1)
                         If DataSetAcc.RecordCount > 0 Then
                             Do While Not DataSetAcc.EOF
                                 If Not IsDBNull(DataSetAcc.Fields("salesaccount").Value) Then
@@ -923,7 +923,7 @@ Partial Public Class AccRepModule
                             Loop
                         End If
                         stramt = "select mastercode1,(select name from master1 where code=tran2.mastercode1) as taxaccount,sum(v3) as taxamount from tran2 where vchcode=" & DataSet.Fields("vchcode").Value & "  and trantype=0 and mastercode1 in (select code from master1 where parentgrp =118) group by mastercode1"
-                        DataSetAcc = QueryExecutor2.RunSqlQueryReturn(stramt, 1)
+                        DataSetAcc = QueryExecutor.RunSqlQueryReturn(stramt, 1)
                         If DataSetAcc.RecordCount > 0 Then
 
                             Do While Not DataSetAcc.EOF
@@ -947,7 +947,7 @@ Partial Public Class AccRepModule
                     If ReportFilters.Item(14) = "Y" Then
 
                         Dim rst As New ADODB.Recordset
-                        rst = QueryExecutor2.RunSqlQueryReturn("select * ,(select v14 from master1 as m where m.code=" & SeriesCode & ") as noofop from vchotherinfo as m where m.vchcode=" & Vchcode & "", 1)
+                        rst = QueryExecutor.RunSqlQueryReturn("select * ,(select v14 from master1 as m where m.code=" & SeriesCode & ") as noofop from vchotherinfo as m where m.vchcode=" & Vchcode & "", 1)
                         reccnt = 0
                         valReccnt = 0
                         OPToD = ""
@@ -994,9 +994,9 @@ Partial Public Class AccRepModule
                                 ' for each row, so only the last row's text is shown.
                                 For reccnt = 1 To valReccnt
                                     If reccnt = 1 Then
-                                        OPToD = Masters.MasterOptFldCode2Name(rst.Fields("op" & reccnt & "").Value)
+                                        OPToD = MasterData.MasterOptFldCode2Name(rst.Fields("op" & reccnt & "").Value)
                                     Else
-                                        OPToD = OPToD & " , " & Masters.MasterOptFldCode2Name(rst.Fields("op" & reccnt & "").Value)
+                                        OPToD = OPToD & " , " & MasterData.MasterOptFldCode2Name(rst.Fields("op" & reccnt & "").Value)
                                     End If
                                 Next
                                 rst.MoveNext()
@@ -1178,7 +1178,7 @@ Partial Public Class AccRepModule
                     ' The quantity cell uses QtyDecimal places, but its footer is rounded to 2
                     ' places. The footer adds the quantity on every line, with no voucher-change
                     ' check, because each line is a separate item.
-                    ListViews(cnt) = adjDblStrin(DataSet.Fields("qty").Value, AppSettings.QtyDecimal)
+                    ListViews(cnt) = adjDblStrin(DataSet.Fields("qty").Value, InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
                     Throw_Total_Footer(cnt) = FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + CDbl(DataSet.Fields("qty").Value), 2)
                     cnt = cnt + 1
@@ -1187,7 +1187,7 @@ Partial Public Class AccRepModule
                         cnt = cnt + 1
                     End If
                     If ReportFilters.Item(19) = "Y" Then
-                        If AppSettings.EnableItemWiseDiscount = True Then
+                        If InventorySettings.EnableItemWiseDiscount = True Then
                             If Not IsDBNull(DataSet.Fields("disfields").Value) Then
                                 ListViews(cnt) = ""
                                 ' disfields (v1 of the master at v82) gives how many discount
@@ -1204,7 +1204,7 @@ Partial Public Class AccRepModule
                                 cnt = cnt + 1
                             End If
                         End If
-                        If AppSettings.EnableItemWiseMarkup Then
+                        If InventorySettings.EnableItemWiseMarkup Then
                             If Not IsDBNull(DataSet.Fields("markfields").Value) Then
                                 ListViews(cnt) = ""
                                 ' markfields (v1 of the master at v83) works the same way for
@@ -1224,7 +1224,7 @@ Partial Public Class AccRepModule
 
                     ' The Rate column shows netamount (v43), formatted to the company's currency
                     ' decimal places.
-                    ListViews(cnt) = FormatAmount2(DataSet.Fields("netamount").Value, CompanyInfo2.CurrencyDecimalPlace)
+                    ListViews(cnt) = FormatAmount2(DataSet.Fields("netamount").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     cnt = cnt + 1
                 End If
                 If TotalMoreThanTwoLedger = True Then
@@ -1235,7 +1235,7 @@ Partial Public Class AccRepModule
                         ' on.
                         If ReportState.Comp_Country = "Pakistan" Then
                             If Not IsDBNull(DataSet.Fields("TotalTaxableAmt").Value) Then
-                                ListViews(cnt) = FormatAmount2(DataSet.Fields("TotalTaxableAmt").Value, CompanyInfo2.CurrencyDecimalPlace)
+                                ListViews(cnt) = FormatAmount2(DataSet.Fields("TotalTaxableAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Not Vchcode = DataSet.Fields("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
                                     Throw_Total_Footer(cnt) = FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + CDbl(DataSet.Fields("TotalTaxableAmt").Value), 2)
@@ -1243,7 +1243,7 @@ Partial Public Class AccRepModule
                             End If
                             cnt = cnt + 1
                             If Not IsDBNull(DataSet.Fields("TotalSgstAmt").Value) Then
-                                ListViews(cnt) = FormatAmount2(DataSet.Fields("TotalSgstAmt").Value, CompanyInfo2.CurrencyDecimalPlace)
+                                ListViews(cnt) = FormatAmount2(DataSet.Fields("TotalSgstAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Not Vchcode = DataSet.Fields("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
                                     Throw_Total_Footer(cnt) = FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + CDbl(DataSet.Fields("TotalSgstAmt").Value), 2)
@@ -1291,7 +1291,7 @@ Partial Public Class AccRepModule
                             ' Amt" and "Import Tax" added at 80.
                             If ReportState.Comp_Country <> "India" Then
                                 If Not IsDBNull(DataSet.Fields("TotalTaxableAmt").Value) Then
-                                    ListViews(cnt) = FormatAmount2(DataSet.Fields("TotalTaxableAmt").Value, CompanyInfo2.CurrencyDecimalPlace)
+                                    ListViews(cnt) = FormatAmount2(DataSet.Fields("TotalTaxableAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Not Vchcode = DataSet.Fields("Vchcode").Value Then
                                         If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
                                         Throw_Total_Footer(cnt) = FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + CDbl(DataSet.Fields("TotalTaxableAmt").Value), 2)
@@ -1299,7 +1299,7 @@ Partial Public Class AccRepModule
                                 End If
                                 cnt = cnt + 1
                                 If Not IsDBNull(DataSet.Fields("TotalSgstAmt").Value) Then
-                                    ListViews(cnt) = FormatAmount2(DataSet.Fields("TotalSgstAmt").Value, CompanyInfo2.CurrencyDecimalPlace)
+                                    ListViews(cnt) = FormatAmount2(DataSet.Fields("TotalSgstAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Not Vchcode = DataSet.Fields("Vchcode").Value Then
                                         If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
                                         Throw_Total_Footer(cnt) = FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + CDbl(DataSet.Fields("TotalSgstAmt").Value), 2)
@@ -1307,16 +1307,16 @@ Partial Public Class AccRepModule
                                 End If
                                 cnt = cnt + 1
                                 If Not IsDBNull(DataSet.Fields("TotalIgstAmt").Value) Then
-                                    ListViews(cnt) = FormatAmount2(DataSet.Fields("TotalIgstAmt").Value, CompanyInfo2.CurrencyDecimalPlace)
+                                    ListViews(cnt) = FormatAmount2(DataSet.Fields("TotalIgstAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Not Vchcode = DataSet.Fields("Vchcode").Value Then
                                         If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
                                         Throw_Total_Footer(cnt) = FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + CDbl(DataSet.Fields("TotalIgstAmt").Value), 2)
                                     End If
                                 End If
                                 cnt = cnt + 1
-                                If ReportState.Comp_EnableCess Or CompanyOptions.EnableCess Then
+                                If ReportState.Comp_EnableCess Or GstInfoSettings.EnableCess Then
                                     If Not IsDBNull(DataSet.Fields("TotalCessAmt").Value) Then
-                                        ListViews(cnt) = FormatAmount2(DataSet.Fields("TotalCessAmt").Value, CompanyInfo2.CurrencyDecimalPlace)
+                                        ListViews(cnt) = FormatAmount2(DataSet.Fields("TotalCessAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                         If Not Vchcode = DataSet.Fields("Vchcode").Value Then
                                             If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
                                             Throw_Total_Footer(cnt) = FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + CDbl(DataSet.Fields("TotalCessAmt").Value), 2)
@@ -1324,9 +1324,9 @@ Partial Public Class AccRepModule
                                     End If
                                     cnt = cnt + 1
                                 End If
-                                If ReportState.Comp_EnableACess Or CompanyOptions.EnableAddCess Then
+                                If ReportState.Comp_EnableACess Or GstInfoSettings.EnableAddCess Then
                                     If Not IsDBNull(DataSet.Fields("TotalAcessAmt").Value) Then
-                                        ListViews(cnt) = FormatAmount2(DataSet.Fields("TotalAcessAmt").Value, CompanyInfo2.CurrencyDecimalPlace)
+                                        ListViews(cnt) = FormatAmount2(DataSet.Fields("TotalAcessAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                         If Not Vchcode = DataSet.Fields("Vchcode").Value Then
                                             If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
                                             Throw_Total_Footer(cnt) = FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + CDbl(DataSet.Fields("TotalAcessAmt").Value), 2)
@@ -1353,7 +1353,7 @@ Partial Public Class AccRepModule
                                 cnt = cnt + 1
                             Else
                                 If Not IsDBNull(DataSet.Fields("TotalTaxableAmt").Value) Then
-                                    ListViews(cnt) = FormatAmount2(DataSet.Fields("TotalTaxableAmt").Value, CompanyInfo2.CurrencyDecimalPlace)
+                                    ListViews(cnt) = FormatAmount2(DataSet.Fields("TotalTaxableAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Not Vchcode = DataSet.Fields("Vchcode").Value Then
                                         If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
                                         Throw_Total_Footer(cnt) = FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + CDbl(DataSet.Fields("TotalTaxableAmt").Value), 2)
@@ -1361,7 +1361,7 @@ Partial Public Class AccRepModule
                                 End If
                                 cnt = cnt + 1
                                 If Not IsDBNull(DataSet.Fields("TotalIgstAmt").Value) Then
-                                    ListViews(cnt) = FormatAmount2(DataSet.Fields("TotalIgstAmt").Value, CompanyInfo2.CurrencyDecimalPlace)
+                                    ListViews(cnt) = FormatAmount2(DataSet.Fields("TotalIgstAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Not Vchcode = DataSet.Fields("Vchcode").Value Then
                                         If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
                                         Throw_Total_Footer(cnt) = FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + CDbl(DataSet.Fields("TotalIgstAmt").Value), 2)
@@ -1369,7 +1369,7 @@ Partial Public Class AccRepModule
                                 End If
                                 cnt = cnt + 1
                                 If Not IsDBNull(DataSet.Fields("TotalCgstAmt").Value) Then
-                                    ListViews(cnt) = FormatAmount2(DataSet.Fields("TotalCgstAmt").Value, CompanyInfo2.CurrencyDecimalPlace)
+                                    ListViews(cnt) = FormatAmount2(DataSet.Fields("TotalCgstAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Not Vchcode = DataSet.Fields("Vchcode").Value Then
                                         If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
                                         Throw_Total_Footer(cnt) = FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + CDbl(DataSet.Fields("TotalCgstAmt").Value), 2)
@@ -1377,16 +1377,16 @@ Partial Public Class AccRepModule
                                 End If
                                 cnt = cnt + 1
                                 If Not IsDBNull(DataSet.Fields("TotalSgstAmt").Value) Then
-                                    ListViews(cnt) = FormatAmount2(DataSet.Fields("TotalSgstAmt").Value, CompanyInfo2.CurrencyDecimalPlace)
+                                    ListViews(cnt) = FormatAmount2(DataSet.Fields("TotalSgstAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Not Vchcode = DataSet.Fields("Vchcode").Value Then
                                         If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
                                         Throw_Total_Footer(cnt) = FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + CDbl(DataSet.Fields("TotalSgstAmt").Value), 2)
                                     End If
                                 End If
                                 cnt = cnt + 1
-                                If ReportState.Comp_EnableCess Or CompanyOptions.EnableCess Then
+                                If ReportState.Comp_EnableCess Or GstInfoSettings.EnableCess Then
                                     If Not IsDBNull(DataSet.Fields("TotalCessAmt").Value) Then
-                                        ListViews(cnt) = FormatAmount2(DataSet.Fields("TotalCessAmt").Value, CompanyInfo2.CurrencyDecimalPlace)
+                                        ListViews(cnt) = FormatAmount2(DataSet.Fields("TotalCessAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                         If Not Vchcode = DataSet.Fields("Vchcode").Value Then
                                             If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
                                             Throw_Total_Footer(cnt) = FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + CDbl(DataSet.Fields("TotalCessAmt").Value), 2)
@@ -1394,9 +1394,9 @@ Partial Public Class AccRepModule
                                     End If
                                     cnt = cnt + 1
                                 End If
-                                If ReportState.Comp_EnableACess Or CompanyOptions.EnableAddCess Then
+                                If ReportState.Comp_EnableACess Or GstInfoSettings.EnableAddCess Then
                                     If Not IsDBNull(DataSet.Fields("TotalAcessAmt").Value) Then
-                                        ListViews(cnt) = FormatAmount2(DataSet.Fields("TotalAcessAmt").Value, CompanyInfo2.CurrencyDecimalPlace)
+                                        ListViews(cnt) = FormatAmount2(DataSet.Fields("TotalAcessAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                         If Not Vchcode = DataSet.Fields("Vchcode").Value Then
                                             If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
                                             Throw_Total_Footer(cnt) = FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + CDbl(DataSet.Fields("TotalAcessAmt").Value), 2)
@@ -1438,7 +1438,7 @@ Partial Public Class AccRepModule
                             cnt = cnt + 1
                         End If
                         If Not IsDBNull(totalamt) Then
-                            ListViews(cnt) = FormatAmount2(totalamt, CompanyInfo2.CurrencyDecimalPlace)
+                            ListViews(cnt) = FormatAmount2(totalamt, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
                             Throw_Total_Footer(cnt) = FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + totalamt, 2)
 
@@ -1455,7 +1455,7 @@ Partial Public Class AccRepModule
                             cnt = cnt + 1
                         End If
                         If Not IsDBNull(taxamt) Then
-                            ListViews(cnt) = FormatAmount2(taxamt, CompanyInfo2.CurrencyDecimalPlace)
+                            ListViews(cnt) = FormatAmount2(taxamt, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
                             Throw_Total_Footer(cnt) = FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + taxamt, 2)
                             cnt = cnt + 1
@@ -1484,129 +1484,129 @@ Partial Public Class AccRepModule
                 End If
                 If BlnOpOne Then
                     If Not IsDBNull(DataSet.Fields("opf1").Value) Then
-                        ListViews(cnt) = Masters.MasterOptFldCode2Name(DataSet.Fields("opf1").Value)
+                        ListViews(cnt) = MasterData.MasterOptFldCode2Name(DataSet.Fields("opf1").Value)
                     End If
                     cnt = cnt + 1
                 End If
                 If BlnOpTwo Then
                     If Not IsDBNull(DataSet.Fields("opf2").Value) Then
-                        ListViews(cnt) = Masters.MasterOptFldCode2Name(DataSet.Fields("opf2").Value)
+                        ListViews(cnt) = MasterData.MasterOptFldCode2Name(DataSet.Fields("opf2").Value)
                     End If
                     cnt = cnt + 1
                 End If
                 If BlnOpThr Then
                     If Not IsDBNull(DataSet.Fields("opf3").Value) Then
-                        ListViews(cnt) = Masters.MasterOptFldCode2Name(DataSet.Fields("opf3").Value)
+                        ListViews(cnt) = MasterData.MasterOptFldCode2Name(DataSet.Fields("opf3").Value)
                     End If
                     cnt = cnt + 1
                 End If
                 If BlnOpFor Then
                     If Not IsDBNull(DataSet.Fields("opf4").Value) Then
-                        ListViews(cnt) = Masters.MasterOptFldCode2Name(DataSet.Fields("opf4").Value)
+                        ListViews(cnt) = MasterData.MasterOptFldCode2Name(DataSet.Fields("opf4").Value)
                     End If
                     cnt = cnt + 1
                 End If
                 If BlnOpFiv Then
                     If Not IsDBNull(DataSet.Fields("opf5").Value) Then
-                        ListViews(cnt) = Masters.MasterOptFldCode2Name(DataSet.Fields("opf5").Value)
+                        ListViews(cnt) = MasterData.MasterOptFldCode2Name(DataSet.Fields("opf5").Value)
                     End If
                     cnt = cnt + 1
                 End If
                 If BlnOpSix Then
                     If Not IsDBNull(DataSet.Fields("opf6").Value) Then
-                        ListViews(cnt) = Masters.MasterOptFldCode2Name(DataSet.Fields("opf6").Value)
+                        ListViews(cnt) = MasterData.MasterOptFldCode2Name(DataSet.Fields("opf6").Value)
                     End If
                     cnt = cnt + 1
                 End If
                 If BlnOpSev Then
                     If Not IsDBNull(DataSet.Fields("opf7").Value) Then
-                        ListViews(cnt) = Masters.MasterOptFldCode2Name(DataSet.Fields("opf7").Value)
+                        ListViews(cnt) = MasterData.MasterOptFldCode2Name(DataSet.Fields("opf7").Value)
                     End If
                     cnt = cnt + 1
                 End If
                 If BlnOpEig Then
                     If Not IsDBNull(DataSet.Fields("opf8").Value) Then
-                        ListViews(cnt) = Masters.MasterOptFldCode2Name(DataSet.Fields("opf8").Value)
+                        ListViews(cnt) = MasterData.MasterOptFldCode2Name(DataSet.Fields("opf8").Value)
                     End If
                     cnt = cnt + 1
                 End If
                 If BlnOpNine Then
                     If Not IsDBNull(DataSet.Fields("opf9").Value) Then
-                        ListViews(cnt) = Masters.MasterOptFldCode2Name(DataSet.Fields("opf9").Value)
+                        ListViews(cnt) = MasterData.MasterOptFldCode2Name(DataSet.Fields("opf9").Value)
                     End If
                     cnt = cnt + 1
                 End If
                 If BlnOpTen Then
                     If Not IsDBNull(DataSet.Fields("opf10").Value) Then
-                        ListViews(cnt) = Masters.MasterOptFldCode2Name(DataSet.Fields("opf10").Value)
+                        ListViews(cnt) = MasterData.MasterOptFldCode2Name(DataSet.Fields("opf10").Value)
                     End If
                     cnt = cnt + 1
                 End If
 
                 If BlnOpEleven Then
                     If Not IsDBNull(DataSet.Fields("opf11").Value) Then
-                        ListViews(cnt) = Masters.MasterOptFldCode2Name(DataSet.Fields("opf11").Value)
+                        ListViews(cnt) = MasterData.MasterOptFldCode2Name(DataSet.Fields("opf11").Value)
                     End If
                     cnt = cnt + 1
                 End If
                 If BlnOpTwelve Then
                     If Not IsDBNull(DataSet.Fields("opf12").Value) Then
-                        ListViews(cnt) = Masters.MasterOptFldCode2Name(DataSet.Fields("opf12").Value)
+                        ListViews(cnt) = MasterData.MasterOptFldCode2Name(DataSet.Fields("opf12").Value)
                     End If
                     cnt = cnt + 1
                 End If
                 If BlnOpThirteen Then
                     If Not IsDBNull(DataSet.Fields("opf13").Value) Then
-                        ListViews(cnt) = Masters.MasterOptFldCode2Name(DataSet.Fields("opf13").Value)
+                        ListViews(cnt) = MasterData.MasterOptFldCode2Name(DataSet.Fields("opf13").Value)
                     End If
                     cnt = cnt + 1
                 End If
 
                 If BlnOpFourteen Then
                     If Not IsDBNull(DataSet.Fields("opf14").Value) Then
-                        ListViews(cnt) = Masters.MasterOptFldCode2Name(DataSet.Fields("opf14").Value)
+                        ListViews(cnt) = MasterData.MasterOptFldCode2Name(DataSet.Fields("opf14").Value)
                     End If
                     cnt = cnt + 1
                 End If
 
                 If BlnOpFifteen Then
                     If Not IsDBNull(DataSet.Fields("opf15").Value) Then
-                        ListViews(cnt) = Masters.MasterOptFldCode2Name(DataSet.Fields("opf15").Value)
+                        ListViews(cnt) = MasterData.MasterOptFldCode2Name(DataSet.Fields("opf15").Value)
                     End If
                     cnt = cnt + 1
                 End If
 
                 If BlnOpSixteen Then
                     If Not IsDBNull(DataSet.Fields("opf16").Value) Then
-                        ListViews(cnt) = Masters.MasterOptFldCode2Name(DataSet.Fields("opf16").Value)
+                        ListViews(cnt) = MasterData.MasterOptFldCode2Name(DataSet.Fields("opf16").Value)
                     End If
                     cnt = cnt + 1
                 End If
 
                 If BlnOpSeventeen Then
                     If Not IsDBNull(DataSet.Fields("opf17").Value) Then
-                        ListViews(cnt) = Masters.MasterOptFldCode2Name(DataSet.Fields("opf17").Value)
+                        ListViews(cnt) = MasterData.MasterOptFldCode2Name(DataSet.Fields("opf17").Value)
                     End If
                     cnt = cnt + 1
                 End If
 
                 If BlnOpEighteen Then
                     If Not IsDBNull(DataSet.Fields("opf18").Value) Then
-                        ListViews(cnt) = Masters.MasterOptFldCode2Name(DataSet.Fields("opf18").Value)
+                        ListViews(cnt) = MasterData.MasterOptFldCode2Name(DataSet.Fields("opf18").Value)
                     End If
                     cnt = cnt + 1
                 End If
 
                 If BlnOpNineteen Then
                     If Not IsDBNull(DataSet.Fields("opf19").Value) Then
-                        ListViews(cnt) = Masters.MasterOptFldCode2Name(DataSet.Fields("opf19").Value)
+                        ListViews(cnt) = MasterData.MasterOptFldCode2Name(DataSet.Fields("opf19").Value)
                     End If
                     cnt = cnt + 1
                 End If
 
                 If BlnOpTwenty Then
                     If Not IsDBNull(DataSet.Fields("opf20").Value) Then
-                        ListViews(cnt) = Masters.MasterOptFldCode2Name(DataSet.Fields("opf20").Value)
+                        ListViews(cnt) = MasterData.MasterOptFldCode2Name(DataSet.Fields("opf20").Value)
                     End If
                     cnt = cnt + 1
                 End If
@@ -1638,7 +1638,7 @@ Partial Public Class AccRepModule
         If ReportFilters.Item(14) = "Y" Then
 
             Dim rst As New ADODB.Recordset
-            rst = QueryExecutor2.RunSqlQueryReturn("select * ,(select v14 from master1 as m where m.code=" & SeriesCode & ") as noofop from vchotherinfo as m where m.vchcode=" & Vchcode & "", 1)
+            rst = QueryExecutor.RunSqlQueryReturn("select * ,(select v14 from master1 as m where m.code=" & SeriesCode & ") as noofop from vchotherinfo as m where m.vchcode=" & Vchcode & "", 1)
             reccnt = 0
             valReccnt = 0
             OPToD = ""
@@ -1682,9 +1682,9 @@ Partial Public Class AccRepModule
                     ' last vchotherinfo row's text remains.
                     For reccnt = 1 To valReccnt
                         If reccnt = 1 Then
-                            OPToD = Masters.MasterOptFldCode2Name(rst.Fields("op" & reccnt & "").Value)
+                            OPToD = MasterData.MasterOptFldCode2Name(rst.Fields("op" & reccnt & "").Value)
                         Else
-                            OPToD = OPToD & " , " & Masters.MasterOptFldCode2Name(rst.Fields("op" & reccnt & "").Value)
+                            OPToD = OPToD & " , " & MasterData.MasterOptFldCode2Name(rst.Fields("op" & reccnt & "").Value)
                         End If
                     Next
                     rst.MoveNext()

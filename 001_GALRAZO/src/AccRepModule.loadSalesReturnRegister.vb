@@ -199,19 +199,19 @@ Partial Public Class AccRepModule
             SqlStr = SqlStr & ""
         Else
             ' The series name is turned into a single code and compared with =.
-            SqlStr = SqlStr & " and seriescode = " & AppGlobals.Masters.MasterSeriesName2Code(ReportFilters(5), 3) & "  "
+            SqlStr = SqlStr & " and seriescode = " & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters(5), 3) & "  "
         End If
 
         ' Every account scope applies the same sales type condition on v3 when filter 3 is ONE.
         ' Only the v1 condition differs.
         If ReportFilters(0) = "ONE" Then
-            SqlStr = SqlStr & " and v1 in (" & AppGlobals.Masters.MasterName2Code(ReportFilters(2), 2, 0) & ")"
+            SqlStr = SqlStr & " and v1 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 2, 0) & ")"
             If ReportFilters(3) = "ONE" Then
-                SqlStr = SqlStr & " and v3 in (" & AppGlobals.Masters.MasterName2Code(ReportFilters(4), 13, 0) & ")"
+                SqlStr = SqlStr & " and v3 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 13, 0) & ")"
             End If
         ElseIf ReportFilters(0) = "ALL" Then
             If ReportFilters(3) = "ONE" Then
-                SqlStr = SqlStr & " and v3 in (" & AppGlobals.Masters.MasterName2Code(ReportFilters(4), 13, 0) & ")"
+                SqlStr = SqlStr & " and v3 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 13, 0) & ")"
             End If
         ElseIf ReportFilters(0) = "GROUP" Then
             ' The code list is closed with -1, so a group with no members still gives a valid IN
@@ -219,21 +219,21 @@ Partial Public Class AccRepModule
             ' comma, or its last code and the -1 would read as a subtraction.
             SqlStr = SqlStr & " and v1 in (" & GetGroupMemberCodes(ReportFilters(2), False) & "-1)"
             If ReportFilters(3) = "ONE" Then
-                SqlStr = SqlStr & " and v3 in (" & AppGlobals.Masters.MasterName2Code(ReportFilters(4), 13, 0) & ")"
+                SqlStr = SqlStr & " and v3 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 13, 0) & ")"
             End If
         ElseIf ReportFilters(0) = "SELECTED" Then
             ' TempSelectedAccount must be a non-empty comma-separated list of codes. An empty
             ' value gives IN (), which SQL Server rejects.
             SqlStr = SqlStr & " and v1 in (" & StockValuationReport.ReportState.TempSelectedAccount & ")"
             If ReportFilters(3) = "ONE" Then
-                SqlStr = SqlStr & " and v3 in (" & AppGlobals.Masters.MasterName2Code(ReportFilters(4), 13, 0) & ")"
+                SqlStr = SqlStr & " and v3 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 13, 0) & ")"
             End If
         ElseIf ReportFilters(0) = "CATEGORY" Then
             ' Category scope matches accounts through mastercategory rows for the chosen category
             ' code.
-            SqlStr = SqlStr & " and v1 in (select mastercode from mastercategory where catecode=" & AppGlobals.Masters.MasterName2Code(ReportFilters(2), 101, 0) & ")"
+            SqlStr = SqlStr & " and v1 in (select mastercode from mastercategory where catecode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 101, 0) & ")"
             If ReportFilters(3) = "ONE" Then
-                SqlStr = SqlStr & " and v3 in (" & AppGlobals.Masters.MasterName2Code(ReportFilters(4), 13, 0) & ")"
+                SqlStr = SqlStr & " and v3 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 13, 0) & ")"
             End If
         End If
 
@@ -246,7 +246,7 @@ Partial Public Class AccRepModule
         SqlStr = SqlStr & " ) as m order by dated,vchno,vchcode"
 
         RsMasterMain = New ADODB.Recordset
-        RsMasterMain = AppGlobals.QueryExecutor2.RunSqlQueryReturn(SqlStr, 1)
+        RsMasterMain = AppGlobals.QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
 
 
         ' Progress runs from 1 to RecordCount. For example, the 3rd of 12 vouchers gives 3 / 12 *
@@ -311,7 +311,7 @@ Partial Public Class AccRepModule
                     SqlItemInfo = SqlItemInfo & " from tran2 where vchtype=3 and mastercode2 > 0 and trantype=1 and vchcode=" & RsMasterMain.Fields("vchcode").Value & " "
                     Dim RsItemInfo As ADODB.Recordset
                     RsItemInfo = New ADODB.Recordset
-                    RsItemInfo = AppGlobals.QueryExecutor2.RunSqlQueryReturn(SqlItemInfo, 1)
+                    RsItemInfo = AppGlobals.QueryExecutor.RunSqlQueryReturn(SqlItemInfo, 1)
 
                     ' A voucher with no such lines, or a cancelled voucher, adds no item row.
                     If RsItemInfo.RecordCount > 0 And RsMasterMain.Fields("Cancelled").Value = 0 Then
@@ -350,7 +350,7 @@ Partial Public Class AccRepModule
                                 TmpCurCol = 0
 
                                 ' setting  OtherAmt
-                                tmpOtherAmt = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("OtherAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                tmpOtherAmt = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("OtherAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
                                 If StockValuationReport.ReportState.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
                                     TmpStrArr(0 + TmpCurCol) = FormatCompanyDate(RsMasterMain.Fields("dated").Value)
@@ -432,7 +432,7 @@ Partial Public Class AccRepModule
 
                                 ' The rate is shown with the item price decimals but added to the
                                 ' footer at 2 decimals, so the Rate total is a plain sum of rates.
-                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RsItemInfo.Fields("price").Value, AppGlobals.AppSettings.ItemPriceDecimal)
+                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RsItemInfo.Fields("price").Value, AppGlobals.InventorySettings.ItemPriceDecimal)
                                 If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
                                 Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + CDbl(RsItemInfo.Fields("price").Value), 2)
                                 TmpCurCol = TmpCurCol + 1
@@ -443,12 +443,12 @@ Partial Public Class AccRepModule
                                     If StockValuationReport.ReportState.Comp_Country <> "India" Then
                                         ' Outside India the three tax columns are Taxable, Tax and
                                         ' Other. Tax takes the summed SGST field.
-                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalTaxableAmt").Value), AppGlobals.AppSettings.ItemPriceDecimal)
+                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalTaxableAmt").Value), AppGlobals.InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
                                         Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + RecalculateBalance.Num(RsMasterMain.Fields("TotalTaxableAmt").Value), 2)
 
                                         TmpCurCol = TmpCurCol + 1
-                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalSgstAmt").Value), AppGlobals.AppSettings.ItemPriceDecimal)
+                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalSgstAmt").Value), AppGlobals.InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
                                         Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + RecalculateBalance.Num(RsMasterMain.Fields("TotalSgstAmt").Value), 2)
 
@@ -457,36 +457,36 @@ Partial Public Class AccRepModule
                                         ' Example: GrandTotal 1200 and OtherAmt 1180 give 20.
                                         TmpCgstSgstAmt = RsMasterMain.Fields("GrandTotal").Value - tmpOtherAmt
                                         If TmpCgstSgstAmt < 0 Then TmpCgstSgstAmt = TmpCgstSgstAmt
-                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(TmpCgstSgstAmt, AppGlobals.AppSettings.ItemPriceDecimal)
+                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(TmpCgstSgstAmt, AppGlobals.InventorySettings.ItemPriceDecimal)
 
                                         If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
                                         Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + TmpCgstSgstAmt, 2)
 
                                         TmpCurCol = TmpCurCol + 1
                                     Else
-                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalTaxableAmt").Value), AppGlobals.AppSettings.ItemPriceDecimal)
+                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalTaxableAmt").Value), AppGlobals.InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
                                         Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + RecalculateBalance.Num(RsMasterMain.Fields("TotalTaxableAmt").Value), 2)
 
                                         TmpCurCol = TmpCurCol + 1
-                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalIgstAmt").Value), AppGlobals.AppSettings.ItemPriceDecimal)
+                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalIgstAmt").Value), AppGlobals.InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
                                         Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + RecalculateBalance.Num(RsMasterMain.Fields("TotalIgstAmt").Value), 2)
 
                                         TmpCurCol = TmpCurCol + 1
-                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalCgstAmt").Value), AppGlobals.AppSettings.ItemPriceDecimal)
+                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalCgstAmt").Value), AppGlobals.InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
                                         Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + RecalculateBalance.Num(RsMasterMain.Fields("TotalCgstAmt").Value), 2)
 
                                         TmpCurCol = TmpCurCol + 1
-                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalSgstAmt").Value), AppGlobals.AppSettings.ItemPriceDecimal)
+                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalSgstAmt").Value), AppGlobals.InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
                                         Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + RecalculateBalance.Num(RsMasterMain.Fields("TotalSgstAmt").Value), 2)
 
                                         TmpCurCol = TmpCurCol + 1
                                         TmpCgstSgstAmt = RsMasterMain.Fields("GrandTotal").Value - tmpOtherAmt
                                         If TmpCgstSgstAmt < 0 Then TmpCgstSgstAmt = TmpCgstSgstAmt
-                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(TmpCgstSgstAmt, AppGlobals.AppSettings.ItemPriceDecimal)
+                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(TmpCgstSgstAmt, AppGlobals.InventorySettings.ItemPriceDecimal)
 
                                         If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
                                         Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + TmpCgstSgstAmt, 2)
@@ -499,7 +499,7 @@ Partial Public Class AccRepModule
 
                                 If ReportFilters(13) = "Y" Then
                                     If Not IsDBNull(RsMasterMain.Fields("salesaccount").Value) Then
-                                        TmpStrArr(0 + TmpCurCol) = AppGlobals.Masters.MasterCode2Name(RsMasterMain.Fields("salesaccount").Value)
+                                        TmpStrArr(0 + TmpCurCol) = AppGlobals.MasterData.MasterCode2Name(RsMasterMain.Fields("salesaccount").Value)
                                         TmpCurCol = TmpCurCol + 1
                                     Else
                                         TmpStrArr(0 + TmpCurCol) = ""
@@ -509,7 +509,7 @@ Partial Public Class AccRepModule
                                     If Not IsDBNull(RsMasterMain.Fields("salesamt").Value) Then
                                         ' The stored amount is negated for display and for the
                                         ' footer. Example: a stored -1000 shows as 1000.
-                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RsMasterMain.Fields("salesamt").Value * (-1), AppGlobals.AppSettings.ItemPriceDecimal)
+                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RsMasterMain.Fields("salesamt").Value * (-1), AppGlobals.InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
                                         Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + CDbl(RsMasterMain.Fields("salesamt").Value * (-1)), 2)
                                         TmpCurCol = TmpCurCol + 1
@@ -519,7 +519,7 @@ Partial Public Class AccRepModule
                                     End If
 
                                     If Not IsDBNull(RsMasterMain.Fields("taxaccount").Value) Then
-                                        TmpStrArr(0 + TmpCurCol) = AppGlobals.Masters.MasterCode2Name(RsMasterMain.Fields("taxaccount").Value)
+                                        TmpStrArr(0 + TmpCurCol) = AppGlobals.MasterData.MasterCode2Name(RsMasterMain.Fields("taxaccount").Value)
                                         TmpCurCol = TmpCurCol + 1
                                     Else
                                         TmpStrArr(0 + TmpCurCol) = ""
@@ -527,7 +527,7 @@ Partial Public Class AccRepModule
                                     End If
 
                                     If Not IsDBNull(RsMasterMain.Fields("taxamount").Value) Then
-                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RsMasterMain.Fields("taxamount").Value * (-1), AppGlobals.AppSettings.ItemPriceDecimal)
+                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RsMasterMain.Fields("taxamount").Value * (-1), AppGlobals.InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
                                         Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + CDbl(RsMasterMain.Fields("taxamount").Value * (-1)), 2)
                                         TmpCurCol = TmpCurCol + 1
@@ -654,7 +654,7 @@ Partial Public Class AccRepModule
                                     TmpCurCol = TmpCurCol + 1
                                 End If
 
-                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RsItemInfo.Fields("price").Value, AppGlobals.AppSettings.ItemPriceDecimal)
+                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RsItemInfo.Fields("price").Value, AppGlobals.InventorySettings.ItemPriceDecimal)
                                 If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
                                 Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + CDbl(RsItemInfo.Fields("price").Value), 2)
 
@@ -666,40 +666,40 @@ Partial Public Class AccRepModule
                                     If ReportFilters(11) = "Y" Then
                                         Dim TmpCgstSgstAmt As Double = 0
                                         If StockValuationReport.ReportState.Comp_Country <> "India" Then
-                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalTaxableAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalTaxableAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
                                             Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + RecalculateBalance.Num(RsMasterMain.Fields("TotalTaxableAmt").Value), 2)
                                             TmpCurCol = TmpCurCol + 1
-                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalSgstAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalSgstAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
                                             Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + RecalculateBalance.Num(RsMasterMain.Fields("TotalSgstAmt").Value), 2)
                                             TmpCurCol = TmpCurCol + 1
                                             TmpCgstSgstAmt = RsMasterMain.Fields("GrandTotal").Value - tmpOtherAmt
-                                            If TmpCgstSgstAmt < 0 Then TmpCgstSgstAmt = NumberToWords.FormatAmount(TmpCgstSgstAmt, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
-                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(TmpCgstSgstAmt, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            If TmpCgstSgstAmt < 0 Then TmpCgstSgstAmt = NumberToWords.FormatAmount(TmpCgstSgstAmt, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(TmpCgstSgstAmt, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
                                             Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + TmpCgstSgstAmt, 2)
                                             TmpCurCol = TmpCurCol + 1
                                         Else
-                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalTaxableAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalTaxableAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
                                             Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + RecalculateBalance.Num(RsMasterMain.Fields("TotalTaxableAmt").Value), 2)
                                             TmpCurCol = TmpCurCol + 1
-                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalIgstAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalIgstAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
                                             Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + RecalculateBalance.Num(RsMasterMain.Fields("TotalIgstAmt").Value), 2)
                                             TmpCurCol = TmpCurCol + 1
-                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalCgstAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalCgstAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
                                             Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + RecalculateBalance.Num(RsMasterMain.Fields("TotalCgstAmt").Value), 2)
                                             TmpCurCol = TmpCurCol + 1
-                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalSgstAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalSgstAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
                                             Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + RecalculateBalance.Num(RsMasterMain.Fields("TotalSgstAmt").Value), 2)
                                             TmpCurCol = TmpCurCol + 1
                                             TmpCgstSgstAmt = RsMasterMain.Fields("GrandTotal").Value - tmpOtherAmt
-                                            If TmpCgstSgstAmt < 0 Then TmpCgstSgstAmt = NumberToWords.FormatAmount(TmpCgstSgstAmt, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
-                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(TmpCgstSgstAmt, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            If TmpCgstSgstAmt < 0 Then TmpCgstSgstAmt = NumberToWords.FormatAmount(TmpCgstSgstAmt, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(TmpCgstSgstAmt, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
                                             Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + TmpCgstSgstAmt, 2)
                                             TmpCurCol = TmpCurCol + 1
@@ -707,7 +707,7 @@ Partial Public Class AccRepModule
                                     End If
                                     If ReportFilters(13) = "Y" Then
                                         If Not IsDBNull(RsMasterMain.Fields("salesaccount").Value) Then
-                                            TmpStrArr(0 + TmpCurCol) = AppGlobals.Masters.MasterCode2Name(RsMasterMain.Fields("salesaccount").Value)
+                                            TmpStrArr(0 + TmpCurCol) = AppGlobals.MasterData.MasterCode2Name(RsMasterMain.Fields("salesaccount").Value)
                                             TmpCurCol = TmpCurCol + 1
                                         Else
                                             TmpStrArr(0 + TmpCurCol) = ""
@@ -715,7 +715,7 @@ Partial Public Class AccRepModule
                                         End If
 
                                         If Not IsDBNull(RsMasterMain.Fields("salesamt").Value) Then
-                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RsMasterMain.Fields("salesamt").Value * (-1), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RsMasterMain.Fields("salesamt").Value * (-1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
                                             Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + CDbl(RsMasterMain.Fields("salesamt").Value * (-1)), 2)
                                             TmpCurCol = TmpCurCol + 1
@@ -725,7 +725,7 @@ Partial Public Class AccRepModule
                                         End If
 
                                         If Not IsDBNull(RsMasterMain.Fields("taxaccount").Value) Then
-                                            TmpStrArr(0 + TmpCurCol) = AppGlobals.Masters.MasterCode2Name(RsMasterMain.Fields("taxaccount").Value)
+                                            TmpStrArr(0 + TmpCurCol) = AppGlobals.MasterData.MasterCode2Name(RsMasterMain.Fields("taxaccount").Value)
                                             TmpCurCol = TmpCurCol + 1
                                         Else
                                             TmpStrArr(0 + TmpCurCol) = ""
@@ -733,7 +733,7 @@ Partial Public Class AccRepModule
                                         End If
 
                                         If Not IsDBNull(RsMasterMain.Fields("taxamount").Value) Then
-                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RsMasterMain.Fields("taxamount").Value * (-1), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RsMasterMain.Fields("taxamount").Value * (-1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
                                             Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + CDbl(RsMasterMain.Fields("taxamount").Value * (-1)), 2)
                                             TmpCurCol = TmpCurCol + 1
@@ -819,7 +819,7 @@ Partial Public Class AccRepModule
                         ' A NULL OtherAmt (no gstsummary rows) counts as 0, so Other Amt then
                         ' equals GrandTotal.
                         If Not IsDBNull(RsMasterMain.Fields("OtherAmt").Value) Then
-                            tmpOtherAmt = NumberToWords.FormatAmount(RsMasterMain.Fields("OtherAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                            tmpOtherAmt = NumberToWords.FormatAmount(RsMasterMain.Fields("OtherAmt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         End If
 
                         If StockValuationReport.ReportState.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
@@ -876,46 +876,46 @@ Partial Public Class AccRepModule
                         If ReportFilters(11) = "Y" Then
                             Dim TmpCgstSgstAmt As Double = 0
                             If StockValuationReport.ReportState.Comp_Country <> "India" Then
-                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalTaxableAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalTaxableAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
                                 Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + RecalculateBalance.Num(RsMasterMain.Fields("TotalTaxableAmt").Value), 2)
 
                                 TmpCurCol = TmpCurCol + 1
-                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalSgstAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalSgstAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
                                 Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + RecalculateBalance.Num(RsMasterMain.Fields("TotalSgstAmt").Value), 2)
 
                                 TmpCurCol = TmpCurCol + 1
                                 TmpCgstSgstAmt = RsMasterMain.Fields("GrandTotal").Value - tmpOtherAmt
-                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(TmpCgstSgstAmt, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(TmpCgstSgstAmt, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
                                 If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
                                 Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + TmpCgstSgstAmt, 2)
 
                                 TmpCurCol = TmpCurCol + 1
                             Else
-                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalTaxableAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalTaxableAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
                                 Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + RecalculateBalance.Num(RsMasterMain.Fields("TotalTaxableAmt").Value), 2)
 
                                 TmpCurCol = TmpCurCol + 1
-                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalIgstAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalIgstAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
                                 Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + RecalculateBalance.Num(RsMasterMain.Fields("TotalIgstAmt").Value), 2)
 
                                 TmpCurCol = TmpCurCol + 1
-                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalCgstAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalCgstAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
                                 Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + RecalculateBalance.Num(RsMasterMain.Fields("TotalCgstAmt").Value), 2)
 
                                 TmpCurCol = TmpCurCol + 1
-                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalSgstAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalSgstAmt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
                                 Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + RecalculateBalance.Num(RsMasterMain.Fields("TotalSgstAmt").Value), 2)
 
                                 TmpCurCol = TmpCurCol + 1
                                 TmpCgstSgstAmt = RsMasterMain.Fields("GrandTotal").Value - tmpOtherAmt
-                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(TmpCgstSgstAmt, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(TmpCgstSgstAmt, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
                                 If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
                                 Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + TmpCgstSgstAmt, 2)
@@ -928,7 +928,7 @@ Partial Public Class AccRepModule
 
                         If ReportFilters(13) = "Y" Then
                             If Not IsDBNull(RsMasterMain.Fields("salesaccount").Value) Then
-                                TmpStrArr(0 + TmpCurCol) = AppGlobals.Masters.MasterCode2Name(RsMasterMain.Fields("salesaccount").Value)
+                                TmpStrArr(0 + TmpCurCol) = AppGlobals.MasterData.MasterCode2Name(RsMasterMain.Fields("salesaccount").Value)
                                 TmpCurCol = TmpCurCol + 1
                             Else
                                 TmpStrArr(0 + TmpCurCol) = ""
@@ -936,7 +936,7 @@ Partial Public Class AccRepModule
                             End If
 
                             If Not IsDBNull(RsMasterMain.Fields("salesamt").Value) Then
-                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RsMasterMain.Fields("salesamt").Value * (-1), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RsMasterMain.Fields("salesamt").Value * (-1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
                                 Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + CDbl(RsMasterMain.Fields("salesamt").Value * (-1)), 2)
                                 TmpCurCol = TmpCurCol + 1
@@ -946,7 +946,7 @@ Partial Public Class AccRepModule
                             End If
 
                             If Not IsDBNull(RsMasterMain.Fields("taxaccount").Value) Then
-                                TmpStrArr(0 + TmpCurCol) = AppGlobals.Masters.MasterCode2Name(RsMasterMain.Fields("taxaccount").Value)
+                                TmpStrArr(0 + TmpCurCol) = AppGlobals.MasterData.MasterCode2Name(RsMasterMain.Fields("taxaccount").Value)
                                 TmpCurCol = TmpCurCol + 1
                             Else
                                 TmpStrArr(0 + TmpCurCol) = ""
@@ -954,7 +954,7 @@ Partial Public Class AccRepModule
                             End If
 
                             If Not IsDBNull(RsMasterMain.Fields("taxamount").Value) Then
-                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RsMasterMain.Fields("taxamount").Value * (-1), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RsMasterMain.Fields("taxamount").Value * (-1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
                                 Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + CDbl(RsMasterMain.Fields("taxamount").Value * (-1)), 2)
                                 TmpCurCol = TmpCurCol + 1
@@ -1005,7 +1005,7 @@ Partial Public Class AccRepModule
                     ' noofop is v14 of the voucher's series master. The inner alias m refers to
                     ' master1, not to the outer vchotherinfo. vchotherinfo must have columns op1
                     ' up to that count.
-                    RsOtherInfo = AppGlobals.QueryExecutor2.RunSqlQueryReturn("select * ,(select v14 from master1 as m where m.code=" & RsMasterMain.Fields("seriescode").Value & ") as noofop from vchotherinfo as m where m.vchcode=" & RsMasterMain.Fields("vchcode").Value & "", 1)
+                    RsOtherInfo = AppGlobals.QueryExecutor.RunSqlQueryReturn("select * ,(select v14 from master1 as m where m.code=" & RsMasterMain.Fields("seriescode").Value & ") as noofop from vchotherinfo as m where m.vchcode=" & RsMasterMain.Fields("vchcode").Value & "", 1)
 
 
                     Dim tmpICol As Integer = 0
@@ -1048,9 +1048,9 @@ Partial Public Class AccRepModule
 
 
                                 If tmpICol = 1 Then
-                                    OtherFldName = AppGlobals.Masters.MasterOptFldCode2Name(RsOtherInfo.Fields("op" & tmpICol & "").Value)
+                                    OtherFldName = AppGlobals.MasterData.MasterOptFldCode2Name(RsOtherInfo.Fields("op" & tmpICol & "").Value)
                                 Else
-                                    OtherFldName = OtherFldName & " , " & AppGlobals.Masters.MasterOptFldCode2Name(RsOtherInfo.Fields("op" & tmpICol & "").Value)
+                                    OtherFldName = OtherFldName & " , " & AppGlobals.MasterData.MasterOptFldCode2Name(RsOtherInfo.Fields("op" & tmpICol & "").Value)
 
                                 End If
 

@@ -80,7 +80,7 @@ Partial Public Class AccRepModule
                 sql19 &= " 0 AS Level"
                 sql19 &= " FROM master1 as m WHERE "
                 If ReportFilters(0) = "GROUP" Then
-                    sql19 &= "    m.code =  " & AppGlobals.Masters.MasterName2Code(ReportFilters(1), 1, 0)
+                    sql19 &= "    m.code =  " & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 1, 0)
                 Else
                     sql19 &= "         (ParentGrp = 0 Or ParentGrp Is NULL)"
                 End If
@@ -110,7 +110,7 @@ Partial Public Class AccRepModule
             End If
             Dim Rs19 As New ADODB.Recordset, Rs19_SUB As New ADODB.Recordset
 
-            Rs19 = AppGlobals.QueryExecutor2.RunSqlQueryReturn(sql19, 1)
+            Rs19 = AppGlobals.QueryExecutor.RunSqlQueryReturn(sql19, 1)
             ProgressCounter = 1
             Dim MasterLevelCount As Integer = 0, MispName As String = ""
             MastList.BeginUpdate()
@@ -152,55 +152,55 @@ Partial Public Class AccRepModule
                         Bvar = Split(CheckBalance(Rs19.Fields("code").Value, CDate(ReportFilters(2)), False, Nothing), ";")
                         ClsBal = Bvar(0)
                         If ReportFilters(5) = "N" Then
-                            If CDbl(NumberToWords.FormatAmount2(ClsBal, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)) = 0 Then GoTo NotProcessMaster
+                            If CDbl(NumberToWords.FormatAmount2(ClsBal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)) = 0 Then GoTo NotProcessMaster
                         End If
                     End If
                 Else
                     Bvar = Split(CheckBalance_Group(CDbl(Rs19.Fields("code").Value), CDate(ReportFilters(2)), CDbl(Rs19.Fields("ParentGrp").Value), False, Nothing), ";")
                     ClsBal = Bvar(0)
                     If ReportFilters(4) = "N" Then
-                        If CDbl(NumberToWords.FormatAmount2(ClsBal, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)) = 0 Then GoTo NotProcessMaster
+                        If CDbl(NumberToWords.FormatAmount2(ClsBal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)) = 0 Then GoTo NotProcessMaster
                     End If
                 End If
                 If ReportFilters(8) = "Y" Then
                     If ClsBal < 0 Then
-                        lv(1) = NumberToWords.FormatAmount2(ClsBal * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)   'Dr Amount  1
+                        lv(1) = NumberToWords.FormatAmount2(ClsBal * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)   'Dr Amount  1
                         If Rs19.Fields("mastertype").Value = 2 Then
                             If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                            Throw_Total_Footer(1) = NumberToWords.FormatAmount2(Throw_Total_Footer(1) + (ClsBal * -1), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                            Throw_Total_Footer(1) = NumberToWords.FormatAmount2(Throw_Total_Footer(1) + (ClsBal * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         End If
                         MasterLevelCount = MasterLevelCount + 1
                     Else
                         MasterLevelCount = MasterLevelCount + 1
-                        lv(2) = NumberToWords.FormatAmount2(ClsBal, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)   'Cr Amount  1
+                        lv(2) = NumberToWords.FormatAmount2(ClsBal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)   'Cr Amount  1
                         If Rs19.Fields("mastertype").Value = 2 Then
                             If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                            Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + ClsBal, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)   'Cr Amount  1
+                            Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + ClsBal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)   'Cr Amount  1
                         End If
                         MasterLevelCount = MasterLevelCount + 1
                     End If
                 Else
                     If ClsBal < 0 Then
                         If Rs19.Fields("mastertype").Value = 1 Then
-                            lv(1) = NumberToWords.FormatAmount2(ClsBal * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)   'Dr Amount  1
+                            lv(1) = NumberToWords.FormatAmount2(ClsBal * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)   'Dr Amount  1
                             MasterLevelCount = MasterLevelCount + 1
                         Else
                             MasterLevelCount = MasterLevelCount + 2
-                            lv(2) = NumberToWords.FormatAmount2(ClsBal * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                            lv(2) = NumberToWords.FormatAmount2(ClsBal * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                            Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + (ClsBal * -1), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                            Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + (ClsBal * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                             MasterLevelCount = MasterLevelCount + 1
                         End If
                     Else
                         If Rs19.Fields("mastertype").Value = 1 Then
                             MasterLevelCount = MasterLevelCount + 1
-                            lv(3) = NumberToWords.FormatAmount2(ClsBal, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                            lv(3) = NumberToWords.FormatAmount2(ClsBal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                             MasterLevelCount = MasterLevelCount + 1
                         Else
                             MasterLevelCount = MasterLevelCount + 3
-                            lv(4) = NumberToWords.FormatAmount2(ClsBal, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)   'Cr Amount
+                            lv(4) = NumberToWords.FormatAmount2(ClsBal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)   'Cr Amount
                             If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
-                            Throw_Total_Footer(4) = NumberToWords.FormatAmount2(Throw_Total_Footer(4) + ClsBal, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)   'Cr Amount
+                            Throw_Total_Footer(4) = NumberToWords.FormatAmount2(Throw_Total_Footer(4) + ClsBal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)   'Cr Amount
                             MasterLevelCount = MasterLevelCount + 1
                         End If
                     End If
@@ -236,7 +236,7 @@ Partial Public Class AccRepModule
                     sql19 &= "  WHERE m.MasterType IN (1,2))SELECT     h.FullPath,    h.Level,    h.Code,    h.Name,    f.opening AS TrailTotal,    f.bal AS TrailTotal2 FROM HierarchyCTE h INNER JOIN FilteredData f ON h.Code = f.pcode1 ORDER BY h.FullPath, h.Level, h.Code;"
 
 
-                    Rs19_SUB = AppGlobals.QueryExecutor2.RunSqlQueryReturn(sql19, 1)
+                    Rs19_SUB = AppGlobals.QueryExecutor.RunSqlQueryReturn(sql19, 1)
 
                     If Rs19_SUB.RecordCount > 0 Then
 

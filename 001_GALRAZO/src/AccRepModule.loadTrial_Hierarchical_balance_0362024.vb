@@ -132,14 +132,14 @@ Partial Public Class AccRepModule
                 ' The 117 and 116 parent exclusions apply only when the matching account
                 ' setting is on and filter 9 or 10 is not "Y". The same pair of checks is
                 ' appended to every query below.
-                If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
+                If AppGlobals.AccountSettings.CreditBalUnderCrGrp = True Then
                     If ReportFilters(9) = "Y" Then
                         ListSQL += " "
                     Else
                         ListSQL += " and parentgrp not in(117)"
                     End If
                 End If
-                If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
+                If AppGlobals.AccountSettings.DebitBalUnderDrGrp = True Then
                     If ReportFilters(10) = "Y" Then
                         ListSQL += " "
                     Else
@@ -150,14 +150,14 @@ Partial Public Class AccRepModule
             Else
                 ' Quotes in the chosen name are doubled so the literal stays closed.
                 ListSQL = ListSQL & " where code in (select code from master1 where mastertype=1 and (name='" & Replace(CStr(ReportFilters(1)), "'", "''") & "') ) "
-                If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
+                If AppGlobals.AccountSettings.CreditBalUnderCrGrp = True Then
                     If ReportFilters(9) = "Y" Then
                         ListSQL += " "
                     Else
                         ListSQL += " and parentgrp not in(117)"
                     End If
                 End If
-                If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
+                If AppGlobals.AccountSettings.DebitBalUnderDrGrp = True Then
                     If ReportFilters(10) = "Y" Then
                         ListSQL += " "
                     Else
@@ -167,7 +167,7 @@ Partial Public Class AccRepModule
             End If
 
             Record1 = New ADODB.Recordset
-            Record1 = AppGlobals.QueryExecutor2.RunSqlQueryReturn(ListSQL, 1)
+            Record1 = AppGlobals.QueryExecutor.RunSqlQueryReturn(ListSQL, 1)
             totalop = 0
             ProgressCounter = 1
             While Record1.EOF = False
@@ -215,14 +215,14 @@ Partial Public Class AccRepModule
                 ' itself in StrSQLRes_AllGroups. Its balance is v12 plus every tran2 v8 up to
                 ' the report date, with no lower date bound.
                 CrGroupName = CrGroupName & " from master1 where mastertype=2 and parentgrp not in (" & StrSQLRes_AllGroups & ") and parentgrp in (" & Record1.Fields("code").Value & ")"
-                If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
+                If AppGlobals.AccountSettings.CreditBalUnderCrGrp = True Then
                     If ReportFilters(9) = "Y" Then
                         CrGroupName += " "
                     Else
                         CrGroupName += " and parentgrp not in(117)"
                     End If
                 End If
-                If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
+                If AppGlobals.AccountSettings.DebitBalUnderDrGrp = True Then
                     If ReportFilters(10) = "Y" Then
                         CrGroupName += " "
                     Else
@@ -245,14 +245,14 @@ Partial Public Class AccRepModule
                 ' group's code. So it returns rows only when the current group's code is
                 ' itself one of the StrSQLRes_SubGroups codes.
                 CrGroupName = CrGroupName & " from master1 where mastertype=2 and parentgrp in (" & StrSQLRes_SubGroups & ") and parentgrp in (" & Record1.Fields("code").Value & ")"
-                If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
+                If AppGlobals.AccountSettings.CreditBalUnderCrGrp = True Then
                     If ReportFilters(9) = "Y" Then
                         CrGroupName += " "
                     Else
                         CrGroupName += " and parentgrp not in(117)"
                     End If
                 End If
-                If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
+                If AppGlobals.AccountSettings.DebitBalUnderDrGrp = True Then
                     If ReportFilters(10) = "Y" Then
                         CrGroupName += " "
                     Else
@@ -271,14 +271,14 @@ Partial Public Class AccRepModule
                 ' Part 3 takes accounts under SqlResidual. Unlike parts 1 and 2, it has no
                 ' condition on the current group's code.
                 CrGroupName = CrGroupName & " from master1 where mastertype=2 and parentgrp in (" & SqlResidual & "-1) "
-                If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
+                If AppGlobals.AccountSettings.CreditBalUnderCrGrp = True Then
                     If ReportFilters(9) = "Y" Then
                         CrGroupName += " "
                     Else
                         CrGroupName += " and parentgrp not in(117)"
                     End If
                 End If
-                If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
+                If AppGlobals.AccountSettings.DebitBalUnderDrGrp = True Then
                     If ReportFilters(10) = "Y" Then
                         CrGroupName += " "
                     Else
@@ -301,14 +301,14 @@ Partial Public Class AccRepModule
                 CrGroupName = CrGroupName & "  dated < " & SqlFormatter.FormatDate(ReportState.Comp_BooksFrom, 0, False) & "   "
                 CrGroupName += " and mastercode=master1.code  order by dated desc) as bal "
                 CrGroupName = CrGroupName & " from master1 where mastertype=2 and parentgrp in (" & StrSQLRes_Total & "-1) "
-                If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
+                If AppGlobals.AccountSettings.CreditBalUnderCrGrp = True Then
                     If ReportFilters(9) = "Y" Then
                         CrGroupName += " "
                     Else
                         CrGroupName += " and parentgrp not in(117)"
                     End If
                 End If
-                If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
+                If AppGlobals.AccountSettings.DebitBalUnderDrGrp = True Then
                     If ReportFilters(10) = "Y" Then
                         CrGroupName += " "
                     Else
@@ -320,7 +320,7 @@ Partial Public Class AccRepModule
                 CrGroupName += ") as v order by nam"
 
                 RecordCr = New ADODB.Recordset
-                RecordCr = AppGlobals.QueryExecutor2.RunSqlQueryReturn(CrGroupName, 1)
+                RecordCr = AppGlobals.QueryExecutor.RunSqlQueryReturn(CrGroupName, 1)
 
                 While RecordCr.EOF = False
                     If Not IsDBNull(RecordCr.Fields("bal").Value) Then
@@ -340,14 +340,14 @@ Partial Public Class AccRepModule
                 ' with "-1", so it must be a comma-terminated list of codes.
                 GroupparentSql = removeGrpc_SundryDb(Record1.Fields("name").Value, False)
                 GroupSQL = " select code, name from master1 where mastertype=1 and parentgrp in (" & GroupparentSql & "-1)"
-                If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
+                If AppGlobals.AccountSettings.CreditBalUnderCrGrp = True Then
                     If ReportFilters(9) = "Y" Then
                         GroupSQL += " "
                     Else
                         GroupSQL += " and parentgrp not in(117)"
                     End If
                 End If
-                If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
+                If AppGlobals.AccountSettings.DebitBalUnderDrGrp = True Then
                     If ReportFilters(10) = "Y" Then
                         GroupSQL += " "
                     Else
@@ -356,7 +356,7 @@ Partial Public Class AccRepModule
                 End If
                 GroupSQL += "  order by name"
                 RecordGroups = New ADODB.Recordset
-                RecordGroups = AppGlobals.QueryExecutor2.RunSqlQueryReturn(GroupSQL, 1)
+                RecordGroups = AppGlobals.QueryExecutor.RunSqlQueryReturn(GroupSQL, 1)
 
                 While RecordGroups.EOF = False
                     ' This is the same four-part balance query, run for each child group found
@@ -370,14 +370,14 @@ Partial Public Class AccRepModule
                     End If
                     CrSQL += " group by mastercode1 ) as bal  "
                     CrSQL = CrSQL & " from master1 where mastertype=2 and parentgrp not in (" & StrSQLRes_AllGroups & ") and parentgrp in (" & RecordGroups.Fields("code").Value & ")"
-                    If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
+                    If AppGlobals.AccountSettings.CreditBalUnderCrGrp = True Then
                         If ReportFilters(9) = "Y" Then
                             CrSQL += " "
                         Else
                             CrSQL += " and parentgrp not in(117)"
                         End If
                     End If
-                    If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
+                    If AppGlobals.AccountSettings.DebitBalUnderDrGrp = True Then
                         If ReportFilters(10) = "Y" Then
                             CrSQL += " "
                         Else
@@ -394,14 +394,14 @@ Partial Public Class AccRepModule
                     End If
                     CrSQL += " group by mastercode1 ) as bal  "
                     CrSQL = CrSQL & " from master1 where mastertype=2 and parentgrp in (" & StrSQLRes_SubGroups & ") and parentgrp in (" & RecordGroups.Fields("code").Value & ")"
-                    If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
+                    If AppGlobals.AccountSettings.CreditBalUnderCrGrp = True Then
                         If ReportFilters(9) = "Y" Then
                             CrSQL += " "
                         Else
                             CrSQL += " and parentgrp not in(117)"
                         End If
                     End If
-                    If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
+                    If AppGlobals.AccountSettings.DebitBalUnderDrGrp = True Then
                         If ReportFilters(10) = "Y" Then
                             CrSQL += " "
                         Else
@@ -418,14 +418,14 @@ Partial Public Class AccRepModule
                     End If
                     CrSQL += " group by mastercode1 ) as bal  "
                     CrSQL = CrSQL & " from master1 where mastertype=2 and parentgrp in (" & SqlResidual & "-1) "
-                    If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
+                    If AppGlobals.AccountSettings.CreditBalUnderCrGrp = True Then
                         If ReportFilters(9) = "Y" Then
                             CrSQL += " "
                         Else
                             CrSQL += " and parentgrp not in(117)"
                         End If
                     End If
-                    If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
+                    If AppGlobals.AccountSettings.DebitBalUnderDrGrp = True Then
                         If ReportFilters(10) = "Y" Then
                             CrSQL += " "
                         Else
@@ -442,14 +442,14 @@ Partial Public Class AccRepModule
                     CrSQL = CrSQL & "  dated < " & SqlFormatter.FormatDate(ReportState.Comp_BooksFrom, 0, False) & "   "
                     CrSQL += " and mastercode=master1.code  order by dated desc) as bal "
                     CrSQL = CrSQL & " from master1 where mastertype=2 and parentgrp in (" & StrSQLRes_Total & " -1)"
-                    If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
+                    If AppGlobals.AccountSettings.CreditBalUnderCrGrp = True Then
                         If ReportFilters(9) = "Y" Then
                             CrSQL += " "
                         Else
                             CrSQL += " and parentgrp not in(117)"
                         End If
                     End If
-                    If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
+                    If AppGlobals.AccountSettings.DebitBalUnderDrGrp = True Then
                         If ReportFilters(10) = "Y" Then
                             CrSQL += " "
                         Else
@@ -459,7 +459,7 @@ Partial Public Class AccRepModule
                     CrSQL += " ) as v order by nam"
 
                     RecordCr2 = New ADODB.Recordset
-                    RecordCr2 = AppGlobals.QueryExecutor2.RunSqlQueryReturn(CrSQL, 1)
+                    RecordCr2 = AppGlobals.QueryExecutor.RunSqlQueryReturn(CrSQL, 1)
                     While RecordCr2.EOF = False
                         If Not IsDBNull(RecordCr2.Fields("bal").Value) Then
                             GrpOpBal = RecordCr2.Fields("bal").Value
@@ -483,9 +483,9 @@ Partial Public Class AccRepModule
                     CRHide_str_head(0) = Record1.Fields("name").Value
                     If ReportFilters(8) = "N" Then
                         If totalop < 0 Then
-                            CRHide_str_head(1) = NumberToWords.FormatAmount2(totalop * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                            CRHide_str_head(1) = NumberToWords.FormatAmount2(totalop * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         ElseIf totalop > 0 Then
-                            CRHide_str_head(3) = NumberToWords.FormatAmount2(totalop, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                            CRHide_str_head(3) = NumberToWords.FormatAmount2(totalop, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         Else
                             CRHide_str_head(1) = ""
                             CRHide_str_head(3) = ""
@@ -502,9 +502,9 @@ Partial Public Class AccRepModule
                         CRHide_str_head(0) = Record1.Fields("name").Value
                         If ReportFilters(8) = "N" Then
                             If totalop < 0 Then
-                                CRHide_str_head(1) = NumberToWords.FormatAmount2(totalop * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                CRHide_str_head(1) = NumberToWords.FormatAmount2(totalop * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                             ElseIf totalop > 0 Then
-                                CRHide_str_head(3) = NumberToWords.FormatAmount2(totalop, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                CRHide_str_head(3) = NumberToWords.FormatAmount2(totalop, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                             Else
                                 CRHide_str_head(1) = ""
                                 CRHide_str_head(3) = ""
@@ -530,14 +530,14 @@ Partial Public Class AccRepModule
                 End If
                 AccountSQL += " group by mastercode1 ) as bal "
                 AccountSQL = AccountSQL & " from master1 where mastertype=2 and parentgrp not in (" & StrSQLRes_AllGroups & ")  and parentgrp in (" & Record1.Fields("code").Value & ")"
-                If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
+                If AppGlobals.AccountSettings.CreditBalUnderCrGrp = True Then
                     If ReportFilters(9) = "Y" Then
                         AccountSQL += " "
                     Else
                         AccountSQL += " and parentgrp not in(117)"
                     End If
                 End If
-                If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
+                If AppGlobals.AccountSettings.DebitBalUnderDrGrp = True Then
                     If ReportFilters(10) = "Y" Then
                         AccountSQL += " "
                     Else
@@ -556,14 +556,14 @@ Partial Public Class AccRepModule
                 End If
                 AccountSQL += " group by mastercode1 ) as bal "
                 AccountSQL = AccountSQL & " from master1 where mastertype=2 and parentgrp in (" & StrSQLRes_SubGroups & ") and parentgrp in (" & Record1.Fields("code").Value & ")"
-                If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
+                If AppGlobals.AccountSettings.CreditBalUnderCrGrp = True Then
                     If ReportFilters(9) = "Y" Then
                         AccountSQL += " "
                     Else
                         AccountSQL += " and parentgrp not in(117)"
                     End If
                 End If
-                If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
+                If AppGlobals.AccountSettings.DebitBalUnderDrGrp = True Then
                     If ReportFilters(10) = "Y" Then
                         AccountSQL += " "
                     Else
@@ -580,14 +580,14 @@ Partial Public Class AccRepModule
                 End If
                 AccountSQL += " group by mastercode1 ) as bal "
                 AccountSQL = AccountSQL & " from master1 where mastertype=2 and  parentgrp in (" & SqlResidual & "-1) "
-                If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
+                If AppGlobals.AccountSettings.CreditBalUnderCrGrp = True Then
                     If ReportFilters(9) = "Y" Then
                         AccountSQL += " "
                     Else
                         AccountSQL += " and parentgrp not in(117)"
                     End If
                 End If
-                If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
+                If AppGlobals.AccountSettings.DebitBalUnderDrGrp = True Then
                     If ReportFilters(10) = "Y" Then
                         AccountSQL += " "
                     Else
@@ -604,14 +604,14 @@ Partial Public Class AccRepModule
                 AccountSQL = AccountSQL & "  dated < " & SqlFormatter.FormatDate(ReportState.Comp_BooksFrom_Roman, 0, False) & "   "
                 AccountSQL += " and mastercode=master1.code  order by dated desc) as bal "
                 AccountSQL = AccountSQL & " from master1 where mastertype=2 and parentgrp in (" & StrSQLRes_Total & " -1)"
-                If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
+                If AppGlobals.AccountSettings.CreditBalUnderCrGrp = True Then
                     If ReportFilters(9) = "Y" Then
                         AccountSQL += " "
                     Else
                         AccountSQL += " and parentgrp not in(117)"
                     End If
                 End If
-                If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
+                If AppGlobals.AccountSettings.DebitBalUnderDrGrp = True Then
                     If ReportFilters(10) = "Y" Then
                         AccountSQL += " "
                     Else
@@ -621,7 +621,7 @@ Partial Public Class AccRepModule
                 AccountSQL += " ) as v order by nam"
 
                 RecordCr1 = New ADODB.Recordset
-                RecordCr1 = AppGlobals.QueryExecutor2.RunSqlQueryReturn(AccountSQL, 1)
+                RecordCr1 = AppGlobals.QueryExecutor.RunSqlQueryReturn(AccountSQL, 1)
 
                 While RecordCr1.EOF = False
                     CRHide_str_head(0) = ""
@@ -633,7 +633,7 @@ Partial Public Class AccRepModule
                     CRHide_str_head(6) = ""
 
                     If Not IsDBNull(RecordCr1.Fields("bal").Value) Then
-                        AccOpBal = NumberToWords.FormatAmount2(RecordCr1.Fields("bal").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                        AccOpBal = NumberToWords.FormatAmount2(RecordCr1.Fields("bal").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     Else
                         AccOpBal = 0
                     End If
@@ -651,21 +651,21 @@ Partial Public Class AccRepModule
                             ' again with 2 decimals, whatever CurrencyDecimalPlace is.
                             ' Example: "10.50" plus 3.25 is stored as "13.75".
                             If AccOpBal1 < 0 Then
-                                CRHide_str_head(2) = NumberToWords.FormatAmount2(AccOpBal1 * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                CRHide_str_head(2) = NumberToWords.FormatAmount2(AccOpBal1 * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                                 Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + AccOpBal1 * -1, 2)
                             ElseIf AccOpBal1 > 0 Then
-                                CRHide_str_head(4) = NumberToWords.FormatAmount2(AccOpBal1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                CRHide_str_head(4) = NumberToWords.FormatAmount2(AccOpBal1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                                 Throw_Total_Footer(4) = NumberToWords.FormatAmount2(Throw_Total_Footer(4) + AccOpBal1, 2)
                             End If
                         Else
                             If AccOpBal1 < 0 Then
-                                CRHide_str_head(1) = NumberToWords.FormatAmount2(AccOpBal1 * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                CRHide_str_head(1) = NumberToWords.FormatAmount2(AccOpBal1 * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
                                 Throw_Total_Footer(1) = NumberToWords.FormatAmount2(Throw_Total_Footer(1) + AccOpBal1 * -1, 2)
                             ElseIf AccOpBal1 > 0 Then
-                                CRHide_str_head(2) = NumberToWords.FormatAmount2(AccOpBal1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                CRHide_str_head(2) = NumberToWords.FormatAmount2(AccOpBal1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                                 Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + AccOpBal1, 2)
                             End If
@@ -676,35 +676,35 @@ Partial Public Class AccRepModule
                         ' report code, account name, Comp_BooksFrom_Roman, report date, name
                         ' column, then fixed options. Only account rows carry a Tag. Group
                         ' rows have none.
-                        ListItem1.Tag = "Rep5026" & ";" & AppGlobals.Masters.MasterCode2Name(RecordCr1.Fields("code").Value) & ";" & ReportState.Comp_BooksFrom_Roman & ";" & ReportFilters(2) & ";" & ReportFilters(3) & ";" & "Single Account (Auto)" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "All Entries" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";"
+                        ListItem1.Tag = "Rep5026" & ";" & AppGlobals.MasterData.MasterCode2Name(RecordCr1.Fields("code").Value) & ";" & ReportState.Comp_BooksFrom_Roman & ";" & ReportFilters(2) & ";" & ReportFilters(3) & ";" & "Single Account (Auto)" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "All Entries" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";"
                         MastList.Items.Add(ListItem1)
                     Else
                         If AccOpBal1 <> 0 Then
                             CRHide_str_head(0) = "|->      " & RecordCr1.Fields("nam").Value
                             If ReportFilters(8) = "N" Then
                                 If AccOpBal1 < 0 Then
-                                    CRHide_str_head(2) = NumberToWords.FormatAmount2(AccOpBal1 * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                    CRHide_str_head(2) = NumberToWords.FormatAmount2(AccOpBal1 * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                                     Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + AccOpBal1 * -1, 2)
                                 ElseIf AccOpBal1 > 0 Then
-                                    CRHide_str_head(4) = NumberToWords.FormatAmount2(AccOpBal1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                    CRHide_str_head(4) = NumberToWords.FormatAmount2(AccOpBal1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                                     Throw_Total_Footer(4) = NumberToWords.FormatAmount2(Throw_Total_Footer(4) + AccOpBal1, 2)
                                 End If
                             Else
                                 If AccOpBal1 < 0 Then
-                                    CRHide_str_head(1) = NumberToWords.FormatAmount2(AccOpBal1 * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                    CRHide_str_head(1) = NumberToWords.FormatAmount2(AccOpBal1 * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
                                     Throw_Total_Footer(1) = NumberToWords.FormatAmount2(Throw_Total_Footer(1) + AccOpBal1 * -1, 2)
                                 ElseIf AccOpBal1 > 0 Then
-                                    CRHide_str_head(2) = NumberToWords.FormatAmount2(AccOpBal1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                    CRHide_str_head(2) = NumberToWords.FormatAmount2(AccOpBal1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                                     Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + AccOpBal1, 2)
                                 End If
                             End If
                             ListItem1 = New ListViewItem(CRHide_str_head)
                             ListItem1.ForeColor = Color.Chocolate
-                            ListItem1.Tag = "Rep5026" & ";" & AppGlobals.Masters.MasterCode2Name(RecordCr1.Fields("code").Value) & ";" & ReportState.Comp_BooksFrom_Roman & ";" & ReportFilters(2) & ";" & ReportFilters(3) & ";" & "Single Account (Auto)" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "All Entries" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";"
+                            ListItem1.Tag = "Rep5026" & ";" & AppGlobals.MasterData.MasterCode2Name(RecordCr1.Fields("code").Value) & ";" & ReportState.Comp_BooksFrom_Roman & ";" & ReportFilters(2) & ";" & ReportFilters(3) & ";" & "Single Account (Auto)" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "All Entries" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";"
                             MastList.Items.Add(ListItem1)
                         End If
                     End If
@@ -717,14 +717,14 @@ Partial Public Class AccRepModule
                 GroupparentSql = removeGrpc_SundryDb(Record1.Fields("name").Value, False)
                 SundryTotal = 0
                 SundryparentSql = " select code, name from master1 where mastertype=1 and parentgrp in (" & GroupparentSql & "-1)"
-                If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
+                If AppGlobals.AccountSettings.CreditBalUnderCrGrp = True Then
                     If ReportFilters(9) = "Y" Then
                         SundryparentSql += " "
                     Else
                         SundryparentSql += " and parentgrp not in(117)"
                     End If
                 End If
-                If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
+                If AppGlobals.AccountSettings.DebitBalUnderDrGrp = True Then
                     If ReportFilters(10) = "Y" Then
                         SundryparentSql += " "
                     Else
@@ -733,7 +733,7 @@ Partial Public Class AccRepModule
                 End If
                 SundryparentSql += " order by name"
                 Record_Sundry_List = New ADODB.Recordset
-                Record_Sundry_List = AppGlobals.QueryExecutor2.RunSqlQueryReturn(SundryparentSql, 1)
+                Record_Sundry_List = AppGlobals.QueryExecutor.RunSqlQueryReturn(SundryparentSql, 1)
 
                 While Record_Sundry_List.EOF = False
                     CRHide_str_head(0) = ""
@@ -760,14 +760,14 @@ Partial Public Class AccRepModule
                     End If
                     SundryName += " group by mastercode1 ) as bal  "
                     SundryName = SundryName & " from master1 where mastertype=2 and parentgrp not in (" & StrSQLRes_AllGroups & ") and parentgrp in (" & Record_Sundry_List.Fields("code").Value & ")"
-                    If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
+                    If AppGlobals.AccountSettings.CreditBalUnderCrGrp = True Then
                         If ReportFilters(9) = "Y" Then
                             SundryName += " "
                         Else
                             SundryName += " and parentgrp not in(117)"
                         End If
                     End If
-                    If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
+                    If AppGlobals.AccountSettings.DebitBalUnderDrGrp = True Then
                         If ReportFilters(10) = "Y" Then
                             SundryName += " "
                         Else
@@ -783,14 +783,14 @@ Partial Public Class AccRepModule
                     End If
                     SundryName += " group by mastercode1 ) as bal  "
                     SundryName = SundryName & " from master1 where mastertype=2 and parentgrp in (" & StrSQLRes_SubGroups & ")and parentgrp in (" & Record_Sundry_List.Fields("code").Value & ")"
-                    If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
+                    If AppGlobals.AccountSettings.CreditBalUnderCrGrp = True Then
                         If ReportFilters(9) = "Y" Then
                             SundryName += " "
                         Else
                             SundryName += " and parentgrp not in(117)"
                         End If
                     End If
-                    If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
+                    If AppGlobals.AccountSettings.DebitBalUnderDrGrp = True Then
                         If ReportFilters(10) = "Y" Then
                             SundryName += " "
                         Else
@@ -806,14 +806,14 @@ Partial Public Class AccRepModule
                     End If
                     SundryName += " group by mastercode1 ) as bal  "
                     SundryName = SundryName & " from master1 where mastertype=2 and parentgrp in (" & SqlResidual & "-1) "
-                    If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
+                    If AppGlobals.AccountSettings.CreditBalUnderCrGrp = True Then
                         If ReportFilters(9) = "Y" Then
                             SundryName += " "
                         Else
                             SundryName += " and parentgrp not in(117)"
                         End If
                     End If
-                    If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
+                    If AppGlobals.AccountSettings.DebitBalUnderDrGrp = True Then
                         If ReportFilters(10) = "Y" Then
                             SundryName += " "
                         Else
@@ -830,14 +830,14 @@ Partial Public Class AccRepModule
                     SundryName = SundryName & "  dated < " & SqlFormatter.FormatDate(ReportState.Comp_BooksFrom_Roman, 0, False) & "   "
                     SundryName += " and mastercode=master1.code  order by dated desc) as bal "
                     SundryName = SundryName & " from master1 where mastertype=2 and parentgrp in (" & StrSQLRes_Total & " -1)"
-                    If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
+                    If AppGlobals.AccountSettings.CreditBalUnderCrGrp = True Then
                         If ReportFilters(9) = "Y" Then
                             SundryName += " "
                         Else
                             SundryName += " and parentgrp not in(117)"
                         End If
                     End If
-                    If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
+                    If AppGlobals.AccountSettings.DebitBalUnderDrGrp = True Then
                         If ReportFilters(10) = "Y" Then
                             SundryName += " "
                         Else
@@ -847,7 +847,7 @@ Partial Public Class AccRepModule
                     SundryName += " ) as v order by nam"
 
                     RecordSundryCr = New ADODB.Recordset
-                    RecordSundryCr = AppGlobals.QueryExecutor2.RunSqlQueryReturn(SundryName, 1)
+                    RecordSundryCr = AppGlobals.QueryExecutor.RunSqlQueryReturn(SundryName, 1)
 
                     While RecordSundryCr.EOF = False
                         If Not IsDBNull(RecordSundryCr.Fields("bal").Value) Then
@@ -874,19 +874,19 @@ Partial Public Class AccRepModule
                                 CRHide_str_head(1) = NumberToWords.FormatAmount2(SundryTotal * -1, 2)
                                 If ReportFilters(6) = "Y" And ReportFilters(7) = "N" Then
                                     If Record_Sundry_List.Fields("code").Value = 116 Then
-                                        CRHide_str_head(2) = NumberToWords.FormatAmount2(SundryTotal * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                        CRHide_str_head(2) = NumberToWords.FormatAmount2(SundryTotal * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                                         Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + SundryTotal * -1, 2)
                                     End If
                                 ElseIf ReportFilters(6) = "N" And ReportFilters(7) = "Y" Then
                                     If Record_Sundry_List.Fields("code").Value = 117 Then
-                                        CRHide_str_head(2) = NumberToWords.FormatAmount2(SundryTotal * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                        CRHide_str_head(2) = NumberToWords.FormatAmount2(SundryTotal * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                                         Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + SundryTotal * -1, 2)
                                     End If
                                 ElseIf ReportFilters(6) = "Y" And ReportFilters(7) = "Y" Then
                                     If Record_Sundry_List.Fields("code").Value = 116 Or Record_Sundry_List.Fields("code").Value = 117 Then
-                                        CRHide_str_head(2) = NumberToWords.FormatAmount2(SundryTotal * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                        CRHide_str_head(2) = NumberToWords.FormatAmount2(SundryTotal * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                                         Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + SundryTotal * -1, 2)
                                     End If
@@ -895,19 +895,19 @@ Partial Public Class AccRepModule
                                 CRHide_str_head(3) = NumberToWords.FormatAmount2(SundryTotal, 2)
                                 If ReportFilters(6) = "Y" And ReportFilters(7) = "N" Then
                                     If Record_Sundry_List.Fields("code").Value = 116 Then
-                                        CRHide_str_head(4) = NumberToWords.FormatAmount2(SundryTotal, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                        CRHide_str_head(4) = NumberToWords.FormatAmount2(SundryTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                                         Throw_Total_Footer(4) = NumberToWords.FormatAmount2(Throw_Total_Footer(4) + SundryTotal, 2)
                                     End If
                                 ElseIf ReportFilters(6) = "N" And ReportFilters(7) = "Y" Then
                                     If Record_Sundry_List.Fields("code").Value = 117 Then
-                                        CRHide_str_head(4) = NumberToWords.FormatAmount2(SundryTotal, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                        CRHide_str_head(4) = NumberToWords.FormatAmount2(SundryTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                                         Throw_Total_Footer(4) = NumberToWords.FormatAmount2(Throw_Total_Footer(4) + SundryTotal, 2)
                                     End If
                                 ElseIf ReportFilters(6) = "Y" And ReportFilters(7) = "Y" Then
                                     If Record_Sundry_List.Fields("code").Value = 116 Or Record_Sundry_List.Fields("code").Value = 117 Then
-                                        CRHide_str_head(4) = NumberToWords.FormatAmount2(SundryTotal, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                        CRHide_str_head(4) = NumberToWords.FormatAmount2(SundryTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                                         Throw_Total_Footer(4) = NumberToWords.FormatAmount2(Throw_Total_Footer(4) + SundryTotal, 2)
                                     End If
@@ -925,19 +925,19 @@ Partial Public Class AccRepModule
                             If SundryTotal < 0 Then
                                 If ReportFilters(6) = "Y" And ReportFilters(7) = "N" Then
                                     If Record_Sundry_List.Fields("code").Value = 116 Then
-                                        CRHide_str_head(1) = NumberToWords.FormatAmount2(SundryTotal * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                        CRHide_str_head(1) = NumberToWords.FormatAmount2(SundryTotal * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
                                         Throw_Total_Footer(1) = NumberToWords.FormatAmount2(Throw_Total_Footer(1) + SundryTotal * -1, 2)
                                     End If
                                 ElseIf ReportFilters(6) = "N" And ReportFilters(7) = "Y" Then
                                     If Record_Sundry_List.Fields("code").Value = 117 Then
-                                        CRHide_str_head(1) = NumberToWords.FormatAmount2(SundryTotal * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                        CRHide_str_head(1) = NumberToWords.FormatAmount2(SundryTotal * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
                                         Throw_Total_Footer(1) = NumberToWords.FormatAmount2(Throw_Total_Footer(1) + SundryTotal * -1, 2)
                                     End If
                                 ElseIf ReportFilters(6) = "Y" And ReportFilters(7) = "Y" Then
                                     If Record_Sundry_List.Fields("code").Value = 116 Or Record_Sundry_List.Fields("code").Value = 117 Then
-                                        CRHide_str_head(1) = NumberToWords.FormatAmount2(SundryTotal * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                        CRHide_str_head(1) = NumberToWords.FormatAmount2(SundryTotal * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
                                         Throw_Total_Footer(1) = NumberToWords.FormatAmount2(Throw_Total_Footer(1) + SundryTotal * -1, 2)
                                     End If
@@ -945,19 +945,19 @@ Partial Public Class AccRepModule
                             ElseIf SundryTotal > 0 Then
                                 If ReportFilters(6) = "Y" And ReportFilters(7) = "N" Then
                                     If Record_Sundry_List.Fields("code").Value = 116 Then
-                                        CRHide_str_head(2) = NumberToWords.FormatAmount2(SundryTotal, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                        CRHide_str_head(2) = NumberToWords.FormatAmount2(SundryTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                                         Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + SundryTotal, 2)
                                     End If
                                 ElseIf ReportFilters(6) = "N" And ReportFilters(7) = "Y" Then
                                     If Record_Sundry_List.Fields("code").Value = 117 Then
-                                        CRHide_str_head(2) = NumberToWords.FormatAmount2(SundryTotal, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                        CRHide_str_head(2) = NumberToWords.FormatAmount2(SundryTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                                         Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + SundryTotal, 2)
                                     End If
                                 ElseIf ReportFilters(6) = "Y" And ReportFilters(7) = "Y" Then
                                     If Record_Sundry_List.Fields("code").Value = 116 Or Record_Sundry_List.Fields("code").Value = 117 Then
-                                        CRHide_str_head(2) = NumberToWords.FormatAmount2(SundryTotal, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                        CRHide_str_head(2) = NumberToWords.FormatAmount2(SundryTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                                         Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + SundryTotal, 2)
                                     End If
@@ -977,19 +977,19 @@ Partial Public Class AccRepModule
                                     CRHide_str_head(1) = NumberToWords.FormatAmount2(SundryTotal * -1, 2)
                                     If ReportFilters(6) = "Y" And ReportFilters(7) = "N" Then
                                         If Record_Sundry_List.Fields("code").Value = 116 Then
-                                            CRHide_str_head(2) = NumberToWords.FormatAmount2(SundryTotal * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            CRHide_str_head(2) = NumberToWords.FormatAmount2(SundryTotal * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                                             Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + SundryTotal * -1, 2)
                                         End If
                                     ElseIf ReportFilters(6) = "N" And ReportFilters(7) = "Y" Then
                                         If Record_Sundry_List.Fields("code").Value = 117 Then
-                                            CRHide_str_head(2) = NumberToWords.FormatAmount2(SundryTotal * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            CRHide_str_head(2) = NumberToWords.FormatAmount2(SundryTotal * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                                             Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + SundryTotal * -1, 2)
                                         End If
                                     ElseIf ReportFilters(6) = "Y" And ReportFilters(7) = "Y" Then
                                         If Record_Sundry_List.Fields("code").Value = 116 Or Record_Sundry_List.Fields("code").Value = 117 Then
-                                            CRHide_str_head(2) = NumberToWords.FormatAmount2(SundryTotal * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            CRHide_str_head(2) = NumberToWords.FormatAmount2(SundryTotal * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                                             Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + SundryTotal * -1, 2)
                                         End If
@@ -998,19 +998,19 @@ Partial Public Class AccRepModule
                                     CRHide_str_head(3) = NumberToWords.FormatAmount2(SundryTotal, 2)
                                     If ReportFilters(6) = "Y" And ReportFilters(7) = "N" Then
                                         If Record_Sundry_List.Fields("code").Value = 116 Then
-                                            CRHide_str_head(4) = NumberToWords.FormatAmount2(SundryTotal, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            CRHide_str_head(4) = NumberToWords.FormatAmount2(SundryTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                                             Throw_Total_Footer(4) = NumberToWords.FormatAmount2(Throw_Total_Footer(4) + SundryTotal, 2)
                                         End If
                                     ElseIf ReportFilters(6) = "N" And ReportFilters(7) = "Y" Then
                                         If Record_Sundry_List.Fields("code").Value = 117 Then
-                                            CRHide_str_head(4) = NumberToWords.FormatAmount2(SundryTotal, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            CRHide_str_head(4) = NumberToWords.FormatAmount2(SundryTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                                             Throw_Total_Footer(4) = NumberToWords.FormatAmount2(Throw_Total_Footer(4) + SundryTotal, 2)
                                         End If
                                     ElseIf ReportFilters(6) = "Y" And ReportFilters(7) = "Y" Then
                                         If Record_Sundry_List.Fields("code").Value = 116 Or Record_Sundry_List.Fields("code").Value = 117 Then
-                                            CRHide_str_head(4) = NumberToWords.FormatAmount2(SundryTotal, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            CRHide_str_head(4) = NumberToWords.FormatAmount2(SundryTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                                             Throw_Total_Footer(4) = NumberToWords.FormatAmount2(Throw_Total_Footer(4) + SundryTotal, 2)
                                         End If
@@ -1025,19 +1025,19 @@ Partial Public Class AccRepModule
                                 If SundryTotal < 0 Then
                                     If ReportFilters(6) = "Y" And ReportFilters(7) = "N" Then
                                         If Record_Sundry_List.Fields("code").Value = 116 Then
-                                            CRHide_str_head(1) = NumberToWords.FormatAmount2(SundryTotal * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            CRHide_str_head(1) = NumberToWords.FormatAmount2(SundryTotal * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
                                             Throw_Total_Footer(1) = NumberToWords.FormatAmount2(Throw_Total_Footer(1) + SundryTotal * -1, 2)
                                         End If
                                     ElseIf ReportFilters(6) = "N" And ReportFilters(7) = "Y" Then
                                         If Record_Sundry_List.Fields("code").Value = 117 Then
-                                            CRHide_str_head(1) = NumberToWords.FormatAmount2(SundryTotal * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            CRHide_str_head(1) = NumberToWords.FormatAmount2(SundryTotal * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
                                             Throw_Total_Footer(1) = NumberToWords.FormatAmount2(Throw_Total_Footer(1) + SundryTotal * -1, 2)
                                         End If
                                     ElseIf ReportFilters(6) = "Y" And ReportFilters(7) = "Y" Then
                                         If Record_Sundry_List.Fields("code").Value = 116 Or Record_Sundry_List.Fields("code").Value = 117 Then
-                                            CRHide_str_head(1) = NumberToWords.FormatAmount2(SundryTotal * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            CRHide_str_head(1) = NumberToWords.FormatAmount2(SundryTotal * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
                                             Throw_Total_Footer(1) = NumberToWords.FormatAmount2(Throw_Total_Footer(1) + SundryTotal * -1, 2)
                                         End If
@@ -1045,19 +1045,19 @@ Partial Public Class AccRepModule
                                 ElseIf SundryTotal > 0 Then
                                     If ReportFilters(6) = "Y" And ReportFilters(7) = "N" Then
                                         If Record_Sundry_List.Fields("code").Value = 116 Then
-                                            CRHide_str_head(2) = NumberToWords.FormatAmount2(SundryTotal, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            CRHide_str_head(2) = NumberToWords.FormatAmount2(SundryTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                                             Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + SundryTotal, 2)
                                         End If
                                     ElseIf ReportFilters(6) = "N" And ReportFilters(7) = "Y" Then
                                         If Record_Sundry_List.Fields("code").Value = 117 Then
-                                            CRHide_str_head(2) = NumberToWords.FormatAmount2(SundryTotal, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            CRHide_str_head(2) = NumberToWords.FormatAmount2(SundryTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                                             Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + SundryTotal, 2)
                                         End If
                                     ElseIf ReportFilters(6) = "Y" And ReportFilters(7) = "Y" Then
                                         If Record_Sundry_List.Fields("code").Value = 116 Or Record_Sundry_List.Fields("code").Value = 117 Then
-                                            CRHide_str_head(2) = NumberToWords.FormatAmount2(SundryTotal, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            CRHide_str_head(2) = NumberToWords.FormatAmount2(SundryTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                                             Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + SundryTotal, 2)
                                         End If
@@ -1088,14 +1088,14 @@ Partial Public Class AccRepModule
                             End If
                             StrSQLRes_20A_16A += " group by mastercode1 ) as bal  "
                             StrSQLRes_20A_16A = StrSQLRes_20A_16A & " from master1 where mastertype=2 and parentgrp not in (" & StrSQLRes_AllGroups & ") and parentgrp in (" & Record_Sundry_List.Fields("code").Value & ")"
-                            If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
+                            If AppGlobals.AccountSettings.CreditBalUnderCrGrp = True Then
                                 If ReportFilters(9) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
                                     StrSQLRes_20A_16A += "  and parentgrp not in(117)"
                                 End If
                             End If
-                            If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
+                            If AppGlobals.AccountSettings.DebitBalUnderDrGrp = True Then
                                 If ReportFilters(10) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
@@ -1112,14 +1112,14 @@ Partial Public Class AccRepModule
                             End If
                             StrSQLRes_20A_16A += " group by mastercode1 ) as bal  "
                             StrSQLRes_20A_16A = StrSQLRes_20A_16A & " from master1 where mastertype=2 and parentgrp in (" & StrSQLRes_SubGroups & ") and parentgrp in (" & Record_Sundry_List.Fields("code").Value & ")"
-                            If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
+                            If AppGlobals.AccountSettings.CreditBalUnderCrGrp = True Then
                                 If ReportFilters(9) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
                                     StrSQLRes_20A_16A += "  and parentgrp not in(117)"
                                 End If
                             End If
-                            If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
+                            If AppGlobals.AccountSettings.DebitBalUnderDrGrp = True Then
                                 If ReportFilters(10) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
@@ -1136,14 +1136,14 @@ Partial Public Class AccRepModule
                             End If
                             StrSQLRes_20A_16A += " group by mastercode1 ) as bal  "
                             StrSQLRes_20A_16A = StrSQLRes_20A_16A & " from master1 where mastertype=2 and parentgrp in (" & SqlResidual & " -1)"
-                            If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
+                            If AppGlobals.AccountSettings.CreditBalUnderCrGrp = True Then
                                 If ReportFilters(9) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
                                     StrSQLRes_20A_16A += "  and parentgrp not in(117)"
                                 End If
                             End If
-                            If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
+                            If AppGlobals.AccountSettings.DebitBalUnderDrGrp = True Then
                                 If ReportFilters(10) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
@@ -1160,14 +1160,14 @@ Partial Public Class AccRepModule
                             StrSQLRes_20A_16A = StrSQLRes_20A_16A & "  dated < " & SqlFormatter.FormatDate(ReportState.Comp_BooksFrom_Roman, 0, False) & "   "
                             StrSQLRes_20A_16A += " and mastercode=master1.code  order by dated desc) as bal "
                             StrSQLRes_20A_16A = StrSQLRes_20A_16A & " from master1 where mastertype=2 and parentgrp in (" & StrSQLRes_Total & " -1)"
-                            If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
+                            If AppGlobals.AccountSettings.CreditBalUnderCrGrp = True Then
                                 If ReportFilters(9) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
                                     StrSQLRes_20A_16A += "  and parentgrp not in(117)"
                                 End If
                             End If
-                            If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
+                            If AppGlobals.AccountSettings.DebitBalUnderDrGrp = True Then
                                 If ReportFilters(10) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
@@ -1191,14 +1191,14 @@ Partial Public Class AccRepModule
                             End If
                             StrSQLRes_20A_16A += "  group by mastercode1 ) as bal  "
                             StrSQLRes_20A_16A = StrSQLRes_20A_16A & " from master1 where mastertype=2 and parentgrp not in (" & StrSQLRes_AllGroups & ") and parentgrp in (" & Record_Sundry_List.Fields("code").Value & ")"
-                            If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
+                            If AppGlobals.AccountSettings.CreditBalUnderCrGrp = True Then
                                 If ReportFilters(9) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
                                     StrSQLRes_20A_16A += "  and parentgrp not in(117)"
                                 End If
                             End If
-                            If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
+                            If AppGlobals.AccountSettings.DebitBalUnderDrGrp = True Then
                                 If ReportFilters(10) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
@@ -1215,14 +1215,14 @@ Partial Public Class AccRepModule
                             End If
                             StrSQLRes_20A_16A += "  group by mastercode1 ) as bal  "
                             StrSQLRes_20A_16A = StrSQLRes_20A_16A & " from master1 where mastertype=2 and parentgrp in (" & StrSQLRes_SubGroups & ") and parentgrp in (" & Record_Sundry_List.Fields("code").Value & ")"
-                            If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
+                            If AppGlobals.AccountSettings.CreditBalUnderCrGrp = True Then
                                 If ReportFilters(9) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
                                     StrSQLRes_20A_16A += "  and parentgrp not in(117)"
                                 End If
                             End If
-                            If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
+                            If AppGlobals.AccountSettings.DebitBalUnderDrGrp = True Then
                                 If ReportFilters(10) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
@@ -1239,14 +1239,14 @@ Partial Public Class AccRepModule
                             End If
                             StrSQLRes_20A_16A += "  group by mastercode1 ) as bal  "
                             StrSQLRes_20A_16A = StrSQLRes_20A_16A & " from master1 where mastertype=2 and parentgrp in (" & SqlResidual & "-1) "
-                            If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
+                            If AppGlobals.AccountSettings.CreditBalUnderCrGrp = True Then
                                 If ReportFilters(9) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
                                     StrSQLRes_20A_16A += "  and parentgrp not in(117)"
                                 End If
                             End If
-                            If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
+                            If AppGlobals.AccountSettings.DebitBalUnderDrGrp = True Then
                                 If ReportFilters(10) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
@@ -1263,14 +1263,14 @@ Partial Public Class AccRepModule
                             StrSQLRes_20A_16A = StrSQLRes_20A_16A & "  dated < " & SqlFormatter.FormatDate(ReportState.Comp_BooksFrom_Roman, 0, False) & "   "
                             StrSQLRes_20A_16A += " and mastercode=master1.code  order by dated desc) as bal "
                             StrSQLRes_20A_16A = StrSQLRes_20A_16A & " from master1 where mastertype=2 and parentgrp in (" & StrSQLRes_Total & " -1)"
-                            If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
+                            If AppGlobals.AccountSettings.CreditBalUnderCrGrp = True Then
                                 If ReportFilters(9) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
                                     StrSQLRes_20A_16A += "  and parentgrp not in(117)"
                                 End If
                             End If
-                            If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
+                            If AppGlobals.AccountSettings.DebitBalUnderDrGrp = True Then
                                 If ReportFilters(10) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
@@ -1295,14 +1295,14 @@ Partial Public Class AccRepModule
                             End If
                             StrSQLRes_20A_16A += " group by mastercode1 ) as bal  "
                             StrSQLRes_20A_16A = StrSQLRes_20A_16A & " from master1 where mastertype=2 and parentgrp not in (" & StrSQLRes_AllGroups & ") and parentgrp in (" & Record_Sundry_List.Fields("code").Value & ")"
-                            If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
+                            If AppGlobals.AccountSettings.CreditBalUnderCrGrp = True Then
                                 If ReportFilters(9) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
                                     StrSQLRes_20A_16A += "  and parentgrp not in(117)"
                                 End If
                             End If
-                            If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
+                            If AppGlobals.AccountSettings.DebitBalUnderDrGrp = True Then
                                 If ReportFilters(10) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
@@ -1319,14 +1319,14 @@ Partial Public Class AccRepModule
                             End If
                             StrSQLRes_20A_16A += " group by mastercode1 ) as bal  "
                             StrSQLRes_20A_16A = StrSQLRes_20A_16A & " from master1 where mastertype=2 and parentgrp in (" & StrSQLRes_SubGroups & ") and parentgrp in (" & Record_Sundry_List.Fields("code").Value & ")"
-                            If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
+                            If AppGlobals.AccountSettings.CreditBalUnderCrGrp = True Then
                                 If ReportFilters(9) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
                                     StrSQLRes_20A_16A += "  and parentgrp not in(117)"
                                 End If
                             End If
-                            If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
+                            If AppGlobals.AccountSettings.DebitBalUnderDrGrp = True Then
                                 If ReportFilters(10) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
@@ -1343,14 +1343,14 @@ Partial Public Class AccRepModule
                             End If
                             StrSQLRes_20A_16A += " group by mastercode1 ) as bal  "
                             StrSQLRes_20A_16A = StrSQLRes_20A_16A & " from master1 where mastertype=2 and parentgrp in (" & SqlResidual & "-1) "
-                            If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
+                            If AppGlobals.AccountSettings.CreditBalUnderCrGrp = True Then
                                 If ReportFilters(9) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
                                     StrSQLRes_20A_16A += "  and parentgrp not in(117)"
                                 End If
                             End If
-                            If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
+                            If AppGlobals.AccountSettings.DebitBalUnderDrGrp = True Then
                                 If ReportFilters(10) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
@@ -1367,14 +1367,14 @@ Partial Public Class AccRepModule
                             StrSQLRes_20A_16A = StrSQLRes_20A_16A & "  dated < " & SqlFormatter.FormatDate(ReportState.Comp_BooksFrom_Roman, 0, False) & "   "
                             StrSQLRes_20A_16A += " and mastercode=master1.code  order by dated desc) as bal "
                             StrSQLRes_20A_16A = StrSQLRes_20A_16A & " from master1 where mastertype=2 and parentgrp in (" & StrSQLRes_Total & " -1)"
-                            If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
+                            If AppGlobals.AccountSettings.CreditBalUnderCrGrp = True Then
                                 If ReportFilters(9) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
                                     StrSQLRes_20A_16A += "  and parentgrp not in(117)"
                                 End If
                             End If
-                            If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
+                            If AppGlobals.AccountSettings.DebitBalUnderDrGrp = True Then
                                 If ReportFilters(10) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
@@ -1397,14 +1397,14 @@ Partial Public Class AccRepModule
                         End If
                         StrSQLRes_20A_16A += " group by mastercode1 ) as bal  "
                         StrSQLRes_20A_16A = StrSQLRes_20A_16A & " from master1 where mastertype=2 and parentgrp not in (" & StrSQLRes_AllGroups & ") and parentgrp in (" & Record_Sundry_List.Fields("code").Value & ") "
-                        If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
+                        If AppGlobals.AccountSettings.CreditBalUnderCrGrp = True Then
                             If ReportFilters(9) = "Y" Then
                                 StrSQLRes_20A_16A += "  "
                             Else
                                 StrSQLRes_20A_16A += "  and parentgrp not in(117)"
                             End If
                         End If
-                        If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
+                        If AppGlobals.AccountSettings.DebitBalUnderDrGrp = True Then
                             If ReportFilters(10) = "Y" Then
                                 StrSQLRes_20A_16A += "  "
                             Else
@@ -1421,14 +1421,14 @@ Partial Public Class AccRepModule
                         End If
                         StrSQLRes_20A_16A += " group by mastercode1 ) as bal  "
                         StrSQLRes_20A_16A = StrSQLRes_20A_16A & " from master1 where mastertype=2 and parentgrp in (" & StrSQLRes_SubGroups & ") and parentgrp in (" & Record_Sundry_List.Fields("code").Value & ") "
-                        If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
+                        If AppGlobals.AccountSettings.CreditBalUnderCrGrp = True Then
                             If ReportFilters(9) = "Y" Then
                                 StrSQLRes_20A_16A += "  "
                             Else
                                 StrSQLRes_20A_16A += "  and parentgrp not in(117)"
                             End If
                         End If
-                        If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
+                        If AppGlobals.AccountSettings.DebitBalUnderDrGrp = True Then
                             If ReportFilters(10) = "Y" Then
                                 StrSQLRes_20A_16A += "  "
                             Else
@@ -1445,14 +1445,14 @@ Partial Public Class AccRepModule
                         End If
                         StrSQLRes_20A_16A += " group by mastercode1 ) as bal  "
                         StrSQLRes_20A_16A = StrSQLRes_20A_16A & " from master1 where mastertype=2 and parentgrp in (" & SqlResidual & "-1) "
-                        If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
+                        If AppGlobals.AccountSettings.CreditBalUnderCrGrp = True Then
                             If ReportFilters(9) = "Y" Then
                                 StrSQLRes_20A_16A += "  "
                             Else
                                 StrSQLRes_20A_16A += "  and parentgrp not in(117)"
                             End If
                         End If
-                        If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
+                        If AppGlobals.AccountSettings.DebitBalUnderDrGrp = True Then
                             If ReportFilters(10) = "Y" Then
                                 StrSQLRes_20A_16A += "  "
                             Else
@@ -1469,14 +1469,14 @@ Partial Public Class AccRepModule
                         StrSQLRes_20A_16A = StrSQLRes_20A_16A & "  dated < " & SqlFormatter.FormatDate(ReportState.Comp_BooksFrom_Roman, 0, False) & "   "
                         StrSQLRes_20A_16A += " and mastercode=master1.code  order by dated desc) as bal "
                         StrSQLRes_20A_16A = StrSQLRes_20A_16A & " from master1 where mastertype=2 and parentgrp in (" & StrSQLRes_Total & " -1)"
-                        If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
+                        If AppGlobals.AccountSettings.CreditBalUnderCrGrp = True Then
                             If ReportFilters(9) = "Y" Then
                                 StrSQLRes_20A_16A += "  "
                             Else
                                 StrSQLRes_20A_16A += "  and parentgrp not in(117)"
                             End If
                         End If
-                        If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
+                        If AppGlobals.AccountSettings.DebitBalUnderDrGrp = True Then
                             If ReportFilters(10) = "Y" Then
                                 StrSQLRes_20A_16A += "  "
                             Else
@@ -1489,7 +1489,7 @@ Partial Public Class AccRepModule
 
                     If Len(StrSQLRes_20A_16A) > 0 Then
                         RecordCr3 = New ADODB.Recordset
-                        RecordCr3 = AppGlobals.QueryExecutor2.RunSqlQueryReturn(StrSQLRes_20A_16A, 1)
+                        RecordCr3 = AppGlobals.QueryExecutor.RunSqlQueryReturn(StrSQLRes_20A_16A, 1)
 
                         While RecordCr3.EOF = False
                             CRHide_str_head(0) = ""
@@ -1501,7 +1501,7 @@ Partial Public Class AccRepModule
                             CRHide_str_head(6) = ""
 
                             If Not IsDBNull(RecordCr3.Fields("bal").Value) Then
-                                SubAccOpBal = NumberToWords.FormatAmount2(RecordCr3.Fields("bal").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                SubAccOpBal = NumberToWords.FormatAmount2(RecordCr3.Fields("bal").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                             Else
                                 SubAccOpBal = 0
                             End If
@@ -1513,56 +1513,56 @@ Partial Public Class AccRepModule
                                 CRHide_str_head(0) = "|->         " & RecordCr3.Fields("nam").Value
                                 If ReportFilters(8) = "N" Then
                                     If SubAccOpBal1 < 0 Then
-                                        CRHide_str_head(2) = NumberToWords.FormatAmount2(SubAccOpBal1 * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                        CRHide_str_head(2) = NumberToWords.FormatAmount2(SubAccOpBal1 * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                                         Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + SubAccOpBal1 * -1, 2)
                                     ElseIf SubAccOpBal1 > 0 Then
-                                        CRHide_str_head(4) = NumberToWords.FormatAmount2(SubAccOpBal1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                        CRHide_str_head(4) = NumberToWords.FormatAmount2(SubAccOpBal1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                                         Throw_Total_Footer(4) = NumberToWords.FormatAmount2(Throw_Total_Footer(4) + SubAccOpBal1, 2)
                                     End If
                                 Else
                                     If SubAccOpBal1 < 0 Then
-                                        CRHide_str_head(1) = NumberToWords.FormatAmount2(SubAccOpBal1 * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                        CRHide_str_head(1) = NumberToWords.FormatAmount2(SubAccOpBal1 * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
                                         Throw_Total_Footer(1) = NumberToWords.FormatAmount2(Throw_Total_Footer(1) + SubAccOpBal1 * -1, 2)
                                     ElseIf SubAccOpBal1 > 0 Then
-                                        CRHide_str_head(2) = NumberToWords.FormatAmount2(SubAccOpBal1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                        CRHide_str_head(2) = NumberToWords.FormatAmount2(SubAccOpBal1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                                         Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + SubAccOpBal1, 2)
                                     End If
                                 End If
                                 ListItem1 = New ListViewItem(CRHide_str_head)
                                 ListItem1.ForeColor = Color.Chocolate
-                                ListItem1.Tag = "Rep5026" & ";" & AppGlobals.Masters.MasterCode2Name(RecordCr3.Fields("code").Value) & ";" & ReportState.Comp_BooksFrom_Roman & ";" & ReportFilters(2) & ";" & ReportFilters(3) & ";" & "Single Account (Auto)" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "All Entries" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";"
+                                ListItem1.Tag = "Rep5026" & ";" & AppGlobals.MasterData.MasterCode2Name(RecordCr3.Fields("code").Value) & ";" & ReportState.Comp_BooksFrom_Roman & ";" & ReportFilters(2) & ";" & ReportFilters(3) & ";" & "Single Account (Auto)" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "All Entries" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";"
                                 MastList.Items.Add(ListItem1)
                             Else
                                 If SubAccOpBal1 <> 0 Then
                                     CRHide_str_head(0) = "|->         " & RecordCr3.Fields("nam").Value
                                     If ReportFilters(8) = "N" Then
                                         If SubAccOpBal1 < 0 Then
-                                            CRHide_str_head(2) = NumberToWords.FormatAmount2(SubAccOpBal1 * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            CRHide_str_head(2) = NumberToWords.FormatAmount2(SubAccOpBal1 * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                                             Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + SubAccOpBal1 * -1, 2)
                                         ElseIf SubAccOpBal1 > 0 Then
-                                            CRHide_str_head(4) = NumberToWords.FormatAmount2(SubAccOpBal1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            CRHide_str_head(4) = NumberToWords.FormatAmount2(SubAccOpBal1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                                             Throw_Total_Footer(4) = NumberToWords.FormatAmount2(Throw_Total_Footer(4) + SubAccOpBal1, 2)
                                         End If
                                     Else
                                         If SubAccOpBal1 < 0 Then
-                                            CRHide_str_head(1) = NumberToWords.FormatAmount2(SubAccOpBal1 * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            CRHide_str_head(1) = NumberToWords.FormatAmount2(SubAccOpBal1 * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
                                             Throw_Total_Footer(1) = NumberToWords.FormatAmount2(Throw_Total_Footer(1) + SubAccOpBal1 * -1, 2)
                                         ElseIf SubAccOpBal1 > 0 Then
-                                            CRHide_str_head(2) = NumberToWords.FormatAmount2(SubAccOpBal1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            CRHide_str_head(2) = NumberToWords.FormatAmount2(SubAccOpBal1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
                                             Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + SubAccOpBal1, 2)
                                         End If
                                     End If
                                     ListItem1 = New ListViewItem(CRHide_str_head)
                                     ListItem1.ForeColor = Color.Chocolate
-                                    ListItem1.Tag = "Rep5026" & ";" & AppGlobals.Masters.MasterCode2Name(RecordCr3.Fields("code").Value) & ";" & ReportState.Comp_BooksFrom_Roman & ";" & ReportFilters(2) & ";" & ReportFilters(3) & ";" & "Single Account (Auto)" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "All Entries" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";"
+                                    ListItem1.Tag = "Rep5026" & ";" & AppGlobals.MasterData.MasterCode2Name(RecordCr3.Fields("code").Value) & ";" & ReportState.Comp_BooksFrom_Roman & ";" & ReportFilters(2) & ";" & ReportFilters(3) & ";" & "Single Account (Auto)" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "All Entries" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";"
                                     MastList.Items.Add(ListItem1)
                                 End If
                             End If

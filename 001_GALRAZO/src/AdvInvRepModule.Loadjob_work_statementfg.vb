@@ -54,9 +54,9 @@ Partial Public Class AdvInvRepModule
             ' M1 is loaded only for ONE and GROUP. For ONE it is the parent group of the named
             ' item, so the parameter headers come from that item's group.
             If ReportFilters(3) = "ONE" Then
-                M1 = AppGlobals.MasterCfg.LoadItemGrpMaster(AppGlobals.MasterSvc.MasterCode2ParGrpCode(AppGlobals.MasterSvc.MasterName2Code(ReportFilters(5), 6, 0)))
+                M1 = AppGlobals.MasterSettings.LoadItemGrpMaster(AppGlobals.MasterData.MasterCode2ParGrpCode(AppGlobals.MasterData.MasterName2Code(ReportFilters(5), 6, 0)))
             ElseIf ReportFilters(3) = "GROUP" Then
-                M1 = AppGlobals.MasterCfg.LoadItemGrpMaster(AppGlobals.MasterSvc.MasterName2Code(ReportFilters(4), 5, 0))
+                M1 = AppGlobals.MasterSettings.LoadItemGrpMaster(AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 5, 0))
             End If
 
 
@@ -68,7 +68,7 @@ Partial Public Class AdvInvRepModule
                 If M1.ParameterConfigType = 0 Then
                     Sqlstring = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(-1)"
                 Else
-                    Sqlstring = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(4), 5, 0) & ")"
+                    Sqlstring = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(" & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 5, 0) & ")"
 
                 End If
 
@@ -77,7 +77,7 @@ Partial Public Class AdvInvRepModule
                     Sqlstring = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(-1)"
                 Else
                     ' Selects by the item's parentgrp, the same group M1 was loaded from at 46.
-                    Sqlstring = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(5), 6, 0) & ")"
+                    Sqlstring = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(5), 6, 0) & ")"
                 End If
             ElseIf ReportFilters(3) = "CATEGORY" Then
                 If M1.ParameterConfigType = 0 Then
@@ -85,12 +85,12 @@ Partial Public Class AdvInvRepModule
                 Else
                     ' Can match the groups of several items at once, giving more than one row for
                     ' the loop at 79.
-                    Sqlstring = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code in (select mastercode from mastercategory where catecode = " & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(5), 121, 0) & "))"
+                    Sqlstring = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code in (select mastercode from mastercategory where catecode = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(5), 121, 0) & "))"
                 End If
             End If
 
             RS = New ADODB.Recordset
-            RS = AppGlobals.QueryExec.RunSqlQueryReturn(Sqlstring, 1)
+            RS = AppGlobals.QueryExecutor.RunSqlQueryReturn(Sqlstring, 1)
 
             ' Each parameterconfig row adds its own full column set and reruns the voucher query,
             ' while the columns were cleared only once, at 38. If no row matches, the list ends
@@ -324,7 +324,7 @@ Partial Public Class AdvInvRepModule
                 End If
 
                 If ReportFilters(0) = "ONE" Then
-                    Sqlstring += " and Partycode = " & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(2), 2, 0) & ""
+                    Sqlstring += " and Partycode = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 2, 0) & ""
                 End If
                 If ReportFilters(0) = "SELECTED" Then
                     ' TempSelectedAccount is pasted into the IN list as it stands. It must be a
@@ -332,7 +332,7 @@ Partial Public Class AdvInvRepModule
                     Sqlstring += " and Partycode in (" & AppGlobals.TempSelectedAccount & ")"
                 End If
                 If ReportFilters(0) = "CATEGORY" Then
-                    Sqlstring += " and Partycode in(select mastercode from mastercategory where catecode in (" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(2), 101, 0) & "))"
+                    Sqlstring += " and Partycode in(select mastercode from mastercategory where catecode in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 101, 0) & "))"
                 End If
 
                 If ReportFilters(3) = "ALL" Then
@@ -346,7 +346,7 @@ Partial Public Class AdvInvRepModule
                 End If
 
                 If ReportFilters(3) = "ONE" Then
-                    Sqlstring += " and itemcode = " & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(5), 6, 0) & ""
+                    Sqlstring += " and itemcode = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(5), 6, 0) & ""
                 End If
 
                 If ReportFilters(3) = "SELECTED" Then
@@ -355,12 +355,12 @@ Partial Public Class AdvInvRepModule
                 End If
 
                 If ReportFilters(3) = "CATEGORY" Then
-                    Sqlstring += " and itemcode in(select mastercode from mastercategory where catecode in (" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(5), 121, 0) & "))"
+                    Sqlstring += " and itemcode in(select mastercode from mastercategory where catecode in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(5), 121, 0) & "))"
                 End If
                 ' Rows are listed in voucher-date order.
                 Sqlstring += "  order by dated"
                 myRecordset = New ADODB.Recordset
-                myRecordset = AppGlobals.QueryExec.RunSqlQueryReturn(Sqlstring, 1)
+                myRecordset = AppGlobals.QueryExecutor.RunSqlQueryReturn(Sqlstring, 1)
                 ReportRowNo = 1
 
                 Do Until myRecordset.EOF
@@ -439,7 +439,7 @@ Partial Public Class AdvInvRepModule
 
                             Fields(j) = Trim(myRecordset.Fields("jobid").Value)
                             j = j + 1
-                            Fields(j) = AppGlobals.MasterSvc.Vchtype2ShortName(myRecordset.Fields("vchtype").Value)
+                            Fields(j) = AppGlobals.MasterData.Vchtype2ShortName(myRecordset.Fields("vchtype").Value)
                             j = j + 1
                             Fields(j) = myRecordset.Fields("Partyname").Value
                             j = j + 1
@@ -448,333 +448,333 @@ Partial Public Class AdvInvRepModule
 
                             If RS.Fields("numberofparameter").Value = 1 Then
                                 If Not IsDBNull(myRecordset.Fields("parameter1").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
                                 End If
                                 j = j + 1
                             ElseIf RS.Fields("numberofparameter").Value = 2 Then
                                 If Not IsDBNull(myRecordset.Fields("parameter1").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter2").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
                                 End If
                                 j = j + 1
                             ElseIf RS.Fields("numberofparameter").Value = 3 Then
                                 If Not IsDBNull(myRecordset.Fields("parameter1").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter2").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter3").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter3").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter3").Value))
                                 End If
                                 j = j + 1
                             ElseIf RS.Fields("numberofparameter").Value = 4 Then
                                 If Not IsDBNull(myRecordset.Fields("parameter1").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter2").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter3").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter3").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter3").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter4").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter4").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter4").Value))
                                 End If
                                 j = j + 1
                             ElseIf RS.Fields("numberofparameter").Value = 5 Then
                                 If Not IsDBNull(myRecordset.Fields("parameter1").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter2").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter3").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter3").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter3").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter4").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter4").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter4").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter5").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter5").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter5").Value))
                                 End If
                                 j = j + 1
                             ElseIf RS.Fields("numberofparameter").Value = 6 Then
 
                                 If Not IsDBNull(myRecordset.Fields("parameter1").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter2").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter3").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter3").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter3").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter4").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter4").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter4").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter5").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter5").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter5").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter6").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter6").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter6").Value))
                                 End If
                                 j = j + 1
                             ElseIf RS.Fields("numberofparameter").Value = 7 Then
 
                                 If Not IsDBNull(myRecordset.Fields("parameter1").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter2").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter3").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter3").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter3").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter4").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter4").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter4").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter5").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter5").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter5").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter6").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter6").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter6").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter7").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter7").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter7").Value))
                                 End If
                                 j = j + 1
                             ElseIf RS.Fields("numberofparameter").Value = 8 Then
 
                                 If Not IsDBNull(myRecordset.Fields("parameter1").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter2").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter3").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter3").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter3").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter4").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter4").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter4").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter5").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter5").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter5").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter6").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter6").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter6").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter7").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter7").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter7").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter8").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter8").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter8").Value))
                                 End If
                                 j = j + 1
                             ElseIf RS.Fields("numberofparameter").Value = 9 Then
 
                                 If Not IsDBNull(myRecordset.Fields("parameter1").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter2").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter3").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter3").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter3").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter4").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter4").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter4").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter5").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter5").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter5").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter6").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter6").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter6").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter7").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter7").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter7").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter8").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter8").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter8").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter9").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter9").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter9").Value))
                                 End If
                                 j = j + 1
                             ElseIf RS.Fields("numberofparameter").Value = 10 Then
 
                                 If Not IsDBNull(myRecordset.Fields("parameter1").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter2").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter3").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter3").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter3").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter4").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter4").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter4").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter5").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter5").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter5").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter6").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter6").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter6").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter7").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter7").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter7").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter8").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter8").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter8").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter9").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter9").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter9").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter10").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter10").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter10").Value))
                                 End If
                                 j = j + 1
                             ElseIf RS.Fields("numberofparameter").Value = 11 Then
 
                                 If Not IsDBNull(myRecordset.Fields("parameter1").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter2").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter3").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter3").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter3").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter4").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter4").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter4").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter5").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter5").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter5").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter6").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter6").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter6").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter7").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter7").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter7").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter8").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter8").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter8").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter9").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter9").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter9").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter10").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter10").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter10").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter11").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter11").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter11").Value))
                                 End If
                                 j = j + 1
                             ElseIf RS.Fields("numberofparameter").Value = 12 Then
 
                                 If Not IsDBNull(myRecordset.Fields("parameter1").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter2").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter3").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter3").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter3").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter4").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter4").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter4").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter5").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter5").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter5").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter6").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter6").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter6").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter7").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter7").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter7").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter8").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter8").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter8").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter9").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter9").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter9").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter10").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter10").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter10").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter11").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter11").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter11").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter12").Value) Then
-                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter12").Value))
+                                    Fields(j) = AppGlobals.MasterData.MasterParameterCode2Name(AppGlobals.MasterData.MasterParameterCode2Name(myRecordset.Fields("parameter12").Value))
                                 End If
                                 j = j + 1
 
@@ -972,7 +972,7 @@ Partial Public Class AdvInvRepModule
             End If
 
             If ReportFilters(0) = "ONE" Then
-                Sqlstring += " and Partycode = " & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(2), 2, 0) & ""
+                Sqlstring += " and Partycode = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 2, 0) & ""
             End If
 
             If ReportFilters(0) = "SELECTED" Then
@@ -980,7 +980,7 @@ Partial Public Class AdvInvRepModule
             End If
 
             If ReportFilters(0) = "CATEGORY" Then
-                Sqlstring += " and Partycode in(select mastercode from mastercategory where catecode in (" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(2), 101, 0) & "))"
+                Sqlstring += " and Partycode in(select mastercode from mastercategory where catecode in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 101, 0) & "))"
             End If
 
             If ReportFilters(3) = "ALL" Then
@@ -992,18 +992,18 @@ Partial Public Class AdvInvRepModule
             End If
 
             If ReportFilters(3) = "ONE" Then
-                Sqlstring += " and itemcode = " & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(5), 6, 0) & ""
+                Sqlstring += " and itemcode = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(5), 6, 0) & ""
             End If
 
             If ReportFilters(3) = "SELECTED" Then
                 Sqlstring += " and itemcode in ( " & AppGlobals.TempSelectedItem & ") "
             End If
             If ReportFilters(3) = "CATEGORY" Then
-                Sqlstring += " and itemcode in(select mastercode from mastercategory where catecode in (" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(5), 121, 0) & "))"
+                Sqlstring += " and itemcode in(select mastercode from mastercategory where catecode in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(5), 121, 0) & "))"
             End If
             Sqlstring += "  order by dated"
             myRecordset = New ADODB.Recordset
-            myRecordset = AppGlobals.QueryExec.RunSqlQueryReturn(Sqlstring, 1)
+            myRecordset = AppGlobals.QueryExecutor.RunSqlQueryReturn(Sqlstring, 1)
             ReportRowNo = 1
             Dim tmpValue As Integer
 
@@ -1065,7 +1065,7 @@ Partial Public Class AdvInvRepModule
 
                     Fields(tmpValue) = Trim(myRecordset.Fields("jobid").Value)
                     tmpValue = tmpValue + 1
-                    Fields(tmpValue) = AppGlobals.MasterSvc.Vchtype2ShortName(myRecordset.Fields("vchtype").Value)
+                    Fields(tmpValue) = AppGlobals.MasterData.Vchtype2ShortName(myRecordset.Fields("vchtype").Value)
                     tmpValue = tmpValue + 1
                     Fields(tmpValue) = myRecordset.Fields("Partyname").Value
                     tmpValue = tmpValue + 1

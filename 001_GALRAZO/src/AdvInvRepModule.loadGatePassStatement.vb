@@ -39,9 +39,9 @@ Partial Public Class AdvInvRepModule
         Dim ParameterGroup As Long = -1
 
         If ReportFilters(0) = "ONE" Then
-            ParameterGroup = MasterSrv.MasterCode2ParGrpCode(MasterSrv.MasterName2Code(ReportFilters(2), 6, 0))
+            ParameterGroup = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6, 0))
         Else
-            If ReportFilters(0) = "GROUP" Then ParameterGroup = MasterSrv.MasterName2Code(ReportFilters(1), 5, 0)
+            If ReportFilters(0) = "GROUP" Then ParameterGroup = MasterData.MasterName2Code(ReportFilters(1), 5, 0)
         End If
         Dim tmpGrpConfig As MasterConfig.udtMasterItemGrp = ItemGroupConfigSrv.LoadItemGrpMaster(ParameterGroup)
         ' A group configured without parameters falls back to -1, like the modes that never look
@@ -228,7 +228,7 @@ Partial Public Class AdvInvRepModule
         If ReportFilters(3) = "--All Series--" Then
             SqlStr = SqlStr & ""
         Else
-            SqlStr = SqlStr & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterSrv.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
+            SqlStr = SqlStr & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
         End If
         ' Grouping collapses repeated lines that share voucher, item, ref, bin, centre, party and
         ' parameters into one row. Order is by date, then voucher, then ref.
@@ -269,62 +269,62 @@ Partial Public Class AdvInvRepModule
                     If IsDBNull(tmpArrayRecords.Fields("Para1").Value) = False Then tmpPara1 = tmpArrayRecords.Fields("para1").Value
                     ' The stored parameter code is shown by name. A null code leaves the cell
                     ' blank.
-                    If IsDBNull(tmpArrayRecords.Fields("Para1").Value) = False Then tmpItemDetail(tmpCount2) = MasterSrv.MasterParameterCode2Name(tmpArrayRecords.Fields("para1").Value)
+                    If IsDBNull(tmpArrayRecords.Fields("Para1").Value) = False Then tmpItemDetail(tmpCount2) = MasterData.MasterParameterCode2Name(tmpArrayRecords.Fields("para1").Value)
                     tmpCount2 = tmpCount2 + 1
                 End If
                 If para2EnableFlag = True Then
                     If IsDBNull(tmpArrayRecords.Fields("Para2").Value) = False Then tmpPara2 = tmpArrayRecords.Fields("Para2").Value
-                    If IsDBNull(tmpArrayRecords.Fields("Para2").Value) = False Then tmpItemDetail(tmpCount2) = MasterSrv.MasterParameterCode2Name(tmpArrayRecords.Fields("Para2").Value)
+                    If IsDBNull(tmpArrayRecords.Fields("Para2").Value) = False Then tmpItemDetail(tmpCount2) = MasterData.MasterParameterCode2Name(tmpArrayRecords.Fields("Para2").Value)
                     tmpCount2 = tmpCount2 + 1
                 End If
                 If para3EnableFlag = True Then
                     If IsDBNull(tmpArrayRecords.Fields("Para3").Value) = False Then tmpPara3 = tmpArrayRecords.Fields("Para3").Value
-                    If IsDBNull(tmpArrayRecords.Fields("Para3").Value) = False Then tmpItemDetail(tmpCount2) = MasterSrv.MasterParameterCode2Name(tmpArrayRecords.Fields("Para3").Value)
+                    If IsDBNull(tmpArrayRecords.Fields("Para3").Value) = False Then tmpItemDetail(tmpCount2) = MasterData.MasterParameterCode2Name(tmpArrayRecords.Fields("Para3").Value)
                     tmpCount2 = tmpCount2 + 1
                 End If
                 If para4EnableFlag = True Then
                     If IsDBNull(tmpArrayRecords.Fields("Para4").Value) = False Then tmpPara4 = tmpArrayRecords.Fields("Para4").Value
-                    If IsDBNull(tmpArrayRecords.Fields("Para4").Value) = False Then tmpItemDetail(tmpCount2) = MasterSrv.MasterParameterCode2Name(tmpArrayRecords.Fields("Para4").Value)
+                    If IsDBNull(tmpArrayRecords.Fields("Para4").Value) = False Then tmpItemDetail(tmpCount2) = MasterData.MasterParameterCode2Name(tmpArrayRecords.Fields("Para4").Value)
                     tmpCount2 = tmpCount2 + 1
                 End If
                 If para5EnableFlag = True Then
                     If IsDBNull(tmpArrayRecords.Fields("Para5").Value) = False Then tmpPara5 = tmpArrayRecords.Fields("Para5").Value
-                    If IsDBNull(tmpArrayRecords.Fields("Para5").Value) = False Then tmpItemDetail(tmpCount2) = MasterSrv.MasterParameterCode2Name(tmpArrayRecords.Fields("Para5").Value)
+                    If IsDBNull(tmpArrayRecords.Fields("Para5").Value) = False Then tmpItemDetail(tmpCount2) = MasterData.MasterParameterCode2Name(tmpArrayRecords.Fields("Para5").Value)
                     tmpCount2 = tmpCount2 + 1
                 End If
                 If para6EnableFlag = True Then
                     If IsDBNull(tmpArrayRecords.Fields("Para6").Value) = False Then tmpPara6 = tmpArrayRecords.Fields("Para6").Value
-                    If IsDBNull(tmpArrayRecords.Fields("Para6").Value) = False Then tmpItemDetail(tmpCount2) = MasterSrv.MasterParameterCode2Name(tmpArrayRecords.Fields("Para6").Value)
+                    If IsDBNull(tmpArrayRecords.Fields("Para6").Value) = False Then tmpItemDetail(tmpCount2) = MasterData.MasterParameterCode2Name(tmpArrayRecords.Fields("Para6").Value)
                     tmpCount2 = tmpCount2 + 1
                 End If
                 If para7EnableFlag = True Then
                     If IsDBNull(tmpArrayRecords.Fields("Para7").Value) = False Then tmpPara7 = tmpArrayRecords.Fields("Para7").Value
-                    If IsDBNull(tmpArrayRecords.Fields("Para7").Value) = False Then tmpItemDetail(tmpCount2) = MasterSrv.MasterParameterCode2Name(tmpArrayRecords.Fields("Para7").Value)
+                    If IsDBNull(tmpArrayRecords.Fields("Para7").Value) = False Then tmpItemDetail(tmpCount2) = MasterData.MasterParameterCode2Name(tmpArrayRecords.Fields("Para7").Value)
                     tmpCount2 = tmpCount2 + 1
                 End If
                 If para8EnableFlag = True Then
                     If IsDBNull(tmpArrayRecords.Fields("Para8").Value) = False Then tmpPara8 = tmpArrayRecords.Fields("Para8").Value
-                    If IsDBNull(tmpArrayRecords.Fields("Para8").Value) = False Then tmpItemDetail(tmpCount2) = MasterSrv.MasterParameterCode2Name(tmpArrayRecords.Fields("Para8").Value)
+                    If IsDBNull(tmpArrayRecords.Fields("Para8").Value) = False Then tmpItemDetail(tmpCount2) = MasterData.MasterParameterCode2Name(tmpArrayRecords.Fields("Para8").Value)
                     tmpCount2 = tmpCount2 + 1
                 End If
                 If para9EnableFlag = True Then
                     If IsDBNull(tmpArrayRecords.Fields("Para9").Value) = False Then tmpPara9 = tmpArrayRecords.Fields("Para9").Value
-                    If IsDBNull(tmpArrayRecords.Fields("Para9").Value) = False Then tmpItemDetail(tmpCount2) = MasterSrv.MasterParameterCode2Name(tmpArrayRecords.Fields("Para9").Value)
+                    If IsDBNull(tmpArrayRecords.Fields("Para9").Value) = False Then tmpItemDetail(tmpCount2) = MasterData.MasterParameterCode2Name(tmpArrayRecords.Fields("Para9").Value)
                     tmpCount2 = tmpCount2 + 1
                 End If
                 If para10EnableFlag = True Then
                     If IsDBNull(tmpArrayRecords.Fields("Para10").Value) = False Then tmpPara10 = tmpArrayRecords.Fields("Para10").Value
-                    If IsDBNull(tmpArrayRecords.Fields("Para10").Value) = False Then tmpItemDetail(tmpCount2) = MasterSrv.MasterParameterCode2Name(tmpArrayRecords.Fields("Para10").Value)
+                    If IsDBNull(tmpArrayRecords.Fields("Para10").Value) = False Then tmpItemDetail(tmpCount2) = MasterData.MasterParameterCode2Name(tmpArrayRecords.Fields("Para10").Value)
                     tmpCount2 = tmpCount2 + 1
                 End If
                 If para11EnableFlag = True Then
                     If IsDBNull(tmpArrayRecords.Fields("Para11").Value) = False Then tmpPara11 = tmpArrayRecords.Fields("Para11").Value
-                    If IsDBNull(tmpArrayRecords.Fields("Para11").Value) = False Then tmpItemDetail(tmpCount2) = MasterSrv.MasterParameterCode2Name(tmpArrayRecords.Fields("Para11").Value)
+                    If IsDBNull(tmpArrayRecords.Fields("Para11").Value) = False Then tmpItemDetail(tmpCount2) = MasterData.MasterParameterCode2Name(tmpArrayRecords.Fields("Para11").Value)
                     tmpCount2 = tmpCount2 + 1
                 End If
                 If para12EnableFlag = True Then
                     If IsDBNull(tmpArrayRecords.Fields("Para12").Value) = False Then tmpPara12 = tmpArrayRecords.Fields("Para12").Value
-                    If IsDBNull(tmpArrayRecords.Fields("Para12").Value) = False Then tmpItemDetail(tmpCount2) = MasterSrv.MasterParameterCode2Name(tmpArrayRecords.Fields("Para12").Value)
+                    If IsDBNull(tmpArrayRecords.Fields("Para12").Value) = False Then tmpItemDetail(tmpCount2) = MasterData.MasterParameterCode2Name(tmpArrayRecords.Fields("Para12").Value)
                     tmpCount2 = tmpCount2 + 1
                 End If
             End If
@@ -434,7 +434,7 @@ Partial Public Class AdvInvRepModule
                     ' main rows.
                     tmpItemDetail(tmpCount2) = tmpadjdate : tmpCount2 = tmpCount2 + 1
                     ' Shown as voucher number, then "/", then the voucher type's short name.
-                    tmpItemDetail(tmpCount2) = Trim(tmpadjvchno) & "/" & MasterSrv.Vchtype2ShortName(tmpadjvchtype) : tmpCount2 = tmpCount2 + 1
+                    tmpItemDetail(tmpCount2) = Trim(tmpadjvchno) & "/" & MasterData.Vchtype2ShortName(tmpadjvchtype) : tmpCount2 = tmpCount2 + 1
                     ' The adjustment quantity and amount are negated and totalled in the trailing
                     ' columns. These totals are separate from the main Adj. Qty column total.
                     tmpItemDetail(tmpCount2) = FormatRound(tmpadjqty * -1, 2)

@@ -48,9 +48,9 @@ Partial Public Class AdvInvRepModule
         ' For a single item, the parameter setup comes from the item's parent group; for a group
         ' filter, from that group.
         If ReportFilters.Item(3) = "ONE" Then
-            parentMgrpCode = MasterSrv.MasterCode2ParGrpCode(MasterSrv.MasterName2Code(ReportFilters.Item(5), 6, 0))
+            parentMgrpCode = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters.Item(5), 6, 0))
         ElseIf ReportFilters.Item(3) = "GROUP" Then
-            parentMgrpCode = MasterSrv.MasterName2Code(ReportFilters.Item(4), 5, 0)
+            parentMgrpCode = MasterData.MasterName2Code(ReportFilters.Item(4), 5, 0)
         End If
         ParamConfigDetails = ItemGroupSrv.LoadItemGrpMaster(parentMgrpCode)
         ' A group with ParameterConfigType 0 has no setup of its own, so the general one is used.
@@ -332,24 +332,24 @@ Partial Public Class AdvInvRepModule
             ' result.
             tstr = tstr & " and itemcode in (select code from master1 where parentgrp in (" & GetItemGroup(ReportFilters.Item(4)) & "-1))"
         ElseIf ReportFilters.Item(3) = "ONE" Then
-            tstr = tstr & " and itemcode = " & MasterSrv.MasterName2Code(ReportFilters.Item(5), 6, 0) & ""
+            tstr = tstr & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(5), 6, 0) & ""
         ElseIf ReportFilters.Item(3) = "SELECTED" Then
             tstr = tstr & " and itemcode in ( " & ReportVars.TempSelectedItem & ") "
         ElseIf ReportFilters.Item(3) = "CATEGORY" Then
-            tstr = tstr & " and itemcode in(select mastercode from mastercategory where catecode in (" & MasterSrv.MasterName2Code(ReportFilters.Item(5), 121, 0) & "))"
+            tstr = tstr & " and itemcode in(select mastercode from mastercategory where catecode in (" & MasterData.MasterName2Code(ReportFilters.Item(5), 121, 0) & "))"
         End If
         ' This literal must match the all-series entry exactly. Any other text is looked up as a
         ' series name.
         If ReportFilters.Item(6) = "--All Series--" Then
             tstr = tstr & ""
         Else
-            tstr = tstr & " and vchcode in (select vchcode from tran1 as t where t.seriescode = " & MasterSrv.MasterSeriesName2Code(ReportFilters.Item(6), 31) & ")  "
+            tstr = tstr & " and vchcode in (select vchcode from tran1 as t where t.seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(6), 31) & ")  "
         End If
         ' Grouping includes the para1 to para12 columns, so lines of one voucher for the same item
         ' with different parameter values stay separate rows.
         tstr = tstr & " group by dated,vchno,vchtype,refcode,itemcode,para1,para2,para3,para4,para5,para6,para7,para8,para9,para10,para11,para12, mccode,vchcode,refcode,mccode,PostApprovalStatus"
         tRs = New Recordset
-        tRs = QueryExec.RunSqlQueryReturn(tstr, 1)
+        tRs = QueryExecutor.RunSqlQueryReturn(tstr, 1)
         ' The bar is set before tmpcnt advances. With 50 rows, the first row sets 2 and the last
         ' sets 100.
         tmpcnt = 1
@@ -508,51 +508,51 @@ Partial Public Class AdvInvRepModule
                 Rcnt = Rcnt + 1
                 If ReportFilters.Item(14) = "Y" Then
                     If Paraapplicable1 = True Then
-                        tmparr(Rcnt) = MasterSrv.MasterParameterCode2Name(t_Parameter1)
+                        tmparr(Rcnt) = MasterData.MasterParameterCode2Name(t_Parameter1)
                         Rcnt = Rcnt + 1
                     End If
                     If Paraapplicable2 = True Then
-                        tmparr(Rcnt) = MasterSrv.MasterParameterCode2Name(t_Parameter2)
+                        tmparr(Rcnt) = MasterData.MasterParameterCode2Name(t_Parameter2)
                         Rcnt = Rcnt + 1
                     End If
                     If Paraapplicable3 = True Then
-                        tmparr(Rcnt) = MasterSrv.MasterParameterCode2Name(t_Parameter3)
+                        tmparr(Rcnt) = MasterData.MasterParameterCode2Name(t_Parameter3)
                         Rcnt = Rcnt + 1
                     End If
                     If Paraapplicable4 = True Then
-                        tmparr(Rcnt) = MasterSrv.MasterParameterCode2Name(t_Parameter4)
+                        tmparr(Rcnt) = MasterData.MasterParameterCode2Name(t_Parameter4)
                         Rcnt = Rcnt + 1
                     End If
                     If Paraapplicable5 = True Then
-                        tmparr(Rcnt) = MasterSrv.MasterParameterCode2Name(t_Parameter5)
+                        tmparr(Rcnt) = MasterData.MasterParameterCode2Name(t_Parameter5)
                         Rcnt = Rcnt + 1
                     End If
                     If Paraapplicable6 = True Then
-                        tmparr(Rcnt) = MasterSrv.MasterParameterCode2Name(t_Parameter6)
+                        tmparr(Rcnt) = MasterData.MasterParameterCode2Name(t_Parameter6)
                         Rcnt = Rcnt + 1
                     End If
                     If Paraapplicable7 = True Then
-                        tmparr(Rcnt) = MasterSrv.MasterParameterCode2Name(t_Parameter7)
+                        tmparr(Rcnt) = MasterData.MasterParameterCode2Name(t_Parameter7)
                         Rcnt = Rcnt + 1
                     End If
                     If Paraapplicable8 = True Then
-                        tmparr(Rcnt) = MasterSrv.MasterParameterCode2Name(t_Parameter8)
+                        tmparr(Rcnt) = MasterData.MasterParameterCode2Name(t_Parameter8)
                         Rcnt = Rcnt + 1
                     End If
                     If Paraapplicable9 = True Then
-                        tmparr(Rcnt) = MasterSrv.MasterParameterCode2Name(t_Parameter9)
+                        tmparr(Rcnt) = MasterData.MasterParameterCode2Name(t_Parameter9)
                         Rcnt = Rcnt + 1
                     End If
                     If Paraapplicable10 = True Then
-                        tmparr(Rcnt) = MasterSrv.MasterParameterCode2Name(t_Parameter10)
+                        tmparr(Rcnt) = MasterData.MasterParameterCode2Name(t_Parameter10)
                         Rcnt = Rcnt + 1
                     End If
                     If Paraapplicable11 = True Then
-                        tmparr(Rcnt) = MasterSrv.MasterParameterCode2Name(t_Parameter11)
+                        tmparr(Rcnt) = MasterData.MasterParameterCode2Name(t_Parameter11)
                         Rcnt = Rcnt + 1
                     End If
                     If Paraapplicable12 = True Then
-                        tmparr(Rcnt) = MasterSrv.MasterParameterCode2Name(t_Parameter12)
+                        tmparr(Rcnt) = MasterData.MasterParameterCode2Name(t_Parameter12)
                         Rcnt = Rcnt + 1
                     End If
                 End If
@@ -647,7 +647,7 @@ Partial Public Class AdvInvRepModule
                     tstr = tstr & "   Group BY adjvchcode,adjvchtype,adjvchno,adjdated,Narration,VRefno"
                     Dim tRs1 As ADODB.Recordset
                     tRs1 = New Recordset
-                    tRs1 = QueryExec.RunSqlQueryReturn(tstr, 1)
+                    tRs1 = QueryExecutor.RunSqlQueryReturn(tstr, 1)
 
                     Do While tRs1.EOF = False
                         If ReportVars.reportAbort = True Then
@@ -677,7 +677,7 @@ Partial Public Class AdvInvRepModule
                         If ReportFilters.Item(15) = "Y" Then Rcnt = Rcnt + 1
                         tAdjRefno = "" : adjvchno = "" : adjvchtype = "" : t_AjdQty = 0 : t_AjdAmt = 0
                         If IsDBNull(tRs1.Fields("adjvchno").Value) = False Then adjvchno = Trim(tRs1.Fields("adjvchno").Value)
-                        If IsDBNull(tRs1.Fields("adjvchtype").Value) = False Then adjvchtype = MasterSrv.Vchtype2ShortName(tRs1.Fields("adjvchtype").Value)
+                        If IsDBNull(tRs1.Fields("adjvchtype").Value) = False Then adjvchtype = MasterData.Vchtype2ShortName(tRs1.Fields("adjvchtype").Value)
                         adjvchnoStr = adjvchno & "/" & adjvchtype
                         ' Adjustment quantity and amount are negated like the cleared quantity,
                         ' and the footer totals add the negated values.

@@ -59,7 +59,7 @@ Partial Public Class AdvInvRepModule
             ' udtPcfg is not local. The row loop and the adjustment rows read SrNo from it to
             ' decide how many parameter cells to emit, so it must be loaded before the columns are
             ' built.
-            udtPcfg = paraConfig.LoadConfigParameter(ItemGrpCode)
+            udtPcfg = Configuration.LoadConfigParameter(ItemGrpCode)
 
 
             Dim tmpHeading As String = ""
@@ -201,13 +201,13 @@ Partial Public Class AdvInvRepModule
                 MastList.Columns.Add("Indent Qty (MU)", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Adjust Qty (MU)", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Pending Qty (MU)", 100, HorizontalAlignment.Right)
-                If CompSettings.AltUnit = True Then
+                If InventorySettings.AltUnit = True Then
                     MastList.Columns.Add("Alt. Unit", 80, HorizontalAlignment.Left)
                     MastList.Columns.Add("Indent Qty (AU)", 100, HorizontalAlignment.Right)
                     MastList.Columns.Add("Adjust Qty (AU)", 100, HorizontalAlignment.Right)
                     MastList.Columns.Add("Pending Qty (AU)", 100, HorizontalAlignment.Right)
                 End If
-                If CompSettings.SubUnit = True Then
+                If InventorySettings.SubUnit = True Then
                     MastList.Columns.Add("Sub. Unit", 80, HorizontalAlignment.Left)
                     MastList.Columns.Add("Indent Qty (SU)", 100, HorizontalAlignment.Right)
                     MastList.Columns.Add("Adjust Qty (SU)", 100, HorizontalAlignment.Right)
@@ -375,7 +375,7 @@ Partial Public Class AdvInvRepModule
 
 
             Dim rec As Integer = 1
-            rsItem = exeQuery.RunSqlQueryReturn(sqlStr, rec)
+            rsItem = QueryExecutor.RunSqlQueryReturn(sqlStr, rec)
 
             templecnt = 1
             Dim tempvchCode As Long = -999
@@ -396,7 +396,7 @@ Partial Public Class AdvInvRepModule
                 Next
                 Dim tempMainQty As Double = 0
                 tempMainQty = 0
-                If IsDBNull(rsItem.Fields("MPenQty1").Value) = False Then tempMainQty = ToReal(rsItem.Fields("MPenQty1").Value, CompSettings.QtyDecimal)
+                If IsDBNull(rsItem.Fields("MPenQty1").Value) = False Then tempMainQty = ToReal(rsItem.Fields("MPenQty1").Value, InventorySettings.QtyDecimal)
 
                 Dim rowcnt As Integer = 0
                 Dim para1 As String = ""
@@ -714,7 +714,7 @@ Partial Public Class AdvInvRepModule
                     rowcnt = rowcnt + 1
 
                     If IsDBNull(rsItem.Fields("MActQty1").Value) = False Then
-                        tempStr(rowcnt) = ToReal(rsItem.Fields("MActQty1").Value, CompSettings.QtyDecimal)
+                        tempStr(rowcnt) = ToReal(rsItem.Fields("MActQty1").Value, InventorySettings.QtyDecimal)
                         ' Throw_Total_Footer is indexed by column position, so the caller's array
                         ' must reach the last quantity column. Positions can go up to 33 with 12
                         ' parameters, all units and adjustment columns. A blank slot is set to 0
@@ -732,13 +732,13 @@ Partial Public Class AdvInvRepModule
                         ' total. With method 2 rows totalling -30, the cell shows 30 and 30 is
                         ' added to the footer. When there are no method 2 rows the SQL sum is
                         ' NULL, so the cell stays blank and the footer is not touched.
-                        tempStr(rowcnt) = ToReal(rsItem.Fields("MAdjQty1").Value * (-1), CompSettings.QtyDecimal)
+                        tempStr(rowcnt) = ToReal(rsItem.Fields("MAdjQty1").Value * (-1), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then Throw_Total_Footer(rowcnt) = 0
                         Throw_Total_Footer(rowcnt) = RoundOff(CDbl(Throw_Total_Footer(rowcnt)) + CDbl(rsItem.Fields("MAdjQty1").Value * (-1)), 2)
                     End If
                     rowcnt = rowcnt + 1
                     If IsDBNull(rsItem.Fields("MPenQty1").Value) = False Then
-                        tempStr(rowcnt) = ToReal(rsItem.Fields("MPenQty1").Value, CompSettings.QtyDecimal)
+                        tempStr(rowcnt) = ToReal(rsItem.Fields("MPenQty1").Value, InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then Throw_Total_Footer(rowcnt) = 0
                         Throw_Total_Footer(rowcnt) = RoundOff(CDbl(Throw_Total_Footer(rowcnt)) + CDbl(rsItem.Fields("MPenQty1").Value), 2)
                     End If
@@ -748,21 +748,21 @@ Partial Public Class AdvInvRepModule
                     rowcnt = rowcnt + 1
 
                     If IsDBNull(rsItem.Fields("AActQty1").Value) = False Then
-                        tempStr(rowcnt) = ToReal(rsItem.Fields("AActQty1").Value, CompSettings.AltQtyDecimal)
+                        tempStr(rowcnt) = ToReal(rsItem.Fields("AActQty1").Value, InventorySettings.AltQtyDecimal)
                         If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then Throw_Total_Footer(rowcnt) = 0
                         Throw_Total_Footer(rowcnt) = RoundOff(CDbl(Throw_Total_Footer(rowcnt)) + CDbl(rsItem.Fields("AActQty1").Value), 2)
                     End If
                     rowcnt = rowcnt + 1
 
                     If IsDBNull(rsItem.Fields("AAdjQty1").Value) = False Then
-                        tempStr(rowcnt) = ToReal(rsItem.Fields("AAdjQty1").Value * (-1), CompSettings.AltQtyDecimal)
+                        tempStr(rowcnt) = ToReal(rsItem.Fields("AAdjQty1").Value * (-1), InventorySettings.AltQtyDecimal)
                         If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then Throw_Total_Footer(rowcnt) = 0
                         Throw_Total_Footer(rowcnt) = RoundOff(CDbl(Throw_Total_Footer(rowcnt)) + CDbl(rsItem.Fields("AAdjQty1").Value * (-1)), 2)
                     End If
                     rowcnt = rowcnt + 1
 
                     If IsDBNull(rsItem.Fields("APenQty1").Value) = False Then
-                        tempStr(rowcnt) = ToReal(rsItem.Fields("APenQty1").Value, CompSettings.AltQtyDecimal)
+                        tempStr(rowcnt) = ToReal(rsItem.Fields("APenQty1").Value, InventorySettings.AltQtyDecimal)
                         If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then Throw_Total_Footer(rowcnt) = 0
                         Throw_Total_Footer(rowcnt) = RoundOff(CDbl(Throw_Total_Footer(rowcnt)) + CDbl(rsItem.Fields("APenQty1").Value), 2)
                     End If
@@ -774,21 +774,21 @@ Partial Public Class AdvInvRepModule
                     rowcnt = rowcnt + 1
 
                     If IsDBNull(rsItem.Fields("SActQty1").Value) = False Then
-                        tempStr(rowcnt) = ToReal(rsItem.Fields("SActQty1").Value, CompSettings.SubUnitDecimal)
+                        tempStr(rowcnt) = ToReal(rsItem.Fields("SActQty1").Value, InventorySettings.SubUnitDecimal)
                         If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then Throw_Total_Footer(rowcnt) = 0
                         Throw_Total_Footer(rowcnt) = RoundOff(CDbl(Throw_Total_Footer(rowcnt)) + CDbl(rsItem.Fields("SActQty1").Value), 2)
                     End If
                     rowcnt = rowcnt + 1
 
                     If IsDBNull(rsItem.Fields("SAdjQty1").Value) = False Then
-                        tempStr(rowcnt) = ToReal(rsItem.Fields("SAdjQty1").Value * (-1), CompSettings.SubUnitDecimal)
+                        tempStr(rowcnt) = ToReal(rsItem.Fields("SAdjQty1").Value * (-1), InventorySettings.SubUnitDecimal)
                         If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then Throw_Total_Footer(rowcnt) = 0
                         Throw_Total_Footer(rowcnt) = RoundOff(CDbl(Throw_Total_Footer(rowcnt)) + CDbl(rsItem.Fields("SAdjQty1").Value * (-1)), 2)
                     End If
                     rowcnt = rowcnt + 1
 
                     If IsDBNull(rsItem.Fields("SPenQty1").Value) = False Then
-                        tempStr(rowcnt) = ToReal(rsItem.Fields("SPenQty1").Value, CompSettings.SubUnitDecimal)
+                        tempStr(rowcnt) = ToReal(rsItem.Fields("SPenQty1").Value, InventorySettings.SubUnitDecimal)
                         If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then Throw_Total_Footer(rowcnt) = 0
                         Throw_Total_Footer(rowcnt) = RoundOff(CDbl(Throw_Total_Footer(rowcnt)) + CDbl(rsItem.Fields("SPenQty1").Value), 2)
                     End If
@@ -801,14 +801,14 @@ Partial Public Class AdvInvRepModule
                     rowcnt = rowcnt + 1
 
                     If IsDBNull(rsItem.Fields("MActQty1").Value) = False Then
-                        tempStr(rowcnt) = ToReal(rsItem.Fields("MActQty1").Value, CompSettings.QtyDecimal)
+                        tempStr(rowcnt) = ToReal(rsItem.Fields("MActQty1").Value, InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then Throw_Total_Footer(rowcnt) = 0
                         Throw_Total_Footer(rowcnt) = RoundOff(CDbl(Throw_Total_Footer(rowcnt)) + CDbl(rsItem.Fields("MActQty1").Value), 2)
                     End If
                     rowcnt = rowcnt + 1
 
                     If IsDBNull(rsItem.Fields("MAdjQty1").Value) = False Then
-                        tempStr(rowcnt) = ToReal(rsItem.Fields("MAdjQty1").Value * (-1), CompSettings.QtyDecimal)
+                        tempStr(rowcnt) = ToReal(rsItem.Fields("MAdjQty1").Value * (-1), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then Throw_Total_Footer(rowcnt) = 0
                         Throw_Total_Footer(rowcnt) = RoundOff(CDbl(Throw_Total_Footer(rowcnt)) + CDbl(rsItem.Fields("MAdjQty1").Value * (-1)), 2)
                     End If
@@ -816,33 +816,33 @@ Partial Public Class AdvInvRepModule
 
 
                     If IsDBNull(rsItem.Fields("MPenQty1").Value) = False Then
-                        tempStr(rowcnt) = ToReal(rsItem.Fields("MPenQty1").Value, CompSettings.QtyDecimal)
+                        tempStr(rowcnt) = ToReal(rsItem.Fields("MPenQty1").Value, InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then Throw_Total_Footer(rowcnt) = 0
                         Throw_Total_Footer(rowcnt) = RoundOff(CDbl(Throw_Total_Footer(rowcnt)) + CDbl(rsItem.Fields("MPenQty1").Value), 2)
                     End If
                     rowcnt = rowcnt + 1
 
                     'Alt Unit
-                    If CompSettings.AltUnit = True Then
+                    If InventorySettings.AltUnit = True Then
                         If IsDBNull(rsItem.Fields("AUnitName").Value) = False Then tempStr(rowcnt) = rsItem.Fields("AUnitName").Value
                         rowcnt = rowcnt + 1
 
                         If IsDBNull(rsItem.Fields("AActQty1").Value) = False Then
-                            tempStr(rowcnt) = ToReal(rsItem.Fields("AActQty1").Value, CompSettings.AltQtyDecimal)
+                            tempStr(rowcnt) = ToReal(rsItem.Fields("AActQty1").Value, InventorySettings.AltQtyDecimal)
                             If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then Throw_Total_Footer(rowcnt) = 0
                             Throw_Total_Footer(rowcnt) = RoundOff(CDbl(Throw_Total_Footer(rowcnt)) + CDbl(rsItem.Fields("AActQty1").Value), 2)
                         End If
                         rowcnt = rowcnt + 1
 
                         If IsDBNull(rsItem.Fields("AAdjQty1").Value) = False Then
-                            tempStr(rowcnt) = ToReal(rsItem.Fields("AAdjQty1").Value * (-1), CompSettings.AltQtyDecimal)
+                            tempStr(rowcnt) = ToReal(rsItem.Fields("AAdjQty1").Value * (-1), InventorySettings.AltQtyDecimal)
                             If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then Throw_Total_Footer(rowcnt) = 0
                             Throw_Total_Footer(rowcnt) = RoundOff(CDbl(Throw_Total_Footer(rowcnt)) + CDbl(rsItem.Fields("AAdjQty1").Value * (-1)), 2)
                         End If
                         rowcnt = rowcnt + 1
 
                         If IsDBNull(rsItem.Fields("APenQty1").Value) = False Then
-                            tempStr(rowcnt) = ToReal(rsItem.Fields("APenQty1").Value, CompSettings.AltQtyDecimal)
+                            tempStr(rowcnt) = ToReal(rsItem.Fields("APenQty1").Value, InventorySettings.AltQtyDecimal)
                             If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then Throw_Total_Footer(rowcnt) = 0
                             Throw_Total_Footer(rowcnt) = RoundOff(CDbl(Throw_Total_Footer(rowcnt)) + CDbl(rsItem.Fields("APenQty1").Value), 2)
                         End If
@@ -850,26 +850,26 @@ Partial Public Class AdvInvRepModule
                     End If
 
                     'Sub Unit
-                    If CompSettings.SubUnit = True Then
+                    If InventorySettings.SubUnit = True Then
                         If IsDBNull(rsItem.Fields("SUnitName").Value) = False Then tempStr(rowcnt) = rsItem.Fields("SUnitName").Value
                         rowcnt = rowcnt + 1
 
                         If IsDBNull(rsItem.Fields("SActQty1").Value) = False Then
-                            tempStr(rowcnt) = ToReal(rsItem.Fields("SActQty1").Value, CompSettings.SubUnitDecimal)
+                            tempStr(rowcnt) = ToReal(rsItem.Fields("SActQty1").Value, InventorySettings.SubUnitDecimal)
                             If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then Throw_Total_Footer(rowcnt) = 0
                             Throw_Total_Footer(rowcnt) = RoundOff(CDbl(Throw_Total_Footer(rowcnt)) + CDbl(rsItem.Fields("SActQty1").Value), 2)
                         End If
                         rowcnt = rowcnt + 1
 
                         If IsDBNull(rsItem.Fields("SAdjQty1").Value) = False Then
-                            tempStr(rowcnt) = ToReal(rsItem.Fields("SAdjQty1").Value * (-1), CompSettings.SubUnitDecimal)
+                            tempStr(rowcnt) = ToReal(rsItem.Fields("SAdjQty1").Value * (-1), InventorySettings.SubUnitDecimal)
                             If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then Throw_Total_Footer(rowcnt) = 0
                             Throw_Total_Footer(rowcnt) = RoundOff(CDbl(Throw_Total_Footer(rowcnt)) + CDbl(rsItem.Fields("SAdjQty1").Value * (-1)), 2)
                         End If
                         rowcnt = rowcnt + 1
 
                         If IsDBNull(rsItem.Fields("SPenQty1").Value) = False Then
-                            tempStr(rowcnt) = ToReal(rsItem.Fields("SPenQty1").Value, CompSettings.SubUnitDecimal)
+                            tempStr(rowcnt) = ToReal(rsItem.Fields("SPenQty1").Value, InventorySettings.SubUnitDecimal)
                             If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then Throw_Total_Footer(rowcnt) = 0
                             Throw_Total_Footer(rowcnt) = RoundOff(CDbl(Throw_Total_Footer(rowcnt)) + CDbl(rsItem.Fields("SPenQty1").Value), 2)
                         End If
@@ -883,21 +883,21 @@ Partial Public Class AdvInvRepModule
                     rowcnt = rowcnt + 1
 
                     If IsDBNull(rsItem.Fields("MActQty1").Value) = False Then
-                        tempStr(rowcnt) = ToReal(rsItem.Fields("MActQty1").Value, CompSettings.QtyDecimal)
+                        tempStr(rowcnt) = ToReal(rsItem.Fields("MActQty1").Value, InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then Throw_Total_Footer(rowcnt) = 0
                         Throw_Total_Footer(rowcnt) = RoundOff(CDbl(Throw_Total_Footer(rowcnt)) + CDbl(rsItem.Fields("MActQty1").Value), 2)
                     End If
                     rowcnt = rowcnt + 1
 
                     If IsDBNull(rsItem.Fields("MAdjQty1").Value) = False Then
-                        tempStr(rowcnt) = ToReal(rsItem.Fields("MAdjQty1").Value * (-1), CompSettings.QtyDecimal)
+                        tempStr(rowcnt) = ToReal(rsItem.Fields("MAdjQty1").Value * (-1), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then Throw_Total_Footer(rowcnt) = 0
                         Throw_Total_Footer(rowcnt) = RoundOff(CDbl(Throw_Total_Footer(rowcnt)) + CDbl(rsItem.Fields("MAdjQty1").Value * (-1)), 2)
                     End If
                     rowcnt = rowcnt + 1
 
                     If IsDBNull(rsItem.Fields("MPenQty1").Value) = False Then
-                        tempStr(rowcnt) = ToReal(rsItem.Fields("MPenQty1").Value, CompSettings.QtyDecimal)
+                        tempStr(rowcnt) = ToReal(rsItem.Fields("MPenQty1").Value, InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then Throw_Total_Footer(rowcnt) = 0
                         Throw_Total_Footer(rowcnt) = RoundOff(CDbl(Throw_Total_Footer(rowcnt)) + CDbl(rsItem.Fields("MPenQty1").Value), 2)
                     End If
@@ -910,21 +910,21 @@ Partial Public Class AdvInvRepModule
                     rowcnt = rowcnt + 1
 
                     If IsDBNull(rsItem.Fields("AActQty1").Value) = False Then
-                        tempStr(rowcnt) = ToReal(rsItem.Fields("AActQty1").Value, CompSettings.AltQtyDecimal)
+                        tempStr(rowcnt) = ToReal(rsItem.Fields("AActQty1").Value, InventorySettings.AltQtyDecimal)
                         If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then Throw_Total_Footer(rowcnt) = 0
                         Throw_Total_Footer(rowcnt) = RoundOff(CDbl(Throw_Total_Footer(rowcnt)) + CDbl(rsItem.Fields("AActQty1").Value), 2)
                     End If
                     rowcnt = rowcnt + 1
 
                     If IsDBNull(rsItem.Fields("AAdjQty1").Value) = False Then
-                        tempStr(rowcnt) = ToReal(rsItem.Fields("AAdjQty1").Value * (-1), CompSettings.AltQtyDecimal)
+                        tempStr(rowcnt) = ToReal(rsItem.Fields("AAdjQty1").Value * (-1), InventorySettings.AltQtyDecimal)
                         If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then Throw_Total_Footer(rowcnt) = 0
                         Throw_Total_Footer(rowcnt) = RoundOff(CDbl(Throw_Total_Footer(rowcnt)) + CDbl(rsItem.Fields("AAdjQty1").Value * (-1)), 2)
                     End If
                     rowcnt = rowcnt + 1
 
                     If IsDBNull(rsItem.Fields("APenQty1").Value) = False Then
-                        tempStr(rowcnt) = ToReal(rsItem.Fields("APenQty1").Value, CompSettings.AltQtyDecimal)
+                        tempStr(rowcnt) = ToReal(rsItem.Fields("APenQty1").Value, InventorySettings.AltQtyDecimal)
                         If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then Throw_Total_Footer(rowcnt) = 0
                         Throw_Total_Footer(rowcnt) = RoundOff(CDbl(Throw_Total_Footer(rowcnt)) + CDbl(rsItem.Fields("APenQty1").Value), 2)
                     End If
@@ -937,21 +937,21 @@ Partial Public Class AdvInvRepModule
                     rowcnt = rowcnt + 1
 
                     If IsDBNull(rsItem.Fields("SActQty1").Value) = False Then
-                        tempStr(rowcnt) = ToReal(rsItem.Fields("SActQty1").Value, CompSettings.SubUnitDecimal)
+                        tempStr(rowcnt) = ToReal(rsItem.Fields("SActQty1").Value, InventorySettings.SubUnitDecimal)
                         If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then Throw_Total_Footer(rowcnt) = 0
                         Throw_Total_Footer(rowcnt) = RoundOff(CDbl(Throw_Total_Footer(rowcnt)) + CDbl(rsItem.Fields("SActQty1").Value), 2)
                     End If
                     rowcnt = rowcnt + 1
 
                     If IsDBNull(rsItem.Fields("SAdjQty1").Value) = False Then
-                        tempStr(rowcnt) = ToReal(rsItem.Fields("SAdjQty1").Value * (-1), CompSettings.SubUnitDecimal)
+                        tempStr(rowcnt) = ToReal(rsItem.Fields("SAdjQty1").Value * (-1), InventorySettings.SubUnitDecimal)
                         If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then Throw_Total_Footer(rowcnt) = 0
                         Throw_Total_Footer(rowcnt) = RoundOff(CDbl(Throw_Total_Footer(rowcnt)) + CDbl(rsItem.Fields("SAdjQty1").Value * (-1)), 2)
                     End If
                     rowcnt = rowcnt + 1
 
                     If IsDBNull(rsItem.Fields("SPenQty1").Value) = False Then
-                        tempStr(rowcnt) = ToReal(rsItem.Fields("SPenQty1").Value, CompSettings.SubUnitDecimal)
+                        tempStr(rowcnt) = ToReal(rsItem.Fields("SPenQty1").Value, InventorySettings.SubUnitDecimal)
                         If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then Throw_Total_Footer(rowcnt) = 0
                         Throw_Total_Footer(rowcnt) = RoundOff(CDbl(Throw_Total_Footer(rowcnt)) + CDbl(rsItem.Fields("SPenQty1").Value), 2)
                     End If
@@ -988,7 +988,7 @@ Partial Public Class AdvInvRepModule
                     ' rec is reset because the previous RunSqlQueryReturn call received it by
                     ' position.
                     rec = 1
-                    rsItem2 = exeQuery.RunSqlQueryReturn(sqlStr2, rec)
+                    rsItem2 = QueryExecutor.RunSqlQueryReturn(sqlStr2, rec)
                     While rsItem2.EOF = False
                         If AppGlobals.reportAbort Then
                             Exit While
@@ -1073,14 +1073,14 @@ Partial Public Class AdvInvRepModule
                             tempStr(j) = "" : j = j + 1  'Qty. 2
                             tempStr(j) = "" : j = j + 1  'Qty. 3
 
-                            If CompSettings.AltUnit = True Then
+                            If InventorySettings.AltUnit = True Then
                                 tempStr(j) = "" : j = j + 1  'Alt Unit
                                 tempStr(j) = "" : j = j + 1  'Qty. 1
                                 tempStr(j) = "" : j = j + 1  'Qty. 2
                                 tempStr(j) = "" : j = j + 1  'Qty. 3
                             End If
 
-                            If CompSettings.SubUnit = True Then
+                            If InventorySettings.SubUnit = True Then
 
                                 tempStr(j) = "" : j = j + 1  'Sub Unit
                                 tempStr(j) = "" : j = j + 1  'Qty. 1

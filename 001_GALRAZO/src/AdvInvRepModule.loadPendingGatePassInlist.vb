@@ -195,7 +195,7 @@ Partial Public Class AdvInvRepModule
                     End If
                     UpperIndex = UpperIndex + 1
 
-                    MastStr(UpperIndex) = ConvertFromMySqlNumeric(rsBill.Fields("qty").Value, QtySettings.QtyDecimal)
+                    MastStr(UpperIndex) = ConvertFromMySqlNumeric(rsBill.Fields("qty").Value, InventorySettings.QtyDecimal)
                     ' Footer totals are kept by column position. An empty slot is treated as 0,
                     ' and each sum is rounded to 2 places. This sum uses the raw line qty, not the
                     ' pending qty.
@@ -207,7 +207,7 @@ Partial Public Class AdvInvRepModule
 
                     UpperIndex = UpperIndex + 1
                     If ReportFilters(8) = "Y" Then
-                        MastStr(UpperIndex) = RoundDouble(rsBill.Fields("amt").Value, CurrencySettings.CurrencyDecimalPlace)
+                        MastStr(UpperIndex) = RoundDouble(rsBill.Fields("amt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(UpperIndex))) = 0 Then Throw_Total_Footer(UpperIndex) = CStr(0)
                         Throw_Total_Footer(UpperIndex) = RoundDouble((CDbl(Throw_Total_Footer(UpperIndex)) + CDbl(rsBill.Fields("amt").Value)), 2)
                         UpperIndex = UpperIndex + 1
@@ -234,19 +234,19 @@ Partial Public Class AdvInvRepModule
                         End If
                         UpperIndex = UpperIndex + 1
                         If Not IsDBNull(rsBill.Fields("adjqty").Value) Then
-                            MastStr(UpperIndex) = ConvertFromMySqlNumeric(CStr(rsBill.Fields("adjqty").Value * -1), QtySettings.QtyDecimal)
+                            MastStr(UpperIndex) = ConvertFromMySqlNumeric(CStr(rsBill.Fields("adjqty").Value * -1), InventorySettings.QtyDecimal)
                         End If
                         UpperIndex = UpperIndex + 1
                     End If
 
-                    MastStr(UpperIndex) = ConvertFromMySqlNumeric(CStr(qty), QtySettings.QtyDecimal)
+                    MastStr(UpperIndex) = ConvertFromMySqlNumeric(CStr(qty), InventorySettings.QtyDecimal)
 
                     UpperIndex = UpperIndex + 1
                     ' Only the first tran1 row of the voucher supplies the Bill Amount.
                     qt1 = "select * from tran1 where Vchcode = " & rsBill.Fields("Vchcode").Value & " "
                     rs1 = QueryExecutor.RunSqlQueryReturn(qt1, 1)
                     If rs1.RecordCount > 0 Then
-                        MastStr(UpperIndex) = ConvertFromMySqlNumeric(rs1.Fields("Amount").Value, QtySettings.QtyDecimal)
+                        MastStr(UpperIndex) = ConvertFromMySqlNumeric(rs1.Fields("Amount").Value, InventorySettings.QtyDecimal)
                         UpperIndex = UpperIndex + 1
                     End If
                     rs1.Close()

@@ -95,7 +95,7 @@ Partial Public Class AdvInvRepModule
 
         Dim Pendinglist As Recordset
         Pendinglist = New Recordset
-        Pendinglist = ExecQuery.RunSqlQueryReturn(StrCmd, 1)
+        Pendinglist = QueryExecutor.RunSqlQueryReturn(StrCmd, 1)
         temp_initialcount = 1
         Dim DbFlag As Boolean
         While Pendinglist.EOF = False
@@ -136,14 +136,14 @@ Partial Public Class AdvInvRepModule
                 x = x + 1
                 tempArr(CInt(x)) = Pendinglist.Fields("itemdesc").Value
                 x = x + 1
-                tempArr(CInt(x)) = Disp_Amt(Pendinglist.Fields("qty").Value, CompSetting.QtyDecimal)
+                tempArr(CInt(x)) = Disp_Amt(Pendinglist.Fields("qty").Value, InventorySettings.QtyDecimal)
                 If Len(Trim(Throw_Total_Footer(CInt(x)))) = 0 Then Throw_Total_Footer(CInt(x)) = "0"
                 Throw_Total_Footer(CInt(x)) = MathRound(CDbl(Throw_Total_Footer(CInt(x))) + CDbl(Pendinglist.Fields("qty").Value), 2)
                 x = x + 1
                 tempArr(CInt(x)) = Pendinglist.Fields("unit").Value
                 x = x + 1
                 If ReportFilters(8) = "Y" Then
-                    tempArr(CInt(x)) = MathRound(CDbl(Pendinglist.Fields("amt").Value), CompCurrency.CurrencyDecimalPlace)
+                    tempArr(CInt(x)) = MathRound(CDbl(Pendinglist.Fields("amt").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(CInt(x)))) = 0 Then Throw_Total_Footer(CInt(x)) = "0"
                     Throw_Total_Footer(CInt(x)) = MathRound(CDbl(Throw_Total_Footer(CInt(x))) + CDbl(Pendinglist.Fields("amt").Value), 2)
                     x = x + 1

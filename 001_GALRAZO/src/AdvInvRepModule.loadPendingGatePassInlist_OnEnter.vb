@@ -64,7 +64,7 @@ Partial Public Class AdvInvRepModule
         sql += "   order by dated "
 
         Dim rsRunno As New ADODB.Recordset
-        rsRunno = ExeQuery.RunSqlQueryReturn(sql, 1)
+        rsRunno = QueryExecutor.RunSqlQueryReturn(sql, 1)
 
         rowcnt = 1
         Do While rsRunno.EOF = False
@@ -84,16 +84,16 @@ Partial Public Class AdvInvRepModule
             pos = pos + 1
 
             ROWARRAY(pos) = Trim(rsRunno.Fields("vchno").Value) : pos = pos + 1
-            If Not IsDBNull(rsRunno.Fields("vchtype").Value) Then ROWARRAY(pos) = MasterFun.Vchtype2ShortName(rsRunno.Fields("vchtype").Value)
+            If Not IsDBNull(rsRunno.Fields("vchtype").Value) Then ROWARRAY(pos) = MasterData.Vchtype2ShortName(rsRunno.Fields("vchtype").Value)
 
             pos = pos + 1
 
             ROWARRAY(pos) = "Gate Pass" : pos = pos + 1
 
             ROWARRAY(pos) = IIf(IsDBNull(rsRunno.Fields("party_name").Value), "", rsRunno.Fields("party_name").Value) : pos = pos + 1
-            ROWARRAY(pos) = MasterFun.MasterCode2Name(rsRunno.Fields("itemcode").Value)
+            ROWARRAY(pos) = MasterData.MasterCode2Name(rsRunno.Fields("itemcode").Value)
             pos = pos + 1
-            ROWARRAY(pos) = MyDecimalString(rsRunno.Fields("qty").Value, Curr_Company.QtyDecimal) : pos = pos + 1
+            ROWARRAY(pos) = MyDecimalString(rsRunno.Fields("qty").Value, InventorySettings.QtyDecimal) : pos = pos + 1
             ROWARRAY(pos) = IIf(IsDBNull(rsRunno.Fields("unit").Value), "", rsRunno.Fields("unit").Value) : pos = pos + 1
 
             If ReportFilters(2) = "Y" Then ROWARRAY(pos) = DecimalPoint(rsRunno.Fields("amt").Value, Curr_Settings.CurrencyDecimalPlace) : pos = pos + 1  '10-01-2015 amount
@@ -124,7 +124,7 @@ Partial Public Class AdvInvRepModule
         sql += "  order by dated"
 
         Dim rsRunno1 As New ADODB.Recordset
-        rsRunno1 = ExeQuery.RunSqlQueryReturn(sql, 1)
+        rsRunno1 = QueryExecutor.RunSqlQueryReturn(sql, 1)
 
         rowcnt = 1
 
@@ -146,15 +146,15 @@ Partial Public Class AdvInvRepModule
             End If
             pos = pos + 1
             ROWARRAY(pos) = Trim(rsRunno1.Fields("vchno").Value) : pos = pos + 1
-            If Not IsDBNull(rsRunno1.Fields("vchtype").Value) Then ROWARRAY(pos) = MasterFun.Vchtype2ShortName(rsRunno1.Fields("vchtype").Value)
+            If Not IsDBNull(rsRunno1.Fields("vchtype").Value) Then ROWARRAY(pos) = MasterData.Vchtype2ShortName(rsRunno1.Fields("vchtype").Value)
             pos = pos + 1
 
 
             ROWARRAY(pos) = "New Ref." : pos = pos + 1
 
             ROWARRAY(pos) = IIf(IsDBNull(rsRunno1.Fields("party_name").Value), "", rsRunno1.Fields("party_name").Value) : pos = pos + 1
-            ROWARRAY(pos) = MasterFun.MasterCode2Name(rsRunno1.Fields("itemcode").Value) : pos = pos + 1
-            ROWARRAY(pos) = MyDecimalString(rsRunno1.Fields("qty").Value, Curr_Company.QtyDecimal) : pos = pos + 1
+            ROWARRAY(pos) = MasterData.MasterCode2Name(rsRunno1.Fields("itemcode").Value) : pos = pos + 1
+            ROWARRAY(pos) = MyDecimalString(rsRunno1.Fields("qty").Value, InventorySettings.QtyDecimal) : pos = pos + 1
             ROWARRAY(pos) = IIf(IsDBNull(rsRunno1.Fields("unit").Value), "", rsRunno1.Fields("unit").Value) : pos = pos + 1
 
             If ReportFilters(2) = "Y" Then ROWARRAY(pos) = DecimalPoint(rsRunno1.Fields("amt").Value, Curr_Settings.CurrencyDecimalPlace) : pos = pos + 1  '10-01-2015 amount

@@ -82,12 +82,12 @@ Partial Public Class AdvInvRepModule
 		If ReportFilters(3) = "--All Series--" Then
 			Sql = Sql & ""
 		Else
-			Sql = Sql & " and vchcode in(select vchcode from tran1 as t where t.seriescode = " & AppGlobals.ObjMaster.MasterSeriesName2Code(ReportFilters(3), 29) & ")  "
+			Sql = Sql & " and vchcode in(select vchcode from tran1 as t where t.seriescode = " & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters(3), 29) & ")  "
 		End If
 		Sql = Sql & " and dated >= " & funcDatePickerString(CType(ReportFilters(4), Date), 0, False) & "  and dated <= " & funcDatePickerString(CType(ReportFilters(5), Date), 0, False) & "  "
 		Sql = Sql & "  order by dated,vchcode"
 		Dim rs As New Recordset
-		rs = AppGlobals.ObjExecuteQuery.RunSqlQueryReturn(Sql, 1)
+		rs = AppGlobals.QueryExecutor.RunSqlQueryReturn(Sql, 1)
 		Int_Countrec = 1
 		Do While Not rs.EOF()
 			If AppGlobals.reportAbort = True Then
@@ -128,31 +128,31 @@ Partial Public Class AdvInvRepModule
 			i = i + 1
 			Rowstr(i) = Trim(rs.Fields("vchno").Value) : i = i + 1
 			If Not IsDBNull(rs.Fields("Vchtype").Value) Then
-				Rowstr(i) = AppGlobals.ObjMaster.Vchtype2ShortName(CLng(rs.Fields("Vchtype").Value))
+				Rowstr(i) = AppGlobals.MasterData.Vchtype2ShortName(CLng(rs.Fields("Vchtype").Value))
 			End If
 			i = i + 1
 			Rowstr(i) = rs.Fields("party_name").Value : i = i + 1
 			Rowstr(i) = rs.Fields("item_name").Value : i = i + 1
-			Rowstr(i) = NumberFormat(rs.Fields("MainQty").Value, AppGlobals.ObjItemClass.QtyDecimal)
+			Rowstr(i) = NumberFormat(rs.Fields("MainQty").Value, AppGlobals.InventorySettings.QtyDecimal)
 			If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
 			Throw_Total_Footer(i) = DblDecFix(CDbl(Throw_Total_Footer(i)) + CDbl(rs.Fields("MainQty").Value), 2)
 			i = i + 1
 			If Not IsDBNull(rs.Fields("AdjQTY").Value) Then
-				Rowstr(i) = NumberFormat(rs.Fields("AdjQTY").Value * -1, AppGlobals.ObjItemClass.QtyDecimal)
+				Rowstr(i) = NumberFormat(rs.Fields("AdjQTY").Value * -1, AppGlobals.InventorySettings.QtyDecimal)
 				If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
 				Throw_Total_Footer(i) = DblDecFix(CDbl(Throw_Total_Footer(i)) + CDbl(rs.Fields("AdjQTY").Value * -1), 2)
 				i = i + 1
 			Else
 				Rowstr(i) = "" : i = i + 1
 			End If
-			Rowstr(i) = NumberFormat(rs.Fields("PendingQTY").Value, AppGlobals.ObjItemClass.QtyDecimal)
+			Rowstr(i) = NumberFormat(rs.Fields("PendingQTY").Value, AppGlobals.InventorySettings.QtyDecimal)
 			If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
 			Throw_Total_Footer(i) = DblDecFix(CDbl(Throw_Total_Footer(i)) + CDbl(rs.Fields("PendingQTY").Value), 2)
 			i = i + 1
 			Rowstr(i) = rs.Fields("unit").Value : i = i + 1
 
 			If ReportFilters(8) = "Y" Then
-				Rowstr(i) = DblDecFix(rs.Fields("amt").Value, AppGlobals.ObjCurrency.CurrencyDecimalPlace)
+				Rowstr(i) = DblDecFix(rs.Fields("amt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 				If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
 				Throw_Total_Footer(i) = DblDecFix(CDbl(Throw_Total_Footer(i)) + CDbl(rs.Fields("amt").Value), 2)
 				i = i + 1
@@ -184,7 +184,7 @@ Partial Public Class AdvInvRepModule
 			MastList.Items.Add(lvitem)
 			Sql2 = "select *,(select seriescode from Tran1 as t where t.vchcode=VchItemRef_GatePass.vchcode) as seriescode from VchItemRef_GatePass where  refcode = " & rs.Fields("Refcode").Value & " and Method = 2"
 			If rsCopy IsNot Nothing AndAlso rsCopy.State = ObjectStateEnum.adStateOpen Then rsCopy.Close()
-			rsCopy = AppGlobals.ObjExecuteQuery.RunSqlQueryReturn(Sql2, 1)
+			rsCopy = AppGlobals.QueryExecutor.RunSqlQueryReturn(Sql2, 1)
 
 			Do While Not rsCopy.EOF()
 				If AppGlobals.reportAbort = True Then
@@ -234,7 +234,7 @@ Partial Public Class AdvInvRepModule
 				If Not IsDBNull(rsCopy.Fields("Vchno").Value) Then Rowstr(i) = Trim(rsCopy.Fields("Vchno").Value)
 				i = i + 1
 				If Not IsDBNull(rsCopy.Fields("MainQty").Value) Then
-					Rowstr(i) = NumberFormat(rsCopy.Fields("MainQty").Value * -1, AppGlobals.ObjItemClass.QtyDecimal)
+					Rowstr(i) = NumberFormat(rsCopy.Fields("MainQty").Value * -1, AppGlobals.InventorySettings.QtyDecimal)
 					If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
 					Throw_Total_Footer(i) = DblDecFix(CDbl(Throw_Total_Footer(i)) + CDbl(rsCopy.Fields("MainQty").Value * -1), 2)
 					i = i + 1
@@ -244,7 +244,7 @@ Partial Public Class AdvInvRepModule
 				If Len(rsCopy.Fields("Vchtype").Value) > 0 Then
 					If Not IsDBNull(rsCopy.Fields("Vchtype").Value) Then
 						If Not IsDBNull(rsCopy.Fields("Vchtype").Value) Then
-							Rowstr(i) = AppGlobals.ObjMaster.Vchtype2ShortName(CLng(rsCopy.Fields("Vchtype").Value))
+							Rowstr(i) = AppGlobals.MasterData.Vchtype2ShortName(CLng(rsCopy.Fields("Vchtype").Value))
 						End If
 					Else
 						Rowstr(i) = ""

@@ -505,7 +505,7 @@ Partial Public Class AdvInvRepModule
                         ' The cell is rounded to the currency's decimal places, but the footer
                         ' total is still rounded to 2 places. With three currency decimals,
                         ' the total can differ from the sum of the cells shown.
-                        vchArr(Counter) = (gfun_Round_Funcation(Txn_Rs2.Fields("packed_amount").Value, gCurrencyInfo.CurrencyDecimalPlace))
+                        vchArr(Counter) = (gfun_Round_Funcation(Txn_Rs2.Fields("packed_amount").Value, DefaultInfoSettings.CurrencyDecimalPlace))
                         If Len(Trim(Throw_Total_Footer(Counter))) = 0 Then
                             Throw_Total_Footer(Counter) = 0
                         End If

@@ -75,7 +75,7 @@ Partial Public Class AdvInvRepModule
             Dim recm1 As ADODB.Recordset = Nothing
             recm1 = New ADODB.Recordset
 
-            recm1 = gCon.RunSqlQueryReturn(sqlStr, 1)
+            recm1 = QueryExecutor.RunSqlQueryReturn(sqlStr, 1)
 
             Lbl_Header4.Text = "VchType Name : " & ReportFilters(2)
             If Comp_CompanyDateType = English Then

@@ -94,7 +94,7 @@ Partial Public Class AdvInvRepModule
             If ReportFilters.Item(5) = "--All Series--" Then
                 TmpStr = TmpStr & " "
             Else
-                TmpStr = TmpStr & " and seriescode = " & MasterFn.MasterSeriesName2Code(ReportFilters.Item(5), 43) & "  "
+                TmpStr = TmpStr & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(5), 43) & "  "
             End If
             TmpStr = TmpStr & " and dated >= " & SDate(CDate(ReportFilters.Item(3)), 0, False) & "  and dated <= " & SDate(CDate(ReportFilters.Item(4)), 0, False) & " "
             TmpStr = TmpStr & "  order by dated"
@@ -171,7 +171,7 @@ Partial Public Class AdvInvRepModule
                             mIndex = mIndex + 1
                             If IsDBNull(m_rs.Fields("adjvchno").Value) = False Then ReportRow(mIndex) = Trim(m_rs.Fields("adjvchno").Value)
                             mIndex = mIndex + 1
-                            If IsDBNull(m_rs.Fields("adjvchtype").Value) = False Then ReportRow(mIndex) = MasterFn.Vchtype2ShortName(m_rs.Fields("adjvchtype").Value)
+                            If IsDBNull(m_rs.Fields("adjvchtype").Value) = False Then ReportRow(mIndex) = MasterData.Vchtype2ShortName(m_rs.Fields("adjvchtype").Value)
                             mIndex = mIndex + 1
                             If IsDBNull(m_rs.Fields("adjqty").Value) = False Then
                                 vAdjAmount = ConvDBNull2Val(m_rs.Fields("adjqty").Value, 2)

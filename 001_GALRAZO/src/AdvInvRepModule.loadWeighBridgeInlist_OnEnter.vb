@@ -65,7 +65,7 @@ Partial Public Class AdvInvRepModule
         SqlStr = SqlStr & "   and dated >= " & FormatDate(CDate(ReportFilters(0)), 0, False) & "  and dated <= " & FormatDate(CDate(ReportFilters(1)), 0, False) & "  "
         SqlStr = SqlStr & "   order by dated "
         oRs = New ADODB.Recordset
-        oRs = ExeQuery.RunSqlQueryReturn(SqlStr, 1)
+        oRs = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
 
         count = 1
         Do While Not oRs.EOF
@@ -130,7 +130,7 @@ Partial Public Class AdvInvRepModule
         SqlStr = SqlStr & "   and dated >= " & FormatDate(CDate(ReportFilters(0)), 0, False) & "  and dated <= " & FormatDate(CDate(ReportFilters(1)), 0, False) & "  "
         SqlStr = SqlStr & "   order by dated "
         oRs = New ADODB.Recordset
-        oRs = ExeQuery.RunSqlQueryReturn(SqlStr, 1)
+        oRs = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
         Do While Not oRs.EOF
             ' Exit Do falls through to the same closing steps that an abort in the first loop
             ' jumps to.

@@ -395,7 +395,7 @@ Partial Public Class AdvInvRepModule
         If ReportFilters(0) = "ALL" Then
 
         ElseIf ReportFilters(0) = "ONE" Then
-            SqlQueryString = SqlQueryString & "  and  vir.PartyCode  = " & objMasterService.MasterName2Code(ReportFilters(2), 2, 0)
+            SqlQueryString = SqlQueryString & "  and  vir.PartyCode  = " & MasterData.MasterName2Code(ReportFilters(2), 2, 0)
         ElseIf ReportFilters(0) = "GROUP" Then
             ' The trailing -1 closes the group list. With no child groups the clause becomes in (
             ' -1 ).
@@ -407,7 +407,7 @@ Partial Public Class AdvInvRepModule
         If ReportFilters(3) = "ALL" Then
 
         ElseIf ReportFilters(3) = "ONE" Then
-            SqlQueryString = SqlQueryString & "  and  vir.ItemCode  = " & objMasterService.MasterName2Code(ReportFilters(5), 6, 0)
+            SqlQueryString = SqlQueryString & "  and  vir.ItemCode  = " & MasterData.MasterName2Code(ReportFilters(5), 6, 0)
         ElseIf ReportFilters(3) = "GROUP" Then
             SqlQueryString = SqlQueryString & "  and   (select m1.ParentGrp from master1 as m1 where m1.code =  vir.ItemCode) in ( " & GetChildGroup(ReportFilters(4)) & " -1 ) "
         ElseIf ReportFilters(3) = "SELECTED" Then
@@ -421,7 +421,7 @@ Partial Public Class AdvInvRepModule
 
         MastList.BeginUpdate()
         Dim mrsToReport As New ADODB.Recordset
-        mrsToReport = objExecuteQuery.RunSqlQueryReturn(SqlQueryString, 1)
+        mrsToReport = QueryExecutor.RunSqlQueryReturn(SqlQueryString, 1)
         ReportRowCounter = 1
         Dim prvVchType As Integer = -1
         Dim VchName As String = ""
@@ -433,7 +433,7 @@ Partial Public Class AdvInvRepModule
         ' still hidden.
         If ReportFilters(8) = "Y" Then
             SqlQueryString = " select vv.RefCode from VchItemRef as vv where vv.method =2 "
-            mrsAdj = objExecuteQuery.RunSqlQueryReturn(SqlQueryString, 1)
+            mrsAdj = QueryExecutor.RunSqlQueryReturn(SqlQueryString, 1)
         End If
 
 
@@ -475,7 +475,7 @@ Partial Public Class AdvInvRepModule
                 ' The short name is looked up only when the type changes from the previous row.
                 ' Starting prvVchType at -1 forces a lookup on the first row.
                 If prvVchType <> mrsToReport.Fields("VchType").Value Then
-                    VchName = objMasterService.Vchtype2ShortName(mrsToReport.Fields("VchType").Value).ToString.Trim()
+                    VchName = MasterData.Vchtype2ShortName(mrsToReport.Fields("VchType").Value).ToString.Trim()
                 End If
                 prvVchType = mrsToReport.Fields("VchType").Value
                 report_array(counter) = VchName
@@ -524,7 +524,7 @@ Partial Public Class AdvInvRepModule
                 MastList.Items.Add(LvItem)
 
                 Dim mrsAttribute As New ADODB.Recordset
-                mrsAttribute = objExecuteQuery.RunSqlQueryReturn(SqlQueryString, 1)
+                mrsAttribute = QueryExecutor.RunSqlQueryReturn(SqlQueryString, 1)
                 If mrsAttribute.RecordCount > 0 Then
                     Do Until mrsAttribute.EOF
                         ' Adjustment row in the "N" layout: index 1 is VchNo, 6 is Clear Quantity,

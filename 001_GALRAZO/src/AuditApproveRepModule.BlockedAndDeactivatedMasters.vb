@@ -64,7 +64,7 @@ Partial Public Class AuditApproveRepModule
 			' MCGID is a number built in code, so only that value is joined into the SQL text.
 			Select_Qry = "select mastercode,(select name from master1 as m where m.code=masterhelp.mastercode) as name,blocknotes,blockvchtype from masterhelp where blockmaster=-1 and mastertype=" & CStr(MCGID) & " "
 			short_RS = New Recordset
-			short_RS = gconnection.RunSqlQueryReturn(Select_Qry, 1)
+			short_RS = QueryExecutor.RunSqlQueryReturn(Select_Qry, 1)
 			ReportRowCount = 1
 			Do While short_RS.EOF = False
 				Debug.Print(Now)
@@ -225,7 +225,7 @@ Partial Public Class AuditApproveRepModule
 			Select_Qry = "select parentgrp,name,code,(select name from master1 as m where m.code=master1.parentgrp) as parentgrpname from master1 where b44=-1 and mastertype=" & CStr(MCGID) & " order by name "
 			
 			short_RS = New Recordset
-			short_RS = gconnection.RunSqlQueryReturn(Select_Qry, 1)
+			short_RS = QueryExecutor.RunSqlQueryReturn(Select_Qry, 1)
 			ReportRowCount = 1
 			Do While short_RS.EOF = False
 				Debug.Print(Now)

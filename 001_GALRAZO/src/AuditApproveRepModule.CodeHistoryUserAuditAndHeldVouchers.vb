@@ -46,7 +46,7 @@ Partial Public Class AuditApproveRepModule
             SqlStr = "Select * from checklist where type=1 and vchcode=" & Val(ReportFilters(0))
 
             Dim rtemp As New ADODB.Recordset
-            rtemp = QueryRunner.RunSqlQueryReturn(SqlStr, 1)
+            rtemp = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
             tmpInt1 = 1
             Do While rtemp.EOF = False
                 If AppGlobals.reportAbort = True Then
@@ -138,7 +138,7 @@ EndReport:
             ' this one at its first row.
             AppGlobals.reportAbort = False
             Dim rtemp As New ADODB.Recordset
-            rtemp = QueryRunner.RunSqlQueryReturn(SqlStr, 1)
+            rtemp = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
             tmpInt1 = 1
             Do While rtemp.EOF = False
                 If AppGlobals.reportAbort = True Then
@@ -248,7 +248,7 @@ EndReport:
             End If
 
             Dim rtemp As New ADODB.Recordset
-            rtemp = QueryRunner.RunSqlQueryReturn(SqlStr, 1)
+            rtemp = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
             tmpInt1 = 1
             Do While rtemp.EOF = False
                 If AppGlobals.reportAbort = True Then
@@ -373,13 +373,13 @@ EndReport:
 
 
             RsTmp = New ADODB.Recordset
-            RsTmp = QueryRunner.RunSqlQueryReturn(SqlNoRec, 1)
+            RsTmp = QueryExecutor.RunSqlQueryReturn(SqlNoRec, 1)
 
             Lbl_Header2.Visible = True
             ' The count comes from its own query before the loop, so it shows the full total
             ' even when the listing is stopped early.
             Lbl_Header2.Text = "Count : " & RsTmp.Fields("v1").Value
-            RecSel = QueryRunner.RunSqlQueryReturn(StrRpt, 1)
+            RecSel = QueryExecutor.RunSqlQueryReturn(StrRpt, 1)
 
             tmpInt1 = 1
 

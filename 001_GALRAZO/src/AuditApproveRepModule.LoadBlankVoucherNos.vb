@@ -156,75 +156,75 @@ Partial Public Class AuditApproveRepModule
                 ' all-series list above. Otherwise a series name shared across types resolves to
                 ' the wrong code.
                 If ReportFilters.Item(0) = "Payment" Then
-                    sql = sql & " and seriescode = " & MasterLookup.MasterSeriesName2Code(ReportFilters.Item(1), 19) & ""
+                    sql = sql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(1), 19) & ""
                 ElseIf ReportFilters.Item(0) = "Receipt" Then
-                    sql = sql & " and seriescode = " & MasterLookup.MasterSeriesName2Code(ReportFilters.Item(1), 14) & ""
+                    sql = sql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(1), 14) & ""
                 ElseIf ReportFilters.Item(0) = "Contra" Then
-                    sql = sql & " and seriescode = " & MasterLookup.MasterSeriesName2Code(ReportFilters.Item(1), 15) & ""
+                    sql = sql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(1), 15) & ""
                 ElseIf ReportFilters.Item(0) = "Journal" Then
-                    sql = sql & " and seriescode = " & MasterLookup.MasterSeriesName2Code(ReportFilters.Item(1), 16) & ""
+                    sql = sql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(1), 16) & ""
                 ElseIf ReportFilters.Item(0) = "Credit Note" Then
-                    sql = sql & " and seriescode = " & MasterLookup.MasterSeriesName2Code(ReportFilters.Item(1), 18) & ""
+                    sql = sql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(1), 18) & ""
                 ElseIf ReportFilters.Item(0) = "Debit Note" Then
-                    sql = sql & " and seriescode = " & MasterLookup.MasterSeriesName2Code(ReportFilters.Item(1), 17) & ""
+                    sql = sql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(1), 17) & ""
                 ElseIf ReportFilters.Item(0) = "Sales" Then
-                    sql = sql & " and seriescode = " & MasterLookup.MasterSeriesName2Code(ReportFilters.Item(1), 9) & ""
+                    sql = sql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(1), 9) & ""
                 ElseIf ReportFilters.Item(0) = "Purchase" Then
-                    sql = sql & " and seriescode = " & MasterLookup.MasterSeriesName2Code(ReportFilters.Item(1), 2) & ""
+                    sql = sql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(1), 2) & ""
                 ElseIf ReportFilters.Item(0) = "Purchase Return" Then
-                    sql = sql & " and seriescode = " & MasterLookup.MasterSeriesName2Code(ReportFilters.Item(1), 10) & ""
+                    sql = sql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(1), 10) & ""
                 ElseIf ReportFilters.Item(0) = "Sale Return" Then
-                    sql = sql & " and seriescode = " & MasterLookup.MasterSeriesName2Code(ReportFilters.Item(1), 3) & ""
+                    sql = sql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(1), 3) & ""
                 ElseIf ReportFilters.Item(0) = "Sale Quotation" Then
-                    sql = sql & " and seriescode = " & MasterLookup.MasterSeriesName2Code(ReportFilters.Item(1), 26) & "  "
+                    sql = sql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(1), 26) & "  "
                 ElseIf ReportFilters.Item(0) = "Sale Order" Then
-                    sql = sql & " and seriescode = " & MasterLookup.MasterSeriesName2Code(ReportFilters.Item(1), 12) & "  "
+                    sql = sql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(1), 12) & "  "
                 ElseIf ReportFilters.Item(0) = "Delivery Note" Then
-                    sql = sql & " and seriescode = " & MasterLookup.MasterSeriesName2Code(ReportFilters.Item(1), 11) & "  "
+                    sql = sql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(1), 11) & "  "
                 ElseIf ReportFilters.Item(0) = "Purchase Quotation" Then
-                    sql = sql & " and seriescode = " & MasterLookup.MasterSeriesName2Code(ReportFilters.Item(1), 27) & "  "
+                    sql = sql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(1), 27) & "  "
                 ElseIf ReportFilters.Item(0) = "Purchase Order" Then
-                    sql = sql & " and seriescode = " & MasterLookup.MasterSeriesName2Code(ReportFilters.Item(1), 13) & "  "
+                    sql = sql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(1), 13) & "  "
                 ElseIf ReportFilters.Item(0) = "Material Receipt Note" Then
-                    sql = sql & " and seriescode = " & MasterLookup.MasterSeriesName2Code(ReportFilters.Item(1), 4) & "  "
+                    sql = sql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(1), 4) & "  "
                 ElseIf ReportFilters.Item(0) = "Job Work Transfer" Then
-                    sql = sql & " and seriescode = " & MasterLookup.MasterSeriesName2Code(ReportFilters.Item(1), 39) & "  "
+                    sql = sql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(1), 39) & "  "
                 ElseIf ReportFilters.Item(0) = "Purchase Requisition" Then
-                    sql = sql & " and seriescode = " & MasterLookup.MasterSeriesName2Code(ReportFilters.Item(1), 32) & "  "
+                    sql = sql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(1), 32) & "  "
                 ElseIf ReportFilters.Item(0) = "Stock Transfer" Then
-                    sql = sql & " and seriescode = " & MasterLookup.MasterSeriesName2Code(ReportFilters.Item(1), 5) & "  "
+                    sql = sql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(1), 5) & "  "
                 ElseIf ReportFilters.Item(0) = "Stock Journal" Then
-                    sql = sql & " and seriescode = " & MasterLookup.MasterSeriesName2Code(ReportFilters.Item(1), 8) & "  "
+                    sql = sql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(1), 8) & "  "
                 ElseIf ReportFilters.Item(0) = "Production" Then
-                    sql = sql & " and seriescode = " & MasterLookup.MasterSeriesName2Code(ReportFilters.Item(1), 6) & "  "
+                    sql = sql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(1), 6) & "  "
                 ElseIf ReportFilters.Item(0) = "Unassemble" Then
-                    sql = sql & " and seriescode = " & MasterLookup.MasterSeriesName2Code(ReportFilters.Item(1), 7) & "  "
+                    sql = sql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(1), 7) & "  "
                 ElseIf ReportFilters.Item(0) = "Stock Verification" Then
-                    sql = sql & " and seriescode = " & MasterLookup.MasterSeriesName2Code(ReportFilters.Item(1), 36) & "  "
+                    sql = sql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(1), 36) & "  "
                 ElseIf ReportFilters.Item(0) = "Packing List" Then
-                    sql = sql & " and seriescode = " & MasterLookup.MasterSeriesName2Code(ReportFilters.Item(1), 35) & "  "
+                    sql = sql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(1), 35) & "  "
                 ElseIf ReportFilters.Item(0) = "Gate Pass In" Then
-                    sql = sql & " and seriescode = " & MasterLookup.MasterSeriesName2Code(ReportFilters.Item(1), 28) & "  "
+                    sql = sql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(1), 28) & "  "
                 ElseIf ReportFilters.Item(0) = "Gate Pass Out" Then
-                    sql = sql & " and seriescode = " & MasterLookup.MasterSeriesName2Code(ReportFilters.Item(1), 29) & "  "
+                    sql = sql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(1), 29) & "  "
                 ElseIf ReportFilters.Item(0) = "QC Material In" Then
-                    sql = sql & " and seriescode = " & MasterLookup.MasterSeriesName2Code(ReportFilters.Item(1), 33) & "  "
+                    sql = sql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(1), 33) & "  "
                 ElseIf ReportFilters.Item(0) = "QC Material Out" Then
-                    sql = sql & " and seriescode = " & MasterLookup.MasterSeriesName2Code(ReportFilters.Item(1), 34) & "  "
+                    sql = sql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(1), 34) & "  "
                 ElseIf ReportFilters.Item(0) = "Indent" Then
-                    sql = sql & " and seriescode = " & MasterLookup.MasterSeriesName2Code(ReportFilters.Item(1), 31) & "  "
+                    sql = sql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(1), 31) & "  "
                 ElseIf ReportFilters.Item(0) = "Work Order" Then
-                    sql = sql & " and seriescode = " & MasterLookup.MasterSeriesName2Code(ReportFilters.Item(1), 30) & "  "
+                    sql = sql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(1), 30) & "  "
                 ElseIf ReportFilters.Item(0) = "Internal Challan Out (ICO)" Then
                     sql = sql & " and vchtype=""  "
                 ElseIf ReportFilters.Item(0) = "Internal Challan In (ICI)" Then
                     sql = sql & " and vchtype=""  "
                 ElseIf ReportFilters.Item(0) = "Job Card" Then
-                    sql = sql & " and seriescode = " & MasterLookup.MasterSeriesName2Code(ReportFilters.Item(1), 42) & "  "
+                    sql = sql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(1), 42) & "  "
                 End If
             End If
             Dim rs As New Recordset
-            rs = QueryRunner.RunSqlQueryReturn(sql, 1)
+            rs = QueryExecutor.RunSqlQueryReturn(sql, 1)
             ' slnoM counts the rows read, to drive the progress bar. It starts at 1, so the first
             ' row already shows some progress. With 40 rows, the 10th row sets 10 / 40 * 100 = 25,
             ' and the 40th sets 100.

@@ -158,78 +158,78 @@ Partial Public Class AuditApproveRepModule
                 If ReportFilters(0) = "Payment" Then
                     ' Series names are looked up per voucher type, so the same name under another
                     ' type can resolve to a different code.
-                    sSql = sSql & " and seriescode = " & MasterFunc.MasterSeriesName2Code(ReportFilters(1), VchType.Payment) & ""
+                    sSql = sSql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(1), VchType.Payment) & ""
                 ElseIf ReportFilters(0) = "Receipt" Then
-                    sSql = sSql & " and seriescode = " & MasterFunc.MasterSeriesName2Code(ReportFilters(1), VchType.Receipt) & ""
+                    sSql = sSql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(1), VchType.Receipt) & ""
                 ElseIf ReportFilters(0) = "Contra" Then
-                    sSql = sSql & " and seriescode = " & MasterFunc.MasterSeriesName2Code(ReportFilters(1), VchType.Contra) & ""
+                    sSql = sSql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(1), VchType.Contra) & ""
                 ElseIf ReportFilters(0) = "Journal" Then
-                    sSql = sSql & " and seriescode = " & MasterFunc.MasterSeriesName2Code(ReportFilters(1), VchType.Journal) & ""
+                    sSql = sSql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(1), VchType.Journal) & ""
                 ElseIf ReportFilters(0) = "Credit Note" Then
-                    sSql = sSql & " and seriescode = " & MasterFunc.MasterSeriesName2Code(ReportFilters(1), VchType.CreditNote) & ""
+                    sSql = sSql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(1), VchType.CreditNote) & ""
                 ElseIf ReportFilters(0) = "Debit Note" Then
-                    sSql = sSql & " and seriescode = " & MasterFunc.MasterSeriesName2Code(ReportFilters(1), VchType.DebitNote) & ""
+                    sSql = sSql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(1), VchType.DebitNote) & ""
                 ElseIf ReportFilters(0) = "Sales" Then
-                    sSql = sSql & " and seriescode = " & MasterFunc.MasterSeriesName2Code(ReportFilters(1), VchType.Sales) & ""
+                    sSql = sSql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(1), VchType.Sales) & ""
                 ElseIf ReportFilters(0) = "Purchase" Then
-                    sSql = sSql & " and seriescode = " & MasterFunc.MasterSeriesName2Code(ReportFilters(1), VchType.Purchase) & ""
+                    sSql = sSql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(1), VchType.Purchase) & ""
                 ElseIf ReportFilters(0) = "Purchase Return" Then
-                    sSql = sSql & " and seriescode = " & MasterFunc.MasterSeriesName2Code(ReportFilters(1), VchType.PurchaseReturn) & ""
+                    sSql = sSql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(1), VchType.PurchaseReturn) & ""
                 ElseIf ReportFilters(0) = "Sale Return" Then
-                    sSql = sSql & " and seriescode = " & MasterFunc.MasterSeriesName2Code(ReportFilters(1), VchType.SalesReturn) & ""
+                    sSql = sSql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(1), VchType.SalesReturn) & ""
                 ElseIf ReportFilters(0) = "Sale Quotation" Then
-                    sSql = sSql & " and seriescode = " & MasterFunc.MasterSeriesName2Code(ReportFilters(1), VchType.SaleQuotation) & "  "
+                    sSql = sSql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(1), VchType.SaleQuotation) & "  "
                 ElseIf ReportFilters(0) = "Sale Order" Then
-                    sSql = sSql & " and seriescode = " & MasterFunc.MasterSeriesName2Code(ReportFilters(1), VchType.SaleOrder) & "  "
+                    sSql = sSql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(1), VchType.SaleOrder) & "  "
                 ElseIf ReportFilters(0) = "Delivery Note" Then
-                    sSql = sSql & " and seriescode = " & MasterFunc.MasterSeriesName2Code(ReportFilters(1), VchType.DeliveryNote) & "  "
+                    sSql = sSql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(1), VchType.DeliveryNote) & "  "
                 ElseIf ReportFilters(0) = "Purchase Quotation" Then
-                    sSql = sSql & " and seriescode = " & MasterFunc.MasterSeriesName2Code(ReportFilters(1), VchType.PurchaseQuotation) & "  "
+                    sSql = sSql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(1), VchType.PurchaseQuotation) & "  "
                 ElseIf ReportFilters(0) = "Purchase Order" Then
-                    sSql = sSql & " and seriescode = " & MasterFunc.MasterSeriesName2Code(ReportFilters(1), VchType.PurchaseOrder) & "  "
+                    sSql = sSql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(1), VchType.PurchaseOrder) & "  "
                 ElseIf ReportFilters(0) = "Material Receipt Note" Then
-                    sSql = sSql & " and seriescode = " & MasterFunc.MasterSeriesName2Code(ReportFilters(1), VchType.MaterialReceipt) & "  "
+                    sSql = sSql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(1), VchType.MaterialReceipt) & "  "
                 ElseIf ReportFilters(0) = "Job Work Transfer" Then
-                    sSql = sSql & " and seriescode = " & MasterFunc.MasterSeriesName2Code(ReportFilters(1), VchType.JobWorkTransfer) & "  "
+                    sSql = sSql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(1), VchType.JobWorkTransfer) & "  "
                 ElseIf ReportFilters(0) = "Purchase Requisition" Then
-                    sSql = sSql & " and seriescode = " & MasterFunc.MasterSeriesName2Code(ReportFilters(1), VchType.PurchaseRequisition) & "  "
+                    sSql = sSql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(1), VchType.PurchaseRequisition) & "  "
                 ElseIf ReportFilters(0) = "Stock Transfer" Then
-                    sSql = sSql & " and seriescode = " & MasterFunc.MasterSeriesName2Code(ReportFilters(1), VchType.StockTransfer) & "  "
+                    sSql = sSql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(1), VchType.StockTransfer) & "  "
                 ElseIf ReportFilters(0) = "Stock Journal" Then
-                    sSql = sSql & " and seriescode = " & MasterFunc.MasterSeriesName2Code(ReportFilters(1), VchType.StockJournal) & "  "
+                    sSql = sSql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(1), VchType.StockJournal) & "  "
                 ElseIf ReportFilters(0) = "Production" Then
-                    sSql = sSql & " and seriescode = " & MasterFunc.MasterSeriesName2Code(ReportFilters(1), VchType.Manufacturing) & "  "
+                    sSql = sSql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(1), VchType.Manufacturing) & "  "
                 ElseIf ReportFilters(0) = "Unassemble" Then
-                    sSql = sSql & " and seriescode = " & MasterFunc.MasterSeriesName2Code(ReportFilters(1), VchType.Unassemble) & "  "
+                    sSql = sSql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(1), VchType.Unassemble) & "  "
                 ElseIf ReportFilters(0) = "Stock Verification" Then
-                    sSql = sSql & " and seriescode = " & MasterFunc.MasterSeriesName2Code(ReportFilters(1), VchType.StockVerification) & "  "
+                    sSql = sSql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(1), VchType.StockVerification) & "  "
                 ElseIf ReportFilters(0) = "Packing List" Then
-                    sSql = sSql & " and seriescode = " & MasterFunc.MasterSeriesName2Code(ReportFilters(1), VchType.PackingList) & "  "
+                    sSql = sSql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(1), VchType.PackingList) & "  "
                 ElseIf ReportFilters(0) = "Gate Pass In" Then
-                    sSql = sSql & " and seriescode = " & MasterFunc.MasterSeriesName2Code(ReportFilters(1), VchType.GatePassIn) & "  "
+                    sSql = sSql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(1), VchType.GatePassIn) & "  "
                 ElseIf ReportFilters(0) = "Gate Pass Out" Then
-                    sSql = sSql & " and seriescode = " & MasterFunc.MasterSeriesName2Code(ReportFilters(1), VchType.GatePassOut) & "  "
+                    sSql = sSql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(1), VchType.GatePassOut) & "  "
                 ElseIf ReportFilters(0) = "QC Material In" Then
-                    sSql = sSql & " and seriescode = " & MasterFunc.MasterSeriesName2Code(ReportFilters(1), VchType.QCMaterialIn) & "  "
+                    sSql = sSql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(1), VchType.QCMaterialIn) & "  "
                 ElseIf ReportFilters(0) = "QC Material Out" Then
-                    sSql = sSql & " and seriescode = " & MasterFunc.MasterSeriesName2Code(ReportFilters(1), VchType.QCMaterialOut) & "  "
+                    sSql = sSql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(1), VchType.QCMaterialOut) & "  "
                 ElseIf ReportFilters(0) = "Indent" Then
-                    sSql = sSql & " and seriescode = " & MasterFunc.MasterSeriesName2Code(ReportFilters(1), VchType.Indent) & "  "
+                    sSql = sSql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(1), VchType.Indent) & "  "
                 ElseIf ReportFilters(0) = "Work Order" Then
-                    sSql = sSql & " and seriescode = " & MasterFunc.MasterSeriesName2Code(ReportFilters(1), VchType.WorkOrder) & "  "
+                    sSql = sSql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(1), VchType.WorkOrder) & "  "
                 ElseIf ReportFilters(0) = "Internal Challan Out (ICO)" Then
                     sSql = sSql & " and vchtype=""  "
                 ElseIf ReportFilters(0) = "Internal Challan In (ICI)" Then
                     sSql = sSql & " and vchtype=""  "
                 ElseIf ReportFilters(0) = "Job Card" Then
-                    sSql = sSql & " and seriescode = " & MasterFunc.MasterSeriesName2Code(ReportFilters(1), VchType.JobCard) & "  "
+                    sSql = sSql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(1), VchType.JobCard) & "  "
                 End If
             End If
 
 
             Dim rscn As Recordset
             rscn = New ADODB.Recordset
-            rscn = ExecQuery.RunSqlQueryReturn(sSql, 1)
+            rscn = QueryExecutor.RunSqlQueryReturn(sSql, 1)
             ' Counting starts at 1 so the bar moves on the first row and reaches 100 on the last
             ' row.
             tranCnt = 1

@@ -231,7 +231,7 @@ Partial Public Class AuditApproveRepModule
         sqlstring = sqlstring & " order by vchno,dated"
 
         Dim dtaDTTran As New ADODB.Recordset
-        dtaDTTran = bq.RunSqlQueryReturn(sqlstring, 1)
+        dtaDTTran = QueryExecutor.RunSqlQueryReturn(sqlstring, 1)
 
         tmpCnt = 1
         Dim tmpvchno = "33333333"
@@ -396,7 +396,7 @@ Partial Public Class AuditApproveRepModule
             ' trimmed number and are compared against the trimmed number.
             occurence_string = occurence_string & " group by trim(vchno)"
             Dim dtaocc As New ADODB.Recordset
-            dtaocc = bq.RunSqlQueryReturn(occurence_string, 1)
+            dtaocc = QueryExecutor.RunSqlQueryReturn(occurence_string, 1)
 
             ' A row is added only when the current voucher's trimmed number equals the counted
             ' number.

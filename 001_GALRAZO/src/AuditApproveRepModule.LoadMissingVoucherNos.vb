@@ -116,7 +116,7 @@ Partial Public Class AuditApproveRepModule
 
         Dim Rs2 As New ADODB.Recordset
         Dim RsBank As New ADODB.Recordset
-        Rs2 = AppGlobals.CoreSqlProcedures.RunSqlQueryReturn(strsql, 1)
+        Rs2 = AppGlobals.QueryExecutor.RunSqlQueryReturn(strsql, 1)
         reccnt = 1
         Do Until Rs2.EOF
 
@@ -169,7 +169,7 @@ Partial Public Class AuditApproveRepModule
                     ' candidate.
                     strsql = strsql + " and trim(vchno) = '" & MissingVchno.Replace("'", "''") & "' "
 
-                    RsBank = AppGlobals.CoreSqlProcedures.RunSqlQueryReturn(strsql, 1)
+                    RsBank = AppGlobals.QueryExecutor.RunSqlQueryReturn(strsql, 1)
                     ' VoucherDt keeps its value across iterations, so a gap shows the date of the
                     ' last voucher found before it. Until one is found, it shows Not Found.
                     If RsBank.RecordCount <> 0 Then

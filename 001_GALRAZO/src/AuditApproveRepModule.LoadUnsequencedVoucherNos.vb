@@ -215,7 +215,7 @@ Partial Public Class AuditApproveRepModule
                 End If
             End If
             rssearch = New ADODB.Recordset
-            rssearch = SqlConnectionclass.RunSqlQueryReturn(tststr, 1)
+            rssearch = QueryExecutor.RunSqlQueryReturn(tststr, 1)
             LineCount = 1
             Dim tempvchno As String
             ' Reference value that each row's vchno is compared against below. The loop never

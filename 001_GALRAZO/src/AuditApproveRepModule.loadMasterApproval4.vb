@@ -128,7 +128,7 @@ Partial Public Class AuditApproveRepModule
         sql2 = sql2 & " order by  dated, vchno "
 
         Dim rsmast As New ADODB.Recordset
-        rsmast = ExecQuery.RunSqlQueryReturn(sql2, 1)
+        rsmast = QueryExecutor.RunSqlQueryReturn(sql2, 1)
         mCtr1 = 1
 TmpFolder:
 
@@ -160,7 +160,7 @@ TmpFolder:
                 Tmp_Entries_Detailed(0) = Format(rsmast.Fields("Dated").Value, "dd-MM-yyyy")
             End If
             Tmp_Entries_Detailed(1) = Trim(rsmast.Fields("vchno").Value)
-            Tmp_Entries_Detailed(2) = VoucherHelper.Vchtype2ShortName(rsmast.Fields("vchtype").Value)
+            Tmp_Entries_Detailed(2) = MasterData.Vchtype2ShortName(rsmast.Fields("vchtype").Value)
             If IsDBNull(rsmast.Fields("partyname").Value) = False Then Tmp_Entries_Detailed(3) = rsmast.Fields("partyname").Value
             If IsDBNull(rsmast.Fields("amount1").Value) = False Then
                 Tmp_Entries_Detailed(4) = FormatDecimal(CDbl(rsmast.Fields("amount1").Value), 2)

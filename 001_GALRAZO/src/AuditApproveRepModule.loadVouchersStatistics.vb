@@ -207,7 +207,7 @@ Partial Public Class AuditApproveRepModule
                 Dim rsMoth As New ADODB.Recordset
                 ' The counter restarts at 1 for each type, so the progress bar runs 0 to 100 once
                 ' per voucher type.
-                rsMoth = ObjExecQuery.RunSqlQueryReturn(StrQuery, 1) : tmpentercnt = 1
+                rsMoth = QueryExecutor.RunSqlQueryReturn(StrQuery, 1) : tmpentercnt = 1
 
                 ' Guards the division below against a zero count. A count of -1 also skips the
                 ' loop, leaving the row at zeros.

@@ -544,7 +544,7 @@ Partial Public Class AuditApproveRepModule
                 ShowRecord(3) = ""
                 ShowRecord(4) = ""
                 ShowRecord(5) = ""
-                ShowRecord(0) = MasterLookup.MasterCode2Name(RunningRs.Fields("vchcode").Value)
+                ShowRecord(0) = MasterData.MasterCode2Name(RunningRs.Fields("vchcode").Value)
                 ShowRecord(1) = Vchtype2Name(RunningRs.Fields("Tranmasttype").Value)
                 ShowRecord(2) = RunningRs.Fields("Computername").Value
                 ShowRecord(3) = RunningRs.Fields("username").Value
@@ -724,7 +724,7 @@ Partial Public Class AuditApproveRepModule
                     ShowRecord(p) = "Cancel"
                     p = p + 1
                 End If
-                ShowRecord(p) = MasterLookup.Vchtype2ShortName(RunningRs.Fields("tranMastType").Value)
+                ShowRecord(p) = MasterData.Vchtype2ShortName(RunningRs.Fields("tranMastType").Value)
                 p = p + 1
                 If IsDBNull(RunningRs.Fields("series").Value) Then
                     ShowRecord(p) = ""
@@ -765,11 +765,11 @@ Partial Public Class AuditApproveRepModule
                     ShowRecord(p) = ""
                     p = p + 1
                 Else
-                    ShowRecord(p) = Dung(RunningRs.Fields("orgamt").Value, CompanySettings.CurrencyDecimalPlace)
+                    ShowRecord(p) = Dung(RunningRs.Fields("orgamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     p = p + 1
                 End If
 
-                ShowRecord(p) = Dung(RunningRs.Fields("vchamount").Value, CompanySettings.CurrencyDecimalPlace)
+                ShowRecord(p) = Dung(RunningRs.Fields("vchamount").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                 p = p + 1
 
                 itmx = New ListViewItem(ShowRecord)
@@ -826,7 +826,7 @@ Partial Public Class AuditApproveRepModule
                         ' amount, and a positive one goes under Credit. For -250 the row shows
                         ' Debit 250 and a blank Credit, and a zero amount leaves both blank.
                         If RunningRs1.Fields("drcr").Value < 0 Then
-                            ShowRecord(p) = Dung(RunningRs1.Fields("drcr").Value * -1, CompanySettings.CurrencyDecimalPlace)
+                            ShowRecord(p) = Dung(RunningRs1.Fields("drcr").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                             p = p + 1
                         Else
                             ShowRecord(p) = ""
@@ -834,7 +834,7 @@ Partial Public Class AuditApproveRepModule
                         End If
 
                         If RunningRs1.Fields("drcr").Value > 0 Then
-                            ShowRecord(p) = Dung(RunningRs1.Fields("drcr").Value, CompanySettings.CurrencyDecimalPlace)
+                            ShowRecord(p) = Dung(RunningRs1.Fields("drcr").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                             p = p + 1
                         Else
                             ShowRecord(p) = ""

@@ -68,7 +68,7 @@ Partial Public Class BatchRepModule
             sqlBatchAgeing = sqlBatchAgeing & " from configuration2 where mastercode=11 and mastertype=11"
 
             Dim RsAgeingSettings As New ADODB.Recordset
-            RsAgeingSettings = QueryExec.RunSqlQueryReturn(sqlBatchAgeing, 1)
+            RsAgeingSettings = QueryExecutor.RunSqlQueryReturn(sqlBatchAgeing, 1)
 
             While RsAgeingSettings.EOF = False
                 temp(0) = RsAgeingSettings.Fields("v2").Value
@@ -151,11 +151,11 @@ Partial Public Class BatchRepModule
             ElseIf ReportFilters(0) = "GROUP" Then
                 sqlBatchAgeing = sqlBatchAgeing & " and  mastercode2 in (select code from master1 where parentgrp in (" & funcGroup(ReportFilters(1)) & "-1))"
             ElseIf ReportFilters(0) = "ONE" Then
-                sqlBatchAgeing = sqlBatchAgeing & " and mastercode2 = " & MasterSrv.MasterName2Code(ReportFilters(2), 6, 0) & " "
+                sqlBatchAgeing = sqlBatchAgeing & " and mastercode2 = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & " "
             ElseIf ReportFilters(0) = "SELECTED" Then
                 sqlBatchAgeing = sqlBatchAgeing & " and mastercode2 in ( " & ReportState.TempSelectedItem & ") "
             ElseIf ReportFilters(0) = "CATEGORY" Then
-                sqlBatchAgeing = sqlBatchAgeing & " and mastercode2 in (select mastercode from mastercategory where catecode = " & MasterSrv.MasterName2Code(ReportFilters(2), 121, 0) & ")"
+                sqlBatchAgeing = sqlBatchAgeing & " and mastercode2 in (select mastercode from mastercategory where catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & ")"
             End If
 
             If ReportFilters(3) = "ALL" Then
@@ -163,7 +163,7 @@ Partial Public Class BatchRepModule
             ElseIf ReportFilters(3) = "GROUP" Then
                 sqlBatchAgeing = sqlBatchAgeing & " and  mastercode1 in (select code from master1 where parentgrp in (" & funcMCGroup(ReportFilters(4)) & "-1))"
             ElseIf ReportFilters(3) = "ONE" Then
-                sqlBatchAgeing = sqlBatchAgeing & " and mastercode1 = " & MasterSrv.MasterName2Code(ReportFilters(5), 11, 0) & " "
+                sqlBatchAgeing = sqlBatchAgeing & " and mastercode1 = " & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & " "
             ElseIf ReportFilters(3) = "SELECTED" Then
                 sqlBatchAgeing = sqlBatchAgeing & " and mastercode1 in ( " & ReportState.TempSelectedMC & ") "
             End If
@@ -171,14 +171,14 @@ Partial Public Class BatchRepModule
             If ReportFilters(6) = "ALL" Then
                 sqlBatchAgeing = sqlBatchAgeing & ""
             ElseIf ReportFilters(6) = "Under MC" Then
-                sqlBatchAgeing = sqlBatchAgeing & " and mastercode1 = " & MasterSrv.MasterName2Code(ReportFilters(7), 11, 0) & " "
+                sqlBatchAgeing = sqlBatchAgeing & " and mastercode1 = " & MasterData.MasterName2Code(ReportFilters(7), 11, 0) & " "
             ElseIf ReportFilters(6) = "ONE" Then
-                sqlBatchAgeing = sqlBatchAgeing & " and bincode = " & MasterSrv.MasterName2Code(ReportFilters(8), 130, 0) & " "
+                sqlBatchAgeing = sqlBatchAgeing & " and bincode = " & MasterData.MasterName2Code(ReportFilters(8), 130, 0) & " "
             End If
             sqlBatchAgeing = sqlBatchAgeing & " group by mastercode2,mastercode1,bincode,BatchNo,vchtype ) as v group by iname,mcname,bincode,unit,qty,amt,BatchNo, mastercode2,mastercode1 order by Iname,mcname,BatchNo "
 
             Dim rs As ADODB.Recordset
-            rs = QueryExec.RunSqlQueryReturn(sqlBatchAgeing, 1)
+            rs = QueryExecutor.RunSqlQueryReturn(sqlBatchAgeing, 1)
 
             dtw = 0
             Dim old As Double = -1
@@ -224,7 +224,7 @@ Partial Public Class BatchRepModule
                 ListItm(12) = " "
                 ListItm(13) = " "
 
-                value = MasterSrv.ItemBatchCosting(rs.Fields("mastercode2").Value, rs.Fields("mastercode1").Value, ReportFilters(8), 0, rs.Fields("BatchNo").Value, 0)
+                value = MasterData.ItemBatchCosting(rs.Fields("mastercode2").Value, rs.Fields("mastercode1").Value, ReportFilters(8), 0, rs.Fields("BatchNo").Value, 0)
 
                 Dim sqlTran As String
 
@@ -235,28 +235,28 @@ Partial Public Class BatchRepModule
                 sqlTran = sqlTran & " and dated >= " & funcDate(CDate(ReportFilters(7)), 0, False) & " and dated <= " & funcDate(CDate(ReportFilters(8)), 0, False) & " "
                 sqlTran = sqlTran & "group by Dated,MasterCode2,Srno,batchno order by batchno,dated"
                 Dim rsTran As New ADODB.Recordset
-                rsTran = QueryExec.RunSqlQueryReturn(sqlTran, 1)
+                rsTran = QueryExecutor.RunSqlQueryReturn(sqlTran, 1)
 
                 While rsTran.EOF = False
                     dtw = DateDiff(DateInterval.Day, CDate(rsTran.Fields("dated").Value), CDate(ReportFilters(9)))
                     If dtw >= temp(0) And dtw <= temp(1) Then
                         batc1_qty = batc1_qty + FormatQty(rsTran.Fields("qty1").Value, CompanyInfo.QtyDecimal)
-                        batc1_amt = batc1_amt + MasterSrv.ItemBatchCosting(rs.Fields("mastercode2").Value, rs.Fields("mastercode1").Value, ReportFilters(8), rsTran.Fields("qty1").Value, rs.Fields("BatchNo").Value, 0)
+                        batc1_amt = batc1_amt + MasterData.ItemBatchCosting(rs.Fields("mastercode2").Value, rs.Fields("mastercode1").Value, ReportFilters(8), rsTran.Fields("qty1").Value, rs.Fields("BatchNo").Value, 0)
                     ElseIf dtw >= temp(2) And dtw <= temp(3) Then
                         batc2_qty = batc2_qty + FormatQty(rsTran.Fields("qty1").Value, CompanyInfo.QtyDecimal)
-                        batc2_amt = batc2_amt + MasterSrv.ItemBatchCosting(rs.Fields("mastercode2").Value, rs.Fields("mastercode1").Value, ReportFilters(8), rsTran.Fields("qty1").Value, rs.Fields("BatchNo").Value, 0)
+                        batc2_amt = batc2_amt + MasterData.ItemBatchCosting(rs.Fields("mastercode2").Value, rs.Fields("mastercode1").Value, ReportFilters(8), rsTran.Fields("qty1").Value, rs.Fields("BatchNo").Value, 0)
                     ElseIf dtw >= temp(4) And dtw <= temp(5) Then
                         batc3_qty = batc3_qty + FormatQty(rsTran.Fields("qty1").Value, CompanyInfo.QtyDecimal)
-                        batc3_amt = batc3_amt + MasterSrv.ItemBatchCosting(rs.Fields("mastercode2").Value, rs.Fields("mastercode1").Value, ReportFilters(8), rsTran.Fields("qty1").Value, rs.Fields("BatchNo").Value, 0)
+                        batc3_amt = batc3_amt + MasterData.ItemBatchCosting(rs.Fields("mastercode2").Value, rs.Fields("mastercode1").Value, ReportFilters(8), rsTran.Fields("qty1").Value, rs.Fields("BatchNo").Value, 0)
                     ElseIf dtw >= temp(6) And dtw <= temp(7) Then
                         batc4_qty = batc4_qty + FormatQty(rsTran.Fields("qty1").Value, CompanyInfo.QtyDecimal)
-                        batc4_amt = batc4_amt + MasterSrv.ItemBatchCosting(rs.Fields("mastercode2").Value, rs.Fields("mastercode1").Value, ReportFilters(8), rsTran.Fields("qty1").Value, rs.Fields("BatchNo").Value, 0)
+                        batc4_amt = batc4_amt + MasterData.ItemBatchCosting(rs.Fields("mastercode2").Value, rs.Fields("mastercode1").Value, ReportFilters(8), rsTran.Fields("qty1").Value, rs.Fields("BatchNo").Value, 0)
                     ElseIf dtw >= temp(8) And dtw <= temp(9) Then
                         batc5_qty = batc5_qty + FormatQty(rsTran.Fields("qty1").Value, CompanyInfo.QtyDecimal)
-                        batc5_amt = batc5_amt + MasterSrv.ItemBatchCosting(rs.Fields("mastercode2").Value, rs.Fields("mastercode1").Value, ReportFilters(8), rsTran.Fields("qty1").Value, rs.Fields("BatchNo").Value, 0)
+                        batc5_amt = batc5_amt + MasterData.ItemBatchCosting(rs.Fields("mastercode2").Value, rs.Fields("mastercode1").Value, ReportFilters(8), rsTran.Fields("qty1").Value, rs.Fields("BatchNo").Value, 0)
                     ElseIf dtw >= temp(10) Then
                         batcgt5_qty = batcgt5_qty + FormatQty(rsTran.Fields("qty1").Value, CompanyInfo.QtyDecimal)
-                        batcgt5_amt = batcgt5_amt + MasterSrv.ItemBatchCosting(rs.Fields("mastercode2").Value, rs.Fields("mastercode1").Value, ReportFilters(8), rsTran.Fields("qty1").Value, rs.Fields("BatchNo").Value, 0)
+                        batcgt5_amt = batcgt5_amt + MasterData.ItemBatchCosting(rs.Fields("mastercode2").Value, rs.Fields("mastercode1").Value, ReportFilters(8), rsTran.Fields("qty1").Value, rs.Fields("BatchNo").Value, 0)
                     End If
                     tutqty = batc1_qty + batc2_qty + batc3_qty + batc4_qty + batc5_qty + batcgt5_qty
                     tutamt = batc1_amt + batc2_amt + batc3_amt + batc4_amt + batc5_amt + batcgt5_amt
@@ -313,7 +313,7 @@ Partial Public Class BatchRepModule
                         Throw_Total_Footer(i) = Micro2(CDbl(Throw_Total_Footer(i)) + CDbl(rs.Fields("qty").Value), 2)
                         i = i + 1
                         If ReportFilters(10) = "Y" Then
-                            ListItm(i) = Micro2(value, CurrencyInfo.CurrencyDecimalPlace)
+                            ListItm(i) = Micro2(value, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                             Throw_Total_Footer(i) = Micro2(CDbl(Throw_Total_Footer(i)) + CDbl(value), 2)
                             i = i + 1
@@ -324,7 +324,7 @@ Partial Public Class BatchRepModule
                         Throw_Total_Footer(i) = Micro2(CDbl(Throw_Total_Footer(i)) + CDbl(rs.Fields("qty").Value), 2)
                         i = i + 1
                         If ReportFilters(10) = "Y" Then
-                            ListItm(i) = Micro2(value * -1, CurrencyInfo.CurrencyDecimalPlace)
+                            ListItm(i) = Micro2(value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                             Throw_Total_Footer(i) = Micro2(CDbl(Throw_Total_Footer(i)) + CDbl(value), 2)
                             i = i + 1
@@ -341,23 +341,23 @@ Partial Public Class BatchRepModule
                     End If
 
                     If tutqty > 0 Then
-                        ListItm(i) = Micro2(tutqty, CurrencyInfo.CurrencyDecimalPlace)
+                        ListItm(i) = Micro2(tutqty, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                         Throw_Total_Footer(i) = Micro2(CDbl(Throw_Total_Footer(i)) + CDbl(tutqty), 2)
                         i = i + 1
                         If ReportFilters(10) = "Y" Then
-                            ListItm(i) = Micro2(tutamt, CurrencyInfo.CurrencyDecimalPlace)
+                            ListItm(i) = Micro2(tutamt, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                             Throw_Total_Footer(i) = Micro2(CDbl(Throw_Total_Footer(i)) + CDbl(tutamt), 2)
                             i = i + 1
                         End If
                     Else
-                        ListItm(i) = Micro2(tutqty * -1, CurrencyInfo.CurrencyDecimalPlace)
+                        ListItm(i) = Micro2(tutqty * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                         Throw_Total_Footer(i) = Micro2(CDbl(Throw_Total_Footer(i)) + CDbl(tutqty), 2)
                         i = i + 1
                         If ReportFilters(10) = "Y" Then
-                            ListItm(i) = Micro2(tutamt * -1, CurrencyInfo.CurrencyDecimalPlace)
+                            ListItm(i) = Micro2(tutamt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                             Throw_Total_Footer(i) = Micro2(CDbl(Throw_Total_Footer(i)) + CDbl(tutamt), 2)
                             i = i + 1
@@ -365,23 +365,23 @@ Partial Public Class BatchRepModule
                     End If
 
                     If batc1_qty > 0 Then
-                        ListItm(i) = Micro2(batc1_qty, CurrencyInfo.CurrencyDecimalPlace)
+                        ListItm(i) = Micro2(batc1_qty, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                         Throw_Total_Footer(i) = Micro2(CDbl(Throw_Total_Footer(i)) + CDbl(batc1_qty), 2)
                         i = i + 1
                         If ReportFilters(10) = "Y" Then
-                            ListItm(i) = Micro2(batc1_amt, CurrencyInfo.CurrencyDecimalPlace)
+                            ListItm(i) = Micro2(batc1_amt, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                             Throw_Total_Footer(i) = Micro2(CDbl(Throw_Total_Footer(i)) + CDbl(batc1_amt), 2)
                             i = i + 1
                         End If
                     Else
-                        ListItm(i) = Micro2(batc1_qty * -1, CurrencyInfo.CurrencyDecimalPlace)
+                        ListItm(i) = Micro2(batc1_qty * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                         Throw_Total_Footer(i) = Micro2(CDbl(Throw_Total_Footer(i)) + CDbl(batc1_qty), 2)
                         i = i + 1
                         If ReportFilters(10) = "Y" Then
-                            ListItm(i) = Micro2(batc1_amt * -1, CurrencyInfo.CurrencyDecimalPlace)
+                            ListItm(i) = Micro2(batc1_amt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                             Throw_Total_Footer(i) = Micro2(CDbl(Throw_Total_Footer(i)) + CDbl(batc1_amt), 2)
                             i = i + 1
@@ -389,23 +389,23 @@ Partial Public Class BatchRepModule
                     End If
 
                     If batc2_qty > 0 Then
-                        ListItm(i) = Micro2(batc2_qty, CurrencyInfo.CurrencyDecimalPlace)
+                        ListItm(i) = Micro2(batc2_qty, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                         Throw_Total_Footer(i) = Micro2(CDbl(Throw_Total_Footer(i)) + CDbl(batc2_qty), 2)
                         i = i + 1
                         If ReportFilters(10) = "Y" Then
-                            ListItm(i) = Micro2(batc2_amt, CurrencyInfo.CurrencyDecimalPlace)
+                            ListItm(i) = Micro2(batc2_amt, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                             Throw_Total_Footer(i) = Micro2(CDbl(Throw_Total_Footer(i)) + CDbl(batc2_amt), 2)
                             i = i + 1
                         End If
                     Else
-                        ListItm(i) = Micro2(batc2_qty * -1, CurrencyInfo.CurrencyDecimalPlace)
+                        ListItm(i) = Micro2(batc2_qty * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                         Throw_Total_Footer(i) = Micro2(CDbl(Throw_Total_Footer(i)) + CDbl(batc2_qty), 2)
                         i = i + 1
                         If ReportFilters(10) = "Y" Then
-                            ListItm(i) = Micro2(batc2_amt * -1, CurrencyInfo.CurrencyDecimalPlace)
+                            ListItm(i) = Micro2(batc2_amt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                             Throw_Total_Footer(i) = Micro2(CDbl(Throw_Total_Footer(i)) + CDbl(batc2_amt), 2)
                             i = i + 1
@@ -413,23 +413,23 @@ Partial Public Class BatchRepModule
                     End If
 
                     If batc3_qty > 0 Then
-                        ListItm(i) = Micro2(batc3_qty, CurrencyInfo.CurrencyDecimalPlace)
+                        ListItm(i) = Micro2(batc3_qty, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                         Throw_Total_Footer(i) = Micro2(CDbl(Throw_Total_Footer(i)) + CDbl(batc3_qty), 2)
                         i = i + 1
                         If ReportFilters(10) = "Y" Then
-                            ListItm(i) = Micro2(batc3_amt, CurrencyInfo.CurrencyDecimalPlace)
+                            ListItm(i) = Micro2(batc3_amt, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                             Throw_Total_Footer(i) = Micro2(CDbl(Throw_Total_Footer(i)) + CDbl(batc3_amt), 2)
                             i = i + 1
                         End If
                     Else
-                        ListItm(i) = Micro2(batc3_qty * -1, CurrencyInfo.CurrencyDecimalPlace)
+                        ListItm(i) = Micro2(batc3_qty * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                         Throw_Total_Footer(i) = Micro2(CDbl(Throw_Total_Footer(i)) + CDbl(batc3_qty), 2)
                         i = i + 1
                         If ReportFilters(10) = "Y" Then
-                            ListItm(i) = Micro2(batc3_amt * -1, CurrencyInfo.CurrencyDecimalPlace)
+                            ListItm(i) = Micro2(batc3_amt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                             Throw_Total_Footer(i) = Micro2(CDbl(Throw_Total_Footer(i)) + CDbl(batc3_amt), 2)
                             i = i + 1
@@ -437,23 +437,23 @@ Partial Public Class BatchRepModule
                     End If
 
                     If batc4_qty > 0 Then
-                        ListItm(i) = Micro2(batc4_qty, CurrencyInfo.CurrencyDecimalPlace)
+                        ListItm(i) = Micro2(batc4_qty, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                         Throw_Total_Footer(i) = Micro2(CDbl(Throw_Total_Footer(i)) + CDbl(batc4_qty), 2)
                         i = i + 1
                         If ReportFilters(10) = "Y" Then
-                            ListItm(i) = Micro2(batc4_amt, CurrencyInfo.CurrencyDecimalPlace)
+                            ListItm(i) = Micro2(batc4_amt, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                             Throw_Total_Footer(i) = Micro2(CDbl(Throw_Total_Footer(i)) + CDbl(batc4_amt), 2)
                             i = i + 1
                         End If
                     Else
-                        ListItm(i) = Micro2(batc4_qty * -1, CurrencyInfo.CurrencyDecimalPlace)
+                        ListItm(i) = Micro2(batc4_qty * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                         Throw_Total_Footer(i) = Micro2(CDbl(Throw_Total_Footer(i)) + CDbl(batc4_qty), 2)
                         i = i + 1
                         If ReportFilters(10) = "Y" Then
-                            ListItm(i) = Micro2(batc4_amt * -1, CurrencyInfo.CurrencyDecimalPlace)
+                            ListItm(i) = Micro2(batc4_amt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                             Throw_Total_Footer(i) = Micro2(CDbl(Throw_Total_Footer(i)) + CDbl(batc4_amt), 2)
                             i = i + 1
@@ -461,23 +461,23 @@ Partial Public Class BatchRepModule
                     End If
 
                     If batc5_qty > 0 Then
-                        ListItm(i) = Micro2(batc5_qty, CurrencyInfo.CurrencyDecimalPlace)
+                        ListItm(i) = Micro2(batc5_qty, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                         Throw_Total_Footer(i) = Micro2(CDbl(Throw_Total_Footer(i)) + CDbl(batc5_qty), 2)
                         i = i + 1
                         If ReportFilters(10) = "Y" Then
-                            ListItm(i) = Micro2(batc5_amt, CurrencyInfo.CurrencyDecimalPlace)
+                            ListItm(i) = Micro2(batc5_amt, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                             Throw_Total_Footer(i) = Micro2(CDbl(Throw_Total_Footer(i)) + CDbl(batc5_amt), 2)
                             i = i + 1
                         End If
                     Else
-                        ListItm(i) = Micro2(batc5_qty * -1, CurrencyInfo.CurrencyDecimalPlace)
+                        ListItm(i) = Micro2(batc5_qty * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                         Throw_Total_Footer(i) = Micro2(CDbl(Throw_Total_Footer(i)) + CDbl(batc5_qty), 2)
                         i = i + 1
                         If ReportFilters(10) = "Y" Then
-                            ListItm(i) = Micro2(batc5_amt * -1, CurrencyInfo.CurrencyDecimalPlace)
+                            ListItm(i) = Micro2(batc5_amt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                             Throw_Total_Footer(i) = Micro2(CDbl(Throw_Total_Footer(i)) + CDbl(batc5_amt), 2)
                             i = i + 1
@@ -485,23 +485,23 @@ Partial Public Class BatchRepModule
                     End If
 
                     If batcgt5_qty > 0 Then
-                        ListItm(i) = Micro2(batcgt5_qty, CurrencyInfo.CurrencyDecimalPlace)
+                        ListItm(i) = Micro2(batcgt5_qty, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                         Throw_Total_Footer(i) = Micro2(CDbl(Throw_Total_Footer(i)) + CDbl(batcgt5_qty), 2)
                         i = i + 1
                         If ReportFilters(10) = "Y" Then
-                            ListItm(i) = Micro2(batcgt5_amt, CurrencyInfo.CurrencyDecimalPlace)
+                            ListItm(i) = Micro2(batcgt5_amt, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                             Throw_Total_Footer(i) = Micro2(CDbl(Throw_Total_Footer(i)) + CDbl(batcgt5_amt), 2)
                             i = i + 1
                         End If
                     Else
-                        ListItm(i) = Micro2(batcgt5_qty * -1, CurrencyInfo.CurrencyDecimalPlace)
+                        ListItm(i) = Micro2(batcgt5_qty * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                         Throw_Total_Footer(i) = Micro2(CDbl(Throw_Total_Footer(i)) + CDbl(batcgt5_qty), 2)
                         i = i + 1
                         If ReportFilters(10) = "Y" Then
-                            ListItm(i) = Micro2(batcgt5_amt * -1, CurrencyInfo.CurrencyDecimalPlace)
+                            ListItm(i) = Micro2(batcgt5_amt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                             Throw_Total_Footer(i) = Micro2(CDbl(Throw_Total_Footer(i)) + CDbl(batcgt5_amt), 2)
                             i = i + 1

@@ -62,7 +62,7 @@ Partial Public Class BatchRepModule
         ' Voucher type 39 is kept in the report only when job-work transfer quantities are
         ' enabled. The rest of the list is excluded either way. The same filter is reused in every
         ' query below.
-        If AgainstTran.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+        If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
             BatchVchTypeFilter = "vchtype not in(12,13,26,27,30,31,32,36)"
         Else
             BatchVchTypeFilter = "vchtype not in(12,13,26,27,30,31,32,39,36)"
@@ -173,7 +173,7 @@ Partial Public Class BatchRepModule
         ElseIf ReportFilters(0) = "GROUP" Then
             Str1 = Str1 & " and  mastercode2 in (select code from master1 where parentgrp in (" & ConvertArrayIntoString(ReportFilters(1)) & "-1))"
         ElseIf ReportFilters(0) = "ONE" Then
-            Str1 = Str1 & " and mastercode2 = " & masterDataService.MasterName2Code(ReportFilters(2), eMasterType.Item, 0) & " "
+            Str1 = Str1 & " and mastercode2 = " & MasterData.MasterName2Code(ReportFilters(2), eMasterType.Item, 0) & " "
         ElseIf ReportFilters(0) = "SELECTED" Then
             Str1 = Str1 & " and mastercode2 in ( " & ReportVars.TempSelectedItem & ") "
         End If
@@ -183,7 +183,7 @@ Partial Public Class BatchRepModule
         ElseIf ReportFilters(3) = "GROUP" Then
             Str1 = Str1 & " and  mastercode1 in (select code from master1 where parentgrp in (" & ConvertMCArrayIntoString(ReportFilters(4)) & "-1))"
         ElseIf ReportFilters(3) = "ONE" Then
-            Str1 = Str1 & " and mastercode1 = " & masterDataService.MasterName2Code(ReportFilters(5), eMasterType.Material_Center, 0) & " "
+            Str1 = Str1 & " and mastercode1 = " & MasterData.MasterName2Code(ReportFilters(5), eMasterType.Material_Center, 0) & " "
         ElseIf ReportFilters(3) = "SELECTED" Then
             Str1 = Str1 & " and mastercode1 in ( " & ReportVars.TempSelectedMC & ") "
         End If
@@ -191,13 +191,13 @@ Partial Public Class BatchRepModule
         If ReportFilters(6) = "ALL" Then
             Str1 = Str1 + ""
         ElseIf ReportFilters(6) = "Under MC" Then
-            Str1 = Str1 & " and mastercode1 = " & masterDataService.MasterName2Code(ReportFilters(7), eMasterType.Material_Center, 0) & " "
+            Str1 = Str1 & " and mastercode1 = " & MasterData.MasterName2Code(ReportFilters(7), eMasterType.Material_Center, 0) & " "
         ElseIf ReportFilters(6) = "ONE" Then
-            Str1 = Str1 & " and bincode = " & masterDataService.MasterName2Code(ReportFilters(8), eMasterType.Bin, 0) & " "
+            Str1 = Str1 & " and bincode = " & MasterData.MasterName2Code(ReportFilters(8), eMasterType.Bin, 0) & " "
         End If
         Str1 = Str1 & "   group by mastercode2,mastercode1,bincode,BatchNo,vchtype) as v group by iname,mcname,bincode,unit,qty,amt,BatchNo, mastercode2,mastercode1 order by Iname,mcname,BatchNo "
         rsTmp = New ADODB.Recordset
-        rsTmp = queryService.RunSqlQueryReturn(Str1, 1)
+        rsTmp = QueryExecutor.RunSqlQueryReturn(Str1, 1)
         Daysdiff = 0
         LastICode = -1
         LastMCCode = -1
@@ -243,7 +243,7 @@ Partial Public Class BatchRepModule
 
             ' Cost for the Total Amt column, fetched once per batch with a quantity argument of 0.
             ' The band amounts below instead pass each detail row's quantity.
-            tempAmt = masterDataService.ItemBatchCosting(rsTmp.Fields("mastercode2").Value, rsTmp.Fields("mastercode1").Value, ReportFilters(8), 0, rsTmp.Fields("BatchNo").Value, 0)
+            tempAmt = MasterData.ItemBatchCosting(rsTmp.Fields("mastercode2").Value, rsTmp.Fields("mastercode1").Value, ReportFilters(8), 0, rsTmp.Fields("BatchNo").Value, 0)
             TmpStr = "select mfgdated, MasterCode2,"
             TmpStr = TmpStr & " Srno, sum(Mainqty) as qty1,sum(v3) as amt1 from batchdetails "
             ' Detail rows are limited to the bin of the current row and to the mfgdated range.
@@ -254,7 +254,7 @@ Partial Public Class BatchRepModule
             TmpStr = TmpStr & " and mfgdated >= " & FormatedSysDate(CDate(ReportFilters(7)), 0, False) & " and mfgdated <= " & FormatedSysDate(CDate(ReportFilters(8)), 0, False) & " "
             TmpStr = TmpStr & "group by mfgdated,MasterCode2,Srno,batchno order by batchno,mfgdated"
             rsTmp1 = New ADODB.Recordset
-            rsTmp1 = queryService.RunSqlQueryReturn(TmpStr, 1)
+            rsTmp1 = QueryExecutor.RunSqlQueryReturn(TmpStr, 1)
             While Not rsTmp1.EOF
                 ' Age is counted in whole days from the manufacturing date to the as-on date in
                 ' ReportFilters(9).
@@ -266,22 +266,22 @@ Partial Public Class BatchRepModule
                     qty0To30 = qty0To30 + FormatFloat(rsTmp1.Fields("qty1").Value, 2)
                     ' Each detail row is costed on its own quantity and added, so a band amount is
                     ' the sum of per-row costs.
-                    amt0To30 = amt0To30 + masterDataService.ItemBatchCosting(rsTmp.Fields("mastercode2").Value, rsTmp.Fields("mastercode1").Value, ReportFilters(8), rsTmp1.Fields("qty1").Value, rsTmp.Fields("BatchNo").Value, 0)
+                    amt0To30 = amt0To30 + MasterData.ItemBatchCosting(rsTmp.Fields("mastercode2").Value, rsTmp.Fields("mastercode1").Value, ReportFilters(8), rsTmp1.Fields("qty1").Value, rsTmp.Fields("BatchNo").Value, 0)
                 ElseIf Daysdiff >= arrday(2) And Daysdiff <= arrday(3) Then
                     qty31To60 = qty31To60 + FormatFloat(rsTmp1.Fields("qty1").Value, 2)
-                    amt31To60 = amt31To60 + masterDataService.ItemBatchCosting(rsTmp.Fields("mastercode2").Value, rsTmp.Fields("mastercode1").Value, ReportFilters(8), rsTmp1.Fields("qty1").Value, rsTmp.Fields("BatchNo").Value, 0)
+                    amt31To60 = amt31To60 + MasterData.ItemBatchCosting(rsTmp.Fields("mastercode2").Value, rsTmp.Fields("mastercode1").Value, ReportFilters(8), rsTmp1.Fields("qty1").Value, rsTmp.Fields("BatchNo").Value, 0)
                 ElseIf Daysdiff >= arrday(4) And Daysdiff <= arrday(5) Then
                     qty61To90 = qty61To90 + FormatFloat(rsTmp1.Fields("qty1").Value, 2)
-                    amt61To90 = amt61To90 + masterDataService.ItemBatchCosting(rsTmp.Fields("mastercode2").Value, rsTmp.Fields("mastercode1").Value, ReportFilters(8), rsTmp1.Fields("qty1").Value, rsTmp.Fields("BatchNo").Value, 0)
+                    amt61To90 = amt61To90 + MasterData.ItemBatchCosting(rsTmp.Fields("mastercode2").Value, rsTmp.Fields("mastercode1").Value, ReportFilters(8), rsTmp1.Fields("qty1").Value, rsTmp.Fields("BatchNo").Value, 0)
                 ElseIf Daysdiff >= arrday(6) And Daysdiff <= arrday(7) Then
                     qty91To120 = qty91To120 + FormatFloat(rsTmp1.Fields("qty1").Value, 2)
-                    amt91To120 = amt91To120 + masterDataService.ItemBatchCosting(rsTmp.Fields("mastercode2").Value, rsTmp.Fields("mastercode1").Value, ReportFilters(8), rsTmp1.Fields("qty1").Value, rsTmp.Fields("BatchNo").Value, 0)
+                    amt91To120 = amt91To120 + MasterData.ItemBatchCosting(rsTmp.Fields("mastercode2").Value, rsTmp.Fields("mastercode1").Value, ReportFilters(8), rsTmp1.Fields("qty1").Value, rsTmp.Fields("BatchNo").Value, 0)
                 ElseIf Daysdiff >= arrday(8) And Daysdiff <= arrday(9) Then
                     qty121To150 = qty121To150 + FormatFloat(rsTmp1.Fields("qty1").Value, 2)
-                    amt121To150 = amt121To150 + masterDataService.ItemBatchCosting(rsTmp.Fields("mastercode2").Value, rsTmp.Fields("mastercode1").Value, ReportFilters(8), rsTmp1.Fields("qty1").Value, rsTmp.Fields("BatchNo").Value, 0)
+                    amt121To150 = amt121To150 + MasterData.ItemBatchCosting(rsTmp.Fields("mastercode2").Value, rsTmp.Fields("mastercode1").Value, ReportFilters(8), rsTmp1.Fields("qty1").Value, rsTmp.Fields("BatchNo").Value, 0)
                 ElseIf Daysdiff >= arrday(10) Then
                     qtymorethan150 = qtymorethan150 + FormatFloat(rsTmp1.Fields("qty1").Value, 2)
-                    amtmorethan150 = amtmorethan150 + masterDataService.ItemBatchCosting(rsTmp.Fields("mastercode2").Value, rsTmp.Fields("mastercode1").Value, ReportFilters(8), rsTmp1.Fields("qty1").Value, rsTmp.Fields("BatchNo").Value, 0)
+                    amtmorethan150 = amtmorethan150 + MasterData.ItemBatchCosting(rsTmp.Fields("mastercode2").Value, rsTmp.Fields("mastercode1").Value, ReportFilters(8), rsTmp1.Fields("qty1").Value, rsTmp.Fields("BatchNo").Value, 0)
                 End If
                 ' Pending is the sum of the six bands. A detail row whose age falls in no band
                 ' adds to none of them, for example a negative Daysdiff when mfgdated is after the
@@ -545,13 +545,13 @@ Partial Public Class BatchRepModule
                 ' Drill-down key with fields separated by semicolons. The four branches differ
                 ' only in the ninth and tenth fields, which carry the AltUnit and SubUnit settings
                 ' as Y or N. The thirteenth field passes on the amount flag.
-                If AgainstTran.AltUnit = False And AgainstTran.SubUnit = False Then
+                If InventorySettings.AltUnit = False And InventorySettings.SubUnit = False Then
                     listitem.Tag = "BatchRefDtl;" & ReportFilters(7) & ";" & ReportFilters(8) & ";" & "Y" & ";" & rsTmp.Fields("Iname").Value & ";" & rsTmp.Fields("MCname").Value & ";" & rsTmp.Fields("Batchno").Value & ";" & "Y" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "Y" & ";" & ReportFilters(10) & ";" & "N" & ";"
-                ElseIf AgainstTran.AltUnit = False And AgainstTran.SubUnit = True Then
+                ElseIf InventorySettings.AltUnit = False And InventorySettings.SubUnit = True Then
                     listitem.Tag = "BatchRefDtl;" & ReportFilters(7) & ";" & ReportFilters(8) & ";" & "Y" & ";" & rsTmp.Fields("Iname").Value & ";" & rsTmp.Fields("MCname").Value & ";" & rsTmp.Fields("Batchno").Value & ";" & "Y" & ";" & "N" & ";" & "Y" & ";" & "Y" & ";" & "Y" & ";" & ReportFilters(10) & ";" & "N" & ";"
-                ElseIf AgainstTran.AltUnit = True And AgainstTran.SubUnit = False Then
+                ElseIf InventorySettings.AltUnit = True And InventorySettings.SubUnit = False Then
                     listitem.Tag = "BatchRefDtl;" & ReportFilters(7) & ";" & ReportFilters(8) & ";" & "Y" & ";" & rsTmp.Fields("Iname").Value & ";" & rsTmp.Fields("MCname").Value & ";" & rsTmp.Fields("Batchno").Value & ";" & "Y" & ";" & "Y" & ";" & "N" & ";" & "Y" & ";" & "Y" & ";" & ReportFilters(10) & ";" & "N" & ";"
-                ElseIf AgainstTran.AltUnit = True And AgainstTran.SubUnit = True Then
+                ElseIf InventorySettings.AltUnit = True And InventorySettings.SubUnit = True Then
                     listitem.Tag = "BatchRefDtl;" & ReportFilters(7) & ";" & ReportFilters(8) & ";" & "Y" & ";" & rsTmp.Fields("Iname").Value & ";" & rsTmp.Fields("MCname").Value & ";" & rsTmp.Fields("Batchno").Value & ";" & "Y" & ";" & "Y" & ";" & "Y" & ";" & "Y" & ";" & "Y" & ";" & ReportFilters(10) & ";" & "N" & ";"
                 End If
                 MastList.Items.Add(listitem)

@@ -25,7 +25,7 @@ Partial Public Class BatchRepModule
             MastList.Refresh()
             ClearReportHeader_footer(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
-            If gSetup.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+            If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
                 SqlStr_AccmAdjVchCode = "vchtype not in(12,13,26,27,30,31,32,36)"
             Else
                 SqlStr_AccmAdjVchCode = "vchtype not in(12,13,26,27,30,31,32,39,36)"
@@ -35,7 +35,7 @@ Partial Public Class BatchRepModule
                 MastList.Columns.Add("Item Name", 330, HorizontalAlignment.Left)
             End If
             MastList.Columns.Add("Unit", 100, HorizontalAlignment.Left)
-            If gSetup.udtInvBatchDet.MaintainSupplier = True Then
+            If InventorySettings.udtInvBatchDet.MaintainSupplier = True Then
                 MastList.Columns.Add("Party Name", 330, HorizontalAlignment.Left)
             End If
 
@@ -96,7 +96,7 @@ Partial Public Class BatchRepModule
             sSQL = sSQL & ",(select seriescode from tran1 as t where t.vchcode=batchdetails.vchcode)as series"
             sSQL = sSQL & ",(select name from master1 where code=batchdetails.SupplierName) as PName from batchdetails where "
             If ReportFilters(7) = "Y" Then
-                sSQL = sSQL & "  " & SqlStr_AccmAdjVchCode & " and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) and expdated <= " & gMaster.getLongDate(VB.Format(DateAdd("d", Val(ReportFilters(8)), ReportFilters(6)), "dd-MM-yyyy")) & "  "
+                sSQL = sSQL & "  " & SqlStr_AccmAdjVchCode & " and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) and expdated <= " & MasterData.getLongDate(VB.Format(DateAdd("d", Val(ReportFilters(8)), ReportFilters(6)), "dd-MM-yyyy")) & "  "
 
             Else
                 sSQL = sSQL & "  " & SqlStr_AccmAdjVchCode & " and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491) ) " & " and  expdated <= " & DateToLongString(CDate(ReportFilters(6)), 0, False) & " "
@@ -110,24 +110,24 @@ Partial Public Class BatchRepModule
                 sSQL = sSQL & " and  Mastercode2 in (select code from master1 where parentgrp in (" & FormatString_for_sql_In_Clause(CStr(ReportFilters.Item(3))) & "-1))"
 
             ElseIf ReportFilters.Item(2) = "ONE" Then
-                sSQL = sSQL & " and Mastercode2 = " & gMaster.MasterName2Code(CStr(ReportFilters.Item(4)), 6, 0) & " "
+                sSQL = sSQL & " and Mastercode2 = " & MasterData.MasterName2Code(CStr(ReportFilters.Item(4)), 6, 0) & " "
 
             ElseIf ReportFilters.Item(2) = "SELECTED" Then
                 sSQL = sSQL & " and Mastercode2 in ( " & AppGlobals.TempSelectedItem & ") "
             ElseIf ReportFilters.Item(2) = "CATEGORY" Then
-                sSQL = sSQL & " and mastercode2 in (select mastercode from mastercategory where  catecode = " & gMaster.MasterName2Code(CStr(ReportFilters.Item(4)), 121, 0) & ")"
+                sSQL = sSQL & " and mastercode2 in (select mastercode from mastercategory where  catecode = " & MasterData.MasterName2Code(CStr(ReportFilters.Item(4)), 121, 0) & ")"
 
             End If
 
             If ReportFilters.Item(0) = "Y" Then
-                sSQL = sSQL & " and MasterCode1= " & gMaster.MasterName2Code(CStr(ReportFilters.Item(1)), 11, 0) & " "
+                sSQL = sSQL & " and MasterCode1= " & MasterData.MasterName2Code(CStr(ReportFilters.Item(1)), 11, 0) & " "
             End If
 
             sSQL = sSQL & "  and mainqty>0 " & PostApprovalStatus & ") as v order by Dated,Iname,vchtype,Batchno,PostApprovalStatus"
 
             Dim MyRs As ADODB.Recordset
             MyRs = New ADODB.Recordset
-            MyRs = gQuery.RunSqlQueryReturn(sSQL, 1)
+            MyRs = QueryExecutor.RunSqlQueryReturn(sSQL, 1)
             ReportProgressCount = 1
 
             Dim lvItems As ListViewItem
@@ -196,7 +196,7 @@ Partial Public Class BatchRepModule
                 End If
                 Unit_Int = MyRs.Fields("mastercode2").Value
 
-                If gSetup.udtInvBatchDet.MaintainSupplier = True Then
+                If InventorySettings.udtInvBatchDet.MaintainSupplier = True Then
                     If IsDBNull(MyRs.Fields("pname").Value) = True Then
                         SelectedColumn(ColIncI) = "---"
                         ColIncI += 1
@@ -216,7 +216,7 @@ Partial Public Class BatchRepModule
                     SelectedColumn(ColIncI) = "OpnBl"
                     ColIncI += 1
                 Else
-                    SelectedColumn(ColIncI) = gMaster.Vchtype2ShortName(MyRs.Fields("VchType").Value)
+                    SelectedColumn(ColIncI) = MasterData.Vchtype2ShortName(MyRs.Fields("VchType").Value)
                     ColIncI += 1
                 End If
                 SelectedColumn(ColIncI) = VB.Format(MyRs.Fields("Dated").Value, "dd-MM-yyyy")

@@ -48,7 +48,7 @@ Partial Public Class BatchRepModule
 
         ' The only difference between the two filters is type 39: it is excluded unless the job
         ' work transfer quantity setting is on.
-        If gRsCompany.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty Then
+        If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty Then
             tmpstr = "vchtype not in(12,13,26,27,30,31,32,36)"
         Else
             tmpstr = "vchtype not in(12,13,26,27,30,31,32,39,36)"
@@ -98,21 +98,21 @@ Partial Public Class BatchRepModule
         MastList.Columns.Add("Balance", 100, HorizontalAlignment.Right)
 
         If ReportFilters.Item(9) = "Y" Then
-            If gRsCompany.udtInvBatchDet.MaintainMRP = True Then
+            If InventorySettings.udtInvBatchDet.MaintainMRP = True Then
                 MastList.Columns.Add("MRP", 150, HorizontalAlignment.Right)
             End If
         End If
         If ReportFilters.Item(10) = "Y" Then
-            If gRsCompany.udtInvBatchDet.MaintainSalePrice = True Then
-                If gRsCompany.udtInvBatchDet.PriceFld = 1 Then
-                    MastList.Columns.Add(gRsCompany.udtInvBatchDet.BatchSalePriceName1, 150, HorizontalAlignment.Right)
-                ElseIf gRsCompany.udtInvBatchDet.PriceFld = 2 Then
-                    MastList.Columns.Add(gRsCompany.udtInvBatchDet.BatchSalePriceName1, 150, HorizontalAlignment.Right)
-                    MastList.Columns.Add(gRsCompany.udtInvBatchDet.BatchSalePriceName2, 150, HorizontalAlignment.Right)
-                ElseIf gRsCompany.udtInvBatchDet.PriceFld = 3 Then
-                    MastList.Columns.Add(gRsCompany.udtInvBatchDet.BatchSalePriceName1, 150, HorizontalAlignment.Right)
-                    MastList.Columns.Add(gRsCompany.udtInvBatchDet.BatchSalePriceName2, 150, HorizontalAlignment.Right)
-                    MastList.Columns.Add(gRsCompany.udtInvBatchDet.BatchSalePriceName3, 150, HorizontalAlignment.Right)
+            If InventorySettings.udtInvBatchDet.MaintainSalePrice = True Then
+                If InventorySettings.udtInvBatchDet.PriceFld = 1 Then
+                    MastList.Columns.Add(InventorySettings.udtInvBatchDet.BatchSalePriceName1, 150, HorizontalAlignment.Right)
+                ElseIf InventorySettings.udtInvBatchDet.PriceFld = 2 Then
+                    MastList.Columns.Add(InventorySettings.udtInvBatchDet.BatchSalePriceName1, 150, HorizontalAlignment.Right)
+                    MastList.Columns.Add(InventorySettings.udtInvBatchDet.BatchSalePriceName2, 150, HorizontalAlignment.Right)
+                ElseIf InventorySettings.udtInvBatchDet.PriceFld = 3 Then
+                    MastList.Columns.Add(InventorySettings.udtInvBatchDet.BatchSalePriceName1, 150, HorizontalAlignment.Right)
+                    MastList.Columns.Add(InventorySettings.udtInvBatchDet.BatchSalePriceName2, 150, HorizontalAlignment.Right)
+                    MastList.Columns.Add(InventorySettings.udtInvBatchDet.BatchSalePriceName3, 150, HorizontalAlignment.Right)
 
                 End If
             End If
@@ -217,11 +217,11 @@ Partial Public Class BatchRepModule
                 ' The first movement row starts the running total, and each later row adds its
                 ' signed main quantity to it.
                 If tmpflg = 1 Then
-                    x = CDbl(Ar(Rsr.Fields("mainqty").Value, gRsCompany.QtyDecimal))
+                    x = CDbl(Ar(Rsr.Fields("mainqty").Value, InventorySettings.QtyDecimal))
                     currentBal = x
                     tmpflg = 2
                 Else
-                    x = currentBal + CDbl(Ar(Rsr.Fields("mainqty").Value, gRsCompany.QtyDecimal))
+                    x = currentBal + CDbl(Ar(Rsr.Fields("mainqty").Value, InventorySettings.QtyDecimal))
                     currentBal = x
                 End If
 
@@ -247,7 +247,7 @@ Partial Public Class BatchRepModule
                     ' stay under their headers.
                     If Rsr.Fields("mainqty").Value > 0 Then
 
-                        tmpstr1(tmpcol) = Ar(Rsr.Fields("mainqty").Value, gRsCompany.QtyDecimal)
+                        tmpstr1(tmpcol) = Ar(Rsr.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                         ' Footer totals share the list's column index, so each total sits under
                         ' its own column. A blank slot is set to 0 before adding.
                         If Len(Trim(Throw_Total_Footer(tmpcol))) = 0 Then
@@ -266,7 +266,7 @@ Partial Public Class BatchRepModule
                 If ReportFilters.Item(7) = "Y" Then
 
                     If Rsr.Fields("altqty").Value > 0 Then
-                        tmpstr1(tmpcol) = Ar(Rsr.Fields("altqty").Value, gRsCompany.AltQtyDecimal)
+                        tmpstr1(tmpcol) = Ar(Rsr.Fields("altqty").Value, InventorySettings.AltQtyDecimal)
                         If Len(Trim(Throw_Total_Footer(tmpcol))) = 0 Then
                             Throw_Total_Footer(tmpcol) = 0
                         End If
@@ -282,7 +282,7 @@ Partial Public Class BatchRepModule
 
                     If Rsr.Fields("subqty").Value > 0 Then
 
-                        tmpstr1(tmpcol) = Ar(Rsr.Fields("subqty").Value, gRsCompany.SubUnitDecimal)
+                        tmpstr1(tmpcol) = Ar(Rsr.Fields("subqty").Value, InventorySettings.SubUnitDecimal)
                         If Len(Trim(Throw_Total_Footer(tmpcol))) = 0 Then
                             Throw_Total_Footer(tmpcol) = 0
                         End If
@@ -311,7 +311,7 @@ Partial Public Class BatchRepModule
                 If ReportFilters.Item(6) = "Y" Then
 
                     If Rsr.Fields("mainqty").Value < 0 Then
-                        tmpstr1(tmpcol) = Ar(Rsr.Fields("mainqty").Value * -1, gRsCompany.QtyDecimal)
+                        tmpstr1(tmpcol) = Ar(Rsr.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(tmpcol))) = 0 Then
                             Throw_Total_Footer(tmpcol) = 0
                         End If
@@ -327,7 +327,7 @@ Partial Public Class BatchRepModule
 
                     If Rsr.Fields("altqty").Value < 0 Then
 
-                        tmpstr1(tmpcol) = Ar(Rsr.Fields("altqty").Value * -1, gRsCompany.AltQtyDecimal)
+                        tmpstr1(tmpcol) = Ar(Rsr.Fields("altqty").Value * -1, InventorySettings.AltQtyDecimal)
                         If Len(Trim(Throw_Total_Footer(tmpcol))) = 0 Then
                             Throw_Total_Footer(tmpcol) = 0
                         End If
@@ -342,7 +342,7 @@ Partial Public Class BatchRepModule
                 If ReportFilters.Item(8) = "Y" Then
 
                     If Rsr.Fields("subqty").Value < 0 Then
-                        tmpstr1(tmpcol) = Ar(Rsr.Fields("subqty").Value * -1, gRsCompany.SubUnitDecimal)
+                        tmpstr1(tmpcol) = Ar(Rsr.Fields("subqty").Value * -1, InventorySettings.SubUnitDecimal)
                         If Len(Trim(Throw_Total_Footer(tmpcol))) = 0 Then
                             Throw_Total_Footer(tmpcol) = 0
                         End If
@@ -373,32 +373,32 @@ Partial Public Class BatchRepModule
                 ' Only the size of the balance is shown here, so a negative balance looks the same
                 ' as a positive one.
                 If tmptrnbal < 0 Then
-                    tmpstr1(tmpcol) = FormatNumber(tmptrnbal * -1, gRsGeneral.CurrencyDecimalPlace)
+                    tmpstr1(tmpcol) = FormatNumber(tmptrnbal * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                     tmpcol += 1
 
                 Else
-                    tmpstr1(tmpcol) = FormatNumber(tmptrnbal, gRsGeneral.CurrencyDecimalPlace)
+                    tmpstr1(tmpcol) = FormatNumber(tmptrnbal, DefaultInfoSettings.CurrencyDecimalPlace)
                     tmpcol += 1
                 End If
 
                 If ReportFilters.Item(9) = "Y" Then
-                    If gRsCompany.udtInvBatchDet.MaintainMRP = True Then
+                    If InventorySettings.udtInvBatchDet.MaintainMRP = True Then
                         tmpstr1(tmpcol) = FormatNumber(Rsr.Fields("MRP").Value, 2)
                         tmpcol += 1
                     End If
                 End If
                 If ReportFilters.Item(10) = "Y" Then
-                    If gRsCompany.udtInvBatchDet.MaintainSalePrice = True Then
-                        If gRsCompany.udtInvBatchDet.PriceFld = 1 Then
+                    If InventorySettings.udtInvBatchDet.MaintainSalePrice = True Then
+                        If InventorySettings.udtInvBatchDet.PriceFld = 1 Then
                             tmpstr1(tmpcol) = FormatNumber(Rsr.Fields("SalePrice1").Value, 2)
                             tmpcol += 1
-                        ElseIf gRsCompany.udtInvBatchDet.PriceFld = 2 Then
+                        ElseIf InventorySettings.udtInvBatchDet.PriceFld = 2 Then
                             tmpstr1(tmpcol) = FormatNumber(Rsr.Fields("SalePrice1").Value, 2)
                             tmpcol += 1
                             tmpstr1(tmpcol) = FormatNumber(Rsr.Fields("SalePrice2").Value, 2)
                             tmpcol += 1
 
-                        ElseIf gRsCompany.udtInvBatchDet.PriceFld = 3 Then
+                        ElseIf InventorySettings.udtInvBatchDet.PriceFld = 3 Then
 
                             tmpstr1(tmpcol) = FormatNumber(Rsr.Fields("SalePrice1").Value, 2)
                             tmpcol += 1
@@ -426,19 +426,19 @@ Partial Public Class BatchRepModule
             ' This header is rewritten for every record, including the opening row, so it ends up
             ' with the dates of the last row read. With no rows it keeps what ResetFooterHeading
             ' set.
-            If gRsCompany.udtInvBatchDet.MaintainManuFacturingDate = True And gRsCompany.udtInvBatchDet.MaintainExpDate = True Then
+            If InventorySettings.udtInvBatchDet.MaintainManuFacturingDate = True And InventorySettings.udtInvBatchDet.MaintainExpDate = True Then
                 Lbl_Header2.Text = "Batch No : " & ReportFilters.Item(5) & " , Mfg. Date : " & VB.Format(Rsr.Fields("mfgdated").Value, "dd-MM-yyyy") & " , Exp. Date : " & VB.Format(Rsr.Fields("expdated").Value, "dd-MM-yyyy")
-            ElseIf gRsCompany.udtInvBatchDet.MaintainManuFacturingDate = True And Not gRsCompany.udtInvBatchDet.MaintainExpDate = True Then
+            ElseIf InventorySettings.udtInvBatchDet.MaintainManuFacturingDate = True And Not InventorySettings.udtInvBatchDet.MaintainExpDate = True Then
                 Lbl_Header2.Text = "Batch No : " & ReportFilters.Item(5) & " , Mfg. Date : " & VB.Format(Rsr.Fields("mfgdated").Value, "dd-MM-yyyy")
-            ElseIf Not gRsCompany.udtInvBatchDet.MaintainManuFacturingDate = True And gRsCompany.udtInvBatchDet.MaintainExpDate = True Then
+            ElseIf Not InventorySettings.udtInvBatchDet.MaintainManuFacturingDate = True And InventorySettings.udtInvBatchDet.MaintainExpDate = True Then
                 Lbl_Header2.Text = "Batch No : " & ReportFilters.Item(5) & " , Exp. Date : " & VB.Format(Rsr.Fields("expdated").Value, "dd-MM-yyyy")
-            ElseIf Not gRsCompany.udtInvBatchDet.MaintainManuFacturingDate = True And Not gRsCompany.udtInvBatchDet.MaintainExpDate = True Then
+            ElseIf Not InventorySettings.udtInvBatchDet.MaintainManuFacturingDate = True And Not InventorySettings.udtInvBatchDet.MaintainExpDate = True Then
                 Lbl_Header2.Text = "Batch No : " & ReportFilters.Item(5)
             End If
             ' closingBalance holds the opening quantity and feeds the "Opening Bal." label. It
             ' stays 0 if the range has no opening row.
             If Rsr.Fields("vchtype").Value = 0 Then
-                closingBalance = CDbl(Ar(Rsr.Fields("mainqty").Value, gRsCompany.QtyDecimal))
+                closingBalance = CDbl(Ar(Rsr.Fields("mainqty").Value, InventorySettings.QtyDecimal))
             End If
             ' The unit comes from the last record that has a non-null unit.
             If Not IsDBNull(Rsr.Fields("unit").Value) Then

@@ -46,7 +46,7 @@ Partial Public Class BatchRepModule
 
             ' The two filters exclude the same voucher types except 39. Vouchers of type 39 count
             ' toward stock only when EnableJobWorkOut_JobTranfQty is on.
-            If InvSetup.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+            If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
                 VchTypeFilter = "vchtype not in(12,13,26,27,30,31,32,36)"
             Else
                 VchTypeFilter = "vchtype not in(12,13,26,27,30,31,32,39,36)"
@@ -62,7 +62,7 @@ Partial Public Class BatchRepModule
                 MastList.Columns.Add("Location", 100, HorizontalAlignment.Left)
             End If
 
-            If (InvSetup.EnableBin And ReportFilters.Item(14) = "Y") Then
+            If (InventorySettings.EnableBin And ReportFilters.Item(14) = "Y") Then
                 MastList.Columns.Add("Bin Name", 100, HorizontalAlignment.Left)
             End If
 
@@ -86,11 +86,11 @@ Partial Public Class BatchRepModule
 
             MastList.Columns.Add("Batch No", 100, HorizontalAlignment.Left)
 
-            If InvSetup.udtInvBatchDet.MaintainManuFacturingDate Then
+            If InventorySettings.udtInvBatchDet.MaintainManuFacturingDate Then
                 MastList.Columns.Add("Mfg. Dated", 100, HorizontalAlignment.Left)
             End If
 
-            If InvSetup.udtInvBatchDet.MaintainExpDate Then
+            If InventorySettings.udtInvBatchDet.MaintainExpDate Then
                 MastList.Columns.Add("Exp. Dated", 100, HorizontalAlignment.Left)
             End If
 
@@ -107,7 +107,7 @@ Partial Public Class BatchRepModule
             End If
 
             If ReportFilters.Item(9) = "Y" Then
-                If InvSetup.udtInvBatchDet.MaintainMRP Then
+                If InventorySettings.udtInvBatchDet.MaintainMRP Then
                     MastList.Columns.Add("MRP", 100, HorizontalAlignment.Right)
                 End If
             End If
@@ -115,31 +115,31 @@ Partial Public Class BatchRepModule
             If ReportFilters.Item(10) = "Y" Then
                 ' PriceFld 1 gives one sale price column, 2 gives two and any other value three,
                 ' each headed by its configured name.
-                If InvSetup.udtInvBatchDet.PriceFld = 1 Then
-                    MastList.Columns.Add(InvSetup.udtInvBatchDet.BatchSalePriceName1, 100, HorizontalAlignment.Right)
-                ElseIf InvSetup.udtInvBatchDet.PriceFld = 2 Then
-                    MastList.Columns.Add(InvSetup.udtInvBatchDet.BatchSalePriceName1, 100, HorizontalAlignment.Right)
-                    MastList.Columns.Add(InvSetup.udtInvBatchDet.BatchSalePriceName2, 100, HorizontalAlignment.Right)
+                If InventorySettings.udtInvBatchDet.PriceFld = 1 Then
+                    MastList.Columns.Add(InventorySettings.udtInvBatchDet.BatchSalePriceName1, 100, HorizontalAlignment.Right)
+                ElseIf InventorySettings.udtInvBatchDet.PriceFld = 2 Then
+                    MastList.Columns.Add(InventorySettings.udtInvBatchDet.BatchSalePriceName1, 100, HorizontalAlignment.Right)
+                    MastList.Columns.Add(InventorySettings.udtInvBatchDet.BatchSalePriceName2, 100, HorizontalAlignment.Right)
                 Else
-                    MastList.Columns.Add(InvSetup.udtInvBatchDet.BatchSalePriceName1, 100, HorizontalAlignment.Right)
-                    MastList.Columns.Add(InvSetup.udtInvBatchDet.BatchSalePriceName2, 100, HorizontalAlignment.Right)
-                    MastList.Columns.Add(InvSetup.udtInvBatchDet.BatchSalePriceName3, 100, HorizontalAlignment.Right)
+                    MastList.Columns.Add(InventorySettings.udtInvBatchDet.BatchSalePriceName1, 100, HorizontalAlignment.Right)
+                    MastList.Columns.Add(InventorySettings.udtInvBatchDet.BatchSalePriceName2, 100, HorizontalAlignment.Right)
+                    MastList.Columns.Add(InventorySettings.udtInvBatchDet.BatchSalePriceName3, 100, HorizontalAlignment.Right)
                 End If
             End If
 
-            If InvSetup.udtInvBatchDet.MaintainNarration And ReportFilters.Item(12) = "Y" Then
+            If InventorySettings.udtInvBatchDet.MaintainNarration And ReportFilters.Item(12) = "Y" Then
                 MastList.Columns.Add("Narration", 100, HorizontalAlignment.Left)
             End If
             If (ReportFilters.Item(6) = "Y" Or ReportFilters.Item(7) = "Y" Or ReportFilters.Item(8) = "Y") And ReportFilters.Item(11) = "Y" Then
                 MastList.Columns.Add("Amount", 100, HorizontalAlignment.Right)
             End If
-            If InvSetup.udtInvBatchDet.MaintainManufactureName Then
+            If InventorySettings.udtInvBatchDet.MaintainManufactureName Then
                 If ReportFilters.Item(13) = "Y" Then
                     'ManufactureName
                     MastList.Columns.Add("Manufacture Name", 150, HorizontalAlignment.Left)
                 End If
             End If
-            If InvSetup.udtInvBatchDet.MaintainSupplier Then
+            If InventorySettings.udtInvBatchDet.MaintainSupplier Then
                 If ReportFilters.Item(15) = "Y" Then
                     'SupplierName
                     MastList.Columns.Add("Supplier Name", 150, HorizontalAlignment.Left)
@@ -211,7 +211,7 @@ Partial Public Class BatchRepModule
                     QryStr = QryStr & "(select sum(mainqty) from BatchDetails as s1 where s1." & VchTypeFilter & _
                                         " and s1.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8)" & _
                                         " and t.vchtype in(9,2))" & _
-                                        " and s1.mastercode2=b2.mastercode2 and s1.MasterCode1= " & MasterSvc.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s1.BinCode=b2.BinCode and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
+                                        " and s1.mastercode2=b2.mastercode2 and s1.MasterCode1= " & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s1.BinCode=b2.BinCode and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
                     ' The cutoff is inclusive, so entries dated on the report date itself are
                     ' counted. The same DateToDbFormat literal goes into every subquery and into
                     ' the outer filter, so all figures share one cutoff.
@@ -223,7 +223,7 @@ Partial Public Class BatchRepModule
                     QryStr = QryStr & "(select sum(altqty) from BatchDetails as s2 where s2." & VchTypeFilter & _
                                         " and s2.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8)" & _
                                         " and t.vchtype in(9,2))" & _
-                                        " and s2.mastercode2=b2.mastercode2 and s2.MasterCode1= " & MasterSvc.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s2.BinCode=b2.BinCode and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
+                                        " and s2.mastercode2=b2.mastercode2 and s2.MasterCode1= " & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s2.BinCode=b2.BinCode and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
                     QryStr = QryStr & " and s2.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
                     QryStr = QryStr & " ) as tqty1,"
                 End If
@@ -232,7 +232,7 @@ Partial Public Class BatchRepModule
                     QryStr = QryStr & "(select sum(subqty) from BatchDetails as s3 where s3." & VchTypeFilter & _
                                         " and s3.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8)" & _
                                         " and t.vchtype in(9,2))" & _
-                                        " and s3.mastercode2=b2.mastercode2 and s3.MasterCode1= " & MasterSvc.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s3.BinCode=b2.BinCode and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
+                                        " and s3.mastercode2=b2.mastercode2 and s3.MasterCode1= " & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s3.BinCode=b2.BinCode and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                     QryStr = QryStr & " and s3.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
                     QryStr = QryStr & ") as tqty2,"
                 End If
@@ -240,7 +240,7 @@ Partial Public Class BatchRepModule
                 QryStr = QryStr & "(select sum(v3) from BatchDetails as s4 where s4." & VchTypeFilter & _
                                     " and s4.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8)" & _
                                     " and t.vchtype in(9,2))" & _
-                                    " and s4.mastercode2=b2.mastercode2 and s4.MasterCode1= " & MasterSvc.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s4.BinCode=b2.BinCode and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
+                                    " and s4.mastercode2=b2.mastercode2 and s4.MasterCode1= " & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s4.BinCode=b2.BinCode and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                 QryStr = QryStr & " and s4.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
                 QryStr = QryStr & " ) as tAmt,"
             ElseIf ReportFilters.Item(4) = "N" And ReportFilters.Item(14) = "Y" Then
@@ -287,7 +287,7 @@ Partial Public Class BatchRepModule
                     'Main Qty
                     QryStr = QryStr & "(select sum(mainqty) from BatchDetails as s1 where s1." & VchTypeFilter & _
                                         " and s1.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2))" & _
-                                        " and s1.mastercode2=b2.mastercode2 and s1.MasterCode1= " & MasterSvc.MasterName2Code(ReportFilters.Item(5), 11, 0) & "  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
+                                        " and s1.mastercode2=b2.mastercode2 and s1.MasterCode1= " & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & "  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                     QryStr = QryStr & " and s1.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
                     QryStr = QryStr & ") as tqty,"
                 End If
@@ -296,7 +296,7 @@ Partial Public Class BatchRepModule
                     QryStr = QryStr & "(select sum(altqty) from BatchDetails as s2 where s2." & VchTypeFilter & _
                                         " and s2.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8)" & _
                                         " and t.vchtype in(9,2))" & _
-                                        " and s2.mastercode2=b2.mastercode2 and s2.MasterCode1= " & MasterSvc.MasterName2Code(ReportFilters.Item(5), 11, 0) & "  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
+                                        " and s2.mastercode2=b2.mastercode2 and s2.MasterCode1= " & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & "  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                     QryStr = QryStr & "and s2.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
                     QryStr = QryStr & " ) as tqty1,"
                 End If
@@ -305,7 +305,7 @@ Partial Public Class BatchRepModule
                     QryStr = QryStr & "(select sum(subqty) from BatchDetails as s3 where s3." & VchTypeFilter & _
                                         " and s3.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8)" & _
                                         " and t.vchtype in(9,2))" & _
-                                        " and s3.mastercode2=b2.mastercode2 and s3.MasterCode1= " & MasterSvc.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
+                                        " and s3.mastercode2=b2.mastercode2 and s3.MasterCode1= " & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
                     QryStr = QryStr & " and s3.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
                     QryStr = QryStr & ") as tqty2,"
                 End If
@@ -313,7 +313,7 @@ Partial Public Class BatchRepModule
                 QryStr = QryStr & "(select sum(v3) from BatchDetails as s4 where s4." & VchTypeFilter & _
                                     " and s4.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8" & _
                                     ") and t.vchtype in(9,2))" & _
-                                    " and s4.mastercode2=b2.mastercode2 and s4.MasterCode1= " & MasterSvc.MasterName2Code(ReportFilters.Item(5), 11, 0) & "  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
+                                    " and s4.mastercode2=b2.mastercode2 and s4.MasterCode1= " & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & "  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                 QryStr = QryStr & " and s4.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
                 QryStr = QryStr & " ) as tAmt,"
             Else
@@ -366,7 +366,7 @@ Partial Public Class BatchRepModule
                         QryStr = QryStr & ",(select sum(mainqty) from BatchDetails as s4 where s4." & VchTypeFilter & _
                                             " and s4.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8)" & _
                                             " and t.vchtype in(9,2))" & _
-                                            " and s4.mastercode2=b2.mastercode2 and s4.SupplierName=b2.SupplierName and s4.mastercode1=" & MasterSvc.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s4.BinCode=b2.BinCode and s4.batchno=b2.batchno  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
+                                            " and s4.mastercode2=b2.mastercode2 and s4.SupplierName=b2.SupplierName and s4.mastercode1=" & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s4.BinCode=b2.BinCode and s4.batchno=b2.batchno  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                         QryStr = QryStr & " and s4.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
                         QryStr = QryStr & ") as m1"
                     End If
@@ -376,21 +376,21 @@ Partial Public Class BatchRepModule
                     If ReportFilters.Item(6) = "Y" And ReportFilters.Item(11) = "Y" Then
                         'Amt
                         QryStr = QryStr & ",(select sum(v5) from BatchDetails as s7 where s7." & VchTypeFilter & _
-                                            " and s7.mastercode2=b2.mastercode2  and s7.SupplierName=b2.SupplierName and s7.mastercode1=" & MasterSvc.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s7.BinCode=b2.BinCode and s7.batchno=b2.batchno  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
+                                            " and s7.mastercode2=b2.mastercode2  and s7.SupplierName=b2.SupplierName and s7.mastercode1=" & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s7.BinCode=b2.BinCode and s7.batchno=b2.batchno  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                         QryStr = QryStr & " and s7.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
                         QryStr = QryStr & ") as amt"
                     End If
                     If ReportFilters.Item(7) = "Y" Then
                         'Alt Qty
                         QryStr = QryStr & ",(select sum(altqty) from BatchDetails as s5 where s5." & VchTypeFilter & _
-                                            " and s5.mastercode2=b2.mastercode2 and s5.SupplierName=b2.SupplierName  and s5.mastercode1=" & MasterSvc.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s5.BinCode=b2.BinCode and s5.batchno=b2.batchno  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
+                                            " and s5.mastercode2=b2.mastercode2 and s5.SupplierName=b2.SupplierName  and s5.mastercode1=" & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s5.BinCode=b2.BinCode and s5.batchno=b2.batchno  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                         QryStr = QryStr & " and s5.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
                         QryStr = QryStr & ") as a1"
                     End If
                     If ReportFilters.Item(8) = "Y" Then
                         'Sub Qty
                         QryStr = QryStr & ",(select sum(subqty) from BatchDetails as s6 where s6." & VchTypeFilter & _
-                                            " and s6.mastercode2=b2.mastercode2 and s6.SupplierName=b2.SupplierName  and s6.mastercode1=" & MasterSvc.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s6.BinCode=b2.BinCode and s6.batchno=b2.batchno  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
+                                            " and s6.mastercode2=b2.mastercode2 and s6.SupplierName=b2.SupplierName  and s6.mastercode1=" & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s6.BinCode=b2.BinCode and s6.batchno=b2.batchno  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                         QryStr = QryStr & " and s6.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
                         QryStr = QryStr & ") as sq1"
                     End If
@@ -400,7 +400,7 @@ Partial Public Class BatchRepModule
                         QryStr = QryStr & ",(select sum(mainqty) from BatchDetails as s4 where s4." & VchTypeFilter & _
                                             " and s4.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8)" & _
                                             " and t.vchtype in(9,2))" & _
-                                            " and s4.mastercode2=b2.mastercode2 and s4.mastercode1=" & MasterSvc.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s4.BinCode=b2.BinCode and s4.batchno=b2.batchno  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
+                                            " and s4.mastercode2=b2.mastercode2 and s4.mastercode1=" & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s4.BinCode=b2.BinCode and s4.batchno=b2.batchno  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                         QryStr = QryStr & " and s4.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
                         QryStr = QryStr & ") as m1"
                     End If
@@ -408,21 +408,21 @@ Partial Public Class BatchRepModule
                     If ReportFilters.Item(6) = "Y" And ReportFilters.Item(11) = "Y" Then
                         'Amt
                         QryStr = QryStr & ",(select sum(v5) from BatchDetails as s7 where s7." & VchTypeFilter & _
-                                            " and s7.mastercode2=b2.mastercode2 and s7.mastercode1=" & MasterSvc.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s7.BinCode=b2.BinCode and s7.batchno=b2.batchno  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
+                                            " and s7.mastercode2=b2.mastercode2 and s7.mastercode1=" & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s7.BinCode=b2.BinCode and s7.batchno=b2.batchno  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                         QryStr = QryStr & " and s7.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
                         QryStr = QryStr & ") as amt"
                     End If
                     If ReportFilters.Item(7) = "Y" Then
                         'Alt Qty
                         QryStr = QryStr & ",(select sum(altqty) from BatchDetails as s5 where s5." & VchTypeFilter & _
-                                            " and s5.mastercode2=b2.mastercode2 and s5.mastercode1=" & MasterSvc.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s5.BinCode=b2.BinCode and s5.batchno=b2.batchno  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
+                                            " and s5.mastercode2=b2.mastercode2 and s5.mastercode1=" & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s5.BinCode=b2.BinCode and s5.batchno=b2.batchno  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                         QryStr = QryStr & " and s5.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
                         QryStr = QryStr & ") as a1"
                     End If
                     If ReportFilters.Item(8) = "Y" Then
                         'Sub Qty
                         QryStr = QryStr & ",(select sum(subqty) from BatchDetails as s6 where s6." & VchTypeFilter & _
-                                            " and s6.mastercode2=b2.mastercode2 and s6.mastercode1=" & MasterSvc.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s6.BinCode=b2.BinCode and s6.batchno=b2.batchno  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
+                                            " and s6.mastercode2=b2.mastercode2 and s6.mastercode1=" & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s6.BinCode=b2.BinCode and s6.batchno=b2.batchno  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                         QryStr = QryStr & " and s6.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
                         QryStr = QryStr & ") as sq1"
                     End If
@@ -502,7 +502,7 @@ Partial Public Class BatchRepModule
                         QryStr = QryStr & ",(select sum(mainqty) from BatchDetails as s4 where s4." & VchTypeFilter & _
                                             " and s4.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8)" & _
                                             " and t.vchtype in(9,2))" & _
-                                            " and s4.mastercode2=b2.mastercode2 and s4.SupplierName=b2.SupplierName and s4.mastercode1=" & MasterSvc.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s4.batchno=b2.batchno  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
+                                            " and s4.mastercode2=b2.mastercode2 and s4.SupplierName=b2.SupplierName and s4.mastercode1=" & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s4.batchno=b2.batchno  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                         QryStr = QryStr & " and s4.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
                         QryStr = QryStr & " ) as m1"
                     End If
@@ -510,21 +510,21 @@ Partial Public Class BatchRepModule
                     If ReportFilters.Item(6) = "Y" And ReportFilters.Item(11) = "Y" Then
                         'Amt
                         QryStr = QryStr & ",(select sum(v5) from BatchDetails as s7 where s7." & VchTypeFilter & _
-                                            " and s7.mastercode2=b2.mastercode2  and s7.SupplierName=b2.SupplierName and s7.mastercode1=" & MasterSvc.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s7.batchno=b2.batchno  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
+                                            " and s7.mastercode2=b2.mastercode2  and s7.SupplierName=b2.SupplierName and s7.mastercode1=" & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s7.batchno=b2.batchno  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                         QryStr = QryStr & " and s7.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
                         QryStr = QryStr & ") as amt"
                     End If
                     If ReportFilters.Item(7) = "Y" Then
                         'Alt Qty
                         QryStr = QryStr & ",(select sum(altqty) from BatchDetails as s5 where s5." & VchTypeFilter & _
-                                            " and s5.mastercode2=b2.mastercode2 and s5.SupplierName=b2.SupplierName  and s5.mastercode1=" & MasterSvc.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s5.batchno=b2.batchno  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
+                                            " and s5.mastercode2=b2.mastercode2 and s5.SupplierName=b2.SupplierName  and s5.mastercode1=" & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s5.batchno=b2.batchno  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                         QryStr = QryStr & " and s5.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
                         QryStr = QryStr & ") as a1"
                     End If
                     If ReportFilters.Item(8) = "Y" Then
                         'Sub Qty
                         QryStr = QryStr & ",(select sum(subqty) from BatchDetails as s6 where s6." & VchTypeFilter & _
-                                            " and s6.mastercode2=b2.mastercode2 and s6.SupplierName=b2.SupplierName  and s6.mastercode1=" & MasterSvc.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s6.batchno=b2.batchno and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
+                                            " and s6.mastercode2=b2.mastercode2 and s6.SupplierName=b2.SupplierName  and s6.mastercode1=" & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s6.batchno=b2.batchno and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                         QryStr = QryStr & " and s6.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
                         QryStr = QryStr & ") as sq1"
                     End If
@@ -534,28 +534,28 @@ Partial Public Class BatchRepModule
                         QryStr = QryStr & ",(select sum(mainqty) from BatchDetails as s4 where s4." & VchTypeFilter & _
                                             " and s4.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8)" & _
                                             " and t.vchtype in(9,2))" & _
-                                            " and s4.mastercode2=b2.mastercode2 and s4.mastercode1=" & MasterSvc.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s4.batchno=b2.batchno  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
+                                            " and s4.mastercode2=b2.mastercode2 and s4.mastercode1=" & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s4.batchno=b2.batchno  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                         QryStr = QryStr & " and s4.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
                         QryStr = QryStr & ") as m1"
                     End If
                     If ReportFilters.Item(6) = "Y" And ReportFilters.Item(11) = "Y" Then
                         'Amt
                         QryStr = QryStr & ",(select sum(v5) from BatchDetails as s7 where s7." & VchTypeFilter & _
-                                            " and s7.mastercode2=b2.mastercode2 and s7.mastercode1=" & MasterSvc.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s7.batchno=b2.batchno and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
+                                            " and s7.mastercode2=b2.mastercode2 and s7.mastercode1=" & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s7.batchno=b2.batchno and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                         QryStr = QryStr & " and s7.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
                         QryStr = QryStr & ") as amt"
                     End If
                     If ReportFilters.Item(7) = "Y" Then
                         'Alt Qty
                         QryStr = QryStr & ",(select sum(altqty) from BatchDetails as s5 where s5." & VchTypeFilter & _
-                                            " and s5.mastercode2=b2.mastercode2 and s5.mastercode1=" & MasterSvc.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s5.batchno=b2.batchno  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
+                                            " and s5.mastercode2=b2.mastercode2 and s5.mastercode1=" & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s5.batchno=b2.batchno  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                         QryStr = QryStr & " and s5.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
                         QryStr = QryStr & ") as a1"
                     End If
                     If ReportFilters.Item(8) = "Y" Then
                         'Sub Qty
                         QryStr = QryStr & ",(select sum(subqty) from BatchDetails as s6 where s6." & VchTypeFilter & _
-                                            " and s6.mastercode2=b2.mastercode2 and s6.mastercode1=" & MasterSvc.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s6.batchno=b2.batchno  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
+                                            " and s6.mastercode2=b2.mastercode2 and s6.mastercode1=" & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s6.batchno=b2.batchno  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                         QryStr = QryStr & " and s6.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
                         QryStr = QryStr & ") as sq1"
                     End If
@@ -665,7 +665,7 @@ Partial Public Class BatchRepModule
             ' MasterName2Code turns that name into the code placed in the SQL, and the same lookup
             ' runs in each subquery built above.
             If ReportFilters.Item(4) = "Y" Then
-                QryStr = QryStr & " and MasterCode1= " & MasterSvc.MasterName2Code(ReportFilters.Item(5), 11, 0) & ""
+                QryStr = QryStr & " and MasterCode1= " & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & ""
             End If
             ' ALL adds no condition, so every item inside the date and voucher filters is listed.
             If ReportFilters.Item(1) = "ALL" Then
@@ -676,7 +676,7 @@ Partial Public Class BatchRepModule
                 QryStr = QryStr & " and  mastercode2 in (select code from master1 where parentgrp in (" & FindUnderGroups(ReportFilters.Item(2)) & "-1))"
             ElseIf ReportFilters.Item(1) = "ONE" Then
                 'Single Master
-                QryStr = QryStr & " and mastercode2 = " & MasterSvc.MasterName2Code(ReportFilters.Item(3), 6, 0) & " "
+                QryStr = QryStr & " and mastercode2 = " & MasterData.MasterName2Code(ReportFilters.Item(3), 6, 0) & " "
             ElseIf ReportFilters.Item(1) = "SELECTED" Then
                 ' TempSelectedItem is placed inside in ( ) as it stands, so it must already be a
                 ' valid SQL list of item codes.
@@ -684,7 +684,7 @@ Partial Public Class BatchRepModule
             ElseIf ReportFilters.Item(1) = "CATEGORY" Then
                 ' Category membership comes from mastercategory: items whose mastercode is listed
                 ' under the category code looked up from the name in item 3.
-                QryStr = QryStr & " and mastercode2 in (select mastercode from mastercategory where  catecode = " & MasterSvc.MasterName2Code(ReportFilters.Item(3), 121, 0) & ")"
+                QryStr = QryStr & " and mastercode2 in (select mastercode from mastercategory where  catecode = " & MasterData.MasterName2Code(ReportFilters.Item(3), 121, 0) & ")"
             End If
 
             ' One output row per distinct item, batch number, MasterCode1, bin, manufacturer,
@@ -694,7 +694,7 @@ Partial Public Class BatchRepModule
             QryStr = QryStr & " group by Mastercode2,batchno,MasterCode1,BinCode,ManufactureName,SupplierName, expdated,mfgdated order by MasterCode1,Mastercode2"
 
             Dim RsItmLoc As New ADODB.Recordset
-            RsItmLoc = QueryExec.RunSqlQueryReturn(QryStr, 1)
+            RsItmLoc = QueryExecutor.RunSqlQueryReturn(QryStr, 1)
 
             tmpI = 1
             ' Store1 is the cursor into CrDr and, through it, into Throw_Total_Footer. Store2,
@@ -743,8 +743,8 @@ Partial Public Class BatchRepModule
                 ' CostValue is the item's value at the row's MasterCode1 as of the report date and
                 ' fills the total value column. CostValue1 is the batch's own costing figure for
                 ' the same date.
-                CostValue = MasterSvc.ItemCostingValue(RsItmLoc.Fields("mastercode2").Value, RsItmLoc.Fields("mastercode1").Value, CDate(ReportFilters.Item(0)))
-                CostValue1 = MasterSvc.ItemBatchCosting(RsItmLoc.Fields("mastercode2").Value, RsItmLoc.Fields("mastercode1").Value, CDate(ReportFilters.Item(0)), 0, RsItmLoc.Fields("BatchNo").Value, 0)
+                CostValue = MasterData.ItemCostingValue(RsItmLoc.Fields("mastercode2").Value, RsItmLoc.Fields("mastercode1").Value, CDate(ReportFilters.Item(0)))
+                CostValue1 = MasterData.ItemBatchCosting(RsItmLoc.Fields("mastercode2").Value, RsItmLoc.Fields("mastercode1").Value, CDate(ReportFilters.Item(0)), 0, RsItmLoc.Fields("BatchNo").Value, 0)
 
                 ' A row is listed only when both the total tqty and the batch figure m1 are
                 ' non-zero. A batch whose own main quantity nets to zero is hidden even if the
@@ -774,7 +774,7 @@ Partial Public Class BatchRepModule
                                     If ReportFilters.Item(6) = "Y" Then
                                         ' Totals use FormatQty with QtyDecimal places, while the
                                         ' batch quantities further down are always rounded to 2.
-                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty").Value, InvSetup.QtyDecimal)
+                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty").Value, InventorySettings.QtyDecimal)
                                         ' Footer slots start as blank strings and CDbl("") throws,
                                         ' so a blank slot is seeded with 0 before the first
                                         ' addition.
@@ -791,7 +791,7 @@ Partial Public Class BatchRepModule
                                         Store1 = Store1 + 1
                                     End If
                                     If ReportFilters.Item(7) = "Y" Then
-                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty1").Value, InvSetup.QtyDecimal)
+                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty1").Value, InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                             Throw_Total_Footer(Store1) = 0
                                         End If
@@ -799,7 +799,7 @@ Partial Public Class BatchRepModule
                                         Store1 = Store1 + 1
                                     End If
                                     If ReportFilters.Item(8) = "Y" Then
-                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty2").Value, InvSetup.QtyDecimal)
+                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty2").Value, InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                             Throw_Total_Footer(Store1) = 0
                                         End If
@@ -846,7 +846,7 @@ Partial Public Class BatchRepModule
                                     CrDr(Store1) = RsItmLoc.Fields("BinName").Value
                                     Store1 = Store1 + 1
                                     If ReportFilters.Item(6) = "Y" Then
-                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty").Value, InvSetup.QtyDecimal)
+                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty").Value, InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                             Throw_Total_Footer(Store1) = 0
                                         End If
@@ -854,7 +854,7 @@ Partial Public Class BatchRepModule
                                         Store1 = Store1 + 1
                                     End If
                                     If ReportFilters.Item(7) = "Y" Then
-                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty1").Value, InvSetup.QtyDecimal)
+                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty1").Value, InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                             Throw_Total_Footer(Store1) = 0
                                         End If
@@ -862,7 +862,7 @@ Partial Public Class BatchRepModule
                                         Store1 = Store1 + 1
                                     End If
                                     If ReportFilters.Item(8) = "Y" Then
-                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty2").Value, InvSetup.QtyDecimal)
+                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty2").Value, InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                             Throw_Total_Footer(Store1) = 0
                                         End If
@@ -904,7 +904,7 @@ Partial Public Class BatchRepModule
                                 CrDr(Store1) = RsItmLoc.Fields("BinName").Value
                                 Store1 = Store1 + 1
                                 If ReportFilters.Item(6) = "Y" Then
-                                    CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty").Value, InvSetup.QtyDecimal)
+                                    CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty").Value, InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                         Throw_Total_Footer(Store1) = 0
                                     End If
@@ -912,7 +912,7 @@ Partial Public Class BatchRepModule
                                     Store1 = Store1 + 1
                                 End If
                                 If ReportFilters.Item(7) = "Y" Then
-                                    CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty1").Value, InvSetup.QtyDecimal)
+                                    CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty1").Value, InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                         Throw_Total_Footer(Store1) = 0
                                     End If
@@ -920,7 +920,7 @@ Partial Public Class BatchRepModule
                                     Store1 = Store1 + 1
                                 End If
                                 If ReportFilters.Item(8) = "Y" Then
-                                    CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty2").Value, InvSetup.QtyDecimal)
+                                    CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty2").Value, InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                         Throw_Total_Footer(Store1) = 0
                                     End If
@@ -966,7 +966,7 @@ Partial Public Class BatchRepModule
                                     Store1 = Store1 + 1
                                 End If
                                 If ReportFilters.Item(6) = "Y" Then
-                                    CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty").Value, InvSetup.QtyDecimal)
+                                    CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty").Value, InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                         Throw_Total_Footer(Store1) = 0
                                     End If
@@ -974,7 +974,7 @@ Partial Public Class BatchRepModule
                                     Store1 = Store1 + 1
                                 End If
                                 If ReportFilters.Item(7) = "Y" Then
-                                    CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty1").Value, InvSetup.QtyDecimal)
+                                    CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty1").Value, InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                         Throw_Total_Footer(Store1) = 0
                                     End If
@@ -982,7 +982,7 @@ Partial Public Class BatchRepModule
                                     Store1 = Store1 + 1
                                 End If
                                 If ReportFilters.Item(8) = "Y" Then
-                                    CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty2").Value, InvSetup.QtyDecimal)
+                                    CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty2").Value, InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                         Throw_Total_Footer(Store1) = 0
                                     End If
@@ -1004,7 +1004,7 @@ Partial Public Class BatchRepModule
                                         Store1 = Store1 + 1
                                     End If
                                     If ReportFilters.Item(6) = "Y" Then
-                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty").Value, InvSetup.QtyDecimal)
+                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty").Value, InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                             Throw_Total_Footer(Store1) = 0
                                         End If
@@ -1012,7 +1012,7 @@ Partial Public Class BatchRepModule
                                         Store1 = Store1 + 1
                                     End If
                                     If ReportFilters.Item(7) = "Y" Then
-                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty1").Value, InvSetup.QtyDecimal)
+                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty1").Value, InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                             Throw_Total_Footer(Store1) = 0
                                         End If
@@ -1020,7 +1020,7 @@ Partial Public Class BatchRepModule
                                         Store1 = Store1 + 1
                                     End If
                                     If ReportFilters.Item(8) = "Y" Then
-                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty2").Value, InvSetup.QtyDecimal)
+                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty2").Value, InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                             Throw_Total_Footer(Store1) = 0
                                         End If
@@ -1066,7 +1066,7 @@ Partial Public Class BatchRepModule
                                     Store1 = Store1 + 1
                                 End If
                                 If ReportFilters.Item(6) = "Y" Then
-                                    CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty").Value, InvSetup.QtyDecimal)
+                                    CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty").Value, InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                         Throw_Total_Footer(Store1) = 0
                                     End If
@@ -1074,7 +1074,7 @@ Partial Public Class BatchRepModule
                                     Store1 = Store1 + 1
                                 End If
                                 If ReportFilters.Item(7) = "Y" Then
-                                    CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty1").Value, InvSetup.QtyDecimal)
+                                    CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty1").Value, InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                         Throw_Total_Footer(Store1) = 0
                                     End If
@@ -1082,7 +1082,7 @@ Partial Public Class BatchRepModule
                                     Store1 = Store1 + 1
                                 End If
                                 If ReportFilters.Item(8) = "Y" Then
-                                    CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty2").Value, InvSetup.QtyDecimal)
+                                    CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty2").Value, InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                         Throw_Total_Footer(Store1) = 0
                                     End If
@@ -1104,7 +1104,7 @@ Partial Public Class BatchRepModule
                                         Store1 = Store1 + 1
                                     End If
                                     If ReportFilters.Item(6) = "Y" Then
-                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty").Value, InvSetup.QtyDecimal)
+                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty").Value, InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                             Throw_Total_Footer(Store1) = 0
                                         End If
@@ -1112,7 +1112,7 @@ Partial Public Class BatchRepModule
                                         Store1 = Store1 + 1
                                     End If
                                     If ReportFilters.Item(7) = "Y" Then
-                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty1").Value, InvSetup.QtyDecimal)
+                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty1").Value, InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                             Throw_Total_Footer(Store1) = 0
                                         End If
@@ -1120,7 +1120,7 @@ Partial Public Class BatchRepModule
                                         Store1 = Store1 + 1
                                     End If
                                     If ReportFilters.Item(8) = "Y" Then
-                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty2").Value, InvSetup.QtyDecimal)
+                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty2").Value, InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                             Throw_Total_Footer(Store1) = 0
                                         End If
@@ -1164,7 +1164,7 @@ Partial Public Class BatchRepModule
                         Store1 = Store1 + 1
 
                         'Mfg. Date
-                        If InvSetup.udtInvBatchDet.MaintainManuFacturingDate Then
+                        If InventorySettings.udtInvBatchDet.MaintainManuFacturingDate Then
                             ' Dates are written only when the batch setup keeps them, the same
                             ' switches that added the date columns.
                             CrDr(Store1) = Format(RsItmLoc.Fields("mfgdated").Value, "dd-MM-yyyy")
@@ -1172,7 +1172,7 @@ Partial Public Class BatchRepModule
                         End If
 
                         'Exp. Date
-                        If InvSetup.udtInvBatchDet.MaintainExpDate Then
+                        If InventorySettings.udtInvBatchDet.MaintainExpDate Then
                             CrDr(Store1) = Format(RsItmLoc.Fields("expdated").Value, "dd-MM-yyyy")
                             Store1 = Store1 + 1
                         End If
@@ -1256,10 +1256,10 @@ Partial Public Class BatchRepModule
                             ' The number of price cells follows PriceFld in the same way as the
                             ' price headers: 1 gives one cell, 2 gives two and any other value
                             ' three.
-                            If InvSetup.udtInvBatchDet.PriceFld = 1 Then
+                            If InventorySettings.udtInvBatchDet.PriceFld = 1 Then
                                 CrDr(Store1) = GF2DBRND(RsItmLoc.Fields("SalePrice1").Value, 2)
                                 Store1 = Store1 + 1
-                            ElseIf InvSetup.udtInvBatchDet.PriceFld = 2 Then
+                            ElseIf InventorySettings.udtInvBatchDet.PriceFld = 2 Then
                                 CrDr(Store1) = GF2DBRND(RsItmLoc.Fields("SalePrice1").Value, 2)
                                 Store1 = Store1 + 1
                                 CrDr(Store1) = GF2DBRND(RsItmLoc.Fields("SalePrice2").Value, 2)
@@ -1356,7 +1356,7 @@ Partial Public Class BatchRepModule
                                     CrDr(Store1) = RsItmLoc.Fields("BinName").Value
                                     Store1 = Store1 + 1
                                     If ReportFilters.Item(6) = "Y" Then
-                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty").Value, InvSetup.QtyDecimal)
+                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty").Value, InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                             Throw_Total_Footer(Store1) = 0
                                         End If
@@ -1364,7 +1364,7 @@ Partial Public Class BatchRepModule
                                         Store1 = Store1 + 1
                                     End If
                                     If ReportFilters.Item(7) = "Y" Then
-                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty1").Value, InvSetup.QtyDecimal)
+                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty1").Value, InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                             Throw_Total_Footer(Store1) = 0
                                         End If
@@ -1372,7 +1372,7 @@ Partial Public Class BatchRepModule
                                         Store1 = Store1 + 1
                                     End If
                                     If ReportFilters.Item(8) = "Y" Then
-                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty2").Value, InvSetup.QtyDecimal)
+                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty2").Value, InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                             Throw_Total_Footer(Store1) = 0
                                         End If
@@ -1414,7 +1414,7 @@ Partial Public Class BatchRepModule
                                     CrDr(Store1) = RsItmLoc.Fields("BinName").Value
                                     Store1 = Store1 + 1
                                     If ReportFilters.Item(6) = "Y" Then
-                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty").Value, InvSetup.QtyDecimal)
+                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty").Value, InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                             Throw_Total_Footer(Store1) = 0
                                         End If
@@ -1422,7 +1422,7 @@ Partial Public Class BatchRepModule
                                         Store1 = Store1 + 1
                                     End If
                                     If ReportFilters.Item(7) = "Y" Then
-                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty1").Value, InvSetup.QtyDecimal)
+                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty1").Value, InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                             Throw_Total_Footer(Store1) = 0
                                         End If
@@ -1430,7 +1430,7 @@ Partial Public Class BatchRepModule
                                         Store1 = Store1 + 1
                                     End If
                                     If ReportFilters.Item(8) = "Y" Then
-                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty2").Value, InvSetup.QtyDecimal)
+                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty2").Value, InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                             Throw_Total_Footer(Store1) = 0
                                         End If
@@ -1472,7 +1472,7 @@ Partial Public Class BatchRepModule
                                 CrDr(Store1) = RsItmLoc.Fields("BinName").Value
                                 Store1 = Store1 + 1
                                 If ReportFilters.Item(6) = "Y" Then
-                                    CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty").Value, InvSetup.QtyDecimal)
+                                    CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty").Value, InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                         Throw_Total_Footer(Store1) = 0
                                     End If
@@ -1480,7 +1480,7 @@ Partial Public Class BatchRepModule
                                     Store1 = Store1 + 1
                                 End If
                                 If ReportFilters.Item(7) = "Y" Then
-                                    CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty1").Value, InvSetup.QtyDecimal)
+                                    CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty1").Value, InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                         Throw_Total_Footer(Store1) = 0
                                     End If
@@ -1488,7 +1488,7 @@ Partial Public Class BatchRepModule
                                     Store1 = Store1 + 1
                                 End If
                                 If ReportFilters.Item(8) = "Y" Then
-                                    CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty2").Value, InvSetup.QtyDecimal)
+                                    CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty2").Value, InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                         Throw_Total_Footer(Store1) = 0
                                     End If
@@ -1530,7 +1530,7 @@ Partial Public Class BatchRepModule
                                     Store1 = Store1 + 1
                                 End If
                                 If ReportFilters.Item(6) = "Y" Then
-                                    CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty").Value, InvSetup.QtyDecimal)
+                                    CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty").Value, InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                         Throw_Total_Footer(Store1) = 0
                                     End If
@@ -1538,7 +1538,7 @@ Partial Public Class BatchRepModule
                                     Store1 = Store1 + 1
                                 End If
                                 If ReportFilters.Item(7) = "Y" Then
-                                    CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty1").Value, InvSetup.QtyDecimal)
+                                    CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty1").Value, InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                         Throw_Total_Footer(Store1) = 0
                                     End If
@@ -1546,7 +1546,7 @@ Partial Public Class BatchRepModule
                                     Store1 = Store1 + 1
                                 End If
                                 If ReportFilters.Item(8) = "Y" Then
-                                    CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty2").Value, InvSetup.QtyDecimal)
+                                    CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty2").Value, InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                         Throw_Total_Footer(Store1) = 0
                                     End If
@@ -1571,7 +1571,7 @@ Partial Public Class BatchRepModule
                                         Store1 = Store1 + 1
                                     End If
                                     If ReportFilters.Item(6) = "Y" Then
-                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty").Value, InvSetup.QtyDecimal)
+                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty").Value, InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                             Throw_Total_Footer(Store1) = 0
                                         End If
@@ -1579,7 +1579,7 @@ Partial Public Class BatchRepModule
                                         Store1 = Store1 + 1
                                     End If
                                     If ReportFilters.Item(7) = "Y" Then
-                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty1").Value, InvSetup.QtyDecimal)
+                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty1").Value, InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                             Throw_Total_Footer(Store1) = 0
                                         End If
@@ -1587,7 +1587,7 @@ Partial Public Class BatchRepModule
                                         Store1 = Store1 + 1
                                     End If
                                     If ReportFilters.Item(8) = "Y" Then
-                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty2").Value, InvSetup.QtyDecimal)
+                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty2").Value, InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                             Throw_Total_Footer(Store1) = 0
                                         End If
@@ -1633,7 +1633,7 @@ Partial Public Class BatchRepModule
                                     Store1 = Store1 + 1
                                 End If
                                 If ReportFilters.Item(6) = "Y" Then
-                                    CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty").Value, InvSetup.QtyDecimal)
+                                    CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty").Value, InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                         Throw_Total_Footer(Store1) = 0
                                     End If
@@ -1641,7 +1641,7 @@ Partial Public Class BatchRepModule
                                     Store1 = Store1 + 1
                                 End If
                                 If ReportFilters.Item(7) = "Y" Then
-                                    CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty1").Value, InvSetup.QtyDecimal)
+                                    CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty1").Value, InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                         Throw_Total_Footer(Store1) = 0
                                     End If
@@ -1649,7 +1649,7 @@ Partial Public Class BatchRepModule
                                     Store1 = Store1 + 1
                                 End If
                                 If ReportFilters.Item(8) = "Y" Then
-                                    CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty2").Value, InvSetup.QtyDecimal)
+                                    CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty2").Value, InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                         Throw_Total_Footer(Store1) = 0
                                     End If
@@ -1671,7 +1671,7 @@ Partial Public Class BatchRepModule
                                         Store1 = Store1 + 1
                                     End If
                                     If ReportFilters.Item(6) = "Y" Then
-                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty").Value, InvSetup.QtyDecimal)
+                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty").Value, InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                             Throw_Total_Footer(Store1) = 0
                                         End If
@@ -1679,7 +1679,7 @@ Partial Public Class BatchRepModule
                                         Store1 = Store1 + 1
                                     End If
                                     If ReportFilters.Item(7) = "Y" Then
-                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty1").Value, InvSetup.QtyDecimal)
+                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty1").Value, InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                             Throw_Total_Footer(Store1) = 0
                                         End If
@@ -1687,7 +1687,7 @@ Partial Public Class BatchRepModule
                                         Store1 = Store1 + 1
                                     End If
                                     If ReportFilters.Item(8) = "Y" Then
-                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty2").Value, InvSetup.QtyDecimal)
+                                        CrDr(Store1) = FormatQty(RsItmLoc.Fields("tqty2").Value, InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(Store1))) = 0 Then
                                             Throw_Total_Footer(Store1) = 0
                                         End If
@@ -1729,13 +1729,13 @@ Partial Public Class BatchRepModule
                         Store1 = Store1 + 1
 
                         'Mfg. Date
-                        If InvSetup.udtInvBatchDet.MaintainManuFacturingDate Then
+                        If InventorySettings.udtInvBatchDet.MaintainManuFacturingDate Then
                             CrDr(Store1) = Format(RsItmLoc.Fields("mfgdated").Value, "dd-MM-yyyy")
                             Store1 = Store1 + 1
                         End If
 
                         'Exp. Date
-                        If InvSetup.udtInvBatchDet.MaintainExpDate Then
+                        If InventorySettings.udtInvBatchDet.MaintainExpDate Then
                             CrDr(Store1) = Format(RsItmLoc.Fields("expdated").Value, "dd-MM-yyyy")
                             Store1 = Store1 + 1
                         End If
@@ -1808,10 +1808,10 @@ Partial Public Class BatchRepModule
                             Store1 = Store1 + 1
                         End If
                         If ReportFilters.Item(10) = "Y" Then
-                            If InvSetup.udtInvBatchDet.PriceFld = 1 Then
+                            If InventorySettings.udtInvBatchDet.PriceFld = 1 Then
                                 CrDr(Store1) = GF2DBRND(RsItmLoc.Fields("SalePrice1").Value, 2)
                                 Store1 = Store1 + 1
-                            ElseIf InvSetup.udtInvBatchDet.PriceFld = 2 Then
+                            ElseIf InventorySettings.udtInvBatchDet.PriceFld = 2 Then
                                 CrDr(Store1) = GF2DBRND(RsItmLoc.Fields("SalePrice1").Value, 2)
                                 Store1 = Store1 + 1
                                 CrDr(Store1) = GF2DBRND(RsItmLoc.Fields("SalePrice2").Value, 2)

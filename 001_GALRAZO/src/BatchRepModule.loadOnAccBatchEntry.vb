@@ -82,16 +82,16 @@ Partial Public Class BatchRepModule
         ElseIf ReportFilters(2) = "GROUP" Then ' For Group
             MR = MR & " and  code in (select code from master1 where parentgrp in (" & ToaddCommasInReport(CStr(ReportFilters(3))) & "-1))"
         ElseIf ReportFilters(2) = "ONE" Then
-            MR = MR & " and code = " & MasterSrv.MasterName2Code(ReportFilters(4), 6, 0) & " "
+            MR = MR & " and code = " & MasterData.MasterName2Code(ReportFilters(4), 6, 0) & " "
         ElseIf ReportFilters(2) = "SELECTED" Then
             ' TempSelectedItem must hold at least one code, because an empty "in ( )" list is
             ' invalid SQL.
             MR = MR & " and code in ( " & AppGlobals.TempSelectedItem & ") "
         ElseIf ReportFilters(2) = "CATEGORY" Then
-            MR = MR & " and code in (select mastercode from mastercategory where catecode = " & MasterSrv.MasterName2Code(ReportFilters(4), 121, 0) & ")"
+            MR = MR & " and code in (select mastercode from mastercategory where catecode = " & MasterData.MasterName2Code(ReportFilters(4), 121, 0) & ")"
         End If
 
-        MRD = QueryExec.RunSqlQueryReturn(MR, 1)
+        MRD = QueryExecutor.RunSqlQueryReturn(MR, 1)
         Cnt2 = 1
         If MRD.RecordCount > 0 Then
             While Not MRD.EOF
@@ -123,7 +123,7 @@ Partial Public Class BatchRepModule
                 TempStr1 = TempStr1 & " group by dated,seriescode,vchtype,vchno,mastercode1,srno,v151,mastercode2,vchcode ) as v where v.refqty is  null"
 
                 MRD3 = New ADODB.Recordset
-                MRD3 = QueryExec.RunSqlQueryReturn(TempStr1, 1)
+                MRD3 = QueryExecutor.RunSqlQueryReturn(TempStr1, 1)
                 While Not MRD3.EOF
                     D(0) = ""
                     D(1) = ""
@@ -164,7 +164,7 @@ Partial Public Class BatchRepModule
                             Cnt1 = Cnt1 + 1
                         End If
 
-                        D(Cnt1) = MasterSrv.Vchtype2ShortName(MRD3.Fields("VchType").Value)
+                        D(Cnt1) = MasterData.Vchtype2ShortName(MRD3.Fields("VchType").Value)
                         Cnt1 = Cnt1 + 1
 
                         If Len(Trim(MRD3.Fields("VchNo").Value)) = 0 Then

@@ -60,7 +60,7 @@ Partial Public Class BatchRepModule
 
 
             ''''''To Avoide Return Adjust Entry
-            If gCompanySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+            If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
                 ' pEntryNatureFilter must start with a bare column name. The subqueries prefix it
                 ' with their alias ("s4." & filter gives s4.vchtype), and the outer WHERE uses it
                 ' unprefixed against b2. Only that first name is qualified, so keep it a single
@@ -77,12 +77,12 @@ Partial Public Class BatchRepModule
             ' removing or moving a column here needs the matching change in the loop and in the
             ' subquery that feeds it. The footer indexes shift along with it.
             ' Without bins in the company the bin flag is off for the sums and the rows too.
-            If gCompanySettings.EnableBin = False Then ReportFilters(17) = "N"
+            If InventorySettings.EnableBin = False Then ReportFilters(17) = "N"
             With MastList
                 .Columns.Add("Supplier Name", 150, HorizontalAlignment.Left)
                 .Columns.Add("Item Name", 330, HorizontalAlignment.Left)
                 .Columns.Add("Location", 100, HorizontalAlignment.Left)
-                If gCompanySettings.EnableBin = True And ReportFilters(17) = "Y" Then
+                If InventorySettings.EnableBin = True And ReportFilters(17) = "Y" Then
                     .Columns.Add("Bin Name", 100, HorizontalAlignment.Left)
                 End If
                 .Columns.Add("Batch No", 100, HorizontalAlignment.Left)
@@ -96,7 +96,7 @@ Partial Public Class BatchRepModule
                     .Columns.Add("Sub Qty", 100, HorizontalAlignment.Right)
                 End If
                 If ReportFilters(12) = "Y" Then
-                    If gCompanySettings.udtInvBatchDet.MaintainMRP = True Then
+                    If InventorySettings.udtInvBatchDet.MaintainMRP = True Then
                         .Columns.Add("MRP", 100, HorizontalAlignment.Right)
                     End If
                 End If
@@ -104,20 +104,20 @@ Partial Public Class BatchRepModule
                     ' PriceFld 1 gives one price column, 2 gives two, and any other value gives
                     ' three. The loop applies the same split when it reads SalePrice1 to
                     ' SalePrice3.
-                    If gCompanySettings.udtInvBatchDet.PriceFld = 1 Then
-                        .Columns.Add(gCompanySettings.udtInvBatchDet.BatchSalePriceName1, 100, HorizontalAlignment.Right)
+                    If InventorySettings.udtInvBatchDet.PriceFld = 1 Then
+                        .Columns.Add(InventorySettings.udtInvBatchDet.BatchSalePriceName1, 100, HorizontalAlignment.Right)
                     Else
-                        If gCompanySettings.udtInvBatchDet.PriceFld = 2 Then
-                            .Columns.Add(gCompanySettings.udtInvBatchDet.BatchSalePriceName1, 100, HorizontalAlignment.Right)
-                            .Columns.Add(gCompanySettings.udtInvBatchDet.BatchSalePriceName2, 100, HorizontalAlignment.Right)
+                        If InventorySettings.udtInvBatchDet.PriceFld = 2 Then
+                            .Columns.Add(InventorySettings.udtInvBatchDet.BatchSalePriceName1, 100, HorizontalAlignment.Right)
+                            .Columns.Add(InventorySettings.udtInvBatchDet.BatchSalePriceName2, 100, HorizontalAlignment.Right)
                         Else
-                            .Columns.Add(gCompanySettings.udtInvBatchDet.BatchSalePriceName1, 100, HorizontalAlignment.Right)
-                            .Columns.Add(gCompanySettings.udtInvBatchDet.BatchSalePriceName2, 100, HorizontalAlignment.Right)
-                            .Columns.Add(gCompanySettings.udtInvBatchDet.BatchSalePriceName3, 100, HorizontalAlignment.Right)
+                            .Columns.Add(InventorySettings.udtInvBatchDet.BatchSalePriceName1, 100, HorizontalAlignment.Right)
+                            .Columns.Add(InventorySettings.udtInvBatchDet.BatchSalePriceName2, 100, HorizontalAlignment.Right)
+                            .Columns.Add(InventorySettings.udtInvBatchDet.BatchSalePriceName3, 100, HorizontalAlignment.Right)
                         End If
                     End If
                 End If
-                If ReportFilters(15) = "Y" And gCompanySettings.udtInvBatchDet.MaintainNarration = True Then
+                If ReportFilters(15) = "Y" And InventorySettings.udtInvBatchDet.MaintainNarration = True Then
                     .Columns.Add("Narration", 100, HorizontalAlignment.Left)
                 End If
                 ' The Amount column needs both the main quantity flag (9) and the amount flag
@@ -125,7 +125,7 @@ Partial Public Class BatchRepModule
                 If ReportFilters(9) = "Y" And ReportFilters(14) = "Y" Then
                     .Columns.Add("Amount", 100, HorizontalAlignment.Right)
                 End If
-                If ReportFilters(16) = "Y" And gCompanySettings.udtInvBatchDet.MaintainManufactureName = True Then
+                If ReportFilters(16) = "Y" And InventorySettings.udtInvBatchDet.MaintainManufactureName = True Then
                     .Columns.Add("Manufacture Name", 150, HorizontalAlignment.Left)
                 End If
                 .View = View.Details
@@ -398,7 +398,7 @@ Partial Public Class BatchRepModule
             AccMastrec = New Recordset
             ' The progress bar divides by RecordCount. ADO reports -1 when the cursor type cannot
             ' count, which would make the progress value negative.
-            AccMastrec = gExecuteQuery.RunSqlQueryReturn(SQLQuery, 1)
+            AccMastrec = QueryExecutor.RunSqlQueryReturn(SQLQuery, 1)
             MasterNo = 1
             i = 1
             ' These are the seeds for the previous-row comparisons. A supplier code and item of 0
@@ -1017,7 +1017,7 @@ Partial Public Class BatchRepModule
 
                 ' MRP and sale prices are shown but not totalled, so their footer slots are never
                 ' changed here.
-                If ReportFilters(12) = "Y" And gCompanySettings.udtInvBatchDet.MaintainMRP = True Then
+                If ReportFilters(12) = "Y" And InventorySettings.udtInvBatchDet.MaintainMRP = True Then
                     RepCol(i) = Val2Str(AccMastrec!MRP.Value, 2)
 
                     i = i + 1
@@ -1027,12 +1027,12 @@ Partial Public Class BatchRepModule
                 If ReportFilters(13) = "Y" Then
                     ' This must mirror the PriceFld split used for the headers, or the price cells
                     ' slide under the wrong columns.
-                    If gCompanySettings.udtInvBatchDet.PriceFld = 1 Then
+                    If InventorySettings.udtInvBatchDet.PriceFld = 1 Then
                         RepCol(i) = Val2Str(AccMastrec!SalePrice1.Value, 2)
 
                         i = i + 1
                     Else
-                        If gCompanySettings.udtInvBatchDet.PriceFld = 2 Then
+                        If InventorySettings.udtInvBatchDet.PriceFld = 2 Then
                             RepCol(i) = Val2Str(AccMastrec!SalePrice1.Value, 2)
 
                             i = i + 1
@@ -1053,7 +1053,7 @@ Partial Public Class BatchRepModule
                     End If
                 End If
 
-                If ReportFilters(15) = "Y" And gCompanySettings.udtInvBatchDet.MaintainNarration = True Then
+                If ReportFilters(15) = "Y" And InventorySettings.udtInvBatchDet.MaintainNarration = True Then
                     ' A NULL narration still takes its cell, so the later columns stay aligned.
                     If Not IsDBNull(AccMastrec!n1.Value) Then
                         RepCol(i) = AccMastrec!n1.Value '-------narration
@@ -1070,7 +1070,7 @@ Partial Public Class BatchRepModule
                     If AccMastrec!amt.Value > 0 Then
                         ' The cell uses the currency's decimal places, while the running total is
                         ' passed 2.
-                        RepCol(i) = Val2Str(AccMastrec!amt.Value, gCurrencySettings.CurrencyDecimalPlace)
+                        RepCol(i) = Val2Str(AccMastrec!amt.Value, DefaultInfoSettings.CurrencyDecimalPlace)
 
 
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then
@@ -1080,7 +1080,7 @@ Partial Public Class BatchRepModule
                         Throw_Total_Footer(i) = Val2Str(CDbl(Throw_Total_Footer(i)) + CDbl(AccMastrec!amt.Value), 2)
                         i = i + 1
                     Else
-                        RepCol(i) = Val2Str(AccMastrec!amt.Value * (-1), gCurrencySettings.CurrencyDecimalPlace)
+                        RepCol(i) = Val2Str(AccMastrec!amt.Value * (-1), DefaultInfoSettings.CurrencyDecimalPlace)
 
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then
                             Throw_Total_Footer(i) = 0
@@ -1091,7 +1091,7 @@ Partial Public Class BatchRepModule
                 End If
 
 
-                If ReportFilters(16) = "Y" And gCompanySettings.udtInvBatchDet.MaintainManufactureName = True Then
+                If ReportFilters(16) = "Y" And InventorySettings.udtInvBatchDet.MaintainManufactureName = True Then
                     ' A NULL manufacturer name still takes its cell so the row keeps the column
                     ' count.
                     If IsDBNull(AccMastrec!MName.Value) Then

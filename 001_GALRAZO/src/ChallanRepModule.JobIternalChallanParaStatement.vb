@@ -41,9 +41,9 @@ Partial Public Class ChallanRepModule
             ' group. For a group, the group name in filter 4 is looked up directly. -1 means no
             ' single group.
             If ReportFilters.Item(3) = "ONE" Then
-                ItemValue = MasterSrv.MasterCode2ParGrpCode(MasterSrv.MasterName2Code(ReportFilters.Item(5), 6, 0))
+                ItemValue = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters.Item(5), 6, 0))
             ElseIf ReportFilters.Item(3) = "GROUP" Then
-                ItemValue = MasterSrv.MasterName2Code(ReportFilters.Item(4), 5, 0)
+                ItemValue = MasterData.MasterName2Code(ReportFilters.Item(4), 5, 0)
             End If
             udtMastConfig = ItemGrpSrv.LoadItemGrpMaster(ItemValue)
             ' A group whose ParameterConfigType is 0 falls back to -1. The group is still loaded
@@ -60,7 +60,7 @@ Partial Public Class ChallanRepModule
 
             ' The columns added from here on and the cells written for each record into
             ' MastString1 must keep the same order and the same conditions. These are filters 16,
-            ' 17, 18, 21, 22 and 23, udtParameter.SrNo and Comp.EnableProcessManagement. The cell
+            ' 17, 18, 21, 22 and 23, udtParameter.SrNo and DefaultInfoSettings.EnableProcessManagement. The cell
             ' index m is also the index into Throw_Total_Footer. A change made on one side only
             ' moves both the cells and the footer totals under the wrong headings.
             MastList.Columns.Add("Date", 100, HorizontalAlignment.Left)
@@ -338,7 +338,7 @@ Partial Public Class ChallanRepModule
                 Gridstring = Gridstring & " and  mastercode1 in (select code from master1 where parentgrp in (" & GetItemCode(ReportFilters.Item(6)) & "-1))"
             End If
             If ReportFilters.Item(7) = "ONE" Then
-                Gridstring = Gridstring & " and mastercode1 = " & MasterSrv.MasterName2Code(ReportFilters.Item(9), 6, 0) & ""
+                Gridstring = Gridstring & " and mastercode1 = " & MasterData.MasterName2Code(ReportFilters.Item(9), 6, 0) & ""
             End If
             If ReportFilters.Item(7) = "SELECTED" Then
                 ' TempSelectedItem is a global comma-separated list of codes. It must hold at
@@ -346,7 +346,7 @@ Partial Public Class ChallanRepModule
                 Gridstring = Gridstring & " and mastercode1 in ( " & AppGlobals.TempSelectedItem & ") "
             End If
             If ReportFilters.Item(7) = "CATEGORY" Then
-                Gridstring = Gridstring & " and mastercode1 in(select mastercode from mastercategory where catecode in (" & MasterSrv.MasterName2Code(ReportFilters.Item(8), 121, 0) & "))"
+                Gridstring = Gridstring & " and mastercode1 in(select mastercode from mastercategory where catecode in (" & MasterData.MasterName2Code(ReportFilters.Item(8), 121, 0) & "))"
             End If
             If ReportFilters.Item(1) = "ALL" Then
                 Gridstring = Gridstring & ""
@@ -357,7 +357,7 @@ Partial Public Class ChallanRepModule
                 Gridstring = Gridstring & " and mastercode3 in (select code from master1 where mastertype=11 and parentgrp in (" & WriteAccountCode(ReportFilters.Item(2), False) & "-1))"
             End If
             If ReportFilters.Item(1) = "ONE" Then
-                Gridstring = Gridstring & " and mastercode3 = " & MasterSrv.MasterName2Code(ReportFilters.Item(3), 11, 0) & ""
+                Gridstring = Gridstring & " and mastercode3 = " & MasterData.MasterName2Code(ReportFilters.Item(3), 11, 0) & ""
             End If
             If ReportFilters.Item(1) = "SELECTED" Then
                 ' The same global TempSelectedAccount list serves the mastercode3 filter here and
@@ -365,7 +365,7 @@ Partial Public Class ChallanRepModule
                 Gridstring = Gridstring & " and mastercode3 in (" & AppGlobals.TempSelectedAccount & ")"
             End If
             If ReportFilters.Item(1) = "CATEGORY" Then
-                Gridstring = Gridstring & " and mastercode3 in(select mastercode from mastercategory where catecode in (" & MasterSrv.MasterName2Code(ReportFilters.Item(2), 101, 0) & "))"
+                Gridstring = Gridstring & " and mastercode3 in(select mastercode from mastercategory where catecode in (" & MasterData.MasterName2Code(ReportFilters.Item(2), 101, 0) & "))"
             End If
             If ReportFilters.Item(4) = "ALL" Then
                 Gridstring = Gridstring & ""
@@ -375,22 +375,22 @@ Partial Public Class ChallanRepModule
                 Gridstring = Gridstring & " and mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & WriteAccountCode(ReportFilters.Item(5), False) & "-1))"
             End If
             If ReportFilters.Item(4) = "ONE" Then
-                Gridstring = Gridstring & " and mastercode2 = " & MasterSrv.MasterName2Code(ReportFilters.Item(6), 11, 0) & ""
+                Gridstring = Gridstring & " and mastercode2 = " & MasterData.MasterName2Code(ReportFilters.Item(6), 11, 0) & ""
             End If
             If ReportFilters.Item(4) = "SELECTED" Then
                 Gridstring = Gridstring & " and mastercode2 in (" & AppGlobals.TempSelectedAccount & ")"
             End If
             If ReportFilters.Item(4) = "CATEGORY" Then
-                Gridstring = Gridstring & " and mastercode2 in(select mastercode from mastercategory where catecode in (" & MasterSrv.MasterName2Code(ReportFilters.Item(5), 101, 0) & "))"
+                Gridstring = Gridstring & " and mastercode2 in(select mastercode from mastercategory where catecode in (" & MasterData.MasterName2Code(ReportFilters.Item(5), 101, 0) & "))"
             End If
             If ReportFilters.Item(10) = "ALL" Then
                 Gridstring = Gridstring & ""
             End If
             If ReportFilters.Item(10) = "GROUP" Then
-                Gridstring = Gridstring & " and processid in (select code from master1 as m where m.parentgrp in (" & MasterSrv.MasterName2Code(ReportFilters.Item(11), 207, 0) & "))"
+                Gridstring = Gridstring & " and processid in (select code from master1 as m where m.parentgrp in (" & MasterData.MasterName2Code(ReportFilters.Item(11), 207, 0) & "))"
             End If
             If ReportFilters.Item(10) = "ONE" Then
-                Gridstring = Gridstring & " and processid=" & MasterSrv.MasterName2Code(ReportFilters.Item(12), 206, 0) & ""
+                Gridstring = Gridstring & " and processid=" & MasterData.MasterName2Code(ReportFilters.Item(12), 206, 0) & ""
             End If
             ' The text '--All Series--' applies only voucher type, MatIssRecType and dates on
             ' Tran1. Any other value also restricts Tran1 to that series' code.
@@ -400,7 +400,7 @@ Partial Public Class ChallanRepModule
                 Gridstring = Gridstring & "  and dated<=" & FormatDateTime(CDate(ReportFilters.Item(14)), 0, False) & ")"
             Else
                 Gridstring = Gridstring & " and Vchcode in (select Vchcode from Tran1 where vchtype = 40 and MatIssRecType " & RecType
-                Gridstring = Gridstring & " and seriescode = " & MasterSrv.MasterSeriesName2Code(ReportFilters.Item(0), 40)
+                Gridstring = Gridstring & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(0), 40)
                 Gridstring = Gridstring & "   and dated>=" & FormatDateTime(CDate(ReportFilters.Item(13)), 0, False) & ""
                 Gridstring = Gridstring & "  and dated<=" & FormatDateTime(CDate(ReportFilters.Item(14)), 0, False) & ")"
             End If
@@ -408,7 +408,7 @@ Partial Public Class ChallanRepModule
             ' voucher stay together.
             Gridstring = Gridstring & " ) as v order by dated,vchno,vchcode "
             GridRs = New ADODB.Recordset()
-            GridRs = QueryExec.RunSqlQueryReturn(Gridstring, 1)
+            GridRs = QueryExecutor.RunSqlQueryReturn(Gridstring, 1)
             tmp_PCommon = 1
             m = 0
             ProgCntr = False
@@ -487,7 +487,7 @@ Partial Public Class ChallanRepModule
                             Dim strsql As String = "select distinct vchno from vchitemref where refcode in (select refcode from vchitemref where vchcode=" & GridRs.Fields("vchcode").Value & ") and vchtype=40"
                             Dim rst As ADODB.Recordset = New ADODB.Recordset
                             Dim JobCardNo1 As String = ""
-                            rst = QueryExec.RunSqlQueryReturn(strsql, 1)
+                            rst = QueryExecutor.RunSqlQueryReturn(strsql, 1)
                             If rst.RecordCount > 0 Then
                                 Do While Not rst.EOF
                                     JobCardNo1 = JobCardNo1 & rst.Fields("vchno").Value & " ; "
@@ -516,81 +516,81 @@ Partial Public Class ChallanRepModule
                             If Not IsDBNull(GridRs.Fields("para1").Value) Then
                                 ' The cell shows the parameter's name, while par1 keeps the raw
                                 ' code for the Tag; the same split applies to par2 to par5.
-                                MastString1(m) = MasterSrv.MasterParameterCode2Name(GridRs.Fields("para1").Value)
+                                MastString1(m) = MasterData.MasterParameterCode2Name(GridRs.Fields("para1").Value)
                                 par1 = GridRs.Fields("para1").Value
                             End If
                             m = m + 1
                         ElseIf udtParameter.SrNo = 2 Then
                             If Not IsDBNull(GridRs.Fields("para1").Value) Then
-                                MastString1(m) = MasterSrv.MasterParameterCode2Name(GridRs.Fields("para1").Value)
+                                MastString1(m) = MasterData.MasterParameterCode2Name(GridRs.Fields("para1").Value)
                                 par1 = GridRs.Fields("para1").Value
                             End If
                             m = m + 1
                             If Not IsDBNull(GridRs.Fields("para2").Value) Then
-                                MastString1(m) = MasterSrv.MasterParameterCode2Name(GridRs.Fields("para2").Value)
+                                MastString1(m) = MasterData.MasterParameterCode2Name(GridRs.Fields("para2").Value)
                                 par2 = GridRs.Fields("para2").Value
                             End If
                             m = m + 1
                         ElseIf udtParameter.SrNo = 3 Then
                             If Not IsDBNull(GridRs.Fields("para1").Value) Then
-                                MastString1(m) = MasterSrv.MasterParameterCode2Name(GridRs.Fields("para1").Value)
+                                MastString1(m) = MasterData.MasterParameterCode2Name(GridRs.Fields("para1").Value)
                                 par1 = GridRs.Fields("para1").Value
                             End If
                             m = m + 1
                             If Not IsDBNull(GridRs.Fields("para2").Value) Then
-                                MastString1(m) = MasterSrv.MasterParameterCode2Name(GridRs.Fields("para2").Value)
+                                MastString1(m) = MasterData.MasterParameterCode2Name(GridRs.Fields("para2").Value)
                                 par2 = GridRs.Fields("para2").Value
                             End If
                             m = m + 1
                             If Not IsDBNull(GridRs.Fields("para3").Value) Then
-                                MastString1(m) = MasterSrv.MasterParameterCode2Name(GridRs.Fields("para3").Value)
+                                MastString1(m) = MasterData.MasterParameterCode2Name(GridRs.Fields("para3").Value)
                                 par3 = GridRs.Fields("para3").Value
                             End If
                             m = m + 1
                         ElseIf udtParameter.SrNo = 4 Then
                             If Not IsDBNull(GridRs.Fields("para1").Value) Then
-                                MastString1(m) = MasterSrv.MasterParameterCode2Name(GridRs.Fields("para1").Value)
+                                MastString1(m) = MasterData.MasterParameterCode2Name(GridRs.Fields("para1").Value)
                                 par1 = GridRs.Fields("para1").Value
                             End If
                             m = m + 1
                             If Not IsDBNull(GridRs.Fields("para2").Value) Then
-                                MastString1(m) = MasterSrv.MasterParameterCode2Name(GridRs.Fields("para2").Value)
+                                MastString1(m) = MasterData.MasterParameterCode2Name(GridRs.Fields("para2").Value)
                                 par2 = GridRs.Fields("para2").Value
                             End If
                             m = m + 1
                             If Not IsDBNull(GridRs.Fields("para3").Value) Then
-                                MastString1(m) = MasterSrv.MasterParameterCode2Name(GridRs.Fields("para3").Value)
+                                MastString1(m) = MasterData.MasterParameterCode2Name(GridRs.Fields("para3").Value)
                                 par3 = GridRs.Fields("para3").Value
                             End If
                             m = m + 1
                             If Not IsDBNull(GridRs.Fields("para4").Value) Then
-                                MastString1(m) = MasterSrv.MasterParameterCode2Name(GridRs.Fields("para4").Value)
+                                MastString1(m) = MasterData.MasterParameterCode2Name(GridRs.Fields("para4").Value)
                                 par4 = GridRs.Fields("para4").Value
                             End If
                             m = m + 1
                         ElseIf udtParameter.SrNo = 5 Then
                             If Not IsDBNull(GridRs.Fields("para1").Value) Then
-                                MastString1(m) = MasterSrv.MasterParameterCode2Name(GridRs.Fields("para1").Value)
+                                MastString1(m) = MasterData.MasterParameterCode2Name(GridRs.Fields("para1").Value)
                                 par1 = GridRs.Fields("para1").Value
                             End If
                             m = m + 1
                             If Not IsDBNull(GridRs.Fields("para2").Value) Then
-                                MastString1(m) = MasterSrv.MasterParameterCode2Name(GridRs.Fields("para2").Value)
+                                MastString1(m) = MasterData.MasterParameterCode2Name(GridRs.Fields("para2").Value)
                                 par2 = GridRs.Fields("para2").Value
                             End If
                             m = m + 1
                             If Not IsDBNull(GridRs.Fields("para3").Value) Then
-                                MastString1(m) = MasterSrv.MasterParameterCode2Name(GridRs.Fields("para3").Value)
+                                MastString1(m) = MasterData.MasterParameterCode2Name(GridRs.Fields("para3").Value)
                                 par3 = GridRs.Fields("para3").Value
                             End If
                             m = m + 1
                             If Not IsDBNull(GridRs.Fields("para4").Value) Then
-                                MastString1(m) = MasterSrv.MasterParameterCode2Name(GridRs.Fields("para4").Value)
+                                MastString1(m) = MasterData.MasterParameterCode2Name(GridRs.Fields("para4").Value)
                                 par4 = GridRs.Fields("para4").Value
                             End If
                             m = m + 1
                             If Not IsDBNull(GridRs.Fields("para5").Value) Then
-                                MastString1(m) = MasterSrv.MasterParameterCode2Name(GridRs.Fields("para5").Value)
+                                MastString1(m) = MasterData.MasterParameterCode2Name(GridRs.Fields("para5").Value)
                                 par5 = GridRs.Fields("para5").Value
                             End If
                             m = m + 1
@@ -800,7 +800,7 @@ Partial Public Class ChallanRepModule
                         ' ';' moves every later field. CLng of a DBNull value throws, so
                         ' mastercode1, mastercode2, mastercode3 and processid must be non-NULL on
                         ' every shown line.
-                        Stmd.Tag = "IntChallanParaStatementdet" & ";" & MasterSrv.MasterCode2Name(CLng(GridRs.Fields("mastercode2").Value)) & ";" & MasterSrv.MasterCode2Name(CLng(GridRs.Fields("mastercode1").Value)) & ";" & MasterSrv.MasterCode2Name(CLng(GridRs.Fields("mastercode3").Value)) & ";" & MasterSrv.MasterCode2Name(CLng(GridRs.Fields("processid").Value)) & ";" & GridRs.Fields("refcode").Value & ";" & ReportFilters.Item(12) & ";" & ReportFilters.Item(13) & ";" & ReportFilters.Item(14) & ";" & ReportFilters.Item(15) & ";" & ReportFilters.Item(16) & ";" & ReportFilters.Item(17) & ";" & ReportFilters.Item(18) & ";" & ReportFilters.Item(19) & ";" & ReportFilters.Item(20) & ";" & ReportFilters.Item(21) & ";" & ReportFilters.Item(22) & ";" & ReportFilters.Item(23) & ";" & ReportFilters.Item(24) & ";" & par1 & ";" & par2 & ";" & par3 & ";" & par4 & ";" & par5 & ";"
+                        Stmd.Tag = "IntChallanParaStatementdet" & ";" & MasterData.MasterCode2Name(CLng(GridRs.Fields("mastercode2").Value)) & ";" & MasterData.MasterCode2Name(CLng(GridRs.Fields("mastercode1").Value)) & ";" & MasterData.MasterCode2Name(CLng(GridRs.Fields("mastercode3").Value)) & ";" & MasterData.MasterCode2Name(CLng(GridRs.Fields("processid").Value)) & ";" & GridRs.Fields("refcode").Value & ";" & ReportFilters.Item(12) & ";" & ReportFilters.Item(13) & ";" & ReportFilters.Item(14) & ";" & ReportFilters.Item(15) & ";" & ReportFilters.Item(16) & ";" & ReportFilters.Item(17) & ";" & ReportFilters.Item(18) & ";" & ReportFilters.Item(19) & ";" & ReportFilters.Item(20) & ";" & ReportFilters.Item(21) & ";" & ReportFilters.Item(22) & ";" & ReportFilters.Item(23) & ";" & ReportFilters.Item(24) & ";" & par1 & ";" & par2 & ";" & par3 & ";" & par4 & ";" & par5 & ";"
                         MastList.Items.Add(Stmd)
 
 
@@ -814,7 +814,7 @@ Partial Public Class ChallanRepModule
                             Gridstring = "select dated,vchtype,vchno,sum(v3) as qty,sum(v8) as Altqty,sum(v13) as Subqty,sum(v17) as Wqty,sum(v15) as amt,remarks"
                             Gridstring = Gridstring + " from vchjobdetails where method=2  and refcode=" & GridRs.Fields("refcode").Value & " and rectype in (" & 801 & ") "
                             Gridstring = Gridstring + " group by dated,vchtype,vchno,remarks"
-                            localRs3 = QueryExec.RunSqlQueryReturn(Gridstring, 1)
+                            localRs3 = QueryExecutor.RunSqlQueryReturn(Gridstring, 1)
                             Do While localRs3.EOF = False
                                 ' The adjustment row shares the issue row's columns. Every column
                                 ' before the adjustment section gets a blank cell, so the date,
@@ -923,7 +923,7 @@ Partial Public Class ChallanRepModule
                                 ' Adj. By shows the voucher type's short name and the voucher
                                 ' number, joined by ' ; '. It is filled only when vchno is
                                 ' non-NULL.
-                                If Not IsDBNull(localRs3.Fields("vchno").Value) Then MastString1(m) = MasterSrv.Vchtype2ShortName(CLng(localRs3.Fields("vchtype").Value)) & " ; " & Trim(localRs3.Fields("vchno").Value)
+                                If Not IsDBNull(localRs3.Fields("vchno").Value) Then MastString1(m) = MasterData.Vchtype2ShortName(CLng(localRs3.Fields("vchtype").Value)) & " ; " & Trim(localRs3.Fields("vchno").Value)
                                 m = m + 1
                                 Dim QtyOP As Double = Val(0)
                                 Dim WqtyOP As Double = Val(0)
@@ -1474,7 +1474,7 @@ Partial Public Class ChallanRepModule
                                 ' on the Tag treats them like that line. They are always shown in
                                 ' red.
                                 Stmd = New ListViewItem(MastString1)
-                                Stmd.Tag = "IntChallanParaStatementdet" & ";" & MasterSrv.MasterCode2Name(CLng(GridRs.Fields("mastercode2").Value)) & ";" & MasterSrv.MasterCode2Name(CLng(GridRs.Fields("mastercode1").Value)) & ";" & MasterSrv.MasterCode2Name(CLng(GridRs.Fields("mastercode3").Value)) & ";" & MasterSrv.MasterCode2Name(CLng(GridRs.Fields("processid").Value)) & ";" & GridRs.Fields("refcode").Value & ";" & ReportFilters.Item(12) & ";" & ReportFilters.Item(13) & ";" & ReportFilters.Item(14) & ";" & ReportFilters.Item(15) & ";" & ReportFilters.Item(16) & ";" & ReportFilters.Item(17) & ";" & ReportFilters.Item(18) & ";" & ReportFilters.Item(19) & ";" & ReportFilters.Item(20) & ";" & ReportFilters.Item(21) & ";" & ReportFilters.Item(22) & ";" & ReportFilters.Item(23) & ";" & ReportFilters.Item(24) & ";" & par1 & ";" & par2 & ";" & par3 & ";" & par4 & ";" & par5 & ";"
+                                Stmd.Tag = "IntChallanParaStatementdet" & ";" & MasterData.MasterCode2Name(CLng(GridRs.Fields("mastercode2").Value)) & ";" & MasterData.MasterCode2Name(CLng(GridRs.Fields("mastercode1").Value)) & ";" & MasterData.MasterCode2Name(CLng(GridRs.Fields("mastercode3").Value)) & ";" & MasterData.MasterCode2Name(CLng(GridRs.Fields("processid").Value)) & ";" & GridRs.Fields("refcode").Value & ";" & ReportFilters.Item(12) & ";" & ReportFilters.Item(13) & ";" & ReportFilters.Item(14) & ";" & ReportFilters.Item(15) & ";" & ReportFilters.Item(16) & ";" & ReportFilters.Item(17) & ";" & ReportFilters.Item(18) & ";" & ReportFilters.Item(19) & ";" & ReportFilters.Item(20) & ";" & ReportFilters.Item(21) & ";" & ReportFilters.Item(22) & ";" & ReportFilters.Item(23) & ";" & ReportFilters.Item(24) & ";" & par1 & ";" & par2 & ";" & par3 & ";" & par4 & ";" & par5 & ";"
                                 Stmd.ForeColor = Color.Red
                                 MastList.Items.Add(Stmd)
                                 localRs3.MoveNext()

@@ -72,7 +72,7 @@ Partial Public Class ChallanRepModule
             sql &= " from tran2 where trantype=1 and vchcode in(select vchcode from tran1 as t where t.matissrectype=5 and t.vchtype in (4,11))"
 
             If ReportFilters(0) = "ONE" Then
-                sql = sql & " and vchcode in (select vchcode from tran1 where vchtype in (4,11) and v1 in (" & MasterNo.MasterName2Code(ReportFilters(2), 2, 0) & ")"
+                sql = sql & " and vchcode in (select vchcode from tran1 where vchtype in (4,11) and v1 in (" & MasterData.MasterName2Code(ReportFilters(2), 2, 0) & ")"
                 sql = sql & ")"
 
             ElseIf ReportFilters(0) = "ALL" Then
@@ -88,13 +88,13 @@ Partial Public Class ChallanRepModule
                 sql = sql & ")"
 
             ElseIf ReportFilters(0) = "CATEGORY" Then
-                sql = sql & " and vchcode in (select vchcode from tran1 where vchtype in (4,11) and  v1 in (select mastercode from mastercategory where catecode=" & MasterNo.MasterName2Code(ReportFilters(2), 101, 0) & " )"
+                sql = sql & " and vchcode in (select vchcode from tran1 where vchtype in (4,11) and  v1 in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters(2), 101, 0) & " )"
                 sql = sql & ")"
             End If
             If ReportFilters(3) = "--All Series--" Then
                 sql = sql & ""
             Else
-                sql = sql & " and seriescode = " & MasterNo.MasterSeriesName2Code(ReportFilters(3), 11) & "  "
+                sql = sql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(3), 11) & "  "
             End If
 
             sql = sql & " and dated >= " & FormatDate(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & FormatDate(CDate(ReportFilters(5)), 0, False) & "  "
@@ -127,7 +127,7 @@ Partial Public Class ChallanRepModule
 
 
             rsPoint = New ADODB.Recordset
-            rsPoint = ExecQuery.RunSqlQueryReturn(sql, 1)
+            rsPoint = QueryExecutor.RunSqlQueryReturn(sql, 1)
             ReportRowCounter = 1
             Do While rsPoint.EOF = False
 

@@ -73,7 +73,7 @@ Partial Public Class ChallanRepModule
         End If
         Dim bal As Double = 0
         Dim qty As Double : Dim delQty As Double
-        Dim RecsMast As New ADODB.Recordset : RecsMast = ExeQry.RunSqlQueryReturn(qsql, 1)
+        Dim RecsMast As New ADODB.Recordset : RecsMast = QueryExecutor.RunSqlQueryReturn(qsql, 1)
         Dim lst As ListViewItem
         tmpCnt = 1
         Do While Not RecsMast.EOF

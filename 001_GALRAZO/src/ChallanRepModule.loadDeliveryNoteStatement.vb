@@ -170,7 +170,7 @@ Partial Public Class ChallanRepModule
                         tmpStr = tmpStr
                     Else
                         ' The series name is mapped to its code with type 11 before filtering.
-                        tmpStr = tmpStr & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & GetMasterConfig.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
+                        tmpStr = tmpStr & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
                     End If
 
                     ' para1 to para5 are part of the grouping, so one item on one voucher gives a
@@ -250,39 +250,39 @@ Partial Public Class ChallanRepModule
                             End If
 
                             If CurrentCompany.udtInvParameterDet.NumberofParameter = 1 Then
-                                rowdata(Idx) = GetMasterConfig.MasterParameterCode2Name(DrData.Fields("para1").Value)
+                                rowdata(Idx) = MasterData.MasterParameterCode2Name(DrData.Fields("para1").Value)
                                 Idx = Idx + 1
                             ElseIf CurrentCompany.udtInvParameterDet.NumberofParameter = 2 Then
-                                rowdata(Idx) = GetMasterConfig.MasterParameterCode2Name(DrData.Fields("para1").Value)
+                                rowdata(Idx) = MasterData.MasterParameterCode2Name(DrData.Fields("para1").Value)
                                 Idx = Idx + 1
-                                rowdata(Idx) = GetMasterConfig.MasterParameterCode2Name(DrData.Fields("para2").Value)
+                                rowdata(Idx) = MasterData.MasterParameterCode2Name(DrData.Fields("para2").Value)
                                 Idx = Idx + 1
                             ElseIf CurrentCompany.udtInvParameterDet.NumberofParameter = 3 Then
-                                rowdata(Idx) = GetMasterConfig.MasterParameterCode2Name(DrData.Fields("para1").Value)
+                                rowdata(Idx) = MasterData.MasterParameterCode2Name(DrData.Fields("para1").Value)
                                 Idx = Idx + 1
-                                rowdata(Idx) = GetMasterConfig.MasterParameterCode2Name(DrData.Fields("para2").Value)
+                                rowdata(Idx) = MasterData.MasterParameterCode2Name(DrData.Fields("para2").Value)
                                 Idx = Idx + 1
-                                rowdata(Idx) = GetMasterConfig.MasterParameterCode2Name(DrData.Fields("para3").Value)
+                                rowdata(Idx) = MasterData.MasterParameterCode2Name(DrData.Fields("para3").Value)
                                 Idx = Idx + 1
                             ElseIf CurrentCompany.udtInvParameterDet.NumberofParameter = 4 Then
-                                rowdata(Idx) = GetMasterConfig.MasterParameterCode2Name(DrData.Fields("para1").Value)
+                                rowdata(Idx) = MasterData.MasterParameterCode2Name(DrData.Fields("para1").Value)
                                 Idx = Idx + 1
-                                rowdata(Idx) = GetMasterConfig.MasterParameterCode2Name(DrData.Fields("para2").Value)
+                                rowdata(Idx) = MasterData.MasterParameterCode2Name(DrData.Fields("para2").Value)
                                 Idx = Idx + 1
-                                rowdata(Idx) = GetMasterConfig.MasterParameterCode2Name(DrData.Fields("para3").Value)
+                                rowdata(Idx) = MasterData.MasterParameterCode2Name(DrData.Fields("para3").Value)
                                 Idx = Idx + 1
-                                rowdata(Idx) = GetMasterConfig.MasterParameterCode2Name(DrData.Fields("para4").Value)
+                                rowdata(Idx) = MasterData.MasterParameterCode2Name(DrData.Fields("para4").Value)
                                 Idx = Idx + 1
                             ElseIf CurrentCompany.udtInvParameterDet.NumberofParameter = 5 Then
-                                rowdata(Idx) = GetMasterConfig.MasterParameterCode2Name(DrData.Fields("para1").Value)
+                                rowdata(Idx) = MasterData.MasterParameterCode2Name(DrData.Fields("para1").Value)
                                 Idx = Idx + 1
-                                rowdata(Idx) = GetMasterConfig.MasterParameterCode2Name(DrData.Fields("para2").Value)
+                                rowdata(Idx) = MasterData.MasterParameterCode2Name(DrData.Fields("para2").Value)
                                 Idx = Idx + 1
-                                rowdata(Idx) = GetMasterConfig.MasterParameterCode2Name(DrData.Fields("para3").Value)
+                                rowdata(Idx) = MasterData.MasterParameterCode2Name(DrData.Fields("para3").Value)
                                 Idx = Idx + 1
-                                rowdata(Idx) = GetMasterConfig.MasterParameterCode2Name(DrData.Fields("para4").Value)
+                                rowdata(Idx) = MasterData.MasterParameterCode2Name(DrData.Fields("para4").Value)
                                 Idx = Idx + 1
-                                rowdata(Idx) = GetMasterConfig.MasterParameterCode2Name(DrData.Fields("para5").Value)
+                                rowdata(Idx) = MasterData.MasterParameterCode2Name(DrData.Fields("para5").Value)
                                 Idx = Idx + 1
                             End If
 
@@ -400,39 +400,39 @@ Partial Public Class ChallanRepModule
                                 End If
                             End If
                             If CurrentCompany.udtInvParameterDet.NumberofParameter = 1 Then
-                                rowdata(Idx) = GetMasterConfig.MasterParameterCode2Name(DrData.Fields("para1").Value)
+                                rowdata(Idx) = MasterData.MasterParameterCode2Name(DrData.Fields("para1").Value)
                                 Idx = Idx + 1
                             ElseIf CurrentCompany.udtInvParameterDet.NumberofParameter = 2 Then
-                                rowdata(Idx) = GetMasterConfig.MasterParameterCode2Name(DrData.Fields("para1").Value)
+                                rowdata(Idx) = MasterData.MasterParameterCode2Name(DrData.Fields("para1").Value)
                                 Idx = Idx + 1
-                                rowdata(Idx) = GetMasterConfig.MasterParameterCode2Name(DrData.Fields("para2").Value)
+                                rowdata(Idx) = MasterData.MasterParameterCode2Name(DrData.Fields("para2").Value)
                                 Idx = Idx + 1
                             ElseIf CurrentCompany.udtInvParameterDet.NumberofParameter = 3 Then
-                                rowdata(Idx) = GetMasterConfig.MasterParameterCode2Name(DrData.Fields("para1").Value)
+                                rowdata(Idx) = MasterData.MasterParameterCode2Name(DrData.Fields("para1").Value)
                                 Idx = Idx + 1
-                                rowdata(Idx) = GetMasterConfig.MasterParameterCode2Name(DrData.Fields("para2").Value)
+                                rowdata(Idx) = MasterData.MasterParameterCode2Name(DrData.Fields("para2").Value)
                                 Idx = Idx + 1
-                                rowdata(Idx) = GetMasterConfig.MasterParameterCode2Name(DrData.Fields("para3").Value)
+                                rowdata(Idx) = MasterData.MasterParameterCode2Name(DrData.Fields("para3").Value)
                                 Idx = Idx + 1
                             ElseIf CurrentCompany.udtInvParameterDet.NumberofParameter = 4 Then
-                                rowdata(Idx) = GetMasterConfig.MasterParameterCode2Name(DrData.Fields("para1").Value)
+                                rowdata(Idx) = MasterData.MasterParameterCode2Name(DrData.Fields("para1").Value)
                                 Idx = Idx + 1
-                                rowdata(Idx) = GetMasterConfig.MasterParameterCode2Name(DrData.Fields("para2").Value)
+                                rowdata(Idx) = MasterData.MasterParameterCode2Name(DrData.Fields("para2").Value)
                                 Idx = Idx + 1
-                                rowdata(Idx) = GetMasterConfig.MasterParameterCode2Name(DrData.Fields("para3").Value)
+                                rowdata(Idx) = MasterData.MasterParameterCode2Name(DrData.Fields("para3").Value)
                                 Idx = Idx + 1
-                                rowdata(Idx) = GetMasterConfig.MasterParameterCode2Name(DrData.Fields("para4").Value)
+                                rowdata(Idx) = MasterData.MasterParameterCode2Name(DrData.Fields("para4").Value)
                                 Idx = Idx + 1
                             ElseIf CurrentCompany.udtInvParameterDet.NumberofParameter = 5 Then
-                                rowdata(Idx) = GetMasterConfig.MasterParameterCode2Name(DrData.Fields("para1").Value)
+                                rowdata(Idx) = MasterData.MasterParameterCode2Name(DrData.Fields("para1").Value)
                                 Idx = Idx + 1
-                                rowdata(Idx) = GetMasterConfig.MasterParameterCode2Name(DrData.Fields("para2").Value)
+                                rowdata(Idx) = MasterData.MasterParameterCode2Name(DrData.Fields("para2").Value)
                                 Idx = Idx + 1
-                                rowdata(Idx) = GetMasterConfig.MasterParameterCode2Name(DrData.Fields("para3").Value)
+                                rowdata(Idx) = MasterData.MasterParameterCode2Name(DrData.Fields("para3").Value)
                                 Idx = Idx + 1
-                                rowdata(Idx) = GetMasterConfig.MasterParameterCode2Name(DrData.Fields("para4").Value)
+                                rowdata(Idx) = MasterData.MasterParameterCode2Name(DrData.Fields("para4").Value)
                                 Idx = Idx + 1
-                                rowdata(Idx) = GetMasterConfig.MasterParameterCode2Name(DrData.Fields("para5").Value)
+                                rowdata(Idx) = MasterData.MasterParameterCode2Name(DrData.Fields("para5").Value)
                                 Idx = Idx + 1
                             End If
                             rowdata(Idx) = ConvertToString(DrData.Fields("opqty").Value, CurrentCompany.QtyDecimal)
@@ -561,7 +561,7 @@ Partial Public Class ChallanRepModule
                 If ReportFilters(3) = "--All Series--" Then
                     tmpStr = tmpStr
                 Else
-                    tmpStr = tmpStr & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & GetMasterConfig.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
+                    tmpStr = tmpStr & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
                 End If
 
                 ' Here each voucher gives one row per item, reference, bin and material centre.

@@ -52,19 +52,19 @@ Partial Public Class ChallanRepModule
 
         ' A parameter count N turns on Param1 through ParamN. For example, 3 sets Param1 to
         ' Param3. All stay off when parameter details are disabled.
-        If InvConfig.ParameterDetails = True Then
-            If InvConfig.udtInvParameterDet.NumberofParameter >= 12 Then Param12 = True
-            If InvConfig.udtInvParameterDet.NumberofParameter >= 11 Then Param11 = True
-            If InvConfig.udtInvParameterDet.NumberofParameter >= 10 Then Param10 = True
-            If InvConfig.udtInvParameterDet.NumberofParameter >= 9 Then Param9 = True
-            If InvConfig.udtInvParameterDet.NumberofParameter >= 8 Then Param8 = True
-            If InvConfig.udtInvParameterDet.NumberofParameter >= 7 Then Param7 = True
-            If InvConfig.udtInvParameterDet.NumberofParameter >= 6 Then Param6 = True
-            If InvConfig.udtInvParameterDet.NumberofParameter >= 5 Then Param5 = True
-            If InvConfig.udtInvParameterDet.NumberofParameter >= 4 Then Param4 = True
-            If InvConfig.udtInvParameterDet.NumberofParameter >= 3 Then Param3 = True
-            If InvConfig.udtInvParameterDet.NumberofParameter >= 2 Then Param2 = True
-            If InvConfig.udtInvParameterDet.NumberofParameter >= 1 Then Param1 = True
+        If InventorySettings.ParameterDetails = True Then
+            If InventorySettings.udtInvParameterDet.NumberofParameter >= 12 Then Param12 = True
+            If InventorySettings.udtInvParameterDet.NumberofParameter >= 11 Then Param11 = True
+            If InventorySettings.udtInvParameterDet.NumberofParameter >= 10 Then Param10 = True
+            If InventorySettings.udtInvParameterDet.NumberofParameter >= 9 Then Param9 = True
+            If InventorySettings.udtInvParameterDet.NumberofParameter >= 8 Then Param8 = True
+            If InventorySettings.udtInvParameterDet.NumberofParameter >= 7 Then Param7 = True
+            If InventorySettings.udtInvParameterDet.NumberofParameter >= 6 Then Param6 = True
+            If InventorySettings.udtInvParameterDet.NumberofParameter >= 5 Then Param5 = True
+            If InventorySettings.udtInvParameterDet.NumberofParameter >= 4 Then Param4 = True
+            If InventorySettings.udtInvParameterDet.NumberofParameter >= 3 Then Param3 = True
+            If InventorySettings.udtInvParameterDet.NumberofParameter >= 2 Then Param2 = True
+            If InventorySettings.udtInvParameterDet.NumberofParameter >= 1 Then Param1 = True
         End If
 
         ' Columns are added in the same order and under the same conditions (filters 7, 9, the
@@ -193,7 +193,7 @@ Partial Public Class ChallanRepModule
             ' empty or ends in a comma.
             DeliveryRentIn = DeliveryRentIn & " and partycode in (select code from master1 where mastertype=2 and parentgrp in (" & GetSelectedGroup(ReportFilters.Item(1), False) & "-1))"
         ElseIf ReportFilters.Item(0) = "ONE" Then
-            DeliveryRentIn = DeliveryRentIn & " and partycode in (select code from master1 where code = " & MasterSrv.MasterName2Code((ReportFilters.Item(2)), 2, 0) & " ) "
+            DeliveryRentIn = DeliveryRentIn & " and partycode in (select code from master1 where code = " & MasterData.MasterName2Code((ReportFilters.Item(2)), 2, 0) & " ) "
         ElseIf ReportFilters.Item(0) = "SELECTED" Then
             ' TempSelectedAccount is inserted as written and must be a comma-separated list of
             ' account codes.
@@ -203,7 +203,7 @@ Partial Public Class ChallanRepModule
         If ReportFilters.Item(3) = "--All Series--" Then
             DeliveryRentIn = DeliveryRentIn & ""
         Else
-            DeliveryRentIn = DeliveryRentIn & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterSrv.MasterSeriesName2Code(ReportFilters.Item(3), 4) & ")  "
+            DeliveryRentIn = DeliveryRentIn & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(3), 4) & ")  "
         End If
 
         ' Ordering by voucher number and item serial keeps a voucher's items together. The
@@ -264,69 +264,69 @@ Partial Public Class ChallanRepModule
             End If
             If ReportFilters.Item(9) = "Y" Then
                 If Param1 = True Then
-                    If Not IsDBNull(vch_list.Fields("Para1").Value) Then Values(I1) = MasterSrv.MasterParameterCode2Name(vch_list.Fields("Para1").Value)
+                    If Not IsDBNull(vch_list.Fields("Para1").Value) Then Values(I1) = MasterData.MasterParameterCode2Name(vch_list.Fields("Para1").Value)
                     I1 = I1 + 1
                 End If
                 If Param2 = True Then
-                    If Not IsDBNull(vch_list.Fields("Para2").Value) Then Values(I1) = MasterSrv.MasterParameterCode2Name(vch_list.Fields("Para2").Value)
+                    If Not IsDBNull(vch_list.Fields("Para2").Value) Then Values(I1) = MasterData.MasterParameterCode2Name(vch_list.Fields("Para2").Value)
                     I1 = I1 + 1
                 End If
                 If Param3 = True Then
-                    If Not IsDBNull(vch_list.Fields("para3").Value) Then Values(I1) = MasterSrv.MasterParameterCode2Name(vch_list.Fields("para3").Value)
+                    If Not IsDBNull(vch_list.Fields("para3").Value) Then Values(I1) = MasterData.MasterParameterCode2Name(vch_list.Fields("para3").Value)
                     I1 = I1 + 1
                 End If
                 If Param4 = True Then
-                    If Not IsDBNull(vch_list.Fields("para4").Value) Then Values(I1) = MasterSrv.MasterParameterCode2Name(vch_list.Fields("para4").Value)
+                    If Not IsDBNull(vch_list.Fields("para4").Value) Then Values(I1) = MasterData.MasterParameterCode2Name(vch_list.Fields("para4").Value)
                     I1 = I1 + 1
                 End If
                 If Param5 = True Then
-                    If Not IsDBNull(vch_list.Fields("para5").Value) Then Values(I1) = MasterSrv.MasterParameterCode2Name(vch_list.Fields("para5").Value)
+                    If Not IsDBNull(vch_list.Fields("para5").Value) Then Values(I1) = MasterData.MasterParameterCode2Name(vch_list.Fields("para5").Value)
                     I1 = I1 + 1
                 End If
                 If Param6 = True Then
-                    If Not IsDBNull(vch_list.Fields("para6").Value) Then Values(I1) = MasterSrv.MasterParameterCode2Name(vch_list.Fields("para6").Value)
+                    If Not IsDBNull(vch_list.Fields("para6").Value) Then Values(I1) = MasterData.MasterParameterCode2Name(vch_list.Fields("para6").Value)
                     I1 = I1 + 1
                 End If
                 If Param7 = True Then
-                    If Not IsDBNull(vch_list.Fields("para7").Value) Then Values(I1) = MasterSrv.MasterParameterCode2Name(vch_list.Fields("para7").Value)
+                    If Not IsDBNull(vch_list.Fields("para7").Value) Then Values(I1) = MasterData.MasterParameterCode2Name(vch_list.Fields("para7").Value)
                     I1 = I1 + 1
                 End If
                 If Param8 = True Then
-                    If Not IsDBNull(vch_list.Fields("para8").Value) Then Values(I1) = MasterSrv.MasterParameterCode2Name(vch_list.Fields("para8").Value)
+                    If Not IsDBNull(vch_list.Fields("para8").Value) Then Values(I1) = MasterData.MasterParameterCode2Name(vch_list.Fields("para8").Value)
                     I1 = I1 + 1
                 End If
                 If Param9 = True Then
-                    If Not IsDBNull(vch_list.Fields("para9").Value) Then Values(I1) = MasterSrv.MasterParameterCode2Name(vch_list.Fields("para9").Value)
+                    If Not IsDBNull(vch_list.Fields("para9").Value) Then Values(I1) = MasterData.MasterParameterCode2Name(vch_list.Fields("para9").Value)
                     I1 = I1 + 1
                 End If
                 If Param10 = True Then
-                    If Not IsDBNull(vch_list.Fields("para10").Value) Then Values(I1) = MasterSrv.MasterParameterCode2Name(vch_list.Fields("para10").Value)
+                    If Not IsDBNull(vch_list.Fields("para10").Value) Then Values(I1) = MasterData.MasterParameterCode2Name(vch_list.Fields("para10").Value)
                     I1 = I1 + 1
                 End If
                 If Param11 = True Then
-                    If Not IsDBNull(vch_list.Fields("para11").Value) Then Values(I1) = MasterSrv.MasterParameterCode2Name(vch_list.Fields("para11").Value)
+                    If Not IsDBNull(vch_list.Fields("para11").Value) Then Values(I1) = MasterData.MasterParameterCode2Name(vch_list.Fields("para11").Value)
                     I1 = I1 + 1
                 End If
                 If Param12 = True Then
-                    If Not IsDBNull(vch_list.Fields("para12").Value) Then Values(I1) = MasterSrv.MasterParameterCode2Name(vch_list.Fields("para12").Value)
+                    If Not IsDBNull(vch_list.Fields("para12").Value) Then Values(I1) = MasterData.MasterParameterCode2Name(vch_list.Fields("para12").Value)
                     I1 = I1 + 1
                 End If
             End If
-            Values(I1) = FormatQty(vch_list.Fields("qty").Value, InvConfig.QtyDecimal)
+            Values(I1) = FormatQty(vch_list.Fields("qty").Value, InventorySettings.QtyDecimal)
             ' An empty footer slot is seeded with 0 before the add. Each running total is stored
             ' back as a string, a quantity rounded to the quantity decimal places, the amount to the currency ones.
             If VB.Len(VB.Trim(Throw_Total_Footer(I1))) = 0 Then Throw_Total_Footer(I1) = 0
-            Throw_Total_Footer(I1) = FormatAmount(CDbl(Throw_Total_Footer(I1)) + CDbl(vch_list.Fields("qty").Value), InvConfig.QtyDecimal)
+            Throw_Total_Footer(I1) = FormatAmount(CDbl(Throw_Total_Footer(I1)) + CDbl(vch_list.Fields("qty").Value), InventorySettings.QtyDecimal)
             I1 = I1 + 1
             ' The adjustment is shown and totalled with its sign flipped. A raw AdjQty of -4
             ' appears as 4.
-            Values(I1) = FormatQty(vch_list.Fields("Adj_qty").Value * -1, InvConfig.QtyDecimal)
+            Values(I1) = FormatQty(vch_list.Fields("Adj_qty").Value * -1, InventorySettings.QtyDecimal)
             If VB.Len(VB.Trim(Throw_Total_Footer(I1))) = 0 Then Throw_Total_Footer(I1) = 0
-            Throw_Total_Footer(I1) = FormatAmount(CDbl(Throw_Total_Footer(I1)) + CDbl(vch_list.Fields("Adj_qty").Value) * -1#, InvConfig.QtyDecimal)
+            Throw_Total_Footer(I1) = FormatAmount(CDbl(Throw_Total_Footer(I1)) + CDbl(vch_list.Fields("Adj_qty").Value) * -1#, InventorySettings.QtyDecimal)
             I1 = I1 + 1
-            Values(I1) = FormatQty(vch_list.Fields("Pending").Value, InvConfig.QtyDecimal)
+            Values(I1) = FormatQty(vch_list.Fields("Pending").Value, InventorySettings.QtyDecimal)
             If VB.Len(VB.Trim(Throw_Total_Footer(I1))) = 0 Then Throw_Total_Footer(I1) = 0
-            Throw_Total_Footer(I1) = FormatAmount(CDbl(Throw_Total_Footer(I1)) + CDbl(vch_list.Fields("Pending").Value), InvConfig.QtyDecimal)
+            Throw_Total_Footer(I1) = FormatAmount(CDbl(Throw_Total_Footer(I1)) + CDbl(vch_list.Fields("Pending").Value), InventorySettings.QtyDecimal)
             I1 = I1 + 1
             Values(I1) = vch_list.Fields("unit_name").Value
             I1 = I1 + 1

@@ -138,7 +138,7 @@ Partial Public Class ChallanRepModule
             If ReportFilters(6) = "Y" Then sqlstring = sqlstring & " ,vv.Mc_name "
             If ReportFilters(8) = "Y" Then sqlstring = sqlstring & " ,vv.Party_name "
             If ReportFilters(7) = "Y" Then sqlstring = sqlstring & " ,vv.price ,vv.unit_name"
-            rsReport = bq.RunSqlQueryReturn(sqlstring, 1)
+            rsReport = QueryExecutor.RunSqlQueryReturn(sqlstring, 1)
             reportCounter = 1
             If ReportFilters(0) = "ONE" Then
                 Lbl_Header2.Text = "Account Name : " & ReportFilters(2)
@@ -189,51 +189,51 @@ Partial Public Class ChallanRepModule
                     End If
                     If ReportFilters(10) = "Y" Then
                         If limitParam1 = True Then
-                            If Not IsDBNull(rsReport("Paraa1").Value) Then ary(num) = objMaster.MasterParameterCode2Name(rsReport("Paraa1").Value) Else ary(num) = ""
+                            If Not IsDBNull(rsReport("Paraa1").Value) Then ary(num) = MasterData.MasterParameterCode2Name(rsReport("Paraa1").Value) Else ary(num) = ""
                             num += 1
                         End If
                         If limitParam2 = True Then
-                            If Not IsDBNull(rsReport("Paraa2").Value) Then ary(num) = objMaster.MasterParameterCode2Name(rsReport("Paraa2").Value) Else ary(num) = ""
+                            If Not IsDBNull(rsReport("Paraa2").Value) Then ary(num) = MasterData.MasterParameterCode2Name(rsReport("Paraa2").Value) Else ary(num) = ""
                             num += 1
                         End If
                         If limitParam3 = True Then
-                            If Not IsDBNull(rsReport("paraa3").Value) Then ary(num) = objMaster.MasterParameterCode2Name(rsReport("paraa3").Value) Else ary(num) = ""
+                            If Not IsDBNull(rsReport("paraa3").Value) Then ary(num) = MasterData.MasterParameterCode2Name(rsReport("paraa3").Value) Else ary(num) = ""
                             num += 1
                         End If
                         If limitParam4 = True Then
-                            If Not IsDBNull(rsReport("paraa4").Value) Then ary(num) = objMaster.MasterParameterCode2Name(rsReport("paraa4").Value) Else ary(num) = ""
+                            If Not IsDBNull(rsReport("paraa4").Value) Then ary(num) = MasterData.MasterParameterCode2Name(rsReport("paraa4").Value) Else ary(num) = ""
                             num += 1
                         End If
                         If limitParam5 = True Then
-                            If Not IsDBNull(rsReport("paraa5").Value) Then ary(num) = objMaster.MasterParameterCode2Name(rsReport("paraa5").Value) Else ary(num) = ""
+                            If Not IsDBNull(rsReport("paraa5").Value) Then ary(num) = MasterData.MasterParameterCode2Name(rsReport("paraa5").Value) Else ary(num) = ""
                             num += 1
                         End If
                         If limitParam6 = True Then
-                            If Not IsDBNull(rsReport("paraa6").Value) Then ary(num) = objMaster.MasterParameterCode2Name(rsReport("paraa6").Value) Else ary(num) = ""
+                            If Not IsDBNull(rsReport("paraa6").Value) Then ary(num) = MasterData.MasterParameterCode2Name(rsReport("paraa6").Value) Else ary(num) = ""
                             num += 1
                         End If
                         If limitParam7 = True Then
-                            If Not IsDBNull(rsReport("paraa7").Value) Then ary(num) = objMaster.MasterParameterCode2Name(rsReport("paraa7").Value) Else ary(num) = ""
+                            If Not IsDBNull(rsReport("paraa7").Value) Then ary(num) = MasterData.MasterParameterCode2Name(rsReport("paraa7").Value) Else ary(num) = ""
                             num += 1
                         End If
                         If limitParam8 = True Then
-                            If Not IsDBNull(rsReport("paraa8").Value) Then ary(num) = objMaster.MasterParameterCode2Name(rsReport("paraa8").Value) Else ary(num) = ""
+                            If Not IsDBNull(rsReport("paraa8").Value) Then ary(num) = MasterData.MasterParameterCode2Name(rsReport("paraa8").Value) Else ary(num) = ""
                             num += 1
                         End If
                         If limitParam9 = True Then
-                            If Not IsDBNull(rsReport("paraa9").Value) Then ary(num) = objMaster.MasterParameterCode2Name(rsReport("paraa9").Value) Else ary(num) = ""
+                            If Not IsDBNull(rsReport("paraa9").Value) Then ary(num) = MasterData.MasterParameterCode2Name(rsReport("paraa9").Value) Else ary(num) = ""
                             num += 1
                         End If
                         If limitParam10 = True Then
-                            If Not IsDBNull(rsReport("paraa10").Value) Then ary(num) = objMaster.MasterParameterCode2Name(rsReport("paraa10").Value) Else ary(num) = ""
+                            If Not IsDBNull(rsReport("paraa10").Value) Then ary(num) = MasterData.MasterParameterCode2Name(rsReport("paraa10").Value) Else ary(num) = ""
                             num += 1
                         End If
                         If limitParam11 = True Then
-                            If Not IsDBNull(rsReport("paraa11").Value) Then ary(num) = objMaster.MasterParameterCode2Name(rsReport("paraa11").Value) Else ary(num) = ""
+                            If Not IsDBNull(rsReport("paraa11").Value) Then ary(num) = MasterData.MasterParameterCode2Name(rsReport("paraa11").Value) Else ary(num) = ""
                             num += 1
                         End If
                         If limitParam12 = True Then
-                            If Not IsDBNull(rsReport("paraa12").Value) Then ary(num) = objMaster.MasterParameterCode2Name(rsReport("paraa12").Value) Else ary(num) = ""
+                            If Not IsDBNull(rsReport("paraa12").Value) Then ary(num) = MasterData.MasterParameterCode2Name(rsReport("paraa12").Value) Else ary(num) = ""
                             num += 1
                         End If
                     End If
@@ -248,17 +248,17 @@ Partial Public Class ChallanRepModule
                         num += 1
                     End If
                     If ReportFilters(7) = "Y" Then
-                        ary(num) = fcurrency(CDbl(rsReport("pricee").Value), objCompany.CurrencyDecimalPlace)
+                        ary(num) = fcurrency(CDbl(rsReport("pricee").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                         num += 1
                         ' The cell shows the amount without its sign, while the footer below adds
                         ' the signed value.
                         If rsReport("amount1").Value < 0 Then
-                            ary(num) = fcurrency(CDbl(rsReport("amount1").Value * -1), objCompany.CurrencyDecimalPlace)
+                            ary(num) = fcurrency(CDbl(rsReport("amount1").Value * -1), DefaultInfoSettings.CurrencyDecimalPlace)
                         Else
-                            ary(num) = fcurrency(CDbl(rsReport("amount1").Value), objCompany.CurrencyDecimalPlace)
+                            ary(num) = fcurrency(CDbl(rsReport("amount1").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                         End If
                         If Len(Trim(Throw_Total_Footer(num))) = 0 Then Throw_Total_Footer(num) = 0
-                        Throw_Total_Footer(num) = fcurrency(CDbl(Throw_Total_Footer(num)) + CDbl(rsReport("amount1").Value), objCompany.CurrencyDecimalPlace)
+                        Throw_Total_Footer(num) = fcurrency(CDbl(Throw_Total_Footer(num)) + CDbl(rsReport("amount1").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                         num += 1
                     End If
                     Call filler(MastList, ary, 0, 1, 1, 1, 0)

@@ -47,44 +47,44 @@ Partial Public Class ChallanRepModule
         Dim Param11 As Boolean = False
         Dim Param12 As Boolean = False
 
-        If InvConfig.ParameterDetails Then
+        If InventorySettings.ParameterDetails Then
 
             ' ParamN becomes true when the configured count is at least N. The shown parameters
             ' are therefore always a prefix: a count of 3 enables Param1 to Param3 only.
-            If InvConfig.udtInvParameterDet.NumberofParameter >= 12 Then
+            If InventorySettings.udtInvParameterDet.NumberofParameter >= 12 Then
                 Param12 = True
             End If
-            If InvConfig.udtInvParameterDet.NumberofParameter >= 11 Then
+            If InventorySettings.udtInvParameterDet.NumberofParameter >= 11 Then
                 Param11 = True
             End If
-            If InvConfig.udtInvParameterDet.NumberofParameter >= 10 Then
+            If InventorySettings.udtInvParameterDet.NumberofParameter >= 10 Then
                 Param10 = True
             End If
-            If InvConfig.udtInvParameterDet.NumberofParameter >= 9 Then
+            If InventorySettings.udtInvParameterDet.NumberofParameter >= 9 Then
                 Param9 = True
             End If
-            If InvConfig.udtInvParameterDet.NumberofParameter >= 8 Then
+            If InventorySettings.udtInvParameterDet.NumberofParameter >= 8 Then
                 Param8 = True
             End If
-            If InvConfig.udtInvParameterDet.NumberofParameter >= 7 Then
+            If InventorySettings.udtInvParameterDet.NumberofParameter >= 7 Then
                 Param7 = True
             End If
-            If InvConfig.udtInvParameterDet.NumberofParameter >= 6 Then
+            If InventorySettings.udtInvParameterDet.NumberofParameter >= 6 Then
                 Param6 = True
             End If
-            If InvConfig.udtInvParameterDet.NumberofParameter >= 5 Then
+            If InventorySettings.udtInvParameterDet.NumberofParameter >= 5 Then
                 Param5 = True
             End If
-            If InvConfig.udtInvParameterDet.NumberofParameter >= 4 Then
+            If InventorySettings.udtInvParameterDet.NumberofParameter >= 4 Then
                 Param4 = True
             End If
-            If InvConfig.udtInvParameterDet.NumberofParameter >= 3 Then
+            If InventorySettings.udtInvParameterDet.NumberofParameter >= 3 Then
                 Param3 = True
             End If
-            If InvConfig.udtInvParameterDet.NumberofParameter >= 2 Then
+            If InventorySettings.udtInvParameterDet.NumberofParameter >= 2 Then
                 Param2 = True
             End If
-            If InvConfig.udtInvParameterDet.NumberofParameter >= 1 Then
+            If InventorySettings.udtInvParameterDet.NumberofParameter >= 1 Then
                 Param1 = True
             End If
         End If
@@ -95,10 +95,10 @@ Partial Public Class ChallanRepModule
         If ReportFilters(9) = "All" Then
 
             Unit_All = True
-            If InvConfig.AltUnit = True Then
+            If InventorySettings.AltUnit = True Then
                 Alter_Unit = True
             End If
-            If InvConfig.SubUnit = True Then
+            If InventorySettings.SubUnit = True Then
                 Sub_Unit = True
             End If
         ElseIf ReportFilters(9) = "Main" Then
@@ -277,7 +277,7 @@ Partial Public Class ChallanRepModule
             LMcode = LMcode & " group by v.Party_name,v.Party_name1,v.Item_name,v.Mc_name,v.unit_name,v.A_unit_name,v.S_unit_name,v.price,v.A_unit_name,v.S_unit_name,v.Para1,v.Para2,v.Para3,v.Para4,v.Para5,v.Para6,v.Para7,v.Para8,v.Para9,v.Para10,v.Para11,v.Para12  "
         End If
 
-        RsTmp = ExeQuery.RunSqlQueryReturn(LMcode, 1)
+        RsTmp = QueryExecutor.RunSqlQueryReturn(LMcode, 1)
 
         Dim Brk_Tmp As String
 
@@ -435,7 +435,7 @@ Partial Public Class ChallanRepModule
             End If
 
             If ReportFilters(9) = "All" Then
-                Tmpstr(Cnt) = GetQtyDeci(RsTmp.Fields("Pending1").Value, InvConfig.QtyDecimal)
+                Tmpstr(Cnt) = GetQtyDeci(RsTmp.Fields("Pending1").Value, InventorySettings.QtyDecimal)
                 ' Footer totals are indexed by column position. An empty slot is set to 0 first,
                 ' so CDbl does not fail on a blank string. Each running total is rounded to the
                 ' currency decimal places, and this includes quantities.
@@ -445,7 +445,7 @@ Partial Public Class ChallanRepModule
                 Throw_Total_Footer(Cnt) = CurrencyDecimals(CDbl(Throw_Total_Footer(Cnt)) + CDbl(RsTmp.Fields("Pending1").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                 Cnt = Cnt + 1
                 If Alter_Unit = True Then
-                    Tmpstr(Cnt) = GetQtyDeci(RsTmp.Fields("Alt_Pending1").Value, InvConfig.QtyDecimal)
+                    Tmpstr(Cnt) = GetQtyDeci(RsTmp.Fields("Alt_Pending1").Value, InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(Cnt))) = 0 Then
                         Throw_Total_Footer(Cnt) = 0
                     End If
@@ -453,7 +453,7 @@ Partial Public Class ChallanRepModule
                     Cnt = Cnt + 1
                 End If
                 If Sub_Unit = True Then
-                    Tmpstr(Cnt) = GetQtyDeci(RsTmp.Fields("Sub_Pending1").Value, InvConfig.QtyDecimal)
+                    Tmpstr(Cnt) = GetQtyDeci(RsTmp.Fields("Sub_Pending1").Value, InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(Cnt))) = 0 Then
                         Throw_Total_Footer(Cnt) = 0
                     End If
@@ -461,7 +461,7 @@ Partial Public Class ChallanRepModule
                     Cnt = Cnt + 1
                 End If
             Else
-                Tmpstr(Cnt) = GetQtyDeci(RsTmp.Fields("Pending1").Value, InvConfig.QtyDecimal)
+                Tmpstr(Cnt) = GetQtyDeci(RsTmp.Fields("Pending1").Value, InventorySettings.QtyDecimal)
                 If Len(Trim(Throw_Total_Footer(Cnt))) = 0 Then
                     Throw_Total_Footer(Cnt) = 0
                 End If

@@ -149,7 +149,7 @@ Partial Public Class ChallanRepModule
         ' voucher would each show a header.
         SqlQry = SqlQry & " order by VR.Dated, VR.VchNo, VR.VchCode, VR.ItemSrNo "
 
-        MRec = QueryExec.RunSqlQueryReturn(SqlQry, 1)
+        MRec = QueryExecutor.RunSqlQueryReturn(SqlQry, 1)
 
         CntRec = 1
         If ReportFilters.Item(0) = "ONE" Then

@@ -153,7 +153,7 @@ Partial Public Class ChallanRepModule
             If ReportFilters(8) = "Y" Then sSQL = sSQL & " ,vv.Party_name "
             If ReportFilters(7) = "Y" Then sSQL = sSQL & " ,vv.price ,vv.unit_name"
 
-            RS = gCon.RunSqlQueryReturn(sSQL, 1)
+            RS = QueryExecutor.RunSqlQueryReturn(sSQL, 1)
             ' Starts at 1, so the first row already shows progress. For example, row 3 of 12 shows
             ' 25.
             bytProgCount = 1

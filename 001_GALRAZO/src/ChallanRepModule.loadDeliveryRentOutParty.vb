@@ -35,41 +35,41 @@ Partial Public Class ChallanRepModule
 		Par12 = False
 		' Each ParN is true only when the company uses at least N parameters. For example, 3
 		' parameters turn on Par1 to Par3 and add three Param columns.
-		If CompanySetup.ParameterDetails = True Then
-			If CompanySetup.udtInvParameterDet.NumberofParameter >= 12 Then
+		If InventorySettings.ParameterDetails = True Then
+			If InventorySettings.udtInvParameterDet.NumberofParameter >= 12 Then
 				Par12 = True
 			End If
-			If CompanySetup.udtInvParameterDet.NumberofParameter >= 11 Then
+			If InventorySettings.udtInvParameterDet.NumberofParameter >= 11 Then
 				Par11 = True
 			End If
-			If CompanySetup.udtInvParameterDet.NumberofParameter >= 10 Then
+			If InventorySettings.udtInvParameterDet.NumberofParameter >= 10 Then
 				Par10 = True
 			End If
-			If CompanySetup.udtInvParameterDet.NumberofParameter >= 9 Then
+			If InventorySettings.udtInvParameterDet.NumberofParameter >= 9 Then
 				Par9 = True
 			End If
-			If CompanySetup.udtInvParameterDet.NumberofParameter >= 8 Then
+			If InventorySettings.udtInvParameterDet.NumberofParameter >= 8 Then
 				Par8 = True
 			End If
-			If CompanySetup.udtInvParameterDet.NumberofParameter >= 7 Then
+			If InventorySettings.udtInvParameterDet.NumberofParameter >= 7 Then
 				Par7 = True
 			End If
-			If CompanySetup.udtInvParameterDet.NumberofParameter >= 6 Then
+			If InventorySettings.udtInvParameterDet.NumberofParameter >= 6 Then
 				Par6 = True
 			End If
-			If CompanySetup.udtInvParameterDet.NumberofParameter >= 5 Then
+			If InventorySettings.udtInvParameterDet.NumberofParameter >= 5 Then
 				Par5 = True
 			End If
-			If CompanySetup.udtInvParameterDet.NumberofParameter >= 4 Then
+			If InventorySettings.udtInvParameterDet.NumberofParameter >= 4 Then
 				Par4 = True
 			End If
-			If CompanySetup.udtInvParameterDet.NumberofParameter >= 3 Then
+			If InventorySettings.udtInvParameterDet.NumberofParameter >= 3 Then
 				Par3 = True
 			End If
-			If CompanySetup.udtInvParameterDet.NumberofParameter >= 2 Then
+			If InventorySettings.udtInvParameterDet.NumberofParameter >= 2 Then
 				Par2 = True
 			End If
-			If CompanySetup.udtInvParameterDet.NumberofParameter >= 1 Then
+			If InventorySettings.udtInvParameterDet.NumberofParameter >= 1 Then
 				Par1 = True
 			End If
 		End If
@@ -195,7 +195,7 @@ Partial Public Class ChallanRepModule
 			Str1 = Str1 & " group by v.Party_name,v.Party_name1,v.Item_name,v.Mc_name,v.unit_name,v.price,v.Para1,v.Para2,v.Para3,v.Para4,v.Para5,v.Para6,v.Para7,v.Para8,v.Para9,v.Para10,v.Para11,v.Para12  "
 		End If
 		
-		RS = DB.RunSqlQueryReturn(Str1, 1)
+		RS = QueryExecutor.RunSqlQueryReturn(Str1, 1)
 		RptProgressCnt = 1
 		If ReportFilters.Item(0) = "ONE" Then
 			Lbl_Header2.Text = "Account Name : " & ReportFilters.Item(2)
@@ -327,7 +327,7 @@ Partial Public Class ChallanRepModule
 			' Throw_Total_Footer is indexed by column position, so RowCnt here must equal this
 			' column's index in MastList. An empty slot is seeded with 0 before adding. The
 			' running total is rounded to the currency's decimal places.
-			PRTLine(RowCnt) = roundQty(RS.Fields("Pending1").Value, CompanySetup.QtyDecimal)
+			PRTLine(RowCnt) = roundQty(RS.Fields("Pending1").Value, InventorySettings.QtyDecimal)
 			If Len(Trim(Throw_Total_Footer(RowCnt))) = 0 Then Throw_Total_Footer(RowCnt) = CStr(0)
 			Throw_Total_Footer(RowCnt) = roundDbl(CDbl(Throw_Total_Footer(RowCnt)) + CDbl(RS.Fields("Pending1").Value), DefaultCurrency.CurrencyDecimalPlace)
 			RowCnt = RowCnt + 1

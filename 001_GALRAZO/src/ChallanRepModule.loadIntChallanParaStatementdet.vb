@@ -47,24 +47,24 @@ Partial Public Class ChallanRepModule
             ' Each non-blank parameter code adds both a header fragment and an equality test.
             ' Blank ones filter nothing.
             If Len(Trim(ReportFilters(18))) > 0 Then
-                Lbl_Header5.Text = " ; Param1 : " & MasterServ.MasterParameterCode2Name(ReportFilters(18))
+                Lbl_Header5.Text = " ; Param1 : " & MasterData.MasterParameterCode2Name(ReportFilters(18))
                 ' Single quotes are doubled so the code sits inside a SQL string literal.
                 Jobcndtn = Jobcndtn & " and Para1 = '" & Replace(CStr(ReportFilters(18)), "'", "''") & "'"
             End If
             If Len(Trim(ReportFilters(19))) > 0 Then
-                Lbl_Header5.Text = Lbl_Header5.Text & " ; Param2 : " & MasterServ.MasterParameterCode2Name(ReportFilters(19))
+                Lbl_Header5.Text = Lbl_Header5.Text & " ; Param2 : " & MasterData.MasterParameterCode2Name(ReportFilters(19))
                 Jobcndtn = Jobcndtn & " and Para2 = '" & Replace(CStr(ReportFilters(19)), "'", "''") & "'"
             End If
             If Len(Trim(ReportFilters(20))) > 0 Then
-                Lbl_Header5.Text = Lbl_Header5.Text & " ; Param3 : " & MasterServ.MasterParameterCode2Name(ReportFilters(20))
+                Lbl_Header5.Text = Lbl_Header5.Text & " ; Param3 : " & MasterData.MasterParameterCode2Name(ReportFilters(20))
                 Jobcndtn = Jobcndtn & " and Para3 = '" & Replace(CStr(ReportFilters(20)), "'", "''") & "'"
             End If
             If Len(Trim(ReportFilters(21))) > 0 Then
-                Lbl_Header5.Text = Lbl_Header5.Text & " ; Param4 : " & MasterServ.MasterParameterCode2Name(ReportFilters(21))
+                Lbl_Header5.Text = Lbl_Header5.Text & " ; Param4 : " & MasterData.MasterParameterCode2Name(ReportFilters(21))
                 Jobcndtn = Jobcndtn & " and Para4 = '" & Replace(CStr(ReportFilters(21)), "'", "''") & "'"
             End If
             If Len(Trim(ReportFilters(22))) > 0 Then
-                Lbl_Header5.Text = Lbl_Header5.Text & " ; Param5 : " & MasterServ.MasterParameterCode2Name(ReportFilters(22))
+                Lbl_Header5.Text = Lbl_Header5.Text & " ; Param5 : " & MasterData.MasterParameterCode2Name(ReportFilters(22))
                 Jobcndtn = Jobcndtn & " and Para5 = '" & Replace(CStr(ReportFilters(22)), "'", "''") & "'"
             End If
 
@@ -97,10 +97,10 @@ Partial Public Class ChallanRepModule
             ' Both ends of the date range are inclusive.
             sqlstring = sqlstring & " and dated>= " & FormatDate(CDate(ReportFilters(6)), 0, False) & " and dated<= " & FormatDate(CDate(ReportFilters(7)), 0, False) & ""
             sqlstring = sqlstring & " and refcode=" & Val(ReportFilters(4)) & " and rectype in (" & 801 & ")  "
-            sqlstring = sqlstring & " and mastercode1=" & MasterServ.MasterName2Code(ReportFilters(1), 6, 0) & ""
-            sqlstring = sqlstring & " and mastercode2=" & MasterServ.MasterName2Code(ReportFilters(0), 11, 0) & ""
-            sqlstring = sqlstring & " and mastercode3=" & MasterServ.MasterName2Code(ReportFilters(2), 11, 0) & ""
-            sqlstring = sqlstring & " and processid=" & MasterServ.MasterName2Code(ReportFilters(3), 206, 0) & ""
+            sqlstring = sqlstring & " and mastercode1=" & MasterData.MasterName2Code(ReportFilters(1), 6, 0) & ""
+            sqlstring = sqlstring & " and mastercode2=" & MasterData.MasterName2Code(ReportFilters(0), 11, 0) & ""
+            sqlstring = sqlstring & " and mastercode3=" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ""
+            sqlstring = sqlstring & " and processid=" & MasterData.MasterName2Code(ReportFilters(3), 206, 0) & ""
             sqlstring = sqlstring & " " & Jobcndtn
             sqlstring = sqlstring & " order by dated,vchno,vchcode,refcode"
             rs = DbaseZZCon.RunSqlQueryReturn(sqlstring, 1)
@@ -126,7 +126,7 @@ Partial Public Class ChallanRepModule
                     MastItem(Pr_Slno) = Format(rs.Fields("dated").Value, "dd-MM-yyyy") 'Date
                 End If
                 Pr_Slno = Pr_Slno + 1
-                MastItem(Pr_Slno) = Trim(rs.Fields("vchno").Value) & " ; " & MasterServ.Vchtype2ShortName(rs.Fields("vchtype").Value)
+                MastItem(Pr_Slno) = Trim(rs.Fields("vchno").Value) & " ; " & MasterData.Vchtype2ShortName(rs.Fields("vchtype").Value)
                 Pr_Slno = Pr_Slno + 1
                 If ReportFilters(15) = "Y" Then
                     If Not IsDBNull(rs.Fields("trackingid").Value) Then
@@ -216,7 +216,7 @@ Partial Public Class ChallanRepModule
                         MastItem(Pr_Slno) = Format(rsChallanDet.Fields("dated").Value, "dd-MM-yyyy") 'Date
                     End If
                     Pr_Slno = Pr_Slno + 1
-                    MastItem(Pr_Slno) = Trim(rsChallanDet.Fields("vchno").Value) & " ; " & MasterServ.Vchtype2ShortName(rsChallanDet.Fields("vchtype").Value)
+                    MastItem(Pr_Slno) = Trim(rsChallanDet.Fields("vchno").Value) & " ; " & MasterData.Vchtype2ShortName(rsChallanDet.Fields("vchtype").Value)
                     Pr_Slno = Pr_Slno + 1
                     If ReportFilters(15) = "Y" Then
                         If Not IsDBNull(rsChallanDet.Fields("trackingid").Value) Then

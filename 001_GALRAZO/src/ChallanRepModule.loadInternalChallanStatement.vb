@@ -298,11 +298,11 @@ Partial Public Class ChallanRepModule
             If ReportFilters.Item(7) = "GROUP" Then sStr = sStr & " and  mastercode1 in (select code from master1 where parentgrp in (" & _
                     ConvertSelectedItemsToUnits(ReportFilters.Item(8)) & "-1))"
             If ReportFilters.Item(7) = "ONE" Then sStr = sStr & " and mastercode1 = " & _
-                  MasterSrv.MasterName2Code(ReportFilters.Item(9), 6, 0) & ""
+                  MasterData.MasterName2Code(ReportFilters.Item(9), 6, 0) & ""
             If ReportFilters.Item(7) = "SELECTED" Then sStr = sStr & " and mastercode1 in ( " & _
                   AppGlobals.TempSelectedItem & ") "
             If ReportFilters.Item(7) = "CATEGORY" Then sStr = sStr & " and mastercode1 in(select mastercode from mastercategory where catecode in (" _
-                      & MasterSrv.MasterName2Code(ReportFilters.Item(8), 121, 0) & "))"
+                      & MasterData.MasterName2Code(ReportFilters.Item(8), 121, 0) & "))"
             ' Item 1 filters the source location (mastercode3). Item 4 filters the target location
             ' (mastercode2) in the same way. "SELECTED" in both cases reads
             ' AppGlobals.TempSelectedAccount.
@@ -310,26 +310,26 @@ Partial Public Class ChallanRepModule
             If ReportFilters.Item(1) = "GROUP" Then sStr = sStr & " and mastercode3 in (select code from master1 where mastertype=11 and parentgrp in (" & _
         ConvertSelectedAccountToUnits(ReportFilters.Item(2), False) & "-1))"
             If ReportFilters.Item(1) = "ONE" Then sStr = sStr & " and mastercode3 = " & _
-              MasterSrv.MasterName2Code(ReportFilters.Item(3), 11, 0) & ""
+              MasterData.MasterName2Code(ReportFilters.Item(3), 11, 0) & ""
             If ReportFilters.Item(1) = "SELECTED" Then sStr = sStr & " and mastercode3 in (" & _
               AppGlobals.TempSelectedAccount & ")"
             If ReportFilters.Item(1) = "CATEGORY" Then sStr = sStr & " and mastercode3 in(select mastercode from mastercategory where catecode in (" _
-                      & MasterSrv.MasterName2Code(ReportFilters.Item(2), 101, 0) & "))"
+                      & MasterData.MasterName2Code(ReportFilters.Item(2), 101, 0) & "))"
 
             If ReportFilters.Item(4) = "ALL" Then sStr = sStr & ""
             If ReportFilters.Item(4) = "GROUP" Then sStr = sStr & " and mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & _
         ConvertSelectedAccountToUnits(ReportFilters.Item(5), False) & "-1))"
             If ReportFilters.Item(4) = "ONE" Then sStr = sStr & " and mastercode2 = " & _
-              MasterSrv.MasterName2Code(ReportFilters.Item(6), 11, 0) & ""
+              MasterData.MasterName2Code(ReportFilters.Item(6), 11, 0) & ""
             If ReportFilters.Item(4) = "SELECTED" Then sStr = sStr & " and mastercode2 in (" & _
               AppGlobals.TempSelectedAccount & ")"
             If ReportFilters.Item(4) = "CATEGORY" Then sStr = sStr & " and mastercode2 in(select mastercode from mastercategory where catecode in (" _
-                      & MasterSrv.MasterName2Code(ReportFilters.Item(5), 101, 0) & "))"
+                      & MasterData.MasterName2Code(ReportFilters.Item(5), 101, 0) & "))"
             If ReportFilters.Item(10) = "ALL" Then sStr = sStr & ""
             If ReportFilters.Item(10) = "GROUP" Then sStr = sStr & " and processid in (select code from master1 as m where m.parentgrp in (" & _
-                MasterSrv.MasterName2Code(ReportFilters.Item(11), 207, 0) & "))"
+                MasterData.MasterName2Code(ReportFilters.Item(11), 207, 0) & "))"
             If ReportFilters.Item(10) = "ONE" Then sStr = sStr & " and processid=" & _
-                MasterSrv.MasterName2Code(ReportFilters.Item(12), 206, 0) & ""
+                MasterData.MasterName2Code(ReportFilters.Item(12), 206, 0) & ""
 
             ' "--All Series--" leaves out the series condition. Any other value is turned into a
             ' series code for voucher type 40. The Tran1 subquery repeats the same date range and
@@ -340,7 +340,7 @@ Partial Public Class ChallanRepModule
 
             Else
                 sStr = sStr & " and Vchcode in (select Vchcode from Tran1 where vchtype = 40 and MatIssRecType " _
-               & tempStr & " and seriescode = " & MasterSrv.MasterSeriesName2Code(ReportFilters.Item(0), 40) & "   and dated>=" & FormatDateTime(CDate(ReportFilters.Item(13)), 0, False) & "  and dated<=" & FormatDateTime(CDate(ReportFilters.Item(14)), 0, False) & ")"
+               & tempStr & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(0), 40) & "   and dated>=" & FormatDateTime(CDate(ReportFilters.Item(13)), 0, False) & "  and dated<=" & FormatDateTime(CDate(ReportFilters.Item(14)), 0, False) & ")"
 
             End If
             ' Wrapping the whole select as derived table v lets the ordering apply to the finished
@@ -703,7 +703,7 @@ Partial Public Class ChallanRepModule
                     ' mastercode3 and processid, the refcode, and then filter items 12 to 24. The
                     ' tag ends with a semicolon. A name that itself contains a semicolon would
                     ' shift every later field for anything that splits the tag on semicolons.
-                    ItemX.Tag = "InternalChallanDetailed;" & MasterSrv.MasterCode2Name(recSet.Fields("mastercode2").Value) & ";" & MasterSrv.MasterCode2Name(recSet.Fields("mastercode1").Value) & ";" & MasterSrv.MasterCode2Name(recSet.Fields("mastercode3").Value) & ";" & MasterSrv.MasterCode2Name(recSet.Fields("processid").Value) & ";" & recSet.Fields("refcode").Value & ";" & ReportFilters.Item(12) & ";" & ReportFilters.Item(13) & ";" & ReportFilters.Item(14) & ";" & ReportFilters.Item(15) & ";" & ReportFilters.Item(16) & ";" & ReportFilters.Item(17) & ";" & ReportFilters.Item(18) & ";" & ReportFilters.Item(19) & ";" & ReportFilters.Item(20) & ";" & ReportFilters.Item(21) & ";" & ReportFilters.Item(22) & ";" & ReportFilters.Item(23) & ";" & ReportFilters.Item(24) & ";"
+                    ItemX.Tag = "InternalChallanDetailed;" & MasterData.MasterCode2Name(recSet.Fields("mastercode2").Value) & ";" & MasterData.MasterCode2Name(recSet.Fields("mastercode1").Value) & ";" & MasterData.MasterCode2Name(recSet.Fields("mastercode3").Value) & ";" & MasterData.MasterCode2Name(recSet.Fields("processid").Value) & ";" & recSet.Fields("refcode").Value & ";" & ReportFilters.Item(12) & ";" & ReportFilters.Item(13) & ";" & ReportFilters.Item(14) & ";" & ReportFilters.Item(15) & ";" & ReportFilters.Item(16) & ";" & ReportFilters.Item(17) & ";" & ReportFilters.Item(18) & ";" & ReportFilters.Item(19) & ";" & ReportFilters.Item(20) & ";" & ReportFilters.Item(21) & ";" & ReportFilters.Item(22) & ";" & ReportFilters.Item(23) & ";" & ReportFilters.Item(24) & ";"
                     MastList.Items.Add(ItemX)
 
                     Dim sStr2 As String
@@ -790,7 +790,7 @@ Partial Public Class ChallanRepModule
                             If IsDBNull(recSet2.Fields("vchno").Value) = False Then
                                 ' The voucher is shown as the short name for its type, then " ; ",
                                 ' then the trimmed number.
-                                listdata(i) = MasterSrv.Vchtype2ShortName(recSet2.Fields("vchtype").Value) & " ; " & Trim(recSet2.Fields("vchno").Value)
+                                listdata(i) = MasterData.Vchtype2ShortName(recSet2.Fields("vchtype").Value) & " ; " & Trim(recSet2.Fields("vchno").Value)
                             End If
                             i = i + 1
 
@@ -1324,7 +1324,7 @@ Partial Public Class ChallanRepModule
                             Dim ItemX2 As New ListViewItem(listdata)
                             ' Carries the same tag as its issue row, so an adjustment row holds
                             ' the parent's names, refcode and filters.
-                            ItemX2.Tag = "InternalChallanDetailed;" & MasterSrv.MasterCode2Name(recSet.Fields("mastercode2").Value) & ";" & MasterSrv.MasterCode2Name(recSet.Fields("mastercode1").Value) & ";" & MasterSrv.MasterCode2Name(recSet.Fields("mastercode3").Value) & ";" & MasterSrv.MasterCode2Name(recSet.Fields("processid").Value) & ";" & recSet.Fields("refcode").Value & ";" & ReportFilters.Item(12) & ";" & ReportFilters.Item(13) & ";" & ReportFilters.Item(14) & ";" & ReportFilters.Item(15) & ";" & ReportFilters.Item(16) & ";" & ReportFilters.Item(17) & ";" & ReportFilters.Item(18) & ";" & ReportFilters.Item(19) & ";" & ReportFilters.Item(20) & ";" & ReportFilters.Item(21) & ";" & ReportFilters.Item(22) & ";" & ReportFilters.Item(23) & ";" & ReportFilters.Item(24) & ";"
+                            ItemX2.Tag = "InternalChallanDetailed;" & MasterData.MasterCode2Name(recSet.Fields("mastercode2").Value) & ";" & MasterData.MasterCode2Name(recSet.Fields("mastercode1").Value) & ";" & MasterData.MasterCode2Name(recSet.Fields("mastercode3").Value) & ";" & MasterData.MasterCode2Name(recSet.Fields("processid").Value) & ";" & recSet.Fields("refcode").Value & ";" & ReportFilters.Item(12) & ";" & ReportFilters.Item(13) & ";" & ReportFilters.Item(14) & ";" & ReportFilters.Item(15) & ";" & ReportFilters.Item(16) & ";" & ReportFilters.Item(17) & ";" & ReportFilters.Item(18) & ";" & ReportFilters.Item(19) & ";" & ReportFilters.Item(20) & ";" & ReportFilters.Item(21) & ";" & ReportFilters.Item(22) & ";" & ReportFilters.Item(23) & ";" & ReportFilters.Item(24) & ";"
                             ItemX2.ForeColor = Color.Red
                             MastList.Items.Add(ItemX2)
 

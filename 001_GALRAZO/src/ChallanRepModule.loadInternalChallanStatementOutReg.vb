@@ -67,13 +67,13 @@ Partial Public Class ChallanRepModule
             AddHeadField = ""
 
             If ReportFilters.Item(7) = "ONE" Then
-                ReportBaseGrp = MasterSrv.MasterCode2ParGrpCode(MasterSrv.MasterName2Code(ReportFilters.Item(9), 6, 0))
+                ReportBaseGrp = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters.Item(9), 6, 0))
             ElseIf ReportFilters.Item(7) = "GROUP" Then
-                ReportBaseGrp = MasterSrv.MasterName2Code(ReportFilters.Item(8), 5, 0)
+                ReportBaseGrp = MasterData.MasterName2Code(ReportFilters.Item(8), 5, 0)
             End If
 
 
-            ConfigType = MasterCfg.LoadItemGrpMaster(ReportBaseGrp)
+            ConfigType = MasterSettings.LoadItemGrpMaster(ReportBaseGrp)
             ' A group with no parameter setup falls back to -1, the same as when no group applies.
             If ConfigType.ParameterConfigType = 0 Then      'Not Defined
                 ReportBaseGrp = -1
@@ -152,7 +152,7 @@ Partial Public Class ChallanRepModule
                 MastList.Columns.Add("Price", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Amount", 100, HorizontalAlignment.Right)
             End If
-            If CompanyConfig.EnableProcessManagement Then
+            If InventorySettings.EnableProcessManagement Then
                 MastList.Columns.Add("Process", 220, HorizontalAlignment.Left)
             End If
 
@@ -320,9 +320,9 @@ Partial Public Class ChallanRepModule
             End If
 
             ' The item filter is on mastercode1, the same code the ItemName subquery resolves.
-            If ReportFilters.Item(7) = "ONE" Then SqlStr = SqlStr & " and mastercode1 = " & MasterSrv.MasterName2Code(ReportFilters.Item(9), 6, 0) & ""
+            If ReportFilters.Item(7) = "ONE" Then SqlStr = SqlStr & " and mastercode1 = " & MasterData.MasterName2Code(ReportFilters.Item(9), 6, 0) & ""
             If ReportFilters.Item(7) = "SELECTED" Then SqlStr = SqlStr & " and mastercode1 in ( " & AppGlobals.TempSelectedItem & ") "
-            If ReportFilters.Item(7) = "CATEGORY" Then SqlStr = SqlStr & " and mastercode1 in(select mastercode from mastercategory where catecode in (" & MasterSrv.MasterName2Code(ReportFilters.Item(8), 121, 0) & "))"
+            If ReportFilters.Item(7) = "CATEGORY" Then SqlStr = SqlStr & " and mastercode1 in(select mastercode from mastercategory where catecode in (" & MasterData.MasterName2Code(ReportFilters.Item(8), 121, 0) & "))"
 
             If ReportFilters.Item(1) = "ALL" Then SqlStr = SqlStr & ""
             ' Item(1) filters on mastercode3, which fills the Source Location column. Item(4)
@@ -330,9 +330,9 @@ Partial Public Class ChallanRepModule
             If ReportFilters.Item(1) = "GROUP" Then
                 SqlStr = SqlStr & " and mastercode3 in (select code from master1 where mastertype=11 and parentgrp in (" & GetLedgerGrpCdStr(ReportFilters.Item(2), False) & "-1))"
             End If
-            If ReportFilters.Item(1) = "ONE" Then SqlStr = SqlStr & " and mastercode3 = " & MasterSrv.MasterName2Code(ReportFilters.Item(3), 11, 0) & ""
+            If ReportFilters.Item(1) = "ONE" Then SqlStr = SqlStr & " and mastercode3 = " & MasterData.MasterName2Code(ReportFilters.Item(3), 11, 0) & ""
             If ReportFilters.Item(1) = "SELECTED" Then SqlStr = SqlStr & " and mastercode3 in (" & AppGlobals.TempSelectedAccount & ")"
-            If ReportFilters.Item(1) = "CATEGORY" Then SqlStr = SqlStr & " and mastercode3 in(select mastercode from mastercategory where catecode in (" & MasterSrv.MasterName2Code(ReportFilters.Item(2), 101, 0) & "))"
+            If ReportFilters.Item(1) = "CATEGORY" Then SqlStr = SqlStr & " and mastercode3 in(select mastercode from mastercategory where catecode in (" & MasterData.MasterName2Code(ReportFilters.Item(2), 101, 0) & "))"
 
             If ReportFilters.Item(4) = "ALL" Then
                 SqlStr = SqlStr & ""
@@ -341,24 +341,24 @@ Partial Public Class ChallanRepModule
                 SqlStr = SqlStr & " and mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & GetLedgerGrpCdStr(ReportFilters.Item(5), False) & "-1))"
             End If
             If ReportFilters.Item(4) = "ONE" Then
-                SqlStr = SqlStr & " and mastercode2 = " & MasterSrv.MasterName2Code(ReportFilters.Item(6), 11, 0) & ""
+                SqlStr = SqlStr & " and mastercode2 = " & MasterData.MasterName2Code(ReportFilters.Item(6), 11, 0) & ""
             End If
             If ReportFilters.Item(4) = "SELECTED" Then
                 SqlStr = SqlStr & " and mastercode2 in (" & AppGlobals.TempSelectedAccount & ")"
             End If
             If ReportFilters.Item(4) = "CATEGORY" Then
-                SqlStr = SqlStr & " and mastercode2 in(select mastercode from mastercategory where catecode in (" & MasterSrv.MasterName2Code(ReportFilters.Item(5), 101, 0) & "))"
+                SqlStr = SqlStr & " and mastercode2 in(select mastercode from mastercategory where catecode in (" & MasterData.MasterName2Code(ReportFilters.Item(5), 101, 0) & "))"
             End If
             If ReportFilters.Item(10) = "ALL" Then SqlStr = SqlStr & ""
-            If ReportFilters.Item(10) = "GROUP" Then SqlStr = SqlStr & " and processid in (select code from master1 as m where m.parentgrp in (" & MasterSrv.MasterName2Code(ReportFilters.Item(11), 207, 0) & "))"
-            If ReportFilters.Item(10) = "ONE" Then SqlStr = SqlStr & " and processid=" & MasterSrv.MasterName2Code(ReportFilters.Item(12), 206, 0) & ""
+            If ReportFilters.Item(10) = "GROUP" Then SqlStr = SqlStr & " and processid in (select code from master1 as m where m.parentgrp in (" & MasterData.MasterName2Code(ReportFilters.Item(11), 207, 0) & "))"
+            If ReportFilters.Item(10) = "ONE" Then SqlStr = SqlStr & " and processid=" & MasterData.MasterName2Code(ReportFilters.Item(12), 206, 0) & ""
 
             ' Item(0) is compared with the all-series label here. Any other value is looked up as
             ' a series name for voucher type 41.
             If ReportFilters.Item(0) = "--All Series--" Then
                 SqlStr = SqlStr & " and Vchcode in (select Vchcode from Tran1 where vchtype = 41 and MatIssRecType " & VchTypeCnd & " and dated>=" & FormatDateValueForSQLite(CDate(ReportFilters.Item(13)), 0, False) & "  and dated<=" & FormatDateValueForSQLite(CDate(ReportFilters.Item(14)), 0, False) & ")"
             Else
-                SqlStr = SqlStr & " and Vchcode in (select Vchcode from Tran1 where vchtype = 41 and MatIssRecType " & VchTypeCnd & " and seriescode = " & MasterSrv.MasterSeriesName2Code(ReportFilters.Item(0), 41) & "   and dated>=" & FormatDateValueForSQLite(CDate(ReportFilters.Item(13)), 0, False) & "  and dated<=" & FormatDateValueForSQLite(CDate(ReportFilters.Item(14)), 0, False) & ")"
+                SqlStr = SqlStr & " and Vchcode in (select Vchcode from Tran1 where vchtype = 41 and MatIssRecType " & VchTypeCnd & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(0), 41) & "   and dated>=" & FormatDateValueForSQLite(CDate(ReportFilters.Item(13)), 0, False) & "  and dated<=" & FormatDateValueForSQLite(CDate(ReportFilters.Item(14)), 0, False) & ")"
             End If
 
             ' Rows sort by date, then voucher number, then voucher code. Lines of one voucher
@@ -366,7 +366,7 @@ Partial Public Class ChallanRepModule
             SqlStr = SqlStr & " ) as v order by dated,vchno,vchcode "
 
             RecordSet = New ADODB.Recordset
-            RecordSet = QueryExec.RunSqlQueryReturn(SqlStr, 1)
+            RecordSet = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
 
             rcnt = 1
 
@@ -460,81 +460,81 @@ Partial Public Class ChallanRepModule
                         Dim Para5 As String = ""
                         If ParaConfig.SrNo = 1 Then
                             If Not IsDBNull(RecordSet.Fields("para1").Value) Then
-                                LineValue(RECIndex) = MasterSrv.MasterParameterCode2Name(RecordSet.Fields("para1").Value)
+                                LineValue(RECIndex) = MasterData.MasterParameterCode2Name(RecordSet.Fields("para1").Value)
                                 Para1 = RecordSet.Fields("para1").Value
                             End If
                             RECIndex = RECIndex + 1
                         ElseIf ParaConfig.SrNo = 2 Then
                             If Not IsDBNull(RecordSet.Fields("para1").Value) Then
-                                LineValue(RECIndex) = MasterSrv.MasterParameterCode2Name(RecordSet.Fields("para1").Value)
+                                LineValue(RECIndex) = MasterData.MasterParameterCode2Name(RecordSet.Fields("para1").Value)
                                 Para1 = RecordSet.Fields("para1").Value
                             End If
                             RECIndex = RECIndex + 1
                             If Not IsDBNull(RecordSet.Fields("para2").Value) Then
-                                LineValue(RECIndex) = MasterSrv.MasterParameterCode2Name(RecordSet.Fields("para2").Value)
+                                LineValue(RECIndex) = MasterData.MasterParameterCode2Name(RecordSet.Fields("para2").Value)
                                 Para2 = RecordSet.Fields("para2").Value
                             End If
                             RECIndex = RECIndex + 1
                         ElseIf ParaConfig.SrNo = 3 Then
                             If Not IsDBNull(RecordSet.Fields("para1").Value) Then
-                                LineValue(RECIndex) = MasterSrv.MasterParameterCode2Name(RecordSet.Fields("para1").Value)
+                                LineValue(RECIndex) = MasterData.MasterParameterCode2Name(RecordSet.Fields("para1").Value)
                                 Para1 = RecordSet.Fields("para1").Value
                             End If
                             RECIndex = RECIndex + 1
                             If Not IsDBNull(RecordSet.Fields("para2").Value) Then
-                                LineValue(RECIndex) = MasterSrv.MasterParameterCode2Name(RecordSet.Fields("para2").Value)
+                                LineValue(RECIndex) = MasterData.MasterParameterCode2Name(RecordSet.Fields("para2").Value)
                                 Para2 = RecordSet.Fields("para2").Value
                             End If
                             RECIndex = RECIndex + 1
                             If Not IsDBNull(RecordSet.Fields("para3").Value) Then
-                                LineValue(RECIndex) = MasterSrv.MasterParameterCode2Name(RecordSet.Fields("para3").Value)
+                                LineValue(RECIndex) = MasterData.MasterParameterCode2Name(RecordSet.Fields("para3").Value)
                                 Para3 = RecordSet.Fields("para3").Value
                             End If
                             RECIndex = RECIndex + 1
                         ElseIf ParaConfig.SrNo = 4 Then
                             If Not IsDBNull(RecordSet.Fields("para1").Value) Then
-                                LineValue(RECIndex) = MasterSrv.MasterParameterCode2Name(RecordSet.Fields("para1").Value)
+                                LineValue(RECIndex) = MasterData.MasterParameterCode2Name(RecordSet.Fields("para1").Value)
                                 Para1 = RecordSet.Fields("para1").Value
                             End If
                             RECIndex = RECIndex + 1
                             If Not IsDBNull(RecordSet.Fields("para2").Value) Then
-                                LineValue(RECIndex) = MasterSrv.MasterParameterCode2Name(RecordSet.Fields("para2").Value)
+                                LineValue(RECIndex) = MasterData.MasterParameterCode2Name(RecordSet.Fields("para2").Value)
                                 Para2 = RecordSet.Fields("para2").Value
                             End If
                             RECIndex = RECIndex + 1
                             If Not IsDBNull(RecordSet.Fields("para3").Value) Then
-                                LineValue(RECIndex) = MasterSrv.MasterParameterCode2Name(RecordSet.Fields("para3").Value)
+                                LineValue(RECIndex) = MasterData.MasterParameterCode2Name(RecordSet.Fields("para3").Value)
                                 Para3 = RecordSet.Fields("para3").Value
                             End If
                             RECIndex = RECIndex + 1
                             If Not IsDBNull(RecordSet.Fields("para4").Value) Then
-                                LineValue(RECIndex) = MasterSrv.MasterParameterCode2Name(RecordSet.Fields("para4").Value)
+                                LineValue(RECIndex) = MasterData.MasterParameterCode2Name(RecordSet.Fields("para4").Value)
                                 Para4 = RecordSet.Fields("para4").Value
                             End If
                             RECIndex = RECIndex + 1
                         ElseIf ParaConfig.SrNo = 5 Then
                             If Not IsDBNull(RecordSet.Fields("para1").Value) Then
-                                LineValue(RECIndex) = MasterSrv.MasterParameterCode2Name(RecordSet.Fields("para1").Value)
+                                LineValue(RECIndex) = MasterData.MasterParameterCode2Name(RecordSet.Fields("para1").Value)
                                 Para1 = RecordSet.Fields("para1").Value
                             End If
                             RECIndex = RECIndex + 1
                             If Not IsDBNull(RecordSet.Fields("para2").Value) Then
-                                LineValue(RECIndex) = MasterSrv.MasterParameterCode2Name(RecordSet.Fields("para2").Value)
+                                LineValue(RECIndex) = MasterData.MasterParameterCode2Name(RecordSet.Fields("para2").Value)
                                 Para2 = RecordSet.Fields("para2").Value
                             End If
                             RECIndex = RECIndex + 1
                             If Not IsDBNull(RecordSet.Fields("para3").Value) Then
-                                LineValue(RECIndex) = MasterSrv.MasterParameterCode2Name(RecordSet.Fields("para3").Value)
+                                LineValue(RECIndex) = MasterData.MasterParameterCode2Name(RecordSet.Fields("para3").Value)
                                 Para3 = RecordSet.Fields("para3").Value
                             End If
                             RECIndex = RECIndex + 1
                             If Not IsDBNull(RecordSet.Fields("para4").Value) Then
-                                LineValue(RECIndex) = MasterSrv.MasterParameterCode2Name(RecordSet.Fields("para4").Value)
+                                LineValue(RECIndex) = MasterData.MasterParameterCode2Name(RecordSet.Fields("para4").Value)
                                 Para4 = RecordSet.Fields("para4").Value
                             End If
                             RECIndex = RECIndex + 1
                             If Not IsDBNull(RecordSet.Fields("para5").Value) Then
-                                LineValue(RECIndex) = MasterSrv.MasterParameterCode2Name(RecordSet.Fields("para5").Value)
+                                LineValue(RECIndex) = MasterData.MasterParameterCode2Name(RecordSet.Fields("para5").Value)
                                 Para5 = RecordSet.Fields("para5").Value
                             End If
                             RECIndex = RECIndex + 1
@@ -599,7 +599,7 @@ Partial Public Class ChallanRepModule
 
                     ' This is tested on the same CompanyConfig flag that added the Process column,
                     ' so cell and column appear together.
-                    If CompanyConfig.EnableProcessManagement Then
+                    If InventorySettings.EnableProcessManagement Then
                         If Not IsDBNull(RecordSet.Fields("Processname").Value) Then LineValue(RECIndex) = RecordSet.Fields("Processname").Value
                         RECIndex = RECIndex + 1
                     End If

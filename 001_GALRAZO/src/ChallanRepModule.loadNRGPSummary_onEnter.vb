@@ -65,12 +65,12 @@ Partial Public Class ChallanRepModule
             pfilter = pfilter & ", v145 as delqty ,v151 as delamt "
             pfilter = pfilter & ",(select matissrectype from tran1 as t where t.vchcode=tran2.vchcode and t.vchtype = 4) as mtissrecty,(select t18 from master1 where code=tran2.mastercode1) as MobileNo"
             pfilter = pfilter & " from tran2 where trantype=1 and vchcode in(select vchcode from tran1 as t where t.matissrectype=5 and t.vchtype = 4 )"
-            pfilter = pfilter & " and vchcode in (select vchcode from tran1 where vchtype = 4 and v1 in (" & MasterSrv.MasterName2Code(ReportFilters(2), 2, 0) & "))"
-            pfilter = pfilter & " and mastercode1 = " & MasterSrv.MasterName2Code(ReportFilters(1), 6, 0)
+            pfilter = pfilter & " and vchcode in (select vchcode from tran1 where vchtype = 4 and v1 in (" & MasterData.MasterName2Code(ReportFilters(2), 2, 0) & "))"
+            pfilter = pfilter & " and mastercode1 = " & MasterData.MasterName2Code(ReportFilters(1), 6, 0)
             If ReportFilters(3) = "--All Series--" Then
                 pfilter = pfilter & ""
             Else
-                pfilter = pfilter & " and seriescode = " & MasterSrv.MasterSeriesName2Code(ReportFilters(3), seriescode) & "  "
+                pfilter = pfilter & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(3), seriescode) & "  "
             End If
             pfilter = pfilter & " and dated >= " & funir(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & funir(CDate(ReportFilters(5)), 0, False) & "  "
 
@@ -90,12 +90,12 @@ Partial Public Class ChallanRepModule
 
             pfilter = pfilter & ",(select matissrectype from tran1 as t where t.vchcode=tran2.vchcode and t.vchtype = 11) as mtissrecty,(select t18 from master1 where code=tran2.mastercode1) as MobileNo"
             pfilter = pfilter & " from tran2 where trantype=1 and vchcode in(select vchcode from tran1 as t where t.matissrectype=5 and t.vchtype = 11 )"
-            pfilter = pfilter & " and vchcode in (select vchcode from tran1 where vchtype = 11 and v1 in (" & MasterSrv.MasterName2Code(ReportFilters(2), 2, 0) & "))"
-            pfilter = pfilter & " and mastercode1 = " & MasterSrv.MasterName2Code(ReportFilters(1), 6, 0)
+            pfilter = pfilter & " and vchcode in (select vchcode from tran1 where vchtype = 11 and v1 in (" & MasterData.MasterName2Code(ReportFilters(2), 2, 0) & "))"
+            pfilter = pfilter & " and mastercode1 = " & MasterData.MasterName2Code(ReportFilters(1), 6, 0)
             If ReportFilters(3) = "--All Series--" Then
                 pfilter = pfilter & ""
             Else
-                pfilter = pfilter & " and seriescode = " & MasterSrv.MasterSeriesName2Code(ReportFilters(3), Discriptioncode) & "  "
+                pfilter = pfilter & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(3), Discriptioncode) & "  "
             End If
 
             pfilter = pfilter & " and dated >= " & funir(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & funir(CDate(ReportFilters(5)), 0, False) & "  "
@@ -112,7 +112,7 @@ Partial Public Class ChallanRepModule
             End If
 
             rs = New ADODB.Recordset
-            rs = DbQuery.RunSqlQueryReturn(pfilter, 1)
+            rs = QueryExecutor.RunSqlQueryReturn(pfilter, 1)
             ReportRowNo = 1
             Do While Not rs.EOF
                 If AppGlobals.reportAbort = True Then

@@ -81,7 +81,7 @@ Partial Public Class ChallanRepModule
 
         If ReportFilters(0) = "ONE" Then
             Sql = Sql & " and vchcode in (select vchcode from tran1 where vchtype=11 and v1 in (" & _
-                        MasterSrv.MasterName2Code(CStr(ReportFilters(2)), 2, 0) & ")"
+                        AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters(2)), 2, 0) & ")"
             Sql = Sql & ")"
 
         ElseIf ReportFilters(0) = "ALL" Then
@@ -98,7 +98,7 @@ Partial Public Class ChallanRepModule
 
         ElseIf ReportFilters(0) = "CATEGORY" Then
             Sql = Sql & " and vchcode in (select vchcode from tran1 where vchtype=11 and  v1 in (select mastercode from mastercategory where catecode=" & _
-                        MasterSrv.MasterName2Code(CStr(ReportFilters(2)), 101, 0) & " )"
+                        AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters(2)), 101, 0) & " )"
             Sql = Sql & ")"
 
         End If
@@ -106,7 +106,7 @@ Partial Public Class ChallanRepModule
         If ReportFilters(3) = "--All Series--" Then
             Sql = Sql & ""
         Else
-            Sql = Sql & " and seriescode = " & MasterSrv.MasterSeriesName2Code(CStr(ReportFilters(3)), 11) & "  "
+            Sql = Sql & " and seriescode = " & AppGlobals.MasterData.MasterSeriesName2Code(CStr(ReportFilters(3)), 11) & "  "
         End If
 
         Sql = Sql & " and dated >= " & FormatSqlDate(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & FormatSqlDate(CDate(ReportFilters(5)), 0, False) & "  "

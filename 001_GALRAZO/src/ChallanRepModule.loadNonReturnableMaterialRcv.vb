@@ -97,7 +97,7 @@ Partial Public Class ChallanRepModule
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy")
             End If
             rs1 = New ADODB.Recordset
-            rs1 = ExecQuery.RunSqlQueryReturn(Qrystr, 1)
+            rs1 = QueryExecutor.RunSqlQueryReturn(Qrystr, 1)
             tmpcnt = 1
             Do While rs1.EOF = False
                 If AppGlobals.reportAbort = True Then
@@ -130,15 +130,15 @@ Partial Public Class ChallanRepModule
                 M = M + 1
                 ArrPrint(M) = rs1.Fields("v145").Value
                 If Len(Trim(Throw_Total_Footer(M))) = 0 Then Throw_Total_Footer(M) = 0
-                Throw_Total_Footer(M) = GetDecimalFromString(CDbl(Throw_Total_Footer(M)) + CDbl(rs1.Fields("v145").Value), CompanySetting.CurrencyDecimalPlace)
+                Throw_Total_Footer(M) = GetDecimalFromString(CDbl(Throw_Total_Footer(M)) + CDbl(rs1.Fields("v145").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                 M = M + 1
                 ArrPrint(M) = Convert.ToString(rs1.Fields("unit").Value)
                 M = M + 1
-                ArrPrint(M) = GetDecimalFromString(rs1.Fields("v151").Value / rs1.Fields("v145").Value, CompanySetting.CurrencyDecimalPlace)
+                ArrPrint(M) = GetDecimalFromString(rs1.Fields("v151").Value / rs1.Fields("v145").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                 M = M + 1
-                ArrPrint(M) = GetDecimalFromString(rs1.Fields("v151").Value, CompanySetting.CurrencyDecimalPlace)
+                ArrPrint(M) = GetDecimalFromString(rs1.Fields("v151").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                 If Len(Trim(Throw_Total_Footer(M))) = 0 Then Throw_Total_Footer(M) = 0
-                Throw_Total_Footer(M) = GetDecimalFromString(CDbl(Throw_Total_Footer(M)) + CDbl(rs1.Fields("v151").Value), CompanySetting.CurrencyDecimalPlace)
+                Throw_Total_Footer(M) = GetDecimalFromString(CDbl(Throw_Total_Footer(M)) + CDbl(rs1.Fields("v151").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                 M = M + 1
                 Call AddInColumns(MastList, ArrPrint, rs1.Fields("vchcode").Value, 1, 1, 1, rs1.Fields("seriesCode").Value)
                 TmpMItem = New System.Windows.Forms.ListViewItem(ArrPrint)

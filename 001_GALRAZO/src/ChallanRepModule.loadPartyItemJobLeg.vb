@@ -114,20 +114,20 @@ Partial Public Class ChallanRepModule
                 ' A blank footer slot is seeded with 0 so that CDbl does not fail on an empty
                 ' string.
                 If Len(Trim(Throw_Total_Footer(mInd))) = 0 Then Throw_Total_Footer(mInd) = 0
-                Throw_Total_Footer(mInd) = AccountDisplay(CDbl(Throw_Total_Footer(mInd)) + CDbl(rsTmp.Fields("QtyIss").Value), gCurrencyInfo.CurrencyDecimalPlace)
+                Throw_Total_Footer(mInd) = AccountDisplay(CDbl(Throw_Total_Footer(mInd)) + CDbl(rsTmp.Fields("QtyIss").Value), DefaultInfoSettings.CurrencyDecimalPlace)
             End If
             mInd = mInd + 1
             If IsDBNull(rsTmp.Fields("OtyAdj").Value) = False Then
                 FieldArr(mInd) = GetQtyString(CStr(rsTmp.Fields("OtyAdj").Value), gProgramSetting.QtyDecimal)
                 OP_Bal = OP_Bal - rsTmp.Fields("OtyAdj").Value
                 If Len(Trim(Throw_Total_Footer(mInd))) = 0 Then Throw_Total_Footer(mInd) = 0
-                Throw_Total_Footer(mInd) = AccountDisplay(CDbl(Throw_Total_Footer(mInd)) + CDbl(rsTmp.Fields("OtyAdj").Value), gCurrencyInfo.CurrencyDecimalPlace)
+                Throw_Total_Footer(mInd) = AccountDisplay(CDbl(Throw_Total_Footer(mInd)) + CDbl(rsTmp.Fields("OtyAdj").Value), DefaultInfoSettings.CurrencyDecimalPlace)
             End If
             mInd = mInd + 1
             If IsDBNull(OP_Bal) = False Then
                 FieldArr(mInd) = GetQtyString(CStr(OP_Bal), gProgramSetting.QtyDecimal)
                 If Len(Trim(Throw_Total_Footer(mInd))) = 0 Then Throw_Total_Footer(mInd) = 0
-                Throw_Total_Footer(mInd) = AccountDisplay(OP_Bal, gCurrencyInfo.CurrencyDecimalPlace)
+                Throw_Total_Footer(mInd) = AccountDisplay(OP_Bal, DefaultInfoSettings.CurrencyDecimalPlace)
             End If
             mInd = mInd + 1
             Call addItemInListView(MastList, FieldArr, 0, 1, 1, 1, 0)

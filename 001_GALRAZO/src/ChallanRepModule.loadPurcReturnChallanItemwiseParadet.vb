@@ -53,16 +53,16 @@ Partial Public Class ChallanRepModule
         clearfooter(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
         ' The item is looked up by the name in filter 2 with master type 6, the same type the unit
         ' subqueries below use for item rows.
-        mpobj = MasterConfigObj.LoadItemGrpMaster(MasterServiceObj.MasterCode2ParGrpCode(MasterServiceObj.MasterName2Code((ReportFilters.Item(2)), 6)))
+        mpobj = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code((ReportFilters.Item(2)), 6)))
         ' A ParameterConfigType of 0 queries itemgrpcode -1. Otherwise the configuration comes
         ' from the parent group of the item named in filter 2.
         If mpobj.ParameterConfigType = 0 Then
             SqlStr = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
         Else
-            SqlStr = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & MasterServiceObj.MasterName2Code((ReportFilters.Item(2)), 6) & ")"
+            SqlStr = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & MasterData.MasterName2Code((ReportFilters.Item(2)), 6) & ")"
         End If
         MainPrmdt = New ADODB.Recordset
-        MainPrmdt = ExecuteQueryObj.RunSqlQueryReturn(SqlStr, 1)
+        MainPrmdt = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
         ' One full pass per parameter configuration row: columns are added and the voucher query
         ' runs again. With no rows the list gets no columns or items and only the final setup
         ' runs.
@@ -264,7 +264,7 @@ Partial Public Class ChallanRepModule
             psqty1 = 0
             If Mainrs IsNot Nothing AndAlso Mainrs.State = ADODB.ObjectStateEnum.adStateOpen Then Mainrs.Close()
             Mainrs = New ADODB.Recordset
-            Mainrs = ExecuteQueryObj.RunSqlQueryReturn(sqlstring, 1)
+            Mainrs = QueryExecutor.RunSqlQueryReturn(sqlstring, 1)
             ' The progress counter restarts at 1 each pass.
             bki = 1
             Do While Mainrs.EOF = False
@@ -351,7 +351,7 @@ Partial Public Class ChallanRepModule
                         itbl(flds) = Trim(Mainrs.Fields("vchno").Value)
                         flds = flds + 1
                     End If
-                    itbl(flds) = MasterServiceObj.Vchtype2ShortName(Mainrs.Fields("vchtype").Value)
+                    itbl(flds) = MasterData.Vchtype2ShortName(Mainrs.Fields("vchtype").Value)
                     flds = flds + 1
                     itbl(flds) = Mainrs.Fields("pname").Value
                     flds = flds + 1
@@ -569,7 +569,7 @@ Partial Public Class ChallanRepModule
                         itbl(flds) = Trim(Mainrs.Fields("vchno").Value)
                         flds = flds + 1
                     End If
-                    itbl(flds) = MasterServiceObj.Vchtype2ShortName(Mainrs.Fields("vchtype").Value)
+                    itbl(flds) = MasterData.Vchtype2ShortName(Mainrs.Fields("vchtype").Value)
                     flds = flds + 1
                     itbl(flds) = Mainrs.Fields("pname").Value
                     flds = flds + 1

@@ -226,7 +226,7 @@ Partial Public Class ChallanRepModule
         AGrandT = 0 : At = 0 : AGrand = 0 : TLaQty = 0
         SGrandT = 0 : St = 0 : SGrand = 0 : TLsQty = 0
         Rs = New ADODB.Recordset
-        Rs = queryService.RunSqlQueryReturn(WhereStr, 1)
+        Rs = QueryExecutor.RunSqlQueryReturn(WhereStr, 1)
         RecCount = 1
         Do While Not Rs.EOF
             ' An abort jumps straight to ReportDone, so Total_Footer is not applied to a partial

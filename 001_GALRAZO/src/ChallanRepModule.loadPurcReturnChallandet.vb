@@ -51,62 +51,62 @@ Partial Public Class ChallanRepModule
                 SqlQry = "select * from(select dated,refcode,refno,duedate,itemcode,mccode,partycode,vchno,vchcode,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series," & _
                                     "(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select " & ReportFilters(6) & " from master1 as m where m.code=vchitemref.itemcode " & _
                                     "and m.mastertype=6)as Iname,(select name from master1 as m where m.code=vchitemref.mccode and m.mastertype=11)as mcname," & _
-                                   " 0 as opqty,(select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4) and ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0 and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterServ.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.mccode=" & MasterServ.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.itemcode=" & MasterServ.MasterName2Code(ReportFilters(7), 6, 0) & ")as qty1," & _
+                                   " 0 as opqty,(select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4) and ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0 and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(7), 6, 0) & ")as qty1," & _
                                    "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
-                SqlQry = SqlQry & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(4) and ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1  and ip.partycode=" & MasterServ.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.mccode=" & MasterServ.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.itemcode=" & MasterServ.MasterName2Code(ReportFilters(7), 6, 0) & ") as amt "
+                SqlQry = SqlQry & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(4) and ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1  and ip.partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(7), 6, 0) & ") as amt "
                 SqlQry = SqlQry & "  from vchitemref where method=1 and rectype in( " & 25 & ") "
                 SqlQry = SqlQry & "  and dated>=" & DateToSql(CDate(ReportFilters(4)), 0, False) & " and dated<=" & DateToSql(CDate(ReportFilters(5)), 0, False) & ""
-                SqlQry = SqlQry & " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(CStr(ReportFilters(0)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(0)), "'", "''") & "') ) and mccode=" & MasterServ.MasterName2Code(ReportFilters(2), 11, 0) & ""
+                SqlQry = SqlQry & " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(CStr(ReportFilters(0)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(0)), "'", "''") & "') ) and mccode=" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ""
                 If ReportFilters(3) = "--All Series--" Then
                     SqlQry = SqlQry & ""
                 Else
-                    SqlQry = SqlQry & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterServ.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
+                    SqlQry = SqlQry & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
                 End If
                 SqlQry = SqlQry & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,mccode,vchtype,partycode) as v "
                 SqlQry = SqlQry & " union all "
                 SqlQry = SqlQry & " select * from(select dated,refcode,refno,duedate,itemcode,mccode,partycode,vchno,vchcode,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series," & _
                                 "(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select " & ReportFilters(6) & " from master1 as m where m.code=vchitemref.itemcode and " & _
                                 "m.mastertype=6)as Iname,(select name from master1 as m where m.code=vchitemref.mccode and m.mastertype=11)as mcname,"
-                SqlQry = SqlQry & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4) and ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0 and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterServ.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.mccode=" & MasterServ.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.itemcode=" & MasterServ.MasterName2Code(ReportFilters(7), 6, 0) & ")as opqty,(select sum(Mainqty) from vchitemref as ip where ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0    and ip.refcode=vchitemref.refcode and ip.method=2 and ip.partycode=" & MasterServ.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterServ.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.mccode=" & MasterServ.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.vchcode=vchitemref.vchcode) as qty1,"
+                SqlQry = SqlQry & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4) and ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0 and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(7), 6, 0) & ")as opqty,(select sum(Mainqty) from vchitemref as ip where ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0    and ip.refcode=vchitemref.refcode and ip.method=2 and ip.partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.vchcode=vchitemref.vchcode) as qty1,"
                 SqlQry = SqlQry & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
-                SqlQry = SqlQry & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(4) and ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterServ.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterServ.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.mccode=" & MasterServ.MasterName2Code(ReportFilters(2), 11, 0) & ") as amt "
+                SqlQry = SqlQry & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(4) and ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ") as amt "
                 SqlQry = SqlQry & "  from vchitemref where method=2 and rectype in( " & 25 & ") and refcode = " & ReportFilters(9) & " "
                 SqlQry = SqlQry & "  and dated>=" & DateToSql(CDate(ReportFilters(4)), 0, False) & " and dated<=" & DateToSql(CDate(ReportFilters(5)), 0, False) & ""
-                SqlQry = SqlQry & " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(CStr(ReportFilters(0)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(0)), "'", "''") & "') ) and mccode=" & MasterServ.MasterName2Code(ReportFilters(2), 11, 0) & ""
+                SqlQry = SqlQry & " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(CStr(ReportFilters(0)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(0)), "'", "''") & "') ) and mccode=" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ""
                 If ReportFilters(3) = "--All Series--" Then
                     SqlQry = SqlQry & ""
                 Else
-                    SqlQry = SqlQry & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterServ.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
+                    SqlQry = SqlQry & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
                 End If
                 SqlQry = SqlQry & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,mccode,vchtype,partycode) as v order by dated,vchno,refcode"
             Else
                 SqlQry = SqlQry & "select * from(select dated,refcode,refno,duedate,itemcode,partycode,vchno,vchcode,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series," & _
                                     "(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select " & ReportFilters(6) & " from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6)as Iname," & _
-                                    " 0 as opqty,(select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4) and ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0 and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterServ.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterServ.MasterName2Code(ReportFilters(7), 6, 0) & ")as qty1," & _
+                                    " 0 as opqty,(select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4) and ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0 and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(7), 6, 0) & ")as qty1," & _
                                     "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
-                SqlQry = SqlQry & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(4) and ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1  and ip.partycode=" & MasterServ.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterServ.MasterName2Code(ReportFilters(7), 6, 0) & ") as amt "
+                SqlQry = SqlQry & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(4) and ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1  and ip.partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(7), 6, 0) & ") as amt "
                 SqlQry = SqlQry & "  from vchitemref where method=1 and rectype in( " & 25 & ") "
                 SqlQry = SqlQry & "  and dated>=" & DateToSql(CDate(ReportFilters(4)), 0, False) & " and dated<=" & DateToSql(CDate(ReportFilters(5)), 0, False) & " and refcode = " & ReportFilters(9) & " "
                 SqlQry = SqlQry & " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(CStr(ReportFilters(0)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(0)), "'", "''") & "') )"
                 If ReportFilters(3) = "--All Series--" Then
                     SqlQry = SqlQry & ""
                 Else
-                    SqlQry = SqlQry & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterServ.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
+                    SqlQry = SqlQry & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
                 End If
                 SqlQry = SqlQry & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,vchtype,partycode) as v "
                 SqlQry = SqlQry & " union all "
                 SqlQry = SqlQry & " select * from(select dated,refcode,refno,duedate,itemcode,partycode,vchno,vchcode,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series," & _
                                 "(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select " & ReportFilters(6) & " from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6)as Iname,"
-                SqlQry = SqlQry & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4) and ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0 and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterServ.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterServ.MasterName2Code(ReportFilters(7), 6, 0) & ")as opqty,(select sum(Mainqty) from vchitemref as ip where ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0    and ip.refcode=vchitemref.refcode and ip.method=2 and ip.partycode=" & MasterServ.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterServ.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.vchcode=vchitemref.vchcode) as qty1,"
+                SqlQry = SqlQry & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4) and ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0 and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(7), 6, 0) & ")as opqty,(select sum(Mainqty) from vchitemref as ip where ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0    and ip.refcode=vchitemref.refcode and ip.method=2 and ip.partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.vchcode=vchitemref.vchcode) as qty1,"
                 SqlQry = SqlQry & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
-                SqlQry = SqlQry & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(4) and ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterServ.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterServ.MasterName2Code(ReportFilters(7), 6, 0) & " ) as amt "
+                SqlQry = SqlQry & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(4) and ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(7), 6, 0) & " ) as amt "
                 SqlQry = SqlQry & "  from vchitemref where method=2 and rectype in( " & 25 & ") and refcode = " & ReportFilters(9) & ""
                 SqlQry = SqlQry & "  and dated>=" & DateToSql(CDate(ReportFilters(4)), 0, False) & " and dated<=" & DateToSql(CDate(ReportFilters(5)), 0, False) & ""
                 SqlQry = SqlQry & " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(CStr(ReportFilters(0)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(0)), "'", "''") & "') )"
                 If ReportFilters(3) = "--All Series--" Then
                     SqlQry = SqlQry & ""
                 Else
-                    SqlQry = SqlQry & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterServ.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
+                    SqlQry = SqlQry & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
                 End If
                 SqlQry = SqlQry & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,vchtype,partycode) as v order by dated,vchno,refcode"
             End If
@@ -122,7 +122,7 @@ Partial Public Class ChallanRepModule
             End If
 
             Dim RS As New Recordset
-            RS = QueryExec.RunSqlQueryReturn(SqlQry, 1)
+            RS = QueryExecutor.RunSqlQueryReturn(SqlQry, 1)
             tmpRowno = 1
             Do While RS.EOF = False
                 If AppGlobals.reportAbort = True Then Exit Do
@@ -137,7 +137,7 @@ Partial Public Class ChallanRepModule
                     NewRow(0) = Format(RS("dated").Value, "dd-MM-yyyy")
                 End If
                 NewRow(1) = VB.Trim(RS("vchno").Value)
-                NewRow(2) = MasterServ.Vchtype2ShortName(RS("vchtype").Value)
+                NewRow(2) = MasterData.Vchtype2ShortName(RS("vchtype").Value)
                 NewRow(3) = RS("pname").Value
                 RowCount = 4
                 NewRow(RowCount) = RS("Iname").Value

@@ -19,7 +19,7 @@ Partial Public Class ChallanRepModule
         If ReportFilters(10) = "Y" Then
             Dim cstrsql As String = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode=-1"
             Dim crecord As New ADODB.Recordset
-            crecord = QueryExec.RunSqlQueryReturn(cstrsql, 1)
+            crecord = QueryExecutor.RunSqlQueryReturn(cstrsql, 1)
             Do While crecord.EOF = False
                 'GenerateColumn
                 MastList.Columns.Add("Date", 100, HorizontalAlignment.Left)
@@ -29,21 +29,21 @@ Partial Public Class ChallanRepModule
                 If ReportFilters(7) = "Y" Then
                     MastList.Columns.Add("Material Centre", 100, HorizontalAlignment.Left)
                 End If
-                If InvSettings.udtInvParameterDet.NumberofParameter = 1 Then
+                If InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
                     MastList.Columns.Add("P1(" & crecord.Fields("p1").Value & ")", 100, HorizontalAlignment.Left)
-                ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 2 Then
+                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
                     MastList.Columns.Add("P1(" & crecord.Fields("p1").Value & ")", 100, HorizontalAlignment.Left)
                     MastList.Columns.Add("P2(" & crecord.Fields("p2").Value & ")", 100, HorizontalAlignment.Left)
-                ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 3 Then
+                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
                     MastList.Columns.Add("P1(" & crecord.Fields("p1").Value & ")", 100, HorizontalAlignment.Left)
                     MastList.Columns.Add("P2(" & crecord.Fields("p2").Value & ")", 100, HorizontalAlignment.Left)
                     MastList.Columns.Add("P3(" & crecord.Fields("p3").Value & ")", 100, HorizontalAlignment.Left)
-                ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 4 Then
+                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
                     MastList.Columns.Add("P1(" & crecord.Fields("p1").Value & ")", 100, HorizontalAlignment.Left)
                     MastList.Columns.Add("P2(" & crecord.Fields("p2").Value & ")", 100, HorizontalAlignment.Left)
                     MastList.Columns.Add("P3(" & crecord.Fields("p3").Value & ")", 100, HorizontalAlignment.Left)
                     MastList.Columns.Add("P4(" & crecord.Fields("p4").Value & ")", 100, HorizontalAlignment.Left)
-                ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 5 Then
+                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
                     MastList.Columns.Add("P1(" & crecord.Fields("p1").Value & ")", 100, HorizontalAlignment.Left)
                     MastList.Columns.Add("P2(" & crecord.Fields("p2").Value & ")", 100, HorizontalAlignment.Left)
                     MastList.Columns.Add("P3(" & crecord.Fields("p3").Value & ")", 100, HorizontalAlignment.Left)
@@ -143,7 +143,7 @@ Partial Public Class ChallanRepModule
                 If ReportFilters(3) = "--All Series--" Then
                     str = str & ""
                 Else
-                    str = str & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterFunc.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
+                    str = str & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
                 End If
                 str = str & " group by itemcode,refcode,refno,vchcode,vchtype,vchno,duedate,dated,bincode,mccode,partycode,para1,para2,para3,para4,para5) as v order by dated,vchcode,vchtype,vchno,refcode"
 
@@ -169,7 +169,7 @@ Partial Public Class ChallanRepModule
                 End If
 
                 Dim TRecord As New ADODB.Recordset
-                TRecord = QueryExec.RunSqlQueryReturn(str, 1)
+                TRecord = QueryExecutor.RunSqlQueryReturn(str, 1)
 
                 loopcnt = 1
                 Do While TRecord.EOF = False
@@ -196,49 +196,49 @@ Partial Public Class ChallanRepModule
                             If ReportFilters(7) = "Y" Then
                                 If IsDBNull(TRecord.Fields("mcname").Value) Then
                                     Items(i) = "" : i = i + 1
-                                    If InvSettings.udtInvParameterDet.NumberofParameter = 1 Then
-                                        Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
-                                    ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 2 Then
-                                        Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
-                                        Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
-                                    ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 3 Then
-                                        Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
-                                        Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
-                                        Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
-                                    ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 4 Then
-                                        Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
-                                        Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
-                                        Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
-                                        Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para4").Value) : i = i + 1
-                                    ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 5 Then
-                                        Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
-                                        Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
-                                        Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
-                                        Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para4").Value) : i = i + 1
-                                        Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para5").Value) : i = i + 1
+                                    If InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
+                                        Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
+                                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
+                                        Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
+                                        Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
+                                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
+                                        Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
+                                        Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
+                                        Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
+                                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
+                                        Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
+                                        Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
+                                        Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
+                                        Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para4").Value) : i = i + 1
+                                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
+                                        Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
+                                        Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
+                                        Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
+                                        Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para4").Value) : i = i + 1
+                                        Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para5").Value) : i = i + 1
                                     End If
-                                    Items(i) = FormatNumberDown(TRecord.Fields("opqty").Value, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                    Items(i) = FormatNumberDown(TRecord.Fields("opqty").Value, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                     Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("opqty").Value), 2) : i = i + 1
                                     If Not IsDBNull(TRecord.Fields("qty1").Value) Then
                                         If TRecord.Fields("qty1").Value > 0 Then
-                                            Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                            Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                             Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("qty1").Value), 2) : i = i + 1
                                         Else
-                                            Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value * -1, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                            Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value * -1, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                             Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("qty1").Value * -1), 2) : i = i + 1
                                         End If
                                     Else
                                         Items(i) = "" : i = i + 1
                                     End If
                                     If TRecord.Fields("clqty").Value >= 0 Then
-                                        Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                        Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                         Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("clqty").Value), 2) : i = i + 1
                                         Items(i) = TRecord.Fields("unit").Value : i = i + 1
                                         If ReportFilters(8) = "Y" Then
                                             Items(i) = MathRound(TRecord.Fields("clamt").Value / TRecord.Fields("opqty").Value, 2) : i = i + 1
                                         End If
                                     Else
-                                        Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value * -1, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                        Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value * -1, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                         Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + (CDbl(TRecord.Fields("clqty").Value * -1)), 2) : i = i + 1
                                         Items(i) = TRecord.Fields("unit").Value : i = i + 1
                                         If ReportFilters(8) = "Y" Then
@@ -257,49 +257,49 @@ Partial Public Class ChallanRepModule
                                 Else
                                     If rstMcCode <> TRecord.Fields("mccode").Value Then
                                         Items(i) = TRecord.Fields("mcname").Value : i = i + 1
-                                        If InvSettings.udtInvParameterDet.NumberofParameter = 1 Then
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
-                                        ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 2 Then
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
-                                        ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 3 Then
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
-                                        ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 4 Then
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para4").Value) : i = i + 1
-                                        ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 5 Then
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para4").Value) : i = i + 1
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para5").Value) : i = i + 1
+                                        If InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
+                                        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
+                                        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
+                                        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para4").Value) : i = i + 1
+                                        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para4").Value) : i = i + 1
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para5").Value) : i = i + 1
                                         End If
-                                        Items(i) = FormatNumberDown(TRecord.Fields("opqty").Value, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                        Items(i) = FormatNumberDown(TRecord.Fields("opqty").Value, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                         Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("opqty").Value), 2) : i = i + 1
                                         If Not IsDBNull(TRecord.Fields("qty1").Value) Then
                                             If TRecord.Fields("qty1").Value > 0 Then
-                                                Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                                Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                                 Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("qty1").Value), 2) : i = i + 1
                                             Else
-                                                Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value * -1, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                                Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value * -1, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                                 Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("qty1").Value * -1), 2) : i = i + 1
                                             End If
                                         Else
                                             Items(i) = "" : i = i + 1
                                         End If
                                         If TRecord.Fields("clqty").Value >= 0 Then
-                                            Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                            Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                             Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("clqty").Value), 2) : i = i + 1
                                             Items(i) = TRecord.Fields("unit").Value : i = i + 1
                                             If ReportFilters(8) = "Y" Then
                                                 Items(i) = MathRound(TRecord.Fields("clamt").Value / TRecord.Fields("opqty").Value, 2) : i = i + 1
                                             End If
                                         Else
-                                            Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value * -1, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                            Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value * -1, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                             Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + (CDbl(TRecord.Fields("clqty").Value * -1)), 2) : i = i + 1
                                             Items(i) = TRecord.Fields("unit").Value : i = i + 1
                                             If ReportFilters(8) = "Y" Then
@@ -317,49 +317,49 @@ Partial Public Class ChallanRepModule
                                         End If
                                     Else
                                         Items(i) = "" : i = i + 1
-                                        If InvSettings.udtInvParameterDet.NumberofParameter = 1 Then
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
-                                        ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 2 Then
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
-                                        ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 3 Then
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
-                                        ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 4 Then
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para4").Value) : i = i + 1
-                                        ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 5 Then
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para4").Value) : i = i + 1
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para5").Value) : i = i + 1
+                                        If InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
+                                        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
+                                        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
+                                        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para4").Value) : i = i + 1
+                                        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para4").Value) : i = i + 1
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para5").Value) : i = i + 1
                                         End If
-                                        Items(i) = FormatNumberDown(TRecord.Fields("opqty").Value, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                        Items(i) = FormatNumberDown(TRecord.Fields("opqty").Value, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                         Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("opqty").Value), 2) : i = i + 1
                                         If Not IsDBNull(TRecord.Fields("qty1").Value) Then
                                             If TRecord.Fields("qty1").Value > 0 Then
-                                                Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                                Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                                 Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("qty1").Value), 2) : i = i + 1
                                             Else
-                                                Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value * -1, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                                Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value * -1, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                                 Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("qty1").Value * -1), 2) : i = i + 1
                                             End If
                                         Else
                                             Items(i) = "" : i = i + 1
                                         End If
                                         If TRecord.Fields("clqty").Value >= 0 Then
-                                            Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                            Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                             Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("clqty").Value), 2) : i = i + 1
                                             Items(i) = TRecord.Fields("unit").Value : i = i + 1
                                             If ReportFilters(8) = "Y" Then
                                                 Items(i) = MathRound(TRecord.Fields("clamt").Value / TRecord.Fields("opqty").Value, 2) : i = i + 1
                                             End If
                                         Else
-                                            Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value * -1, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                            Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value * -1, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                             Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + (CDbl(TRecord.Fields("clqty").Value * -1)), 2) : i = i + 1
                                             Items(i) = TRecord.Fields("unit").Value : i = i + 1
                                             If ReportFilters(8) = "Y" Then
@@ -380,49 +380,49 @@ Partial Public Class ChallanRepModule
                                 End If
 
                             Else
-                                If InvSettings.udtInvParameterDet.NumberofParameter = 1 Then
-                                    Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
-                                ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 2 Then
-                                    Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
-                                    Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
-                                ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 3 Then
-                                    Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
-                                    Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
-                                    Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
-                                ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 4 Then
-                                    Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
-                                    Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
-                                    Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
-                                    Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para4").Value) : i = i + 1
-                                ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 5 Then
-                                    Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
-                                    Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
-                                    Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
-                                    Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para4").Value) : i = i + 1
-                                    Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para5").Value) : i = i + 1
+                                If InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
+                                    Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
+                                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
+                                    Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
+                                    Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
+                                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
+                                    Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
+                                    Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
+                                    Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
+                                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
+                                    Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
+                                    Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
+                                    Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
+                                    Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para4").Value) : i = i + 1
+                                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
+                                    Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
+                                    Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
+                                    Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
+                                    Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para4").Value) : i = i + 1
+                                    Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para5").Value) : i = i + 1
                                 End If
-                                Items(i) = FormatNumberDown(TRecord.Fields("opqty").Value, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                Items(i) = FormatNumberDown(TRecord.Fields("opqty").Value, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                 Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("opqty").Value), 2) : i = i + 1
                                 If Not IsDBNull(TRecord.Fields("qty1").Value) Then
                                     If TRecord.Fields("qty1").Value > 0 Then
-                                        Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                        Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                         Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("qty1").Value), 2) : i = i + 1
                                     Else
-                                        Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value * -1, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                        Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value * -1, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                         Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("qty1").Value * -1), 2) : i = i + 1
                                     End If
                                 Else
                                     Items(i) = "" : i = i + 1
                                 End If
                                 If TRecord.Fields("clqty").Value >= 0 Then
-                                    Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                    Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                     Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("clqty").Value), 2) : i = i + 1
                                     Items(i) = TRecord.Fields("unit").Value : i = i + 1
                                     If ReportFilters(8) = "Y" Then
                                         Items(i) = MathRound(TRecord.Fields("clamt").Value / TRecord.Fields("opqty").Value, 2) : i = i + 1
                                     End If
                                 Else
-                                    Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value * -1, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                    Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value * -1, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                     Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + (CDbl(TRecord.Fields("clqty").Value * -1)), 2) : i = i + 1
                                     Items(i) = TRecord.Fields("unit").Value : i = i + 1
                                     If ReportFilters(8) = "Y" Then
@@ -477,49 +477,49 @@ Partial Public Class ChallanRepModule
                             If ReportFilters(7) = "Y" Then
                                 If IsDBNull(TRecord.Fields("mcname").Value) Then
                                     Items(i) = "" : i = i + 1
-                                    If InvSettings.udtInvParameterDet.NumberofParameter = 1 Then
-                                        Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
-                                    ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 2 Then
-                                        Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
-                                        Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
-                                    ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 3 Then
-                                        Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
-                                        Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
-                                        Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
-                                    ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 4 Then
-                                        Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
-                                        Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
-                                        Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
-                                        Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para4").Value) : i = i + 1
-                                    ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 5 Then
-                                        Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
-                                        Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
-                                        Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
-                                        Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para4").Value) : i = i + 1
-                                        Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para5").Value) : i = i + 1
+                                    If InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
+                                        Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
+                                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
+                                        Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
+                                        Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
+                                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
+                                        Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
+                                        Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
+                                        Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
+                                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
+                                        Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
+                                        Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
+                                        Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
+                                        Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para4").Value) : i = i + 1
+                                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
+                                        Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
+                                        Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
+                                        Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
+                                        Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para4").Value) : i = i + 1
+                                        Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para5").Value) : i = i + 1
                                     End If
-                                    Items(i) = FormatNumberDown(TRecord.Fields("opqty").Value, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                    Items(i) = FormatNumberDown(TRecord.Fields("opqty").Value, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                     Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("opqty").Value), 2) : i = i + 1
                                     If Not IsDBNull(TRecord.Fields("qty1").Value) Then
                                         If TRecord.Fields("qty1").Value > 0 Then
-                                            Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                            Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                             Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("qty1").Value), 2) : i = i + 1
                                         Else
-                                            Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value * -1, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                            Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value * -1, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                             Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("qty1").Value * -1), 2) : i = i + 1
                                         End If
                                     Else
                                         Items(i) = "" : i = i + 1
                                     End If
                                     If TRecord.Fields("clqty").Value >= 0 Then
-                                        Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                        Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                         Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("clqty").Value), 2) : i = i + 1
                                         Items(i) = TRecord.Fields("unit").Value : i = i + 1
                                         If ReportFilters(8) = "Y" Then
                                             Items(i) = MathRound(TRecord.Fields("clamt").Value / TRecord.Fields("opqty").Value, 2) : i = i + 1
                                         End If
                                     Else
-                                        Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value * -1, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                        Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value * -1, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                         Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + (CDbl(TRecord.Fields("clqty").Value * -1)), 2) : i = i + 1
                                         Items(i) = TRecord.Fields("unit").Value : i = i + 1
                                         If ReportFilters(8) = "Y" Then
@@ -538,49 +538,49 @@ Partial Public Class ChallanRepModule
                                 Else
                                     If rstMcCode <> TRecord.Fields("mccode").Value Then
                                         Items(i) = TRecord.Fields("mcname").Value : i = i + 1
-                                        If InvSettings.udtInvParameterDet.NumberofParameter = 1 Then
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
-                                        ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 2 Then
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
-                                        ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 3 Then
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
-                                        ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 4 Then
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para4").Value) : i = i + 1
-                                        ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 5 Then
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para4").Value) : i = i + 1
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para5").Value) : i = i + 1
+                                        If InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
+                                        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
+                                        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
+                                        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para4").Value) : i = i + 1
+                                        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para4").Value) : i = i + 1
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para5").Value) : i = i + 1
                                         End If
-                                        Items(i) = FormatNumberDown(TRecord.Fields("opqty").Value, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                        Items(i) = FormatNumberDown(TRecord.Fields("opqty").Value, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                         Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("opqty").Value), 2) : i = i + 1
                                         If Not IsDBNull(TRecord.Fields("qty1").Value) Then
                                             If TRecord.Fields("qty1").Value > 0 Then
-                                                Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                                Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                                 Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("qty1").Value), 2) : i = i + 1
                                             Else
-                                                Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value * -1, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                                Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value * -1, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                                 Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("qty1").Value * -1), 2) : i = i + 1
                                             End If
                                         Else
                                             Items(i) = "" : i = i + 1
                                         End If
                                         If TRecord.Fields("clqty").Value >= 0 Then
-                                            Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                            Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                             Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("clqty").Value), 2) : i = i + 1
                                             Items(i) = TRecord.Fields("unit").Value : i = i + 1
                                             If ReportFilters(8) = "Y" Then
                                                 Items(i) = MathRound(TRecord.Fields("clamt").Value / TRecord.Fields("opqty").Value, 2) : i = i + 1
                                             End If
                                         Else
-                                            Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value * -1, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                            Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value * -1, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                             Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + (CDbl(TRecord.Fields("clqty").Value * -1)), 2) : i = i + 1
                                             Items(i) = TRecord.Fields("unit").Value : i = i + 1
                                             If ReportFilters(8) = "Y" Then
@@ -598,49 +598,49 @@ Partial Public Class ChallanRepModule
                                         End If
                                     Else
                                         Items(i) = "" : i = i + 1
-                                        If InvSettings.udtInvParameterDet.NumberofParameter = 1 Then
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
-                                        ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 2 Then
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
-                                        ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 3 Then
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
-                                        ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 4 Then
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para4").Value) : i = i + 1
-                                        ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 5 Then
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para4").Value) : i = i + 1
-                                            Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para5").Value) : i = i + 1
+                                        If InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
+                                        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
+                                        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
+                                        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para4").Value) : i = i + 1
+                                        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para4").Value) : i = i + 1
+                                            Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para5").Value) : i = i + 1
                                         End If
-                                        Items(i) = FormatNumberDown(TRecord.Fields("opqty").Value, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                        Items(i) = FormatNumberDown(TRecord.Fields("opqty").Value, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                         Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("opqty").Value), 2) : i = i + 1
                                         If Not IsDBNull(TRecord.Fields("qty1").Value) Then
                                             If TRecord.Fields("qty1").Value > 0 Then
-                                                Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                                Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                                 Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("qty1").Value), 2) : i = i + 1
                                             Else
-                                                Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value * -1, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                                Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value * -1, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                                 Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("qty1").Value * -1), 2) : i = i + 1
                                             End If
                                         Else
                                             Items(i) = "" : i = i + 1
                                         End If
                                         If TRecord.Fields("clqty").Value >= 0 Then
-                                            Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                            Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                             Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("clqty").Value), 2) : i = i + 1
                                             Items(i) = TRecord.Fields("unit").Value : i = i + 1
                                             If ReportFilters(8) = "Y" Then
                                                 Items(i) = MathRound(TRecord.Fields("clamt").Value / TRecord.Fields("opqty").Value, 2) : i = i + 1
                                             End If
                                         Else
-                                            Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value * -1, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                            Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value * -1, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                             Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + (CDbl(TRecord.Fields("clqty").Value * -1)), 2) : i = i + 1
                                             Items(i) = TRecord.Fields("unit").Value : i = i + 1
                                             If ReportFilters(8) = "Y" Then
@@ -659,49 +659,49 @@ Partial Public Class ChallanRepModule
                                     End If
                                 End If
                             Else
-                                If InvSettings.udtInvParameterDet.NumberofParameter = 1 Then
-                                    Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
-                                ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 2 Then
-                                    Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
-                                    Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
-                                ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 3 Then
-                                    Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
-                                    Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
-                                    Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
-                                ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 4 Then
-                                    Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
-                                    Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
-                                    Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
-                                    Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para4").Value) : i = i + 1
-                                ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 5 Then
-                                    Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
-                                    Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
-                                    Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
-                                    Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para4").Value) : i = i + 1
-                                    Items(i) = MasterFunc.MasterParameterCode2Name(TRecord.Fields("para5").Value) : i = i + 1
+                                If InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
+                                    Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
+                                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
+                                    Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
+                                    Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
+                                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
+                                    Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
+                                    Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
+                                    Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
+                                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
+                                    Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
+                                    Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
+                                    Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
+                                    Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para4").Value) : i = i + 1
+                                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
+                                    Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para1").Value) : i = i + 1
+                                    Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para2").Value) : i = i + 1
+                                    Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para3").Value) : i = i + 1
+                                    Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para4").Value) : i = i + 1
+                                    Items(i) = MasterData.MasterParameterCode2Name(TRecord.Fields("para5").Value) : i = i + 1
                                 End If
-                                Items(i) = FormatNumberDown(TRecord.Fields("opqty").Value, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                Items(i) = FormatNumberDown(TRecord.Fields("opqty").Value, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                 Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("opqty").Value), 2) : i = i + 1
                                 If Not IsDBNull(TRecord.Fields("qty1").Value) Then
                                     If TRecord.Fields("qty1").Value > 0 Then
-                                        Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                        Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                         Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("qty1").Value), 2) : i = i + 1
                                     Else
-                                        Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value * -1, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                        Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value * -1, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                         Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("qty1").Value * -1), 2) : i = i + 1
                                     End If
                                 Else
                                     Items(i) = "" : i = i + 1
                                 End If
                                 If TRecord.Fields("clqty").Value >= 0 Then
-                                    Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                    Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                     Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("clqty").Value), 2) : i = i + 1
                                     Items(i) = TRecord.Fields("unit").Value : i = i + 1
                                     If ReportFilters(8) = "Y" Then
                                         Items(i) = MathRound(TRecord.Fields("clamt").Value / TRecord.Fields("opqty").Value, 2) : i = i + 1
                                     End If
                                 Else
-                                    Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value * -1, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                    Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value * -1, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                     Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + (CDbl(TRecord.Fields("clqty").Value * -1)), 2) : i = i + 1
                                     Items(i) = TRecord.Fields("unit").Value : i = i + 1
                                     If ReportFilters(8) = "Y" Then
@@ -740,12 +740,12 @@ Partial Public Class ChallanRepModule
                     If Not IsDBNull(TRecord.Fields("qty1").Value) Then
                         If ReportFilters(9) = "Y" Then
                             Items(i) = Format(TRecord.Fields("adjdate").Value, "dd-MM-yyyy") : i = i + 1
-                            Items(i) = Trim(TRecord.Fields("adjvchno").Value) & "/" & MasterFunc.Vchtype2ShortName(TRecord.Fields("adjvchtype").Value) : i = i + 1
+                            Items(i) = Trim(TRecord.Fields("adjvchno").Value) & "/" & MasterData.Vchtype2ShortName(TRecord.Fields("adjvchtype").Value) : i = i + 1
                             If TRecord.Fields("qty1").Value > 0 Then
-                                Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                 Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("qty1").Value), 2) : i = i + 1
                             Else
-                                Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value * -1, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value * -1, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                 Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("qty1").Value * -1), 2) : i = i + 1
                             End If
                             If ReportFilters(8) = "Y" Then
@@ -875,7 +875,7 @@ Partial Public Class ChallanRepModule
             If ReportFilters(3) = "--All Series--" Then
                 str = str & ""
             Else
-                str = str & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterFunc.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
+                str = str & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
             End If
             str = str & " group by itemcode,refcode,refno,vchcode,vchtype,vchno,duedate,dated,bincode,mccode,partycode) as v order by dated,Iname,refcode"
 
@@ -901,7 +901,7 @@ Partial Public Class ChallanRepModule
             End If
 
             Dim TRecord As New ADODB.Recordset
-            TRecord = QueryExec.RunSqlQueryReturn(str, 1)
+            TRecord = QueryExecutor.RunSqlQueryReturn(str, 1)
 
             loopcnt = 1
             Do While TRecord.EOF = False
@@ -933,28 +933,28 @@ Partial Public Class ChallanRepModule
                             Else
                                 If rstMcCode <> TRecord.Fields("mccode").Value Or rstItemCode <> TRecord.Fields("itemcode").Value Or rstRefCode <> TRecord.Fields("refcode").Value Then
                                     Items(i) = TRecord.Fields("mcname").Value : i = i + 1
-                                    Items(i) = FormatNumberDown(TRecord.Fields("opqty").Value, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                    Items(i) = FormatNumberDown(TRecord.Fields("opqty").Value, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                     Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("opqty").Value), 2) : i = i + 1
                                     If Not IsDBNull(TRecord.Fields("qty1").Value) Then
                                         If TRecord.Fields("qty1").Value > 0 Then
-                                            Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                            Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                             Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("qty1").Value), 2) : i = i + 1
                                         Else
-                                            Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value * -1, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                            Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value * -1, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                             Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("qty1").Value * -1), 2) : i = i + 1
                                         End If
                                     Else
                                         Items(i) = "" : i = i + 1
                                     End If
                                     If TRecord.Fields("clqty").Value >= 0 Then
-                                        Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                        Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                         Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("clqty").Value), 2) : i = i + 1
                                         Items(i) = TRecord.Fields("unit").Value : i = i + 1
                                         If ReportFilters(8) = "Y" Then
                                             Items(i) = MathRound(TRecord.Fields("clamt").Value / TRecord.Fields("opqty").Value, 2) : i = i + 1
                                         End If
                                     Else
-                                        Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value * -1, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                        Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value * -1, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                         Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + (CDbl(TRecord.Fields("clqty").Value * -1)), 2) : i = i + 1
                                         Items(i) = TRecord.Fields("unit").Value : i = i + 1
                                         If ReportFilters(8) = "Y" Then
@@ -983,28 +983,28 @@ Partial Public Class ChallanRepModule
                                 End If
                             End If
                         Else
-                            Items(i) = FormatNumberDown(TRecord.Fields("opqty").Value, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                            Items(i) = FormatNumberDown(TRecord.Fields("opqty").Value, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                             Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("opqty").Value), 2) : i = i + 1
                             If Not IsDBNull(TRecord.Fields("qty1").Value) Then
                                 If TRecord.Fields("qty1").Value > 0 Then
-                                    Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                    Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                     Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("qty1").Value), 2) : i = i + 1
                                 Else
-                                    Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value * -1, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                    Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value * -1, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                     Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("qty1").Value * -1), 2) : i = i + 1
                                 End If
                             Else
                                 Items(i) = "" : i = i + 1
                             End If
                             If TRecord.Fields("clqty").Value >= 0 Then
-                                Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                 Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("clqty").Value), 2) : i = i + 1
                                 Items(i) = TRecord.Fields("unit").Value : i = i + 1
                                 If ReportFilters(8) = "Y" Then
                                     Items(i) = MathRound(TRecord.Fields("clamt").Value / TRecord.Fields("opqty").Value, 2) : i = i + 1
                                 End If
                             Else
-                                Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value * -1, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value * -1, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                 Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + (CDbl(TRecord.Fields("clqty").Value * -1)), 2) : i = i + 1
                                 Items(i) = TRecord.Fields("unit").Value : i = i + 1
                                 If ReportFilters(8) = "Y" Then
@@ -1061,28 +1061,28 @@ Partial Public Class ChallanRepModule
                             Else
                                 If rstMcCode <> TRecord.Fields("mccode").Value Or rstItemCode <> TRecord.Fields("itemcode").Value Or rstRefCode <> TRecord.Fields("refcode").Value Then
                                     Items(i) = TRecord.Fields("mcname").Value : i = i + 1
-                                    Items(i) = FormatNumberDown(TRecord.Fields("opqty").Value, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                    Items(i) = FormatNumberDown(TRecord.Fields("opqty").Value, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                     Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("opqty").Value), 2) : i = i + 1
                                     If Not IsDBNull(TRecord.Fields("qty1").Value) Then
                                         If TRecord.Fields("qty1").Value > 0 Then
-                                            Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                            Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                             Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("qty1").Value), 2) : i = i + 1
                                         Else
-                                            Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value * -1, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                            Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value * -1, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                             Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("qty1").Value * -1), 2) : i = i + 1
                                         End If
                                     Else
                                         Items(i) = "" : i = i + 1
                                     End If
                                     If TRecord.Fields("clqty").Value >= 0 Then
-                                        Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                        Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                         Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("clqty").Value), 2) : i = i + 1
                                         Items(i) = TRecord.Fields("unit").Value : i = i + 1
                                         If ReportFilters(8) = "Y" Then
                                             Items(i) = MathRound(TRecord.Fields("clamt").Value / TRecord.Fields("opqty").Value, 2) : i = i + 1
                                         End If
                                     Else
-                                        Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value * -1, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                        Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value * -1, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                         Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + (CDbl(TRecord.Fields("clqty").Value * -1)), 2) : i = i + 1
                                         Items(i) = TRecord.Fields("unit").Value : i = i + 1
                                         If ReportFilters(8) = "Y" Then
@@ -1111,28 +1111,28 @@ Partial Public Class ChallanRepModule
                                 End If
                             End If
                         Else
-                            Items(i) = FormatNumberDown(TRecord.Fields("opqty").Value, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                            Items(i) = FormatNumberDown(TRecord.Fields("opqty").Value, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                             Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("opqty").Value), 2) : i = i + 1
                             If Not IsDBNull(TRecord.Fields("qty1").Value) Then
                                 If TRecord.Fields("qty1").Value > 0 Then
-                                    Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                    Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                     Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("qty1").Value), 2) : i = i + 1
                                 Else
-                                    Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value * -1, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                    Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value * -1, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                     Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("qty1").Value * -1), 2) : i = i + 1
                                 End If
                             Else
                                 Items(i) = "" : i = i + 1
                             End If
                             If TRecord.Fields("clqty").Value >= 0 Then
-                                Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                 Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("clqty").Value), 2) : i = i + 1
                                 Items(i) = TRecord.Fields("unit").Value : i = i + 1
                                 If ReportFilters(8) = "Y" Then
                                     Items(i) = MathRound(TRecord.Fields("clamt").Value / TRecord.Fields("opqty").Value, 2) : i = i + 1
                                 End If
                             Else
-                                Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value * -1, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                                Items(i) = FormatNumberDown(TRecord.Fields("clqty").Value * -1, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                                 Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + (CDbl(TRecord.Fields("clqty").Value * -1)), 2) : i = i + 1
                                 Items(i) = TRecord.Fields("unit").Value : i = i + 1
                                 If ReportFilters(8) = "Y" Then
@@ -1171,12 +1171,12 @@ Partial Public Class ChallanRepModule
                 If Not IsDBNull(TRecord.Fields("qty1").Value) Then
                     If ReportFilters(9) = "Y" Then
                         Items(i) = Format(TRecord.Fields("adjdate").Value, "dd-MM-yyyy") : i = i + 1
-                        Items(i) = Trim(TRecord.Fields("adjvchno").Value) & "/" & MasterFunc.Vchtype2ShortName(TRecord.Fields("adjvchtype").Value) : i = i + 1
+                        Items(i) = Trim(TRecord.Fields("adjvchno").Value) & "/" & MasterData.Vchtype2ShortName(TRecord.Fields("adjvchtype").Value) : i = i + 1
                         If TRecord.Fields("qty1").Value > 0 Then
-                            Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                            Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                             Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("qty1").Value), 2) : i = i + 1
                         Else
-                            Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value * -1, InvSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
+                            Items(i) = FormatNumberDown(TRecord.Fields("qty1").Value * -1, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                             Throw_Total_Footer(i) = MathRound(Throw_Total_Footer(i) + CDbl(TRecord.Fields("qty1").Value * -1), 2) : i = i + 1
                         End If
                         If ReportFilters(8) = "Y" Then

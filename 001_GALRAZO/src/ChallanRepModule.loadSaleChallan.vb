@@ -33,9 +33,9 @@ Partial Public Class ChallanRepModule
 
             'Execute Query on the basis of filters
             If ReportFilters(0) = "ONE" Then
-                Lcode = MasterSrv.MasterCode2ParGrpCode(MasterSrv.MasterName2Code(ReportFilters(2), 6, 0))
+                Lcode = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6, 0))
             ElseIf ReportFilters(0) = "GROUP" Then
-                Lcode = MasterSrv.MasterName2Code(ReportFilters(1), 5, 0)
+                Lcode = MasterData.MasterName2Code(ReportFilters(1), 5, 0)
             End If
             Dim master_itemgrp As New udtMasterItemGrp
 
@@ -43,7 +43,7 @@ Partial Public Class ChallanRepModule
             If master_itemgrp.ParameterConfigType = 0 Then
                 Lcode = -1
             End If
-            ConfigPara = ConfigSrv.LoadConfigParameter(Lcode)
+            ConfigPara = Configuration.LoadConfigParameter(Lcode)
 
             If ConfigPara.SrNo = 1 Then
                 Para1 = True
@@ -307,13 +307,13 @@ Partial Public Class ChallanRepModule
 
             If ReportFilters(3) = "--All Series--" Then
             Else
-                tQString += " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterSrv.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
+                tQString += " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
             End If
 
             tQString += " group by itemcode,refcode,refno,vchcode,vchtype,vchno,duedate,dated,bincode,mccode,partycode,para1,para2,para3,para4,para5,para6,para7,para8,para9,para10,para11,para12) as v order by dated,vchcode,vchtype,vchno,refcode"
 
             rsChallan = New Recordset
-            rsChallan = QueryExec.RunSqlQueryReturn(tQString, 1)
+            rsChallan = QueryExecutor.RunSqlQueryReturn(tQString, 1)
 
             tmpRecCnt = 1
 
@@ -396,7 +396,7 @@ Partial Public Class ChallanRepModule
                             p1 = rsChallan.Fields("para1").Value
                         End If
                         If Not (IsDBNull(rsChallan.Fields("Para1").Value)) Then
-                            Lvw(srno) = MasterSrv.MasterParameterCode2Name(rsChallan.Fields("para1").Value)
+                            Lvw(srno) = MasterData.MasterParameterCode2Name(rsChallan.Fields("para1").Value)
                         End If
 
                         srno = srno + 1
@@ -406,7 +406,7 @@ Partial Public Class ChallanRepModule
                             p2 = (rsChallan.Fields("Para2").Value)
                         End If
                         If Not (IsDBNull(rsChallan.Fields("Para2").Value)) Then
-                            Lvw(srno) = MasterSrv.MasterParameterCode2Name(rsChallan.Fields("Para2").Value)
+                            Lvw(srno) = MasterData.MasterParameterCode2Name(rsChallan.Fields("Para2").Value)
                         End If
                         srno = srno + 1
                     End If
@@ -416,7 +416,7 @@ Partial Public Class ChallanRepModule
                         End If
 
                         If Not (IsDBNull(rsChallan.Fields("Para3").Value)) Then
-                            Lvw(srno) = MasterSrv.MasterParameterCode2Name(rsChallan.Fields("Para3").Value)
+                            Lvw(srno) = MasterData.MasterParameterCode2Name(rsChallan.Fields("Para3").Value)
                         End If
 
                         srno = srno + 1
@@ -427,7 +427,7 @@ Partial Public Class ChallanRepModule
                             p4 = (rsChallan.Fields("Para4").Value)
                         End If
                         If Not (IsDBNull(rsChallan.Fields("Para4").Value)) Then
-                            Lvw(srno) = MasterSrv.MasterParameterCode2Name(rsChallan.Fields("Para4").Value)
+                            Lvw(srno) = MasterData.MasterParameterCode2Name(rsChallan.Fields("Para4").Value)
                         End If
 
                         srno = srno + 1
@@ -438,7 +438,7 @@ Partial Public Class ChallanRepModule
                             p5 = (rsChallan.Fields("Para5").Value)
                         End If
                         If Not (IsDBNull(rsChallan.Fields("Para5").Value)) Then
-                            Lvw(srno) = MasterSrv.MasterParameterCode2Name(rsChallan.Fields("Para5").Value)
+                            Lvw(srno) = MasterData.MasterParameterCode2Name(rsChallan.Fields("Para5").Value)
                         End If
 
                         srno = srno + 1
@@ -449,7 +449,7 @@ Partial Public Class ChallanRepModule
                             p6 = (rsChallan.Fields("Para6").Value)
                         End If
                         If Not (IsDBNull(rsChallan.Fields("Para6").Value)) Then
-                            Lvw(srno) = MasterSrv.MasterParameterCode2Name(rsChallan.Fields("Para6").Value)
+                            Lvw(srno) = MasterData.MasterParameterCode2Name(rsChallan.Fields("Para6").Value)
                         End If
 
                         srno = srno + 1
@@ -460,7 +460,7 @@ Partial Public Class ChallanRepModule
                             p7 = (rsChallan.Fields("Para7").Value)
                         End If
                         If Not (IsDBNull(rsChallan.Fields("Para7").Value)) Then
-                            Lvw(srno) = MasterSrv.MasterParameterCode2Name(rsChallan.Fields("Para7").Value)
+                            Lvw(srno) = MasterData.MasterParameterCode2Name(rsChallan.Fields("Para7").Value)
                         End If
 
                         srno = srno + 1
@@ -471,7 +471,7 @@ Partial Public Class ChallanRepModule
                             p8 = (rsChallan.Fields("Para8").Value)
                         End If
                         If Not (IsDBNull(rsChallan.Fields("Para8").Value)) Then
-                            Lvw(srno) = MasterSrv.MasterParameterCode2Name(rsChallan.Fields("Para8").Value)
+                            Lvw(srno) = MasterData.MasterParameterCode2Name(rsChallan.Fields("Para8").Value)
                         End If
 
                         srno = srno + 1
@@ -482,7 +482,7 @@ Partial Public Class ChallanRepModule
                             p9 = (rsChallan.Fields("Para9").Value)
                         End If
                         If Not (IsDBNull(rsChallan.Fields("Para9").Value)) Then
-                            Lvw(srno) = MasterSrv.MasterParameterCode2Name(rsChallan.Fields("Para9").Value)
+                            Lvw(srno) = MasterData.MasterParameterCode2Name(rsChallan.Fields("Para9").Value)
                         End If
 
                         srno = srno + 1
@@ -493,7 +493,7 @@ Partial Public Class ChallanRepModule
                             p10 = (rsChallan.Fields("Para10").Value)
                         End If
                         If Not (IsDBNull(rsChallan.Fields("Para10").Value)) Then
-                            Lvw(srno) = MasterSrv.MasterParameterCode2Name(rsChallan.Fields("Para10").Value)
+                            Lvw(srno) = MasterData.MasterParameterCode2Name(rsChallan.Fields("Para10").Value)
                         End If
 
                         srno = srno + 1
@@ -504,7 +504,7 @@ Partial Public Class ChallanRepModule
                             p11 = (rsChallan.Fields("Para11").Value)
                         End If
                         If Not (IsDBNull(rsChallan.Fields("Para11").Value)) Then
-                            Lvw(srno) = MasterSrv.MasterParameterCode2Name(rsChallan.Fields("Para11").Value)
+                            Lvw(srno) = MasterData.MasterParameterCode2Name(rsChallan.Fields("Para11").Value)
                         End If
 
                         srno = srno + 1
@@ -515,7 +515,7 @@ Partial Public Class ChallanRepModule
                             p12 = (rsChallan.Fields("Para12").Value)
                         End If
                         If Not (IsDBNull(rsChallan.Fields("Para12").Value)) Then
-                            Lvw(srno) = MasterSrv.MasterParameterCode2Name(rsChallan.Fields("Para12").Value)
+                            Lvw(srno) = MasterData.MasterParameterCode2Name(rsChallan.Fields("Para12").Value)
 
                         End If
 
@@ -597,7 +597,7 @@ Partial Public Class ChallanRepModule
                 If ReportFilters(9) = "Y" Then
                     Dim strgcode As String = "     select vchno as adjvchno,vchcode as adjvchcode,vchtype as adjvchtype,dated as adjdated,mainqty as adjqty,amount as adjamt,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series from vchitemref where method=2 and rectype=8 and refcode=" & rsChallan.Fields("refcode").Value & ""
                     Dim rssale As New Recordset
-                    rssale = QueryExec.RunSqlQueryReturn(strgcode, 1)
+                    rssale = QueryExecutor.RunSqlQueryReturn(strgcode, 1)
                     While (Not rssale.EOF)
                         If AppGlobals.reportAbort = True Then
                             rssale.Close()
@@ -745,7 +745,7 @@ Partial Public Class ChallanRepModule
 
                         Lvw(srno) = bill_dgn
                         srno = srno + 1
-                        Lvw(srno) = Trim(bill_adjdoc) & "/" & MasterSrv.Vchtype2ShortName(doc_new)
+                        Lvw(srno) = Trim(bill_adjdoc) & "/" & MasterData.Vchtype2ShortName(doc_new)
                         srno = srno + 1
                         Lvw(srno) = GetFormattedStringForNumbers(Adjqty * -1, ResultantCurrRec.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(srno))) = 0 Then

@@ -41,7 +41,7 @@ Partial Public Class ChallanRepModule
 
                 StrSQL = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode=-1"
                 ParaRs = New Recordset
-                ParaRs = gDBW.RunSqlQueryReturn(StrSQL, 1)
+                ParaRs = QueryExecutor.RunSqlQueryReturn(StrSQL, 1)
 
                 Do While (Not ParaRs.EOF)
                     MastList.Columns.Add("Date", 100, HorizontalAlignment.Left)
@@ -50,21 +50,21 @@ Partial Public Class ChallanRepModule
                     MastList.Columns.Add("Item Details", 330, HorizontalAlignment.Left)
 
                     If ReportFilters(7) = "Y" Then MastList.Columns.Add("Material Centre", 100, HorizontalAlignment.Left)
-                    If gConfig.udtInvParameterDet.NumberofParameter = 1 Then
+                    If InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
                         MastList.Columns.Add("P1(" & ParaRs.Fields("p1").Value & ")", 100, HorizontalAlignment.Left)
-                    ElseIf gConfig.udtInvParameterDet.NumberofParameter = 2 Then
+                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
                         MastList.Columns.Add("P1(" & ParaRs.Fields("p1").Value & ")", 100, HorizontalAlignment.Left)
                         MastList.Columns.Add("P2(" & ParaRs.Fields("p2").Value & ")", 100, HorizontalAlignment.Left)
-                    ElseIf gConfig.udtInvParameterDet.NumberofParameter = 3 Then
+                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
                         MastList.Columns.Add("P1(" & ParaRs.Fields("p1").Value & ")", 100, HorizontalAlignment.Left)
                         MastList.Columns.Add("P2(" & ParaRs.Fields("p2").Value & ")", 100, HorizontalAlignment.Left)
                         MastList.Columns.Add("P3(" & ParaRs.Fields("p3").Value & ")", 100, HorizontalAlignment.Left)
-                    ElseIf gConfig.udtInvParameterDet.NumberofParameter = 4 Then
+                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
                         MastList.Columns.Add("P1(" & ParaRs.Fields("p1").Value & ")", 100, HorizontalAlignment.Left)
                         MastList.Columns.Add("P2(" & ParaRs.Fields("p2").Value & ")", 100, HorizontalAlignment.Left)
                         MastList.Columns.Add("P3(" & ParaRs.Fields("p3").Value & ")", 100, HorizontalAlignment.Left)
                         MastList.Columns.Add("P4(" & ParaRs.Fields("p4").Value & ")", 100, HorizontalAlignment.Left)
-                    ElseIf gConfig.udtInvParameterDet.NumberofParameter = 5 Then
+                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
                         MastList.Columns.Add("P1(" & ParaRs.Fields("p1").Value & ")", 100, HorizontalAlignment.Left)
                         MastList.Columns.Add("P2(" & ParaRs.Fields("p2").Value & ")", 100, HorizontalAlignment.Left)
                         MastList.Columns.Add("P3(" & ParaRs.Fields("p3").Value & ")", 100, HorizontalAlignment.Left)
@@ -171,7 +171,7 @@ Partial Public Class ChallanRepModule
                     End If
 
                     RecSet = New ADODB.Recordset
-                    RecSet = gDBW.RunSqlQueryReturn(StrSQL, 1)
+                    RecSet = QueryExecutor.RunSqlQueryReturn(StrSQL, 1)
                     gRowCounter = 1
                     Do While (RecSet.EOF = False)
                         If gCompInfo.reportAbort = True Then GoTo ReportDone
@@ -203,22 +203,22 @@ Partial Public Class ChallanRepModule
                                         data2(ColCnt) = ""
                                         ColCnt = ColCnt + 1
 
-                                        If gConfig.udtInvParameterDet.NumberofParameter = 1 Then
+                                        If InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
                                             data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para1").Value)
                                             ColCnt = ColCnt + 1
-                                        ElseIf gConfig.udtInvParameterDet.NumberofParameter = 2 Then
+                                        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
                                             data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para1").Value)
                                             ColCnt = ColCnt + 1
                                             data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para2").Value)
                                             ColCnt = ColCnt + 1
-                                        ElseIf gConfig.udtInvParameterDet.NumberofParameter = 3 Then
+                                        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
                                             data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para1").Value)
                                             ColCnt = ColCnt + 1
                                             data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para2").Value)
                                             ColCnt = ColCnt + 1
                                             data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para3").Value)
                                             ColCnt = ColCnt + 1
-                                        ElseIf gConfig.udtInvParameterDet.NumberofParameter = 4 Then
+                                        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
                                             data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para1").Value)
                                             ColCnt = ColCnt + 1
                                             data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para2").Value)
@@ -227,7 +227,7 @@ Partial Public Class ChallanRepModule
                                             ColCnt = ColCnt + 1
                                             data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para4").Value)
                                             ColCnt = ColCnt + 1
-                                        ElseIf gConfig.udtInvParameterDet.NumberofParameter = 5 Then
+                                        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
                                             data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para1").Value)
                                             ColCnt = ColCnt + 1
                                             data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para2").Value)
@@ -240,19 +240,19 @@ Partial Public Class ChallanRepModule
                                             ColCnt = ColCnt + 1
                                         End If
 
-                                        data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("opqty").Value, gConfig.QtyDecimal)
+                                        data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("opqty").Value, InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                         Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("opqty").Value), 2)
                                         ColCnt = ColCnt + 1
 
                                         If IsDBNull(RecSet.Fields("qty1").Value) = False Then
                                             If RecSet.Fields("qty1").Value > 0 Then
-                                                data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value, gConfig.QtyDecimal)
+                                                data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value, InventorySettings.QtyDecimal)
                                                 If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                                 Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("qty1").Value), 2)
                                                 ColCnt = ColCnt + 1
                                             Else
-                                                data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value * -1, gConfig.QtyDecimal)
+                                                data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value * -1, InventorySettings.QtyDecimal)
                                                 If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                                 Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("qty1").Value * -1), 2)
                                                 ColCnt = ColCnt + 1
@@ -263,7 +263,7 @@ Partial Public Class ChallanRepModule
                                         End If
 
                                         If RecSet.Fields("clqty").Value >= 0 Then
-                                            data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value, gConfig.QtyDecimal)
+                                            data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value, InventorySettings.QtyDecimal)
                                             If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                             Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("clqty").Value), 2)
                                             ColCnt = ColCnt + 1
@@ -274,7 +274,7 @@ Partial Public Class ChallanRepModule
                                                 ColCnt = ColCnt + 1
                                             End If
                                         Else
-                                            data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value * -1, gConfig.QtyDecimal)
+                                            data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value * -1, InventorySettings.QtyDecimal)
                                             If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                             Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("clqty").Value * -1), 2)
                                             ColCnt = ColCnt + 1
@@ -304,22 +304,22 @@ Partial Public Class ChallanRepModule
                                             data2(ColCnt) = RecSet.Fields("mcname").Value
                                             ColCnt = ColCnt + 1
 
-                                            If gConfig.udtInvParameterDet.NumberofParameter = 1 Then
+                                            If InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para1").Value)
                                                 ColCnt = ColCnt + 1
-                                            ElseIf gConfig.udtInvParameterDet.NumberofParameter = 2 Then
+                                            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para1").Value)
                                                 ColCnt = ColCnt + 1
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para2").Value)
                                                 ColCnt = ColCnt + 1
-                                            ElseIf gConfig.udtInvParameterDet.NumberofParameter = 3 Then
+                                            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para1").Value)
                                                 ColCnt = ColCnt + 1
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para2").Value)
                                                 ColCnt = ColCnt + 1
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para3").Value)
                                                 ColCnt = ColCnt + 1
-                                            ElseIf gConfig.udtInvParameterDet.NumberofParameter = 4 Then
+                                            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para1").Value)
                                                 ColCnt = ColCnt + 1
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para2").Value)
@@ -328,7 +328,7 @@ Partial Public Class ChallanRepModule
                                                 ColCnt = ColCnt + 1
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para4").Value)
                                                 ColCnt = ColCnt + 1
-                                            ElseIf gConfig.udtInvParameterDet.NumberofParameter = 5 Then
+                                            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para1").Value)
                                                 ColCnt = ColCnt + 1
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para2").Value)
@@ -341,19 +341,19 @@ Partial Public Class ChallanRepModule
                                                 ColCnt = ColCnt + 1
                                             End If
 
-                                            data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("opqty").Value, gConfig.QtyDecimal)
+                                            data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("opqty").Value, InventorySettings.QtyDecimal)
                                             If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                             Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("opqty").Value), 2)
                                             ColCnt = ColCnt + 1
 
                                             If IsDBNull(RecSet.Fields("qty1").Value) = False Then
                                                 If RecSet.Fields("qty1").Value > 0 Then
-                                                    data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value, gConfig.QtyDecimal)
+                                                    data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value, InventorySettings.QtyDecimal)
                                                     If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                                     Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("qty1").Value), 2)
                                                     ColCnt = ColCnt + 1
                                                 Else
-                                                    data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value * -1, gConfig.QtyDecimal)
+                                                    data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value * -1, InventorySettings.QtyDecimal)
                                                     If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                                     Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("qty1").Value * -1), 2)
                                                     ColCnt = ColCnt + 1
@@ -364,7 +364,7 @@ Partial Public Class ChallanRepModule
                                             End If
 
                                             If RecSet.Fields("clqty").Value >= 0 Then
-                                                data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value, gConfig.QtyDecimal)
+                                                data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value, InventorySettings.QtyDecimal)
                                                 If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                                 Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("clqty").Value), 2)
                                                 ColCnt = ColCnt + 1
@@ -375,7 +375,7 @@ Partial Public Class ChallanRepModule
                                                     ColCnt = ColCnt + 1
                                                 End If
                                             Else
-                                                data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value * -1, gConfig.QtyDecimal)
+                                                data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value * -1, InventorySettings.QtyDecimal)
                                                 If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                                 Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("clqty").Value * -1), 2)
                                                 ColCnt = ColCnt + 1
@@ -405,22 +405,22 @@ Partial Public Class ChallanRepModule
                                             data2(ColCnt) = ""
                                             ColCnt = ColCnt + 1
 
-                                            If gConfig.udtInvParameterDet.NumberofParameter = 1 Then
+                                            If InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para1").Value)
                                                 ColCnt = ColCnt + 1
-                                            ElseIf gConfig.udtInvParameterDet.NumberofParameter = 2 Then
+                                            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para1").Value)
                                                 ColCnt = ColCnt + 1
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para2").Value)
                                                 ColCnt = ColCnt + 1
-                                            ElseIf gConfig.udtInvParameterDet.NumberofParameter = 3 Then
+                                            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para1").Value)
                                                 ColCnt = ColCnt + 1
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para2").Value)
                                                 ColCnt = ColCnt + 1
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para3").Value)
                                                 ColCnt = ColCnt + 1
-                                            ElseIf gConfig.udtInvParameterDet.NumberofParameter = 4 Then
+                                            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para1").Value)
                                                 ColCnt = ColCnt + 1
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para2").Value)
@@ -429,7 +429,7 @@ Partial Public Class ChallanRepModule
                                                 ColCnt = ColCnt + 1
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para4").Value)
                                                 ColCnt = ColCnt + 1
-                                            ElseIf gConfig.udtInvParameterDet.NumberofParameter = 5 Then
+                                            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para1").Value)
                                                 ColCnt = ColCnt + 1
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para2").Value)
@@ -442,19 +442,19 @@ Partial Public Class ChallanRepModule
                                                 ColCnt = ColCnt + 1
                                             End If
 
-                                            data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("opqty").Value, gConfig.QtyDecimal)
+                                            data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("opqty").Value, InventorySettings.QtyDecimal)
                                             If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                             Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("opqty").Value), 2)
                                             ColCnt = ColCnt + 1
 
                                             If IsDBNull(RecSet.Fields("qty1").Value) = False Then
                                                 If RecSet.Fields("qty1").Value > 0 Then
-                                                    data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value, gConfig.QtyDecimal)
+                                                    data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value, InventorySettings.QtyDecimal)
                                                     If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                                     Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("qty1").Value), 2)
                                                     ColCnt = ColCnt + 1
                                                 Else
-                                                    data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value * -1, gConfig.QtyDecimal)
+                                                    data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value * -1, InventorySettings.QtyDecimal)
                                                     If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                                     Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("qty1").Value * -1), 2)
                                                     ColCnt = ColCnt + 1
@@ -465,7 +465,7 @@ Partial Public Class ChallanRepModule
                                             End If
 
                                             If RecSet.Fields("clqty").Value >= 0 Then
-                                                data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value, gConfig.QtyDecimal)
+                                                data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value, InventorySettings.QtyDecimal)
                                                 If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                                 Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("clqty").Value), 2)
                                                 ColCnt = ColCnt + 1
@@ -476,7 +476,7 @@ Partial Public Class ChallanRepModule
                                                     ColCnt = ColCnt + 1
                                                 End If
                                             Else
-                                                data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value * -1, gConfig.QtyDecimal)
+                                                data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value * -1, InventorySettings.QtyDecimal)
                                                 If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                                 Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("clqty").Value * -1), 2)
                                                 ColCnt = ColCnt + 1
@@ -504,22 +504,22 @@ Partial Public Class ChallanRepModule
                                         End If
                                     End If
                                 Else
-                                    If gConfig.udtInvParameterDet.NumberofParameter = 1 Then
+                                    If InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
                                         data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para1").Value)
                                         ColCnt = ColCnt + 1
-                                    ElseIf gConfig.udtInvParameterDet.NumberofParameter = 2 Then
+                                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
                                         data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para1").Value)
                                         ColCnt = ColCnt + 1
                                         data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para2").Value)
                                         ColCnt = ColCnt + 1
-                                    ElseIf gConfig.udtInvParameterDet.NumberofParameter = 3 Then
+                                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
                                         data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para1").Value)
                                         ColCnt = ColCnt + 1
                                         data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para2").Value)
                                         ColCnt = ColCnt + 1
                                         data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para3").Value)
                                         ColCnt = ColCnt + 1
-                                    ElseIf gConfig.udtInvParameterDet.NumberofParameter = 4 Then
+                                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
                                         data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para1").Value)
                                         ColCnt = ColCnt + 1
                                         data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para2").Value)
@@ -528,7 +528,7 @@ Partial Public Class ChallanRepModule
                                         ColCnt = ColCnt + 1
                                         data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para4").Value)
                                         ColCnt = ColCnt + 1
-                                    ElseIf gConfig.udtInvParameterDet.NumberofParameter = 5 Then
+                                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
                                         data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para1").Value)
                                         ColCnt = ColCnt + 1
                                         data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para2").Value)
@@ -541,19 +541,19 @@ Partial Public Class ChallanRepModule
                                         ColCnt = ColCnt + 1
                                     End If
 
-                                    data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("opqty").Value, gConfig.QtyDecimal)
+                                    data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("opqty").Value, InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                     Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("opqty").Value), 2)
                                     ColCnt = ColCnt + 1
 
                                     If IsDBNull(RecSet.Fields("qty1").Value) = False Then
                                         If RecSet.Fields("qty1").Value > 0 Then
-                                            data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value, gConfig.QtyDecimal)
+                                            data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value, InventorySettings.QtyDecimal)
                                             If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                             Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("qty1").Value), 2)
                                             ColCnt = ColCnt + 1
                                         Else
-                                            data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value * -1, gConfig.QtyDecimal)
+                                            data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value * -1, InventorySettings.QtyDecimal)
                                             If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                             Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("qty1").Value * -1), 2)
                                             ColCnt = ColCnt + 1
@@ -564,7 +564,7 @@ Partial Public Class ChallanRepModule
                                     End If
 
                                     If RecSet.Fields("clqty").Value >= 0 Then
-                                        data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value, gConfig.QtyDecimal)
+                                        data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value, InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                         Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("clqty").Value), 2)
                                         ColCnt = ColCnt + 1
@@ -575,7 +575,7 @@ Partial Public Class ChallanRepModule
                                             ColCnt = ColCnt + 1
                                         End If
                                     Else
-                                        data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value * -1, gConfig.QtyDecimal)
+                                        data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value * -1, InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                         Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("clqty").Value * -1), 2)
                                         ColCnt = ColCnt + 1
@@ -660,22 +660,22 @@ Partial Public Class ChallanRepModule
                                         data2(ColCnt) = ""
                                         ColCnt = ColCnt + 1
 
-                                        If gConfig.udtInvParameterDet.NumberofParameter = 1 Then
+                                        If InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
                                             data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para1").Value)
                                             ColCnt = ColCnt + 1
-                                        ElseIf gConfig.udtInvParameterDet.NumberofParameter = 2 Then
+                                        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
                                             data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para1").Value)
                                             ColCnt = ColCnt + 1
                                             data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para2").Value)
                                             ColCnt = ColCnt + 1
-                                        ElseIf gConfig.udtInvParameterDet.NumberofParameter = 3 Then
+                                        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
                                             data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para1").Value)
                                             ColCnt = ColCnt + 1
                                             data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para2").Value)
                                             ColCnt = ColCnt + 1
                                             data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para3").Value)
                                             ColCnt = ColCnt + 1
-                                        ElseIf gConfig.udtInvParameterDet.NumberofParameter = 4 Then
+                                        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
                                             data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para1").Value)
                                             ColCnt = ColCnt + 1
                                             data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para2").Value)
@@ -684,7 +684,7 @@ Partial Public Class ChallanRepModule
                                             ColCnt = ColCnt + 1
                                             data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para4").Value)
                                             ColCnt = ColCnt + 1
-                                        ElseIf gConfig.udtInvParameterDet.NumberofParameter = 5 Then
+                                        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
                                             data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para1").Value)
                                             ColCnt = ColCnt + 1
                                             data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para2").Value)
@@ -697,19 +697,19 @@ Partial Public Class ChallanRepModule
                                             ColCnt = ColCnt + 1
                                         End If
 
-                                        data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("opqty").Value, gConfig.QtyDecimal)
+                                        data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("opqty").Value, InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                         Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("opqty").Value), 2)
                                         ColCnt = ColCnt + 1
 
                                         If IsDBNull(RecSet.Fields("qty1").Value) = False Then
                                             If RecSet.Fields("qty1").Value > 0 Then
-                                                data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value, gConfig.QtyDecimal)
+                                                data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value, InventorySettings.QtyDecimal)
                                                 If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                                 Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("qty1").Value), 2)
                                                 ColCnt = ColCnt + 1
                                             Else
-                                                data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value * -1, gConfig.QtyDecimal)
+                                                data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value * -1, InventorySettings.QtyDecimal)
                                                 If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                                 Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("qty1").Value * -1), 2)
                                                 ColCnt = ColCnt + 1
@@ -720,7 +720,7 @@ Partial Public Class ChallanRepModule
                                         End If
 
                                         If RecSet.Fields("clqty").Value >= 0 Then
-                                            data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value, gConfig.QtyDecimal)
+                                            data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value, InventorySettings.QtyDecimal)
                                             If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                             Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("clqty").Value), 2)
                                             ColCnt = ColCnt + 1
@@ -731,7 +731,7 @@ Partial Public Class ChallanRepModule
                                                 ColCnt = ColCnt + 1
                                             End If
                                         Else
-                                            data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value * -1, gConfig.QtyDecimal)
+                                            data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value * -1, InventorySettings.QtyDecimal)
                                             If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                             Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("clqty").Value * -1), 2)
                                             ColCnt = ColCnt + 1
@@ -762,22 +762,22 @@ Partial Public Class ChallanRepModule
                                             data2(ColCnt) = RecSet.Fields("mcname").Value
                                             ColCnt = ColCnt + 1
 
-                                            If gConfig.udtInvParameterDet.NumberofParameter = 1 Then
+                                            If InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para1").Value)
                                                 ColCnt = ColCnt + 1
-                                            ElseIf gConfig.udtInvParameterDet.NumberofParameter = 2 Then
+                                            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para1").Value)
                                                 ColCnt = ColCnt + 1
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para2").Value)
                                                 ColCnt = ColCnt + 1
-                                            ElseIf gConfig.udtInvParameterDet.NumberofParameter = 3 Then
+                                            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para1").Value)
                                                 ColCnt = ColCnt + 1
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para2").Value)
                                                 ColCnt = ColCnt + 1
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para3").Value)
                                                 ColCnt = ColCnt + 1
-                                            ElseIf gConfig.udtInvParameterDet.NumberofParameter = 4 Then
+                                            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para1").Value)
                                                 ColCnt = ColCnt + 1
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para2").Value)
@@ -786,7 +786,7 @@ Partial Public Class ChallanRepModule
                                                 ColCnt = ColCnt + 1
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para4").Value)
                                                 ColCnt = ColCnt + 1
-                                            ElseIf gConfig.udtInvParameterDet.NumberofParameter = 5 Then
+                                            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para1").Value)
                                                 ColCnt = ColCnt + 1
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para2").Value)
@@ -799,19 +799,19 @@ Partial Public Class ChallanRepModule
                                                 ColCnt = ColCnt + 1
                                             End If
 
-                                            data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("opqty").Value, gConfig.QtyDecimal)
+                                            data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("opqty").Value, InventorySettings.QtyDecimal)
                                             If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                             Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("opqty").Value), 2)
                                             ColCnt = ColCnt + 1
 
                                             If IsDBNull(RecSet.Fields("qty1").Value) = False Then
                                                 If RecSet.Fields("qty1").Value > 0 Then
-                                                    data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value, gConfig.QtyDecimal)
+                                                    data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value, InventorySettings.QtyDecimal)
                                                     If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                                     Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("qty1").Value), 2)
                                                     ColCnt = ColCnt + 1
                                                 Else
-                                                    data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value * -1, gConfig.QtyDecimal)
+                                                    data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value * -1, InventorySettings.QtyDecimal)
                                                     If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                                     Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("qty1").Value * -1), 2)
                                                     ColCnt = ColCnt + 1
@@ -822,7 +822,7 @@ Partial Public Class ChallanRepModule
                                             End If
 
                                             If RecSet.Fields("clqty").Value >= 0 Then
-                                                data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value, gConfig.QtyDecimal)
+                                                data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value, InventorySettings.QtyDecimal)
                                                 If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                                 Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("clqty").Value), 2)
                                                 ColCnt = ColCnt + 1
@@ -833,7 +833,7 @@ Partial Public Class ChallanRepModule
                                                     ColCnt = ColCnt + 1
                                                 End If
                                             Else
-                                                data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value * -1, gConfig.QtyDecimal)
+                                                data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value * -1, InventorySettings.QtyDecimal)
                                                 If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                                 Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("clqty").Value * -1), 2)
                                                 ColCnt = ColCnt + 1
@@ -863,22 +863,22 @@ Partial Public Class ChallanRepModule
                                             data2(ColCnt) = ""
                                             ColCnt = ColCnt + 1
 
-                                            If gConfig.udtInvParameterDet.NumberofParameter = 1 Then
+                                            If InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para1").Value)
                                                 ColCnt = ColCnt + 1
-                                            ElseIf gConfig.udtInvParameterDet.NumberofParameter = 2 Then
+                                            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para1").Value)
                                                 ColCnt = ColCnt + 1
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para2").Value)
                                                 ColCnt = ColCnt + 1
-                                            ElseIf gConfig.udtInvParameterDet.NumberofParameter = 3 Then
+                                            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para1").Value)
                                                 ColCnt = ColCnt + 1
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para2").Value)
                                                 ColCnt = ColCnt + 1
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para3").Value)
                                                 ColCnt = ColCnt + 1
-                                            ElseIf gConfig.udtInvParameterDet.NumberofParameter = 4 Then
+                                            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para1").Value)
                                                 ColCnt = ColCnt + 1
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para2").Value)
@@ -887,7 +887,7 @@ Partial Public Class ChallanRepModule
                                                 ColCnt = ColCnt + 1
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para4").Value)
                                                 ColCnt = ColCnt + 1
-                                            ElseIf gConfig.udtInvParameterDet.NumberofParameter = 5 Then
+                                            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para1").Value)
                                                 ColCnt = ColCnt + 1
                                                 data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para2").Value)
@@ -900,19 +900,19 @@ Partial Public Class ChallanRepModule
                                                 ColCnt = ColCnt + 1
                                             End If
 
-                                            data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("opqty").Value, gConfig.QtyDecimal)
+                                            data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("opqty").Value, InventorySettings.QtyDecimal)
                                             If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                             Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("opqty").Value), 2)
                                             ColCnt = ColCnt + 1
 
                                             If IsDBNull(RecSet.Fields("qty1").Value) = False Then
                                                 If RecSet.Fields("qty1").Value > 0 Then
-                                                    data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value, gConfig.QtyDecimal)
+                                                    data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value, InventorySettings.QtyDecimal)
                                                     If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                                     Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("qty1").Value), 2)
                                                     ColCnt = ColCnt + 1
                                                 Else
-                                                    data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value * -1, gConfig.QtyDecimal)
+                                                    data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value * -1, InventorySettings.QtyDecimal)
                                                     If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                                     Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("qty1").Value * -1), 2)
                                                     ColCnt = ColCnt + 1
@@ -923,7 +923,7 @@ Partial Public Class ChallanRepModule
                                             End If
 
                                             If RecSet.Fields("clqty").Value >= 0 Then
-                                                data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value, gConfig.QtyDecimal)
+                                                data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value, InventorySettings.QtyDecimal)
                                                 If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                                 Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("clqty").Value), 2)
                                                 ColCnt = ColCnt + 1
@@ -934,7 +934,7 @@ Partial Public Class ChallanRepModule
                                                     ColCnt = ColCnt + 1
                                                 End If
                                             Else
-                                                data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value * -1, gConfig.QtyDecimal)
+                                                data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value * -1, InventorySettings.QtyDecimal)
                                                 If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                                 Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("clqty").Value * -1), 2)
                                                 ColCnt = ColCnt + 1
@@ -962,22 +962,22 @@ Partial Public Class ChallanRepModule
                                         End If
                                     End If
                                 Else
-                                    If gConfig.udtInvParameterDet.NumberofParameter = 1 Then
+                                    If InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
                                         data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para1").Value)
                                         ColCnt = ColCnt + 1
-                                    ElseIf gConfig.udtInvParameterDet.NumberofParameter = 2 Then
+                                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
                                         data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para1").Value)
                                         ColCnt = ColCnt + 1
                                         data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para2").Value)
                                         ColCnt = ColCnt + 1
-                                    ElseIf gConfig.udtInvParameterDet.NumberofParameter = 3 Then
+                                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
                                         data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para1").Value)
                                         ColCnt = ColCnt + 1
                                         data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para2").Value)
                                         ColCnt = ColCnt + 1
                                         data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para3").Value)
                                         ColCnt = ColCnt + 1
-                                    ElseIf gConfig.udtInvParameterDet.NumberofParameter = 4 Then
+                                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
                                         data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para1").Value)
                                         ColCnt = ColCnt + 1
                                         data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para2").Value)
@@ -986,7 +986,7 @@ Partial Public Class ChallanRepModule
                                         ColCnt = ColCnt + 1
                                         data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para4").Value)
                                         ColCnt = ColCnt + 1
-                                    ElseIf gConfig.udtInvParameterDet.NumberofParameter = 5 Then
+                                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
                                         data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para1").Value)
                                         ColCnt = ColCnt + 1
                                         data2(ColCnt) = gMasters.MasterParameterCode2Name(RecSet.Fields("para2").Value)
@@ -999,19 +999,19 @@ Partial Public Class ChallanRepModule
                                         ColCnt = ColCnt + 1
                                     End If
 
-                                    data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("opqty").Value, gConfig.QtyDecimal)
+                                    data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("opqty").Value, InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                     Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("opqty").Value), 2)
                                     ColCnt = ColCnt + 1
 
                                     If IsDBNull(RecSet.Fields("qty1").Value) = False Then
                                         If RecSet.Fields("qty1").Value > 0 Then
-                                            data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value, gConfig.QtyDecimal)
+                                            data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value, InventorySettings.QtyDecimal)
                                             If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                             Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("qty1").Value), 2)
                                             ColCnt = ColCnt + 1
                                         Else
-                                            data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value * -1, gConfig.QtyDecimal)
+                                            data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value * -1, InventorySettings.QtyDecimal)
                                             If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                             Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("qty1").Value * -1), 2)
                                             ColCnt = ColCnt + 1
@@ -1022,7 +1022,7 @@ Partial Public Class ChallanRepModule
                                     End If
 
                                     If RecSet.Fields("clqty").Value >= 0 Then
-                                        data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value, gConfig.QtyDecimal)
+                                        data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value, InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                         Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("clqty").Value), 2)
                                         ColCnt = ColCnt + 1
@@ -1033,7 +1033,7 @@ Partial Public Class ChallanRepModule
                                             ColCnt = ColCnt + 1
                                         End If
                                     Else
-                                        data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value * -1, gConfig.QtyDecimal)
+                                        data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value * -1, InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                         Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("clqty").Value * -1), 2)
                                         ColCnt = ColCnt + 1
@@ -1104,12 +1104,12 @@ Partial Public Class ChallanRepModule
                                 ColCnt = ColCnt + 1
 
                                 If RecSet.Fields("qty1").Value > 0 Then
-                                    data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value, gConfig.QtyDecimal)
+                                    data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value, InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                     Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("qty1").Value), 2)
                                     ColCnt = ColCnt + 1
                                 Else
-                                    data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value * -1, gConfig.QtyDecimal)
+                                    data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value * -1, InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                     Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("qty1").Value * -1), 2)
                                     ColCnt = ColCnt + 1
@@ -1261,7 +1261,7 @@ Partial Public Class ChallanRepModule
                 End If
 
                 RecSet = New ADODB.Recordset
-                RecSet = gDBW.RunSqlQueryReturn(StrSQL, 1)
+                RecSet = QueryExecutor.RunSqlQueryReturn(StrSQL, 1)
                 gRowCounter = 1
                 Do While (RecSet.EOF = False)
                     If gCompInfo.reportAbort = True Then Exit Do
@@ -1294,19 +1294,19 @@ Partial Public Class ChallanRepModule
                                         data2(ColCnt) = "" & RecSet.Fields("mcname").Value
                                         ColCnt = ColCnt + 1
 
-                                        data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("opqty").Value, gConfig.QtyDecimal)
+                                        data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("opqty").Value, InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                         Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("opqty").Value), 2)
                                         ColCnt = ColCnt + 1
 
                                         If IsDBNull(RecSet.Fields("qty1").Value) = False Then
                                             If RecSet.Fields("qty1").Value > 0 Then
-                                                data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value, gConfig.QtyDecimal)
+                                                data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value, InventorySettings.QtyDecimal)
                                                 If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                                 Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("qty1").Value), 2)
                                                 ColCnt = ColCnt + 1
                                             Else
-                                                data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value * -1, gConfig.QtyDecimal)
+                                                data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value * -1, InventorySettings.QtyDecimal)
                                                 If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                                 Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("qty1").Value * -1), 2)
                                                 ColCnt = ColCnt + 1
@@ -1317,7 +1317,7 @@ Partial Public Class ChallanRepModule
                                         End If
 
                                         If RecSet.Fields("clqty").Value >= 0 Then
-                                            data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value, gConfig.QtyDecimal)
+                                            data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value, InventorySettings.QtyDecimal)
                                             If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                             Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("clqty").Value), 2)
                                             ColCnt = ColCnt + 1
@@ -1328,7 +1328,7 @@ Partial Public Class ChallanRepModule
                                                 ColCnt = ColCnt + 1
                                             End If
                                         Else
-                                            data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value * -1, gConfig.QtyDecimal)
+                                            data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value * -1, InventorySettings.QtyDecimal)
                                             If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                             Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("clqty").Value * -1), 2)
                                             ColCnt = ColCnt + 1
@@ -1372,19 +1372,19 @@ Partial Public Class ChallanRepModule
                                         End If
                                     End If
                             Else
-                                data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("opqty").Value, gConfig.QtyDecimal)
+                                data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("opqty").Value, InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                 Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("opqty").Value), 2)
                                 ColCnt = ColCnt + 1
 
                                 If IsDBNull(RecSet.Fields("qty1").Value) = False Then
                                     If RecSet.Fields("qty1").Value > 0 Then
-                                        data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value, gConfig.QtyDecimal)
+                                        data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value, InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                         Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("qty1").Value), 2)
                                         ColCnt = ColCnt + 1
                                     Else
-                                        data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value * -1, gConfig.QtyDecimal)
+                                        data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value * -1, InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                         Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("qty1").Value * -1), 2)
                                         ColCnt = ColCnt + 1
@@ -1395,7 +1395,7 @@ Partial Public Class ChallanRepModule
                                 End If
 
                                 If RecSet.Fields("clqty").Value >= 0 Then
-                                    data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value, gConfig.QtyDecimal)
+                                    data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value, InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                     Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("clqty").Value), 2)
                                     ColCnt = ColCnt + 1
@@ -1406,7 +1406,7 @@ Partial Public Class ChallanRepModule
                                         ColCnt = ColCnt + 1
                                     End If
                                 Else
-                                    data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value * -1, gConfig.QtyDecimal)
+                                    data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value * -1, InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                     Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("clqty").Value * -1), 2)
                                     ColCnt = ColCnt + 1
@@ -1487,19 +1487,19 @@ Partial Public Class ChallanRepModule
                                         data2(ColCnt) = "" & RecSet.Fields("mcname").Value
                                         ColCnt = ColCnt + 1
 
-                                        data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("opqty").Value, gConfig.QtyDecimal)
+                                        data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("opqty").Value, InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                         Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("opqty").Value), 2)
                                         ColCnt = ColCnt + 1
 
                                         If IsDBNull(RecSet.Fields("qty1").Value) = False Then
                                             If RecSet.Fields("qty1").Value > 0 Then
-                                                data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value, gConfig.QtyDecimal)
+                                                data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value, InventorySettings.QtyDecimal)
                                                 If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                                 Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("qty1").Value), 2)
                                                 ColCnt = ColCnt + 1
                                             Else
-                                                data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value * -1, gConfig.QtyDecimal)
+                                                data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value * -1, InventorySettings.QtyDecimal)
                                                 If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                                 Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("qty1").Value * -1), 2)
                                                 ColCnt = ColCnt + 1
@@ -1510,7 +1510,7 @@ Partial Public Class ChallanRepModule
                                         End If
 
                                         If RecSet.Fields("clqty").Value >= 0 Then
-                                            data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value, gConfig.QtyDecimal)
+                                            data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value, InventorySettings.QtyDecimal)
                                             If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                             Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("clqty").Value), 2)
                                             ColCnt = ColCnt + 1
@@ -1521,7 +1521,7 @@ Partial Public Class ChallanRepModule
                                                 ColCnt = ColCnt + 1
                                             End If
                                         Else
-                                            data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value * -1, gConfig.QtyDecimal)
+                                            data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value * -1, InventorySettings.QtyDecimal)
                                             If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                             Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("clqty").Value * -1), 2)
                                             ColCnt = ColCnt + 1
@@ -1565,19 +1565,19 @@ Partial Public Class ChallanRepModule
                                         End If
                                     End If
                             Else
-                                data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("opqty").Value, gConfig.QtyDecimal)
+                                data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("opqty").Value, InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                 Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("opqty").Value), 2)
                                 ColCnt = ColCnt + 1
 
                                 If IsDBNull(RecSet.Fields("qty1").Value) = False Then
                                     If RecSet.Fields("qty1").Value > 0 Then
-                                        data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value, gConfig.QtyDecimal)
+                                        data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value, InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                         Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("qty1").Value), 2)
                                         ColCnt = ColCnt + 1
                                     Else
-                                        data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value * -1, gConfig.QtyDecimal)
+                                        data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value * -1, InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                         Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("qty1").Value * -1), 2)
                                         ColCnt = ColCnt + 1
@@ -1588,7 +1588,7 @@ Partial Public Class ChallanRepModule
                                 End If
 
                                 If RecSet.Fields("clqty").Value >= 0 Then
-                                    data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value, gConfig.QtyDecimal)
+                                    data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value, InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                     Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("clqty").Value), 2)
                                     ColCnt = ColCnt + 1
@@ -1599,7 +1599,7 @@ Partial Public Class ChallanRepModule
                                         ColCnt = ColCnt + 1
                                     End If
                                 Else
-                                    data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value * -1, gConfig.QtyDecimal)
+                                    data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("clqty").Value * -1, InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                     Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("clqty").Value * -1), 2)
                                     ColCnt = ColCnt + 1
@@ -1669,12 +1669,12 @@ Partial Public Class ChallanRepModule
                             ColCnt = ColCnt + 1
 
                             If RecSet.Fields("qty1").Value > 0 Then
-                                data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value, gConfig.QtyDecimal)
+                                data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value, InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                 Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("qty1").Value), 2)
                                 ColCnt = ColCnt + 1
                             Else
-                                data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value * -1, gConfig.QtyDecimal)
+                                data2(ColCnt) = MainUnit.ConvQty2String(RecSet.Fields("qty1").Value * -1, InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = CStr(0)
                                 Throw_Total_Footer(ColCnt) = gRound(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RecSet.Fields("qty1").Value * -1), 2)
                                 ColCnt = ColCnt + 1

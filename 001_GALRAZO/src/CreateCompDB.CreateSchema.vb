@@ -180,7 +180,7 @@ Partial Public Class CreateCompDB
         ' This statement runs through AppGlobals.QueryExecutor2 rather than ExecuteOnConnection,
         ' so whatever ExecuteOnConnection does around a statement does not apply here.
         ' TB_CustomColumns declares no defaults, so omitted columns are NULL.
-        AppGlobals.QueryExecutor2.RunSqlQueryExecute("  Create Table TB_CustomColumns ([RepID] Varchar(40),[FormatName] Varchar(40),[C1] Varchar(40),[C2] Varchar(40),[C3] Varchar(40),[C4] Varchar(40),[C5] Varchar(40),[D1] Float,[D2] Float,[D3] Float,[D4] Float,[D5] Float,[D6] Float,[D7] Float,[D8] Float,[D9] Float,[D10] Float  )", 1, 0, "", False, False)
+        AppGlobals.QueryExecutor.RunSqlQueryExecute("  Create Table TB_CustomColumns ([RepID] Varchar(40),[FormatName] Varchar(40),[C1] Varchar(40),[C2] Varchar(40),[C3] Varchar(40),[C4] Varchar(40),[C5] Varchar(40),[D1] Float,[D2] Float,[D3] Float,[D4] Float,[D5] Float,[D6] Float,[D7] Float,[D8] Float,[D9] Float,[D10] Float  )", 1, 0, "", False, False)
 
         If Model = Nothing Or Model = "Acc_Model" Then
             strSqlQuery = "CREATE TABLE MasterSecondLang (Mastercode float DEFAULT 0,MasterType float DEFAULT 0"
@@ -1169,11 +1169,11 @@ Partial Public Class CreateCompDB
         If Model = Nothing Or Model = "Acc_Model" Then
             ' On this branch AddInfo1 is MEMO with no default, so an omitted value is NULL. The
             ' other branch declares NVARCHAR(MAX) DEFAULT '', so an omitted value is ''.
-            AppGlobals.QueryExecutor2.RunSqlQueryExecute("CREATE TABLE Master3 ([code] float,[Name] varchar(50),[MasterType] float,[GrpName] varchar(50),[AddInfo] varchar(255),[AddInfo1] MEMO,[D1] float,[D2] float,[D3] Float,[Type] float,[L1] varchar(250),[L2] varchar(250),[L3] varchar(250),[MU] varchar(50),[AU] varchar(50),[SU] varchar(50))", 1, 0, "", False, False)
+            AppGlobals.QueryExecutor.RunSqlQueryExecute("CREATE TABLE Master3 ([code] float,[Name] varchar(50),[MasterType] float,[GrpName] varchar(50),[AddInfo] varchar(255),[AddInfo1] MEMO,[D1] float,[D2] float,[D3] Float,[Type] float,[L1] varchar(250),[L2] varchar(250),[L3] varchar(250),[MU] varchar(50),[AU] varchar(50),[SU] varchar(50))", 1, 0, "", False, False)
         Else
             ' Master3 columns other than AddInfo1 have no defaults on either branch, so omitted
             ' values are NULL.
-            AppGlobals.QueryExecutor2.RunSqlQueryExecute("Create Table Master3([code] float,[Name] Varchar(50),[MasterType] float,[GrpName] Varchar(50),[AddInfo] Varchar(255),[AddInfo1] NVARCHAR(MAX) DEFAULT '',[D1] float,[D2] float,[D3] float,[Type] float,[L1] varchar(250),[L2] varchar(250),[L3] varchar(250),[MU] varchar(50),[AU] varchar(50),[SU] varchar(50))", 1, 0, "", False, False)
+            AppGlobals.QueryExecutor.RunSqlQueryExecute("Create Table Master3([code] float,[Name] Varchar(50),[MasterType] float,[GrpName] Varchar(50),[AddInfo] Varchar(255),[AddInfo1] NVARCHAR(MAX) DEFAULT '',[D1] float,[D2] float,[D3] float,[Type] float,[L1] varchar(250),[L2] varchar(250),[L3] varchar(250),[MU] varchar(50),[AU] varchar(50),[SU] varchar(50))", 1, 0, "", False, False)
         End If
 
         ' UserName is float here, a code, unlike the varchar UserName of UserLog and Tran1.

@@ -41,7 +41,7 @@ Partial Public Class InvRepModule
             SQuery = SQuery & " (select top 1 t1 from tran2 as t where t.vchcode=tran1.vchcode) as item_desc "
             SQuery = SQuery & " from tran1 where vchtype = " & 29 & ""
             If ReportFilters(0) = "ONE" Then
-                SQuery = SQuery & " and v1 in (" & ClsMaster.MasterName2Code(ReportFilters(2), 2, 0) & ")"
+                SQuery = SQuery & " and v1 in (" & MasterData.MasterName2Code(ReportFilters(2), 2, 0) & ")"
             ElseIf ReportFilters(0) = "ALL" Then
                 SQuery = SQuery & " "
             ElseIf ReportFilters(0) = "GROUP" Then
@@ -52,7 +52,7 @@ Partial Public Class InvRepModule
             If ReportFilters(3) = "--All Series--" Then
                 SQuery = SQuery & ""
             Else
-                SQuery = SQuery & " and seriescode = " & ClsMaster.MasterSeriesName2Code(ReportFilters(3), 29) & "  "
+                SQuery = SQuery & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(3), 29) & "  "
             End If
             SQuery = SQuery & " and dated >= " & FormatDBDateTime(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & FormatDBDateTime(CDate(ReportFilters(5)), 0, False) & "  "
             SQuery = SQuery & "  order by dated,vchcode"
@@ -84,7 +84,7 @@ Partial Public Class InvRepModule
                 Throw_Total_Footer(LoopCounter) = ConvDec(CDbl(Throw_Total_Footer(LoopCounter)) + CDbl(RSTemp.Fields("qty").Value), 2)
                 LoopCounter = LoopCounter + 1 : Column_data(LoopCounter) = RSTemp.Fields("unit").Value : LoopCounter = LoopCounter + 1
                 If ReportFilters(8) = "Y" Then
-                    Column_data(LoopCounter) = ConvDec(RSTemp.Fields("amt").Value, CurrencySettings.CurrencyDecimalPlace)
+                    Column_data(LoopCounter) = ConvDec(RSTemp.Fields("amt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(LoopCounter))) = 0 Then Throw_Total_Footer(LoopCounter) = 0
                     Throw_Total_Footer(LoopCounter) = ConvDec(CDbl(Throw_Total_Footer(LoopCounter)) + CDbl(RSTemp.Fields("amt").Value), 2) : LoopCounter = LoopCounter + 1
                 End If
@@ -138,7 +138,7 @@ Partial Public Class InvRepModule
             SQuery = SQuery & " (select Top 1 t1 from tran2 as t where t.vchcode=tran1.vchcode ) as item_desc "
             SQuery = SQuery & " from tran1 where vchtype = " & 28 & ""
             If ReportFilters(0) = "ONE" Then
-                SQuery = SQuery & " and v1 in (" & ClsMaster.MasterName2Code(ReportFilters(2), 2, 0) & ")"
+                SQuery = SQuery & " and v1 in (" & MasterData.MasterName2Code(ReportFilters(2), 2, 0) & ")"
             ElseIf ReportFilters(0) = "ALL" Then
                 SQuery = SQuery & " "
             ElseIf ReportFilters(0) = "GROUP" Then
@@ -149,7 +149,7 @@ Partial Public Class InvRepModule
             If ReportFilters(3) = "--All Series--" Then
                 SQuery = SQuery & ""
             Else
-                SQuery = SQuery & " and seriescode = " & ClsMaster.MasterSeriesName2Code(ReportFilters(3), 28) & "  "
+                SQuery = SQuery & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(3), 28) & "  "
             End If
             SQuery = SQuery & " and dated >= " & FormatDBDateTime(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & FormatDBDateTime(CDate(ReportFilters(5)), 0, False) & "  "
             SQuery = SQuery & "  order by dated,vchcode"
@@ -181,7 +181,7 @@ Partial Public Class InvRepModule
                 Throw_Total_Footer(LoopCounter) = ConvDec(CDbl(Throw_Total_Footer(LoopCounter)) + CDbl(RSTemp.Fields("qty").Value), 2)
                 LoopCounter = LoopCounter + 1 : Column_data(LoopCounter) = RSTemp.Fields("unit").Value : LoopCounter = LoopCounter + 1
                 If ReportFilters(8) = "Y" Then
-                    Column_data(LoopCounter) = ConvDec(RSTemp.Fields("amt").Value, CurrencySettings.CurrencyDecimalPlace)
+                    Column_data(LoopCounter) = ConvDec(RSTemp.Fields("amt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(LoopCounter))) = 0 Then Throw_Total_Footer(LoopCounter) = 0
                     Throw_Total_Footer(LoopCounter) = ConvDec(CDbl(Throw_Total_Footer(LoopCounter)) + CDbl(RSTemp.Fields("amt").Value), 2) : LoopCounter = LoopCounter + 1
                 End If

@@ -114,7 +114,7 @@ Partial Public Class InvRepModule
                 Contitem1 = True : Contitem2 = True : Contitem3 = True : Contitem4 = True : Contitem5 = True : Contitem6 = True : Contitem7 = True : Contitem8 = True : Contitem9 = True : Contitem10 = True : Contitem11 = True : Contitem12 = True : Contitem13 = True : Contitem14 = True : Contitem15 = True : Contitem16 = True : Contitem17 = True : Contitem18 = True : Contitem19 = True : Contitem20 = True
                 Contcap1 = "Op1" : Contcap2 = "Op2" : Contcap3 = "Op3" : Contcap4 = "Op4" : Contcap5 = "Op5" : Contcap6 = "Op6" : Contcap7 = "Op7" : Contcap8 = "Op8" : Contcap9 = "Op9" : Contcap10 = "Op10" : Contcap11 = "Op11" : Contcap12 = "Op12" : Contcap13 = "Op13" : Contcap14 = "Op14" : Contcap15 = "Op15" : Contcap16 = "Op16" : Contcap17 = "Op17" : Contcap18 = "Op18" : Contcap19 = "Op19" : Contcap20 = "Op20"
             Else
-                udtMasterConfig = objSeriesConfig.LoadVoucherSeriesConfig(objMasterService.MasterSeriesName2Code(ReportFilters(0), 36), "OptionalWindow", 0)
+                udtMasterConfig = Configuration.LoadVoucherSeriesConfig(MasterData.MasterSeriesName2Code(ReportFilters(0), 36), "OptionalWindow", 0)
                 ' OptFld = N turns on fields 1 to N. A value of 0, a negative value or one above
                 ' 20 matches no branch, so no optional column is added.
                 If (udtMasterConfig.OptFld = 1) Then
@@ -273,7 +273,7 @@ Partial Public Class InvRepModule
             If (ReportFilters(0) = "--All Series--") Then
                 Sql &= "" ''Series Name & FROM & TO DATE Check
             Else
-                Sql &= " and seriescode = " & objMasterService.MasterSeriesName2Code(ReportFilters(0), 36) & "  "
+                Sql &= " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(0), 36) & "  "
             End If
             ' Both date bounds are inclusive. SeriesFltr starts with "and", so it can be appended
             ' after any condition.
@@ -284,7 +284,7 @@ Partial Public Class InvRepModule
             ' splits a voucher's lines repeats those heading cells.
             Sql &= " order by dated,vchno,vchcode,srno"
 
-            rsTran = objExecuteQuery.RunSqlQueryReturn(Sql, 1)
+            rsTran = QueryExecutor.RunSqlQueryReturn(Sql, 1)
 
             ' The first row is always treated as the start of a new voucher, unless its vchcode is
             ' 9999999.
@@ -330,7 +330,7 @@ Partial Public Class InvRepModule
                 If IsDBNull(rsTran.Fields("iname").Value) = False Then PrintArr(cnt) = rsTran.Fields("iname").Value
                 cnt += 1
                 ' Quantity is shown with two decimals here, while the parameter rows below use
-                ' objCompanyConfig.QtyDecimal.
+                ' DefaultInfoSettings.QtyDecimal.
                 If IsDBNull(rsTran.Fields("v1").Value) = False Then PrintArr(cnt) = RoundToString(rsTran.Fields("v1").Value, 2)
                 cnt += 1
                 ' Slot 6 is the Unit column in this branch, because the item columns are always
@@ -354,83 +354,83 @@ Partial Public Class InvRepModule
                 ' fields after it stay under their own headers. Stored codes are turned into
                 ' display names through MasterOptFldCode2Name.
                 If Contitem1 = True Then
-                    If IsDBNull(rsTran.Fields("opf1").Value) = False Then PrintArr(cnt) = objMasterService.MasterOptFldCode2Name(rsTran.Fields("opf1").Value)
+                    If IsDBNull(rsTran.Fields("opf1").Value) = False Then PrintArr(cnt) = MasterData.MasterOptFldCode2Name(rsTran.Fields("opf1").Value)
                     cnt += 1
                 End If
                 If Contitem2 = True Then
-                    If IsDBNull(rsTran.Fields("opf2").Value) = False Then PrintArr(cnt) = objMasterService.MasterOptFldCode2Name(rsTran.Fields("opf2").Value)
+                    If IsDBNull(rsTran.Fields("opf2").Value) = False Then PrintArr(cnt) = MasterData.MasterOptFldCode2Name(rsTran.Fields("opf2").Value)
                     cnt += 1
                 End If
                 If Contitem3 = True Then
-                    If IsDBNull(rsTran.Fields("opf3").Value) = False Then PrintArr(cnt) = objMasterService.MasterOptFldCode2Name(rsTran.Fields("opf3").Value)
+                    If IsDBNull(rsTran.Fields("opf3").Value) = False Then PrintArr(cnt) = MasterData.MasterOptFldCode2Name(rsTran.Fields("opf3").Value)
                     cnt += 1
                 End If
                 If Contitem4 = True Then
-                    If IsDBNull(rsTran.Fields("opf4").Value) = False Then PrintArr(cnt) = objMasterService.MasterOptFldCode2Name(rsTran.Fields("opf4").Value)
+                    If IsDBNull(rsTran.Fields("opf4").Value) = False Then PrintArr(cnt) = MasterData.MasterOptFldCode2Name(rsTran.Fields("opf4").Value)
                     cnt += 1
                 End If
                 If Contitem5 = True Then
-                    If IsDBNull(rsTran.Fields("opf5").Value) = False Then PrintArr(cnt) = objMasterService.MasterOptFldCode2Name(rsTran.Fields("opf5").Value)
+                    If IsDBNull(rsTran.Fields("opf5").Value) = False Then PrintArr(cnt) = MasterData.MasterOptFldCode2Name(rsTran.Fields("opf5").Value)
                     cnt += 1
                 End If
                 If Contitem6 = True Then
-                    If IsDBNull(rsTran.Fields("opf6").Value) = False Then PrintArr(cnt) = objMasterService.MasterOptFldCode2Name(rsTran.Fields("opf6").Value)
+                    If IsDBNull(rsTran.Fields("opf6").Value) = False Then PrintArr(cnt) = MasterData.MasterOptFldCode2Name(rsTran.Fields("opf6").Value)
                     cnt += 1
                 End If
                 If Contitem7 = True Then
-                    If IsDBNull(rsTran.Fields("opf7").Value) = False Then PrintArr(cnt) = objMasterService.MasterOptFldCode2Name(rsTran.Fields("opf7").Value)
+                    If IsDBNull(rsTran.Fields("opf7").Value) = False Then PrintArr(cnt) = MasterData.MasterOptFldCode2Name(rsTran.Fields("opf7").Value)
                     cnt += 1
                 End If
                 If Contitem8 = True Then
-                    If IsDBNull(rsTran.Fields("opf8").Value) = False Then PrintArr(cnt) = objMasterService.MasterOptFldCode2Name(rsTran.Fields("opf8").Value)
+                    If IsDBNull(rsTran.Fields("opf8").Value) = False Then PrintArr(cnt) = MasterData.MasterOptFldCode2Name(rsTran.Fields("opf8").Value)
                     cnt += 1
                 End If
                 If Contitem9 = True Then
-                    If IsDBNull(rsTran.Fields("opf9").Value) = False Then PrintArr(cnt) = objMasterService.MasterOptFldCode2Name(rsTran.Fields("opf9").Value)
+                    If IsDBNull(rsTran.Fields("opf9").Value) = False Then PrintArr(cnt) = MasterData.MasterOptFldCode2Name(rsTran.Fields("opf9").Value)
                     cnt += 1
                 End If
                 If Contitem10 = True Then
-                    If IsDBNull(rsTran.Fields("opf10").Value) = False Then PrintArr(cnt) = objMasterService.MasterOptFldCode2Name(rsTran.Fields("opf10").Value)
+                    If IsDBNull(rsTran.Fields("opf10").Value) = False Then PrintArr(cnt) = MasterData.MasterOptFldCode2Name(rsTran.Fields("opf10").Value)
                     cnt += 1
                 End If
                 If Contitem11 = True Then
-                    If IsDBNull(rsTran.Fields("opf11").Value) = False Then PrintArr(cnt) = objMasterService.MasterOptFldCode2Name(rsTran.Fields("opf11").Value)
+                    If IsDBNull(rsTran.Fields("opf11").Value) = False Then PrintArr(cnt) = MasterData.MasterOptFldCode2Name(rsTran.Fields("opf11").Value)
                     cnt += 1
                 End If
                 If Contitem12 = True Then
-                    If IsDBNull(rsTran.Fields("opf12").Value) = False Then PrintArr(cnt) = objMasterService.MasterOptFldCode2Name(rsTran.Fields("opf12").Value)
+                    If IsDBNull(rsTran.Fields("opf12").Value) = False Then PrintArr(cnt) = MasterData.MasterOptFldCode2Name(rsTran.Fields("opf12").Value)
                     cnt += 1
                 End If
                 If Contitem13 = True Then
-                    If IsDBNull(rsTran.Fields("opf13").Value) = False Then PrintArr(cnt) = objMasterService.MasterOptFldCode2Name(rsTran.Fields("opf13").Value)
+                    If IsDBNull(rsTran.Fields("opf13").Value) = False Then PrintArr(cnt) = MasterData.MasterOptFldCode2Name(rsTran.Fields("opf13").Value)
                     cnt += 1
                 End If
                 If Contitem14 = True Then
-                    If IsDBNull(rsTran.Fields("opf14").Value) = False Then PrintArr(cnt) = objMasterService.MasterOptFldCode2Name(rsTran.Fields("opf14").Value)
+                    If IsDBNull(rsTran.Fields("opf14").Value) = False Then PrintArr(cnt) = MasterData.MasterOptFldCode2Name(rsTran.Fields("opf14").Value)
                     cnt += 1
                 End If
                 If Contitem15 = True Then
-                    If IsDBNull(rsTran.Fields("opf15").Value) = False Then PrintArr(cnt) = objMasterService.MasterOptFldCode2Name(rsTran.Fields("opf15").Value)
+                    If IsDBNull(rsTran.Fields("opf15").Value) = False Then PrintArr(cnt) = MasterData.MasterOptFldCode2Name(rsTran.Fields("opf15").Value)
                     cnt += 1
                 End If
                 If Contitem16 = True Then
-                    If IsDBNull(rsTran.Fields("opf16").Value) = False Then PrintArr(cnt) = objMasterService.MasterOptFldCode2Name(rsTran.Fields("opf16").Value)
+                    If IsDBNull(rsTran.Fields("opf16").Value) = False Then PrintArr(cnt) = MasterData.MasterOptFldCode2Name(rsTran.Fields("opf16").Value)
                     cnt += 1
                 End If
                 If Contitem17 = True Then
-                    If IsDBNull(rsTran.Fields("opf17").Value) = False Then PrintArr(cnt) = objMasterService.MasterOptFldCode2Name(rsTran.Fields("opf17").Value)
+                    If IsDBNull(rsTran.Fields("opf17").Value) = False Then PrintArr(cnt) = MasterData.MasterOptFldCode2Name(rsTran.Fields("opf17").Value)
                     cnt += 1
                 End If
                 If Contitem18 = True Then
-                    If IsDBNull(rsTran.Fields("opf18").Value) = False Then PrintArr(cnt) = objMasterService.MasterOptFldCode2Name(rsTran.Fields("opf18").Value)
+                    If IsDBNull(rsTran.Fields("opf18").Value) = False Then PrintArr(cnt) = MasterData.MasterOptFldCode2Name(rsTran.Fields("opf18").Value)
                     cnt += 1
                 End If
                 If Contitem19 = True Then
-                    If IsDBNull(rsTran.Fields("opf19").Value) = False Then PrintArr(cnt) = objMasterService.MasterOptFldCode2Name(rsTran.Fields("opf19").Value)
+                    If IsDBNull(rsTran.Fields("opf19").Value) = False Then PrintArr(cnt) = MasterData.MasterOptFldCode2Name(rsTran.Fields("opf19").Value)
                     cnt += 1
                 End If
                 If Contitem20 = True Then
-                    If IsDBNull(rsTran.Fields("opf20").Value) = False Then PrintArr(cnt) = objMasterService.MasterOptFldCode2Name(rsTran.Fields("opf20").Value)
+                    If IsDBNull(rsTran.Fields("opf20").Value) = False Then PrintArr(cnt) = MasterData.MasterOptFldCode2Name(rsTran.Fields("opf20").Value)
                     cnt += 1
                 End If
 
@@ -461,7 +461,7 @@ Partial Public Class InvRepModule
                 ' line they belong to.
                 If (ReportFilters(8) = "Y" And rsTran.Fields("type1").Value = 1) Then
                     ' Only ParameterConfigType is used from this group configuration.
-                    Dim udtMasterParConfig As MasterConfig.udtMasterItemGrp = objMasterConfig.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(rsTran.Fields("mastercode1").Value))
+                    Dim udtMasterParConfig As MasterConfig.udtMasterItemGrp = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(rsTran.Fields("mastercode1").Value))
                     Dim SQL5 As String
                     ' ParameterConfigType 0 takes the parameterconfig row keyed -1. Any other
                     ' value takes the row for the item's parent group.
@@ -474,7 +474,7 @@ Partial Public Class InvRepModule
                     Dim cap1 As String : Dim cap2 As String : Dim cap3 As String : Dim cap4 As String : Dim cap5 As String
                     Dim cap6 As String : Dim cap7 As String : Dim cap8 As String : Dim cap9 As String : Dim cap10 As String
                     Dim cap11 As String : Dim cap12 As String
-                    rsSupport1 = objExecuteQuery.RunSqlQueryReturn(SQL5, 1)
+                    rsSupport1 = QueryExecutor.RunSqlQueryReturn(SQL5, 1)
                     ' When several rows come back, the last one wins. When none come back, or the
                     ' count is above 12, the caption and detail rows are still added but with
                     ' blank cells.
@@ -554,7 +554,7 @@ Partial Public Class InvRepModule
                     SQL3 = "Select bcn,para1,para2,para3,para4,para5,para6,para7,para8,para9,para10,para11,para12, mainqty,(select name from master1 as ms where ms.code in(select v1 from master1 as m where m.code=" & rsTran.Fields("mastercode1").Value & ")) as munit from itemparameterdetails where itemcode=" & rsTran.Fields("mastercode1").Value & ""
                     SQL3 = SQL3 & " and itemsrno=" & rsTran.Fields("srno").Value & " and vchcode=" & rsTran.Fields("Vchcode").Value & " and vchtype=" & 36 & " "
                     Dim rsTrans As New ADODB.Recordset
-                    rsTrans = objExecuteQuery.RunSqlQueryReturn(SQL3, 1)
+                    rsTrans = QueryExecutor.RunSqlQueryReturn(SQL3, 1)
                     If rsTrans.RecordCount > 0 Then
                         Do While rsTrans.EOF = False
                             ' Detail rows use the same slot layout as the caption row above, so
@@ -562,7 +562,7 @@ Partial Public Class InvRepModule
                             ' values in the same slots.
                             If numberofparameter = 1 Then
                                 If AppGlobals.InventorySettings.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = rsTrans.Fields("bcn").Value
-                                PrintArr(1) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para1").Value)
+                                PrintArr(1) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para1").Value)
                                 PrintArr(2) = RoundQtyToString(rsTrans.Fields("mainqty").Value, AppGlobals.InventorySettings.QtyDecimal)
                                 ' Quantities are shown without sign: -5 and 5 both display as 5,
                                 ' formatted to QtyDecimal places.
@@ -570,133 +570,133 @@ Partial Public Class InvRepModule
                                 PrintArr(3) = rsTrans.Fields("munit").Value
                             ElseIf numberofparameter = 2 Then
                                 If AppGlobals.InventorySettings.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = rsTrans.Fields("bcn").Value
-                                PrintArr(1) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para1").Value)
-                                PrintArr(2) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para2").Value)
+                                PrintArr(1) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para1").Value)
+                                PrintArr(2) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para2").Value)
                                 PrintArr(3) = RoundQtyToString(rsTrans.Fields("mainqty").Value, AppGlobals.InventorySettings.QtyDecimal)
                                 If rsTrans.Fields("mainqty").Value < 0 Then PrintArr(3) = RoundQtyToString(rsTrans.Fields("mainqty").Value * -1, AppGlobals.InventorySettings.QtyDecimal)
                                 PrintArr(4) = rsTrans.Fields("munit").Value
                             ElseIf numberofparameter = 3 Then
                                 If AppGlobals.InventorySettings.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = rsTrans.Fields("bcn").Value
-                                PrintArr(1) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para1").Value)
-                                PrintArr(2) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para2").Value)
-                                PrintArr(3) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para3").Value)
+                                PrintArr(1) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para1").Value)
+                                PrintArr(2) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para2").Value)
+                                PrintArr(3) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para3").Value)
                                 PrintArr(4) = RoundQtyToString(rsTrans.Fields("mainqty").Value, AppGlobals.InventorySettings.QtyDecimal)
                                 If rsTrans.Fields("mainqty").Value < 0 Then PrintArr(4) = RoundQtyToString(rsTrans.Fields("mainqty").Value * -1, AppGlobals.InventorySettings.QtyDecimal)
                                 PrintArr(5) = rsTrans.Fields("munit").Value
                             ElseIf numberofparameter = 4 Then
                                 If AppGlobals.InventorySettings.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = rsTrans.Fields("bcn").Value
-                                PrintArr(1) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para1").Value)
-                                PrintArr(2) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para2").Value)
-                                PrintArr(3) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para3").Value)
-                                PrintArr(4) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para4").Value)
+                                PrintArr(1) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para1").Value)
+                                PrintArr(2) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para2").Value)
+                                PrintArr(3) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para3").Value)
+                                PrintArr(4) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para4").Value)
                                 PrintArr(5) = RoundQtyToString(rsTrans.Fields("mainqty").Value, AppGlobals.InventorySettings.QtyDecimal)
                                 If rsTrans.Fields("mainqty").Value < 0 Then PrintArr(5) = RoundQtyToString(rsTrans.Fields("mainqty").Value * -1, AppGlobals.InventorySettings.QtyDecimal)
                                 PrintArr(6) = rsTrans.Fields("munit").Value
                             ElseIf numberofparameter = 5 Then
                                 If AppGlobals.InventorySettings.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = rsTrans.Fields("bcn").Value
-                                PrintArr(1) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para1").Value)
-                                PrintArr(2) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para2").Value)
-                                PrintArr(3) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para3").Value)
-                                PrintArr(4) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para4").Value)
-                                PrintArr(5) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para5").Value)
+                                PrintArr(1) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para1").Value)
+                                PrintArr(2) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para2").Value)
+                                PrintArr(3) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para3").Value)
+                                PrintArr(4) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para4").Value)
+                                PrintArr(5) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para5").Value)
                                 PrintArr(6) = RoundQtyToString(rsTrans.Fields("mainqty").Value, AppGlobals.InventorySettings.QtyDecimal)
                                 If rsTrans.Fields("mainqty").Value < 0 Then PrintArr(6) = RoundQtyToString(rsTrans.Fields("mainqty").Value * -1, AppGlobals.InventorySettings.QtyDecimal)
                                 PrintArr(7) = rsTrans.Fields("munit").Value
                             ElseIf numberofparameter = 6 Then
                                 If AppGlobals.InventorySettings.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = rsTrans.Fields("bcn").Value
-                                PrintArr(1) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para1").Value)
-                                PrintArr(2) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para2").Value)
-                                PrintArr(3) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para3").Value)
-                                PrintArr(4) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para4").Value)
-                                PrintArr(5) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para5").Value)
-                                PrintArr(6) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para6").Value)
+                                PrintArr(1) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para1").Value)
+                                PrintArr(2) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para2").Value)
+                                PrintArr(3) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para3").Value)
+                                PrintArr(4) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para4").Value)
+                                PrintArr(5) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para5").Value)
+                                PrintArr(6) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para6").Value)
                                 PrintArr(7) = RoundQtyToString(rsTrans.Fields("mainqty").Value, AppGlobals.InventorySettings.QtyDecimal)
                                 If rsTrans.Fields("mainqty").Value < 0 Then PrintArr(7) = RoundQtyToString(rsTrans.Fields("mainqty").Value * -1, AppGlobals.InventorySettings.QtyDecimal)
                                 PrintArr(8) = rsTrans.Fields("munit").Value
                             ElseIf numberofparameter = 7 Then
                                 If AppGlobals.InventorySettings.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = rsTrans.Fields("bcn").Value
-                                PrintArr(1) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para1").Value)
-                                PrintArr(2) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para2").Value)
-                                PrintArr(3) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para3").Value)
-                                PrintArr(4) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para4").Value)
-                                PrintArr(5) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para5").Value)
-                                PrintArr(6) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para6").Value)
-                                PrintArr(7) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para7").Value)
+                                PrintArr(1) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para1").Value)
+                                PrintArr(2) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para2").Value)
+                                PrintArr(3) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para3").Value)
+                                PrintArr(4) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para4").Value)
+                                PrintArr(5) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para5").Value)
+                                PrintArr(6) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para6").Value)
+                                PrintArr(7) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para7").Value)
                                 PrintArr(8) = RoundQtyToString(rsTrans.Fields("mainqty").Value, AppGlobals.InventorySettings.QtyDecimal)
                                 If rsTrans.Fields("mainqty").Value < 0 Then PrintArr(8) = RoundQtyToString(rsTrans.Fields("mainqty").Value * -1, AppGlobals.InventorySettings.QtyDecimal)
                                 PrintArr(9) = rsTrans.Fields("munit").Value
                             ElseIf numberofparameter = 8 Then
                                 If AppGlobals.InventorySettings.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = rsTrans.Fields("bcn").Value
-                                PrintArr(1) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para1").Value)
-                                PrintArr(2) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para2").Value)
-                                PrintArr(3) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para3").Value)
-                                PrintArr(4) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para4").Value)
-                                PrintArr(5) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para5").Value)
-                                PrintArr(6) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para6").Value)
-                                PrintArr(7) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para7").Value)
-                                PrintArr(8) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para8").Value)
+                                PrintArr(1) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para1").Value)
+                                PrintArr(2) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para2").Value)
+                                PrintArr(3) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para3").Value)
+                                PrintArr(4) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para4").Value)
+                                PrintArr(5) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para5").Value)
+                                PrintArr(6) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para6").Value)
+                                PrintArr(7) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para7").Value)
+                                PrintArr(8) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para8").Value)
                                 PrintArr(9) = RoundQtyToString(rsTrans.Fields("mainqty").Value, AppGlobals.InventorySettings.QtyDecimal)
                                 If rsTrans.Fields("mainqty").Value < 0 Then PrintArr(9) = RoundQtyToString(rsTrans.Fields("mainqty").Value * -1, AppGlobals.InventorySettings.QtyDecimal)
                                 PrintArr(10) = rsTrans.Fields("munit").Value
                             ElseIf numberofparameter = 9 Then
                                 If AppGlobals.InventorySettings.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = rsTrans.Fields("bcn").Value
-                                PrintArr(1) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para1").Value)
-                                PrintArr(2) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para2").Value)
-                                PrintArr(3) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para3").Value)
-                                PrintArr(4) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para4").Value)
-                                PrintArr(5) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para5").Value)
-                                PrintArr(6) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para6").Value)
-                                PrintArr(7) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para7").Value)
-                                PrintArr(8) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para8").Value)
-                                PrintArr(9) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para9").Value)
+                                PrintArr(1) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para1").Value)
+                                PrintArr(2) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para2").Value)
+                                PrintArr(3) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para3").Value)
+                                PrintArr(4) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para4").Value)
+                                PrintArr(5) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para5").Value)
+                                PrintArr(6) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para6").Value)
+                                PrintArr(7) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para7").Value)
+                                PrintArr(8) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para8").Value)
+                                PrintArr(9) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para9").Value)
                                 PrintArr(10) = RoundQtyToString(rsTrans.Fields("mainqty").Value, AppGlobals.InventorySettings.QtyDecimal)
                                 If rsTrans.Fields("mainqty").Value < 0 Then PrintArr(10) = RoundQtyToString(rsTrans.Fields("mainqty").Value * -1, AppGlobals.InventorySettings.QtyDecimal)
                                 PrintArr(11) = rsTrans.Fields("munit").Value
                             ElseIf numberofparameter = 10 Then
                                 If AppGlobals.InventorySettings.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = rsTrans.Fields("bcn").Value
-                                PrintArr(1) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para1").Value)
-                                PrintArr(2) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para2").Value)
-                                PrintArr(3) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para3").Value)
-                                PrintArr(4) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para4").Value)
-                                PrintArr(5) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para5").Value)
-                                PrintArr(6) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para6").Value)
-                                PrintArr(7) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para7").Value)
-                                PrintArr(8) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para8").Value)
-                                PrintArr(9) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para9").Value)
-                                PrintArr(10) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para10").Value)
+                                PrintArr(1) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para1").Value)
+                                PrintArr(2) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para2").Value)
+                                PrintArr(3) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para3").Value)
+                                PrintArr(4) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para4").Value)
+                                PrintArr(5) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para5").Value)
+                                PrintArr(6) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para6").Value)
+                                PrintArr(7) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para7").Value)
+                                PrintArr(8) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para8").Value)
+                                PrintArr(9) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para9").Value)
+                                PrintArr(10) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para10").Value)
                                 PrintArr(11) = RoundQtyToString(rsTrans.Fields("mainqty").Value, AppGlobals.InventorySettings.QtyDecimal)
                                 If rsTrans.Fields("mainqty").Value < 0 Then PrintArr(11) = RoundQtyToString(rsTrans.Fields("mainqty").Value * -1, AppGlobals.InventorySettings.QtyDecimal)
                                 PrintArr(12) = rsTrans.Fields("munit").Value
                             ElseIf numberofparameter = 11 Then
                                 If AppGlobals.InventorySettings.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = rsTrans.Fields("bcn").Value
-                                PrintArr(1) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para1").Value)
-                                PrintArr(2) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para2").Value)
-                                PrintArr(3) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para3").Value)
-                                PrintArr(4) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para4").Value)
-                                PrintArr(5) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para5").Value)
-                                PrintArr(6) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para6").Value)
-                                PrintArr(7) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para7").Value)
-                                PrintArr(8) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para8").Value)
-                                PrintArr(9) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para9").Value)
-                                PrintArr(10) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para10").Value)
-                                PrintArr(11) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para11").Value)
+                                PrintArr(1) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para1").Value)
+                                PrintArr(2) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para2").Value)
+                                PrintArr(3) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para3").Value)
+                                PrintArr(4) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para4").Value)
+                                PrintArr(5) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para5").Value)
+                                PrintArr(6) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para6").Value)
+                                PrintArr(7) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para7").Value)
+                                PrintArr(8) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para8").Value)
+                                PrintArr(9) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para9").Value)
+                                PrintArr(10) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para10").Value)
+                                PrintArr(11) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para11").Value)
                                 PrintArr(12) = RoundQtyToString(rsTrans.Fields("mainqty").Value, AppGlobals.InventorySettings.QtyDecimal)
                                 If rsTrans.Fields("mainqty").Value < 0 Then PrintArr(12) = RoundQtyToString(rsTrans.Fields("mainqty").Value * -1, AppGlobals.InventorySettings.QtyDecimal)
                                 PrintArr(13) = rsTrans.Fields("munit").Value
                             ElseIf numberofparameter = 12 Then
                                 If AppGlobals.InventorySettings.udtInvParameterDet.MaintainBarcode = True Then PrintArr(0) = rsTrans.Fields("bcn").Value
-                                PrintArr(1) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para1").Value)
-                                PrintArr(2) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para2").Value)
-                                PrintArr(3) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para3").Value)
-                                PrintArr(4) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para4").Value)
-                                PrintArr(5) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para5").Value)
-                                PrintArr(6) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para6").Value)
-                                PrintArr(7) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para7").Value)
-                                PrintArr(8) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para8").Value)
-                                PrintArr(9) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para9").Value)
-                                PrintArr(10) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para10").Value)
-                                PrintArr(11) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para11").Value)
-                                PrintArr(12) = objMasterService.MasterParameterCode2Name(rsTrans.Fields("para12").Value)
+                                PrintArr(1) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para1").Value)
+                                PrintArr(2) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para2").Value)
+                                PrintArr(3) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para3").Value)
+                                PrintArr(4) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para4").Value)
+                                PrintArr(5) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para5").Value)
+                                PrintArr(6) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para6").Value)
+                                PrintArr(7) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para7").Value)
+                                PrintArr(8) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para8").Value)
+                                PrintArr(9) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para9").Value)
+                                PrintArr(10) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para10").Value)
+                                PrintArr(11) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para11").Value)
+                                PrintArr(12) = MasterData.MasterParameterCode2Name(rsTrans.Fields("para12").Value)
                                 PrintArr(13) = RoundQtyToString(rsTrans.Fields("mainqty").Value, AppGlobals.InventorySettings.QtyDecimal)
                                 If rsTrans.Fields("mainqty").Value < 0 Then PrintArr(13) = RoundQtyToString(rsTrans.Fields("mainqty").Value * -1, AppGlobals.InventorySettings.QtyDecimal)
                                 PrintArr(14) = rsTrans.Fields("munit").Value
@@ -722,14 +722,14 @@ Partial Public Class InvRepModule
             If (ReportFilters(0) = "--All Series--") Then
                 Sql &= "" ''Series Name & FROM & TO DATE Check
             Else
-                Sql &= " and seriescode = " & objMasterService.MasterSeriesName2Code(ReportFilters(0), 36) & "  "
+                Sql &= " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(0), 36) & "  "
             End If
             Sql &= " and dated >= " & GetSQLDateTime(CDate(ReportFilters(1)), 0, False) & _
                          "  and dated <= " & GetSQLDateTime(CDate(ReportFilters(2)), 0, False) & "  " & SeriesFltr & ""
             ' Here each row is a whole voucher, so no heading grouping depends on this order.
             Sql &= " order by dated,vchno,vchcode"
 
-            rsTran = objExecuteQuery.RunSqlQueryReturn(Sql, 1)
+            rsTran = QueryExecutor.RunSqlQueryReturn(Sql, 1)
 
             Do While rsTran.EOF = False
 

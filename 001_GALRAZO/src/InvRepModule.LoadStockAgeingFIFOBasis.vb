@@ -146,7 +146,7 @@ Partial Public Class InvRepModule
             If ReportFilters(3) = "GROUP" Then
                 OpnMC = " and  mastercode2 in (select code from master1 where parentgrp in (" & filterCommaGroup(ReportFilters(4)) & "-1))"
             ElseIf ReportFilters(3) = "ONE" Then
-                OpnMC = " and mastercode2 = " & objMasterService.MasterName2Code(ReportFilters(5), 11, 0) & " "
+                OpnMC = " and mastercode2 = " & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & " "
             ElseIf ReportFilters(3) = "SELECTED" Then
                 OpnMC = " and mastercode2 in ( " & TempSelectedMC & ") "
             End If
@@ -173,7 +173,7 @@ Partial Public Class InvRepModule
             MasterStr = MasterStr & "  mastertype=6 and b18=-1"
 
             If ReportFilters(0) = "ONE" Then
-                MasterStr = MasterStr & " and code = " & objMasterService.MasterName2Code(ReportFilters(2), 6, 0) & ""
+                MasterStr = MasterStr & " and code = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & ""
             ElseIf ReportFilters(0) = "GROUP" Then
                 MasterStr = MasterStr & " and parentgrp in (" & filterComma(ReportFilters(1)) & "-1) "
 
@@ -182,13 +182,13 @@ Partial Public Class InvRepModule
             ElseIf ReportFilters(0) = "SELECTED" Then
                 MasterStr = MasterStr & " and code in (" & TempSelectedItem & ") "
             ElseIf ReportFilters(0) = "CATEGORY" Then
-                MasterStr = MasterStr & " and code in (select mastercode from mastercategory where  catecode = " & objMasterService.MasterName2Code(ReportFilters(2), 121, 0) & ")"
+                MasterStr = MasterStr & " and code in (select mastercode from mastercategory where  catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & ")"
             End If
 
             MasterStr = MasterStr & " group by name,code,v1,v4,v8," & ReportFilters(8) & " order by name"
             qty = 0
             Dim rsstk As Recordset = New ADODB.Recordset
-            rsstk = objExecuteQuery.RunSqlQueryReturn(MasterStr, 1)
+            rsstk = QueryExecutor.RunSqlQueryReturn(MasterStr, 1)
             Dim AmountValue As Double
             Dim mastercode1 As Double
             mastercode1 = -1
@@ -247,7 +247,7 @@ Partial Public Class InvRepModule
 
                     strsql = strsql & " and  mastercode2 in (select code from master1 where parentgrp in (" & filterCommaGroup(ReportFilters(4)) & "-1))"
                 ElseIf ReportFilters(3) = "ONE" Then
-                    strsql = strsql & " and mastercode2 = " & objMasterService.MasterName2Code(ReportFilters(5), 11, 0) & " "
+                    strsql = strsql & " and mastercode2 = " & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & " "
                 ElseIf ReportFilters(3) = "SELECTED" Then
                     strsql = strsql & " and mastercode2 in ( " & TempSelectedMC & ") "
 
@@ -256,7 +256,7 @@ Partial Public Class InvRepModule
                 strsql = strsql & " group by Dated, mastercode1,mastercode2 order by mastercode2,Dated"
 
                 Dim rs As Recordset = New ADODB.Recordset
-                rs = objExecuteQuery.RunSqlQueryReturn(strsql, 1)
+                rs = QueryExecutor.RunSqlQueryReturn(strsql, 1)
                 Dim CurrentDateDiff As Integer = 0
                 Dim movingcode As Long = -999999999999999999
                 Dim ClosingValue1 As Double
@@ -268,7 +268,7 @@ Partial Public Class InvRepModule
 
                     If movingcode <> rs.Fields("mastercode2").Value Then
 
-                        ClosingValue1 = ClosingValue1 + objMasterService.ItemCostingValue(rs.Fields("mastercode1").Value, rs.Fields("mastercode2").Value,
+                        ClosingValue1 = ClosingValue1 + MasterData.ItemCostingValue(rs.Fields("mastercode1").Value, rs.Fields("mastercode2").Value,
                                                                           ReportFilters(6))
                         ValuedMC.Add(rs.Fields("mastercode2").Value)
                     End If
@@ -377,7 +377,7 @@ Partial Public Class InvRepModule
                 ' A store holding an opening and no movement to the date is valued too.
                 rs = AccountingVoucherUDT.RunParamQuery("select distinct mastercode2 from masteropnitem where mastercode1 = ?" & OpnMC, New Object() {rsstk.Fields("code").Value})
                 While Not rs.EOF
-                    If Not ValuedMC.Contains(rs.Fields("mastercode2").Value) Then ClosingValue1 = ClosingValue1 + objMasterService.ItemCostingValue(rsstk.Fields("code").Value, rs.Fields("mastercode2").Value, ReportFilters(6))
+                    If Not ValuedMC.Contains(rs.Fields("mastercode2").Value) Then ClosingValue1 = ClosingValue1 + MasterData.ItemCostingValue(rsstk.Fields("code").Value, rs.Fields("mastercode2").Value, ReportFilters(6))
                     rs.MoveNext()
                 End While
 

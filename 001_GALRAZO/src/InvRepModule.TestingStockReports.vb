@@ -56,7 +56,7 @@ Partial Public Class InvRepModule
             tmpQuery = "Select   Code,Name From Master1     Where MasterType=6 order by name"
             DefaultGroup = 0
 
-            RawRs_MasterName = gDbTrans.RunSqlQueryReturn(tmpQuery, 1)
+            RawRs_MasterName = QueryExecutor.RunSqlQueryReturn(tmpQuery, 1)
 
             ' The counter i is not declared in this method. It is reset here so the progress bar
             ' starts from the first item.
@@ -85,7 +85,7 @@ Partial Public Class InvRepModule
                     Query = Query & " SELECT   [InQty],[InQtyAlt],[InQtySub],[InAmt],[OutQty],[OutQtyAlt],[OutQtySub],[OutAmt],[BalAmt]"
                     Query = Query & " FROM TB_StockLedger   where mastercode1=" & RawRs_MasterName.Fields("code").Value & "  and Date>=" & FromDateConversion(CDate(ReportFilters.Item(0)), 0, False) & "   and  Date<=" & FromDateConversion(CDate(ReportFilters.Item(1)), 0, False) & "    ) as RPPP  "
 
-                    RawRs = gDbTrans.RunSqlQueryReturn(Query, 1)
+                    RawRs = QueryExecutor.RunSqlQueryReturn(Query, 1)
 
 
                     Dim RawRs_OP_CL As ADODB.Recordset
@@ -104,7 +104,7 @@ Partial Public Class InvRepModule
                                     "  ) as RPT_Group"
 
 
-                    RawRs_OP_CL = gDbTrans.RunSqlQueryReturn(Query, 1)
+                    RawRs_OP_CL = QueryExecutor.RunSqlQueryReturn(Query, 1)
 
 
                     ' An aggregate without GROUP BY always returns one row, so the item filtering
@@ -270,7 +270,7 @@ theend:
             tmpQuery = "Select   Code,Name From Master1     Where MasterType=6 order by name"
             DefaultGroup = 0
 
-            RawRs_MasterName = gDbTrans.RunSqlQueryReturn(tmpQuery, 1)
+            RawRs_MasterName = QueryExecutor.RunSqlQueryReturn(tmpQuery, 1)
 
             i = 1
             If RawRs_MasterName.RecordCount > 0 Then
@@ -287,7 +287,7 @@ theend:
 
                     ' TOP 1 ordered by date descending returns at most one row, so the inner loop
                     ' below runs once per item.
-                    RawRs = gDbTrans.RunSqlQueryReturn(" Select   Top 1  BalQty,BalQtyAlt,BalQtySub,BalAmt,Price  From TB_StockLedger Where MasterCode1= " & RawRs_MasterName.Fields("code").Value & "  and Date<= " & FromDateConversion(CDate(ReportFilters.Item(1)), 0, False) & "     Order By Date Desc", 1)
+                    RawRs = QueryExecutor.RunSqlQueryReturn(" Select   Top 1  BalQty,BalQtyAlt,BalQtySub,BalAmt,Price  From TB_StockLedger Where MasterCode1= " & RawRs_MasterName.Fields("code").Value & "  and Date<= " & FromDateConversion(CDate(ReportFilters.Item(1)), 0, False) & "     Order By Date Desc", 1)
 
                     If RawRs.RecordCount > 0 Then
 
@@ -329,8 +329,8 @@ theend:
                                 Dim Item As ListViewItem
                                 Item = New ListViewItem(FooterArr)
                                 ' Unlike Testing_report, the name in the tag comes from
-                                ' gMaster.MasterCode2Name for the item code.
-                                Item.Tag = "TestingReport2" & ";" & gMaster.MasterCode2Name(RawRs_MasterName.Fields("code").Value) & ";" & ReportFilters.Item(1) & ";"
+                                ' MasterData.MasterCode2Name for the item code.
+                                Item.Tag = "TestingReport2" & ";" & MasterData.MasterCode2Name(RawRs_MasterName.Fields("code").Value) & ";" & ReportFilters.Item(1) & ";"
                                 MastList.Items.Add(Item)
 
                                 RawRs.MoveNext()

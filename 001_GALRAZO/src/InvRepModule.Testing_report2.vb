@@ -99,10 +99,10 @@ Partial Public Class InvRepModule
 
 
             ' Rows are sorted by date so the balance columns read in time order.
-            query = "Select    *    from    TB_StockLedger  where MasterCode1= " & gMasterService.MasterName2Code(ReportFilters(0), 6, 0) & " and  Date<=" & getDateForDB(CDate(ReportFilters(1)), 0, False) & "  order by date"
+            query = "Select    *    from    TB_StockLedger  where MasterCode1= " & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and  Date<=" & getDateForDB(CDate(ReportFilters(1)), 0, False) & "  order by date"
             Mastercode = 0
 
-            tmpval1 = gExecuteQuery.RunSqlQueryReturn(query, 1)
+            tmpval1 = QueryExecutor.RunSqlQueryReturn(query, 1)
             ' The counter starts at 1, so the bar reaches 100 on the last row. For example, with 4
             ' rows the bar shows 25, 50, 75, then 100.
             gReportRowIndex = 1

@@ -59,7 +59,7 @@ Partial Public Class InvRepModule
         TotalRecords = 0
         SQLQuery = "select code from master1 as m where m.mastertype=11 and m.b1=-1"
         MasterSet = New Recordset
-        MasterSet = gDbTran.RunSqlQueryReturn(SQLQuery)
+        MasterSet = QueryExecutor.RunSqlQueryReturn(SQLQuery)
         TotalRecords = MasterSet.RecordCount
 
         MastList.Columns.Add("Item Details", 330, HorizontalAlignment.Left)
@@ -121,7 +121,7 @@ Partial Public Class InvRepModule
         StockGroup = ""
         LedgerFilter = " and  BalQty <> 0"
         StkValueMethod = 3
-        StkValueMethod = gProcessor.StkValueMethod
+        StkValueMethod = InventorySettings.StkValueMethod
 
         If ReportFilters(7) = "Y" Then
             LedgerFilter = " "
@@ -129,36 +129,36 @@ Partial Public Class InvRepModule
 
         If ReportFilters(3) = "ALL" Then
             Constraint = " = 0"
-            If gProcessor.EnableMultiGodown = False Then
+            If InventorySettings.EnableMultiGodown = False Then
                 Lbl_Header4.Text = "Location Range : " & ReportFilters(3)
             End If
         ElseIf ReportFilters(3) = "ONE" Then
-            Constraint = " = " & gMaster.MasterName2Code(ReportFilters(5), 11)
-            StockGroup = " and code = " & gMaster.MasterName2Code(ReportFilters(5), 11)
-            If gProcessor.EnableMultiGodown = False Then
+            Constraint = " = " & MasterData.MasterName2Code(ReportFilters(5), 11)
+            StockGroup = " and code = " & MasterData.MasterName2Code(ReportFilters(5), 11)
+            If InventorySettings.EnableMultiGodown = False Then
                 Lbl_Header4.Text = "Location Name : " & ReportFilters(5)
             End If
         ElseIf ReportFilters(3) = "GROUP" Then
             Constraint = " in ( select code from master1 where parentgrp in (  " & GetCommaSeperatedString(ReportFilters(4)) & " ))"
             StockGroup = " and  Parentgrp in (" & GetCommaSeperatedString(ReportFilters(4)) & " )"
-            If gProcessor.EnableMultiGodown = False Then
+            If InventorySettings.EnableMultiGodown = False Then
                 Lbl_Header4.Text = "Location Group Name : " & ReportFilters(4)
             End If
         ElseIf ReportFilters(3) = "SELECTED" Then
             Constraint = " in (" & AppGlobals.TempSelectedMC & ")"
             StockGroup = " and  code in (" & AppGlobals.TempSelectedMC & " )"
-            If gProcessor.EnableMultiGodown = False Then
+            If InventorySettings.EnableMultiGodown = False Then
                 Lbl_Header4.Text = "Location Range : " & ReportFilters(3)
             End If
         Else
-            If gProcessor.EnableMultiGodown = False Then
+            If InventorySettings.EnableMultiGodown = False Then
                 Lbl_Header4.Text = "Location Range : " & ReportFilters(3)
             End If
         End If
 
         ItemConstraint = " "
         If ReportFilters(0) = "ONE" Then
-            ItemConstraint = " and m1.code = " & gMaster.MasterName2Code(ReportFilters(2), 6)
+            ItemConstraint = " and m1.code = " & MasterData.MasterName2Code(ReportFilters(2), 6)
             Lbl_Header2.Text = "Item Name : " & ReportFilters(2)
         ElseIf ReportFilters(0) = "GROUP" Then
             ItemConstraint = "  and m1.Parentgrp in ( " & GetCommaSeperatedCodeString(ReportFilters(1)) & "-1 )"
@@ -201,7 +201,7 @@ Partial Public Class InvRepModule
         isNagativeStock = False
         I = 0
 
-        StockRecordset = gDbTran.RunSqlQueryReturn(SQLQuery)
+        StockRecordset = QueryExecutor.RunSqlQueryReturn(SQLQuery)
 
         itemRate = -9999999
 
@@ -252,13 +252,13 @@ Partial Public Class InvRepModule
                         End If
                     Else
                         If ReportFilters(3) = "ALL" Then
-                            Value = Value + gMaster.ItemCostingValueWithoutMC(StockRecordset.Fields("code").Value, ReportFilters(6))
+                            Value = Value + MasterData.ItemCostingValueWithoutMC(StockRecordset.Fields("code").Value, ReportFilters(6))
 
                         Else
-                            ItemvalueSet = gDbTran.RunSqlQueryReturn("Select code from master1 where mastertype = 11 " & StockGroup)
+                            ItemvalueSet = QueryExecutor.RunSqlQueryReturn("Select code from master1 where mastertype = 11 " & StockGroup)
                             If ItemvalueSet.RecordCount > 0 Then
                                 While (Not ItemvalueSet.EOF)
-                                    Value = Value + gMaster.ItemCostingValue(StockRecordset.Fields("code").Value, ItemvalueSet.Fields("code").Value, ReportFilters(6))
+                                    Value = Value + MasterData.ItemCostingValue(StockRecordset.Fields("code").Value, ItemvalueSet.Fields("code").Value, ReportFilters(6))
                                     ItemvalueSet.MoveNext()
                                 End While
                             End If
@@ -286,9 +286,9 @@ Partial Public Class InvRepModule
                 End If
 
                 If ReportFilters(10) = "Y" Then
-                    Row(I) = g_RoundDecValue(MainQty, gProcessor.QtyDecimal)
+                    Row(I) = g_RoundDecValue(MainQty, InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(I))) = 0 Then Throw_Total_Footer(I) = 0
-                    Throw_Total_Footer(I) = g_RoundDecValue(Throw_Total_Footer(I) + MainQty, gProcessor.QtyDecimal)
+                    Throw_Total_Footer(I) = g_RoundDecValue(Throw_Total_Footer(I) + MainQty, InventorySettings.QtyDecimal)
                     I = I + 1
                     If ReportFilters(13) = "Y" Then
                         Row(I) = g_RoundDecimal(MainPrice, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
@@ -299,9 +299,9 @@ Partial Public Class InvRepModule
                     If g_RoundDecimal(MainQty, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) < 0 Then isNagativeStock = True
                 End If
                 If ReportFilters(11) = "Y" Then
-                    Row(I) = g_RoundDecValue(ALTQty, gProcessor.AltQtyDecimal)
+                    Row(I) = g_RoundDecValue(ALTQty, InventorySettings.AltQtyDecimal)
                     If Len(Trim(Throw_Total_Footer(I))) = 0 Then Throw_Total_Footer(I) = 0
-                    Throw_Total_Footer(I) = g_RoundDecValue(Throw_Total_Footer(I) + ALTQty, gProcessor.AltQtyDecimal)
+                    Throw_Total_Footer(I) = g_RoundDecValue(Throw_Total_Footer(I) + ALTQty, InventorySettings.AltQtyDecimal)
                     I = I + 1
                     If ReportFilters(13) = "Y" Then
                         Row(I) = g_RoundDecimal(AltPrice, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
@@ -316,9 +316,9 @@ Partial Public Class InvRepModule
                     If g_RoundDecimal(ALTQty, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) < 0 Then isNagativeStock = True
                 End If
                 If ReportFilters(12) = "Y" Then
-                    Row(I) = g_RoundDecValue(SubQty, gProcessor.SubUnitDecimal)
+                    Row(I) = g_RoundDecValue(SubQty, InventorySettings.SubUnitDecimal)
                     If Len(Trim(Throw_Total_Footer(I))) = 0 Then Throw_Total_Footer(I) = 0
-                    Throw_Total_Footer(I) = g_RoundDecValue(Throw_Total_Footer(I) + SubQty, gProcessor.SubUnitDecimal)
+                    Throw_Total_Footer(I) = g_RoundDecValue(Throw_Total_Footer(I) + SubQty, InventorySettings.SubUnitDecimal)
                     I = I + 1
                     If ReportFilters(13) = "Y" Then
                         Row(I) = g_RoundDecimal(SubPrice, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
@@ -347,30 +347,30 @@ Partial Public Class InvRepModule
 
                 ' multiple drilldown
                 '---------------------------------------------------
-                If gProcessor.SerialNoWiseDetails = True Then
+                If InventorySettings.SerialNoWiseDetails = True Then
                     Li.Tag = "StockLedgerItemWise;" & StockRecordset.Fields("iname").Value & ";" & ReportFilters(3) & ";" & ReportFilters(4) _
                                  & ";" & ReportFilters(5) & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & _
                                     ReportFilters(11) & ";" & ReportFilters(12) & ";" & ReportFilters(13) & ";" & "N" & ";" & ReportFilters(15) & ";" & "Y" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
                 End If
 
-                If gProcessor.ParameterDetails = True Then
+                If InventorySettings.ParameterDetails = True Then
                     Li.Tag = "StockLedgerItemWise;" & StockRecordset.Fields("iname").Value & ";" & ReportFilters(3) & ";" & ReportFilters(4) _
                                  & ";" & ReportFilters(5) & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & _
                                     ReportFilters(11) & ";" & ReportFilters(12) & ";" & ReportFilters(13) & ";" & "N" & ";" & ReportFilters(15) & ";" & "N" & ";" & "Y" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
                 End If
 
-                If gProcessor.EnableBatch = True Then
+                If InventorySettings.EnableBatch = True Then
                     Li.Tag = "StockLedgerItemWise;" & StockRecordset.Fields("iname").Value & ";" & ReportFilters(3) & ";" & ReportFilters(4) _
                                  & ";" & ReportFilters(5) & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & _
                                     ReportFilters(11) & ";" & ReportFilters(12) & ";" & ReportFilters(13) & ";" & "N" & ";" & ReportFilters(15) & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
                 End If
 
-                If gProcessor.MRPWiseDetails = True Then
+                If InventorySettings.MRPWiseDetails = True Then
                     Li.Tag = "StockLedgerItemWise;" & StockRecordset.Fields("iname").Value & ";" & ReportFilters(3) & ";" & ReportFilters(4) _
                                  & ";" & ReportFilters(5) & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & _
                                     ReportFilters(11) & ";" & ReportFilters(12) & ";" & ReportFilters(13) & ";" & "N" & ";" & ReportFilters(15) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "Y" & ";" & "N" & ";"
                 End If
-                If gProcessor.SerialNoWiseDetails = False And gProcessor.ParameterDetails = False And gProcessor.EnableBatch = False And gProcessor.MRPWiseDetails = False Then
+                If InventorySettings.SerialNoWiseDetails = False And InventorySettings.ParameterDetails = False And InventorySettings.EnableBatch = False And InventorySettings.MRPWiseDetails = False Then
                     Li.Tag = "StockLedgerItemWise;" & StockRecordset.Fields("iname").Value & ";" & ReportFilters(3) & ";" & ReportFilters(4) _
                                  & ";" & ReportFilters(5) & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & _
                                     ReportFilters(11) & ";" & ReportFilters(12) & ";" & ReportFilters(13) & ";" & "N" & ";" & ReportFilters(15) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"

@@ -131,31 +131,31 @@ Partial Public Class InvRepModule
                     End If
                     tmp_item(1) = Trim(rs.Fields("vchno").Value)
                     tmp_item(2) = rs.Fields("partyname").Value
-                    tmp_item(3) = format_s(rs.Fields("v7").Value, _CompanySetting.CurrencyDecimalPlace) & " %"
-                    tmp_item(4) = format_s(rs.Fields("v6").Value, _CompanySetting.CurrencyDecimalPlace)
+                    tmp_item(3) = format_s(rs.Fields("v7").Value, DefaultInfoSettings.CurrencyDecimalPlace) & " %"
+                    tmp_item(4) = format_s(rs.Fields("v6").Value, DefaultInfoSettings.CurrencyDecimalPlace)
 
                     If ReportFilters(5) = "All" Then
                         If rs.Fields("vchtype").Value = 9 Then
-                            tmp_item(5) = format_s(tmp_amt, _CompanySetting.CurrencyDecimalPlace)
+                            tmp_item(5) = format_s(tmp_amt, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(5))) = 0 Then Throw_Total_Footer(5) = 0
-                            Throw_Total_Footer(5) = format_s((Throw_Total_Footer(5) + tmp_amt), _CompanySetting.CurrencyDecimalPlace)
+                            Throw_Total_Footer(5) = format_s((Throw_Total_Footer(5) + tmp_amt), DefaultInfoSettings.CurrencyDecimalPlace)
                         ElseIf rs.Fields("vchtype").Value = 3 Then
-                            tmp_item(6) = format_s(tmp_amt, _CompanySetting.CurrencyDecimalPlace)
+                            tmp_item(6) = format_s(tmp_amt, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
-                            Throw_Total_Footer(6) = format_s((Throw_Total_Footer(6) + tmp_amt), _CompanySetting.CurrencyDecimalPlace)
+                            Throw_Total_Footer(6) = format_s((Throw_Total_Footer(6) + tmp_amt), DefaultInfoSettings.CurrencyDecimalPlace)
                         ElseIf rs.Fields("vchtype").Value = 2 Then
-                            tmp_item(7) = format_s(tmp_amt, _CompanySetting.CurrencyDecimalPlace)
+                            tmp_item(7) = format_s(tmp_amt, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(7))) = 0 Then Throw_Total_Footer(7) = 0
-                            Throw_Total_Footer(7) = format_s((Throw_Total_Footer(7) + tmp_amt), _CompanySetting.CurrencyDecimalPlace)
+                            Throw_Total_Footer(7) = format_s((Throw_Total_Footer(7) + tmp_amt), DefaultInfoSettings.CurrencyDecimalPlace)
                         ElseIf rs.Fields("vchtype").Value = 10 Then
-                            tmp_item(8) = format_s(tmp_amt, _CompanySetting.CurrencyDecimalPlace)
+                            tmp_item(8) = format_s(tmp_amt, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(8))) = 0 Then Throw_Total_Footer(8) = 0
-                            Throw_Total_Footer(8) = format_s((Throw_Total_Footer(8) + tmp_amt), _CompanySetting.CurrencyDecimalPlace)
+                            Throw_Total_Footer(8) = format_s((Throw_Total_Footer(8) + tmp_amt), DefaultInfoSettings.CurrencyDecimalPlace)
                         End If
                     Else
-                        tmp_item(5) = format_s(tmp_amt, _CompanySetting.CurrencyDecimalPlace)
+                        tmp_item(5) = format_s(tmp_amt, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(5))) = 0 Then Throw_Total_Footer(5) = 0
-                        Throw_Total_Footer(5) = format_s((Throw_Total_Footer(5) + tmp_amt), _CompanySetting.CurrencyDecimalPlace)
+                        Throw_Total_Footer(5) = format_s((Throw_Total_Footer(5) + tmp_amt), DefaultInfoSettings.CurrencyDecimalPlace)
                     End If
 
                     Call Add_RowData(MastList, tmp_item, rs.Fields("Vchcode").Value, 1, 1, 1, rs.Fields("seriescode").Value)

@@ -113,7 +113,7 @@ Partial Public Class InvRepModule
             Dim vchtypeall As String
             ' With the job work transfer setting on, vchtype 39 drops out of the exclusion list,
             ' so its movements count in stock. The other excluded types are the same either way.
-            If InvSettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty Then
+            If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty Then
                 vchtypeall = "vchtype not in(12,13,26,27,28,29,30,31,32,36)"
             Else
                 vchtypeall = "vchtype not in(12,13,26,27,28,29,30,31,32,39,36)"
@@ -179,19 +179,19 @@ Partial Public Class InvRepModule
                     ' Under MC with the location split pins the location in the sums to the one
                     ' named in filter 5 instead of correlating it to the outer row. The outer
                     ' where clause narrows to the same location.
-                    mQry = mQry & ",(select sum(v1) from masterbinitem as m4 where m4." & vchtypeall & " and m4.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m4.mastercode2=masterbinitem.mastercode2 and m4.mastercode1=" & MasterSrv.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and m4.mastercode=masterbinitem.mastercode and " & " vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and " & " vchtype in (9,2) " & " or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
+                    mQry = mQry & ",(select sum(v1) from masterbinitem as m4 where m4." & vchtypeall & " and m4.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m4.mastercode2=masterbinitem.mastercode2 and m4.mastercode1=" & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and m4.mastercode=masterbinitem.mastercode and " & " vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and " & " vchtype in (9,2) " & " or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
                     mQry = mQry & " and dated <=" & DateToSql(CDate(ReportFilters.Item(0)), 0, False) & ""
                     mQry = mQry & "  ) as Mqty1"
-                    mQry = mQry & ",(select sum(v2) from masterbinitem as m5 where m5." & vchtypeall & " and m5.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m5.mastercode2=masterbinitem.mastercode2 and m5.mastercode1= " & MasterSrv.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and m5.mastercode=masterbinitem.mastercode and " & " vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and " & " vchtype in (9,2) " & " or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
+                    mQry = mQry & ",(select sum(v2) from masterbinitem as m5 where m5." & vchtypeall & " and m5.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m5.mastercode2=masterbinitem.mastercode2 and m5.mastercode1= " & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and m5.mastercode=masterbinitem.mastercode and " & " vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and " & " vchtype in (9,2) " & " or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
                     mQry = mQry & " and dated <=" & DateToSql(CDate(ReportFilters.Item(0)), 0, False) & ""
                     mQry = mQry & "  ) as Aqty1"
-                    mQry = mQry & ",(select sum(v3) from masterbinitem as m6 where m6." & vchtypeall & " and m6.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m6.mastercode2=masterbinitem.mastercode2 and m6.mastercode1 = " & MasterSrv.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and m6.mastercode=masterbinitem.mastercode and " & " vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and " & " vchtype in (9,2) " & " or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
+                    mQry = mQry & ",(select sum(v3) from masterbinitem as m6 where m6." & vchtypeall & " and m6.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m6.mastercode2=masterbinitem.mastercode2 and m6.mastercode1 = " & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and m6.mastercode=masterbinitem.mastercode and " & " vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and " & " vchtype in (9,2) " & " or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                     mQry = mQry & " and dated <=" & DateToSql(CDate(ReportFilters.Item(0)), 0, False) & ""
                     mQry = mQry & "  ) as Sqty1"
                     mQry = mQry & ",(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=masterbinitem.mastercode and mastertype=6)) as Munit"
                     mQry = mQry & ",(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=masterbinitem.mastercode and mastertype=6)) as Aunit"
                     mQry = mQry & ",(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=masterbinitem.mastercode and mastertype=6)) as Sunit"
-                    mQry = mQry & ",(select sum(v6) from masterbinitem as m7 where m7." & vchtypeall & " and m7.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m7.mastercode2=masterbinitem.mastercode2 and m7.mastercode1 = " & MasterSrv.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and m7.mastercode=masterbinitem.mastercode and " & " vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and " & " vchtype in (9,2) " & " or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
+                    mQry = mQry & ",(select sum(v6) from masterbinitem as m7 where m7." & vchtypeall & " and m7.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m7.mastercode2=masterbinitem.mastercode2 and m7.mastercode1 = " & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and m7.mastercode=masterbinitem.mastercode and " & " vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and " & " vchtype in (9,2) " & " or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                     mQry = mQry & " and dated <=" & DateToSql(CDate(ReportFilters.Item(0)), 0, False) & ""
                     mQry = mQry & "  ) as Amt1"
                 Else
@@ -217,19 +217,19 @@ Partial Public Class InvRepModule
                 If ReportFilters.Item(8) = "Y" Then
                     ' With a single bin and the location split, the bin in the sums is pinned to
                     ' the one named in filter 6. The outer where clause applies the same bin.
-                    mQry = mQry & ",(select sum(v1) from masterbinitem as m4 where m4." & vchtypeall & " and m4.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m4.mastercode2 = " & MasterSrv.MasterName2Code(ReportFilters.Item(6), 130, 0) & " and m4.mastercode1=masterbinitem.mastercode1 and m4.mastercode=masterbinitem.mastercode and " & " vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and " & " vchtype in (9,2) " & " or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
+                    mQry = mQry & ",(select sum(v1) from masterbinitem as m4 where m4." & vchtypeall & " and m4.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m4.mastercode2 = " & MasterData.MasterName2Code(ReportFilters.Item(6), 130, 0) & " and m4.mastercode1=masterbinitem.mastercode1 and m4.mastercode=masterbinitem.mastercode and " & " vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and " & " vchtype in (9,2) " & " or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
                     mQry = mQry & " and dated <=" & DateToSql(CDate(ReportFilters.Item(0)), 0, False) & ""
                     mQry = mQry & "   ) as Mqty1"
-                    mQry = mQry & ",(select sum(v2) from masterbinitem as m5 where m5." & vchtypeall & " and m5.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m5.mastercode2 = " & MasterSrv.MasterName2Code(ReportFilters.Item(6), 130, 0) & " and m5.mastercode1=masterbinitem.mastercode1 and m5.mastercode=masterbinitem.mastercode and " & " vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and " & " vchtype in (9,2) " & " or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
+                    mQry = mQry & ",(select sum(v2) from masterbinitem as m5 where m5." & vchtypeall & " and m5.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m5.mastercode2 = " & MasterData.MasterName2Code(ReportFilters.Item(6), 130, 0) & " and m5.mastercode1=masterbinitem.mastercode1 and m5.mastercode=masterbinitem.mastercode and " & " vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and " & " vchtype in (9,2) " & " or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                     mQry = mQry & " and dated <=" & DateToSql(CDate(ReportFilters.Item(0)), 0, False) & ""
                     mQry = mQry & "   ) as Aqty1"
-                    mQry = mQry & ",(select sum(v3) from masterbinitem as m6 where m6." & vchtypeall & " and m6.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and  m6.mastercode2 = " & MasterSrv.MasterName2Code(ReportFilters.Item(6), 130, 0) & " and m6.mastercode1=masterbinitem.mastercode1 and m6.mastercode=masterbinitem.mastercode and " & " vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and " & " vchtype in (9,2) " & " or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
+                    mQry = mQry & ",(select sum(v3) from masterbinitem as m6 where m6." & vchtypeall & " and m6.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and  m6.mastercode2 = " & MasterData.MasterName2Code(ReportFilters.Item(6), 130, 0) & " and m6.mastercode1=masterbinitem.mastercode1 and m6.mastercode=masterbinitem.mastercode and " & " vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and " & " vchtype in (9,2) " & " or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
                     mQry = mQry & " and dated <=" & DateToSql(CDate(ReportFilters.Item(0)), 0, False) & ""
                     mQry = mQry & "  ) as Sqty1"
                     mQry = mQry & ",(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=masterbinitem.mastercode and mastertype=6)) as Munit"
                     mQry = mQry & ",(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=masterbinitem.mastercode and mastertype=6)) as Aunit"
                     mQry = mQry & ",(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=masterbinitem.mastercode and mastertype=6)) as Sunit"
-                    mQry = mQry & ",(select sum(v6) from masterbinitem as m7 where m7." & vchtypeall & " and m7.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m7.mastercode2 = " & MasterSrv.MasterName2Code(ReportFilters.Item(6), 130, 0) & " and m7.mastercode1=masterbinitem.mastercode1 and m7.mastercode=masterbinitem.mastercode and " & " vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and " & " vchtype in (9,2) " & " or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
+                    mQry = mQry & ",(select sum(v6) from masterbinitem as m7 where m7." & vchtypeall & " and m7.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m7.mastercode2 = " & MasterData.MasterName2Code(ReportFilters.Item(6), 130, 0) & " and m7.mastercode1=masterbinitem.mastercode1 and m7.mastercode=masterbinitem.mastercode and " & " vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and " & " vchtype in (9,2) " & " or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
                     mQry = mQry & " and dated <=" & DateToSql(CDate(ReportFilters.Item(0)), 0, False) & ""
                     mQry = mQry & "  ) as Amt1"
                 Else
@@ -265,20 +265,20 @@ Partial Public Class InvRepModule
                 ' a comma. Otherwise a trailing code would join the -1 as a subtraction.
                 mQry = mQry & " and  mastercode in (select code from master1 where parentgrp in (" & FindLeafNode(ReportFilters.Item(2)) & "-1))"
             ElseIf ReportFilters.Item(1) = "ONE" Then
-                mQry = mQry & " and mastercode = " & MasterSrv.MasterName2Code(ReportFilters.Item(3), 6, 0) & " "
+                mQry = mQry & " and mastercode = " & MasterData.MasterName2Code(ReportFilters.Item(3), 6, 0) & " "
             ElseIf ReportFilters.Item(1) = "SELECTED" Then
                 ' TempSelectedItem is pasted into the IN list as it stands, so it must hold a
                 ' non-empty, comma-separated list of item codes.
                 mQry = mQry & " and mastercode in ( " & AppGlobals.TempSelectedItem & ") "
             ElseIf ReportFilters.Item(1) = "CATEGORY" Then
-                mQry = mQry & " and mastercode in (select mastercode from mastercategory where  catecode = " & MasterSrv.MasterName2Code(ReportFilters.Item(3), 121, 0) & ")"
+                mQry = mQry & " and mastercode in (select mastercode from mastercategory where  catecode = " & MasterData.MasterName2Code(ReportFilters.Item(3), 121, 0) & ")"
             End If
             If ReportFilters.Item(4) = "ALL" Then
                 mQry = mQry & ""
             ElseIf ReportFilters.Item(4) = "Under MC" Then
-                mQry = mQry & " and mastercode1 = " & MasterSrv.MasterName2Code(ReportFilters.Item(5), 11, 0) & " "
+                mQry = mQry & " and mastercode1 = " & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & " "
             ElseIf ReportFilters.Item(4) = "ONE" Then
-                mQry = mQry & " and mastercode2 = " & MasterSrv.MasterName2Code(ReportFilters.Item(6), 130, 0) & " "
+                mQry = mQry & " and mastercode2 = " & MasterData.MasterName2Code(ReportFilters.Item(6), 130, 0) & " "
             End If
             ' The inner level gives one row per location, bin and item. Each correlated subquery
             ' above therefore holds that item's totals in that bin up to the report date.
@@ -290,7 +290,7 @@ Partial Public Class InvRepModule
             mQry = mQry & " ) as v group by mastercode1,mastercode2,Binname,mcname,munit,Aunit,Sunit order by BinName,MCName"
 
             Dim rsCust As New ADODB.Recordset
-            rsCust = QueryExec.RunSqlQueryReturn(mQry, 1)
+            rsCust = QueryExecutor.RunSqlQueryReturn(mQry, 1)
             llgStkReportItemI = 1
             mRow = 0
             Dim mbinCode As Long = -1
@@ -358,7 +358,7 @@ Partial Public Class InvRepModule
                         If ReportFilters.Item(9) = "Y" Then
                             TmpArr(mRow) = rsCust.Fields("Munit").Value
                             mRow = mRow + 1
-                            TmpArr(mRow) = Qty2Str(rsCust.Fields("Mqty").Value, InvSettings.QtyDecimal)
+                            TmpArr(mRow) = Qty2Str(rsCust.Fields("Mqty").Value, InventorySettings.QtyDecimal)
                             ' Throw_Total_Footer keeps a running total as text for each column
                             ' index. A blank slot is set to 0 first because CDbl on an empty
                             ' string throws. Example: a slot holding 12.5 plus a row with Mqty 3
@@ -378,7 +378,7 @@ Partial Public Class InvRepModule
                         If ReportFilters.Item(10) = "Y" Then
                             TmpArr(mRow) = If(IsDBNull(rsCust.Fields("Aunit").Value), "", rsCust.Fields("Aunit").Value)
                             mRow = mRow + 1
-                            TmpArr(mRow) = Qty2Str(rsCust.Fields("Aqty").Value, InvSettings.AltQtyDecimal)
+                            TmpArr(mRow) = Qty2Str(rsCust.Fields("Aqty").Value, InventorySettings.AltQtyDecimal)
                             If Len(Trim(Throw_Total_Footer(mRow))) = 0 Then
                                 Throw_Total_Footer(mRow) = 0
                             End If
@@ -392,7 +392,7 @@ Partial Public Class InvRepModule
                         If ReportFilters.Item(11) = "Y" Then
                             TmpArr(mRow) = If(IsDBNull(rsCust.Fields("Sunit").Value), "", rsCust.Fields("Sunit").Value)
                             mRow = mRow + 1
-                            TmpArr(mRow) = Qty2Str(rsCust.Fields("Sqty").Value, InvSettings.SubUnitDecimal)
+                            TmpArr(mRow) = Qty2Str(rsCust.Fields("Sqty").Value, InventorySettings.SubUnitDecimal)
                             If Len(Trim(Throw_Total_Footer(mRow))) = 0 Then
                                 Throw_Total_Footer(mRow) = 0
                             End If
@@ -444,16 +444,16 @@ Partial Public Class InvRepModule
                             ElseIf ReportFilters.Item(1) = "GROUP" Then
                                 mItemQry = mItemQry & " and  mastercode in (select code from master1 where parentgrp in (" & FindLeafNode(ReportFilters.Item(2)) & "-1))"
                             ElseIf ReportFilters.Item(1) = "ONE" Then
-                                mItemQry = mItemQry & " and mastercode = " & MasterSrv.MasterName2Code(ReportFilters.Item(3), 6, 0) & " "
+                                mItemQry = mItemQry & " and mastercode = " & MasterData.MasterName2Code(ReportFilters.Item(3), 6, 0) & " "
                             ElseIf ReportFilters.Item(1) = "SELECTED" Then
                                 mItemQry = mItemQry & " and mastercode in ( " & AppGlobals.TempSelectedItem & ") "
                             ElseIf ReportFilters.Item(1) = "CATEGORY" Then
-                                mItemQry = mItemQry & " and mastercode in (select mastercode from mastercategory where  catecode = " & MasterSrv.MasterName2Code(ReportFilters.Item(3), 121, 0) & ")"
+                                mItemQry = mItemQry & " and mastercode in (select mastercode from mastercategory where  catecode = " & MasterData.MasterName2Code(ReportFilters.Item(3), 121, 0) & ")"
                             End If
                             mItemQry = mItemQry & " group by mastercode"
                             mItemQry = mItemQry & " ) as v order by Iname"
                             Dim rsItem As New ADODB.Recordset
-                            rsItem = QueryExec.RunSqlQueryReturn(mItemQry, 1)
+                            rsItem = QueryExecutor.RunSqlQueryReturn(mItemQry, 1)
                             While rsItem.EOF = False
                                 TmpArr(0) = ""
                                 TmpArr(1) = ""
@@ -475,7 +475,7 @@ Partial Public Class InvRepModule
                                 ' ItemBinCosting gets the item, the bin row's location, the report
                                 ' date and the bin. Its result fills the Value column of the item
                                 ' row and is divided by each quantity to give the price columns.
-                                PreviousOpnPrice = MasterSrv.ItemBinCosting(rsItem.Fields("mastercode").Value, rsCust.Fields("mastercode1").Value, ReportFilters.Item(0), 0, rsCust.Fields("mastercode2").Value, 0)
+                                PreviousOpnPrice = MasterData.ItemBinCosting(rsItem.Fields("mastercode").Value, rsCust.Fields("mastercode1").Value, ReportFilters.Item(0), 0, rsCust.Fields("mastercode2").Value, 0)
                                 ' This branch skips item rows whose main quantity is zero.
                                 If rsItem.Fields("IMqty").Value <> 0 Then
                                     TmpArr(mRow) = rsItem.Fields("IName").Value
@@ -489,7 +489,7 @@ Partial Public Class InvRepModule
                                     If ReportFilters.Item(9) = "Y" Then
                                         TmpArr(mRow) = rsItem.Fields("IMunit").Value
                                         mRow = mRow + 1
-                                        TmpArr(mRow) = Qty2Str(rsItem.Fields("IMqty").Value, InvSettings.QtyDecimal)
+                                        TmpArr(mRow) = Qty2Str(rsItem.Fields("IMqty").Value, InventorySettings.QtyDecimal)
                                         mRow = mRow + 1
                                     End If
                                     If ReportFilters.Item(9) = "Y" And ReportFilters.Item(12) = "Y" Then
@@ -502,7 +502,7 @@ Partial Public Class InvRepModule
                                     If ReportFilters.Item(10) = "Y" Then
                                         TmpArr(mRow) = If(IsDBNull(rsItem.Fields("IAunit").Value), "", rsItem.Fields("IAunit").Value)
                                         mRow = mRow + 1
-                                        TmpArr(mRow) = Qty2Str(rsItem.Fields("IAqty").Value, InvSettings.AltQtyDecimal)
+                                        TmpArr(mRow) = Qty2Str(rsItem.Fields("IAqty").Value, InventorySettings.AltQtyDecimal)
                                         mRow = mRow + 1
                                     End If
                                     If ReportFilters.Item(10) = "Y" And ReportFilters.Item(12) = "Y" Then
@@ -512,7 +512,7 @@ Partial Public Class InvRepModule
                                     If ReportFilters.Item(11) = "Y" Then
                                         TmpArr(mRow) = If(IsDBNull(rsItem.Fields("ISunit").Value), "", rsItem.Fields("ISunit").Value)
                                         mRow = mRow + 1
-                                        TmpArr(mRow) = Qty2Str(rsItem.Fields("ISqty").Value, InvSettings.SubUnitDecimal)
+                                        TmpArr(mRow) = Qty2Str(rsItem.Fields("ISqty").Value, InventorySettings.SubUnitDecimal)
                                         mRow = mRow + 1
                                     End If
                                     If ReportFilters.Item(11) = "Y" And ReportFilters.Item(12) = "Y" Then
@@ -520,7 +520,7 @@ Partial Public Class InvRepModule
                                         mRow = mRow + 1
                                     End If
                                     If ReportFilters.Item(12) = "Y" Then
-                                        TmpArr(mRow) = Val2Str(PreviousOpnPrice, CompanySettings.CurrencyDecimalPlace)
+                                        TmpArr(mRow) = Val2Str(PreviousOpnPrice, DefaultInfoSettings.CurrencyDecimalPlace)
                                         mRow = mRow + 1
                                     End If
                                     lvItem = New ListViewItem(TmpArr)
@@ -560,7 +560,7 @@ Partial Public Class InvRepModule
                     If ReportFilters.Item(9) = "Y" Then
                         TmpArr(mRow) = rsCust.Fields("Munit").Value
                         mRow = mRow + 1
-                        TmpArr(mRow) = Qty2Str(rsCust.Fields("Mqty").Value, InvSettings.QtyDecimal)
+                        TmpArr(mRow) = Qty2Str(rsCust.Fields("Mqty").Value, InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(mRow))) = 0 Then
                             Throw_Total_Footer(mRow) = 0
                         End If
@@ -574,7 +574,7 @@ Partial Public Class InvRepModule
                     If ReportFilters.Item(10) = "Y" Then
                         TmpArr(mRow) = If(IsDBNull(rsCust.Fields("Aunit").Value), "", rsCust.Fields("Aunit").Value)
                         mRow = mRow + 1
-                        TmpArr(mRow) = Qty2Str(rsCust.Fields("Aqty").Value, InvSettings.AltQtyDecimal)
+                        TmpArr(mRow) = Qty2Str(rsCust.Fields("Aqty").Value, InventorySettings.AltQtyDecimal)
                         If Len(Trim(Throw_Total_Footer(mRow))) = 0 Then
                             Throw_Total_Footer(mRow) = 0
                         End If
@@ -588,7 +588,7 @@ Partial Public Class InvRepModule
                     If ReportFilters.Item(11) = "Y" Then
                         TmpArr(mRow) = If(IsDBNull(rsCust.Fields("Sunit").Value), "", rsCust.Fields("Sunit").Value)
                         mRow = mRow + 1
-                        TmpArr(mRow) = Qty2Str(rsCust.Fields("Sqty").Value, InvSettings.SubUnitDecimal)
+                        TmpArr(mRow) = Qty2Str(rsCust.Fields("Sqty").Value, InventorySettings.SubUnitDecimal)
                         If Len(Trim(Throw_Total_Footer(mRow))) = 0 Then
                             Throw_Total_Footer(mRow) = 0
                         End If
@@ -630,17 +630,17 @@ Partial Public Class InvRepModule
                         ElseIf ReportFilters.Item(1) = "GROUP" Then
                             mItemQry = mItemQry & " and  mastercode in (select code from master1 where parentgrp in (" & FindLeafNode(ReportFilters.Item(2)) & "-1))"
                         ElseIf ReportFilters.Item(1) = "ONE" Then
-                            mItemQry = mItemQry & " and mastercode = " & MasterSrv.MasterName2Code(ReportFilters.Item(3), 6, 0) & " "
+                            mItemQry = mItemQry & " and mastercode = " & MasterData.MasterName2Code(ReportFilters.Item(3), 6, 0) & " "
                         ElseIf ReportFilters.Item(1) = "SELECTED" Then
                             mItemQry = mItemQry & " and mastercode in ( " & AppGlobals.TempSelectedItem & ") "
                         ElseIf ReportFilters.Item(1) = "CATEGORY" Then
-                            mItemQry = mItemQry & " and mastercode in (select mastercode from mastercategory where  catecode = " & MasterSrv.MasterName2Code(ReportFilters.Item(3), 121, 0) & ")"
+                            mItemQry = mItemQry & " and mastercode in (select mastercode from mastercategory where  catecode = " & MasterData.MasterName2Code(ReportFilters.Item(3), 121, 0) & ")"
                         End If
 
                         mItemQry = mItemQry & " group by mastercode"
                         mItemQry = mItemQry & " ) as v order by Iname"
                         Dim rsItem As New ADODB.Recordset
-                        rsItem = QueryExec.RunSqlQueryReturn(mItemQry, 1)
+                        rsItem = QueryExecutor.RunSqlQueryReturn(mItemQry, 1)
                         While rsItem.EOF = False
                             TmpArr(0) = ""
                             TmpArr(1) = ""
@@ -657,7 +657,7 @@ Partial Public Class InvRepModule
                             TmpArr(12) = ""
                             TmpArr(13) = ""
                             mRow = 0
-                            PreviousOpnPrice = MasterSrv.ItemBinCosting(rsItem.Fields("mastercode").Value, rsCust.Fields("mastercode1").Value, ReportFilters.Item(0), 0, rsCust.Fields("mastercode2").Value, 0)
+                            PreviousOpnPrice = MasterData.ItemBinCosting(rsItem.Fields("mastercode").Value, rsCust.Fields("mastercode1").Value, ReportFilters.Item(0), 0, rsCust.Fields("mastercode2").Value, 0)
                             ' Unlike the branch above, this loop writes every item returned,
                             ' including those with zero main quantity.
                             TmpArr(mRow) = rsItem.Fields("IName").Value
@@ -669,7 +669,7 @@ Partial Public Class InvRepModule
                             If ReportFilters.Item(9) = "Y" Then
                                 TmpArr(mRow) = rsItem.Fields("IMunit").Value
                                 mRow = mRow + 1
-                                TmpArr(mRow) = Qty2Str(rsItem.Fields("IMqty").Value, InvSettings.QtyDecimal)
+                                TmpArr(mRow) = Qty2Str(rsItem.Fields("IMqty").Value, InventorySettings.QtyDecimal)
                                 mRow = mRow + 1
                             End If
                             If ReportFilters.Item(9) = "Y" And ReportFilters.Item(12) = "Y" Then
@@ -679,7 +679,7 @@ Partial Public Class InvRepModule
                             If ReportFilters.Item(10) = "Y" Then
                                 TmpArr(mRow) = If(IsDBNull(rsItem.Fields("IAunit").Value), "", rsItem.Fields("IAunit").Value)
                                 mRow = mRow + 1
-                                TmpArr(mRow) = Qty2Str(rsItem.Fields("IAqty").Value, InvSettings.AltQtyDecimal)
+                                TmpArr(mRow) = Qty2Str(rsItem.Fields("IAqty").Value, InventorySettings.AltQtyDecimal)
                                 mRow = mRow + 1
                             End If
                             If ReportFilters.Item(10) = "Y" And ReportFilters.Item(12) = "Y" Then
@@ -689,7 +689,7 @@ Partial Public Class InvRepModule
                             If ReportFilters.Item(11) = "Y" Then
                                 TmpArr(mRow) = If(IsDBNull(rsItem.Fields("ISunit").Value), "", rsItem.Fields("ISunit").Value)
                                 mRow = mRow + 1
-                                TmpArr(mRow) = Qty2Str(rsItem.Fields("ISqty").Value, InvSettings.SubUnitDecimal)
+                                TmpArr(mRow) = Qty2Str(rsItem.Fields("ISqty").Value, InventorySettings.SubUnitDecimal)
                                 mRow = mRow + 1
                             End If
                             If ReportFilters.Item(11) = "Y" And ReportFilters.Item(12) = "Y" Then
@@ -697,7 +697,7 @@ Partial Public Class InvRepModule
                                 mRow = mRow + 1
                             End If
                             If ReportFilters.Item(12) = "Y" Then
-                                TmpArr(mRow) = Val2Str(PreviousOpnPrice, CompanySettings.CurrencyDecimalPlace)
+                                TmpArr(mRow) = Val2Str(PreviousOpnPrice, DefaultInfoSettings.CurrencyDecimalPlace)
                                 mRow = mRow + 1
                             End If
                             lvItem = New ListViewItem(TmpArr)

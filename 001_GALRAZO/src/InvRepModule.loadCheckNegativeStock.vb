@@ -197,7 +197,7 @@ Partial Public Class InvRepModule
 
         tmpStr = tmpStr & "  order by itemname,Date"
 
-        rsCheckNegativeStock = cn.RunSqlQueryReturn(tmpStr, 1)
+        rsCheckNegativeStock = QueryExecutor.RunSqlQueryReturn(tmpStr, 1)
         Counter = 1
         ' Progress is Counter / RecordCount * 100. Counter is advanced after use, so with 50 rows
         ' the first row shows 2% and the last shows 100%.

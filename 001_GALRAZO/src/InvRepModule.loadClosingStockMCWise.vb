@@ -84,7 +84,7 @@ Partial Public Class InvRepModule
 
         SqlString = "Select v10 from config where mastercode=1"
 
-        rs = runsql.RunSqlQueryReturn(SqlString, 1)
+        rs = QueryExecutor.RunSqlQueryReturn(SqlString, 1)
         If rs.RecordCount > 0 Then
             val = rs.Fields("v10").Value
         End If
@@ -92,10 +92,10 @@ Partial Public Class InvRepModule
         Dim QtyCond As String
 
         Dim StkValueMethod As Integer = 0
-        StkValueMethod = config.StkValueMethod
+        StkValueMethod = InventorySettings.StkValueMethod
         ' When the job work transfer option is on, vchtype 39 is not in the excluded list, so
         ' those vouchers count toward every quantity and amount below.
-        If config.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+        If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
             QtyCond = "vchtype not in(12,13,26,27,28,29,30,31,32,36,36)"
         Else
             QtyCond = "vchtype not in(12,13,26,27,28,29,30,31,32,39,36,36)"
@@ -121,7 +121,7 @@ Partial Public Class InvRepModule
             btch_srch = btch_srch & " and parentgrp in (" & MCGrpCode(ReportFilters(4)) & "-1)"
         ElseIf ReportFilters(3) = "ONE" Then
 
-            btch_srch = btch_srch & " and Code = " & MasterSvc.MasterName2Code(ReportFilters(5), 11, 0) & " "
+            btch_srch = btch_srch & " and Code = " & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & " "
         ElseIf ReportFilters(3) = "SELECTED" Then
             ' TempSelectedMC is inserted as it stands. It must be a non-empty comma-separated list
             ' of codes, or the IN clause is not valid SQL.
@@ -132,7 +132,7 @@ Partial Public Class InvRepModule
         btch_srch = btch_srch & " order by name "
         Dim rs1 As New ADODB.Recordset
 
-        rs1 = runsql.RunSqlQueryReturn(btch_srch, 1)
+        rs1 = QueryExecutor.RunSqlQueryReturn(btch_srch, 1)
 
         Dim Tot_Op_Qty, OpValue, Tot_Item_Value As Double
         Dim billrate1, billrate2 As Double
@@ -215,7 +215,7 @@ Partial Public Class InvRepModule
                     ' Only master1 rows with mastertype 6 and b18 = -1 are counted as items.
                     sql = sql & " where mastertype=6 and b18=-1"
                     If ReportFilters(0) = "ONE" Then
-                        sql = sql & " and code = " & MasterSvc.MasterName2Code(ReportFilters(2), 6, 0)
+                        sql = sql & " and code = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0)
                     ElseIf ReportFilters(0) = "ALL" Then
                         sql = sql & " "
                     ElseIf ReportFilters(0) = "GROUP" Then
@@ -227,7 +227,7 @@ Partial Public Class InvRepModule
                         ' codes.
                         sql = sql & " and code in (" & (AppGlobals.TempSelectedItem) & ") "
                     ElseIf ReportFilters(0) = "CATEGORY" Then
-                        sql = sql & " and code in (select mastercode from mastercategory where  catecode = " & MasterSvc.MasterName2Code(ReportFilters(2), 121, 0) & ")"
+                        sql = sql & " and code in (select mastercode from mastercategory where  catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & ")"
                     End If
                     sql = sql & " order by name"
 
@@ -270,7 +270,7 @@ Partial Public Class InvRepModule
                     ' branch has no such filter.
                     sql = sql & " where mastertype=6 and b18=-1 and v45<>4 "
                     If ReportFilters(0) = "ONE" Then
-                        sql = sql & " and code = " & MasterSvc.MasterName2Code(ReportFilters(2), 6, 0)
+                        sql = sql & " and code = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0)
                     ElseIf ReportFilters(0) = "ALL" Then
                         sql = sql & " "
                     ElseIf ReportFilters(0) = "GROUP" Then
@@ -278,7 +278,7 @@ Partial Public Class InvRepModule
                     ElseIf ReportFilters(0) = "SELECTED" Then
                         sql = sql & " and code in (" & (AppGlobals.TempSelectedItem) & ") "
                     ElseIf ReportFilters(0) = "CATEGORY" Then
-                        sql = sql & " and code in (select mastercode from mastercategory where  catecode = " & MasterSvc.MasterName2Code(ReportFilters(2), 121, 0) & ")"
+                        sql = sql & " and code in (select mastercode from mastercategory where  catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & ")"
                     End If
                     ' UNION ALL is required here. A plain UNION would drop the bin row whenever it
                     ' exactly matched the transaction row, and that item's bin movement would be
@@ -315,7 +315,7 @@ Partial Public Class InvRepModule
                     sql = sql & " from master1 "
                     sql = sql & " where mastertype=6 and b18=-1 and v45<>4 "
                     If ReportFilters(0) = "ONE" Then
-                        sql = sql & " and  code = " & MasterSvc.MasterName2Code(ReportFilters(2), 6, 0)
+                        sql = sql & " and  code = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0)
                     ElseIf ReportFilters(0) = "ALL" Then
                         sql = sql & " "
                     ElseIf ReportFilters(0) = "GROUP" Then
@@ -323,13 +323,13 @@ Partial Public Class InvRepModule
                     ElseIf ReportFilters(0) = "SELECTED" Then
                         sql = sql & " and code in (" & (AppGlobals.TempSelectedItem) & ") "
                     ElseIf ReportFilters(0) = "CATEGORY" Then
-                        sql = sql & " and code in (select mastercode from mastercategory where  catecode = " & MasterSvc.MasterName2Code(ReportFilters(2), 121, 0) & ")"
+                        sql = sql & " and code in (select mastercode from mastercategory where  catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & ")"
                     End If
                     sql = sql & " ) as v group by code,MainOpeningStock,AltOpeningStock,SubOpeningStock,OpeningValue,mrp,parentgrp"
                 End If
 
                 Dim rs3 As New ADODB.Recordset
-                rs3 = runsql.RunSqlQueryReturn(sql, 1)
+                rs3 = QueryExecutor.RunSqlQueryReturn(sql, 1)
                 ' A location with no matching items leaves all its totals at zero.
                 Do While rs3.EOF = False
                     nullarr(0) = ""
@@ -344,17 +344,17 @@ Partial Public Class InvRepModule
                     ' NULL here means no counted movement up to the as-on date, which is taken as
                     ' zero.
                     If Not IsDBNull(rs3.Fields("mainqty").Value) Then
-                        mainCols = GetQty(rs3.Fields("mainqty").Value, config.QtyDecimal)
+                        mainCols = GetQty(rs3.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                     Else
                         mainCols = 0
                     End If
                     If Not IsDBNull(rs3.Fields("altqty").Value) Then
-                        altcols = GetQty(rs3.Fields("altqty").Value, config.AltQtyDecimal)
+                        altcols = GetQty(rs3.Fields("altqty").Value, InventorySettings.AltQtyDecimal)
                     Else
                         altcols = 0
                     End If
                     If Not IsDBNull(rs3.Fields("subqty").Value) Then
-                        SubCols = GetQty(rs3.Fields("subqty").Value, config.SubUnitDecimal)
+                        SubCols = GetQty(rs3.Fields("subqty").Value, InventorySettings.SubUnitDecimal)
                     Else
                         SubCols = 0
                     End If
@@ -380,7 +380,7 @@ Partial Public Class InvRepModule
                         OpeningValue = 0
                     End If
                     If Not IsDBNull(rs3.Fields("tAmt").Value) Then
-                        amt = FormatNum(rs3.Fields("tAmt").Value, AccSettings.CurrencyDecimalPlace)
+                        amt = FormatNum(rs3.Fields("tAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     Else
                         amt = 0
                     End If
@@ -390,7 +390,7 @@ Partial Public Class InvRepModule
                     AltOpQty = AltOpeningStock + altcols
                     SubOpQty = SubOpeningStock + SubCols
                     OpeningVal = amt + OpeningValue
-                    billrate1 = MasterSvc.ItemCostingValue(rs3.Fields("code").Value, rs1.Fields("code").Value, CalculateDate)
+                    billrate1 = MasterData.ItemCostingValue(rs3.Fields("code").Value, rs1.Fields("code").Value, CalculateDate)
                     If Temp_MCCode <> rs3.Fields("code").Value Then
                         billrate2 = billrate1
                     Else
@@ -427,9 +427,9 @@ Partial Public Class InvRepModule
                         If ReportFilters(9) = "Y" Then
 
                             If Tot_mainQty > 0 Then
-                                nullarr(kcnt) = GetQty(Tot_mainQty, config.QtyDecimal)
+                                nullarr(kcnt) = GetQty(Tot_mainQty, InventorySettings.QtyDecimal)
                             Else
-                                nullarr(kcnt) = GetQty(Tot_mainQty, config.QtyDecimal)
+                                nullarr(kcnt) = GetQty(Tot_mainQty, InventorySettings.QtyDecimal)
                             End If
                             ' A blank footer slot is seeded with 0 because CDbl on an empty string
                             ' throws.
@@ -444,9 +444,9 @@ Partial Public Class InvRepModule
                         If ReportFilters(10) = "Y" Then
 
                             If Tot_altQty > 0 Then
-                                nullarr(kcnt) = GetQty(Tot_altQty, config.AltQtyDecimal)
+                                nullarr(kcnt) = GetQty(Tot_altQty, InventorySettings.AltQtyDecimal)
                             Else
-                                nullarr(kcnt) = GetQty(Tot_altQty, config.AltQtyDecimal)
+                                nullarr(kcnt) = GetQty(Tot_altQty, InventorySettings.AltQtyDecimal)
                             End If
                             If Len(Trim(Throw_Total_Footer(kcnt))) = 0 Then
                                 Throw_Total_Footer(kcnt) = 0
@@ -457,9 +457,9 @@ Partial Public Class InvRepModule
                         If ReportFilters(11) = "Y" Then
 
                             If Tot_subQty > 0 Then
-                                nullarr(kcnt) = GetQty(Tot_subQty, config.SubUnitDecimal)
+                                nullarr(kcnt) = GetQty(Tot_subQty, InventorySettings.SubUnitDecimal)
                             Else
-                                nullarr(kcnt) = GetQty(Tot_subQty, config.SubUnitDecimal)
+                                nullarr(kcnt) = GetQty(Tot_subQty, InventorySettings.SubUnitDecimal)
                             End If
                             If Len(Trim(Throw_Total_Footer(kcnt))) = 0 Then
                                 Throw_Total_Footer(kcnt) = 0
@@ -486,7 +486,7 @@ Partial Public Class InvRepModule
                         ' Locations with B6 = -1 drill into the bin view, but only while bins are
                         ' enabled. The tag is a semicolon-separated list that the drill-down reads
                         ' by position, so fields must not be reordered or dropped.
-                        If config.EnableBin = True And rs1.Fields("B6").Value = -1 Then
+                        If InventorySettings.EnableBin = True And rs1.Fields("B6").Value = -1 Then
                             litem.Tag = "BinWiseItemWise" & ";" & ReportFilters(6) & ";" & ReportFilters(0) & ";" & ReportFilters(1) & ";" & ReportFilters(2) & ";" & "Under MC" & ";" & rs1.Fields(("Name")).Value & ";" & "" & ";" & "Y" & ";" & "Y" & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & ";"
 
                         Else
@@ -494,22 +494,22 @@ Partial Public Class InvRepModule
                             ' so the last enabled one wins: MRP over batch, batch over parameter,
                             ' parameter over serial number.
                             If ReportFilters(0) = "ONE" Then
-                                If config.SerialNoWiseDetails = True Then
+                                If InventorySettings.SerialNoWiseDetails = True Then
                                     litem.Tag = "StockLedgerItemWise;" & ReportFilters(2) & ";" & "ONE" & ";" & "" & ";" & rs1.Fields("Name").Value & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & ";" & ReportFilters(13) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
                                 End If
-                                If config.ParameterDetails = True Then
+                                If InventorySettings.ParameterDetails = True Then
 
                                     litem.Tag = "StockLedgerItemWise" & ";" & ReportFilters(2) & ";" & "ONE" & ";" & "" & ";" & rs1.Fields("Name").Value & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & ";" & ReportFilters(13) & ";" & "N" & ";" & "Y" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
                                 End If
 
 
-                                If config.EnableBatch = True Then
+                                If InventorySettings.EnableBatch = True Then
                                     litem.Tag = "StockLedgerItemWise" & ";" & ReportFilters(2) & ";" & "ONE" & ";" & "" & ";" & rs1.Fields("Name").Value & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & ";" & ReportFilters(13) & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
                                 End If
-                                If config.MRPWiseDetails = True Then
+                                If InventorySettings.MRPWiseDetails = True Then
                                     litem.Tag = "StockLedgerItemWise" & ";" & ReportFilters(2) & ";" & "ONE" & ";" & "" & ";" & rs1.Fields("Name").Value & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & ";" & ReportFilters(13) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "Y" & ";" & "N" & ";"
                                 End If
-                                If config.SerialNoWiseDetails = False And config.ParameterDetails = False And config.EnableBatch = False And config.MRPWiseDetails = False Then
+                                If InventorySettings.SerialNoWiseDetails = False And InventorySettings.ParameterDetails = False And InventorySettings.EnableBatch = False And InventorySettings.MRPWiseDetails = False Then
                                     litem.Tag = "StockLedgerItemWise" & ";" & ReportFilters(2) & ";" & "ONE" & ";" & "" & ";" & rs1.Fields("Name").Value & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & ";" & ReportFilters(13) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
                                 End If
                             Else
@@ -530,9 +530,9 @@ Partial Public Class InvRepModule
                         If ReportFilters(9) = "Y" Then
 
                             If Tot_mainQty > 0 Then
-                                nullarr(kcnt) = GetQty(Tot_mainQty, config.QtyDecimal)
+                                nullarr(kcnt) = GetQty(Tot_mainQty, InventorySettings.QtyDecimal)
                             Else
-                                nullarr(kcnt) = GetQty(Tot_mainQty, config.QtyDecimal)
+                                nullarr(kcnt) = GetQty(Tot_mainQty, InventorySettings.QtyDecimal)
                             End If
                             If Len(Trim(Throw_Total_Footer(kcnt))) = 0 Then
                                 Throw_Total_Footer(kcnt) = 0
@@ -543,9 +543,9 @@ Partial Public Class InvRepModule
                         If ReportFilters(10) = "Y" Then
 
                             If Tot_altQty > 0 Then
-                                nullarr(kcnt) = GetQty(Tot_altQty, config.AltQtyDecimal)
+                                nullarr(kcnt) = GetQty(Tot_altQty, InventorySettings.AltQtyDecimal)
                             Else
-                                nullarr(kcnt) = GetQty(Tot_altQty, config.AltQtyDecimal)
+                                nullarr(kcnt) = GetQty(Tot_altQty, InventorySettings.AltQtyDecimal)
                             End If
                             If Len(Trim(Throw_Total_Footer(kcnt))) = 0 Then
                                 Throw_Total_Footer(kcnt) = 0
@@ -556,9 +556,9 @@ Partial Public Class InvRepModule
                         If ReportFilters(11) = "Y" Then
 
                             If Tot_subQty > 0 Then
-                                nullarr(kcnt) = GetQty(Tot_subQty, config.SubUnitDecimal)
+                                nullarr(kcnt) = GetQty(Tot_subQty, InventorySettings.SubUnitDecimal)
                             Else
-                                nullarr(kcnt) = GetQty(Tot_subQty, config.SubUnitDecimal)
+                                nullarr(kcnt) = GetQty(Tot_subQty, InventorySettings.SubUnitDecimal)
                             End If
                             If Len(Trim(Throw_Total_Footer(kcnt))) = 0 Then
                                 Throw_Total_Footer(kcnt) = 0
@@ -580,29 +580,29 @@ Partial Public Class InvRepModule
                             kcnt = kcnt + 1
                         End If
                         litem = New ListViewItem(nullarr)
-                        If config.EnableBin = True And rs1.Fields("B6").Value = -1 Then
+                        If InventorySettings.EnableBin = True And rs1.Fields("B6").Value = -1 Then
                             litem.Tag = "BinWiseItemWise" & ";" & ReportFilters(6) & ";" & ReportFilters(0) & ";" & ReportFilters(1) & ";" & ReportFilters(2) & ";" & "Under MC" & ";" & rs1.Fields(("Name")).Value & ";" & "" & ";" & "Y" & ";" & "Y" & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & ";"
 
                         Else
                             If ReportFilters(0) = "ONE" Then
-                                If config.SerialNoWiseDetails = True Then
+                                If InventorySettings.SerialNoWiseDetails = True Then
                                     litem.Tag = "StockLedgerItemWise;" & ReportFilters(2) & ";" & "ONE" & ";" & "" & ";" & rs1.Fields("Name").Value & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & ";" & ReportFilters(13) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
                                 End If
-                                If config.ParameterDetails = True Then
+                                If InventorySettings.ParameterDetails = True Then
 
                                     litem.Tag = "StockLedgerItemWise" & ";" & ReportFilters(2) & ";" & "ONE" & ";" & "" & ";" & rs1.Fields("Name").Value & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & ";" & ReportFilters(13) & ";" & "N" & ";" & "Y" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
                                 End If
 
 
-                                If config.EnableBatch = True Then
+                                If InventorySettings.EnableBatch = True Then
                                     litem.Tag = "StockLedgerItemWise" & ";" & ReportFilters(2) & ";" & "ONE" & ";" & "" & ";" & rs1.Fields("Name").Value & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & ";" & ReportFilters(13) & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
                                 End If
-                                If config.MRPWiseDetails = True Then
+                                If InventorySettings.MRPWiseDetails = True Then
                                     litem.Tag = "StockLedgerItemWise" & ";" & ReportFilters(2) & ";" & "ONE" & ";" & "" & ";" & rs1.Fields("Name").Value & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & ";" & ReportFilters(13) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "Y" & ";" & "N" & ";"
                                 End If
 
 
-                                If config.SerialNoWiseDetails = False And config.ParameterDetails = False And config.EnableBatch = False And config.MRPWiseDetails = False Then
+                                If InventorySettings.SerialNoWiseDetails = False And InventorySettings.ParameterDetails = False And InventorySettings.EnableBatch = False And InventorySettings.MRPWiseDetails = False Then
                                     litem.Tag = "StockLedgerItemWise" & ";" & ReportFilters(2) & ";" & "ONE" & ";" & "" & ";" & rs1.Fields("Name").Value & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & ";" & ReportFilters(13) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
                                 End If
                             Else

@@ -66,7 +66,7 @@ Partial Public Class InvRepModule
             Dim curmainqty, curaltqty, cursubqty As Double
 
             Dim rate1, rate2, rate3, rate4 As Double
-            If (AppGlobals.Settings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty) Then
+            If (AppGlobals.InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty) Then
                 SqlStr1 = "vchtype not in(12,13,26,27,28,29,30,31,32,36)"
             Else
                 SqlStr1 = "vchtype not in(12,13,26,27,28,29,30,31,32,39,36)"
@@ -173,7 +173,7 @@ Partial Public Class InvRepModule
             toplimit = "top 999999999 "
             If AcConfigMode <> "Acc_Model" Then toplimit = ""
             Dim Rs1 As ADODB.Recordset
-            StkValueMethod = CInt(AppGlobals.Settings.StkValueMethod)
+            StkValueMethod = CInt(AppGlobals.InventorySettings.StkValueMethod)
 
             Dim tempsql, tempsql1 As String
             ' Filter 9 picks the column read as iname2. It is quoted once, and the same text goes
@@ -185,7 +185,7 @@ Partial Public Class InvRepModule
 
             If ReportFilters.Item(0) = "ONE" Then
                 ' Type 6 is the master type the item query filters on.
-                Itemtyps = " and m1.code = " & AppGlobals.MasterSvc.MasterName2Code(CStr(ReportFilters.Item(2)), 6, 0)
+                Itemtyps = " and m1.code = " & AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters.Item(2)), 6, 0)
             ElseIf ReportFilters.Item(0) = "GROUP" Then
                 ' The -1 closes the group list, so the IN clause always holds at least one value.
                 Itemtyps = "  and m1.Parentgrp in ( " & pFindGroups(ReportFilters.Item(1)) & "-1 )"
@@ -198,7 +198,7 @@ Partial Public Class InvRepModule
                 ' used in the inner query, in the outer WHERE and in the union.
                 typcalc = " = 0"
             ElseIf ReportFilters.Item(3) = "ONE" Then
-                typcalc = " = " & AppGlobals.MasterSvc.MasterName2Code(CStr(ReportFilters.Item(5)), 11, 0)
+                typcalc = " = " & AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters.Item(5)), 11, 0)
             ElseIf ReportFilters.Item(3) = "GROUP" Then
                 typcalc = " in ( select code from master1 where parentgrp in (  " & pFindGroupsmc(ReportFilters.Item(4)) & " ))"
             ElseIf ReportFilters.Item(3) = "SELECTED" Then
@@ -237,7 +237,7 @@ Partial Public Class InvRepModule
             End If
             ' Items come out sorted by the name column chosen through filter 9.
             SqlStr2 = SqlStr2 & " ) as ott order by iname2"
-            RcGetReportdata = AppGlobals.QueryExec.RunSqlQueryReturn(SqlStr2, 1)
+            RcGetReportdata = AppGlobals.QueryExecutor.RunSqlQueryReturn(SqlStr2, 1)
             Dim billvaluess As Recordset
             billvaluess = New Recordset
 
@@ -278,19 +278,19 @@ Partial Public Class InvRepModule
                         total = RcGetReportdata.Fields("Balamt1").Value
                     Else
                         If ReportFilters.Item(3) = "ALL" Then
-                            total = AppGlobals.MasterSvc.ItemCostingValueWithoutMC(RcGetReportdata.Fields("code").Value, ReportFilters.Item(6))
+                            total = AppGlobals.MasterData.ItemCostingValueWithoutMC(RcGetReportdata.Fields("code").Value, ReportFilters.Item(6))
                         Else
                             ' Material centres are master type 11, the same type passed to
                             ' MasterName2Code when a centre name is resolved.
                             tempsql1 = "Select Code from master1 where mastertype=11 "
-                            If ReportFilters.Item(3) = "ONE" Then tempsql1 = tempsql1 & " and code = " & AppGlobals.MasterSvc.MasterName2Code(CStr(ReportFilters.Item(5)), 11, 0) & " "
+                            If ReportFilters.Item(3) = "ONE" Then tempsql1 = tempsql1 & " and code = " & AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters.Item(5)), 11, 0) & " "
                             If ReportFilters.Item(3) = "GROUP" Then tempsql1 = tempsql1 & " and parentgrp in (" & pFindGroups(ReportFilters.Item(4)) & "-1) "
                             If ReportFilters.Item(3) = "SELECTED" Then tempsql1 = tempsql1 & " and code in ( " & AppGlobals.TempSelectedMC & ") "
-                            Rs1 = AppGlobals.QueryExec.RunSqlQueryReturn(tempsql1, 1)
+                            Rs1 = AppGlobals.QueryExecutor.RunSqlQueryReturn(tempsql1, 1)
                             If Rs1.RecordCount > 0 Then
                                 Do While Not Rs1.EOF
 
-                                    total = total + AppGlobals.MasterSvc.ItemCostingValue(RcGetReportdata.Fields("code").Value, Rs1.Fields("code").Value, ReportFilters.Item(6))
+                                    total = total + AppGlobals.MasterData.ItemCostingValue(RcGetReportdata.Fields("code").Value, Rs1.Fields("code").Value, ReportFilters.Item(6))
                                     Rs1.MoveNext()
                                 Loop
                             End If
@@ -305,9 +305,9 @@ Partial Public Class InvRepModule
                     multiunit = 0
                     ' The closing quantities, rounded to each unit's configured decimals, become
                     ' the remainders that the voucher and opening allocation draw down.
-                    Itmtotalqty = CDbl(pSetDecimal(CStr(MainQty), AppGlobals.Settings.QtyDecimal))
-                    Itmtotalaltqty = CDbl(pSetDecimal(CStr(AltQty), AppGlobals.Settings.AltQtyDecimal))
-                    Itmtotalsubqty = CDbl(pSetDecimal(CStr(SubQty), AppGlobals.Settings.SubUnitDecimal))
+                    Itmtotalqty = CDbl(pSetDecimal(CStr(MainQty), AppGlobals.InventorySettings.QtyDecimal))
+                    Itmtotalaltqty = CDbl(pSetDecimal(CStr(AltQty), AppGlobals.InventorySettings.AltQtyDecimal))
+                    Itmtotalsubqty = CDbl(pSetDecimal(CStr(SubQty), AppGlobals.InventorySettings.SubUnitDecimal))
                     Itmtotalamount = CDbl(f8(total, 2))
 
 
@@ -327,7 +327,7 @@ Partial Public Class InvRepModule
                                 multiunit = multiunit + 1
                             End If
                             If ReportFilters.Item(10) = "Y" And ReportFilters.Item(13) = "Y" Then
-                                Report(multiunit) = pSetDecimal(CStr(MainQty), AppGlobals.Settings.QtyDecimal)
+                                Report(multiunit) = pSetDecimal(CStr(MainQty), AppGlobals.InventorySettings.QtyDecimal)
                                 ' Throw_Total_Footer is indexed by column, the same index as
                                 ' Report. A blank slot starts at 0 before the quantity is added.
                                 If Len(Trim(Throw_Total_Footer(multiunit))) = 0 Then Throw_Total_Footer(multiunit) = CStr(0)
@@ -338,7 +338,7 @@ Partial Public Class InvRepModule
                                 Report(multiunit) = f8(total / MainQty, 2)
                                 multiunit = multiunit + 1
                             ElseIf ReportFilters.Item(10) = "Y" Then
-                                Report(multiunit) = pSetDecimal(CStr(MainQty), AppGlobals.Settings.QtyDecimal)
+                                Report(multiunit) = pSetDecimal(CStr(MainQty), AppGlobals.InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(multiunit))) = 0 Then Throw_Total_Footer(multiunit) = CStr(0)
                                 Throw_Total_Footer(multiunit) = f8(CDbl(Throw_Total_Footer(multiunit)) + MainQty, 2)
                                 multiunit = multiunit + 1
@@ -347,7 +347,7 @@ Partial Public Class InvRepModule
                             End If
 
                             If ReportFilters.Item(11) = "Y" And ReportFilters.Item(13) = "Y" Then
-                                Report(multiunit) = pSetDecimal(CStr(AltQty), AppGlobals.Settings.AltQtyDecimal)
+                                Report(multiunit) = pSetDecimal(CStr(AltQty), AppGlobals.InventorySettings.AltQtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(multiunit))) = 0 Then Throw_Total_Footer(multiunit) = CStr(0)
                                 Throw_Total_Footer(multiunit) = f8(CDbl(Throw_Total_Footer(multiunit)) + AltQty, 2)
                                 multiunit = multiunit + 1
@@ -356,7 +356,7 @@ Partial Public Class InvRepModule
                                 Report(multiunit) = f8(total / AltQty, 2)
                                 multiunit = multiunit + 1
                             ElseIf ReportFilters.Item(11) = "Y" Then
-                                Report(multiunit) = pSetDecimal(CStr(AltQty), AppGlobals.Settings.AltQtyDecimal)
+                                Report(multiunit) = pSetDecimal(CStr(AltQty), AppGlobals.InventorySettings.AltQtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(multiunit))) = 0 Then Throw_Total_Footer(multiunit) = CStr(0)
                                 Throw_Total_Footer(multiunit) = f8(CDbl(Throw_Total_Footer(multiunit)) + AltQty, 2)
                                 multiunit = multiunit + 1
@@ -364,7 +364,7 @@ Partial Public Class InvRepModule
                                 multiunit = multiunit + 1
                             End If
                             If ReportFilters.Item(12) = "Y" And ReportFilters.Item(13) = "Y" Then
-                                Report(multiunit) = pSetDecimal(CStr(SubQty), AppGlobals.Settings.SubUnitDecimal)
+                                Report(multiunit) = pSetDecimal(CStr(SubQty), AppGlobals.InventorySettings.SubUnitDecimal)
                                 If Len(Trim(Throw_Total_Footer(multiunit))) = 0 Then Throw_Total_Footer(multiunit) = CStr(0)
                                 Throw_Total_Footer(multiunit) = f8(CDbl(Throw_Total_Footer(multiunit)) + SubQty, 2)
                                 multiunit = multiunit + 1
@@ -373,7 +373,7 @@ Partial Public Class InvRepModule
                                 Report(multiunit) = f8(total / SubQty, 2)
                                 multiunit = multiunit + 1
                             ElseIf ReportFilters.Item(12) = "Y" Then
-                                Report(multiunit) = pSetDecimal(CStr(SubQty), AppGlobals.Settings.SubUnitDecimal)
+                                Report(multiunit) = pSetDecimal(CStr(SubQty), AppGlobals.InventorySettings.SubUnitDecimal)
                                 If Len(Trim(Throw_Total_Footer(multiunit))) = 0 Then Throw_Total_Footer(multiunit) = CStr(0)
                                 Throw_Total_Footer(multiunit) = f8(CDbl(Throw_Total_Footer(multiunit)) + SubQty, 2)
                                 multiunit = multiunit + 1
@@ -408,7 +408,7 @@ Partial Public Class InvRepModule
                             multiunit = multiunit + 1
                         End If
                         If ReportFilters.Item(10) = "Y" And ReportFilters.Item(13) = "Y" Then
-                            Report(multiunit) = pSetDecimal(CStr(MainQty), AppGlobals.Settings.QtyDecimal)
+                            Report(multiunit) = pSetDecimal(CStr(MainQty), AppGlobals.InventorySettings.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(multiunit))) = 0 Then Throw_Total_Footer(multiunit) = CStr(0)
                             Throw_Total_Footer(multiunit) = f8(CDbl(Throw_Total_Footer(multiunit)) + MainQty, 2)
                             multiunit = multiunit + 1
@@ -417,7 +417,7 @@ Partial Public Class InvRepModule
                             Report(multiunit) = f8(total / MainQty, 2)
                             multiunit = multiunit + 1
                         ElseIf ReportFilters.Item(10) = "Y" Then
-                            Report(multiunit) = pSetDecimal(CStr(MainQty), AppGlobals.Settings.QtyDecimal)
+                            Report(multiunit) = pSetDecimal(CStr(MainQty), AppGlobals.InventorySettings.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(multiunit))) = 0 Then Throw_Total_Footer(multiunit) = CStr(0)
                             Throw_Total_Footer(multiunit) = f8(CDbl(Throw_Total_Footer(multiunit)) + MainQty, 2)
                             multiunit = multiunit + 1
@@ -426,7 +426,7 @@ Partial Public Class InvRepModule
                         End If
 
                         If ReportFilters.Item(11) = "Y" And ReportFilters.Item(13) = "Y" Then
-                            Report(multiunit) = pSetDecimal(CStr(AltQty), AppGlobals.Settings.AltQtyDecimal)
+                            Report(multiunit) = pSetDecimal(CStr(AltQty), AppGlobals.InventorySettings.AltQtyDecimal)
                             If Len(Trim(Throw_Total_Footer(multiunit))) = 0 Then Throw_Total_Footer(multiunit) = CStr(0)
                             Throw_Total_Footer(multiunit) = f8(CDbl(Throw_Total_Footer(multiunit)) + AltQty, 2)
                             multiunit = multiunit + 1
@@ -435,7 +435,7 @@ Partial Public Class InvRepModule
                             Report(multiunit) = f8(total / AltQty, 2)
                             multiunit = multiunit + 1
                         ElseIf ReportFilters.Item(11) = "Y" Then
-                            Report(multiunit) = pSetDecimal(CStr(AltQty), AppGlobals.Settings.AltQtyDecimal)
+                            Report(multiunit) = pSetDecimal(CStr(AltQty), AppGlobals.InventorySettings.AltQtyDecimal)
                             If Len(Trim(Throw_Total_Footer(multiunit))) = 0 Then Throw_Total_Footer(multiunit) = CStr(0)
                             Throw_Total_Footer(multiunit) = f8(CDbl(Throw_Total_Footer(multiunit)) + AltQty, 2)
                             multiunit = multiunit + 1
@@ -443,7 +443,7 @@ Partial Public Class InvRepModule
                             multiunit = multiunit + 1
                         End If
                         If ReportFilters.Item(12) = "Y" And ReportFilters.Item(13) = "Y" Then
-                            Report(multiunit) = pSetDecimal(CStr(SubQty), AppGlobals.Settings.SubUnitDecimal)
+                            Report(multiunit) = pSetDecimal(CStr(SubQty), AppGlobals.InventorySettings.SubUnitDecimal)
                             If Len(Trim(Throw_Total_Footer(multiunit))) = 0 Then Throw_Total_Footer(multiunit) = CStr(0)
                             Throw_Total_Footer(multiunit) = f8(CDbl(Throw_Total_Footer(multiunit)) + SubQty, 2)
                             multiunit = multiunit + 1
@@ -452,7 +452,7 @@ Partial Public Class InvRepModule
                             Report(multiunit) = f8(total / SubQty, 2)
                             multiunit = multiunit + 1
                         ElseIf ReportFilters.Item(12) = "Y" Then
-                            Report(multiunit) = pSetDecimal(CStr(SubQty), AppGlobals.Settings.SubUnitDecimal)
+                            Report(multiunit) = pSetDecimal(CStr(SubQty), AppGlobals.InventorySettings.SubUnitDecimal)
                             If Len(Trim(Throw_Total_Footer(multiunit))) = 0 Then Throw_Total_Footer(multiunit) = CStr(0)
                             Throw_Total_Footer(multiunit) = f8(CDbl(Throw_Total_Footer(multiunit)) + SubQty, 2)
                             multiunit = multiunit + 1
@@ -481,7 +481,7 @@ Partial Public Class InvRepModule
                     ' the rate division below always has a nonzero mq.
                     tempsql1 = tempsql1 & " from tran2 where trantype=1 and v145>0   and VchType in (2,3,4,5,6,7,8,9,10,11,40,41) and mastercode1=" & RcGetReportdata.Fields("code").Value & " and mastercode1 in (select code from master1  where mastertype = 6 and b18 = -1)"
                     tempsql1 = tempsql1 & " and dated <=   " & pGetDate(CDate(ReportFilters.Item(6)), 0, False) & " "
-                    If ReportFilters.Item(3) = "ONE" Then tempsql1 = tempsql1 & " and Mastercode2 = " & AppGlobals.MasterSvc.MasterName2Code(CStr(ReportFilters.Item(5)), 11, 0) & " "
+                    If ReportFilters.Item(3) = "ONE" Then tempsql1 = tempsql1 & " and Mastercode2 = " & AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters.Item(5)), 11, 0) & " "
                     If ReportFilters.Item(3) = "ALL" Then tempsql1 = tempsql1 & " "
                     If ReportFilters.Item(3) = "GROUP" Then tempsql1 = tempsql1 & " and Mastercode2 in (select code from master1 where parentgrp in (" & pFindGroups(ReportFilters.Item(4)) & "-1) )"
                     If ReportFilters.Item(3) = "SELECTED" Then tempsql1 = tempsql1 & " and Mastercode2 in ( " & AppGlobals.TempSelectedMC & ") "
@@ -490,7 +490,7 @@ Partial Public Class InvRepModule
                     ' ones left out once the balance is covered.
                     tempsql1 = tempsql1 & "  group by dated,vchcode,vchno,vchtype,mastercode1,v150,v151,seriescode , v21 order by  dated desc ,vchcode desc "
 
-                    billvaluess = AppGlobals.QueryExec.RunSqlQueryReturn(tempsql1, 1)
+                    billvaluess = AppGlobals.QueryExecutor.RunSqlQueryReturn(tempsql1, 1)
 
 
                     Dim grmamtqty As Double
@@ -511,26 +511,26 @@ Partial Public Class InvRepModule
                                     ' quantities follow the same rule on their own remainders.
                                     If Itmtotalqty > billvaluess.Fields("mq").Value Then
                                         Itmtotalqty = Itmtotalqty - CDbl(billvaluess.Fields("mq").Value)
-                                        qtymain = pSetDecimal(CStr(billvaluess.Fields("mq").Value), AppGlobals.Settings.QtyDecimal)
+                                        qtymain = pSetDecimal(CStr(billvaluess.Fields("mq").Value), AppGlobals.InventorySettings.QtyDecimal)
                                         curmainqty = curmainqty + qtymain
                                     Else
-                                        qtymain = pSetDecimal(CStr(Itmtotalqty), AppGlobals.Settings.QtyDecimal)
+                                        qtymain = pSetDecimal(CStr(Itmtotalqty), AppGlobals.InventorySettings.QtyDecimal)
                                         curmainqty = curmainqty + qtymain
                                     End If
                                     If Itmtotalaltqty > billvaluess.Fields("aq").Value Then
                                         Itmtotalaltqty = Itmtotalaltqty - CDbl(billvaluess.Fields("aq").Value)
-                                        qtyalt = pSetDecimal(CStr(billvaluess.Fields("aq").Value), AppGlobals.Settings.AltQtyDecimal)
+                                        qtyalt = pSetDecimal(CStr(billvaluess.Fields("aq").Value), AppGlobals.InventorySettings.AltQtyDecimal)
                                         curaltqty = curaltqty + qtyalt
                                     Else
-                                        qtyalt = pSetDecimal(CStr(Itmtotalaltqty), AppGlobals.Settings.AltQtyDecimal)
+                                        qtyalt = pSetDecimal(CStr(Itmtotalaltqty), AppGlobals.InventorySettings.AltQtyDecimal)
                                         curaltqty = curaltqty + qtyalt
                                     End If
                                     If Itmtotalsubqty > billvaluess.Fields("sq").Value Then
                                         Itmtotalsubqty = Itmtotalsubqty - CDbl(billvaluess.Fields("sq").Value)
-                                        qtysub = pSetDecimal(CStr(billvaluess.Fields("sq").Value), AppGlobals.Settings.SubUnitDecimal)
+                                        qtysub = pSetDecimal(CStr(billvaluess.Fields("sq").Value), AppGlobals.InventorySettings.SubUnitDecimal)
                                         cursubqty = cursubqty + qtysub
                                     Else
-                                        qtysub = pSetDecimal(CStr(Itmtotalsubqty), AppGlobals.Settings.SubUnitDecimal)
+                                        qtysub = pSetDecimal(CStr(Itmtotalsubqty), AppGlobals.InventorySettings.SubUnitDecimal)
                                         cursubqty = cursubqty + qtysub
                                     End If
 
@@ -590,43 +590,43 @@ Partial Public Class InvRepModule
                                             multiunit = multiunit + 1
                                         End If
                                         If ReportFilters.Item(10) = "Y" And ReportFilters.Item(13) = "Y" Then
-                                            Report(multiunit) = pSetDecimal(CStr(qtymain), AppGlobals.Settings.QtyDecimal)
+                                            Report(multiunit) = pSetDecimal(CStr(qtymain), AppGlobals.InventorySettings.QtyDecimal)
                                             multiunit = multiunit + 1
                                             ' Unit cells stay blank on detail rows; units appear
                                             ' only on the item row.
                                             Report(multiunit) = ""
                                             multiunit = multiunit + 1
-                                            Report(multiunit) = f8(rate1, AppGlobals.Settings.ItemPriceDecimal)
+                                            Report(multiunit) = f8(rate1, AppGlobals.InventorySettings.ItemPriceDecimal)
                                             multiunit = multiunit + 1
                                         ElseIf ReportFilters.Item(10) = "Y" Then
-                                            Report(multiunit) = pSetDecimal(CStr(qtymain), AppGlobals.Settings.QtyDecimal)
+                                            Report(multiunit) = pSetDecimal(CStr(qtymain), AppGlobals.InventorySettings.QtyDecimal)
                                             multiunit = multiunit + 1
                                             Report(multiunit) = ""
                                             multiunit = multiunit + 1
 
                                         End If
                                         If ReportFilters.Item(11) = "Y" And ReportFilters.Item(13) = "Y" Then
-                                            Report(multiunit) = pSetDecimal(CStr(qtyalt), AppGlobals.Settings.AltQtyDecimal)
+                                            Report(multiunit) = pSetDecimal(CStr(qtyalt), AppGlobals.InventorySettings.AltQtyDecimal)
                                             multiunit = multiunit + 1
                                             Report(multiunit) = ""
                                             multiunit = multiunit + 1
-                                            Report(multiunit) = f8(rate2, AppGlobals.Settings.ItemPriceDecimal)
+                                            Report(multiunit) = f8(rate2, AppGlobals.InventorySettings.ItemPriceDecimal)
                                             multiunit = multiunit + 1
                                         ElseIf ReportFilters.Item(11) = "Y" Then
-                                            Report(multiunit) = pSetDecimal(CStr(qtyalt), AppGlobals.Settings.AltQtyDecimal)
+                                            Report(multiunit) = pSetDecimal(CStr(qtyalt), AppGlobals.InventorySettings.AltQtyDecimal)
                                             multiunit = multiunit + 1
                                             Report(multiunit) = ""
                                             multiunit = multiunit + 1
                                         End If
                                         If ReportFilters.Item(12) = "Y" And ReportFilters.Item(13) = "Y" Then
-                                            Report(multiunit) = pSetDecimal(CStr(qtysub), AppGlobals.Settings.SubUnitDecimal)
+                                            Report(multiunit) = pSetDecimal(CStr(qtysub), AppGlobals.InventorySettings.SubUnitDecimal)
                                             multiunit = multiunit + 1
                                             Report(multiunit) = ""
                                             multiunit = multiunit + 1
-                                            Report(multiunit) = f8(rate3, AppGlobals.Settings.ItemPriceDecimal)
+                                            Report(multiunit) = f8(rate3, AppGlobals.InventorySettings.ItemPriceDecimal)
                                             multiunit = multiunit + 1
                                         ElseIf ReportFilters.Item(12) = "Y" Then
-                                            Report(multiunit) = pSetDecimal(CStr(qtysub), AppGlobals.Settings.SubUnitDecimal)
+                                            Report(multiunit) = pSetDecimal(CStr(qtysub), AppGlobals.InventorySettings.SubUnitDecimal)
                                             multiunit = multiunit + 1
                                             Report(multiunit) = ""
                                             multiunit = multiunit + 1
@@ -683,10 +683,10 @@ Partial Public Class InvRepModule
                             If Not IsDBNull(RcGetReportdata.Fields("mqty").Value) Then
                                 If Itmtotalqty > RcGetReportdata.Fields("mqty").Value Then
                                     Itmtotalqty = Itmtotalqty - CDbl(RcGetReportdata.Fields("mqty").Value)
-                                    qtymain = pSetDecimal(CStr(RcGetReportdata.Fields("mqty").Value), AppGlobals.Settings.QtyDecimal)
+                                    qtymain = pSetDecimal(CStr(RcGetReportdata.Fields("mqty").Value), AppGlobals.InventorySettings.QtyDecimal)
                                     curmainqty = curmainqty + qtymain
                                 Else
-                                    qtymain = pSetDecimal(CStr(Itmtotalqty), AppGlobals.Settings.QtyDecimal)
+                                    qtymain = pSetDecimal(CStr(Itmtotalqty), AppGlobals.InventorySettings.QtyDecimal)
                                     curmainqty = curmainqty + qtymain
                                 End If
                             End If
@@ -694,20 +694,20 @@ Partial Public Class InvRepModule
                             If Not IsDBNull(RcGetReportdata.Fields("aqty").Value) Then
                                 If Itmtotalaltqty > RcGetReportdata.Fields("aqty").Value Then
                                     Itmtotalaltqty = Itmtotalaltqty - CDbl(RcGetReportdata.Fields("aqty").Value)
-                                    qtyalt = pSetDecimal(CStr(RcGetReportdata.Fields("aqty").Value), AppGlobals.Settings.AltQtyDecimal)
+                                    qtyalt = pSetDecimal(CStr(RcGetReportdata.Fields("aqty").Value), AppGlobals.InventorySettings.AltQtyDecimal)
                                     curaltqty = curaltqty + qtyalt
                                 Else
-                                    qtyalt = pSetDecimal(CStr(Itmtotalaltqty), AppGlobals.Settings.AltQtyDecimal)
+                                    qtyalt = pSetDecimal(CStr(Itmtotalaltqty), AppGlobals.InventorySettings.AltQtyDecimal)
                                     curaltqty = curaltqty + qtyalt
                                 End If
                             End If
                             If Not IsDBNull(RcGetReportdata.Fields("sqty").Value) Then
                                 If Itmtotalsubqty > RcGetReportdata.Fields("sqty").Value Then
                                     Itmtotalsubqty = Itmtotalsubqty - CDbl(RcGetReportdata.Fields("sqty").Value)
-                                    qtysub = pSetDecimal(CStr(RcGetReportdata.Fields("sqty").Value), AppGlobals.Settings.SubUnitDecimal)
+                                    qtysub = pSetDecimal(CStr(RcGetReportdata.Fields("sqty").Value), AppGlobals.InventorySettings.SubUnitDecimal)
                                     cursubqty = cursubqty + qtysub
                                 Else
-                                    qtysub = pSetDecimal(CStr(Itmtotalsubqty), AppGlobals.Settings.SubUnitDecimal)
+                                    qtysub = pSetDecimal(CStr(Itmtotalsubqty), AppGlobals.InventorySettings.SubUnitDecimal)
                                     cursubqty = cursubqty + qtysub
                                 End If
                             End If
@@ -754,42 +754,42 @@ Partial Public Class InvRepModule
 
                                     End If
                                     If ReportFilters.Item(10) = "Y" And ReportFilters.Item(13) = "Y" Then
-                                        Report(multiunit) = pSetDecimal(CStr(qtymain), AppGlobals.Settings.QtyDecimal)
+                                        Report(multiunit) = pSetDecimal(CStr(qtymain), AppGlobals.InventorySettings.QtyDecimal)
                                         multiunit = multiunit + 1
                                         Report(multiunit) = ""
                                         multiunit = multiunit + 1
                                         Report(multiunit) = f8(grmamtqty / qtymain, 2)
                                         multiunit = multiunit + 1
                                     ElseIf ReportFilters.Item(10) = "Y" Then
-                                        Report(multiunit) = pSetDecimal(CStr(qtymain), AppGlobals.Settings.QtyDecimal)
+                                        Report(multiunit) = pSetDecimal(CStr(qtymain), AppGlobals.InventorySettings.QtyDecimal)
                                         multiunit = multiunit + 1
                                         Report(multiunit) = ""
                                         multiunit = multiunit + 1
                                     End If
 
                                     If ReportFilters.Item(11) = "Y" And ReportFilters.Item(13) = "Y" Then
-                                        Report(multiunit) = pSetDecimal(CStr(qtyalt), AppGlobals.Settings.AltQtyDecimal)
+                                        Report(multiunit) = pSetDecimal(CStr(qtyalt), AppGlobals.InventorySettings.AltQtyDecimal)
                                         multiunit = multiunit + 1
                                         Report(multiunit) = ""
                                         multiunit = multiunit + 1
                                         Report(multiunit) = f8(grmamtqty / qtyalt, 2)
                                         multiunit = multiunit + 1
                                     ElseIf ReportFilters.Item(11) = "Y" Then
-                                        Report(multiunit) = pSetDecimal(CStr(qtyalt), AppGlobals.Settings.AltQtyDecimal)
+                                        Report(multiunit) = pSetDecimal(CStr(qtyalt), AppGlobals.InventorySettings.AltQtyDecimal)
                                         multiunit = multiunit + 1
                                         Report(multiunit) = ""
                                         multiunit = multiunit + 1
                                     End If
 
                                     If ReportFilters.Item(12) = "Y" And ReportFilters.Item(13) = "Y" Then
-                                        Report(multiunit) = pSetDecimal(CStr(qtysub), AppGlobals.Settings.SubUnitDecimal)
+                                        Report(multiunit) = pSetDecimal(CStr(qtysub), AppGlobals.InventorySettings.SubUnitDecimal)
                                         multiunit = multiunit + 1
                                         Report(multiunit) = ""
                                         multiunit = multiunit + 1
                                         Report(multiunit) = f8(grmamtqty / qtysub, 2)
                                         multiunit = multiunit + 1
                                     ElseIf ReportFilters.Item(12) = "Y" Then
-                                        Report(multiunit) = pSetDecimal(CStr(qtysub), AppGlobals.Settings.SubUnitDecimal)
+                                        Report(multiunit) = pSetDecimal(CStr(qtysub), AppGlobals.InventorySettings.SubUnitDecimal)
                                         multiunit = multiunit + 1
                                         Report(multiunit) = ""
                                         multiunit = multiunit + 1
@@ -824,26 +824,26 @@ Partial Public Class InvRepModule
                                 qtymain = 0 : qtyalt = 0 : qtysub = 0 : grmamtqty = 0 : curaltqty = 0 : cursubqty = 0
                                 If Itmtotalqty > billvaluess.Fields("mq").Value Then
                                     Itmtotalqty = Itmtotalqty - CDbl(billvaluess.Fields("mq").Value)
-                                    qtymain = pSetDecimal(CStr(billvaluess.Fields("mq").Value), AppGlobals.Settings.QtyDecimal)
+                                    qtymain = pSetDecimal(CStr(billvaluess.Fields("mq").Value), AppGlobals.InventorySettings.QtyDecimal)
                                     curmainqty = curmainqty + qtymain
                                 Else
-                                    qtymain = pSetDecimal(CStr(Itmtotalqty), AppGlobals.Settings.QtyDecimal)
+                                    qtymain = pSetDecimal(CStr(Itmtotalqty), AppGlobals.InventorySettings.QtyDecimal)
                                     curmainqty = curmainqty + qtymain
                                 End If
                                 If Itmtotalaltqty > billvaluess.Fields("aq").Value Then
                                     Itmtotalaltqty = Itmtotalaltqty - CDbl(billvaluess.Fields("aq").Value)
-                                    qtyalt = pSetDecimal(CStr(billvaluess.Fields("aq").Value), AppGlobals.Settings.AltQtyDecimal)
+                                    qtyalt = pSetDecimal(CStr(billvaluess.Fields("aq").Value), AppGlobals.InventorySettings.AltQtyDecimal)
                                     curaltqty = curaltqty + qtyalt
                                 Else
-                                    qtyalt = pSetDecimal(CStr(Itmtotalaltqty), AppGlobals.Settings.AltQtyDecimal)
+                                    qtyalt = pSetDecimal(CStr(Itmtotalaltqty), AppGlobals.InventorySettings.AltQtyDecimal)
                                     curaltqty = curaltqty + qtyalt
                                 End If
                                 If Itmtotalsubqty > billvaluess.Fields("sq").Value Then
                                     Itmtotalsubqty = Itmtotalsubqty - CDbl(billvaluess.Fields("sq").Value)
-                                    qtysub = pSetDecimal(CStr(billvaluess.Fields("sq").Value), AppGlobals.Settings.SubUnitDecimal)
+                                    qtysub = pSetDecimal(CStr(billvaluess.Fields("sq").Value), AppGlobals.InventorySettings.SubUnitDecimal)
                                     cursubqty = cursubqty + qtysub
                                 Else
-                                    qtysub = pSetDecimal(CStr(Itmtotalsubqty), AppGlobals.Settings.SubUnitDecimal)
+                                    qtysub = pSetDecimal(CStr(Itmtotalsubqty), AppGlobals.InventorySettings.SubUnitDecimal)
                                     cursubqty = cursubqty + qtysub
                                 End If
 
@@ -885,41 +885,41 @@ Partial Public Class InvRepModule
                                         multiunit = multiunit + 1
                                     End If
                                     If ReportFilters.Item(10) = "Y" And ReportFilters.Item(13) = "Y" Then
-                                        Report(multiunit) = pSetDecimal(CStr(qtymain), AppGlobals.Settings.QtyDecimal)
+                                        Report(multiunit) = pSetDecimal(CStr(qtymain), AppGlobals.InventorySettings.QtyDecimal)
                                         multiunit = multiunit + 1
                                         Report(multiunit) = ""
                                         multiunit = multiunit + 1
-                                        Report(multiunit) = f8(rate1, AppGlobals.Settings.ItemPriceDecimal)
+                                        Report(multiunit) = f8(rate1, AppGlobals.InventorySettings.ItemPriceDecimal)
                                         multiunit = multiunit + 1
                                     ElseIf ReportFilters.Item(10) = "Y" Then
-                                        Report(multiunit) = pSetDecimal(CStr(qtymain), AppGlobals.Settings.QtyDecimal)
+                                        Report(multiunit) = pSetDecimal(CStr(qtymain), AppGlobals.InventorySettings.QtyDecimal)
                                         multiunit = multiunit + 1
                                         Report(multiunit) = ""
                                         multiunit = multiunit + 1
 
                                     End If
                                     If ReportFilters.Item(11) = "Y" And ReportFilters.Item(13) = "Y" Then
-                                        Report(multiunit) = pSetDecimal(CStr(qtyalt), AppGlobals.Settings.AltQtyDecimal)
+                                        Report(multiunit) = pSetDecimal(CStr(qtyalt), AppGlobals.InventorySettings.AltQtyDecimal)
                                         multiunit = multiunit + 1
                                         Report(multiunit) = ""
                                         multiunit = multiunit + 1
-                                        Report(multiunit) = f8(rate2, AppGlobals.Settings.ItemPriceDecimal)
+                                        Report(multiunit) = f8(rate2, AppGlobals.InventorySettings.ItemPriceDecimal)
                                         multiunit = multiunit + 1
                                     ElseIf ReportFilters.Item(11) = "Y" Then
-                                        Report(multiunit) = pSetDecimal(CStr(qtyalt), AppGlobals.Settings.AltQtyDecimal)
+                                        Report(multiunit) = pSetDecimal(CStr(qtyalt), AppGlobals.InventorySettings.AltQtyDecimal)
                                         multiunit = multiunit + 1
                                         Report(multiunit) = ""
                                         multiunit = multiunit + 1
                                     End If
                                     If ReportFilters.Item(12) = "Y" And ReportFilters.Item(13) = "Y" Then
-                                        Report(multiunit) = pSetDecimal(CStr(qtysub), AppGlobals.Settings.SubUnitDecimal)
+                                        Report(multiunit) = pSetDecimal(CStr(qtysub), AppGlobals.InventorySettings.SubUnitDecimal)
                                         multiunit = multiunit + 1
                                         Report(multiunit) = ""
                                         multiunit = multiunit + 1
-                                        Report(multiunit) = f8(rate3, AppGlobals.Settings.ItemPriceDecimal)
+                                        Report(multiunit) = f8(rate3, AppGlobals.InventorySettings.ItemPriceDecimal)
                                         multiunit = multiunit + 1
                                     ElseIf ReportFilters.Item(12) = "Y" Then
-                                        Report(multiunit) = pSetDecimal(CStr(qtysub), AppGlobals.Settings.SubUnitDecimal)
+                                        Report(multiunit) = pSetDecimal(CStr(qtysub), AppGlobals.InventorySettings.SubUnitDecimal)
                                         multiunit = multiunit + 1
                                         Report(multiunit) = ""
                                         multiunit = multiunit + 1
@@ -959,10 +959,10 @@ Partial Public Class InvRepModule
                         If Not IsDBNull(RcGetReportdata.Fields("mqty").Value) Then
                             If Itmtotalqty > RcGetReportdata.Fields("mqty").Value Then
                                 Itmtotalqty = Itmtotalqty - CDbl(RcGetReportdata.Fields("mqty").Value)
-                                qtymain = pSetDecimal(CStr(RcGetReportdata.Fields("mqty").Value), AppGlobals.Settings.QtyDecimal)
+                                qtymain = pSetDecimal(CStr(RcGetReportdata.Fields("mqty").Value), AppGlobals.InventorySettings.QtyDecimal)
                                 curmainqty = curmainqty + qtymain
                             Else
-                                qtymain = pSetDecimal(CStr(Itmtotalqty), AppGlobals.Settings.QtyDecimal)
+                                qtymain = pSetDecimal(CStr(Itmtotalqty), AppGlobals.InventorySettings.QtyDecimal)
                                 curmainqty = curmainqty + qtymain
                             End If
                         End If
@@ -970,20 +970,20 @@ Partial Public Class InvRepModule
                         If Not IsDBNull(RcGetReportdata.Fields("aqty").Value) Then
                             If Itmtotalaltqty > RcGetReportdata.Fields("aqty").Value Then
                                 Itmtotalaltqty = Itmtotalaltqty - CDbl(RcGetReportdata.Fields("aqty").Value)
-                                qtyalt = pSetDecimal(CStr(RcGetReportdata.Fields("aqty").Value), AppGlobals.Settings.AltQtyDecimal)
+                                qtyalt = pSetDecimal(CStr(RcGetReportdata.Fields("aqty").Value), AppGlobals.InventorySettings.AltQtyDecimal)
                                 curaltqty = curaltqty + qtyalt
                             Else
-                                qtyalt = pSetDecimal(CStr(Itmtotalaltqty), AppGlobals.Settings.AltQtyDecimal)
+                                qtyalt = pSetDecimal(CStr(Itmtotalaltqty), AppGlobals.InventorySettings.AltQtyDecimal)
                                 curaltqty = curaltqty + qtyalt
                             End If
                         End If
                         If Not IsDBNull(RcGetReportdata.Fields("sqty").Value) Then
                             If Itmtotalsubqty > RcGetReportdata.Fields("sqty").Value Then
                                 Itmtotalsubqty = Itmtotalsubqty - CDbl(RcGetReportdata.Fields("sqty").Value)
-                                qtysub = pSetDecimal(CStr(RcGetReportdata.Fields("sqty").Value), AppGlobals.Settings.SubUnitDecimal)
+                                qtysub = pSetDecimal(CStr(RcGetReportdata.Fields("sqty").Value), AppGlobals.InventorySettings.SubUnitDecimal)
                                 cursubqty = cursubqty + qtysub
                             Else
-                                qtysub = pSetDecimal(CStr(Itmtotalsubqty), AppGlobals.Settings.SubUnitDecimal)
+                                qtysub = pSetDecimal(CStr(Itmtotalsubqty), AppGlobals.InventorySettings.SubUnitDecimal)
                                 cursubqty = cursubqty + qtysub
                             End If
                         End If
@@ -1019,42 +1019,42 @@ Partial Public Class InvRepModule
 
                                 End If
                                 If ReportFilters.Item(10) = "Y" And ReportFilters.Item(13) = "Y" Then
-                                    Report(multiunit) = pSetDecimal(CStr(qtymain), AppGlobals.Settings.QtyDecimal)
+                                    Report(multiunit) = pSetDecimal(CStr(qtymain), AppGlobals.InventorySettings.QtyDecimal)
                                     multiunit = multiunit + 1
                                     Report(multiunit) = ""
                                     multiunit = multiunit + 1
                                     Report(multiunit) = f8(grmamtqty / qtymain, 2)
                                     multiunit = multiunit + 1
                                 ElseIf ReportFilters.Item(10) = "Y" Then
-                                    Report(multiunit) = pSetDecimal(CStr(qtymain), AppGlobals.Settings.QtyDecimal)
+                                    Report(multiunit) = pSetDecimal(CStr(qtymain), AppGlobals.InventorySettings.QtyDecimal)
                                     multiunit = multiunit + 1
                                     Report(multiunit) = ""
                                     multiunit = multiunit + 1
                                 End If
 
                                 If ReportFilters.Item(11) = "Y" And ReportFilters.Item(13) = "Y" Then
-                                    Report(multiunit) = pSetDecimal(CStr(qtyalt), AppGlobals.Settings.AltQtyDecimal)
+                                    Report(multiunit) = pSetDecimal(CStr(qtyalt), AppGlobals.InventorySettings.AltQtyDecimal)
                                     multiunit = multiunit + 1
                                     Report(multiunit) = ""
                                     multiunit = multiunit + 1
                                     Report(multiunit) = f8(grmamtqty / qtyalt, 2)
                                     multiunit = multiunit + 1
                                 ElseIf ReportFilters.Item(11) = "Y" Then
-                                    Report(multiunit) = pSetDecimal(CStr(qtyalt), AppGlobals.Settings.AltQtyDecimal)
+                                    Report(multiunit) = pSetDecimal(CStr(qtyalt), AppGlobals.InventorySettings.AltQtyDecimal)
                                     multiunit = multiunit + 1
                                     Report(multiunit) = ""
                                     multiunit = multiunit + 1
                                 End If
 
                                 If ReportFilters.Item(12) = "Y" And ReportFilters.Item(13) = "Y" Then
-                                    Report(multiunit) = pSetDecimal(CStr(qtysub), AppGlobals.Settings.SubUnitDecimal)
+                                    Report(multiunit) = pSetDecimal(CStr(qtysub), AppGlobals.InventorySettings.SubUnitDecimal)
                                     multiunit = multiunit + 1
                                     Report(multiunit) = ""
                                     multiunit = multiunit + 1
                                     Report(multiunit) = f8(grmamtqty / qtysub, 2)
                                     multiunit = multiunit + 1
                                 ElseIf ReportFilters.Item(12) = "Y" Then
-                                    Report(multiunit) = pSetDecimal(CStr(qtysub), AppGlobals.Settings.SubUnitDecimal)
+                                    Report(multiunit) = pSetDecimal(CStr(qtysub), AppGlobals.InventorySettings.SubUnitDecimal)
                                     multiunit = multiunit + 1
                                     Report(multiunit) = ""
                                     multiunit = multiunit + 1

@@ -112,7 +112,7 @@ Partial Public Class InvRepModule
                 ' rows at all.
                 Dim MyLocalsel As String = "select numberofparameter,p1,p2,p3,p4,p5,P6,P7,P8,P9,P10,P11,P12 from parameterconfig where itemgrpcode=-1"
                 MyLocalRs1 = New ADODB.Recordset
-                MyLocalRs1 = ClsExecQuery.RunSqlQueryReturn(MyLocalsel, 1)
+                MyLocalRs1 = QueryExecutor.RunSqlQueryReturn(MyLocalsel, 1)
                 ' RecordCount must be a real count here. A count of -1 fails this test and the
                 ' list stays empty.
                 If MyLocalRs1.RecordCount > 0 Then
@@ -132,34 +132,34 @@ Partial Public Class InvRepModule
 
 
                         ''Parameter columns 
-                        If ClsMine.udtInvParameterDet.NumberofParameter = 1 Then
+                        If InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
                             MastList.Columns.Add("P1(" & MyLocalRs1.Fields("p1").Value & ")", 100, HorizontalAlignment.Left)
-                        ElseIf ClsMine.udtInvParameterDet.NumberofParameter = 2 Then
+                        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
                             MastList.Columns.Add("P1(" & MyLocalRs1.Fields("p1").Value & ")", 100, HorizontalAlignment.Left)
                             MastList.Columns.Add("P2(" & MyLocalRs1.Fields("p2").Value & ")", 100, HorizontalAlignment.Left)
-                        ElseIf ClsMine.udtInvParameterDet.NumberofParameter = 3 Then
+                        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
                             MastList.Columns.Add("P1(" & MyLocalRs1.Fields("p1").Value & ")", 100, HorizontalAlignment.Left)
                             MastList.Columns.Add("P2(" & MyLocalRs1.Fields("p2").Value & ")", 100, HorizontalAlignment.Left)
                             MastList.Columns.Add("P3(" & MyLocalRs1.Fields("p3").Value & ")", 100, HorizontalAlignment.Left)
-                        ElseIf ClsMine.udtInvParameterDet.NumberofParameter = 4 Then
+                        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
                             MastList.Columns.Add("P1(" & MyLocalRs1.Fields("p1").Value & ")", 100, HorizontalAlignment.Left)
                             MastList.Columns.Add("P2(" & MyLocalRs1.Fields("p2").Value & ")", 100, HorizontalAlignment.Left)
                             MastList.Columns.Add("P3(" & MyLocalRs1.Fields("p3").Value & ")", 100, HorizontalAlignment.Left)
                             MastList.Columns.Add("P4(" & MyLocalRs1.Fields("p4").Value & ")", 100, HorizontalAlignment.Left)
-                        ElseIf ClsMine.udtInvParameterDet.NumberofParameter = 5 Then
+                        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
                             MastList.Columns.Add("P1(" & MyLocalRs1.Fields("p1").Value & ")", 100, HorizontalAlignment.Left)
                             MastList.Columns.Add("P2(" & MyLocalRs1.Fields("p2").Value & ")", 100, HorizontalAlignment.Left)
                             MastList.Columns.Add("P3(" & MyLocalRs1.Fields("p3").Value & ")", 100, HorizontalAlignment.Left)
                             MastList.Columns.Add("P4(" & MyLocalRs1.Fields("p4").Value & ")", 100, HorizontalAlignment.Left)
                             MastList.Columns.Add("P5(" & MyLocalRs1.Fields("p5").Value & ")", 100, HorizontalAlignment.Left)
-                        ElseIf ClsMine.udtInvParameterDet.NumberofParameter = 6 Then
+                        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 6 Then
                             MastList.Columns.Add("P1(" & MyLocalRs1.Fields("p1").Value & ")", 100, HorizontalAlignment.Left)
                             MastList.Columns.Add("P2(" & MyLocalRs1.Fields("p2").Value & ")", 100, HorizontalAlignment.Left)
                             MastList.Columns.Add("P3(" & MyLocalRs1.Fields("p3").Value & ")", 100, HorizontalAlignment.Left)
                             MastList.Columns.Add("P4(" & MyLocalRs1.Fields("p4").Value & ")", 100, HorizontalAlignment.Left)
                             MastList.Columns.Add("P5(" & MyLocalRs1.Fields("p5").Value & ")", 100, HorizontalAlignment.Left)
                             MastList.Columns.Add("P6(" & MyLocalRs1.Fields("p6").Value & ")", 100, HorizontalAlignment.Left)
-                        ElseIf ClsMine.udtInvParameterDet.NumberofParameter = 7 Then
+                        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 7 Then
                             MastList.Columns.Add("P1(" & MyLocalRs1.Fields("p1").Value & ")", 100, HorizontalAlignment.Left)
                             MastList.Columns.Add("P2(" & MyLocalRs1.Fields("p2").Value & ")", 100, HorizontalAlignment.Left)
                             MastList.Columns.Add("P3(" & MyLocalRs1.Fields("p3").Value & ")", 100, HorizontalAlignment.Left)
@@ -167,7 +167,7 @@ Partial Public Class InvRepModule
                             MastList.Columns.Add("P5(" & MyLocalRs1.Fields("p5").Value & ")", 100, HorizontalAlignment.Left)
                             MastList.Columns.Add("P6(" & MyLocalRs1.Fields("p6").Value & ")", 100, HorizontalAlignment.Left)
                             MastList.Columns.Add("P7(" & MyLocalRs1.Fields("p7").Value & ")", 100, HorizontalAlignment.Left)
-                        ElseIf ClsMine.udtInvParameterDet.NumberofParameter = 8 Then
+                        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 8 Then
                             MastList.Columns.Add("P1(" & MyLocalRs1.Fields("p1").Value & ")", 100, HorizontalAlignment.Left)
                             MastList.Columns.Add("P2(" & MyLocalRs1.Fields("p2").Value & ")", 100, HorizontalAlignment.Left)
                             MastList.Columns.Add("P3(" & MyLocalRs1.Fields("p3").Value & ")", 100, HorizontalAlignment.Left)
@@ -176,7 +176,7 @@ Partial Public Class InvRepModule
                             MastList.Columns.Add("P6(" & MyLocalRs1.Fields("p6").Value & ")", 100, HorizontalAlignment.Left)
                             MastList.Columns.Add("P7(" & MyLocalRs1.Fields("p7").Value & ")", 100, HorizontalAlignment.Left)
                             MastList.Columns.Add("P8(" & MyLocalRs1.Fields("p8").Value & ")", 100, HorizontalAlignment.Left)
-                        ElseIf ClsMine.udtInvParameterDet.NumberofParameter = 9 Then
+                        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 9 Then
                             MastList.Columns.Add("P1(" & MyLocalRs1.Fields("p1").Value & ")", 100, HorizontalAlignment.Left)
                             MastList.Columns.Add("P2(" & MyLocalRs1.Fields("p2").Value & ")", 100, HorizontalAlignment.Left)
                             MastList.Columns.Add("P3(" & MyLocalRs1.Fields("p3").Value & ")", 100, HorizontalAlignment.Left)
@@ -186,7 +186,7 @@ Partial Public Class InvRepModule
                             MastList.Columns.Add("P7(" & MyLocalRs1.Fields("p7").Value & ")", 100, HorizontalAlignment.Left)
                             MastList.Columns.Add("P8(" & MyLocalRs1.Fields("p8").Value & ")", 100, HorizontalAlignment.Left)
                             MastList.Columns.Add("P9(" & MyLocalRs1.Fields("p9").Value & ")", 100, HorizontalAlignment.Left)
-                        ElseIf ClsMine.udtInvParameterDet.NumberofParameter = 10 Then
+                        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 10 Then
                             MastList.Columns.Add("P1(" & MyLocalRs1.Fields("p1").Value & ")", 100, HorizontalAlignment.Left)
                             MastList.Columns.Add("P2(" & MyLocalRs1.Fields("p2").Value & ")", 100, HorizontalAlignment.Left)
                             MastList.Columns.Add("P3(" & MyLocalRs1.Fields("p3").Value & ")", 100, HorizontalAlignment.Left)
@@ -197,7 +197,7 @@ Partial Public Class InvRepModule
                             MastList.Columns.Add("P8(" & MyLocalRs1.Fields("p8").Value & ")", 100, HorizontalAlignment.Left)
                             MastList.Columns.Add("P9(" & MyLocalRs1.Fields("p9").Value & ")", 100, HorizontalAlignment.Left)
                             MastList.Columns.Add("P10(" & MyLocalRs1.Fields("p10").Value & ")", 100, HorizontalAlignment.Left)
-                        ElseIf ClsMine.udtInvParameterDet.NumberofParameter = 11 Then
+                        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 11 Then
                             MastList.Columns.Add("P1(" & MyLocalRs1.Fields("p1").Value & ")", 100, HorizontalAlignment.Left)
                             MastList.Columns.Add("P2(" & MyLocalRs1.Fields("p2").Value & ")", 100, HorizontalAlignment.Left)
                             MastList.Columns.Add("P3(" & MyLocalRs1.Fields("p3").Value & ")", 100, HorizontalAlignment.Left)
@@ -209,7 +209,7 @@ Partial Public Class InvRepModule
                             MastList.Columns.Add("P9(" & MyLocalRs1.Fields("p9").Value & ")", 100, HorizontalAlignment.Left)
                             MastList.Columns.Add("P10(" & MyLocalRs1.Fields("p10").Value & ")", 100, HorizontalAlignment.Left)
                             MastList.Columns.Add("P11(" & MyLocalRs1.Fields("p11").Value & ")", 100, HorizontalAlignment.Left)
-                        ElseIf ClsMine.udtInvParameterDet.NumberofParameter = 12 Then
+                        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 12 Then
                             MastList.Columns.Add("P1(" & MyLocalRs1.Fields("p1").Value & ")", 100, HorizontalAlignment.Left)
                             MastList.Columns.Add("P2(" & MyLocalRs1.Fields("p2").Value & ")", 100, HorizontalAlignment.Left)
                             MastList.Columns.Add("P3(" & MyLocalRs1.Fields("p3").Value & ")", 100, HorizontalAlignment.Left)
@@ -289,7 +289,7 @@ Partial Public Class InvRepModule
                                 ' OptFld in the loaded config is a count. Fields 1 to OptFld are
                                 ' switched on, always starting from the first. A value outside 1
                                 ' to 20 leaves every flag False, so no optional columns appear.
-                                CLS = VoucherSeriesConfig.LoadVoucherSeriesConfig(ClsMaster.MasterSeriesName2Code(ReportFilters.Item(0), 9), "OptionalWindow", 0)
+                                CLS = VoucherSeriesConfig.LoadVoucherSeriesConfig(MasterData.MasterSeriesName2Code(ReportFilters.Item(0), 9), "OptionalWindow", 0)
                                 If CLS.OptFld = 1 Then
                                     Optionalfld1 = True
                                 ElseIf CLS.OptFld = 2 Then
@@ -810,7 +810,7 @@ Partial Public Class InvRepModule
                             ' MasterSeriesName2Code turns the series name in filter 0 into a
                             ' seriescode of tran1, passing 31. Vouchers in any other series are
                             ' dropped.
-                            sQry = sQry & " and vchcode in (select vchcode from tran1 as t where t.seriescode = " & ClsMaster.MasterSeriesName2Code(ReportFilters.Item(0), 31) & ")  "
+                            sQry = sQry & " and vchcode in (select vchcode from tran1 as t where t.seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(0), 31) & ")  "
                         End If
 
                         sQry = sQry & "  and dated >= " & FromDateSel(ReportFilters.Item(1), 0, False) & "  and dated <= " & FromDateSel(ReportFilters.Item(2), 0, False) & "  "
@@ -840,7 +840,7 @@ Partial Public Class InvRepModule
                         rs = New ADODB.Recordset
                         ' Rows are produced in the order of the query's order by. Nothing below
                         ' sorts them again.
-                        rs = ClsExecQuery.RunSqlQueryReturn(sQry, 1)
+                        rs = QueryExecutor.RunSqlQueryReturn(sQry, 1)
                         RptRecordCnt = 1
 
                         If rs.RecordCount > 0 Then
@@ -904,173 +904,173 @@ Partial Public Class InvRepModule
                                     ' The parameter cells follow the same count and order as the
                                     ' parameter columns, with each code shown by its name. l ends
                                     ' at 6 plus the count, which is where Qty goes.
-                                    If ClsMine.udtInvParameterDet.NumberofParameter = 1 Then
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para1").Value)
+                                    If InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para1").Value)
                                         l = l + 1
-                                    ElseIf ClsMine.udtInvParameterDet.NumberofParameter = 2 Then
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para1").Value)
+                                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para1").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para2").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para2").Value)
                                         l = l + 1
-                                    ElseIf ClsMine.udtInvParameterDet.NumberofParameter = 3 Then
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para1").Value)
+                                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para1").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para2").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para2").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para3").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para3").Value)
                                         l = l + 1
-                                    ElseIf ClsMine.udtInvParameterDet.NumberofParameter = 4 Then
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para1").Value)
+                                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para1").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para2").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para2").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para3").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para3").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para4").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para4").Value)
                                         l = l + 1
-                                    ElseIf ClsMine.udtInvParameterDet.NumberofParameter = 5 Then
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para1").Value)
+                                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para1").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para2").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para2").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para3").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para3").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para4").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para4").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para5").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para5").Value)
                                         l = l + 1
-                                    ElseIf ClsMine.udtInvParameterDet.NumberofParameter = 6 Then
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para1").Value)
+                                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 6 Then
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para1").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para2").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para2").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para3").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para3").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para4").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para4").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para5").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para5").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para6").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para6").Value)
                                         l = l + 1
-                                    ElseIf ClsMine.udtInvParameterDet.NumberofParameter = 7 Then
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para1").Value)
+                                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 7 Then
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para1").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para2").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para2").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para3").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para3").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para4").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para4").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para5").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para5").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para6").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para6").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para7").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para7").Value)
                                         l = l + 1
-                                    ElseIf ClsMine.udtInvParameterDet.NumberofParameter = 8 Then
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para1").Value)
+                                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 8 Then
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para1").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para2").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para2").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para3").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para3").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para4").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para4").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para5").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para5").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para6").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para6").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para7").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para7").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para8").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para8").Value)
                                         l = l + 1
-                                    ElseIf ClsMine.udtInvParameterDet.NumberofParameter = 9 Then
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para1").Value)
+                                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 9 Then
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para1").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para2").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para2").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para3").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para3").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para4").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para4").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para5").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para5").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para6").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para6").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para7").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para7").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para8").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para8").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para9").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para9").Value)
                                         l = l + 1
-                                    ElseIf ClsMine.udtInvParameterDet.NumberofParameter = 10 Then
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para1").Value)
+                                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 10 Then
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para1").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para2").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para2").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para3").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para3").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para4").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para4").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para5").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para5").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para6").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para6").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para7").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para7").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para8").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para8").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para9").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para9").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para10").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para10").Value)
                                         l = l + 1
-                                    ElseIf ClsMine.udtInvParameterDet.NumberofParameter = 11 Then
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para1").Value)
+                                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 11 Then
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para1").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para2").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para2").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para3").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para3").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para4").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para4").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para5").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para5").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para6").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para6").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para7").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para7").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para8").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para8").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para9").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para9").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para10").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para10").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para11").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para11").Value)
                                         l = l + 1
-                                    ElseIf ClsMine.udtInvParameterDet.NumberofParameter = 12 Then
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para1").Value)
+                                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 12 Then
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para1").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para2").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para2").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para3").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para3").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para4").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para4").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para5").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para5").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para6").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para6").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para7").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para7").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para8").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para8").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para9").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para9").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para10").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para10").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para11").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para11").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para12").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para12").Value)
                                         l = l + 1
                                     End If
 
@@ -1083,7 +1083,7 @@ Partial Public Class InvRepModule
                                     If totamount < 0 Then totamount = totamount * -1
                                     ' The Qty cell uses QtyDecimal, but the footer total for this
                                     ' column is always rounded to 2 places.
-                                    dsp(l) = GetLineTotalformonlist(rs.Fields("qty").Value, ClsMine.QtyDecimal)
+                                    dsp(l) = GetLineTotalformonlist(rs.Fields("qty").Value, InventorySettings.QtyDecimal)
                                     ' Footer entries are strings. A blank entry is set to 0 before
                                     ' the first addition to it.
                                     If Len(Trim((Throw_Total_Footer(l)))) = 0 Then Throw_Total_Footer(l) = 0
@@ -1102,7 +1102,7 @@ Partial Public Class InvRepModule
                                         ' uses the unrounded rate. Example: amt 100 over opqty 3
                                         ' is 33.3333. With 2 price decimals Price shows 33.33,
                                         ' while qty 3 gives Amount 100.00, not 99.99.
-                                        dsp(l) = Roundnew(totamount, ClsMine.ItemPriceDecimal)
+                                        dsp(l) = Roundnew(totamount, InventorySettings.ItemPriceDecimal)
                                         l = l + 1
                                         dsp(l) = Roundnew(totamount * rs.Fields("qty").Value, 2)
                                         If Len(Trim((Throw_Total_Footer(l)))) = 0 Then Throw_Total_Footer(l) = 0
@@ -1122,121 +1122,121 @@ Partial Public Class InvRepModule
                                         If IsDBNull(rs.Fields("opf1").Value) = False Then
                                             ' The value from vchotherinfo is a code and is shown
                                             ' through MasterOptFldCode2Name.
-                                            dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf1").Value)
+                                            dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf1").Value)
                                         End If
                                         l = l + 1
                                     End If
                                     If OptionalFld2 = True Then
                                         If IsDBNull(rs.Fields("opf2").Value) = False Then
-                                            dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf2").Value)
+                                            dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf2").Value)
                                         End If
                                         l = l + 1
                                     End If
                                     If OptionalFld3 = True Then
                                         If IsDBNull(rs.Fields("opf3").Value) = False Then
-                                            dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf3").Value)
+                                            dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf3").Value)
                                         End If
                                         l = l + 1
                                     End If
                                     If OptionalFld4 = True Then
                                         If IsDBNull(rs.Fields("opf4").Value) = False Then
-                                            dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf4").Value)
+                                            dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf4").Value)
                                         End If
                                         l = l + 1
                                     End If
                                     If OptionalFld5 = True Then
                                         If IsDBNull(rs.Fields("opf5").Value) = False Then
-                                            dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf5").Value)
+                                            dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf5").Value)
                                         End If
                                         l = l + 1
                                     End If
                                     If OptionalFld6 = True Then
                                         If IsDBNull(rs.Fields("opf6").Value) = False Then
-                                            dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf6").Value)
+                                            dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf6").Value)
                                         End If
                                         l = l + 1
                                     End If
                                     If OptionalFld7 = True Then
                                         If IsDBNull(rs.Fields("opf7").Value) = False Then
-                                            dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf7").Value)
+                                            dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf7").Value)
                                         End If
                                         l = l + 1
                                     End If
                                     If OptionalFld8 = True Then
                                         If IsDBNull(rs.Fields("opf8").Value) = False Then
-                                            dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf8").Value)
+                                            dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf8").Value)
                                         End If
                                         l = l + 1
                                     End If
                                     If OptionalFld9 = True Then
                                         If IsDBNull(rs.Fields("opf9").Value) = False Then
-                                            dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf9").Value)
+                                            dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf9").Value)
                                         End If
                                         l = l + 1
                                     End If
                                     If OptionalFld10 = True Then
                                         If IsDBNull(rs.Fields("opf10").Value) = False Then
-                                            dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf10").Value)
+                                            dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf10").Value)
                                         End If
                                         l = l + 1
                                     End If
                                     If OptionalFld11 = True Then
                                         If IsDBNull(rs.Fields("opf11").Value) = False Then
-                                            dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf11").Value)
+                                            dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf11").Value)
                                         End If
                                         l = l + 1
                                     End If
                                     If OptionalFld12 = True Then
                                         If IsDBNull(rs.Fields("opf12").Value) = False Then
-                                            dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf12").Value)
+                                            dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf12").Value)
                                         End If
                                         l = l + 1
                                     End If
                                     If OptionalFld13 = True Then
                                         If IsDBNull(rs.Fields("opf13").Value) = False Then
-                                            dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf13").Value)
+                                            dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf13").Value)
                                         End If
                                         l = l + 1
                                     End If
                                     If OptionalFld14 = True Then
                                         If IsDBNull(rs.Fields("opf14").Value) = False Then
-                                            dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf14").Value)
+                                            dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf14").Value)
                                         End If
                                         l = l + 1
                                     End If
                                     If OptionalFld15 = True Then
                                         If IsDBNull(rs.Fields("opf15").Value) = False Then
-                                            dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf15").Value)
+                                            dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf15").Value)
                                         End If
                                         l = l + 1
                                     End If
                                     If OptionalFld16 = True Then
                                         If IsDBNull(rs.Fields("opf16").Value) = False Then
-                                            dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf16").Value)
+                                            dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf16").Value)
                                         End If
                                         l = l + 1
                                     End If
                                     If OptionalFld17 = True Then
                                         If IsDBNull(rs.Fields("opf17").Value) = False Then
-                                            dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf17").Value)
+                                            dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf17").Value)
                                         End If
                                         l = l + 1
                                     End If
                                     If OptionalFld18 = True Then
                                         If IsDBNull(rs.Fields("opf18").Value) = False Then
-                                            dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf18").Value)
+                                            dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf18").Value)
                                         End If
                                         l = l + 1
                                     End If
                                     If OptionalFld19 = True Then
                                         If IsDBNull(rs.Fields("opf19").Value) = False Then
-                                            dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf19").Value)
+                                            dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf19").Value)
                                         End If
                                         l = l + 1
                                     End If
                                     If OptionalFld20 = True Then
                                         If IsDBNull(rs.Fields("opf20").Value) = False Then
-                                            dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf20").Value)
+                                            dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf20").Value)
                                         End If
                                         l = l + 1
                                     End If
@@ -1257,173 +1257,173 @@ Partial Public Class InvRepModule
 
                                     ' Same parameter count and order as the columns, so Qty again
                                     ' lands at index 6 plus NumberofParameter.
-                                    If ClsMine.udtInvParameterDet.NumberofParameter = 1 Then
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para1").Value)
+                                    If InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para1").Value)
                                         l = l + 1
-                                    ElseIf ClsMine.udtInvParameterDet.NumberofParameter = 2 Then
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para1").Value)
+                                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para1").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para2").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para2").Value)
                                         l = l + 1
-                                    ElseIf ClsMine.udtInvParameterDet.NumberofParameter = 3 Then
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para1").Value)
+                                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para1").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para2").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para2").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para3").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para3").Value)
                                         l = l + 1
-                                    ElseIf ClsMine.udtInvParameterDet.NumberofParameter = 4 Then
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para1").Value)
+                                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para1").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para2").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para2").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para3").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para3").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para4").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para4").Value)
                                         l = l + 1
-                                    ElseIf ClsMine.udtInvParameterDet.NumberofParameter = 5 Then
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para1").Value)
+                                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para1").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para2").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para2").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para3").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para3").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para4").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para4").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para5").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para5").Value)
                                         l = l + 1
-                                    ElseIf ClsMine.udtInvParameterDet.NumberofParameter = 6 Then
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para1").Value)
+                                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 6 Then
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para1").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para2").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para2").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para3").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para3").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para4").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para4").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para5").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para5").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para6").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para6").Value)
                                         l = l + 1
-                                    ElseIf ClsMine.udtInvParameterDet.NumberofParameter = 7 Then
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para1").Value)
+                                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 7 Then
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para1").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para2").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para2").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para3").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para3").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para4").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para4").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para5").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para5").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para6").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para6").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para7").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para7").Value)
                                         l = l + 1
-                                    ElseIf ClsMine.udtInvParameterDet.NumberofParameter = 8 Then
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para1").Value)
+                                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 8 Then
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para1").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para2").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para2").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para3").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para3").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para4").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para4").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para5").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para5").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para6").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para6").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para7").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para7").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para8").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para8").Value)
                                         l = l + 1
-                                    ElseIf ClsMine.udtInvParameterDet.NumberofParameter = 9 Then
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para1").Value)
+                                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 9 Then
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para1").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para2").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para2").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para3").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para3").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para4").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para4").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para5").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para5").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para6").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para6").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para7").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para7").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para8").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para8").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para9").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para9").Value)
                                         l = l + 1
-                                    ElseIf ClsMine.udtInvParameterDet.NumberofParameter = 10 Then
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para1").Value)
+                                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 10 Then
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para1").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para2").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para2").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para3").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para3").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para4").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para4").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para5").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para5").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para6").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para6").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para7").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para7").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para8").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para8").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para9").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para9").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para10").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para10").Value)
                                         l = l + 1
-                                    ElseIf ClsMine.udtInvParameterDet.NumberofParameter = 11 Then
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para1").Value)
+                                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 11 Then
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para1").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para2").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para2").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para3").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para3").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para4").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para4").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para5").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para5").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para6").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para6").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para7").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para7").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para8").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para8").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para9").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para9").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para10").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para10").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para11").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para11").Value)
                                         l = l + 1
-                                    ElseIf ClsMine.udtInvParameterDet.NumberofParameter = 12 Then
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para1").Value)
+                                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 12 Then
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para1").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para2").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para2").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para3").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para3").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para4").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para4").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para5").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para5").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para6").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para6").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para7").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para7").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para8").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para8").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para9").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para9").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para10").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para10").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para11").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para11").Value)
                                         l = l + 1
-                                        dsp(l) = ClsMaster.MasterParameterCode2Name(rs.Fields("para12").Value)
+                                        dsp(l) = MasterData.MasterParameterCode2Name(rs.Fields("para12").Value)
                                         l = l + 1
                                     End If
 
@@ -1432,7 +1432,7 @@ Partial Public Class InvRepModule
                                     ' depend on the item and its parameter set.
                                     totamount = rs.Fields("amt").Value / rs.Fields("opqty").Value
                                     If totamount < 0 Then totamount = totamount * -1
-                                    dsp(l) = Roundnew(rs.Fields("qty").Value, ClsMine.QtyDecimal)
+                                    dsp(l) = Roundnew(rs.Fields("qty").Value, InventorySettings.QtyDecimal)
                                     ' This is the same Qty column as on a voucher's first row, so
                                     ' both kinds of row add into one footer slot.
                                     If Len(Trim((Throw_Total_Footer(l)))) = 0 Then Throw_Total_Footer(l) = 0
@@ -1444,7 +1444,7 @@ Partial Public Class InvRepModule
                                     ' Amount columns, so the optional cells that follow keep their
                                     ' indices.
                                     If ReportFilters.Item(4) = "Y" Then
-                                        dsp(l) = Roundnew(totamount, ClsMine.ItemPriceDecimal)
+                                        dsp(l) = Roundnew(totamount, InventorySettings.ItemPriceDecimal)
                                         l = l + 1
                                         dsp(l) = Roundnew((totamount * rs.Fields("qty").Value), 2)
                                         If Len(Trim((Throw_Total_Footer(l)))) = 0 Then Throw_Total_Footer(l) = 0
@@ -1457,121 +1457,121 @@ Partial Public Class InvRepModule
                                         ' The optional cells are filled exactly as on a voucher's
                                         ' first row, skipping nulls but always advancing l.
                                         If IsDBNull(rs.Fields("opf1").Value) = False Then
-                                            dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf1").Value)
+                                            dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf1").Value)
                                         End If
                                         l = l + 1
                                     End If
                                     If OptionalFld2 = True Then
                                         If IsDBNull(rs.Fields("opf2").Value) = False Then
-                                            dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf2").Value)
+                                            dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf2").Value)
                                         End If
                                         l = l + 1
                                     End If
                                     If OptionalFld3 = True Then
                                         If IsDBNull(rs.Fields("opf3").Value) = False Then
-                                            dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf3").Value)
+                                            dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf3").Value)
                                         End If
                                         l = l + 1
                                     End If
                                     If OptionalFld4 = True Then
                                         If IsDBNull(rs.Fields("opf4").Value) = False Then
-                                            dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf4").Value)
+                                            dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf4").Value)
                                         End If
                                         l = l + 1
                                     End If
                                     If OptionalFld5 = True Then
                                         If IsDBNull(rs.Fields("opf5").Value) = False Then
-                                            dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf5").Value)
+                                            dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf5").Value)
                                         End If
                                         l = l + 1
                                     End If
                                     If OptionalFld6 = True Then
                                         If IsDBNull(rs.Fields("opf6").Value) = False Then
-                                            dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf6").Value)
+                                            dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf6").Value)
                                         End If
                                         l = l + 1
                                     End If
                                     If OptionalFld7 = True Then
                                         If IsDBNull(rs.Fields("opf7").Value) = False Then
-                                            dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf7").Value)
+                                            dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf7").Value)
                                         End If
                                         l = l + 1
                                     End If
                                     If OptionalFld8 = True Then
                                         If IsDBNull(rs.Fields("opf8").Value) = False Then
-                                            dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf8").Value)
+                                            dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf8").Value)
                                         End If
                                         l = l + 1
                                     End If
                                     If OptionalFld9 = True Then
                                         If IsDBNull(rs.Fields("opf9").Value) = False Then
-                                            dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf9").Value)
+                                            dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf9").Value)
                                         End If
                                         l = l + 1
                                     End If
                                     If OptionalFld10 = True Then
                                         If IsDBNull(rs.Fields("opf10").Value) = False Then
-                                            dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf10").Value)
+                                            dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf10").Value)
                                         End If
                                         l = l + 1
                                     End If
                                     If OptionalFld11 = True Then
                                         If IsDBNull(rs.Fields("opf11").Value) = False Then
-                                            dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf11").Value)
+                                            dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf11").Value)
                                         End If
                                         l = l + 1
                                     End If
                                     If OptionalFld12 = True Then
                                         If IsDBNull(rs.Fields("opf12").Value) = False Then
-                                            dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf12").Value)
+                                            dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf12").Value)
                                         End If
                                         l = l + 1
                                     End If
                                     If OptionalFld13 = True Then
                                         If IsDBNull(rs.Fields("opf13").Value) = False Then
-                                            dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf13").Value)
+                                            dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf13").Value)
                                         End If
                                         l = l + 1
                                     End If
                                     If OptionalFld14 = True Then
                                         If IsDBNull(rs.Fields("opf14").Value) = False Then
-                                            dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf14").Value)
+                                            dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf14").Value)
                                         End If
                                         l = l + 1
                                     End If
                                     If OptionalFld15 = True Then
                                         If IsDBNull(rs.Fields("opf15").Value) = False Then
-                                            dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf15").Value)
+                                            dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf15").Value)
                                         End If
                                         l = l + 1
                                     End If
                                     If OptionalFld16 = True Then
                                         If IsDBNull(rs.Fields("opf16").Value) = False Then
-                                            dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf16").Value)
+                                            dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf16").Value)
                                         End If
                                         l = l + 1
                                     End If
                                     If OptionalFld17 = True Then
                                         If IsDBNull(rs.Fields("opf17").Value) = False Then
-                                            dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf17").Value)
+                                            dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf17").Value)
                                         End If
                                         l = l + 1
                                     End If
                                     If OptionalFld18 = True Then
                                         If IsDBNull(rs.Fields("opf18").Value) = False Then
-                                            dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf18").Value)
+                                            dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf18").Value)
                                         End If
                                         l = l + 1
                                     End If
                                     If OptionalFld19 = True Then
                                         If IsDBNull(rs.Fields("opf19").Value) = False Then
-                                            dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf19").Value)
+                                            dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf19").Value)
                                         End If
                                         l = l + 1
                                     End If
                                     If OptionalFld20 = True Then
                                         If IsDBNull(rs.Fields("opf20").Value) = False Then
-                                            dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf20").Value)
+                                            dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf20").Value)
                                         End If
                                         l = l + 1
                                     End If
@@ -1675,7 +1675,7 @@ Partial Public Class InvRepModule
                         strOp20 = "Op20"
                     Else
 
-                        CLS = VoucherSeriesConfig.LoadVoucherSeriesConfig(ClsMaster.MasterSeriesName2Code(ReportFilters.Item(0), 9), "OptionalWindow", 0)
+                        CLS = VoucherSeriesConfig.LoadVoucherSeriesConfig(MasterData.MasterSeriesName2Code(ReportFilters.Item(0), 9), "OptionalWindow", 0)
                         If CLS.OptFld = 1 Then
                             Optionalfld1 = True
                         ElseIf CLS.OptFld = 2 Then
@@ -2165,7 +2165,7 @@ Partial Public Class InvRepModule
                 Else
                     ' The series filter is the same as in the parameter layout: vouchers whose
                     ' tran1 seriescode does not match are dropped.
-                    sQry = sQry & " and vchcode in (select vchcode from tran1 as t where t.seriescode = " & ClsMaster.MasterSeriesName2Code(ReportFilters.Item(0), 31) & ")  "
+                    sQry = sQry & " and vchcode in (select vchcode from tran1 as t where t.seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(0), 31) & ")  "
                 End If
 
                 sQry = sQry & "  and dated >= " & FromDateSel(ReportFilters.Item(1), 0, False) & "  and dated <= " & FromDateSel(ReportFilters.Item(2), 0, False) & "  "
@@ -2188,7 +2188,7 @@ Partial Public Class InvRepModule
                 ' The start value -1 makes the first record print its voucher header cells.
                 Vchcode = -1
                 rs = New ADODB.Recordset
-                rs = ClsExecQuery.RunSqlQueryReturn(sQry, 1)
+                rs = QueryExecutor.RunSqlQueryReturn(sQry, 1)
                 RptRecordCnt = 1
                 If rs.RecordCount > 0 Then
                     Do While Not rs.EOF
@@ -2248,21 +2248,21 @@ Partial Public Class InvRepModule
                             If rs.Fields("vchcode").Value = rs.Fields("vchcode").Value Then
                                 Quantity = 0
                                 Quantity = Quantity + rs.Fields("qty").Value
-                                dsp(l) = GetLineTotalformonlist(Quantity, ClsMine.QtyDecimal)
+                                dsp(l) = GetLineTotalformonlist(Quantity, InventorySettings.QtyDecimal)
                                 If Len(Trim((Throw_Total_Footer(l)))) = 0 Then Throw_Total_Footer(l) = 0
                                 Throw_Total_Footer(l) = Roundnew(Throw_Total_Footer(l) + Quantity, 2)
                                 l = l + 1
                             End If
 
                             ' Unit is at index 7 and shows the name for the item's v1 code.
-                            dsp(l) = ClsMaster.MasterCode2Name(rs.Fields("unit").Value)
+                            dsp(l) = MasterData.MasterCode2Name(rs.Fields("unit").Value)
                             l = l + 1
 
                             ' Price at 8 and Amount at 9 exist only when filter 4 is "Y". Amount
                             ' uses the unrounded rate, and its footer sum is rounded to 2 places.
                             If ReportFilters.Item(4) = "Y" Then
 
-                                dsp(l) = Roundnew(totamount, ClsMine.ItemPriceDecimal)
+                                dsp(l) = Roundnew(totamount, InventorySettings.ItemPriceDecimal)
                                 l = l + 1
                                 dsp(l) = Roundnew(totamount * rs.Fields("qty").Value, 2)
                                 If Len(Trim((Throw_Total_Footer(l)))) = 0 Then Throw_Total_Footer(l) = 0
@@ -2275,121 +2275,121 @@ Partial Public Class InvRepModule
                             ''''''''''''''''''''OPTIONAL FIELD SECTION
                             If Optionalfld1 = True Then
                                 If IsDBNull(rs.Fields("opf1").Value) = False Then
-                                    dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf1").Value)
+                                    dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf1").Value)
                                 End If
                                 l = l + 1
                             End If
                             If OptionalFld2 = True Then
                                 If IsDBNull(rs.Fields("opf2").Value) = False Then
-                                    dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf2").Value)
+                                    dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf2").Value)
                                 End If
                                 l = l + 1
                             End If
                             If OptionalFld3 = True Then
                                 If IsDBNull(rs.Fields("opf3").Value) = False Then
-                                    dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf3").Value)
+                                    dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf3").Value)
                                 End If
                                 l = l + 1
                             End If
                             If OptionalFld4 = True Then
                                 If IsDBNull(rs.Fields("opf4").Value) = False Then
-                                    dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf4").Value)
+                                    dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf4").Value)
                                 End If
                                 l = l + 1
                             End If
                             If OptionalFld5 = True Then
                                 If IsDBNull(rs.Fields("opf5").Value) = False Then
-                                    dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf5").Value)
+                                    dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf5").Value)
                                 End If
                                 l = l + 1
                             End If
                             If OptionalFld6 = True Then
                                 If IsDBNull(rs.Fields("opf6").Value) = False Then
-                                    dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf6").Value)
+                                    dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf6").Value)
                                 End If
                                 l = l + 1
                             End If
                             If OptionalFld7 = True Then
                                 If IsDBNull(rs.Fields("opf7").Value) = False Then
-                                    dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf7").Value)
+                                    dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf7").Value)
                                 End If
                                 l = l + 1
                             End If
                             If OptionalFld8 = True Then
                                 If IsDBNull(rs.Fields("opf8").Value) = False Then
-                                    dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf8").Value)
+                                    dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf8").Value)
                                 End If
                                 l = l + 1
                             End If
                             If OptionalFld9 = True Then
                                 If IsDBNull(rs.Fields("opf9").Value) = False Then
-                                    dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf9").Value)
+                                    dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf9").Value)
                                 End If
                                 l = l + 1
                             End If
                             If OptionalFld10 = True Then
                                 If IsDBNull(rs.Fields("opf10").Value) = False Then
-                                    dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf10").Value)
+                                    dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf10").Value)
                                 End If
                                 l = l + 1
                             End If
                             If OptionalFld11 = True Then
                                 If IsDBNull(rs.Fields("opf11").Value) = False Then
-                                    dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf11").Value)
+                                    dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf11").Value)
                                 End If
                                 l = l + 1
                             End If
                             If OptionalFld12 = True Then
                                 If IsDBNull(rs.Fields("opf12").Value) = False Then
-                                    dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf12").Value)
+                                    dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf12").Value)
                                 End If
                                 l = l + 1
                             End If
                             If OptionalFld13 = True Then
                                 If IsDBNull(rs.Fields("opf13").Value) = False Then
-                                    dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf13").Value)
+                                    dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf13").Value)
                                 End If
                                 l = l + 1
                             End If
                             If OptionalFld14 = True Then
                                 If IsDBNull(rs.Fields("opf14").Value) = False Then
-                                    dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf14").Value)
+                                    dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf14").Value)
                                 End If
                                 l = l + 1
                             End If
                             If OptionalFld15 = True Then
                                 If IsDBNull(rs.Fields("opf15").Value) = False Then
-                                    dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf15").Value)
+                                    dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf15").Value)
                                 End If
                                 l = l + 1
                             End If
                             If OptionalFld16 = True Then
                                 If IsDBNull(rs.Fields("opf16").Value) = False Then
-                                    dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf16").Value)
+                                    dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf16").Value)
                                 End If
                                 l = l + 1
                             End If
                             If OptionalFld17 = True Then
                                 If IsDBNull(rs.Fields("opf17").Value) = False Then
-                                    dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf17").Value)
+                                    dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf17").Value)
                                 End If
                                 l = l + 1
                             End If
                             If OptionalFld18 = True Then
                                 If IsDBNull(rs.Fields("opf18").Value) = False Then
-                                    dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf18").Value)
+                                    dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf18").Value)
                                 End If
                                 l = l + 1
                             End If
                             If OptionalFld19 = True Then
                                 If IsDBNull(rs.Fields("opf19").Value) = False Then
-                                    dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf19").Value)
+                                    dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf19").Value)
                                 End If
                                 l = l + 1
                             End If
                             If OptionalFld20 = True Then
                                 If IsDBNull(rs.Fields("opf20").Value) = False Then
-                                    dsp(l) = ClsMaster.MasterOptFldCode2Name(rs.Fields("opf20").Value)
+                                    dsp(l) = MasterData.MasterOptFldCode2Name(rs.Fields("opf20").Value)
                                 End If
                                 l = l + 1
                             End If

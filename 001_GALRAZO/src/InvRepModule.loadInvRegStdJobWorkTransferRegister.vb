@@ -88,7 +88,7 @@ Partial Public Class InvRepModule
         End If
 
         rsTran2 = New ADODB.Recordset
-        rsTran2 = objExecuteQuery.RunSqlQueryReturn(SqlQry, 1)
+        rsTran2 = QueryExecutor.RunSqlQueryReturn(SqlQry, 1)
         RptProgressCount = 1
         Do While Not rsTran2.EOF
             If AppGlobals.reportAbort Then
@@ -126,7 +126,7 @@ Partial Public Class InvRepModule
                 If ReportFilters(0) = "--All Series--" Then
                     strSqlQueryString = strSqlQueryString & ""
                 Else
-                    strSqlQueryString = strSqlQueryString & " and seriescode = " & objMasterService.MasterSeriesName2Code(ReportFilters(0), 39) & "  "
+                    strSqlQueryString = strSqlQueryString & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(0), 39) & "  "
                 End If
 
                 strSqlQueryString = strSqlQueryString & "  and dated >= " & FormatDateForReports(ReportFilters(1), 0, False) & "  and dated <= " & FormatDateForReports(ReportFilters(2), 0, False) & "  "
@@ -152,7 +152,7 @@ Partial Public Class InvRepModule
                 If ReportFilters(0) = "--All Series--" Then
                     strSqlQueryString = strSqlQueryString & ""
                 Else
-                    strSqlQueryString = strSqlQueryString & " and seriescode = " & objMasterService.MasterSeriesName2Code(ReportFilters(0), 39) & "  "
+                    strSqlQueryString = strSqlQueryString & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(0), 39) & "  "
                 End If
 
                 strSqlQueryString = strSqlQueryString & "  and dated >= " & FormatDateForReports(ReportFilters(1), 0, False) & "  and dated <= " & FormatDateForReports(ReportFilters(2), 0, False) & "  "
@@ -176,7 +176,7 @@ Partial Public Class InvRepModule
                 If ReportFilters(0) = "--All Series--" Then
                     strSqlQueryString = strSqlQueryString & ""
                 Else
-                    strSqlQueryString = strSqlQueryString & " and seriescode = " & objMasterService.MasterSeriesName2Code(ReportFilters(0), 39) & "  "
+                    strSqlQueryString = strSqlQueryString & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(0), 39) & "  "
                 End If
 
                 strSqlQueryString = strSqlQueryString & "  and dated >= " & FormatDateForReports(ReportFilters(1), 0, False) & "  and dated <= " & FormatDateForReports(ReportFilters(2), 0, False) & "  "
@@ -187,7 +187,7 @@ Partial Public Class InvRepModule
 
 
             rsTran1 = New ADODB.Recordset
-            rsTran1 = objExecuteQuery.RunSqlQueryReturn(strSqlQueryString, 1)
+            rsTran1 = QueryExecutor.RunSqlQueryReturn(strSqlQueryString, 1)
 
             Dim LastVchCode As String : LastVchCode = ""
 
@@ -267,13 +267,13 @@ Partial Public Class InvRepModule
 
                             arrStr(ArgPos) = rsTran1.Fields("GMC").Value
                             ArgPos = ArgPos + 1
-                            arrStr(ArgPos) = ArabicDigit2HindiString(rsTran1.Fields("gqty").Value, objInvSetup.QtyDecimal)
+                            arrStr(ArgPos) = ArabicDigit2HindiString(rsTran1.Fields("gqty").Value, InventorySettings.QtyDecimal)
                             ArgPos = ArgPos + 1
                             If ReportFilters(5) = "Y" Then
                                 arrStr(ArgPos) = Round(rsTran1.Fields("gamt").Value / rsTran1.Fields("gqty").Value, 2)
                                 ArgPos = ArgPos + 1
 
-                                arrStr(ArgPos) = Round(rsTran1.Fields("gamt").Value, objAccSetup.CurrencyDecimalPlace)
+                                arrStr(ArgPos) = Round(rsTran1.Fields("gamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 ArgPos = ArgPos + 1
                             End If
                         End If
@@ -312,13 +312,13 @@ Partial Public Class InvRepModule
                         Else
                             arrStr(ArgPos) = rsTran1.Fields("CMC").Value
                             ArgPos = ArgPos + 1
-                            arrStr(ArgPos) = ArabicDigit2HindiString(rsTran1.Fields("cqty").Value, objInvSetup.QtyDecimal)
+                            arrStr(ArgPos) = ArabicDigit2HindiString(rsTran1.Fields("cqty").Value, InventorySettings.QtyDecimal)
                             ArgPos = ArgPos + 1
                             If ReportFilters(5) = "Y" Then
                                 arrStr(ArgPos) = Round(rsTran1.Fields("camt").Value / rsTran1.Fields("cqty").Value, 2)
                                 ArgPos = ArgPos + 1
 
-                                arrStr(ArgPos) = Round(rsTran1.Fields("camt").Value, objAccSetup.CurrencyDecimalPlace)
+                                arrStr(ArgPos) = Round(rsTran1.Fields("camt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 ArgPos = ArgPos + 1
                             End If
                         End If
@@ -379,13 +379,13 @@ Partial Public Class InvRepModule
 
                                 arrStr(ArgPos) = rsTran1.Fields("GMC").Value
                                 ArgPos = ArgPos + 1
-                                arrStr(ArgPos) = ArabicDigit2HindiString(rsTran1.Fields("gqty").Value, objInvSetup.QtyDecimal)
+                                arrStr(ArgPos) = ArabicDigit2HindiString(rsTran1.Fields("gqty").Value, InventorySettings.QtyDecimal)
                                 ArgPos = ArgPos + 1
                                 If ReportFilters(5) = "Y" Then
                                     arrStr(ArgPos) = Round(rsTran1.Fields("gamt").Value / rsTran1.Fields("gqty").Value, 2)
                                     ArgPos = ArgPos + 1
 
-                                    arrStr(ArgPos) = Round(rsTran1.Fields("gamt").Value, objAccSetup.CurrencyDecimalPlace)
+                                    arrStr(ArgPos) = Round(rsTran1.Fields("gamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ArgPos = ArgPos + 1
                                 End If
                             End If
@@ -426,13 +426,13 @@ Partial Public Class InvRepModule
 
                                 arrStr(ArgPos) = rsTran1.Fields("CMC").Value
                                 ArgPos = ArgPos + 1
-                                arrStr(ArgPos) = ArabicDigit2HindiString(rsTran1.Fields("cqty").Value, objInvSetup.QtyDecimal)
+                                arrStr(ArgPos) = ArabicDigit2HindiString(rsTran1.Fields("cqty").Value, InventorySettings.QtyDecimal)
                                 ArgPos = ArgPos + 1
                                 If ReportFilters(5) = "Y" Then
                                     arrStr(ArgPos) = Round(rsTran1.Fields("camt").Value / rsTran1.Fields("cqty").Value, 2)
                                     ArgPos = ArgPos + 1
 
-                                    arrStr(ArgPos) = Round(rsTran1.Fields("camt").Value, objAccSetup.CurrencyDecimalPlace)
+                                    arrStr(ArgPos) = Round(rsTran1.Fields("camt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ArgPos = ArgPos + 1
                                 End If
                             End If
@@ -452,7 +452,7 @@ Partial Public Class InvRepModule
                     SqlQry = SqlQry & "  and dated >= " & FormatDateForReports(ReportFilters(1), 0, False) & "  and dated <= " & FormatDateForReports(ReportFilters(2), 0, False) & "  "
 
                     rsTmpRecordset = New ADODB.Recordset
-                    rsTmpRecordset = objExecuteQuery.RunSqlQueryReturn(SqlQry, 1)
+                    rsTmpRecordset = QueryExecutor.RunSqlQueryReturn(SqlQry, 1)
                     If rsTmpRecordset.RecordCount > 0 Then
                         arrStr(0) = ""
                         arrStr(1) = ""
@@ -496,17 +496,17 @@ Partial Public Class InvRepModule
                             If rsTmpRecordset.Fields("mainqty").Value >= 0 Then
 
                                 If ReportFilters(5) = "Y" Then
-                                    arrStr(2) = rsTmpRecordset.Fields("serialno").Value & " " & Space(5) & " " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value, objInvSetup.QtyDecimal) & " " & Space(5) & " " & Round(rsTmpRecordset.Fields("v3").Value, 2)
+                                    arrStr(2) = rsTmpRecordset.Fields("serialno").Value & " " & Space(5) & " " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value, InventorySettings.QtyDecimal) & " " & Space(5) & " " & Round(rsTmpRecordset.Fields("v3").Value, 2)
                                 Else
-                                    arrStr(2) = rsTmpRecordset.Fields("serialno").Value & " " & Space(5) & " " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value, objInvSetup.QtyDecimal)
+                                    arrStr(2) = rsTmpRecordset.Fields("serialno").Value & " " & Space(5) & " " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                                 End If
                             Else
 
                                 If ReportFilters(5) = "Y" Then
-                                    arrStr(2) = rsTmpRecordset.Fields("serialno").Value & " " & Space(5) & " " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value * (-1), objInvSetup.QtyDecimal) & " " & Space(5) & " " & Round(rsTmpRecordset.Fields("v3").Value * (-1), 2)
+                                    arrStr(2) = rsTmpRecordset.Fields("serialno").Value & " " & Space(5) & " " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value * (-1), InventorySettings.QtyDecimal) & " " & Space(5) & " " & Round(rsTmpRecordset.Fields("v3").Value * (-1), 2)
 
                                 Else
-                                    arrStr(2) = rsTmpRecordset.Fields("serialno").Value & " " & Space(5) & " " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value * (-1), objInvSetup.QtyDecimal)
+                                    arrStr(2) = rsTmpRecordset.Fields("serialno").Value & " " & Space(5) & " " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value * (-1), InventorySettings.QtyDecimal)
                                 End If
                             End If
                             ArgPos = 3
@@ -552,7 +552,7 @@ Partial Public Class InvRepModule
                     SqlQry = SqlQry & "  and dated >= " & FormatDateForReports(ReportFilters(1), 0, False) & "  and dated <= " & FormatDateForReports(ReportFilters(2), 0, False) & "  "
 
                     rsTmpRecordset = New ADODB.Recordset
-                    rsTmpRecordset = objExecuteQuery.RunSqlQueryReturn(SqlQry, 1)
+                    rsTmpRecordset = QueryExecutor.RunSqlQueryReturn(SqlQry, 1)
                     If rsTmpRecordset.RecordCount > 0 Then
                         arrStr(0) = ""
                         arrStr(1) = ""
@@ -596,17 +596,17 @@ Partial Public Class InvRepModule
                             If rsTmpRecordset.Fields("mainqty").Value >= 0 Then
 
                                 If ReportFilters(5) = "Y" Then
-                                    arrStr(2) = rsTmpRecordset.Fields("batchno").Value & " " & Space(5) & " " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value, objInvSetup.QtyDecimal) & " " & Space(5) & " " & Round(rsTmpRecordset.Fields("v3").Value, 2)
+                                    arrStr(2) = rsTmpRecordset.Fields("batchno").Value & " " & Space(5) & " " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value, InventorySettings.QtyDecimal) & " " & Space(5) & " " & Round(rsTmpRecordset.Fields("v3").Value, 2)
                                 Else
-                                    arrStr(2) = rsTmpRecordset.Fields("batchno").Value & " " & Space(5) & " " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value, objInvSetup.QtyDecimal)
+                                    arrStr(2) = rsTmpRecordset.Fields("batchno").Value & " " & Space(5) & " " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                                 End If
                             Else
 
                                 If ReportFilters(5) = "Y" Then
-                                    arrStr(2) = rsTmpRecordset.Fields("batchno").Value & " " & Space(5) & " " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value * (-1), objInvSetup.QtyDecimal) & " " & Space(5) & " " & Round(rsTmpRecordset.Fields("v3").Value * (-1), 2)
+                                    arrStr(2) = rsTmpRecordset.Fields("batchno").Value & " " & Space(5) & " " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value * (-1), InventorySettings.QtyDecimal) & " " & Space(5) & " " & Round(rsTmpRecordset.Fields("v3").Value * (-1), 2)
 
                                 Else
-                                    arrStr(2) = rsTmpRecordset.Fields("batchno").Value & " " & Space(5) & " " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value * (-1), objInvSetup.QtyDecimal)
+                                    arrStr(2) = rsTmpRecordset.Fields("batchno").Value & " " & Space(5) & " " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value * (-1), InventorySettings.QtyDecimal)
                                 End If
                             End If
                             ArgPos = 3
@@ -653,14 +653,14 @@ Partial Public Class InvRepModule
                     Dim NO_OF_PARA As Object
                     SqlQry = ""
                     Dim masteritemgrp As MasterConfig.udtMasterItemGrp
-                    masteritemgrp = objMasterConfig.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(rsTran1.Fields("mastercode1").Value))
+                    masteritemgrp = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(rsTran1.Fields("mastercode1").Value))
                     If masteritemgrp.ParameterConfigType = 0 Then
                         strSql = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                     Else
                         strSql = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & rsTran1.Fields("mastercode1").Value & ")"
                     End If
                     rsmast = New ADODB.Recordset
-                    rsmast = objExecuteQuery.RunSqlQueryReturn(strSql, 1)
+                    rsmast = QueryExecutor.RunSqlQueryReturn(strSql, 1)
                     Do While Not rsmast.EOF
                         arrStr(0) = ""
                         arrStr(1) = ""
@@ -687,7 +687,7 @@ Partial Public Class InvRepModule
                         strSql = strSql & "  and dated >= " & FormatDateForReports(ReportFilters(1), 0, False) & "  and dated <= " & FormatDateForReports(ReportFilters(2), 0, False) & "  "
 
                         rsTmpRecordset = New ADODB.Recordset
-                        rsTmpRecordset = objExecuteQuery.RunSqlQueryReturn(strSql, 1)
+                        rsTmpRecordset = QueryExecutor.RunSqlQueryReturn(strSql, 1)
                         If rsTmpRecordset.RecordCount > 0 Then
                             arrStr(0) = ""
                             arrStr(1) = ""
@@ -729,28 +729,28 @@ Partial Public Class InvRepModule
                                 If rsTmpRecordset.Fields("mainqty").Value >= 0 Then
 
                                     If NO_OF_PARA = 1 Then
-                                        arrStr(2) = "P1(" & rsmast.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsTmpRecordset.Fields("para1").Value) & " , Qty : " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value, objInvSetup.QtyDecimal) & "(" & rsTmpRecordset.Fields("munit").Value & ")"
+                                        arrStr(2) = "P1(" & rsmast.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsTmpRecordset.Fields("para1").Value) & " , Qty : " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value, InventorySettings.QtyDecimal) & "(" & rsTmpRecordset.Fields("munit").Value & ")"
                                     ElseIf NO_OF_PARA = 2 Then
-                                        arrStr(2) = "P1(" & rsmast.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsTmpRecordset.Fields("para1").Value) & " , P2(" & rsmast.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsTmpRecordset.Fields("para2").Value) & " , Qty : " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value, objInvSetup.QtyDecimal) & "(" & rsTmpRecordset.Fields("munit").Value & ")"
+                                        arrStr(2) = "P1(" & rsmast.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsTmpRecordset.Fields("para1").Value) & " , P2(" & rsmast.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsTmpRecordset.Fields("para2").Value) & " , Qty : " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value, InventorySettings.QtyDecimal) & "(" & rsTmpRecordset.Fields("munit").Value & ")"
                                     ElseIf NO_OF_PARA = 3 Then
-                                        arrStr(2) = "P1(" & rsmast.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsTmpRecordset.Fields("para1").Value) & " , P2(" & rsmast.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsTmpRecordset.Fields("para2").Value) & " , P3(" & rsmast.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsTmpRecordset.Fields("para3").Value) & " , Qty : " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value, objInvSetup.QtyDecimal) & "(" & rsTmpRecordset.Fields("munit").Value & ")"
+                                        arrStr(2) = "P1(" & rsmast.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsTmpRecordset.Fields("para1").Value) & " , P2(" & rsmast.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsTmpRecordset.Fields("para2").Value) & " , P3(" & rsmast.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsTmpRecordset.Fields("para3").Value) & " , Qty : " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value, InventorySettings.QtyDecimal) & "(" & rsTmpRecordset.Fields("munit").Value & ")"
                                     ElseIf NO_OF_PARA = 4 Then
-                                        arrStr(2) = "P1(" & rsmast.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsTmpRecordset.Fields("para1").Value) & " , P2(" & rsmast.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsTmpRecordset.Fields("para2").Value) & " , P3(" & rsmast.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsTmpRecordset.Fields("para3").Value) & " , P4(" & rsmast.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsTmpRecordset.Fields("para4").Value) & " , Qty : " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value, objInvSetup.QtyDecimal) & "(" & rsTmpRecordset.Fields("munit").Value & ")"
+                                        arrStr(2) = "P1(" & rsmast.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsTmpRecordset.Fields("para1").Value) & " , P2(" & rsmast.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsTmpRecordset.Fields("para2").Value) & " , P3(" & rsmast.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsTmpRecordset.Fields("para3").Value) & " , P4(" & rsmast.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsTmpRecordset.Fields("para4").Value) & " , Qty : " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value, InventorySettings.QtyDecimal) & "(" & rsTmpRecordset.Fields("munit").Value & ")"
                                     ElseIf NO_OF_PARA = 5 Then
-                                        arrStr(2) = "P1(" & rsmast.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsTmpRecordset.Fields("para1").Value) & " , P2(" & rsmast.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsTmpRecordset.Fields("para2").Value) & " , P3(" & rsmast.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsTmpRecordset.Fields("para3").Value) & " , P4(" & rsmast.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsTmpRecordset.Fields("para4").Value) & " , P5(" & rsmast.Fields("p5").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsTmpRecordset.Fields("para5").Value) & " , Qty : " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value, objInvSetup.QtyDecimal) & "(" & rsTmpRecordset.Fields("munit").Value & ")"
+                                        arrStr(2) = "P1(" & rsmast.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsTmpRecordset.Fields("para1").Value) & " , P2(" & rsmast.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsTmpRecordset.Fields("para2").Value) & " , P3(" & rsmast.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsTmpRecordset.Fields("para3").Value) & " , P4(" & rsmast.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsTmpRecordset.Fields("para4").Value) & " , P5(" & rsmast.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsTmpRecordset.Fields("para5").Value) & " , Qty : " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value, InventorySettings.QtyDecimal) & "(" & rsTmpRecordset.Fields("munit").Value & ")"
                                     End If
                                 Else
 
                                     If NO_OF_PARA = 1 Then
-                                        arrStr(2) = "P1(" & rsmast.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsTmpRecordset.Fields("para1").Value) & " , Qty : " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value * (-1), objInvSetup.QtyDecimal) & "(" & rsTmpRecordset.Fields("munit").Value & ")"
+                                        arrStr(2) = "P1(" & rsmast.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsTmpRecordset.Fields("para1").Value) & " , Qty : " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value * (-1), InventorySettings.QtyDecimal) & "(" & rsTmpRecordset.Fields("munit").Value & ")"
                                     ElseIf NO_OF_PARA = 2 Then
-                                        arrStr(2) = "P1(" & rsmast.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsTmpRecordset.Fields("para1").Value) & " , P2(" & rsmast.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsTmpRecordset.Fields("para2").Value) & " , Qty : " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value * (-1), objInvSetup.QtyDecimal) & "(" & rsTmpRecordset.Fields("munit").Value & ")"
+                                        arrStr(2) = "P1(" & rsmast.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsTmpRecordset.Fields("para1").Value) & " , P2(" & rsmast.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsTmpRecordset.Fields("para2").Value) & " , Qty : " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value * (-1), InventorySettings.QtyDecimal) & "(" & rsTmpRecordset.Fields("munit").Value & ")"
                                     ElseIf NO_OF_PARA = 3 Then
-                                        arrStr(2) = "P1(" & rsmast.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsTmpRecordset.Fields("para1").Value) & " , P2(" & rsmast.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsTmpRecordset.Fields("para2").Value) & " , P3(" & rsmast.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsTmpRecordset.Fields("para3").Value) & " , Qty : " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value * (-1), objInvSetup.QtyDecimal) & "(" & rsTmpRecordset.Fields("munit").Value & ")"
+                                        arrStr(2) = "P1(" & rsmast.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsTmpRecordset.Fields("para1").Value) & " , P2(" & rsmast.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsTmpRecordset.Fields("para2").Value) & " , P3(" & rsmast.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsTmpRecordset.Fields("para3").Value) & " , Qty : " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value * (-1), InventorySettings.QtyDecimal) & "(" & rsTmpRecordset.Fields("munit").Value & ")"
                                     ElseIf NO_OF_PARA = 4 Then
-                                        arrStr(2) = "P1(" & rsmast.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsTmpRecordset.Fields("para1").Value) & " , P2(" & rsmast.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsTmpRecordset.Fields("para2").Value) & " , P3(" & rsmast.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsTmpRecordset.Fields("para3").Value) & " , P4(" & rsmast.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsTmpRecordset.Fields("para4").Value) & " , Qty : " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value * (-1), objInvSetup.QtyDecimal) & "(" & rsTmpRecordset.Fields("munit").Value & ")"
+                                        arrStr(2) = "P1(" & rsmast.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsTmpRecordset.Fields("para1").Value) & " , P2(" & rsmast.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsTmpRecordset.Fields("para2").Value) & " , P3(" & rsmast.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsTmpRecordset.Fields("para3").Value) & " , P4(" & rsmast.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsTmpRecordset.Fields("para4").Value) & " , Qty : " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value * (-1), InventorySettings.QtyDecimal) & "(" & rsTmpRecordset.Fields("munit").Value & ")"
                                     ElseIf NO_OF_PARA = 5 Then
-                                        arrStr(2) = "P1(" & rsmast.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsTmpRecordset.Fields("para1").Value) & " , P2(" & rsmast.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsTmpRecordset.Fields("para2").Value) & " , P3(" & rsmast.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsTmpRecordset.Fields("para3").Value) & " , P4(" & rsmast.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsTmpRecordset.Fields("para4").Value) & " , P5(" & rsmast.Fields("p5").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsTmpRecordset.Fields("para5").Value) & " , Qty : " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value * (-1), objInvSetup.QtyDecimal) & "(" & rsTmpRecordset.Fields("munit").Value & ")"
+                                        arrStr(2) = "P1(" & rsmast.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsTmpRecordset.Fields("para1").Value) & " , P2(" & rsmast.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsTmpRecordset.Fields("para2").Value) & " , P3(" & rsmast.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsTmpRecordset.Fields("para3").Value) & " , P4(" & rsmast.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsTmpRecordset.Fields("para4").Value) & " , P5(" & rsmast.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsTmpRecordset.Fields("para5").Value) & " , Qty : " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value * (-1), InventorySettings.QtyDecimal) & "(" & rsTmpRecordset.Fields("munit").Value & ")"
                                     End If
                                 End If
                                 ArgPos = 3
@@ -800,7 +800,7 @@ Partial Public Class InvRepModule
                     SqlQry = SqlQry & "  and dated >= " & FormatDateForReports(ReportFilters(1), 0, False) & "  and dated <= " & FormatDateForReports(ReportFilters(2), 0, False) & "  "
 
                     rsTmpRecordset = New ADODB.Recordset
-                    rsTmpRecordset = objExecuteQuery.RunSqlQueryReturn(SqlQry, 1)
+                    rsTmpRecordset = QueryExecutor.RunSqlQueryReturn(SqlQry, 1)
                     If rsTmpRecordset.RecordCount > 0 Then
                         arrStr(0) = ""
                         arrStr(1) = ""
@@ -844,17 +844,17 @@ Partial Public Class InvRepModule
                             If rsTmpRecordset.Fields("mainqty").Value >= 0 Then
 
                                 If ReportFilters(5) = "Y" Then
-                                    arrStr(2) = "MRP:" & rsTmpRecordset.Fields("mrp").Value & " " & Space(5) & " " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value, objInvSetup.QtyDecimal) & " " & Space(5) & " " & Round(rsTmpRecordset.Fields("v3").Value, 2)
+                                    arrStr(2) = "MRP:" & rsTmpRecordset.Fields("mrp").Value & " " & Space(5) & " " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value, InventorySettings.QtyDecimal) & " " & Space(5) & " " & Round(rsTmpRecordset.Fields("v3").Value, 2)
                                 Else
-                                    arrStr(2) = "MRP:" & rsTmpRecordset.Fields("mrp").Value & " " & Space(5) & " " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value, objInvSetup.QtyDecimal)
+                                    arrStr(2) = "MRP:" & rsTmpRecordset.Fields("mrp").Value & " " & Space(5) & " " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                                 End If
                             Else
 
                                 If ReportFilters(5) = "Y" Then
-                                    arrStr(2) = "MRP:" & rsTmpRecordset.Fields("mrp").Value & " " & Space(5) & " " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value * (-1), objInvSetup.QtyDecimal) & " " & Space(5) & " " & Round(rsTmpRecordset.Fields("v3").Value * (-1), 2)
+                                    arrStr(2) = "MRP:" & rsTmpRecordset.Fields("mrp").Value & " " & Space(5) & " " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value * (-1), InventorySettings.QtyDecimal) & " " & Space(5) & " " & Round(rsTmpRecordset.Fields("v3").Value * (-1), 2)
 
                                 Else
-                                    arrStr(2) = "MRP:" & rsTmpRecordset.Fields("mrp").Value & " " & Space(5) & " " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value * (-1), objInvSetup.QtyDecimal)
+                                    arrStr(2) = "MRP:" & rsTmpRecordset.Fields("mrp").Value & " " & Space(5) & " " & ArabicDigit2HindiString(rsTmpRecordset.Fields("mainqty").Value * (-1), InventorySettings.QtyDecimal)
 
                                 End If
                             End If

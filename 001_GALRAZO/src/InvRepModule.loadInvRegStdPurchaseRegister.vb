@@ -46,32 +46,32 @@ Partial Public Class InvRepModule
         ' This item, purchase type, series and date filter is built again at 615 for the row
         ' query. Both copies must stay identical, or the two queries select different lines.
         If ReportFilters.Item(0) = "ONE" Then
-            WhereStr = WhereStr & " and mastercode1 in (" & BtnStatus.MasterName2Code(ReportFilters.Item(2), 6, 0) & ")"
+            WhereStr = WhereStr & " and mastercode1 in (" & MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0) & ")"
             If ReportFilters.Item(3) = "ONE" Then
-                WhereStr = WhereStr & " and vchcode in(select vchcode from tran1 as t where t.v3 in (" & BtnStatus.MasterName2Code(ReportFilters.Item(4), 14, 0) & "))"
+                WhereStr = WhereStr & " and vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterData.MasterName2Code(ReportFilters.Item(4), 14, 0) & "))"
             End If
         ElseIf ReportFilters.Item(0) = "ALL" Then
             WhereStr = WhereStr & " "
             If ReportFilters.Item(3) = "ONE" Then
-                WhereStr = WhereStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & BtnStatus.MasterName2Code(ReportFilters.Item(4), 14, 0) & "))"
+                WhereStr = WhereStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterData.MasterName2Code(ReportFilters.Item(4), 14, 0) & "))"
             End If
         ElseIf ReportFilters.Item(0) = "GROUP" Then
-            WhereStr = WhereStr & " and mastercode1 in (select code from master1 as m where m.parentgrp in(" & BtnStatus.MasterName2Code(ReportFilters.Item(1), 5, 0) & ") and m.mastertype=6)"
+            WhereStr = WhereStr & " and mastercode1 in (select code from master1 as m where m.parentgrp in(" & MasterData.MasterName2Code(ReportFilters.Item(1), 5, 0) & ") and m.mastertype=6)"
             If ReportFilters.Item(3) = "ONE" Then
-                WhereStr = WhereStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & BtnStatus.MasterName2Code(ReportFilters.Item(4), 14, 0) & "))"
+                WhereStr = WhereStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterData.MasterName2Code(ReportFilters.Item(4), 14, 0) & "))"
             End If
         ElseIf ReportFilters.Item(0) = "SELECTED" Then
             ' TempSelectedItem is inserted into the IN list as it stands. It must already hold a
             ' non-empty, comma-separated list of item codes.
             WhereStr = WhereStr & " and mastercode1 in (" & AppGlobals.TempSelectedItem & ")"
             If ReportFilters.Item(3) = "ONE" Then
-                WhereStr = WhereStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & BtnStatus.MasterName2Code(ReportFilters.Item(4), 14, 0) & "))"
+                WhereStr = WhereStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterData.MasterName2Code(ReportFilters.Item(4), 14, 0) & "))"
             End If
         ElseIf ReportFilters.Item(0) = "CATEGORY" Then
             ' Category uses "=", not IN, so this lookup must yield a single code.
-            WhereStr = WhereStr & " and mastercode1 in (select mastercode from mastercategory where catecode=" & BtnStatus.MasterName2Code(ReportFilters.Item(2), 121, 0) & ")"
+            WhereStr = WhereStr & " and mastercode1 in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters.Item(2), 121, 0) & ")"
             If ReportFilters.Item(3) = "ONE" Then
-                WhereStr = WhereStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & BtnStatus.MasterName2Code(ReportFilters.Item(4), 14, 0) & "))"
+                WhereStr = WhereStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterData.MasterName2Code(ReportFilters.Item(4), 14, 0) & "))"
             End If
         End If
 
@@ -80,7 +80,7 @@ Partial Public Class InvRepModule
         If ReportFilters.Item(5) = "--All Series--" Then
             WhereStr = WhereStr & ""
         Else
-            WhereStr = WhereStr & " and seriescode = " & BtnStatus.MasterSeriesName2Code(ReportFilters.Item(5), 2) & "  "
+            WhereStr = WhereStr & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(5), 2) & "  "
         End If
         ' CDate parses the filter text and raises an error if it is not a date. Both ends of the
         ' range are inclusive.
@@ -91,7 +91,7 @@ Partial Public Class InvRepModule
 
 
         ParaRec = New ADODB.Recordset
-        ParaRec = ExecQuery.RunSqlQueryReturn(WhereStr, 1)
+        ParaRec = QueryExecutor.RunSqlQueryReturn(WhereStr, 1)
         ' A VB array bound is the upper index, so this gives RecordCount + 1 slots. With 5
         ' records, slots 0 to 4 are filled and slot 5 stays Nothing.
         Dim mArr(ParaRec.RecordCount) As String
@@ -172,7 +172,7 @@ Partial Public Class InvRepModule
             Else
                 ' For one series, OptFld = n turns on the first n optional fields, and their
                 ' captions come from entries 0 to n-1. A value outside 1 to 20 turns none on.
-                OneWinOptionalFld = ObjVoucherConfig.LoadVoucherSeriesConfig(BtnStatus.MasterSeriesName2Code(ReportFilters.Item(5), 9), "OptionalWindow", 0)
+                OneWinOptionalFld = Configuration.LoadVoucherSeriesConfig(MasterData.MasterSeriesName2Code(ReportFilters.Item(5), 9), "OptionalWindow", 0)
                 If OneWinOptionalFld.OptFld = 1 Then
                     Chkopt1 = True
                 ElseIf OneWinOptionalFld.OptFld = 2 Then
@@ -647,36 +647,36 @@ Partial Public Class InvRepModule
         WhereStr = WhereStr & " from tran2 where trantype in (1,1001)    and vchtype=2 "
         ' Same filter as at 42. Keep the two copies in step.
         If ReportFilters.Item(0) = "ONE" Then
-            WhereStr = WhereStr & " and mastercode1 in (" & BtnStatus.MasterName2Code(ReportFilters.Item(2), 6, 0) & ")"
+            WhereStr = WhereStr & " and mastercode1 in (" & MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0) & ")"
             If ReportFilters.Item(3) = "ONE" Then
-                WhereStr = WhereStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & BtnStatus.MasterName2Code(ReportFilters.Item(4), 14, 0) & "))"
+                WhereStr = WhereStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterData.MasterName2Code(ReportFilters.Item(4), 14, 0) & "))"
             End If
         ElseIf ReportFilters.Item(0) = "ALL" Then
             WhereStr = WhereStr & " "
             If ReportFilters.Item(3) = "ONE" Then
-                WhereStr = WhereStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & BtnStatus.MasterName2Code(ReportFilters.Item(4), 14, 0) & "))"
+                WhereStr = WhereStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterData.MasterName2Code(ReportFilters.Item(4), 14, 0) & "))"
             End If
         ElseIf ReportFilters.Item(0) = "GROUP" Then
-            WhereStr = WhereStr & " and mastercode1 in (select code from master1 as m where m.parentgrp in(" & BtnStatus.MasterName2Code(ReportFilters.Item(1), 5, 0) & ") and m.mastertype=6)"
+            WhereStr = WhereStr & " and mastercode1 in (select code from master1 as m where m.parentgrp in(" & MasterData.MasterName2Code(ReportFilters.Item(1), 5, 0) & ") and m.mastertype=6)"
             If ReportFilters.Item(3) = "ONE" Then
-                WhereStr = WhereStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & BtnStatus.MasterName2Code(ReportFilters.Item(4), 14, 0) & "))"
+                WhereStr = WhereStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterData.MasterName2Code(ReportFilters.Item(4), 14, 0) & "))"
             End If
         ElseIf ReportFilters.Item(0) = "SELECTED" Then
             WhereStr = WhereStr & " and mastercode1 in (" & AppGlobals.TempSelectedItem & ")"
             If ReportFilters.Item(3) = "ONE" Then
-                WhereStr = WhereStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & BtnStatus.MasterName2Code(ReportFilters.Item(4), 14, 0) & "))"
+                WhereStr = WhereStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterData.MasterName2Code(ReportFilters.Item(4), 14, 0) & "))"
             End If
         ElseIf ReportFilters.Item(0) = "CATEGORY" Then
-            WhereStr = WhereStr & " and mastercode1 in (select mastercode from mastercategory where catecode=" & BtnStatus.MasterName2Code(ReportFilters.Item(2), 121, 0) & ")"
+            WhereStr = WhereStr & " and mastercode1 in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters.Item(2), 121, 0) & ")"
             If ReportFilters.Item(3) = "ONE" Then
-                WhereStr = WhereStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & BtnStatus.MasterName2Code(ReportFilters.Item(4), 14, 0) & "))"
+                WhereStr = WhereStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterData.MasterName2Code(ReportFilters.Item(4), 14, 0) & "))"
             End If
         End If
 
         If ReportFilters.Item(5) = "--All Series--" Then
             WhereStr = WhereStr & ""
         Else
-            WhereStr = WhereStr & " and seriescode = " & BtnStatus.MasterSeriesName2Code(ReportFilters.Item(5), 2) & "  "
+            WhereStr = WhereStr & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(5), 2) & "  "
         End If
         WhereStr = WhereStr & "   and dated >= " & SQLFormatDate(CDate(ReportFilters.Item(6)), 0, False) _
                 & "  and dated <= " & SQLFormatDate(CDate(ReportFilters.Item(7)), 0, False) _
@@ -718,7 +718,7 @@ Partial Public Class InvRepModule
 
 
         ParaRec = New ADODB.Recordset
-        ParaRec = ExecQuery.RunSqlQueryReturn(WhereStr, 1)
+        ParaRec = QueryExecutor.RunSqlQueryReturn(WhereStr, 1)
         ' Progress is the row position over RecordCount. For example, row 3 of 12 gives CInt(3 /
         ' 12 * 100) = 25.
         PrgCnt = 1
@@ -762,7 +762,7 @@ Partial Public Class InvRepModule
                 g(ColNum) = "___"
                 ColNum = ColNum + 1
             Else
-                g(ColNum) = BtnStatus.MasterCode2Name(ParaRec.Fields("SalePurType").Value)
+                g(ColNum) = MasterData.MasterCode2Name(ParaRec.Fields("SalePurType").Value)
                 ColNum = ColNum + 1
             End If
 
@@ -782,14 +782,14 @@ Partial Public Class InvRepModule
             If ReportFilters.Item(10) = "Y" Then
                 ' Price is amt / qty for the row. The footer adds the row prices together rather
                 ' than averaging them: rows priced 10 and 20 give a Price total of 30.
-                If ParaRec.Fields("qty").Value <> 0 Then g(ColNum) = FormatIndianNumber((ParaRec.Fields("amt").Value / ParaRec.Fields("qty").Value), CompanySettings.CurrencyDecimalPlace)
+                If ParaRec.Fields("qty").Value <> 0 Then g(ColNum) = FormatIndianNumber((ParaRec.Fields("amt").Value / ParaRec.Fields("qty").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                 If Len(Trim(Throw_Total_Footer(ColNum))) = 0 Then Throw_Total_Footer(ColNum) = 0
-                If ParaRec.Fields("qty").Value <> 0 Then Throw_Total_Footer(ColNum) = FormatIndianNumber(CDbl(Throw_Total_Footer(ColNum)) + CDbl(ParaRec.Fields("amt").Value / ParaRec.Fields("qty").Value), CompanySettings.CurrencyDecimalPlace)
+                If ParaRec.Fields("qty").Value <> 0 Then Throw_Total_Footer(ColNum) = FormatIndianNumber(CDbl(Throw_Total_Footer(ColNum)) + CDbl(ParaRec.Fields("amt").Value / ParaRec.Fields("qty").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                 ColNum = ColNum + 1
 
-                g(ColNum) = FormatIndianNumber(ParaRec.Fields("amt").Value, CompanySettings.CurrencyDecimalPlace)
+                g(ColNum) = FormatIndianNumber(ParaRec.Fields("amt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                 If Len(Trim(Throw_Total_Footer(ColNum))) = 0 Then Throw_Total_Footer(ColNum) = 0
-                Throw_Total_Footer(ColNum) = FormatIndianNumber(CDbl(Throw_Total_Footer(ColNum)) + CDbl(ParaRec.Fields("amt").Value), CompanySettings.CurrencyDecimalPlace)
+                Throw_Total_Footer(ColNum) = FormatIndianNumber(CDbl(Throw_Total_Footer(ColNum)) + CDbl(ParaRec.Fields("amt").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                 ColNum = ColNum + 1
             End If
 
@@ -797,125 +797,125 @@ Partial Public Class InvRepModule
             ' fields keep their columns.
             If Chkopt1 = True Then
                 If IsDBNull(ParaRec.Fields("opf1").Value) = False Then
-                    g(ColNum) = BtnStatus.MasterOptFldCode2Name(ParaRec.Fields("opf1").Value)
+                    g(ColNum) = MasterData.MasterOptFldCode2Name(ParaRec.Fields("opf1").Value)
                 End If
                 ColNum = ColNum + 1
             End If
             If Chkopt2 = True Then
                 If IsDBNull(ParaRec.Fields("opf2").Value) = False Then
-                    g(ColNum) = BtnStatus.MasterOptFldCode2Name(ParaRec.Fields("opf2").Value)
+                    g(ColNum) = MasterData.MasterOptFldCode2Name(ParaRec.Fields("opf2").Value)
                 End If
                 ColNum = ColNum + 1
             End If
             If Chkopt3 = True Then
                 If IsDBNull(ParaRec.Fields("opf3").Value) = False Then
-                    g(ColNum) = BtnStatus.MasterOptFldCode2Name(ParaRec.Fields("opf3").Value)
+                    g(ColNum) = MasterData.MasterOptFldCode2Name(ParaRec.Fields("opf3").Value)
                 End If
                 ColNum = ColNum + 1
             End If
             If Chkopt4 = True Then
                 If IsDBNull(ParaRec.Fields("opf4").Value) = False Then
-                    g(ColNum) = BtnStatus.MasterOptFldCode2Name(ParaRec.Fields("opf4").Value)
+                    g(ColNum) = MasterData.MasterOptFldCode2Name(ParaRec.Fields("opf4").Value)
                 End If
                 ColNum = ColNum + 1
             End If
             If Chkopt5 = True Then
                 If IsDBNull(ParaRec.Fields("opf5").Value) = False Then
-                    g(ColNum) = BtnStatus.MasterOptFldCode2Name(ParaRec.Fields("opf5").Value)
+                    g(ColNum) = MasterData.MasterOptFldCode2Name(ParaRec.Fields("opf5").Value)
                 End If
                 ColNum = ColNum + 1
             End If
             If Chkopt6 = True Then
                 If IsDBNull(ParaRec.Fields("opf6").Value) = False Then
-                    g(ColNum) = BtnStatus.MasterOptFldCode2Name(ParaRec.Fields("opf6").Value)
+                    g(ColNum) = MasterData.MasterOptFldCode2Name(ParaRec.Fields("opf6").Value)
                 End If
                 ColNum = ColNum + 1
             End If
 
             If Chkopt7 = True Then
                 If IsDBNull(ParaRec.Fields("opf7").Value) = False Then
-                    g(ColNum) = BtnStatus.MasterOptFldCode2Name(ParaRec.Fields("opf7").Value)
+                    g(ColNum) = MasterData.MasterOptFldCode2Name(ParaRec.Fields("opf7").Value)
                 End If
                 ColNum = ColNum + 1
             End If
             If Chkopt8 = True Then
                 If IsDBNull(ParaRec.Fields("opf8").Value) = False Then
-                    g(ColNum) = BtnStatus.MasterOptFldCode2Name(ParaRec.Fields("opf8").Value)
+                    g(ColNum) = MasterData.MasterOptFldCode2Name(ParaRec.Fields("opf8").Value)
                 End If
                 ColNum = ColNum + 1
             End If
             If Chkopt9 = True Then
                 If IsDBNull(ParaRec.Fields("opf9").Value) = False Then
-                    g(ColNum) = BtnStatus.MasterOptFldCode2Name(ParaRec.Fields("opf9").Value)
+                    g(ColNum) = MasterData.MasterOptFldCode2Name(ParaRec.Fields("opf9").Value)
                 End If
                 ColNum = ColNum + 1
             End If
             If Chkopt10 = True Then
                 If IsDBNull(ParaRec.Fields("opf10").Value) = False Then
-                    g(ColNum) = BtnStatus.MasterOptFldCode2Name(ParaRec.Fields("opf10").Value)
+                    g(ColNum) = MasterData.MasterOptFldCode2Name(ParaRec.Fields("opf10").Value)
                 End If
                 ColNum = ColNum + 1
             End If
 
             If Chkopt11 = True Then
                 If IsDBNull(ParaRec.Fields("opf11").Value) = False Then
-                    g(ColNum) = BtnStatus.MasterOptFldCode2Name(ParaRec.Fields("opf11").Value)
+                    g(ColNum) = MasterData.MasterOptFldCode2Name(ParaRec.Fields("opf11").Value)
                 End If
                 ColNum = ColNum + 1
             End If
             If Chkopt12 = True Then
                 If IsDBNull(ParaRec.Fields("opf12").Value) = False Then
-                    g(ColNum) = BtnStatus.MasterOptFldCode2Name(ParaRec.Fields("opf12").Value)
+                    g(ColNum) = MasterData.MasterOptFldCode2Name(ParaRec.Fields("opf12").Value)
                 End If
                 ColNum = ColNum + 1
             End If
             If Chkopt13 = True Then
                 If IsDBNull(ParaRec.Fields("opf13").Value) = False Then
-                    g(ColNum) = BtnStatus.MasterOptFldCode2Name(ParaRec.Fields("opf13").Value)
+                    g(ColNum) = MasterData.MasterOptFldCode2Name(ParaRec.Fields("opf13").Value)
                 End If
                 ColNum = ColNum + 1
             End If
             If Chkopt14 = True Then
                 If IsDBNull(ParaRec.Fields("opf14").Value) = False Then
-                    g(ColNum) = BtnStatus.MasterOptFldCode2Name(ParaRec.Fields("opf14").Value)
+                    g(ColNum) = MasterData.MasterOptFldCode2Name(ParaRec.Fields("opf14").Value)
                 End If
                 ColNum = ColNum + 1
             End If
 
             If Chkopt15 = True Then
                 If IsDBNull(ParaRec.Fields("opf15").Value) = False Then
-                    g(ColNum) = BtnStatus.MasterOptFldCode2Name(ParaRec.Fields("opf15").Value)
+                    g(ColNum) = MasterData.MasterOptFldCode2Name(ParaRec.Fields("opf15").Value)
                 End If
                 ColNum = ColNum + 1
             End If
             If Chkopt16 = True Then
                 If IsDBNull(ParaRec.Fields("opf16").Value) = False Then
-                    g(ColNum) = BtnStatus.MasterOptFldCode2Name(ParaRec.Fields("opf16").Value)
+                    g(ColNum) = MasterData.MasterOptFldCode2Name(ParaRec.Fields("opf16").Value)
                 End If
                 ColNum = ColNum + 1
             End If
             If Chkopt17 = True Then
                 If IsDBNull(ParaRec.Fields("opf17").Value) = False Then
-                    g(ColNum) = BtnStatus.MasterOptFldCode2Name(ParaRec.Fields("opf17").Value)
+                    g(ColNum) = MasterData.MasterOptFldCode2Name(ParaRec.Fields("opf17").Value)
                 End If
                 ColNum = ColNum + 1
             End If
             If Chkopt18 = True Then
                 If IsDBNull(ParaRec.Fields("opf18").Value) = False Then
-                    g(ColNum) = BtnStatus.MasterOptFldCode2Name(ParaRec.Fields("opf18").Value)
+                    g(ColNum) = MasterData.MasterOptFldCode2Name(ParaRec.Fields("opf18").Value)
                 End If
                 ColNum = ColNum + 1
             End If
 
             If Chkopt19 = True Then
                 If IsDBNull(ParaRec.Fields("opf19").Value) = False Then
-                    g(ColNum) = BtnStatus.MasterOptFldCode2Name(ParaRec.Fields("opf19").Value)
+                    g(ColNum) = MasterData.MasterOptFldCode2Name(ParaRec.Fields("opf19").Value)
                 End If
                 ColNum = ColNum + 1
             End If
             If Chkopt20 = True Then
                 If IsDBNull(ParaRec.Fields("opf20").Value) = False Then
-                    g(ColNum) = BtnStatus.MasterOptFldCode2Name(ParaRec.Fields("opf20").Value)
+                    g(ColNum) = MasterData.MasterOptFldCode2Name(ParaRec.Fields("opf20").Value)
                 End If
                 ColNum = ColNum + 1
             End If
@@ -954,7 +954,7 @@ Partial Public Class InvRepModule
                 ' serials.
                 BatchSqlStr = "select serialno,vchtype,mainqty,v3 from itemserialnumer where itemcode=" & ParaRec.Fields("mastercode1").Value & " and vchtype=" & 2 & " and vchcode=" & ParaRec.Fields("vchcode").Value & ""
                 MyBatchRecSet = New ADODB.Recordset
-                MyBatchRecSet = ExecQuery.RunSqlQueryReturn(BatchSqlStr, 1)
+                MyBatchRecSet = QueryExecutor.RunSqlQueryReturn(BatchSqlStr, 1)
 
 
                 If MyBatchRecSet.RecordCount > 0 Then
@@ -1051,7 +1051,7 @@ Partial Public Class InvRepModule
                 & "  and dated <= " & SQLFormatDate(CDate(ReportFilters.Item(7)), 0, False) _
                 & "  "
                 MyBatchRecSet = New ADODB.Recordset
-                MyBatchRecSet = ExecQuery.RunSqlQueryReturn(BatchSqlStr, 1)
+                MyBatchRecSet = QueryExecutor.RunSqlQueryReturn(BatchSqlStr, 1)
 
 
                 If MyBatchRecSet.RecordCount > 0 Then
@@ -1136,14 +1136,14 @@ Partial Public Class InvRepModule
                 ' ParameterConfigType 0 on the item's parent group selects the configuration
                 ' stored under itemgrpcode -1. Any other value selects the group's own
                 ' configuration.
-                If ObjMasterConfig.LoadItemGrpMaster(BtnStatus.MasterCode2ParGrpCode(ParaRec.Fields("mastercode1").Value)).ParameterConfigType = 0 Then
+                If MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(ParaRec.Fields("mastercode1").Value)).ParameterConfigType = 0 Then
                     SqlStr = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                 Else
                     SqlStr = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & ParaRec.Fields("mastercode1").Value & ")"
                 End If
 
                 ObjRecordSet = New ADODB.Recordset
-                ObjRecordSet = ExecQuery.RunSqlQueryReturn(SqlStr, 1)
+                ObjRecordSet = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
 
                 Dim NofPara As Integer = 0
                 ' If several configuration rows come back, the last one wins. With none, NofPara
@@ -1256,42 +1256,42 @@ Partial Public Class InvRepModule
                 & "  and dated <= " & SQLFormatDate(CDate(ReportFilters.Item(7)), 0, False) _
                 & "  "
                 MyBatchRecSet = New ADODB.Recordset
-                MyBatchRecSet = ExecQuery.RunSqlQueryReturn(BatchSqlStr, 1)
+                MyBatchRecSet = QueryExecutor.RunSqlQueryReturn(BatchSqlStr, 1)
                 If MyBatchRecSet.RecordCount > 0 Then
                     Do While Not MyBatchRecSet.EOF
                         If NofPara = 1 Then
-                            g(1) = BtnStatus.MasterParameterCode2Name(MyBatchRecSet.Fields("para1").Value)
+                            g(1) = MasterData.MasterParameterCode2Name(MyBatchRecSet.Fields("para1").Value)
                             g(2) = FormatQtyNumber(MyBatchRecSet.Fields("mainqty").Value, MainClass.QtyDecimal)
                             ' Negative quantities are shown without the sign, so -3 displays as 3.
                             If MyBatchRecSet.Fields("mainqty").Value < 0 Then g(2) = FormatQtyNumber(MyBatchRecSet.Fields("mainqty").Value * -1, MainClass.QtyDecimal)
                             g(3) = MyBatchRecSet.Fields("munit").Value
                         ElseIf NofPara = 2 Then
-                            g(1) = BtnStatus.MasterParameterCode2Name(MyBatchRecSet.Fields("para1").Value)
-                            g(2) = BtnStatus.MasterParameterCode2Name(MyBatchRecSet.Fields("para2").Value)
+                            g(1) = MasterData.MasterParameterCode2Name(MyBatchRecSet.Fields("para1").Value)
+                            g(2) = MasterData.MasterParameterCode2Name(MyBatchRecSet.Fields("para2").Value)
                             g(3) = FormatQtyNumber(MyBatchRecSet.Fields("mainqty").Value, MainClass.QtyDecimal)
                             If MyBatchRecSet.Fields("mainqty").Value < 0 Then g(3) = FormatQtyNumber(MyBatchRecSet.Fields("mainqty").Value * -1, MainClass.QtyDecimal)
                             g(4) = MyBatchRecSet.Fields("munit").Value
                         ElseIf NofPara = 3 Then
-                            g(1) = BtnStatus.MasterParameterCode2Name(MyBatchRecSet.Fields("para1").Value)
-                            g(2) = BtnStatus.MasterParameterCode2Name(MyBatchRecSet.Fields("para2").Value)
-                            g(3) = BtnStatus.MasterParameterCode2Name(MyBatchRecSet.Fields("para3").Value)
+                            g(1) = MasterData.MasterParameterCode2Name(MyBatchRecSet.Fields("para1").Value)
+                            g(2) = MasterData.MasterParameterCode2Name(MyBatchRecSet.Fields("para2").Value)
+                            g(3) = MasterData.MasterParameterCode2Name(MyBatchRecSet.Fields("para3").Value)
                             g(4) = FormatQtyNumber(MyBatchRecSet.Fields("mainqty").Value, MainClass.QtyDecimal)
                             If MyBatchRecSet.Fields("mainqty").Value < 0 Then g(4) = FormatQtyNumber(MyBatchRecSet.Fields("mainqty").Value * -1, MainClass.QtyDecimal)
                             g(5) = MyBatchRecSet.Fields("munit").Value
                         ElseIf NofPara = 4 Then
-                            g(1) = BtnStatus.MasterParameterCode2Name(MyBatchRecSet.Fields("para1").Value)
-                            g(2) = BtnStatus.MasterParameterCode2Name(MyBatchRecSet.Fields("para2").Value)
-                            g(3) = BtnStatus.MasterParameterCode2Name(MyBatchRecSet.Fields("para3").Value)
-                            g(4) = BtnStatus.MasterParameterCode2Name(MyBatchRecSet.Fields("para4").Value)
+                            g(1) = MasterData.MasterParameterCode2Name(MyBatchRecSet.Fields("para1").Value)
+                            g(2) = MasterData.MasterParameterCode2Name(MyBatchRecSet.Fields("para2").Value)
+                            g(3) = MasterData.MasterParameterCode2Name(MyBatchRecSet.Fields("para3").Value)
+                            g(4) = MasterData.MasterParameterCode2Name(MyBatchRecSet.Fields("para4").Value)
                             g(5) = FormatQtyNumber(MyBatchRecSet.Fields("mainqty").Value, MainClass.QtyDecimal)
                             If MyBatchRecSet.Fields("mainqty").Value < 0 Then g(5) = FormatQtyNumber(MyBatchRecSet.Fields("mainqty").Value * -1, MainClass.QtyDecimal)
                             g(6) = MyBatchRecSet.Fields("munit").Value
                         ElseIf NofPara = 5 Then
-                            g(0) = BtnStatus.MasterParameterCode2Name(MyBatchRecSet.Fields("para1").Value)
-                            g(1) = BtnStatus.MasterParameterCode2Name(MyBatchRecSet.Fields("para2").Value)
-                            g(2) = BtnStatus.MasterParameterCode2Name(MyBatchRecSet.Fields("para3").Value)
-                            g(3) = BtnStatus.MasterParameterCode2Name(MyBatchRecSet.Fields("para4").Value)
-                            g(4) = BtnStatus.MasterParameterCode2Name(MyBatchRecSet.Fields("para5").Value)
+                            g(0) = MasterData.MasterParameterCode2Name(MyBatchRecSet.Fields("para1").Value)
+                            g(1) = MasterData.MasterParameterCode2Name(MyBatchRecSet.Fields("para2").Value)
+                            g(2) = MasterData.MasterParameterCode2Name(MyBatchRecSet.Fields("para3").Value)
+                            g(3) = MasterData.MasterParameterCode2Name(MyBatchRecSet.Fields("para4").Value)
+                            g(4) = MasterData.MasterParameterCode2Name(MyBatchRecSet.Fields("para5").Value)
                             g(5) = FormatQtyNumber(MyBatchRecSet.Fields("mainqty").Value, MainClass.QtyDecimal)
                             If MyBatchRecSet.Fields("mainqty").Value < 0 Then g(5) = FormatQtyNumber(MyBatchRecSet.Fields("mainqty").Value * -1, MainClass.QtyDecimal)
                             g(6) = MyBatchRecSet.Fields("munit").Value
@@ -1318,7 +1318,7 @@ Partial Public Class InvRepModule
                 & "  and dated <= " & SQLFormatDate(CDate(ReportFilters.Item(7)), 0, False) _
                 & "  "
                 MyBatchRecSet = New ADODB.Recordset
-                MyBatchRecSet = ExecQuery.RunSqlQueryReturn(BatchSqlStr, 1)
+                MyBatchRecSet = QueryExecutor.RunSqlQueryReturn(BatchSqlStr, 1)
 
 
                 If MyBatchRecSet.RecordCount > 0 Then
@@ -1414,7 +1414,7 @@ Partial Public Class InvRepModule
                 & "  and dated <= " & SQLFormatDate(CDate(ReportFilters.Item(7)), 0, False) _
                 & "  "
                 MyBillRecptRecSet = New ADODB.Recordset
-                MyBillRecptRecSet = ExecQuery.RunSqlQueryReturn(BillSqlStr, 1)
+                MyBillRecptRecSet = QueryExecutor.RunSqlQueryReturn(BillSqlStr, 1)
                 Do While Not MyBillRecptRecSet.EOF
                     If AppGlobals.reportAbort = True Then GoTo AfterReportShow
                     ColNum = 0

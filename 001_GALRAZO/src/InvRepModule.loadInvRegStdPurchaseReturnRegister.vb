@@ -18,30 +18,30 @@ Partial Public Class InvRepModule
             LStr = LStr & " from tran2 where trantype in (1,1001)   and vchtype=10  "
             Dim rsMain As ADODB.Recordset
             If ReportFilters(0) = "ONE" Then
-                LStr = LStr & " and mastercode1 in (" & objMasterService.MasterName2Code(ReportFilters(2), 6, 0) & ")"
-                If ReportFilters(3) = "ONE" Then LStr = LStr & " and vchcode in(select vchcode from tran1 as t where t.v3 in (" & objMasterService.MasterName2Code(ReportFilters(4), 14, 0) & "))"
+                LStr = LStr & " and mastercode1 in (" & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & ")"
+                If ReportFilters(3) = "ONE" Then LStr = LStr & " and vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterData.MasterName2Code(ReportFilters(4), 14, 0) & "))"
             ElseIf ReportFilters(0) = "ALL" Then
                 LStr = LStr & " "
-                If ReportFilters(3) = "ONE" Then LStr = LStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & objMasterService.MasterName2Code(ReportFilters(4), 14, 0) & "))"
+                If ReportFilters(3) = "ONE" Then LStr = LStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterData.MasterName2Code(ReportFilters(4), 14, 0) & "))"
             ElseIf ReportFilters(0) = "GROUP" Then
-                LStr = LStr & " and mastercode1 in (select code from master1 as m where m.parentgrp in(" & objMasterService.MasterName2Code(ReportFilters(1), 5, 0) & ") and m.mastertype=6)"
-                If ReportFilters(3) = "ONE" Then LStr = LStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & objMasterService.MasterName2Code(ReportFilters(4), 14, 0) & "))"
+                LStr = LStr & " and mastercode1 in (select code from master1 as m where m.parentgrp in(" & MasterData.MasterName2Code(ReportFilters(1), 5, 0) & ") and m.mastertype=6)"
+                If ReportFilters(3) = "ONE" Then LStr = LStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterData.MasterName2Code(ReportFilters(4), 14, 0) & "))"
             ElseIf ReportFilters(0) = "SELECTED" Then
                 LStr = LStr & " and mastercode1 in (" & AppGlobals.TempSelectedItem & ")"
-                If ReportFilters(3) = "ONE" Then LStr = LStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & objMasterService.MasterName2Code(ReportFilters(4), 14, 0) & "))"
+                If ReportFilters(3) = "ONE" Then LStr = LStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterData.MasterName2Code(ReportFilters(4), 14, 0) & "))"
             ElseIf ReportFilters(0) = "CATEGORY" Then
-                LStr = LStr & " and mastercode1 in (select mastercode from mastercategory where catecode=" & objMasterService.MasterName2Code(ReportFilters(2), 121, 0) & ")"
-                If ReportFilters(3) = "ONE" Then LStr = LStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & objMasterService.MasterName2Code(ReportFilters(4), 14, 0) & "))"
+                LStr = LStr & " and mastercode1 in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & ")"
+                If ReportFilters(3) = "ONE" Then LStr = LStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterData.MasterName2Code(ReportFilters(4), 14, 0) & "))"
             End If
             If ReportFilters(5) = "--All Series--" Then
                 LStr = LStr & ""
             Else
-                LStr = LStr & " and seriescode = " & objMasterService.MasterSeriesName2Code(ReportFilters(5), 10) & "  "
+                LStr = LStr & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(5), 10) & "  "
             End If
             LStr = LStr & "  and dated >= " & EntryDateString(CDate(ReportFilters(6)), 0, False) & "  and dated <= " & EntryDateString(CDate(ReportFilters(7)), 0, False) & "  "
             LStr = LStr & " group by mastercode1,srno ) as v order by srno,pname"
             rsMain = New ADODB.Recordset
-            rsMain = objExecuteQuery.RunSqlQueryReturn(LStr, 1)
+            rsMain = QueryExecutor.RunSqlQueryReturn(LStr, 1)
 
             Dim SelectedMasterList(rsMain.RecordCount) As String
             Dim SelectedMasterCounter As Integer = 0
@@ -149,7 +149,7 @@ Partial Public Class InvRepModule
                     Op19 = "Op19"
                     Op20 = "Op20"
                 Else
-                    SeriesOptFldConfig = objVoucherConfig.LoadVoucherSeriesConfig(objMasterService.MasterSeriesName2Code(ReportFilters(5), 9), "OptionalWindow", 0)
+                    SeriesOptFldConfig = Configuration.LoadVoucherSeriesConfig(MasterData.MasterSeriesName2Code(ReportFilters(5), 9), "OptionalWindow", 0)
                     If SeriesOptFldConfig.OptFld = 1 Then
                         OptionalField1 = True
                     ElseIf SeriesOptFldConfig.OptFld = 2 Then
@@ -461,25 +461,25 @@ Partial Public Class InvRepModule
 
             LStr = LStr & " from tran2 where trantype in (1,1001)    and vchtype=10  "
             If ReportFilters(0) = "ONE" Then
-                LStr = LStr & " and mastercode1 in (" & objMasterService.MasterName2Code(ReportFilters(2), 6, 0) & ")"
-                If ReportFilters(3) = "ONE" Then LStr = LStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & objMasterService.MasterName2Code(ReportFilters(4), 14, 0) & "))"
+                LStr = LStr & " and mastercode1 in (" & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & ")"
+                If ReportFilters(3) = "ONE" Then LStr = LStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterData.MasterName2Code(ReportFilters(4), 14, 0) & "))"
             ElseIf ReportFilters(0) = "ALL" Then
                 LStr = LStr & " "
-                If ReportFilters(3) = "ONE" Then LStr = LStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & objMasterService.MasterName2Code(ReportFilters(4), 14, 0) & "))"
+                If ReportFilters(3) = "ONE" Then LStr = LStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterData.MasterName2Code(ReportFilters(4), 14, 0) & "))"
             ElseIf ReportFilters(0) = "GROUP" Then
-                LStr = LStr & " and mastercode1 in (select code from master1 as m where m.parentgrp in(" & objMasterService.MasterName2Code(ReportFilters(1), 5, 0) & ") and m.mastertype=6)"
-                If ReportFilters(3) = "ONE" Then LStr = LStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & objMasterService.MasterName2Code(ReportFilters(4), 14, 0) & "))"
+                LStr = LStr & " and mastercode1 in (select code from master1 as m where m.parentgrp in(" & MasterData.MasterName2Code(ReportFilters(1), 5, 0) & ") and m.mastertype=6)"
+                If ReportFilters(3) = "ONE" Then LStr = LStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterData.MasterName2Code(ReportFilters(4), 14, 0) & "))"
             ElseIf ReportFilters(0) = "SELECTED" Then
                 LStr = LStr & " and mastercode1 in (" & AppGlobals.TempSelectedItem & ")"
-                If ReportFilters(3) = "ONE" Then LStr = LStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & objMasterService.MasterName2Code(ReportFilters(4), 14, 0) & "))"
+                If ReportFilters(3) = "ONE" Then LStr = LStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterData.MasterName2Code(ReportFilters(4), 14, 0) & "))"
             ElseIf ReportFilters(0) = "CATEGORY" Then
-                LStr = LStr & " and mastercode1 in (select mastercode from mastercategory where catecode=" & objMasterService.MasterName2Code(ReportFilters(2), 121, 0) & ")"
-                If ReportFilters(3) = "ONE" Then LStr = LStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & objMasterService.MasterName2Code(ReportFilters(4), 14, 0) & "))"
+                LStr = LStr & " and mastercode1 in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & ")"
+                If ReportFilters(3) = "ONE" Then LStr = LStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterData.MasterName2Code(ReportFilters(4), 14, 0) & "))"
             End If
             If ReportFilters(5) = "--All Series--" Then
                 LStr = LStr & ""
             Else
-                LStr = LStr & " and seriescode = " & objMasterService.MasterSeriesName2Code(ReportFilters(5), 10) & "  "
+                LStr = LStr & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(5), 10) & "  "
             End If
             LStr = LStr & "   and dated >= " & EntryDateString(CDate(ReportFilters(6)), 0, False) & "  and dated <= " & EntryDateString(CDate(ReportFilters(7)), 0, False) & "  "
             LStr = LStr & "    group by dated,vchcode,vchno,mastercode1,seriescode ,mastercode2,v4,srno  order by dated,vchno,vchcode"
@@ -511,7 +511,7 @@ Partial Public Class InvRepModule
 
             Dim rsDet As ADODB.Recordset
             rsDet = New ADODB.Recordset
-            rsDet = objExecuteQuery.RunSqlQueryReturn(LStr, 1)
+            rsDet = QueryExecutor.RunSqlQueryReturn(LStr, 1)
             ProgressCounter = 1
             MastList.BeginUpdate()
             While rsDet.EOF = False
@@ -539,10 +539,10 @@ Partial Public Class InvRepModule
                     arr(itmcnt) = "___"
                     itmcnt = itmcnt + 1
                 Else
-                    arr(itmcnt) = objMasterService.MasterCode2Name(rsDet.Fields("SalePurType").Value)
+                    arr(itmcnt) = MasterData.MasterCode2Name(rsDet.Fields("SalePurType").Value)
                     itmcnt = itmcnt + 1
                 End If
-                arr(itmcnt) = LedAmt(rsDet.Fields("qty").Value * -1, mProductCodeInfo.QtyDecimal)
+                arr(itmcnt) = LedAmt(rsDet.Fields("qty").Value * -1, InventorySettings.QtyDecimal)
 
                 If Len(Trim(Throw_Total_Footer(itmcnt))) = 0 Then
                     Throw_Total_Footer(itmcnt) = 0
@@ -558,7 +558,7 @@ Partial Public Class InvRepModule
                     End If
                     If rsDet.Fields("qty").Value <> 0 Then Throw_Total_Footer(itmcnt) = Dis_Amount(CDbl(Throw_Total_Footer(itmcnt)) + CDbl(rsDet.Fields("amt").Value / (rsDet.Fields("qty").Value * -1)), 2)
                     itmcnt = itmcnt + 1
-                    arr(itmcnt) = Dis_Amount(rsDet.Fields("amt").Value, CompCurrencyFormat.CurrencyDecimalPlace)
+                    arr(itmcnt) = Dis_Amount(rsDet.Fields("amt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(itmcnt))) = 0 Then
                         Throw_Total_Footer(itmcnt) = 0
                     End If
@@ -567,121 +567,121 @@ Partial Public Class InvRepModule
                 End If
                 If OptionalField1 = True Then
                     If IsDBNull(rsDet.Fields("opf1").Value) = False Then
-                        arr(itmcnt) = objMasterService.MasterOptFldCode2Name(rsDet.Fields("opf1").Value)
+                        arr(itmcnt) = MasterData.MasterOptFldCode2Name(rsDet.Fields("opf1").Value)
                     End If
                     itmcnt = itmcnt + 1
                 End If
                 If OptionalField2 = True Then
                     If IsDBNull(rsDet.Fields("opf2").Value) = False Then
-                        arr(itmcnt) = objMasterService.MasterOptFldCode2Name(rsDet.Fields("opf2").Value)
+                        arr(itmcnt) = MasterData.MasterOptFldCode2Name(rsDet.Fields("opf2").Value)
                     End If
                     itmcnt = itmcnt + 1
                 End If
                 If OptionalField3 = True Then
                     If IsDBNull(rsDet.Fields("opf3").Value) = False Then
-                        arr(itmcnt) = objMasterService.MasterOptFldCode2Name(rsDet.Fields("opf3").Value)
+                        arr(itmcnt) = MasterData.MasterOptFldCode2Name(rsDet.Fields("opf3").Value)
                     End If
                     itmcnt = itmcnt + 1
                 End If
                 If OptionalField4 = True Then
                     If IsDBNull(rsDet.Fields("opf4").Value) = False Then
-                        arr(itmcnt) = objMasterService.MasterOptFldCode2Name(rsDet.Fields("opf4").Value)
+                        arr(itmcnt) = MasterData.MasterOptFldCode2Name(rsDet.Fields("opf4").Value)
                     End If
                     itmcnt = itmcnt + 1
                 End If
                 If OptionalField5 = True Then
                     If IsDBNull(rsDet.Fields("opf5").Value) = False Then
-                        arr(itmcnt) = objMasterService.MasterOptFldCode2Name(rsDet.Fields("opf5").Value)
+                        arr(itmcnt) = MasterData.MasterOptFldCode2Name(rsDet.Fields("opf5").Value)
                     End If
                     itmcnt = itmcnt + 1
                 End If
                 If OptionalField6 = True Then
                     If IsDBNull(rsDet.Fields("opf6").Value) = False Then
-                        arr(itmcnt) = objMasterService.MasterOptFldCode2Name(rsDet.Fields("opf6").Value)
+                        arr(itmcnt) = MasterData.MasterOptFldCode2Name(rsDet.Fields("opf6").Value)
                     End If
                     itmcnt = itmcnt + 1
                 End If
                 If OptionalField7 = True Then
                     If IsDBNull(rsDet.Fields("opf7").Value) = False Then
-                        arr(itmcnt) = objMasterService.MasterOptFldCode2Name(rsDet.Fields("opf7").Value)
+                        arr(itmcnt) = MasterData.MasterOptFldCode2Name(rsDet.Fields("opf7").Value)
                     End If
                     itmcnt = itmcnt + 1
                 End If
                 If OptionalField8 = True Then
                     If IsDBNull(rsDet.Fields("opf8").Value) = False Then
-                        arr(itmcnt) = objMasterService.MasterOptFldCode2Name(rsDet.Fields("opf8").Value)
+                        arr(itmcnt) = MasterData.MasterOptFldCode2Name(rsDet.Fields("opf8").Value)
                     End If
                     itmcnt = itmcnt + 1
                 End If
                 If OptionalField9 = True Then
                     If IsDBNull(rsDet.Fields("opf9").Value) = False Then
-                        arr(itmcnt) = objMasterService.MasterOptFldCode2Name(rsDet.Fields("opf9").Value)
+                        arr(itmcnt) = MasterData.MasterOptFldCode2Name(rsDet.Fields("opf9").Value)
                     End If
                     itmcnt = itmcnt + 1
                 End If
                 If OptionalField10 = True Then
                     If IsDBNull(rsDet.Fields("opf10").Value) = False Then
-                        arr(itmcnt) = objMasterService.MasterOptFldCode2Name(rsDet.Fields("opf10").Value)
+                        arr(itmcnt) = MasterData.MasterOptFldCode2Name(rsDet.Fields("opf10").Value)
                     End If
                     itmcnt = itmcnt + 1
                 End If
                 If OptionalField11 = True Then
                     If IsDBNull(rsDet.Fields("opf11").Value) = False Then
-                        arr(itmcnt) = objMasterService.MasterOptFldCode2Name(rsDet.Fields("opf11").Value)
+                        arr(itmcnt) = MasterData.MasterOptFldCode2Name(rsDet.Fields("opf11").Value)
                     End If
                     itmcnt = itmcnt + 1
                 End If
                 If OptionalField12 = True Then
                     If IsDBNull(rsDet.Fields("opf12").Value) = False Then
-                        arr(itmcnt) = objMasterService.MasterOptFldCode2Name(rsDet.Fields("opf12").Value)
+                        arr(itmcnt) = MasterData.MasterOptFldCode2Name(rsDet.Fields("opf12").Value)
                     End If
                     itmcnt = itmcnt + 1
                 End If
                 If OptionalField13 = True Then
                     If IsDBNull(rsDet.Fields("opf13").Value) = False Then
-                        arr(itmcnt) = objMasterService.MasterOptFldCode2Name(rsDet.Fields("opf13").Value)
+                        arr(itmcnt) = MasterData.MasterOptFldCode2Name(rsDet.Fields("opf13").Value)
                     End If
                     itmcnt = itmcnt + 1
                 End If
                 If OptionalField14 = True Then
                     If IsDBNull(rsDet.Fields("opf14").Value) = False Then
-                        arr(itmcnt) = objMasterService.MasterOptFldCode2Name(rsDet.Fields("opf14").Value)
+                        arr(itmcnt) = MasterData.MasterOptFldCode2Name(rsDet.Fields("opf14").Value)
                     End If
                     itmcnt = itmcnt + 1
                 End If
                 If OptionalField15 = True Then
                     If IsDBNull(rsDet.Fields("opf15").Value) = False Then
-                        arr(itmcnt) = objMasterService.MasterOptFldCode2Name(rsDet.Fields("opf15").Value)
+                        arr(itmcnt) = MasterData.MasterOptFldCode2Name(rsDet.Fields("opf15").Value)
                     End If
                     itmcnt = itmcnt + 1
                 End If
                 If OptionalField16 = True Then
                     If IsDBNull(rsDet.Fields("opf16").Value) = False Then
-                        arr(itmcnt) = objMasterService.MasterOptFldCode2Name(rsDet.Fields("opf16").Value)
+                        arr(itmcnt) = MasterData.MasterOptFldCode2Name(rsDet.Fields("opf16").Value)
                     End If
                     itmcnt = itmcnt + 1
                 End If
                 If OptionalField17 = True Then
                     If IsDBNull(rsDet.Fields("opf17").Value) = False Then
-                        arr(itmcnt) = objMasterService.MasterOptFldCode2Name(rsDet.Fields("opf17").Value)
+                        arr(itmcnt) = MasterData.MasterOptFldCode2Name(rsDet.Fields("opf17").Value)
                     End If
                     itmcnt = itmcnt + 1
                 End If
                 If OptionalField18 = True Then
                     If IsDBNull(rsDet.Fields("opf18").Value) = False Then
-                        arr(itmcnt) = objMasterService.MasterOptFldCode2Name(rsDet.Fields("opf18").Value)
+                        arr(itmcnt) = MasterData.MasterOptFldCode2Name(rsDet.Fields("opf18").Value)
                     End If
                     itmcnt = itmcnt + 1
                 End If
                 If OptionalField19 = True Then
                     If IsDBNull(rsDet.Fields("opf19").Value) = False Then
-                        arr(itmcnt) = objMasterService.MasterOptFldCode2Name(rsDet.Fields("opf19").Value)
+                        arr(itmcnt) = MasterData.MasterOptFldCode2Name(rsDet.Fields("opf19").Value)
                     End If
                     itmcnt = itmcnt + 1
                 End If
                 If OptionalField20 = True Then
                     If IsDBNull(rsDet.Fields("opf20").Value) = False Then
-                        arr(itmcnt) = objMasterService.MasterOptFldCode2Name(rsDet.Fields("opf20").Value)
+                        arr(itmcnt) = MasterData.MasterOptFldCode2Name(rsDet.Fields("opf20").Value)
                     End If
                     itmcnt = itmcnt + 1
                 End If
@@ -707,7 +707,7 @@ Partial Public Class InvRepModule
                     Dim sstr As String = "select serialno,vchtype,mainqty,v3 from itemserialnumer where itemcode=" & rsDet.Fields("mastercode1").Value & " and vchtype=" & 10 & " and vchcode=" & rsDet.Fields("vchcode").Value & ""
 
                     Dim rsser As New ADODB.Recordset
-                    rsser = objExecuteQuery.RunSqlQueryReturn(sstr, 1)
+                    rsser = QueryExecutor.RunSqlQueryReturn(sstr, 1)
 
                     If rsser.RecordCount > 0 Then
                         arr(0) = ""
@@ -744,17 +744,17 @@ Partial Public Class InvRepModule
                             arr(0) = ""
                             arr(1) = ""
                             arr(2) = ""
-                            If CDbl(LedAmt(rsser.Fields("mainqty").Value, mProductCodeInfo.QtyDecimal)) >= 0 Then
+                            If CDbl(LedAmt(rsser.Fields("mainqty").Value, InventorySettings.QtyDecimal)) >= 0 Then
                                 If ReportFilters(11) = "Y" Then
-                                    arr(3) = rsser.Fields("serialno").Value & " " & Space(5) & " " & LedAmt(rsser.Fields("mainqty").Value, mProductCodeInfo.QtyDecimal) & " " & Space(5) & " " & Dis_Amount(rsser.Fields("v3").Value, 2)
+                                    arr(3) = rsser.Fields("serialno").Value & " " & Space(5) & " " & LedAmt(rsser.Fields("mainqty").Value, InventorySettings.QtyDecimal) & " " & Space(5) & " " & Dis_Amount(rsser.Fields("v3").Value, 2)
                                 Else
-                                    arr(3) = rsser.Fields("serialno").Value & " " & Space(5) & " " & LedAmt(rsser.Fields("mainqty").Value, mProductCodeInfo.QtyDecimal)
+                                    arr(3) = rsser.Fields("serialno").Value & " " & Space(5) & " " & LedAmt(rsser.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                                 End If
                             Else
                                 If ReportFilters(11) = "Y" Then
-                                    arr(3) = rsser.Fields("serialno").Value & " " & Space(5) & " " & LedAmt(rsser.Fields("mainqty").Value * -1, mProductCodeInfo.QtyDecimal) & " " & Space(5) & " " & Dis_Amount(rsser.Fields("v3").Value * -1, 2)
+                                    arr(3) = rsser.Fields("serialno").Value & " " & Space(5) & " " & LedAmt(rsser.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal) & " " & Space(5) & " " & Dis_Amount(rsser.Fields("v3").Value * -1, 2)
                                 Else
-                                    arr(3) = rsser.Fields("serialno").Value & " " & Space(5) & " " & LedAmt(rsser.Fields("mainqty").Value * -1, mProductCodeInfo.QtyDecimal)
+                                    arr(3) = rsser.Fields("serialno").Value & " " & Space(5) & " " & LedAmt(rsser.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal)
                                 End If
                             End If
 
@@ -789,7 +789,7 @@ Partial Public Class InvRepModule
                     Dim str As String = "select batchno,vchtype,mainqty,v3 from batchdetails where mastercode2=" & rsDet.Fields("mastercode1").Value & " and vchtype=" & 10 & " and vchcode=" & rsDet.Fields("vchcode").Value & "  and itemsrno =  " & rsDet.Fields("srno").Value
                     str = str & "  and dated >= " & EntryDateString(CDate(ReportFilters(6)), 0, False) & "  and dated <= " & EntryDateString(CDate(ReportFilters(7)), 0, False) & "  "
                     Dim rsbatch As New ADODB.Recordset
-                    rsbatch = objExecuteQuery.RunSqlQueryReturn(str, 1)
+                    rsbatch = QueryExecutor.RunSqlQueryReturn(str, 1)
 
                     If rsbatch.RecordCount > 0 Then
                         arr(0) = ""
@@ -824,17 +824,17 @@ Partial Public Class InvRepModule
                             arr(0) = ""
                             arr(1) = ""
                             arr(2) = ""
-                            If CDbl(LedAmt(rsbatch.Fields("mainqty").Value, mProductCodeInfo.QtyDecimal)) >= 0 Then
+                            If CDbl(LedAmt(rsbatch.Fields("mainqty").Value, InventorySettings.QtyDecimal)) >= 0 Then
                                 If ReportFilters(11) = "Y" Then
-                                    arr(3) = rsbatch.Fields("batchno").Value & " " & Space(5) & " " & LedAmt(rsbatch.Fields("mainqty").Value, mProductCodeInfo.QtyDecimal) & " " & Space(5) & " " & Dis_Amount(rsbatch.Fields("v3").Value, 2)
+                                    arr(3) = rsbatch.Fields("batchno").Value & " " & Space(5) & " " & LedAmt(rsbatch.Fields("mainqty").Value, InventorySettings.QtyDecimal) & " " & Space(5) & " " & Dis_Amount(rsbatch.Fields("v3").Value, 2)
                                 Else
-                                    arr(3) = rsbatch.Fields("batchno").Value & " " & Space(5) & " " & LedAmt(rsbatch.Fields("mainqty").Value, mProductCodeInfo.QtyDecimal)
+                                    arr(3) = rsbatch.Fields("batchno").Value & " " & Space(5) & " " & LedAmt(rsbatch.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                                 End If
                             Else
                                 If ReportFilters(11) = "Y" Then
-                                    arr(3) = rsbatch.Fields("batchno").Value & " " & Space(5) & " " & LedAmt(rsbatch.Fields("mainqty").Value * -1, mProductCodeInfo.QtyDecimal) & " " & Space(5) & " " & Dis_Amount(rsbatch.Fields("v3").Value * -1, 2)
+                                    arr(3) = rsbatch.Fields("batchno").Value & " " & Space(5) & " " & LedAmt(rsbatch.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal) & " " & Space(5) & " " & Dis_Amount(rsbatch.Fields("v3").Value * -1, 2)
                                 Else
-                                    arr(3) = rsbatch.Fields("batchno").Value & " " & Space(5) & " " & LedAmt(rsbatch.Fields("mainqty").Value * -1, mProductCodeInfo.QtyDecimal)
+                                    arr(3) = rsbatch.Fields("batchno").Value & " " & Space(5) & " " & LedAmt(rsbatch.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal)
                                 End If
                             End If
 
@@ -869,13 +869,13 @@ Partial Public Class InvRepModule
                     Dim mNarrationStr As String
                     Dim mNoOfPara As Object
 
-                    If objMasterConfig.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(rsDet.Fields("mastercode1").Value)).ParameterConfigType = 0 Then
+                    If MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(rsDet.Fields("mastercode1").Value)).ParameterConfigType = 0 Then
                         mNarrationStr = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                     Else
                         mNarrationStr = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & rsDet.Fields("mastercode1").Value & ")"
                     End If
                     Dim rsPara As New ADODB.Recordset
-                    rsPara = objExecuteQuery.RunSqlQueryReturn(mNarrationStr, 1)
+                    rsPara = QueryExecutor.RunSqlQueryReturn(mNarrationStr, 1)
                     While rsPara.EOF = False
                         arr(0) = ""
                         arr(1) = ""
@@ -891,7 +891,7 @@ Partial Public Class InvRepModule
                         parastr = parastr & " and vchcode=" & rsDet.Fields("Vchcode").Value & " and vchtype=" & 10 & " "
                         parastr = parastr & "  and dated >= " & EntryDateString(CDate(ReportFilters(6)), 0, False) & "  and dated <= " & EntryDateString(CDate(ReportFilters(7)), 0, False) & "  "
                         Dim rspara1 As New ADODB.Recordset
-                        rspara1 = objExecuteQuery.RunSqlQueryReturn(parastr, 1)
+                        rspara1 = QueryExecutor.RunSqlQueryReturn(parastr, 1)
                         If rspara1.RecordCount > 0 Then
                             arr(0) = ""
                             arr(1) = ""
@@ -924,30 +924,30 @@ Partial Public Class InvRepModule
                                 arr(0) = ""
                                 arr(1) = ""
                                 arr(2) = ""
-                                If CDbl(LedAmt(rspara1.Fields("mainqty").Value, mProductCodeInfo.QtyDecimal)) >= 0 Then
+                                If CDbl(LedAmt(rspara1.Fields("mainqty").Value, InventorySettings.QtyDecimal)) >= 0 Then
                                     If mNoOfPara = 1 Then
-                                        arr(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rspara1.Fields("para1").Value) & " , Qty : " & LedAmt(rspara1.Fields("mainqty").Value, mProductCodeInfo.QtyDecimal) & "(" & rspara1.Fields("munit").Value & ")"
+                                        arr(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara1.Fields("para1").Value) & " , Qty : " & LedAmt(rspara1.Fields("mainqty").Value, InventorySettings.QtyDecimal) & "(" & rspara1.Fields("munit").Value & ")"
                                     ElseIf mNoOfPara = 2 Then
-                                        arr(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rspara1.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rspara1.Fields("para2").Value) & " , Qty : " & LedAmt(rspara1.Fields("mainqty").Value, mProductCodeInfo.QtyDecimal) & "(" & rspara1.Fields("munit").Value & ")"
+                                        arr(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara1.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara1.Fields("para2").Value) & " , Qty : " & LedAmt(rspara1.Fields("mainqty").Value, InventorySettings.QtyDecimal) & "(" & rspara1.Fields("munit").Value & ")"
                                     ElseIf mNoOfPara = 3 Then
-                                        arr(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rspara1.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rspara1.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rspara1.Fields("para3").Value) & " , Qty : " & LedAmt(rspara1.Fields("mainqty").Value, mProductCodeInfo.QtyDecimal) & "(" & rspara1.Fields("munit").Value & ")"
+                                        arr(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara1.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara1.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara1.Fields("para3").Value) & " , Qty : " & LedAmt(rspara1.Fields("mainqty").Value, InventorySettings.QtyDecimal) & "(" & rspara1.Fields("munit").Value & ")"
                                     ElseIf mNoOfPara = 4 Then
-                                        arr(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rspara1.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rspara1.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rspara1.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rspara1.Fields("para4").Value) & " , Qty : " & LedAmt(rspara1.Fields("mainqty").Value, mProductCodeInfo.QtyDecimal) & "(" & rspara1.Fields("munit").Value & ")"
+                                        arr(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara1.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara1.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara1.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara1.Fields("para4").Value) & " , Qty : " & LedAmt(rspara1.Fields("mainqty").Value, InventorySettings.QtyDecimal) & "(" & rspara1.Fields("munit").Value & ")"
                                     ElseIf mNoOfPara = 5 Then
-                                        arr(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rspara1.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rspara1.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rspara1.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rspara1.Fields("para4").Value) & " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rspara1.Fields("para5").Value) & " , Qty : " & LedAmt(rspara1.Fields("mainqty").Value, mProductCodeInfo.QtyDecimal) & "(" & rspara1.Fields("munit").Value & ")"
+                                        arr(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara1.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara1.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara1.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara1.Fields("para4").Value) & " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara1.Fields("para5").Value) & " , Qty : " & LedAmt(rspara1.Fields("mainqty").Value, InventorySettings.QtyDecimal) & "(" & rspara1.Fields("munit").Value & ")"
                                     End If
 
                                 Else
                                     If mNoOfPara = 1 Then
-                                        arr(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rspara1.Fields("para1").Value) & " , Qty : " & LedAmt(rspara1.Fields("mainqty").Value * -1, mProductCodeInfo.QtyDecimal) & "(" & rspara1.Fields("munit").Value & ")"
+                                        arr(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara1.Fields("para1").Value) & " , Qty : " & LedAmt(rspara1.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal) & "(" & rspara1.Fields("munit").Value & ")"
                                     ElseIf mNoOfPara = 2 Then
-                                        arr(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rspara1.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rspara1.Fields("para2").Value) & " , Qty : " & LedAmt(rspara1.Fields("mainqty").Value * -1, mProductCodeInfo.QtyDecimal) & "(" & rspara1.Fields("munit").Value & ")"
+                                        arr(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara1.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara1.Fields("para2").Value) & " , Qty : " & LedAmt(rspara1.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal) & "(" & rspara1.Fields("munit").Value & ")"
                                     ElseIf mNoOfPara = 3 Then
-                                        arr(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rspara1.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rspara1.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rspara1.Fields("para3").Value) & " , Qty : " & LedAmt(rspara1.Fields("mainqty").Value * -1, mProductCodeInfo.QtyDecimal) & "(" & rspara1.Fields("munit").Value & ")"
+                                        arr(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara1.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara1.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara1.Fields("para3").Value) & " , Qty : " & LedAmt(rspara1.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal) & "(" & rspara1.Fields("munit").Value & ")"
                                     ElseIf mNoOfPara = 4 Then
-                                        arr(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rspara1.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rspara1.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rspara1.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rspara1.Fields("para4").Value) & " , Qty : " & LedAmt(rspara1.Fields("mainqty").Value * -1, mProductCodeInfo.QtyDecimal) & "(" & rspara1.Fields("munit").Value & ")"
+                                        arr(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara1.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara1.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara1.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara1.Fields("para4").Value) & " , Qty : " & LedAmt(rspara1.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal) & "(" & rspara1.Fields("munit").Value & ")"
                                     ElseIf mNoOfPara = 5 Then
-                                        arr(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rspara1.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rspara1.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rspara1.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rspara1.Fields("para4").Value) & " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rspara1.Fields("para5").Value) & " , Qty : " & LedAmt(rspara1.Fields("mainqty").Value * -1, mProductCodeInfo.QtyDecimal) & "(" & rspara1.Fields("munit").Value & ")"
+                                        arr(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara1.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara1.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara1.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara1.Fields("para4").Value) & " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara1.Fields("para5").Value) & " , Qty : " & LedAmt(rspara1.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal) & "(" & rspara1.Fields("munit").Value & ")"
                                     End If
                                 End If
 
@@ -985,7 +985,7 @@ Partial Public Class InvRepModule
                     str = str & "  and dated >= " & EntryDateString(CDate(ReportFilters(6)), 0, False) & "  and dated <= " & EntryDateString(CDate(ReportFilters(7)), 0, False) & "  "
 
                     Dim rsmrp As New ADODB.Recordset
-                    rsmrp = objExecuteQuery.RunSqlQueryReturn(str, 1)
+                    rsmrp = QueryExecutor.RunSqlQueryReturn(str, 1)
                     If rsmrp.RecordCount > 0 Then
                         arr(0) = ""
                         arr(1) = ""
@@ -1020,17 +1020,17 @@ Partial Public Class InvRepModule
                             arr(0) = ""
                             arr(1) = ""
                             arr(2) = ""
-                            If CDbl(LedAmt(rsmrp.Fields("mainqty").Value, mProductCodeInfo.QtyDecimal)) >= 0 Then
+                            If CDbl(LedAmt(rsmrp.Fields("mainqty").Value, InventorySettings.QtyDecimal)) >= 0 Then
                                 If ReportFilters(11) = "Y" Then
-                                    arr(3) = "MRP:" & rsmrp.Fields("mrp").Value & " " & Space(5) & " " & LedAmt(rsmrp.Fields("mainqty").Value, mProductCodeInfo.QtyDecimal) & " " & Space(5) & " " & Dis_Amount(rsmrp.Fields("v3").Value, 2)
+                                    arr(3) = "MRP:" & rsmrp.Fields("mrp").Value & " " & Space(5) & " " & LedAmt(rsmrp.Fields("mainqty").Value, InventorySettings.QtyDecimal) & " " & Space(5) & " " & Dis_Amount(rsmrp.Fields("v3").Value, 2)
                                 Else
-                                    arr(3) = "MRP:" & rsmrp.Fields("mrp").Value & " " & Space(5) & " " & LedAmt(rsmrp.Fields("mainqty").Value, mProductCodeInfo.QtyDecimal)
+                                    arr(3) = "MRP:" & rsmrp.Fields("mrp").Value & " " & Space(5) & " " & LedAmt(rsmrp.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                                 End If
                             Else
                                 If ReportFilters(11) = "Y" Then
-                                    arr(3) = "MRP:" & rsmrp.Fields("mrp").Value & " " & Space(5) & " " & LedAmt(rsmrp.Fields("mainqty").Value * -1, mProductCodeInfo.QtyDecimal) & " " & Space(5) & " " & Dis_Amount(rsmrp.Fields("v3").Value * -1, 2)
+                                    arr(3) = "MRP:" & rsmrp.Fields("mrp").Value & " " & Space(5) & " " & LedAmt(rsmrp.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal) & " " & Space(5) & " " & Dis_Amount(rsmrp.Fields("v3").Value * -1, 2)
                                 Else
-                                    arr(3) = "MRP:" & rsmrp.Fields("mrp").Value & " " & Space(5) & " " & LedAmt(rsmrp.Fields("mainqty").Value * -1, mProductCodeInfo.QtyDecimal)
+                                    arr(3) = "MRP:" & rsmrp.Fields("mrp").Value & " " & Space(5) & " " & LedAmt(rsmrp.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal)
                                 End If
                             End If
 

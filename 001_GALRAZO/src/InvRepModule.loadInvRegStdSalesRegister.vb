@@ -65,10 +65,10 @@ Partial Public Class InvRepModule
         If ReportFilters.Item(0) = "ONE" Then
 
 
-            qry = qry + " and mastercode1 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(2), eMasterType.Item, 0) & ")"
+            qry = qry + " and mastercode1 in (" & MasterData.MasterName2Code(ReportFilters.Item(2), eMasterType.Item, 0) & ")"
 
             If ReportFilters.Item(3) = "ONE" Then
-                qry = qry + " and vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), eMasterType.Sale_Type, 0) & "))"
+                qry = qry + " and vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterData.MasterName2Code(ReportFilters.Item(4), eMasterType.Sale_Type, 0) & "))"
             End If
 
         ElseIf ReportFilters.Item(0) = "ALL" Then
@@ -76,17 +76,17 @@ Partial Public Class InvRepModule
             qry = qry & " "
 
             If ReportFilters.Item(3) = "ONE" Then
-                qry = qry + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), eMasterType.Sale_Type, 0) & "))"
+                qry = qry + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterData.MasterName2Code(ReportFilters.Item(4), eMasterType.Sale_Type, 0) & "))"
             End If
 
         ElseIf ReportFilters.Item(0) = "GROUP" Then
 
             ' Only master1 rows with mastertype 6 whose parentgrp is among the group codes count
             ' as items of the group.
-            qry = qry + " and mastercode1 in (select code from master1 as m where m.parentgrp in(" & MasterServiceObj.MasterName2Code(ReportFilters.Item(1), eMasterType.ItemGroup, 0) & ") and m.mastertype=6)"
+            qry = qry + " and mastercode1 in (select code from master1 as m where m.parentgrp in(" & MasterData.MasterName2Code(ReportFilters.Item(1), eMasterType.ItemGroup, 0) & ") and m.mastertype=6)"
 
             If ReportFilters.Item(3) = "ONE" Then
-                qry = qry + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), eMasterType.Sale_Type, 0) & "))"
+                qry = qry + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterData.MasterName2Code(ReportFilters.Item(4), eMasterType.Sale_Type, 0) & "))"
             End If
 
         ElseIf ReportFilters.Item(0) = "SELECTED" Then
@@ -94,17 +94,17 @@ Partial Public Class InvRepModule
             qry = qry + " and mastercode1 in (" & AppGlobals.TempSelectedItem & ")"
 
             If ReportFilters.Item(3) = "ONE" Then
-                qry = qry + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), eMasterType.Sale_Type, 0) & "))"
+                qry = qry + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterData.MasterName2Code(ReportFilters.Item(4), eMasterType.Sale_Type, 0) & "))"
             End If
 
 
         ElseIf ReportFilters.Item(0) = "CATEGORY" Then
 
             ' The category code is compared with "=", so the name lookup must yield a single code.
-            qry = qry + " and mastercode1 in (select mastercode from mastercategory where catecode=" & MasterServiceObj.MasterName2Code(ReportFilters.Item(2), eMasterType.Category, 0) & ")"
+            qry = qry + " and mastercode1 in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters.Item(2), eMasterType.Category, 0) & ")"
 
             If ReportFilters.Item(3) = "ONE" Then
-                qry = qry + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), eMasterType.Sale_Type, 0) & "))"
+                qry = qry + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterData.MasterName2Code(ReportFilters.Item(4), eMasterType.Sale_Type, 0) & "))"
             End If
 
         End If
@@ -115,7 +115,7 @@ Partial Public Class InvRepModule
             'No Need to write anything
             qry = qry & ""
         Else
-            qry = qry + " and seriescode = " & MasterServiceObj.MasterSeriesName2Code(ReportFilters.Item(5), VchType.Sales) & "  "
+            qry = qry + " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(5), VchType.Sales) & "  "
         End If
 
 
@@ -238,7 +238,7 @@ Partial Public Class InvRepModule
                 ' For a single series, OptFld n turns on the first n optional fields, with no
                 ' gaps. A value outside 1 to 20, including 0, turns on none, and Item(15) then
                 ' adds no columns.
-                tmpSeriesConfig = VoucherSeriesConfig.LoadVoucherSeriesConfig(MasterServiceObj.MasterSeriesName2Code(ReportFilters.Item(5), VoucherType.Sales), "OptionalWindow", 0)
+                tmpSeriesConfig = VoucherSeriesConfig.LoadVoucherSeriesConfig(MasterData.MasterSeriesName2Code(ReportFilters.Item(5), VoucherType.Sales), "OptionalWindow", 0)
 
                 ' With OptFld = 3, fields one to three are enabled and take their captions from
                 ' udtMasterOptionalFld(0) to (2).
@@ -732,10 +732,10 @@ Partial Public Class InvRepModule
         If ReportFilters.Item(0) = "ONE" Then
 
 
-            TmpqueryString = TmpqueryString + " and mastercode1 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(2), eMasterType.Item, 0) & ")"
+            TmpqueryString = TmpqueryString + " and mastercode1 in (" & MasterData.MasterName2Code(ReportFilters.Item(2), eMasterType.Item, 0) & ")"
 
             If ReportFilters.Item(3) = "ONE" Then
-                TmpqueryString = TmpqueryString + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), eMasterType.Sale_Type, 0) & "))"
+                TmpqueryString = TmpqueryString + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterData.MasterName2Code(ReportFilters.Item(4), eMasterType.Sale_Type, 0) & "))"
             End If
 
         ElseIf ReportFilters.Item(0) = "ALL" Then
@@ -743,15 +743,15 @@ Partial Public Class InvRepModule
             TmpqueryString = TmpqueryString & " "
 
             If ReportFilters.Item(3) = "ONE" Then
-                TmpqueryString = TmpqueryString + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), eMasterType.Sale_Type, 0) & "))"
+                TmpqueryString = TmpqueryString + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterData.MasterName2Code(ReportFilters.Item(4), eMasterType.Sale_Type, 0) & "))"
             End If
 
         ElseIf ReportFilters.Item(0) = "GROUP" Then
 
-            TmpqueryString = TmpqueryString + " and mastercode1 in (select code from master1 as m where m.parentgrp in(" & MasterServiceObj.MasterName2Code(ReportFilters.Item(1), eMasterType.ItemGroup, 0) & ") and m.mastertype=6)"
+            TmpqueryString = TmpqueryString + " and mastercode1 in (select code from master1 as m where m.parentgrp in(" & MasterData.MasterName2Code(ReportFilters.Item(1), eMasterType.ItemGroup, 0) & ") and m.mastertype=6)"
 
             If ReportFilters.Item(3) = "ONE" Then
-                TmpqueryString = TmpqueryString + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), eMasterType.Sale_Type, 0) & "))"
+                TmpqueryString = TmpqueryString + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterData.MasterName2Code(ReportFilters.Item(4), eMasterType.Sale_Type, 0) & "))"
             End If
 
         ElseIf ReportFilters.Item(0) = "SELECTED" Then
@@ -759,16 +759,16 @@ Partial Public Class InvRepModule
             TmpqueryString = TmpqueryString + " and mastercode1 in (" & AppGlobals.TempSelectedItem & ")"
 
             If ReportFilters.Item(3) = "ONE" Then
-                TmpqueryString = TmpqueryString + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), eMasterType.Sale_Type, 0) & "))"
+                TmpqueryString = TmpqueryString + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterData.MasterName2Code(ReportFilters.Item(4), eMasterType.Sale_Type, 0) & "))"
             End If
 
 
         ElseIf ReportFilters.Item(0) = "CATEGORY" Then
 
-            TmpqueryString = TmpqueryString + " and mastercode1 in (select mastercode from mastercategory where catecode=" & MasterServiceObj.MasterName2Code(ReportFilters.Item(2), eMasterType.Category, 0) & ")"
+            TmpqueryString = TmpqueryString + " and mastercode1 in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters.Item(2), eMasterType.Category, 0) & ")"
 
             If ReportFilters.Item(3) = "ONE" Then
-                TmpqueryString = TmpqueryString + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), eMasterType.Sale_Type, 0) & "))"
+                TmpqueryString = TmpqueryString + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterData.MasterName2Code(ReportFilters.Item(4), eMasterType.Sale_Type, 0) & "))"
             End If
 
         End If
@@ -776,7 +776,7 @@ Partial Public Class InvRepModule
         If ReportFilters.Item(5) = "--All Series--" Then
             TmpqueryString = TmpqueryString & ""
         Else
-            TmpqueryString = TmpqueryString + " and seriescode = " & MasterServiceObj.MasterSeriesName2Code(ReportFilters.Item(5), VchType.Sales) & "  "
+            TmpqueryString = TmpqueryString + " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(5), VchType.Sales) & "  "
         End If
 
 
@@ -921,13 +921,13 @@ Partial Public Class InvRepModule
                 TmpArr(ColCnt) = "___"
                 ColCnt = ColCnt + 1
             Else
-                TmpArr(ColCnt) = MasterServiceObj.MasterCode2Name(RS1.Fields("SalePurType").Value)
+                TmpArr(ColCnt) = MasterData.MasterCode2Name(RS1.Fields("SalePurType").Value)
                 ColCnt = ColCnt + 1
             End If
 
             ' Quantities are shown with the sign flipped. A summed qty of -5 is displayed as 5 and
             ' added to the total as 5.
-            TmpArr(ColCnt) = (FormatNumber((RS1.Fields("qty").Value * (-1)), CompDefaultFormat.QtyDecimal))
+            TmpArr(ColCnt) = (FormatNumber((RS1.Fields("qty").Value * (-1)), InventorySettings.QtyDecimal))
 
 
             ' Throw_Total_Footer is indexed by column, so this total lands under the Quantity
@@ -938,7 +938,7 @@ Partial Public Class InvRepModule
                 Throw_Total_Footer(ColCnt) = 0
             End If
 
-            Throw_Total_Footer(ColCnt) = FormatValue(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RS1.Fields("qty").Value * (-1)), CompDefaultFormat.QtyDecimal)
+            Throw_Total_Footer(ColCnt) = FormatValue(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RS1.Fields("qty").Value * (-1)), InventorySettings.QtyDecimal)
 
 
             ColCnt = ColCnt + 1
@@ -954,13 +954,13 @@ Partial Public Class InvRepModule
 
             ' The alternate quantity uses the same sign flip and running total as the main
             ' quantity, in its own column slot.
-            TmpArr(ColCnt) = (FormatNumber((RS1.Fields("Aqty").Value * (-1)), CompDefaultFormat.QtyDecimal))
+            TmpArr(ColCnt) = (FormatNumber((RS1.Fields("Aqty").Value * (-1)), InventorySettings.QtyDecimal))
 
             If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then
                 Throw_Total_Footer(ColCnt) = 0
             End If
 
-            Throw_Total_Footer(ColCnt) = FormatValue(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RS1.Fields("Aqty").Value * (-1)), CompDefaultFormat.QtyDecimal)
+            Throw_Total_Footer(ColCnt) = FormatValue(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RS1.Fields("Aqty").Value * (-1)), InventorySettings.QtyDecimal)
 
             ColCnt = ColCnt + 1
 
@@ -974,13 +974,13 @@ Partial Public Class InvRepModule
             ColCnt = ColCnt + 1
 
             ' The sub quantity works the same way, again in its own column slot.
-            TmpArr(ColCnt) = (FormatNumber((RS1.Fields("Sqty").Value * (-1)), CompDefaultFormat.QtyDecimal))
+            TmpArr(ColCnt) = (FormatNumber((RS1.Fields("Sqty").Value * (-1)), InventorySettings.QtyDecimal))
 
             If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then
                 Throw_Total_Footer(ColCnt) = 0
             End If
 
-            Throw_Total_Footer(ColCnt) = FormatValue(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RS1.Fields("Sqty").Value * (-1)), CompDefaultFormat.QtyDecimal)
+            Throw_Total_Footer(ColCnt) = FormatValue(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RS1.Fields("Sqty").Value * (-1)), InventorySettings.QtyDecimal)
 
             ColCnt = ColCnt + 1
 
@@ -998,14 +998,14 @@ Partial Public Class InvRepModule
                 ' amount of 250 over a summed qty of -4 gives 62.5, which is then shown with the
                 ' price decimals. Both inputs pass through FormatValue first, so the rate is built
                 ' from their formatted values.
-                TmpRate = (FormatValue(RS1.Fields("amt").Value, CompCurrencyFormat.CurrencyDecimalPlace)) / (FormatValue((RS1.Fields("qty").Value * (-1)), CompDefaultFormat.QtyDecimal))
-                TmpArr(ColCnt) = FormatValue(TmpRate, CompDefaultFormat.ItemPriceDecimal)
+                TmpRate = (FormatValue(RS1.Fields("amt").Value, DefaultInfoSettings.CurrencyDecimalPlace)) / (FormatValue((RS1.Fields("qty").Value * (-1)), InventorySettings.QtyDecimal))
+                TmpArr(ColCnt) = FormatValue(TmpRate, InventorySettings.ItemPriceDecimal)
 
                 ColCnt = ColCnt + 1
 
                 ' Unlike the quantities, the amount keeps its sign. Its total uses the currency
                 ' decimals.
-                TmpArr(ColCnt) = FormatValue(RS1.Fields("amt").Value, CompCurrencyFormat.CurrencyDecimalPlace)
+                TmpArr(ColCnt) = FormatValue(RS1.Fields("amt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
 
                 'Total Amount Column
                 If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then
@@ -1013,7 +1013,7 @@ Partial Public Class InvRepModule
 
                 End If
 
-                Throw_Total_Footer(ColCnt) = FormatValue(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RS1.Fields("amt").Value), CompCurrencyFormat.CurrencyDecimalPlace)
+                Throw_Total_Footer(ColCnt) = FormatValue(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(RS1.Fields("amt").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                 ColCnt = ColCnt + 1
             End If
 
@@ -1022,7 +1022,7 @@ Partial Public Class InvRepModule
             If IsOneSelect = True Then
 
                 If Not IsDBNull(RS1.Fields("opf1").Value) Then
-                    TmpArr(ColCnt) = (MasterServiceObj.MasterOptFldCode2Name(RS1.Fields("opf1").Value))
+                    TmpArr(ColCnt) = (MasterData.MasterOptFldCode2Name(RS1.Fields("opf1").Value))
                 End If
                 ColCnt = ColCnt + 1
             End If
@@ -1030,133 +1030,133 @@ Partial Public Class InvRepModule
 
                 If Not IsDBNull(RS1.Fields("opf2").Value) Then
 
-                    TmpArr(ColCnt) = (MasterServiceObj.MasterOptFldCode2Name(RS1.Fields("opf2").Value))
+                    TmpArr(ColCnt) = (MasterData.MasterOptFldCode2Name(RS1.Fields("opf2").Value))
                 End If
                 ColCnt = ColCnt + 1
             End If
             If IsThreeSelect = True Then
 
                 If Not IsDBNull(RS1.Fields("opf3").Value) Then
-                    TmpArr(ColCnt) = (MasterServiceObj.MasterOptFldCode2Name(RS1.Fields("opf3").Value))
+                    TmpArr(ColCnt) = (MasterData.MasterOptFldCode2Name(RS1.Fields("opf3").Value))
                 End If
                 ColCnt = ColCnt + 1
             End If
             If IsFourSelect = True Then
 
                 If Not IsDBNull(RS1.Fields("opf4").Value) Then
-                    TmpArr(ColCnt) = (MasterServiceObj.MasterOptFldCode2Name(RS1.Fields("opf4").Value))
+                    TmpArr(ColCnt) = (MasterData.MasterOptFldCode2Name(RS1.Fields("opf4").Value))
                 End If
                 ColCnt = ColCnt + 1
             End If
             If IsFiveSelect = True Then
 
                 If Not IsDBNull(RS1.Fields("opf5").Value) Then
-                    TmpArr(ColCnt) = (MasterServiceObj.MasterOptFldCode2Name(RS1.Fields("opf5").Value))
+                    TmpArr(ColCnt) = (MasterData.MasterOptFldCode2Name(RS1.Fields("opf5").Value))
                 End If
                 ColCnt = ColCnt + 1
             End If
             If IsSixSelect = True Then
 
                 If Not IsDBNull(RS1.Fields("opf6").Value) Then
-                    TmpArr(ColCnt) = (MasterServiceObj.MasterOptFldCode2Name(RS1.Fields("opf6").Value))
+                    TmpArr(ColCnt) = (MasterData.MasterOptFldCode2Name(RS1.Fields("opf6").Value))
                 End If
                 ColCnt = ColCnt + 1
             End If
             If IsSevenSelect = True Then
 
                 If Not IsDBNull(RS1.Fields("opf7").Value) Then
-                    TmpArr(ColCnt) = (MasterServiceObj.MasterOptFldCode2Name(RS1.Fields("opf7").Value))
+                    TmpArr(ColCnt) = (MasterData.MasterOptFldCode2Name(RS1.Fields("opf7").Value))
                 End If
                 ColCnt = ColCnt + 1
             End If
             If IsEightSelect = True Then
 
                 If Not IsDBNull(RS1.Fields("opf8").Value) Then
-                    TmpArr(ColCnt) = (MasterServiceObj.MasterOptFldCode2Name(RS1.Fields("opf8").Value))
+                    TmpArr(ColCnt) = (MasterData.MasterOptFldCode2Name(RS1.Fields("opf8").Value))
                 End If
                 ColCnt = ColCnt + 1
             End If
             If IsNineSelect = True Then
 
                 If Not IsDBNull(RS1.Fields("opf9").Value) Then
-                    TmpArr(ColCnt) = (MasterServiceObj.MasterOptFldCode2Name(RS1.Fields("opf9").Value))
+                    TmpArr(ColCnt) = (MasterData.MasterOptFldCode2Name(RS1.Fields("opf9").Value))
                 End If
                 ColCnt = ColCnt + 1
             End If
             If IsTenSelect = True Then
 
                 If Not IsDBNull(RS1.Fields("opf10").Value) Then
-                    TmpArr(ColCnt) = (MasterServiceObj.MasterOptFldCode2Name(RS1.Fields("opf10").Value))
+                    TmpArr(ColCnt) = (MasterData.MasterOptFldCode2Name(RS1.Fields("opf10").Value))
                 End If
                 ColCnt = ColCnt + 1
             End If
             If IsElevenSelect = True Then
 
                 If Not IsDBNull(RS1.Fields("opf11").Value) Then
-                    TmpArr(ColCnt) = (MasterServiceObj.MasterOptFldCode2Name(RS1.Fields("opf11").Value))
+                    TmpArr(ColCnt) = (MasterData.MasterOptFldCode2Name(RS1.Fields("opf11").Value))
                 End If
                 ColCnt = ColCnt + 1
             End If
             If IsTwelveSelect = True Then
 
                 If Not IsDBNull(RS1.Fields("opf12").Value) Then
-                    TmpArr(ColCnt) = (MasterServiceObj.MasterOptFldCode2Name(RS1.Fields("opf12").Value))
+                    TmpArr(ColCnt) = (MasterData.MasterOptFldCode2Name(RS1.Fields("opf12").Value))
                 End If
                 ColCnt = ColCnt + 1
             End If
             If IsThirteenSelect = True Then
 
                 If Not IsDBNull(RS1.Fields("opf13").Value) Then
-                    TmpArr(ColCnt) = (MasterServiceObj.MasterOptFldCode2Name(RS1.Fields("opf13").Value))
+                    TmpArr(ColCnt) = (MasterData.MasterOptFldCode2Name(RS1.Fields("opf13").Value))
                 End If
                 ColCnt = ColCnt + 1
             End If
             If IsFourteenSelect = True Then
 
                 If Not IsDBNull(RS1.Fields("opf14").Value) Then
-                    TmpArr(ColCnt) = (MasterServiceObj.MasterOptFldCode2Name(RS1.Fields("opf14").Value))
+                    TmpArr(ColCnt) = (MasterData.MasterOptFldCode2Name(RS1.Fields("opf14").Value))
                 End If
                 ColCnt = ColCnt + 1
             End If
             If IsFifteenSelect = True Then
 
                 If Not IsDBNull(RS1.Fields("opf15").Value) Then
-                    TmpArr(ColCnt) = (MasterServiceObj.MasterOptFldCode2Name(RS1.Fields("opf15").Value))
+                    TmpArr(ColCnt) = (MasterData.MasterOptFldCode2Name(RS1.Fields("opf15").Value))
                 End If
                 ColCnt = ColCnt + 1
             End If
             If IsSixteenSelect = True Then
 
                 If Not IsDBNull(RS1.Fields("opf16").Value) Then
-                    TmpArr(ColCnt) = (MasterServiceObj.MasterOptFldCode2Name(RS1.Fields("opf16").Value))
+                    TmpArr(ColCnt) = (MasterData.MasterOptFldCode2Name(RS1.Fields("opf16").Value))
                 End If
                 ColCnt = ColCnt + 1
             End If
             If IsSeventeenSelect = True Then
 
                 If Not IsDBNull(RS1.Fields("opf17").Value) Then
-                    TmpArr(ColCnt) = (MasterServiceObj.MasterOptFldCode2Name(RS1.Fields("opf17").Value))
+                    TmpArr(ColCnt) = (MasterData.MasterOptFldCode2Name(RS1.Fields("opf17").Value))
                 End If
                 ColCnt = ColCnt + 1
             End If
             If IsEighteenSelect = True Then
 
                 If Not IsDBNull(RS1.Fields("opf18").Value) Then
-                    TmpArr(ColCnt) = (MasterServiceObj.MasterOptFldCode2Name(RS1.Fields("opf18").Value))
+                    TmpArr(ColCnt) = (MasterData.MasterOptFldCode2Name(RS1.Fields("opf18").Value))
                 End If
                 ColCnt = ColCnt + 1
             End If
             If IsNineteenSelect = True Then
 
                 If Not IsDBNull(RS1.Fields("opf19").Value) Then
-                    TmpArr(ColCnt) = (MasterServiceObj.MasterOptFldCode2Name(RS1.Fields("opf19").Value))
+                    TmpArr(ColCnt) = (MasterData.MasterOptFldCode2Name(RS1.Fields("opf19").Value))
                 End If
                 ColCnt = ColCnt + 1
             End If
             If IsTwentySelect = True Then
 
                 If Not IsDBNull(RS1.Fields("opf20").Value) Then
-                    TmpArr(ColCnt) = (MasterServiceObj.MasterOptFldCode2Name(RS1.Fields("opf20").Value))
+                    TmpArr(ColCnt) = (MasterData.MasterOptFldCode2Name(RS1.Fields("opf20").Value))
                 End If
                 ColCnt = ColCnt + 1
             End If
@@ -1285,18 +1285,18 @@ Partial Public Class InvRepModule
                                 ' Parts are joined by a space, five spaces and another space.
                                 ' Serial A100 with quantity 3 therefore reads A100, seven spaces,
                                 ' then 3.
-                                TmpArr(ColCnt) = RS2.Fields("serialno").Value & " " & Space(5) & " " & FormatValue(RS2.Fields("mainqty").Value, CompDefaultFormat.QtyDecimal) & " " & Space(5) & " " & FormatValue(RS2.Fields("v3").Value, CompDefaultFormat.QtyDecimal)
+                                TmpArr(ColCnt) = RS2.Fields("serialno").Value & " " & Space(5) & " " & FormatValue(RS2.Fields("mainqty").Value, InventorySettings.QtyDecimal) & " " & Space(5) & " " & FormatValue(RS2.Fields("v3").Value, InventorySettings.QtyDecimal)
                             Else
-                                TmpArr(ColCnt) = RS2.Fields("serialno").Value & " " & Space(5) & " " & FormatValue(RS2.Fields("mainqty").Value, CompDefaultFormat.QtyDecimal)
+                                TmpArr(ColCnt) = RS2.Fields("serialno").Value & " " & Space(5) & " " & FormatValue(RS2.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                             End If
 
                         Else
                             If ReportFilters.Item(10) = "Y" Then
 
-                                TmpArr(ColCnt) = RS2.Fields("serialno").Value & " " & Space(5) & " " & FormatValue((RS2.Fields("mainqty").Value * (-1)), CompDefaultFormat.QtyDecimal) & " " & Space(5) & " " & FormatValue(RS2.Fields("v3").Value, CompDefaultFormat.QtyDecimal)
+                                TmpArr(ColCnt) = RS2.Fields("serialno").Value & " " & Space(5) & " " & FormatValue((RS2.Fields("mainqty").Value * (-1)), InventorySettings.QtyDecimal) & " " & Space(5) & " " & FormatValue(RS2.Fields("v3").Value, InventorySettings.QtyDecimal)
 
                             Else
-                                TmpArr(ColCnt) = RS2.Fields("serialno").Value & " " & Space(5) & " " & FormatValue((RS2.Fields("mainqty").Value * (-1)), CompDefaultFormat.QtyDecimal)
+                                TmpArr(ColCnt) = RS2.Fields("serialno").Value & " " & Space(5) & " " & FormatValue((RS2.Fields("mainqty").Value * (-1)), InventorySettings.QtyDecimal)
 
                             End If
                         End If
@@ -1428,22 +1428,22 @@ Partial Public Class InvRepModule
                         ' The sign test runs on the rounded text, so a tiny negative that rounds
                         ' to zero takes the first branch. Batch and MRP rows print v3 with two
                         ' decimals, not the quantity decimals.
-                        If CDbl(FormatNumber(RS2.Fields("mainqty").Value, CompDefaultFormat.QtyDecimal)) >= 0 Then
+                        If CDbl(FormatNumber(RS2.Fields("mainqty").Value, InventorySettings.QtyDecimal)) >= 0 Then
 
                             If ReportFilters.Item(10) = "Y" Then
-                                TmpArr(ColCnt) = RS2.Fields("batchno").Value & " " & Space(5) & " " & (FormatNumber(RS2.Fields("mainqty").Value, CompDefaultFormat.QtyDecimal)) & " " & Space(5) & " " & FormatValue(RS2.Fields("v3").Value, 2)
+                                TmpArr(ColCnt) = RS2.Fields("batchno").Value & " " & Space(5) & " " & (FormatNumber(RS2.Fields("mainqty").Value, InventorySettings.QtyDecimal)) & " " & Space(5) & " " & FormatValue(RS2.Fields("v3").Value, 2)
                             Else
-                                TmpArr(ColCnt) = RS2.Fields("batchno").Value & " " & Space(5) & " " & FormatNumber(RS2.Fields("mainqty").Value, CompDefaultFormat.QtyDecimal)
+                                TmpArr(ColCnt) = RS2.Fields("batchno").Value & " " & Space(5) & " " & FormatNumber(RS2.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                             End If
 
                         Else
 
                             If ReportFilters.Item(10) = "Y" Then
 
-                                TmpArr(ColCnt) = RS2.Fields("batchno").Value & " " & Space(5) & " " & (FormatNumber((RS2.Fields("mainqty").Value * (-1)), CompDefaultFormat.QtyDecimal)) & " " & Space(5) & " " & FormatValue(RS2.Fields("v3").Value, 2)
+                                TmpArr(ColCnt) = RS2.Fields("batchno").Value & " " & Space(5) & " " & (FormatNumber((RS2.Fields("mainqty").Value * (-1)), InventorySettings.QtyDecimal)) & " " & Space(5) & " " & FormatValue(RS2.Fields("v3").Value, 2)
 
                             Else
-                                TmpArr(ColCnt) = RS2.Fields("batchno").Value & " " & Space(5) & " " & (FormatNumber((RS2.Fields("mainqty").Value * (-1)), CompDefaultFormat.QtyDecimal))
+                                TmpArr(ColCnt) = RS2.Fields("batchno").Value & " " & Space(5) & " " & (FormatNumber((RS2.Fields("mainqty").Value * (-1)), InventorySettings.QtyDecimal))
 
                             End If
 
@@ -1495,7 +1495,7 @@ Partial Public Class InvRepModule
                 Dim qry3 As String = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(-1)"
                 ' A group whose ParameterConfigType is 0 uses the parameterconfig rows with
                 ' itemgrpcode -1. Any other value uses the rows for the item's parent group.
-                If MasterItemGrp.LoadItemGrpMaster(MasterServiceObj.MasterCode2ParGrpCode(RS1.Fields("mastercode1").Value)).ParameterConfigType = 0 Then
+                If MasterItemGrp.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(RS1.Fields("mastercode1").Value)).ParameterConfigType = 0 Then
                     qry3 = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(-1)"
                 Else
                     qry3 = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & RS1.Fields("mastercode1").Value & ")"
@@ -1608,85 +1608,85 @@ Partial Public Class InvRepModule
                             ' With two parameters and a quantity of -2, the row reads P1(label) :
                             ' name , P2(label) : name , Qty : 2 followed by the unit in brackets.
                             ' As elsewhere, the quantity appears without its sign.
-                            If CDbl(FormatNumber(RS5.Fields("mainqty").Value, CompDefaultFormat.QtyDecimal)) >= 0 Then
+                            If CDbl(FormatNumber(RS5.Fields("mainqty").Value, InventorySettings.QtyDecimal)) >= 0 Then
 
                                 If tmpNoOfParameter = 1 Then
 
-                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , Qty : " & FormatNumber(RS5.Fields("mainqty").Value, CompDefaultFormat.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
+                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , Qty : " & FormatNumber(RS5.Fields("mainqty").Value, InventorySettings.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
 
                                 ElseIf tmpNoOfParameter = 2 Then
 
-                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , Qty : " & FormatNumber(RS5.Fields("mainqty").Value, CompDefaultFormat.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
+                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , Qty : " & FormatNumber(RS5.Fields("mainqty").Value, InventorySettings.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
                                 ElseIf tmpNoOfParameter = 3 Then
 
-                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , P3(" & RS3.Fields("p3").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para3").Value) & " , Qty : " & FormatNumber(RS5.Fields("mainqty").Value, CompDefaultFormat.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
+                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , P3(" & RS3.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para3").Value) & " , Qty : " & FormatNumber(RS5.Fields("mainqty").Value, InventorySettings.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
                                 ElseIf tmpNoOfParameter = 4 Then
 
-                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , P3(" & RS3.Fields("p3").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para3").Value) & " , P4(" & RS3.Fields("p4").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para4").Value) & " , Qty : " & FormatNumber(RS5.Fields("mainqty").Value, CompDefaultFormat.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
+                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , P3(" & RS3.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para3").Value) & " , P4(" & RS3.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para4").Value) & " , Qty : " & FormatNumber(RS5.Fields("mainqty").Value, InventorySettings.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
                                 ElseIf tmpNoOfParameter = 5 Then
 
-                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , P3(" & RS3.Fields("p3").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para3").Value) & " , P4(" & RS3.Fields("p4").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para4").Value) & " , P5(" & RS3.Fields("p5").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para5").Value) & " , Qty : " & FormatNumber(RS5.Fields("mainqty").Value, CompDefaultFormat.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
+                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , P3(" & RS3.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para3").Value) & " , P4(" & RS3.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para4").Value) & " , P5(" & RS3.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para5").Value) & " , Qty : " & FormatNumber(RS5.Fields("mainqty").Value, InventorySettings.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
                                 ElseIf tmpNoOfParameter = 6 Then
 
-                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , P3(" & RS3.Fields("p3").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para3").Value) & " , P4(" & RS3.Fields("p4").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para4").Value) & " , P5(" & RS3.Fields("p5").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para5").Value) & " , P6(" & RS3.Fields("p6").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para6").Value) & " , Qty : " & FormatNumber(RS5.Fields("mainqty").Value, CompDefaultFormat.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
+                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , P3(" & RS3.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para3").Value) & " , P4(" & RS3.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para4").Value) & " , P5(" & RS3.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para5").Value) & " , P6(" & RS3.Fields("p6").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para6").Value) & " , Qty : " & FormatNumber(RS5.Fields("mainqty").Value, InventorySettings.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
                                 ElseIf tmpNoOfParameter = 7 Then
 
-                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , P3(" & RS3.Fields("p3").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para3").Value) & " , P4(" & RS3.Fields("p4").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para4").Value) & " , P5(" & RS3.Fields("p5").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para5").Value) & " , P6(" & RS3.Fields("p6").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para6").Value) & " , P7(" & RS3.Fields("p7").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para7").Value) & " , Qty : " & FormatNumber(RS5.Fields("mainqty").Value, CompDefaultFormat.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
+                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , P3(" & RS3.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para3").Value) & " , P4(" & RS3.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para4").Value) & " , P5(" & RS3.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para5").Value) & " , P6(" & RS3.Fields("p6").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para6").Value) & " , P7(" & RS3.Fields("p7").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para7").Value) & " , Qty : " & FormatNumber(RS5.Fields("mainqty").Value, InventorySettings.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
                                 ElseIf tmpNoOfParameter = 8 Then
 
-                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , P3(" & RS3.Fields("p3").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para3").Value) & " , P4(" & RS3.Fields("p4").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para4").Value) & " , P5(" & RS3.Fields("p5").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para5").Value) & " , P6(" & RS3.Fields("p6").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para6").Value) & " , P7(" & RS3.Fields("p7").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para7").Value) & " , P8(" & RS3.Fields("p8").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para8").Value) & " , Qty : " & FormatNumber(RS5.Fields("mainqty").Value, CompDefaultFormat.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
+                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , P3(" & RS3.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para3").Value) & " , P4(" & RS3.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para4").Value) & " , P5(" & RS3.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para5").Value) & " , P6(" & RS3.Fields("p6").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para6").Value) & " , P7(" & RS3.Fields("p7").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para7").Value) & " , P8(" & RS3.Fields("p8").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para8").Value) & " , Qty : " & FormatNumber(RS5.Fields("mainqty").Value, InventorySettings.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
                                 ElseIf tmpNoOfParameter = 9 Then
 
-                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , P3(" & RS3.Fields("p3").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para3").Value) & " , P4(" & RS3.Fields("p4").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para4").Value) & " , P5(" & RS3.Fields("p5").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para5").Value) & " , P6(" & RS3.Fields("p6").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para6").Value) & " , P7(" & RS3.Fields("p7").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para7").Value) & " , P8(" & RS3.Fields("p8").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para8").Value) & " , P9(" & RS3.Fields("p9").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para9").Value) & " , Qty : " & FormatNumber(RS5.Fields("mainqty").Value, CompDefaultFormat.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
+                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , P3(" & RS3.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para3").Value) & " , P4(" & RS3.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para4").Value) & " , P5(" & RS3.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para5").Value) & " , P6(" & RS3.Fields("p6").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para6").Value) & " , P7(" & RS3.Fields("p7").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para7").Value) & " , P8(" & RS3.Fields("p8").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para8").Value) & " , P9(" & RS3.Fields("p9").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para9").Value) & " , Qty : " & FormatNumber(RS5.Fields("mainqty").Value, InventorySettings.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
                                 ElseIf tmpNoOfParameter = 10 Then
 
-                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , P3(" & RS3.Fields("p3").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para3").Value) & " , P4(" & RS3.Fields("p4").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para4").Value) & " , P5(" & RS3.Fields("p5").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para5").Value) & " , P6(" & RS3.Fields("p6").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para6").Value) & " , P7(" & RS3.Fields("p7").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para7").Value) & " , P8(" & RS3.Fields("p8").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para8").Value) & " , P9(" & RS3.Fields("p9").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para9").Value) & " , P10(" & RS3.Fields("p10").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para10").Value) & " , Qty : " & FormatNumber(RS5.Fields("mainqty").Value, CompDefaultFormat.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
+                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , P3(" & RS3.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para3").Value) & " , P4(" & RS3.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para4").Value) & " , P5(" & RS3.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para5").Value) & " , P6(" & RS3.Fields("p6").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para6").Value) & " , P7(" & RS3.Fields("p7").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para7").Value) & " , P8(" & RS3.Fields("p8").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para8").Value) & " , P9(" & RS3.Fields("p9").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para9").Value) & " , P10(" & RS3.Fields("p10").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para10").Value) & " , Qty : " & FormatNumber(RS5.Fields("mainqty").Value, InventorySettings.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
                                 ElseIf tmpNoOfParameter = 11 Then
 
-                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , P3(" & RS3.Fields("p3").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para3").Value) & " , P4(" & RS3.Fields("p4").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para4").Value) & " , P5(" & RS3.Fields("p5").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para5").Value) & " , P6(" & RS3.Fields("p6").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para6").Value) & " , P7(" & RS3.Fields("p7").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para7").Value) & " , P8(" & RS3.Fields("p8").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para8").Value) & " , P9(" & RS3.Fields("p9").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para9").Value) & " , P10(" & RS3.Fields("p10").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para10").Value) & " , P11(" & RS3.Fields("p11").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para11").Value) & " , Qty : " & FormatNumber(RS5.Fields("mainqty").Value, CompDefaultFormat.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
+                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , P3(" & RS3.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para3").Value) & " , P4(" & RS3.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para4").Value) & " , P5(" & RS3.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para5").Value) & " , P6(" & RS3.Fields("p6").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para6").Value) & " , P7(" & RS3.Fields("p7").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para7").Value) & " , P8(" & RS3.Fields("p8").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para8").Value) & " , P9(" & RS3.Fields("p9").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para9").Value) & " , P10(" & RS3.Fields("p10").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para10").Value) & " , P11(" & RS3.Fields("p11").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para11").Value) & " , Qty : " & FormatNumber(RS5.Fields("mainqty").Value, InventorySettings.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
                                 ElseIf tmpNoOfParameter = 12 Then
 
-                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , P3(" & RS3.Fields("p3").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para3").Value) & " , P4(" & RS3.Fields("p4").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para4").Value) & " , P5(" & RS3.Fields("p5").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para5").Value) & " , P6(" & RS3.Fields("p6").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para6").Value) & " , P7(" & RS3.Fields("p7").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para7").Value) & " , P8(" & RS3.Fields("p8").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para8").Value) & " , P9(" & RS3.Fields("p9").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para9").Value) & " , P10(" & RS3.Fields("p10").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para10").Value) & " , P11(" & RS3.Fields("p11").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para11").Value) & " , P12(" & RS3.Fields("p12").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para12").Value) & " , Qty : " & FormatNumber(RS5.Fields("mainqty").Value, CompDefaultFormat.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
+                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , P3(" & RS3.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para3").Value) & " , P4(" & RS3.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para4").Value) & " , P5(" & RS3.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para5").Value) & " , P6(" & RS3.Fields("p6").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para6").Value) & " , P7(" & RS3.Fields("p7").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para7").Value) & " , P8(" & RS3.Fields("p8").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para8").Value) & " , P9(" & RS3.Fields("p9").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para9").Value) & " , P10(" & RS3.Fields("p10").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para10").Value) & " , P11(" & RS3.Fields("p11").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para11").Value) & " , P12(" & RS3.Fields("p12").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para12").Value) & " , Qty : " & FormatNumber(RS5.Fields("mainqty").Value, InventorySettings.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
                                 End If
                             Else
 
                                 If tmpNoOfParameter = 1 Then
 
-                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , Qty : " & FormatNumber((RS5.Fields("mainqty").Value * (-1)), CompDefaultFormat.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
+                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , Qty : " & FormatNumber((RS5.Fields("mainqty").Value * (-1)), InventorySettings.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
 
                                 ElseIf tmpNoOfParameter = 2 Then
 
-                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , Qty : " & FormatNumber((RS5.Fields("mainqty").Value * (-1)), CompDefaultFormat.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
+                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , Qty : " & FormatNumber((RS5.Fields("mainqty").Value * (-1)), InventorySettings.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
                                 ElseIf tmpNoOfParameter = 3 Then
 
-                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , P3(" & RS3.Fields("p3").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para3").Value) & " , Qty : " & FormatNumber((RS5.Fields("mainqty").Value * (-1)), CompDefaultFormat.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
+                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , P3(" & RS3.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para3").Value) & " , Qty : " & FormatNumber((RS5.Fields("mainqty").Value * (-1)), InventorySettings.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
                                 ElseIf tmpNoOfParameter = 4 Then
 
-                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , P3(" & RS3.Fields("p3").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para3").Value) & " , P4(" & RS3.Fields("p4").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para4").Value) & " , Qty : " & FormatNumber((RS5.Fields("mainqty").Value * (-1)), CompDefaultFormat.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
+                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , P3(" & RS3.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para3").Value) & " , P4(" & RS3.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para4").Value) & " , Qty : " & FormatNumber((RS5.Fields("mainqty").Value * (-1)), InventorySettings.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
                                 ElseIf tmpNoOfParameter = 5 Then
 
-                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , P3(" & RS3.Fields("p3").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para3").Value) & " , P4(" & RS3.Fields("p4").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para4").Value) & " , P5(" & RS3.Fields("p5").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para5").Value) & " , Qty : " & FormatNumber((RS5.Fields("mainqty").Value * (-1)), CompDefaultFormat.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
+                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , P3(" & RS3.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para3").Value) & " , P4(" & RS3.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para4").Value) & " , P5(" & RS3.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para5").Value) & " , Qty : " & FormatNumber((RS5.Fields("mainqty").Value * (-1)), InventorySettings.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
                                 ElseIf tmpNoOfParameter = 6 Then
 
-                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , P3(" & RS3.Fields("p3").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para3").Value) & " , P4(" & RS3.Fields("p4").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para4").Value) & " , P5(" & RS3.Fields("p5").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para5").Value) & " , P6(" & RS3.Fields("p6").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para6").Value) & " , Qty : " & FormatNumber((RS5.Fields("mainqty").Value * (-1)), CompDefaultFormat.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
+                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , P3(" & RS3.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para3").Value) & " , P4(" & RS3.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para4").Value) & " , P5(" & RS3.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para5").Value) & " , P6(" & RS3.Fields("p6").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para6").Value) & " , Qty : " & FormatNumber((RS5.Fields("mainqty").Value * (-1)), InventorySettings.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
                                 ElseIf tmpNoOfParameter = 7 Then
 
-                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , P3(" & RS3.Fields("p3").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para3").Value) & " , P4(" & RS3.Fields("p4").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para4").Value) & " , P5(" & RS3.Fields("p5").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para5").Value) & " , P6(" & RS3.Fields("p6").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para6").Value) & " , P7(" & RS3.Fields("p7").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para7").Value) & " , Qty : " & FormatNumber((RS5.Fields("mainqty").Value * (-1)), CompDefaultFormat.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
+                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , P3(" & RS3.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para3").Value) & " , P4(" & RS3.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para4").Value) & " , P5(" & RS3.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para5").Value) & " , P6(" & RS3.Fields("p6").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para6").Value) & " , P7(" & RS3.Fields("p7").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para7").Value) & " , Qty : " & FormatNumber((RS5.Fields("mainqty").Value * (-1)), InventorySettings.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
                                 ElseIf tmpNoOfParameter = 8 Then
 
-                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , P3(" & RS3.Fields("p3").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para3").Value) & " , P4(" & RS3.Fields("p4").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para4").Value) & " , P5(" & RS3.Fields("p5").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para5").Value) & " , P6(" & RS3.Fields("p6").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para6").Value) & " , P7(" & RS3.Fields("p7").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para7").Value) & " , P8(" & RS3.Fields("p8").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para8").Value) & " , Qty : " & FormatNumber((RS5.Fields("mainqty").Value * (-1)), CompDefaultFormat.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
+                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , P3(" & RS3.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para3").Value) & " , P4(" & RS3.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para4").Value) & " , P5(" & RS3.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para5").Value) & " , P6(" & RS3.Fields("p6").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para6").Value) & " , P7(" & RS3.Fields("p7").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para7").Value) & " , P8(" & RS3.Fields("p8").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para8").Value) & " , Qty : " & FormatNumber((RS5.Fields("mainqty").Value * (-1)), InventorySettings.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
                                 ElseIf tmpNoOfParameter = 9 Then
 
-                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , P3(" & RS3.Fields("p3").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para3").Value) & " , P4(" & RS3.Fields("p4").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para4").Value) & " , P5(" & RS3.Fields("p5").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para5").Value) & " , P6(" & RS3.Fields("p6").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para6").Value) & " , P7(" & RS3.Fields("p7").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para7").Value) & " , P8(" & RS3.Fields("p8").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para8").Value) & " , P9(" & RS3.Fields("p9").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para9").Value) & " , Qty : " & FormatNumber((RS5.Fields("mainqty").Value * (-1)), CompDefaultFormat.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
+                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , P3(" & RS3.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para3").Value) & " , P4(" & RS3.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para4").Value) & " , P5(" & RS3.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para5").Value) & " , P6(" & RS3.Fields("p6").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para6").Value) & " , P7(" & RS3.Fields("p7").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para7").Value) & " , P8(" & RS3.Fields("p8").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para8").Value) & " , P9(" & RS3.Fields("p9").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para9").Value) & " , Qty : " & FormatNumber((RS5.Fields("mainqty").Value * (-1)), InventorySettings.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
                                 ElseIf tmpNoOfParameter = 10 Then
 
-                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , P3(" & RS3.Fields("p3").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para3").Value) & " , P4(" & RS3.Fields("p4").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para4").Value) & " , P5(" & RS3.Fields("p5").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para5").Value) & " , P6(" & RS3.Fields("p6").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para6").Value) & " , P7(" & RS3.Fields("p7").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para7").Value) & " , P8(" & RS3.Fields("p8").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para8").Value) & " , P9(" & RS3.Fields("p9").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para9").Value) & " , P10(" & RS3.Fields("p10").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para10").Value) & " , Qty : " & FormatNumber((RS5.Fields("mainqty").Value * (-1)), CompDefaultFormat.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
+                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , P3(" & RS3.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para3").Value) & " , P4(" & RS3.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para4").Value) & " , P5(" & RS3.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para5").Value) & " , P6(" & RS3.Fields("p6").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para6").Value) & " , P7(" & RS3.Fields("p7").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para7").Value) & " , P8(" & RS3.Fields("p8").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para8").Value) & " , P9(" & RS3.Fields("p9").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para9").Value) & " , P10(" & RS3.Fields("p10").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para10").Value) & " , Qty : " & FormatNumber((RS5.Fields("mainqty").Value * (-1)), InventorySettings.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
                                 ElseIf tmpNoOfParameter = 11 Then
 
-                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , P3(" & RS3.Fields("p3").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para3").Value) & " , P4(" & RS3.Fields("p4").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para4").Value) & " , P5(" & RS3.Fields("p5").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para5").Value) & " , P6(" & RS3.Fields("p6").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para6").Value) & " , P7(" & RS3.Fields("p7").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para7").Value) & " , P8(" & RS3.Fields("p8").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para8").Value) & " , P9(" & RS3.Fields("p9").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para9").Value) & " , P10(" & RS3.Fields("p10").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para10").Value) & " , P11(" & RS3.Fields("p11").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para11").Value) & " , Qty : " & FormatNumber((RS5.Fields("mainqty").Value * (-1)), CompDefaultFormat.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
+                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , P3(" & RS3.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para3").Value) & " , P4(" & RS3.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para4").Value) & " , P5(" & RS3.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para5").Value) & " , P6(" & RS3.Fields("p6").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para6").Value) & " , P7(" & RS3.Fields("p7").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para7").Value) & " , P8(" & RS3.Fields("p8").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para8").Value) & " , P9(" & RS3.Fields("p9").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para9").Value) & " , P10(" & RS3.Fields("p10").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para10").Value) & " , P11(" & RS3.Fields("p11").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para11").Value) & " , Qty : " & FormatNumber((RS5.Fields("mainqty").Value * (-1)), InventorySettings.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
                                 ElseIf tmpNoOfParameter = 12 Then
 
-                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , P3(" & RS3.Fields("p3").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para3").Value) & " , P4(" & RS3.Fields("p4").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para4").Value) & " , P5(" & RS3.Fields("p5").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para5").Value) & " , P6(" & RS3.Fields("p6").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para6").Value) & " , P7(" & RS3.Fields("p7").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para7").Value) & " , P8(" & RS3.Fields("p8").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para8").Value) & " , P9(" & RS3.Fields("p9").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para9").Value) & " , P10(" & RS3.Fields("p10").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para10").Value) & " , P11(" & RS3.Fields("p11").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para11").Value) & " , P12(" & RS3.Fields("p12").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(RS5.Fields("para12").Value) & " , Qty : " & FormatNumber((RS5.Fields("mainqty").Value * (-1)), CompDefaultFormat.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
+                                    TmpArr(ColCnt) = "P1(" & RS3.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para1").Value) & " , P2(" & RS3.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para2").Value) & " , P3(" & RS3.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para3").Value) & " , P4(" & RS3.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para4").Value) & " , P5(" & RS3.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para5").Value) & " , P6(" & RS3.Fields("p6").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para6").Value) & " , P7(" & RS3.Fields("p7").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para7").Value) & " , P8(" & RS3.Fields("p8").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para8").Value) & " , P9(" & RS3.Fields("p9").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para9").Value) & " , P10(" & RS3.Fields("p10").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para10").Value) & " , P11(" & RS3.Fields("p11").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para11").Value) & " , P12(" & RS3.Fields("p12").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RS5.Fields("para12").Value) & " , Qty : " & FormatNumber((RS5.Fields("mainqty").Value * (-1)), InventorySettings.QtyDecimal) & "(" & RS5.Fields("munit").Value & ")"
                                 End If
                             End If
 
@@ -1818,24 +1818,24 @@ Partial Public Class InvRepModule
                             ColCnt = ColCnt + 1
                         End If
 
-                        If CDbl(FormatNumber(RS2.Fields("mainqty").Value, CompDefaultFormat.QtyDecimal)) >= 0 Then
+                        If CDbl(FormatNumber(RS2.Fields("mainqty").Value, InventorySettings.QtyDecimal)) >= 0 Then
 
                             If ReportFilters.Item(10) = "Y" Then
                                 ' Shows "MRP:" and the mrp value, then the unsigned quantity, then
                                 ' v3 at two decimals when price columns are on.
-                                TmpArr(ColCnt) = "MRP:" & RS2.Fields("mrp").Value & " " & Space(5) & " " & FormatNumber(RS2.Fields("mainqty").Value, CompDefaultFormat.QtyDecimal) & " " & Space(5) & " " & FormatValue(RS2.Fields("v3").Value, 2)
+                                TmpArr(ColCnt) = "MRP:" & RS2.Fields("mrp").Value & " " & Space(5) & " " & FormatNumber(RS2.Fields("mainqty").Value, InventorySettings.QtyDecimal) & " " & Space(5) & " " & FormatValue(RS2.Fields("v3").Value, 2)
                             Else
-                                TmpArr(ColCnt) = "MRP:" & RS2.Fields("mrp").Value & " " & Space(5) & " " & FormatNumber(RS2.Fields("mainqty").Value, CompDefaultFormat.QtyDecimal)
+                                TmpArr(ColCnt) = "MRP:" & RS2.Fields("mrp").Value & " " & Space(5) & " " & FormatNumber(RS2.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                             End If
 
                         Else
 
                             If ReportFilters.Item(10) = "Y" Then
 
-                                TmpArr(ColCnt) = "MRP:" & RS2.Fields("mrp").Value & " " & Space(5) & " " & FormatNumber((RS2.Fields("mainqty").Value * (-1)), CompDefaultFormat.QtyDecimal) & " " & Space(5) & " " & FormatValue(RS2.Fields("v3").Value, 2)
+                                TmpArr(ColCnt) = "MRP:" & RS2.Fields("mrp").Value & " " & Space(5) & " " & FormatNumber((RS2.Fields("mainqty").Value * (-1)), InventorySettings.QtyDecimal) & " " & Space(5) & " " & FormatValue(RS2.Fields("v3").Value, 2)
 
                             Else
-                                TmpArr(ColCnt) = "MRP:" & RS2.Fields("mrp").Value & " " & Space(5) & " " & FormatNumber((RS2.Fields("mainqty").Value * (-1)), CompDefaultFormat.QtyDecimal)
+                                TmpArr(ColCnt) = "MRP:" & RS2.Fields("mrp").Value & " " & Space(5) & " " & FormatNumber((RS2.Fields("mainqty").Value * (-1)), InventorySettings.QtyDecimal)
 
                             End If
 

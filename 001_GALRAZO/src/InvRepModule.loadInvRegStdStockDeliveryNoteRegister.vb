@@ -77,10 +77,10 @@ Partial Public Class InvRepModule
         Dim ShowingMainUnit As Boolean = False
         If ReportFilters.Item(19) = "All" Then
             ShowingMainUnit = True
-            If AppGlobals.Settings.AltUnit = True Then
+            If AppGlobals.InventorySettings.AltUnit = True Then
                 ShowingAltUnit = True
             End If
-            If AppGlobals.Settings.SubUnit = True Then
+            If AppGlobals.InventorySettings.SubUnit = True Then
                 ShowingSubUnit = True
             End If
         ElseIf ReportFilters.Item(19) = "Main" Then
@@ -171,7 +171,7 @@ Partial Public Class InvRepModule
                     Opf_Vch19Name = "Op19"
                     Opf_Vch20Name = "Op20"
                 Else
-                    StockValuationReport.udtOptionalWindowControl = AppGlobals.VoucherConfig.LoadVoucherSeriesConfig(AppGlobals.MasterSvc.MasterSeriesName2Code(ReportFilters.Item(5), 9), "OptionalWindow", 0)
+                    StockValuationReport.udtOptionalWindowControl = AppGlobals.Configuration.LoadVoucherSeriesConfig(AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters.Item(5), 9), "OptionalWindow", 0)
                     If StockValuationReport.udtOptionalWindowControl.OptFld = 1 Then
                         Opf_Vch1 = True
                     ElseIf StockValuationReport.udtOptionalWindowControl.OptFld = 2 Then
@@ -629,7 +629,7 @@ Partial Public Class InvRepModule
         End If
 
         Dim JobWorkOutJobTransfQty As String
-        If AppGlobals.Settings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+        If AppGlobals.InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
             JobWorkOutJobTransfQty = "vchtype not in(12,13,26,27,30,31,32,36)"
         Else
             JobWorkOutJobTransfQty = "vchtype not in(12,13,26,27,30,31,32,39,36)"
@@ -641,24 +641,24 @@ Partial Public Class InvRepModule
         End If
 
         If ReportFilters.Item(3) = "ONE" Then
-                cmd_text = cmd_text & " and  mastercode1 in (" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters.Item(5), eMasterType.Item, 0) & ")"
+                cmd_text = cmd_text & " and  mastercode1 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(5), eMasterType.Item, 0) & ")"
         ElseIf ReportFilters.Item(3) = "ALL" Then
             cmd_text = cmd_text & "  "
         ElseIf ReportFilters.Item(3) = "GROUP" Then
-            cmd_text = cmd_text & " and mastercode1 in (select code from master1 as m where m.parentgrp in(" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters.Item(4), eMasterType.ItemGroup, 0) & ") and m.mastertype=6)"
+            cmd_text = cmd_text & " and mastercode1 in (select code from master1 as m where m.parentgrp in(" & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(4), eMasterType.ItemGroup, 0) & ") and m.mastertype=6)"
         ElseIf ReportFilters.Item(3) = "SELECTED" Then
             cmd_text = cmd_text & " and mastercode1 in (" & StockValuationReport.ReportVars.TempSelectedItem & ")"
         ElseIf ReportFilters.Item(3) = "CATEGORY" Then
-            cmd_text = cmd_text & " and mastercode1 in (select mastercode from mastercategory where catecode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters.Item(5), eMasterType.ItemCategory, 0) & " )"
+            cmd_text = cmd_text & " and mastercode1 in (select mastercode from mastercategory where catecode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(5), eMasterType.ItemCategory, 0) & " )"
         End If
 
             If ReportFilters.Item(6) = "ALL" Then
                 cmd_text = cmd_text & ""
                 If ReportFilters.Item(0) = "ONE" Then
-                    cmd_text = cmd_text & " and  vchcode in (select vchcode from tran1 as t where t.v1= " & AppGlobals.MasterSvc.MasterName2Code(ReportFilters.Item(2), eMasterType.Account, 0) & " and vchtype=" & ECVochTypes.DeliveryNote & ") "
+                    cmd_text = cmd_text & " and  vchcode in (select vchcode from tran1 as t where t.v1= " & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(2), eMasterType.Account, 0) & " and vchtype=" & ECVochTypes.DeliveryNote & ") "
 
                 ElseIf ReportFilters.Item(0) = "GROUP" Then
-                    cmd_text = cmd_text & " and vchcode in (select vchcode from tran1 as t where t.v1 in (select code from master1 as m where m.parentgrp in (" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters.Item(1), eMasterType.AccountGroup, 0) & ") and m.mastertype=2) and vchtype=" & ECVochTypes.DeliveryNote & ") "
+                    cmd_text = cmd_text & " and vchcode in (select vchcode from tran1 as t where t.v1 in (select code from master1 as m where m.parentgrp in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(1), eMasterType.AccountGroup, 0) & ") and m.mastertype=2) and vchtype=" & ECVochTypes.DeliveryNote & ") "
                 ElseIf ReportFilters.Item(0) = "SELECTED" Then
                     cmd_text = cmd_text & " and  vchcode in (select vchcode from tran1 as t where t.v1 in ( " & StockValuationReport.ReportVars.TempSelectedAccount & ") and vchtype=" & ECVochTypes.DeliveryNote & ")"
                 End If
@@ -666,9 +666,9 @@ Partial Public Class InvRepModule
                 cmd_text = cmd_text & " and vchcode in(select vchcode from tran1 as t where t.matissrectype=" & MatRecieptIssueType & ""
 
                 If ReportFilters.Item(0) = "ONE" Then
-                    cmd_text = cmd_text & " and  vchcode in (select vchcode from tran1 as t where t.v1= " & AppGlobals.MasterSvc.MasterName2Code(ReportFilters.Item(2), eMasterType.Account, 0) & " and vchtype=" & ECVochTypes.DeliveryNote & ") "
+                    cmd_text = cmd_text & " and  vchcode in (select vchcode from tran1 as t where t.v1= " & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(2), eMasterType.Account, 0) & " and vchtype=" & ECVochTypes.DeliveryNote & ") "
                 ElseIf ReportFilters.Item(0) = "GROUP" Then
-                    cmd_text = cmd_text & " and vchcode in (select vchcode from tran1 as t where t.v1 in (select code from master1 as m where m.parentgrp in (" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters.Item(1), eMasterType.AccountGroup, 0) & ") and m.mastertype=2) and vchtype=" & ECVochTypes.DeliveryNote & ") "
+                    cmd_text = cmd_text & " and vchcode in (select vchcode from tran1 as t where t.v1 in (select code from master1 as m where m.parentgrp in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(1), eMasterType.AccountGroup, 0) & ") and m.mastertype=2) and vchtype=" & ECVochTypes.DeliveryNote & ") "
                 ElseIf ReportFilters.Item(0) = "SELECTED" Then
                     cmd_text = cmd_text & " and  vchcode in (select vchcode from tran1 as t where t.v1 in ( " & StockValuationReport.ReportVars.TempSelectedAccount & ") and vchtype=" & ECVochTypes.DeliveryNote & ")"
                 End If
@@ -677,7 +677,7 @@ Partial Public Class InvRepModule
             If ReportFilters.Item(7) = "--All Series--" Then
                 cmd_text = cmd_text & ""
             Else
-                cmd_text = cmd_text & " and seriescode = " & AppGlobals.MasterSvc.MasterSeriesName2Code(ReportFilters.Item(7), ECVochTypes.DeliveryNote) & "  "
+                cmd_text = cmd_text & " and seriescode = " & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters.Item(7), ECVochTypes.DeliveryNote) & "  "
             End If
             cmd_text = cmd_text & " and dated >= " & SqlFormatter.FromDateQuote(CDate(ReportFilters.Item(8)), 0, False) & "  and dated <= " & SqlFormatter.FromDateQuote(CDate(ReportFilters.Item(9)), 0, False) & "  "
         cmd_text = cmd_text & "  order by dated,vchno,vchcode,srno"
@@ -713,7 +713,7 @@ Partial Public Class InvRepModule
 
         Dim Last_vchcode As Long = -1
         Dim Rs As New ADODB.Recordset
-        Rs = AppGlobals.QueryRunner.RunSqlQueryReturn(cmd_text, 1)
+        Rs = AppGlobals.QueryExecutor.RunSqlQueryReturn(cmd_text, 1)
         StockValuationReport.Bar_StatusNo = 1
         MastList.BeginUpdate()
         Do While Rs.EOF = False
@@ -840,121 +840,121 @@ Partial Public Class InvRepModule
 
                 If Opf_Vch1 = True Then
                     If IsDBNull(Rs.Fields.Item("opf1").Value) = False Then
-                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf1").Value)
+                        itmArr(Ctr) = AppGlobals.MasterData.MasterOptFldCode2Name(Rs.Fields.Item("opf1").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch2 = True Then
                     If IsDBNull(Rs.Fields.Item("opf2").Value) = False Then
-                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf2").Value)
+                        itmArr(Ctr) = AppGlobals.MasterData.MasterOptFldCode2Name(Rs.Fields.Item("opf2").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch3 = True Then
                     If IsDBNull(Rs.Fields.Item("opf3").Value) = False Then
-                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf3").Value)
+                        itmArr(Ctr) = AppGlobals.MasterData.MasterOptFldCode2Name(Rs.Fields.Item("opf3").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch4 = True Then
                     If IsDBNull(Rs.Fields.Item("opf4").Value) = False Then
-                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf4").Value)
+                        itmArr(Ctr) = AppGlobals.MasterData.MasterOptFldCode2Name(Rs.Fields.Item("opf4").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch5 = True Then
                     If IsDBNull(Rs.Fields.Item("opf5").Value) = False Then
-                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf5").Value)
+                        itmArr(Ctr) = AppGlobals.MasterData.MasterOptFldCode2Name(Rs.Fields.Item("opf5").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch6 = True Then
                     If IsDBNull(Rs.Fields.Item("opf6").Value) = False Then
-                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf6").Value)
+                        itmArr(Ctr) = AppGlobals.MasterData.MasterOptFldCode2Name(Rs.Fields.Item("opf6").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch7 = True Then
                     If IsDBNull(Rs.Fields.Item("opf7").Value) = False Then
-                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf7").Value)
+                        itmArr(Ctr) = AppGlobals.MasterData.MasterOptFldCode2Name(Rs.Fields.Item("opf7").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch8 = True Then
                     If IsDBNull(Rs.Fields.Item("opf8").Value) = False Then
-                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf8").Value)
+                        itmArr(Ctr) = AppGlobals.MasterData.MasterOptFldCode2Name(Rs.Fields.Item("opf8").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch9 = True Then
                     If IsDBNull(Rs.Fields.Item("opf9").Value) = False Then
-                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf9").Value)
+                        itmArr(Ctr) = AppGlobals.MasterData.MasterOptFldCode2Name(Rs.Fields.Item("opf9").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch10 = True Then
                     If IsDBNull(Rs.Fields.Item("opf10").Value) = False Then
-                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf10").Value)
+                        itmArr(Ctr) = AppGlobals.MasterData.MasterOptFldCode2Name(Rs.Fields.Item("opf10").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch11 = True Then
                     If IsDBNull(Rs.Fields.Item("opf11").Value) = False Then
-                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf11").Value)
+                        itmArr(Ctr) = AppGlobals.MasterData.MasterOptFldCode2Name(Rs.Fields.Item("opf11").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch12 = True Then
                     If IsDBNull(Rs.Fields.Item("opf12").Value) = False Then
-                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf12").Value)
+                        itmArr(Ctr) = AppGlobals.MasterData.MasterOptFldCode2Name(Rs.Fields.Item("opf12").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch13 = True Then
                     If IsDBNull(Rs.Fields.Item("opf13").Value) = False Then
-                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf13").Value)
+                        itmArr(Ctr) = AppGlobals.MasterData.MasterOptFldCode2Name(Rs.Fields.Item("opf13").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch14 = True Then
                     If IsDBNull(Rs.Fields.Item("opf14").Value) = False Then
-                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf14").Value)
+                        itmArr(Ctr) = AppGlobals.MasterData.MasterOptFldCode2Name(Rs.Fields.Item("opf14").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch15 = True Then
                     If IsDBNull(Rs.Fields.Item("opf15").Value) = False Then
-                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf15").Value)
+                        itmArr(Ctr) = AppGlobals.MasterData.MasterOptFldCode2Name(Rs.Fields.Item("opf15").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch16 = True Then
                     If IsDBNull(Rs.Fields.Item("opf16").Value) = False Then
-                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf16").Value)
+                        itmArr(Ctr) = AppGlobals.MasterData.MasterOptFldCode2Name(Rs.Fields.Item("opf16").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch17 = True Then
                     If IsDBNull(Rs.Fields.Item("opf17").Value) = False Then
-                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf17").Value)
+                        itmArr(Ctr) = AppGlobals.MasterData.MasterOptFldCode2Name(Rs.Fields.Item("opf17").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch18 = True Then
                     If IsDBNull(Rs.Fields.Item("opf18").Value) = False Then
-                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf18").Value)
+                        itmArr(Ctr) = AppGlobals.MasterData.MasterOptFldCode2Name(Rs.Fields.Item("opf18").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch19 = True Then
                     If IsDBNull(Rs.Fields.Item("opf19").Value) = False Then
-                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf19").Value)
+                        itmArr(Ctr) = AppGlobals.MasterData.MasterOptFldCode2Name(Rs.Fields.Item("opf19").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch20 = True Then
                     If IsDBNull(Rs.Fields.Item("opf20").Value) = False Then
-                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf20").Value)
+                        itmArr(Ctr) = AppGlobals.MasterData.MasterOptFldCode2Name(Rs.Fields.Item("opf20").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
@@ -1010,121 +1010,121 @@ Partial Public Class InvRepModule
                 End If
                 If Opf_Vch1 = True Then
                     If IsDBNull(Rs.Fields.Item("opf1").Value) = False Then
-                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf1").Value)
+                        itmArr(Ctr) = AppGlobals.MasterData.MasterOptFldCode2Name(Rs.Fields.Item("opf1").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch2 = True Then
                     If IsDBNull(Rs.Fields.Item("opf2").Value) = False Then
-                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf2").Value)
+                        itmArr(Ctr) = AppGlobals.MasterData.MasterOptFldCode2Name(Rs.Fields.Item("opf2").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch3 = True Then
                     If IsDBNull(Rs.Fields.Item("opf3").Value) = False Then
-                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf3").Value)
+                        itmArr(Ctr) = AppGlobals.MasterData.MasterOptFldCode2Name(Rs.Fields.Item("opf3").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch4 = True Then
                     If IsDBNull(Rs.Fields.Item("opf4").Value) = False Then
-                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf4").Value)
+                        itmArr(Ctr) = AppGlobals.MasterData.MasterOptFldCode2Name(Rs.Fields.Item("opf4").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch5 = True Then
                     If IsDBNull(Rs.Fields.Item("opf5").Value) = False Then
-                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf5").Value)
+                        itmArr(Ctr) = AppGlobals.MasterData.MasterOptFldCode2Name(Rs.Fields.Item("opf5").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch6 = True Then
                     If IsDBNull(Rs.Fields.Item("opf6").Value) = False Then
-                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf6").Value)
+                        itmArr(Ctr) = AppGlobals.MasterData.MasterOptFldCode2Name(Rs.Fields.Item("opf6").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch7 = True Then
                     If IsDBNull(Rs.Fields.Item("opf7").Value) = False Then
-                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf7").Value)
+                        itmArr(Ctr) = AppGlobals.MasterData.MasterOptFldCode2Name(Rs.Fields.Item("opf7").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch8 = True Then
                     If IsDBNull(Rs.Fields.Item("opf8").Value) = False Then
-                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf8").Value)
+                        itmArr(Ctr) = AppGlobals.MasterData.MasterOptFldCode2Name(Rs.Fields.Item("opf8").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch9 = True Then
                     If IsDBNull(Rs.Fields.Item("opf9").Value) = False Then
-                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf9").Value)
+                        itmArr(Ctr) = AppGlobals.MasterData.MasterOptFldCode2Name(Rs.Fields.Item("opf9").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch10 = True Then
                     If IsDBNull(Rs.Fields.Item("opf10").Value) = False Then
-                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf10").Value)
+                        itmArr(Ctr) = AppGlobals.MasterData.MasterOptFldCode2Name(Rs.Fields.Item("opf10").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch11 = True Then
                     If IsDBNull(Rs.Fields.Item("opf11").Value) = False Then
-                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf11").Value)
+                        itmArr(Ctr) = AppGlobals.MasterData.MasterOptFldCode2Name(Rs.Fields.Item("opf11").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch12 = True Then
                     If IsDBNull(Rs.Fields.Item("opf12").Value) = False Then
-                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf12").Value)
+                        itmArr(Ctr) = AppGlobals.MasterData.MasterOptFldCode2Name(Rs.Fields.Item("opf12").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch13 = True Then
                     If IsDBNull(Rs.Fields.Item("opf13").Value) = False Then
-                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf13").Value)
+                        itmArr(Ctr) = AppGlobals.MasterData.MasterOptFldCode2Name(Rs.Fields.Item("opf13").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch14 = True Then
                     If IsDBNull(Rs.Fields.Item("opf14").Value) = False Then
-                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf14").Value)
+                        itmArr(Ctr) = AppGlobals.MasterData.MasterOptFldCode2Name(Rs.Fields.Item("opf14").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch15 = True Then
                     If IsDBNull(Rs.Fields.Item("opf15").Value) = False Then
-                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf15").Value)
+                        itmArr(Ctr) = AppGlobals.MasterData.MasterOptFldCode2Name(Rs.Fields.Item("opf15").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch16 = True Then
                     If IsDBNull(Rs.Fields.Item("opf16").Value) = False Then
-                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf16").Value)
+                        itmArr(Ctr) = AppGlobals.MasterData.MasterOptFldCode2Name(Rs.Fields.Item("opf16").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch17 = True Then
                     If IsDBNull(Rs.Fields.Item("opf17").Value) = False Then
-                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf17").Value)
+                        itmArr(Ctr) = AppGlobals.MasterData.MasterOptFldCode2Name(Rs.Fields.Item("opf17").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch18 = True Then
                     If IsDBNull(Rs.Fields.Item("opf18").Value) = False Then
-                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf18").Value)
+                        itmArr(Ctr) = AppGlobals.MasterData.MasterOptFldCode2Name(Rs.Fields.Item("opf18").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch19 = True Then
                     If IsDBNull(Rs.Fields.Item("opf19").Value) = False Then
-                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf19").Value)
+                        itmArr(Ctr) = AppGlobals.MasterData.MasterOptFldCode2Name(Rs.Fields.Item("opf19").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch20 = True Then
                     If IsDBNull(Rs.Fields.Item("opf20").Value) = False Then
-                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf20").Value)
+                        itmArr(Ctr) = AppGlobals.MasterData.MasterOptFldCode2Name(Rs.Fields.Item("opf20").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
@@ -1154,7 +1154,7 @@ Partial Public Class InvRepModule
                 Dim cmd_Srno_text As String = "select serialno,vchtype,mainqty,v3 from itemserialnumer where " & JobWorkOutJobTransfQty & " and vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))" &
                     " and itemcode=" & Rs.Fields.Item("mastercode1").Value & " and vchtype=" & ECVochTypes.DeliveryNote & " and vchcode=" & Rs.Fields.Item("vchcode").Value & " and dated>= " & SqlFormatter.FromDateQuote(CDate(ReportFilters.Item(8)), 0, False) & " and dated<=" & SqlFormatter.FromDateQuote(CDate(ReportFilters.Item(9)), 0, False) & ""
                 Dim Rssrno As New ADODB.Recordset
-                Rssrno = AppGlobals.QueryRunner.RunSqlQueryReturn(cmd_Srno_text, 1)
+                Rssrno = AppGlobals.QueryExecutor.RunSqlQueryReturn(cmd_Srno_text, 1)
                 StockValuationReport.Bar_StatusNo = 1
                 If Rssrno.RecordCount > 0 Then
                     itmArr(0) = ""
@@ -1265,7 +1265,7 @@ Partial Public Class InvRepModule
                 Dim cmd_batch_text As String = "select batchno,vchtype,mainqty,v3 from batchdetails where " & JobWorkOutJobTransfQty & " and vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))" &
                     "  and mastercode2=" & Rs.Fields.Item("mastercode1").Value & " and vchtype=" & ECVochTypes.DeliveryNote & " and vchcode=" & Rs.Fields.Item("vchcode").Value & " and dated>= " & SqlFormatter.FromDateQuote(CDate(ReportFilters.Item(8)), 0, False) & " and dated<=" & SqlFormatter.FromDateQuote(CDate(ReportFilters.Item(9)), 0, False) & ""
                 Dim Rsbatch As New ADODB.Recordset
-                Rsbatch = AppGlobals.QueryRunner.RunSqlQueryReturn(cmd_batch_text, 1)
+                Rsbatch = AppGlobals.QueryExecutor.RunSqlQueryReturn(cmd_batch_text, 1)
                 StockValuationReport.Bar_StatusNo = 1
                 If Rsbatch.RecordCount > 0 Then
                     itmArr(0) = ""
@@ -1366,14 +1366,14 @@ Partial Public Class InvRepModule
 
                 Dim parametertype As Object
                 Dim CmdItmParameter As String
-                If AppGlobals.MasterCfg.LoadItemGrpMaster(AppGlobals.MasterSvc.MasterCode2ParGrpCode(Rs.Fields.Item("mastercode1").Value)).ParameterConfigType = MasterConfig.EnumGrpCategory.DefaultConfig Then
+                If AppGlobals.MasterSettings.LoadItemGrpMaster(AppGlobals.MasterData.MasterCode2ParGrpCode(Rs.Fields.Item("mastercode1").Value)).ParameterConfigType = MasterConfig.EnumGrpCategory.DefaultConfig Then
                     CmdItmParameter = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12  from parameterconfig where itemgrpcode in(-1)"
                 Else
                     CmdItmParameter = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12" &
                 " from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & Rs.Fields.Item("mastercode1").Value & ")"
                 End If
                 Dim RsItmParameter As New ADODB.Recordset
-                RsItmParameter = AppGlobals.QueryRunner.RunSqlQueryReturn(CmdItmParameter, 1)
+                RsItmParameter = AppGlobals.QueryExecutor.RunSqlQueryReturn(CmdItmParameter, 1)
                 Do While RsItmParameter.EOF = False
                     itmArr(0) = ""
                     itmArr(1) = ""
@@ -1400,7 +1400,7 @@ Partial Public Class InvRepModule
                     cmd_Parameter_text = cmd_Parameter_text & " from itemparameterdetails where " & JobWorkOutJobTransfQty & " and vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) and itemcode=" & Rs.Fields.Item("mastercode1").Value & ""
                     cmd_Parameter_text = cmd_Parameter_text & " and itemsrno=" & Rs.Fields.Item("srno").Value & " and vchcode=" & Rs.Fields.Item("Vchcode").Value & " and vchtype=" & ECVochTypes.DeliveryNote & " and dated >= " & SqlFormatter.FromDateQuote(CDate(ReportFilters.Item(8)), 0, False) & "  and dated <= " & SqlFormatter.FromDateQuote(CDate(ReportFilters.Item(9)), 0, False) & " "
                     Dim Rsparameter As New ADODB.Recordset
-                    Rsparameter = AppGlobals.QueryRunner.RunSqlQueryReturn(cmd_Parameter_text, 1)
+                    Rsparameter = AppGlobals.QueryExecutor.RunSqlQueryReturn(cmd_Parameter_text, 1)
                     If Rsparameter.RecordCount > 0 Then
                         itmArr(0) = ""
                         itmArr(1) = ""
@@ -1445,55 +1445,55 @@ Partial Public Class InvRepModule
                             itmArr(2) = ""
                             If Rsparameter.Fields.Item("mainqty").Value >= 0 Then
                                 If parametertype = 1 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , Qty : " & NumberToWords.Rounding(Rsparameter.Fields.Item("mainqty").Value, 2) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , Qty : " & NumberToWords.Rounding(Rsparameter.Fields.Item("mainqty").Value, 2) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 2 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , Qty : " & NumberToWords.Rounding(Rsparameter.Fields.Item("mainqty").Value, 2) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , Qty : " & NumberToWords.Rounding(Rsparameter.Fields.Item("mainqty").Value, 2) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 3 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , Qty : " & NumberToWords.Rounding(Rsparameter.Fields.Item("mainqty").Value, 2) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , Qty : " & NumberToWords.Rounding(Rsparameter.Fields.Item("mainqty").Value, 2) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 4 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , Qty : " & NumberToWords.Rounding(Rsparameter.Fields.Item("mainqty").Value, 2) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , Qty : " & NumberToWords.Rounding(Rsparameter.Fields.Item("mainqty").Value, 2) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 5 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , Qty : " & NumberToWords.Rounding(Rsparameter.Fields.Item("mainqty").Value, 2) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , Qty : " & NumberToWords.Rounding(Rsparameter.Fields.Item("mainqty").Value, 2) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 6 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , Qty : " & StockValuationReport.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, AppGlobals.Settings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , Qty : " & StockValuationReport.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, AppGlobals.InventorySettings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 7 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , Qty : " & StockValuationReport.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, AppGlobals.Settings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , Qty : " & StockValuationReport.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, AppGlobals.InventorySettings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 8 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , P8(" & RsItmParameter.Fields.Item("p8").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para8").Value) & " , Qty : " & StockValuationReport.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, AppGlobals.Settings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , P8(" & RsItmParameter.Fields.Item("p8").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para8").Value) & " , Qty : " & StockValuationReport.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, AppGlobals.InventorySettings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 9 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , P8(" & RsItmParameter.Fields.Item("p8").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para8").Value) & " , P9(" & RsItmParameter.Fields.Item("p9").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para9").Value) & " , Qty : " & StockValuationReport.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, AppGlobals.Settings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , P8(" & RsItmParameter.Fields.Item("p8").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para8").Value) & " , P9(" & RsItmParameter.Fields.Item("p9").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para9").Value) & " , Qty : " & StockValuationReport.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, AppGlobals.InventorySettings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 10 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , P8(" & RsItmParameter.Fields.Item("p8").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para8").Value) & " , P9(" & RsItmParameter.Fields.Item("p9").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para9").Value) & " , P10(" & RsItmParameter.Fields.Item("p10").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para10").Value) & " , Qty : " & StockValuationReport.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, AppGlobals.Settings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , P8(" & RsItmParameter.Fields.Item("p8").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para8").Value) & " , P9(" & RsItmParameter.Fields.Item("p9").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para9").Value) & " , P10(" & RsItmParameter.Fields.Item("p10").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para10").Value) & " , Qty : " & StockValuationReport.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, AppGlobals.InventorySettings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 11 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , P8(" & RsItmParameter.Fields.Item("p8").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para8").Value) & " , P9(" & RsItmParameter.Fields.Item("p9").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para9").Value) & " , P10(" & RsItmParameter.Fields.Item("p10").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para10").Value) & " , P11(" & RsItmParameter.Fields.Item("p11").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para11").Value) & " , Qty : " & StockValuationReport.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, AppGlobals.Settings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , P8(" & RsItmParameter.Fields.Item("p8").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para8").Value) & " , P9(" & RsItmParameter.Fields.Item("p9").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para9").Value) & " , P10(" & RsItmParameter.Fields.Item("p10").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para10").Value) & " , P11(" & RsItmParameter.Fields.Item("p11").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para11").Value) & " , Qty : " & StockValuationReport.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, AppGlobals.InventorySettings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 12 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , P8(" & RsItmParameter.Fields.Item("p8").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para8").Value) & " , P9(" & RsItmParameter.Fields.Item("p9").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para9").Value) & " , P10(" & RsItmParameter.Fields.Item("p10").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para10").Value) & " , P11(" & RsItmParameter.Fields.Item("p11").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para11").Value) & " , P12(" & RsItmParameter.Fields.Item("p12").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para12").Value) & " , Qty : " & StockValuationReport.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, AppGlobals.Settings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , P8(" & RsItmParameter.Fields.Item("p8").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para8").Value) & " , P9(" & RsItmParameter.Fields.Item("p9").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para9").Value) & " , P10(" & RsItmParameter.Fields.Item("p10").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para10").Value) & " , P11(" & RsItmParameter.Fields.Item("p11").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para11").Value) & " , P12(" & RsItmParameter.Fields.Item("p12").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para12").Value) & " , Qty : " & StockValuationReport.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, AppGlobals.InventorySettings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 End If
                             Else
                                 If parametertype = 1 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , Qty : " & NumberToWords.Rounding(Rsparameter.Fields.Item("mainqty").Value * -1, 2) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , Qty : " & NumberToWords.Rounding(Rsparameter.Fields.Item("mainqty").Value * -1, 2) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 2 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , Qty : " & NumberToWords.Rounding(Rsparameter.Fields.Item("mainqty").Value * -1, 2) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , Qty : " & NumberToWords.Rounding(Rsparameter.Fields.Item("mainqty").Value * -1, 2) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 3 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , Qty : " & NumberToWords.Rounding(Rsparameter.Fields.Item("mainqty").Value * -1, 2) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , Qty : " & NumberToWords.Rounding(Rsparameter.Fields.Item("mainqty").Value * -1, 2) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 4 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , Qty : " & NumberToWords.Rounding(Rsparameter.Fields.Item("mainqty").Value * -1, 2) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , Qty : " & NumberToWords.Rounding(Rsparameter.Fields.Item("mainqty").Value * -1, 2) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 5 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , Qty : " & NumberToWords.Rounding(Rsparameter.Fields.Item("mainqty").Value * -1, 2) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , Qty : " & NumberToWords.Rounding(Rsparameter.Fields.Item("mainqty").Value * -1, 2) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 6 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , Qty : " & StockValuationReport.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, AppGlobals.Settings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , Qty : " & StockValuationReport.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, AppGlobals.InventorySettings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 7 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , Qty : " & StockValuationReport.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, AppGlobals.Settings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , Qty : " & StockValuationReport.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, AppGlobals.InventorySettings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 8 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , P8(" & RsItmParameter.Fields.Item("p8").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para8").Value) & " , Qty : " & StockValuationReport.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, AppGlobals.Settings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , P8(" & RsItmParameter.Fields.Item("p8").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para8").Value) & " , Qty : " & StockValuationReport.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, AppGlobals.InventorySettings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 9 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , P8(" & RsItmParameter.Fields.Item("p8").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para8").Value) & " , P9(" & RsItmParameter.Fields.Item("p9").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para9").Value) & " , Qty : " & StockValuationReport.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, AppGlobals.Settings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , P8(" & RsItmParameter.Fields.Item("p8").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para8").Value) & " , P9(" & RsItmParameter.Fields.Item("p9").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para9").Value) & " , Qty : " & StockValuationReport.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, AppGlobals.InventorySettings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 10 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , P8(" & RsItmParameter.Fields.Item("p8").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para8").Value) & " , P9(" & RsItmParameter.Fields.Item("p9").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para9").Value) & " , P10(" & RsItmParameter.Fields.Item("p10").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para10").Value) & " , Qty : " & StockValuationReport.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, AppGlobals.Settings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , P8(" & RsItmParameter.Fields.Item("p8").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para8").Value) & " , P9(" & RsItmParameter.Fields.Item("p9").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para9").Value) & " , P10(" & RsItmParameter.Fields.Item("p10").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para10").Value) & " , Qty : " & StockValuationReport.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, AppGlobals.InventorySettings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 11 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , P8(" & RsItmParameter.Fields.Item("p8").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para8").Value) & " , P9(" & RsItmParameter.Fields.Item("p9").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para9").Value) & " , P10(" & RsItmParameter.Fields.Item("p10").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para10").Value) & " , P11(" & RsItmParameter.Fields.Item("p11").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para11").Value) & " , Qty : " & StockValuationReport.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, AppGlobals.Settings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , P8(" & RsItmParameter.Fields.Item("p8").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para8").Value) & " , P9(" & RsItmParameter.Fields.Item("p9").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para9").Value) & " , P10(" & RsItmParameter.Fields.Item("p10").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para10").Value) & " , P11(" & RsItmParameter.Fields.Item("p11").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para11").Value) & " , Qty : " & StockValuationReport.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, AppGlobals.InventorySettings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 12 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , P8(" & RsItmParameter.Fields.Item("p8").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para8").Value) & " , P9(" & RsItmParameter.Fields.Item("p9").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para9").Value) & " , P10(" & RsItmParameter.Fields.Item("p10").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para10").Value) & " , P11(" & RsItmParameter.Fields.Item("p11").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para11").Value) & " , P12(" & RsItmParameter.Fields.Item("p12").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para12").Value) & " , Qty : " & StockValuationReport.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, AppGlobals.Settings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , P8(" & RsItmParameter.Fields.Item("p8").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para8").Value) & " , P9(" & RsItmParameter.Fields.Item("p9").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para9").Value) & " , P10(" & RsItmParameter.Fields.Item("p10").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para10").Value) & " , P11(" & RsItmParameter.Fields.Item("p11").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para11").Value) & " , P12(" & RsItmParameter.Fields.Item("p12").Value & ")" & " : " & AppGlobals.MasterData.MasterParameterCode2Name(Rsparameter.Fields.Item("para12").Value) & " , Qty : " & StockValuationReport.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, AppGlobals.InventorySettings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 End If
                             End If
 
@@ -1540,7 +1540,7 @@ Partial Public Class InvRepModule
                 Dim cmd_mrp_text As String = "select mrp,vchtype,mainqty,v3 from itemmrpwisedetails where " & JobWorkOutJobTransfQty & " and vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))" &
                     " and itemcode=" & Rs.Fields.Item("mastercode1").Value & " and vchtype=" & ECVochTypes.DeliveryNote & " and vchcode=" & Rs.Fields.Item("vchcode").Value & " and dated>= " & SqlFormatter.FromDateQuote(CDate(ReportFilters.Item(8)), 0, False) & " and dated<=" & SqlFormatter.FromDateQuote(CDate(ReportFilters.Item(9)), 0, False) & ""
                 Dim Rsmrp As New ADODB.Recordset
-                Rsmrp = AppGlobals.QueryRunner.RunSqlQueryReturn(cmd_mrp_text, 1)
+                Rsmrp = AppGlobals.QueryExecutor.RunSqlQueryReturn(cmd_mrp_text, 1)
                 StockValuationReport.Bar_StatusNo = 1
                 If Rsmrp.RecordCount > 0 Then
                     itmArr(0) = ""

@@ -163,7 +163,7 @@ Partial Public Class InvRepModule
                     ' For a single series, its optional-field count OptFld enables the first N
                     ' fields, in order. A count outside 1 to 20 enables none, so no optional
                     ' columns or subqueries are added.
-                    udtVchSeriesConfig = objVchSeriesConfig.LoadVoucherSeriesConfig(objMasterService.MasterSeriesName2Code(ReportFilters(0), 8), "OptionalWindow", 0)
+                    udtVchSeriesConfig = Configuration.LoadVoucherSeriesConfig(MasterData.MasterSeriesName2Code(ReportFilters(0), 8), "OptionalWindow", 0)
                     If udtVchSeriesConfig.OptFld = 1 Then
                         opt1fld = True
                     ElseIf udtVchSeriesConfig.OptFld = 2 Then
@@ -605,7 +605,7 @@ Partial Public Class InvRepModule
             If ReportFilters(0) <> "--All Series--" Then
                 ' A single series is filtered by code, converted from the selected name for
                 ' voucher type 8.
-                tmpadd = tmpadd & " and seriescode = " & objMasterService.MasterSeriesName2Code(ReportFilters(0), 8) & "  "
+                tmpadd = tmpadd & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(0), 8) & "  "
             End If
 
             ' This ordering is required by the voucher grouping in the row loop and by the
@@ -615,7 +615,7 @@ Partial Public Class InvRepModule
             Dim rsList As New Recordset
             ' All rows come back in one recordset. RecordCount is used for progress, and MoveNext
             ' at the loop end advances it.
-            rsList = objExecuteQuery.RunSqlQueryReturn(tmpadd, 1)
+            rsList = QueryExecutor.RunSqlQueryReturn(tmpadd, 1)
             tmpslcnt = 1
             Dim tmpdate As Double = -999999999
             Dim tmpInvamt As Double = 0
@@ -698,7 +698,7 @@ Partial Public Class InvRepModule
                         tmpcnt = tmpcnt + 1
                     End If
                     ' Quantity is rounded to the company's QtyDecimal places.
-                    List_Arry(tmpcnt) = Ccur(DRCR, objCompConfig.QtyDecimal)
+                    List_Arry(tmpcnt) = Ccur(DRCR, InventorySettings.QtyDecimal)
                     ' An empty or blank slot is seeded with "0" before adding, because converting
                     ' "" to a number in the addition below would throw. Trim of Nothing also gives
                     ' "", so unset slots are seeded the same way.
@@ -710,7 +710,7 @@ Partial Public Class InvRepModule
                     ' numerically, for example "12.5" plus 3 gives 15.5, which is then rounded to
                     ' QtyDecimal. Inserting a column without moving these indexes would add totals
                     ' into the wrong column.
-                    Throw_Total_Footer(tmpcnt) = Ccur(Throw_Total_Footer(tmpcnt) + CDbl(DRCR), objCompConfig.QtyDecimal)
+                    Throw_Total_Footer(tmpcnt) = Ccur(Throw_Total_Footer(tmpcnt) + CDbl(DRCR), InventorySettings.QtyDecimal)
                     tmpcnt = tmpcnt + 1
 
                     ' Consumed is left blank on generated lines, but its index still advances so
@@ -724,16 +724,16 @@ Partial Public Class InvRepModule
                             ' example 500 over 20 gives 25. It is rounded with QtyDecimal, not a
                             ' currency precision. With zero quantity the division is skipped and
                             ' the Price cell stays blank, but the index still advances.
-                            List_Arry(tmpcnt) = Ccur((rsList.Fields("V151").Value / DRCR), objCompConfig.QtyDecimal)
+                            List_Arry(tmpcnt) = Ccur((rsList.Fields("V151").Value / DRCR), InventorySettings.QtyDecimal)
                         End If
                         tmpcnt = tmpcnt + 1
-                        List_Arry(tmpcnt) = Ccur(rsList.Fields("V151").Value, objCompConfig.QtyDecimal)
+                        List_Arry(tmpcnt) = Ccur(rsList.Fields("V151").Value, InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(tmpcnt))) = 0 Then
                             Throw_Total_Footer(tmpcnt) = CStr(0)
                         End If
                         ' Amount totals are rounded with QtyDecimal, the same precision as the
                         ' quantity totals.
-                        Throw_Total_Footer(tmpcnt) = Ccur(Throw_Total_Footer(tmpcnt) + CDbl(rsList.Fields("V151").Value), objCompConfig.QtyDecimal)
+                        Throw_Total_Footer(tmpcnt) = Ccur(Throw_Total_Footer(tmpcnt) + CDbl(rsList.Fields("V151").Value), InventorySettings.QtyDecimal)
                         tmpcnt = tmpcnt + 1
                     End If
 
@@ -745,22 +745,22 @@ Partial Public Class InvRepModule
                     ' Generated is left blank on consumed lines, mirroring the branch above.
                     List_Arry(tmpcnt) = ""
                     tmpcnt = tmpcnt + 1
-                    List_Arry(tmpcnt) = Ccur(DRCR, objCompConfig.QtyDecimal)
+                    List_Arry(tmpcnt) = Ccur(DRCR, InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(tmpcnt))) = 0 Then
                         Throw_Total_Footer(tmpcnt) = CStr(0)
                     End If
-                    Throw_Total_Footer(tmpcnt) = Ccur(Throw_Total_Footer(tmpcnt) + CDbl(DRCR), objCompConfig.QtyDecimal)
+                    Throw_Total_Footer(tmpcnt) = Ccur(Throw_Total_Footer(tmpcnt) + CDbl(DRCR), InventorySettings.QtyDecimal)
                     tmpcnt = tmpcnt + 1
                     If ReportFilters(5) = "Y" Then
                         If DRCR <> 0 Then
-                            List_Arry(tmpcnt) = Ccur((rsList.Fields("V151").Value / DRCR), objCompConfig.QtyDecimal)
+                            List_Arry(tmpcnt) = Ccur((rsList.Fields("V151").Value / DRCR), InventorySettings.QtyDecimal)
                         End If
                         tmpcnt = tmpcnt + 1
-                        List_Arry(tmpcnt) = Ccur(rsList.Fields("V151").Value, objCompConfig.QtyDecimal)
+                        List_Arry(tmpcnt) = Ccur(rsList.Fields("V151").Value, InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(tmpcnt))) = 0 Then
                             Throw_Total_Footer(tmpcnt) = CStr(0)
                         End If
-                        Throw_Total_Footer(tmpcnt) = Ccur(Throw_Total_Footer(tmpcnt) + CDbl(rsList.Fields("V151").Value), objCompConfig.QtyDecimal)
+                        Throw_Total_Footer(tmpcnt) = Ccur(Throw_Total_Footer(tmpcnt) + CDbl(rsList.Fields("V151").Value), InventorySettings.QtyDecimal)
                         tmpcnt = tmpcnt + 1
                     End If
                     ' Optional field cells are filled only on this branch, for srno of 1000 or
@@ -770,122 +770,122 @@ Partial Public Class InvRepModule
                         ' A NULL optional value leaves its cell blank, but the index still
                         ' advances.
                         If Not IsDBNull(rsList.Fields("opf1").Value) Then
-                            List_Arry(tmpcnt) = objMasterService.MasterOptFldCode2Name(rsList.Fields("opf1").Value)
+                            List_Arry(tmpcnt) = MasterData.MasterOptFldCode2Name(rsList.Fields("opf1").Value)
                         End If
                         tmpcnt = tmpcnt + 1
                     End If
                     If opt2fld = True Then
                         If Not IsDBNull(rsList.Fields("opf2").Value) Then
-                            List_Arry(tmpcnt) = objMasterService.MasterOptFldCode2Name(rsList.Fields("opf2").Value)
+                            List_Arry(tmpcnt) = MasterData.MasterOptFldCode2Name(rsList.Fields("opf2").Value)
                         End If
                         tmpcnt = tmpcnt + 1
                     End If
                     If opt3fld = True Then
                         If Not IsDBNull(rsList.Fields("opf3").Value) Then
-                            List_Arry(tmpcnt) = objMasterService.MasterOptFldCode2Name(rsList.Fields("opf3").Value)
+                            List_Arry(tmpcnt) = MasterData.MasterOptFldCode2Name(rsList.Fields("opf3").Value)
                         End If
                         tmpcnt = tmpcnt + 1
                     End If
                     If opt4fld = True Then
                         If Not IsDBNull(rsList.Fields("opf4").Value) Then
-                            List_Arry(tmpcnt) = objMasterService.MasterOptFldCode2Name(rsList.Fields("opf4").Value)
+                            List_Arry(tmpcnt) = MasterData.MasterOptFldCode2Name(rsList.Fields("opf4").Value)
                         End If
                         tmpcnt = tmpcnt + 1
                     End If
                     If opt5fld = True Then
                         If Not IsDBNull(rsList.Fields("opf5").Value) Then
-                            List_Arry(tmpcnt) = objMasterService.MasterOptFldCode2Name(rsList.Fields("opf5").Value)
+                            List_Arry(tmpcnt) = MasterData.MasterOptFldCode2Name(rsList.Fields("opf5").Value)
                         End If
                         tmpcnt = tmpcnt + 1
                     End If
                     If opt6fld = True Then
                         If Not IsDBNull(rsList.Fields("opf6").Value) Then
-                            List_Arry(tmpcnt) = objMasterService.MasterOptFldCode2Name(rsList.Fields("opf6").Value)
+                            List_Arry(tmpcnt) = MasterData.MasterOptFldCode2Name(rsList.Fields("opf6").Value)
                         End If
                         tmpcnt = tmpcnt + 1
                     End If
                     If opt7fld = True Then
                         If Not IsDBNull(rsList.Fields("opf7").Value) Then
-                            List_Arry(tmpcnt) = objMasterService.MasterOptFldCode2Name(rsList.Fields("opf7").Value)
+                            List_Arry(tmpcnt) = MasterData.MasterOptFldCode2Name(rsList.Fields("opf7").Value)
                         End If
                         tmpcnt = tmpcnt + 1
                     End If
                     If opt8fld = True Then
                         If Not IsDBNull(rsList.Fields("opf8").Value) Then
-                            List_Arry(tmpcnt) = objMasterService.MasterOptFldCode2Name(rsList.Fields("opf8").Value)
+                            List_Arry(tmpcnt) = MasterData.MasterOptFldCode2Name(rsList.Fields("opf8").Value)
                         End If
                         tmpcnt = tmpcnt + 1
                     End If
                     If opt9fld = True Then
                         If Not IsDBNull(rsList.Fields("opf9").Value) Then
-                            List_Arry(tmpcnt) = objMasterService.MasterOptFldCode2Name(rsList.Fields("opf9").Value)
+                            List_Arry(tmpcnt) = MasterData.MasterOptFldCode2Name(rsList.Fields("opf9").Value)
                         End If
                         tmpcnt = tmpcnt + 1
                     End If
                     If opt10fld = True Then
                         If Not IsDBNull(rsList.Fields("opf10").Value) Then
-                            List_Arry(tmpcnt) = objMasterService.MasterOptFldCode2Name(rsList.Fields("opf10").Value)
+                            List_Arry(tmpcnt) = MasterData.MasterOptFldCode2Name(rsList.Fields("opf10").Value)
                         End If
                         tmpcnt = tmpcnt + 1
                     End If
                     If opt11fld = True Then
                         If Not IsDBNull(rsList.Fields("opf11").Value) Then
-                            List_Arry(tmpcnt) = objMasterService.MasterOptFldCode2Name(rsList.Fields("opf11").Value)
+                            List_Arry(tmpcnt) = MasterData.MasterOptFldCode2Name(rsList.Fields("opf11").Value)
                         End If
                         tmpcnt = tmpcnt + 1
                     End If
                     If opt12fld = True Then
                         If Not IsDBNull(rsList.Fields("opf12").Value) Then
-                            List_Arry(tmpcnt) = objMasterService.MasterOptFldCode2Name(rsList.Fields("opf12").Value)
+                            List_Arry(tmpcnt) = MasterData.MasterOptFldCode2Name(rsList.Fields("opf12").Value)
                         End If
                         tmpcnt = tmpcnt + 1
                     End If
                     If opt13fld = True Then
                         If Not IsDBNull(rsList.Fields("opf13").Value) Then
-                            List_Arry(tmpcnt) = objMasterService.MasterOptFldCode2Name(rsList.Fields("opf13").Value)
+                            List_Arry(tmpcnt) = MasterData.MasterOptFldCode2Name(rsList.Fields("opf13").Value)
                         End If
                         tmpcnt = tmpcnt + 1
                     End If
                     If opt14fld = True Then
                         If Not IsDBNull(rsList.Fields("opf14").Value) Then
-                            List_Arry(tmpcnt) = objMasterService.MasterOptFldCode2Name(rsList.Fields("opf14").Value)
+                            List_Arry(tmpcnt) = MasterData.MasterOptFldCode2Name(rsList.Fields("opf14").Value)
                         End If
                         tmpcnt = tmpcnt + 1
                     End If
                     If opt15fld = True Then
                         If Not IsDBNull(rsList.Fields("opf15").Value) Then
-                            List_Arry(tmpcnt) = objMasterService.MasterOptFldCode2Name(rsList.Fields("opf15").Value)
+                            List_Arry(tmpcnt) = MasterData.MasterOptFldCode2Name(rsList.Fields("opf15").Value)
                         End If
                         tmpcnt = tmpcnt + 1
                     End If
                     If opt16fld = True Then
                         If Not IsDBNull(rsList.Fields("opf16").Value) Then
-                            List_Arry(tmpcnt) = objMasterService.MasterOptFldCode2Name(rsList.Fields("opf16").Value)
+                            List_Arry(tmpcnt) = MasterData.MasterOptFldCode2Name(rsList.Fields("opf16").Value)
                         End If
                         tmpcnt = tmpcnt + 1
                     End If
                     If opt17fld = True Then
                         If Not IsDBNull(rsList.Fields("opf17").Value) Then
-                            List_Arry(tmpcnt) = objMasterService.MasterOptFldCode2Name(rsList.Fields("opf17").Value)
+                            List_Arry(tmpcnt) = MasterData.MasterOptFldCode2Name(rsList.Fields("opf17").Value)
                         End If
                         tmpcnt = tmpcnt + 1
                     End If
                     If opt18fld = True Then
                         If Not IsDBNull(rsList.Fields("opf18").Value) Then
-                            List_Arry(tmpcnt) = objMasterService.MasterOptFldCode2Name(rsList.Fields("opf18").Value)
+                            List_Arry(tmpcnt) = MasterData.MasterOptFldCode2Name(rsList.Fields("opf18").Value)
                         End If
                         tmpcnt = tmpcnt + 1
                     End If
                     If opt19fld = True Then
                         If Not IsDBNull(rsList.Fields("opf19").Value) Then
-                            List_Arry(tmpcnt) = objMasterService.MasterOptFldCode2Name(rsList.Fields("opf19").Value)
+                            List_Arry(tmpcnt) = MasterData.MasterOptFldCode2Name(rsList.Fields("opf19").Value)
                         End If
                         tmpcnt = tmpcnt + 1
                     End If
 
                     If opt20fld = True Then
                         If Not IsDBNull(rsList.Fields("opf20").Value) Then
-                            List_Arry(tmpcnt) = objMasterService.MasterOptFldCode2Name(rsList.Fields("opf20").Value)
+                            List_Arry(tmpcnt) = MasterData.MasterOptFldCode2Name(rsList.Fields("opf20").Value)
                         End If
                         tmpcnt = tmpcnt + 1
                     End If
@@ -916,7 +916,7 @@ Partial Public Class InvRepModule
                     Dim rsList2 As New Recordset
                     ' A new recordset is read for every main row, so this runs once per voucher
                     ' line while serial rows are on.
-                    rsList2 = objExecuteQuery.RunSqlQueryReturn(tmpadd2, 1)
+                    rsList2 = QueryExecutor.RunSqlQueryReturn(tmpadd2, 1)
                     Dim x1 As Double
                     ' The green heading row is added only when at least one serial exists.
                     ' Otherwise nothing is added for this item.
@@ -971,15 +971,15 @@ Partial Public Class InvRepModule
                                 If ReportFilters(5) = "Y" Then
                                     ' Serial number, quantity and, when price is on, v3 are packed
                                     ' into the Item Name cell, separated by Space(5).
-                                    List_Arry(2) = rsList2.Fields("serialno").Value & " " & Space(5) & " " & Qty2QtyStr(rsList2.Fields("mainqty").Value, objCompConfig.QtyDecimal) & " " & Space(5) & " " & Ccur(rsList2.Fields("v3").Value, 2)
+                                    List_Arry(2) = rsList2.Fields("serialno").Value & " " & Space(5) & " " & Qty2QtyStr(rsList2.Fields("mainqty").Value, InventorySettings.QtyDecimal) & " " & Space(5) & " " & Ccur(rsList2.Fields("v3").Value, 2)
                                 Else
-                                    List_Arry(2) = rsList2.Fields("serialno").Value & " " & Space(5) & " " & Qty2QtyStr(rsList2.Fields("mainqty").Value, objCompConfig.QtyDecimal)
+                                    List_Arry(2) = rsList2.Fields("serialno").Value & " " & Space(5) & " " & Qty2QtyStr(rsList2.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                                 End If
                             Else
                                 If ReportFilters(5) = "Y" Then
-                                    List_Arry(2) = rsList2.Fields("serialno").Value & " " & Space(5) & " " & Qty2QtyStr(rsList2.Fields("mainqty").Value * -1, objCompConfig.QtyDecimal) & " " & Space(5) & " " & Ccur(rsList2.Fields("v3").Value * -1, 2)
+                                    List_Arry(2) = rsList2.Fields("serialno").Value & " " & Space(5) & " " & Qty2QtyStr(rsList2.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal) & " " & Space(5) & " " & Ccur(rsList2.Fields("v3").Value * -1, 2)
                                 Else
-                                    List_Arry(2) = rsList2.Fields("serialno").Value & " " & Space(5) & " " & Qty2QtyStr(rsList2.Fields("mainqty").Value * -1, objCompConfig.QtyDecimal)
+                                    List_Arry(2) = rsList2.Fields("serialno").Value & " " & Space(5) & " " & Qty2QtyStr(rsList2.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal)
                                 End If
                             End If
                             x1 = 3
@@ -1023,7 +1023,7 @@ Partial Public Class InvRepModule
                     Dim tmpadd2 As String = "select batchno,vchtype,mainqty,v3 from batchdetails where mastercode2=" & rsList.Fields("mastercode1").Value & " and vchtype=" & 8 & " and vchcode=" & rsList.Fields("vchcode").Value & " "
                     tmpadd2 = tmpadd2 & "  and dated >= " & FormatDateConvert(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & FormatDateConvert(CDate(ReportFilters(2)), 0, False) & "  "
                     Dim rsList2 As New Recordset
-                    rsList2 = objExecuteQuery.RunSqlQueryReturn(tmpadd2, 1)
+                    rsList2 = QueryExecutor.RunSqlQueryReturn(tmpadd2, 1)
                     Dim x1 As Double
                     ' As with serials, the batch heading appears only when batch records exist.
                     If rsList2.RecordCount > 0 Then
@@ -1073,15 +1073,15 @@ Partial Public Class InvRepModule
                             ' rounded to 2 places.
                             If rsList2.Fields("mainqty").Value >= 0 Then
                                 If ReportFilters(5) = "Y" Then
-                                    List_Arry(2) = rsList2.Fields("batchno").Value & " " & Space(5) & " " & Qty2QtyStr(rsList2.Fields("mainqty").Value, objCompConfig.QtyDecimal) & " " & Space(5) & " " & Ccur(rsList2.Fields("v3").Value, 2)
+                                    List_Arry(2) = rsList2.Fields("batchno").Value & " " & Space(5) & " " & Qty2QtyStr(rsList2.Fields("mainqty").Value, InventorySettings.QtyDecimal) & " " & Space(5) & " " & Ccur(rsList2.Fields("v3").Value, 2)
                                 Else
-                                    List_Arry(2) = rsList2.Fields("batchno").Value & " " & Space(5) & " " & Qty2QtyStr(rsList2.Fields("mainqty").Value, objCompConfig.QtyDecimal)
+                                    List_Arry(2) = rsList2.Fields("batchno").Value & " " & Space(5) & " " & Qty2QtyStr(rsList2.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                                 End If
                             Else
                                 If ReportFilters(5) = "Y" Then
-                                    List_Arry(2) = rsList2.Fields("batchno").Value & " " & Space(5) & " " & Qty2QtyStr(rsList2.Fields("mainqty").Value * -1, objCompConfig.QtyDecimal) & " " & Space(5) & " " & Ccur(rsList2.Fields("v3").Value * -1, 2)
+                                    List_Arry(2) = rsList2.Fields("batchno").Value & " " & Space(5) & " " & Qty2QtyStr(rsList2.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal) & " " & Space(5) & " " & Ccur(rsList2.Fields("v3").Value * -1, 2)
                                 Else
-                                    List_Arry(2) = rsList2.Fields("batchno").Value & " " & Space(5) & " " & Qty2QtyStr(rsList2.Fields("mainqty").Value * -1, objCompConfig.QtyDecimal)
+                                    List_Arry(2) = rsList2.Fields("batchno").Value & " " & Space(5) & " " & Qty2QtyStr(rsList2.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal)
                                 End If
                             End If
                             x1 = 3
@@ -1123,7 +1123,7 @@ Partial Public Class InvRepModule
                     Dim udtGrp As MasterConfig.udtMasterItemGrp
                     ' The parameter layout comes from the item's group configuration, loaded
                     ' through the item's parent group.
-                    udtGrp = objMasterConfig.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(rsList.Fields("mastercode1").Value))
+                    udtGrp = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(rsList.Fields("mastercode1").Value))
                     Dim tmprs As Recordset
                     Dim tmpSql As String
                     ' A ParameterConfigType of 0 reads the configuration stored under itemgrpcode
@@ -1136,7 +1136,7 @@ Partial Public Class InvRepModule
                     End If
                     ' tmprs is replaced by the recordset returned from the query.
                     tmprs = New Recordset
-                    tmprs = objExecuteQuery.RunSqlQueryReturn(tmpSql, 1)
+                    tmprs = QueryExecutor.RunSqlQueryReturn(tmpSql, 1)
                     Dim numpara As Integer = 0
                     Dim p1 As String
                     Dim p2 As String
@@ -1382,7 +1382,7 @@ Partial Public Class InvRepModule
 
                     Dim rsList2 As New Recordset
                     ' Runs once per voucher line while parameter rows are on.
-                    rsList2 = objExecuteQuery.RunSqlQueryReturn(tmpadd2, 1)
+                    rsList2 = QueryExecutor.RunSqlQueryReturn(tmpadd2, 1)
                     ' Cells outside the numpara layout keep the blanks set before the caption row,
                     ' because the caption row and detail rows reuse List_Arry.
                     If rsList2.RecordCount > 0 Then
@@ -1391,164 +1391,164 @@ Partial Public Class InvRepModule
                             ' Parameter codes are turned into names, and a negative quantity is
                             ' shown positive.
                             If numpara = 1 Then
-                                List_Arry(2) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para1").Value)
-                                List_Arry(3) = Qty2QtyStr(rsList2.Fields("mainqty").Value, objCompConfig.QtyDecimal)
+                                List_Arry(2) = MasterData.MasterParameterCode2Name(rsList2.Fields("para1").Value)
+                                List_Arry(3) = Qty2QtyStr(rsList2.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                                 If rsList2.Fields("mainqty").Value < 0 Then
-                                    List_Arry(3) = Qty2QtyStr(rsList2.Fields("mainqty").Value * -1, objCompConfig.QtyDecimal)
+                                    List_Arry(3) = Qty2QtyStr(rsList2.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal)
                                 End If
                                 List_Arry(4) = rsList2.Fields("munit").Value
 
                             ElseIf numpara = 2 Then
-                                List_Arry(2) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para1").Value)
-                                List_Arry(3) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para2").Value)
-                                List_Arry(4) = Qty2QtyStr(rsList2.Fields("mainqty").Value, objCompConfig.QtyDecimal)
+                                List_Arry(2) = MasterData.MasterParameterCode2Name(rsList2.Fields("para1").Value)
+                                List_Arry(3) = MasterData.MasterParameterCode2Name(rsList2.Fields("para2").Value)
+                                List_Arry(4) = Qty2QtyStr(rsList2.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                                 If rsList2.Fields("mainqty").Value < 0 Then
-                                    List_Arry(4) = Qty2QtyStr(rsList2.Fields("mainqty").Value * -1, objCompConfig.QtyDecimal)
+                                    List_Arry(4) = Qty2QtyStr(rsList2.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal)
                                 End If
                                 List_Arry(5) = rsList2.Fields("munit").Value
 
                             ElseIf numpara = 3 Then
-                                List_Arry(2) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para1").Value)
-                                List_Arry(3) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para2").Value)
-                                List_Arry(4) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para3").Value)
-                                List_Arry(5) = Qty2QtyStr(rsList2.Fields("mainqty").Value, objCompConfig.QtyDecimal)
+                                List_Arry(2) = MasterData.MasterParameterCode2Name(rsList2.Fields("para1").Value)
+                                List_Arry(3) = MasterData.MasterParameterCode2Name(rsList2.Fields("para2").Value)
+                                List_Arry(4) = MasterData.MasterParameterCode2Name(rsList2.Fields("para3").Value)
+                                List_Arry(5) = Qty2QtyStr(rsList2.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                                 If rsList2.Fields("mainqty").Value < 0 Then
-                                    List_Arry(5) = Qty2QtyStr(rsList2.Fields("mainqty").Value * -1, objCompConfig.QtyDecimal)
+                                    List_Arry(5) = Qty2QtyStr(rsList2.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal)
                                 End If
                                 List_Arry(6) = rsList2.Fields("munit").Value
 
                             ElseIf numpara = 4 Then
-                                List_Arry(2) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para1").Value)
-                                List_Arry(3) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para2").Value)
-                                List_Arry(4) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para3").Value)
-                                List_Arry(5) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para4").Value)
-                                List_Arry(6) = Qty2QtyStr(rsList2.Fields("mainqty").Value, objCompConfig.QtyDecimal)
+                                List_Arry(2) = MasterData.MasterParameterCode2Name(rsList2.Fields("para1").Value)
+                                List_Arry(3) = MasterData.MasterParameterCode2Name(rsList2.Fields("para2").Value)
+                                List_Arry(4) = MasterData.MasterParameterCode2Name(rsList2.Fields("para3").Value)
+                                List_Arry(5) = MasterData.MasterParameterCode2Name(rsList2.Fields("para4").Value)
+                                List_Arry(6) = Qty2QtyStr(rsList2.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                                 If rsList2.Fields("mainqty").Value < 0 Then
-                                    List_Arry(6) = Qty2QtyStr(rsList2.Fields("mainqty").Value * -1, objCompConfig.QtyDecimal)
+                                    List_Arry(6) = Qty2QtyStr(rsList2.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal)
                                 End If
                                 List_Arry(7) = rsList2.Fields("munit").Value
 
                             ElseIf numpara = 5 Then
-                                List_Arry(2) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para1").Value)
-                                List_Arry(3) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para2").Value)
-                                List_Arry(4) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para3").Value)
-                                List_Arry(5) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para4").Value)
-                                List_Arry(6) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para5").Value)
-                                List_Arry(7) = Qty2QtyStr(rsList2.Fields("mainqty").Value, objCompConfig.QtyDecimal)
+                                List_Arry(2) = MasterData.MasterParameterCode2Name(rsList2.Fields("para1").Value)
+                                List_Arry(3) = MasterData.MasterParameterCode2Name(rsList2.Fields("para2").Value)
+                                List_Arry(4) = MasterData.MasterParameterCode2Name(rsList2.Fields("para3").Value)
+                                List_Arry(5) = MasterData.MasterParameterCode2Name(rsList2.Fields("para4").Value)
+                                List_Arry(6) = MasterData.MasterParameterCode2Name(rsList2.Fields("para5").Value)
+                                List_Arry(7) = Qty2QtyStr(rsList2.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                                 If rsList2.Fields("mainqty").Value < 0 Then
-                                    List_Arry(7) = Qty2QtyStr(rsList2.Fields("mainqty").Value * -1, objCompConfig.QtyDecimal)
+                                    List_Arry(7) = Qty2QtyStr(rsList2.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal)
                                 End If
                                 List_Arry(8) = rsList2.Fields("munit").Value
 
                             ElseIf numpara = 6 Then
-                                List_Arry(2) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para1").Value)
-                                List_Arry(3) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para2").Value)
-                                List_Arry(4) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para3").Value)
-                                List_Arry(5) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para4").Value)
-                                List_Arry(6) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para5").Value)
-                                List_Arry(7) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para6").Value)
-                                List_Arry(8) = Qty2QtyStr(rsList2.Fields("mainqty").Value, objCompConfig.QtyDecimal)
+                                List_Arry(2) = MasterData.MasterParameterCode2Name(rsList2.Fields("para1").Value)
+                                List_Arry(3) = MasterData.MasterParameterCode2Name(rsList2.Fields("para2").Value)
+                                List_Arry(4) = MasterData.MasterParameterCode2Name(rsList2.Fields("para3").Value)
+                                List_Arry(5) = MasterData.MasterParameterCode2Name(rsList2.Fields("para4").Value)
+                                List_Arry(6) = MasterData.MasterParameterCode2Name(rsList2.Fields("para5").Value)
+                                List_Arry(7) = MasterData.MasterParameterCode2Name(rsList2.Fields("para6").Value)
+                                List_Arry(8) = Qty2QtyStr(rsList2.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                                 If rsList2.Fields("mainqty").Value < 0 Then
-                                    List_Arry(8) = Qty2QtyStr(rsList2.Fields("mainqty").Value * -1, objCompConfig.QtyDecimal)
+                                    List_Arry(8) = Qty2QtyStr(rsList2.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal)
                                 End If
                                 List_Arry(9) = rsList2.Fields("munit").Value
 
                             ElseIf numpara = 7 Then
-                                List_Arry(2) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para1").Value)
-                                List_Arry(3) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para2").Value)
-                                List_Arry(4) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para3").Value)
-                                List_Arry(5) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para4").Value)
-                                List_Arry(6) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para5").Value)
-                                List_Arry(7) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para6").Value)
-                                List_Arry(8) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para7").Value)
-                                List_Arry(9) = Qty2QtyStr(rsList2.Fields("mainqty").Value, objCompConfig.QtyDecimal)
+                                List_Arry(2) = MasterData.MasterParameterCode2Name(rsList2.Fields("para1").Value)
+                                List_Arry(3) = MasterData.MasterParameterCode2Name(rsList2.Fields("para2").Value)
+                                List_Arry(4) = MasterData.MasterParameterCode2Name(rsList2.Fields("para3").Value)
+                                List_Arry(5) = MasterData.MasterParameterCode2Name(rsList2.Fields("para4").Value)
+                                List_Arry(6) = MasterData.MasterParameterCode2Name(rsList2.Fields("para5").Value)
+                                List_Arry(7) = MasterData.MasterParameterCode2Name(rsList2.Fields("para6").Value)
+                                List_Arry(8) = MasterData.MasterParameterCode2Name(rsList2.Fields("para7").Value)
+                                List_Arry(9) = Qty2QtyStr(rsList2.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                                 If rsList2.Fields("mainqty").Value < 0 Then
-                                    List_Arry(9) = Qty2QtyStr(rsList2.Fields("mainqty").Value * -1, objCompConfig.QtyDecimal)
+                                    List_Arry(9) = Qty2QtyStr(rsList2.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal)
                                 End If
                                 List_Arry(10) = rsList2.Fields("munit").Value
 
                             ElseIf numpara = 8 Then
-                                List_Arry(2) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para1").Value)
-                                List_Arry(3) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para2").Value)
-                                List_Arry(4) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para3").Value)
-                                List_Arry(5) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para4").Value)
-                                List_Arry(6) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para5").Value)
-                                List_Arry(7) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para6").Value)
-                                List_Arry(8) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para7").Value)
-                                List_Arry(9) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para8").Value)
-                                List_Arry(10) = Qty2QtyStr(rsList2.Fields("mainqty").Value, objCompConfig.QtyDecimal)
+                                List_Arry(2) = MasterData.MasterParameterCode2Name(rsList2.Fields("para1").Value)
+                                List_Arry(3) = MasterData.MasterParameterCode2Name(rsList2.Fields("para2").Value)
+                                List_Arry(4) = MasterData.MasterParameterCode2Name(rsList2.Fields("para3").Value)
+                                List_Arry(5) = MasterData.MasterParameterCode2Name(rsList2.Fields("para4").Value)
+                                List_Arry(6) = MasterData.MasterParameterCode2Name(rsList2.Fields("para5").Value)
+                                List_Arry(7) = MasterData.MasterParameterCode2Name(rsList2.Fields("para6").Value)
+                                List_Arry(8) = MasterData.MasterParameterCode2Name(rsList2.Fields("para7").Value)
+                                List_Arry(9) = MasterData.MasterParameterCode2Name(rsList2.Fields("para8").Value)
+                                List_Arry(10) = Qty2QtyStr(rsList2.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                                 If rsList2.Fields("mainqty").Value < 0 Then
-                                    List_Arry(10) = Qty2QtyStr(rsList2.Fields("mainqty").Value * -1, objCompConfig.QtyDecimal)
+                                    List_Arry(10) = Qty2QtyStr(rsList2.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal)
                                 End If
                                 List_Arry(11) = rsList2.Fields("munit").Value
 
                             ElseIf numpara = 9 Then
-                                List_Arry(2) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para1").Value)
-                                List_Arry(3) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para2").Value)
-                                List_Arry(4) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para3").Value)
-                                List_Arry(5) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para4").Value)
-                                List_Arry(6) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para5").Value)
-                                List_Arry(7) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para6").Value)
-                                List_Arry(8) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para7").Value)
-                                List_Arry(9) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para8").Value)
-                                List_Arry(10) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para9").Value)
-                                List_Arry(11) = Qty2QtyStr(rsList2.Fields("mainqty").Value, objCompConfig.QtyDecimal)
+                                List_Arry(2) = MasterData.MasterParameterCode2Name(rsList2.Fields("para1").Value)
+                                List_Arry(3) = MasterData.MasterParameterCode2Name(rsList2.Fields("para2").Value)
+                                List_Arry(4) = MasterData.MasterParameterCode2Name(rsList2.Fields("para3").Value)
+                                List_Arry(5) = MasterData.MasterParameterCode2Name(rsList2.Fields("para4").Value)
+                                List_Arry(6) = MasterData.MasterParameterCode2Name(rsList2.Fields("para5").Value)
+                                List_Arry(7) = MasterData.MasterParameterCode2Name(rsList2.Fields("para6").Value)
+                                List_Arry(8) = MasterData.MasterParameterCode2Name(rsList2.Fields("para7").Value)
+                                List_Arry(9) = MasterData.MasterParameterCode2Name(rsList2.Fields("para8").Value)
+                                List_Arry(10) = MasterData.MasterParameterCode2Name(rsList2.Fields("para9").Value)
+                                List_Arry(11) = Qty2QtyStr(rsList2.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                                 If rsList2.Fields("mainqty").Value < 0 Then
-                                    List_Arry(11) = Qty2QtyStr(rsList2.Fields("mainqty").Value * -1, objCompConfig.QtyDecimal)
+                                    List_Arry(11) = Qty2QtyStr(rsList2.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal)
                                 End If
                                 List_Arry(12) = rsList2.Fields("munit").Value
 
                             ElseIf numpara = 10 Then
-                                List_Arry(2) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para1").Value)
-                                List_Arry(3) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para2").Value)
-                                List_Arry(4) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para3").Value)
-                                List_Arry(5) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para4").Value)
-                                List_Arry(6) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para5").Value)
-                                List_Arry(7) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para6").Value)
-                                List_Arry(8) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para7").Value)
-                                List_Arry(9) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para8").Value)
-                                List_Arry(10) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para9").Value)
-                                List_Arry(11) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para10").Value)
-                                List_Arry(12) = Qty2QtyStr(rsList2.Fields("mainqty").Value, objCompConfig.QtyDecimal)
+                                List_Arry(2) = MasterData.MasterParameterCode2Name(rsList2.Fields("para1").Value)
+                                List_Arry(3) = MasterData.MasterParameterCode2Name(rsList2.Fields("para2").Value)
+                                List_Arry(4) = MasterData.MasterParameterCode2Name(rsList2.Fields("para3").Value)
+                                List_Arry(5) = MasterData.MasterParameterCode2Name(rsList2.Fields("para4").Value)
+                                List_Arry(6) = MasterData.MasterParameterCode2Name(rsList2.Fields("para5").Value)
+                                List_Arry(7) = MasterData.MasterParameterCode2Name(rsList2.Fields("para6").Value)
+                                List_Arry(8) = MasterData.MasterParameterCode2Name(rsList2.Fields("para7").Value)
+                                List_Arry(9) = MasterData.MasterParameterCode2Name(rsList2.Fields("para8").Value)
+                                List_Arry(10) = MasterData.MasterParameterCode2Name(rsList2.Fields("para9").Value)
+                                List_Arry(11) = MasterData.MasterParameterCode2Name(rsList2.Fields("para10").Value)
+                                List_Arry(12) = Qty2QtyStr(rsList2.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                                 If rsList2.Fields("mainqty").Value < 0 Then
-                                    List_Arry(12) = Qty2QtyStr(rsList2.Fields("mainqty").Value * -1, objCompConfig.QtyDecimal)
+                                    List_Arry(12) = Qty2QtyStr(rsList2.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal)
                                 End If
                                 List_Arry(13) = rsList2.Fields("munit").Value
 
                             ElseIf numpara = 11 Then
-                                List_Arry(2) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para1").Value)
-                                List_Arry(3) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para2").Value)
-                                List_Arry(4) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para3").Value)
-                                List_Arry(5) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para4").Value)
-                                List_Arry(6) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para5").Value)
-                                List_Arry(7) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para6").Value)
-                                List_Arry(8) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para7").Value)
-                                List_Arry(9) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para8").Value)
-                                List_Arry(10) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para9").Value)
-                                List_Arry(11) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para10").Value)
-                                List_Arry(12) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para11").Value)
-                                List_Arry(13) = Qty2QtyStr(rsList2.Fields("mainqty").Value, objCompConfig.QtyDecimal)
+                                List_Arry(2) = MasterData.MasterParameterCode2Name(rsList2.Fields("para1").Value)
+                                List_Arry(3) = MasterData.MasterParameterCode2Name(rsList2.Fields("para2").Value)
+                                List_Arry(4) = MasterData.MasterParameterCode2Name(rsList2.Fields("para3").Value)
+                                List_Arry(5) = MasterData.MasterParameterCode2Name(rsList2.Fields("para4").Value)
+                                List_Arry(6) = MasterData.MasterParameterCode2Name(rsList2.Fields("para5").Value)
+                                List_Arry(7) = MasterData.MasterParameterCode2Name(rsList2.Fields("para6").Value)
+                                List_Arry(8) = MasterData.MasterParameterCode2Name(rsList2.Fields("para7").Value)
+                                List_Arry(9) = MasterData.MasterParameterCode2Name(rsList2.Fields("para8").Value)
+                                List_Arry(10) = MasterData.MasterParameterCode2Name(rsList2.Fields("para9").Value)
+                                List_Arry(11) = MasterData.MasterParameterCode2Name(rsList2.Fields("para10").Value)
+                                List_Arry(12) = MasterData.MasterParameterCode2Name(rsList2.Fields("para11").Value)
+                                List_Arry(13) = Qty2QtyStr(rsList2.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                                 If rsList2.Fields("mainqty").Value < 0 Then
-                                    List_Arry(13) = Qty2QtyStr(rsList2.Fields("mainqty").Value * -1, objCompConfig.QtyDecimal)
+                                    List_Arry(13) = Qty2QtyStr(rsList2.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal)
                                 End If
                                 List_Arry(14) = rsList2.Fields("munit").Value
 
                             ElseIf numpara = 12 Then
-                                List_Arry(2) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para1").Value)
-                                List_Arry(3) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para2").Value)
-                                List_Arry(4) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para3").Value)
-                                List_Arry(5) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para4").Value)
-                                List_Arry(6) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para5").Value)
-                                List_Arry(7) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para6").Value)
-                                List_Arry(8) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para7").Value)
-                                List_Arry(9) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para8").Value)
-                                List_Arry(10) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para9").Value)
-                                List_Arry(11) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para10").Value)
-                                List_Arry(12) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para11").Value)
-                                List_Arry(13) = objMasterService.MasterParameterCode2Name(rsList2.Fields("para12").Value)
-                                List_Arry(14) = Qty2QtyStr(rsList2.Fields("mainqty").Value, objCompConfig.QtyDecimal)
+                                List_Arry(2) = MasterData.MasterParameterCode2Name(rsList2.Fields("para1").Value)
+                                List_Arry(3) = MasterData.MasterParameterCode2Name(rsList2.Fields("para2").Value)
+                                List_Arry(4) = MasterData.MasterParameterCode2Name(rsList2.Fields("para3").Value)
+                                List_Arry(5) = MasterData.MasterParameterCode2Name(rsList2.Fields("para4").Value)
+                                List_Arry(6) = MasterData.MasterParameterCode2Name(rsList2.Fields("para5").Value)
+                                List_Arry(7) = MasterData.MasterParameterCode2Name(rsList2.Fields("para6").Value)
+                                List_Arry(8) = MasterData.MasterParameterCode2Name(rsList2.Fields("para7").Value)
+                                List_Arry(9) = MasterData.MasterParameterCode2Name(rsList2.Fields("para8").Value)
+                                List_Arry(10) = MasterData.MasterParameterCode2Name(rsList2.Fields("para9").Value)
+                                List_Arry(11) = MasterData.MasterParameterCode2Name(rsList2.Fields("para10").Value)
+                                List_Arry(12) = MasterData.MasterParameterCode2Name(rsList2.Fields("para11").Value)
+                                List_Arry(13) = MasterData.MasterParameterCode2Name(rsList2.Fields("para12").Value)
+                                List_Arry(14) = Qty2QtyStr(rsList2.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                                 If rsList2.Fields("mainqty").Value < 0 Then
-                                    List_Arry(14) = Qty2QtyStr(rsList2.Fields("mainqty").Value * -1, objCompConfig.QtyDecimal)
+                                    List_Arry(14) = Qty2QtyStr(rsList2.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal)
                                 End If
                                 List_Arry(15) = rsList2.Fields("munit").Value
                             End If
@@ -1566,7 +1566,7 @@ Partial Public Class InvRepModule
                     Dim tmpadd2 As String = "select mrp,vchtype,mainqty,v3 from itemmrpwisedetails where itemcode=" & rsList.Fields("mastercode1").Value & " and vchtype=" & 8 & " and vchcode=" & rsList.Fields("vchcode").Value & " "
                     tmpadd2 = tmpadd2 & "  and dated >= " & FormatDateConvert(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & FormatDateConvert(CDate(ReportFilters(2)), 0, False) & "  "
                     Dim rsList2 As New Recordset
-                    rsList2 = objExecuteQuery.RunSqlQueryReturn(tmpadd2, 1)
+                    rsList2 = QueryExecutor.RunSqlQueryReturn(tmpadd2, 1)
                     Dim x1 As Double
                     ' The MRP heading appears only when MRP records exist.
                     If rsList2.RecordCount > 0 Then
@@ -1617,15 +1617,15 @@ Partial Public Class InvRepModule
                                     ' The MRP value is prefixed with "MRP:" and packed with the
                                     ' positive quantity and, when price is on, v3 rounded to 2
                                     ' places, into the Item Name cell.
-                                    List_Arry(2) = "MRP:" & rsList2.Fields("mrp").Value & " " & Space(5) & " " & Qty2QtyStr(rsList2.Fields("mainqty").Value, objCompConfig.QtyDecimal) & " " & Space(5) & " " & Ccur(rsList2.Fields("v3").Value, 2)
+                                    List_Arry(2) = "MRP:" & rsList2.Fields("mrp").Value & " " & Space(5) & " " & Qty2QtyStr(rsList2.Fields("mainqty").Value, InventorySettings.QtyDecimal) & " " & Space(5) & " " & Ccur(rsList2.Fields("v3").Value, 2)
                                 Else
-                                    List_Arry(2) = "MRP:" & rsList2.Fields("mrp").Value & " " & Space(5) & " " & Qty2QtyStr(rsList2.Fields("mainqty").Value, objCompConfig.QtyDecimal)
+                                    List_Arry(2) = "MRP:" & rsList2.Fields("mrp").Value & " " & Space(5) & " " & Qty2QtyStr(rsList2.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                                 End If
                             Else
                                 If ReportFilters(5) = "Y" Then
-                                    List_Arry(2) = "MRP:" & rsList2.Fields("mrp").Value & " " & Space(5) & " " & Qty2QtyStr(rsList2.Fields("mainqty").Value * -1, objCompConfig.QtyDecimal) & " " & Space(5) & " " & Ccur(rsList2.Fields("v3").Value * -1, 2)
+                                    List_Arry(2) = "MRP:" & rsList2.Fields("mrp").Value & " " & Space(5) & " " & Qty2QtyStr(rsList2.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal) & " " & Space(5) & " " & Ccur(rsList2.Fields("v3").Value * -1, 2)
                                 Else
-                                    List_Arry(2) = "MRP:" & rsList2.Fields("mrp").Value & " " & Space(5) & " " & Qty2QtyStr(rsList2.Fields("mainqty").Value * -1, objCompConfig.QtyDecimal)
+                                    List_Arry(2) = "MRP:" & rsList2.Fields("mrp").Value & " " & Space(5) & " " & Qty2QtyStr(rsList2.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal)
                                 End If
                             End If
                             x1 = 3

@@ -119,7 +119,7 @@ Partial Public Class InvRepModule
             Else
                 ' This reads the optional field setup of the selected series. The field flags and
                 ' captions below come from it.
-                SeriesConfig = VoucherConfigSvc.LoadVoucherSeriesConfig(MasterSvc.MasterSeriesName2Code(ReportFilters(0), 5), "OptionalWindow", 0)
+                SeriesConfig = Configuration.LoadVoucherSeriesConfig(MasterData.MasterSeriesName2Code(ReportFilters(0), 5), "OptionalWindow", 0)
                 ' OptFld N switches on the first N optional fields, in fixed order. Example:
                 ' OptFld 3 turns on the first three, and their captions come from
                 ' udtMasterOptionalFld indexes 0, 1 and 2. A value outside 1 to 20 turns none on,
@@ -619,7 +619,7 @@ Partial Public Class InvRepModule
                 If ReportFilters(0) = "--All Series--" Then
                     strSQL = strSQL & ""
                 Else
-                    strSQL = strSQL & " and seriescode = " & MasterSvc.MasterSeriesName2Code(ReportFilters(0), 5) & "  "
+                    strSQL = strSQL & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(0), 5) & "  "
                 End If
                 strSQLQuery = strSQLQuery & "  and dated >= " & DateToSqlString(CDate(ReportFilters(1)), 0, False)
                 strSQLQuery = strSQLQuery & "  and dated <= " & DateToSqlString(CDate(ReportFilters(2)), 0, False)
@@ -709,7 +709,7 @@ Partial Public Class InvRepModule
                 If ReportFilters(0) = "--All Series--" Then
                     strSQL = strSQL & ""
                 Else
-                    strSQL = strSQL & " and seriescode = " & MasterSvc.MasterSeriesName2Code(ReportFilters(0), 5) & "  "
+                    strSQL = strSQL & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(0), 5) & "  "
                 End If
                 strSQLQuery = strSQLQuery & "  and dated >= " & DateToSqlString(CDate(ReportFilters(1)), 0, False)
                 strSQLQuery = strSQLQuery & "  and dated <= " & DateToSqlString(CDate(ReportFilters(2)), 0, False)
@@ -793,7 +793,7 @@ Partial Public Class InvRepModule
                 If ReportFilters(0) = "--All Series--" Then
                     strSQL = strSQL & ""
                 Else
-                    strSQL = strSQL & " and seriescode = " & MasterSvc.MasterSeriesName2Code(ReportFilters(0), 5) & "  "
+                    strSQL = strSQL & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(0), 5) & "  "
                 End If
                 strSQLQuery = strSQLQuery & "  and dated >= " & DateToSqlString(CDate(ReportFilters(1)), 0, False)
                 strSQLQuery = strSQLQuery & "  and dated <= " & DateToSqlString(CDate(ReportFilters(2)), 0, False)
@@ -890,121 +890,121 @@ Partial Public Class InvRepModule
                 ' fields keep their columns.
                 If optGST Then
                     If Not VB.IsDBNull(qitem.Fields("opf1").Value) Then
-                        t(CountColumn) = MasterSvc.MasterOptFldCode2Name(qitem.Fields("opf1").Value)
+                        t(CountColumn) = MasterData.MasterOptFldCode2Name(qitem.Fields("opf1").Value)
                     End If
                     CountColumn = CountColumn + 1
                 End If
                 If optCST Then
                     If Not VB.IsDBNull(qitem.Fields("opf2").Value) Then
-                        t(CountColumn) = MasterSvc.MasterOptFldCode2Name(qitem.Fields("opf2").Value)
+                        t(CountColumn) = MasterData.MasterOptFldCode2Name(qitem.Fields("opf2").Value)
                     End If
                     CountColumn = CountColumn + 1
                 End If
                 If optSTax Then
                     If Not VB.IsDBNull(qitem.Fields("opf3").Value) Then
-                        t(CountColumn) = MasterSvc.MasterOptFldCode2Name(qitem.Fields("opf3").Value)
+                        t(CountColumn) = MasterData.MasterOptFldCode2Name(qitem.Fields("opf3").Value)
                     End If
                     CountColumn = CountColumn + 1
                 End If
                 If optFreight Then
                     If Not VB.IsDBNull(qitem.Fields("opf4").Value) Then
-                        t(CountColumn) = MasterSvc.MasterOptFldCode2Name(qitem.Fields("opf4").Value)
+                        t(CountColumn) = MasterData.MasterOptFldCode2Name(qitem.Fields("opf4").Value)
                     End If
                     CountColumn = CountColumn + 1
                 End If
                 If optAddLess Then
                     If Not VB.IsDBNull(qitem.Fields("opf5").Value) Then
-                        t(CountColumn) = MasterSvc.MasterOptFldCode2Name(qitem.Fields("opf5").Value)
+                        t(CountColumn) = MasterData.MasterOptFldCode2Name(qitem.Fields("opf5").Value)
                     End If
                     CountColumn = CountColumn + 1
                 End If
                 If optSubTotal Then
                     If Not VB.IsDBNull(qitem.Fields("opf6").Value) Then
-                        t(CountColumn) = MasterSvc.MasterOptFldCode2Name(qitem.Fields("opf6").Value)
+                        t(CountColumn) = MasterData.MasterOptFldCode2Name(qitem.Fields("opf6").Value)
                     End If
                     CountColumn = CountColumn + 1
                 End If
                 If optRoundOff Then
                     If Not VB.IsDBNull(qitem.Fields("opf7").Value) Then
-                        t(CountColumn) = MasterSvc.MasterOptFldCode2Name(qitem.Fields("opf7").Value)
+                        t(CountColumn) = MasterData.MasterOptFldCode2Name(qitem.Fields("opf7").Value)
                     End If
                     CountColumn = CountColumn + 1
                 End If
                 If optGrandTotal Then
                     If Not VB.IsDBNull(qitem.Fields("opf8").Value) Then
-                        t(CountColumn) = MasterSvc.MasterOptFldCode2Name(qitem.Fields("opf8").Value)
+                        t(CountColumn) = MasterData.MasterOptFldCode2Name(qitem.Fields("opf8").Value)
                     End If
                     CountColumn = CountColumn + 1
                 End If
                 If optFld9 Then
                     If Not VB.IsDBNull(qitem.Fields("opf9").Value) Then
-                        t(CountColumn) = MasterSvc.MasterOptFldCode2Name(qitem.Fields("opf9").Value)
+                        t(CountColumn) = MasterData.MasterOptFldCode2Name(qitem.Fields("opf9").Value)
                     End If
                     CountColumn = CountColumn + 1
                 End If
                 If optFld10 Then
                     If Not VB.IsDBNull(qitem.Fields("opf10").Value) Then
-                        t(CountColumn) = MasterSvc.MasterOptFldCode2Name(qitem.Fields("opf10").Value)
+                        t(CountColumn) = MasterData.MasterOptFldCode2Name(qitem.Fields("opf10").Value)
                     End If
                     CountColumn = CountColumn + 1
                 End If
                 If optFld11 Then
                     If Not VB.IsDBNull(qitem.Fields("opf11").Value) Then
-                        t(CountColumn) = MasterSvc.MasterOptFldCode2Name(qitem.Fields("opf11").Value)
+                        t(CountColumn) = MasterData.MasterOptFldCode2Name(qitem.Fields("opf11").Value)
                     End If
                     CountColumn = CountColumn + 1
                 End If
                 If optFld12 Then
                     If Not VB.IsDBNull(qitem.Fields("opf12").Value) Then
-                        t(CountColumn) = MasterSvc.MasterOptFldCode2Name(qitem.Fields("opf12").Value)
+                        t(CountColumn) = MasterData.MasterOptFldCode2Name(qitem.Fields("opf12").Value)
                     End If
                     CountColumn = CountColumn + 1
                 End If
                 If optFld13 Then
                     If Not VB.IsDBNull(qitem.Fields("opf13").Value) Then
-                        t(CountColumn) = MasterSvc.MasterOptFldCode2Name(qitem.Fields("opf13").Value)
+                        t(CountColumn) = MasterData.MasterOptFldCode2Name(qitem.Fields("opf13").Value)
                     End If
                     CountColumn = CountColumn + 1
                 End If
                 If optFld14 Then
                     If Not VB.IsDBNull(qitem.Fields("opf14").Value) Then
-                        t(CountColumn) = MasterSvc.MasterOptFldCode2Name(qitem.Fields("opf14").Value)
+                        t(CountColumn) = MasterData.MasterOptFldCode2Name(qitem.Fields("opf14").Value)
                     End If
                     CountColumn = CountColumn + 1
                 End If
                 If optFld15 Then
                     If Not VB.IsDBNull(qitem.Fields("opf15").Value) Then
-                        t(CountColumn) = MasterSvc.MasterOptFldCode2Name(qitem.Fields("opf15").Value)
+                        t(CountColumn) = MasterData.MasterOptFldCode2Name(qitem.Fields("opf15").Value)
                     End If
                     CountColumn = CountColumn + 1
                 End If
                 If optFld16 Then
                     If Not VB.IsDBNull(qitem.Fields("opf16").Value) Then
-                        t(CountColumn) = MasterSvc.MasterOptFldCode2Name(qitem.Fields("opf16").Value)
+                        t(CountColumn) = MasterData.MasterOptFldCode2Name(qitem.Fields("opf16").Value)
                     End If
                     CountColumn = CountColumn + 1
                 End If
                 If optFld17 Then
                     If Not VB.IsDBNull(qitem.Fields("opf17").Value) Then
-                        t(CountColumn) = MasterSvc.MasterOptFldCode2Name(qitem.Fields("opf17").Value)
+                        t(CountColumn) = MasterData.MasterOptFldCode2Name(qitem.Fields("opf17").Value)
                     End If
                     CountColumn = CountColumn + 1
                 End If
                 If optFld18 Then
                     If Not VB.IsDBNull(qitem.Fields("opf18").Value) Then
-                        t(CountColumn) = MasterSvc.MasterOptFldCode2Name(qitem.Fields("opf18").Value)
+                        t(CountColumn) = MasterData.MasterOptFldCode2Name(qitem.Fields("opf18").Value)
                     End If
                     CountColumn = CountColumn + 1
                 End If
                 If optFld19 Then
                     If Not VB.IsDBNull(qitem.Fields("opf19").Value) Then
-                        t(CountColumn) = MasterSvc.MasterOptFldCode2Name(qitem.Fields("opf19").Value)
+                        t(CountColumn) = MasterData.MasterOptFldCode2Name(qitem.Fields("opf19").Value)
                     End If
                     CountColumn = CountColumn + 1
                 End If
                 If optFld20 Then
                     If Not VB.IsDBNull(qitem.Fields("opf20").Value) Then
-                        t(CountColumn) = MasterSvc.MasterOptFldCode2Name(qitem.Fields("opf20").Value)
+                        t(CountColumn) = MasterData.MasterOptFldCode2Name(qitem.Fields("opf20").Value)
                     End If
                     CountColumn = CountColumn + 1
                 End If
@@ -1237,7 +1237,7 @@ Partial Public Class InvRepModule
                 ' row per parameter detail line. The name row and the detail rows place their
                 ' cells by numberofParameter, not by CountColumn.
                 If ReportFilters(7) = "Y" Then
-                    Dim udtMasterItemGrp As MasterConfig.udtMasterItemGrp = MasterConfigSvc.LoadItemGrpMaster(MasterSvc.MasterCode2ParGrpCode(qitem.Fields("mastercode1").Value))
+                    Dim udtMasterItemGrp As MasterConfig.udtMasterItemGrp = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(qitem.Fields("mastercode1").Value))
                     Dim strSQL1 As String
                     ' With ParameterConfigType 0, the parameter names come from the
                     ' parameterconfig row stored under itemgrpcode -1. Otherwise they come from
@@ -1484,135 +1484,135 @@ Partial Public Class InvRepModule
                     If q2.RecordCount > 0 Then
                         Do While q2.EOF = False
                             If numberofParameter = 1 Then
-                                t(2) = MasterSvc.MasterParameterCode2Name(q2.Fields("para1").Value)
+                                t(2) = MasterData.MasterParameterCode2Name(q2.Fields("para1").Value)
                                 t(3) = FormatQty(q2.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                                 If q2.Fields("mainqty").Value < 0 Then t(3) = FormatQty(q2.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal)
                                 t(4) = q2.Fields("munit").Value
                             ElseIf numberofParameter = 2 Then
-                                t(2) = MasterSvc.MasterParameterCode2Name(q2.Fields("para1").Value)
-                                t(3) = MasterSvc.MasterParameterCode2Name(q2.Fields("para2").Value)
+                                t(2) = MasterData.MasterParameterCode2Name(q2.Fields("para1").Value)
+                                t(3) = MasterData.MasterParameterCode2Name(q2.Fields("para2").Value)
                                 t(4) = FormatQty(q2.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                                 If q2.Fields("mainqty").Value < 0 Then t(4) = FormatQty(q2.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal)
                                 t(5) = q2.Fields("munit").Value
 
                             ElseIf numberofParameter = 3 Then
-                                t(2) = MasterSvc.MasterParameterCode2Name(q2.Fields("para1").Value)
-                                t(3) = MasterSvc.MasterParameterCode2Name(q2.Fields("para2").Value)
-                                t(4) = MasterSvc.MasterParameterCode2Name(q2.Fields("para3").Value)
+                                t(2) = MasterData.MasterParameterCode2Name(q2.Fields("para1").Value)
+                                t(3) = MasterData.MasterParameterCode2Name(q2.Fields("para2").Value)
+                                t(4) = MasterData.MasterParameterCode2Name(q2.Fields("para3").Value)
                                 t(5) = FormatQty(q2.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                                 If q2.Fields("mainqty").Value < 0 Then t(5) = FormatQty(q2.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal)
                                 t(6) = q2.Fields("munit").Value
 
                             ElseIf numberofParameter = 4 Then
-                                t(2) = MasterSvc.MasterParameterCode2Name(q2.Fields("para1").Value)
-                                t(3) = MasterSvc.MasterParameterCode2Name(q2.Fields("para2").Value)
-                                t(4) = MasterSvc.MasterParameterCode2Name(q2.Fields("para3").Value)
-                                t(5) = MasterSvc.MasterParameterCode2Name(q2.Fields("para4").Value)
+                                t(2) = MasterData.MasterParameterCode2Name(q2.Fields("para1").Value)
+                                t(3) = MasterData.MasterParameterCode2Name(q2.Fields("para2").Value)
+                                t(4) = MasterData.MasterParameterCode2Name(q2.Fields("para3").Value)
+                                t(5) = MasterData.MasterParameterCode2Name(q2.Fields("para4").Value)
                                 t(6) = FormatQty(q2.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                                 If q2.Fields("mainqty").Value < 0 Then t(6) = FormatQty(q2.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal)
                                 t(7) = q2.Fields("munit").Value
 
                             ElseIf numberofParameter = 5 Then
-                                t(2) = MasterSvc.MasterParameterCode2Name(q2.Fields("para1").Value)
-                                t(3) = MasterSvc.MasterParameterCode2Name(q2.Fields("para2").Value)
-                                t(4) = MasterSvc.MasterParameterCode2Name(q2.Fields("para3").Value)
-                                t(5) = MasterSvc.MasterParameterCode2Name(q2.Fields("para4").Value)
-                                t(6) = MasterSvc.MasterParameterCode2Name(q2.Fields("para5").Value)
+                                t(2) = MasterData.MasterParameterCode2Name(q2.Fields("para1").Value)
+                                t(3) = MasterData.MasterParameterCode2Name(q2.Fields("para2").Value)
+                                t(4) = MasterData.MasterParameterCode2Name(q2.Fields("para3").Value)
+                                t(5) = MasterData.MasterParameterCode2Name(q2.Fields("para4").Value)
+                                t(6) = MasterData.MasterParameterCode2Name(q2.Fields("para5").Value)
                                 t(7) = FormatQty(q2.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                                 If q2.Fields("mainqty").Value < 0 Then t(7) = FormatQty(q2.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal)
                                 t(8) = q2.Fields("munit").Value
 
                             ElseIf numberofParameter = 6 Then
-                                t(2) = MasterSvc.MasterParameterCode2Name(q2.Fields("para1").Value)
-                                t(3) = MasterSvc.MasterParameterCode2Name(q2.Fields("para2").Value)
-                                t(4) = MasterSvc.MasterParameterCode2Name(q2.Fields("para3").Value)
-                                t(5) = MasterSvc.MasterParameterCode2Name(q2.Fields("para4").Value)
-                                t(6) = MasterSvc.MasterParameterCode2Name(q2.Fields("para5").Value)
-                                t(7) = MasterSvc.MasterParameterCode2Name(q2.Fields("para6").Value)
+                                t(2) = MasterData.MasterParameterCode2Name(q2.Fields("para1").Value)
+                                t(3) = MasterData.MasterParameterCode2Name(q2.Fields("para2").Value)
+                                t(4) = MasterData.MasterParameterCode2Name(q2.Fields("para3").Value)
+                                t(5) = MasterData.MasterParameterCode2Name(q2.Fields("para4").Value)
+                                t(6) = MasterData.MasterParameterCode2Name(q2.Fields("para5").Value)
+                                t(7) = MasterData.MasterParameterCode2Name(q2.Fields("para6").Value)
                                 t(8) = FormatQty(q2.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                                 If q2.Fields("mainqty").Value < 0 Then t(8) = FormatQty(q2.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal)
                                 t(9) = q2.Fields("munit").Value
 
                             ElseIf numberofParameter = 7 Then
-                                t(2) = MasterSvc.MasterParameterCode2Name(q2.Fields("para1").Value)
-                                t(3) = MasterSvc.MasterParameterCode2Name(q2.Fields("para2").Value)
-                                t(4) = MasterSvc.MasterParameterCode2Name(q2.Fields("para3").Value)
-                                t(5) = MasterSvc.MasterParameterCode2Name(q2.Fields("para4").Value)
-                                t(6) = MasterSvc.MasterParameterCode2Name(q2.Fields("para5").Value)
-                                t(7) = MasterSvc.MasterParameterCode2Name(q2.Fields("para6").Value)
-                                t(8) = MasterSvc.MasterParameterCode2Name(q2.Fields("para7").Value)
+                                t(2) = MasterData.MasterParameterCode2Name(q2.Fields("para1").Value)
+                                t(3) = MasterData.MasterParameterCode2Name(q2.Fields("para2").Value)
+                                t(4) = MasterData.MasterParameterCode2Name(q2.Fields("para3").Value)
+                                t(5) = MasterData.MasterParameterCode2Name(q2.Fields("para4").Value)
+                                t(6) = MasterData.MasterParameterCode2Name(q2.Fields("para5").Value)
+                                t(7) = MasterData.MasterParameterCode2Name(q2.Fields("para6").Value)
+                                t(8) = MasterData.MasterParameterCode2Name(q2.Fields("para7").Value)
                                 t(9) = FormatQty(q2.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                                 If q2.Fields("mainqty").Value < 0 Then t(9) = FormatQty(q2.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal)
                                 t(10) = q2.Fields("munit").Value
 
                             ElseIf numberofParameter = 8 Then
-                                t(2) = MasterSvc.MasterParameterCode2Name(q2.Fields("para1").Value)
-                                t(3) = MasterSvc.MasterParameterCode2Name(q2.Fields("para2").Value)
-                                t(4) = MasterSvc.MasterParameterCode2Name(q2.Fields("para3").Value)
-                                t(5) = MasterSvc.MasterParameterCode2Name(q2.Fields("para4").Value)
-                                t(6) = MasterSvc.MasterParameterCode2Name(q2.Fields("para5").Value)
-                                t(7) = MasterSvc.MasterParameterCode2Name(q2.Fields("para6").Value)
-                                t(8) = MasterSvc.MasterParameterCode2Name(q2.Fields("para7").Value)
-                                t(9) = MasterSvc.MasterParameterCode2Name(q2.Fields("para8").Value)
+                                t(2) = MasterData.MasterParameterCode2Name(q2.Fields("para1").Value)
+                                t(3) = MasterData.MasterParameterCode2Name(q2.Fields("para2").Value)
+                                t(4) = MasterData.MasterParameterCode2Name(q2.Fields("para3").Value)
+                                t(5) = MasterData.MasterParameterCode2Name(q2.Fields("para4").Value)
+                                t(6) = MasterData.MasterParameterCode2Name(q2.Fields("para5").Value)
+                                t(7) = MasterData.MasterParameterCode2Name(q2.Fields("para6").Value)
+                                t(8) = MasterData.MasterParameterCode2Name(q2.Fields("para7").Value)
+                                t(9) = MasterData.MasterParameterCode2Name(q2.Fields("para8").Value)
                                 t(10) = FormatQty(q2.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                                 If q2.Fields("mainqty").Value < 0 Then t(10) = FormatQty(q2.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal)
                                 t(11) = q2.Fields("munit").Value
 
                             ElseIf numberofParameter = 9 Then
-                                t(2) = MasterSvc.MasterParameterCode2Name(q2.Fields("para1").Value)
-                                t(3) = MasterSvc.MasterParameterCode2Name(q2.Fields("para2").Value)
-                                t(4) = MasterSvc.MasterParameterCode2Name(q2.Fields("para3").Value)
-                                t(5) = MasterSvc.MasterParameterCode2Name(q2.Fields("para4").Value)
-                                t(6) = MasterSvc.MasterParameterCode2Name(q2.Fields("para5").Value)
-                                t(7) = MasterSvc.MasterParameterCode2Name(q2.Fields("para6").Value)
-                                t(8) = MasterSvc.MasterParameterCode2Name(q2.Fields("para7").Value)
-                                t(9) = MasterSvc.MasterParameterCode2Name(q2.Fields("para8").Value)
-                                t(10) = MasterSvc.MasterParameterCode2Name(q2.Fields("para9").Value)
+                                t(2) = MasterData.MasterParameterCode2Name(q2.Fields("para1").Value)
+                                t(3) = MasterData.MasterParameterCode2Name(q2.Fields("para2").Value)
+                                t(4) = MasterData.MasterParameterCode2Name(q2.Fields("para3").Value)
+                                t(5) = MasterData.MasterParameterCode2Name(q2.Fields("para4").Value)
+                                t(6) = MasterData.MasterParameterCode2Name(q2.Fields("para5").Value)
+                                t(7) = MasterData.MasterParameterCode2Name(q2.Fields("para6").Value)
+                                t(8) = MasterData.MasterParameterCode2Name(q2.Fields("para7").Value)
+                                t(9) = MasterData.MasterParameterCode2Name(q2.Fields("para8").Value)
+                                t(10) = MasterData.MasterParameterCode2Name(q2.Fields("para9").Value)
                                 t(11) = FormatQty(q2.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                                 If q2.Fields("mainqty").Value < 0 Then t(11) = FormatQty(q2.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal)
                                 t(12) = q2.Fields("munit").Value
                             ElseIf numberofParameter = 10 Then
-                                t(2) = MasterSvc.MasterParameterCode2Name(q2.Fields("para1").Value)
-                                t(3) = MasterSvc.MasterParameterCode2Name(q2.Fields("para2").Value)
-                                t(4) = MasterSvc.MasterParameterCode2Name(q2.Fields("para3").Value)
-                                t(5) = MasterSvc.MasterParameterCode2Name(q2.Fields("para4").Value)
-                                t(6) = MasterSvc.MasterParameterCode2Name(q2.Fields("para5").Value)
-                                t(7) = MasterSvc.MasterParameterCode2Name(q2.Fields("para6").Value)
-                                t(8) = MasterSvc.MasterParameterCode2Name(q2.Fields("para7").Value)
-                                t(9) = MasterSvc.MasterParameterCode2Name(q2.Fields("para8").Value)
-                                t(10) = MasterSvc.MasterParameterCode2Name(q2.Fields("para9").Value)
-                                t(11) = MasterSvc.MasterParameterCode2Name(q2.Fields("para10").Value)
+                                t(2) = MasterData.MasterParameterCode2Name(q2.Fields("para1").Value)
+                                t(3) = MasterData.MasterParameterCode2Name(q2.Fields("para2").Value)
+                                t(4) = MasterData.MasterParameterCode2Name(q2.Fields("para3").Value)
+                                t(5) = MasterData.MasterParameterCode2Name(q2.Fields("para4").Value)
+                                t(6) = MasterData.MasterParameterCode2Name(q2.Fields("para5").Value)
+                                t(7) = MasterData.MasterParameterCode2Name(q2.Fields("para6").Value)
+                                t(8) = MasterData.MasterParameterCode2Name(q2.Fields("para7").Value)
+                                t(9) = MasterData.MasterParameterCode2Name(q2.Fields("para8").Value)
+                                t(10) = MasterData.MasterParameterCode2Name(q2.Fields("para9").Value)
+                                t(11) = MasterData.MasterParameterCode2Name(q2.Fields("para10").Value)
                                 t(12) = FormatQty(q2.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                                 If q2.Fields("mainqty").Value < 0 Then t(12) = FormatQty(q2.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal)
                                 t(13) = q2.Fields("munit").Value
                             ElseIf numberofParameter = 11 Then
-                                t(2) = MasterSvc.MasterParameterCode2Name(q2.Fields("para1").Value)
-                                t(3) = MasterSvc.MasterParameterCode2Name(q2.Fields("para2").Value)
-                                t(4) = MasterSvc.MasterParameterCode2Name(q2.Fields("para3").Value)
-                                t(5) = MasterSvc.MasterParameterCode2Name(q2.Fields("para4").Value)
-                                t(6) = MasterSvc.MasterParameterCode2Name(q2.Fields("para5").Value)
-                                t(7) = MasterSvc.MasterParameterCode2Name(q2.Fields("para6").Value)
-                                t(8) = MasterSvc.MasterParameterCode2Name(q2.Fields("para7").Value)
-                                t(9) = MasterSvc.MasterParameterCode2Name(q2.Fields("para8").Value)
-                                t(10) = MasterSvc.MasterParameterCode2Name(q2.Fields("para9").Value)
-                                t(11) = MasterSvc.MasterParameterCode2Name(q2.Fields("para10").Value)
-                                t(12) = MasterSvc.MasterParameterCode2Name(q2.Fields("para11").Value)
+                                t(2) = MasterData.MasterParameterCode2Name(q2.Fields("para1").Value)
+                                t(3) = MasterData.MasterParameterCode2Name(q2.Fields("para2").Value)
+                                t(4) = MasterData.MasterParameterCode2Name(q2.Fields("para3").Value)
+                                t(5) = MasterData.MasterParameterCode2Name(q2.Fields("para4").Value)
+                                t(6) = MasterData.MasterParameterCode2Name(q2.Fields("para5").Value)
+                                t(7) = MasterData.MasterParameterCode2Name(q2.Fields("para6").Value)
+                                t(8) = MasterData.MasterParameterCode2Name(q2.Fields("para7").Value)
+                                t(9) = MasterData.MasterParameterCode2Name(q2.Fields("para8").Value)
+                                t(10) = MasterData.MasterParameterCode2Name(q2.Fields("para9").Value)
+                                t(11) = MasterData.MasterParameterCode2Name(q2.Fields("para10").Value)
+                                t(12) = MasterData.MasterParameterCode2Name(q2.Fields("para11").Value)
                                 t(13) = FormatQty(q2.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                                 If q2.Fields("mainqty").Value < 0 Then t(13) = FormatQty(q2.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal)
                                 t(14) = q2.Fields("munit").Value
                             ElseIf numberofParameter = 12 Then
-                                t(2) = MasterSvc.MasterParameterCode2Name(q2.Fields("para1").Value)
-                                t(3) = MasterSvc.MasterParameterCode2Name(q2.Fields("para2").Value)
-                                t(4) = MasterSvc.MasterParameterCode2Name(q2.Fields("para3").Value)
-                                t(5) = MasterSvc.MasterParameterCode2Name(q2.Fields("para4").Value)
-                                t(6) = MasterSvc.MasterParameterCode2Name(q2.Fields("para5").Value)
-                                t(7) = MasterSvc.MasterParameterCode2Name(q2.Fields("para6").Value)
-                                t(8) = MasterSvc.MasterParameterCode2Name(q2.Fields("para7").Value)
-                                t(9) = MasterSvc.MasterParameterCode2Name(q2.Fields("para8").Value)
-                                t(10) = MasterSvc.MasterParameterCode2Name(q2.Fields("para9").Value)
-                                t(11) = MasterSvc.MasterParameterCode2Name(q2.Fields("para10").Value)
-                                t(12) = MasterSvc.MasterParameterCode2Name(q2.Fields("para11").Value)
-                                t(13) = MasterSvc.MasterParameterCode2Name(q2.Fields("para12").Value)
+                                t(2) = MasterData.MasterParameterCode2Name(q2.Fields("para1").Value)
+                                t(3) = MasterData.MasterParameterCode2Name(q2.Fields("para2").Value)
+                                t(4) = MasterData.MasterParameterCode2Name(q2.Fields("para3").Value)
+                                t(5) = MasterData.MasterParameterCode2Name(q2.Fields("para4").Value)
+                                t(6) = MasterData.MasterParameterCode2Name(q2.Fields("para5").Value)
+                                t(7) = MasterData.MasterParameterCode2Name(q2.Fields("para6").Value)
+                                t(8) = MasterData.MasterParameterCode2Name(q2.Fields("para7").Value)
+                                t(9) = MasterData.MasterParameterCode2Name(q2.Fields("para8").Value)
+                                t(10) = MasterData.MasterParameterCode2Name(q2.Fields("para9").Value)
+                                t(11) = MasterData.MasterParameterCode2Name(q2.Fields("para10").Value)
+                                t(12) = MasterData.MasterParameterCode2Name(q2.Fields("para11").Value)
+                                t(13) = MasterData.MasterParameterCode2Name(q2.Fields("para12").Value)
                                 t(14) = FormatQty(q2.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                                 If q2.Fields("mainqty").Value < 0 Then t(14) = FormatQty(q2.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal)
                                 t(15) = q2.Fields("munit").Value

@@ -94,9 +94,9 @@ Partial Public Class InvRepModule
             If ReportFilters(3) = "ALL" Then
                 SqlStr1 = SqlStr1 + " "
             ElseIf ReportFilters(3) = "ONE" Then
-                SqlStr1 = SqlStr1 + " and mastercode1 in (" & MasterSvc.MasterName2Code(ReportFilters(5), 6, 0) & ")"
+                SqlStr1 = SqlStr1 + " and mastercode1 in (" & MasterData.MasterName2Code(ReportFilters(5), 6, 0) & ")"
             ElseIf ReportFilters(3) = "GROUP" Then
-                SqlStr1 = SqlStr1 + " and mastercode1 in (select code from master1 as m where m.parentgrp in(" & MasterSvc.MasterName2Code(ReportFilters(4), 5, 0) & ") and m.mastertype=6)"
+                SqlStr1 = SqlStr1 + " and mastercode1 in (select code from master1 as m where m.parentgrp in(" & MasterData.MasterName2Code(ReportFilters(4), 5, 0) & ") and m.mastertype=6)"
             ElseIf ReportFilters(3) = "SELECTED" Then
                 ' TempSelectedItem must already hold a comma-separated list of item codes.
                 SqlStr1 = SqlStr1 + " and mastercode1 in (" + TempSelectedItem + ")"
@@ -105,9 +105,9 @@ Partial Public Class InvRepModule
                 ' The account filter matches on the voucher header (tran1.v1) through vchcode. The
                 ' item filter matches the line's mastercode1. An account filter of "ALL" adds no
                 ' condition.
-                SqlStr1 = SqlStr1 & " and  vchcode in (select vchcode from tran1 as t where t.v1= " & MasterSvc.MasterName2Code(ReportFilters(2), 2, 0) & " and vchtype=" & 43 & ") "
+                SqlStr1 = SqlStr1 & " and  vchcode in (select vchcode from tran1 as t where t.v1= " & MasterData.MasterName2Code(ReportFilters(2), 2, 0) & " and vchtype=" & 43 & ") "
             ElseIf ReportFilters(0) = "GROUP" Then
-                SqlStr1 = SqlStr1 & " and vchcode in (select vchcode from tran1 as t where t.v1 in (select code from master1 as m where m.parentgrp in (" & MasterSvc.MasterName2Code(ReportFilters(1), 1, 0) & ") and m.mastertype=2) and vchtype=" & 43 & ") "
+                SqlStr1 = SqlStr1 & " and vchcode in (select vchcode from tran1 as t where t.v1 in (select code from master1 as m where m.parentgrp in (" & MasterData.MasterName2Code(ReportFilters(1), 1, 0) & ") and m.mastertype=2) and vchtype=" & 43 & ") "
             ElseIf ReportFilters(0) = "SELECTED" Then
                 SqlStr1 = SqlStr1 & " and  vchcode in (select vchcode from tran1 as t where t.v1 in ( " & TempSelectedAccount & ") and vchtype=" & 43 & ")"
             End If
@@ -115,13 +115,13 @@ Partial Public Class InvRepModule
             If ReportFilters(6) = "--All Series--" Then
                 SqlStr1 = SqlStr1 + " "
             Else
-                SqlStr1 = SqlStr1 + " and seriescode = " & MasterSvc.MasterSeriesName2Code(ReportFilters(6), 43) & "  "
+                SqlStr1 = SqlStr1 + " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(6), 43) & "  "
             End If
             ' Both dates are inclusive.
             SqlStr1 = SqlStr1 & " and dated >= " & FormatSqlDate(CDate(ReportFilters(7)), 0, False) & "  and dated <= " & FormatSqlDate(CDate(ReportFilters(8)), 0, False) & " "
             SqlStr1 = SqlStr1 & " ) as v order by dated,vchno,vchcode,srno "
 
-            Rs1 = QueryExec.RunSqlQueryReturn(SqlStr1, 1)
+            Rs1 = QueryExecutor.RunSqlQueryReturn(SqlStr1, 1)
 
             If ReportFilters(3) = "ONE" Then
                 Lbl_Header2.Text = "Item Name : " & ReportFilters(5)
@@ -185,7 +185,7 @@ Partial Public Class InvRepModule
                         SqlStr1 = SqlStr1 + " from VchWeighBridgeRef where method = 1 " _
                                         + " and  vchcode = " & Rs1.Fields("vchcode").Value
                         SqlStr1 = SqlStr1 + "   order by duedate "
-                        Rs2 = QueryExec.RunSqlQueryReturn(SqlStr1, 1)
+                        Rs2 = QueryExecutor.RunSqlQueryReturn(SqlStr1, 1)
 
                         If Rs2.RecordCount > 0 Then
                             Do While Not Rs2.EOF

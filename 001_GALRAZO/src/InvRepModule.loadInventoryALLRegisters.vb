@@ -64,10 +64,10 @@ Partial Public Class InvRepModule
         ' columns.
         If ReportFilters(20) = "All" Then
             tmpMainCheck = True
-            If gCompanySettings.AltUnit = True Then
+            If InventorySettings.AltUnit = True Then
                 tmpaltCheck = True
             End If
-            If gCompanySettings.SubUnit = True Then
+            If InventorySettings.SubUnit = True Then
                 tmpSubCheck = True
             End If
         ElseIf ReportFilters(20) = "Main" Then
@@ -97,10 +97,10 @@ Partial Public Class InvRepModule
             If ReportFilters(5) <> "--All Series--" Then
                 ' The t2-prefixed form is built for queries that alias the table. The unprefixed
                 ' form below is the one appended to the main query after the date range.
-                tmpSrchSeriesCode = " and t2.seriescode = " & gMasterService.MasterSeriesName2Code(ReportFilters(5), 10) & "  "
+                tmpSrchSeriesCode = " and t2.seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(5), 10) & "  "
             End If
             If ReportFilters(5) <> "--All Series--" Then
-                tmpSrhSeriesCode = " and seriescode = " & gMasterService.MasterSeriesName2Code(ReportFilters(5), 10) & "  "
+                tmpSrhSeriesCode = " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(5), 10) & "  "
             End If
             tmpStdSerCode = " = 10 "
             MagicNumber = "* -1 "
@@ -110,14 +110,14 @@ Partial Public Class InvRepModule
             Registername = "Purchase Return "
             ' The series configuration loaded here supplies OptFld and the optional field captions
             ' used when a single series is chosen.
-            gc_Voucher_Config = gVoucherSeriesService.LoadVoucherSeriesConfig(gMasterService.MasterSeriesName2Code(ReportFilters(5), 10), "", 0)
+            gc_Voucher_Config = Configuration.LoadVoucherSeriesConfig(MasterData.MasterSeriesName2Code(ReportFilters(5), 10), "", 0)
         ElseIf MasterType = "InvRegStdSalesRegister" Then
 
             If ReportFilters(5) <> "--All Series--" Then
-                tmpSrchSeriesCode = " and t2.seriescode = " & gMasterService.MasterSeriesName2Code(ReportFilters(5), 9) & "  "
+                tmpSrchSeriesCode = " and t2.seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(5), 9) & "  "
             End If
             If ReportFilters(5) <> "--All Series--" Then
-                tmpSrhSeriesCode = " and seriescode = " & gMasterService.MasterSeriesName2Code(ReportFilters(5), 9) & "  "
+                tmpSrhSeriesCode = " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(5), 9) & "  "
             End If
             tmpStdSerCode = " = 9 "
             tmpVchType = 9
@@ -125,31 +125,31 @@ Partial Public Class InvRepModule
             tmptranpur = -1
             StockJvAcTypeFilter = 13
             Registername = "Sales "
-            gc_Voucher_Config = gVoucherSeriesService.LoadVoucherSeriesConfig(gMasterService.MasterSeriesName2Code(ReportFilters(5), 9), "", 0)
+            gc_Voucher_Config = Configuration.LoadVoucherSeriesConfig(MasterData.MasterSeriesName2Code(ReportFilters(5), 9), "", 0)
         ElseIf MasterType = "InvRegStdSalesReturnRegister" Then
             If ReportFilters(5) <> "--All Series--" Then
-                tmpSrchSeriesCode = " and t2.seriescode = " & gMasterService.MasterSeriesName2Code(ReportFilters(5), 3) & "  "
+                tmpSrchSeriesCode = " and t2.seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(5), 3) & "  "
             End If
             If ReportFilters(5) <> "--All Series--" Then
-                tmpSrhSeriesCode = " and seriescode = " & gMasterService.MasterSeriesName2Code(ReportFilters(5), 3) & "  "
+                tmpSrhSeriesCode = " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(5), 3) & "  "
             End If
             tmpStdSerCode = " = 3 "
             StockJvAcTypeFilter = 13
             tmpVchType = 3
             Registername = "Sales Return "
-            gc_Voucher_Config = gVoucherSeriesService.LoadVoucherSeriesConfig(gMasterService.MasterSeriesName2Code(ReportFilters(5), 3), "", 0)
+            gc_Voucher_Config = Configuration.LoadVoucherSeriesConfig(MasterData.MasterSeriesName2Code(ReportFilters(5), 3), "", 0)
         ElseIf MasterType = "InvRegStdPurchaseRegister" Then
             If ReportFilters(5) <> "--All Series--" Then
-                tmpSrchSeriesCode = " and t2.seriescode = " & gMasterService.MasterSeriesName2Code(ReportFilters(5), 2) & "  "
+                tmpSrchSeriesCode = " and t2.seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(5), 2) & "  "
             End If
             If ReportFilters(5) <> "--All Series--" Then
-                tmpSrhSeriesCode = " and seriescode = " & gMasterService.MasterSeriesName2Code(ReportFilters(5), 2) & "  "
+                tmpSrhSeriesCode = " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(5), 2) & "  "
             End If
             tmpStdSerCode = " = 2 "
             tmpVchType = 2
             StockJvAcTypeFilter = 14
             Registername = "Purchase "
-            gc_Voucher_Config = gVoucherSeriesService.LoadVoucherSeriesConfig(gMasterService.MasterSeriesName2Code(ReportFilters(5), 2), "", 0)
+            gc_Voucher_Config = Configuration.LoadVoucherSeriesConfig(MasterData.MasterSeriesName2Code(ReportFilters(5), 2), "", 0)
         End If
         ' A branch restriction is added to both series filter strings. The second argument to
         ' ValueFetchBranchList is True only when a branch group is chosen.
@@ -174,35 +174,35 @@ Partial Public Class InvRepModule
         tmpSQLstring = "select * from (select mastercode1,srno,(select name from master1 where code=tran2.mastercode1) as pname"
         tmpSQLstring = tmpSQLstring & " from tran2 where trantype in (1,1001)  and vchtype=9 "
         If ReportFilters(0) = "ONE" Then
-            tmpSQLstring = tmpSQLstring & " and mastercode1 in (" & gMasterService.MasterName2Code(ReportFilters(2), 6, 0) & ")"
+            tmpSQLstring = tmpSQLstring & " and mastercode1 in (" & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & ")"
             If ReportFilters(3) = "ONE" Then
-                tmpSQLstring = tmpSQLstring & " and vchcode in(select vchcode from tran1 as t where t.v3 in (" & gMasterService.MasterName2Code(ReportFilters(4), StockJvAcTypeFilter, 0) & "))"
+                tmpSQLstring = tmpSQLstring & " and vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterData.MasterName2Code(ReportFilters(4), StockJvAcTypeFilter, 0) & "))"
             End If
         ElseIf ReportFilters(0) = "ALL" Then
             tmpSQLstring = tmpSQLstring & " "
             If ReportFilters(3) = "ONE" Then
-                tmpSQLstring = tmpSQLstring & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & gMasterService.MasterName2Code(ReportFilters(4), StockJvAcTypeFilter, 0) & "))"
+                tmpSQLstring = tmpSQLstring & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterData.MasterName2Code(ReportFilters(4), StockJvAcTypeFilter, 0) & "))"
             End If
         ElseIf ReportFilters(0) = "GROUP" Then
             ' GROUP takes items (master type 6) whose parent group is the chosen group (master
             ' type 5).
-            tmpSQLstring = tmpSQLstring & " and mastercode1 in (select code from master1 as m where " & "m.parentgrp in(" & gMasterService.MasterName2Code(ReportFilters(1), 5, 0) & ")" & " and m.mastertype=6)"
+            tmpSQLstring = tmpSQLstring & " and mastercode1 in (select code from master1 as m where " & "m.parentgrp in(" & MasterData.MasterName2Code(ReportFilters(1), 5, 0) & ")" & " and m.mastertype=6)"
             If ReportFilters(3) = "ONE" Then
-                tmpSQLstring = tmpSQLstring & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & gMasterService.MasterName2Code(ReportFilters(4), StockJvAcTypeFilter, 0) & "))"
+                tmpSQLstring = tmpSQLstring & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterData.MasterName2Code(ReportFilters(4), StockJvAcTypeFilter, 0) & "))"
             End If
         ElseIf ReportFilters(0) = "SELECTED" Then
             ' TempSelectedItem is inserted into the IN list as it stands, so it must be a
             ' comma-separated list of item codes.
             tmpSQLstring = tmpSQLstring & " and mastercode1 in (" & AppGlobals.TempSelectedItem & ")"
             If ReportFilters(3) = "ONE" Then
-                tmpSQLstring = tmpSQLstring & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & gMasterService.MasterName2Code(ReportFilters(4), StockJvAcTypeFilter, 0) & "))"
+                tmpSQLstring = tmpSQLstring & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterData.MasterName2Code(ReportFilters(4), StockJvAcTypeFilter, 0) & "))"
             End If
         ElseIf ReportFilters(0) = "CATEGORY" Then
             ' CATEGORY matches items through the mastercategory link table, using the category
             ' master type 121.
-            tmpSQLstring = tmpSQLstring & " and mastercode1 in (select mastercode from mastercategory where catecode=" & gMasterService.MasterName2Code(ReportFilters(2), 121, 0) & ")"
+            tmpSQLstring = tmpSQLstring & " and mastercode1 in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & ")"
             If ReportFilters(3) = "ONE" Then
-                tmpSQLstring = tmpSQLstring & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & gMasterService.MasterName2Code(ReportFilters(4), StockJvAcTypeFilter, 0) & "))"
+                tmpSQLstring = tmpSQLstring & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterData.MasterName2Code(ReportFilters(4), StockJvAcTypeFilter, 0) & "))"
             End If
         End If
         ' "--All Series--" is matched exactly as a sentinel. Any other text is resolved as a
@@ -210,13 +210,13 @@ Partial Public Class InvRepModule
         If ReportFilters(5) = "--All Series--" Then
             tmpSQLstring = tmpSQLstring & ""
         Else
-            tmpSQLstring = tmpSQLstring & " and seriescode = " & gMasterService.MasterSeriesName2Code(ReportFilters(5), 9) & "  "
+            tmpSQLstring = tmpSQLstring & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(5), 9) & "  "
         End If
         ' CDate throws if the from or to filter text is not a valid date.
         tmpSQLstring = tmpSQLstring & " and dated >= " & ConvertDateStringFormat(CDate(ReportFilters(6)), 0, False) & "  " & " and dated <= " & ConvertDateStringFormat(CDate(ReportFilters(7)), 0, False) & "  "
         tmpSQLstring = tmpSQLstring & " group by mastercode1,srno ) as v order by srno,pname"
         Dim rstB As New ADODB.Recordset
-        rstB = gExecuteQuery.RunSqlQueryReturn(tmpSQLstring, 1)
+        rstB = QueryExecutor.RunSqlQueryReturn(tmpSQLstring, 1)
 
         ' VB array bounds are inclusive, so this gives RecordCount + 1 slots.
         Dim tmparray(rstB.RecordCount) As String
@@ -793,35 +793,35 @@ Partial Public Class InvRepModule
         ' Item filter. These branches mirror the ones in the first query, and the two must be kept
         ' in step.
         If ReportFilters(0) = "ONE" Then
-            newSQLstring = newSQLstring & " and mastercode1 in (" & gMasterService.MasterName2Code(ReportFilters(2), 6, 0) & ")"
+            newSQLstring = newSQLstring & " and mastercode1 in (" & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & ")"
             If ReportFilters(3) = "ONE" Then
-                newSQLstring = newSQLstring & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & gMasterService.MasterName2Code(ReportFilters(4), StockJvAcTypeFilter, 0) & "))"
+                newSQLstring = newSQLstring & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterData.MasterName2Code(ReportFilters(4), StockJvAcTypeFilter, 0) & "))"
             End If
         ElseIf ReportFilters(0) = "ALL" Then
             newSQLstring = newSQLstring & " "
             If ReportFilters(3) = "ONE" Then
-                newSQLstring = newSQLstring & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & gMasterService.MasterName2Code(ReportFilters(4), StockJvAcTypeFilter, 0) & "))"
+                newSQLstring = newSQLstring & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterData.MasterName2Code(ReportFilters(4), StockJvAcTypeFilter, 0) & "))"
             End If
         ElseIf ReportFilters(0) = "GROUP" Then
-            newSQLstring = newSQLstring & " and mastercode1 in (select code from master1 as m where " & "m.parentgrp in(" & gMasterService.MasterName2Code(ReportFilters(1), 5, 0) & ")" & " and m.mastertype=6)"
+            newSQLstring = newSQLstring & " and mastercode1 in (select code from master1 as m where " & "m.parentgrp in(" & MasterData.MasterName2Code(ReportFilters(1), 5, 0) & ")" & " and m.mastertype=6)"
             If ReportFilters(3) = "ONE" Then
-                newSQLstring = newSQLstring & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & gMasterService.MasterName2Code(ReportFilters(4), StockJvAcTypeFilter, 0) & "))"
+                newSQLstring = newSQLstring & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterData.MasterName2Code(ReportFilters(4), StockJvAcTypeFilter, 0) & "))"
             End If
         ElseIf ReportFilters(0) = "SELECTED" Then
             newSQLstring = newSQLstring & " and mastercode1 in (" & AppGlobals.TempSelectedItem & ")"
             If ReportFilters(3) = "ONE" Then
-                newSQLstring = newSQLstring & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & gMasterService.MasterName2Code(ReportFilters(4), StockJvAcTypeFilter, 0) & "))"
+                newSQLstring = newSQLstring & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterData.MasterName2Code(ReportFilters(4), StockJvAcTypeFilter, 0) & "))"
             End If
         ElseIf ReportFilters(0) = "CATEGORY" Then
-            newSQLstring = newSQLstring & " and mastercode1 in (select mastercode from mastercategory where catecode=" & gMasterService.MasterName2Code(ReportFilters(2), 121, 0) & ")"
+            newSQLstring = newSQLstring & " and mastercode1 in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & ")"
             If ReportFilters(3) = "ONE" Then
-                newSQLstring = newSQLstring & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & gMasterService.MasterName2Code(ReportFilters(4), StockJvAcTypeFilter, 0) & "))"
+                newSQLstring = newSQLstring & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterData.MasterName2Code(ReportFilters(4), StockJvAcTypeFilter, 0) & "))"
             End If
         End If
         If ReportFilters(5) = "--All Series--" Then
             newSQLstring = newSQLstring & ""
         Else
-            newSQLstring = newSQLstring & " and seriescode = " & gMasterService.MasterSeriesName2Code(ReportFilters(5), tmpVchType) & "  "
+            newSQLstring = newSQLstring & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(5), tmpVchType) & "  "
         End If
         ' Both date bounds are inclusive.
         newSQLstring = newSQLstring & "  and dated >= " & ConvertDateStringFormat(CDate(ReportFilters(6)), 0, False) & "  and dated <= " & ConvertDateStringFormat(CDate(ReportFilters(7)), 0, False) & tmpSrhSeriesCode
@@ -875,7 +875,7 @@ Partial Public Class InvRepModule
         ' Start value compared against vchcode. The first row always takes the header branch
         ' unless its voucher code equals this number.
         Dim idxPriority As Double = -9999
-        rs = gExecuteQuery.RunSqlQueryReturn(newSQLstring, 1)
+        rs = QueryExecutor.RunSqlQueryReturn(newSQLstring, 1)
         ReportProgressCount = 1
         MastList.BeginUpdate()
         While Not rs.EOF
@@ -946,7 +946,7 @@ Partial Public Class InvRepModule
                 itmMast(tmpbgcodein) = "___"
                 tmpbgcodein = tmpbgcodein + 1
             Else
-                itmMast(tmpbgcodein) = gMasterService.MasterCode2Name(rs.Fields("SalePurType").Value)
+                itmMast(tmpbgcodein) = MasterData.MasterCode2Name(rs.Fields("SalePurType").Value)
                 tmpbgcodein = tmpbgcodein + 1
             End If
             ' tmptranpur is -1 for the sales and purchase return registers and 1 otherwise, so
@@ -954,13 +954,13 @@ Partial Public Class InvRepModule
             ' -5 in the sales register shows as 5. The footer total for this column adds the same
             ' signed value.
             If tmpMainCheck = True Then
-                itmMast(tmpbgcodein) = ConvertwithDecimal((rs.Fields("qty").Value * tmptranpur), gCompanySettings.QtyDecimal)
+                itmMast(tmpbgcodein) = ConvertwithDecimal((rs.Fields("qty").Value * tmptranpur), InventorySettings.QtyDecimal)
                 ' Footer cells start blank. A blank cell is set to 0 first so that CDbl on the
                 ' running total does not fail.
                 If Len(Trim(Throw_Total_Footer(tmpbgcodein))) = 0 Then
                     Throw_Total_Footer(tmpbgcodein) = 0
                 End If
-                Throw_Total_Footer(tmpbgcodein) = GetToDecimal(CDbl(Throw_Total_Footer(tmpbgcodein)) + CDbl((rs.Fields("qty").Value * tmptranpur)), gCompanySettings.QtyDecimal)
+                Throw_Total_Footer(tmpbgcodein) = GetToDecimal(CDbl(Throw_Total_Footer(tmpbgcodein)) + CDbl((rs.Fields("qty").Value * tmptranpur)), InventorySettings.QtyDecimal)
                 tmpbgcodein = tmpbgcodein + 1
                 If Not IsDBNull(rs.Fields("unit").Value) Then
                     itmMast(tmpbgcodein) = CStr(rs.Fields("unit").Value)
@@ -974,19 +974,19 @@ Partial Public Class InvRepModule
                     ' example, 250.00 / 4 gives 62.5. The amount is used as stored, without the
                     ' sign flip. Double division by a zero quantity gives a non-finite value
                     ' rather than an error.
-                    tmpPriceAmount = GetToDecimal(CDbl(rs.Fields("amt").Value), gCurrencySettings.CurrencyDecimalPlace) / GetToDecimal(CDbl((rs.Fields("qty").Value * tmptranpur)), gCompanySettings.QtyDecimal)
+                    tmpPriceAmount = GetToDecimal(CDbl(rs.Fields("amt").Value), DefaultInfoSettings.CurrencyDecimalPlace) / GetToDecimal(CDbl((rs.Fields("qty").Value * tmptranpur)), InventorySettings.QtyDecimal)
 
 
-                    itmMast(tmpbgcodein) = GetToDecimal(tmpPriceAmount, gCompanySettings.ItemPriceDecimal)
+                    itmMast(tmpbgcodein) = GetToDecimal(tmpPriceAmount, InventorySettings.ItemPriceDecimal)
                     tmpbgcodein = tmpbgcodein + 1
                 End If
             End If
             If tmpaltCheck = True Then
-                itmMast(tmpbgcodein) = ConvertwithDecimal((rs.Fields("Aqty").Value * tmptranpur), gCompanySettings.QtyDecimal)
+                itmMast(tmpbgcodein) = ConvertwithDecimal((rs.Fields("Aqty").Value * tmptranpur), InventorySettings.QtyDecimal)
                 If Len(Trim(Throw_Total_Footer(tmpbgcodein))) = 0 Then
                     Throw_Total_Footer(tmpbgcodein) = 0
                 End If
-                Throw_Total_Footer(tmpbgcodein) = GetToDecimal(CDbl(Throw_Total_Footer(tmpbgcodein)) + CDbl((rs.Fields("Aqty").Value * tmptranpur)), gCompanySettings.QtyDecimal)
+                Throw_Total_Footer(tmpbgcodein) = GetToDecimal(CDbl(Throw_Total_Footer(tmpbgcodein)) + CDbl((rs.Fields("Aqty").Value * tmptranpur)), InventorySettings.QtyDecimal)
                 tmpbgcodein = tmpbgcodein + 1
                 If Not IsDBNull(rs.Fields("Aunit").Value) Then
                     itmMast(tmpbgcodein) = CStr(rs.Fields("Aunit").Value)
@@ -995,18 +995,18 @@ Partial Public Class InvRepModule
                 End If
                 tmpbgcodein = tmpbgcodein + 1
                 If ReportFilters(10) = "Y" Then
-                    tmpPriceAmount = GetToDecimal(CDbl(rs.Fields("amt").Value), gCurrencySettings.CurrencyDecimalPlace) / GetToDecimal(CDbl((rs.Fields("aqty").Value * tmptranpur)), gCompanySettings.QtyDecimal)
+                    tmpPriceAmount = GetToDecimal(CDbl(rs.Fields("amt").Value), DefaultInfoSettings.CurrencyDecimalPlace) / GetToDecimal(CDbl((rs.Fields("aqty").Value * tmptranpur)), InventorySettings.QtyDecimal)
 
-                    itmMast(tmpbgcodein) = GetToDecimal(tmpPriceAmount, gCompanySettings.ItemPriceDecimal)
+                    itmMast(tmpbgcodein) = GetToDecimal(tmpPriceAmount, InventorySettings.ItemPriceDecimal)
                     tmpbgcodein = tmpbgcodein + 1
                 End If
             End If
             If tmpSubCheck = True Then
-                itmMast(tmpbgcodein) = ConvertwithDecimal((rs.Fields("Sqty").Value * tmptranpur), gCompanySettings.QtyDecimal)
+                itmMast(tmpbgcodein) = ConvertwithDecimal((rs.Fields("Sqty").Value * tmptranpur), InventorySettings.QtyDecimal)
                 If Len(Trim(Throw_Total_Footer(tmpbgcodein))) = 0 Then
                     Throw_Total_Footer(tmpbgcodein) = 0
                 End If
-                Throw_Total_Footer(tmpbgcodein) = GetToDecimal(CDbl(Throw_Total_Footer(tmpbgcodein)) + CDbl((rs.Fields("Sqty").Value * tmptranpur)), gCompanySettings.QtyDecimal)
+                Throw_Total_Footer(tmpbgcodein) = GetToDecimal(CDbl(Throw_Total_Footer(tmpbgcodein)) + CDbl((rs.Fields("Sqty").Value * tmptranpur)), InventorySettings.QtyDecimal)
                 tmpbgcodein = tmpbgcodein + 1
                 If Not IsDBNull(rs.Fields("Sunit").Value) Then
                     itmMast(tmpbgcodein) = CStr(rs.Fields("Sunit").Value)
@@ -1015,9 +1015,9 @@ Partial Public Class InvRepModule
                 End If
                 tmpbgcodein = tmpbgcodein + 1
                 If ReportFilters(10) = "Y" Then
-                    tmpPriceAmount = GetToDecimal(CDbl(rs.Fields("amt").Value), gCurrencySettings.CurrencyDecimalPlace) / GetToDecimal(CDbl((rs.Fields("sqty").Value * tmptranpur)), gCompanySettings.QtyDecimal)
+                    tmpPriceAmount = GetToDecimal(CDbl(rs.Fields("amt").Value), DefaultInfoSettings.CurrencyDecimalPlace) / GetToDecimal(CDbl((rs.Fields("sqty").Value * tmptranpur)), InventorySettings.QtyDecimal)
 
-                    itmMast(tmpbgcodein) = GetToDecimal(tmpPriceAmount, gCompanySettings.ItemPriceDecimal)
+                    itmMast(tmpbgcodein) = GetToDecimal(tmpPriceAmount, InventorySettings.ItemPriceDecimal)
                     tmpbgcodein = tmpbgcodein + 1
                 End If
             End If
@@ -1026,11 +1026,11 @@ Partial Public Class InvRepModule
             ' Amount is shown and totalled as stored, without tmptranpur, at the currency decimal
             ' places.
             If ReportFilters(10) = "Y" Then
-                itmMast(tmpbgcodein) = GetToDecimal(rs.Fields("amt").Value, gCurrencySettings.CurrencyDecimalPlace)
+                itmMast(tmpbgcodein) = GetToDecimal(rs.Fields("amt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                 If Len(Trim(Throw_Total_Footer(tmpbgcodein))) = 0 Then
                     Throw_Total_Footer(tmpbgcodein) = 0
                 End If
-                Throw_Total_Footer(tmpbgcodein) = GetToDecimal(CDbl(Throw_Total_Footer(tmpbgcodein)) + CDbl(rs.Fields("amt").Value), gCurrencySettings.CurrencyDecimalPlace)
+                Throw_Total_Footer(tmpbgcodein) = GetToDecimal(CDbl(Throw_Total_Footer(tmpbgcodein)) + CDbl(rs.Fields("amt").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                 tmpbgcodein = tmpbgcodein + 1
             End If
 
@@ -1039,121 +1039,121 @@ Partial Public Class InvRepModule
             If ReportFilters(15) = "Y" Then
                 If ckbF1 = True Then
                     If Not IsDBNull(rs.Fields("opf1").Value) Then
-                        itmMast(tmpbgcodein) = gMasterService.MasterOptFldCode2Name(rs.Fields("opf1").Value)
+                        itmMast(tmpbgcodein) = MasterData.MasterOptFldCode2Name(rs.Fields("opf1").Value)
                     End If
                     tmpbgcodein = tmpbgcodein + 1
                 End If
                 If ckbF2 = True Then
                     If Not IsDBNull(rs.Fields("opf2").Value) Then
-                        itmMast(tmpbgcodein) = gMasterService.MasterOptFldCode2Name(rs.Fields("opf2").Value)
+                        itmMast(tmpbgcodein) = MasterData.MasterOptFldCode2Name(rs.Fields("opf2").Value)
                     End If
                     tmpbgcodein = tmpbgcodein + 1
                 End If
                 If ckbF3 = True Then
                     If Not IsDBNull(rs.Fields("opf3").Value) Then
-                        itmMast(tmpbgcodein) = gMasterService.MasterOptFldCode2Name(rs.Fields("opf3").Value)
+                        itmMast(tmpbgcodein) = MasterData.MasterOptFldCode2Name(rs.Fields("opf3").Value)
                     End If
                     tmpbgcodein = tmpbgcodein + 1
                 End If
                 If ckbF4 = True Then
                     If Not IsDBNull(rs.Fields("opf4").Value) Then
-                        itmMast(tmpbgcodein) = gMasterService.MasterOptFldCode2Name(rs.Fields("opf4").Value)
+                        itmMast(tmpbgcodein) = MasterData.MasterOptFldCode2Name(rs.Fields("opf4").Value)
                     End If
                     tmpbgcodein = tmpbgcodein + 1
                 End If
                 If ckbF5 = True Then
                     If Not IsDBNull(rs.Fields("opf5").Value) Then
-                        itmMast(tmpbgcodein) = gMasterService.MasterOptFldCode2Name(rs.Fields("opf5").Value)
+                        itmMast(tmpbgcodein) = MasterData.MasterOptFldCode2Name(rs.Fields("opf5").Value)
                     End If
                     tmpbgcodein = tmpbgcodein + 1
                 End If
                 If ckbF6 = True Then
                     If Not IsDBNull(rs.Fields("opf6").Value) Then
-                        itmMast(tmpbgcodein) = gMasterService.MasterOptFldCode2Name(rs.Fields("opf6").Value)
+                        itmMast(tmpbgcodein) = MasterData.MasterOptFldCode2Name(rs.Fields("opf6").Value)
                     End If
                     tmpbgcodein = tmpbgcodein + 1
                 End If
                 If ckbF7 = True Then
                     If Not IsDBNull(rs.Fields("opf7").Value) Then
-                        itmMast(tmpbgcodein) = gMasterService.MasterOptFldCode2Name(rs.Fields("opf7").Value)
+                        itmMast(tmpbgcodein) = MasterData.MasterOptFldCode2Name(rs.Fields("opf7").Value)
                     End If
                     tmpbgcodein = tmpbgcodein + 1
                 End If
                 If ckbF8 = True Then
                     If Not IsDBNull(rs.Fields("opf8").Value) Then
-                        itmMast(tmpbgcodein) = gMasterService.MasterOptFldCode2Name(rs.Fields("opf8").Value)
+                        itmMast(tmpbgcodein) = MasterData.MasterOptFldCode2Name(rs.Fields("opf8").Value)
                     End If
                     tmpbgcodein = tmpbgcodein + 1
                 End If
                 If ckbF9 = True Then
                     If Not IsDBNull(rs.Fields("opf9").Value) Then
-                        itmMast(tmpbgcodein) = gMasterService.MasterOptFldCode2Name(rs.Fields("opf9").Value)
+                        itmMast(tmpbgcodein) = MasterData.MasterOptFldCode2Name(rs.Fields("opf9").Value)
                     End If
                     tmpbgcodein = tmpbgcodein + 1
                 End If
                 If ckbF10 = True Then
                     If Not IsDBNull(rs.Fields("opf10").Value) Then
-                        itmMast(tmpbgcodein) = gMasterService.MasterOptFldCode2Name(rs.Fields("opf10").Value)
+                        itmMast(tmpbgcodein) = MasterData.MasterOptFldCode2Name(rs.Fields("opf10").Value)
                     End If
                     tmpbgcodein = tmpbgcodein + 1
                 End If
                 If ckbF11 = True Then
                     If Not IsDBNull(rs.Fields("opf11").Value) Then
-                        itmMast(tmpbgcodein) = gMasterService.MasterOptFldCode2Name(rs.Fields("opf11").Value)
+                        itmMast(tmpbgcodein) = MasterData.MasterOptFldCode2Name(rs.Fields("opf11").Value)
                     End If
                     tmpbgcodein = tmpbgcodein + 1
                 End If
                 If ckbF12 = True Then
                     If Not IsDBNull(rs.Fields("opf12").Value) Then
-                        itmMast(tmpbgcodein) = gMasterService.MasterOptFldCode2Name(rs.Fields("opf12").Value)
+                        itmMast(tmpbgcodein) = MasterData.MasterOptFldCode2Name(rs.Fields("opf12").Value)
                     End If
                     tmpbgcodein = tmpbgcodein + 1
                 End If
                 If ckbF13 = True Then
                     If Not IsDBNull(rs.Fields("opf13").Value) Then
-                        itmMast(tmpbgcodein) = gMasterService.MasterOptFldCode2Name(rs.Fields("opf13").Value)
+                        itmMast(tmpbgcodein) = MasterData.MasterOptFldCode2Name(rs.Fields("opf13").Value)
                     End If
                     tmpbgcodein = tmpbgcodein + 1
                 End If
                 If ckbF14 = True Then
                     If Not IsDBNull(rs.Fields("opf14").Value) Then
-                        itmMast(tmpbgcodein) = gMasterService.MasterOptFldCode2Name(rs.Fields("opf14").Value)
+                        itmMast(tmpbgcodein) = MasterData.MasterOptFldCode2Name(rs.Fields("opf14").Value)
                     End If
                     tmpbgcodein = tmpbgcodein + 1
                 End If
                 If ckbF15 = True Then
                     If Not IsDBNull(rs.Fields("opf15").Value) Then
-                        itmMast(tmpbgcodein) = gMasterService.MasterOptFldCode2Name(rs.Fields("opf15").Value)
+                        itmMast(tmpbgcodein) = MasterData.MasterOptFldCode2Name(rs.Fields("opf15").Value)
                     End If
                     tmpbgcodein = tmpbgcodein + 1
                 End If
                 If ckbF16 = True Then
                     If Not IsDBNull(rs.Fields("opf16").Value) Then
-                        itmMast(tmpbgcodein) = gMasterService.MasterOptFldCode2Name(rs.Fields("opf16").Value)
+                        itmMast(tmpbgcodein) = MasterData.MasterOptFldCode2Name(rs.Fields("opf16").Value)
                     End If
                     tmpbgcodein = tmpbgcodein + 1
                 End If
                 If ckbF17 = True Then
                     If Not IsDBNull(rs.Fields("opf17").Value) Then
-                        itmMast(tmpbgcodein) = gMasterService.MasterOptFldCode2Name(rs.Fields("opf17").Value)
+                        itmMast(tmpbgcodein) = MasterData.MasterOptFldCode2Name(rs.Fields("opf17").Value)
                     End If
                     tmpbgcodein = tmpbgcodein + 1
                 End If
                 If ckbF18 = True Then
                     If Not IsDBNull(rs.Fields("opf18").Value) Then
-                        itmMast(tmpbgcodein) = gMasterService.MasterOptFldCode2Name(rs.Fields("opf18").Value)
+                        itmMast(tmpbgcodein) = MasterData.MasterOptFldCode2Name(rs.Fields("opf18").Value)
                     End If
                     tmpbgcodein = tmpbgcodein + 1
                 End If
                 If ckbF19 = True Then
                     If Not IsDBNull(rs.Fields("opf19").Value) Then
-                        itmMast(tmpbgcodein) = gMasterService.MasterOptFldCode2Name(rs.Fields("opf19").Value)
+                        itmMast(tmpbgcodein) = MasterData.MasterOptFldCode2Name(rs.Fields("opf19").Value)
                     End If
                     tmpbgcodein = tmpbgcodein + 1
                 End If
                 If ckbF20 = True Then
                     If Not IsDBNull(rs.Fields("opf20").Value) Then
-                        itmMast(tmpbgcodein) = gMasterService.MasterOptFldCode2Name(rs.Fields("opf20").Value)
+                        itmMast(tmpbgcodein) = MasterData.MasterOptFldCode2Name(rs.Fields("opf20").Value)
                     End If
                     tmpbgcodein = tmpbgcodein + 1
                 End If
@@ -1186,7 +1186,7 @@ Partial Public Class InvRepModule
                 ' a voucher lists the same serials.
                 SERIALstring = "select serialno,vchtype,mainqty,v3 from itemserialnumer where itemcode=" & rs.Fields("mastercode1").Value & " and vchcode=" & rs.Fields("vchcode").Value & ""
                 Dim rsserial As New ADODB.Recordset
-                rsserial = gExecuteQuery.RunSqlQueryReturn(SERIALstring, 1)
+                rsserial = QueryExecutor.RunSqlQueryReturn(SERIALstring, 1)
                 If rsserial.RecordCount > 0 Then
                     ' Voucher cells are blanked so the detail rows read as part of the row above.
                     itmMast(0) = ""
@@ -1243,15 +1243,15 @@ Partial Public Class InvRepModule
                         ' when prices are shown.
                         If rsserial.Fields("mainqty").Value >= 0 Then
                             If ReportFilters(10) = "Y" Then
-                                itmMast(tmpbgcodein) = "" & rsserial.Fields("serialno").Value & " " & Space(5) & " " & GetToDecimal(rsserial.Fields("mainqty").Value, gCompanySettings.QtyDecimal) & " " & Space(5) & " " & GetToDecimal(rsserial.Fields("v3").Value, gCompanySettings.QtyDecimal) & ""
+                                itmMast(tmpbgcodein) = "" & rsserial.Fields("serialno").Value & " " & Space(5) & " " & GetToDecimal(rsserial.Fields("mainqty").Value, InventorySettings.QtyDecimal) & " " & Space(5) & " " & GetToDecimal(rsserial.Fields("v3").Value, InventorySettings.QtyDecimal) & ""
                             Else
-                                itmMast(tmpbgcodein) = "" & rsserial.Fields("serialno").Value & " " & Space(5) & " " & GetToDecimal(rsserial.Fields("mainqty").Value, gCompanySettings.QtyDecimal) & ""
+                                itmMast(tmpbgcodein) = "" & rsserial.Fields("serialno").Value & " " & Space(5) & " " & GetToDecimal(rsserial.Fields("mainqty").Value, InventorySettings.QtyDecimal) & ""
                             End If
                         Else
                             If ReportFilters(10) = "Y" Then
-                                itmMast(tmpbgcodein) = "" & rsserial.Fields("serialno").Value & " " & Space(5) & " " & GetToDecimal(rsserial.Fields("mainqty").Value * (-1), gCompanySettings.QtyDecimal) & " " & Space(5) & " " & GetToDecimal(rsserial.Fields("v3").Value, gCompanySettings.QtyDecimal) & ""
+                                itmMast(tmpbgcodein) = "" & rsserial.Fields("serialno").Value & " " & Space(5) & " " & GetToDecimal(rsserial.Fields("mainqty").Value * (-1), InventorySettings.QtyDecimal) & " " & Space(5) & " " & GetToDecimal(rsserial.Fields("v3").Value, InventorySettings.QtyDecimal) & ""
                             Else
-                                itmMast(tmpbgcodein) = "" & rsserial.Fields("serialno").Value & " " & Space(5) & " " & GetToDecimal(rsserial.Fields("mainqty").Value * (-1), gCompanySettings.QtyDecimal) & ""
+                                itmMast(tmpbgcodein) = "" & rsserial.Fields("serialno").Value & " " & Space(5) & " " & GetToDecimal(rsserial.Fields("mainqty").Value * (-1), InventorySettings.QtyDecimal) & ""
                             End If
                         End If
 
@@ -1291,7 +1291,7 @@ Partial Public Class InvRepModule
                 BATCHstring = "select batchno,vchtype,mainqty,v3 from batchdetails where mastercode2=" & rs.Fields("mastercode1").Value & " and vchtype=" & tmpVchType & " and vchcode=" & rs.Fields("vchcode").Value & "" & "  and itemsrno =  " & rs.Fields("srno").Value & ""
                 BATCHstring = BATCHstring & "  and dated >= " & ConvertDateStringFormat(CDate(ReportFilters(6)), 0, False) & "  " & " and dated <= " & ConvertDateStringFormat(CDate(ReportFilters(7)), 0, False) & "  "
                 Dim rsBATCH As New ADODB.Recordset
-                rsBATCH = gExecuteQuery.RunSqlQueryReturn(BATCHstring, 1)
+                rsBATCH = QueryExecutor.RunSqlQueryReturn(BATCHstring, 1)
                 If rsBATCH.RecordCount > 0 Then
                     itmMast(0) = ""
                     itmMast(1) = ""
@@ -1343,19 +1343,19 @@ Partial Public Class InvRepModule
                         End If
                         ' The sign is tested after rounding to QtyDecimal. For example, -0.004
                         ' with 2 decimals rounds to zero and is shown as is.
-                        If ConvertwithDecimal(rsBATCH.Fields("mainqty").Value, gCompanySettings.QtyDecimal) >= 0 Then
+                        If ConvertwithDecimal(rsBATCH.Fields("mainqty").Value, InventorySettings.QtyDecimal) >= 0 Then
                             If ReportFilters(10) = "Y" Then
                                 ' The batch v3 value is shown with 2 decimals, unlike the serial
                                 ' rows, which use QtyDecimal.
-                                itmMast(tmpbgcodein) = "" & rsBATCH.Fields("batchno").Value & " " & Space(5) & " " & ConvertwithDecimal(rsBATCH.Fields("mainqty").Value, gCompanySettings.QtyDecimal) & " " & Space(5) & " " & GetToDecimal(rsBATCH.Fields("v3").Value, 2) & ""
+                                itmMast(tmpbgcodein) = "" & rsBATCH.Fields("batchno").Value & " " & Space(5) & " " & ConvertwithDecimal(rsBATCH.Fields("mainqty").Value, InventorySettings.QtyDecimal) & " " & Space(5) & " " & GetToDecimal(rsBATCH.Fields("v3").Value, 2) & ""
                             Else
-                                itmMast(tmpbgcodein) = "" & rsBATCH.Fields("batchno").Value & " " & Space(5) & " " & ConvertwithDecimal(rsBATCH.Fields("mainqty").Value, gCompanySettings.QtyDecimal) & ""
+                                itmMast(tmpbgcodein) = "" & rsBATCH.Fields("batchno").Value & " " & Space(5) & " " & ConvertwithDecimal(rsBATCH.Fields("mainqty").Value, InventorySettings.QtyDecimal) & ""
                             End If
                         Else
                             If ReportFilters(10) = "Y" Then
-                                itmMast(tmpbgcodein) = "" & rsBATCH.Fields("batchno").Value & " " & Space(5) & " " & ConvertwithDecimal(rsBATCH.Fields("mainqty").Value * (-1), gCompanySettings.QtyDecimal) & " " & Space(5) & " " & GetToDecimal(rsBATCH.Fields("v3").Value, 2) & ""
+                                itmMast(tmpbgcodein) = "" & rsBATCH.Fields("batchno").Value & " " & Space(5) & " " & ConvertwithDecimal(rsBATCH.Fields("mainqty").Value * (-1), InventorySettings.QtyDecimal) & " " & Space(5) & " " & GetToDecimal(rsBATCH.Fields("v3").Value, 2) & ""
                             Else
-                                itmMast(tmpbgcodein) = "" & rsBATCH.Fields("batchno").Value & " " & Space(5) & " " & ConvertwithDecimal(rsBATCH.Fields("mainqty").Value * (-1), gCompanySettings.QtyDecimal) & ""
+                                itmMast(tmpbgcodein) = "" & rsBATCH.Fields("batchno").Value & " " & Space(5) & " " & ConvertwithDecimal(rsBATCH.Fields("mainqty").Value * (-1), InventorySettings.QtyDecimal) & ""
                             End If
                         End If
 
@@ -1390,14 +1390,14 @@ Partial Public Class InvRepModule
             ' parent group.
             If ReportFilters(13) = "Y" Then
                 Dim tmpDimStr As String
-                If gc_ParaConfig_Master.LoadItemGrpMaster(gMasterService.MasterCode2ParGrpCode(rs.Fields("mastercode1").Value)).ParameterConfigType = 0 Then
+                If MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(rs.Fields("mastercode1").Value)).ParameterConfigType = 0 Then
                     tmpDimStr = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(-1)"
                 Else
                     tmpDimStr = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & rs.Fields("mastercode1").Value & ")"
                 End If
                 Dim tmpparano As Object
                 Dim rsDimStr As New ADODB.Recordset
-                rsDimStr = gExecuteQuery.RunSqlQueryReturn(tmpDimStr, 1)
+                rsDimStr = QueryExecutor.RunSqlQueryReturn(tmpDimStr, 1)
                 Do While Not rsDimStr.EOF
                     ' Cells 0 to 7 are cleared for each configuration row before its parameter
                     ' lines are built.
@@ -1418,7 +1418,7 @@ Partial Public Class InvRepModule
                     tmpDimStr = tmpDimStr & " and vchcode=" & rs.Fields("Vchcode").Value & " and vchtype=" & tmpVchType & " "
                     tmpDimStr = tmpDimStr & "  and dated >= " & ConvertDateStringFormat(CDate(ReportFilters(6)), 0, False) & "  " & " and dated <= " & ConvertDateStringFormat(CDate(ReportFilters(7)), 0, False) & "  "
                     Dim rsDimStr2 As New ADODB.Recordset
-                    rsDimStr2 = gExecuteQuery.RunSqlQueryReturn(tmpDimStr, 1)
+                    rsDimStr2 = QueryExecutor.RunSqlQueryReturn(tmpDimStr, 1)
                     If rsDimStr2.RecordCount > 0 Then
                         itmMast(0) = ""
                         itmMast(1) = ""
@@ -1466,70 +1466,70 @@ Partial Public Class InvRepModule
                             End If
 
 
-                            If ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value, gCompanySettings.QtyDecimal) >= 0 Then
+                            If ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value, InventorySettings.QtyDecimal) >= 0 Then
                                 If tmpparano = 1 Then
                                     ' Format is "P1(<p1 caption>) : <para1 name> , Qty :
                                     ' <qty>(<unit>)". Each further parameter adds another " ,
                                     ' Pn(...) : ..." pair before the quantity.
-                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value, gCompanySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
+                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value, InventorySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
                                 ElseIf tmpparano = 2 Then
-                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value, gCompanySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
+                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value, InventorySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
                                 ElseIf tmpparano = 3 Then
-                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , P3(" & rsDimStr.Fields("p3").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para3").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value, gCompanySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
+                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , P3(" & rsDimStr.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para3").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value, InventorySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
 
                                 ElseIf tmpparano = 4 Then
-                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , P3(" & rsDimStr.Fields("p3").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para3").Value) & " , P4(" & rsDimStr.Fields("p4").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para4").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value, gCompanySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
+                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , P3(" & rsDimStr.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para3").Value) & " , P4(" & rsDimStr.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para4").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value, InventorySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
 
                                 ElseIf tmpparano = 5 Then
-                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , P3(" & rsDimStr.Fields("p3").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para3").Value) & " , P4(" & rsDimStr.Fields("p4").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para4").Value) & " , P5(" & rsDimStr.Fields("p5").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para5").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value, gCompanySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
+                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , P3(" & rsDimStr.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para3").Value) & " , P4(" & rsDimStr.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para4").Value) & " , P5(" & rsDimStr.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para5").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value, InventorySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
                                 ElseIf tmpparano = 6 Then
-                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , P3(" & rsDimStr.Fields("p3").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para3").Value) & " , P4(" & rsDimStr.Fields("p4").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para4").Value) & " , P5(" & rsDimStr.Fields("p5").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para5").Value) & " , P6(" & rsDimStr.Fields("p6").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para6").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value, gCompanySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
+                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , P3(" & rsDimStr.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para3").Value) & " , P4(" & rsDimStr.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para4").Value) & " , P5(" & rsDimStr.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para5").Value) & " , P6(" & rsDimStr.Fields("p6").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para6").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value, InventorySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
                                 ElseIf tmpparano = 7 Then
-                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , P3(" & rsDimStr.Fields("p3").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para3").Value) & " , P4(" & rsDimStr.Fields("p4").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para4").Value) & " , P5(" & rsDimStr.Fields("p5").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para5").Value) & " , P6(" & rsDimStr.Fields("p6").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para6").Value) & " , P7(" & rsDimStr.Fields("p7").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para7").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value, gCompanySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
+                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , P3(" & rsDimStr.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para3").Value) & " , P4(" & rsDimStr.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para4").Value) & " , P5(" & rsDimStr.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para5").Value) & " , P6(" & rsDimStr.Fields("p6").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para6").Value) & " , P7(" & rsDimStr.Fields("p7").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para7").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value, InventorySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
                                 ElseIf tmpparano = 8 Then
-                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , P3(" & rsDimStr.Fields("p3").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para3").Value) & " , P4(" & rsDimStr.Fields("p4").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para4").Value) & " , P5(" & rsDimStr.Fields("p5").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para5").Value) & " , P6(" & rsDimStr.Fields("p6").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para6").Value) & " , P7(" & rsDimStr.Fields("p7").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para7").Value) & " , P8(" & rsDimStr.Fields("p8").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para8").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value, gCompanySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
+                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , P3(" & rsDimStr.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para3").Value) & " , P4(" & rsDimStr.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para4").Value) & " , P5(" & rsDimStr.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para5").Value) & " , P6(" & rsDimStr.Fields("p6").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para6").Value) & " , P7(" & rsDimStr.Fields("p7").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para7").Value) & " , P8(" & rsDimStr.Fields("p8").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para8").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value, InventorySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
                                 ElseIf tmpparano = 9 Then
-                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , P3(" & rsDimStr.Fields("p3").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para3").Value) & " , P4(" & rsDimStr.Fields("p4").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para4").Value) & " , P5(" & rsDimStr.Fields("p5").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para5").Value) & " , P6(" & rsDimStr.Fields("p6").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para6").Value) & " , P7(" & rsDimStr.Fields("p7").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para7").Value) & " , P8(" & rsDimStr.Fields("p8").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para8").Value) & " , P9(" & rsDimStr.Fields("p9").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para9").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value, gCompanySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
+                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , P3(" & rsDimStr.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para3").Value) & " , P4(" & rsDimStr.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para4").Value) & " , P5(" & rsDimStr.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para5").Value) & " , P6(" & rsDimStr.Fields("p6").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para6").Value) & " , P7(" & rsDimStr.Fields("p7").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para7").Value) & " , P8(" & rsDimStr.Fields("p8").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para8").Value) & " , P9(" & rsDimStr.Fields("p9").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para9").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value, InventorySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
                                 ElseIf tmpparano = 10 Then
-                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , P3(" & rsDimStr.Fields("p3").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para3").Value) & " , P4(" & rsDimStr.Fields("p4").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para4").Value) & " , P5(" & rsDimStr.Fields("p5").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para5").Value) & " , P6(" & rsDimStr.Fields("p6").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para6").Value) & " , P7(" & rsDimStr.Fields("p7").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para7").Value) & " , P8(" & rsDimStr.Fields("p8").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para8").Value) & " , P9(" & rsDimStr.Fields("p9").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para9").Value) & " , P10(" & rsDimStr.Fields("p10").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para10").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value, gCompanySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
+                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , P3(" & rsDimStr.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para3").Value) & " , P4(" & rsDimStr.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para4").Value) & " , P5(" & rsDimStr.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para5").Value) & " , P6(" & rsDimStr.Fields("p6").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para6").Value) & " , P7(" & rsDimStr.Fields("p7").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para7").Value) & " , P8(" & rsDimStr.Fields("p8").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para8").Value) & " , P9(" & rsDimStr.Fields("p9").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para9").Value) & " , P10(" & rsDimStr.Fields("p10").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para10").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value, InventorySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
 
                                 ElseIf tmpparano = 11 Then
-                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , P3(" & rsDimStr.Fields("p3").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para3").Value) & " , P4(" & rsDimStr.Fields("p4").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para4").Value) & " , P5(" & rsDimStr.Fields("p5").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para5").Value) & " , P6(" & rsDimStr.Fields("p6").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para6").Value) & " , P7(" & rsDimStr.Fields("p7").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para7").Value) & " , P8(" & rsDimStr.Fields("p8").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para8").Value) & " , P9(" & rsDimStr.Fields("p9").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para9").Value) & " , P10(" & rsDimStr.Fields("p10").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para10").Value) & " , P11(" & rsDimStr.Fields("p11").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para11").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value, gCompanySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
+                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , P3(" & rsDimStr.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para3").Value) & " , P4(" & rsDimStr.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para4").Value) & " , P5(" & rsDimStr.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para5").Value) & " , P6(" & rsDimStr.Fields("p6").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para6").Value) & " , P7(" & rsDimStr.Fields("p7").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para7").Value) & " , P8(" & rsDimStr.Fields("p8").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para8").Value) & " , P9(" & rsDimStr.Fields("p9").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para9").Value) & " , P10(" & rsDimStr.Fields("p10").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para10").Value) & " , P11(" & rsDimStr.Fields("p11").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para11").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value, InventorySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
                                 ElseIf tmpparano = 12 Then
-                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , P3(" & rsDimStr.Fields("p3").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para3").Value) & " , P4(" & rsDimStr.Fields("p4").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para4").Value) & " , P5(" & rsDimStr.Fields("p5").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para5").Value) & " , P6(" & rsDimStr.Fields("p6").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para6").Value) & " , P7(" & rsDimStr.Fields("p7").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para7").Value) & " , P8(" & rsDimStr.Fields("p8").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para8").Value) & " , P9(" & rsDimStr.Fields("p9").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para9").Value) & " , P10(" & rsDimStr.Fields("p10").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para10").Value) & " , P11(" & rsDimStr.Fields("p11").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para11").Value) & " , P12(" & rsDimStr.Fields("p12").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para12").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value, gCompanySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
+                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , P3(" & rsDimStr.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para3").Value) & " , P4(" & rsDimStr.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para4").Value) & " , P5(" & rsDimStr.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para5").Value) & " , P6(" & rsDimStr.Fields("p6").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para6").Value) & " , P7(" & rsDimStr.Fields("p7").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para7").Value) & " , P8(" & rsDimStr.Fields("p8").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para8").Value) & " , P9(" & rsDimStr.Fields("p9").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para9").Value) & " , P10(" & rsDimStr.Fields("p10").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para10").Value) & " , P11(" & rsDimStr.Fields("p11").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para11").Value) & " , P12(" & rsDimStr.Fields("p12").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para12").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value, InventorySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
 
                                 End If
                             Else
                                 ' Negative parameter quantities are shown as positive, with the
                                 ' same layout as above.
                                 If tmpparano = 1 Then
-                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value * (-1), gCompanySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
+                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value * (-1), InventorySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
 
                                 ElseIf tmpparano = 2 Then
-                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value * (-1), gCompanySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
+                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value * (-1), InventorySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
 
                                 ElseIf tmpparano = 3 Then
-                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , P3(" & rsDimStr.Fields("p3").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para3").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value * (-1), gCompanySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
+                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , P3(" & rsDimStr.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para3").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value * (-1), InventorySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
                                 ElseIf tmpparano = 4 Then
-                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , P3(" & rsDimStr.Fields("p3").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para3").Value) & " , P4(" & rsDimStr.Fields("p4").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para4").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value * (-1), gCompanySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
+                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , P3(" & rsDimStr.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para3").Value) & " , P4(" & rsDimStr.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para4").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value * (-1), InventorySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
 
                                 ElseIf tmpparano = 5 Then
-                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , P3(" & rsDimStr.Fields("p3").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para3").Value) & " , P4(" & rsDimStr.Fields("p4").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para4").Value) & " , P5(" & rsDimStr.Fields("p5").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para5").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value * (-1), gCompanySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
+                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , P3(" & rsDimStr.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para3").Value) & " , P4(" & rsDimStr.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para4").Value) & " , P5(" & rsDimStr.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para5").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value * (-1), InventorySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
                                 ElseIf tmpparano = 6 Then
-                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , P3(" & rsDimStr.Fields("p3").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para3").Value) & " , P4(" & rsDimStr.Fields("p4").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para4").Value) & " , P5(" & rsDimStr.Fields("p5").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para5").Value) & " , P6(" & rsDimStr.Fields("p6").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para6").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value * (-1), gCompanySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
+                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , P3(" & rsDimStr.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para3").Value) & " , P4(" & rsDimStr.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para4").Value) & " , P5(" & rsDimStr.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para5").Value) & " , P6(" & rsDimStr.Fields("p6").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para6").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value * (-1), InventorySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
                                 ElseIf tmpparano = 7 Then
-                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , P3(" & rsDimStr.Fields("p3").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para3").Value) & " , P4(" & rsDimStr.Fields("p4").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para4").Value) & " , P5(" & rsDimStr.Fields("p5").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para5").Value) & " , P6(" & rsDimStr.Fields("p6").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para6").Value) & " , P7(" & rsDimStr.Fields("p7").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para7").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value * (-1), gCompanySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
+                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , P3(" & rsDimStr.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para3").Value) & " , P4(" & rsDimStr.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para4").Value) & " , P5(" & rsDimStr.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para5").Value) & " , P6(" & rsDimStr.Fields("p6").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para6").Value) & " , P7(" & rsDimStr.Fields("p7").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para7").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value * (-1), InventorySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
                                 ElseIf tmpparano = 8 Then
-                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , P3(" & rsDimStr.Fields("p3").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para3").Value) & " , P4(" & rsDimStr.Fields("p4").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para4").Value) & " , P5(" & rsDimStr.Fields("p5").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para5").Value) & " , P6(" & rsDimStr.Fields("p6").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para6").Value) & " , P7(" & rsDimStr.Fields("p7").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para7").Value) & " , P8(" & rsDimStr.Fields("p8").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para8").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value * (-1), gCompanySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
+                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , P3(" & rsDimStr.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para3").Value) & " , P4(" & rsDimStr.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para4").Value) & " , P5(" & rsDimStr.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para5").Value) & " , P6(" & rsDimStr.Fields("p6").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para6").Value) & " , P7(" & rsDimStr.Fields("p7").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para7").Value) & " , P8(" & rsDimStr.Fields("p8").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para8").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value * (-1), InventorySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
                                 ElseIf tmpparano = 9 Then
-                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , P3(" & rsDimStr.Fields("p3").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para3").Value) & " , P4(" & rsDimStr.Fields("p4").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para4").Value) & " , P5(" & rsDimStr.Fields("p5").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para5").Value) & " , P6(" & rsDimStr.Fields("p6").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para6").Value) & " , P7(" & rsDimStr.Fields("p7").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para7").Value) & " , P8(" & rsDimStr.Fields("p8").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para8").Value) & " , P9(" & rsDimStr.Fields("p9").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para9").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value * (-1), gCompanySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
+                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , P3(" & rsDimStr.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para3").Value) & " , P4(" & rsDimStr.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para4").Value) & " , P5(" & rsDimStr.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para5").Value) & " , P6(" & rsDimStr.Fields("p6").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para6").Value) & " , P7(" & rsDimStr.Fields("p7").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para7").Value) & " , P8(" & rsDimStr.Fields("p8").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para8").Value) & " , P9(" & rsDimStr.Fields("p9").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para9").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value * (-1), InventorySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
                                 ElseIf tmpparano = 10 Then
-                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , P3(" & rsDimStr.Fields("p3").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para3").Value) & " , P4(" & rsDimStr.Fields("p4").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para4").Value) & " , P5(" & rsDimStr.Fields("p5").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para5").Value) & " , P6(" & rsDimStr.Fields("p6").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para6").Value) & " , P7(" & rsDimStr.Fields("p7").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para7").Value) & " , P8(" & rsDimStr.Fields("p8").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para8").Value) & " , P9(" & rsDimStr.Fields("p9").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para9").Value) & " , P10(" & rsDimStr.Fields("p10").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para10").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value * (-1), gCompanySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
+                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , P3(" & rsDimStr.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para3").Value) & " , P4(" & rsDimStr.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para4").Value) & " , P5(" & rsDimStr.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para5").Value) & " , P6(" & rsDimStr.Fields("p6").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para6").Value) & " , P7(" & rsDimStr.Fields("p7").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para7").Value) & " , P8(" & rsDimStr.Fields("p8").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para8").Value) & " , P9(" & rsDimStr.Fields("p9").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para9").Value) & " , P10(" & rsDimStr.Fields("p10").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para10").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value * (-1), InventorySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
                                 ElseIf tmpparano = 11 Then
-                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , P3(" & rsDimStr.Fields("p3").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para3").Value) & " , P4(" & rsDimStr.Fields("p4").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para4").Value) & " , P5(" & rsDimStr.Fields("p5").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para5").Value) & " , P6(" & rsDimStr.Fields("p6").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para6").Value) & " , P7(" & rsDimStr.Fields("p7").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para7").Value) & " , P8(" & rsDimStr.Fields("p8").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para8").Value) & " , P9(" & rsDimStr.Fields("p9").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para9").Value) & " , P10(" & rsDimStr.Fields("p10").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para10").Value) & " , P11(" & rsDimStr.Fields("p11").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para11").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value * (-1), gCompanySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
+                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , P3(" & rsDimStr.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para3").Value) & " , P4(" & rsDimStr.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para4").Value) & " , P5(" & rsDimStr.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para5").Value) & " , P6(" & rsDimStr.Fields("p6").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para6").Value) & " , P7(" & rsDimStr.Fields("p7").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para7").Value) & " , P8(" & rsDimStr.Fields("p8").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para8").Value) & " , P9(" & rsDimStr.Fields("p9").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para9").Value) & " , P10(" & rsDimStr.Fields("p10").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para10").Value) & " , P11(" & rsDimStr.Fields("p11").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para11").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value * (-1), InventorySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
 
                                 ElseIf tmpparano = 12 Then
-                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , P3(" & rsDimStr.Fields("p3").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para3").Value) & " , P4(" & rsDimStr.Fields("p4").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para4").Value) & " , P5(" & rsDimStr.Fields("p5").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para5").Value) & " , P6(" & rsDimStr.Fields("p6").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para6").Value) & " , P7(" & rsDimStr.Fields("p7").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para7").Value) & " , P8(" & rsDimStr.Fields("p8").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para8").Value) & " , P9(" & rsDimStr.Fields("p9").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para9").Value) & " , P10(" & rsDimStr.Fields("p10").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para10").Value) & " , P11(" & rsDimStr.Fields("p11").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para11").Value) & " , P12(" & rsDimStr.Fields("p12").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(rsDimStr2.Fields("para12").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value * (-1), gCompanySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
+                                    itmMast(tmpbgcodein) = "P1(" & rsDimStr.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para1").Value) & " , P2(" & rsDimStr.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para2").Value) & " , P3(" & rsDimStr.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para3").Value) & " , P4(" & rsDimStr.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para4").Value) & " , P5(" & rsDimStr.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para5").Value) & " , P6(" & rsDimStr.Fields("p6").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para6").Value) & " , P7(" & rsDimStr.Fields("p7").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para7").Value) & " , P8(" & rsDimStr.Fields("p8").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para8").Value) & " , P9(" & rsDimStr.Fields("p9").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para9").Value) & " , P10(" & rsDimStr.Fields("p10").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para10").Value) & " , P11(" & rsDimStr.Fields("p11").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para11").Value) & " , P12(" & rsDimStr.Fields("p12").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsDimStr2.Fields("para12").Value) & " , Qty : " & ConvertwithDecimal(rsDimStr2.Fields("mainqty").Value * (-1), InventorySettings.QtyDecimal) & "(" & rsDimStr2.Fields("munit").Value & ")"
                                 End If
                             End If
 
@@ -1573,7 +1573,7 @@ Partial Public Class InvRepModule
                 MRPstring = "select mrp,vchtype,mainqty,v3 from itemmrpwisedetails where itemcode=" & rs.Fields("mastercode1").Value & " and vchtype=" & tmpVchType & " and vchcode=" & rs.Fields("vchcode").Value & " "
                 MRPstring = MRPstring & "  and dated >= " & ConvertDateStringFormat(CDate(ReportFilters(6)), 0, False) & "  " & " and dated <= " & ConvertDateStringFormat(CDate(ReportFilters(7)), 0, False) & "  "
                 Dim rsmrp As New ADODB.Recordset
-                rsmrp = gExecuteQuery.RunSqlQueryReturn(MRPstring, 1)
+                rsmrp = QueryExecutor.RunSqlQueryReturn(MRPstring, 1)
                 If rsmrp.RecordCount > 0 Then
                     itmMast(0) = ""
                     itmMast(1) = ""
@@ -1623,19 +1623,19 @@ Partial Public Class InvRepModule
 
                         ' As with batches, the sign test uses the rounded quantity, and v3 is
                         ' shown with 2 decimals.
-                        If ConvertwithDecimal(rsmrp.Fields("mainqty").Value, gCompanySettings.QtyDecimal) >= 0 Then
+                        If ConvertwithDecimal(rsmrp.Fields("mainqty").Value, InventorySettings.QtyDecimal) >= 0 Then
                             If ReportFilters(10) = "Y" Then
-                                itmMast(tmpbgcodein) = "" & "MRP:" & rsmrp.Fields("mrp").Value & " " & Space(5) & " " & ConvertwithDecimal(rsmrp.Fields("mainqty").Value, gCompanySettings.QtyDecimal) & " " & Space(5) & " " & GetToDecimal(rsmrp.Fields("v3").Value, 2) & ""
+                                itmMast(tmpbgcodein) = "" & "MRP:" & rsmrp.Fields("mrp").Value & " " & Space(5) & " " & ConvertwithDecimal(rsmrp.Fields("mainqty").Value, InventorySettings.QtyDecimal) & " " & Space(5) & " " & GetToDecimal(rsmrp.Fields("v3").Value, 2) & ""
                             Else
-                                itmMast(tmpbgcodein) = "" & "MRP:" & rsmrp.Fields("mrp").Value & " " & Space(5) & " " & ConvertwithDecimal(rsmrp.Fields("mainqty").Value, gCompanySettings.QtyDecimal) & ""
+                                itmMast(tmpbgcodein) = "" & "MRP:" & rsmrp.Fields("mrp").Value & " " & Space(5) & " " & ConvertwithDecimal(rsmrp.Fields("mainqty").Value, InventorySettings.QtyDecimal) & ""
                             End If
 
                         Else
                             If ReportFilters(10) = "Y" Then
-                                itmMast(tmpbgcodein) = "" & "MRP:" & rsmrp.Fields("mrp").Value & " " & Space(5) & " " & ConvertwithDecimal(rsmrp.Fields("mainqty").Value * (-1), gCompanySettings.QtyDecimal) & " " & Space(5) & " " & GetToDecimal(rsmrp.Fields("v3").Value, 2) & ""
+                                itmMast(tmpbgcodein) = "" & "MRP:" & rsmrp.Fields("mrp").Value & " " & Space(5) & " " & ConvertwithDecimal(rsmrp.Fields("mainqty").Value * (-1), InventorySettings.QtyDecimal) & " " & Space(5) & " " & GetToDecimal(rsmrp.Fields("v3").Value, 2) & ""
 
                             Else
-                                itmMast(tmpbgcodein) = "" & "MRP:" & rsmrp.Fields("mrp").Value & " " & Space(5) & " " & ConvertwithDecimal(rsmrp.Fields("mainqty").Value * (-1), gCompanySettings.QtyDecimal) & ""
+                                itmMast(tmpbgcodein) = "" & "MRP:" & rsmrp.Fields("mrp").Value & " " & Space(5) & " " & ConvertwithDecimal(rsmrp.Fields("mainqty").Value * (-1), InventorySettings.QtyDecimal) & ""
 
                             End If
                         End If

@@ -80,8 +80,8 @@ Partial Public Class InvRepModule
         ' GstConfig. "Alternate" and "Sub" show only that unit. "Main" and any other value show
         ' the main unit only.
         If ReportFilters(14) = "All" Then
-            If GstConfig.AltUnit = True Then chkAltUnit = True
-            If GstConfig.SubUnit = True Then chkSubUnit = True
+            If InventorySettings.AltUnit = True Then chkAltUnit = True
+            If InventorySettings.SubUnit = True Then chkSubUnit = True
         ElseIf ReportFilters(14) = "Main" Then
             chkMainUnit = True
         ElseIf ReportFilters(14) = "Alternate" Then
@@ -392,7 +392,7 @@ Partial Public Class InvRepModule
             Tranqry = " vchtype not in(-99) "
         Else
 
-            If GstConfig.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+            If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
                 Tranqry = " vchtype not in(12,13,26,27,28,29,30,31,32,36) "
             Else
                 Tranqry = " vchtype not in(12,13,26,27,28,29,30,31,32,39,36) "
@@ -439,7 +439,7 @@ Partial Public Class InvRepModule
         ' per voucher.
         sqlstr = sqlstr & " order by dated,vchno,vchcode"
         Dim rs As Recordset = New Recordset
-        rs = ExecQuery.RunSqlQueryReturn(sqlstr, 1)
+        rs = QueryExecutor.RunSqlQueryReturn(sqlstr, 1)
 
         tmpPrgBarCnt = 1
         SumOfAmount = 0
@@ -492,7 +492,7 @@ Partial Public Class InvRepModule
                     subitemarr(tmpFieldcnt) = "PUR"
                     tmpFieldcnt = tmpFieldcnt + 1
                 Else
-                    subitemarr(tmpFieldcnt) = MasterSrv.Vchtype2ShortName(rs.Fields("vchtype").Value)
+                    subitemarr(tmpFieldcnt) = MasterData.Vchtype2ShortName(rs.Fields("vchtype").Value)
                     tmpFieldcnt = tmpFieldcnt + 1
                 End If
                 'in special case of item-in-out issue no. consider, 
@@ -567,15 +567,15 @@ Partial Public Class InvRepModule
                 ' Cells show the magnitude, but the footer adds the signed value, so the total is
                 ' net. For example, lines of 10 and -4 show 10 and 4, and the footer shows 6.
                 If rs.Fields("qty").Value >= 0 Then
-                    subitemarr(tmpFieldcnt) = QtyToStr(rs.Fields("qty").Value, GstConfig.QtyDecimal)
+                    subitemarr(tmpFieldcnt) = QtyToStr(rs.Fields("qty").Value, InventorySettings.QtyDecimal)
                     ' Footer slots use the same column index as subitemarr, and an empty slot
                     ' starts at 0 before the first add. Each running total is stored back as text
-                    ' through CurrToStr with 2 places, whatever GstConfig.QtyDecimal is set to.
+                    ' through CurrToStr with 2 places, whatever InventorySettings.QtyDecimal is set to.
                     If Len(Trim(Throw_Total_Footer(tmpFieldcnt))) = 0 Then Throw_Total_Footer(tmpFieldcnt) = 0
                     Throw_Total_Footer(tmpFieldcnt) = CurrToStr(CDbl(Throw_Total_Footer(tmpFieldcnt)) + CDbl(rs.Fields("qty").Value), 2)
                     tmpFieldcnt = tmpFieldcnt + 1
                 Else
-                    subitemarr(tmpFieldcnt) = QtyToStr((rs.Fields("qty").Value * -1), GstConfig.QtyDecimal)
+                    subitemarr(tmpFieldcnt) = QtyToStr((rs.Fields("qty").Value * -1), InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(tmpFieldcnt))) = 0 Then Throw_Total_Footer(tmpFieldcnt) = 0
                     Throw_Total_Footer(tmpFieldcnt) = CurrToStr(CDbl(Throw_Total_Footer(tmpFieldcnt)) + CDbl(rs.Fields("qty").Value), 2)
                     tmpFieldcnt = tmpFieldcnt + 1
@@ -586,18 +586,18 @@ Partial Public Class InvRepModule
                 tmpFieldcnt = tmpFieldcnt + 1
 
                 If ReportFilters(4) = "Y" Then
-                    subitemarr(tmpFieldcnt) = CurrToStr(rs.Fields("price").Value, GstConfig.ItemPriceDecimal)
+                    subitemarr(tmpFieldcnt) = CurrToStr(rs.Fields("price").Value, InventorySettings.ItemPriceDecimal)
                     tmpFieldcnt = tmpFieldcnt + 1
                 End If
             End If
             If chkAltUnit = True Then
                 If rs.Fields("qty").Value >= 0 Then
-                    subitemarr(tmpFieldcnt) = QtyToStr(rs.Fields("aqty").Value, GstConfig.QtyDecimal)
+                    subitemarr(tmpFieldcnt) = QtyToStr(rs.Fields("aqty").Value, InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(tmpFieldcnt))) = 0 Then Throw_Total_Footer(tmpFieldcnt) = 0
                     Throw_Total_Footer(tmpFieldcnt) = CurrToStr(CDbl(Throw_Total_Footer(tmpFieldcnt)) + CDbl(rs.Fields("aqty").Value), 2)
                     tmpFieldcnt = tmpFieldcnt + 1
                 Else
-                    subitemarr(tmpFieldcnt) = QtyToStr((rs.Fields("aqty").Value * -1), GstConfig.QtyDecimal)
+                    subitemarr(tmpFieldcnt) = QtyToStr((rs.Fields("aqty").Value * -1), InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(tmpFieldcnt))) = 0 Then Throw_Total_Footer(tmpFieldcnt) = 0
                     Throw_Total_Footer(tmpFieldcnt) = CurrToStr(CDbl(Throw_Total_Footer(tmpFieldcnt)) + CDbl(rs.Fields("aqty").Value), 2)
                     tmpFieldcnt = tmpFieldcnt + 1
@@ -608,7 +608,7 @@ Partial Public Class InvRepModule
                 tmpFieldcnt = tmpFieldcnt + 1
 
                 If ReportFilters(4) = "Y" Then
-                    subitemarr(tmpFieldcnt) = CurrToStr(rs.Fields("aprice").Value, GstConfig.ItemPriceDecimal)
+                    subitemarr(tmpFieldcnt) = CurrToStr(rs.Fields("aprice").Value, InventorySettings.ItemPriceDecimal)
                     tmpFieldcnt = tmpFieldcnt + 1
                 End If
 
@@ -622,12 +622,12 @@ Partial Public Class InvRepModule
 
             If chkSubUnit = True Then
                 If rs.Fields("sqty").Value >= 0 Then
-                    subitemarr(tmpFieldcnt) = QtyToStr(rs.Fields("sqty").Value, GstConfig.QtyDecimal)
+                    subitemarr(tmpFieldcnt) = QtyToStr(rs.Fields("sqty").Value, InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(tmpFieldcnt))) = 0 Then Throw_Total_Footer(tmpFieldcnt) = 0
                     Throw_Total_Footer(tmpFieldcnt) = CurrToStr(CDbl(Throw_Total_Footer(tmpFieldcnt)) + CDbl(rs.Fields("sqty").Value), 2)
                     tmpFieldcnt = tmpFieldcnt + 1
                 Else
-                    subitemarr(tmpFieldcnt) = QtyToStr((rs.Fields("sqty").Value * -1), GstConfig.QtyDecimal)
+                    subitemarr(tmpFieldcnt) = QtyToStr((rs.Fields("sqty").Value * -1), InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(tmpFieldcnt))) = 0 Then Throw_Total_Footer(tmpFieldcnt) = 0
                     Throw_Total_Footer(tmpFieldcnt) = CurrToStr(CDbl(Throw_Total_Footer(tmpFieldcnt)) + CDbl(rs.Fields("sqty").Value), 2)
                     tmpFieldcnt = tmpFieldcnt + 1
@@ -639,19 +639,19 @@ Partial Public Class InvRepModule
 
                 If ReportFilters(4) = "Y" Then
                     ' Uses the derived rate rather than the stored sprice column.
-                    subitemarr(tmpFieldcnt) = CurrToStr(sumOfReverse, GstConfig.ItemPriceDecimal)
+                    subitemarr(tmpFieldcnt) = CurrToStr(sumOfReverse, InventorySettings.ItemPriceDecimal)
                     tmpFieldcnt = tmpFieldcnt + 1
                 End If
             End If
 
             ' Amount is shown as a magnitude and added to the footer signed, like the quantities.
             If ReportFilters(4) = "Y" And rs.Fields("amount").Value >= 0 Then
-                subitemarr(tmpFieldcnt) = CurrToStr(rs.Fields("amount").Value, CurrencyConfig.CurrencyDecimalPlace)
+                subitemarr(tmpFieldcnt) = CurrToStr(rs.Fields("amount").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                 If Len(Trim(Throw_Total_Footer(tmpFieldcnt))) = 0 Then Throw_Total_Footer(tmpFieldcnt) = 0
                 Throw_Total_Footer(tmpFieldcnt) = CurrToStr(CDbl(Throw_Total_Footer(tmpFieldcnt)) + CDbl(rs.Fields("amount").Value), 2)
                 tmpFieldcnt = tmpFieldcnt + 1
             ElseIf ReportFilters(4) = "Y" And rs.Fields("amount").Value < 0 Then
-                subitemarr(tmpFieldcnt) = CurrToStr(rs.Fields("amount").Value * -1, CurrencyConfig.CurrencyDecimalPlace)
+                subitemarr(tmpFieldcnt) = CurrToStr(rs.Fields("amount").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                 If Len(Trim(Throw_Total_Footer(tmpFieldcnt))) = 0 Then Throw_Total_Footer(tmpFieldcnt) = 0
                 Throw_Total_Footer(tmpFieldcnt) = CurrToStr(CDbl(Throw_Total_Footer(tmpFieldcnt)) + CDbl(rs.Fields("amount").Value), 2)
                 tmpFieldcnt = tmpFieldcnt + 1
@@ -663,7 +663,7 @@ Partial Public Class InvRepModule
                 ' shows the same optional values. Only the current record of the result is read.
                 AddQuery = "select * from vchotherinfo where vchcode=" & rs.Fields("vchcode").Value & ""
                 Dim rs1 As Recordset = New Recordset
-                rs1 = ExecQuery.RunSqlQueryReturn(AddQuery, 1)
+                rs1 = QueryExecutor.RunSqlQueryReturn(AddQuery, 1)
 
                 ' With no vchotherinfo row, nothing is written to these slots.
                 If rs1.RecordCount > 0 Then
@@ -1133,7 +1133,7 @@ Partial Public Class InvRepModule
                 ' also passes the branch filter.
                 tmpQueryA1 = "select Narration1,Narration2 from tran1 where vchcode=" & rs.Fields("vchcode").Value & " " & CmpCondition
                 Dim rs0 As Recordset = New Recordset
-                rs0 = ExecQuery.RunSqlQueryReturn(tmpQueryA1, 1)
+                rs0 = QueryExecutor.RunSqlQueryReturn(tmpQueryA1, 1)
                 If rs0.RecordCount > 0 Then
                     Do While rs0.EOF = False
                         If AppGlobals.reportAbort = True Then
@@ -1183,7 +1183,7 @@ Partial Public Class InvRepModule
                 ' optional fields. Only TransactionType 1 records are shown.
                 AddQuery = "select grno,transport,Vechile,station,dated,vchno,vchcode from VchTransport where vchcode=" & rs.Fields("vchcode").Value & " and TransactionType=1 "
                 Dim rs1 As Recordset = New Recordset
-                rs1 = ExecQuery.RunSqlQueryReturn(AddQuery, 1)
+                rs1 = QueryExecutor.RunSqlQueryReturn(AddQuery, 1)
 
                 '***** Transport Details *****
                 If rs1.RecordCount > 0 Then
@@ -1268,7 +1268,7 @@ Partial Public Class InvRepModule
                 End If
                 tmpQueryVatA = tmpQueryVatA & " and dated>= " & getDateString(CDate(ReportFilters(0)), 0, False) & " and dated<=" & getDateString(CDate(ReportFilters(1)), 0, False)
                 Dim rs0 As Recordset = New Recordset
-                rs0 = ExecQuery.RunSqlQueryReturn(tmpQueryVatA, 1)
+                rs0 = QueryExecutor.RunSqlQueryReturn(tmpQueryVatA, 1)
                 If rs0.RecordCount > 0 Then
 
                     tmpFieldcnt = 4 + tmpFieldEndPosition
@@ -1358,7 +1358,7 @@ Partial Public Class InvRepModule
                 End If
                 tmpQueryVatA = tmpQueryVatA & "   and dated>= " & getDateString(CDate(ReportFilters(0)), 0, False) & " and dated<=" & getDateString(CDate(ReportFilters(1)), 0, False)
                 Dim rs0 As Recordset = New Recordset
-                rs0 = ExecQuery.RunSqlQueryReturn(tmpQueryVatA, 1)
+                rs0 = QueryExecutor.RunSqlQueryReturn(tmpQueryVatA, 1)
                 If rs0.RecordCount > 0 Then
 
                     tmpFieldcnt = 4 + tmpFieldEndPosition
@@ -1434,7 +1434,7 @@ Partial Public Class InvRepModule
                 Dim tmpVQA As String
                 Dim tmpItemGroup As MasterConfig.udtMasterItemGrp
                 'v.199 start
-                tmpItemGroup = MasterCfg.LoadItemGrpMaster(MasterSrv.MasterCode2ParGrpCode(rs.Fields("mastercode1").Value))
+                tmpItemGroup = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(rs.Fields("mastercode1").Value))
                 If tmpItemGroup.ParameterConfigType = 0 Then
                     tmpVQA = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                 Else
@@ -1444,7 +1444,7 @@ Partial Public Class InvRepModule
                 'v.199 ended
 
                 Dim rs11 As Recordset = New Recordset
-                rs11 = ExecQuery.RunSqlQueryReturn(tmpVQA, 1)
+                rs11 = QueryExecutor.RunSqlQueryReturn(tmpVQA, 1)
 
                 Dim prm As Object
 
@@ -1498,7 +1498,7 @@ Partial Public Class InvRepModule
                     tmpQueryVatA = tmpQueryVatA & "  and dated >= " & getDateString(CDate(ReportFilters(0)), 0, False) & "  and dated <= " & getDateString(CDate(ReportFilters(1)), 0, False) & " "
 
                     Dim rs0 As Recordset = New Recordset
-                    rs0 = ExecQuery.RunSqlQueryReturn(tmpQueryVatA, 1)
+                    rs0 = QueryExecutor.RunSqlQueryReturn(tmpQueryVatA, 1)
                     If rs0.RecordCount > 0 Then
 
                         tmpFieldcnt = 4 + tmpFieldEndPosition
@@ -1546,28 +1546,28 @@ Partial Public Class InvRepModule
                                     ' Builds text such as "P1(<p1 label>) : <name of para1> , Qty
                                     ' : 2.00(<munit>)", with the quantity always shown as a
                                     ' magnitude.
-                                    subitemarr(tmpFieldcnt) = "P1(" & rs11.Fields("p1").Value & ")" & " : " & MasterSrv.MasterParameterCode2Name(rs0.Fields("para1").Value) & " , Qty : " & CurrToStr(rs0.Fields("mainqty").Value, 2) & "(" & rs0.Fields("munit").Value & ")"
+                                    subitemarr(tmpFieldcnt) = "P1(" & rs11.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs0.Fields("para1").Value) & " , Qty : " & CurrToStr(rs0.Fields("mainqty").Value, 2) & "(" & rs0.Fields("munit").Value & ")"
                                 ElseIf prm = 2 Then
-                                    subitemarr(tmpFieldcnt) = "P1(" & rs11.Fields("p1").Value & ")" & " : " & MasterSrv.MasterParameterCode2Name(rs0.Fields("para1").Value) & " , P2(" & rs11.Fields("p2").Value & ")" & " : " & MasterSrv.MasterParameterCode2Name(rs0.Fields("para2").Value) & " , Qty : " & CurrToStr(rs0.Fields("mainqty").Value, 2) & "(" & rs0.Fields("munit").Value & ")"
+                                    subitemarr(tmpFieldcnt) = "P1(" & rs11.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs0.Fields("para1").Value) & " , P2(" & rs11.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs0.Fields("para2").Value) & " , Qty : " & CurrToStr(rs0.Fields("mainqty").Value, 2) & "(" & rs0.Fields("munit").Value & ")"
                                 ElseIf prm = 3 Then
-                                    subitemarr(tmpFieldcnt) = "P1(" & rs11.Fields("p1").Value & ")" & " : " & MasterSrv.MasterParameterCode2Name(rs0.Fields("para1").Value) & " , P2(" & rs11.Fields("p2").Value & ")" & " : " & MasterSrv.MasterParameterCode2Name(rs0.Fields("para2").Value) & " , P3(" & rs11.Fields("p3").Value & ")" & " : " & MasterSrv.MasterParameterCode2Name(rs0.Fields("para3").Value) & " , Qty : " & CurrToStr(rs0.Fields("mainqty").Value, 2) & "(" & rs0.Fields("munit").Value & ")"
+                                    subitemarr(tmpFieldcnt) = "P1(" & rs11.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs0.Fields("para1").Value) & " , P2(" & rs11.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs0.Fields("para2").Value) & " , P3(" & rs11.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs0.Fields("para3").Value) & " , Qty : " & CurrToStr(rs0.Fields("mainqty").Value, 2) & "(" & rs0.Fields("munit").Value & ")"
                                 ElseIf prm = 4 Then
-                                    subitemarr(tmpFieldcnt) = "P1(" & rs11.Fields("p1").Value & ")" & " : " & MasterSrv.MasterParameterCode2Name(rs0.Fields("para1").Value) & " , P2(" & rs11.Fields("p2").Value & ")" & " : " & MasterSrv.MasterParameterCode2Name(rs0.Fields("para2").Value) & " , P3(" & rs11.Fields("p3").Value & ")" & " : " & MasterSrv.MasterParameterCode2Name(rs0.Fields("para3").Value) & " , P4(" & rs11.Fields("p4").Value & ")" & " : " & MasterSrv.MasterParameterCode2Name(rs0.Fields("para4").Value) & " , Qty : " & CurrToStr(rs0.Fields("mainqty").Value, 2) & "(" & rs0.Fields("munit").Value & ")"
+                                    subitemarr(tmpFieldcnt) = "P1(" & rs11.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs0.Fields("para1").Value) & " , P2(" & rs11.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs0.Fields("para2").Value) & " , P3(" & rs11.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs0.Fields("para3").Value) & " , P4(" & rs11.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs0.Fields("para4").Value) & " , Qty : " & CurrToStr(rs0.Fields("mainqty").Value, 2) & "(" & rs0.Fields("munit").Value & ")"
                                 ElseIf prm = 5 Then
-                                    subitemarr(tmpFieldcnt) = "P1(" & rs11.Fields("p1").Value & ")" & " : " & MasterSrv.MasterParameterCode2Name(rs0.Fields("para1").Value) & " , P2(" & rs11.Fields("p2").Value & ")" & " : " & MasterSrv.MasterParameterCode2Name(rs0.Fields("para2").Value) & " , P3(" & rs11.Fields("p3").Value & ")" & " : " & MasterSrv.MasterParameterCode2Name(rs0.Fields("para3").Value) & " , P4(" & rs11.Fields("p4").Value & ")" & " : " & MasterSrv.MasterParameterCode2Name(rs0.Fields("para4").Value) & " , P5(" & rs11.Fields("p5").Value & ")" & " : " & MasterSrv.MasterParameterCode2Name(rs0.Fields("para5").Value) & " , Qty : " & CurrToStr(rs0.Fields("mainqty").Value, 2) & "(" & rs0.Fields("munit").Value & ")"
+                                    subitemarr(tmpFieldcnt) = "P1(" & rs11.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs0.Fields("para1").Value) & " , P2(" & rs11.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs0.Fields("para2").Value) & " , P3(" & rs11.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs0.Fields("para3").Value) & " , P4(" & rs11.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs0.Fields("para4").Value) & " , P5(" & rs11.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs0.Fields("para5").Value) & " , Qty : " & CurrToStr(rs0.Fields("mainqty").Value, 2) & "(" & rs0.Fields("munit").Value & ")"
                                 End If
                                 tmpFieldcnt = tmpFieldcnt + 1
                             Else
                                 If prm = 1 Then
-                                    subitemarr(tmpFieldcnt) = "P1(" & rs11.Fields("p1").Value & ")" & " : " & MasterSrv.MasterParameterCode2Name(rs0.Fields("para1").Value) & " , Qty : " & CurrToStr((rs0.Fields("mainqty").Value) * -1, 2) & "(" & rs0.Fields("munit").Value & ")"
+                                    subitemarr(tmpFieldcnt) = "P1(" & rs11.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs0.Fields("para1").Value) & " , Qty : " & CurrToStr((rs0.Fields("mainqty").Value) * -1, 2) & "(" & rs0.Fields("munit").Value & ")"
                                 ElseIf prm = 2 Then
-                                    subitemarr(tmpFieldcnt) = "P1(" & rs11.Fields("p1").Value & ")" & " : " & MasterSrv.MasterParameterCode2Name(rs0.Fields("para1").Value) & " , P2(" & rs11.Fields("p2").Value & ")" & " : " & MasterSrv.MasterParameterCode2Name(rs0.Fields("para2").Value) & " , Qty : " & CurrToStr((rs0.Fields("mainqty").Value) * -1, 2) & "(" & rs0.Fields("munit").Value & ")"
+                                    subitemarr(tmpFieldcnt) = "P1(" & rs11.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs0.Fields("para1").Value) & " , P2(" & rs11.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs0.Fields("para2").Value) & " , Qty : " & CurrToStr((rs0.Fields("mainqty").Value) * -1, 2) & "(" & rs0.Fields("munit").Value & ")"
                                 ElseIf prm = 3 Then
-                                    subitemarr(tmpFieldcnt) = "P1(" & rs11.Fields("p1").Value & ")" & " : " & MasterSrv.MasterParameterCode2Name(rs0.Fields("para1").Value) & " , P2(" & rs11.Fields("p2").Value & ")" & " : " & MasterSrv.MasterParameterCode2Name(rs0.Fields("para2").Value) & " , P3(" & rs11.Fields("p3").Value & ")" & " : " & MasterSrv.MasterParameterCode2Name(rs0.Fields("para3").Value) & " , Qty : " & CurrToStr((rs0.Fields("mainqty").Value) * -1, 2) & "(" & rs0.Fields("munit").Value & ")"
+                                    subitemarr(tmpFieldcnt) = "P1(" & rs11.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs0.Fields("para1").Value) & " , P2(" & rs11.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs0.Fields("para2").Value) & " , P3(" & rs11.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs0.Fields("para3").Value) & " , Qty : " & CurrToStr((rs0.Fields("mainqty").Value) * -1, 2) & "(" & rs0.Fields("munit").Value & ")"
                                 ElseIf prm = 4 Then
-                                    subitemarr(tmpFieldcnt) = "P1(" & rs11.Fields("p1").Value & ")" & " : " & MasterSrv.MasterParameterCode2Name(rs0.Fields("para1").Value) & " , P2(" & rs11.Fields("p2").Value & ")" & " : " & MasterSrv.MasterParameterCode2Name(rs0.Fields("para2").Value) & " , P3(" & rs11.Fields("p3").Value & ")" & " : " & MasterSrv.MasterParameterCode2Name(rs0.Fields("para3").Value) & " , P4(" & rs11.Fields("p4").Value & ")" & " : " & MasterSrv.MasterParameterCode2Name(rs0.Fields("para4").Value) & " , Qty : " & CurrToStr((rs0.Fields("mainqty").Value) * -1, 2) & "(" & rs0.Fields("munit").Value & ")"
+                                    subitemarr(tmpFieldcnt) = "P1(" & rs11.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs0.Fields("para1").Value) & " , P2(" & rs11.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs0.Fields("para2").Value) & " , P3(" & rs11.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs0.Fields("para3").Value) & " , P4(" & rs11.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs0.Fields("para4").Value) & " , Qty : " & CurrToStr((rs0.Fields("mainqty").Value) * -1, 2) & "(" & rs0.Fields("munit").Value & ")"
                                 ElseIf prm = 5 Then
-                                    subitemarr(tmpFieldcnt) = "P1(" & rs11.Fields("p1").Value & ")" & " : " & MasterSrv.MasterParameterCode2Name(rs0.Fields("para1").Value) & " , P2(" & rs11.Fields("p2").Value & ")" & " : " & MasterSrv.MasterParameterCode2Name(rs0.Fields("para2").Value) & " , P3(" & rs11.Fields("p3").Value & ")" & " : " & MasterSrv.MasterParameterCode2Name(rs0.Fields("para3").Value) & " , P4(" & rs11.Fields("p4").Value & ")" & " : " & MasterSrv.MasterParameterCode2Name(rs0.Fields("para4").Value) & " , P5(" & rs11.Fields("p5").Value & ")" & " : " & MasterSrv.MasterParameterCode2Name(rs0.Fields("para5").Value) & " , Qty : " & CurrToStr((rs0.Fields("mainqty").Value) * -1, 2) & "(" & rs0.Fields("munit").Value & ")"
+                                    subitemarr(tmpFieldcnt) = "P1(" & rs11.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs0.Fields("para1").Value) & " , P2(" & rs11.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs0.Fields("para2").Value) & " , P3(" & rs11.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs0.Fields("para3").Value) & " , P4(" & rs11.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs0.Fields("para4").Value) & " , P5(" & rs11.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs0.Fields("para5").Value) & " , Qty : " & CurrToStr((rs0.Fields("mainqty").Value) * -1, 2) & "(" & rs0.Fields("munit").Value & ")"
                                 End If
                                 tmpFieldcnt = tmpFieldcnt + 1
                             End If
@@ -1610,7 +1610,7 @@ Partial Public Class InvRepModule
                 tmpQueryVatA = tmpQueryVatA & ""
 
                 Dim rs0 As Recordset = New Recordset
-                rs0 = ExecQuery.RunSqlQueryReturn(tmpQueryVatA, 1)
+                rs0 = QueryExecutor.RunSqlQueryReturn(tmpQueryVatA, 1)
                 If rs0.RecordCount > 0 Then
 
                     tmpFieldcnt = 4 + tmpFieldEndPosition

@@ -41,7 +41,7 @@ Partial Public Class InvRepModule
         FillBlank1(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
         Dim Dumispresent As Int32 = 0
         Dim StockValueCode As Integer = 0
-        StockValueCode = InvSettings.StkValueMethod
+        StockValueCode = InventorySettings.StkValueMethod
         Dim strsqlquerystring As String = ""
         Dim tmpqryname As String
         Dim tmprate As Double = 0
@@ -53,7 +53,7 @@ Partial Public Class InvRepModule
 
         Dim vchview As String
         If ReportFilters(8) = "N" Then
-            If InvSettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty Then
+            If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty Then
                 vchview = "vchtype not in(12,13,26,27,28,29,31,32,5,36)"
             Else
                 vchview = "vchtype not in(12,13,26,27,28,29,31,32,5,39,36)"
@@ -91,33 +91,33 @@ Partial Public Class InvRepModule
         Dim rsunit As ADODB.Recordset
         Dim cn1 As ADODB.Recordset
 
-        rs = QueryExec.RunSqlQueryReturn("select v1,v2,v3,v4,mastercode2,(select v1 from master1 where code=" & MasterServ.MasterName2Code(ReportFilters(0), 6, 0) & ") as munit,(select v4 from master1 where code=" & MasterServ.MasterName2Code(ReportFilters(0), 6, 0) & ") as aunit,(select v8 from master1 where code=" & MasterServ.MasterName2Code(ReportFilters(0), 6, 0) & ") as sunit from masteropnitem as m where m.mastercode1=" & MasterServ.MasterName2Code(ReportFilters(0), 6, 0) & "" & "", 1)
+        rs = QueryExecutor.RunSqlQueryReturn("select v1,v2,v3,v4,mastercode2,(select v1 from master1 where code=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ") as munit,(select v4 from master1 where code=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ") as aunit,(select v8 from master1 where code=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ") as sunit from masteropnitem as m where m.mastercode1=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & "" & "", 1)
         rsunit = New ADODB.Recordset
-        rsunit = QueryExec.RunSqlQueryReturn("select v1 as munit, v4 as  aunit , v8 as  sunit  from master1 as m where m.code=" & MasterServ.MasterName2Code(ReportFilters(0), 6, 0) & "" & "", 1)
+        rsunit = QueryExecutor.RunSqlQueryReturn("select v1 as munit, v4 as  aunit , v8 as  sunit  from master1 as m where m.code=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & "" & "", 1)
 
         While Not rs.EOF
             tmpdailybal1 = tmpdailybal1 + rs.Fields("v1").Value
             tmpaltdailybal1 = tmpaltdailybal1 + rs.Fields("v2").Value
             tmpsubdailybal1 = tmpsubdailybal1 + rs.Fields("v3").Value
             tmpdailyamount1 = tmpdailyamount1 + rs.Fields("v4").Value
-            MaterialCentre = If(MaterialCentre = "", MasterServ.MasterCode2Name(rs.Fields("mastercode2").Value), "ALL")
+            MaterialCentre = If(MaterialCentre = "", MasterData.MasterCode2Name(rs.Fields("mastercode2").Value), "ALL")
             rs.MoveNext()
         End While
         ' The movement before From is in the opening, valued the day before From, as the item ledger (InvRepModule.loadItemWise) opens.
-        rs = AccountingVoucherUDT.RunParamQuery("select sum(v145) as v1,sum(v146) as v2,sum(v147) as v3 from tran2 where " & vchview & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)or t.SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) and vchcode in (select vchcode from tran1 where v40 <> 0) and trantype<>0 and mastercode1 = ? and dated < ?", New Object() {MasterServ.MasterName2Code(ReportFilters(0), 6, 0), CDate(ReportFilters(1))})
+        rs = AccountingVoucherUDT.RunParamQuery("select sum(v145) as v1,sum(v146) as v2,sum(v147) as v3 from tran2 where " & vchview & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)or t.SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) and vchcode in (select vchcode from tran1 where v40 <> 0) and trantype<>0 and mastercode1 = ? and dated < ?", New Object() {MasterData.MasterName2Code(ReportFilters(0), 6, 0), CDate(ReportFilters(1))})
         If Not IsDBNull(rs.Fields("v1").Value) Then
             tmpdailybal1 = tmpdailybal1 + rs.Fields("v1").Value : tmpaltdailybal1 = tmpaltdailybal1 + rs.Fields("v2").Value : tmpsubdailybal1 = tmpsubdailybal1 + rs.Fields("v3").Value
             tmpdailyamount1 = 0
-            rs = QueryExec.RunSqlQueryReturn("select code from master1 where mastertype = 11", 1)
+            rs = QueryExecutor.RunSqlQueryReturn("select code from master1 where mastertype = 11", 1)
             While Not rs.EOF
-                tmpdailyamount1 = tmpdailyamount1 + MasterServ.ItemCostingValue(MasterServ.MasterName2Code(ReportFilters(0), 6, 0), rs.Fields("code").Value, DateAdd(DateInterval.Day, -1, CDate(ReportFilters(1))))
+                tmpdailyamount1 = tmpdailyamount1 + MasterData.ItemCostingValue(MasterData.MasterName2Code(ReportFilters(0), 6, 0), rs.Fields("code").Value, DateAdd(DateInterval.Day, -1, CDate(ReportFilters(1))))
                 rs.MoveNext()
             End While
         End If
         If rsunit.RecordCount > 0 Then
-            Mainunitname = MasterServ.MasterCode2Name(rsunit.Fields("munit").Value)
-            Aunitname = MasterServ.MasterCode2Name(rsunit.Fields("aunit").Value)
-            Sunitname = MasterServ.MasterCode2Name(rsunit.Fields("sunit").Value)
+            Mainunitname = MasterData.MasterCode2Name(rsunit.Fields("munit").Value)
+            Aunitname = MasterData.MasterCode2Name(rsunit.Fields("aunit").Value)
+            Sunitname = MasterData.MasterCode2Name(rsunit.Fields("sunit").Value)
         End If
 
         tmpqryname = "select seriescode,dated,vchtype,vchcode,vchno,mastercode2,(select name from master1 as m where m.code=tran2.mastercode2) as mcname,"
@@ -131,9 +131,9 @@ Partial Public Class InvRepModule
         tmpqryname = tmpqryname & "v145 as mqty,v146 as aqty, v147 as sqty,v151 as amount"
         tmpqryname = tmpqryname & " from tran2 where " & vchview & qrybrgcondition1
         tmpqryname = tmpqryname & " and  dated>= " & ConvertDatetoString(CDate(ReportFilters(1)), 0, False) & " and dated<=" & ConvertDatetoString(CDate(ReportFilters(2)), 0, False) & ""
-        tmpqryname = tmpqryname & " and mastercode1=" & MasterServ.MasterName2Code(ReportFilters(0), 6, 0) & " and vchcode in (select vchcode from tran1 where v40 <> 0)   order by dated,seriescode"
+        tmpqryname = tmpqryname & " and mastercode1=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and vchcode in (select vchcode from tran1 where v40 <> 0)   order by dated,seriescode"
         cn1 = New ADODB.Recordset
-        cn1 = QueryExec.RunSqlQueryReturn(tmpqryname, 1)
+        cn1 = QueryExecutor.RunSqlQueryReturn(tmpqryname, 1)
         clvSrNo = 1
         While Not cn1.EOF
             If AppGlobals.reportAbort Then GoTo L10
@@ -167,13 +167,13 @@ Partial Public Class InvRepModule
             tmpsubdailbal = tmpsubdailybal1
 
             Dim dummyqry As String
-            dummyqry = "select sum(dailymainbal) as bal1,sum(adailymainbal) as bal2,sum(sdailymainbal) as bal3,sum(dlamt) as dt from(select sum(v145) as dailymainbal,sum(v146) as adailymainbal,sum(v147) as sdailymainbal,sum(v19) as dlamt from tran2 where  " & vchview & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)or t.SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) and vchcode in (select vchcode from tran1 where v40 <> 0) and trantype<>0 and mastercode1 = " & MasterServ.MasterName2Code(ReportFilters(0), 6, 0) & " "
+            dummyqry = "select sum(dailymainbal) as bal1,sum(adailymainbal) as bal2,sum(sdailymainbal) as bal3,sum(dlamt) as dt from(select sum(v145) as dailymainbal,sum(v146) as adailymainbal,sum(v147) as sdailymainbal,sum(v19) as dlamt from tran2 where  " & vchview & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)or t.SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) and vchcode in (select vchcode from tran1 where v40 <> 0) and trantype<>0 and mastercode1 = " & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " "
             dummyqry = dummyqry & " and dated <= " & ConvertDatetoString(CDate(ReportFilters(2)), 0, False) & " "
             dummyqry = dummyqry & " union all "
-            dummyqry = dummyqry & "select sum(v1) as dailymainbal,sum(v2) as adailymainbal,sum(v3) as sdailymainbal,sum(v4) as dlamt from masteropnitem where mastercode1=" & MasterServ.MasterName2Code(ReportFilters(0), 6, 0) & ") as m"
+            dummyqry = dummyqry & "select sum(v1) as dailymainbal,sum(v2) as adailymainbal,sum(v3) as sdailymainbal,sum(v4) as dlamt from masteropnitem where mastercode1=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ") as m"
             Dim rsdummydailybalance As ADODB.Recordset
             rsdummydailybalance = New ADODB.Recordset
-            rsdummydailybalance = QueryExec.RunSqlQueryReturn(dummyqry, 1)
+            rsdummydailybalance = QueryExecutor.RunSqlQueryReturn(dummyqry, 1)
             clvSrNo = 1
             While Not rsdummydailybalance.EOF
                 If Not IsDBNull(rsdummydailybalance.Fields("bal1").Value) Then ClsDailyBal = CDbl(Format11CurrencyWithoutSymbols(rsdummydailybalance.Fields("bal1").Value, 2))
@@ -181,9 +181,9 @@ Partial Public Class InvRepModule
                 If Not IsDBNull(rsdummydailybalance.Fields("bal3").Value) Then ClsSubDailyBal = CDbl(Format11CurrencyWithoutSymbols(rsdummydailybalance.Fields("bal3").Value, 2))
 
                 ItemWiseCostingvalue = 0
-                Dim rsMC As ADODB.Recordset = QueryExec.RunSqlQueryReturn("select code from master1 where mastertype = 11", 1)
+                Dim rsMC As ADODB.Recordset = QueryExecutor.RunSqlQueryReturn("select code from master1 where mastertype = 11", 1)
                 While Not rsMC.EOF
-                    ItemWiseCostingvalue = ItemWiseCostingvalue + MasterServ.ItemCostingValue(MasterServ.MasterName2Code(ReportFilters(0), 6, 0), rsMC.Fields("code").Value, ReportFilters(2))
+                    ItemWiseCostingvalue = ItemWiseCostingvalue + MasterData.ItemCostingValue(MasterData.MasterName2Code(ReportFilters(0), 6, 0), rsMC.Fields("code").Value, ReportFilters(2))
                     rsMC.MoveNext()
                 End While
                 rsdummydailybalance.MoveNext()
@@ -235,20 +235,20 @@ Partial Public Class InvRepModule
 
                 End If
 
-                MdailyBalance = CDbl(md(DailyBalance, InvSettings.QtyDecimal))
-                MaltDailyBalance = CDbl(md(AltDailyBalance, InvSettings.AltQtyDecimal))
-                MsubDailyBalance = CDbl(md(SubDailyBalance, InvSettings.SubUnitDecimal))
+                MdailyBalance = CDbl(md(DailyBalance, InventorySettings.QtyDecimal))
+                MaltDailyBalance = CDbl(md(AltDailyBalance, InventorySettings.AltQtyDecimal))
+                MsubDailyBalance = CDbl(md(SubDailyBalance, InventorySettings.SubUnitDecimal))
 
             End If
 
             If ReportFilters(4) = "Y" Then
                 If StockValueCode = 1 Then
-                    strsqlquerystring = "select top 1 v145,v146,v147,v151 from tran2 where " & vchview & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)or t.SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) and vchcode in (select vchcode from tran1 where v40 <> 0)   and  mastercode1=" & MasterServ.MasterName2Code(ReportFilters(0), 6, 0) & " and vchtype=2  "
+                    strsqlquerystring = "select top 1 v145,v146,v147,v151 from tran2 where " & vchview & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)or t.SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) and vchcode in (select vchcode from tran1 where v40 <> 0)   and  mastercode1=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and vchtype=2  "
                     strsqlquerystring = strsqlquerystring & " and dated >= " & ConvertDatetoString(CDate(ReportFilters(1)), 0, False) & " and dated <= " & ConvertDatetoString(CDate(ReportFilters(2)), 0, False) & "  " & qrybrgcondition1
                     strsqlquerystring = strsqlquerystring & " and mastercode2=" & cn1.Fields("mastercode2").Value & " "
                     strsqlquerystring = strsqlquerystring & " order by dated desc "
                     Dim cn1stockvalue As New ADODB.Recordset
-                    cn1stockvalue = QueryExec.RunSqlQueryReturn(strsqlquerystring, 1)
+                    cn1stockvalue = QueryExecutor.RunSqlQueryReturn(strsqlquerystring, 1)
                     If cn1stockvalue.RecordCount > 0 Then
                         While Not cn1stockvalue.EOF
                             If Not IsDBNull(cn1stockvalue.Fields("v145").Value) Then
@@ -265,9 +265,9 @@ Partial Public Class InvRepModule
                     End If
 
                 ElseIf StockValueCode = 5 Then
-                    strsqlquerystring = "select v31 from master1 where code=" & MasterServ.MasterName2Code(ReportFilters(0), 6, 0) & " "
+                    strsqlquerystring = "select v31 from master1 where code=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " "
                     Dim cn1stockvalue As New ADODB.Recordset
-                    cn1stockvalue = QueryExec.RunSqlQueryReturn(strsqlquerystring, 1)
+                    cn1stockvalue = QueryExecutor.RunSqlQueryReturn(strsqlquerystring, 1)
                     If cn1stockvalue.RecordCount > 0 Then
                         While Not cn1stockvalue.EOF
                             tmprate = cn1stockvalue.Fields("v31").Value
@@ -277,12 +277,12 @@ Partial Public Class InvRepModule
                         End While
                     End If
                 ElseIf StockValueCode = 2 Then
-                    strsqlquerystring = "select top 1 v145,v146,v147,v151 from tran2 where " & vchview & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)or t.SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) and vchcode in (select vchcode from tran1 where v40 <> 0)   and mastercode1=" & MasterServ.MasterName2Code(ReportFilters(0), 6, 0) & " and vchtype=9  "
+                    strsqlquerystring = "select top 1 v145,v146,v147,v151 from tran2 where " & vchview & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)or t.SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) and vchcode in (select vchcode from tran1 where v40 <> 0)   and mastercode1=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and vchtype=9  "
                     strsqlquerystring = strsqlquerystring & " and dated >= " & ConvertDatetoString(CDate(ReportFilters(1)), 0, False) & " and dated <= " & ConvertDatetoString(CDate(ReportFilters(2)), 0, False) & "  "
                     strsqlquerystring = strsqlquerystring & "  and mastercode2=" & cn1.Fields("mastercode2").Value & " "
                     strsqlquerystring = strsqlquerystring & " order by dated desc "
                     Dim cn1stockvalue As New ADODB.Recordset
-                    cn1stockvalue = QueryExec.RunSqlQueryReturn(strsqlquerystring, 1)
+                    cn1stockvalue = QueryExecutor.RunSqlQueryReturn(strsqlquerystring, 1)
 
                     If cn1stockvalue.RecordCount > 0 Then
                         While Not cn1stockvalue.EOF
@@ -300,16 +300,16 @@ Partial Public Class InvRepModule
                     End If
                 ElseIf StockValueCode = 0 Then
                     If cn1.Fields("vchtype").Value = 9 Then
-                        strsqlquerystring = " select * from ( select v1,v4,0 as vchcode from masteropnitem where mastercode1=" & MasterServ.MasterName2Code(ReportFilters(0), 6, 0) & ""
+                        strsqlquerystring = " select * from ( select v1,v4,0 as vchcode from masteropnitem where mastercode1=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ""
                         strsqlquerystring = strsqlquerystring & " and mastercode2=" & cn1.Fields("mastercode2").Value & " "
                         strsqlquerystring = strsqlquerystring & "   union all"
-                        strsqlquerystring = strsqlquerystring & " select  v145,v151,vchcode from tran2 where " & vchview & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)or t.SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) and mastercode1=" & MasterServ.MasterName2Code(ReportFilters(0), 6, 0) & " and vchtype=2  "
+                        strsqlquerystring = strsqlquerystring & " select  v145,v151,vchcode from tran2 where " & vchview & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)or t.SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) and mastercode1=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and vchtype=2  "
                         strsqlquerystring = strsqlquerystring & " and dated >= " & ConvertDatetoString(CDate(ReportFilters(1)), 0, False) & " and dated <= " & ConvertDatetoString(CDate(ReportFilters(2)), 0, False) & "  "
                         strsqlquerystring = strsqlquerystring & " and mastercode2=" & cn1.Fields("mastercode2").Value & " "
                         strsqlquerystring = strsqlquerystring & "   ) as v and v.vchcode in (select vchcode from tran1 where v40 <> 0)   order by vchcode desc"
 
                         Dim cn4 As New ADODB.Recordset
-                        cn4 = QueryExec.RunSqlQueryReturn(strsqlquerystring, 1)
+                        cn4 = QueryExecutor.RunSqlQueryReturn(strsqlquerystring, 1)
                         tmpavgqty = 0
                         avgqty = tmpdailybal + CDbl(Format11CurrencyWithoutSymbols(cn1.Fields("mainv1").Value, 2))
                         If cn4.RecordCount > 0 Then
@@ -335,15 +335,15 @@ Partial Public Class InvRepModule
                 ElseIf StockValueCode = 3 Then
 
                     Dim tmpsqlquerystring As String
-                    tmpsqlquerystring = "select v1,v4,0 as vchcode,0 as vchtype,0 as dated,0 as SrNo from masteropnitem where mastercode1=" & MasterServ.MasterName2Code(ReportFilters(0), 6, 0) & " "
+                    tmpsqlquerystring = "select v1,v4,0 as vchcode,0 as vchtype,0 as dated,0 as SrNo from masteropnitem where mastercode1=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " "
                     tmpsqlquerystring = tmpsqlquerystring & " and mastercode2=" & cn1.Fields("mastercode2").Value & " "
                     tmpsqlquerystring = tmpsqlquerystring & " union all "
-                    tmpsqlquerystring = tmpsqlquerystring & "  select  v145,v151,vchcode,vchtype,dated,SrNo from tran2 where " & vchview & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)or t.SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) and vchcode in (select vchcode from tran1 where v40 <> 0)   and mastercode1=" & MasterServ.MasterName2Code(ReportFilters(0), 6, 0) & "  "
+                    tmpsqlquerystring = tmpsqlquerystring & "  select  v145,v151,vchcode,vchtype,dated,SrNo from tran2 where " & vchview & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)or t.SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) and vchcode in (select vchcode from tran1 where v40 <> 0)   and mastercode1=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & "  "
                     tmpsqlquerystring = tmpsqlquerystring & "  and dated >= " & ConvertDatetoString(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & ConvertDatetoString(CDate(ReportFilters(2)), 0, False) & " "
                     tmpsqlquerystring = tmpsqlquerystring & " and mastercode2=" & cn1.Fields("mastercode2").Value & " and vchcode=" & cn1.Fields("vchcode").Value & " "
                     tmpsqlquerystring = tmpsqlquerystring & "  order by dated,vchtype,vchcode  "
                     Dim cn4 As New ADODB.Recordset
-                    cn4 = QueryExec.RunSqlQueryReturn(tmpsqlquerystring, 1)
+                    cn4 = QueryExecutor.RunSqlQueryReturn(tmpsqlquerystring, 1)
 
                     If cn4.RecordCount > 0 Then
                         While Not cn4.EOF
@@ -408,7 +408,7 @@ Partial Public Class InvRepModule
             Else
                 StrArr(0) = Trim(Format(cn1.Fields("dated").Value, "dd-MM-yyyy"))
             End If
-            StrArr(1) = MasterServ.Vchtype2ShortName(cn1.Fields("vchtype").Value)
+            StrArr(1) = MasterData.Vchtype2ShortName(cn1.Fields("vchtype").Value)
             StrArr(2) = Trim(cn1.Fields("vchno").Value)
             If (cn1.Fields("vchtype").Value = 8 Or cn1.Fields("vchtype").Value = 30 Or cn1.Fields("vchtype").Value = 5 Or cn1.Fields("vchtype").Value = 31 Or cn1.Fields("vchtype").Value = 6) Then
                 If IsDBNull(cn1.Fields("mcname").Value) Then
@@ -431,12 +431,12 @@ Partial Public Class InvRepModule
                 Tmpaqty = 0
                 Tmpsqty = 0
             Else
-                Tmpmqty = md(cn1.Fields("mqty").Value, InvSettings.QtyDecimal)
-                Tmpaqty = md(cn1.Fields("aqty").Value, InvSettings.AltQtyDecimal)
-                Tmpsqty = md(cn1.Fields("sqty").Value, InvSettings.SubUnitDecimal)
+                Tmpmqty = md(cn1.Fields("mqty").Value, InventorySettings.QtyDecimal)
+                Tmpaqty = md(cn1.Fields("aqty").Value, InventorySettings.AltQtyDecimal)
+                Tmpsqty = md(cn1.Fields("sqty").Value, InventorySettings.SubUnitDecimal)
             End If
             If Tmpmqty > 0 Then
-                StrArr(resetcount) = md(Tmpmqty, InvSettings.QtyDecimal)
+                StrArr(resetcount) = md(Tmpmqty, InventorySettings.QtyDecimal)
                 If Len(Trim(Throw_Total_Footer(resetcount))) = 0 Then Throw_Total_Footer(resetcount) = 0
                 Throw_Total_Footer(resetcount) = Format11CurrencyWithoutSymbols(Throw_Total_Footer(resetcount) + Tmpmqty, 2)
                 resetcount = resetcount + 1
@@ -460,7 +460,7 @@ Partial Public Class InvRepModule
             End If
 
             If Tmpmqty < 0 Then
-                StrArr(resetcount) = md(Tmpmqty * -1, InvSettings.QtyDecimal)
+                StrArr(resetcount) = md(Tmpmqty * -1, InventorySettings.QtyDecimal)
 
                 If Len(Trim(Throw_Total_Footer(resetcount))) = 0 Then Throw_Total_Footer(resetcount) = 0
                 Throw_Total_Footer(resetcount) = Format11CurrencyWithoutSymbols(Throw_Total_Footer(resetcount) + Tmpmqty * -1, 2)
@@ -508,7 +508,7 @@ Partial Public Class InvRepModule
             If ReportFilters(6) = "Y" Then
 
                 If Tmpaqty > 0 Then
-                    StrArr(resetcount) = md(Tmpaqty, InvSettings.AltQtyDecimal)
+                    StrArr(resetcount) = md(Tmpaqty, InventorySettings.AltQtyDecimal)
 
                     If Len(Trim(Throw_Total_Footer(resetcount))) = 0 Then Throw_Total_Footer(resetcount) = 0
                     Throw_Total_Footer(resetcount) = Format11CurrencyWithoutSymbols(Throw_Total_Footer(resetcount) + Tmpaqty, 2)
@@ -519,7 +519,7 @@ Partial Public Class InvRepModule
                     resetcount = resetcount + 1
                 End If
                 If Tmpaqty < 0 Then
-                    StrArr(resetcount) = md(Tmpaqty * -1, InvSettings.AltQtyDecimal)
+                    StrArr(resetcount) = md(Tmpaqty * -1, InventorySettings.AltQtyDecimal)
                     If Len(Trim(Throw_Total_Footer(resetcount))) = 0 Then Throw_Total_Footer(resetcount) = 0
                     Throw_Total_Footer(resetcount) = Format11CurrencyWithoutSymbols(Throw_Total_Footer(resetcount) + (Tmpaqty * -1), 2)
                     resetcount = resetcount + 1
@@ -538,7 +538,7 @@ Partial Public Class InvRepModule
             If ReportFilters(7) = "Y" Then
 
                 If Tmpsqty > 0 Then
-                    StrArr(resetcount) = md(Tmpsqty, InvSettings.SubUnitDecimal)
+                    StrArr(resetcount) = md(Tmpsqty, InventorySettings.SubUnitDecimal)
                     If Len(Trim(Throw_Total_Footer(resetcount))) = 0 Then Throw_Total_Footer(resetcount) = 0
                     Throw_Total_Footer(resetcount) = Format11CurrencyWithoutSymbols(Throw_Total_Footer(resetcount) + Tmpsqty, 2)
 
@@ -548,7 +548,7 @@ Partial Public Class InvRepModule
                     resetcount = resetcount + 1
                 End If
                 If Tmpsqty < 0 Then
-                    StrArr(resetcount) = md(Tmpsqty * -1, InvSettings.SubUnitDecimal)
+                    StrArr(resetcount) = md(Tmpsqty * -1, InventorySettings.SubUnitDecimal)
                     If Len(Trim(Throw_Total_Footer(resetcount))) = 0 Then Throw_Total_Footer(resetcount) = 0
                     Throw_Total_Footer(resetcount) = Format11CurrencyWithoutSymbols(Throw_Total_Footer(resetcount) + (Tmpsqty * -1), 2)
 
@@ -573,7 +573,7 @@ Partial Public Class InvRepModule
             If ReportFilters(5) = "Y" Then
                 Dim rssrno As ADODB.Recordset
                 rssrno = New ADODB.Recordset
-                rssrno = QueryExec.RunSqlQueryReturn("select serialno,vchtype,mrp,saleprice1 from itemserialnumer where itemcode=" & MasterServ.MasterName2Code(ReportFilters(0), 6, 0) & " and vchtype=" & cn1.Fields("vchtype").Value & " and vchcode=" & cn1.Fields("vchcode").Value & " and dated> " & ConvertDatetoString(CDate(ReportFilters(1)), 0, False) & " and dated<=" & ConvertDatetoString(CDate(ReportFilters(2)), 0, False) & " and PostApprovalStatus <> 0", 1)
+                rssrno = QueryExecutor.RunSqlQueryReturn("select serialno,vchtype,mrp,saleprice1 from itemserialnumer where itemcode=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and vchtype=" & cn1.Fields("vchtype").Value & " and vchcode=" & cn1.Fields("vchcode").Value & " and dated> " & ConvertDatetoString(CDate(ReportFilters(1)), 0, False) & " and dated<=" & ConvertDatetoString(CDate(ReportFilters(2)), 0, False) & " and PostApprovalStatus <> 0", 1)
                 clvSrNo = 1
                 While Not rssrno.EOF
                     If rssrno.Fields("vchtype").Value <> 0 Then

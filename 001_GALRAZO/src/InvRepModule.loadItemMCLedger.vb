@@ -53,7 +53,7 @@ Partial Public Class InvRepModule
         Dim i As Integer = 1
         Dim balval As Double = 0
         Dim Vch_Condition As String
-        If gUDTDecimalPlace.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+        If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
             Vch_Condition = "vchtype not in(12,13,26,27,28,29,30,31,32,36)"
         Else
             Vch_Condition = "vchtype not in(12,13,26,27,28,29,30,31,32,39,36)"
@@ -61,9 +61,9 @@ Partial Public Class InvRepModule
 
         Dim opnsql As String
 
-        opnsql = "select sum(v1) as opnqty,sum(v2) as aopnqty,sum(v3) as sopnqty,sum(v4) as opnamt,(select v1 from master1 as m where m.code=" & udtVouchers.MasterName2Code(ReportFilters(0), 6, 0) & "" & ")as munit1,(select v4 from master1 as m where m.code=" & udtVouchers.MasterName2Code(ReportFilters(0), 6, 0) & "" & ") as aunit1,(select v8 from master1 as m where m.code=" & udtVouchers.MasterName2Code(ReportFilters(0), 6, 0) & "" & ") as sunit1 from masteropnitem where mastercode1=" & udtVouchers.MasterName2Code(ReportFilters(0), 6, 0) & "" & ""
+        opnsql = "select sum(v1) as opnqty,sum(v2) as aopnqty,sum(v3) as sopnqty,sum(v4) as opnamt,(select v1 from master1 as m where m.code=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & "" & ")as munit1,(select v4 from master1 as m where m.code=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & "" & ") as aunit1,(select v8 from master1 as m where m.code=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & "" & ") as sunit1 from masteropnitem where mastercode1=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & "" & ""
         If ReportFilters(3) = "ONE" Then
-            opnsql = opnsql & " and mastercode2=" & udtVouchers.MasterName2Code(ReportFilters(5), 11, 0) & "" & " "
+            opnsql = opnsql & " and mastercode2=" & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & "" & " "
         Else
             If ReportFilters(3) = "ALL" Then
                 opnsql = opnsql & "" & ""
@@ -79,7 +79,7 @@ Partial Public Class InvRepModule
         End If
 
         Dim opnrs As New Recordset
-        opnrs = gExecuteQuery.RunSqlQueryReturn(opnsql, 1)
+        opnrs = QueryExecutor.RunSqlQueryReturn(opnsql, 1)
 
         ProgressCounter = 1
 
@@ -122,21 +122,21 @@ Partial Public Class InvRepModule
             ProgressCounter = ProgressCounter + 1
 
             If IsDBNull(opnrs.Fields("opnqty").Value) = False Then
-                bfqty = FormatQty(opnrs.Fields("opnqty").Value, gUDTDecimalPlace.QtyDecimal)
-                baqty = FormatQty(opnrs.Fields("aopnqty").Value, gUDTDecimalPlace.AltQtyDecimal)
-                bsqty = FormatQty(opnrs.Fields("sopnqty").Value, gUDTDecimalPlace.SubUnitDecimal)
+                bfqty = FormatQty(opnrs.Fields("opnqty").Value, InventorySettings.QtyDecimal)
+                baqty = FormatQty(opnrs.Fields("aopnqty").Value, InventorySettings.AltQtyDecimal)
+                bsqty = FormatQty(opnrs.Fields("sopnqty").Value, InventorySettings.SubUnitDecimal)
 
-                Close_aqty = FormatQty(opnrs.Fields("aopnqty").Value, gUDTDecimalPlace.AltQtyDecimal)
-                Close_sqty = FormatQty(opnrs.Fields("sopnqty").Value, gUDTDecimalPlace.SubUnitDecimal)
+                Close_aqty = FormatQty(opnrs.Fields("aopnqty").Value, InventorySettings.AltQtyDecimal)
+                Close_sqty = FormatQty(opnrs.Fields("sopnqty").Value, InventorySettings.SubUnitDecimal)
 
-                bfamt = FormatValue(CDbl(opnrs.Fields("opnamt").Value), gCompanySetting.CurrencyDecimalPlace)
+                bfamt = FormatValue(CDbl(opnrs.Fields("opnamt").Value), DefaultInfoSettings.CurrencyDecimalPlace)
             End If
 
             Dim sql As String
 
             If ReportFilters(11) = "N" Then
                 sql = "select seriescode,dated,vchtype,vchcode,vchno,mastercode2,(select name from master1 as m where m.code=tran2.mastercode2) as mcname,"
-                sql = sql & " (select " & ReportFilters(6) & " from master1 as m where m.code=" & udtVouchers.MasterName2Code(ReportFilters(0), 6, 0) & ") as Iname,"
+                sql = sql & " (select " & ReportFilters(6) & " from master1 as m where m.code=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ") as Iname,"
                 sql = sql & "  (select " & ReportFilters(6) & " from master1 as m where m.code=tran2.v80)as party,"
 
                 sql = sql & " (select name from master1 where code=tran2.v4) as munit, (select name from master1 where code=tran2.v7) as aunit,(select name from master1 where code=tran2.v10) as sunit,"
@@ -147,7 +147,7 @@ Partial Public Class InvRepModule
                 sql = sql & StrCompanyCode
 
                 If ReportFilters(3) = "ONE" Then
-                    sql = sql & " and mastercode2=" & udtVouchers.MasterName2Code(ReportFilters(5), 11, 0) & "" & " "
+                    sql = sql & " and mastercode2=" & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & "" & " "
                 Else
                     If ReportFilters(3) = "ALL" Then
                         sql = sql & "" & ""
@@ -162,7 +162,7 @@ Partial Public Class InvRepModule
                     End If
                 End If
 
-                sql = sql & "and mastercode1=" & udtVouchers.MasterName2Code(ReportFilters(0), 6, 0) & "" & " order by Dated"
+                sql = sql & "and mastercode1=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & "" & " order by Dated"
 
             Else
 
@@ -178,12 +178,12 @@ Partial Public Class InvRepModule
                 sql = sql & " (select name from master1 where code=tran2.v4) as munit, (select name from master1 where code=tran2.v7) as aunit,(select name from master1 where code=tran2.v10) as sunit,"
                 sql = sql & "v145 as mqty,v146 as aqty, v147 as sqty,v151 as amount"
 
-                sql = sql & " from tran2 where " & Vch_Condition & " and mastercode1=" & udtVouchers.MasterName2Code(ReportFilters(0), 6, 0) & "" & " and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  and vchcode in (select vchcode from tran1 where v40 <> 0)  "
+                sql = sql & " from tran2 where " & Vch_Condition & " and mastercode1=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & "" & " and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  and vchcode in (select vchcode from tran1 where v40 <> 0)  "
                 sql = sql & " and dated>= " & FormatSqlDate(CDate(ReportFilters(1)), 0, False) & " and dated<=" & FormatSqlDate(CDate(ReportFilters(2)), 0, False) & ""
                 sql = sql & StrCompanyCode
 
                 If ReportFilters(3) = "ONE" Then
-                    sql = sql & " and mastercode2=" & udtVouchers.MasterName2Code(ReportFilters(5), 11, 0) & "" & " "
+                    sql = sql & " and mastercode2=" & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & "" & " "
                 Else
                     If ReportFilters(3) = "ALL" Then
                         sql = sql & "" & ""
@@ -197,7 +197,7 @@ Partial Public Class InvRepModule
                         End If
                     End If
                 End If
-                sql = sql & "and mastercode1=" & udtVouchers.MasterName2Code(ReportFilters(0), 6, 0) & "" & "  "
+                sql = sql & "and mastercode1=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & "" & "  "
 
                 sql = sql & " union all "
 
@@ -218,7 +218,7 @@ Partial Public Class InvRepModule
                 sql = sql & StrCompanyCode
 
                 If ReportFilters(3) = "ONE" Then
-                    sql = sql & " and mccode=" & udtVouchers.MasterName2Code(ReportFilters(5), 11, 0) & "" & " "
+                    sql = sql & " and mccode=" & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & "" & " "
                 Else
                     If ReportFilters(3) = "ALL" Then
                         sql = sql & "" & ""
@@ -232,12 +232,12 @@ Partial Public Class InvRepModule
                         End If
                     End If
                 End If
-                sql = sql & "and griditemcode=" & udtVouchers.MasterName2Code(ReportFilters(0), 6, 0) & "" & ""
+                sql = sql & "and griditemcode=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & "" & ""
 
             End If
 
             Dim RS As New Recordset
-            RS = gExecuteQuery.RunSqlQueryReturn(sql, 1)
+            RS = QueryExecutor.RunSqlQueryReturn(sql, 1)
 
             While RS.EOF = False
                 Dlyvchcode1(0) = ""
@@ -272,14 +272,14 @@ Partial Public Class InvRepModule
                     Mysql = "select sum(dailymainbal) as bal1,sum(adailymainbal) as bal2,sum(sdailymainbal) as bal3, sum(dlamt) as dt from(select sum(v145) as dailymainbal,sum(v146) as adailymainbal,sum(v147) as sdailymainbal,sum(v151) as dlamt from tran2 where " & Vch_Condition & "  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                     Mysql = Mysql & " and dated>= " & FormatSqlDate(CDate(ReportFilters(1)), 0, False) & " and dated<=" & FormatSqlDate(CDate(ReportFilters(2)), 0, False) & " "
                     Mysql = Mysql & StrCompanyCode
-                    Mysql = Mysql & "and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2))  and vchcode in (select vchcode from tran1 where v40 <> 0)   and trantype<>0 and mastercode1=" & udtVouchers.MasterName2Code(ReportFilters(0), 6, 0) & "" & ""
+                    Mysql = Mysql & "and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2))  and vchcode in (select vchcode from tran1 where v40 <> 0)   and trantype<>0 and mastercode1=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & "" & ""
                     Mysql = Mysql & " union all "
-                    Mysql = Mysql & "select sum(v1) as dailymainbal,sum(v2) as adailymainbal,sum(v3) as sdailymainbal,sum(v4) as dlamt from masteropnitem where mastercode1=" & udtVouchers.MasterName2Code(ReportFilters(0), 6, 0) & "" & ""
+                    Mysql = Mysql & "select sum(v1) as dailymainbal,sum(v2) as adailymainbal,sum(v3) as sdailymainbal,sum(v4) as dlamt from masteropnitem where mastercode1=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & "" & ""
                     Mysql = Mysql & " union all "
                     Mysql = Mysql & "select sum(mainqty) as dailymainbal,sum(altqty) as adailymainbal,sum(subqty) as sdailymainbal,sum(GrdTag_GrdAmount) as dlamt from masterbundle where " & Vch_Condition & " and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  and PostApprovalStatus <> 0 "
                     Mysql = Mysql & " and dated>= " & FormatSqlDate(CDate(ReportFilters(1)), 0, False) & " and dated<=" & FormatSqlDate(CDate(ReportFilters(2)), 0, False) & " "
                     Mysql = Mysql & StrCompanyCode
-                    Mysql = Mysql & "and griditemcode=" & udtVouchers.MasterName2Code(ReportFilters(0), 6, 0) & "" & ""
+                    Mysql = Mysql & "and griditemcode=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & "" & ""
                     Mysql = Mysql & ") as m"
 
                 Else
@@ -287,35 +287,35 @@ Partial Public Class InvRepModule
                     Mysql = "select sum(dailymainbal) as bal1,sum(adailymainbal) as bal2,sum(sdailymainbal) as bal3, sum(dlamt) as dt from(select sum(v145) as dailymainbal,sum(v146) as adailymainbal,sum(v147) as sdailymainbal,sum(v151) as dlamt from tran2 where " & Vch_Condition & " and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                     Mysql = Mysql & " and dated>= " & FormatSqlDate(CDate(ReportFilters(1)), 0, False) & " and dated<=" & FormatSqlDate(CDate(ReportFilters(2)), 0, False) & " "
                     Mysql = Mysql & StrCompanyCode
-                    Mysql = Mysql & "and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and vchcode in (select vchcode from tran1 where v40 <> 0) and trantype<>0 and mastercode1=" & udtVouchers.MasterName2Code(ReportFilters(0), 6, 0) & "" & ""
+                    Mysql = Mysql & "and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and vchcode in (select vchcode from tran1 where v40 <> 0) and trantype<>0 and mastercode1=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & "" & ""
                     Mysql = Mysql & " union all "
-                    Mysql = Mysql & "select sum(v1) as dailymainbal,sum(v2) as adailymainbal,sum(v3) as sdailymainbal,sum(v4) as dlamt from masteropnitem where mastercode1=" & udtVouchers.MasterName2Code(ReportFilters(0), 6, 0) & "" & ") as m"
+                    Mysql = Mysql & "select sum(v1) as dailymainbal,sum(v2) as adailymainbal,sum(v3) as sdailymainbal,sum(v4) as dlamt from masteropnitem where mastercode1=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & "" & ") as m"
 
                 End If
 
                 Dim RS1 As New Recordset
-                RS1 = gExecuteQuery.RunSqlQueryReturn(Mysql, 1)
+                RS1 = QueryExecutor.RunSqlQueryReturn(Mysql, 1)
                 While RS1.EOF = False
-                    balval = udtVouchers.ItemCostingValue(udtVouchers.MasterName2Code(ReportFilters(0), 6, 0), CLng(RS.Fields("mastercode2").Value), CDate(ReportFilters(2)))
+                    balval = MasterData.ItemCostingValue(MasterData.MasterName2Code(ReportFilters(0), 6, 0), CLng(RS.Fields("mastercode2").Value), CDate(ReportFilters(2)))
                     RS1.MoveNext()
                 End While
 
                 If i = 1 Then
 
-                    sum_opnqty = bfqty + FormatQty(RS.Fields("mqty").Value, gUDTDecimalPlace.QtyDecimal)
-                    sum_aopnqty = baqty + FormatQty(RS.Fields("aqty").Value, gUDTDecimalPlace.AltQtyDecimal)
-                    sum_sopnqty = bsqty + FormatQty(RS.Fields("sqty").Value, gUDTDecimalPlace.SubUnitDecimal)
+                    sum_opnqty = bfqty + FormatQty(RS.Fields("mqty").Value, InventorySettings.QtyDecimal)
+                    sum_aopnqty = baqty + FormatQty(RS.Fields("aqty").Value, InventorySettings.AltQtyDecimal)
+                    sum_sopnqty = bsqty + FormatQty(RS.Fields("sqty").Value, InventorySettings.SubUnitDecimal)
 
-                    Sum_bfqty = bfqty + FormatQty(RS.Fields("mqty").Value, gUDTDecimalPlace.QtyDecimal)
-                    Sum_baqty = baqty + FormatQty(RS.Fields("aqty").Value, gUDTDecimalPlace.AltQtyDecimal)
-                    Sum_bsqty = bsqty + FormatQty(RS.Fields("sqty").Value, gUDTDecimalPlace.SubUnitDecimal)
+                    Sum_bfqty = bfqty + FormatQty(RS.Fields("mqty").Value, InventorySettings.QtyDecimal)
+                    Sum_baqty = baqty + FormatQty(RS.Fields("aqty").Value, InventorySettings.AltQtyDecimal)
+                    Sum_bsqty = bsqty + FormatQty(RS.Fields("sqty").Value, InventorySettings.SubUnitDecimal)
 
                     i = 2
                 Else
 
-                    sum_opnqty = Sum_bfqty + FormatQty(RS.Fields("mqty").Value, gUDTDecimalPlace.QtyDecimal)
-                    sum_aopnqty = Sum_baqty + FormatQty(RS.Fields("aqty").Value, gUDTDecimalPlace.AltQtyDecimal)
-                    sum_sopnqty = Sum_bsqty + FormatQty(RS.Fields("sqty").Value, gUDTDecimalPlace.SubUnitDecimal)
+                    sum_opnqty = Sum_bfqty + FormatQty(RS.Fields("mqty").Value, InventorySettings.QtyDecimal)
+                    sum_aopnqty = Sum_baqty + FormatQty(RS.Fields("aqty").Value, InventorySettings.AltQtyDecimal)
+                    sum_sopnqty = Sum_bsqty + FormatQty(RS.Fields("sqty").Value, InventorySettings.SubUnitDecimal)
 
                     Sum_bfqty = sum_opnqty
                     Sum_baqty = sum_aopnqty
@@ -328,7 +328,7 @@ Partial Public Class InvRepModule
                 Else
                     Dlyvchcode1(0) = Trim(Format(RS.Fields("dated").Value, "dd-MM-yyyy"))
                 End If
-                Dlyvchcode1(1) = udtVouchers.Vchtype2ShortName(RS.Fields("vchtype").Value)
+                Dlyvchcode1(1) = MasterData.Vchtype2ShortName(RS.Fields("vchtype").Value)
                 Dlyvchcode1(2) = Trim(CStr(RS.Fields("vchno").Value))
 
                 If RS.Fields("vchtype").Value = 8 Or RS.Fields("vchtype").Value = 30 Or RS.Fields("vchtype").Value = 5 Or RS.Fields("vchtype").Value = 31 Or RS.Fields("vchtype").Value = 6 Then
@@ -346,14 +346,14 @@ Partial Public Class InvRepModule
                 End If
 
                 If RS.Fields("mqty").Value > 0 Then
-                    Dlyvchcode1(j) = FormatQty(RS.Fields("mqty").Value, gUDTDecimalPlace.QtyDecimal)
+                    Dlyvchcode1(j) = FormatQty(RS.Fields("mqty").Value, InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(j))) = 0 Then
                         Throw_Total_Footer(j) = 0
                     End If
                     Throw_Total_Footer(j) = FormatValue(CDbl(Throw_Total_Footer(j)) + CDbl(RS.Fields("mqty").Value), 2)
                     j = j + 1
                     If ReportFilters(7) = "Y" Then
-                        Dlyvchcode1(j) = FormatValue(CDbl(RS.Fields("amount").Value), gCompanySetting.CurrencyDecimalPlace)
+                        Dlyvchcode1(j) = FormatValue(CDbl(RS.Fields("amount").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(j))) = 0 Then
                             Throw_Total_Footer(j) = 0
                         End If
@@ -372,14 +372,14 @@ Partial Public Class InvRepModule
 
                 If RS.Fields("mqty").Value < 0 Then
 
-                    Dlyvchcode1(j) = FormatQty(RS.Fields("mqty").Value * (-1), gUDTDecimalPlace.QtyDecimal)
+                    Dlyvchcode1(j) = FormatQty(RS.Fields("mqty").Value * (-1), InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(j))) = 0 Then
                         Throw_Total_Footer(j) = 0
                     End If
                     Throw_Total_Footer(j) = FormatValue(CDbl(Throw_Total_Footer(j)) + CDbl(RS.Fields("mqty").Value * (-1)), 2)
                     j = j + 1
                     If ReportFilters(7) = "Y" Then
-                        Dlyvchcode1(j) = FormatValue(CDbl(RS.Fields("amount").Value), gCompanySetting.CurrencyDecimalPlace)
+                        Dlyvchcode1(j) = FormatValue(CDbl(RS.Fields("amount").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(j))) = 0 Then
                             Throw_Total_Footer(j) = 0
                         End If
@@ -404,7 +404,7 @@ Partial Public Class InvRepModule
 
                 If ReportFilters(9) = "Y" Then
                     If RS.Fields("aqty").Value > 0 Then
-                        Dlyvchcode1(j) = FormatQty(RS.Fields("aqty").Value, gUDTDecimalPlace.AltQtyDecimal)
+                        Dlyvchcode1(j) = FormatQty(RS.Fields("aqty").Value, InventorySettings.AltQtyDecimal)
                         If Len(Trim(Throw_Total_Footer(j))) = 0 Then
                             Throw_Total_Footer(j) = 0
                         End If
@@ -416,7 +416,7 @@ Partial Public Class InvRepModule
                     End If
 
                     If RS.Fields("aqty").Value < 0 Then
-                        Dlyvchcode1(j) = FormatQty(RS.Fields("aqty").Value * (-1), gUDTDecimalPlace.AltQtyDecimal)
+                        Dlyvchcode1(j) = FormatQty(RS.Fields("aqty").Value * (-1), InventorySettings.AltQtyDecimal)
                         If Len(Trim(Throw_Total_Footer(j))) = 0 Then
                             Throw_Total_Footer(j) = 0
                         End If
@@ -439,7 +439,7 @@ Partial Public Class InvRepModule
 
                 If ReportFilters(10) = "Y" Then
                     If RS.Fields("sqty").Value > 0 Then
-                        Dlyvchcode1(j) = FormatQty(RS.Fields("sqty").Value, gUDTDecimalPlace.SubUnitDecimal)
+                        Dlyvchcode1(j) = FormatQty(RS.Fields("sqty").Value, InventorySettings.SubUnitDecimal)
                         If Len(Trim(Throw_Total_Footer(j))) = 0 Then
                             Throw_Total_Footer(j) = 0
                         End If
@@ -451,7 +451,7 @@ Partial Public Class InvRepModule
                         j = j + 1
                     End If
                     If RS.Fields("sqty").Value < 0 Then
-                        Dlyvchcode1(j) = FormatQty(RS.Fields("sqty").Value * (-1), gUDTDecimalPlace.SubUnitDecimal)
+                        Dlyvchcode1(j) = FormatQty(RS.Fields("sqty").Value * (-1), InventorySettings.SubUnitDecimal)
                         If Len(Trim(Throw_Total_Footer(j))) = 0 Then
                             Throw_Total_Footer(j) = 0
                         End If
@@ -481,9 +481,9 @@ Partial Public Class InvRepModule
                 '*********showing the serial Number according to vchtype & vchcode
                 If ReportFilters(8) = "Y" Then
                     Dim rssr As New Recordset
-                    Dim str As String = "select serialno,vchtype,mrp,saleprice1 from itemserialnumer where itemcode=" & udtVouchers.MasterName2Code(ReportFilters(0), 6, 0) & " and vchtype=" & RS.Fields("vchtype").Value & " and vchcode=" & RS.Fields("vchcode").Value & " and PostApprovalStatus <> 0 "
+                    Dim str As String = "select serialno,vchtype,mrp,saleprice1 from itemserialnumer where itemcode=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and vchtype=" & RS.Fields("vchtype").Value & " and vchcode=" & RS.Fields("vchcode").Value & " and PostApprovalStatus <> 0 "
                     str = str & "  and dated>= " & FormatSqlDate(CDate(ReportFilters(1)), 0, False) & " and dated<=" & FormatSqlDate(CDate(ReportFilters(2)), 0, False) & ""
-                    rssr = gExecuteQuery.RunSqlQueryReturn(str, 1)
+                    rssr = QueryExecutor.RunSqlQueryReturn(str, 1)
 
                     While rssr.EOF = False
                         If rssr.Fields("vchtype").Value <> 0 Then

@@ -42,7 +42,7 @@ Partial Public Class InvRepModule
 
             ' n is the code of the item named in ReportFilters(0), and every later query keys
             ' on it.
-            n = objMasterService.MasterName2Code(ReportFilters(0), 6, 0)
+            n = MasterData.MasterName2Code(ReportFilters(0), 6, 0)
 
             Dim I As Integer
             Dim desc, desc2, desc3 As String
@@ -66,12 +66,12 @@ Partial Public Class InvRepModule
             ' the item's b23 flag is -1. A value of 3 selects ItemClosingStock and the
             ' row-by-row valuation; any other value selects ItemCostingValue.
             ssql2 = "Select v1 FROM Configuration2 where masterCode = 6 and MasterType = 6"
-            rsTemp = objExecuteQuery.RunSqlQueryReturn(ssql2, 1)
+            rsTemp = QueryExecutor.RunSqlQueryReturn(ssql2, 1)
             If rsTemp.RecordCount > 0 Then
                 CostMethod = rsTemp.Fields("v1").Value
             End If
             ssql2 = "Select b23,v56 FROM master1 where code = " & n & vbNullString & ""
-            rsTemp = objExecuteQuery.RunSqlQueryReturn(ssql2, 1)
+            rsTemp = QueryExecutor.RunSqlQueryReturn(ssql2, 1)
             If rsTemp.RecordCount > 0 Then
                 If rsTemp.Fields("b23").Value = -1 Then
                     CostMethod = rsTemp.Fields("v56").Value
@@ -81,7 +81,7 @@ Partial Public Class InvRepModule
             ' Unit names come from the item's master row. A NULL unit leaves its name empty,
             ' so its headers read " (In)". If several rows matched, the last one would win.
             ssql = "select v4 as altunit,v1 as mainunit,v8 as subunit,B18 from master1 where code =" & n & " "
-            rsTemp = objExecuteQuery.RunSqlQueryReturn(ssql, 1)
+            rsTemp = QueryExecutor.RunSqlQueryReturn(ssql, 1)
             Do While rsTemp.EOF = False
                 ' The abort flag is checked in every loop. A stop keeps the rows added so far
                 ' and jumps to eps1, which also skips the footer totals.
@@ -95,13 +95,13 @@ Partial Public Class InvRepModule
                 End If
 
                 If Not IsDBNull(rsTemp.Fields("mainunit").Value) Then
-                    desc = objMasterService.MasterCode2Name(rsTemp.Fields("mainunit").Value)
+                    desc = MasterData.MasterCode2Name(rsTemp.Fields("mainunit").Value)
                 End If
                 If Not IsDBNull(rsTemp.Fields("altunit").Value) Then
-                    desc2 = objMasterService.MasterCode2Name(rsTemp.Fields("altunit").Value)
+                    desc2 = MasterData.MasterCode2Name(rsTemp.Fields("altunit").Value)
                 End If
                 If Not IsDBNull(rsTemp.Fields("subunit").Value) Then
-                    desc3 = objMasterService.MasterCode2Name(rsTemp.Fields("subunit").Value)
+                    desc3 = MasterData.MasterCode2Name(rsTemp.Fields("subunit").Value)
                 End If
 
                 rsTemp.MoveNext()
@@ -192,9 +192,9 @@ Partial Public Class InvRepModule
             ' limit.
             x = "" : Y = "" : Z = ""
             If ReportFilters(1) = "ONE" Then
-                x = " and mastercode2=" & objMasterService.MasterName2Code(ReportFilters(3), 11, 0) & " "
-                Y = " and mccode=" & objMasterService.MasterName2Code(ReportFilters(3), 11, 0) & " "
-                Z = " and mastercode1=" & objMasterService.MasterName2Code(ReportFilters(3), 11, 0) & " "
+                x = " and mastercode2=" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & " "
+                Y = " and mccode=" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & " "
+                Z = " and mastercode1=" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & " "
             ElseIf ReportFilters(1) = "GROUP" Then
                 ' The IN list is the text from MasterGroup1 followed by -1. For the list to
                 ' parse, that text must be empty or end in a comma.
@@ -213,15 +213,15 @@ Partial Public Class InvRepModule
             ' job-work transfer setting off, vchtype 39 is added to it.
             If ReportFilters(17) = "Y" Then
 
-                If objInvSettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty Then
+                If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty Then
                     VchTypeFilter = " and vchtype not in (12,13,26,27,28,29,30,31,32,9,2,36) "
-                ElseIf objInvSettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = False Then '6-1-2023
+                ElseIf InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = False Then '6-1-2023
                     VchTypeFilter = " and vchtype not in (12,13,26,27,28,29,30,31,32,39,9,2,36) "
                 End If
             Else
-                If objInvSettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty Then
+                If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty Then
                     VchTypeFilter = " and vchtype not in (12,13,26,27,28,29,30,31,32,5,9,2,36) "
-                ElseIf objInvSettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = False Then '6-1-2023
+                ElseIf InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = False Then '6-1-2023
                     VchTypeFilter = " and vchtype not in (12,13,26,27,28,29,30,31,32,39,5,9,2,36) "
                 End If
 
@@ -232,7 +232,7 @@ Partial Public Class InvRepModule
             ' sums, as when no rows match, leave 0. OpnTotalQty holds the summed value v4.
             ssql = ssql & "select sum(v1) as MainOpnStock,sum(v2) as AltOpnStock,sum(v3) as SubOpnStock,sum(v4) as OpnValue from masteropnitem where mastercode1=" & n & " " & x & " "
 
-            rsTemp = objExecuteQuery.RunSqlQueryReturn(ssql, 1)
+            rsTemp = QueryExecutor.RunSqlQueryReturn(ssql, 1)
             OpnMainQty = 0 : OpnAltQty = 0 : OpnSubQty = 0 : OpnTotalQty = 0 : TotalMainPType = 0 : TotalAltPType = 0 : TotalSubPType = 0 : TotalMFPType = 0 : TotalAFPType = 0 : TotalSFPType = 0 : TotalTotalPType = 0 : TotalMRType = 0 : TotalARType = 0 : TotalSRType = 0 : FinalRate = 0 : AvgARate = 0 : AvgSRate = 0
             OpnStr = "Opn Bal : " : Str1 = "" : Str2 = "" : Str3 = "" : Str4 = "" : CloseStr = "Closing Bal : " : CloseStr1 = "" : CloseStr2 = "" : CloseStr3 = "" : CloseStr4 = ""
             If rsTemp.RecordCount > 0 Then
@@ -282,7 +282,7 @@ Partial Public Class InvRepModule
 
             End If
 
-            rsTemp = objExecuteQuery.RunSqlQueryReturn(ssql, 1)
+            rsTemp = QueryExecutor.RunSqlQueryReturn(ssql, 1)
             If rsTemp.RecordCount > 0 Then
                 TotalMainPType = 0 : TotalAltPType = 0 : TotalSubPType = 0
                 TotalMFPType = 0 : TotalAFPType = 0 : TotalSFPType = 0
@@ -324,7 +324,7 @@ Partial Public Class InvRepModule
             ' secondfiltervch limits the material-centre list used by the value loops. With
             ' "ALL" it stays empty, so every mastertype 11 master is included.
             If ReportFilters(1) = "ONE" Then
-                secondfiltervch = " and code = " & objMasterService.MasterName2Code(ReportFilters(3), 11, 0)
+                secondfiltervch = " and code = " & MasterData.MasterName2Code(ReportFilters(3), 11, 0)
 
             ElseIf ReportFilters(1) = "GROUP" Then
                 secondfiltervch = " and  code in (" & MaterialCenterGroupCodes(ReportFilters(2)) & " )"
@@ -337,25 +337,25 @@ Partial Public Class InvRepModule
             If CostMethod = 3 Then
                 If ReportFilters(1) = "ONE" Then
 
-                    TotalAmt = ItemClosingStock(objMasterService.MasterName2Code(ReportFilters(0), 6, 0), DateAdd(DateInterval.Day, -1, CDate(ReportFilters(4))), objMasterService.MasterName2Code(ReportFilters(3), 11, 0), -999)
+                    TotalAmt = ItemClosingStock(MasterData.MasterName2Code(ReportFilters(0), 6, 0), DateAdd(DateInterval.Day, -1, CDate(ReportFilters(4))), MasterData.MasterName2Code(ReportFilters(3), 11, 0), -999)
                 Else
-                    rsMC = objExecuteQuery.RunSqlQueryReturn("Select code from master1 where mastertype = 11 " & secondfiltervch, 1)
+                    rsMC = QueryExecutor.RunSqlQueryReturn("Select code from master1 where mastertype = 11 " & secondfiltervch, 1)
                     If rsMC.RecordCount > 0 Then
                         Do While rsMC.EOF = False
 
                             ' Each material centre is valued at the day before the from-date,
                             ' and the results are added up.
-                            TotalAmt = TotalAmt + ItemClosingStock(objMasterService.MasterName2Code(ReportFilters(0), 6, 0), DateAdd(DateInterval.Day, -1, CDate(ReportFilters(4))), rsMC.Fields("code").Value, -999)
+                            TotalAmt = TotalAmt + ItemClosingStock(MasterData.MasterName2Code(ReportFilters(0), 6, 0), DateAdd(DateInterval.Day, -1, CDate(ReportFilters(4))), rsMC.Fields("code").Value, -999)
                             rsMC.MoveNext()
                         Loop
                     End If
                 End If
             Else
-                rsMC = objExecuteQuery.RunSqlQueryReturn("Select code from master1 where mastertype = 11 " & secondfiltervch, 1)
+                rsMC = QueryExecutor.RunSqlQueryReturn("Select code from master1 where mastertype = 11 " & secondfiltervch, 1)
                 If rsMC.RecordCount > 0 Then
                     Do While rsMC.EOF = False
 
-                        TotalAmt = TotalAmt + objMasterService.ItemCostingValue(objMasterService.MasterName2Code(ReportFilters(0), 6, 0), rsMC.Fields("code").Value, DateAdd(DateInterval.Day, -1, CDate(ReportFilters(4))))
+                        TotalAmt = TotalAmt + MasterData.ItemCostingValue(MasterData.MasterName2Code(ReportFilters(0), 6, 0), rsMC.Fields("code").Value, DateAdd(DateInterval.Day, -1, CDate(ReportFilters(4))))
                         rsMC.MoveNext()
                     Loop
                 End If
@@ -363,17 +363,17 @@ Partial Public Class InvRepModule
 
 
             If ReportFilters(7) = "Y" Then
-                Str1 = RoundToString(CStr(TBal1), objInvSettings.QtyDecimal) & "(" & desc & ") ,"
+                Str1 = RoundToString(CStr(TBal1), InventorySettings.QtyDecimal) & "(" & desc & ") ,"
             End If
             If ReportFilters(8) = "Y" Then
-                Str2 = RoundToString(CStr(TBal2), objInvSettings.AltQtyDecimal) & "(" & desc2 & ") ,"
+                Str2 = RoundToString(CStr(TBal2), InventorySettings.AltQtyDecimal) & "(" & desc2 & ") ,"
             End If
             If ReportFilters(9) = "Y" Then
-                Str3 = RoundToString(CStr(TBal3), objInvSettings.SubUnitDecimal) & "(" & desc3 & ") ,"
+                Str3 = RoundToString(CStr(TBal3), InventorySettings.SubUnitDecimal) & "(" & desc3 & ") ,"
             End If
             If ReportFilters(10) = "Y" Then
 
-                Str4 = " Amt : " & FormatNumberStr(TotalAmt, objCompanyInfo.CurrencyDecimalPlace) & " /- "
+                Str4 = " Amt : " & FormatNumberStr(TotalAmt, DefaultInfoSettings.CurrencyDecimalPlace) & " /- "
             End If
             If I = 1 Then
                 Lbl_Header5.Text = OpnStr & Str1 & Str2 & Str3 & Str4
@@ -381,16 +381,16 @@ Partial Public Class InvRepModule
             ' The closing label starts equal to the opening figures, so with no rows in the
             ' range, closing equals opening.
             If ReportFilters(7) = "Y" Then
-                CloseStr1 = "  " & RoundToString(CStr(TBal1), objInvSettings.QtyDecimal) & "(" & desc & ") ,"
+                CloseStr1 = "  " & RoundToString(CStr(TBal1), InventorySettings.QtyDecimal) & "(" & desc & ") ,"
             End If
             If ReportFilters(8) = "Y" Then
-                CloseStr2 = "  " & RoundToString(CStr(TBal2), objInvSettings.AltQtyDecimal) & "(" & desc2 & ") ,"
+                CloseStr2 = "  " & RoundToString(CStr(TBal2), InventorySettings.AltQtyDecimal) & "(" & desc2 & ") ,"
             End If
             If ReportFilters(9) = "Y" Then
-                CloseStr3 = "  " & RoundToString(CStr(TBal3), objInvSettings.SubUnitDecimal) & "(" & desc3 & ") "
+                CloseStr3 = "  " & RoundToString(CStr(TBal3), InventorySettings.SubUnitDecimal) & "(" & desc3 & ") "
             End If
             If ReportFilters(10) = "Y" Then
-                CloseStr4 = " Amt : " & FormatNumberStr(TotalAmt, objCompanyInfo.CurrencyDecimalPlace) & " /- "
+                CloseStr4 = " Amt : " & FormatNumberStr(TotalAmt, DefaultInfoSettings.CurrencyDecimalPlace) & " /- "
             End If
             If I = 1 Then
                 Lbl_Footer4.Text = CloseStr & CloseStr1 & CloseStr2 & CloseStr3 & CloseStr4
@@ -460,7 +460,7 @@ Partial Public Class InvRepModule
                 ' movements come before inward ones within a date.
                 ssql = ssql & " ) as v   group by rectype,dated,vchcode,vchno,vchtype,seriescode,mastercode1,mastercode2,srno,pName,mcname ) as vv  order by dated,T_Main,VchType,VchNo"
             End If
-            rsTemp = objExecuteQuery.RunSqlQueryReturn(ssql, 1)
+            rsTemp = QueryExecutor.RunSqlQueryReturn(ssql, 1)
 
 
             ReportRowCount = 1
@@ -491,16 +491,16 @@ Partial Public Class InvRepModule
                     ' RoundToString returns text that is converted back to Double here. Each
                     ' movement is rounded to its unit's decimal places before it reaches the
                     ' running balances, so the balances are sums of rounded movements.
-                    If Not IsDBNull(rsTemp.Fields("T_Main").Value) Then TotalMainPType = RoundToString(rsTemp.Fields("T_Main").Value, objInvSettings.QtyDecimal)
-                    If Not IsDBNull(rsTemp.Fields("T_Alt").Value) Then TotalAltPType = RoundToString(rsTemp.Fields("T_Alt").Value, objInvSettings.AltQtyDecimal)
-                    If Not IsDBNull(rsTemp.Fields("T_Sub").Value) Then TotalSubPType = RoundToString(rsTemp.Fields("T_Sub").Value, objInvSettings.SubUnitDecimal)
-                    If Not IsDBNull(rsTemp.Fields("MFQty").Value) Then TotalMFPType = RoundToString(rsTemp.Fields("MFQty").Value, objInvSettings.QtyDecimal)
-                    If Not IsDBNull(rsTemp.Fields("AFQty").Value) Then TotalAFPType = RoundToString(rsTemp.Fields("AFQty").Value, objInvSettings.AltQtyDecimal)
-                    If Not IsDBNull(rsTemp.Fields("SFQty").Value) Then TotalSFPType = RoundToString(rsTemp.Fields("SFQty").Value, objInvSettings.SubUnitDecimal)
+                    If Not IsDBNull(rsTemp.Fields("T_Main").Value) Then TotalMainPType = RoundToString(rsTemp.Fields("T_Main").Value, InventorySettings.QtyDecimal)
+                    If Not IsDBNull(rsTemp.Fields("T_Alt").Value) Then TotalAltPType = RoundToString(rsTemp.Fields("T_Alt").Value, InventorySettings.AltQtyDecimal)
+                    If Not IsDBNull(rsTemp.Fields("T_Sub").Value) Then TotalSubPType = RoundToString(rsTemp.Fields("T_Sub").Value, InventorySettings.SubUnitDecimal)
+                    If Not IsDBNull(rsTemp.Fields("MFQty").Value) Then TotalMFPType = RoundToString(rsTemp.Fields("MFQty").Value, InventorySettings.QtyDecimal)
+                    If Not IsDBNull(rsTemp.Fields("AFQty").Value) Then TotalAFPType = RoundToString(rsTemp.Fields("AFQty").Value, InventorySettings.AltQtyDecimal)
+                    If Not IsDBNull(rsTemp.Fields("SFQty").Value) Then TotalSFPType = RoundToString(rsTemp.Fields("SFQty").Value, InventorySettings.SubUnitDecimal)
                 Else
-                    If Not IsDBNull(rsTemp.Fields("T_Main").Value) Then TotalMainPType = RoundToString(rsTemp.Fields("T_Main").Value, objInvSettings.QtyDecimal)
-                    If Not IsDBNull(rsTemp.Fields("T_Alt").Value) Then TotalAltPType = RoundToString(rsTemp.Fields("T_Alt").Value, objInvSettings.AltQtyDecimal)
-                    If Not IsDBNull(rsTemp.Fields("T_Sub").Value) Then TotalSubPType = RoundToString(rsTemp.Fields("T_Sub").Value, objInvSettings.SubUnitDecimal)
+                    If Not IsDBNull(rsTemp.Fields("T_Main").Value) Then TotalMainPType = RoundToString(rsTemp.Fields("T_Main").Value, InventorySettings.QtyDecimal)
+                    If Not IsDBNull(rsTemp.Fields("T_Alt").Value) Then TotalAltPType = RoundToString(rsTemp.Fields("T_Alt").Value, InventorySettings.AltQtyDecimal)
+                    If Not IsDBNull(rsTemp.Fields("T_Sub").Value) Then TotalSubPType = RoundToString(rsTemp.Fields("T_Sub").Value, InventorySettings.SubUnitDecimal)
                     TotalMFPType = 0 : TotalAFPType = 0 : TotalSFPType = 0
                 End If
 
@@ -520,7 +520,7 @@ Partial Public Class InvRepModule
 
                 ' The line amount is rounded to currency decimals. It feeds both the valuation
                 ' step and the amount cells.
-                If Not IsDBNull(rsTemp.Fields("T_Total").Value) Then TotalTotalPType = FormatNumberStr(rsTemp.Fields("T_Total").Value, objCompanyInfo.CurrencyDecimalPlace)
+                If Not IsDBNull(rsTemp.Fields("T_Total").Value) Then TotalTotalPType = FormatNumberStr(rsTemp.Fields("T_Total").Value, DefaultInfoSettings.CurrencyDecimalPlace)
 
                 TBal1 = TBal1 + TotalMRType
                 TBal2 = TBal2 + TotalARType
@@ -547,24 +547,24 @@ Partial Public Class InvRepModule
                                 ' The value becomes this line's own rate, rounded to
                                 ' ItemPriceDecimal, times the new balance. Example: 600 for 50
                                 ' units is a rate of 12, so a new balance of 30 gives 360.
-                                TotalAmt = FormatNumberStr(TotalAmt / TotalMRType, objInvSettings.ItemPriceDecimal) * TBal1
+                                TotalAmt = FormatNumberStr(TotalAmt / TotalMRType, InventorySettings.ItemPriceDecimal) * TBal1
                             End If
                         Else
                             If rsTemp.Fields("vchtype").Value = 9 Or rsTemp.Fields("vchtype").Value = 3 Then
                                 TotalAmt = TotalAmt
                                 ' The whole new balance is revalued at the prior rate TotalAmt
                                 ' / TBalMainQty, rounded to ItemPriceDecimal.
-                                TotalAmt = FormatNumberStr(TotalAmt / TBalMainQty, objInvSettings.ItemPriceDecimal) * TBal1
+                                TotalAmt = FormatNumberStr(TotalAmt / TBalMainQty, InventorySettings.ItemPriceDecimal) * TBal1
                             Else
                                 ' A prior balance of zero or below drops the carried value and
                                 ' prices the new balance at this line's rate.
                                 If TBalMainQty < 0 Or TBalMainQty = 0 Then
                                     If TotalMRType <> 0 Then
-                                        TotalAmt = FormatNumberStr(TotalTotalPType / TotalMRType, objInvSettings.ItemPriceDecimal) * TBal1
+                                        TotalAmt = FormatNumberStr(TotalTotalPType / TotalMRType, InventorySettings.ItemPriceDecimal) * TBal1
                                     End If
                                 ElseIf TotalMRType > TBal1 Then
                                     TotalAmt = TotalAmt + TotalTotalPType
-                                    TotalAmt = FormatNumberStr(TotalAmt / TotalMRType, objInvSettings.ItemPriceDecimal) * TBal1
+                                    TotalAmt = FormatNumberStr(TotalAmt / TotalMRType, InventorySettings.ItemPriceDecimal) * TBal1
                                 Else
                                     ' This is a plain receipt, so the line amount is added.
                                     ' Example: 1000 on 100 units plus 600 for 50 units gives
@@ -604,50 +604,50 @@ Partial Public Class InvRepModule
                     ' revalued at the average rate instead of having its amount added.
                     If TotalARType > 0 Then
                         If TBalAltQty < 0 And ClosingValue < 0 Then
-                            ClosingValue = FormatNumberStr(TotalTotalPType, objCompanyInfo.CurrencyDecimalPlace)
+                            ClosingValue = FormatNumberStr(TotalTotalPType, DefaultInfoSettings.CurrencyDecimalPlace)
 
-                            ClosingValue = FormatNumberStr(ClosingValue / TotalARType, objInvSettings.ItemPriceDecimal) * TBal2
+                            ClosingValue = FormatNumberStr(ClosingValue / TotalARType, InventorySettings.ItemPriceDecimal) * TBal2
                         Else
                             ClosingValue = ClosingValue + TotalTotalPType
                         End If
                         ' TBalAltQty is stored rounded to AltQtyDecimal, and the next row's
                         ' average rate divides by that rounded figure.
-                        TBalAltQty = RoundToString(CStr(TBal2), objInvSettings.AltQtyDecimal)
+                        TBalAltQty = RoundToString(CStr(TBal2), InventorySettings.AltQtyDecimal)
                     Else
                         If TBalAltQty <> 0 Then AvgARate = ClosingValue / TBalAltQty
-                        TBalAltQty = RoundToString(CStr(TBal2), objInvSettings.AltQtyDecimal)
-                        ClosingValue = FormatNumberStr(AvgARate, objInvSettings.ItemPriceDecimal) * TBal2
+                        TBalAltQty = RoundToString(CStr(TBal2), InventorySettings.AltQtyDecimal)
+                        ClosingValue = FormatNumberStr(AvgARate, InventorySettings.ItemPriceDecimal) * TBal2
                     End If
                     ' The sub-unit value runs in TotalRateAmount under the same rules as the
                     ' alt unit.
                     If TotalSRType > 0 Then
                         If TBalSubQty < 0 And TotalRateAmount < 0 Then
-                            TotalRateAmount = FormatNumberStr(TotalTotalPType, objCompanyInfo.CurrencyDecimalPlace)
-                            TotalRateAmount = FormatNumberStr(TotalRateAmount / TotalSRType, objInvSettings.ItemPriceDecimal) * TBal3
+                            TotalRateAmount = FormatNumberStr(TotalTotalPType, DefaultInfoSettings.CurrencyDecimalPlace)
+                            TotalRateAmount = FormatNumberStr(TotalRateAmount / TotalSRType, InventorySettings.ItemPriceDecimal) * TBal3
                         Else
                             TotalRateAmount = TotalRateAmount + TotalTotalPType
                         End If
-                        TBalSubQty = RoundToString(CStr(TBal3), objInvSettings.SubUnitDecimal)
+                        TBalSubQty = RoundToString(CStr(TBal3), InventorySettings.SubUnitDecimal)
                     Else
                         If TBalSubQty <> 0 Then
                             AvgSRate = TotalRateAmount / TBalSubQty
                         End If
-                        TBalSubQty = RoundToString(CStr(TBal3), objInvSettings.SubUnitDecimal)
-                        TotalRateAmount = FormatNumberStr(AvgSRate, objInvSettings.ItemPriceDecimal) * TBal3
+                        TBalSubQty = RoundToString(CStr(TBal3), InventorySettings.SubUnitDecimal)
+                        TotalRateAmount = FormatNumberStr(AvgSRate, InventorySettings.ItemPriceDecimal) * TBal3
                     End If
 
                     ' After the step, a negative balance never carries a positive value. The
                     ' value is negated and rounded to currency decimals. Example: balance -4
                     ' with value 80 becomes -80.
                     If TBal1 < 0 And TotalAmt > 0 Then
-                        TotalAmt = FormatNumberStr(TotalAmt * -1, objCompanyInfo.CurrencyDecimalPlace)
+                        TotalAmt = FormatNumberStr(TotalAmt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                     End If
 
                     If TBal2 < 0 And ClosingValue > 0 Then
-                        ClosingValue = FormatNumberStr(ClosingValue * -1, objCompanyInfo.CurrencyDecimalPlace)
+                        ClosingValue = FormatNumberStr(ClosingValue * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                     End If
                     If TBal3 < 0 And TotalRateAmount > 0 Then
-                        TotalRateAmount = FormatNumberStr(TotalRateAmount * -1, objCompanyInfo.CurrencyDecimalPlace)
+                        TotalRateAmount = FormatNumberStr(TotalRateAmount * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                     End If
 
                 End If
@@ -662,7 +662,7 @@ Partial Public Class InvRepModule
 
                 a = a + 1
 
-                v(a) = objMasterService.Vchtype2ShortName((rsTemp.Fields("vchtype").Value))
+                v(a) = MasterData.Vchtype2ShortName((rsTemp.Fields("vchtype").Value))
                 a = a + 1
                 v(a) = Trim(rsTemp.Fields("vchno").Value)
                 a = a + 1
@@ -714,26 +714,26 @@ Partial Public Class InvRepModule
                             End If
                             Dim totalmmqty As Double = 0
                             If ReportFilters(11) = "Y" Then
-                                v(a) = RoundToString(CStr(-1 * TotalMainPType), objInvSettings.QtyDecimal) & " + " & RoundToString(CStr(-1 * TotalMFPType), objInvSettings.QtyDecimal)
+                                v(a) = RoundToString(CStr(-1 * TotalMainPType), InventorySettings.QtyDecimal) & " + " & RoundToString(CStr(-1 * TotalMFPType), InventorySettings.QtyDecimal)
                                 ' Throw_Total_Footer holds text per column. A blank slot is
                                 ' set to 0 before adding, and the running total is stored back
                                 ' as rounded text.
                                 If Len(Trim(Throw_Total_Footer(a))) = 0 Then
                                     Throw_Total_Footer(a) = 0
                                 End If
-                                Throw_Total_Footer(a) = RoundToString(Throw_Total_Footer(a) + (-1 * TotalMainPType) + (-1 * TotalMFPType), objInvSettings.QtyDecimal)
+                                Throw_Total_Footer(a) = RoundToString(Throw_Total_Footer(a) + (-1 * TotalMainPType) + (-1 * TotalMFPType), InventorySettings.QtyDecimal)
                             End If
                             If ReportFilters(11) = "N" Then
-                                v(a) = RoundToString(CStr(-1 * TotalMRType), objInvSettings.QtyDecimal)
+                                v(a) = RoundToString(CStr(-1 * TotalMRType), InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(a))) = 0 Then
                                     Throw_Total_Footer(a) = 0
                                 End If
-                                Throw_Total_Footer(a) = RoundToString(Throw_Total_Footer(a) + (-1 * TotalMRType), objInvSettings.QtyDecimal)
+                                Throw_Total_Footer(a) = RoundToString(Throw_Total_Footer(a) + (-1 * TotalMRType), InventorySettings.QtyDecimal)
                             End If
 
                             a = a + 1
                             If ReportFilters(10) = "Y" Then
-                                If Not IsDBNull(rsTemp.Fields("T_Total").Value) Then TotalTotalPType = FormatNumberStr(rsTemp.Fields("T_Total").Value, objCompanyInfo.CurrencyDecimalPlace)
+                                If Not IsDBNull(rsTemp.Fields("T_Total").Value) Then TotalTotalPType = FormatNumberStr(rsTemp.Fields("T_Total").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 ' Amount cells and their totals use 2 decimal places.
                                 v(a) = FormatNumberStr(CDbl(TotalTotalPType), 2)
                                 If Len(Trim(Throw_Total_Footer(a))) = 0 Then
@@ -744,24 +744,24 @@ Partial Public Class InvRepModule
                             End If
                         Else
                             If ReportFilters(11) = "Y" Then
-                                v(a) = RoundToString(CStr(TotalMainPType), objInvSettings.QtyDecimal) & " + " & FormatNumberStr(CDbl(TotalMFPType), objInvSettings.QtyDecimal)
+                                v(a) = RoundToString(CStr(TotalMainPType), InventorySettings.QtyDecimal) & " + " & FormatNumberStr(CDbl(TotalMFPType), InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(a))) = 0 Then
                                     Throw_Total_Footer(a) = 0
                                 End If
-                                Throw_Total_Footer(a) = RoundToString(Throw_Total_Footer(a) + CDbl(TotalMainPType) + CDbl(TotalMFPType), objInvSettings.QtyDecimal)
+                                Throw_Total_Footer(a) = RoundToString(Throw_Total_Footer(a) + CDbl(TotalMainPType) + CDbl(TotalMFPType), InventorySettings.QtyDecimal)
                             End If
                             If ReportFilters(11) = "N" Then
-                                v(a) = RoundToString(CStr(TotalMRType), objInvSettings.QtyDecimal)
+                                v(a) = RoundToString(CStr(TotalMRType), InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(a))) = 0 Then
                                     Throw_Total_Footer(a) = 0
                                 End If
-                                Throw_Total_Footer(a) = RoundToString(Throw_Total_Footer(a) + CDbl(TotalMRType), objInvSettings.QtyDecimal)
+                                Throw_Total_Footer(a) = RoundToString(Throw_Total_Footer(a) + CDbl(TotalMRType), InventorySettings.QtyDecimal)
                             End If
 
 
                             a = a + 1
                             If ReportFilters(10) = "Y" Then
-                                If Not IsDBNull(rsTemp.Fields("T_Total").Value) Then TotalTotalPType = FormatNumberStr(rsTemp.Fields("T_Total").Value, objCompanyInfo.CurrencyDecimalPlace)
+                                If Not IsDBNull(rsTemp.Fields("T_Total").Value) Then TotalTotalPType = FormatNumberStr(rsTemp.Fields("T_Total").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 v(a) = FormatNumberStr(CDbl(TotalTotalPType), 2)
                                 If Len(Trim(Throw_Total_Footer(a))) = 0 Then
                                     Throw_Total_Footer(a) = 0
@@ -781,22 +781,22 @@ Partial Public Class InvRepModule
                         End If
                         If ReportFilters(11) = "Y" Then
 
-                            v(a) = RoundToString(CStr(-1 * TotalMainPType), objInvSettings.QtyDecimal) & " + " & RoundToString(CStr(-1 * TotalMFPType), objInvSettings.QtyDecimal)
+                            v(a) = RoundToString(CStr(-1 * TotalMainPType), InventorySettings.QtyDecimal) & " + " & RoundToString(CStr(-1 * TotalMFPType), InventorySettings.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(a))) = 0 Then
                                 Throw_Total_Footer(a) = 0
                             End If
-                            Throw_Total_Footer(a) = RoundToString(Throw_Total_Footer(a) + (-1 * TotalMainPType) + (-1 * TotalMFPType), objInvSettings.QtyDecimal)
+                            Throw_Total_Footer(a) = RoundToString(Throw_Total_Footer(a) + (-1 * TotalMainPType) + (-1 * TotalMFPType), InventorySettings.QtyDecimal)
                         End If
                         If ReportFilters(11) = "N" Then
-                            v(a) = RoundToString(CStr(-1 * TotalMRType), objInvSettings.QtyDecimal)
+                            v(a) = RoundToString(CStr(-1 * TotalMRType), InventorySettings.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(a))) = 0 Then
                                 Throw_Total_Footer(a) = 0
                             End If
-                            Throw_Total_Footer(a) = RoundToString(Throw_Total_Footer(a) + (-1 * TotalMRType), objInvSettings.QtyDecimal)
+                            Throw_Total_Footer(a) = RoundToString(Throw_Total_Footer(a) + (-1 * TotalMRType), InventorySettings.QtyDecimal)
                         End If
                         a = a + 1
                         If ReportFilters(10) = "Y" Then
-                            If Not IsDBNull(rsTemp.Fields("T_Total").Value) Then TotalTotalPType = FormatNumberStr(rsTemp.Fields("T_Total").Value, objCompanyInfo.CurrencyDecimalPlace)
+                            If Not IsDBNull(rsTemp.Fields("T_Total").Value) Then TotalTotalPType = FormatNumberStr(rsTemp.Fields("T_Total").Value, DefaultInfoSettings.CurrencyDecimalPlace)
 
                             v(a) = FormatNumberStr(CDbl(TotalTotalPType), 2)
                             If Len(Trim(Throw_Total_Footer(a))) = 0 Then
@@ -808,7 +808,7 @@ Partial Public Class InvRepModule
                     End If
                     ' Every branch above moves a past In, Amt In, Out and Amt Out, so the
                     ' balance lands in the group's last column.
-                    v(a) = RoundToString(CStr(TBal1), objInvSettings.QtyDecimal) : a = a + 1
+                    v(a) = RoundToString(CStr(TBal1), InventorySettings.QtyDecimal) : a = a + 1
                 End If
 
                 If ReportFilters(8) = "Y" Then
@@ -820,22 +820,22 @@ Partial Public Class InvRepModule
                                 v(a) = "" : a = a + 1
                             End If
                             If ReportFilters(11) = "Y" Then
-                                v(a) = RoundToString(CStr(-1 * TotalAltPType), objInvSettings.AltQtyDecimal) & " + " & RoundToString(CStr(-1 * TotalAFPType), objInvSettings.AltQtyDecimal)
+                                v(a) = RoundToString(CStr(-1 * TotalAltPType), InventorySettings.AltQtyDecimal) & " + " & RoundToString(CStr(-1 * TotalAFPType), InventorySettings.AltQtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(a))) = 0 Then
                                     Throw_Total_Footer(a) = 0
                                 End If
-                                Throw_Total_Footer(a) = RoundToString(Throw_Total_Footer(a) + (-1 * TotalAltPType) + (-1 * TotalAFPType), objInvSettings.AltQtyDecimal)
+                                Throw_Total_Footer(a) = RoundToString(Throw_Total_Footer(a) + (-1 * TotalAltPType) + (-1 * TotalAFPType), InventorySettings.AltQtyDecimal)
                             End If
                             If ReportFilters(11) = "N" Then
-                                v(a) = RoundToString(CStr(-1 * TotalARType), objInvSettings.AltQtyDecimal)
+                                v(a) = RoundToString(CStr(-1 * TotalARType), InventorySettings.AltQtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(a))) = 0 Then
                                     Throw_Total_Footer(a) = 0
                                 End If
-                                Throw_Total_Footer(a) = RoundToString(Throw_Total_Footer(a) + (-1 * TotalARType), objInvSettings.AltQtyDecimal)
+                                Throw_Total_Footer(a) = RoundToString(Throw_Total_Footer(a) + (-1 * TotalARType), InventorySettings.AltQtyDecimal)
                             End If
                             a = a + 1
                             If ReportFilters(10) = "Y" Then
-                                If Not IsDBNull(rsTemp.Fields("T_Total").Value) Then TotalTotalPType = FormatNumberStr(rsTemp.Fields("T_Total").Value, objCompanyInfo.CurrencyDecimalPlace)
+                                If Not IsDBNull(rsTemp.Fields("T_Total").Value) Then TotalTotalPType = FormatNumberStr(rsTemp.Fields("T_Total").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 v(a) = FormatNumberStr(CDbl(TotalTotalPType), 2)
                                 If Len(Trim(Throw_Total_Footer(a))) = 0 Then
                                     Throw_Total_Footer(a) = 0
@@ -845,23 +845,23 @@ Partial Public Class InvRepModule
                             End If
                         Else
                             If ReportFilters(11) = "Y" Then
-                                v(a) = RoundToString(CStr(TotalAltPType), objInvSettings.AltQtyDecimal) & " + " & RoundToString(CStr(TotalAFPType), objInvSettings.AltQtyDecimal)
+                                v(a) = RoundToString(CStr(TotalAltPType), InventorySettings.AltQtyDecimal) & " + " & RoundToString(CStr(TotalAFPType), InventorySettings.AltQtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(a))) = 0 Then
                                     Throw_Total_Footer(a) = 0
                                 End If
-                                Throw_Total_Footer(a) = RoundToString(Throw_Total_Footer(a) + CDbl(TotalAltPType) + CDbl(TotalAFPType), objInvSettings.AltQtyDecimal)
+                                Throw_Total_Footer(a) = RoundToString(Throw_Total_Footer(a) + CDbl(TotalAltPType) + CDbl(TotalAFPType), InventorySettings.AltQtyDecimal)
                             End If
 
                             If ReportFilters(11) = "N" Then
-                                v(a) = RoundToString(CStr(TotalARType), objInvSettings.AltQtyDecimal)
+                                v(a) = RoundToString(CStr(TotalARType), InventorySettings.AltQtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(a))) = 0 Then
                                     Throw_Total_Footer(a) = 0
                                 End If
-                                Throw_Total_Footer(a) = RoundToString(Throw_Total_Footer(a) + CDbl(TotalARType), objInvSettings.AltQtyDecimal)
+                                Throw_Total_Footer(a) = RoundToString(Throw_Total_Footer(a) + CDbl(TotalARType), InventorySettings.AltQtyDecimal)
                             End If
                             a = a + 1
                             If ReportFilters(10) = "Y" Then
-                                If Not IsDBNull(rsTemp.Fields("T_Total").Value) Then TotalTotalPType = FormatNumberStr(rsTemp.Fields("T_Total").Value, objCompanyInfo.CurrencyDecimalPlace)
+                                If Not IsDBNull(rsTemp.Fields("T_Total").Value) Then TotalTotalPType = FormatNumberStr(rsTemp.Fields("T_Total").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 v(a) = FormatNumberStr(CDbl(TotalTotalPType), 2)
                                 If Len(Trim(Throw_Total_Footer(a))) = 0 Then
                                     Throw_Total_Footer(a) = 0
@@ -880,22 +880,22 @@ Partial Public Class InvRepModule
                             v(a) = "" : a = a + 1
                         End If
                         If ReportFilters(11) = "Y" Then
-                            v(a) = RoundToString(CStr(-1 * TotalAltPType), objInvSettings.AltQtyDecimal) & " + " & RoundToString(CStr(-1 * TotalAFPType), objInvSettings.AltQtyDecimal)
+                            v(a) = RoundToString(CStr(-1 * TotalAltPType), InventorySettings.AltQtyDecimal) & " + " & RoundToString(CStr(-1 * TotalAFPType), InventorySettings.AltQtyDecimal)
                             If Len(Trim(Throw_Total_Footer(a))) = 0 Then
                                 Throw_Total_Footer(a) = 0
                             End If
-                            Throw_Total_Footer(a) = RoundToString(Throw_Total_Footer(a) + (-1 * TotalAltPType) + (-1 * TotalAFPType), objInvSettings.AltQtyDecimal)
+                            Throw_Total_Footer(a) = RoundToString(Throw_Total_Footer(a) + (-1 * TotalAltPType) + (-1 * TotalAFPType), InventorySettings.AltQtyDecimal)
                         End If
                         If ReportFilters(11) = "N" Then
-                            v(a) = RoundToString(CStr(-1 * TotalARType), objInvSettings.AltQtyDecimal)
+                            v(a) = RoundToString(CStr(-1 * TotalARType), InventorySettings.AltQtyDecimal)
                             If Len(Trim(Throw_Total_Footer(a))) = 0 Then
                                 Throw_Total_Footer(a) = 0
                             End If
-                            Throw_Total_Footer(a) = RoundToString(Throw_Total_Footer(a) + (-1 * TotalARType), objInvSettings.AltQtyDecimal)
+                            Throw_Total_Footer(a) = RoundToString(Throw_Total_Footer(a) + (-1 * TotalARType), InventorySettings.AltQtyDecimal)
                         End If
                         a = a + 1
                         If ReportFilters(10) = "Y" Then
-                            If Not IsDBNull(rsTemp.Fields("T_Total").Value) Then TotalTotalPType = FormatNumberStr(rsTemp.Fields("T_Total").Value, objCompanyInfo.CurrencyDecimalPlace)
+                            If Not IsDBNull(rsTemp.Fields("T_Total").Value) Then TotalTotalPType = FormatNumberStr(rsTemp.Fields("T_Total").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                             v(a) = FormatNumberStr(CDbl(TotalTotalPType), 2)
                             If Len(Trim(Throw_Total_Footer(a))) = 0 Then
                                 Throw_Total_Footer(a) = 0
@@ -905,7 +905,7 @@ Partial Public Class InvRepModule
                         End If
                     End If
                     ' The alt balance is written with the alt-unit decimal places.
-                    v(a) = RoundToString(CStr(TBal2), objInvSettings.AltQtyDecimal) : a = a + 1
+                    v(a) = RoundToString(CStr(TBal2), InventorySettings.AltQtyDecimal) : a = a + 1
                 End If
 
                 If ReportFilters(9) = "Y" Then
@@ -916,7 +916,7 @@ Partial Public Class InvRepModule
                                 v(a) = "" : a = a + 1
                             End If
                             If ReportFilters(11) = "Y" Then
-                                v(a) = RoundToString(CStr(-1 * TotalSubPType), objInvSettings.SubUnitDecimal) & " + " & RoundToString(CStr(-1 * TotalSFPType), objInvSettings.SubUnitDecimal)
+                                v(a) = RoundToString(CStr(-1 * TotalSubPType), InventorySettings.SubUnitDecimal) & " + " & RoundToString(CStr(-1 * TotalSFPType), InventorySettings.SubUnitDecimal)
                                 If Len(Trim(Throw_Total_Footer(a))) = 0 Then
                                     Throw_Total_Footer(a) = 0
                                 End If
@@ -925,7 +925,7 @@ Partial Public Class InvRepModule
                                 Throw_Total_Footer(a) = Throw_Total_Footer(a) + (-1 * TotalSubPType) + (-1 * TotalSFPType)
                             End If
                             If ReportFilters(11) = "N" Then
-                                v(a) = RoundToString(CStr(-1 * TotalSRType), objInvSettings.SubUnitDecimal)
+                                v(a) = RoundToString(CStr(-1 * TotalSRType), InventorySettings.SubUnitDecimal)
                                 If Len(Trim(Throw_Total_Footer(a))) = 0 Then
                                     Throw_Total_Footer(a) = 0
                                 End If
@@ -933,7 +933,7 @@ Partial Public Class InvRepModule
                             End If
                             a = a + 1
                             If ReportFilters(10) = "Y" Then
-                                If Not IsDBNull(rsTemp.Fields("T_Total").Value) Then TotalTotalPType = FormatNumberStr(rsTemp.Fields("T_Total").Value, objCompanyInfo.CurrencyDecimalPlace)
+                                If Not IsDBNull(rsTemp.Fields("T_Total").Value) Then TotalTotalPType = FormatNumberStr(rsTemp.Fields("T_Total").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 v(a) = FormatNumberStr(CDbl(TotalTotalPType), 2)
                                 If Len(Trim(Throw_Total_Footer(a))) = 0 Then
                                     Throw_Total_Footer(a) = 0
@@ -943,14 +943,14 @@ Partial Public Class InvRepModule
                             End If
                         Else
                             If ReportFilters(11) = "Y" Then
-                                v(a) = RoundToString(CStr(TotalSubPType), objInvSettings.SubUnitDecimal) & " + " & RoundToString(CStr(TotalSFPType), objInvSettings.SubUnitDecimal)
+                                v(a) = RoundToString(CStr(TotalSubPType), InventorySettings.SubUnitDecimal) & " + " & RoundToString(CStr(TotalSFPType), InventorySettings.SubUnitDecimal)
                                 If Len(Trim(Throw_Total_Footer(a))) = 0 Then
                                     Throw_Total_Footer(a) = 0
                                 End If
                                 Throw_Total_Footer(a) = Throw_Total_Footer(a) + CDbl(TotalSubPType) + CDbl(TotalSFPType)
                             End If
                             If ReportFilters(11) = "N" Then
-                                v(a) = RoundToString(CStr(TotalSRType), objInvSettings.SubUnitDecimal)
+                                v(a) = RoundToString(CStr(TotalSRType), InventorySettings.SubUnitDecimal)
                                 If Len(Trim(Throw_Total_Footer(a))) = 0 Then
                                     Throw_Total_Footer(a) = 0
                                 End If
@@ -958,7 +958,7 @@ Partial Public Class InvRepModule
                             End If
                             a = a + 1
                             If ReportFilters(10) = "Y" Then
-                                If Not IsDBNull(rsTemp.Fields("T_Total").Value) Then TotalTotalPType = FormatNumberStr(rsTemp.Fields("T_Total").Value, objCompanyInfo.CurrencyDecimalPlace)
+                                If Not IsDBNull(rsTemp.Fields("T_Total").Value) Then TotalTotalPType = FormatNumberStr(rsTemp.Fields("T_Total").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 v(a) = FormatNumberStr(CDbl(TotalTotalPType), 2)
                                 If Len(Trim(Throw_Total_Footer(a))) = 0 Then
                                     Throw_Total_Footer(a) = 0
@@ -977,14 +977,14 @@ Partial Public Class InvRepModule
                             v(a) = "" : a = a + 1
                         End If
                         If ReportFilters(11) = "Y" Then
-                            v(a) = RoundToString(CStr(-1 * TotalSubPType), objInvSettings.SubUnitDecimal) & " + " & RoundToString(CStr(-1 * TotalSFPType), objInvSettings.SubUnitDecimal)
+                            v(a) = RoundToString(CStr(-1 * TotalSubPType), InventorySettings.SubUnitDecimal) & " + " & RoundToString(CStr(-1 * TotalSFPType), InventorySettings.SubUnitDecimal)
                             If Len(Trim(Throw_Total_Footer(a))) = 0 Then
                                 Throw_Total_Footer(a) = 0
                             End If
                             Throw_Total_Footer(a) = Throw_Total_Footer(a) + (-1 * TotalSubPType) + (-1 * TotalSFPType)
                         End If
                         If ReportFilters(11) = "N" Then
-                            v(a) = RoundToString(CStr(-1 * TotalSRType), objInvSettings.SubUnitDecimal)
+                            v(a) = RoundToString(CStr(-1 * TotalSRType), InventorySettings.SubUnitDecimal)
                             If Len(Trim(Throw_Total_Footer(a))) = 0 Then
                                 Throw_Total_Footer(a) = 0
                             End If
@@ -992,7 +992,7 @@ Partial Public Class InvRepModule
                         End If
                         a = a + 1
                         If ReportFilters(10) = "Y" Then
-                            If Not IsDBNull(rsTemp.Fields("T_Total").Value) Then TotalTotalPType = FormatNumberStr(rsTemp.Fields("T_Total").Value, objCompanyInfo.CurrencyDecimalPlace)
+                            If Not IsDBNull(rsTemp.Fields("T_Total").Value) Then TotalTotalPType = FormatNumberStr(rsTemp.Fields("T_Total").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                             v(a) = FormatNumberStr(CDbl(TotalTotalPType), 2)
                             If Len(Trim(Throw_Total_Footer(a))) = 0 Then
                                 Throw_Total_Footer(a) = 0
@@ -1002,7 +1002,7 @@ Partial Public Class InvRepModule
                         End If
 
                     End If
-                    v(a) = RoundToString(CStr(TBal3), objInvSettings.SubUnitDecimal) : a = a + 1
+                    v(a) = RoundToString(CStr(TBal3), InventorySettings.SubUnitDecimal) : a = a + 1
                 End If
 
                 '================================================================================================
@@ -1021,36 +1021,36 @@ Partial Public Class InvRepModule
                 ' 0.
                 If CostMethod = 3 Then
                     If ReportFilters(1) = "ONE" Then
-                        TotalAmt = ItemClosingStock(objMasterService.MasterName2Code(ReportFilters(0), 6, 0), ReportFilters(5), objMasterService.MasterName2Code(ReportFilters(3), 11, 0), -999)
+                        TotalAmt = ItemClosingStock(MasterData.MasterName2Code(ReportFilters(0), 6, 0), ReportFilters(5), MasterData.MasterName2Code(ReportFilters(3), 11, 0), -999)
 
                     Else
-                        rsMC = objExecuteQuery.RunSqlQueryReturn("Select code from master1 where mastertype = 11 " & secondfiltervch, 1)
+                        rsMC = QueryExecutor.RunSqlQueryReturn("Select code from master1 where mastertype = 11 " & secondfiltervch, 1)
                         If rsMC.RecordCount > 0 Then
                             Do While rsMC.EOF = False
-                                TotalAmt = TotalAmt + ItemClosingStock(objMasterService.MasterName2Code(ReportFilters(0), 6, 0), CDate(ReportFilters(5)), rsMC.Fields("code").Value, -999)
+                                TotalAmt = TotalAmt + ItemClosingStock(MasterData.MasterName2Code(ReportFilters(0), 6, 0), CDate(ReportFilters(5)), rsMC.Fields("code").Value, -999)
                                 rsMC.MoveNext()
                             Loop
                         End If
                     End If
 
                 Else
-                    rsMC = objExecuteQuery.RunSqlQueryReturn("Select code from master1 where mastertype = 11 " & secondfiltervch, 1)
+                    rsMC = QueryExecutor.RunSqlQueryReturn("Select code from master1 where mastertype = 11 " & secondfiltervch, 1)
                     If rsMC.RecordCount > 0 Then
                         Do While rsMC.EOF = False
-                            TotalAmt = TotalAmt + objMasterService.ItemCostingValue(objMasterService.MasterName2Code(ReportFilters(0), 6, 0), rsMC.Fields("code").Value, CDate(ReportFilters(5)))
+                            TotalAmt = TotalAmt + MasterData.ItemCostingValue(MasterData.MasterName2Code(ReportFilters(0), 6, 0), rsMC.Fields("code").Value, CDate(ReportFilters(5)))
                             rsMC.MoveNext()
                         Loop
                     End If
                 End If
 
                 If ReportFilters(7) = "Y" Then
-                    CloseStr1 = "  " & RoundToString(CStr(TBal1), objInvSettings.QtyDecimal) & "(" & desc & ") ,"
+                    CloseStr1 = "  " & RoundToString(CStr(TBal1), InventorySettings.QtyDecimal) & "(" & desc & ") ,"
                 End If
                 If ReportFilters(8) = "Y" Then
-                    CloseStr2 = "  " & RoundToString(CStr(TBal2), objInvSettings.AltQtyDecimal) & "(" & desc2 & ") ,"
+                    CloseStr2 = "  " & RoundToString(CStr(TBal2), InventorySettings.AltQtyDecimal) & "(" & desc2 & ") ,"
                 End If
                 If ReportFilters(9) = "Y" Then
-                    CloseStr3 = "  " & RoundToString(CStr(TBal3), objInvSettings.SubUnitDecimal) & "(" & desc3 & ") "
+                    CloseStr3 = "  " & RoundToString(CStr(TBal3), InventorySettings.SubUnitDecimal) & "(" & desc3 & ") "
                 End If
                 If ReportFilters(10) = "Y" Then
                     CloseStr4 = " Amt " & FormatNumberStr(TotalAmt, 2) & " /- "
@@ -1089,7 +1089,7 @@ Partial Public Class InvRepModule
                     a = 0
                     ssql = "select  purcbillno,purcbilldate,PurcDesofGoods from tran1 where Vchcode=" & rsTemp.Fields("vchcode").Value & " "
                     Dim rs3 As New ADODB.Recordset
-                    rs3 = objExecuteQuery.RunSqlQueryReturn(ssql, 1)
+                    rs3 = QueryExecutor.RunSqlQueryReturn(ssql, 1)
                     Do While rs3.EOF = False
                         If AppGlobals.reportAbort Then GoTo eps1
 
@@ -1151,7 +1151,7 @@ Partial Public Class InvRepModule
                     Dim numofpara
 
                     Dim itemgrp As udtMasterItemGrp
-                    itemgrp = objItemGroupService.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(n))
+                    itemgrp = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(n))
                     ' ParameterConfigType 0 reads the config row stored under itemgrpcode -1.
                     ' Any other value reads the config of the item's parent group. Each config
                     ' row yields its own block of detail rows.
@@ -1161,7 +1161,7 @@ Partial Public Class InvRepModule
                         ParaQry = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & n & ")"
                     End If
 
-                    rsPara = objExecuteQuery.RunSqlQueryReturn(ParaQry, 1)
+                    rsPara = QueryExecutor.RunSqlQueryReturn(ParaQry, 1)
                     Dim paraqryRsetFeilds As String
 
                     Do While rsPara.EOF = False
@@ -1213,7 +1213,7 @@ Partial Public Class InvRepModule
                             paraqryRsetFeilds = paraqryRsetFeilds & " "
                         End If
                         Dim rs5 As New ADODB.Recordset
-                        rs5 = objExecuteQuery.RunSqlQueryReturn(paraqryRsetFeilds, 1)
+                        rs5 = QueryExecutor.RunSqlQueryReturn(paraqryRsetFeilds, 1)
 
                         ' The green header row is added only when details exist.
                         If rs5.RecordCount > 0 Then
@@ -1257,57 +1257,57 @@ Partial Public Class InvRepModule
                                 ' blank.
                                 If rs5.Fields("mainqty").Value >= 0 Then
                                     If numofpara = 1 Then
-                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value, 2) & "(" & rs5.Fields("munit").Value & ")"
+                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value, 2) & "(" & rs5.Fields("munit").Value & ")"
                                     ElseIf numofpara = 2 Then
-                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value, 2) & "(" & rs5.Fields("munit").Value & ")"
+                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value, 2) & "(" & rs5.Fields("munit").Value & ")"
                                     ElseIf numofpara = 3 Then
-                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para3").Value) & " , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value, 2) & "(" & rs5.Fields("munit").Value & ")"
+                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para3").Value) & " , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value, 2) & "(" & rs5.Fields("munit").Value & ")"
                                     ElseIf numofpara = 4 Then
-                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para4").Value) & " , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value, 2) & "(" & rs5.Fields("munit").Value & ")"
+                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para4").Value) & " , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value, 2) & "(" & rs5.Fields("munit").Value & ")"
                                     ElseIf numofpara = 5 Then
-                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para4").Value) & " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para5").Value) & "  , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value, 2) & "(" & rs5.Fields("munit").Value & ")"
+                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para4").Value) & " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para5").Value) & "  , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value, 2) & "(" & rs5.Fields("munit").Value & ")"
                                     ElseIf numofpara = 6 Then
-                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para4").Value) & " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para5").Value) & " , P6(" & rsPara.Fields("p6").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para6").Value) & " , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value, 2) & "(" & rs5.Fields("munit").Value & ")"
+                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para4").Value) & " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para5").Value) & " , P6(" & rsPara.Fields("p6").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para6").Value) & " , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value, 2) & "(" & rs5.Fields("munit").Value & ")"
                                     ElseIf numofpara = 7 Then
-                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para4").Value) & " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para5").Value) & " , P6(" & rsPara.Fields("p6").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para6").Value) & " , P7(" & rsPara.Fields("p7").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para7").Value) & "  , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value, 2) & "(" & rs5.Fields("munit").Value & ")"
+                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para4").Value) & " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para5").Value) & " , P6(" & rsPara.Fields("p6").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para6").Value) & " , P7(" & rsPara.Fields("p7").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para7").Value) & "  , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value, 2) & "(" & rs5.Fields("munit").Value & ")"
                                     ElseIf numofpara = 8 Then
-                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para4").Value) & " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para5").Value) & " , P6(" & rsPara.Fields("p6").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para6").Value) & " , P7(" & rsPara.Fields("p7").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para7").Value) & " , P8(" & rsPara.Fields("p8").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para8").Value) & "  , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value, 2) & "(" & rs5.Fields("munit").Value & ")"
+                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para4").Value) & " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para5").Value) & " , P6(" & rsPara.Fields("p6").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para6").Value) & " , P7(" & rsPara.Fields("p7").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para7").Value) & " , P8(" & rsPara.Fields("p8").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para8").Value) & "  , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value, 2) & "(" & rs5.Fields("munit").Value & ")"
                                     ElseIf numofpara = 9 Then
-                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para4").Value) & " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para5").Value) & " , P6(" & rsPara.Fields("p6").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para6").Value) & " , P7(" & rsPara.Fields("p7").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para7").Value) & " , P8(" & rsPara.Fields("p8").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para8").Value) & " , P9(" & rsPara.Fields("p9").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para9").Value) & "  , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value, 2) & "(" & rs5.Fields("munit").Value & ")"
+                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para4").Value) & " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para5").Value) & " , P6(" & rsPara.Fields("p6").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para6").Value) & " , P7(" & rsPara.Fields("p7").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para7").Value) & " , P8(" & rsPara.Fields("p8").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para8").Value) & " , P9(" & rsPara.Fields("p9").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para9").Value) & "  , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value, 2) & "(" & rs5.Fields("munit").Value & ")"
                                     ElseIf numofpara = 10 Then
-                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para4").Value) & " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para5").Value) & " , P6(" & rsPara.Fields("p6").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para6").Value) & " , P7(" & rsPara.Fields("p7").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para7").Value) & " , P8(" & rsPara.Fields("p8").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para8").Value) & " , P9(" & rsPara.Fields("p9").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para9").Value) & " , P10(" & rsPara.Fields("p10").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para10").Value) & "  , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value, 2) & "(" & rs5.Fields("munit").Value & ")"
+                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para4").Value) & " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para5").Value) & " , P6(" & rsPara.Fields("p6").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para6").Value) & " , P7(" & rsPara.Fields("p7").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para7").Value) & " , P8(" & rsPara.Fields("p8").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para8").Value) & " , P9(" & rsPara.Fields("p9").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para9").Value) & " , P10(" & rsPara.Fields("p10").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para10").Value) & "  , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value, 2) & "(" & rs5.Fields("munit").Value & ")"
                                     ElseIf numofpara = 11 Then
-                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para4").Value) & " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para5").Value) & " , P6(" & rsPara.Fields("p6").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para6").Value) & " , P7(" & rsPara.Fields("p7").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para7").Value) & " , P8(" & rsPara.Fields("p8").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para8").Value) & " , P9(" & rsPara.Fields("p9").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para9").Value) & " , P10(" & rsPara.Fields("p10").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para10").Value) & " , P11(" & rsPara.Fields("p11").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para11").Value) & "  , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value, 2) & "(" & rs5.Fields("munit").Value & ")"
+                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para4").Value) & " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para5").Value) & " , P6(" & rsPara.Fields("p6").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para6").Value) & " , P7(" & rsPara.Fields("p7").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para7").Value) & " , P8(" & rsPara.Fields("p8").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para8").Value) & " , P9(" & rsPara.Fields("p9").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para9").Value) & " , P10(" & rsPara.Fields("p10").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para10").Value) & " , P11(" & rsPara.Fields("p11").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para11").Value) & "  , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value, 2) & "(" & rs5.Fields("munit").Value & ")"
                                     ElseIf numofpara = 12 Then
-                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para4").Value) & " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para5").Value) & " , P6(" & rsPara.Fields("p6").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para6").Value) & " , P7(" & rsPara.Fields("p7").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para7").Value) & " , P8(" & rsPara.Fields("p8").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para8").Value) & " , P9(" & rsPara.Fields("p9").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para9").Value) & " , P10(" & rsPara.Fields("p10").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para10").Value) & " ,P11(" & rsPara.Fields("p11").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para11").Value) & " , P12(" & rsPara.Fields("p12").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para12").Value) & "  , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value, 2) & "(" & rs5.Fields("munit").Value & ")"
+                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para4").Value) & " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para5").Value) & " , P6(" & rsPara.Fields("p6").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para6").Value) & " , P7(" & rsPara.Fields("p7").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para7").Value) & " , P8(" & rsPara.Fields("p8").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para8").Value) & " , P9(" & rsPara.Fields("p9").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para9").Value) & " , P10(" & rsPara.Fields("p10").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para10").Value) & " ,P11(" & rsPara.Fields("p11").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para11").Value) & " , P12(" & rsPara.Fields("p12").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para12").Value) & "  , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value, 2) & "(" & rs5.Fields("munit").Value & ")"
 
                                     End If
 
                                 Else
                                     If numofpara = 1 Then
-                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value * -1, 2) & "(" & rs5.Fields("munit").Value & ")"
+                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value * -1, 2) & "(" & rs5.Fields("munit").Value & ")"
                                     ElseIf numofpara = 2 Then
-                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value * -1, 2) & "(" & rs5.Fields("munit").Value & ")"
+                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value * -1, 2) & "(" & rs5.Fields("munit").Value & ")"
                                     ElseIf numofpara = 3 Then
-                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para3").Value) & " , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value * -1, 2) & "(" & rs5.Fields("munit").Value & ")"
+                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para3").Value) & " , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value * -1, 2) & "(" & rs5.Fields("munit").Value & ")"
                                     ElseIf numofpara = 4 Then
-                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para4").Value) & " , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value * -1, 2) & "(" & rs5.Fields("munit").Value & ")"
+                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para4").Value) & " , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value * -1, 2) & "(" & rs5.Fields("munit").Value & ")"
                                     ElseIf numofpara = 5 Then
-                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para4").Value) & " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para5").Value) & " , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value * -1, 2) & "(" & rs5.Fields("munit").Value & ")"
+                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para4").Value) & " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para5").Value) & " , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value * -1, 2) & "(" & rs5.Fields("munit").Value & ")"
                                     ElseIf numofpara = 6 Then
-                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para4").Value) & " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para5").Value) & " , P6(" & rsPara.Fields("p6").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para6").Value) & " , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value * -1, 2) & "(" & rs5.Fields("munit").Value & ")"
+                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para4").Value) & " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para5").Value) & " , P6(" & rsPara.Fields("p6").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para6").Value) & " , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value * -1, 2) & "(" & rs5.Fields("munit").Value & ")"
                                     ElseIf numofpara = 7 Then
-                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para4").Value) & " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para5").Value) & " , P6(" & rsPara.Fields("p6").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para6").Value) & " , P7(" & rsPara.Fields("p7").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para7").Value) & "  , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value * -1, 2) & "(" & rs5.Fields("munit").Value & ")"
+                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para4").Value) & " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para5").Value) & " , P6(" & rsPara.Fields("p6").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para6").Value) & " , P7(" & rsPara.Fields("p7").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para7").Value) & "  , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value * -1, 2) & "(" & rs5.Fields("munit").Value & ")"
                                     ElseIf numofpara = 8 Then
-                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para4").Value) & " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para5").Value) & " , P6(" & rsPara.Fields("p6").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para6").Value) & " , P7(" & rsPara.Fields("p7").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para7").Value) & " , P8(" & rsPara.Fields("p8").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para8").Value) & "  , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value * -1, 2) & "(" & rs5.Fields("munit").Value & ")"
+                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para4").Value) & " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para5").Value) & " , P6(" & rsPara.Fields("p6").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para6").Value) & " , P7(" & rsPara.Fields("p7").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para7").Value) & " , P8(" & rsPara.Fields("p8").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para8").Value) & "  , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value * -1, 2) & "(" & rs5.Fields("munit").Value & ")"
                                     ElseIf numofpara = 9 Then
-                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para4").Value) & " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para5").Value) & " , P6(" & rsPara.Fields("p6").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para6").Value) & " , P7(" & rsPara.Fields("p7").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para7").Value) & " , P8(" & rsPara.Fields("p8").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para8").Value) & " , P9(" & rsPara.Fields("p9").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para9").Value) & "  , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value * -1, 2) & "(" & rs5.Fields("munit").Value & ")"
+                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para4").Value) & " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para5").Value) & " , P6(" & rsPara.Fields("p6").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para6").Value) & " , P7(" & rsPara.Fields("p7").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para7").Value) & " , P8(" & rsPara.Fields("p8").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para8").Value) & " , P9(" & rsPara.Fields("p9").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para9").Value) & "  , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value * -1, 2) & "(" & rs5.Fields("munit").Value & ")"
                                     ElseIf numofpara = 10 Then
-                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para4").Value) & " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para5").Value) & " , P6(" & rsPara.Fields("p6").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para6").Value) & " , P7(" & rsPara.Fields("p7").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para7").Value) & " , P8(" & rsPara.Fields("p8").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para8").Value) & " , P9(" & rsPara.Fields("p9").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para9").Value) & " , P10(" & rsPara.Fields("p10").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para10").Value) & "  , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value * -1, 2) & "(" & rs5.Fields("munit").Value & ")"
+                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para4").Value) & " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para5").Value) & " , P6(" & rsPara.Fields("p6").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para6").Value) & " , P7(" & rsPara.Fields("p7").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para7").Value) & " , P8(" & rsPara.Fields("p8").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para8").Value) & " , P9(" & rsPara.Fields("p9").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para9").Value) & " , P10(" & rsPara.Fields("p10").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para10").Value) & "  , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value * -1, 2) & "(" & rs5.Fields("munit").Value & ")"
                                     ElseIf numofpara = 11 Then
-                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para4").Value) & " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para5").Value) & " , P6(" & rsPara.Fields("p6").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para6").Value) & " , P7(" & rsPara.Fields("p7").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para7").Value) & " , P8(" & rsPara.Fields("p8").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para8").Value) & " , P9(" & rsPara.Fields("p9").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para9").Value) & " , P10(" & rsPara.Fields("p10").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para10").Value) & " , P11(" & rsPara.Fields("p11").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para11").Value) & "  , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value * -1, 2) & "(" & rs5.Fields("munit").Value & ")"
+                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para4").Value) & " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para5").Value) & " , P6(" & rsPara.Fields("p6").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para6").Value) & " , P7(" & rsPara.Fields("p7").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para7").Value) & " , P8(" & rsPara.Fields("p8").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para8").Value) & " , P9(" & rsPara.Fields("p9").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para9").Value) & " , P10(" & rsPara.Fields("p10").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para10").Value) & " , P11(" & rsPara.Fields("p11").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para11").Value) & "  , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value * -1, 2) & "(" & rs5.Fields("munit").Value & ")"
                                     ElseIf numofpara = 12 Then
-                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para4").Value) & " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para5").Value) & " , P6(" & rsPara.Fields("p6").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para6").Value) & " , P7(" & rsPara.Fields("p7").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para7").Value) & " , P8(" & rsPara.Fields("p8").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para8").Value) & " , P9(" & rsPara.Fields("p9").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para9").Value) & " , P10(" & rsPara.Fields("p10").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para10").Value) & " ,P11(" & rsPara.Fields("p11").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para11").Value) & " , P12(" & rsPara.Fields("p12").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rs5.Fields("para12").Value) & "  , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value * -1, 2) & "(" & rs5.Fields("munit").Value & ")"
+                                        v(3) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para4").Value) & " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para5").Value) & " , P6(" & rsPara.Fields("p6").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para6").Value) & " , P7(" & rsPara.Fields("p7").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para7").Value) & " , P8(" & rsPara.Fields("p8").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para8").Value) & " , P9(" & rsPara.Fields("p9").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para9").Value) & " , P10(" & rsPara.Fields("p10").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para10").Value) & " ,P11(" & rsPara.Fields("p11").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para11").Value) & " , P12(" & rsPara.Fields("p12").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs5.Fields("para12").Value) & "  , Qty : " & FormatNumberStr(rs5.Fields("mainqty").Value * -1, 2) & "(" & rs5.Fields("munit").Value & ")"
                                     End If
 
                                 End If
@@ -1354,7 +1354,7 @@ Partial Public Class InvRepModule
                     MastList.Items.Add(SB)
 
                     batchqry = "select BatchNo,MainQty,MainPrice from BatchDetails where MasterCode2 = " & n & " and Vchcode = " & rsTemp.Fields("Vchcode").Value
-                    batchrstemp = objExecuteQuery.RunSqlQueryReturn(batchqry, 1)
+                    batchrstemp = QueryExecutor.RunSqlQueryReturn(batchqry, 1)
 
                     If batchrstemp.RecordCount > 0 Then
                         Dim BatchCnt As Integer = 0
@@ -1409,7 +1409,7 @@ Partial Public Class InvRepModule
                     ssql1 = ssql1 & " and  dated >= " & QueryDateString(CDate(ReportFilters(4)), 0, False)
                     ssql1 = ssql1 & "  and dated <= " & QueryDateString(CDate(ReportFilters(5)), 0, False)
                     ssql1 = ssql1 & " "
-                    rs1 = objExecuteQuery.RunSqlQueryReturn(ssql1, 1)
+                    rs1 = QueryExecutor.RunSqlQueryReturn(ssql1, 1)
                     If rs1.RecordCount > 0 Then
 
                         v(0) = ""

@@ -106,7 +106,7 @@ Partial Public Class InvRepModule
             setRepTabs("ItemWiseBinWise", MastList)
             Dim lv As ListViewItem
             Dim mycmd As String
-            If CompanySetup.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+            If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
                 mycmd = "vchtype not in(12,13,26,27,28,29,30,31,32,36)"
             Else
                 mycmd = "vchtype not in(12,13,26,27,28,29,30,31,32,39,36)"
@@ -127,19 +127,19 @@ Partial Public Class InvRepModule
                     ' With one bin chosen, every correlated sum repeats the mastercode2 filter.
                     ' The outer where clause only decides which pairs appear, so without this the
                     ' sums would cover every mastercode2 of the pair.
-                    sql = sql & " and m4.mastercode2 = " & MasterLookup.MasterName2Code(ReportFilters(6), 130, 0) & " "
+                    sql = sql & " and m4.mastercode2 = " & MasterData.MasterName2Code(ReportFilters(6), 130, 0) & " "
                 End If
                 sql = sql & " and dated <=" & FormatDateTimeSerial(CDate(ReportFilters(0)), 0, False) & ""
                 sql = sql & "  ) as Mqty"
                 sql = sql & " ,(select sum(v2) from masterbinitem as m5 where   m5.mastercode=masterbinitem.mastercode and m5.mastercode1=masterbinitem.mastercode1 and (vchcode in (select vchcode from tran2 where trantype = 1 and v65 <> 0  group by vchcode ) or vchcode = 0 )   "
                 If ReportFilters(4) = "ONE" Then
-                    sql = sql & " and m5.mastercode2 = " & MasterLookup.MasterName2Code(ReportFilters(6), 130, 0) & " "
+                    sql = sql & " and m5.mastercode2 = " & MasterData.MasterName2Code(ReportFilters(6), 130, 0) & " "
                 End If
                 sql = sql & " and dated <=" & FormatDateTimeSerial(CDate(ReportFilters(0)), 0, False) & ""
                 sql = sql & "   ) as Aqty"
                 sql = sql & ",(select sum(v3) from masterbinitem as m6 where   m6.mastercode=masterbinitem.mastercode and m6.mastercode1=masterbinitem.mastercode1 and (vchcode in (select vchcode from tran2 where trantype = 1 and v65 <> 0  group by vchcode ) or vchcode = 0 )    "
                 If ReportFilters(4) = "ONE" Then
-                    sql = sql & " and m6.mastercode2 = " & MasterLookup.MasterName2Code(ReportFilters(6), 130, 0) & " "
+                    sql = sql & " and m6.mastercode2 = " & MasterData.MasterName2Code(ReportFilters(6), 130, 0) & " "
                 End If
                 sql = sql & " and dated <=" & FormatDateTimeSerial(CDate(ReportFilters(0)), 0, False) & ""
                 sql = sql & " ) as Sqty"
@@ -150,7 +150,7 @@ Partial Public Class InvRepModule
                 sql = sql & ",(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=masterbinitem.mastercode and mastertype=6)) as Sunit"
                 sql = sql & ",(select sum(v6) from masterbinitem as m7 where  m7.mastercode=masterbinitem.mastercode and m7.mastercode1=masterbinitem.mastercode1 and (vchcode in (select vchcode from tran2 where trantype = 1 and v65 <> 0  group by vchcode ) or vchcode = 0 )     "
                 If ReportFilters(4) = "ONE" Then
-                    sql = sql & " and m7.mastercode2 = " & MasterLookup.MasterName2Code(ReportFilters(6), 130, 0) & " "
+                    sql = sql & " and m7.mastercode2 = " & MasterData.MasterName2Code(ReportFilters(6), 130, 0) & " "
                 End If
                 sql = sql & " and dated <=" & FormatDateTimeSerial(CDate(ReportFilters(0)), 0, False) & ""
                 sql = sql & "  ) as Amt"
@@ -160,19 +160,19 @@ Partial Public Class InvRepModule
                 ' the Under Location filter on the outer query does not narrow it.
                 sql = sql & ",(select sum(v1) from masterbinitem as m4 where   m4.mastercode=masterbinitem.mastercode and (vchcode in (select vchcode from tran2 where trantype = 1 and v65 <> 0 group by vchcode ) or vchcode = 0 )    "
                 If ReportFilters(4) = "ONE" Then
-                    sql = sql & " and m4.mastercode2 = " & MasterLookup.MasterName2Code(ReportFilters(6), 130, 0) & " "
+                    sql = sql & " and m4.mastercode2 = " & MasterData.MasterName2Code(ReportFilters(6), 130, 0) & " "
                 End If
                 sql = sql & " and dated <=" & FormatDateTimeSerial(CDate(ReportFilters(0)), 0, False) & ""
                 sql = sql & " ) as Mqty"
                 sql = sql & ",(select sum(v2) from masterbinitem as m5 where   m5.mastercode=masterbinitem.mastercode and (vchcode in (select vchcode from tran2 where trantype = 1 and v65 <> 0 group by vchcode  ) or vchcode = 0 )       "
                 If ReportFilters(4) = "ONE" Then
-                    sql = sql & " and m5.mastercode2 = " & MasterLookup.MasterName2Code(ReportFilters(6), 130, 0) & " "
+                    sql = sql & " and m5.mastercode2 = " & MasterData.MasterName2Code(ReportFilters(6), 130, 0) & " "
                 End If
                 sql = sql & " and dated <=" & FormatDateTimeSerial(CDate(ReportFilters(0)), 0, False) & " "
                 sql = sql & " ) as Aqty"
                 sql = sql & ",(select sum(v3) from masterbinitem as m6 where  m6.mastercode=masterbinitem.mastercode and (vchcode in (select vchcode from tran2 where trantype = 1 and v65 <> 0 group by vchcode  ) or vchcode = 0 )       "
                 If ReportFilters(4) = "ONE" Then
-                    sql = sql & " and m6.mastercode2 = " & MasterLookup.MasterName2Code(ReportFilters(6), 130, 0) & " "
+                    sql = sql & " and m6.mastercode2 = " & MasterData.MasterName2Code(ReportFilters(6), 130, 0) & " "
                 End If
                 sql = sql & " and dated <=" & FormatDateTimeSerial(CDate(ReportFilters(0)), 0, False) & " "
                 sql = sql & "  ) as Sqty"
@@ -181,7 +181,7 @@ Partial Public Class InvRepModule
                 sql = sql & ",(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=masterbinitem.mastercode and mastertype=6)) as Sunit"
                 sql = sql & ",(select sum(v6) from masterbinitem as m7 where  m7.mastercode=masterbinitem.mastercode and (vchcode in (select vchcode from tran2 where trantype = 1 and v65 <> 0 group by vchcode  ) or vchcode = 0 )       "
                 If ReportFilters(4) = "ONE" Then
-                    sql = sql & " and m7.mastercode2 = " & MasterLookup.MasterName2Code(ReportFilters(6), 130, 0) & " "
+                    sql = sql & " and m7.mastercode2 = " & MasterData.MasterName2Code(ReportFilters(6), 130, 0) & " "
                 End If
                 sql = sql & " and dated <=" & FormatDateTimeSerial(CDate(ReportFilters(0)), 0, False) & " "
                 sql = sql & " ) as Amt"
@@ -199,20 +199,20 @@ Partial Public Class InvRepModule
                 ' GetGroupCodeList has to end with a comma. An empty list becomes in (-1).
                 sql = sql & " and  mastercode in (select code from master1 where parentgrp in (" & GetGroupCodeList(ReportFilters(2)) & "-1))"
             ElseIf ReportFilters(1) = "ONE" Then
-                sql = sql & " and mastercode = " & MasterLookup.MasterName2Code(ReportFilters(3), 6, 0) & " "
+                sql = sql & " and mastercode = " & MasterData.MasterName2Code(ReportFilters(3), 6, 0) & " "
             ElseIf ReportFilters(1) = "SELECTED" Then
                 ' TempSelectedItem is inserted as it stands, so it must hold a comma-separated
                 ' list of codes before this runs.
                 sql = sql & " and mastercode in ( " & AppGlobals.TempSelectedItem & ") "
             ElseIf ReportFilters(1) = "CATEGORY" Then
-                sql = sql & " and mastercode in (select mastercode from mastercategory where  catecode = " & MasterLookup.MasterName2Code(ReportFilters(3), 121, 0) & ")"
+                sql = sql & " and mastercode in (select mastercode from mastercategory where  catecode = " & MasterData.MasterName2Code(ReportFilters(3), 121, 0) & ")"
             End If
             If ReportFilters(4) = "ALL" Then
                 sql = sql & ""
             ElseIf ReportFilters(4) = "Under Location" Then
-                sql = sql & " and mastercode1 = " & MasterLookup.MasterName2Code(ReportFilters(5), 11, 0) & " "
+                sql = sql & " and mastercode1 = " & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & " "
             ElseIf ReportFilters(4) = "ONE" Then
-                sql = sql & " and mastercode2 = " & MasterLookup.MasterName2Code(ReportFilters(6), 130, 0) & " "
+                sql = sql & " and mastercode2 = " & MasterData.MasterName2Code(ReportFilters(6), 130, 0) & " "
             End If
             ' This yields one RS1 row per (mastercode1, mastercode) pair. The outer select over v
             ' orders the result by the looked-up names.
@@ -220,7 +220,7 @@ Partial Public Class InvRepModule
             sql = sql & " ) as v order by BinName,MCName"
             Dim RS1 As ADODB.Recordset
             RS1 = New ADODB.Recordset
-            RS1 = QueryRunner.RunSqlQueryReturn(sql, 1)
+            RS1 = QueryExecutor.RunSqlQueryReturn(sql, 1)
             ReportRowCounter = 1
             Dim j As Integer = 0
             Dim A1 As Long = -1
@@ -274,7 +274,7 @@ Partial Public Class InvRepModule
                             Else
                                 If RS1.Fields("Mqty").Value > 0 Then
 
-                                    ReportFilters2(j) = FormatQuantity(RS1.Fields("Mqty").Value, CompanySetup.QtyDecimal)
+                                    ReportFilters2(j) = FormatQuantity(RS1.Fields("Mqty").Value, InventorySettings.QtyDecimal)
                                     ' A blank footer cell is seeded with 0 first, because CDbl of
                                     ' an empty or blank string throws InvalidCastException.
                                     If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
@@ -288,7 +288,7 @@ Partial Public Class InvRepModule
                                     ' A negative Mqty is shown and totalled as its magnitude, so
                                     ' the footer sums sizes, not signed balances. An Mqty of -7.5
                                     ' shows 7.5 and adds 7.5. A zero also lands here and shows 0.
-                                    ReportFilters2(j) = FormatQuantity(RS1.Fields("Mqty").Value * -1, CompanySetup.QtyDecimal)
+                                    ReportFilters2(j) = FormatQuantity(RS1.Fields("Mqty").Value * -1, InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
                                     Throw_Total_Footer(j) = FormatAmount(CDbl(Throw_Total_Footer(j)) + CDbl(RS1.Fields("Mqty").Value * -1), 2)
                                     j = j + 1
@@ -316,12 +316,12 @@ Partial Public Class InvRepModule
 
                                 If RS1.Fields("Aqty").Value > 0 Then
 
-                                    ReportFilters2(j) = FormatQuantity(RS1.Fields("Aqty").Value, CompanySetup.AltQtyDecimal)
+                                    ReportFilters2(j) = FormatQuantity(RS1.Fields("Aqty").Value, InventorySettings.AltQtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
                                     Throw_Total_Footer(j) = FormatAmount(CDbl(Throw_Total_Footer(j)) + CDbl(RS1.Fields("Aqty").Value), 2)
                                     j = j + 1
                                 Else
-                                    ReportFilters2(j) = FormatQuantity(RS1.Fields("Aqty").Value * -1, CompanySetup.AltQtyDecimal)
+                                    ReportFilters2(j) = FormatQuantity(RS1.Fields("Aqty").Value * -1, InventorySettings.AltQtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
                                     Throw_Total_Footer(j) = FormatAmount(CDbl(Throw_Total_Footer(j)) + CDbl(RS1.Fields("Aqty").Value * -1), 2)
                                     j = j + 1
@@ -348,12 +348,12 @@ Partial Public Class InvRepModule
                             Else
 
                                 If RS1.Fields("Sqty").Value > 0 Then
-                                    ReportFilters2(j) = FormatQuantity(RS1.Fields("Sqty").Value, CompanySetup.SubUnitDecimal)
+                                    ReportFilters2(j) = FormatQuantity(RS1.Fields("Sqty").Value, InventorySettings.SubUnitDecimal)
                                     If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
                                     Throw_Total_Footer(j) = FormatAmount(CDbl(Throw_Total_Footer(j)) + CDbl(RS1.Fields("Sqty").Value), 2)
                                     j = j + 1
                                 Else
-                                    ReportFilters2(j) = FormatQuantity(RS1.Fields("Sqty").Value * -1, CompanySetup.SubUnitDecimal)
+                                    ReportFilters2(j) = FormatQuantity(RS1.Fields("Sqty").Value * -1, InventorySettings.SubUnitDecimal)
                                     If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
                                     Throw_Total_Footer(j) = FormatAmount(CDbl(Throw_Total_Footer(j)) + CDbl(RS1.Fields("Sqty").Value * -1), 2)
                                     j = j + 1
@@ -383,12 +383,12 @@ Partial Public Class InvRepModule
                             Else
                                 If RS1.Fields("Mqty").Value > 0 Then
 
-                                    ReportFilters2(j) = FormatQuantity(RS1.Fields("Mqty").Value, CompanySetup.QtyDecimal)
+                                    ReportFilters2(j) = FormatQuantity(RS1.Fields("Mqty").Value, InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
                                     Throw_Total_Footer(j) = FormatAmount(CDbl(Throw_Total_Footer(j)) + CDbl(RS1.Fields("Mqty").Value), 2)
                                     j = j + 1
                                 Else
-                                    ReportFilters2(j) = FormatQuantity(RS1.Fields("Mqty").Value * -1, CompanySetup.QtyDecimal)
+                                    ReportFilters2(j) = FormatQuantity(RS1.Fields("Mqty").Value * -1, InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
                                     Throw_Total_Footer(j) = FormatAmount(CDbl(Throw_Total_Footer(j)) + CDbl(RS1.Fields("Mqty").Value * -1), 2)
                                     j = j + 1
@@ -415,12 +415,12 @@ Partial Public Class InvRepModule
                             Else
 
                                 If RS1.Fields("Aqty").Value > 0 Then
-                                    ReportFilters2(j) = FormatQuantity(RS1.Fields("Aqty").Value, CompanySetup.AltQtyDecimal)
+                                    ReportFilters2(j) = FormatQuantity(RS1.Fields("Aqty").Value, InventorySettings.AltQtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
                                     Throw_Total_Footer(j) = FormatAmount(CDbl(Throw_Total_Footer(j)) + CDbl(RS1.Fields("Aqty").Value), 2)
                                     j = j + 1
                                 Else
-                                    ReportFilters2(j) = FormatQuantity(RS1.Fields("Aqty").Value * -1, CompanySetup.AltQtyDecimal)
+                                    ReportFilters2(j) = FormatQuantity(RS1.Fields("Aqty").Value * -1, InventorySettings.AltQtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
                                     Throw_Total_Footer(j) = FormatAmount(CDbl(Throw_Total_Footer(j)) + CDbl(RS1.Fields("Aqty").Value * -1), 2)
                                     j = j + 1
@@ -445,12 +445,12 @@ Partial Public Class InvRepModule
                             Else
 
                                 If RS1.Fields("Sqty").Value > 0 Then
-                                    ReportFilters2(j) = FormatQuantity(RS1.Fields("Sqty").Value, CompanySetup.SubUnitDecimal)
+                                    ReportFilters2(j) = FormatQuantity(RS1.Fields("Sqty").Value, InventorySettings.SubUnitDecimal)
                                     If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
                                     Throw_Total_Footer(j) = FormatAmount(CDbl(Throw_Total_Footer(j)) + CDbl(RS1.Fields("Sqty").Value), 2)
                                     j = j + 1
                                 Else
-                                    ReportFilters2(j) = FormatQuantity(RS1.Fields("Sqty").Value * -1, CompanySetup.SubUnitDecimal)
+                                    ReportFilters2(j) = FormatQuantity(RS1.Fields("Sqty").Value * -1, InventorySettings.SubUnitDecimal)
                                     If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
                                     Throw_Total_Footer(j) = FormatAmount(CDbl(Throw_Total_Footer(j)) + CDbl(RS1.Fields("Sqty").Value * -1), 2)
                                     j = j + 1
@@ -506,13 +506,13 @@ Partial Public Class InvRepModule
                             sql &= " and dated <=" & FormatDateTimeSerial(CDate(ReportFilters(0)), 0, False) & " "
                             ' With one bin chosen, the grouping leaves a single mastercode2, so at
                             ' most one detail row appears.
-                            sql = sql & " and mastercode2 = " & MasterLookup.MasterName2Code(ReportFilters(6), 130, 0) & "  and mastercode1=" & RS1.Fields("mastercode1").Value & " and mastercode=" & RS1.Fields("mastercode").Value & " "
+                            sql = sql & " and mastercode2 = " & MasterData.MasterName2Code(ReportFilters(6), 130, 0) & "  and mastercode1=" & RS1.Fields("mastercode1").Value & " and mastercode=" & RS1.Fields("mastercode").Value & " "
                         End If
                         sql = sql & " group by mastercode,mastercode2"
                         sql = sql & " ) as v order by Iname"
                         Dim RS2 As ADODB.Recordset
                         RS2 = New ADODB.Recordset
-                        RS2 = QueryRunner.RunSqlQueryReturn(sql, 1)
+                        RS2 = QueryExecutor.RunSqlQueryReturn(sql, 1)
                         While (RS2.EOF = False)
                             ReportFilters2(0) = ""
                             ReportFilters2(1) = ""
@@ -546,10 +546,10 @@ Partial Public Class InvRepModule
                                         j = j + 1
                                     Else
                                         If RS2.Fields("IMqty").Value > 0 Then
-                                            ReportFilters2(j) = FormatQuantity(RS2.Fields("IMqty").Value, CompanySetup.QtyDecimal)
+                                            ReportFilters2(j) = FormatQuantity(RS2.Fields("IMqty").Value, InventorySettings.QtyDecimal)
                                             j = j + 1
                                         Else
-                                            ReportFilters2(j) = FormatQuantity(RS2.Fields("IMqty").Value * -1, CompanySetup.QtyDecimal)
+                                            ReportFilters2(j) = FormatQuantity(RS2.Fields("IMqty").Value * -1, InventorySettings.QtyDecimal)
                                             j = j + 1
                                         End If
                                     End If
@@ -573,10 +573,10 @@ Partial Public Class InvRepModule
                                         j = j + 1
                                     Else
                                         If RS2.Fields("IAqty").Value > 0 Then
-                                            ReportFilters2(j) = FormatQuantity(RS2.Fields("IAqty").Value, CompanySetup.AltQtyDecimal)
+                                            ReportFilters2(j) = FormatQuantity(RS2.Fields("IAqty").Value, InventorySettings.AltQtyDecimal)
                                             j = j + 1
                                         Else
-                                            ReportFilters2(j) = FormatQuantity(RS2.Fields("IAqty").Value * -1, CompanySetup.AltQtyDecimal)
+                                            ReportFilters2(j) = FormatQuantity(RS2.Fields("IAqty").Value * -1, InventorySettings.AltQtyDecimal)
                                             j = j + 1
                                         End If
                                     End If
@@ -597,10 +597,10 @@ Partial Public Class InvRepModule
                                         j = j + 1
                                     Else
                                         If RS2.Fields("ISqty").Value > 0 Then
-                                            ReportFilters2(j) = FormatQuantity(RS2.Fields("ISqty").Value, CompanySetup.SubUnitDecimal)
+                                            ReportFilters2(j) = FormatQuantity(RS2.Fields("ISqty").Value, InventorySettings.SubUnitDecimal)
                                             j = j + 1
                                         Else
-                                            ReportFilters2(j) = FormatQuantity(RS2.Fields("ISqty").Value * -1, CompanySetup.SubUnitDecimal)
+                                            ReportFilters2(j) = FormatQuantity(RS2.Fields("ISqty").Value * -1, InventorySettings.SubUnitDecimal)
                                             j = j + 1
                                         End If
                                     End If
@@ -655,12 +655,12 @@ Partial Public Class InvRepModule
                                     Else
                                         If RS1.Fields("Mqty").Value > 0 Then
 
-                                            ReportFilters2(j) = FormatQuantity(RS1.Fields("Mqty").Value, CompanySetup.QtyDecimal)
+                                            ReportFilters2(j) = FormatQuantity(RS1.Fields("Mqty").Value, InventorySettings.QtyDecimal)
                                             If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
                                             Throw_Total_Footer(j) = FormatAmount(CDbl(Throw_Total_Footer(j)) + CDbl(RS1.Fields("Mqty").Value), 2)
                                             j = j + 1
                                         Else
-                                            ReportFilters2(j) = FormatQuantity(RS1.Fields("Mqty").Value * -1, CompanySetup.QtyDecimal)
+                                            ReportFilters2(j) = FormatQuantity(RS1.Fields("Mqty").Value * -1, InventorySettings.QtyDecimal)
                                             If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
                                             Throw_Total_Footer(j) = FormatAmount(CDbl(Throw_Total_Footer(j)) + CDbl(RS1.Fields("Mqty").Value * -1), 2)
                                             j = j + 1
@@ -685,12 +685,12 @@ Partial Public Class InvRepModule
 
                                         If RS1.Fields("Aqty").Value > 0 Then
 
-                                            ReportFilters2(j) = FormatQuantity(RS1.Fields("Aqty").Value, CompanySetup.AltQtyDecimal)
+                                            ReportFilters2(j) = FormatQuantity(RS1.Fields("Aqty").Value, InventorySettings.AltQtyDecimal)
                                             If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
                                             Throw_Total_Footer(j) = FormatAmount(CDbl(Throw_Total_Footer(j)) + CDbl(RS1.Fields("Aqty").Value), 2)
                                             j = j + 1
                                         Else
-                                            ReportFilters2(j) = FormatQuantity(RS1.Fields("Aqty").Value * -1, CompanySetup.AltQtyDecimal)
+                                            ReportFilters2(j) = FormatQuantity(RS1.Fields("Aqty").Value * -1, InventorySettings.AltQtyDecimal)
                                             If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
                                             Throw_Total_Footer(j) = FormatAmount(CDbl(Throw_Total_Footer(j)) + CDbl(RS1.Fields("Aqty").Value * -1), 2)
                                             j = j + 1
@@ -717,12 +717,12 @@ Partial Public Class InvRepModule
                                     Else
 
                                         If RS1.Fields("Sqty").Value > 0 Then
-                                            ReportFilters2(j) = FormatQuantity(RS1.Fields("Sqty").Value, CompanySetup.SubUnitDecimal)
+                                            ReportFilters2(j) = FormatQuantity(RS1.Fields("Sqty").Value, InventorySettings.SubUnitDecimal)
                                             If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
                                             Throw_Total_Footer(j) = FormatAmount(CDbl(Throw_Total_Footer(j)) + CDbl(RS1.Fields("Sqty").Value), 2)
                                             j = j + 1
                                         Else
-                                            ReportFilters2(j) = FormatQuantity(RS1.Fields("Sqty").Value * -1, CompanySetup.SubUnitDecimal)
+                                            ReportFilters2(j) = FormatQuantity(RS1.Fields("Sqty").Value * -1, InventorySettings.SubUnitDecimal)
                                             If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
                                             Throw_Total_Footer(j) = FormatAmount(CDbl(Throw_Total_Footer(j)) + CDbl(RS1.Fields("Sqty").Value * -1), 2)
                                             j = j + 1
@@ -752,12 +752,12 @@ Partial Public Class InvRepModule
                                     Else
                                         If RS1.Fields("Mqty").Value > 0 Then
 
-                                            ReportFilters2(j) = FormatQuantity(RS1.Fields("Mqty").Value, CompanySetup.QtyDecimal)
+                                            ReportFilters2(j) = FormatQuantity(RS1.Fields("Mqty").Value, InventorySettings.QtyDecimal)
                                             If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
                                             Throw_Total_Footer(j) = FormatAmount(CDbl(Throw_Total_Footer(j)) + CDbl(RS1.Fields("Mqty").Value), 2)
                                             j = j + 1
                                         Else
-                                            ReportFilters2(j) = FormatQuantity(RS1.Fields("Mqty").Value * -1, CompanySetup.QtyDecimal)
+                                            ReportFilters2(j) = FormatQuantity(RS1.Fields("Mqty").Value * -1, InventorySettings.QtyDecimal)
                                             If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
                                             Throw_Total_Footer(j) = FormatAmount(CDbl(Throw_Total_Footer(j)) + CDbl(RS1.Fields("Mqty").Value * -1), 2)
                                             j = j + 1
@@ -784,12 +784,12 @@ Partial Public Class InvRepModule
                                     Else
 
                                         If RS1.Fields("Aqty").Value > 0 Then
-                                            ReportFilters2(j) = FormatQuantity(RS1.Fields("Aqty").Value, CompanySetup.AltQtyDecimal)
+                                            ReportFilters2(j) = FormatQuantity(RS1.Fields("Aqty").Value, InventorySettings.AltQtyDecimal)
                                             If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
                                             Throw_Total_Footer(j) = FormatAmount(CDbl(Throw_Total_Footer(j)) + CDbl(RS1.Fields("Aqty").Value), 2)
                                             j = j + 1
                                         Else
-                                            ReportFilters2(j) = FormatQuantity(RS1.Fields("Aqty").Value * -1, CompanySetup.AltQtyDecimal)
+                                            ReportFilters2(j) = FormatQuantity(RS1.Fields("Aqty").Value * -1, InventorySettings.AltQtyDecimal)
                                             If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
                                             Throw_Total_Footer(j) = FormatAmount(CDbl(Throw_Total_Footer(j)) + CDbl(RS1.Fields("Aqty").Value * -1), 2)
                                             j = j + 1
@@ -816,12 +816,12 @@ Partial Public Class InvRepModule
                                     Else
 
                                         If RS1.Fields("Sqty").Value > 0 Then
-                                            ReportFilters2(j) = FormatQuantity(RS1.Fields("Sqty").Value, CompanySetup.SubUnitDecimal)
+                                            ReportFilters2(j) = FormatQuantity(RS1.Fields("Sqty").Value, InventorySettings.SubUnitDecimal)
                                             If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
                                             Throw_Total_Footer(j) = FormatAmount(CDbl(Throw_Total_Footer(j)) + CDbl(RS1.Fields("Sqty").Value), 2)
                                             j = j + 1
                                         Else
-                                            ReportFilters2(j) = FormatQuantity(RS1.Fields("Sqty").Value * -1, CompanySetup.SubUnitDecimal)
+                                            ReportFilters2(j) = FormatQuantity(RS1.Fields("Sqty").Value * -1, InventorySettings.SubUnitDecimal)
                                             If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
                                             Throw_Total_Footer(j) = FormatAmount(CDbl(Throw_Total_Footer(j)) + CDbl(RS1.Fields("Sqty").Value * -1), 2)
                                             j = j + 1
@@ -869,13 +869,13 @@ Partial Public Class InvRepModule
                                 ElseIf ReportFilters(4) = "ONE" Then
                                     sql &= " from masterbinitem where   (vchcode in (select vchcode from tran2 where trantype = 1 and v65 <> 0 group by vchcode  ) or vchcode = 0 ) "
                                     sql &= " and dated <=" & FormatDateTimeSerial(CDate(ReportFilters(0)), 0, False) & " "
-                                    sql = sql & "and mastercode2 = " & MasterLookup.MasterName2Code(ReportFilters(6), 130, 0) & "  and mastercode1=" & RS1.Fields("mastercode1").Value & " and mastercode=" & RS1.Fields("mastercode").Value & " "
+                                    sql = sql & "and mastercode2 = " & MasterData.MasterName2Code(ReportFilters(6), 130, 0) & "  and mastercode1=" & RS1.Fields("mastercode1").Value & " and mastercode=" & RS1.Fields("mastercode").Value & " "
                                 End If
                                 sql = sql & " group by mastercode,mastercode2"
                                 sql = sql & " ) as v order by Iname"
                                 Dim RS2 As ADODB.Recordset
                                 RS2 = New ADODB.Recordset
-                                RS2 = QueryRunner.RunSqlQueryReturn(sql, 1)
+                                RS2 = QueryExecutor.RunSqlQueryReturn(sql, 1)
                                 While (RS2.EOF = False)
                                     ReportFilters2(0) = ""
                                     ReportFilters2(1) = ""
@@ -902,10 +902,10 @@ Partial Public Class InvRepModule
                                                 j = j + 1
                                             Else
                                                 If RS2.Fields("IMqty").Value > 0 Then
-                                                    ReportFilters2(j) = FormatQuantity(RS2.Fields("IMqty").Value, CompanySetup.QtyDecimal)
+                                                    ReportFilters2(j) = FormatQuantity(RS2.Fields("IMqty").Value, InventorySettings.QtyDecimal)
                                                     j = j + 1
                                                 Else
-                                                    ReportFilters2(j) = FormatQuantity(RS2.Fields("IMqty").Value * -1, CompanySetup.QtyDecimal)
+                                                    ReportFilters2(j) = FormatQuantity(RS2.Fields("IMqty").Value * -1, InventorySettings.QtyDecimal)
                                                     j = j + 1
                                                 End If
                                             End If
@@ -926,10 +926,10 @@ Partial Public Class InvRepModule
                                                 j = j + 1
                                             Else
                                                 If RS2.Fields("IAqty").Value > 0 Then
-                                                    ReportFilters2(j) = FormatQuantity(RS2.Fields("IAqty").Value, CompanySetup.AltQtyDecimal)
+                                                    ReportFilters2(j) = FormatQuantity(RS2.Fields("IAqty").Value, InventorySettings.AltQtyDecimal)
                                                     j = j + 1
                                                 Else
-                                                    ReportFilters2(j) = FormatQuantity(RS2.Fields("IAqty").Value * -1, CompanySetup.AltQtyDecimal)
+                                                    ReportFilters2(j) = FormatQuantity(RS2.Fields("IAqty").Value * -1, InventorySettings.AltQtyDecimal)
                                                     j = j + 1
                                                 End If
                                             End If
@@ -950,10 +950,10 @@ Partial Public Class InvRepModule
                                                 j = j + 1
                                             Else
                                                 If RS2.Fields("ISqty").Value > 0 Then
-                                                    ReportFilters2(j) = FormatQuantity(RS2.Fields("ISqty").Value, CompanySetup.SubUnitDecimal)
+                                                    ReportFilters2(j) = FormatQuantity(RS2.Fields("ISqty").Value, InventorySettings.SubUnitDecimal)
                                                     j = j + 1
                                                 Else
-                                                    ReportFilters2(j) = FormatQuantity(RS2.Fields("ISqty").Value * -1, CompanySetup.SubUnitDecimal)
+                                                    ReportFilters2(j) = FormatQuantity(RS2.Fields("ISqty").Value * -1, InventorySettings.SubUnitDecimal)
                                                     j = j + 1
                                                 End If
                                             End If

@@ -83,7 +83,7 @@ Partial Public Class InvRepModule
             Dim s As String
             ' With job-work transfer quantity enabled, vchtype 39 is left in the report. Otherwise
             ' it is excluded along with the rest of the list.
-            If InvSettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+            If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
                 s = " vchtype not in(12,13,26,27,30,31,32,2,9,36)"
             Else
                 s = " vchtype not in(12,13,26,27,30,31,32,39,2,9,36) "
@@ -181,21 +181,21 @@ Partial Public Class InvRepModule
                     ' Negative quantities are shown and totalled as their absolute value, so
                     ' returns and sales add up in the same direction.
                     If RES!qty.Value < 0 Then
-                        TempStr(cntr) = Get_Rounded_Qty(RES!qty.Value * -1, InvSettings.QtyDecimal)
+                        TempStr(cntr) = Get_Rounded_Qty(RES!qty.Value * -1, InventorySettings.QtyDecimal)
                         ' Each footer slot shares its index with its column, so slot 4 is Qty. A
                         ' blank slot is set to 0 first because CDbl cannot convert an empty
                         ' string.
                         If Len(Trim(Throw_Total_Footer(cntr))) = 0 Then
                             Throw_Total_Footer(cntr) = 0
                         End If
-                        Throw_Total_Footer(cntr) = Get_Rounded_Value_With_Refondment_check(CDbl(Throw_Total_Footer(cntr)) + CDbl(RES!qty.Value * -1), InvSettings.QtyDecimal)
+                        Throw_Total_Footer(cntr) = Get_Rounded_Value_With_Refondment_check(CDbl(Throw_Total_Footer(cntr)) + CDbl(RES!qty.Value * -1), InventorySettings.QtyDecimal)
                         cntr = cntr + 1
                     Else
-                        TempStr(cntr) = Get_Rounded_Qty(RES!qty.Value, InvSettings.QtyDecimal)
+                        TempStr(cntr) = Get_Rounded_Qty(RES!qty.Value, InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(cntr))) = 0 Then
                             Throw_Total_Footer(cntr) = 0
                         End If
-                        Throw_Total_Footer(cntr) = Get_Rounded_Value_With_Refondment_check(CDbl(Throw_Total_Footer(cntr)) + CDbl(RES!qty.Value), InvSettings.QtyDecimal)
+                        Throw_Total_Footer(cntr) = Get_Rounded_Value_With_Refondment_check(CDbl(Throw_Total_Footer(cntr)) + CDbl(RES!qty.Value), InventorySettings.QtyDecimal)
                         cntr = cntr + 1
                     End If
                     ' The discount scheme is the five discount fields joined with "+", for example
@@ -209,47 +209,47 @@ Partial Public Class InvRepModule
                         ' percentage. For example, a discount of 50 with price 100 and qty 5 gives
                         ' 50 / 500 * 100 = 10%. When qty is negative the product is negated, so
                         ' the percentage keeps the discount's sign.
-                        TempStr(cntr) = Get_Rounded_Value_With_Refondment_check(DiscountPercent(IDiscAmt, (RES!price.Value * RES!qty.Value) * -1), AccSettings.CurrencyDecimalPlace) & "%"
+                        TempStr(cntr) = Get_Rounded_Value_With_Refondment_check(DiscountPercent(IDiscAmt, (RES!price.Value * RES!qty.Value) * -1), DefaultInfoSettings.CurrencyDecimalPlace) & "%"
                         If Len(Trim(Throw_Total_Footer(cntr))) = 0 Then
                             Throw_Total_Footer(cntr) = 0
                         End If
 
-                        Throw_Total_Footer(cntr) = Get_Rounded_Value_With_Refondment_check(CDbl(Throw_Total_Footer(cntr)) + DiscountPercent(IDiscAmt, (RES!price.Value * RES!qty.Value) * -1), AccSettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(cntr) = Get_Rounded_Value_With_Refondment_check(CDbl(Throw_Total_Footer(cntr)) + DiscountPercent(IDiscAmt, (RES!price.Value * RES!qty.Value) * -1), DefaultInfoSettings.CurrencyDecimalPlace)
                         cntr = cntr + 1
                     Else
-                        TempStr(cntr) = Get_Rounded_Value_With_Refondment_check(DiscountPercent(IDiscAmt, RES!price.Value * RES!qty.Value), AccSettings.CurrencyDecimalPlace) & "%"
+                        TempStr(cntr) = Get_Rounded_Value_With_Refondment_check(DiscountPercent(IDiscAmt, RES!price.Value * RES!qty.Value), DefaultInfoSettings.CurrencyDecimalPlace) & "%"
                         If Len(Trim(Throw_Total_Footer(cntr))) = 0 Then
                             Throw_Total_Footer(cntr) = 0
                         End If
 
-                        Throw_Total_Footer(cntr) = Get_Rounded_Value_With_Refondment_check(CDbl(Throw_Total_Footer(cntr)) + DiscountPercent(IDiscAmt, RES!price.Value * RES!qty.Value), AccSettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(cntr) = Get_Rounded_Value_With_Refondment_check(CDbl(Throw_Total_Footer(cntr)) + DiscountPercent(IDiscAmt, RES!price.Value * RES!qty.Value), DefaultInfoSettings.CurrencyDecimalPlace)
                         cntr = cntr + 1
                     End If
 
                     If RES!qty.Value < 0 Then
                         ' The gross amount is price times qty for the grouped row, which is
                         ' sum(v2*v145), made positive when qty is negative.
-                        TempStr(cntr) = Get_Rounded_Value_With_Refondment_check((RES!price.Value * RES!qty.Value) * -1, AccSettings.CurrencyDecimalPlace)
+                        TempStr(cntr) = Get_Rounded_Value_With_Refondment_check((RES!price.Value * RES!qty.Value) * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(cntr))) = 0 Then
                             Throw_Total_Footer(cntr) = 0
                         End If
-                        Throw_Total_Footer(cntr) = Get_Rounded_Value_With_Refondment_check(CDbl(Throw_Total_Footer(cntr)) + CDbl((RES!price.Value * RES!qty.Value) * -1), AccSettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(cntr) = Get_Rounded_Value_With_Refondment_check(CDbl(Throw_Total_Footer(cntr)) + CDbl((RES!price.Value * RES!qty.Value) * -1), DefaultInfoSettings.CurrencyDecimalPlace)
                         cntr = cntr + 1
                     Else
-                        TempStr(cntr) = Get_Rounded_Value_With_Refondment_check((RES!price.Value * RES!qty.Value), AccSettings.CurrencyDecimalPlace)
+                        TempStr(cntr) = Get_Rounded_Value_With_Refondment_check((RES!price.Value * RES!qty.Value), DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(cntr))) = 0 Then
                             Throw_Total_Footer(cntr) = 0
                         End If
-                        Throw_Total_Footer(cntr) = Get_Rounded_Value_With_Refondment_check(CDbl(Throw_Total_Footer(cntr)) + CDbl(RES!price.Value * RES!qty.Value), AccSettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(cntr) = Get_Rounded_Value_With_Refondment_check(CDbl(Throw_Total_Footer(cntr)) + CDbl(RES!price.Value * RES!qty.Value), DefaultInfoSettings.CurrencyDecimalPlace)
                         cntr = cntr + 1
                     End If
 
 
-                    TempStr(cntr) = Get_Rounded_Value_With_Refondment_check(IDiscAmt, AccSettings.CurrencyDecimalPlace)
+                    TempStr(cntr) = Get_Rounded_Value_With_Refondment_check(IDiscAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(cntr))) = 0 Then
                         Throw_Total_Footer(cntr) = 0
                     End If
-                    Throw_Total_Footer(cntr) = Get_Rounded_Value_With_Refondment_check(CDbl(Throw_Total_Footer(cntr)) + CDbl(IDiscAmt), AccSettings.CurrencyDecimalPlace)
+                    Throw_Total_Footer(cntr) = Get_Rounded_Value_With_Refondment_check(CDbl(Throw_Total_Footer(cntr)) + CDbl(IDiscAmt), DefaultInfoSettings.CurrencyDecimalPlace)
                     cntr = cntr + 1
 
                 Else
@@ -264,18 +264,18 @@ Partial Public Class InvRepModule
                     cntr = 4
 
                     If RES!qty.Value < 0 Then
-                        TempStr(cntr) = Get_Rounded_Qty(RES!qty.Value * -1, InvSettings.QtyDecimal)
+                        TempStr(cntr) = Get_Rounded_Qty(RES!qty.Value * -1, InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(cntr))) = 0 Then
                             Throw_Total_Footer(cntr) = 0
                         End If
-                        Throw_Total_Footer(cntr) = Get_Rounded_Value_With_Refondment_check(CDbl(Throw_Total_Footer(cntr)) + CDbl(RES!qty.Value * -1), InvSettings.QtyDecimal)
+                        Throw_Total_Footer(cntr) = Get_Rounded_Value_With_Refondment_check(CDbl(Throw_Total_Footer(cntr)) + CDbl(RES!qty.Value * -1), InventorySettings.QtyDecimal)
                         cntr = cntr + 1
                     Else
-                        TempStr(cntr) = Get_Rounded_Qty(RES!qty.Value, InvSettings.QtyDecimal)
+                        TempStr(cntr) = Get_Rounded_Qty(RES!qty.Value, InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(cntr))) = 0 Then
                             Throw_Total_Footer(cntr) = 0
                         End If
-                        Throw_Total_Footer(cntr) = Get_Rounded_Value_With_Refondment_check(CDbl(Throw_Total_Footer(cntr)) + CDbl(RES!qty.Value), InvSettings.QtyDecimal)
+                        Throw_Total_Footer(cntr) = Get_Rounded_Value_With_Refondment_check(CDbl(Throw_Total_Footer(cntr)) + CDbl(RES!qty.Value), InventorySettings.QtyDecimal)
                         cntr = cntr + 1
                     End If
 
@@ -283,43 +283,43 @@ Partial Public Class InvRepModule
                     cntr = cntr + 1
 
                     If RES!qty.Value < 0 Then
-                        TempStr(cntr) = Get_Rounded_Value_With_Refondment_check(DiscountPercent(IDiscAmt, (RES!price.Value * RES!qty.Value) * -1), AccSettings.CurrencyDecimalPlace) & "%"
+                        TempStr(cntr) = Get_Rounded_Value_With_Refondment_check(DiscountPercent(IDiscAmt, (RES!price.Value * RES!qty.Value) * -1), DefaultInfoSettings.CurrencyDecimalPlace) & "%"
                         If Len(Trim(Throw_Total_Footer(cntr))) = 0 Then
                             Throw_Total_Footer(cntr) = 0
                         End If
-                        Throw_Total_Footer(cntr) = Get_Rounded_Value_With_Refondment_check(CDbl(Throw_Total_Footer(cntr)) + DiscountPercent(IDiscAmt, (RES!price.Value * RES!qty.Value) * -1), AccSettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(cntr) = Get_Rounded_Value_With_Refondment_check(CDbl(Throw_Total_Footer(cntr)) + DiscountPercent(IDiscAmt, (RES!price.Value * RES!qty.Value) * -1), DefaultInfoSettings.CurrencyDecimalPlace)
                         cntr = cntr + 1
                     Else
-                        TempStr(cntr) = Get_Rounded_Value_With_Refondment_check(DiscountPercent(IDiscAmt, RES!price.Value * RES!qty.Value), AccSettings.CurrencyDecimalPlace) & "%"
+                        TempStr(cntr) = Get_Rounded_Value_With_Refondment_check(DiscountPercent(IDiscAmt, RES!price.Value * RES!qty.Value), DefaultInfoSettings.CurrencyDecimalPlace) & "%"
                         If Len(Trim(Throw_Total_Footer(cntr))) = 0 Then
                             Throw_Total_Footer(cntr) = 0
                         End If
-                        Throw_Total_Footer(cntr) = Get_Rounded_Value_With_Refondment_check(CDbl(Throw_Total_Footer(cntr)) + DiscountPercent(IDiscAmt, RES!price.Value * RES!qty.Value), AccSettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(cntr) = Get_Rounded_Value_With_Refondment_check(CDbl(Throw_Total_Footer(cntr)) + DiscountPercent(IDiscAmt, RES!price.Value * RES!qty.Value), DefaultInfoSettings.CurrencyDecimalPlace)
                         cntr = cntr + 1
                     End If
 
                     If RES!qty.Value < 0 Then
-                        TempStr(cntr) = Get_Rounded_Value_With_Refondment_check((RES!price.Value * RES!qty.Value) * -1, AccSettings.CurrencyDecimalPlace)
+                        TempStr(cntr) = Get_Rounded_Value_With_Refondment_check((RES!price.Value * RES!qty.Value) * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(cntr))) = 0 Then
                             Throw_Total_Footer(cntr) = 0
                         End If
-                        Throw_Total_Footer(cntr) = Get_Rounded_Value_With_Refondment_check(CDbl(Throw_Total_Footer(cntr)) + CDbl((RES!price.Value * RES!qty.Value) * -1), AccSettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(cntr) = Get_Rounded_Value_With_Refondment_check(CDbl(Throw_Total_Footer(cntr)) + CDbl((RES!price.Value * RES!qty.Value) * -1), DefaultInfoSettings.CurrencyDecimalPlace)
                         cntr = cntr + 1
                     Else
-                        TempStr(cntr) = Get_Rounded_Value_With_Refondment_check((RES!price.Value * RES!qty.Value), AccSettings.CurrencyDecimalPlace)
+                        TempStr(cntr) = Get_Rounded_Value_With_Refondment_check((RES!price.Value * RES!qty.Value), DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(cntr))) = 0 Then
                             Throw_Total_Footer(cntr) = 0
                         End If
-                        Throw_Total_Footer(cntr) = Get_Rounded_Value_With_Refondment_check(CDbl(Throw_Total_Footer(cntr)) + CDbl(RES!price.Value * RES!qty.Value), AccSettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(cntr) = Get_Rounded_Value_With_Refondment_check(CDbl(Throw_Total_Footer(cntr)) + CDbl(RES!price.Value * RES!qty.Value), DefaultInfoSettings.CurrencyDecimalPlace)
                         cntr = cntr + 1
                     End If
 
 
-                    TempStr(cntr) = Get_Rounded_Value_With_Refondment_check(IDiscAmt, AccSettings.CurrencyDecimalPlace)
+                    TempStr(cntr) = Get_Rounded_Value_With_Refondment_check(IDiscAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(cntr))) = 0 Then
                         Throw_Total_Footer(cntr) = 0
                     End If
-                    Throw_Total_Footer(cntr) = Get_Rounded_Value_With_Refondment_check(CDbl(Throw_Total_Footer(cntr)) + CDbl(IDiscAmt), AccSettings.CurrencyDecimalPlace)
+                    Throw_Total_Footer(cntr) = Get_Rounded_Value_With_Refondment_check(CDbl(Throw_Total_Footer(cntr)) + CDbl(IDiscAmt), DefaultInfoSettings.CurrencyDecimalPlace)
                     cntr = cntr + 1
 
                 End If

@@ -45,11 +45,11 @@ Partial Public Class InvRepModule
             QRY += " (select " & ReportFilters(3) & " from master1 where code=tran2.v80) as party, "
             QRY += " (select " & ReportFilters(4) & " from master1 where code=tran2.mastercode1) as item ,v1,v11, "
             QRY += " (select name from master1 where code=tran2.v4) as unit "
-            QRY += " from tran2 where type<>4 and mastercode2=" & MasterSvc.MasterName2Code(CStr(ReportFilters(0)), 11, 0) & "  "
+            QRY += " from tran2 where type<>4 and mastercode2=" & MasterData.MasterName2Code(CStr(ReportFilters(0)), 11, 0) & "  "
             QRY += " and dated >= " & FormatDateForSql(CDate(ReportFilters(1)), 0, False) & " and  dated <= " & FormatDateForSql(CDate(ReportFilters(2)), 0, False) & "   "
             QRY += " order by dated,vchcode,vchno,srno "
             adors = New Recordset
-            adors = QueryExec.RunSqlQueryReturn(QRY, 1)
+            adors = QueryExecutor.RunSqlQueryReturn(QRY, 1)
             Call LoadFooterHedderText(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             Lbl_Header4.Text = "Material Center : " & ReportFilters(0)
             If AppGlobals.Comp_CompanyDateType = GNYMD Then
@@ -108,11 +108,11 @@ Partial Public Class InvRepModule
                 Dim rs1 As Double = If(adors.Fields("v1").Value = 0, 0.0#, adors.Fields("v11").Value / adors.Fields("v1").Value)
                 If ReportFilters(5) = "Y" Then
                     If rs1 < 0.0# Then
-                        Tags(9) = RoundValue(rs1 * -1, InvSettings.ItemPriceDecimal)
+                        Tags(9) = RoundValue(rs1 * -1, InventorySettings.ItemPriceDecimal)
                         If Len(Trim(Throw_Total_Footer(9))) = 0 Then Throw_Total_Footer(9) = 0
                         Throw_Total_Footer(9) = RoundValue(Throw_Total_Footer(9) + (rs1 * -1), 2)
                     Else
-                        Tags(9) = RoundValue(rs1, InvSettings.ItemPriceDecimal)
+                        Tags(9) = RoundValue(rs1, InventorySettings.ItemPriceDecimal)
                         If Len(Trim(Throw_Total_Footer(9))) = 0 Then Throw_Total_Footer(9) = 0
                         Throw_Total_Footer(9) = RoundValue(Throw_Total_Footer(9) + rs1, 2)
                     End If

@@ -93,15 +93,15 @@ Partial Public Class InvRepModule
         Dim dss As ADODB.Recordset
         qry = "Select v10 from config where mastercode=1"
         dss = New ADODB.Recordset
-        dss = ExeQuery.RunSqlQueryReturn(qry, 1)
+        dss = QueryExecutor.RunSqlQueryReturn(qry, 1)
         If dss.RecordCount > 0 Then
             parentGroup = dss("v10").Value
         End If
 
         stockvaluemethod = 0
-        stockvaluemethod = udtDefault.StkValueMethod
+        stockvaluemethod = InventorySettings.StkValueMethod
 
-        If udtDefault.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+        If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
             stockblockstatusstr = "vchtype not in(12,13,26,27,30,31,32,36)"
         Else
             stockblockstatusstr = "vchtype not in(12,13,26,27,30,31,32,39,36)"
@@ -561,7 +561,7 @@ Partial Public Class InvRepModule
         End If
 
 
-        dsList = ExeQuery.RunSqlQueryReturn(SQLQuery, 1)
+        dsList = QueryExecutor.RunSqlQueryReturn(SQLQuery, 1)
 
         Dim prvmastercode As Long = 999999999999999999
         rowentertitle = 1
@@ -680,27 +680,27 @@ Partial Public Class InvRepModule
 
                             If Not IsDBNull(dsList("qtyin" & i).Value) Then
 
-                                resultArray(looper) = QtyDP(dsList("qtyin" & i).Value, udtDefault.QtyDecimal)
+                                resultArray(looper) = QtyDP(dsList("qtyin" & i).Value, InventorySettings.QtyDecimal)
 
                                 If Len(Trim(Throw_Total_Footer(looper))) = 0 Then Throw_Total_Footer(looper) = 0
-                                Throw_Total_Footer(looper) = CurrencyDP(CDbl(Throw_Total_Footer(looper)) + CDbl(resultArray(looper)), udtDefault.QtyDecimal)
+                                Throw_Total_Footer(looper) = CurrencyDP(CDbl(Throw_Total_Footer(looper)) + CDbl(resultArray(looper)), InventorySettings.QtyDecimal)
                                 looper = looper + 1
 
                                 qtyin = qtyin + dsList("qtyin" & i).Value
                             Else
-                                resultArray(looper) = CurrencyDP(0, udtDefault.QtyDecimal)
+                                resultArray(looper) = CurrencyDP(0, InventorySettings.QtyDecimal)
                                 looper = looper + 1
                                 qtyin = qtyin + 0
                             End If
 
                             If Not IsDBNull(dsList("qtyout" & i).Value) Then
-                                resultArray(looper) = QtyDP(dsList("qtyout" & i).Value, udtDefault.QtyDecimal)
+                                resultArray(looper) = QtyDP(dsList("qtyout" & i).Value, InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(looper))) = 0 Then Throw_Total_Footer(looper) = 0
-                                Throw_Total_Footer(looper) = CurrencyDP(CDbl(Throw_Total_Footer(looper)) + CDbl(resultArray(looper)), udtDefault.QtyDecimal)
+                                Throw_Total_Footer(looper) = CurrencyDP(CDbl(Throw_Total_Footer(looper)) + CDbl(resultArray(looper)), InventorySettings.QtyDecimal)
                                 looper = looper + 1
                                 qtyout = qtyout + dsList("qtyout" & i).Value
                             Else
-                                resultArray(looper) = CurrencyDP(0, udtDefault.QtyDecimal)
+                                resultArray(looper) = CurrencyDP(0, InventorySettings.QtyDecimal)
                                 looper = looper + 1
                                 qtyout = qtyout + 0
                             End If
@@ -710,21 +710,21 @@ Partial Public Class InvRepModule
                         Next
                         If dsList("a").Value = "4" Then
 
-                            resultArray(looper) = CurrencyDP(Bal_ItemQtyFD(FilterFromDateGet(ReportFilters(6)), FilterToDateGet(ReportFilters(7)), stockvaluemethod, ReportFilters, dsList("mastercode1").Value), udtDefault.QtyDecimal)
+                            resultArray(looper) = CurrencyDP(Bal_ItemQtyFD(FilterFromDateGet(ReportFilters(6)), FilterToDateGet(ReportFilters(7)), stockvaluemethod, ReportFilters, dsList("mastercode1").Value), InventorySettings.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(looper))) = 0 Then Throw_Total_Footer(looper) = 0
-                            Throw_Total_Footer(looper) = CurrencyDP(CDbl(Throw_Total_Footer(looper)) + CDbl(resultArray(looper)), udtDefault.QtyDecimal)
+                            Throw_Total_Footer(looper) = CurrencyDP(CDbl(Throw_Total_Footer(looper)) + CDbl(resultArray(looper)), InventorySettings.QtyDecimal)
                             looper = looper + 1
 
                         Else
                             If op_stk + qtyin - qtyout > 0 Then
-                                resultArray(looper) = CurrencyDP(op_stk + qtyin - qtyout, udtDefault.QtyDecimal)
+                                resultArray(looper) = CurrencyDP(op_stk + qtyin - qtyout, InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(looper))) = 0 Then Throw_Total_Footer(looper) = 0
-                                Throw_Total_Footer(looper) = CurrencyDP(CDbl(Throw_Total_Footer(looper)) + CDbl(resultArray(looper)), udtDefault.QtyDecimal)
+                                Throw_Total_Footer(looper) = CurrencyDP(CDbl(Throw_Total_Footer(looper)) + CDbl(resultArray(looper)), InventorySettings.QtyDecimal)
                                 looper = looper + 1
                             Else
-                                resultArray(looper) = CurrencyDP((op_stk + qtyin - qtyout) * -1, udtDefault.QtyDecimal)
+                                resultArray(looper) = CurrencyDP((op_stk + qtyin - qtyout) * -1, InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(looper))) = 0 Then Throw_Total_Footer(looper) = 0
-                                Throw_Total_Footer(looper) = CurrencyDP(CDbl(Throw_Total_Footer(looper)) + CDbl(resultArray(looper)), udtDefault.QtyDecimal)
+                                Throw_Total_Footer(looper) = CurrencyDP(CDbl(Throw_Total_Footer(looper)) + CDbl(resultArray(looper)), InventorySettings.QtyDecimal)
                                 looper = looper + 1
                             End If
 
@@ -759,11 +759,11 @@ Partial Public Class InvRepModule
                         End If
 
                         If Not IsDBNull(dsList("openingstock").Value) Then
-                            resultArray(3) = CurrencyDP(dsList("openingstock").Value, udtDefault.QtyDecimal)
+                            resultArray(3) = CurrencyDP(dsList("openingstock").Value, InventorySettings.QtyDecimal)
 
                             op_stk = op_stk + dsList("openingstock").Value
                         Else
-                            resultArray(3) = CurrencyDP(0, udtDefault.QtyDecimal)
+                            resultArray(3) = CurrencyDP(0, InventorySettings.QtyDecimal)
                             op_stk = op_stk + 0
                         End If
 
@@ -773,27 +773,27 @@ Partial Public Class InvRepModule
 
                             If Not IsDBNull(dsList("qtyin" & i).Value) Then
 
-                                resultArray(looper) = QtyDP(dsList("qtyin" & i).Value, udtDefault.QtyDecimal)
+                                resultArray(looper) = QtyDP(dsList("qtyin" & i).Value, InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(looper))) = 0 Then Throw_Total_Footer(looper) = 0
-                                Throw_Total_Footer(looper) = CurrencyDP(CDbl(Throw_Total_Footer(looper)) + CDbl(resultArray(looper)), udtDefault.QtyDecimal)
+                                Throw_Total_Footer(looper) = CurrencyDP(CDbl(Throw_Total_Footer(looper)) + CDbl(resultArray(looper)), InventorySettings.QtyDecimal)
                                 looper = looper + 1
 
                                 qtyin = qtyin + dsList("qtyin" & i).Value
                             Else
-                                resultArray(looper) = CurrencyDP(0, udtDefault.QtyDecimal)
+                                resultArray(looper) = CurrencyDP(0, InventorySettings.QtyDecimal)
                                 looper = looper + 1
                                 qtyin = qtyin + 0
                             End If
 
                             If Not IsDBNull(dsList("qtyout" & i).Value) Then
-                                resultArray(looper) = QtyDP(dsList("qtyout" & i).Value, udtDefault.QtyDecimal)
+                                resultArray(looper) = QtyDP(dsList("qtyout" & i).Value, InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(looper))) = 0 Then Throw_Total_Footer(looper) = 0
-                                Throw_Total_Footer(looper) = CurrencyDP(CDbl(Throw_Total_Footer(looper)) + CDbl(resultArray(looper)), udtDefault.QtyDecimal)
+                                Throw_Total_Footer(looper) = CurrencyDP(CDbl(Throw_Total_Footer(looper)) + CDbl(resultArray(looper)), InventorySettings.QtyDecimal)
                                 looper = looper + 1
 
                                 qtyout = qtyout + dsList("qtyout" & i).Value
                             Else
-                                resultArray(looper) = CurrencyDP(0, udtDefault.QtyDecimal)
+                                resultArray(looper) = CurrencyDP(0, InventorySettings.QtyDecimal)
                                 looper = looper + 1
                                 qtyout = qtyout + 0
                             End If
@@ -801,20 +801,20 @@ Partial Public Class InvRepModule
                         Next
 
                         If dsList("a").Value = "2" Then
-                            resultArray(looper) = CurrencyDP(Bal_ItemQtyFD(FilterFromDateGet(ReportFilters(6)), FilterToDateGet(ReportFilters(7)), stockvaluemethod, ReportFilters, dsList("mastercode1").Value), udtDefault.QtyDecimal)
+                            resultArray(looper) = CurrencyDP(Bal_ItemQtyFD(FilterFromDateGet(ReportFilters(6)), FilterToDateGet(ReportFilters(7)), stockvaluemethod, ReportFilters, dsList("mastercode1").Value), InventorySettings.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(looper))) = 0 Then Throw_Total_Footer(looper) = 0
-                            Throw_Total_Footer(looper) = CurrencyDP(CDbl(Throw_Total_Footer(looper)) + CDbl(resultArray(looper)), udtDefault.QtyDecimal)
+                            Throw_Total_Footer(looper) = CurrencyDP(CDbl(Throw_Total_Footer(looper)) + CDbl(resultArray(looper)), InventorySettings.QtyDecimal)
                             looper = looper + 1
                         Else
                             If op_stk + qtyin - qtyout > 0 Then
-                                resultArray(looper) = CurrencyDP(op_stk + qtyin - qtyout, udtDefault.QtyDecimal)
+                                resultArray(looper) = CurrencyDP(op_stk + qtyin - qtyout, InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(looper))) = 0 Then Throw_Total_Footer(looper) = 0
-                                Throw_Total_Footer(looper) = CurrencyDP(CDbl(Throw_Total_Footer(looper)) + CDbl(resultArray(looper)), udtDefault.QtyDecimal)
+                                Throw_Total_Footer(looper) = CurrencyDP(CDbl(Throw_Total_Footer(looper)) + CDbl(resultArray(looper)), InventorySettings.QtyDecimal)
                                 looper = looper + 1
                             Else
-                                resultArray(looper) = CurrencyDP((op_stk + qtyin - qtyout) * -1, udtDefault.QtyDecimal)
+                                resultArray(looper) = CurrencyDP((op_stk + qtyin - qtyout) * -1, InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(looper))) = 0 Then Throw_Total_Footer(looper) = 0
-                                Throw_Total_Footer(looper) = CurrencyDP(CDbl(Throw_Total_Footer(looper)) + CDbl(resultArray(looper)), udtDefault.QtyDecimal)
+                                Throw_Total_Footer(looper) = CurrencyDP(CDbl(Throw_Total_Footer(looper)) + CDbl(resultArray(looper)), InventorySettings.QtyDecimal)
                                 looper = looper + 1
                             End If
 
@@ -842,13 +842,13 @@ Partial Public Class InvRepModule
                         End If
 
                         If Not IsDBNull(dsList("openingstock").Value) Then
-                            resultArray(3) = CurrencyDP(dsList("openingstock").Value, udtDefault.QtyDecimal)
+                            resultArray(3) = CurrencyDP(dsList("openingstock").Value, InventorySettings.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                            Throw_Total_Footer(3) = CurrencyDP(CDbl(Throw_Total_Footer(3)) + CDbl(resultArray(3)), udtDefault.QtyDecimal)
+                            Throw_Total_Footer(3) = CurrencyDP(CDbl(Throw_Total_Footer(3)) + CDbl(resultArray(3)), InventorySettings.QtyDecimal)
 
                             op_stk = op_stk + dsList("openingstock").Value
                         Else
-                            resultArray(3) = CurrencyDP(0, udtDefault.QtyDecimal)
+                            resultArray(3) = CurrencyDP(0, InventorySettings.QtyDecimal)
                             op_stk = op_stk + 0
                         End If
                         looper = 4
@@ -857,48 +857,48 @@ Partial Public Class InvRepModule
 
                             If Not IsDBNull(dsList("qtyin" & i).Value) Then
 
-                                resultArray(looper) = QtyDP(dsList("qtyin" & i).Value, udtDefault.QtyDecimal)
+                                resultArray(looper) = QtyDP(dsList("qtyin" & i).Value, InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(looper))) = 0 Then Throw_Total_Footer(looper) = 0
-                                Throw_Total_Footer(looper) = CurrencyDP(CDbl(Throw_Total_Footer(looper)) + CDbl(resultArray(looper)), udtDefault.QtyDecimal)
+                                Throw_Total_Footer(looper) = CurrencyDP(CDbl(Throw_Total_Footer(looper)) + CDbl(resultArray(looper)), InventorySettings.QtyDecimal)
                                 looper = looper + 1
 
                                 qtyin = qtyin + dsList("qtyin" & i).Value
                             Else
-                                resultArray(looper) = CurrencyDP(0, udtDefault.QtyDecimal)
+                                resultArray(looper) = CurrencyDP(0, InventorySettings.QtyDecimal)
                                 looper = looper + 1
                                 qtyin = qtyin + 0
                             End If
 
                             If Not IsDBNull(dsList("qtyout" & i).Value) Then
-                                resultArray(looper) = QtyDP(dsList("qtyout" & i).Value, udtDefault.QtyDecimal)
+                                resultArray(looper) = QtyDP(dsList("qtyout" & i).Value, InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(looper))) = 0 Then Throw_Total_Footer(looper) = 0
-                                Throw_Total_Footer(looper) = CurrencyDP(CDbl(Throw_Total_Footer(looper)) + CDbl(resultArray(looper)), udtDefault.QtyDecimal)
+                                Throw_Total_Footer(looper) = CurrencyDP(CDbl(Throw_Total_Footer(looper)) + CDbl(resultArray(looper)), InventorySettings.QtyDecimal)
                                 looper = looper + 1
                                 qtyout = qtyout + dsList("qtyout" & i).Value
                             Else
-                                resultArray(looper) = CurrencyDP(0, udtDefault.QtyDecimal)
+                                resultArray(looper) = CurrencyDP(0, InventorySettings.QtyDecimal)
                                 looper = looper + 1
                                 qtyout = qtyout + 0
                             End If
 
                         Next
                         If dsList("a").Value = "4" Then
-                            resultArray(looper) = CurrencyDP(Bal_ItemQtyFD(FilterFromDateGet(ReportFilters(6)), FilterToDateGet(ReportFilters(7)), stockvaluemethod, ReportFilters, dsList("mastercode1").Value), udtDefault.QtyDecimal)
+                            resultArray(looper) = CurrencyDP(Bal_ItemQtyFD(FilterFromDateGet(ReportFilters(6)), FilterToDateGet(ReportFilters(7)), stockvaluemethod, ReportFilters, dsList("mastercode1").Value), InventorySettings.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(looper))) = 0 Then Throw_Total_Footer(looper) = 0
-                            Throw_Total_Footer(looper) = CurrencyDP(CDbl(Throw_Total_Footer(looper)) + CDbl(resultArray(looper)), udtDefault.QtyDecimal)
+                            Throw_Total_Footer(looper) = CurrencyDP(CDbl(Throw_Total_Footer(looper)) + CDbl(resultArray(looper)), InventorySettings.QtyDecimal)
                             looper = looper + 1
                         Else
                             If op_stk + qtyin - qtyout > 0 Then
-                                resultArray(looper) = CurrencyDP(op_stk + qtyin - qtyout, udtDefault.QtyDecimal)
+                                resultArray(looper) = CurrencyDP(op_stk + qtyin - qtyout, InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(looper))) = 0 Then Throw_Total_Footer(looper) = 0
-                                Throw_Total_Footer(looper) = CurrencyDP(CDbl(Throw_Total_Footer(looper)) + CDbl(resultArray(looper)), udtDefault.QtyDecimal)
+                                Throw_Total_Footer(looper) = CurrencyDP(CDbl(Throw_Total_Footer(looper)) + CDbl(resultArray(looper)), InventorySettings.QtyDecimal)
 
                                 looper = looper + 1
                             Else
-                                resultArray(looper) = CurrencyDP((op_stk + qtyin - qtyout) * -1, udtDefault.QtyDecimal)
+                                resultArray(looper) = CurrencyDP((op_stk + qtyin - qtyout) * -1, InventorySettings.QtyDecimal)
 
                                 If Len(Trim(Throw_Total_Footer(looper))) = 0 Then Throw_Total_Footer(looper) = 0
-                                Throw_Total_Footer(looper) = CurrencyDP(CDbl(Throw_Total_Footer(looper)) + CDbl(resultArray(looper)), udtDefault.QtyDecimal)
+                                Throw_Total_Footer(looper) = CurrencyDP(CDbl(Throw_Total_Footer(looper)) + CDbl(resultArray(looper)), InventorySettings.QtyDecimal)
                                 looper = looper + 1
                             End If
 
@@ -932,14 +932,14 @@ Partial Public Class InvRepModule
                         End If
 
                         If Not IsDBNull(dsList("openingstock").Value) Then
-                            resultArray(3) = CurrencyDP(dsList("openingstock").Value, udtDefault.QtyDecimal)
+                            resultArray(3) = CurrencyDP(dsList("openingstock").Value, InventorySettings.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                            Throw_Total_Footer(3) = CurrencyDP(CDbl(Throw_Total_Footer(3)) + CDbl(resultArray(3)), udtDefault.QtyDecimal)
+                            Throw_Total_Footer(3) = CurrencyDP(CDbl(Throw_Total_Footer(3)) + CDbl(resultArray(3)), InventorySettings.QtyDecimal)
 
 
                             op_stk = op_stk + dsList("openingstock").Value
                         Else
-                            resultArray(3) = CurrencyDP(0, udtDefault.QtyDecimal)
+                            resultArray(3) = CurrencyDP(0, InventorySettings.QtyDecimal)
                             op_stk = op_stk + 0
                         End If
 
@@ -949,26 +949,26 @@ Partial Public Class InvRepModule
 
                             If Not IsDBNull(dsList("qtyin" & i).Value) Then
 
-                                resultArray(looper) = QtyDP(dsList("qtyin" & i).Value, udtDefault.QtyDecimal)
+                                resultArray(looper) = QtyDP(dsList("qtyin" & i).Value, InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(looper))) = 0 Then Throw_Total_Footer(looper) = 0
-                                Throw_Total_Footer(looper) = CurrencyDP(CDbl(Throw_Total_Footer(looper)) + CDbl(resultArray(looper)), udtDefault.QtyDecimal)
+                                Throw_Total_Footer(looper) = CurrencyDP(CDbl(Throw_Total_Footer(looper)) + CDbl(resultArray(looper)), InventorySettings.QtyDecimal)
                                 looper = looper + 1
 
                                 qtyin = qtyin + dsList("qtyin" & i).Value
                             Else
-                                resultArray(looper) = CurrencyDP(0, udtDefault.QtyDecimal)
+                                resultArray(looper) = CurrencyDP(0, InventorySettings.QtyDecimal)
                                 looper = looper + 1
                                 qtyin = qtyin + 0
                             End If
 
                             If Not IsDBNull(dsList("qtyout" & i).Value) Then
-                                resultArray(looper) = QtyDP(dsList("qtyout" & i).Value, udtDefault.QtyDecimal)
+                                resultArray(looper) = QtyDP(dsList("qtyout" & i).Value, InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(looper))) = 0 Then Throw_Total_Footer(looper) = 0
-                                Throw_Total_Footer(looper) = CurrencyDP(CDbl(Throw_Total_Footer(looper)) + CDbl(resultArray(looper)), udtDefault.QtyDecimal)
+                                Throw_Total_Footer(looper) = CurrencyDP(CDbl(Throw_Total_Footer(looper)) + CDbl(resultArray(looper)), InventorySettings.QtyDecimal)
                                 looper = looper + 1
                                 qtyout = qtyout + dsList("qtyout" & i).Value
                             Else
-                                resultArray(looper) = CurrencyDP(0, udtDefault.QtyDecimal)
+                                resultArray(looper) = CurrencyDP(0, InventorySettings.QtyDecimal)
                                 looper = looper + 1
                                 qtyout = qtyout + 0
                             End If
@@ -976,20 +976,20 @@ Partial Public Class InvRepModule
 
                         Next
                         If dsList("a").Value = "2" Then
-                            resultArray(looper) = CurrencyDP(Bal_ItemQtyFD(FilterFromDateGet(ReportFilters(6)), FilterToDateGet(ReportFilters(7)), stockvaluemethod, ReportFilters, dsList("mastercode1").Value), udtDefault.QtyDecimal)
+                            resultArray(looper) = CurrencyDP(Bal_ItemQtyFD(FilterFromDateGet(ReportFilters(6)), FilterToDateGet(ReportFilters(7)), stockvaluemethod, ReportFilters, dsList("mastercode1").Value), InventorySettings.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(looper))) = 0 Then Throw_Total_Footer(looper) = 0
-                            Throw_Total_Footer(looper) = CurrencyDP(CDbl(Throw_Total_Footer(looper)) + CDbl(resultArray(looper)), udtDefault.QtyDecimal)
+                            Throw_Total_Footer(looper) = CurrencyDP(CDbl(Throw_Total_Footer(looper)) + CDbl(resultArray(looper)), InventorySettings.QtyDecimal)
                             looper = looper + 1
                         Else
                             If op_stk + qtyin - qtyout > 0 Then
-                                resultArray(looper) = CurrencyDP(op_stk + qtyin - qtyout, udtDefault.QtyDecimal)
+                                resultArray(looper) = CurrencyDP(op_stk + qtyin - qtyout, InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(looper))) = 0 Then Throw_Total_Footer(looper) = 0
-                                Throw_Total_Footer(looper) = CurrencyDP(CDbl(Throw_Total_Footer(looper)) + CDbl(resultArray(looper)), udtDefault.QtyDecimal)
+                                Throw_Total_Footer(looper) = CurrencyDP(CDbl(Throw_Total_Footer(looper)) + CDbl(resultArray(looper)), InventorySettings.QtyDecimal)
                                 looper = looper + 1
                             Else
-                                resultArray(looper) = CurrencyDP((op_stk + qtyin - qtyout) * -1, udtDefault.QtyDecimal)
+                                resultArray(looper) = CurrencyDP((op_stk + qtyin - qtyout) * -1, InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(looper))) = 0 Then Throw_Total_Footer(looper) = 0
-                                Throw_Total_Footer(looper) = CurrencyDP(CDbl(Throw_Total_Footer(looper)) + CDbl(resultArray(looper)), udtDefault.QtyDecimal)
+                                Throw_Total_Footer(looper) = CurrencyDP(CDbl(Throw_Total_Footer(looper)) + CDbl(resultArray(looper)), InventorySettings.QtyDecimal)
                                 looper = looper + 1
                             End If
                         End If

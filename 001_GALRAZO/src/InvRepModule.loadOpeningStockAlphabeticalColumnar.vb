@@ -35,7 +35,7 @@ Partial Public Class InvRepModule
             Dim FieldTempCount As Integer = 0
             Dim i As Integer = 0
             Dim VouFilter As String
-            If InvConfig.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+            If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
 
                 VouFilter = "vchtype not in(12,13,26,27,30,31,32,36)"
 
@@ -297,16 +297,16 @@ Partial Public Class InvRepModule
                                     If ReportFilters(6) = "Main" Then
 
                                         If rsData.Fields.Item("mqty").Value > 0 Then
-                                            no(I1) = DisplayDigitType(rsData.Fields.Item("mqty").Value, InvConfig.QtyDecimal)
+                                            no(I1) = DisplayDigitType(rsData.Fields.Item("mqty").Value, InventorySettings.QtyDecimal)
                                         Else
-                                            no(I1) = DisplayDigitType(rsData.Fields.Item("mqty").Value * -1, InvConfig.QtyDecimal)
+                                            no(I1) = DisplayDigitType(rsData.Fields.Item("mqty").Value * -1, InventorySettings.QtyDecimal)
                                         End If
 
                                         'For Total Stock In Qty
                                         If tmpmastcode1 <> rsData.Fields.Item("mastercode1").Value Then
                                             MainTotalQty = 0
                                         Else
-                                            MainTotalQty = MainTotalQty + DisplayDigitType(rsData.Fields.Item("mqty").Value, InvConfig.QtyDecimal)
+                                            MainTotalQty = MainTotalQty + DisplayDigitType(rsData.Fields.Item("mqty").Value, InventorySettings.QtyDecimal)
                                         End If
                                         'End- Total Stock In Qty
 
@@ -324,16 +324,16 @@ Partial Public Class InvRepModule
 
 
                                         If rsData.Fields.Item("aty1").Value > 0 Then
-                                            no(I1) = DisplayDigitType(rsData.Fields.Item("aty1").Value, InvConfig.AltQtyDecimal)
+                                            no(I1) = DisplayDigitType(rsData.Fields.Item("aty1").Value, InventorySettings.AltQtyDecimal)
                                         Else
-                                            no(I1) = DisplayDigitType(rsData.Fields.Item("aty1").Value * -1, InvConfig.AltQtyDecimal)
+                                            no(I1) = DisplayDigitType(rsData.Fields.Item("aty1").Value * -1, InventorySettings.AltQtyDecimal)
                                         End If
 
                                         'For Total Stock In AQty
                                         If tmpmastcode1 <> rsData.Fields.Item("mastercode1").Value Then
                                             AltTotalQty = 0
                                         Else
-                                            AltTotalQty = AltTotalQty + DisplayDigitType(rsData.Fields.Item("aty1").Value, InvConfig.AltQtyDecimal)
+                                            AltTotalQty = AltTotalQty + DisplayDigitType(rsData.Fields.Item("aty1").Value, InventorySettings.AltQtyDecimal)
                                         End If
                                         'End- Total Stock In AQty
 
@@ -351,16 +351,16 @@ Partial Public Class InvRepModule
                                     ElseIf ReportFilters(6) = "Sub" Then
 
                                         If rsData.Fields.Item("sqty1").Value > 0 Then
-                                            no(I1) = DisplayDigitType(rsData.Fields.Item("sqty1").Value, InvConfig.SubUnitDecimal)
+                                            no(I1) = DisplayDigitType(rsData.Fields.Item("sqty1").Value, InventorySettings.SubUnitDecimal)
                                         Else
-                                            no(I1) = DisplayDigitType(rsData.Fields.Item("sqty1").Value * -1, InvConfig.SubUnitDecimal)
+                                            no(I1) = DisplayDigitType(rsData.Fields.Item("sqty1").Value * -1, InventorySettings.SubUnitDecimal)
                                         End If
 
                                         'For Total Stock In SQty
                                         If tmpmastcode1 <> rsData.Fields.Item("mastercode1").Value Then
                                             SubTotalQty = 0
                                         Else
-                                            SubTotalQty = SubTotalQty + DisplayDigitType(rsData.Fields.Item("sqty1").Value, InvConfig.SubUnitDecimal)
+                                            SubTotalQty = SubTotalQty + DisplayDigitType(rsData.Fields.Item("sqty1").Value, InventorySettings.SubUnitDecimal)
                                         End If
                                         'End- Total Stock In SQty
 
@@ -384,16 +384,16 @@ Partial Public Class InvRepModule
                                     If ReportFilters(6) = "Main" Then
 
                                         If rsData.Fields.Item("mqty").Value > 0 Then
-                                            no(I1) = DisplayDigitType(rsData.Fields.Item("mqty").Value, InvConfig.QtyDecimal)
+                                            no(I1) = DisplayDigitType(rsData.Fields.Item("mqty").Value, InventorySettings.QtyDecimal)
                                         Else
-                                            no(I1) = DisplayDigitType(rsData.Fields.Item("mqty").Value * -1, InvConfig.QtyDecimal)
+                                            no(I1) = DisplayDigitType(rsData.Fields.Item("mqty").Value * -1, InventorySettings.QtyDecimal)
                                         End If
 
                                         'For Total Stock In Qty
                                         If tmpmastcode1 <> rsData.Fields.Item("mastercode1").Value Then
                                             MainTotalQty = 0
                                         Else
-                                            MainTotalQty = MainTotalQty + DisplayDigitType(rsData.Fields.Item("mqty").Value, InvConfig.QtyDecimal)
+                                            MainTotalQty = MainTotalQty + DisplayDigitType(rsData.Fields.Item("mqty").Value, InventorySettings.QtyDecimal)
                                         End If
                                         'End- Total Stock In Qty
 
@@ -402,32 +402,32 @@ Partial Public Class InvRepModule
 
 
                                         If rsData.Fields.Item("aty1").Value > 0 Then
-                                            no(I1) = DisplayDigitType(rsData.Fields.Item("aty1").Value, InvConfig.AltQtyDecimal)
+                                            no(I1) = DisplayDigitType(rsData.Fields.Item("aty1").Value, InventorySettings.AltQtyDecimal)
                                         Else
-                                            no(I1) = DisplayDigitType(rsData.Fields.Item("aty1").Value * -1, InvConfig.AltQtyDecimal)
+                                            no(I1) = DisplayDigitType(rsData.Fields.Item("aty1").Value * -1, InventorySettings.AltQtyDecimal)
                                         End If
 
                                         'For Total Stock In AQty
                                         If tmpmastcode1 <> rsData.Fields.Item("mastercode1").Value Then
                                             AltTotalQty = 0
                                         Else
-                                            AltTotalQty = AltTotalQty + DisplayDigitType(rsData.Fields.Item("aty1").Value, InvConfig.AltQtyDecimal)
+                                            AltTotalQty = AltTotalQty + DisplayDigitType(rsData.Fields.Item("aty1").Value, InventorySettings.AltQtyDecimal)
                                         End If
                                         'End- Total Stock In AQty
 
                                     ElseIf ReportFilters(6) = "Sub" Then
 
                                         If rsData.Fields.Item("sqty1").Value > 0 Then
-                                            no(I1) = DisplayDigitType(rsData.Fields.Item("sqty1").Value, InvConfig.SubUnitDecimal)
+                                            no(I1) = DisplayDigitType(rsData.Fields.Item("sqty1").Value, InventorySettings.SubUnitDecimal)
                                         Else
-                                            no(I1) = DisplayDigitType(rsData.Fields.Item("sqty1").Value * -1, InvConfig.SubUnitDecimal)
+                                            no(I1) = DisplayDigitType(rsData.Fields.Item("sqty1").Value * -1, InventorySettings.SubUnitDecimal)
                                         End If
 
                                         'For Total Stock In SQty
                                         If tmpmastcode1 <> rsData.Fields.Item("mastercode1").Value Then
                                             SubTotalQty = 0
                                         Else
-                                            SubTotalQty = SubTotalQty + DisplayDigitType(rsData.Fields.Item("sqty1").Value, InvConfig.SubUnitDecimal)
+                                            SubTotalQty = SubTotalQty + DisplayDigitType(rsData.Fields.Item("sqty1").Value, InventorySettings.SubUnitDecimal)
                                         End If
                                         'End- Total Stock In SQty
 
@@ -439,13 +439,13 @@ Partial Public Class InvRepModule
 
 
                         If ReportFilters(6) = "Main" Then
-                            mainQTY = DisplayDigitType(MainTotalQty, InvConfig.QtyDecimal)
+                            mainQTY = DisplayDigitType(MainTotalQty, InventorySettings.QtyDecimal)
                             TotalAmt = CurrDisplay(MainTotalValue, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         ElseIf ReportFilters(6) = "Alternate" Then
-                            mainQTY = DisplayDigitType(AltTotalQty, InvConfig.AltQtyDecimal)
+                            mainQTY = DisplayDigitType(AltTotalQty, InventorySettings.AltQtyDecimal)
                             TotalAmt = CurrDisplay(AltTotalValue, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         ElseIf ReportFilters(6) = "Sub" Then
-                            mainQTY = DisplayDigitType(SubTotalQty, InvConfig.SubUnitDecimal)
+                            mainQTY = DisplayDigitType(SubTotalQty, InventorySettings.SubUnitDecimal)
                             TotalAmt = CurrDisplay(SubTotalValue, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
                         End If
@@ -457,9 +457,9 @@ Partial Public Class InvRepModule
                         End If
 
                         If mainQTY < 0 Then
-                            no(CountCol) = DisplayDigitType(mainQTY * -1, If(ReportFilters(6) = "Alternate", InvConfig.AltQtyDecimal, If(ReportFilters(6) = "Sub", InvConfig.SubUnitDecimal, InvConfig.QtyDecimal)))
+                            no(CountCol) = DisplayDigitType(mainQTY * -1, If(ReportFilters(6) = "Alternate", InventorySettings.AltQtyDecimal, If(ReportFilters(6) = "Sub", InventorySettings.SubUnitDecimal, InventorySettings.QtyDecimal)))
                         Else
-                            no(CountCol) = DisplayDigitType(mainQTY, If(ReportFilters(6) = "Alternate", InvConfig.AltQtyDecimal, If(ReportFilters(6) = "Sub", InvConfig.SubUnitDecimal, InvConfig.QtyDecimal)))
+                            no(CountCol) = DisplayDigitType(mainQTY, If(ReportFilters(6) = "Alternate", InventorySettings.AltQtyDecimal, If(ReportFilters(6) = "Sub", InventorySettings.SubUnitDecimal, InventorySettings.QtyDecimal)))
                         End If
 
 
@@ -475,21 +475,21 @@ Partial Public Class InvRepModule
                         MastList.Items.Add(Item)
                     End If
                     Item = New ListViewItem(no)
-                    If InvConfig.SerialNoWiseDetails = True Then
+                    If InventorySettings.SerialNoWiseDetails = True Then
                         Item.Tag = "StockLedgerItemWiseOpen" & ";" & rsData.Fields("Iname").Value & ";" & "ALL" & ";" & "" & ";" & "" & ";" & BindParameter("") & ";" & ReportFilters(3) & ";" & ReportFilters(5) & ";" & "Y" & ";" & "Y" & ";" & "Y" & ";" & ReportFilters(7) & ";" & "N" & ";" & ReportFilters(8) & ";" & "Y" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";"
 
                     End If
-                    If InvConfig.ParameterDetails = True Then
+                    If InventorySettings.ParameterDetails = True Then
                         Item.Tag = "StockLedgerItemWiseOpen" & ";" & rsData.Fields("Iname").Value & ";" & "ALL" & ";" & "" & ";" & "" & ";" & BindParameter("") & ";" & ReportFilters(3) & ";" & ReportFilters(5) & ";" & "Y" & ";" & "Y" & ";" & "Y" & ";" & ReportFilters(7) & ";" & "N" & ";" & ReportFilters(8) & ";" & "N" & ";" & "Y" & ";" & "N" & ";" & "N" & ";" & "Y" & ";"
                     End If
-                    If InvConfig.EnableBatch = True Then
+                    If InventorySettings.EnableBatch = True Then
                         Item.Tag = "StockLedgerItemWiseOpen" & ";" & rsData.Fields("Iname").Value & ";" & "ALL" & ";" & "" & ";" & "" & ";" & BindParameter("") & ";" & ReportFilters(3) & ";" & ReportFilters(5) & ";" & "Y" & ";" & "Y" & ";" & "Y" & ";" & ReportFilters(7) & ";" & "N" & ";" & ReportFilters(8) & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";" & "Y" & ";"
                     End If
-                    If InvConfig.MRPWiseDetails = True Then
+                    If InventorySettings.MRPWiseDetails = True Then
                         Item.Tag = "StockLedgerItemWiseOpen" & ";" & rsData.Fields("Iname").Value & ";" & "ALL" & ";" & "" & ";" & "" & ";" & BindParameter("") & ";" & ReportFilters(3) & ";" & ReportFilters(5) & ";" & "Y" & ";" & "Y" & ";" & "Y" & ";" & ReportFilters(7) & ";" & "N" & ";" & ReportFilters(8) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "Y" & ";"
                     End If
 
-                    If InvConfig.SerialNoWiseDetails = False And InvConfig.ParameterDetails = False And InvConfig.EnableBatch = False And InvConfig.MRPWiseDetails = False Then
+                    If InventorySettings.SerialNoWiseDetails = False And InventorySettings.ParameterDetails = False And InventorySettings.EnableBatch = False And InventorySettings.MRPWiseDetails = False Then
                         Item.Tag = "StockLedgerItemWiseOpen" & ";" & rsData.Fields("Iname").Value & ";" & "ALL" & ";" & "" & ";" & "" & ";" & BindParameter("") & ";" & ReportFilters(3) & ";" & ReportFilters(5) & ";" & "Y" & ";" & "Y" & ";" & "Y" & ";" & ReportFilters(7) & ";" & "N" & ";" & ReportFilters(8) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";"
                     End If
 

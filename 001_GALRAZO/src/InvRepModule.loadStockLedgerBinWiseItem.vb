@@ -129,7 +129,7 @@ Partial Public Class InvRepModule
 
             ' When job-work transfer quantity is enabled, vchtype 39 is kept in the ledger.
             ' Otherwise it is excluded with the others.
-            If gInvSettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+            If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
                 vchtypeClause = "vchtype not in(12,13,26,27,30,31,32,36)"
             Else
                 vchtypeClause = "vchtype not in(12,13,26,27,30,31,32,39,36)"
@@ -160,7 +160,7 @@ Partial Public Class InvRepModule
             strname = strname & " ) as v where v.vchcode in (select vchcode from tran1 where v40 <> 0)  order by dated,VchCode,VchNo "
 
             rs = New ADODB.Recordset
-            rs = gExecuteQuery.RunSqlQueryReturn(strname, 1)
+            rs = QueryExecutor.RunSqlQueryReturn(strname, 1)
 
             ' Progress is counter / RecordCount * 100, with counter starting at 1. For 4 records
             ' the bar shows 25, 50, 75 and 100.
@@ -353,7 +353,7 @@ Partial Public Class InvRepModule
 
 
                 If ReportFilters(10) = "Y" Then
-                    drArray(ii) = Cur2Str(BalanceValue, gCurrencySettings.CurrencyDecimalPlace)
+                    drArray(ii) = Cur2Str(BalanceValue, DefaultInfoSettings.CurrencyDecimalPlace)
                     ii = ii + 1
                 End If
 
@@ -370,9 +370,9 @@ Partial Public Class InvRepModule
             If ReportFilters(10) = "Y" Then
                 ' Written after the loop, so it replaces the date text set in Lbl_Header5 earlier.
                 ' With no opening row, both figures show 0.
-                Lbl_Header5.Text = "Opn. Qty. : " & ReturnDecimalPointQtyDisplayStr(Opnqty, gInvSettings.QtyDecimal) & "(" & Unit & ")" & " , Opn.Amt. : " & Cur2Str(OpnAmt, gCurrencySettings.CurrencyDecimalPlace)
+                Lbl_Header5.Text = "Opn. Qty. : " & ReturnDecimalPointQtyDisplayStr(Opnqty, InventorySettings.QtyDecimal) & "(" & Unit & ")" & " , Opn.Amt. : " & Cur2Str(OpnAmt, DefaultInfoSettings.CurrencyDecimalPlace)
             Else
-                Lbl_Header5.Text = "Opn. Qty. : " & ReturnDecimalPointQtyDisplayStr(Opnqty, gInvSettings.QtyDecimal) & "(" & Unit & ")"
+                Lbl_Header5.Text = "Opn. Qty. : " & ReturnDecimalPointQtyDisplayStr(Opnqty, InventorySettings.QtyDecimal) & "(" & Unit & ")"
             End If
         End If
 

@@ -91,7 +91,7 @@ Partial Public Class InvRepModule
             ' When job-work transfer quantities are enabled, type 39 is left out of the excluded
             ' list and appears among the movements. The opening query names 39 in its own text, so
             ' this switch only changes the movement rows.
-            If CompanySetup.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty Then
+            If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty Then
                 SQLJW = "vchtype not in(12,13,26,27,30,31,32,36)"
             Else
                 SQLJW = "vchtype not in(12,13,26,27,30,31,32,39,36)"
@@ -115,7 +115,7 @@ Partial Public Class InvRepModule
 
             ElseIf ReportFilters.Item(3) = "ONE" Then
 
-                sqlstmt = sqlstmt & " and t2.mastercode = " & MasterSvc.MasterName2Code(ReportFilters.Item(5), 6, 0) & " "
+                sqlstmt = sqlstmt & " and t2.mastercode = " & MasterData.MasterName2Code(ReportFilters.Item(5), 6, 0) & " "
 
             ElseIf ReportFilters.Item(3) = "SELECTED" Then
 
@@ -125,15 +125,15 @@ Partial Public Class InvRepModule
 
             ElseIf ReportFilters.Item(3) = "CATEGORY" Then
 
-                sqlstmt = sqlstmt & " and t2.mastercode in (select mastercode from mastercategory where  catecode = " & MasterSvc.MasterName2Code(ReportFilters.Item(5), 121, 0) & ")"
+                sqlstmt = sqlstmt & " and t2.mastercode in (select mastercode from mastercategory where  catecode = " & MasterData.MasterName2Code(ReportFilters.Item(5), 121, 0) & ")"
             End If
 
-            sqlstmt = sqlstmt & " and t2.mastercode2 = " & MasterSvc.MasterName2Code(ReportFilters.Item(2), 130, 0)
+            sqlstmt = sqlstmt & " and t2.mastercode2 = " & MasterData.MasterName2Code(ReportFilters.Item(2), 130, 0)
             sqlstmt = sqlstmt & " and t2." & SQLJW
 
             tmprs = New ADODB.Recordset
 
-            tmprs = QueryExec.RunSqlQueryReturn(sqlstmt, 1)
+            tmprs = QueryExecutor.RunSqlQueryReturn(sqlstmt, 1)
 
             ' A SUM query gives one row. If nothing matches, both sums are NULL and the opening
             ' figures stay 0.
@@ -159,9 +159,9 @@ Partial Public Class InvRepModule
             End If
 
             If ReportFilters.Item(10) = "Y" Then
-                Lbl_Header5.Text = "Opn. Qty. : " & FormatQty(Opqty1, CompanySetup.QtyDecimal) & ":  Opn.Amt. : " & FormatValue(Opval, 2)
+                Lbl_Header5.Text = "Opn. Qty. : " & FormatQty(Opqty1, InventorySettings.QtyDecimal) & ":  Opn.Amt. : " & FormatValue(Opval, 2)
             Else
-                Lbl_Header5.Text = "Opn. Qty. : " & FormatQty(Opqty1, CompanySetup.QtyDecimal)
+                Lbl_Header5.Text = "Opn. Qty. : " & FormatQty(Opqty1, InventorySettings.QtyDecimal)
             End If
 
             Dim tmpStrArr(14) As String
@@ -187,7 +187,7 @@ Partial Public Class InvRepModule
 
             ElseIf ReportFilters.Item(3) = "ONE" Then
 
-                sqlstmt = sqlstmt & " and mastercode = " & MasterSvc.MasterName2Code(ReportFilters.Item(5), 6, 0) & " "
+                sqlstmt = sqlstmt & " and mastercode = " & MasterData.MasterName2Code(ReportFilters.Item(5), 6, 0) & " "
 
             ElseIf ReportFilters.Item(3) = "SELECTED" Then
 
@@ -195,11 +195,11 @@ Partial Public Class InvRepModule
 
             ElseIf ReportFilters.Item(3) = "CATEGORY" Then
 
-                sqlstmt = sqlstmt & " and mastercode in (select mastercode from mastercategory where  catecode = " & MasterSvc.MasterName2Code(ReportFilters.Item(5), 121, 0) & ")"
+                sqlstmt = sqlstmt & " and mastercode in (select mastercode from mastercategory where  catecode = " & MasterData.MasterName2Code(ReportFilters.Item(5), 121, 0) & ")"
             End If
 
             ' Only the movement query filters on postApprovalstatus; the opening query does not.
-            sqlstmt = sqlstmt & " and mastercode2 = " & MasterSvc.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and postApprovalstatus <> 0 ) as v  "
+            sqlstmt = sqlstmt & " and mastercode2 = " & MasterData.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and postApprovalstatus <> 0 ) as v  "
 
             ' Rows come per item in date order. Balance still runs across all items together,
             ' starting from the combined opening quantity.
@@ -207,7 +207,7 @@ Partial Public Class InvRepModule
 
             tmprs = New ADODB.Recordset
 
-            tmprs = QueryExec.RunSqlQueryReturn(sqlstmt, 1)
+            tmprs = QueryExecutor.RunSqlQueryReturn(sqlstmt, 1)
 
             MasterCounter = 1
 
@@ -281,7 +281,7 @@ Partial Public Class InvRepModule
                     End If
 
                     tmpStrArr(1) = Trim(tmprs.Fields("VchNo").Value)
-                    If tmprs.Fields("VchType").Value = 0 Then tmpStrArr(2) = "Opn" Else tmpStrArr(2) = MasterSvc.Vchtype2ShortName(tmprs.Fields("VchType").Value)
+                    If tmprs.Fields("VchType").Value = 0 Then tmpStrArr(2) = "Opn" Else tmpStrArr(2) = MasterData.Vchtype2ShortName(tmprs.Fields("VchType").Value)
                     tmpStrArr(3) = tmprs.Fields("Iname").Value
 
                     If ReportFilters.Item(7) = "Y" Then

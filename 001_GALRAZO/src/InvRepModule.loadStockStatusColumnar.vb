@@ -114,7 +114,7 @@ Partial Public Class InvRepModule
         ' When the method is 3, the ledger's own balance amount is shown. Any other method asks
         ' MS.ItemCostingValue for each item and location.
         Dim StkValueMethod As Integer = 3
-        StkValueMethod = StkSettings.StkValueMethod
+        StkValueMethod = InventorySettings.StkValueMethod
 
         ' Despite its name, dateCondition carries the item filter that is appended to the inner
         ' WHERE clause. It starts as Nothing, which concatenates as an empty string.
@@ -240,46 +240,46 @@ Partial Public Class InvRepModule
                         For lcntr = 2 To MastList.Columns.Count - 3 Step loccnt
                             If Trim(SetList(lcntr)) <> "" Then
                                 If ReportFilters(6) = "Main" Then
-                                    SetList(lcntr) = Showqty(SetList(lcntr), StkSettings.QtyDecimal)
+                                    SetList(lcntr) = Showqty(SetList(lcntr), InventorySettings.QtyDecimal)
                                     ' Footer totals are kept as text. Empty slots are seeded with
                                     ' 0 because CDbl("") throws, and every value Showqty returns
                                     ' must parse back with CDbl.
                                     If Trim(Throw_Total_Footer(lcntr)) = "" Then : Throw_Total_Footer(lcntr) = 0 : End If
-                                    Throw_Total_Footer(lcntr) = Showqty(CDbl(Throw_Total_Footer(lcntr)) + CDbl(SetList(lcntr)), StkSettings.QtyDecimal)
+                                    Throw_Total_Footer(lcntr) = Showqty(CDbl(Throw_Total_Footer(lcntr)) + CDbl(SetList(lcntr)), InventorySettings.QtyDecimal)
                                 ElseIf ReportFilters(6) = "Alternate" Then
-                                    SetList(lcntr) = Showqty(SetList(lcntr), StkSettings.AltQtyDecimal)
+                                    SetList(lcntr) = Showqty(SetList(lcntr), InventorySettings.AltQtyDecimal)
                                     If Trim(Throw_Total_Footer(lcntr)) = "" Then : Throw_Total_Footer(lcntr) = 0 : End If
-                                    Throw_Total_Footer(lcntr) = Showqty(CDbl(Throw_Total_Footer(lcntr)) + CDbl(SetList(lcntr)), StkSettings.AltQtyDecimal)
+                                    Throw_Total_Footer(lcntr) = Showqty(CDbl(Throw_Total_Footer(lcntr)) + CDbl(SetList(lcntr)), InventorySettings.AltQtyDecimal)
                                 Else
-                                    SetList(lcntr) = Showqty(SetList(lcntr), StkSettings.SubUnitDecimal)
+                                    SetList(lcntr) = Showqty(SetList(lcntr), InventorySettings.SubUnitDecimal)
                                     If Trim(Throw_Total_Footer(lcntr)) = "" Then : Throw_Total_Footer(lcntr) = 0 : End If
-                                    Throw_Total_Footer(lcntr) = Showqty(CDbl(Throw_Total_Footer(lcntr)) + CDbl(SetList(lcntr)), StkSettings.SubUnitDecimal)
+                                    Throw_Total_Footer(lcntr) = Showqty(CDbl(Throw_Total_Footer(lcntr)) + CDbl(SetList(lcntr)), InventorySettings.SubUnitDecimal)
                                 End If
                             End If
                             ' Amount cells are totalled separately, at the currency's decimal
                             ' places.
                             If Trim(SetList(lcntr + 1)) <> "" Then
-                                SetList(lcntr + 1) = Showpricedecimal(SetList(lcntr + 1), CompanySettings.CurrencyDecimalPlace)
+                                SetList(lcntr + 1) = Showpricedecimal(SetList(lcntr + 1), DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Trim(Throw_Total_Footer(lcntr + 1)) = "" Then : Throw_Total_Footer(lcntr + 1) = 0 : End If
-                                Throw_Total_Footer(lcntr + 1) = Showpricedecimal(CDbl(Throw_Total_Footer(lcntr + 1)) + CDbl(SetList(lcntr + 1)), CompanySettings.CurrencyDecimalPlace)
+                                Throw_Total_Footer(lcntr + 1) = Showpricedecimal(CDbl(Throw_Total_Footer(lcntr + 1)) + CDbl(SetList(lcntr + 1)), DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
                         Next
                         If ReportFilters(6) = "Main" Then
-                            SetList(MastList.Columns.Count - 2) = Showqty(QtyStock, StkSettings.QtyDecimal)
+                            SetList(MastList.Columns.Count - 2) = Showqty(QtyStock, InventorySettings.QtyDecimal)
                             If Trim(Throw_Total_Footer(MastList.Columns.Count - 2)) = "" Then : Throw_Total_Footer(MastList.Columns.Count - 2) = 0 : End If
-                            Throw_Total_Footer(MastList.Columns.Count - 2) = Showqty(Throw_Total_Footer(MastList.Columns.Count - 2) + QtyStock, StkSettings.QtyDecimal)
+                            Throw_Total_Footer(MastList.Columns.Count - 2) = Showqty(Throw_Total_Footer(MastList.Columns.Count - 2) + QtyStock, InventorySettings.QtyDecimal)
                         ElseIf ReportFilters(6) = "Alternate" Then
-                            SetList(MastList.Columns.Count - 2) = Showqty(QtyStock, StkSettings.AltQtyDecimal)
+                            SetList(MastList.Columns.Count - 2) = Showqty(QtyStock, InventorySettings.AltQtyDecimal)
                             If Trim(Throw_Total_Footer(MastList.Columns.Count - 2)) = "" Then : Throw_Total_Footer(MastList.Columns.Count - 2) = 0 : End If
-                            Throw_Total_Footer(MastList.Columns.Count - 2) = Showqty(Throw_Total_Footer(MastList.Columns.Count - 2) + QtyStock, StkSettings.AltQtyDecimal)
+                            Throw_Total_Footer(MastList.Columns.Count - 2) = Showqty(Throw_Total_Footer(MastList.Columns.Count - 2) + QtyStock, InventorySettings.AltQtyDecimal)
                         Else
-                            SetList(MastList.Columns.Count - 2) = Showqty(QtyStock, StkSettings.SubUnitDecimal)
+                            SetList(MastList.Columns.Count - 2) = Showqty(QtyStock, InventorySettings.SubUnitDecimal)
                             If Trim(Throw_Total_Footer(MastList.Columns.Count - 2)) = "" Then : Throw_Total_Footer(MastList.Columns.Count - 2) = 0 : End If
-                            Throw_Total_Footer(MastList.Columns.Count - 2) = Showqty(Throw_Total_Footer(MastList.Columns.Count - 2) + QtyStock, StkSettings.SubUnitDecimal)
+                            Throw_Total_Footer(MastList.Columns.Count - 2) = Showqty(Throw_Total_Footer(MastList.Columns.Count - 2) + QtyStock, InventorySettings.SubUnitDecimal)
                         End If
-                        SetList(MastList.Columns.Count - 1) = Showpricedecimal(Curstock, CompanySettings.CurrencyDecimalPlace)
+                        SetList(MastList.Columns.Count - 1) = Showpricedecimal(Curstock, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Trim(Throw_Total_Footer(MastList.Columns.Count - 1)) = "" Then : Throw_Total_Footer(MastList.Columns.Count - 1) = 0 : End If
-                        Throw_Total_Footer(MastList.Columns.Count - 1) = Showpricedecimal(Throw_Total_Footer(MastList.Columns.Count - 1) + Curstock, CompanySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(MastList.Columns.Count - 1) = Showpricedecimal(Throw_Total_Footer(MastList.Columns.Count - 1) + Curstock, DefaultInfoSettings.CurrencyDecimalPlace)
                     Else
 
                         ' Without values, each location has one column and "Total Stock" is the
@@ -288,33 +288,33 @@ Partial Public Class InvRepModule
                         For lcntr = 2 To MastList.Columns.Count - 2 Step loccnt
                             If Trim(SetList(lcntr)) <> "" Then
                                 If ReportFilters(6) = "Main" Then
-                                    SetList(lcntr) = Showqty(SetList(lcntr), StkSettings.QtyDecimal)
+                                    SetList(lcntr) = Showqty(SetList(lcntr), InventorySettings.QtyDecimal)
                                     If Trim(Throw_Total_Footer(lcntr)) = "" Then : Throw_Total_Footer(lcntr) = 0 : End If
-                                    Throw_Total_Footer(lcntr) = Showqty(CDbl(Throw_Total_Footer(lcntr)) + CDbl(SetList(lcntr)), StkSettings.QtyDecimal)
+                                    Throw_Total_Footer(lcntr) = Showqty(CDbl(Throw_Total_Footer(lcntr)) + CDbl(SetList(lcntr)), InventorySettings.QtyDecimal)
                                 ElseIf ReportFilters(6) = "Alternate" Then
-                                    SetList(lcntr) = Showqty(SetList(lcntr), StkSettings.AltQtyDecimal)
+                                    SetList(lcntr) = Showqty(SetList(lcntr), InventorySettings.AltQtyDecimal)
                                     If Trim(Throw_Total_Footer(lcntr)) = "" Then : Throw_Total_Footer(lcntr) = 0 : End If
-                                    Throw_Total_Footer(lcntr) = Showqty(CDbl(Throw_Total_Footer(lcntr)) + CDbl(SetList(lcntr)), StkSettings.AltQtyDecimal)
+                                    Throw_Total_Footer(lcntr) = Showqty(CDbl(Throw_Total_Footer(lcntr)) + CDbl(SetList(lcntr)), InventorySettings.AltQtyDecimal)
                                 Else
-                                    SetList(lcntr) = Showqty(SetList(lcntr), StkSettings.SubUnitDecimal)
+                                    SetList(lcntr) = Showqty(SetList(lcntr), InventorySettings.SubUnitDecimal)
                                     If Trim(Throw_Total_Footer(lcntr)) = "" Then : Throw_Total_Footer(lcntr) = 0 : End If
-                                    Throw_Total_Footer(lcntr) = Showqty(CDbl(Throw_Total_Footer(lcntr)) + CDbl(SetList(lcntr)), StkSettings.SubUnitDecimal)
+                                    Throw_Total_Footer(lcntr) = Showqty(CDbl(Throw_Total_Footer(lcntr)) + CDbl(SetList(lcntr)), InventorySettings.SubUnitDecimal)
                                 End If
                             End If
                         Next
                         If ReportFilters(6) = "Main" Then
-                            SetList(MastList.Columns.Count - 1) = Showqty(QtyStock, StkSettings.QtyDecimal)
+                            SetList(MastList.Columns.Count - 1) = Showqty(QtyStock, InventorySettings.QtyDecimal)
                             If Trim(Throw_Total_Footer(MastList.Columns.Count - 1)) = "" Then : Throw_Total_Footer(MastList.Columns.Count - 1) = 0 : End If
-                            Throw_Total_Footer(MastList.Columns.Count - 1) = Showqty(CDbl(Throw_Total_Footer(MastList.Columns.Count - 1)) + CDbl(SetList(MastList.Columns.Count - 1)), StkSettings.QtyDecimal)
+                            Throw_Total_Footer(MastList.Columns.Count - 1) = Showqty(CDbl(Throw_Total_Footer(MastList.Columns.Count - 1)) + CDbl(SetList(MastList.Columns.Count - 1)), InventorySettings.QtyDecimal)
 
                         ElseIf ReportFilters(6) = "Alternate" Then
-                            SetList(MastList.Columns.Count - 1) = Showqty(QtyStock, StkSettings.AltQtyDecimal)
+                            SetList(MastList.Columns.Count - 1) = Showqty(QtyStock, InventorySettings.AltQtyDecimal)
                             If Trim(Throw_Total_Footer(MastList.Columns.Count - 1)) = "" Then : Throw_Total_Footer(MastList.Columns.Count - 1) = 0 : End If
-                            Throw_Total_Footer(MastList.Columns.Count - 1) = Showqty(CDbl(Throw_Total_Footer(MastList.Columns.Count - 1)) + CDbl(SetList(MastList.Columns.Count - 1)), StkSettings.AltQtyDecimal)
+                            Throw_Total_Footer(MastList.Columns.Count - 1) = Showqty(CDbl(Throw_Total_Footer(MastList.Columns.Count - 1)) + CDbl(SetList(MastList.Columns.Count - 1)), InventorySettings.AltQtyDecimal)
                         Else
-                            SetList(MastList.Columns.Count - 1) = Showqty(QtyStock, StkSettings.SubUnitDecimal)
+                            SetList(MastList.Columns.Count - 1) = Showqty(QtyStock, InventorySettings.SubUnitDecimal)
                             If Trim(Throw_Total_Footer(MastList.Columns.Count - 1)) = "" Then : Throw_Total_Footer(MastList.Columns.Count - 1) = 0 : End If
-                            Throw_Total_Footer(MastList.Columns.Count - 1) = Showqty(Throw_Total_Footer(MastList.Columns.Count - 1) + QtyStock, StkSettings.SubUnitDecimal)
+                            Throw_Total_Footer(MastList.Columns.Count - 1) = Showqty(Throw_Total_Footer(MastList.Columns.Count - 1) + QtyStock, InventorySettings.SubUnitDecimal)
                         End If
                     End If
 
@@ -323,7 +323,7 @@ Partial Public Class InvRepModule
                     ' block wins: MRP over batch, batch over parameter, parameter over serial
                     ' number. The fields are separated by semicolons, and their positions are what
                     ' the drill-down reads.
-                    If StkSettings.SerialNoWiseDetails = True Then
+                    If InventorySettings.SerialNoWiseDetails = True Then
                         If ReportFilters(6) = "Main" Then
                             lstitm.Tag = "StockLedgerItemWise" & ";" & tmpitem & ";" & "ALL" & ";" & "" & ";" & "" & ";" & R14("") & ";" & ReportFilters(3) & ";" & ReportFilters(5) & ";" & "Y" & _
                                         ";" & "N" & ";" & "N" & ";" & ReportFilters(7) & ";" & "N" & ";" & ReportFilters(8) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
@@ -341,7 +341,7 @@ Partial Public Class InvRepModule
                         End If
                     End If
 
-                    If StkSettings.ParameterDetails = True Then
+                    If InventorySettings.ParameterDetails = True Then
                         If ReportFilters(6) = "Main" Then
                             lstitm.Tag = "StockLedgerItemWise" & ";" & tmpitem & ";" & "ALL" & ";" & "" & ";" & "" & ";" & R14("") & ";" & ReportFilters(3) & ";" & ReportFilters(5) & ";" & "Y" & _
                                         ";" & "N" & ";" & "N" & ";" & ReportFilters(7) & ";" & "N" & ";" & ReportFilters(8) & ";" & "N" & ";" & "Y" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
@@ -357,7 +357,7 @@ Partial Public Class InvRepModule
 
                     End If
 
-                    If StkSettings.EnableBatch = True Then
+                    If InventorySettings.EnableBatch = True Then
                         If ReportFilters(6) = "Main" Then
                             lstitm.Tag = "StockLedgerItemWise" & ";" & tmpitem & ";" & "ALL" & ";" & "" & ";" & "" & ";" & R14("") & ";" & ReportFilters(3) & ";" & ReportFilters(5) & ";" & "Y" & _
                                         ";" & "N" & ";" & "N" & ";" & ReportFilters(7) & ";" & "N" & ";" & ReportFilters(8) & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
@@ -372,7 +372,7 @@ Partial Public Class InvRepModule
                         End If
 
                     End If
-                    If StkSettings.MRPWiseDetails = True Then
+                    If InventorySettings.MRPWiseDetails = True Then
                         If ReportFilters(6) = "Main" Then
                             lstitm.Tag = "StockLedgerItemWise" & ";" & tmpitem & ";" & "ALL" & ";" & "" & ";" & "" & ";" & R14("") & ";" & ReportFilters(3) & ";" & ReportFilters(5) & ";" & "Y" & _
                                         ";" & "N" & ";" & "N" & ";" & ReportFilters(7) & ";" & "N" & ";" & ReportFilters(8) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "Y" & ";" & "N" & ";"
@@ -387,7 +387,7 @@ Partial Public Class InvRepModule
                         End If
                     End If
                     ' The plain tag is used only when none of the four detail settings is on.
-                    If StkSettings.SerialNoWiseDetails = False And StkSettings.ParameterDetails = False And StkSettings.EnableBatch = False And StkSettings.MRPWiseDetails = False Then
+                    If InventorySettings.SerialNoWiseDetails = False And InventorySettings.ParameterDetails = False And InventorySettings.EnableBatch = False And InventorySettings.MRPWiseDetails = False Then
                         If ReportFilters(6) = "Main" Then
                             lstitm.Tag = "StockLedgerItemWise" & ";" & tmpitem & ";" & "ALL" & ";" & "" & ";" & "" & ";" & R14("") & ";" & ReportFilters(3) & ";" & ReportFilters(5) & ";" & "Y" & _
                                         ";" & "N" & ";" & "N" & ";" & ReportFilters(7) & ";" & "N" & ";" & ReportFilters(8) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
@@ -466,76 +466,76 @@ Labelnext:
                 For lcntr = 2 To MastList.Columns.Count - 3 Step loccnt
                     If Trim(SetList(lcntr)) <> "" Then
                         If ReportFilters(6) = "Main" Then
-                            SetList(lcntr) = Showqty(SetList(lcntr), StkSettings.QtyDecimal)
+                            SetList(lcntr) = Showqty(SetList(lcntr), InventorySettings.QtyDecimal)
                             If Trim(Throw_Total_Footer(lcntr)) = "" Then : Throw_Total_Footer(lcntr) = 0 : End If
-                            Throw_Total_Footer(lcntr) = Showqty(CDbl(Throw_Total_Footer(lcntr)) + CDbl(SetList(lcntr)), StkSettings.QtyDecimal)
+                            Throw_Total_Footer(lcntr) = Showqty(CDbl(Throw_Total_Footer(lcntr)) + CDbl(SetList(lcntr)), InventorySettings.QtyDecimal)
                         ElseIf ReportFilters(6) = "Alternate" Then
-                            SetList(lcntr) = Showqty(SetList(lcntr), StkSettings.AltQtyDecimal)
+                            SetList(lcntr) = Showqty(SetList(lcntr), InventorySettings.AltQtyDecimal)
                             If Trim(Throw_Total_Footer(lcntr)) = "" Then : Throw_Total_Footer(lcntr) = 0 : End If
-                            Throw_Total_Footer(lcntr) = Showqty(CDbl(Throw_Total_Footer(lcntr)) + CDbl(SetList(lcntr)), StkSettings.AltQtyDecimal)
+                            Throw_Total_Footer(lcntr) = Showqty(CDbl(Throw_Total_Footer(lcntr)) + CDbl(SetList(lcntr)), InventorySettings.AltQtyDecimal)
                         Else
-                            SetList(lcntr) = Showqty(SetList(lcntr), StkSettings.SubUnitDecimal)
+                            SetList(lcntr) = Showqty(SetList(lcntr), InventorySettings.SubUnitDecimal)
                             If Trim(Throw_Total_Footer(lcntr)) = "" Then : Throw_Total_Footer(lcntr) = 0 : End If
-                            Throw_Total_Footer(lcntr) = Showqty(CDbl(Throw_Total_Footer(lcntr)) + CDbl(SetList(lcntr)), StkSettings.SubUnitDecimal)
+                            Throw_Total_Footer(lcntr) = Showqty(CDbl(Throw_Total_Footer(lcntr)) + CDbl(SetList(lcntr)), InventorySettings.SubUnitDecimal)
                         End If
                     End If
                     If Trim(SetList(lcntr + 1)) <> "" Then
-                        SetList(lcntr + 1) = Showpricedecimal(SetList(lcntr + 1), CompanySettings.CurrencyDecimalPlace)
+                        SetList(lcntr + 1) = Showpricedecimal(SetList(lcntr + 1), DefaultInfoSettings.CurrencyDecimalPlace)
                         If Trim(Throw_Total_Footer(lcntr + 1)) = "" Then : Throw_Total_Footer(lcntr + 1) = 0 : End If
-                        Throw_Total_Footer(lcntr + 1) = Showpricedecimal(CDbl(Throw_Total_Footer(lcntr + 1)) + CDbl(SetList(lcntr + 1)), CompanySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(lcntr + 1) = Showpricedecimal(CDbl(Throw_Total_Footer(lcntr + 1)) + CDbl(SetList(lcntr + 1)), DefaultInfoSettings.CurrencyDecimalPlace)
                     End If
                 Next
                 If ReportFilters(6) = "Main" Then
-                    SetList(MastList.Columns.Count - 2) = Showqty(QtyStock, StkSettings.QtyDecimal)
+                    SetList(MastList.Columns.Count - 2) = Showqty(QtyStock, InventorySettings.QtyDecimal)
                     If Trim(Throw_Total_Footer(MastList.Columns.Count - 2)) = "" Then : Throw_Total_Footer(MastList.Columns.Count - 2) = 0 : End If
-                    Throw_Total_Footer(MastList.Columns.Count - 2) = Showqty(Throw_Total_Footer(MastList.Columns.Count - 2) + QtyStock, StkSettings.QtyDecimal)
+                    Throw_Total_Footer(MastList.Columns.Count - 2) = Showqty(Throw_Total_Footer(MastList.Columns.Count - 2) + QtyStock, InventorySettings.QtyDecimal)
                 ElseIf ReportFilters(6) = "Alternate" Then
-                    SetList(MastList.Columns.Count - 2) = Showqty(QtyStock, StkSettings.AltQtyDecimal)
+                    SetList(MastList.Columns.Count - 2) = Showqty(QtyStock, InventorySettings.AltQtyDecimal)
                     If Trim(Throw_Total_Footer(MastList.Columns.Count - 2)) = "" Then : Throw_Total_Footer(MastList.Columns.Count - 2) = 0 : End If
-                    Throw_Total_Footer(MastList.Columns.Count - 2) = Showqty(Throw_Total_Footer(MastList.Columns.Count - 2) + QtyStock, StkSettings.AltQtyDecimal)
+                    Throw_Total_Footer(MastList.Columns.Count - 2) = Showqty(Throw_Total_Footer(MastList.Columns.Count - 2) + QtyStock, InventorySettings.AltQtyDecimal)
                 Else
-                    SetList(MastList.Columns.Count - 2) = Showqty(QtyStock, StkSettings.SubUnitDecimal)
+                    SetList(MastList.Columns.Count - 2) = Showqty(QtyStock, InventorySettings.SubUnitDecimal)
                     If Trim(Throw_Total_Footer(MastList.Columns.Count - 2)) = "" Then : Throw_Total_Footer(MastList.Columns.Count - 2) = 0 : End If
-                    Throw_Total_Footer(MastList.Columns.Count - 2) = Showqty(Throw_Total_Footer(MastList.Columns.Count - 2) + QtyStock, StkSettings.SubUnitDecimal)
+                    Throw_Total_Footer(MastList.Columns.Count - 2) = Showqty(Throw_Total_Footer(MastList.Columns.Count - 2) + QtyStock, InventorySettings.SubUnitDecimal)
                 End If
-                SetList(MastList.Columns.Count - 1) = Showpricedecimal(Curstock, CompanySettings.CurrencyDecimalPlace)
+                SetList(MastList.Columns.Count - 1) = Showpricedecimal(Curstock, DefaultInfoSettings.CurrencyDecimalPlace)
                 If Trim(Throw_Total_Footer(MastList.Columns.Count - 1)) = "" Then : Throw_Total_Footer(MastList.Columns.Count - 1) = 0 : End If
-                Throw_Total_Footer(MastList.Columns.Count - 1) = Showpricedecimal(Throw_Total_Footer(MastList.Columns.Count - 1) + Curstock, CompanySettings.CurrencyDecimalPlace)
+                Throw_Total_Footer(MastList.Columns.Count - 1) = Showpricedecimal(Throw_Total_Footer(MastList.Columns.Count - 1) + Curstock, DefaultInfoSettings.CurrencyDecimalPlace)
             Else
                 For lcntr = 2 To MastList.Columns.Count - 2 Step loccnt
                     If Trim(SetList(lcntr)) <> "" Then
                         If ReportFilters(6) = "Main" Then
-                            SetList(lcntr) = Showqty(SetList(lcntr), StkSettings.QtyDecimal)
+                            SetList(lcntr) = Showqty(SetList(lcntr), InventorySettings.QtyDecimal)
                             If Trim(Throw_Total_Footer(lcntr)) = "" Then : Throw_Total_Footer(lcntr) = 0 : End If
-                            Throw_Total_Footer(lcntr) = Showqty(CDbl(Throw_Total_Footer(lcntr)) + CDbl(SetList(lcntr)), StkSettings.QtyDecimal)
+                            Throw_Total_Footer(lcntr) = Showqty(CDbl(Throw_Total_Footer(lcntr)) + CDbl(SetList(lcntr)), InventorySettings.QtyDecimal)
                         ElseIf ReportFilters(6) = "Alternate" Then
-                            SetList(lcntr) = Showqty(SetList(lcntr), StkSettings.AltQtyDecimal)
+                            SetList(lcntr) = Showqty(SetList(lcntr), InventorySettings.AltQtyDecimal)
                             If Trim(Throw_Total_Footer(lcntr)) = "" Then : Throw_Total_Footer(lcntr) = 0 : End If
-                            Throw_Total_Footer(lcntr) = Showqty(CDbl(Throw_Total_Footer(lcntr)) + CDbl(SetList(lcntr)), StkSettings.AltQtyDecimal)
+                            Throw_Total_Footer(lcntr) = Showqty(CDbl(Throw_Total_Footer(lcntr)) + CDbl(SetList(lcntr)), InventorySettings.AltQtyDecimal)
                         Else
-                            SetList(lcntr) = Showqty(SetList(lcntr), StkSettings.SubUnitDecimal)
+                            SetList(lcntr) = Showqty(SetList(lcntr), InventorySettings.SubUnitDecimal)
                             If Trim(Throw_Total_Footer(lcntr)) = "" Then : Throw_Total_Footer(lcntr) = 0 : End If
-                            Throw_Total_Footer(lcntr) = Showqty(CDbl(Throw_Total_Footer(lcntr)) + CDbl(SetList(lcntr)), StkSettings.SubUnitDecimal)
+                            Throw_Total_Footer(lcntr) = Showqty(CDbl(Throw_Total_Footer(lcntr)) + CDbl(SetList(lcntr)), InventorySettings.SubUnitDecimal)
                         End If
                     End If
                 Next
                 If ReportFilters(6) = "Main" Then
-                    SetList(MastList.Columns.Count - 1) = Showqty(QtyStock, StkSettings.QtyDecimal)
+                    SetList(MastList.Columns.Count - 1) = Showqty(QtyStock, InventorySettings.QtyDecimal)
                     If Trim(Throw_Total_Footer(MastList.Columns.Count - 1)) = "" Then : Throw_Total_Footer(MastList.Columns.Count - 1) = 0 : End If
-                    Throw_Total_Footer(MastList.Columns.Count - 1) = Showqty(CDbl(Throw_Total_Footer(MastList.Columns.Count - 1)) + CDbl(SetList(MastList.Columns.Count - 1)), StkSettings.QtyDecimal)
+                    Throw_Total_Footer(MastList.Columns.Count - 1) = Showqty(CDbl(Throw_Total_Footer(MastList.Columns.Count - 1)) + CDbl(SetList(MastList.Columns.Count - 1)), InventorySettings.QtyDecimal)
                 ElseIf ReportFilters(6) = "Alternate" Then
-                    SetList(MastList.Columns.Count - 1) = Showqty(QtyStock, StkSettings.AltQtyDecimal)
+                    SetList(MastList.Columns.Count - 1) = Showqty(QtyStock, InventorySettings.AltQtyDecimal)
                     If Trim(Throw_Total_Footer(MastList.Columns.Count - 1)) = "" Then : Throw_Total_Footer(MastList.Columns.Count - 1) = 0 : End If
-                    Throw_Total_Footer(MastList.Columns.Count - 1) = Showqty(CDbl(Throw_Total_Footer(MastList.Columns.Count - 1)) + CDbl(SetList(MastList.Columns.Count - 1)), StkSettings.AltQtyDecimal)
+                    Throw_Total_Footer(MastList.Columns.Count - 1) = Showqty(CDbl(Throw_Total_Footer(MastList.Columns.Count - 1)) + CDbl(SetList(MastList.Columns.Count - 1)), InventorySettings.AltQtyDecimal)
                 Else
-                    SetList(MastList.Columns.Count - 1) = Showqty(QtyStock, StkSettings.SubUnitDecimal)
+                    SetList(MastList.Columns.Count - 1) = Showqty(QtyStock, InventorySettings.SubUnitDecimal)
                     If Trim(Throw_Total_Footer(MastList.Columns.Count - 1)) = "" Then : Throw_Total_Footer(MastList.Columns.Count - 1) = 0 : End If
-                    Throw_Total_Footer(MastList.Columns.Count - 1) = Showqty(Throw_Total_Footer(MastList.Columns.Count - 1) + QtyStock, StkSettings.SubUnitDecimal)
+                    Throw_Total_Footer(MastList.Columns.Count - 1) = Showqty(Throw_Total_Footer(MastList.Columns.Count - 1) + QtyStock, InventorySettings.SubUnitDecimal)
                 End If
 
             End If
             lstitm = New ListViewItem(SetList)
-            If StkSettings.SerialNoWiseDetails = True Then
+            If InventorySettings.SerialNoWiseDetails = True Then
                 If ReportFilters(6) = "Main" Then
                     lstitm.Tag = "StockLedgerItemWise" & ";" & tmpitem & ";" & "ALL" & ";" & "" & ";" & "" & ";" & R14("") & ";" & ReportFilters(3) & ";" & ReportFilters(5) & ";" & "Y" & _
                                 ";" & "N" & ";" & "N" & ";" & ReportFilters(7) & ";" & "N" & ";" & ReportFilters(8) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
@@ -547,7 +547,7 @@ Labelnext:
                                 ";" & "N" & ";" & "Y" & ";" & ReportFilters(7) & ";" & "N" & ";" & ReportFilters(8) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
                 End If
             End If
-            If StkSettings.ParameterDetails = True Then
+            If InventorySettings.ParameterDetails = True Then
                 If ReportFilters(6) = "Main" Then
                     lstitm.Tag = "StockLedgerItemWise" & ";" & tmpitem & ";" & "ALL" & ";" & "" & ";" & "" & ";" & R14("") & ";" & ReportFilters(3) & ";" & ReportFilters(5) & ";" & "Y" & _
                                 ";" & "N" & ";" & "N" & ";" & ReportFilters(7) & ";" & "N" & ";" & ReportFilters(8) & ";" & "N" & ";" & "Y" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
@@ -559,7 +559,7 @@ Labelnext:
                                 ";" & "N" & ";" & "Y" & ";" & ReportFilters(7) & ";" & "N" & ";" & ReportFilters(8) & ";" & "N" & ";" & "Y" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
                 End If
             End If
-            If StkSettings.EnableBatch = True Then
+            If InventorySettings.EnableBatch = True Then
                 If ReportFilters(6) = "Main" Then
                     lstitm.Tag = "StockLedgerItemWise" & ";" & tmpitem & ";" & "ALL" & ";" & "" & ";" & "" & ";" & R14("") & ";" & ReportFilters(3) & ";" & ReportFilters(5) & ";" & "Y" & _
                                 ";" & "N" & ";" & "N" & ";" & ReportFilters(7) & ";" & "N" & ";" & ReportFilters(8) & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
@@ -571,7 +571,7 @@ Labelnext:
                                 ";" & "N" & ";" & "Y" & ";" & ReportFilters(7) & ";" & "N" & ";" & ReportFilters(8) & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
                 End If
             End If
-            If StkSettings.MRPWiseDetails = True Then
+            If InventorySettings.MRPWiseDetails = True Then
                 If ReportFilters(6) = "Main" Then
                     lstitm.Tag = "StockLedgerItemWise" & ";" & tmpitem & ";" & "ALL" & ";" & "" & ";" & "" & ";" & R14("") & ";" & ReportFilters(3) & ";" & ReportFilters(5) & ";" & "Y" & _
                                 ";" & "N" & ";" & "N" & ";" & ReportFilters(7) & ";" & "N" & ";" & ReportFilters(8) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "Y" & ";" & "N" & ";"
@@ -583,7 +583,7 @@ Labelnext:
                                 ";" & "N" & ";" & "Y" & ";" & ReportFilters(7) & ";" & "N" & ";" & ReportFilters(8) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "Y" & ";" & "N" & ";"
                 End If
             End If
-            If StkSettings.SerialNoWiseDetails = False And StkSettings.ParameterDetails = False And StkSettings.EnableBatch = False And StkSettings.MRPWiseDetails = False Then
+            If InventorySettings.SerialNoWiseDetails = False And InventorySettings.ParameterDetails = False And InventorySettings.EnableBatch = False And InventorySettings.MRPWiseDetails = False Then
                 If ReportFilters(6) = "Main" Then
                     lstitm.Tag = "StockLedgerItemWise" & ";" & tmpitem & ";" & "ALL" & ";" & "" & ";" & "" & ";" & R14("") & ";" & ReportFilters(3) & ";" & ReportFilters(5) & ";" & "Y" & _
                                 ";" & "N" & ";" & "N" & ";" & ReportFilters(7) & ";" & "N" & ";" & ReportFilters(8) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"

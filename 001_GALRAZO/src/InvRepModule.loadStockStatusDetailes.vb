@@ -70,12 +70,12 @@ Partial Public Class InvRepModule
             MatCentKey = "Y"
             MatCentBrand = "Y"
         ElseIf ReportFilters(16) = "Both" Then
-            If AppGlobals.ItemSetup.AltUnit = True And AppGlobals.ItemSetup.SubUnit = False Then
+            If AppGlobals.InventorySettings.AltUnit = True And AppGlobals.InventorySettings.SubUnit = False Then
                 Mcsel = True
                 Altsel = True
                 MatCentCode = "Y"
                 MatCentKey = "Y"
-            ElseIf AppGlobals.ItemSetup.AltUnit = False And AppGlobals.ItemSetup.SubUnit = True Then
+            ElseIf AppGlobals.InventorySettings.AltUnit = False And AppGlobals.InventorySettings.SubUnit = True Then
                 Mcsel = True
                 Subsel = True
                 MatCentCode = "Y"
@@ -223,7 +223,7 @@ Partial Public Class InvRepModule
         If ReportFilters(3) = "ALL" Then
             MastSubQuery = " = 0"
         ElseIf ReportFilters(3) = "ONE" Then
-            MastSubQuery = " = " & AppGlobals.MasterSrv.MasterName2Code(CStr(ReportFilters(5)), 11, 0)
+            MastSubQuery = " = " & AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters(5)), 11, 0)
         ElseIf ReportFilters(3) = "GROUP" Then
             MastSubQuery = " in (  " & MCGroupCodeList(CStr(ReportFilters(4))) & " )"
         ElseIf ReportFilters(3) = "SELECTED" Then
@@ -233,16 +233,16 @@ Partial Public Class InvRepModule
         Dim MCTB25 As String = ""
         Dim RemoveBalZero As String = " and  BalQty <> 0"
         StkValuMethod = 3
-        StkValuMethod = AppGlobals.ItemSetup.StkValueMethod
+        StkValuMethod = AppGlobals.InventorySettings.StkValueMethod
         If ReportFilters(3) = "ALL" Then
             MastSubQuery = " = 0"
         ElseIf ReportFilters(3) = "ONE" Then
-            MastSubQuery = " = " & AppGlobals.MasterSrv.MasterName2Code(CStr(ReportFilters(5)), 11, 0)
+            MastSubQuery = " = " & AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters(5)), 11, 0)
             ' MCTB25 filters master codes for the per-center valuation loop, and MCTB1 filters
             ' tran2 rows by mastercode2. With All, both stay empty, and those parts get no
             ' material center condition.
-            MCTB25 = " and code = " & AppGlobals.MasterSrv.MasterName2Code(CStr(ReportFilters(5)), 11, 0)
-            MCTB1 = " and mastercode2 = " & AppGlobals.MasterSrv.MasterName2Code(CStr(ReportFilters(5)), 11, 0)
+            MCTB25 = " and code = " & AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters(5)), 11, 0)
+            MCTB1 = " and mastercode2 = " & AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters(5)), 11, 0)
         ElseIf ReportFilters(3) = "GROUP" Then
             ' The group code list is followed by -1, so the list text must end with a comma for
             ' the IN clause to parse.
@@ -256,7 +256,7 @@ Partial Public Class InvRepModule
         End If
         ItemSubQuery = " "
         If ReportFilters(0) = "ONE" Then
-            ItemSubQuery = " and m1.code = " & AppGlobals.MasterSrv.MasterName2Code(CStr(ReportFilters(2)), 6, 0)
+            ItemSubQuery = " and m1.code = " & AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters(2)), 6, 0)
         ElseIf ReportFilters(0) = "GROUP" Then
             ItemSubQuery = "  and m1.parentgrp in (  " & ItemGroupCodeList(CStr(ReportFilters(1))) & " -1 ) "
         ElseIf ReportFilters(0) = "SELECTED" Then
@@ -432,7 +432,7 @@ Partial Public Class InvRepModule
         Dim RsCompany2 As ADODB.Recordset
         RsCompany = New ADODB.Recordset
         RsCompany2 = New ADODB.Recordset
-        RsCompany = AppGlobals.QueryExec.RunSqlQueryReturn(ReadQuery, 1)
+        RsCompany = AppGlobals.QueryExecutor.RunSqlQueryReturn(ReadQuery, 1)
         Dim Colindex As Integer = 0
         Dim Mcavg As Double = -99999
         ReportProgressCount = 1
@@ -525,12 +525,12 @@ Partial Public Class InvRepModule
 
                         ' This runs one extra query per item plus two costing calls per material
                         ' center, so run time grows with items times material centers.
-                        RsCompany2 = AppGlobals.QueryExec.RunSqlQueryReturn("Select code from master1 where mastertype = 11 " & MCTB25, 1)
+                        RsCompany2 = AppGlobals.QueryExecutor.RunSqlQueryReturn("Select code from master1 where mastertype = 11 " & MCTB25, 1)
                         If RsCompany2.RecordCount > 0 Then
                             Do While Not RsCompany2.EOF
 
-                                OpeningItemWise = OpeningItemWise + AppGlobals.MasterSrv.ItemCostingValue(CLng(RsCompany.Fields("code").Value), CLng(RsCompany2.Fields("code").Value), DateAdd(DateInterval.Day, -1, CDate(ReportFilters(6))))
-                                OpeningItemWiseCost = OpeningItemWiseCost + AppGlobals.MasterSrv.ItemCostingValue(CLng(RsCompany.Fields("code").Value), CLng(RsCompany2.Fields("code").Value), CDate(ReportFilters(7)))
+                                OpeningItemWise = OpeningItemWise + AppGlobals.MasterData.ItemCostingValue(CLng(RsCompany.Fields("code").Value), CLng(RsCompany2.Fields("code").Value), DateAdd(DateInterval.Day, -1, CDate(ReportFilters(6))))
+                                OpeningItemWiseCost = OpeningItemWiseCost + AppGlobals.MasterData.ItemCostingValue(CLng(RsCompany.Fields("code").Value), CLng(RsCompany2.Fields("code").Value), CDate(ReportFilters(7)))
 
                                 RsCompany2.MoveNext()
                             Loop
@@ -548,7 +548,7 @@ Partial Public Class InvRepModule
                 End If
                 If ReportFilters(18) = "Y" Then
                     ' The tax rate is shown with the currency decimal places.
-                    GrpCaption(Colindex) = NumberToWords.RoundToString(RsCompany.Fields("tax_rate").Value, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                    GrpCaption(Colindex) = NumberToWords.RoundToString(RsCompany.Fields("tax_rate").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     Colindex = Colindex + 1
                 End If
                 If Mcsel = True Then
@@ -564,12 +564,12 @@ Partial Public Class InvRepModule
                     Colindex = Colindex + 1
                 End If
                 If Mcsel = True Then
-                    GrpCaption(Colindex) = FormatDecimal(RsCompany.Fields("opqty").Value, AppGlobals.ItemSetup.QtyDecimal)
+                    GrpCaption(Colindex) = FormatDecimal(RsCompany.Fields("opqty").Value, AppGlobals.InventorySettings.QtyDecimal)
                     ' A blank footer slot is seeded with 0 first, since CDbl of empty or blank
                     ' text throws. The running total is kept as formatted text and parsed again on
                     ' the next row. Price columns get no footer total.
                     If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then Throw_Total_Footer(Colindex) = 0
-                    Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + CDbl(RsCompany.Fields("opqty").Value), AppGlobals.ItemSetup.QtyDecimal)
+                    Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + CDbl(RsCompany.Fields("opqty").Value), AppGlobals.InventorySettings.QtyDecimal)
                     Colindex = Colindex + 1
                     If t2 = True Then
                         ' Price is the value divided by the quantity of that unit, so the
@@ -577,74 +577,74 @@ Partial Public Class InvRepModule
                         ' Example: value 1200 with main 100 and alternate 10 gives prices of 12
                         ' and 120. With a zero quantity, the Double division yields Infinity or
                         ' NaN instead of throwing.
-                        GrpCaption(Colindex) = NumberToWords.RoundToString((OpeningItemWise / RsCompany.Fields("opqty").Value), AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                        GrpCaption(Colindex) = NumberToWords.RoundToString((OpeningItemWise / RsCompany.Fields("opqty").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         Colindex = Colindex + 1
                     End If
                 End If
                 If Altsel = True Then
-                    GrpCaption(Colindex) = FormatDecimal(RsCompany.Fields("opqtyalt").Value, AppGlobals.ItemSetup.AltQtyDecimal)
+                    GrpCaption(Colindex) = FormatDecimal(RsCompany.Fields("opqtyalt").Value, AppGlobals.InventorySettings.AltQtyDecimal)
                     If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then Throw_Total_Footer(Colindex) = 0
-                    Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + CDbl(RsCompany.Fields("opqtyalt").Value), AppGlobals.ItemSetup.AltQtyDecimal)
+                    Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + CDbl(RsCompany.Fields("opqtyalt").Value), AppGlobals.InventorySettings.AltQtyDecimal)
                     Colindex = Colindex + 1
                     If t2 = True Then
-                        GrpCaption(Colindex) = NumberToWords.RoundToString((OpeningItemWise / RsCompany.Fields("opqtyalt").Value), AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                        GrpCaption(Colindex) = NumberToWords.RoundToString((OpeningItemWise / RsCompany.Fields("opqtyalt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         Colindex = Colindex + 1
                     End If
                 End If
                 If Subsel = True Then
-                    GrpCaption(Colindex) = FormatDecimal(RsCompany.Fields("opqtysub").Value, AppGlobals.ItemSetup.SubUnitDecimal)
+                    GrpCaption(Colindex) = FormatDecimal(RsCompany.Fields("opqtysub").Value, AppGlobals.InventorySettings.SubUnitDecimal)
                     If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then Throw_Total_Footer(Colindex) = 0
-                    Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + CDbl(RsCompany.Fields("opqtysub").Value), AppGlobals.ItemSetup.SubUnitDecimal)
+                    Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + CDbl(RsCompany.Fields("opqtysub").Value), AppGlobals.InventorySettings.SubUnitDecimal)
                     Colindex = Colindex + 1
                     If t2 = True Then
-                        GrpCaption(Colindex) = FormatDecimal((OpeningItemWise / RsCompany.Fields("opqtysub").Value), AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                        GrpCaption(Colindex) = FormatDecimal((OpeningItemWise / RsCompany.Fields("opqtysub").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         Colindex = Colindex + 1
                     End If
                 End If
                 If t2 = True Then
-                    GrpCaption(Colindex) = NumberToWords.RoundToString(OpeningItemWise, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                    GrpCaption(Colindex) = NumberToWords.RoundToString(OpeningItemWise, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then Throw_Total_Footer(Colindex) = 0
-                    Throw_Total_Footer(Colindex) = NumberToWords.RoundToString(CDbl(Throw_Total_Footer(Colindex)) + OpeningItemWise, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                    Throw_Total_Footer(Colindex) = NumberToWords.RoundToString(CDbl(Throw_Total_Footer(Colindex)) + OpeningItemWise, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     Colindex = Colindex + 1
                 End If
 
 
                 If t1 = True Then
                     If Mcsel = True Then
-                        GrpCaption(Colindex) = FormatDecimal(MPurcQty, AppGlobals.ItemSetup.QtyDecimal)
+                        GrpCaption(Colindex) = FormatDecimal(MPurcQty, AppGlobals.InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then Throw_Total_Footer(Colindex) = 0
-                        Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + MPurcQty, AppGlobals.ItemSetup.QtyDecimal)
+                        Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + MPurcQty, AppGlobals.InventorySettings.QtyDecimal)
                         Colindex = Colindex + 1
                         If t2 = True Then
-                            GrpCaption(Colindex) = NumberToWords.RoundToString(AmountPurcJ / MPurcQty, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                            GrpCaption(Colindex) = NumberToWords.RoundToString(AmountPurcJ / MPurcQty, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                             Colindex = Colindex + 1
                         End If
                     End If
 
                     If Altsel = True Then
-                        GrpCaption(Colindex) = FormatDecimal(APurcQty, AppGlobals.ItemSetup.AltQtyDecimal)
+                        GrpCaption(Colindex) = FormatDecimal(APurcQty, AppGlobals.InventorySettings.AltQtyDecimal)
                         If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then Throw_Total_Footer(Colindex) = 0
-                        Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + APurcQty, AppGlobals.ItemSetup.AltQtyDecimal)
+                        Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + APurcQty, AppGlobals.InventorySettings.AltQtyDecimal)
                         Colindex = Colindex + 1
                         If t2 = True Then
-                            GrpCaption(Colindex) = NumberToWords.RoundToString(AmountPurcJ / APurcQty, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                            GrpCaption(Colindex) = NumberToWords.RoundToString(AmountPurcJ / APurcQty, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                             Colindex = Colindex + 1
                         End If
                     End If
                     If Subsel = True Then
-                        GrpCaption(Colindex) = FormatDecimal(SPurcQty, AppGlobals.ItemSetup.SubUnitDecimal)
+                        GrpCaption(Colindex) = FormatDecimal(SPurcQty, AppGlobals.InventorySettings.SubUnitDecimal)
                         If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then Throw_Total_Footer(Colindex) = 0
-                        Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + SPurcQty, AppGlobals.ItemSetup.SubUnitDecimal)
+                        Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + SPurcQty, AppGlobals.InventorySettings.SubUnitDecimal)
                         Colindex = Colindex + 1
                         If t2 = True Then
-                            GrpCaption(Colindex) = NumberToWords.RoundToString(AmountPurcJ / SPurcQty, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                            GrpCaption(Colindex) = NumberToWords.RoundToString(AmountPurcJ / SPurcQty, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                             Colindex = Colindex + 1
                         End If
                     End If
                     If t2 = True Then
-                        GrpCaption(Colindex) = NumberToWords.RoundToString(AmountPurcJ, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                        GrpCaption(Colindex) = NumberToWords.RoundToString(AmountPurcJ, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then Throw_Total_Footer(Colindex) = 0
-                        Throw_Total_Footer(Colindex) = NumberToWords.RoundToString(CDbl(Throw_Total_Footer(Colindex)) + AmountPurcJ, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                        Throw_Total_Footer(Colindex) = NumberToWords.RoundToString(CDbl(Throw_Total_Footer(Colindex)) + AmountPurcJ, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         Colindex = Colindex + 1
                     End If
                 End If
@@ -653,153 +653,153 @@ Partial Public Class InvRepModule
                     ' Purchases are subtracted from the ledger in-quantity so they appear only in
                     ' the purchase column: ledger in 150 with purchases 100 shows 50 here. With t1
                     ' off nothing is subtracted, and the full ledger quantity shows.
-                    GrpCaption(Colindex) = FormatDecimal(RsCompany.Fields("inqty_1").Value - MPurcQty, AppGlobals.ItemSetup.QtyDecimal)
+                    GrpCaption(Colindex) = FormatDecimal(RsCompany.Fields("inqty_1").Value - MPurcQty, AppGlobals.InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then Throw_Total_Footer(Colindex) = 0
-                    Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + CDbl(RsCompany.Fields("inqty_1").Value - MPurcQty), AppGlobals.ItemSetup.QtyDecimal)
+                    Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + CDbl(RsCompany.Fields("inqty_1").Value - MPurcQty), AppGlobals.InventorySettings.QtyDecimal)
                     Colindex = Colindex + 1
                     If t2 = True Then
-                        GrpCaption(Colindex) = NumberToWords.RoundToString((RsCompany.Fields("inamt_1").Value - AmountPurcJ) / (RsCompany.Fields("inqty_1").Value - MPurcQty), AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                        GrpCaption(Colindex) = NumberToWords.RoundToString((RsCompany.Fields("inamt_1").Value - AmountPurcJ) / (RsCompany.Fields("inqty_1").Value - MPurcQty), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         Colindex = Colindex + 1
                     End If
                 End If
                 If Altsel = True Then
-                    GrpCaption(Colindex) = FormatDecimal(RsCompany.Fields("inqtyalt_1").Value - APurcQty, AppGlobals.ItemSetup.AltQtyDecimal)
+                    GrpCaption(Colindex) = FormatDecimal(RsCompany.Fields("inqtyalt_1").Value - APurcQty, AppGlobals.InventorySettings.AltQtyDecimal)
                     If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then Throw_Total_Footer(Colindex) = 0
-                    Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + CDbl(RsCompany.Fields("inqtyalt_1").Value - APurcQty), AppGlobals.ItemSetup.AltQtyDecimal)
+                    Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + CDbl(RsCompany.Fields("inqtyalt_1").Value - APurcQty), AppGlobals.InventorySettings.AltQtyDecimal)
                     Colindex = Colindex + 1
                     If t2 = True Then
-                        GrpCaption(Colindex) = NumberToWords.RoundToString((RsCompany.Fields("inamt_1").Value - AmountPurcJ) / (RsCompany.Fields("inqtyalt_1").Value - APurcQty), AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                        GrpCaption(Colindex) = NumberToWords.RoundToString((RsCompany.Fields("inamt_1").Value - AmountPurcJ) / (RsCompany.Fields("inqtyalt_1").Value - APurcQty), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         Colindex = Colindex + 1
                     End If
                 End If
                 If Subsel = True Then
-                    GrpCaption(Colindex) = FormatDecimal(RsCompany.Fields("inqtysub_1").Value - SPurcQty, AppGlobals.ItemSetup.SubUnitDecimal)
+                    GrpCaption(Colindex) = FormatDecimal(RsCompany.Fields("inqtysub_1").Value - SPurcQty, AppGlobals.InventorySettings.SubUnitDecimal)
                     If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then Throw_Total_Footer(Colindex) = 0
-                    Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + CDbl(RsCompany.Fields("inqtysub_1").Value - SPurcQty), AppGlobals.ItemSetup.SubUnitDecimal)
+                    Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + CDbl(RsCompany.Fields("inqtysub_1").Value - SPurcQty), AppGlobals.InventorySettings.SubUnitDecimal)
                     Colindex = Colindex + 1
                     If t2 = True Then
-                        GrpCaption(Colindex) = NumberToWords.RoundToString((RsCompany.Fields("inamt_1").Value - AmountPurcJ) / (RsCompany.Fields("inqtysub_1").Value - SPurcQty), AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                        GrpCaption(Colindex) = NumberToWords.RoundToString((RsCompany.Fields("inamt_1").Value - AmountPurcJ) / (RsCompany.Fields("inqtysub_1").Value - SPurcQty), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         Colindex = Colindex + 1
                     End If
                 End If
                 If t2 = True Then
                     ' The inward value leaves out the purchase amount the same way; with t1 off it
                     ' is the full ledger in-amount.
-                    GrpCaption(Colindex) = NumberToWords.RoundToString(RsCompany.Fields("inamt_1").Value - AmountPurcJ, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                    GrpCaption(Colindex) = NumberToWords.RoundToString(RsCompany.Fields("inamt_1").Value - AmountPurcJ, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then Throw_Total_Footer(Colindex) = 0
-                    Throw_Total_Footer(Colindex) = NumberToWords.RoundToString(CDbl(Throw_Total_Footer(Colindex)) + CDbl(RsCompany.Fields("inamt_1").Value - AmountPurcJ), AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                    Throw_Total_Footer(Colindex) = NumberToWords.RoundToString(CDbl(Throw_Total_Footer(Colindex)) + CDbl(RsCompany.Fields("inamt_1").Value - AmountPurcJ), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     Colindex = Colindex + 1
                 End If
                 If t1 = True Then
                     If Mcsel = True Then
-                        GrpCaption(Colindex) = FormatDecimal(MSaleQty, AppGlobals.ItemSetup.QtyDecimal)
+                        GrpCaption(Colindex) = FormatDecimal(MSaleQty, AppGlobals.InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then Throw_Total_Footer(Colindex) = 0
-                        Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + MSaleQty, AppGlobals.ItemSetup.QtyDecimal)
+                        Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + MSaleQty, AppGlobals.InventorySettings.QtyDecimal)
                         Colindex = Colindex + 1
                         If t2 = True Then
-                            GrpCaption(Colindex) = NumberToWords.RoundToString(AmountSalJ / MSaleQty, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                            GrpCaption(Colindex) = NumberToWords.RoundToString(AmountSalJ / MSaleQty, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                             Colindex = Colindex + 1
                         End If
                     End If
                     If Altsel = True Then
-                        GrpCaption(Colindex) = FormatDecimal(ASaleQty, AppGlobals.ItemSetup.AltQtyDecimal)
+                        GrpCaption(Colindex) = FormatDecimal(ASaleQty, AppGlobals.InventorySettings.AltQtyDecimal)
                         If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then Throw_Total_Footer(Colindex) = 0
-                        Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + ASaleQty, AppGlobals.ItemSetup.AltQtyDecimal)
+                        Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + ASaleQty, AppGlobals.InventorySettings.AltQtyDecimal)
                         Colindex = Colindex + 1
                         If t2 = True Then
-                            GrpCaption(Colindex) = NumberToWords.RoundToString(AmountSalJ / ASaleQty, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                            GrpCaption(Colindex) = NumberToWords.RoundToString(AmountSalJ / ASaleQty, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                             Colindex = Colindex + 1
                         End If
                     End If
                     If Subsel = True Then
-                        GrpCaption(Colindex) = FormatDecimal(SSaleQty, AppGlobals.ItemSetup.SubUnitDecimal)
+                        GrpCaption(Colindex) = FormatDecimal(SSaleQty, AppGlobals.InventorySettings.SubUnitDecimal)
                         If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then Throw_Total_Footer(Colindex) = 0
-                        Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + SSaleQty, AppGlobals.ItemSetup.SubUnitDecimal)
+                        Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + SSaleQty, AppGlobals.InventorySettings.SubUnitDecimal)
                         Colindex = Colindex + 1
                         If t2 = True Then
-                            GrpCaption(Colindex) = NumberToWords.RoundToString(AmountSalJ / SSaleQty, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                            GrpCaption(Colindex) = NumberToWords.RoundToString(AmountSalJ / SSaleQty, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                             Colindex = Colindex + 1
                         End If
                     End If
                     If t2 = True Then
-                        GrpCaption(Colindex) = NumberToWords.RoundToString(AmountSalJ, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                        GrpCaption(Colindex) = NumberToWords.RoundToString(AmountSalJ, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then Throw_Total_Footer(Colindex) = 0
-                        Throw_Total_Footer(Colindex) = NumberToWords.RoundToString(CDbl(Throw_Total_Footer(Colindex)) + AmountSalJ, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                        Throw_Total_Footer(Colindex) = NumberToWords.RoundToString(CDbl(Throw_Total_Footer(Colindex)) + AmountSalJ, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         Colindex = Colindex + 1
                     End If
                 End If
                 If Mcsel = True Then
                     ' Sales are subtracted from the ledger out-quantity the same way: out 80 with
                     ' sales 60 shows 20.
-                    GrpCaption(Colindex) = FormatDecimal(RsCompany.Fields("outqty_1").Value - MSaleQty, AppGlobals.ItemSetup.QtyDecimal)
+                    GrpCaption(Colindex) = FormatDecimal(RsCompany.Fields("outqty_1").Value - MSaleQty, AppGlobals.InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then Throw_Total_Footer(Colindex) = 0
-                    Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + CDbl(RsCompany.Fields("outqty_1").Value - MSaleQty), AppGlobals.ItemSetup.QtyDecimal)
+                    Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + CDbl(RsCompany.Fields("outqty_1").Value - MSaleQty), AppGlobals.InventorySettings.QtyDecimal)
                     Colindex = Colindex + 1
                     If t2 = True Then
-                        GrpCaption(Colindex) = NumberToWords.RoundToString((RsCompany.Fields("outamt_1").Value - AmountSalJ) / (RsCompany.Fields("outqty_1").Value - MSaleQty), AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                        GrpCaption(Colindex) = NumberToWords.RoundToString((RsCompany.Fields("outamt_1").Value - AmountSalJ) / (RsCompany.Fields("outqty_1").Value - MSaleQty), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         Colindex = Colindex + 1
                     End If
                 End If
                 If Altsel = True Then
-                    GrpCaption(Colindex) = FormatDecimal(RsCompany.Fields("outqtyalt_1").Value - ASaleQty, AppGlobals.ItemSetup.AltQtyDecimal)
+                    GrpCaption(Colindex) = FormatDecimal(RsCompany.Fields("outqtyalt_1").Value - ASaleQty, AppGlobals.InventorySettings.AltQtyDecimal)
                     If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then Throw_Total_Footer(Colindex) = 0
-                    Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + CDbl(RsCompany.Fields("outqtyalt_1").Value - ASaleQty), AppGlobals.ItemSetup.AltQtyDecimal)
+                    Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + CDbl(RsCompany.Fields("outqtyalt_1").Value - ASaleQty), AppGlobals.InventorySettings.AltQtyDecimal)
                     Colindex = Colindex + 1
                     If t2 = True Then
-                        GrpCaption(Colindex) = NumberToWords.RoundToString((RsCompany.Fields("outamt_1").Value - AmountSalJ) / (RsCompany.Fields("outqtyalt_1").Value - ASaleQty), AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                        GrpCaption(Colindex) = NumberToWords.RoundToString((RsCompany.Fields("outamt_1").Value - AmountSalJ) / (RsCompany.Fields("outqtyalt_1").Value - ASaleQty), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         Colindex = Colindex + 1
                     End If
                 End If
                 If Subsel = True Then
-                    GrpCaption(Colindex) = FormatDecimal(RsCompany.Fields("outqtysub_1").Value - SSaleQty, AppGlobals.ItemSetup.SubUnitDecimal)
+                    GrpCaption(Colindex) = FormatDecimal(RsCompany.Fields("outqtysub_1").Value - SSaleQty, AppGlobals.InventorySettings.SubUnitDecimal)
                     If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then Throw_Total_Footer(Colindex) = 0
-                    Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + CDbl(RsCompany.Fields("outqtysub_1").Value - SSaleQty), AppGlobals.ItemSetup.SubUnitDecimal)
+                    Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + CDbl(RsCompany.Fields("outqtysub_1").Value - SSaleQty), AppGlobals.InventorySettings.SubUnitDecimal)
                     Colindex = Colindex + 1
                     If t2 = True Then
-                        GrpCaption(Colindex) = NumberToWords.RoundToString((RsCompany.Fields("outamt_1").Value - AmountSalJ) / (RsCompany.Fields("outqtysub_1").Value - SSaleQty), AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                        GrpCaption(Colindex) = NumberToWords.RoundToString((RsCompany.Fields("outamt_1").Value - AmountSalJ) / (RsCompany.Fields("outqtysub_1").Value - SSaleQty), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         Colindex = Colindex + 1
                     End If
                 End If
                 If t2 = True Then
-                    GrpCaption(Colindex) = NumberToWords.RoundToString(RsCompany.Fields("outamt_1").Value - AmountSalJ, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                    GrpCaption(Colindex) = NumberToWords.RoundToString(RsCompany.Fields("outamt_1").Value - AmountSalJ, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then Throw_Total_Footer(Colindex) = 0
-                    Throw_Total_Footer(Colindex) = NumberToWords.RoundToString(CDbl(Throw_Total_Footer(Colindex)) + CDbl(RsCompany.Fields("outamt_1").Value) - AmountSalJ, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                    Throw_Total_Footer(Colindex) = NumberToWords.RoundToString(CDbl(Throw_Total_Footer(Colindex)) + CDbl(RsCompany.Fields("outamt_1").Value) - AmountSalJ, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     Colindex = Colindex + 1
                 End If
                 If Mcsel = True Then
-                    GrpCaption(Colindex) = FormatDecimal(RsCompany.Fields("BalQty_2").Value, AppGlobals.ItemSetup.QtyDecimal)
+                    GrpCaption(Colindex) = FormatDecimal(RsCompany.Fields("BalQty_2").Value, AppGlobals.InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then Throw_Total_Footer(Colindex) = 0
-                    Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + CDbl(RsCompany.Fields("BalQty_2").Value), AppGlobals.ItemSetup.QtyDecimal)
+                    Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + CDbl(RsCompany.Fields("BalQty_2").Value), AppGlobals.InventorySettings.QtyDecimal)
                     Colindex = Colindex + 1
                     If t2 = True Then
-                        GrpCaption(Colindex) = NumberToWords.RoundToString(OpeningItemWiseCost / RsCompany.Fields("BalQty_2").Value, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                        GrpCaption(Colindex) = NumberToWords.RoundToString(OpeningItemWiseCost / RsCompany.Fields("BalQty_2").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         Colindex = Colindex + 1
                     End If
                 End If
                 If Altsel = True Then
-                    GrpCaption(Colindex) = FormatDecimal(RsCompany.Fields("BalQtyAlt_2").Value, AppGlobals.ItemSetup.AltQtyDecimal)
+                    GrpCaption(Colindex) = FormatDecimal(RsCompany.Fields("BalQtyAlt_2").Value, AppGlobals.InventorySettings.AltQtyDecimal)
                     If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then Throw_Total_Footer(Colindex) = 0
-                    Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + CDbl(RsCompany.Fields("BalQtyAlt_2").Value), AppGlobals.ItemSetup.AltQtyDecimal)
+                    Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + CDbl(RsCompany.Fields("BalQtyAlt_2").Value), AppGlobals.InventorySettings.AltQtyDecimal)
                     Colindex = Colindex + 1
                     If t2 = True Then
-                        GrpCaption(Colindex) = NumberToWords.RoundToString(OpeningItemWiseCost / RsCompany.Fields("BalQtyAlt_2").Value, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                        GrpCaption(Colindex) = NumberToWords.RoundToString(OpeningItemWiseCost / RsCompany.Fields("BalQtyAlt_2").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         Colindex = Colindex + 1
                     End If
                 End If
                 If Subsel = True Then
-                    GrpCaption(Colindex) = FormatDecimal(RsCompany.Fields("BalQtySub_2").Value, AppGlobals.ItemSetup.SubUnitDecimal)
+                    GrpCaption(Colindex) = FormatDecimal(RsCompany.Fields("BalQtySub_2").Value, AppGlobals.InventorySettings.SubUnitDecimal)
                     If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then Throw_Total_Footer(Colindex) = 0
-                    Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + CDbl(RsCompany.Fields("BalQtySub_2").Value), AppGlobals.ItemSetup.SubUnitDecimal)
+                    Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + CDbl(RsCompany.Fields("BalQtySub_2").Value), AppGlobals.InventorySettings.SubUnitDecimal)
                     Colindex = Colindex + 1
                     If t2 = True Then
-                        GrpCaption(Colindex) = NumberToWords.RoundToString(OpeningItemWiseCost / RsCompany.Fields("BalQtySub_2").Value, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                        GrpCaption(Colindex) = NumberToWords.RoundToString(OpeningItemWiseCost / RsCompany.Fields("BalQtySub_2").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         Colindex = Colindex + 1
                     End If
                 End If
                 If t2 = True Then
-                    GrpCaption(Colindex) = NumberToWords.RoundToString(OpeningItemWiseCost, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                    GrpCaption(Colindex) = NumberToWords.RoundToString(OpeningItemWiseCost, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then Throw_Total_Footer(Colindex) = 0
-                    Throw_Total_Footer(Colindex) = NumberToWords.RoundToString(CDbl(Throw_Total_Footer(Colindex)) + OpeningItemWiseCost, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                    Throw_Total_Footer(Colindex) = NumberToWords.RoundToString(CDbl(Throw_Total_Footer(Colindex)) + OpeningItemWiseCost, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     Colindex = Colindex + 1
                 End If
 

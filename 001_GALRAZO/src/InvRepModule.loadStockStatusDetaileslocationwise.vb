@@ -97,12 +97,12 @@ Partial Public Class InvRepModule
             ' For "Both", the unit flags are set only when exactly one of the alternate and sub
             ' units is turned on in the app settings. When both or neither are on, no unit flag is
             ' set, and no unit or quantity columns are added or filled.
-            If AppSpecificSettings.AltUnit = True And AppSpecificSettings.SubUnit = False Then
+            If InventorySettings.AltUnit = True And InventorySettings.SubUnit = False Then
                 ShowMainUnit = True
                 ShowAltUnit = True
                 ShowMain = "Y"
                 ShowAlt = "Y"
-            ElseIf AppSpecificSettings.AltUnit = False And AppSpecificSettings.SubUnit = True Then
+            ElseIf InventorySettings.AltUnit = False And InventorySettings.SubUnit = True Then
                 ShowMainUnit = True
                 ShowSubUnit = True
                 ShowMain = "Y"
@@ -289,7 +289,7 @@ Partial Public Class InvRepModule
         If ReportFilters(3) = "ALL" Then
             strMCCode = " <> 0"
         ElseIf ReportFilters(3) = "ONE" Then
-            strMCCode = " = " & DataBaseService.MasterName2Code(ReportFilters(5), 11, 0)
+            strMCCode = " = " & MasterData.MasterName2Code(ReportFilters(5), 11, 0)
         ElseIf ReportFilters(3) = "GROUP" Then
             strMCCode = " in (  " + GetMCGroupCodes(ReportFilters(4)) + " )"
         ElseIf ReportFilters(3) = "SELECTED" Then
@@ -302,7 +302,7 @@ Partial Public Class InvRepModule
 
         Dim StockValuemethod As Integer = 3
 
-        StockValuemethod = AppSpecificSettings.StkValueMethod
+        StockValuemethod = InventorySettings.StkValueMethod
 
         ' This second pass replaces the strMCCode built above. It also builds strMaincode, which
         ' filters master1 by code or group for the costing lookup, and strMCGroup, which filters
@@ -311,9 +311,9 @@ Partial Public Class InvRepModule
         If ReportFilters(3) = "ALL" Then
             strMCCode = " <> 0"
         ElseIf ReportFilters(3) = "ONE" Then
-            strMCCode = " = " & DataBaseService.MasterName2Code(ReportFilters(5), 11, 0)
-            strMaincode = " and code = " & DataBaseService.MasterName2Code(ReportFilters(5), 11, 0)
-            strMCGroup = " and mastercode2 = " & DataBaseService.MasterName2Code(ReportFilters(5), 11, 0)
+            strMCCode = " = " & MasterData.MasterName2Code(ReportFilters(5), 11, 0)
+            strMaincode = " and code = " & MasterData.MasterName2Code(ReportFilters(5), 11, 0)
+            strMCGroup = " and mastercode2 = " & MasterData.MasterName2Code(ReportFilters(5), 11, 0)
         ElseIf ReportFilters(3) = "GROUP" Then
             strMCCode = " in (   select code from master1 where parentgrp in (" + GetMCGroupCodes(ReportFilters(4)) & " -1)) "
             strMaincode = " and  Parentgrp in (" + GetMCGroupCodes(ReportFilters(4)) & " -1) "
@@ -329,7 +329,7 @@ Partial Public Class InvRepModule
         ' Only ONE, GROUP and SELECTED narrow the items in the query. ALL and CATEGORY leave
         ' strItemCode blank.
         If ReportFilters(0) = "ONE" Then
-            strItemCode = " and m1.code = " & DataBaseService.MasterName2Code(ReportFilters(2), 6, 0)
+            strItemCode = " and m1.code = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0)
         ElseIf ReportFilters(0) = "GROUP" Then
             strItemCode = "  and m1.parentgrp in (  " & GetItemGroupCodes(ReportFilters(1)) & " -1 ) "
         ElseIf ReportFilters(0) = "SELECTED" Then
@@ -722,9 +722,9 @@ Partial Public Class InvRepModule
 
                             Do While Not DtSet2.EOF
 
-                                opAmt = opAmt + DataBaseService.ItemCostingValue(CLng(DtSet.Fields("code").Value), CLng(DtSet2.Fields("code").Value), DateAdd(DateInterval.Day, -1, CDate(ReportFilters(6))))
+                                opAmt = opAmt + MasterData.ItemCostingValue(CLng(DtSet.Fields("code").Value), CLng(DtSet2.Fields("code").Value), DateAdd(DateInterval.Day, -1, CDate(ReportFilters(6))))
 
-                                TotalAmt_1 = TotalAmt_1 + DataBaseService.ItemCostingValue(CLng(DtSet.Fields("code").Value), CLng(DtSet2.Fields("code").Value), CDate(ReportFilters(7)))
+                                TotalAmt_1 = TotalAmt_1 + MasterData.ItemCostingValue(CLng(DtSet.Fields("code").Value), CLng(DtSet2.Fields("code").Value), CDate(ReportFilters(7)))
 
                                 DtSet2.MoveNext()
                             Loop
@@ -755,7 +755,7 @@ Partial Public Class InvRepModule
                 End If
 
                 If ReportFilters(18) = "Y" Then
-                    Tempstr(i) = FormatAmount(DtSet.Fields("tax_rate").Value, CurrencyInfo.CurrencyDecimalPlace)
+                    Tempstr(i) = FormatAmount(DtSet.Fields("tax_rate").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     i = i + 1
                 End If
 
@@ -778,47 +778,47 @@ Partial Public Class InvRepModule
 
                 If ShowMainUnit = True Then
 
-                    Tempstr(i) = gNF(DtSet.Fields("opqty").Value, AppSpecificSettings.QtyDecimal)
+                    Tempstr(i) = gNF(DtSet.Fields("opqty").Value, InventorySettings.QtyDecimal)
                     ' Footer slots hold formatted strings. A blank slot is seeded with 0 so the
                     ' addition starts from zero, and each new running total is formatted back into
                     ' the same slot. All other total columns below follow this pattern.
                     If Len(Trim(Throw_Total_Footer(i))) = 0 Then
                         Throw_Total_Footer(i) = 0
                     End If
-                    Throw_Total_Footer(i) = gNF(Throw_Total_Footer(i) + CDbl(DtSet.Fields("opqty").Value), AppSpecificSettings.QtyDecimal)
+                    Throw_Total_Footer(i) = gNF(Throw_Total_Footer(i) + CDbl(DtSet.Fields("opqty").Value), InventorySettings.QtyDecimal)
                     i = i + 1
                     If ShowAmount = True Then
                         ' A price is the amount divided by the quantity in the same unit. For
                         ' example, an opening amount of 500 over an opening quantity of 20 gives
                         ' 25. Each unit's price column divides the same total amount by that
                         ' unit's own quantity.
-                        Tempstr(i) = FormatAmount(opAmt / DtSet.Fields("opqty").Value, CurrencyInfo.CurrencyDecimalPlace)
+                        Tempstr(i) = FormatAmount(opAmt / DtSet.Fields("opqty").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         i = i + 1
                     End If
                 End If
 
                 If ShowAltUnit = True Then
-                    Tempstr(i) = gNF(DtSet.Fields("opqtyalt").Value, AppSpecificSettings.AltQtyDecimal)
+                    Tempstr(i) = gNF(DtSet.Fields("opqtyalt").Value, InventorySettings.AltQtyDecimal)
                     If Len(Trim(Throw_Total_Footer(i))) = 0 Then
                         Throw_Total_Footer(i) = 0
                     End If
-                    Throw_Total_Footer(i) = gNF(Throw_Total_Footer(i) + CDbl(DtSet.Fields("opqtyalt").Value), AppSpecificSettings.AltQtyDecimal)
+                    Throw_Total_Footer(i) = gNF(Throw_Total_Footer(i) + CDbl(DtSet.Fields("opqtyalt").Value), InventorySettings.AltQtyDecimal)
                     i = i + 1
                     If ShowAmount = True Then
-                        Tempstr(i) = FormatAmount(opAmt / DtSet.Fields("opqtyalt").Value, CurrencyInfo.CurrencyDecimalPlace)
+                        Tempstr(i) = FormatAmount(opAmt / DtSet.Fields("opqtyalt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         i = i + 1
                     End If
                 End If
 
                 If ShowSubUnit = True Then
-                    Tempstr(i) = gNF(DtSet.Fields("opqtysub").Value, AppSpecificSettings.SubUnitDecimal)
+                    Tempstr(i) = gNF(DtSet.Fields("opqtysub").Value, InventorySettings.SubUnitDecimal)
                     If Len(Trim(Throw_Total_Footer(i))) = 0 Then
                         Throw_Total_Footer(i) = 0
                     End If
-                    Throw_Total_Footer(i) = gNF(Throw_Total_Footer(i) + CDbl(DtSet.Fields("opqtysub").Value), AppSpecificSettings.SubUnitDecimal)
+                    Throw_Total_Footer(i) = gNF(Throw_Total_Footer(i) + CDbl(DtSet.Fields("opqtysub").Value), InventorySettings.SubUnitDecimal)
                     i = i + 1
                     If ShowAmount = True Then
-                        Tempstr(i) = gNF(opAmt / DtSet.Fields("opqtysub").Value, CurrencyInfo.CurrencyDecimalPlace)
+                        Tempstr(i) = gNF(opAmt / DtSet.Fields("opqtysub").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         i = i + 1
                     End If
                 End If
@@ -828,11 +828,11 @@ Partial Public Class InvRepModule
                     'Op. Amount
 
 
-                    Tempstr(i) = FormatAmount(opAmt, CurrencyInfo.CurrencyDecimalPlace)
+                    Tempstr(i) = FormatAmount(opAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(i))) = 0 Then
                         Throw_Total_Footer(i) = 0
                     End If
-                    Throw_Total_Footer(i) = FormatAmount(Throw_Total_Footer(i) + opAmt, CurrencyInfo.CurrencyDecimalPlace)
+                    Throw_Total_Footer(i) = FormatAmount(Throw_Total_Footer(i) + opAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                     i = i + 1
 
                 End If
@@ -843,14 +843,14 @@ Partial Public Class InvRepModule
 
 
                     If ShowMainUnit = True Then
-                        Tempstr(i) = gNF(PurcQtyMain, AppSpecificSettings.QtyDecimal)
+                        Tempstr(i) = gNF(PurcQtyMain, InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then
                             Throw_Total_Footer(i) = 0
                         End If
-                        Throw_Total_Footer(i) = gNF(Throw_Total_Footer(i) + PurcQtyMain, AppSpecificSettings.QtyDecimal)
+                        Throw_Total_Footer(i) = gNF(Throw_Total_Footer(i) + PurcQtyMain, InventorySettings.QtyDecimal)
                         i = i + 1
                         If ShowAmount = True Then
-                            Tempstr(i) = FormatAmount(PurcAmt / PurcQtyMain, CurrencyInfo.CurrencyDecimalPlace)
+                            Tempstr(i) = FormatAmount(PurcAmt / PurcQtyMain, DefaultInfoSettings.CurrencyDecimalPlace)
                             i = i + 1
                         End If
 
@@ -858,15 +858,15 @@ Partial Public Class InvRepModule
 
                     If ShowAltUnit = True Then
 
-                        Tempstr(i) = gNF(PurcQtyAlt, AppSpecificSettings.AltQtyDecimal)
+                        Tempstr(i) = gNF(PurcQtyAlt, InventorySettings.AltQtyDecimal)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then
                             Throw_Total_Footer(i) = 0
                         End If
-                        Throw_Total_Footer(i) = gNF(Throw_Total_Footer(i) + PurcQtyAlt, AppSpecificSettings.AltQtyDecimal)
+                        Throw_Total_Footer(i) = gNF(Throw_Total_Footer(i) + PurcQtyAlt, InventorySettings.AltQtyDecimal)
 
                         i = i + 1
                         If ShowAmount = True Then
-                            Tempstr(i) = FormatAmount(PurcAmt / PurcQtyAlt, CurrencyInfo.CurrencyDecimalPlace)
+                            Tempstr(i) = FormatAmount(PurcAmt / PurcQtyAlt, DefaultInfoSettings.CurrencyDecimalPlace)
                             i = i + 1
                         End If
 
@@ -874,15 +874,15 @@ Partial Public Class InvRepModule
 
                     If ShowSubUnit = True Then
 
-                        Tempstr(i) = gNF(PurcQtySub, AppSpecificSettings.SubUnitDecimal)
+                        Tempstr(i) = gNF(PurcQtySub, InventorySettings.SubUnitDecimal)
 
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then
                             Throw_Total_Footer(i) = 0
                         End If
-                        Throw_Total_Footer(i) = gNF(Throw_Total_Footer(i) + PurcQtySub, AppSpecificSettings.SubUnitDecimal)
+                        Throw_Total_Footer(i) = gNF(Throw_Total_Footer(i) + PurcQtySub, InventorySettings.SubUnitDecimal)
                         i = i + 1
                         If ShowAmount = True Then
-                            Tempstr(i) = FormatAmount(PurcAmt / PurcQtySub, CurrencyInfo.CurrencyDecimalPlace)
+                            Tempstr(i) = FormatAmount(PurcAmt / PurcQtySub, DefaultInfoSettings.CurrencyDecimalPlace)
                             i = i + 1
                         End If
                     End If
@@ -890,11 +890,11 @@ Partial Public Class InvRepModule
                     If ShowAmount = True Then
 
 
-                        Tempstr(i) = FormatAmount(PurcAmt, CurrencyInfo.CurrencyDecimalPlace)
+                        Tempstr(i) = FormatAmount(PurcAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then
                             Throw_Total_Footer(i) = 0
                         End If
-                        Throw_Total_Footer(i) = FormatAmount(Throw_Total_Footer(i) + PurcAmt, CurrencyInfo.CurrencyDecimalPlace)
+                        Throw_Total_Footer(i) = FormatAmount(Throw_Total_Footer(i) + PurcAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                         i = i + 1
                     End If
 
@@ -908,47 +908,47 @@ Partial Public Class InvRepModule
 
                     'In qty
 
-                    Tempstr(i) = gNF(DtSet.Fields("inqty_1").Value - PurcQtyMain, AppSpecificSettings.QtyDecimal)
+                    Tempstr(i) = gNF(DtSet.Fields("inqty_1").Value - PurcQtyMain, InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(i))) = 0 Then
                         Throw_Total_Footer(i) = 0
                     End If
-                    Throw_Total_Footer(i) = gNF(Throw_Total_Footer(i) + CDbl(DtSet.Fields("inqty_1").Value - PurcQtyMain), AppSpecificSettings.QtyDecimal)
+                    Throw_Total_Footer(i) = gNF(Throw_Total_Footer(i) + CDbl(DtSet.Fields("inqty_1").Value - PurcQtyMain), InventorySettings.QtyDecimal)
                     i = i + 1
                     If ShowAmount = True Then
                         ' The In price is the inward amount less the purchase amount, divided by
                         ' the inward quantity less the purchase quantity. For example, 900 less
                         ' 300 over 30 less 10 gives 600 / 20 = 30.
-                        Tempstr(i) = FormatAmount((DtSet.Fields("inamt_1").Value - PurcAmt) / (DtSet.Fields("inqty_1").Value - PurcQtyMain), CurrencyInfo.CurrencyDecimalPlace)
+                        Tempstr(i) = FormatAmount((DtSet.Fields("inamt_1").Value - PurcAmt) / (DtSet.Fields("inqty_1").Value - PurcQtyMain), DefaultInfoSettings.CurrencyDecimalPlace)
                         i = i + 1
                     End If
                 End If
 
                 If ShowAltUnit = True Then
 
-                    Tempstr(i) = gNF(DtSet.Fields("inqtyalt_1").Value - PurcQtyAlt, AppSpecificSettings.AltQtyDecimal)
+                    Tempstr(i) = gNF(DtSet.Fields("inqtyalt_1").Value - PurcQtyAlt, InventorySettings.AltQtyDecimal)
                     If Len(Trim(Throw_Total_Footer(i))) = 0 Then
                         Throw_Total_Footer(i) = 0
                     End If
-                    Throw_Total_Footer(i) = gNF(Throw_Total_Footer(i) + CDbl(DtSet.Fields("inqtyalt_1").Value - PurcQtyAlt), AppSpecificSettings.AltQtyDecimal)
+                    Throw_Total_Footer(i) = gNF(Throw_Total_Footer(i) + CDbl(DtSet.Fields("inqtyalt_1").Value - PurcQtyAlt), InventorySettings.AltQtyDecimal)
                     i = i + 1
                     If ShowAmount = True Then
-                        Tempstr(i) = FormatAmount((DtSet.Fields("inamt_1").Value - PurcAmt) / (DtSet.Fields("inqtyalt_1").Value - PurcQtyAlt), CurrencyInfo.CurrencyDecimalPlace)
+                        Tempstr(i) = FormatAmount((DtSet.Fields("inamt_1").Value - PurcAmt) / (DtSet.Fields("inqtyalt_1").Value - PurcQtyAlt), DefaultInfoSettings.CurrencyDecimalPlace)
                         i = i + 1
                     End If
                 End If
 
                 If ShowSubUnit = True Then
 
-                    Tempstr(i) = gNF(DtSet.Fields("inqtysub_1").Value - PurcQtySub, AppSpecificSettings.SubUnitDecimal)
+                    Tempstr(i) = gNF(DtSet.Fields("inqtysub_1").Value - PurcQtySub, InventorySettings.SubUnitDecimal)
                     If Len(Trim(Throw_Total_Footer(i))) = 0 Then
                         Throw_Total_Footer(i) = 0
                     End If
-                    Throw_Total_Footer(i) = gNF(Throw_Total_Footer(i) + CDbl(DtSet.Fields("inqtysub_1").Value - PurcQtySub), AppSpecificSettings.SubUnitDecimal)
+                    Throw_Total_Footer(i) = gNF(Throw_Total_Footer(i) + CDbl(DtSet.Fields("inqtysub_1").Value - PurcQtySub), InventorySettings.SubUnitDecimal)
                     i = i + 1
 
                     If ShowAmount = True Then
 
-                        Tempstr(i) = FormatAmount((DtSet.Fields("inamt_1").Value - PurcAmt) / (DtSet.Fields("inqtysub_1").Value - PurcQtySub), CurrencyInfo.CurrencyDecimalPlace)
+                        Tempstr(i) = FormatAmount((DtSet.Fields("inamt_1").Value - PurcAmt) / (DtSet.Fields("inqtysub_1").Value - PurcQtySub), DefaultInfoSettings.CurrencyDecimalPlace)
                         i = i + 1
                     End If
                 End If
@@ -958,11 +958,11 @@ Partial Public Class InvRepModule
 
                     'In Val
 
-                    Tempstr(i) = FormatAmount((DtSet.Fields("inamt_1").Value - PurcAmt), CurrencyInfo.CurrencyDecimalPlace)
+                    Tempstr(i) = FormatAmount((DtSet.Fields("inamt_1").Value - PurcAmt), DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(i))) = 0 Then
                         Throw_Total_Footer(i) = 0
                     End If
-                    Throw_Total_Footer(i) = FormatAmount(Throw_Total_Footer(i) + CDbl(DtSet.Fields("inamt_1").Value - PurcAmt), CurrencyInfo.CurrencyDecimalPlace)
+                    Throw_Total_Footer(i) = FormatAmount(Throw_Total_Footer(i) + CDbl(DtSet.Fields("inamt_1").Value - PurcAmt), DefaultInfoSettings.CurrencyDecimalPlace)
                     i = i + 1
                 End If
                 If ShowSaleQty = True Then
@@ -970,15 +970,15 @@ Partial Public Class InvRepModule
 
                     If ShowMainUnit = True Then
 
-                        Tempstr(i) = gNF(SaleQtyMain, AppSpecificSettings.QtyDecimal)
+                        Tempstr(i) = gNF(SaleQtyMain, InventorySettings.QtyDecimal)
 
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then
                             Throw_Total_Footer(i) = 0
                         End If
-                        Throw_Total_Footer(i) = gNF(Throw_Total_Footer(i) + SaleQtyMain, AppSpecificSettings.QtyDecimal)
+                        Throw_Total_Footer(i) = gNF(Throw_Total_Footer(i) + SaleQtyMain, InventorySettings.QtyDecimal)
                         i = i + 1
                         If ShowAmount = True Then
-                            Tempstr(i) = FormatAmount(SaleAmt / SaleQtyMain, CurrencyInfo.CurrencyDecimalPlace)
+                            Tempstr(i) = FormatAmount(SaleAmt / SaleQtyMain, DefaultInfoSettings.CurrencyDecimalPlace)
                             i = i + 1
                         End If
                     End If
@@ -986,14 +986,14 @@ Partial Public Class InvRepModule
                     If ShowAltUnit = True Then
 
 
-                        Tempstr(i) = gNF(SaleQtyAlt, AppSpecificSettings.AltQtyDecimal)
+                        Tempstr(i) = gNF(SaleQtyAlt, InventorySettings.AltQtyDecimal)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then
                             Throw_Total_Footer(i) = 0
                         End If
-                        Throw_Total_Footer(i) = gNF(Throw_Total_Footer(i) + SaleQtyAlt, AppSpecificSettings.AltQtyDecimal)
+                        Throw_Total_Footer(i) = gNF(Throw_Total_Footer(i) + SaleQtyAlt, InventorySettings.AltQtyDecimal)
                         i = i + 1
                         If ShowAmount = True Then
-                            Tempstr(i) = FormatAmount(SaleAmt / SaleQtyAlt, CurrencyInfo.CurrencyDecimalPlace)
+                            Tempstr(i) = FormatAmount(SaleAmt / SaleQtyAlt, DefaultInfoSettings.CurrencyDecimalPlace)
                             i = i + 1
                         End If
                     End If
@@ -1001,28 +1001,28 @@ Partial Public Class InvRepModule
                     If ShowSubUnit = True Then
 
 
-                        Tempstr(i) = gNF(SaleQtySub, AppSpecificSettings.SubUnitDecimal)
+                        Tempstr(i) = gNF(SaleQtySub, InventorySettings.SubUnitDecimal)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then
                             Throw_Total_Footer(i) = 0
                         End If
-                        Throw_Total_Footer(i) = gNF(Throw_Total_Footer(i) + SaleQtySub, AppSpecificSettings.SubUnitDecimal)
+                        Throw_Total_Footer(i) = gNF(Throw_Total_Footer(i) + SaleQtySub, InventorySettings.SubUnitDecimal)
                         i = i + 1
 
                         If ShowAmount = True Then
 
 
-                            Tempstr(i) = FormatAmount(SaleAmt / SaleQtySub, CurrencyInfo.CurrencyDecimalPlace)
+                            Tempstr(i) = FormatAmount(SaleAmt / SaleQtySub, DefaultInfoSettings.CurrencyDecimalPlace)
                             i = i + 1
                         End If
                     End If
 
                     If ShowAmount = True Then
 
-                        Tempstr(i) = FormatAmount(SaleAmt, CurrencyInfo.CurrencyDecimalPlace)
+                        Tempstr(i) = FormatAmount(SaleAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then
                             Throw_Total_Footer(i) = 0
                         End If
-                        Throw_Total_Footer(i) = FormatAmount(Throw_Total_Footer(i) + SaleAmt, CurrencyInfo.CurrencyDecimalPlace)
+                        Throw_Total_Footer(i) = FormatAmount(Throw_Total_Footer(i) + SaleAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                         i = i + 1
                     End If
 
@@ -1035,14 +1035,14 @@ Partial Public Class InvRepModule
 
                     'Out Qty.
 
-                    Tempstr(i) = gNF(DtSet.Fields("outqty_1").Value - SaleQtyMain, AppSpecificSettings.QtyDecimal)
+                    Tempstr(i) = gNF(DtSet.Fields("outqty_1").Value - SaleQtyMain, InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(i))) = 0 Then
                         Throw_Total_Footer(i) = 0
                     End If
-                    Throw_Total_Footer(i) = gNF(Throw_Total_Footer(i) + CDbl(DtSet.Fields("outqty_1").Value - SaleQtyMain), AppSpecificSettings.QtyDecimal)
+                    Throw_Total_Footer(i) = gNF(Throw_Total_Footer(i) + CDbl(DtSet.Fields("outqty_1").Value - SaleQtyMain), InventorySettings.QtyDecimal)
                     i = i + 1
                     If ShowAmount = True Then
-                        Tempstr(i) = FormatAmount((DtSet.Fields("outamt_1").Value - SaleAmt) / (DtSet.Fields("outqty_1").Value - SaleQtyMain), CurrencyInfo.CurrencyDecimalPlace)
+                        Tempstr(i) = FormatAmount((DtSet.Fields("outamt_1").Value - SaleAmt) / (DtSet.Fields("outqty_1").Value - SaleQtyMain), DefaultInfoSettings.CurrencyDecimalPlace)
                         i = i + 1
                     End If
 
@@ -1050,14 +1050,14 @@ Partial Public Class InvRepModule
 
                 If ShowAltUnit = True Then
 
-                    Tempstr(i) = gNF(DtSet.Fields("outqtyalt_1").Value - SaleQtyAlt, AppSpecificSettings.AltQtyDecimal)
+                    Tempstr(i) = gNF(DtSet.Fields("outqtyalt_1").Value - SaleQtyAlt, InventorySettings.AltQtyDecimal)
                     If Len(Trim(Throw_Total_Footer(i))) = 0 Then
                         Throw_Total_Footer(i) = 0
                     End If
-                    Throw_Total_Footer(i) = gNF(Throw_Total_Footer(i) + CDbl(DtSet.Fields("outqtyalt_1").Value - SaleQtyAlt), AppSpecificSettings.AltQtyDecimal)
+                    Throw_Total_Footer(i) = gNF(Throw_Total_Footer(i) + CDbl(DtSet.Fields("outqtyalt_1").Value - SaleQtyAlt), InventorySettings.AltQtyDecimal)
                     i = i + 1
                     If ShowAmount = True Then
-                        Tempstr(i) = FormatAmount((DtSet.Fields("outamt_1").Value - SaleAmt) / (DtSet.Fields("outqtyalt_1").Value - SaleQtyAlt), CurrencyInfo.CurrencyDecimalPlace)
+                        Tempstr(i) = FormatAmount((DtSet.Fields("outamt_1").Value - SaleAmt) / (DtSet.Fields("outqtyalt_1").Value - SaleQtyAlt), DefaultInfoSettings.CurrencyDecimalPlace)
                         i = i + 1
                     End If
 
@@ -1065,15 +1065,15 @@ Partial Public Class InvRepModule
 
                 If ShowSubUnit = True Then
 
-                    Tempstr(i) = gNF(DtSet.Fields("outqtysub_1").Value - SaleQtySub, AppSpecificSettings.SubUnitDecimal)
+                    Tempstr(i) = gNF(DtSet.Fields("outqtysub_1").Value - SaleQtySub, InventorySettings.SubUnitDecimal)
                     If Len(Trim(Throw_Total_Footer(i))) = 0 Then
                         Throw_Total_Footer(i) = 0
                     End If
-                    Throw_Total_Footer(i) = gNF(Throw_Total_Footer(i) + CDbl(DtSet.Fields("outqtysub_1").Value - SaleQtySub), AppSpecificSettings.SubUnitDecimal)
+                    Throw_Total_Footer(i) = gNF(Throw_Total_Footer(i) + CDbl(DtSet.Fields("outqtysub_1").Value - SaleQtySub), InventorySettings.SubUnitDecimal)
                     i = i + 1
 
                     If ShowAmount = True Then
-                        Tempstr(i) = FormatAmount((DtSet.Fields("outamt_1").Value - SaleAmt) / (DtSet.Fields("outqtysub_1").Value - SaleQtySub), CurrencyInfo.CurrencyDecimalPlace)
+                        Tempstr(i) = FormatAmount((DtSet.Fields("outamt_1").Value - SaleAmt) / (DtSet.Fields("outqtysub_1").Value - SaleQtySub), DefaultInfoSettings.CurrencyDecimalPlace)
                         i = i + 1
 
                     End If
@@ -1082,69 +1082,69 @@ Partial Public Class InvRepModule
                 If ShowAmount = True Then
 
 
-                    Tempstr(i) = FormatAmount((DtSet.Fields("outamt_1").Value - SaleAmt), CurrencyInfo.CurrencyDecimalPlace)
+                    Tempstr(i) = FormatAmount((DtSet.Fields("outamt_1").Value - SaleAmt), DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(i))) = 0 Then
                         Throw_Total_Footer(i) = 0
                     End If
-                    Throw_Total_Footer(i) = FormatAmount(Throw_Total_Footer(i) + CDbl(DtSet.Fields("outamt_1").Value) - SaleAmt, CurrencyInfo.CurrencyDecimalPlace)
+                    Throw_Total_Footer(i) = FormatAmount(Throw_Total_Footer(i) + CDbl(DtSet.Fields("outamt_1").Value) - SaleAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                     i = i + 1
                 End If
 
 
                 If ShowMainUnit = True Then
 
-                    Tempstr(i) = gNF(DtSet.Fields("BalQty_2").Value, AppSpecificSettings.QtyDecimal)
+                    Tempstr(i) = gNF(DtSet.Fields("BalQty_2").Value, InventorySettings.QtyDecimal)
 
                     If Len(Trim(Throw_Total_Footer(i))) = 0 Then
                         Throw_Total_Footer(i) = 0
                     End If
-                    Throw_Total_Footer(i) = gNF(Throw_Total_Footer(i) + CDbl(DtSet.Fields("BalQty_2").Value), AppSpecificSettings.QtyDecimal)
+                    Throw_Total_Footer(i) = gNF(Throw_Total_Footer(i) + CDbl(DtSet.Fields("BalQty_2").Value), InventorySettings.QtyDecimal)
                     i = i + 1
                     If ShowAmount = True Then
                         ' The closing price is the closing value divided by the closing quantity
                         ' of the same unit. For example, 1200 over 40 gives 30.
-                        Tempstr(i) = FormatAmount(TotalAmt_1 / DtSet.Fields("BalQty_2").Value, CurrencyInfo.CurrencyDecimalPlace)
+                        Tempstr(i) = FormatAmount(TotalAmt_1 / DtSet.Fields("BalQty_2").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         i = i + 1
                     End If
                 End If
 
                 If ShowAltUnit = True Then
 
-                    Tempstr(i) = gNF(DtSet.Fields("BalQtyalt_2").Value, AppSpecificSettings.AltQtyDecimal)
+                    Tempstr(i) = gNF(DtSet.Fields("BalQtyalt_2").Value, InventorySettings.AltQtyDecimal)
                     If Len(Trim(Throw_Total_Footer(i))) = 0 Then
                         Throw_Total_Footer(i) = 0
                     End If
-                    Throw_Total_Footer(i) = gNF(Throw_Total_Footer(i) + CDbl(DtSet.Fields("BalQtyalt_2").Value), AppSpecificSettings.AltQtyDecimal)
+                    Throw_Total_Footer(i) = gNF(Throw_Total_Footer(i) + CDbl(DtSet.Fields("BalQtyalt_2").Value), InventorySettings.AltQtyDecimal)
                     i = i + 1
                     If ShowAmount = True Then
-                        Tempstr(i) = FormatAmount(TotalAmt_1 / DtSet.Fields("BalQtyalt_2").Value, CurrencyInfo.CurrencyDecimalPlace)
+                        Tempstr(i) = FormatAmount(TotalAmt_1 / DtSet.Fields("BalQtyalt_2").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         i = i + 1
                     End If
                 End If
 
                 If ShowSubUnit = True Then
 
-                    Tempstr(i) = gNF(DtSet.Fields("BalQtysub_2").Value, AppSpecificSettings.SubUnitDecimal)
+                    Tempstr(i) = gNF(DtSet.Fields("BalQtysub_2").Value, InventorySettings.SubUnitDecimal)
                     If Len(Trim(Throw_Total_Footer(i))) = 0 Then
                         Throw_Total_Footer(i) = 0
                     End If
-                    Throw_Total_Footer(i) = gNF(Throw_Total_Footer(i) + CDbl(DtSet.Fields("BalQtysub_2").Value), AppSpecificSettings.SubUnitDecimal)
+                    Throw_Total_Footer(i) = gNF(Throw_Total_Footer(i) + CDbl(DtSet.Fields("BalQtysub_2").Value), InventorySettings.SubUnitDecimal)
                     i = i + 1
 
                     If ShowAmount = True Then
 
-                        Tempstr(i) = FormatAmount(TotalAmt_1 / DtSet.Fields("BalQtysub_2").Value, CurrencyInfo.CurrencyDecimalPlace)
+                        Tempstr(i) = FormatAmount(TotalAmt_1 / DtSet.Fields("BalQtysub_2").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         i = i + 1
                     End If
                 End If
 
                 If ShowAmount = True Then
 
-                    Tempstr(i) = FormatAmount(TotalAmt_1, CurrencyInfo.CurrencyDecimalPlace)
+                    Tempstr(i) = FormatAmount(TotalAmt_1, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(i))) = 0 Then
                         Throw_Total_Footer(i) = 0
                     End If
-                    Throw_Total_Footer(i) = FormatAmount(Throw_Total_Footer(i) + TotalAmt_1, CurrencyInfo.CurrencyDecimalPlace)
+                    Throw_Total_Footer(i) = FormatAmount(Throw_Total_Footer(i) + TotalAmt_1, DefaultInfoSettings.CurrencyDecimalPlace)
                     i = i + 1
 
                 End If

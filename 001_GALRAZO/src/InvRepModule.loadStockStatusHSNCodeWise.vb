@@ -51,19 +51,19 @@ Partial Public Class InvRepModule
 
         sSql = "Select v10 from config where mastercode=1"
         rsMonthcls = New ADODB.Recordset
-        rsMonthcls = ExecQuery.RunSqlQueryReturn(sSql, 1)
+        rsMonthcls = QueryExecutor.RunSqlQueryReturn(sSql, 1)
         If rsMonthcls.RecordCount > 0 Then
             ' monthclstk stays 0 when config has no row with mastercode 1.
             monthclstk = CLng(rsMonthcls.Fields("v10").Value)
         End If
 
         stkvaluemethod = 0
-        stkvaluemethod = InvSettings.StkValueMethod
+        stkvaluemethod = InventorySettings.StkValueMethod
 
         ' sJobCon is a SQL fragment spliced into every query below, including the masterbundle
         ' ones. With the job-work transfer setting on, vchtype 39 is no longer excluded, so those
         ' vouchers count as movement.
-        If InvSettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+        If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
             sJobCon = "vchtype not in(12,13,26,27,30,31,32,36)"
         Else
             sJobCon = "vchtype not in(12,13,26,27,30,31,32,39,36)"
@@ -269,9 +269,9 @@ Partial Public Class InvRepModule
                     ' comma-separated list of codes.
                     sSql = sSql & "  and code in (" & AppGlobals.TempSelectedItem & ")"
                 ElseIf ReportFilters(0) = "CATEGORY" Then
-                    ' The category name is turned into a code by MastService.MasterName2Code and
+                    ' The category name is turned into a code by MasterData.MasterName2Code and
                     ' matched through mastercategory.
-                    sSql = sSql & "  and code in (select mastercode from mastercategory where catecode = " & MastService.MasterName2Code(ReportFilters(2), 121, 0) & ")"
+                    sSql = sSql & "  and code in (select mastercode from mastercategory where catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & ")"
                 End If
 
                 If ReportFilters(13) = "Y" Then
@@ -410,7 +410,7 @@ Partial Public Class InvRepModule
                 ElseIf ReportFilters(0) = "SELECTED" Then
                     sSql = sSql & " and mastercode1 in (select code from master1 where mastertype=6 and b18=-1 and code in (" & AppGlobals.TempSelectedItem & "))"
                 ElseIf ReportFilters(0) = "CATEGORY" Then
-                    sSql = sSql & " and mastercode1 in (select mastercode from mastercategory where catecode = " & MastService.MasterName2Code(ReportFilters(2), 121, 0) & ")"
+                    sSql = sSql & " and mastercode1 in (select mastercode from mastercategory where catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & ")"
                 End If
 
                 If ReportFilters(13) = "Y" Then
@@ -523,7 +523,7 @@ Partial Public Class InvRepModule
                 ElseIf ReportFilters(0) = "SELECTED" Then
                     sSql = sSql & " and code in ( " & AppGlobals.TempSelectedItem & ") "
                 ElseIf ReportFilters(0) = "CATEGORY" Then
-                    sSql = sSql & "  and code in (select mastercode from mastercategory where catecode = " & MastService.MasterName2Code(ReportFilters(2), 121, 0) & ")"
+                    sSql = sSql & "  and code in (select mastercode from mastercategory where catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & ")"
                 End If
 
                 If ReportFilters(13) = "Y" Then
@@ -636,7 +636,7 @@ Partial Public Class InvRepModule
                 ElseIf ReportFilters(0) = "SELECTED" Then
                     sSql = sSql & " and code in ( " & AppGlobals.TempSelectedItem & ") "
                 ElseIf ReportFilters(0) = "CATEGORY" Then
-                    sSql = sSql & "  and code in (select mastercode from mastercategory where catecode = " & MastService.MasterName2Code(ReportFilters(2), 121, 0) & ")"
+                    sSql = sSql & "  and code in (select mastercode from mastercategory where catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & ")"
                 End If
 
                 If ReportFilters(13) = "Y" Then
@@ -769,7 +769,7 @@ Partial Public Class InvRepModule
                 ElseIf ReportFilters(0) = "SELECTED" Then
                     sSql = sSql & " and mastercode1 in (select code from master1 where mastertype=6 and v45<>4 and b18=-1 and code in (" & AppGlobals.TempSelectedItem & "))"
                 ElseIf ReportFilters(0) = "CATEGORY" Then
-                    sSql = sSql & " and mastercode1 in (select mastercode from mastercategory where catecode = " & MastService.MasterName2Code(ReportFilters(2), 121, 0) & ")"
+                    sSql = sSql & " and mastercode1 in (select mastercode from mastercategory where catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & ")"
                 End If
 
                 If ReportFilters(13) = "Y" Then
@@ -901,7 +901,7 @@ Partial Public Class InvRepModule
                 ElseIf ReportFilters(0) = "SELECTED" Then
                     sSql = sSql & " and griditemcode in (select code from master1 where mastertype=6 and v45<>4 and b18=-1 and code in (" & AppGlobals.TempSelectedItem & "))"
                 ElseIf ReportFilters(0) = "CATEGORY" Then
-                    sSql = sSql & " and griditemcode in (select mastercode from mastercategory where catecode = " & MastService.MasterName2Code(ReportFilters(2), 121, 0) & ")"
+                    sSql = sSql & " and griditemcode in (select mastercode from mastercategory where catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & ")"
                 End If
 
                 If ReportFilters(13) = "Y" Then
@@ -919,7 +919,7 @@ Partial Public Class InvRepModule
         rsMonthcls = New ADODB.Recordset
         ' The whole report comes from this one query. rsMonthcls is reused for it, replacing the
         ' config recordset read earlier.
-        rsMonthcls = ExecQuery.RunSqlQueryReturn(sSql, 1)
+        rsMonthcls = QueryExecutor.RunSqlQueryReturn(sSql, 1)
 
         guidfield = ""
         ' The loop adds into Throw_Total_Footer and treats a blank entry as 0. Whatever this call
@@ -1005,15 +1005,15 @@ Partial Public Class InvRepModule
 
             If Not IsDBNull(rsMonthcls.Fields("PurcQty").Value) Then
                 ' A NULL inward sum becomes 0. Otherwise the sum is rounded to
-                ' InvSettings.QtyDecimal before any use, so prices and the closing quantity use
+                ' InventorySettings.QtyDecimal before any use, so prices and the closing quantity use
                 ' the rounded figure.
-                PurcQty = CDbl(GetDoubleRoundDB(CStr(rsMonthcls.Fields("PurcQty").Value), InvSettings.QtyDecimal))
+                PurcQty = CDbl(GetDoubleRoundDB(CStr(rsMonthcls.Fields("PurcQty").Value), InventorySettings.QtyDecimal))
             Else
                 PurcQty = 0
             End If
 
             If Not IsDBNull(rsMonthcls.Fields("SaleQty").Value) Then
-                SaleQty = CDbl(GetDoubleRoundDB(CStr(rsMonthcls.Fields("SaleQty").Value), InvSettings.QtyDecimal))
+                SaleQty = CDbl(GetDoubleRoundDB(CStr(rsMonthcls.Fields("SaleQty").Value), InventorySettings.QtyDecimal))
             Else
                 SaleQty = 0
             End If
@@ -1025,10 +1025,10 @@ Partial Public Class InvRepModule
             If ReportFilters(10) = "MOVED/CLOSING BAL" Then
                 If OpQty <> 0 Or SaleQty <> 0 Or PurcQty <> 0 Then
 
-                    arr(counter_arr) = GetDoubleRoundDB(CStr(OpQty), InvSettings.QtyDecimal)
+                    arr(counter_arr) = GetDoubleRoundDB(CStr(OpQty), InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(counter_arr))) = 0 Then Throw_Total_Footer(counter_arr) = CStr(0)
                     ' Each footer total is re-rounded to 2 places on every addition, whatever
-                    ' InvSettings.QtyDecimal is, and is stored back as text.
+                    ' InventorySettings.QtyDecimal is, and is stored back as text.
                     Throw_Total_Footer(counter_arr) = GetDoubleRound(CDbl(Throw_Total_Footer(counter_arr)) + OpQty, 2)
                     counter_arr = counter_arr + 1
                     ' The average opening price is OpAmt / OpQty, e.g. 500 / 20 = 25. The zero
@@ -1084,12 +1084,12 @@ Partial Public Class InvRepModule
                     ' Y and N write the same cell; only the column header differs. Any other value
                     ' writes nothing, matching the header layout.
                     If ReportFilters(11) = "Y" Then
-                        arr(counter_arr) = GetDoubleRoundDB(CStr(PurcQty), InvSettings.QtyDecimal)
+                        arr(counter_arr) = GetDoubleRoundDB(CStr(PurcQty), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(counter_arr))) = 0 Then Throw_Total_Footer(counter_arr) = CStr(0)
                         Throw_Total_Footer(counter_arr) = GetDoubleRound(CDbl(Throw_Total_Footer(counter_arr)) + PurcQty, 2)
                         counter_arr = counter_arr + 1
                     ElseIf ReportFilters(11) = "N" Then
-                        arr(counter_arr) = GetDoubleRoundDB(CStr(PurcQty), InvSettings.QtyDecimal)
+                        arr(counter_arr) = GetDoubleRoundDB(CStr(PurcQty), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(counter_arr))) = 0 Then Throw_Total_Footer(counter_arr) = CStr(0)
                         Throw_Total_Footer(counter_arr) = GetDoubleRound(CDbl(Throw_Total_Footer(counter_arr)) + PurcQty, 2)
                         counter_arr = counter_arr + 1
@@ -1108,12 +1108,12 @@ Partial Public Class InvRepModule
                     End If
 
                     If ReportFilters(11) = "Y" Then
-                        arr(counter_arr) = GetDoubleRoundDB((CStr(SaleQty)), InvSettings.QtyDecimal)
+                        arr(counter_arr) = GetDoubleRoundDB((CStr(SaleQty)), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(counter_arr))) = 0 Then Throw_Total_Footer(counter_arr) = CStr(0)
                         Throw_Total_Footer(counter_arr) = GetDoubleRound(CDbl(Throw_Total_Footer(counter_arr)) + SaleQty, 2)
                         counter_arr = counter_arr + 1
                     ElseIf ReportFilters(11) = "N" Then
-                        arr(counter_arr) = GetDoubleRoundDB(CStr(SaleQty), InvSettings.QtyDecimal)
+                        arr(counter_arr) = GetDoubleRoundDB(CStr(SaleQty), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(counter_arr))) = 0 Then Throw_Total_Footer(counter_arr) = CStr(0)
                         Throw_Total_Footer(counter_arr) = GetDoubleRound(CDbl(Throw_Total_Footer(counter_arr)) + SaleQty, 2)
                         counter_arr = counter_arr + 1
@@ -1134,7 +1134,7 @@ Partial Public Class InvRepModule
                     ' closing = opening + in - out: 20 + 16 - 4 = 32. The closing quantity is
                     ' computed here, not read from the database.
                     ClsQty = OpQty + PurcQty - SaleQty
-                    arr(counter_arr) = GetDoubleRoundDB((CStr(ClsQty)), InvSettings.QtyDecimal)
+                    arr(counter_arr) = GetDoubleRoundDB((CStr(ClsQty)), InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(counter_arr))) = 0 Then Throw_Total_Footer(counter_arr) = CStr(0)
                     Throw_Total_Footer(counter_arr) = GetDoubleRound(CDbl(Throw_Total_Footer(counter_arr)) + ClsQty, 2)
                     counter_arr = counter_arr + 1
@@ -1157,7 +1157,7 @@ Partial Public Class InvRepModule
                 ' above.
                 arr(0) = rsMonthcls.Fields("hsncode").Value & ""
 
-                arr(counter_arr) = GetDoubleRoundDB(CStr(OpQty), InvSettings.QtyDecimal)
+                arr(counter_arr) = GetDoubleRoundDB(CStr(OpQty), InventorySettings.QtyDecimal)
                 If Len(Trim(Throw_Total_Footer(counter_arr))) = 0 Then Throw_Total_Footer(counter_arr) = CStr(0)
                 Throw_Total_Footer(counter_arr) = GetDoubleRound(CDbl(Throw_Total_Footer(counter_arr)) + OpQty, 2)
                 counter_arr = counter_arr + 1
@@ -1204,12 +1204,12 @@ Partial Public Class InvRepModule
                 End If
 
                 If ReportFilters(11) = "Y" Then
-                    arr(counter_arr) = GetDoubleRoundDB(CStr(PurcQty), InvSettings.QtyDecimal)
+                    arr(counter_arr) = GetDoubleRoundDB(CStr(PurcQty), InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(counter_arr))) = 0 Then Throw_Total_Footer(counter_arr) = CStr(0)
                     Throw_Total_Footer(counter_arr) = GetDoubleRound(CDbl(Throw_Total_Footer(counter_arr)) + PurcQty, 2)
                     counter_arr = counter_arr + 1
                 ElseIf ReportFilters(11) = "N" Then
-                    arr(counter_arr) = GetDoubleRoundDB(CStr(PurcQty), InvSettings.QtyDecimal)
+                    arr(counter_arr) = GetDoubleRoundDB(CStr(PurcQty), InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(counter_arr))) = 0 Then Throw_Total_Footer(counter_arr) = CStr(0)
                     Throw_Total_Footer(counter_arr) = GetDoubleRound(CDbl(Throw_Total_Footer(counter_arr)) + PurcQty, 2)
                     counter_arr = counter_arr + 1
@@ -1228,12 +1228,12 @@ Partial Public Class InvRepModule
                 End If
 
                 If ReportFilters(11) = "Y" Then
-                    arr(counter_arr) = GetDoubleRoundDB((CStr(SaleQty)), InvSettings.QtyDecimal)
+                    arr(counter_arr) = GetDoubleRoundDB((CStr(SaleQty)), InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(counter_arr))) = 0 Then Throw_Total_Footer(counter_arr) = CStr(0)
                     Throw_Total_Footer(counter_arr) = GetDoubleRound(CDbl(Throw_Total_Footer(counter_arr)) + SaleQty, 2)
                     counter_arr = counter_arr + 1
                 ElseIf ReportFilters(11) = "N" Then
-                    arr(counter_arr) = GetDoubleRoundDB(CStr(SaleQty), InvSettings.QtyDecimal)
+                    arr(counter_arr) = GetDoubleRoundDB(CStr(SaleQty), InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(counter_arr))) = 0 Then Throw_Total_Footer(counter_arr) = CStr(0)
                     Throw_Total_Footer(counter_arr) = GetDoubleRound(CDbl(Throw_Total_Footer(counter_arr)) + SaleQty, 2)
                     counter_arr = counter_arr + 1
@@ -1251,7 +1251,7 @@ Partial Public Class InvRepModule
                     counter_arr = counter_arr + 1
                 End If
                 ClsQty = OpQty + PurcQty - SaleQty
-                arr(counter_arr) = GetDoubleRoundDB((CStr(ClsQty)), InvSettings.QtyDecimal)
+                arr(counter_arr) = GetDoubleRoundDB((CStr(ClsQty)), InventorySettings.QtyDecimal)
                 If Len(Trim(Throw_Total_Footer(counter_arr))) = 0 Then Throw_Total_Footer(counter_arr) = CStr(0)
                 Throw_Total_Footer(counter_arr) = GetDoubleRound(CDbl(Throw_Total_Footer(counter_arr)) + ClsQty, 2)
                 counter_arr = counter_arr + 1

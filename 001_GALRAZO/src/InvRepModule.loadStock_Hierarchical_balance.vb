@@ -105,7 +105,7 @@ Partial Public Class InvRepModule
             sqlst += " IIF(m.MasterType = 6 AND m.b18 = -1, 'Y', IIF(m.MasterType = 6, 'N', 'Y')) AS itmb"
             sqlst += " FROM master1 as m WHERE "
             If ReportFilters.Item(0) = "GROUP" Then
-                sqlst += "    m.code =  " & ObjMasterService.MasterName2Code(ReportFilters.Item(1), 5, 0)
+                sqlst += "    m.code =  " & MasterData.MasterName2Code(ReportFilters.Item(1), 5, 0)
             Else
                 sqlst += "         (ParentGrp = 0 Or ParentGrp Is NULL)"
             End If
@@ -134,7 +134,7 @@ Partial Public Class InvRepModule
         End If
 
         Dim Rs As New Recordset
-        Rs = ObjExecuteQuery.RunSqlQueryReturn(sqlst, 1)
+        Rs = QueryExecutor.RunSqlQueryReturn(sqlst, 1)
 
         RptRecCount = 1
         MastList.BeginUpdate()
@@ -195,10 +195,10 @@ Partial Public Class InvRepModule
                     TakenArry(1) = Rs.Fields.Item("Unit").Value 'Unit
                 End If
 
-                TakenArry(2) = GetDisplayFormatQty(SectionTotal, ObjInvset.QtyDecimal) 'Qty
+                TakenArry(2) = GetDisplayFormatQty(SectionTotal, InventorySettings.QtyDecimal) 'Qty
                 If Rs.Fields.Item("mastertype").Value = 5 AndAlso (IsDBNull(Rs.Fields.Item("Parentgrp").Value) OrElse Rs.Fields.Item("Parentgrp").Value = 0) Then
                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                    Throw_Total_Footer(2) = GetDisplayFormatQty(Throw_Total_Footer(2) + SectionTotal, ObjInvset.QtyDecimal)
+                    Throw_Total_Footer(2) = GetDisplayFormatQty(Throw_Total_Footer(2) + SectionTotal, InventorySettings.QtyDecimal)
 
                 End If
 
@@ -207,12 +207,12 @@ Partial Public Class InvRepModule
                     If Rate < 0 Then
                         Rate = Rate * -1
                     End If
-                    TakenArry(3) = GetDisplayFormatCurrency(Rate, ObjAccset.CurrencyDecimalPlace) 'price
+                    TakenArry(3) = GetDisplayFormatCurrency(Rate, DefaultInfoSettings.CurrencyDecimalPlace) 'price
 
-                    TakenArry(4) = GetDisplayFormatCurrency(Amount, ObjAccset.CurrencyDecimalPlace) 'Amount
+                    TakenArry(4) = GetDisplayFormatCurrency(Amount, DefaultInfoSettings.CurrencyDecimalPlace) 'Amount
                     If Rs.Fields.Item("mastertype").Value = 5 AndAlso (IsDBNull(Rs.Fields.Item("Parentgrp").Value) OrElse Rs.Fields.Item("Parentgrp").Value = 0) Then
                         If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
-                        Throw_Total_Footer(4) = GetDisplayFormatCurrency(Throw_Total_Footer(4) + Amount, ObjAccset.CurrencyDecimalPlace)
+                        Throw_Total_Footer(4) = GetDisplayFormatCurrency(Throw_Total_Footer(4) + Amount, DefaultInfoSettings.CurrencyDecimalPlace)
 
 
                     End If

@@ -90,7 +90,7 @@ Partial Public Class InvRepModule
             Dim J As Double
             Dim StkValueMethod As Integer = 3
 
-            StkValueMethod = InvSettings.StkValueMethod
+            StkValueMethod = InventorySettings.StkValueMethod
 
             Dim OpnBal As Double = 0
             Dim OpnAmount As Double = 0
@@ -103,7 +103,7 @@ Partial Public Class InvRepModule
             ElseIf ReportFilters(0) = "GROUP" Then
                 ' Groups get mntstk 1 so they are always listed, and items with b18 = 0 are
                 ' dropped. Ordering by mastertype lists the subgroups before the items.
-                TmpFilter = " select * from  (select code ," & ReportFilters(6) & " as name1,name,mastertype,(select name from master1 where code = m1.v1) as unit,iif(mastertype = 6,b18,1) as mntstk  from master1 as m1 where  mastertype in (5,6) and parentgrp =" & MasterSrv.MasterName2Code(ReportFilters(1), 5, 0) & ") as vv where mntstk <> 0 order by mastertype,name"
+                TmpFilter = " select * from  (select code ," & ReportFilters(6) & " as name1,name,mastertype,(select name from master1 where code = m1.v1) as unit,iif(mastertype = 6,b18,1) as mntstk  from master1 as m1 where  mastertype in (5,6) and parentgrp =" & MasterData.MasterName2Code(ReportFilters(1), 5, 0) & ") as vv where mntstk <> 0 order by mastertype,name"
             End If
 
             Dim Rscd As New ADODB.Recordset
@@ -166,21 +166,21 @@ Partial Public Class InvRepModule
                         End If
                     End If
 
-                    Itms4Qry(J) = RoundQty(OpnBal, InvSettings.QtyDecimal)
+                    Itms4Qry(J) = RoundQty(OpnBal, InventorySettings.QtyDecimal)
                     ' A blank footer cell is seeded with 0 before the first value is added to it.
                     If Len(Trim(Throw_Total_Footer(J))) = 0 Then Throw_Total_Footer(J) = 0
-                    Throw_Total_Footer(J) = RoundQty(Throw_Total_Footer(J) + OpnBal, InvSettings.QtyDecimal)
+                    Throw_Total_Footer(J) = RoundQty(Throw_Total_Footer(J) + OpnBal, InventorySettings.QtyDecimal)
                     J = J + 1
                     If ReportFilters(7) = "Y" Then
                         ' The average price is amount over quantity, so 1500 over 60 gives 25.
-                        Itms4Qry(J) = RoundAmount(OpnAmount / OpnBal, AccSettings.CurrencyDecimalPlace)
+                        Itms4Qry(J) = RoundAmount(OpnAmount / OpnBal, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(J))) = 0 Then Throw_Total_Footer(J) = 0
                         J = J + 1
-                        Itms4Qry(J) = RoundAmount(OpnAmount, AccSettings.CurrencyDecimalPlace)
+                        Itms4Qry(J) = RoundAmount(OpnAmount, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(J))) = 0 Then Throw_Total_Footer(J) = 0
-                        Throw_Total_Footer(J) = RoundAmount(Throw_Total_Footer(J) + OpnAmount, AccSettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(J) = RoundAmount(Throw_Total_Footer(J) + OpnAmount, DefaultInfoSettings.CurrencyDecimalPlace)
                         ' The footer's price is the total amount over the total quantity.
-                        Throw_Total_Footer(J - 1) = RoundAmount(Throw_Total_Footer(J) / Throw_Total_Footer(J - 2), AccSettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(J - 1) = RoundAmount(Throw_Total_Footer(J) / Throw_Total_Footer(J - 2), DefaultInfoSettings.CurrencyDecimalPlace)
                         J = J + 1
                     End If
 

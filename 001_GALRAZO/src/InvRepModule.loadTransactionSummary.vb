@@ -62,7 +62,7 @@ Partial Public Class InvRepModule
         Dim JobWorkInQty As String
         ' The two lists differ only in whether vchtype 39 is excluded. The string is used only by
         ' the CATEGORY filter on mastercategory.
-        If CompanySetup.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty Then
+        If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty Then
             JobWorkInQty = " vchtype not in(12,13,26,27,30,31,32,2,9,36)"
         Else
             JobWorkInQty = " vchtype not in(12,13,26,27,30,31,32,39,2,9,36) "
@@ -94,7 +94,7 @@ Partial Public Class InvRepModule
             Lbl_Header5.Text = "MC Name : " & ReportFilters(4)
             ' WhereClauseMC is appended inside every subquery. It must begin with " and " when set
             ' and be a blank when not set, so that the surrounding SQL still parses.
-            WhereClauseMC = " and mastercode2 = " & MasterSvc.MasterName2Code(ReportFilters(4), 11, 0) & " "
+            WhereClauseMC = " and mastercode2 = " & MasterData.MasterName2Code(ReportFilters(4), 11, 0) & " "
         Else
             Lbl_Header5.Text = "All MCs"
             WhereClauseMC = " "
@@ -154,7 +154,7 @@ Partial Public Class InvRepModule
         If ReportFilters(0) = "ONE" Then
             ' The item name is resolved to its code with master type 6, which matches the
             ' mastertype=6 filter on master1.
-            sqlstring += " and code = " & MasterSvc.MasterName2Code(ReportFilters(2), 6, 0) & " "
+            sqlstring += " and code = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & " "
         ElseIf ReportFilters(0) = "GROUP" Then
             ' The trailing -1 closes the IN list after funcGetGroup's output. That output must
             ' therefore be empty or end with a comma.
@@ -168,13 +168,13 @@ Partial Public Class InvRepModule
         ElseIf ReportFilters(0) = "CATEGORY" Then
             ' The category name is resolved with master type 121. The item is listed only if a
             ' mastercategory row links it to that category.
-            sqlstring += " and code in (select mastercode from mastercategory where  " & JobWorkInQty & " and catecode = " & MasterSvc.MasterName2Code(ReportFilters(2), 121, 0) & ")"
+            sqlstring += " and code in (select mastercode from mastercategory where  " & JobWorkInQty & " and catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & ")"
         End If
 
         ' Rows, and so the report, come out in item-name order.
         sqlstring += " order by name"
         Dim Rssqlstring As New ADODB.Recordset
-        Rssqlstring = QueryExec.RunSqlQueryReturn(sqlstring, 1)
+        Rssqlstring = QueryExecutor.RunSqlQueryReturn(sqlstring, 1)
 
         RowCnt = 1
 
@@ -225,7 +225,7 @@ Partial Public Class InvRepModule
             ' Only the master opening quantity goes through funcStockQtyFormat here. The earlier
             ' movements are added unrounded, and rounding happens only when the total is
             ' displayed.
-            If IsDBNull(Rssqlstring.Fields("opqty").Value) = False Then SaleOpnQty = funcStockQtyFormat(Rssqlstring.Fields("opqty").Value, CompanySetup.QtyDecimal)
+            If IsDBNull(Rssqlstring.Fields("opqty").Value) = False Then SaleOpnQty = funcStockQtyFormat(Rssqlstring.Fields("opqty").Value, InventorySettings.QtyDecimal)
             ' Despite its name, SaleOpnQty holds the whole opening balance: the item's opening
             ' stock plus every movement dated before the From date. The period movements below are
             ' added on top of it to reach closing.
@@ -240,20 +240,20 @@ Partial Public Class InvRepModule
             If IsDBNull(Rssqlstring.Fields("ProdOpnQty").Value) = False Then SaleOpnQty = SaleOpnQty + Rssqlstring.Fields("ProdOpnQty").Value
             If IsDBNull(Rssqlstring.Fields("UnAssOpnQty").Value) = False Then SaleOpnQty = SaleOpnQty + Rssqlstring.Fields("UnAssOpnQty").Value
 
-            If IsDBNull(Rssqlstring.Fields("SaleQty").Value) = False Then SaleQty = funcStockQtyFormat(Rssqlstring.Fields("SaleQty").Value, CompanySetup.QtyDecimal)
-            If IsDBNull(Rssqlstring.Fields("SaleRtnQty").Value) = False Then SaleRtnQty = funcStockQtyFormat(Rssqlstring.Fields("SaleRtnQty").Value, CompanySetup.QtyDecimal)
-            If IsDBNull(Rssqlstring.Fields("PurchaseQty").Value) = False Then PurchaseQty = funcStockQtyFormat(Rssqlstring.Fields("PurchaseQty").Value, CompanySetup.QtyDecimal)
-            If IsDBNull(Rssqlstring.Fields("PurchaseRtnQty").Value) = False Then PurchaseRtnQty = funcStockQtyFormat(Rssqlstring.Fields("PurchaseRtnQty").Value, CompanySetup.QtyDecimal)
-            If IsDBNull(Rssqlstring.Fields("DeliveyNoteQty").Value) = False Then DeliveyNoteQty = funcStockQtyFormat(Rssqlstring.Fields("DeliveyNoteQty").Value, CompanySetup.QtyDecimal)
-            If IsDBNull(Rssqlstring.Fields("MaterialReceiptQty").Value) = False Then MaterialReceiptQty = funcStockQtyFormat(Rssqlstring.Fields("MaterialReceiptQty").Value, CompanySetup.QtyDecimal)
-            If IsDBNull(Rssqlstring.Fields("StlTfrInQty").Value) = False Then StlTfrInQty = funcStockQtyFormat(Rssqlstring.Fields("StlTfrInQty").Value, CompanySetup.QtyDecimal)
-            If IsDBNull(Rssqlstring.Fields("StlTfrOutQty").Value) = False Then StlTfrOutQty = funcStockQtyFormat(Rssqlstring.Fields("StlTfrOutQty").Value, CompanySetup.QtyDecimal)
-            If IsDBNull(Rssqlstring.Fields("StkJrnInQty").Value) = False Then StkJrnInQty = funcStockQtyFormat(Rssqlstring.Fields("StkJrnInQty").Value, CompanySetup.QtyDecimal)
-            If IsDBNull(Rssqlstring.Fields("StkJrnOutQty").Value) = False Then StkJrnOutQty = funcStockQtyFormat(Rssqlstring.Fields("StkJrnOutQty").Value, CompanySetup.QtyDecimal)
-            If IsDBNull(Rssqlstring.Fields("ProdInQty").Value) = False Then ProdInQty = funcStockQtyFormat(Rssqlstring.Fields("ProdInQty").Value, CompanySetup.QtyDecimal)
-            If IsDBNull(Rssqlstring.Fields("ProdOutQty").Value) = False Then ProdOutQty = funcStockQtyFormat(Rssqlstring.Fields("ProdOutQty").Value, CompanySetup.QtyDecimal)
-            If IsDBNull(Rssqlstring.Fields("UnAssInQty").Value) = False Then UnAssInQty = funcStockQtyFormat(Rssqlstring.Fields("UnAssInQty").Value, CompanySetup.QtyDecimal)
-            If IsDBNull(Rssqlstring.Fields("UnAssOutQty").Value) = False Then UnAssOutQty = funcStockQtyFormat(Rssqlstring.Fields("UnAssOutQty").Value, CompanySetup.QtyDecimal)
+            If IsDBNull(Rssqlstring.Fields("SaleQty").Value) = False Then SaleQty = funcStockQtyFormat(Rssqlstring.Fields("SaleQty").Value, InventorySettings.QtyDecimal)
+            If IsDBNull(Rssqlstring.Fields("SaleRtnQty").Value) = False Then SaleRtnQty = funcStockQtyFormat(Rssqlstring.Fields("SaleRtnQty").Value, InventorySettings.QtyDecimal)
+            If IsDBNull(Rssqlstring.Fields("PurchaseQty").Value) = False Then PurchaseQty = funcStockQtyFormat(Rssqlstring.Fields("PurchaseQty").Value, InventorySettings.QtyDecimal)
+            If IsDBNull(Rssqlstring.Fields("PurchaseRtnQty").Value) = False Then PurchaseRtnQty = funcStockQtyFormat(Rssqlstring.Fields("PurchaseRtnQty").Value, InventorySettings.QtyDecimal)
+            If IsDBNull(Rssqlstring.Fields("DeliveyNoteQty").Value) = False Then DeliveyNoteQty = funcStockQtyFormat(Rssqlstring.Fields("DeliveyNoteQty").Value, InventorySettings.QtyDecimal)
+            If IsDBNull(Rssqlstring.Fields("MaterialReceiptQty").Value) = False Then MaterialReceiptQty = funcStockQtyFormat(Rssqlstring.Fields("MaterialReceiptQty").Value, InventorySettings.QtyDecimal)
+            If IsDBNull(Rssqlstring.Fields("StlTfrInQty").Value) = False Then StlTfrInQty = funcStockQtyFormat(Rssqlstring.Fields("StlTfrInQty").Value, InventorySettings.QtyDecimal)
+            If IsDBNull(Rssqlstring.Fields("StlTfrOutQty").Value) = False Then StlTfrOutQty = funcStockQtyFormat(Rssqlstring.Fields("StlTfrOutQty").Value, InventorySettings.QtyDecimal)
+            If IsDBNull(Rssqlstring.Fields("StkJrnInQty").Value) = False Then StkJrnInQty = funcStockQtyFormat(Rssqlstring.Fields("StkJrnInQty").Value, InventorySettings.QtyDecimal)
+            If IsDBNull(Rssqlstring.Fields("StkJrnOutQty").Value) = False Then StkJrnOutQty = funcStockQtyFormat(Rssqlstring.Fields("StkJrnOutQty").Value, InventorySettings.QtyDecimal)
+            If IsDBNull(Rssqlstring.Fields("ProdInQty").Value) = False Then ProdInQty = funcStockQtyFormat(Rssqlstring.Fields("ProdInQty").Value, InventorySettings.QtyDecimal)
+            If IsDBNull(Rssqlstring.Fields("ProdOutQty").Value) = False Then ProdOutQty = funcStockQtyFormat(Rssqlstring.Fields("ProdOutQty").Value, InventorySettings.QtyDecimal)
+            If IsDBNull(Rssqlstring.Fields("UnAssInQty").Value) = False Then UnAssInQty = funcStockQtyFormat(Rssqlstring.Fields("UnAssInQty").Value, InventorySettings.QtyDecimal)
+            If IsDBNull(Rssqlstring.Fields("UnAssOutQty").Value) = False Then UnAssOutQty = funcStockQtyFormat(Rssqlstring.Fields("UnAssOutQty").Value, InventorySettings.QtyDecimal)
 
             ' Closing adds every quantity as stored, with no sign flips. The -1 used for the
             ' display columns and footers does not feed into it. For example, opening 100, a
@@ -282,74 +282,74 @@ Partial Public Class InvRepModule
                 ' keeps a blank unit here.
                 If IsDBNull(Rssqlstring.Fields("unit").Value) = False Then MasterDetails(1) = Rssqlstring.Fields("unit").Value
 
-                If SaleOpnQty <> 0 Then MasterDetails(2) = funcStockQtyFormat(SaleOpnQty, CompanySetup.QtyDecimal)
+                If SaleOpnQty <> 0 Then MasterDetails(2) = funcStockQtyFormat(SaleOpnQty, InventorySettings.QtyDecimal)
                 ' A blank footer slot is treated as 0 before adding. Footers accumulate only over
                 ' the items actually listed, and each addition is rounded to QtyDecimal.
                 If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                Throw_Total_Footer(2) = funcRoundDb((Throw_Total_Footer(2) + (SaleOpnQty)), CompanySetup.QtyDecimal)
+                Throw_Total_Footer(2) = funcRoundDb((Throw_Total_Footer(2) + (SaleOpnQty)), InventorySettings.QtyDecimal)
 
                 ' Sale, purchase return, material issue and every Out column are multiplied by -1
                 ' for display and for their footer totals only.
-                If SaleQty <> 0 Then MasterDetails(3) = funcStockQtyFormat(SaleQty * -1, CompanySetup.QtyDecimal)
+                If SaleQty <> 0 Then MasterDetails(3) = funcStockQtyFormat(SaleQty * -1, InventorySettings.QtyDecimal)
                 If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                Throw_Total_Footer(3) = funcRoundDb((Throw_Total_Footer(3) + (SaleQty * -1)), CompanySetup.QtyDecimal)
+                Throw_Total_Footer(3) = funcRoundDb((Throw_Total_Footer(3) + (SaleQty * -1)), InventorySettings.QtyDecimal)
 
-                If SaleRtnQty <> 0 Then MasterDetails(4) = funcStockQtyFormat(SaleRtnQty, CompanySetup.QtyDecimal)
+                If SaleRtnQty <> 0 Then MasterDetails(4) = funcStockQtyFormat(SaleRtnQty, InventorySettings.QtyDecimal)
                 If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
-                Throw_Total_Footer(4) = funcRoundDb((Throw_Total_Footer(4) + (SaleRtnQty)), CompanySetup.QtyDecimal)
+                Throw_Total_Footer(4) = funcRoundDb((Throw_Total_Footer(4) + (SaleRtnQty)), InventorySettings.QtyDecimal)
 
-                If PurchaseQty <> 0 Then MasterDetails(5) = funcStockQtyFormat(PurchaseQty, CompanySetup.QtyDecimal)
+                If PurchaseQty <> 0 Then MasterDetails(5) = funcStockQtyFormat(PurchaseQty, InventorySettings.QtyDecimal)
                 If Len(Trim(Throw_Total_Footer(5))) = 0 Then Throw_Total_Footer(5) = 0
-                Throw_Total_Footer(5) = funcRoundDb((Throw_Total_Footer(5) + (PurchaseQty)), CompanySetup.QtyDecimal)
+                Throw_Total_Footer(5) = funcRoundDb((Throw_Total_Footer(5) + (PurchaseQty)), InventorySettings.QtyDecimal)
 
-                If PurchaseRtnQty <> 0 Then MasterDetails(6) = funcStockQtyFormat(PurchaseRtnQty * -1, CompanySetup.QtyDecimal)
+                If PurchaseRtnQty <> 0 Then MasterDetails(6) = funcStockQtyFormat(PurchaseRtnQty * -1, InventorySettings.QtyDecimal)
                 If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
-                Throw_Total_Footer(6) = funcRoundDb((Throw_Total_Footer(6) + (PurchaseRtnQty * -1)), CompanySetup.QtyDecimal)
+                Throw_Total_Footer(6) = funcRoundDb((Throw_Total_Footer(6) + (PurchaseRtnQty * -1)), InventorySettings.QtyDecimal)
 
-                If DeliveyNoteQty <> 0 Then MasterDetails(7) = funcStockQtyFormat(DeliveyNoteQty * -1, CompanySetup.QtyDecimal)
+                If DeliveyNoteQty <> 0 Then MasterDetails(7) = funcStockQtyFormat(DeliveyNoteQty * -1, InventorySettings.QtyDecimal)
                 If Len(Trim(Throw_Total_Footer(7))) = 0 Then Throw_Total_Footer(7) = 0
-                Throw_Total_Footer(7) = funcRoundDb((Throw_Total_Footer(7) + (DeliveyNoteQty * -1)), CompanySetup.QtyDecimal)
+                Throw_Total_Footer(7) = funcRoundDb((Throw_Total_Footer(7) + (DeliveyNoteQty * -1)), InventorySettings.QtyDecimal)
 
-                If MaterialReceiptQty <> 0 Then MasterDetails(8) = funcStockQtyFormat(MaterialReceiptQty, CompanySetup.QtyDecimal)
+                If MaterialReceiptQty <> 0 Then MasterDetails(8) = funcStockQtyFormat(MaterialReceiptQty, InventorySettings.QtyDecimal)
                 If Len(Trim(Throw_Total_Footer(8))) = 0 Then Throw_Total_Footer(8) = 0
-                Throw_Total_Footer(8) = funcRoundDb((Throw_Total_Footer(8) + (MaterialReceiptQty)), CompanySetup.QtyDecimal)
+                Throw_Total_Footer(8) = funcRoundDb((Throw_Total_Footer(8) + (MaterialReceiptQty)), InventorySettings.QtyDecimal)
 
-                If StlTfrInQty <> 0 Then MasterDetails(9) = funcStockQtyFormat(StlTfrInQty, CompanySetup.QtyDecimal)
+                If StlTfrInQty <> 0 Then MasterDetails(9) = funcStockQtyFormat(StlTfrInQty, InventorySettings.QtyDecimal)
                 If Len(Trim(Throw_Total_Footer(9))) = 0 Then Throw_Total_Footer(9) = 0
-                Throw_Total_Footer(9) = funcRoundDb((Throw_Total_Footer(9) + (StlTfrInQty)), CompanySetup.QtyDecimal)
+                Throw_Total_Footer(9) = funcRoundDb((Throw_Total_Footer(9) + (StlTfrInQty)), InventorySettings.QtyDecimal)
 
-                If StlTfrOutQty <> 0 Then MasterDetails(10) = funcStockQtyFormat(StlTfrOutQty * -1, CompanySetup.QtyDecimal)
+                If StlTfrOutQty <> 0 Then MasterDetails(10) = funcStockQtyFormat(StlTfrOutQty * -1, InventorySettings.QtyDecimal)
                 If Len(Trim(Throw_Total_Footer(10))) = 0 Then Throw_Total_Footer(10) = 0
-                Throw_Total_Footer(10) = funcRoundDb((Throw_Total_Footer(10) + (StlTfrOutQty * -1)), CompanySetup.QtyDecimal)
+                Throw_Total_Footer(10) = funcRoundDb((Throw_Total_Footer(10) + (StlTfrOutQty * -1)), InventorySettings.QtyDecimal)
 
-                If StkJrnInQty <> 0 Then MasterDetails(11) = funcStockQtyFormat(StkJrnInQty, CompanySetup.QtyDecimal)
+                If StkJrnInQty <> 0 Then MasterDetails(11) = funcStockQtyFormat(StkJrnInQty, InventorySettings.QtyDecimal)
                 If Len(Trim(Throw_Total_Footer(11))) = 0 Then Throw_Total_Footer(11) = 0
-                Throw_Total_Footer(11) = funcRoundDb((Throw_Total_Footer(11) + (StkJrnInQty)), CompanySetup.QtyDecimal)
+                Throw_Total_Footer(11) = funcRoundDb((Throw_Total_Footer(11) + (StkJrnInQty)), InventorySettings.QtyDecimal)
 
-                If StkJrnOutQty <> 0 Then MasterDetails(12) = funcStockQtyFormat(StkJrnOutQty * -1, CompanySetup.QtyDecimal)
+                If StkJrnOutQty <> 0 Then MasterDetails(12) = funcStockQtyFormat(StkJrnOutQty * -1, InventorySettings.QtyDecimal)
                 If Len(Trim(Throw_Total_Footer(12))) = 0 Then Throw_Total_Footer(12) = 0
-                Throw_Total_Footer(12) = funcRoundDb((Throw_Total_Footer(12) + (StkJrnOutQty * -1)), CompanySetup.QtyDecimal)
+                Throw_Total_Footer(12) = funcRoundDb((Throw_Total_Footer(12) + (StkJrnOutQty * -1)), InventorySettings.QtyDecimal)
 
-                If ProdInQty <> 0 Then MasterDetails(13) = funcStockQtyFormat(ProdInQty, CompanySetup.QtyDecimal)
+                If ProdInQty <> 0 Then MasterDetails(13) = funcStockQtyFormat(ProdInQty, InventorySettings.QtyDecimal)
                 If Len(Trim(Throw_Total_Footer(13))) = 0 Then Throw_Total_Footer(13) = 0
-                Throw_Total_Footer(13) = funcRoundDb((Throw_Total_Footer(13) + (ProdInQty)), CompanySetup.QtyDecimal)
+                Throw_Total_Footer(13) = funcRoundDb((Throw_Total_Footer(13) + (ProdInQty)), InventorySettings.QtyDecimal)
 
-                If ProdOutQty <> 0 Then MasterDetails(14) = funcStockQtyFormat(ProdOutQty * -1, CompanySetup.QtyDecimal)
+                If ProdOutQty <> 0 Then MasterDetails(14) = funcStockQtyFormat(ProdOutQty * -1, InventorySettings.QtyDecimal)
                 If Len(Trim(Throw_Total_Footer(14))) = 0 Then Throw_Total_Footer(14) = 0
-                Throw_Total_Footer(14) = funcRoundDb((Throw_Total_Footer(14) + (ProdOutQty * -1)), CompanySetup.QtyDecimal)
+                Throw_Total_Footer(14) = funcRoundDb((Throw_Total_Footer(14) + (ProdOutQty * -1)), InventorySettings.QtyDecimal)
 
-                If UnAssInQty <> 0 Then MasterDetails(15) = funcStockQtyFormat(UnAssInQty, CompanySetup.QtyDecimal)
+                If UnAssInQty <> 0 Then MasterDetails(15) = funcStockQtyFormat(UnAssInQty, InventorySettings.QtyDecimal)
                 If Len(Trim(Throw_Total_Footer(15))) = 0 Then Throw_Total_Footer(15) = 0
-                Throw_Total_Footer(15) = funcRoundDb((Throw_Total_Footer(15) + (UnAssInQty)), CompanySetup.QtyDecimal)
+                Throw_Total_Footer(15) = funcRoundDb((Throw_Total_Footer(15) + (UnAssInQty)), InventorySettings.QtyDecimal)
 
-                If UnAssOutQty <> 0 Then MasterDetails(16) = funcStockQtyFormat(UnAssOutQty * -1, CompanySetup.QtyDecimal)
+                If UnAssOutQty <> 0 Then MasterDetails(16) = funcStockQtyFormat(UnAssOutQty * -1, InventorySettings.QtyDecimal)
                 If Len(Trim(Throw_Total_Footer(16))) = 0 Then Throw_Total_Footer(16) = 0
-                Throw_Total_Footer(16) = funcRoundDb((Throw_Total_Footer(16) + (UnAssOutQty * -1)), CompanySetup.QtyDecimal)
+                Throw_Total_Footer(16) = funcRoundDb((Throw_Total_Footer(16) + (UnAssOutQty * -1)), InventorySettings.QtyDecimal)
 
-                If ClosingQty <> 0 Then MasterDetails(17) = funcStockQtyFormat(ClosingQty, CompanySetup.QtyDecimal)
+                If ClosingQty <> 0 Then MasterDetails(17) = funcStockQtyFormat(ClosingQty, InventorySettings.QtyDecimal)
 
                 If Len(Trim(Throw_Total_Footer(17))) = 0 Then Throw_Total_Footer(17) = 0
-                Throw_Total_Footer(17) = funcRoundDb((Throw_Total_Footer(17) + (ClosingQty)), CompanySetup.QtyDecimal)
+                Throw_Total_Footer(17) = funcRoundDb((Throw_Total_Footer(17) + (ClosingQty)), InventorySettings.QtyDecimal)
 
                 funcAddMastRowByCode(MastList, MasterDetails, 0, 1, 1, 1, CLng(Rssqlstring.Fields("code").Value))
                 Lst = New ListViewItem(MasterDetails)

@@ -73,7 +73,7 @@ Partial Public Class InvRepModule
         MastList.BeginUpdate()
         Dim lstitm As ListViewItem, sqlstr As String, SqlItemFilter As String
 
-        If CompSettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+        If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
             SqlItemFilter = " vchtype not in(12,13,26,27,30,31,32,2,9,36)"
         Else
             SqlItemFilter = " vchtype not in(12,13,26,27,30,31,32,39,2,9,36) "
@@ -83,7 +83,7 @@ Partial Public Class InvRepModule
         sqlstr = "select code,name,v1,(select name from master1 as mt where mt.code=m.v1 and mt.mastertype=8) as unit "
         sqlstr = sqlstr + " ,(select sum(v1) from MasterOpnItem where mastercode1=m.code "
         If ReportFilters(5) = "ONE" Then
-            sqlstr = sqlstr + " and  mastercode2 in (" + CStr(MasterSrv.MasterName2Code(ReportFilters(7), Me_Mc, 0)) + ") "
+            sqlstr = sqlstr + " and  mastercode2 in (" + CStr(MasterData.MasterName2Code(ReportFilters(7), Me_Mc, 0)) + ") "
         ElseIf ReportFilters(5) = "GROUP" Then
             sqlstr = sqlstr + "  and mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" + ClubQueryWithSingleQuote(ReportFilters(6)) + "-1)) "
         ElseIf ReportFilters(5) = "ALL" Then
@@ -97,7 +97,7 @@ Partial Public Class InvRepModule
         ' quantity describes the same locations.
         sqlstr = sqlstr + " ,(select sum(v4) from MasterOpnItem where mastercode1=m.code"
         If ReportFilters(5) = "ONE" Then
-            sqlstr = sqlstr + " and  mastercode2 in (" + CStr(MasterSrv.MasterName2Code(ReportFilters(7), Me_Mc, 0)) + ") "
+            sqlstr = sqlstr + " and  mastercode2 in (" + CStr(MasterData.MasterName2Code(ReportFilters(7), Me_Mc, 0)) + ") "
         ElseIf ReportFilters(5) = "GROUP" Then
             sqlstr = sqlstr + "  and mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" + ClubQueryWithSingleQuote(ReportFilters(6)) + "-1)) "
         ElseIf ReportFilters(5) = "ALL" Then
@@ -109,7 +109,7 @@ Partial Public Class InvRepModule
 
         sqlstr = sqlstr + " from master1 as m where m.mastertype=6 "
         If ReportFilters(2) = "ONE" Then
-            sqlstr = sqlstr + " and m.code in (" + CStr(MasterSrv.MasterName2Code(ReportFilters(4), Me_Item, 0)) + ") "
+            sqlstr = sqlstr + " and m.code in (" + CStr(MasterData.MasterName2Code(ReportFilters(4), Me_Item, 0)) + ") "
         ElseIf ReportFilters(2) = "GROUP" Then
             sqlstr = sqlstr + " and m.parentgrp in (" + ClubGroupCodes(ReportFilters(3)) + "-1) "
         ElseIf ReportFilters(2) = "ALL" Then
@@ -117,7 +117,7 @@ Partial Public Class InvRepModule
         ElseIf ReportFilters(2) = "SELECTED" Then
             sqlstr = sqlstr + " and m.code in (" + AppGlobals.TempSelectedItem + ") "
         ElseIf ReportFilters(2) = "CATEGORY" Then
-            sqlstr = sqlstr + " and m.code in (select mastercode from mastercategory where  catecode = " + CStr(MasterSrv.MasterName2Code(ReportFilters(4), 121, 0)) + ")"
+            sqlstr = sqlstr + " and m.code in (select mastercode from mastercategory where  catecode = " + CStr(MasterData.MasterName2Code(ReportFilters(4), 121, 0)) + ")"
         End If
         Dim rst As ADODB.Recordset = New ADODB.Recordset
         ' The item list is read once. RecordCount drives the progress bar, and an empty result

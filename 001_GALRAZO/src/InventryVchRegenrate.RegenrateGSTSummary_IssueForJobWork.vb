@@ -16,7 +16,7 @@ Partial Public Class InventryVchRegenrate
         If DatabaseHandles.ActiveModel = "Acc_Model" Then
             ' When the party state differs from the code looked up for CompStateName, the full rate v129
             ' is booked as IGST. Otherwise it is split into CGST (v130) and SGST (v131).
-            If PartyState <> AppGlobals.Masters.MasterName2Code(CompStateName, 56, lCode) Then
+            If PartyState <> AppGlobals.MasterData.MasterName2Code(CompStateName, 56, lCode) Then
 
                 ' Only tran2 rows with trantype = 1 that share srno and vchcode are matched. For
                 ' example, TaxAmt 1000 at v129 = 18 gives IGSTAmt 180.
@@ -26,7 +26,7 @@ Partial Public Class InventryVchRegenrate
                 sngColumWidthArr = ""
                 blnHideColumnZeroWidth = False
                 blnHideFirstColumn = False
-                AppGlobals.QueryExecutor2.RunSqlQueryExecute(strSQLqry, intNoOfColumns, intNoOfRows, sngColumWidthArr, blnHideColumnZeroWidth, blnHideFirstColumn)
+                AppGlobals.QueryExecutor.RunSqlQueryExecute(strSQLqry, intNoOfColumns, intNoOfRows, sngColumWidthArr, blnHideColumnZeroWidth, blnHideFirstColumn)
 
             Else
 
@@ -37,11 +37,11 @@ Partial Public Class InventryVchRegenrate
                 sngColumWidthArr = ""
                 blnHideColumnZeroWidth = False
                 blnHideFirstColumn = False
-                AppGlobals.QueryExecutor2.RunSqlQueryExecute(strSQLqry, intNoOfColumns, intNoOfRows, sngColumWidthArr, blnHideColumnZeroWidth, blnHideFirstColumn)
+                AppGlobals.QueryExecutor.RunSqlQueryExecute(strSQLqry, intNoOfColumns, intNoOfRows, sngColumWidthArr, blnHideColumnZeroWidth, blnHideFirstColumn)
 
             End If
         Else
-            If PartyState <> AppGlobals.Masters.MasterName2Code(CompStateName, 56, lCode) Then
+            If PartyState <> AppGlobals.MasterData.MasterName2Code(CompStateName, 56, lCode) Then
 
                 strSQLqry = "UPDATE g SET LocalInterstate = 1 ,ZeroTaxType = 4 , PartyState = " & PartyState & " , taxrate = t.v129, IGSTPer = t.v129, IGSTAmt = (TaxAmt * t.v129)/100 ,CGSTAmt =0,SGSTAmt=0, TaxationType = 2  FROM GSTSummaryOtherVch g INNER JOIN tran2 t ON g.srno = t.srno and g.vchcode = t.vchcode where t.trantype = 1 and t.vchcode = " & Vchcode & " "
                 intNoOfColumns = 1
@@ -49,7 +49,7 @@ Partial Public Class InventryVchRegenrate
                 sngColumWidthArr = ""
                 blnHideColumnZeroWidth = False
                 blnHideFirstColumn = False
-                AppGlobals.QueryExecutor2.RunSqlQueryExecute(strSQLqry, intNoOfColumns, intNoOfRows, sngColumWidthArr, blnHideColumnZeroWidth, blnHideFirstColumn)
+                AppGlobals.QueryExecutor.RunSqlQueryExecute(strSQLqry, intNoOfColumns, intNoOfRows, sngColumWidthArr, blnHideColumnZeroWidth, blnHideFirstColumn)
 
             Else
 
@@ -59,7 +59,7 @@ Partial Public Class InventryVchRegenrate
                 sngColumWidthArr = ""
                 blnHideColumnZeroWidth = False
                 blnHideFirstColumn = False
-                AppGlobals.QueryExecutor2.RunSqlQueryExecute(strSQLqry, intNoOfColumns, intNoOfRows, sngColumWidthArr, blnHideColumnZeroWidth, blnHideFirstColumn)
+                AppGlobals.QueryExecutor.RunSqlQueryExecute(strSQLqry, intNoOfColumns, intNoOfRows, sngColumWidthArr, blnHideColumnZeroWidth, blnHideFirstColumn)
 
             End If
         End If
@@ -73,7 +73,7 @@ Partial Public Class InventryVchRegenrate
         sngColumWidthArr = ""
         blnHideColumnZeroWidth = False
         blnHideFirstColumn = False
-        AppGlobals.QueryExecutor2.RunSqlQueryExecute(strSQLqry, intNoOfColumns, intNoOfRows, sngColumWidthArr, blnHideColumnZeroWidth, blnHideFirstColumn)
+        AppGlobals.QueryExecutor.RunSqlQueryExecute(strSQLqry, intNoOfColumns, intNoOfRows, sngColumWidthArr, blnHideColumnZeroWidth, blnHideFirstColumn)
 
     End Sub
 

@@ -63,21 +63,21 @@ Partial Public Class JobWorkRepModule
                 Strsql2 = Strsql2 & " and PartyCode in (select code from master1 where mastertype=2 and parentgrp in (" & ConvertGroupNameToCode(ReportFilters.Item(1), False) & "-1))"
             End If
             If ReportFilters.Item(0) = "ONE" Then
-                Strsql2 = Strsql2 & " and PartyCode = " & ObjMaster.MasterName2Code(ReportFilters.Item(2), 2, 0) & ""
+                Strsql2 = Strsql2 & " and PartyCode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 2, 0) & ""
             End If
             If ReportFilters.Item(0) = "SELECTED" Then
                 ' TempSelectedAccount must already hold a comma-separated list of party codes.
                 Strsql2 = Strsql2 & " and PartyCode in (" & AppGlobals.TempSelectedAccount & ")"
             End If
             If ReportFilters.Item(0) = "CATEGORY" Then
-                Strsql2 = Strsql2 & " and PartyCode in(select mastercode from mastercategory where catecode in (" & ObjMaster.MasterName2Code(ReportFilters.Item(2), 101, 0) & "))"
+                Strsql2 = Strsql2 & " and PartyCode in(select mastercode from mastercategory where catecode in (" & MasterData.MasterName2Code(ReportFilters.Item(2), 101, 0) & "))"
             End If
             ' Rows are ordered by date, then voucher number, then voucher code, so rows on the
             ' same day keep a fixed order.
             Strsql2 = Strsql2 & "  order by dated,vchno,vchcode "
 
             TmpRs2 = New ADODB.Recordset
-            TmpRs2 = ObjQuery.RunSqlQueryReturn(Strsql2, 1)
+            TmpRs2 = QueryExecutor.RunSqlQueryReturn(Strsql2, 1)
 
             REC_NOS = 1
 
@@ -104,9 +104,9 @@ Partial Public Class JobWorkRepModule
                 i = i + 1
                 Mastitm(i) = Format(TmpRs2.Fields("dated").Value, "dd-MM-yyyy")
                 i = i + 1
-                Mastitm(i) = ObjMaster.Vchtype2ShortName(TmpRs2.Fields("Vchtype").Value)
+                Mastitm(i) = MasterData.Vchtype2ShortName(TmpRs2.Fields("Vchtype").Value)
                 i = i + 1
-                Mastitm(i) = ObjMaster.MasterCode2Name(TmpRs2.Fields("VICode").Value)
+                Mastitm(i) = MasterData.MasterCode2Name(TmpRs2.Fields("VICode").Value)
 
                 i = i + 1
                 Mastitm(i) = funcRoundDbl(TmpRs2.Fields("Mainqty").Value, 2)
@@ -121,7 +121,7 @@ Partial Public Class JobWorkRepModule
                 ' The settling voucher is matched on the same Refcode with Method = 2. If several
                 ' match, only the first record is shown.
                 StrSql = "select * from vchitemref where vchtype  = 9 and Method = 2 and rectype  = 12 and  refcode = " & (TmpRs2.Fields("Refcode").Value) & ""
-                TmpRs = ObjQuery.RunSqlQueryReturn(StrSql, 1)
+                TmpRs = QueryExecutor.RunSqlQueryReturn(StrSql, 1)
 
                 ' With no settling voucher, the adjustment cells stay empty from the clearing
                 ' loop.
@@ -130,9 +130,9 @@ Partial Public Class JobWorkRepModule
                     i = i + 1
                     Mastitm(i) = Format(TmpRs.Fields("dated").Value, "dd-MM-yyyy")
                     i = i + 1
-                    Mastitm(i) = ObjMaster.Vchtype2ShortName(TmpRs.Fields("Vchtype").Value)
+                    Mastitm(i) = MasterData.Vchtype2ShortName(TmpRs.Fields("Vchtype").Value)
                     i = i + 1
-                    Mastitm(i) = ObjMaster.MasterCode2Name(TmpRs.Fields("itemCode").Value)
+                    Mastitm(i) = MasterData.MasterCode2Name(TmpRs.Fields("itemCode").Value)
 
                     i = i + 1
                     ' The sign is flipped for display: a stored -5 shows as 5. Amount below is
@@ -231,18 +231,18 @@ Partial Public Class JobWorkRepModule
                 Strsql2 = Strsql2 & " and PartyCode in (select code from master1 where mastertype=2 and parentgrp in (" & ConvertGroupNameToCode(ReportFilters.Item(1), False) & "-1))"
             End If
             If ReportFilters.Item(0) = "ONE" Then
-                Strsql2 = Strsql2 & " and PartyCode = " & ObjMaster.MasterName2Code(ReportFilters.Item(2), 2, 0) & ""
+                Strsql2 = Strsql2 & " and PartyCode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 2, 0) & ""
             End If
             If ReportFilters.Item(0) = "SELECTED" Then
                 Strsql2 = Strsql2 & " and PartyCode in (" & AppGlobals.TempSelectedAccount & ")"
             End If
             If ReportFilters.Item(0) = "CATEGORY" Then
-                Strsql2 = Strsql2 & " and PartyCode in(select mastercode from mastercategory where catecode in (" & ObjMaster.MasterName2Code(ReportFilters.Item(2), 101, 0) & "))"
+                Strsql2 = Strsql2 & " and PartyCode in(select mastercode from mastercategory where catecode in (" & MasterData.MasterName2Code(ReportFilters.Item(2), 101, 0) & "))"
             End If
             Strsql2 = Strsql2 & "  order by dated,vchno,vchcode "
 
             TmpRs2 = New ADODB.Recordset
-            TmpRs2 = ObjQuery.RunSqlQueryReturn(Strsql2, 1)
+            TmpRs2 = QueryExecutor.RunSqlQueryReturn(Strsql2, 1)
 
             REC_NOS = 1
 
@@ -268,9 +268,9 @@ Partial Public Class JobWorkRepModule
                 i = i + 1
                 Mastitm(i) = Format(TmpRs2.Fields("dated").Value, "dd-MM-yyyy")
                 i = i + 1
-                Mastitm(i) = ObjMaster.Vchtype2ShortName(TmpRs2.Fields("Vchtype").Value)
+                Mastitm(i) = MasterData.Vchtype2ShortName(TmpRs2.Fields("Vchtype").Value)
                 i = i + 1
-                Mastitm(i) = ObjMaster.MasterCode2Name(TmpRs2.Fields("VICode").Value)
+                Mastitm(i) = MasterData.MasterCode2Name(TmpRs2.Fields("VICode").Value)
 
                 i = i + 1
                 Mastitm(i) = funcRoundDbl(TmpRs2.Fields("Mainqty").Value, 2)
@@ -285,16 +285,16 @@ Partial Public Class JobWorkRepModule
                 ' The settling voucher is matched on the same Refcode with Method = 2. If several
                 ' match, only the first record is shown.
                 StrSql = "select * from vchitemref where vchtype  = 2 and Method = 2 and rectype  = 29 and  refcode = " & (TmpRs2.Fields("Refcode").Value) & ""
-                TmpRs = ObjQuery.RunSqlQueryReturn(StrSql, 1)
+                TmpRs = QueryExecutor.RunSqlQueryReturn(StrSql, 1)
 
                 If TmpRs.RecordCount > 0 Then
                     Mastitm(i) = Trim(TmpRs.Fields("Vchno").Value)
                     i = i + 1
                     Mastitm(i) = Format(TmpRs.Fields("dated").Value, "dd-MM-yyyy")
                     i = i + 1
-                    Mastitm(i) = ObjMaster.Vchtype2ShortName(TmpRs.Fields("Vchtype").Value)
+                    Mastitm(i) = MasterData.Vchtype2ShortName(TmpRs.Fields("Vchtype").Value)
                     i = i + 1
-                    Mastitm(i) = ObjMaster.MasterCode2Name(TmpRs.Fields("itemCode").Value)
+                    Mastitm(i) = MasterData.MasterCode2Name(TmpRs.Fields("itemCode").Value)
 
                     i = i + 1
                     ' The sign is flipped for display: a stored -5 shows as 5. Amount below is

@@ -36,11 +36,11 @@ Partial Public Class JobWorkRepModule
             Dim tmpPgrCode As Long = -1
             Dim udtMasterGrp As MasterConfig.udtMasterItemGrp
             If ReportFilters.Item(3) = "ONE" Then
-                tmpPgrCode = objMasterService.MasterCode2ParGrpCode(objMasterService.MasterName2Code(ReportFilters.Item(5), 6, 0))
+                tmpPgrCode = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters.Item(5), 6, 0))
             ElseIf ReportFilters.Item(3) = "GROUP" Then
-                tmpPgrCode = objMasterService.MasterName2Code(ReportFilters.Item(4), 5, 0)
+                tmpPgrCode = MasterData.MasterName2Code(ReportFilters.Item(4), 5, 0)
             End If
-            udtMasterGrp = objMasterConfig.LoadItemGrpMaster(tmpPgrCode)
+            udtMasterGrp = MasterSettings.LoadItemGrpMaster(tmpPgrCode)
             If udtMasterGrp.ParameterConfigType = ConfigYesORNo.No Then tmpPgrCode = -1
             If ReportFilters.Item(3) = "ALL" Or ReportFilters.Item(3) = "SELECTED" Or ReportFilters.Item(3) = "CATEGORY" Then
                 tmpPgrCode = -1
@@ -171,12 +171,12 @@ Partial Public Class JobWorkRepModule
             ' The helper's text sits directly before -1, so it must end with a comma for the IN
             ' list to parse. If it is empty, the list is just (-1).
             If ReportFilters.Item(3) = "GROUP" Then tmpSql = tmpSql & " and  mastercode1 in (select code from master1 where parentgrp in (" & FuncGetGroupsUnder(ReportFilters.Item(4)) & "-1))"
-            If ReportFilters.Item(3) = "ONE" Then tmpSql = tmpSql & " and mastercode1 = " & objMasterService.MasterName2Code(ReportFilters.Item(5), 6, 0) & ""
+            If ReportFilters.Item(3) = "ONE" Then tmpSql = tmpSql & " and mastercode1 = " & MasterData.MasterName2Code(ReportFilters.Item(5), 6, 0) & ""
             ' TempSelectedItem is pasted into the IN list as is and must hold a non-empty
             ' comma-separated list of codes. The same holds for TempSelectedAccount below.
             If ReportFilters.Item(3) = "SELECTED" Then tmpSql = tmpSql & " and mastercode1 in ( " & AppGlobals.TempSelectedItem & ") "
             If ReportFilters.Item(3) = "CATEGORY" Then
-                tmpSql = tmpSql & " and mastercode1 in(select mastercode from mastercategory where catecode in (" & objMasterService.MasterName2Code(ReportFilters.Item(5), 121, 0) & "))"
+                tmpSql = tmpSql & " and mastercode1 in(select mastercode from mastercategory where catecode in (" & MasterData.MasterName2Code(ReportFilters.Item(5), 121, 0) & "))"
             End If
             If ReportFilters.Item(0) = "ALL" Then
                 tmpSql = tmpSql & ""
@@ -184,16 +184,16 @@ Partial Public Class JobWorkRepModule
             ' Account groups are limited to codes with mastertype 2; the item group filter above
             ' has no such limit.
             If ReportFilters.Item(0) = "GROUP" Then tmpSql = tmpSql & " and mastercode2 in (select code from master1 where mastertype=2 and parentgrp in (" & FuncGetAcGroupsUnder(ReportFilters.Item(1), False) & "-1))"
-            If ReportFilters.Item(0) = "ONE" Then tmpSql = tmpSql & " and mastercode2 = " & objMasterService.MasterName2Code(ReportFilters.Item(2), 2, 0) & ""
+            If ReportFilters.Item(0) = "ONE" Then tmpSql = tmpSql & " and mastercode2 = " & MasterData.MasterName2Code(ReportFilters.Item(2), 2, 0) & ""
             If ReportFilters.Item(0) = "SELECTED" Then tmpSql = tmpSql & " and mastercode2 in (" & AppGlobals.TempSelectedAccount & ")"
             If ReportFilters.Item(0) = "CATEGORY" Then
-                tmpSql = tmpSql & " and mastercode2 in(select mastercode from mastercategory where catecode in (" & objMasterService.MasterName2Code(ReportFilters.Item(2), 101, 0) & "))"
+                tmpSql = tmpSql & " and mastercode2 in(select mastercode from mastercategory where catecode in (" & MasterData.MasterName2Code(ReportFilters.Item(2), 101, 0) & "))"
             End If
             If ReportFilters.Item(15) = "ALL" Then
                 tmpSql = tmpSql & ""
             End If
-            If ReportFilters.Item(15) = "GROUP" Then tmpSql = tmpSql & " and processid in (select code from master1 as m where m.parentgrp in (" & objMasterService.MasterName2Code(ReportFilters.Item(16), 207, 0) & "))"
-            If ReportFilters.Item(15) = "ONE" Then tmpSql = tmpSql & " and processid=" & objMasterService.MasterName2Code(ReportFilters.Item(17), 206, 0) & ""
+            If ReportFilters.Item(15) = "GROUP" Then tmpSql = tmpSql & " and processid in (select code from master1 as m where m.parentgrp in (" & MasterData.MasterName2Code(ReportFilters.Item(16), 207, 0) & "))"
+            If ReportFilters.Item(15) = "ONE" Then tmpSql = tmpSql & " and processid=" & MasterData.MasterName2Code(ReportFilters.Item(17), 206, 0) & ""
             tmpSql += " ) as v "
 
 
@@ -202,7 +202,7 @@ Partial Public Class JobWorkRepModule
             tmpSql += "  order by dated,vchno,vchcode"
 
             Dim RsMastGitems As New Recordset
-            RsMastGitems = objExecuteQuery.RunSqlQueryReturn(tmpSql, 1)
+            RsMastGitems = QueryExecutor.RunSqlQueryReturn(tmpSql, 1)
             ReportRowCounter = 1
             Dim tmpMCnt As Integer = 0
             Dim Mprice As Boolean
@@ -283,81 +283,81 @@ Partial Public Class JobWorkRepModule
                     Dim tmpPara5 = ""
                     If udtConfigPara.SrNo = 1 Then
                         If IsDBNull(RsMastGitems.Fields("para1").Value) = False Then
-                            tmpArray(tmpMCnt) = objMasterService.MasterParameterCode2Name(RsMastGitems.Fields("para1").Value)
+                            tmpArray(tmpMCnt) = MasterData.MasterParameterCode2Name(RsMastGitems.Fields("para1").Value)
                             tmpPara1 = RsMastGitems.Fields("para1").Value
                         End If
                         tmpMCnt = tmpMCnt + 1
                     ElseIf udtConfigPara.SrNo = 2 Then
                         If IsDBNull(RsMastGitems.Fields("para1").Value) = False Then
-                            tmpArray(tmpMCnt) = objMasterService.MasterParameterCode2Name(RsMastGitems.Fields("para1").Value)
+                            tmpArray(tmpMCnt) = MasterData.MasterParameterCode2Name(RsMastGitems.Fields("para1").Value)
                             tmpPara1 = RsMastGitems.Fields("para1").Value
                         End If
                         tmpMCnt = tmpMCnt + 1
                         If IsDBNull(RsMastGitems.Fields("para2").Value) = False Then
-                            tmpArray(tmpMCnt) = objMasterService.MasterParameterCode2Name(RsMastGitems.Fields("para2").Value)
+                            tmpArray(tmpMCnt) = MasterData.MasterParameterCode2Name(RsMastGitems.Fields("para2").Value)
                             tmpPara2 = RsMastGitems.Fields("para2").Value
                         End If
                         tmpMCnt = tmpMCnt + 1
                     ElseIf udtConfigPara.SrNo = 3 Then
                         If IsDBNull(RsMastGitems.Fields("para1").Value) = False Then
-                            tmpArray(tmpMCnt) = objMasterService.MasterParameterCode2Name(RsMastGitems.Fields("para1").Value)
+                            tmpArray(tmpMCnt) = MasterData.MasterParameterCode2Name(RsMastGitems.Fields("para1").Value)
                             tmpPara1 = RsMastGitems.Fields("para1").Value
                         End If
                         tmpMCnt = tmpMCnt + 1
                         If IsDBNull(RsMastGitems.Fields("para2").Value) = False Then
-                            tmpArray(tmpMCnt) = objMasterService.MasterParameterCode2Name(RsMastGitems.Fields("para2").Value)
+                            tmpArray(tmpMCnt) = MasterData.MasterParameterCode2Name(RsMastGitems.Fields("para2").Value)
                             tmpPara2 = RsMastGitems.Fields("para2").Value
                         End If
                         tmpMCnt = tmpMCnt + 1
                         If IsDBNull(RsMastGitems.Fields("para3").Value) = False Then
-                            tmpArray(tmpMCnt) = objMasterService.MasterParameterCode2Name(RsMastGitems.Fields("para3").Value)
+                            tmpArray(tmpMCnt) = MasterData.MasterParameterCode2Name(RsMastGitems.Fields("para3").Value)
                             tmpPara3 = RsMastGitems.Fields("para3").Value
                         End If
                         tmpMCnt = tmpMCnt + 1
                     ElseIf udtConfigPara.SrNo = 4 Then
                         If IsDBNull(RsMastGitems.Fields("para1").Value) = False Then
-                            tmpArray(tmpMCnt) = objMasterService.MasterParameterCode2Name(RsMastGitems.Fields("para1").Value)
+                            tmpArray(tmpMCnt) = MasterData.MasterParameterCode2Name(RsMastGitems.Fields("para1").Value)
                             tmpPara1 = RsMastGitems.Fields("para1").Value
                         End If
                         tmpMCnt = tmpMCnt + 1
                         If IsDBNull(RsMastGitems.Fields("para2").Value) = False Then
-                            tmpArray(tmpMCnt) = objMasterService.MasterParameterCode2Name(RsMastGitems.Fields("para2").Value)
+                            tmpArray(tmpMCnt) = MasterData.MasterParameterCode2Name(RsMastGitems.Fields("para2").Value)
                             tmpPara2 = RsMastGitems.Fields("para2").Value
                         End If
                         tmpMCnt = tmpMCnt + 1
                         If IsDBNull(RsMastGitems.Fields("para3").Value) = False Then
-                            tmpArray(tmpMCnt) = objMasterService.MasterParameterCode2Name(RsMastGitems.Fields("para3").Value)
+                            tmpArray(tmpMCnt) = MasterData.MasterParameterCode2Name(RsMastGitems.Fields("para3").Value)
                             tmpPara3 = RsMastGitems.Fields("para3").Value
                         End If
                         tmpMCnt = tmpMCnt + 1
                         If IsDBNull(RsMastGitems.Fields("para4").Value) = False Then
-                            tmpArray(tmpMCnt) = objMasterService.MasterParameterCode2Name(RsMastGitems.Fields("para4").Value)
+                            tmpArray(tmpMCnt) = MasterData.MasterParameterCode2Name(RsMastGitems.Fields("para4").Value)
                             tmpPara4 = RsMastGitems.Fields("para4").Value
                         End If
                         tmpMCnt = tmpMCnt + 1
                     ElseIf udtConfigPara.SrNo = 5 Then
                         If IsDBNull(RsMastGitems.Fields("para1").Value) = False Then
-                            tmpArray(tmpMCnt) = objMasterService.MasterParameterCode2Name(RsMastGitems.Fields("para1").Value)
+                            tmpArray(tmpMCnt) = MasterData.MasterParameterCode2Name(RsMastGitems.Fields("para1").Value)
                             tmpPara1 = RsMastGitems.Fields("para1").Value
                         End If
                         tmpMCnt = tmpMCnt + 1
                         If IsDBNull(RsMastGitems.Fields("para2").Value) = False Then
-                            tmpArray(tmpMCnt) = objMasterService.MasterParameterCode2Name(RsMastGitems.Fields("para2").Value)
+                            tmpArray(tmpMCnt) = MasterData.MasterParameterCode2Name(RsMastGitems.Fields("para2").Value)
                             tmpPara2 = RsMastGitems.Fields("para2").Value
                         End If
                         tmpMCnt = tmpMCnt + 1
                         If IsDBNull(RsMastGitems.Fields("para3").Value) = False Then
-                            tmpArray(tmpMCnt) = objMasterService.MasterParameterCode2Name(RsMastGitems.Fields("para3").Value)
+                            tmpArray(tmpMCnt) = MasterData.MasterParameterCode2Name(RsMastGitems.Fields("para3").Value)
                             tmpPara3 = RsMastGitems.Fields("para3").Value
                         End If
                         tmpMCnt = tmpMCnt + 1
                         If IsDBNull(RsMastGitems.Fields("para4").Value) = False Then
-                            tmpArray(tmpMCnt) = objMasterService.MasterParameterCode2Name(RsMastGitems.Fields("para4").Value)
+                            tmpArray(tmpMCnt) = MasterData.MasterParameterCode2Name(RsMastGitems.Fields("para4").Value)
                             tmpPara4 = RsMastGitems.Fields("para4").Value
                         End If
                         tmpMCnt = tmpMCnt + 1
                         If IsDBNull(RsMastGitems.Fields("para5").Value) = False Then
-                            tmpArray(tmpMCnt) = objMasterService.MasterParameterCode2Name(RsMastGitems.Fields("para5").Value)
+                            tmpArray(tmpMCnt) = MasterData.MasterParameterCode2Name(RsMastGitems.Fields("para5").Value)
                             tmpPara5 = RsMastGitems.Fields("para5").Value
                         End If
                         tmpMCnt = tmpMCnt + 1
@@ -437,7 +437,7 @@ Partial Public Class JobWorkRepModule
                     ' unused), filter 14, then a trailing semicolon. A name that contains a
                     ' semicolon adds a field and shifts every later one. The adjustment rows build
                     ' the same tag.
-                    lvi.Tag = "JobWorkInParaStatementdet;" & objMasterService.MasterCode2Name(RsMastGitems.Fields("mastercode2").Value) & ";" & objMasterService.MasterCode2Name(RsMastGitems.Fields("mastercode1").Value) & ";" & objMasterService.MasterCode2Name(RsMastGitems.Fields("processid").Value) & ";" & ReportFilters.Item(6) & ";" & ReportFilters.Item(7) & ";" & ReportFilters.Item(8) & ";" & ReportFilters.Item(9) & ";" & ReportFilters.Item(10) & ";" & RsMastGitems.Fields("refcode").Value & ";" & tmpPara1 & ";" & tmpPara2 & ";" & tmpPara3 & ";" & tmpPara4 & ";" & tmpPara5 & ";" & ReportFilters.Item(14) & ";"
+                    lvi.Tag = "JobWorkInParaStatementdet;" & MasterData.MasterCode2Name(RsMastGitems.Fields("mastercode2").Value) & ";" & MasterData.MasterCode2Name(RsMastGitems.Fields("mastercode1").Value) & ";" & MasterData.MasterCode2Name(RsMastGitems.Fields("processid").Value) & ";" & ReportFilters.Item(6) & ";" & ReportFilters.Item(7) & ";" & ReportFilters.Item(8) & ";" & ReportFilters.Item(9) & ";" & ReportFilters.Item(10) & ";" & RsMastGitems.Fields("refcode").Value & ";" & tmpPara1 & ";" & tmpPara2 & ";" & tmpPara3 & ";" & tmpPara4 & ";" & tmpPara5 & ";" & ReportFilters.Item(14) & ";"
                     MastList.Items.Add(lvi)
 
                     ' Adds one red row for each distinct date, voucher type, voucher number and
@@ -448,7 +448,7 @@ Partial Public Class JobWorkRepModule
                         mystr = "select dated,vchtype,vchno,sum(v3) as qty,sum(v15) as amt,remarks"
                         mystr = mystr & " from vchjobdetails where method=2  and refcode=" & RsMastGitems.Fields("refcode").Value & "  and rectype in (803) "
                         mystr = mystr & " group by dated,vchtype,vchno,remarks"
-                        tmpRs = objExecuteQuery.RunSqlQueryReturn(mystr, 1)
+                        tmpRs = QueryExecutor.RunSqlQueryReturn(mystr, 1)
                         Do While tmpRs.EOF = False
                             tmpMCnt = 0
                             tmpArray(tmpMCnt) = ""
@@ -534,7 +534,7 @@ Partial Public Class JobWorkRepModule
                             tmpMCnt = tmpMCnt + 1
                             ' Adj. By joins the voucher type's short name and the trimmed voucher
                             ' number with " ; ", and stays blank when vchno is NULL.
-                            If IsDBNull(tmpRs.Fields("vchno").Value) = False Then tmpArray(tmpMCnt) = objMasterService.Vchtype2ShortName(tmpRs.Fields("vchtype").Value) & " ; " & Trim(tmpRs.Fields("vchno").Value) Else tmpArray(tmpMCnt) = ""
+                            If IsDBNull(tmpRs.Fields("vchno").Value) = False Then tmpArray(tmpMCnt) = MasterData.Vchtype2ShortName(tmpRs.Fields("vchtype").Value) & " ; " & Trim(tmpRs.Fields("vchno").Value) Else tmpArray(tmpMCnt) = ""
                             tmpMCnt = tmpMCnt + 1
                             Dim tmpadjQty As Double = 0
                             If IsDBNull(tmpRs.Fields("qty").Value) = False Then tmpadjQty = CalDecimalValue(tmpRs.Fields("qty").Value * -1, 2)
@@ -572,7 +572,7 @@ Partial Public Class JobWorkRepModule
                             Call FillListView(MastList, tmpArray, 0, 1, 1, 1, RsMastGitems.Fields("masterCode2").Value)
 
                             lvi = New ListViewItem(tmpArray)
-                            lvi.Tag = "JobWorkInParaStatementdet;" & objMasterService.MasterCode2Name(RsMastGitems.Fields("mastercode2").Value) & ";" & objMasterService.MasterCode2Name(RsMastGitems.Fields("mastercode1").Value) & ";" & objMasterService.MasterCode2Name(RsMastGitems.Fields("processid").Value) & ";" & ReportFilters.Item(6) & ";" & ReportFilters.Item(7) & ";" & ReportFilters.Item(8) & ";" & ReportFilters.Item(9) & ";" & ReportFilters.Item(10) & ";" & RsMastGitems.Fields("refcode").Value & ";" & tmpPara1 & ";" & tmpPara2 & ";" & tmpPara3 & ";" & tmpPara4 & ";" & tmpPara5 & ";" & ReportFilters.Item(14) & ";"
+                            lvi.Tag = "JobWorkInParaStatementdet;" & MasterData.MasterCode2Name(RsMastGitems.Fields("mastercode2").Value) & ";" & MasterData.MasterCode2Name(RsMastGitems.Fields("mastercode1").Value) & ";" & MasterData.MasterCode2Name(RsMastGitems.Fields("processid").Value) & ";" & ReportFilters.Item(6) & ";" & ReportFilters.Item(7) & ";" & ReportFilters.Item(8) & ";" & ReportFilters.Item(9) & ";" & ReportFilters.Item(10) & ";" & RsMastGitems.Fields("refcode").Value & ";" & tmpPara1 & ";" & tmpPara2 & ";" & tmpPara3 & ";" & tmpPara4 & ";" & tmpPara5 & ";" & ReportFilters.Item(14) & ";"
                             lvi.ForeColor = Color.Red
                             MastList.Items.Add(lvi)
                             tmpRs.MoveNext()

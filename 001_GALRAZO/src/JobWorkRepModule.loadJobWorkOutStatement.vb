@@ -238,7 +238,7 @@ Partial Public Class JobWorkRepModule
             If ReportFilters(3) = "ONE" Then
                 ' The code found by name is spliced in as it stands, so the lookup must yield
                 ' numeric text.
-                Str = Str & " and mastercode1 = " & gMasterService.MasterName2Code(CStr(ReportFilters(5)), 6, 0) & ""
+                Str = Str & " and mastercode1 = " & MasterData.MasterName2Code(CStr(ReportFilters(5)), 6, 0) & ""
             End If
             If ReportFilters(3) = "SELECTED" Then
                 ' SELECTED splices AppGlobals.TempSelectedItem in as it stands. It must be a
@@ -246,7 +246,7 @@ Partial Public Class JobWorkRepModule
                 Str = Str & " and mastercode1 in ( " & MainModule.gAppState.TempSelectedItem & ") "
             End If
             If ReportFilters(3) = "CATEGORY" Then
-                Str = Str & " and mastercode1 in(select mastercode from mastercategory where catecode in (" & gMasterService.MasterName2Code(CStr(ReportFilters(5)), 121, 0) & "))"
+                Str = Str & " and mastercode1 in(select mastercode from mastercategory where catecode in (" & MasterData.MasterName2Code(CStr(ReportFilters(5)), 121, 0) & "))"
             End If
 
             If ReportFilters(0) = "ALL" Then
@@ -258,14 +258,14 @@ Partial Public Class JobWorkRepModule
                 Str = Str & " and mastercode2 in (select code from master1 where mastertype=2 and parentgrp in (" & MainModule.Ledger2Groups(CStr(ReportFilters(1)), False) & "-1))"
             End If
             If ReportFilters(0) = "ONE" Then
-                Str = Str & " and mastercode2 = " & gMasterService.MasterName2Code(CStr(ReportFilters(2)), 2, 0) & ""
+                Str = Str & " and mastercode2 = " & MasterData.MasterName2Code(CStr(ReportFilters(2)), 2, 0) & ""
             End If
             If ReportFilters(0) = "SELECTED" Then
                 ' TempSelectedAccount must likewise be a non-empty, comma-separated list of codes.
                 Str = Str & " and mastercode2 in (" & MainModule.gAppState.TempSelectedAccount & ")"
             End If
             If ReportFilters(0) = "CATEGORY" Then
-                Str = Str & " and mastercode2 in(select mastercode from mastercategory where catecode in (" & gMasterService.MasterName2Code(CStr(ReportFilters(2)), 101, 0) & "))"
+                Str = Str & " and mastercode2 in(select mastercode from mastercategory where catecode in (" & MasterData.MasterName2Code(CStr(ReportFilters(2)), 101, 0) & "))"
             End If
 
             ' Process filter: only "ALL", "GROUP" and "ONE" are recognised, and anything else
@@ -276,11 +276,11 @@ Partial Public Class JobWorkRepModule
             If ReportFilters(16) = "GROUP" Then
                 ' This matches processes whose parentgrp equals the one group code found by name.
                 ' Members of nested subgroups are not matched.
-                Str = Str & " and processid in (select code from master1 as m where m.parentgrp in (" & gMasterService.MasterName2Code(CStr(ReportFilters(17)), 207, 0) & "))"
+                Str = Str & " and processid in (select code from master1 as m where m.parentgrp in (" & MasterData.MasterName2Code(CStr(ReportFilters(17)), 207, 0) & "))"
 
             End If
             If ReportFilters(16) = "ONE" Then
-                Str = Str & " and processid=" & gMasterService.MasterName2Code(CStr(ReportFilters(18)), 206, 0) & ""
+                Str = Str & " and processid=" & MasterData.MasterName2Code(CStr(ReportFilters(18)), 206, 0) & ""
             End If
             ' Rows come out by date, then voucher number; vchcode breaks ties between vouchers
             ' that share both.
@@ -619,7 +619,7 @@ Partial Public Class JobWorkRepModule
                     ' trailing separator. A name containing ";" shifts every later field. CLng on
                     ' mastercode2, mastercode1 and processid throws if any of them is DBNull, so
                     ' every listed line needs all three codes.
-                    ListItem.Tag = "JobWorkOutStatementdet" & ";" & gMasterService.MasterCode2Name(CLng(rs2.Fields("mastercode2").Value)) & ";" & gMasterService.MasterCode2Name(CLng(rs2.Fields("mastercode1").Value)) & ";" & gMasterService.MasterCode2Name(CLng(rs2.Fields("processid").Value)) & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(8) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & rs2.Fields("refcode").Value & ";" & ReportFilters(15) & ";"
+                    ListItem.Tag = "JobWorkOutStatementdet" & ";" & MasterData.MasterCode2Name(CLng(rs2.Fields("mastercode2").Value)) & ";" & MasterData.MasterCode2Name(CLng(rs2.Fields("mastercode1").Value)) & ";" & MasterData.MasterCode2Name(CLng(rs2.Fields("processid").Value)) & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(8) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & rs2.Fields("refcode").Value & ";" & ReportFilters(15) & ";"
                     MastList.Items.Add(ListItem)
 
                     ' This is one extra query per listed issue line, so 500 lines mean 500 more
@@ -701,7 +701,7 @@ Partial Public Class JobWorkRepModule
                             ListCount = ListCount + 1
 
                             If Not IsDBNull(rs1.Fields("vchno").Value) Then
-                                ListArray(ListCount) = gMasterService.Vchtype2ShortName(CLng(rs1.Fields("vchtype").Value)) & " ; " & Trim((rs1.Fields("vchno").Value))
+                                ListArray(ListCount) = MasterData.Vchtype2ShortName(CLng(rs1.Fields("vchtype").Value)) & " ; " & Trim((rs1.Fields("vchno").Value))
                             Else
                                 ListArray(ListCount) = ""
                             End If
@@ -1231,7 +1231,7 @@ Partial Public Class JobWorkRepModule
 
                             MainModule.ListView_Add(MastList, ListArray, 0, 1, 1, 1, CLng(rs2.Fields("masterCode2").Value))
                             Dim ListItem1 As ListViewItem = New ListViewItem(ListArray)
-                            ListItem1.Tag = "JobWorkOutStatementdet" & ";" & gMasterService.MasterCode2Name(CLng(rs2.Fields("mastercode2").Value)) & ";" & gMasterService.MasterCode2Name(CLng(rs2.Fields("mastercode1").Value)) & ";" & gMasterService.MasterCode2Name(CLng(rs2.Fields("processid").Value)) & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(8) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & rs2.Fields("refcode").Value & ";" & ReportFilters(15) & ";"
+                            ListItem1.Tag = "JobWorkOutStatementdet" & ";" & MasterData.MasterCode2Name(CLng(rs2.Fields("mastercode2").Value)) & ";" & MasterData.MasterCode2Name(CLng(rs2.Fields("mastercode1").Value)) & ";" & MasterData.MasterCode2Name(CLng(rs2.Fields("processid").Value)) & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(8) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & rs2.Fields("refcode").Value & ";" & ReportFilters(15) & ";"
                             ' Detail rows are always red so they stand apart from the issue line
                             ' above them.
                             ListItem1.ForeColor = Color.Red

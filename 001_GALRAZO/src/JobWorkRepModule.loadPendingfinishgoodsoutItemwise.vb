@@ -30,11 +30,11 @@ Partial Public Class JobWorkRepModule
             Call LoadExitReportLabel(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             paraCode = -1
             If ReportFilters(0) = "ONE" Then
-                paraCode = objMaster.MasterCode2ParGrpCode(objMaster.MasterName2Code(ReportFilters(2), 6, 0))
+                paraCode = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6, 0))
             ElseIf ReportFilters(0) = "GROUP" Then
-                paraCode = objMaster.MasterName2Code(ReportFilters(1), 5, 0)
+                paraCode = MasterData.MasterName2Code(ReportFilters(1), 5, 0)
             End If
-            mpf = objMasterConfig.LoadItemGrpMaster(paraCode)
+            mpf = MasterSettings.LoadItemGrpMaster(paraCode)
             If mpf.ParameterConfigType = 0 Then paraCode = -1
             If ReportFilters(0) = "ALL" Or ReportFilters(0) = "SELECTED" Or ReportFilters(0) = "CATEGORY" Then paraCode = -1
             tparaConfig = objCollection.LoadConfigParameter(paraCode)
@@ -261,11 +261,11 @@ Partial Public Class JobWorkRepModule
                 ElseIf ReportFilters(0) = "GROUP" Then
                     Qstr = Qstr & "  and  itemcode in (select code from master1 where parentgrp in (" & filITGRP(ReportFilters(1)) & "-1))"
                 ElseIf ReportFilters(0) = "ONE" Then
-                    Qstr = Qstr & "  and itemcode = " & objMaster.MasterName2Code(ReportFilters(2), 6, 0) & ""
+                    Qstr = Qstr & "  and itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & ""
                 ElseIf ReportFilters(0) = "SELECTED" Then
                     Qstr = Qstr & "  and itemcode in ( " & SelectedMaster(1) & ") "
                 ElseIf ReportFilters(0) = "CATEGORY" Then
-                    Qstr = Qstr & "  and itemcode in(select mastercode from mastercategory where catecode in (" & objMaster.MasterName2Code(ReportFilters(2), 121, 0) & "))"
+                    Qstr = Qstr & "  and itemcode in(select mastercode from mastercategory where catecode in (" & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & "))"
                 End If
                 If ReportFilters(3) = "ALL" Then
                     Qstr = Qstr & ""
@@ -436,35 +436,35 @@ Partial Public Class JobWorkRepModule
                         Qstr = Qstr & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(11,4,39) and ip.rectype  in (11,29,7,41,59) and ip.itemcode=trackfinishgoods.itemcode " & fstr & "  and ip.jobid=trackfinishgoods.jobid )as mopqty,"
                         Qstr = Qstr & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(11,4,39) and ip.rectype  in (11,29,7,41,59) and ip.itemcode=trackfinishgoods.itemcode " & fstr & "  and ip.vchtype<>0     and ip.jobid=trackfinishgoods.jobid  and ip.method=1) as mqty1,"
                         Qstr = Qstr & " (select sum(v1) from trackfinishgoods as ip where ip.rectype  in (11,29,7,41,59) and ip.itemcode=trackfinishgoods.itemcode " & fstr & "  and ip.vchtype<>0     and ip.jobid=trackfinishgoods.jobid   and ip.jobid=trackfinishgoods.jobid) as mpqty1,"
-                        Qstr = Qstr & " (select sum(v1) from trackfinishgoods as ip where  ip.rectype  in (11,29,7,41,59) and ip.itemcode=trackfinishgoods.itemcode " & fstr & "  and ip.jobid=trackfinishgoods.jobid and ip.partycode in(select mastercode from mastercategory where catecode in (" & objMaster.MasterName2Code(ReportFilters(5), 101, 0) & ")) and ip.vchtype in(11,4,39)) as mclqty,"
+                        Qstr = Qstr & " (select sum(v1) from trackfinishgoods as ip where  ip.rectype  in (11,29,7,41,59) and ip.itemcode=trackfinishgoods.itemcode " & fstr & "  and ip.jobid=trackfinishgoods.jobid and ip.partycode in(select mastercode from mastercategory where catecode in (" & MasterData.MasterName2Code(ReportFilters(5), 101, 0) & ")) and ip.vchtype in(11,4,39)) as mclqty,"
                         Qstr = Qstr & " (select name from master1 where code in(select v1 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6)) as munit, "
                         Qstr = Qstr & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(11,4,39) and ip.rectype  in (11,29,7,41,59) and ip.itemcode=trackfinishgoods.itemcode " & fstr & "  and ip.jobid=trackfinishgoods.jobid )as aopqty,"
                         Qstr = Qstr & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(11,4,39) and ip.rectype  in (11,29,7,41,59) and ip.itemcode=trackfinishgoods.itemcode " & fstr & "  and ip.vchtype<>0     and ip.jobid=trackfinishgoods.jobid  and ip.method=1) as aqty1,"
                         Qstr = Qstr & " (select sum(v2) from trackfinishgoods as ip where ip.rectype  in (11,29,7,41,59) and ip.itemcode=trackfinishgoods.itemcode " & fstr & "  and ip.vchtype<>0     and ip.jobid=trackfinishgoods.jobid   and ip.jobid=trackfinishgoods.jobid) as apqty1,"
-                        Qstr = Qstr & " (select sum(v2) from trackfinishgoods as ip where  ip.rectype  in (11,29,7,41,59) and ip.itemcode=trackfinishgoods.itemcode " & fstr & "  and ip.jobid=trackfinishgoods.jobid and ip.partycode in(select mastercode from mastercategory where catecode in (" & objMaster.MasterName2Code(ReportFilters(5), 101, 0) & ")) and ip.vchtype in(11,4,39)) as aclqty,"
+                        Qstr = Qstr & " (select sum(v2) from trackfinishgoods as ip where  ip.rectype  in (11,29,7,41,59) and ip.itemcode=trackfinishgoods.itemcode " & fstr & "  and ip.jobid=trackfinishgoods.jobid and ip.partycode in(select mastercode from mastercategory where catecode in (" & MasterData.MasterName2Code(ReportFilters(5), 101, 0) & ")) and ip.vchtype in(11,4,39)) as aclqty,"
                         Qstr = Qstr & " (select name from master1 where code in(select v4 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6)) as aunit, "
                         Qstr = Qstr & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(11,4,39) and ip.rectype  in (11,29,7,41,59) and ip.itemcode=trackfinishgoods.itemcode " & fstr & "  and ip.jobid=trackfinishgoods.jobid )as sopqty,"
                         Qstr = Qstr & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(11,4,39) and ip.rectype  in (11,29,7,41,59) and ip.itemcode=trackfinishgoods.itemcode " & fstr & "  and ip.vchtype<>0     and ip.jobid=trackfinishgoods.jobid  and ip.method=1) as sqty1,"
                         Qstr = Qstr & " (select sum(v3) from trackfinishgoods as ip where ip.rectype  in (11,29,7,41,59) and ip.itemcode=trackfinishgoods.itemcode " & fstr & "  and ip.vchtype<>0     and ip.jobid=trackfinishgoods.jobid   and ip.jobid=trackfinishgoods.jobid) as spqty1,"
-                        Qstr = Qstr & " (select sum(v3) from trackfinishgoods as ip where  ip.rectype  in (11,29,7,41,59) and ip.itemcode=trackfinishgoods.itemcode " & fstr & "  and ip.jobid=trackfinishgoods.jobid and ip.partycode in(select mastercode from mastercategory where catecode in (" & objMaster.MasterName2Code(ReportFilters(5), 101, 0) & ")) and ip.vchtype in(11,4,39)) as sclqty,"
+                        Qstr = Qstr & " (select sum(v3) from trackfinishgoods as ip where  ip.rectype  in (11,29,7,41,59) and ip.itemcode=trackfinishgoods.itemcode " & fstr & "  and ip.jobid=trackfinishgoods.jobid and ip.partycode in(select mastercode from mastercategory where catecode in (" & MasterData.MasterName2Code(ReportFilters(5), 101, 0) & ")) and ip.vchtype in(11,4,39)) as sclqty,"
                         Qstr = Qstr & " (select name from master1 where code in(select v8 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6)) as sunit "
                     ElseIf ReportFilters(9) = "Main" Then
                         Qstr = Qstr & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(11,4,39) and ip.rectype  in (11,29,7,41,59) and ip.itemcode=trackfinishgoods.itemcode " & fstr & "  and ip.jobid=trackfinishgoods.jobid )as opqty,"
                         Qstr = Qstr & " (select sum(v1) from trackfinishgoods as ip where ip.vchtype in(11,4,39) and ip.rectype  in (11,29,7,41,59) and ip.itemcode=trackfinishgoods.itemcode " & fstr & "  and ip.vchtype<>0     and ip.jobid=trackfinishgoods.jobid  and ip.method=1) as qty1,"
                         Qstr = Qstr & " (select sum(v1) from trackfinishgoods as ip where ip.rectype  in (11,29,7,41,59) and ip.itemcode=trackfinishgoods.itemcode " & fstr & "  and ip.vchtype<>0     and ip.jobid=trackfinishgoods.jobid   and ip.jobid=trackfinishgoods.jobid) as pqty1,"
-                        Qstr = Qstr & " (select sum(v1) from trackfinishgoods as ip where  ip.rectype  in (11,29,7,41,59) and ip.itemcode=trackfinishgoods.itemcode " & fstr & "  and ip.jobid=trackfinishgoods.jobid and ip.partycode in(select mastercode from mastercategory where catecode in (" & objMaster.MasterName2Code(ReportFilters(5), 101, 0) & ")) and ip.vchtype in(11,4,39)) as clqty,"
+                        Qstr = Qstr & " (select sum(v1) from trackfinishgoods as ip where  ip.rectype  in (11,29,7,41,59) and ip.itemcode=trackfinishgoods.itemcode " & fstr & "  and ip.jobid=trackfinishgoods.jobid and ip.partycode in(select mastercode from mastercategory where catecode in (" & MasterData.MasterName2Code(ReportFilters(5), 101, 0) & ")) and ip.vchtype in(11,4,39)) as clqty,"
                         Qstr = Qstr & " (select name from master1 where code in(select v1 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6)) as unit "
                     ElseIf ReportFilters(9) = "Alternate" Then
                         Qstr = Qstr & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(11,4,39) and ip.rectype  in (11,29,7,41,59) and ip.itemcode=trackfinishgoods.itemcode " & fstr & "  and ip.jobid=trackfinishgoods.jobid )as opqty,"
                         Qstr = Qstr & " (select sum(v2) from trackfinishgoods as ip where ip.vchtype in(11,4,39) and ip.rectype  in (11,29,7,41,59) and ip.itemcode=trackfinishgoods.itemcode " & fstr & "  and ip.vchtype<>0     and ip.jobid=trackfinishgoods.jobid  and ip.method=1) as qty1,"
                         Qstr = Qstr & " (select sum(v2) from trackfinishgoods as ip where ip.rectype  in (11,29,7,41,59) and ip.itemcode=trackfinishgoods.itemcode " & fstr & "  and ip.vchtype<>0     and ip.jobid=trackfinishgoods.jobid   and ip.jobid=trackfinishgoods.jobid) as pqty1,"
-                        Qstr = Qstr & " (select sum(v2) from trackfinishgoods as ip where  ip.rectype  in (11,29,7,41,59) and ip.itemcode=trackfinishgoods.itemcode " & fstr & "  and ip.jobid=trackfinishgoods.jobid and ip.partycode in(select mastercode from mastercategory where catecode in (" & objMaster.MasterName2Code(ReportFilters(5), 101, 0) & ")) and ip.vchtype in(11,4,39)) as clqty,"
+                        Qstr = Qstr & " (select sum(v2) from trackfinishgoods as ip where  ip.rectype  in (11,29,7,41,59) and ip.itemcode=trackfinishgoods.itemcode " & fstr & "  and ip.jobid=trackfinishgoods.jobid and ip.partycode in(select mastercode from mastercategory where catecode in (" & MasterData.MasterName2Code(ReportFilters(5), 101, 0) & ")) and ip.vchtype in(11,4,39)) as clqty,"
                         Qstr = Qstr & " (select name from master1 where code in(select v4 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6)) as unit "
                     ElseIf ReportFilters(9) = "Sub" Then
                         Qstr = Qstr & "(select sum(v3) from trackfinishgoods as ip where ip.vchtype in(11,4,39) and ip.rectype  in (11,29,7,41,59) and ip.itemcode=trackfinishgoods.itemcode " & fstr & "  and ip.jobid=trackfinishgoods.jobid )as opqty,"
                         Qstr = Qstr & " (select sum(v3) from trackfinishgoods as ip where ip.vchtype in(11,4,39) and ip.rectype  in (11,29,7,41,59) and ip.itemcode=trackfinishgoods.itemcode " & fstr & "  and ip.vchtype<>0     and ip.jobid=trackfinishgoods.jobid  and ip.method=1) as qty1,"
                         Qstr = Qstr & " (select sum(v3) from trackfinishgoods as ip where ip.rectype  in (11,29,7,41,59) and ip.itemcode=trackfinishgoods.itemcode " & fstr & "  and ip.vchtype<>0     and ip.jobid=trackfinishgoods.jobid   and ip.jobid=trackfinishgoods.jobid) as pqty1,"
-                        Qstr = Qstr & " (select sum(v3) from trackfinishgoods as ip where  ip.rectype  in (11,29,7,41,59) and ip.itemcode=trackfinishgoods.itemcode " & fstr & "  and ip.jobid=trackfinishgoods.jobid and ip.partycode in(select mastercode from mastercategory where catecode in (" & objMaster.MasterName2Code(ReportFilters(5), 101, 0) & ")) and ip.vchtype in(11,4,39)) as clqty,"
+                        Qstr = Qstr & " (select sum(v3) from trackfinishgoods as ip where  ip.rectype  in (11,29,7,41,59) and ip.itemcode=trackfinishgoods.itemcode " & fstr & "  and ip.jobid=trackfinishgoods.jobid and ip.partycode in(select mastercode from mastercategory where catecode in (" & MasterData.MasterName2Code(ReportFilters(5), 101, 0) & ")) and ip.vchtype in(11,4,39)) as clqty,"
                         Qstr = Qstr & " (select name from master1 where code in(select v8 from master1 as m where m.code=trackfinishgoods.itemcode  and m.mastertype=6)) as unit "
                     End If
                 End If
@@ -481,11 +481,11 @@ Partial Public Class JobWorkRepModule
                 ElseIf ReportFilters(0) = "GROUP" Then
                     Qstr = Qstr & "  and  itemcode in (select code from master1 where parentgrp in (" & filITGRP(ReportFilters(1)) & "-1))"
                 ElseIf ReportFilters(0) = "ONE" Then
-                    Qstr = Qstr & "  and itemcode = " & objMaster.MasterName2Code(ReportFilters(2), 6, 0) & ""
+                    Qstr = Qstr & "  and itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & ""
                 ElseIf ReportFilters(0) = "SELECTED" Then
                     Qstr = Qstr & "  and itemcode in ( " & SelectedMaster(1) & ") "
                 ElseIf ReportFilters(0) = "CATEGORY" Then
-                    Qstr = Qstr & "  and itemcode in(select mastercode from mastercategory where catecode in (" & objMaster.MasterName2Code(ReportFilters(2), 121, 0) & "))"
+                    Qstr = Qstr & "  and itemcode in(select mastercode from mastercategory where catecode in (" & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & "))"
                 End If
                 If ReportFilters(3) = "ALL" Then
                     Qstr = Qstr & ""
@@ -507,7 +507,7 @@ Partial Public Class JobWorkRepModule
             ospqty1 = 0
             supQty = 0
             RcdReader = New ADODB.Recordset
-            RcdReader = objExecuteQuery.RunSqlQueryReturn(Qstr, 1)
+            RcdReader = QueryExecutor.RunSqlQueryReturn(Qstr, 1)
             SrNo = 1
             While Not RcdReader.EOF
                 If AppGlobals.reportAbort Then Exit While
@@ -629,172 +629,172 @@ Partial Public Class JobWorkRepModule
                         lLen += 1
                         If ReportFilters(11) = "Y" Then
                             If tparaConfig.SrNo = 1 Then
-                                If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
+                                If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
                                 lLen += 1
                             ElseIf tparaConfig.SrNo = 2 Then
-                                If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
+                                If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par2").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par2").Value)
+                                If Not IsDBNull(RcdReader.Fields("par2").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par2").Value)
                                 lLen += 1
                             ElseIf tparaConfig.SrNo = 3 Then
-                                If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
+                                If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par2").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par2").Value)
+                                If Not IsDBNull(RcdReader.Fields("par2").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par2").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par3").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par3").Value)
+                                If Not IsDBNull(RcdReader.Fields("par3").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par3").Value)
                                 lLen += 1
                             ElseIf tparaConfig.SrNo = 4 Then
-                                If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
+                                If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par2").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par2").Value)
+                                If Not IsDBNull(RcdReader.Fields("par2").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par2").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par3").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par3").Value)
+                                If Not IsDBNull(RcdReader.Fields("par3").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par3").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par4").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par4").Value)
+                                If Not IsDBNull(RcdReader.Fields("par4").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par4").Value)
                                 lLen += 1
                             ElseIf tparaConfig.SrNo = 5 Then
-                                If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
+                                If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par2").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par2").Value)
+                                If Not IsDBNull(RcdReader.Fields("par2").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par2").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par3").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par3").Value)
+                                If Not IsDBNull(RcdReader.Fields("par3").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par3").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par4").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par4").Value)
+                                If Not IsDBNull(RcdReader.Fields("par4").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par4").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par5").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par5").Value)
+                                If Not IsDBNull(RcdReader.Fields("par5").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par5").Value)
                                 lLen += 1
                             ElseIf tparaConfig.SrNo = 6 Then
-                                If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
+                                If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par2").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par2").Value)
+                                If Not IsDBNull(RcdReader.Fields("par2").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par2").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par3").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par3").Value)
+                                If Not IsDBNull(RcdReader.Fields("par3").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par3").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par4").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par4").Value)
+                                If Not IsDBNull(RcdReader.Fields("par4").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par4").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par5").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par5").Value)
+                                If Not IsDBNull(RcdReader.Fields("par5").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par5").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par6").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par6").Value)
+                                If Not IsDBNull(RcdReader.Fields("par6").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par6").Value)
                                 lLen += 1
                             ElseIf tparaConfig.SrNo = 7 Then
-                                If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
+                                If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par2").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par2").Value)
+                                If Not IsDBNull(RcdReader.Fields("par2").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par2").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par3").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par3").Value)
+                                If Not IsDBNull(RcdReader.Fields("par3").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par3").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par4").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par4").Value)
+                                If Not IsDBNull(RcdReader.Fields("par4").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par4").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par5").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par5").Value)
+                                If Not IsDBNull(RcdReader.Fields("par5").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par5").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par6").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par6").Value)
+                                If Not IsDBNull(RcdReader.Fields("par6").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par6").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par7").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par7").Value)
+                                If Not IsDBNull(RcdReader.Fields("par7").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par7").Value)
                                 lLen += 1
                             ElseIf tparaConfig.SrNo = 8 Then
-                                If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
+                                If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par2").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par2").Value)
+                                If Not IsDBNull(RcdReader.Fields("par2").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par2").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par3").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par3").Value)
+                                If Not IsDBNull(RcdReader.Fields("par3").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par3").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par4").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par4").Value)
+                                If Not IsDBNull(RcdReader.Fields("par4").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par4").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par5").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par5").Value)
+                                If Not IsDBNull(RcdReader.Fields("par5").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par5").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par6").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par6").Value)
+                                If Not IsDBNull(RcdReader.Fields("par6").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par6").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par7").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par7").Value)
+                                If Not IsDBNull(RcdReader.Fields("par7").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par7").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par8").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par8").Value)
+                                If Not IsDBNull(RcdReader.Fields("par8").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par8").Value)
                                 lLen += 1
                             ElseIf tparaConfig.SrNo = 9 Then
-                                If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
+                                If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par2").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par2").Value)
+                                If Not IsDBNull(RcdReader.Fields("par2").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par2").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par3").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par3").Value)
+                                If Not IsDBNull(RcdReader.Fields("par3").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par3").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par4").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par4").Value)
+                                If Not IsDBNull(RcdReader.Fields("par4").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par4").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par5").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par5").Value)
+                                If Not IsDBNull(RcdReader.Fields("par5").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par5").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par6").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par6").Value)
+                                If Not IsDBNull(RcdReader.Fields("par6").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par6").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par7").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par7").Value)
+                                If Not IsDBNull(RcdReader.Fields("par7").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par7").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par8").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par8").Value)
+                                If Not IsDBNull(RcdReader.Fields("par8").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par8").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par9").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par9").Value)
+                                If Not IsDBNull(RcdReader.Fields("par9").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par9").Value)
                                 lLen += 1
                             ElseIf tparaConfig.SrNo = 10 Then
-                                If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
+                                If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par2").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par2").Value)
+                                If Not IsDBNull(RcdReader.Fields("par2").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par2").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par3").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par3").Value)
+                                If Not IsDBNull(RcdReader.Fields("par3").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par3").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par4").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par4").Value)
+                                If Not IsDBNull(RcdReader.Fields("par4").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par4").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par5").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par5").Value)
+                                If Not IsDBNull(RcdReader.Fields("par5").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par5").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par6").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par6").Value)
+                                If Not IsDBNull(RcdReader.Fields("par6").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par6").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par7").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par7").Value)
+                                If Not IsDBNull(RcdReader.Fields("par7").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par7").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par8").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par8").Value)
+                                If Not IsDBNull(RcdReader.Fields("par8").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par8").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par9").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par9").Value)
+                                If Not IsDBNull(RcdReader.Fields("par9").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par9").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par10").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par10").Value)
+                                If Not IsDBNull(RcdReader.Fields("par10").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par10").Value)
                                 lLen += 1
                             ElseIf tparaConfig.SrNo = 11 Then
-                                If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
+                                If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par2").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par2").Value)
+                                If Not IsDBNull(RcdReader.Fields("par2").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par2").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par3").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par3").Value)
+                                If Not IsDBNull(RcdReader.Fields("par3").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par3").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par4").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par4").Value)
+                                If Not IsDBNull(RcdReader.Fields("par4").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par4").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par5").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par5").Value)
+                                If Not IsDBNull(RcdReader.Fields("par5").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par5").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par6").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par6").Value)
+                                If Not IsDBNull(RcdReader.Fields("par6").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par6").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par7").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par7").Value)
+                                If Not IsDBNull(RcdReader.Fields("par7").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par7").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par8").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par8").Value)
+                                If Not IsDBNull(RcdReader.Fields("par8").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par8").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par9").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par9").Value)
+                                If Not IsDBNull(RcdReader.Fields("par9").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par9").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par10").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par10").Value)
+                                If Not IsDBNull(RcdReader.Fields("par10").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par10").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par11").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par11").Value)
+                                If Not IsDBNull(RcdReader.Fields("par11").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par11").Value)
                                 lLen += 1
                             ElseIf tparaConfig.SrNo = 12 Then
-                                If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
+                                If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par2").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par2").Value)
+                                If Not IsDBNull(RcdReader.Fields("par2").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par2").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par3").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par3").Value)
+                                If Not IsDBNull(RcdReader.Fields("par3").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par3").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par4").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par4").Value)
+                                If Not IsDBNull(RcdReader.Fields("par4").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par4").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par5").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par5").Value)
+                                If Not IsDBNull(RcdReader.Fields("par5").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par5").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par6").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par6").Value)
+                                If Not IsDBNull(RcdReader.Fields("par6").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par6").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par7").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par7").Value)
+                                If Not IsDBNull(RcdReader.Fields("par7").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par7").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par8").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par8").Value)
+                                If Not IsDBNull(RcdReader.Fields("par8").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par8").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par9").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par9").Value)
+                                If Not IsDBNull(RcdReader.Fields("par9").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par9").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par10").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par10").Value)
+                                If Not IsDBNull(RcdReader.Fields("par10").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par10").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par11").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par11").Value)
+                                If Not IsDBNull(RcdReader.Fields("par11").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par11").Value)
                                 lLen += 1
-                                If Not IsDBNull(RcdReader.Fields("par12").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par12").Value)
+                                If Not IsDBNull(RcdReader.Fields("par12").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par12").Value)
                                 lLen += 1
                             End If
                         End If
@@ -917,39 +917,39 @@ Partial Public Class JobWorkRepModule
                             lLen += 1
                             If ReportFilters(11) = "Y" Then
                                 If tparaConfig.SrNo = 1 Then
-                                    If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
+                                    If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
                                     lLen += 1
                                 ElseIf tparaConfig.SrNo = 2 Then
-                                    If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
+                                    If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
                                     lLen += 1
-                                    If Not IsDBNull(RcdReader.Fields("par2").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par2").Value)
+                                    If Not IsDBNull(RcdReader.Fields("par2").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par2").Value)
                                     lLen += 1
                                 ElseIf tparaConfig.SrNo = 3 Then
-                                    If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
+                                    If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
                                     lLen += 1
-                                    If Not IsDBNull(RcdReader.Fields("par2").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par2").Value)
+                                    If Not IsDBNull(RcdReader.Fields("par2").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par2").Value)
                                     lLen += 1
-                                    If Not IsDBNull(RcdReader.Fields("par3").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par3").Value)
+                                    If Not IsDBNull(RcdReader.Fields("par3").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par3").Value)
                                     lLen += 1
                                 ElseIf tparaConfig.SrNo = 4 Then
-                                    If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
+                                    If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
                                     lLen += 1
-                                    If Not IsDBNull(RcdReader.Fields("par2").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par2").Value)
+                                    If Not IsDBNull(RcdReader.Fields("par2").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par2").Value)
                                     lLen += 1
-                                    If Not IsDBNull(RcdReader.Fields("par3").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par3").Value)
+                                    If Not IsDBNull(RcdReader.Fields("par3").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par3").Value)
                                     lLen += 1
-                                    If Not IsDBNull(RcdReader.Fields("par4").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par4").Value)
+                                    If Not IsDBNull(RcdReader.Fields("par4").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par4").Value)
                                     lLen += 1
                                 ElseIf tparaConfig.SrNo = 5 Then
-                                    If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
+                                    If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
                                     lLen += 1
-                                    If Not IsDBNull(RcdReader.Fields("par2").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par2").Value)
+                                    If Not IsDBNull(RcdReader.Fields("par2").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par2").Value)
                                     lLen += 1
-                                    If Not IsDBNull(RcdReader.Fields("par3").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par3").Value)
+                                    If Not IsDBNull(RcdReader.Fields("par3").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par3").Value)
                                     lLen += 1
-                                    If Not IsDBNull(RcdReader.Fields("par4").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par4").Value)
+                                    If Not IsDBNull(RcdReader.Fields("par4").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par4").Value)
                                     lLen += 1
-                                    If Not IsDBNull(RcdReader.Fields("par5").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par5").Value)
+                                    If Not IsDBNull(RcdReader.Fields("par5").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par5").Value)
                                     lLen += 1
                                 End If
                             End If
@@ -1024,39 +1024,39 @@ Partial Public Class JobWorkRepModule
                             lLen += 1
                             If ReportFilters(11) = "Y" Then
                                 If tparaConfig.SrNo = 1 Then
-                                    If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
+                                    If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
                                     lLen += 1
                                 ElseIf tparaConfig.SrNo = 2 Then
-                                    If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
+                                    If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
                                     lLen += 1
-                                    If Not IsDBNull(RcdReader.Fields("par2").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par2").Value)
+                                    If Not IsDBNull(RcdReader.Fields("par2").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par2").Value)
                                     lLen += 1
                                 ElseIf tparaConfig.SrNo = 3 Then
-                                    If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
+                                    If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
                                     lLen += 1
-                                    If Not IsDBNull(RcdReader.Fields("par2").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par2").Value)
+                                    If Not IsDBNull(RcdReader.Fields("par2").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par2").Value)
                                     lLen += 1
-                                    If Not IsDBNull(RcdReader.Fields("par3").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par3").Value)
+                                    If Not IsDBNull(RcdReader.Fields("par3").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par3").Value)
                                     lLen += 1
                                 ElseIf tparaConfig.SrNo = 4 Then
-                                    If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
+                                    If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
                                     lLen += 1
-                                    If Not IsDBNull(RcdReader.Fields("par2").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par2").Value)
+                                    If Not IsDBNull(RcdReader.Fields("par2").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par2").Value)
                                     lLen += 1
-                                    If Not IsDBNull(RcdReader.Fields("par3").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par3").Value)
+                                    If Not IsDBNull(RcdReader.Fields("par3").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par3").Value)
                                     lLen += 1
-                                    If Not IsDBNull(RcdReader.Fields("par4").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par4").Value)
+                                    If Not IsDBNull(RcdReader.Fields("par4").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par4").Value)
                                     lLen += 1
                                 ElseIf tparaConfig.SrNo = 5 Then
-                                    If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
+                                    If Not IsDBNull(RcdReader.Fields("par1").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par1").Value)
                                     lLen += 1
-                                    If Not IsDBNull(RcdReader.Fields("par2").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par2").Value)
+                                    If Not IsDBNull(RcdReader.Fields("par2").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par2").Value)
                                     lLen += 1
-                                    If Not IsDBNull(RcdReader.Fields("par3").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par3").Value)
+                                    If Not IsDBNull(RcdReader.Fields("par3").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par3").Value)
                                     lLen += 1
-                                    If Not IsDBNull(RcdReader.Fields("par4").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par4").Value)
+                                    If Not IsDBNull(RcdReader.Fields("par4").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par4").Value)
                                     lLen += 1
-                                    If Not IsDBNull(RcdReader.Fields("par5").Value) Then ArrItem(lLen) = objMaster.MasterParameterCode2Name(RcdReader.Fields("par5").Value)
+                                    If Not IsDBNull(RcdReader.Fields("par5").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par5").Value)
                                     lLen += 1
                                 End If
                             End If

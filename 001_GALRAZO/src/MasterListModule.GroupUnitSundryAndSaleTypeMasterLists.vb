@@ -55,7 +55,7 @@ Partial Public Class MasterListModule
             ' The MasterCodeCondition text is appended right after "mastertype=5", so it must be
             ' empty or start with a connector such as AND. The subquery gives the parent group's
             ' name, or NULL when no master row has that code.
-            MData = objQuery.RunSqlQueryReturn(" select  code,Mastertype,name,b1,(select m.name from master1 as m where m.code=master1.parentgrp) as UnderGroup,Parentgrp  from master1 where mastertype=5 " & MasterCodeCondition(5, "") & " order by name asc ", 1)
+            MData = QueryExecutor.RunSqlQueryReturn(" select  code,Mastertype,name,b1,(select m.name from master1 as m where m.code=master1.parentgrp) as UnderGroup,Parentgrp  from master1 where mastertype=5 " & MasterCodeCondition(5, "") & " order by name asc ", 1)
             Dim Lst As ListViewItem
             curDisplayItem = 1
             ' Painting stays suspended until the EndUpdate after the loop.
@@ -157,7 +157,7 @@ Partial Public Class MasterListModule
             MData = New ADODB.Recordset
             ' The condition text follows "mastertype=10" directly, so it must be empty or start
             ' with AND. UnderGroup is NULL when no master row matches parentgrp.
-            MData = objQuery.RunSqlQueryReturn(" select  code,Mastertype,name,v1,(select m.name from master1 as m where m.code=master1.parentgrp) as UnderGroup,parentgrp  from master1 where mastertype=10 " & MasterCodeCondition(10, "") & " order by name ", 1)
+            MData = QueryExecutor.RunSqlQueryReturn(" select  code,Mastertype,name,v1,(select m.name from master1 as m where m.code=master1.parentgrp) as UnderGroup,parentgrp  from master1 where mastertype=10 " & MasterCodeCondition(10, "") & " order by name ", 1)
 
 
             Dim Lst As ListViewItem
@@ -256,7 +256,7 @@ Partial Public Class MasterListModule
 
             ' The appended condition must be empty or start with AND, because it follows
             ' "mastertype = 219" directly.
-            MData = objQuery.RunSqlQueryReturn(" select   code,Mastertype,Name,V1,V2 from master1 where mastertype = 219 " & MasterCodeCondition(219, "") & " order by name ", 1)
+            MData = QueryExecutor.RunSqlQueryReturn(" select   code,Mastertype,Name,V1,V2 from master1 where mastertype = 219 " & MasterCodeCondition(219, "") & " order by name ", 1)
             Dim Lst As ListViewItem
             curDisplayItem = 1
             MastList.BeginUpdate()
@@ -274,7 +274,7 @@ Partial Public Class MasterListModule
                 Arr_Itm(0) = MData.Fields("Name").Value
                 ' V1 holds an item code that is shown as its name. CLng throws on a DBNull value,
                 ' so V1 must be present on every row.
-                Arr_Itm(1) = objMaster.MasterCode2Name(CLng(MData.Fields("V1").Value))
+                Arr_Itm(1) = MasterData.MasterCode2Name(CLng(MData.Fields("V1").Value))
                 ' The quantity is formatted with the decimal places given by objDltMst.QtyDecimal.
                 Arr_Itm(2) = ConvertQty2Str(MData.Fields("V2").Value, objDltMst.QtyDecimal)
                 Call AddTotals(MastList, Arr_Itm, 0, 1, 1, 1, 0)
@@ -346,7 +346,7 @@ Partial Public Class MasterListModule
 
             ' The condition text follows "mastertype=3" directly, so it must be empty or begin
             ' with AND.
-            MData = objQuery.RunSqlQueryReturn(" select   code,Mastertype,alias,name,(select m.name from master1 as m where m.code=master1.parentgrp) as UnderGroup,Parentgrp  from master1 where mastertype=3 " & MasterCodeCondition(3, "") & " order by name asc ", 1)
+            MData = QueryExecutor.RunSqlQueryReturn(" select   code,Mastertype,alias,name,(select m.name from master1 as m where m.code=master1.parentgrp) as UnderGroup,Parentgrp  from master1 where mastertype=3 " & MasterCodeCondition(3, "") & " order by name asc ", 1)
 
             Dim Lst As ListViewItem
             curDisplayItem = 1
@@ -449,7 +449,7 @@ Partial Public Class MasterListModule
             MData = New ADODB.Recordset
 
             ' The appended text must be empty or start with AND, since it follows "mastertype=8".
-            MData = objQuery.RunSqlQueryReturn(" select   code,Mastertype,name,alias,printname  from master1 where mastertype=8 " & MasterCodeCondition(8, "") & " order by name ", 1)
+            MData = QueryExecutor.RunSqlQueryReturn(" select   code,Mastertype,name,alias,printname  from master1 where mastertype=8 " & MasterCodeCondition(8, "") & " order by name ", 1)
             Dim Lst As ListViewItem
             curDisplayItem = 1
             MastList.BeginUpdate()
@@ -532,7 +532,7 @@ Partial Public Class MasterListModule
 
             ' The appended condition must be empty or start with AND, since it follows
             ' "mastertype=9".
-            MData = objQuery.RunSqlQueryReturn(" select   code,Mastertype,name,alias  from master1 where mastertype=9 " & MasterCodeCondition(9, "") & " order by name ", 1)
+            MData = QueryExecutor.RunSqlQueryReturn(" select   code,Mastertype,name,alias  from master1 where mastertype=9 " & MasterCodeCondition(9, "") & " order by name ", 1)
             Dim Lst As ListViewItem
             curDisplayItem = 1
             MastList.BeginUpdate()
@@ -613,7 +613,7 @@ Partial Public Class MasterListModule
 
             ' The appended condition must be empty or start with AND, since it follows
             ' "mastertype=13".
-            MData = objQuery.RunSqlQueryReturn(" select   code,Mastertype,name,v6  from master1 where mastertype=13 " & MasterCodeCondition(13, "") & " order by name ", 1)
+            MData = QueryExecutor.RunSqlQueryReturn(" select   code,Mastertype,name,v6  from master1 where mastertype=13 " & MasterCodeCondition(13, "") & " order by name ", 1)
             Dim Lst As ListViewItem
             curDisplayItem = 1
             MastList.BeginUpdate()

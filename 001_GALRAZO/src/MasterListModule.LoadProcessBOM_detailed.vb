@@ -114,10 +114,10 @@ Partial Public Class MasterListModule
             ' the master type condition. The trailing "and" relies on the mastertype clause always
             ' following.
             If ReportFilters(0) = "Y" Then
-                strsql = strsql & " code = " & objMasterService.MasterName2Code(CStr(ReportFilters(1)), 208, 0) & " and "
+                strsql = strsql & " code = " & MasterData.MasterName2Code(CStr(ReportFilters(1)), 208, 0) & " and "
             End If
             strsql = strsql & " mastertype=" & 208 & " " & GetUserRestrictedFilter(208, "") & " order by name "
-            rsTemp = objExecuteQuery.RunSqlQueryReturn(strsql, 1)
+            rsTemp = QueryExecutor.RunSqlQueryReturn(strsql, 1)
             ProgressCounter = 1
             ' The RecordCount check keeps the progress division below from dividing by zero when
             ' no bills match.
@@ -246,7 +246,7 @@ Partial Public Class MasterListModule
                     ' The tab only separates the closing parenthesis from WHERE. Steps are ordered
                     ' by Srno so they follow the stored grid order.
                     strsql1 &= vbTab & "WHERE pm.mastercode =  " & rsTemp.Fields("code").Value & " order by Srno"
-                    Rs1 = objExecuteQuery.RunSqlQueryReturn(strsql1, 1)
+                    Rs1 = QueryExecutor.RunSqlQueryReturn(strsql1, 1)
                     If Rs1.RecordCount > 0 Then
                         Do While Rs1.EOF <> True
                             ' This reset is needed for each step row as well as the bill row, for
@@ -285,52 +285,52 @@ Partial Public Class MasterListModule
                                 ' Each non-null parameter code is turned into its name by a
                                 ' separate lookup, so the cost grows with steps times shown
                                 ' parameters.
-                                If IsDBNull(Rs1.Fields("param1").Value) = False Then listviewarray(FldConst) = objMasterService.MasterParameterCode2Name(Rs1.Fields("param1").Value)
+                                If IsDBNull(Rs1.Fields("param1").Value) = False Then listviewarray(FldConst) = MasterData.MasterParameterCode2Name(Rs1.Fields("param1").Value)
                                 FldConst = FldConst + 1
                             End If
 
                             If bln_pmcolumn2 = True Then
-                                If IsDBNull(Rs1.Fields("param2").Value) = False Then listviewarray(FldConst) = objMasterService.MasterParameterCode2Name(Rs1.Fields("param2").Value)
+                                If IsDBNull(Rs1.Fields("param2").Value) = False Then listviewarray(FldConst) = MasterData.MasterParameterCode2Name(Rs1.Fields("param2").Value)
                                 FldConst = FldConst + 1
                             End If
                             If bln_pmcolumn3 = True Then
-                                If IsDBNull(Rs1.Fields("param3").Value) = False Then listviewarray(FldConst) = objMasterService.MasterParameterCode2Name(Rs1.Fields("param3").Value)
+                                If IsDBNull(Rs1.Fields("param3").Value) = False Then listviewarray(FldConst) = MasterData.MasterParameterCode2Name(Rs1.Fields("param3").Value)
                                 FldConst = FldConst + 1
                             End If
                             If bln_pmcolumn4 = True Then
-                                If IsDBNull(Rs1.Fields("param4").Value) = False Then listviewarray(FldConst) = objMasterService.MasterParameterCode2Name(Rs1.Fields("param4").Value)
+                                If IsDBNull(Rs1.Fields("param4").Value) = False Then listviewarray(FldConst) = MasterData.MasterParameterCode2Name(Rs1.Fields("param4").Value)
                                 FldConst = FldConst + 1
                             End If
                             If bln_pmcolumn5 = True Then
-                                If IsDBNull(Rs1.Fields("param5").Value) = False Then listviewarray(FldConst) = objMasterService.MasterParameterCode2Name(Rs1.Fields("param5").Value)
+                                If IsDBNull(Rs1.Fields("param5").Value) = False Then listviewarray(FldConst) = MasterData.MasterParameterCode2Name(Rs1.Fields("param5").Value)
                                 FldConst = FldConst + 1
                             End If
                             If bln_pmcolumn6 = True Then
-                                If IsDBNull(Rs1.Fields("param6").Value) = False Then listviewarray(FldConst) = objMasterService.MasterParameterCode2Name(Rs1.Fields("param6").Value)
+                                If IsDBNull(Rs1.Fields("param6").Value) = False Then listviewarray(FldConst) = MasterData.MasterParameterCode2Name(Rs1.Fields("param6").Value)
                                 FldConst = FldConst + 1
                             End If
                             If bln_pmcolumn7 = True Then
-                                If IsDBNull(Rs1.Fields("param7").Value) = False Then listviewarray(FldConst) = objMasterService.MasterParameterCode2Name(Rs1.Fields("param7").Value)
+                                If IsDBNull(Rs1.Fields("param7").Value) = False Then listviewarray(FldConst) = MasterData.MasterParameterCode2Name(Rs1.Fields("param7").Value)
                                 FldConst = FldConst + 1
                             End If
                             If bln_pmcolumn8 = True Then
-                                If IsDBNull(Rs1.Fields("param8").Value) = False Then listviewarray(FldConst) = objMasterService.MasterParameterCode2Name(Rs1.Fields("param8").Value)
+                                If IsDBNull(Rs1.Fields("param8").Value) = False Then listviewarray(FldConst) = MasterData.MasterParameterCode2Name(Rs1.Fields("param8").Value)
                                 FldConst = FldConst + 1
                             End If
                             If bln_pmcolumn9 = True Then
-                                If IsDBNull(Rs1.Fields("param9").Value) = False Then listviewarray(FldConst) = objMasterService.MasterParameterCode2Name(Rs1.Fields("param9").Value)
+                                If IsDBNull(Rs1.Fields("param9").Value) = False Then listviewarray(FldConst) = MasterData.MasterParameterCode2Name(Rs1.Fields("param9").Value)
                                 FldConst = FldConst + 1
                             End If
                             If bln_pmcolumn10 = True Then
-                                If IsDBNull(Rs1.Fields("param10").Value) = False Then listviewarray(FldConst) = objMasterService.MasterParameterCode2Name(Rs1.Fields("param10").Value)
+                                If IsDBNull(Rs1.Fields("param10").Value) = False Then listviewarray(FldConst) = MasterData.MasterParameterCode2Name(Rs1.Fields("param10").Value)
                                 FldConst = FldConst + 1
                             End If
                             If bln_pmcolumn11 = True Then
-                                If IsDBNull(Rs1.Fields("param11").Value) = False Then listviewarray(FldConst) = objMasterService.MasterParameterCode2Name(Rs1.Fields("param11").Value)
+                                If IsDBNull(Rs1.Fields("param11").Value) = False Then listviewarray(FldConst) = MasterData.MasterParameterCode2Name(Rs1.Fields("param11").Value)
                                 FldConst = FldConst + 1
                             End If
                             If bln_pmcolumn12 = True Then
-                                If IsDBNull(Rs1.Fields("param12").Value) = False Then listviewarray(FldConst) = objMasterService.MasterParameterCode2Name(Rs1.Fields("param12").Value)
+                                If IsDBNull(Rs1.Fields("param12").Value) = False Then listviewarray(FldConst) = MasterData.MasterParameterCode2Name(Rs1.Fields("param12").Value)
                                 FldConst = FldConst + 1
                             End If
                             If IsDBNull(Rs1.Fields("mcname").Value) = False Then listviewarray(FldConst) = Rs1.Fields("mcname").Value

@@ -56,7 +56,7 @@ Partial Public Class MasterListModule
                 "(Select Top 1 name from master1 as H1 where H1.mastertype=1  and H1.Code = M1.ParentGrp) AS ParentGrp1 " & _
                 "FROM MASTER1 AS m1 left join MultiCurrency as mc on mc.Code =  m1.code WHERE m1.MASTERTYPE = 2  " & Module_UserAccess_Company_Common_Condition(2, "") & " "
             ElseIf ReportFilters(1) = "ONE" Then
-                Thro_sql = " select  M1.code, M1.Mastertype,M1.name,M1.alias,M1.parentgrp,(Select Top 1 name from master1 as H1 where H1.mastertype=1  and H1.Code = M1.ParentGrp) AS ParentGrp1,sum(mc.OpBalRs) * -1  as v12  from master1 as M1 left join MultiCurrency as mc on mc.Code =  m1.code where M1.mastertype=2 " & Module_UserAccess_Company_Common_Condition(2, "") & " and M1.code = " & MasterSvc.MasterName2Code(ReportFilters(3), 2, 0) & " "
+                Thro_sql = " select  M1.code, M1.Mastertype,M1.name,M1.alias,M1.parentgrp,(Select Top 1 name from master1 as H1 where H1.mastertype=1  and H1.Code = M1.ParentGrp) AS ParentGrp1,sum(mc.OpBalRs) * -1  as v12  from master1 as M1 left join MultiCurrency as mc on mc.Code =  m1.code where M1.mastertype=2 " & Module_UserAccess_Company_Common_Condition(2, "") & " and M1.code = " & MasterData.MasterName2Code(ReportFilters(3), 2, 0) & " "
             Else
                 ' The literal -1 is always the last member of the IN list, so an empty group
                 ' string still gives the valid list IN(-1).
@@ -66,9 +66,9 @@ Partial Public Class MasterListModule
             ' breaks.
             If AppGlobals.ReportBranchName <> "ALL" Then
                 If AppGlobals.ReportBranchGroup = "ONE" Then
-                    Thro_sql = Thro_sql & " and MultiBranch in ( " & MasterSvc.MasterName2Code(AppGlobals.ReportBranchName, 24, 0) & ") "
+                    Thro_sql = Thro_sql & " and MultiBranch in ( " & MasterData.MasterName2Code(AppGlobals.ReportBranchName, 24, 0) & ") "
                 ElseIf AppGlobals.ReportBranchGroup = "GROUP" Then
-                    Thro_sql = Thro_sql & " and MultiBranch in (select m1.code from master1 as m1 where parentgrp in (" & MasterSvc.MasterName2Code(AppGlobals.ReportBranchName, 23, 0) & "))   "
+                    Thro_sql = Thro_sql & " and MultiBranch in (select m1.code from master1 as m1 where parentgrp in (" & MasterData.MasterName2Code(AppGlobals.ReportBranchName, 23, 0) & "))   "
                 End If
             End If
             If ReportFilters(4) = "Y" Then
@@ -80,7 +80,7 @@ Partial Public Class MasterListModule
             ' without being grouped because it depends only on the grouped m1.ParentGrp.
             Thro_sql = Thro_sql & " group by m1.code,m1.mastertype,m1.name,m1.Alias,m1.ParentGrp order by M1.name "
 
-            RSet1 = QueryExec.RunSqlQueryReturn(Thro_sql, 1)
+            RSet1 = QueryExecutor.RunSqlQueryReturn(Thro_sql, 1)
 
             acccount2 = 1
             Dim Thro_tempno As Integer = 0
@@ -114,7 +114,7 @@ Partial Public Class MasterListModule
                 End If
                 If Not IsDBNull(RSet1.Fields("v12").Value) Then
                     If RSet1.Fields("v12").Value < 0 Then
-                        Throw_TempNarration(3) = FormatNumberDec(RSet1.Fields("v12").Value * -1, CompanySetting.CurrencyDecimalPlace)
+                        Throw_TempNarration(3) = FormatNumberDec(RSet1.Fields("v12").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                         ' Footer totals are held as strings. A blank slot counts as 0 before the
                         ' first addition.
                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then
@@ -123,15 +123,15 @@ Partial Public Class MasterListModule
                         ' The running total is re-formatted to the currency decimals after every
                         ' row, so it is rounded at each step. Slots 3 and 4 match the Dr and Cr
                         ' column positions.
-                        Throw_Total_Footer(3) = FormatNumberDec(CDbl(Throw_Total_Footer(3)) + CDbl(RSet1.Fields("v12").Value * -1), CompanySetting.CurrencyDecimalPlace)
+                        Throw_Total_Footer(3) = FormatNumberDec(CDbl(Throw_Total_Footer(3)) + CDbl(RSet1.Fields("v12").Value * -1), DefaultInfoSettings.CurrencyDecimalPlace)
                         Throw_TempNarration(4) = ""
                     ElseIf RSet1.Fields("v12").Value > 0 Then
                         Throw_TempNarration(3) = ""
-                        Throw_TempNarration(4) = FormatNumberDec(RSet1.Fields("v12").Value, CompanySetting.CurrencyDecimalPlace)
+                        Throw_TempNarration(4) = FormatNumberDec(RSet1.Fields("v12").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(4))) = 0 Then
                             Throw_Total_Footer(4) = 0
                         End If
-                        Throw_Total_Footer(4) = FormatNumberDec(CDbl(Throw_Total_Footer(4)) + CDbl(RSet1.Fields("v12").Value), CompanySetting.CurrencyDecimalPlace)
+                        Throw_Total_Footer(4) = FormatNumberDec(CDbl(Throw_Total_Footer(4)) + CDbl(RSet1.Fields("v12").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                     Else
                         Throw_TempNarration(3) = ""
                         Throw_TempNarration(4) = ""
@@ -214,9 +214,9 @@ Partial Public Class MasterListModule
             If ReportFilters(1) = "ALL" Then
                 Thro_sql = Thro_sql & " select Top 99999999   code,mastertype,name,alias,parentgrp,v2 as OpeningStock,(select m1.name from master1 as m1 where m1.code=master1.parentgrp) as pgrp,(select m.name from master1 as m where m.code=master1.v1) as UnitName  " & TempTaxCol & "  from master1 where mastertype=6 " & TempMastercode & "  "
             ElseIf ReportFilters(1) = "ONE" Then
-                Thro_sql = Thro_sql & " select Top 99999999   code,mastertype,name,alias,parentgrp,v2 as OpeningStock,(select m1.name from master1 as m1 where m1.code=master1.parentgrp) as pgrp,(select m.name from master1 as m where m.code=master1.v1) as UnitName  " & TempTaxCol & "  from master1 where mastertype=6 " & TempMastercode & " and code = " & MasterSvc.MasterName2Code(ReportFilters(3), 6, 0) & "  "
+                Thro_sql = Thro_sql & " select Top 99999999   code,mastertype,name,alias,parentgrp,v2 as OpeningStock,(select m1.name from master1 as m1 where m1.code=master1.parentgrp) as pgrp,(select m.name from master1 as m where m.code=master1.v1) as UnitName  " & TempTaxCol & "  from master1 where mastertype=6 " & TempMastercode & " and code = " & MasterData.MasterName2Code(ReportFilters(3), 6, 0) & "  "
             Else
-                Thro_sql = Thro_sql & " select Top 99999999   code,mastertype,name,alias,parentgrp,v2 as OpeningStock,(select m1.name from master1 as m1 where m1.code=master1.parentgrp) as pgrp,(select m.name from master1 as m where m.code=master1.v1) as UnitName  " & TempTaxCol & "  from master1 where mastertype=6 " & TempMastercode & " and parentgrp in (" & MasterSvc.MasterName2Code(ReportFilters(2), 5, 0) & ") "
+                Thro_sql = Thro_sql & " select Top 99999999   code,mastertype,name,alias,parentgrp,v2 as OpeningStock,(select m1.name from master1 as m1 where m1.code=master1.parentgrp) as pgrp,(select m.name from master1 as m where m.code=master1.v1) as UnitName  " & TempTaxCol & "  from master1 where mastertype=6 " & TempMastercode & " and parentgrp in (" & MasterData.MasterName2Code(ReportFilters(2), 5, 0) & ") "
             End If
             Thro_sql = Thro_sql & " ) as Rpt "
             If ReportFilters(4) = "Y" Then
@@ -227,7 +227,7 @@ Partial Public Class MasterListModule
             End If
             Thro_sql = Thro_sql & "  order by name "
             acccount2 = 1
-            RSet1 = QueryExec.RunSqlQueryReturn(Thro_sql, 1)
+            RSet1 = QueryExecutor.RunSqlQueryReturn(Thro_sql, 1)
             Dim Thro_tempno As Integer = 0
             Dim ColCnt As Integer = 0
             MastList.BeginUpdate()
@@ -333,7 +333,7 @@ Partial Public Class MasterListModule
             System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
             Dim item As ListViewItem
             Dim RSet1 As New ADODB.Recordset
-            RSet1 = QueryExec.RunSqlQueryReturn(" select   code,Mastertype, alias,name,b1,(select m.name from master1 as m where m.code=master1.parentgrp) as UnderGroup,Parentgrp  from master1 where mastertype=1 " & Module_UserAccess_Company_Common_Condition(1, "") & " order by name asc ", 1)
+            RSet1 = QueryExecutor.RunSqlQueryReturn(" select   code,Mastertype, alias,name,b1,(select m.name from master1 as m where m.code=master1.parentgrp) as UnderGroup,Parentgrp  from master1 where mastertype=1 " & Module_UserAccess_Company_Common_Condition(1, "") & " order by name asc ", 1)
             acccount2 = 1
             MastList.BeginUpdate()
             While RSet1.EOF <> True

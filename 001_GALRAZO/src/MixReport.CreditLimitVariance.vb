@@ -64,7 +64,7 @@ Partial Public Class MixReport
         End If
 
         If ReportFilters(0) = "ONE" Then
-            sqlstr = sqlstr & " and code= " & MasterServiceObj.MasterName2Code(CStr(ReportFilters(2)), 2, 0) & "  "
+            sqlstr = sqlstr & " and code= " & MasterData.MasterName2Code(CStr(ReportFilters(2)), 2, 0) & "  "
         ElseIf ReportFilters(0) = "GROUP" Then
             ' The list from Getgroupunder is followed directly by -1, so it must end with a comma,
             ' or be empty, for the IN list to be valid.
@@ -74,13 +74,13 @@ Partial Public Class MixReport
         ElseIf ReportFilters(0) = "SELECTED" Then
             sqlstr = sqlstr & " and code in (" & AppGlobals.TempSelectedAccount & ") "
         ElseIf ReportFilters(0) = "CATEGORY" Then
-            sqlstr = sqlstr & " and code in (select mastercode from mastercategory where catecode=" & MasterServiceObj.MasterName2Code(CStr(ReportFilters(2)), 101, 0) & ") "
+            sqlstr = sqlstr & " and code in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(CStr(ReportFilters(2)), 101, 0) & ") "
         End If
         sqlstr = sqlstr & " order by name "
         sqlstr = sqlstr & ""
         sqlstr = sqlstr & ""
         Accountsrs = New Recordset
-        Accountsrs = ExecuteQueryObj.RunSqlQueryReturn(sqlstr, 1)
+        Accountsrs = QueryExecutor.RunSqlQueryReturn(sqlstr, 1)
         tmpholdername = 1
         While Not Accountsrs.EOF
 
@@ -225,7 +225,7 @@ Partial Public Class MixReport
         sqlstr = sqlstr & " order by name "
 
         mastrs = New Recordset
-        mastrs = ExecuteQueryObj.RunSqlQueryReturn(sqlstr, 1)
+        mastrs = QueryExecutor.RunSqlQueryReturn(sqlstr, 1)
         tmpholdername = 1
         While Not mastrs.EOF
 
@@ -253,7 +253,7 @@ Partial Public Class MixReport
             Dim Accountsrs As ADODB.Recordset
 
             Accountsrs = New Recordset
-            Accountsrs = ExecuteQueryObj.RunSqlQueryReturn(sqlstr1, 1)
+            Accountsrs = QueryExecutor.RunSqlQueryReturn(sqlstr1, 1)
 
             ' A group with no accounts ends with GroupBal 0, so its whole limit shows as pending.
             While Not Accountsrs.EOF

@@ -128,7 +128,7 @@ Partial Public Class MixReport
 
             Dim rsRow As New ADODB.Recordset
             Dim rsRowdetail As New ADODB.Recordset
-            rsRowdetail = DbQuery.RunSqlQueryReturn(query, 1)
+            rsRowdetail = QueryExecutor.RunSqlQueryReturn(query, 1)
 
             ' These codes go into each row's Tag and are set again for each row from its lot.
             Dim prodVchcode, jobOrderVchcode, jobRecVchcode, packIssueVchcode, saleVchcode As Long
@@ -187,7 +187,7 @@ Partial Public Class MixReport
                 query = " select  distinct  vchcode , vchtype	,(select seriescode from tran1 where  vchcode = ItemParameterDetails.vchcode) as series  from ItemParameterDetails  "
                 query += " where    lotno =  " & QuoteSqlString(lot)
 
-                rsRow = DbQuery.RunSqlQueryReturn(query, 1)
+                rsRow = QueryExecutor.RunSqlQueryReturn(query, 1)
                 prodVchcode = 0 : jobOrderVchcode = 0 : jobRecVchcode = 0 : packIssueVchcode = 0 : saleVchcode = 0
                 prodSeries = 0 : jobOrderSeries = 0 : jobRecSeries = 0 : packIssueSeries = 0 : saleSeries = 0
 

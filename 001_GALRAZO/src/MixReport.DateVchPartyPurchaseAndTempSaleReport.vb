@@ -116,11 +116,11 @@ Partial Public Class MixReport
             ' Only vouchers whose tran1.v1 is the code of the party in ReportFilters(0) are
             ' included.
             sql = sql & " and vchcode in (select vchcode from tran1 where v1 in ( " & _
-                MasterServ.MasterName2Code(CStr(ReportFilters.Item(0)), 2, 0) & ")) "
+                MasterData.MasterName2Code(CStr(ReportFilters.Item(0)), 2, 0) & ")) "
 
             If ReportFilters.Item(1) = "ONE" Then         ''Item Filter 
                 sql = sql & "  and mastercode1 in (" & _
-                   MasterServ.MasterName2Code(CStr(ReportFilters.Item(3)), 6, 0) & " ) "
+                   MasterData.MasterName2Code(CStr(ReportFilters.Item(3)), 6, 0) & " ) "
             ElseIf (ReportFilters.Item(1) = "GROUP") Then
                 itmaccgrp = gList(ReportFilters.Item(2))
                 ' The text from gList is followed directly by -1 inside IN (...), so it must be
@@ -134,7 +134,7 @@ Partial Public Class MixReport
 
             If ReportFilters.Item(4) = "ONE" Then       ''MC Filter 
                 sql = sql & " and  mastercode2 in ( " & _
-                                MasterServ.MasterName2Code(CStr(ReportFilters.Item(6)), 11, 0) & " ) "
+                                MasterData.MasterName2Code(CStr(ReportFilters.Item(6)), 11, 0) & " ) "
 
             ElseIf (ReportFilters.Item(4) = "GROUP") Then
                 itmaccgrp = gLList(ReportFilters.Item(5))
@@ -163,7 +163,7 @@ Partial Public Class MixReport
             ' voucher stay separate rows instead of being summed together.
             sql = sql & "  group by vchcode ,vchno,dated ,mastercode1 , vchtype,seriescode ,srno,v145,v4,v8,v1,v146,v147, v4,mastercode1   order by dated,vchno,vchcode    "
 
-            rs = ExecQuery.RunSqlQueryReturn(sql, 1)
+            rs = QueryExecutor.RunSqlQueryReturn(sql, 1)
 
             p_data = ""
 
@@ -298,7 +298,7 @@ Partial Public Class MixReport
             sql = sql & " order by dated,vchno"
             Dim rs As New ADODB.Recordset
             Dim p_data As String
-            rs = ExecQuery.RunSqlQueryReturn(sql, 1)
+            rs = QueryExecutor.RunSqlQueryReturn(sql, 1)
             p_data = ""
             call_Report_Header(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             Lbl_Header4.Text = "Series Name : " & ReportFilters.Item(0)

@@ -63,7 +63,7 @@ Partial Public Class MixReport
             SetHeader(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, _
             Throw_Total_Footer)
 
-            If CompanySetup.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+            If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
                 MiscParameter = "vchtype not in(12,13,26,27,30,31,32,36)"
             Else
                 MiscParameter = "vchtype not in(12,13,26,27,30,31,32,39,36)"
@@ -75,11 +75,11 @@ Partial Public Class MixReport
 
                 ' In ONE mode the parameter configuration comes from the parent group of the named
                 ' item.
-                ItemGroupCode = MasterSrv.MasterCode2ParGrpCode(MasterSrv.MasterName2Code(ReportFilters(2), 6, 0))
+                ItemGroupCode = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6, 0))
 
             ElseIf ReportFilters(0) = "GROUP" Then
 
-                ItemGroupCode = MasterSrv.MasterName2Code(ReportFilters(1), 5, 0)
+                ItemGroupCode = MasterData.MasterName2Code(ReportFilters(1), 5, 0)
 
             End If
 
@@ -103,7 +103,7 @@ Partial Public Class MixReport
 
             ' ItemParameterConfig.SrNo decides both the header layout below and how the row cells
             ' are filled. Both places must agree on the column order.
-            ItemParameterConfig = ConfigSrv.LoadConfigParameter(ItemGroupCode)
+            ItemParameterConfig = Configuration.LoadConfigParameter(ItemGroupCode)
 
             ' The cell order at 411-478 must match these headers: date, party, W/O refno, item
             ' name under "style", and the ParentItemGuid name under "Process".
@@ -123,11 +123,11 @@ Partial Public Class MixReport
                 Qry = "select distinct para1 from itemparameterdetails"
 
 
-                mastrs = QuerySrv.RunSqlQueryReturn(Qry, 1)
+                mastrs = QueryExecutor.RunSqlQueryReturn(Qry, 1)
                 While Not mastrs.EOF
 
 
-                    MastList.Columns.Add(ItemParameterConfig.ParaCaption1 & "(" & MasterSrv.MasterParameterCode2Name(mastrs.Fields("para1").Value) & ")", ColoumnWidth, HorizontalAlignment.Right)
+                    MastList.Columns.Add(ItemParameterConfig.ParaCaption1 & "(" & MasterData.MasterParameterCode2Name(mastrs.Fields("para1").Value) & ")", ColoumnWidth, HorizontalAlignment.Right)
 
 
                     TotalColoumns = TotalColoumns + 1
@@ -143,10 +143,10 @@ Partial Public Class MixReport
 
                 Qry = "select distinct para1 from itemparameterdetails  order by para1"
 
-                mastrs = QuerySrv.RunSqlQueryReturn(Qry, 1)
+                mastrs = QueryExecutor.RunSqlQueryReturn(Qry, 1)
                 While Not mastrs.EOF
 
-                    MastList.Columns.Add(ItemParameterConfig.ParaCaption1 & "(" & MasterSrv.MasterParameterCode2Name(mastrs.Fields("para1").Value) & ")", ColoumnWidth, HorizontalAlignment.Right)
+                    MastList.Columns.Add(ItemParameterConfig.ParaCaption1 & "(" & MasterData.MasterParameterCode2Name(mastrs.Fields("para1").Value) & ")", ColoumnWidth, HorizontalAlignment.Right)
 
 
                     TotalColoumns = TotalColoumns + 1
@@ -168,13 +168,13 @@ Partial Public Class MixReport
                 End If
 
 
-                mastrs = QuerySrv.RunSqlQueryReturn(Qry, 1)
+                mastrs = QueryExecutor.RunSqlQueryReturn(Qry, 1)
                 While Not mastrs.EOF
                     ' Para3 columns whose code has no name are skipped here, and the row loops at
                     ' 367 and 499 run the same query with the same skip. Quantity cells are placed
                     ' by position only, so all three loops must keep the same query, order and
                     ' skip, or quantities land under the wrong headers.
-                    If Len(MasterSrv.MasterParameterCode2Name(mastrs.Fields("para3").Value)) = 0 Then
+                    If Len(MasterData.MasterParameterCode2Name(mastrs.Fields("para3").Value)) = 0 Then
                         mastrs.MoveNext()
                         Continue While
                     End If
@@ -194,10 +194,10 @@ Partial Public Class MixReport
 
                 Qry = "select distinct para1 from itemparameterdetails order by para1"
 
-                mastrs = QuerySrv.RunSqlQueryReturn(Qry, 1)
+                mastrs = QueryExecutor.RunSqlQueryReturn(Qry, 1)
                 While Not mastrs.EOF
 
-                    MastList.Columns.Add(ItemParameterConfig.ParaCaption1 & "(" & MasterSrv.MasterParameterCode2Name(mastrs.Fields("para1").Value) & ")", ColoumnWidth, HorizontalAlignment.Right)
+                    MastList.Columns.Add(ItemParameterConfig.ParaCaption1 & "(" & MasterData.MasterParameterCode2Name(mastrs.Fields("para1").Value) & ")", ColoumnWidth, HorizontalAlignment.Right)
 
 
                     TotalColoumns = TotalColoumns + 1
@@ -216,10 +216,10 @@ Partial Public Class MixReport
 
                 Qry = "select distinct para1 from itemparameterdetails order by para1"
 
-                mastrs = QuerySrv.RunSqlQueryReturn(Qry, 1)
+                mastrs = QueryExecutor.RunSqlQueryReturn(Qry, 1)
                 While Not mastrs.EOF
 
-                    MastList.Columns.Add(ItemParameterConfig.ParaCaption1 & "(" & MasterSrv.MasterParameterCode2Name(mastrs.Fields("para1").Value) & ")", ColoumnWidth, HorizontalAlignment.Right)
+                    MastList.Columns.Add(ItemParameterConfig.ParaCaption1 & "(" & MasterData.MasterParameterCode2Name(mastrs.Fields("para1").Value) & ")", ColoumnWidth, HorizontalAlignment.Right)
 
 
                     TotalColoumns = TotalColoumns + 1
@@ -287,14 +287,14 @@ Partial Public Class MixReport
             ElseIf ReportFilters(0) = "GROUP" Then
                 SubQueryOne = SubQueryOne & " and  itemcode in (select code from master1 where parentgrp in (" & GetMasterCodeCollection(CStr(ReportFilters(1))) & "-1))"
             ElseIf ReportFilters(0) = "ONE" Then
-                SubQueryOne = SubQueryOne & " and itemcode = " & MasterSrv.MasterName2Code(ReportFilters(2), 6, 0) & ""
+                SubQueryOne = SubQueryOne & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & ""
             ElseIf ReportFilters(0) = "SELECTED" Then
                 ' TempSelectedItem is inserted as a raw IN list, so it must be a non-empty,
                 ' comma-separated list of codes.
                 SubQueryOne = SubQueryOne & " and itemcode in ( " & AppGlobals.TempSelectedItem & ") "
             ElseIf ReportFilters(0) = "CATEGORY" Then
                 SubQueryOne = SubQueryOne & " and itemcode in(select mastercode from mastercategory where catecode in (" _
-                & MasterSrv.MasterName2Code(ReportFilters(2), 121, 0) & "))"
+                & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & "))"
             End If
 
             ' SubQueryThree is the machine filter for the Vchitemref quantity sums. An empty value
@@ -309,9 +309,9 @@ Partial Public Class MixReport
                 SubQueryThree = " and McCode in (select code from master1 where mastertype=11 and parentgrp in (" & GetMCCollection(ReportFilters(4)) & "-1))"
 
             ElseIf ReportFilters(3) = "ONE" Then
-                SubQueryOne = SubQueryOne & " and mastercode1 = " & MasterSrv.MasterName2Code(ReportFilters(5), 11, 0) & ""
+                SubQueryOne = SubQueryOne & " and mastercode1 = " & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & ""
 
-                SubQueryThree = " and McCode = " & MasterSrv.MasterName2Code(ReportFilters(5), 11, 0) & ""
+                SubQueryThree = " and McCode = " & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & ""
             ElseIf ReportFilters(3) = "SELECTED" Then
                 SubQueryOne = SubQueryOne & " and  mastercode1 in (" & AppGlobals.TempSelectedMC & ")"
                 SubQueryThree = "and  McCode in (" & AppGlobals.TempSelectedMC & ")"
@@ -328,7 +328,7 @@ Partial Public Class MixReport
             ParaRecordset = New ADODB.Recordset
 
 
-            Qrs = QuerySrv.RunSqlQueryReturn(SubQueryOne, 1)
+            Qrs = QueryExecutor.RunSqlQueryReturn(SubQueryOne, 1)
 
             tmpcode = -1
 
@@ -353,7 +353,7 @@ Partial Public Class MixReport
                 SubQueryTwo = "select * from master1 where code in (select distinct itemcode from ItemParameterDetails where vchcode  = " _
                 & Qrs.Fields("vchcode").Value & ") order by name  "
 
-                Item = QuerySrv.RunSqlQueryReturn(SubQueryTwo, 1)
+                Item = QueryExecutor.RunSqlQueryReturn(SubQueryTwo, 1)
 
                 While Not Item.EOF
                     For i As Integer = 0 To MastList.Columns.Count()
@@ -367,7 +367,7 @@ Partial Public Class MixReport
                     ' Each distinct para1 of this voucher and item becomes a candidate row.
                     instrs = "select distinct para1 from Vchitemref where vchcode  = " & Qrs.Fields("vchcode").Value & " and itemcode = " & Item.Fields("code").Value & " "
 
-                    rtrs = QuerySrv.RunSqlQueryReturn(instrs, 1)
+                    rtrs = QueryExecutor.RunSqlQueryReturn(instrs, 1)
 
                     While Not rtrs.EOF
                         ParentItemGuid = ""
@@ -380,7 +380,7 @@ Partial Public Class MixReport
                         SubQueryTwo = "select Top 1 * from Vchitemref where vchcode = " & Qrs.Fields("vchcode").Value & "   order by  itemsrno desc "
 
 
-                        inrs = QuerySrv.RunSqlQueryReturn(SubQueryTwo, 1)
+                        inrs = QueryExecutor.RunSqlQueryReturn(SubQueryTwo, 1)
 
                         If inrs.RecordCount <> 0 Then
                             Pajy = Trim(inrs.Fields("vchcode").Value)
@@ -408,11 +408,11 @@ Partial Public Class MixReport
                                 Qry = "select distinct para3 as para3 from itemparameterdetails order by para3 "
                             End If
 
-                            mastrs = QuerySrv.RunSqlQueryReturn(Qry, 1)
+                            mastrs = QueryExecutor.RunSqlQueryReturn(Qry, 1)
                             While Not mastrs.EOF
                                 Qty = 0
 
-                                If Len(MasterSrv.MasterParameterCode2Name(mastrs.Fields("para3").Value)) = 0 Then
+                                If Len(MasterData.MasterParameterCode2Name(mastrs.Fields("para3").Value)) = 0 Then
                                     mastrs.MoveNext()
                                     Continue While
                                 End If
@@ -426,23 +426,23 @@ Partial Public Class MixReport
                                     ' the SQL string literals. Only lines with V6 = 2 are counted.
                                     SQLQuery = "select sum(mainqty) a1 from Vchitemref where  vchcode  = " _
                                     & Qrs.Fields("vchcode").Value & " and V6 = 2 and itemcode = " & Item.Fields("code").Value _
-                                    & " and para3 = '" & Replace("@#@#@#" & MasterSrv.MasterParaName2Code(mastrs.Fields("para3").Value, 3, 0, ItemGroupCode), "'", "''") _
+                                    & " and para3 = '" & Replace("@#@#@#" & MasterData.MasterParaName2Code(mastrs.Fields("para3").Value, 3, 0, ItemGroupCode), "'", "''") _
                                     & "' and Para1 = '" & Replace(rtrs.Fields("para1").Value & "", "'", "''") _
                                     & "'  and vchcode  = " & Qrs.Fields("vchcode").Value & " and itemcode = " & Item.Fields("code").Value _
-                                    & " and para3 = '" & Replace("@#@#@#" & MasterSrv.MasterParaName2Code(mastrs.Fields("para3").Value, 3, 0, ItemGroupCode), "'", "''") _
+                                    & " and para3 = '" & Replace("@#@#@#" & MasterData.MasterParaName2Code(mastrs.Fields("para3").Value, 3, 0, ItemGroupCode), "'", "''") _
                                     & "' and Para1 = '" & Replace(rtrs.Fields("para1").Value & "", "'", "''") & "'   "
                                 Else
 
                                     SQLQuery = "select sum(mainqty) a1 from Vchitemref where  vchcode = " _
                                     & Qrs.Fields("vchcode").Value & " and V6 = 2 and itemcode = " & Item.Fields("code").Value _
-                                    & " and para3 = '" & Replace("@#@#@#" & MasterSrv.MasterParaName2Code(mastrs.Fields("para3").Value, 3, 0, ItemGroupCode), "'", "''") _
+                                    & " and para3 = '" & Replace("@#@#@#" & MasterData.MasterParaName2Code(mastrs.Fields("para3").Value, 3, 0, ItemGroupCode), "'", "''") _
                                     & "' and Para1 = '" & Replace(rtrs.Fields("para1").Value & "", "'", "''") & "'  and vchcode  = " & Qrs.Fields("vchcode").Value _
                                     & " and itemcode = " & Item.Fields("code").Value _
-                                    & " and para3 = '" & Replace("@#@#@#" & MasterSrv.MasterParaName2Code(mastrs.Fields("para3").Value, 3, 0, ItemGroupCode), "'", "''") _
+                                    & " and para3 = '" & Replace("@#@#@#" & MasterData.MasterParaName2Code(mastrs.Fields("para3").Value, 3, 0, ItemGroupCode), "'", "''") _
                                     & "' and Para1 = '" & Replace(rtrs.Fields("para1").Value & "", "'", "''") & "'    " & SubQueryThree & "  "
                                 End If
 
-                                para2Qty = QuerySrv.RunSqlQueryReturn(SQLQuery, 1)
+                                para2Qty = QueryExecutor.RunSqlQueryReturn(SQLQuery, 1)
 
                                 ' SUM returns NULL when no line matches, and Qty then stays 0.
                                 If IsDBNull(para2Qty.Fields("a1").Value) = False Then
@@ -474,14 +474,14 @@ Partial Public Class MixReport
 
                                 tmpcode1 = tmpcode1 + 1
 
-                                Values(tmpcode1) = MasterSrv.MasterCode2Name(Qrs.Fields("V1").Value)
+                                Values(tmpcode1) = MasterData.MasterCode2Name(Qrs.Fields("V1").Value)
                                 tmpcode1 = tmpcode1 + 1
 
                                 ' The W/O number comes from the refno of the itemsrno 1 line, then
                                 ' from the srno 1 line, otherwise it is left blank. Each branch
                                 ' advances tmpcode1 exactly once so the later cells stay aligned.
                                 instrs = "select Top 1 * from Vchitemref where vchcode = " & Pajy & " and  Itemsrno = 1 order by  itemsrno desc"
-                                linkwo = QuerySrv.RunSqlQueryReturn(instrs, 1)
+                                linkwo = QueryExecutor.RunSqlQueryReturn(instrs, 1)
 
                                 If linkwo.RecordCount <> 0 Then
                                     Values(tmpcode1) = Trim(linkwo.Fields("refno").Value)
@@ -490,7 +490,7 @@ Partial Public Class MixReport
                                 Else
                                     SubQueryTwo = "select Top 1 * from Vchitemref where vchcode = " & Pajy & " and  srno = 1 order by  itemsrno desc"
 
-                                    inrs = QuerySrv.RunSqlQueryReturn(SubQueryTwo, 1)
+                                    inrs = QueryExecutor.RunSqlQueryReturn(SubQueryTwo, 1)
 
                                     If inrs.RecordCount <> 0 Then
                                         Values(tmpcode1) = Trim(inrs.Fields("refno").Value)
@@ -505,14 +505,14 @@ Partial Public Class MixReport
                                 tmpcode1 = tmpcode1 + 1
 
                                 If Len(ParentItemGuid) > 0 Then
-                                    Values(tmpcode1) = MasterSrv.MasterCode2Name(ParentItemGuid)
+                                    Values(tmpcode1) = MasterData.MasterCode2Name(ParentItemGuid)
                                 Else
                                     Values(tmpcode1) = ""
                                 End If
                                 tmpcode1 = tmpcode1 + 1
 
 
-                                Values(tmpcode1) = MasterSrv.MasterParameterCode2Name(rtrs.Fields("para1").Value)
+                                Values(tmpcode1) = MasterData.MasterParameterCode2Name(rtrs.Fields("para1").Value)
                                 tmpcode1 = tmpcode1 + 1
 
                                 If Len(SubQueryThree) = 0 Then
@@ -526,11 +526,11 @@ Partial Public Class MixReport
                                     & " and Para1 = '" & Replace(rtrs.Fields("para1").Value & "", "'", "''") & "' " & Replace(SubQueryThree, "McCode", "mastercode1") & " "
                                 End If
 
-                                ParaRecordset = QuerySrv.RunSqlQueryReturn(instrs, 1)
+                                ParaRecordset = QueryExecutor.RunSqlQueryReturn(instrs, 1)
 
                                 ' Only the first distinct para2 is shown when there are several.
                                 If ParaRecordset.RecordCount <> 0 Then
-                                    Values(tmpcode1) = MasterSrv.MasterParameterCode2Name(ParaRecordset.Fields("para2").Value)
+                                    Values(tmpcode1) = MasterData.MasterParameterCode2Name(ParaRecordset.Fields("para2").Value)
                                     tmpcode1 = tmpcode1 + 1
                                 Else
                                     Values(tmpcode1) = ""
@@ -551,11 +551,11 @@ Partial Public Class MixReport
                                         Qry = "select distinct para3 as para3 from itemparameterdetails order by para3 "
                                     End If
 
-                                    mastrs = QuerySrv.RunSqlQueryReturn(Qry, 1)
+                                    mastrs = QueryExecutor.RunSqlQueryReturn(Qry, 1)
                                     While Not mastrs.EOF
                                         Qty = 0
 
-                                        If Len(MasterSrv.MasterParameterCode2Name(mastrs.Fields("para3").Value)) = 0 Then
+                                        If Len(MasterData.MasterParameterCode2Name(mastrs.Fields("para3").Value)) = 0 Then
                                             mastrs.MoveNext()
                                             Continue While
                                         End If
@@ -565,17 +565,17 @@ Partial Public Class MixReport
 
                                             SQLQuery = "select sum(mainqty) a1 from Vchitemref where vchcode  = " _
                                             & Qrs.Fields("vchcode").Value & " and itemcode = " & Item.Fields("code").Value _
-                                            & " and  V6 = 2 and para3 = '" & Replace("@#@#@#" & MasterSrv.MasterParaName2Code(mastrs.Fields("para3").Value, 3, 0, ItemGroupCode), "'", "''") _
+                                            & " and  V6 = 2 and para3 = '" & Replace("@#@#@#" & MasterData.MasterParaName2Code(mastrs.Fields("para3").Value, 3, 0, ItemGroupCode), "'", "''") _
                                             & "' and Para1 = '" & Replace(rtrs.Fields("para1").Value & "", "'", "''") & "'  "
 
                                         Else
                                             SQLQuery = "select sum(mainqty) a1 from Vchitemref where  vchcode  = " _
                                             & Qrs.Fields("vchcode").Value & " and itemcode = " & Item.Fields("code").Value _
-                                            & " and  V6 = 2 and para3 = '" & Replace("@#@#@#" & MasterSrv.MasterParaName2Code(mastrs.Fields("para3").Value, 3, 0, ItemGroupCode), "'", "''") _
+                                            & " and  V6 = 2 and para3 = '" & Replace("@#@#@#" & MasterData.MasterParaName2Code(mastrs.Fields("para3").Value, 3, 0, ItemGroupCode), "'", "''") _
                                             & "' and Para1 = '" & Replace(rtrs.Fields("para1").Value & "", "'", "''") & "' " & SubQueryThree & "  "
                                         End If
 
-                                        para2Qty = QuerySrv.RunSqlQueryReturn(SQLQuery, 1)
+                                        para2Qty = QueryExecutor.RunSqlQueryReturn(SQLQuery, 1)
 
                                         ' Negative sums are shown positive, for example -12
                                         ' becomes 12. The footer total uses the same index as the

@@ -51,7 +51,7 @@ Partial Public Class MixReport
             ColWidthRet("GroupOpnstk", lvw)
             Dim strfilterstring As String
 
-            If InvConfig.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty Then
+            If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty Then
 
                 ' vchtype 39 is counted in stock only when job-work transfer quantity is enabled;
                 ' the other listed types are always left out. The string is used both after an
@@ -81,19 +81,19 @@ Partial Public Class MixReport
             Dim recset As New ADODB.Recordset
             Dim mainunit As Long
             sql = "Select v10 from config where mastercode=1"
-            recset = QueryExec.RunSqlQueryReturn(sql, 1)
+            recset = QueryExecutor.RunSqlQueryReturn(sql, 1)
             If recset.RecordCount > 0 Then
                 mainunit = recset.Fields("v10").Value
             End If
 
             Dim stckvaluemethod As Integer = 0
-            stckvaluemethod = InvConfig.StkValueMethod
+            stckvaluemethod = InventorySettings.StkValueMethod
             ' Selects the direct sub-groups (mastertype 5) of the chosen group; each gets one
             ' green row before any item rows.
             sql = "select code,name from master1 where  parentgrp in (" & ms.MasterName2Code(lstDet(1), 5, 0) & ") and mastertype=5 "
             Dim csCommand As New ADODB.Recordset
             Dim groupitemlist() As String
-            csCommand = QueryExec.RunSqlQueryReturn(sql, 1)
+            csCommand = QueryExecutor.RunSqlQueryReturn(sql, 1)
             While csCommand.EOF = False
                 ' This is the percent done for the sub-group loop. ProgrVal is not reset here, so
                 ' it starts from whatever value it holds on entry. Starting at 0 with four
@@ -104,7 +104,7 @@ Partial Public Class MixReport
                 lsttotal(1) = ""
                 lsttotal(2) = ""
                 lsttotal(3) = ""
-                If InvConfig.SeparateStkValuationMethodForItems = False Then
+                If InventorySettings.SeparateStkValuationMethodForItems = False Then
                     If stckvaluemethod = 1 Then
                         ' Each configured method 0, 1, 2, 3 or 5 is passed through unchanged. The
                         ' returned list is comma-separated, and fields 0 and 2 are shown as
@@ -343,7 +343,7 @@ Partial Public Class MixReport
             End If
             Dim csCommand1 As New ADODB.Recordset
 
-            csCommand1 = QueryExec.RunSqlQueryReturn(sql, 1)
+            csCommand1 = QueryExecutor.RunSqlQueryReturn(sql, 1)
 
             ProgrVal = 1
             Dim sqlstr As String
@@ -408,7 +408,7 @@ Partial Public Class MixReport
                 End If
 
 
-                If InvConfig.SeparateStkValuationMethodForItems = False Then
+                If InventorySettings.SeparateStkValuationMethodForItems = False Then
                     sqlstr = ""
 
                     If stckvaluemethod = 1 Then
@@ -474,7 +474,7 @@ Partial Public Class MixReport
 
                         Dim rssqlMaininv As New ADODB.Recordset
 
-                        rssqlMaininv = QueryExec.RunSqlQueryReturn(sqlstr, 1)
+                        rssqlMaininv = QueryExecutor.RunSqlQueryReturn(sqlstr, 1)
 
                         If rssqlMaininv.RecordCount > 0 Then
                             While Not rssqlMaininv.EOF
@@ -510,7 +510,7 @@ Partial Public Class MixReport
 
                         Dim rssqlMaininv As New ADODB.Recordset
 
-                        rssqlMaininv = QueryExec.RunSqlQueryReturn(sqlstr, 1)
+                        rssqlMaininv = QueryExecutor.RunSqlQueryReturn(sqlstr, 1)
 
                         If rssqlMaininv.RecordCount > 0 Then
                             While Not rssqlMaininv.EOF
@@ -575,7 +575,7 @@ Partial Public Class MixReport
                         End If
 
                         Dim rssqlMaininv As New ADODB.Recordset
-                        rssqlMaininv = QueryExec.RunSqlQueryReturn(sqlstr, 1)
+                        rssqlMaininv = QueryExecutor.RunSqlQueryReturn(sqlstr, 1)
 
                         If rssqlMaininv.RecordCount > 0 Then
                             While Not rssqlMaininv.EOF
@@ -650,7 +650,7 @@ Partial Public Class MixReport
 
                         Dim rssqlMaininv As New ADODB.Recordset
 
-                        rssqlMaininv = QueryExec.RunSqlQueryReturn(sqlstr, 1)
+                        rssqlMaininv = QueryExecutor.RunSqlQueryReturn(sqlstr, 1)
 
                         Dim dblval As Double
                         Dim dblbal As Double
@@ -699,7 +699,7 @@ Partial Public Class MixReport
                         End If
 
                         Dim rssqlMaininv As New ADODB.Recordset
-                        rssqlMaininv = QueryExec.RunSqlQueryReturn(sqlstr, 1)
+                        rssqlMaininv = QueryExecutor.RunSqlQueryReturn(sqlstr, 1)
 
                         Dim dblInvQty1 As Double
                         Dim dblinvamt1 As Double
@@ -745,7 +745,7 @@ Partial Public Class MixReport
 
                                 Dim rssqlmcwise As New ADODB.Recordset
 
-                                rssqlmcwise = QueryExec.RunSqlQueryReturn(sqlstr, 1)
+                                rssqlmcwise = QueryExecutor.RunSqlQueryReturn(sqlstr, 1)
                                 dblbal1 = 0
                                 dblInvQty1 = 0
                                 While Not rssqlmcwise.EOF

@@ -57,7 +57,7 @@ Partial Public Class MixReport
             End If
 
             Dim Kq As String
-            If CompanySetup.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty Then
+            If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty Then
                 Kq = "vchtype not in(12,13,26,27,30,31,32,36)"
             Else
                 Kq = "vchtype not in(12,13,26,27,30,31,32,39,36)"
@@ -73,13 +73,13 @@ Partial Public Class MixReport
             Dim strqry As String
             Dim rs As New ADODB.Recordset
             strqry = "Select v10 from config where mastercode=1"
-            rs = DbQuery.RunSqlQueryReturn(strqry, 1)
+            rs = QueryExecutor.RunSqlQueryReturn(strqry, 1)
             If rs.RecordCount > 0 Then
                 ParaSeq = rs.Fields("v10").Value
             End If
             Dim stkvaluemethod As Integer
             stkvaluemethod = 0
-            stkvaluemethod = CompanySetup.StkValueMethod
+            stkvaluemethod = InventorySettings.StkValueMethod
 
             Dim tmppara() As String
             Dim strquery As String
@@ -92,7 +92,7 @@ Partial Public Class MixReport
             End If
 
             Dim rsGroup As New ADODB.Recordset
-            rsGroup = DbQuery.RunSqlQueryReturn(strquery, 1)
+            rsGroup = QueryExecutor.RunSqlQueryReturn(strquery, 1)
             Dim ListItemToPrint As ListViewItem
             Dim chkst As String
             ReportRowCount = 1
@@ -162,7 +162,7 @@ Partial Public Class MixReport
                 strsql = "select code, name, mastertype from master1 where mastertype=5 and parentgrp=" & rsGroup.Fields("code").Value & " order by name"
 
                 Dim rsItem As New ADODB.Recordset
-                rsItem = DbQuery.RunSqlQueryReturn(strsql, 1)
+                rsItem = QueryExecutor.RunSqlQueryReturn(strsql, 1)
                 Do While Not rsItem.EOF
                     tmppara = Split(GetOpeningstockvalue(rsItem.Fields("code").Value, stkvaluemethod, 1, ReportFilters), ",")
 
@@ -264,7 +264,7 @@ Partial Public Class MixReport
             ' and AvlQty.
             Strquery = " Select  ItemCode,Para1,Para2 ,Sum(V1) as ReQty,min(V2) as AvlQty,Sum(V3) as DefQty,Sum(V4) as PenPO From  VchItemRef4 Where RecType=-2100  Group By Para1,Para2,ItemCode  Order   By Para1,Para2"
             Dim Rs As New ADODB.Recordset
-            Rs = DbQuery.RunTmpSqlQueryReturn(Strquery, 1)
+            Rs = QueryExecutor.RunTmpSqlQueryReturn(Strquery, 1)
             Dim ListItemToPrint As ListViewItem
             Dim BasePara As String = "" : Dim tmpVol As Object = 0
             Dim TotalSum As Double = 0

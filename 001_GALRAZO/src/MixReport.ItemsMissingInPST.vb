@@ -176,7 +176,7 @@ Partial Public Class MixReport
             Item_Str = Item_Str & "    )"
             Item_Str = Item_Str & " ORDER BY m.Name      "
 
-            Item_Rs = ExeQuery.RunSqlQueryReturn(Item_Str, 1)
+            Item_Rs = QueryExecutor.RunSqlQueryReturn(Item_Str, 1)
             ReportsInc = 1
 
             While Not Item_Rs.EOF

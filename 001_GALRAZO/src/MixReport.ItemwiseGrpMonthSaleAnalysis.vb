@@ -105,7 +105,7 @@ Partial Public Class MixReport
             ' Each master1 row with mastertype=5 becomes one report row, in name order.
             Sql = "select code , name as nme from master1 where mastertype=5 order by name "
             Chksql = New Recordset
-            Chksql = objExecuteQuery.RunSqlQueryReturn(Sql, 1)
+            Chksql = QueryExecutor.RunSqlQueryReturn(Sql, 1)
             ProgressCounter = 1
             ' On an empty result the loop body never runs, so no rows are added and RecordCount is
             ' never used as a divisor.
@@ -170,11 +170,11 @@ Partial Public Class MixReport
                     Sql1 = "select month(dated),sum(v145) as netqty,sum(v3) as netamt  "
                     ' The machine name is turned into a code by MasterName2Code, and the result is
                     ' placed into the SQL text as returned.
-                    Sql1 = Sql1 & " from tran2   where mastercode2 = " & objMasterService.MasterName2Code(ReportFilters(1), 11, 0) & " and mastercode1 in (" & TCode & ") and vchtype in (9,3) and trantype=1 "
+                    Sql1 = Sql1 & " from tran2   where mastercode2 = " & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and mastercode1 in (" & TCode & ") and vchtype in (9,3) and trantype=1 "
                     Sql1 = Sql1 & " group by month (dated) "
                 End If
                 Chksql1 = New Recordset
-                Chksql1 = objExecuteQuery.RunSqlQueryReturn(Sql1, 1)
+                Chksql1 = QueryExecutor.RunSqlQueryReturn(Sql1, 1)
 
                 ' Every month number from 1 to 12 matches exactly one Head1 slot, so each result
                 ' row lands in one slot and is also added into CrQty0 and CrAmt0. Slot values are

@@ -155,7 +155,7 @@ Partial Public Class MixReport
                     SqlStr = "select month(dated),sum(v145) as netqty,sum(v3) as netamt  "
                     ' The counter name is turned into a code again for every group, and the result
                     ' is placed straight into the SQL text.
-                    SqlStr = SqlStr & " from tran2   where mastercode2 = " & MasterSrv.MasterName2Code(CStr(ReportFilters(1)), 11, 0) & " and mastercode1 in (" & tmpstr & ") and vchtype in (9,3) and trantype=1 "
+                    SqlStr = SqlStr & " from tran2   where mastercode2 = " & MasterData.MasterName2Code(CStr(ReportFilters(1)), 11, 0) & " and mastercode1 in (" & tmpstr & ") and vchtype in (9,3) and trantype=1 "
                     SqlStr = SqlStr & " group by month (dated) "
                 End If
 

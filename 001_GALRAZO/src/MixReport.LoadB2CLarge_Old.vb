@@ -110,7 +110,7 @@ Partial Public Class MixReport
 
         Dim rsMast As New Recordset
 
-        rsMast = ExecQuery.RunSqlQueryReturn(StrUpto, 1)
+        rsMast = QueryExecutor.RunSqlQueryReturn(StrUpto, 1)
 
         counter = 1
         Dim processRecord As Boolean = False

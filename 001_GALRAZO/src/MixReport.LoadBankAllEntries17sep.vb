@@ -58,11 +58,11 @@ Partial Public Class MixReport
                 Dim rsOPN As ADODB.Recordset
                 qrystr = "select srno,mastercode1,v1,type,narration,vchcode,vchno,entrydate,cleardate,insttype,instno,status "
                 qrystr = qrystr & ",(select " & ReportFilters(3) & " from master1 where code=bankrcopn.mastercode2) as pname "
-                qrystr = qrystr & " from bankrcopn where mastercode1=" & MasterServ.MasterName2Code(ReportFilters(0), 2, 0) & " "
+                qrystr = qrystr & " from bankrcopn where mastercode1=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " "
                 qrystr = qrystr & " and entrydate >= " & FixDate2(CDate(ReportFilters(1)), 0, False) & "  and entrydate <= " & FixDate2(CDate(ReportFilters(2)), 0, False)
                 qrystr = qrystr & " order by type,srno"
                 rsOPN = New ADODB.Recordset
-                rsOPN = ExecQuery.RunSqlQueryReturn(qrystr, 1)
+                rsOPN = QueryExecutor.RunSqlQueryReturn(qrystr, 1)
 
                 If rsOPN.RecordCount > 0 Then
                     Do While Not rsOPN.EOF
@@ -169,15 +169,15 @@ Partial Public Class MixReport
                 Dim rs As ADODB.Recordset
                 qrystr = " select seriescode,dated,vchtype,vchno,vchcode,v6,t2,mastercode1,v1 as withdraw ,v2 as deposit,t1,srno,clrdated,clrvch "
                 qrystr = qrystr & ",(select " & ReportFilters(3) & " from master1 where code=tran2.mastercode1) as pname" & _
-                ",(select m.v3 from tran2 as m where m.vchcode= tran2.vchcode and  mastercode1=" & MasterServ.MasterName2Code(ReportFilters(0), 2, 0) & ") as bank"
+                ",(select m.v3 from tran2 as m where m.vchcode= tran2.vchcode and  mastercode1=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ") as bank"
                 qrystr = qrystr & " from tran2 where vchtype in (9,14,19,15,16)" & _
-                " and mastercode1<>" & MasterServ.MasterName2Code(ReportFilters(0), 2, 0) & _
-                " and vchcode in (select vchcode from tran2 where mastercode1=" & MasterServ.MasterName2Code(ReportFilters(0), 2, 0) & ")"
+                " and mastercode1<>" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & _
+                " and vchcode in (select vchcode from tran2 where mastercode1=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ")"
 
                 qrystr = qrystr & " and dated >= " & FixDate2(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & FixDate2(CDate(ReportFilters(2)), 0, False)
                 qrystr = qrystr & " order by dated,vchcode,vchno,srno"
                 rs = New ADODB.Recordset
-                rs = ExecQuery.RunSqlQueryReturn(qrystr, 1)
+                rs = QueryExecutor.RunSqlQueryReturn(qrystr, 1)
 
                 reportSerial = 1
                 Dim PrvVchCode As Double = 0, colsp As Integer
@@ -204,7 +204,7 @@ Partial Public Class MixReport
                                 List(0) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
                             End If
 
-                            List(1) = MasterServ.Vchtype2ShortName(rs.Fields("vchtype").Value)
+                            List(1) = MasterData.Vchtype2ShortName(rs.Fields("vchtype").Value)
                             List(2) = Trim(rs.Fields("vchno").Value)
                             List(3) = rs.Fields("pname").Value
 

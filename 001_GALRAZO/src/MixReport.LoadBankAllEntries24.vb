@@ -33,10 +33,10 @@ Partial Public Class MixReport
             MastList.Columns.Add("Type", 100, HorizontalAlignment.Left)
             MastList.Columns.Add("Vch No.", 120, HorizontalAlignment.Left)
             MastList.Columns.Add("Account", 230, HorizontalAlignment.Left)
-            MastList.Columns.Add("Deposit (" & CompanyCurrency.CurrencySymbol & ")", 150, HorizontalAlignment.Right)
-            MastList.Columns.Add("Withdrawls (" & CompanyCurrency.CurrencySymbol & ")", 150, HorizontalAlignment.Right)
+            MastList.Columns.Add("Deposit (" & DefaultInfoSettings.CurrencySymbol & ")", 150, HorizontalAlignment.Right)
+            MastList.Columns.Add("Withdrawls (" & DefaultInfoSettings.CurrencySymbol & ")", 150, HorizontalAlignment.Right)
             MastList.Columns.Add("Clr. Date", 100, HorizontalAlignment.Left)
-            MastList.Columns.Add("Bank Amt (" & CompanyCurrency.CurrencySymbol & ")", 150, HorizontalAlignment.Right)
+            MastList.Columns.Add("Bank Amt (" & DefaultInfoSettings.CurrencySymbol & ")", 150, HorizontalAlignment.Right)
             If ReportFilters(4) = "Y" Then
                 MastList.Columns.Add("Narration", 150, HorizontalAlignment.Left)
             End If

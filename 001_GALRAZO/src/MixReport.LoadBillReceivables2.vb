@@ -98,9 +98,9 @@ Partial Public Class MixReport
                 ' zero days is red.
                 Dim ledgday As Integer
                 ledgday = 0
-                strCriteria = "select v4 from master1 where code = " & objMasterService.MasterName2Code(ReportFilters.Item(2), 2, 0) & ""
+                strCriteria = "select v4 from master1 where code = " & MasterData.MasterName2Code(ReportFilters.Item(2), 2, 0) & ""
                 clsRsData = New ADODB.Recordset
-                clsRsData = objExecuteQuery.RunSqlQueryReturn(strCriteria, 1)
+                clsRsData = QueryExecutor.RunSqlQueryReturn(strCriteria, 1)
                 If clsRsData.RecordCount > 0 Then
                     ledgday = clsRsData.Fields("v4").Value
                 End If
@@ -150,7 +150,7 @@ Partial Public Class MixReport
                     ElseIf ReportFilters.Item(3) = "ONE" Then
                         ' The reference-group filter applies only when EnableGrpRef is on. With it
                         ' off, Items 3 and 5 are ignored here and in the headers.
-                        sql = sql & "  and refgrp= " & objMasterService.MasterName2Code(ReportFilters.Item(5), 115, 0) & ""
+                        sql = sql & "  and refgrp= " & MasterData.MasterName2Code(ReportFilters.Item(5), 115, 0) & ""
                     End If
                 End If
                 If AppStartUp.SalesManBroker Then
@@ -159,7 +159,7 @@ Partial Public Class MixReport
                     ' down, it also turns on the on-account section. The salesman filter applies
                     ' only to this receivable query.
                     If ReportFilters.Item(16) = "Y" Then
-                        sql = sql & " and (saleman1=" & objMasterService.MasterName2Code(ReportFilters.Item(20), 19, 0) & " or saleman2=" & objMasterService.MasterName2Code(ReportFilters.Item(20), 19, 0) & " or saleman3=" & objMasterService.MasterName2Code(ReportFilters.Item(20), 19, 0) & ") "
+                        sql = sql & " and (saleman1=" & MasterData.MasterName2Code(ReportFilters.Item(20), 19, 0) & " or saleman2=" & MasterData.MasterName2Code(ReportFilters.Item(20), 19, 0) & " or saleman3=" & MasterData.MasterName2Code(ReportFilters.Item(20), 19, 0) & ") "
 
                     End If
                 End If
@@ -168,12 +168,12 @@ Partial Public Class MixReport
                 ' The ORDER BY keeps rows with the same date and refcode together. The repeat-key
                 ' check below depends on this, because it compares each row only with the previous
                 ' printed row.
-                sql = sql & " and mastercode in (" & objMasterService.MasterName2Code(ReportFilters.Item(2), 2, 0) & ") order by dated,refcode,CurrCode "
+                sql = sql & " and mastercode in (" & MasterData.MasterName2Code(ReportFilters.Item(2), 2, 0) & ") order by dated,refcode,CurrCode "
                 Dim mstrClsRs As ADODB.Recordset
                 Dim intJ As Object
                 Dim tmpRef As String
                 mstrClsRs = New ADODB.Recordset
-                mstrClsRs = objExecuteQuery.RunSqlQueryReturn(sql, 1)
+                mstrClsRs = QueryExecutor.RunSqlQueryReturn(sql, 1)
                 tmpRef = ""
                 intJ = 0
                 Dim dblTmpAmount As Double = 0
@@ -220,7 +220,7 @@ Partial Public Class MixReport
                     ' (VB True). Otherwise the prefix is empty and amounts start with a single
                     ' space.
                     If mstrClsRs.Fields("enabmulcurr").Value = -1 Then
-                        Strmulcurr = objMasterService.MasterCode2Name(mstrClsRs.Fields("mulcurr").Value)
+                        Strmulcurr = MasterData.MasterCode2Name(mstrClsRs.Fields("mulcurr").Value)
                     Else
                         Strmulcurr = ""
                     End If
@@ -254,7 +254,7 @@ Partial Public Class MixReport
                             ' the currency name, which is empty for single-currency accounts.
                             If EndDate <> mstrClsRs.Fields("refno").Value & "@@@@@" & Strmulcurr & "@@@@@" & mstrClsRs.Fields("refcode").Value Then
                                 mm(0) = mstrClsRs.Fields("refno").Value
-                                mm(1) = objMasterService.Vchtype2ShortName(mstrClsRs.Fields("vchtype").Value)
+                                mm(1) = MasterData.Vchtype2ShortName(mstrClsRs.Fields("vchtype").Value)
                                 If AppGlobals.Comp_CompanyDateType = strCDT_AD Then
                                     mm(2) = ADDateToAC(mstrClsRs.Fields("dated").Value)
                                 Else
@@ -417,7 +417,7 @@ Partial Public Class MixReport
                             ' BillReferenceDetails, Y, account name, refno, Y. A ';' inside the
                             ' account name or refno shifts the later fields for whatever splits
                             ' this string.
-                            lst.Tag = "tempvalue1;BillReferenceDetails;Y;" & objMasterService.MasterCode2Name(mstrClsRs.Fields("mastercode").Value) & ";" & mstrClsRs.Fields("refno").Value & ";" & "Y" & ";"
+                            lst.Tag = "tempvalue1;BillReferenceDetails;Y;" & MasterData.MasterCode2Name(mstrClsRs.Fields("mastercode").Value) & ";" & mstrClsRs.Fields("refno").Value & ";" & "Y" & ";"
                             MastList.Items.Add(lst)
                             ' The adjustment query matches refno, currency and account only, with
                             ' no date range. Settlements dated after the To date are listed too.
@@ -430,7 +430,7 @@ Partial Public Class MixReport
                                 sSql = sSql & "  from masteropening  where refno='" & Replace(mstrClsRs.Fields("refno").Value & "", "'", "''") & "' and CurrCode=" & mstrClsRs.Fields("mulcurr").Value & " and method = 'Adj. Ref.' and mastercode=" & mstrClsRs.Fields("mastercode").Value & ""
                                 Dim clsRsMast As ADODB.Recordset
                                 clsRsMast = New ADODB.Recordset
-                                clsRsMast = objExecuteQuery.RunSqlQueryReturn(sSql, 1)
+                                clsRsMast = QueryExecutor.RunSqlQueryReturn(sSql, 1)
                                 While Not clsRsMast.EOF
 
                                     ' Adjustment rows leave the bill's columns blank. After the
@@ -471,7 +471,7 @@ Partial Public Class MixReport
                                         intJ = intJ + 1
                                     End If
 
-                                    mm(intJ) = objMasterService.Vchtype2ShortName(clsRsMast.Fields("vchtype").Value)
+                                    mm(intJ) = MasterData.Vchtype2ShortName(clsRsMast.Fields("vchtype").Value)
                                     intJ = intJ + 1
                                     If AppGlobals.Comp_CompanyDateType = strCDT_AD Then
                                         mm(intJ) = ADDateToAC(clsRsMast.Fields("dated").Value)
@@ -505,7 +505,7 @@ Partial Public Class MixReport
                                     If dayDiff - ledgday > 0 Then
                                         lst.ForeColor = System.Drawing.Color.Red
                                     End If
-                                    lst.Tag = "tempvalue1;BillReferenceDetails;Y;" & objMasterService.MasterCode2Name(mstrClsRs.Fields("mastercode").Value) & ";" & mstrClsRs.Fields("refno").Value & ";" & "Y" & ";"
+                                    lst.Tag = "tempvalue1;BillReferenceDetails;Y;" & MasterData.MasterCode2Name(mstrClsRs.Fields("mastercode").Value) & ";" & mstrClsRs.Fields("refno").Value & ";" & "Y" & ";"
                                     MastList.Items.Add(lst)
                                     clsRsMast.MoveNext()
                                 End While
@@ -517,7 +517,7 @@ Partial Public Class MixReport
                             If ReportFilters.Item(21) = "Y" Then
                                 If EndDate <> mstrClsRs.Fields("refno").Value & "@@@@@" & Strmulcurr & "@@@@@" & mstrClsRs.Fields("refcode").Value Then
                                     mm(0) = mstrClsRs.Fields("refno").Value
-                                    mm(1) = objMasterService.Vchtype2ShortName(mstrClsRs.Fields("vchtype").Value)
+                                    mm(1) = MasterData.Vchtype2ShortName(mstrClsRs.Fields("vchtype").Value)
                                     If AppGlobals.Comp_CompanyDateType = strCDT_AD Then
                                         mm(2) = ADDateToAC(mstrClsRs.Fields("dated").Value)
                                     Else
@@ -657,7 +657,7 @@ Partial Public Class MixReport
                                 If (dayDiff - ledgday) > 0 Then
                                     lst.ForeColor = System.Drawing.Color.Red
                                 End If
-                                lst.Tag = "tempvalue1;BillReferenceDetails;Y;" & objMasterService.MasterCode2Name(mstrClsRs.Fields("mastercode").Value) & ";" & mstrClsRs.Fields("refno").Value & ";" & "Y" & ";"
+                                lst.Tag = "tempvalue1;BillReferenceDetails;Y;" & MasterData.MasterCode2Name(mstrClsRs.Fields("mastercode").Value) & ";" & mstrClsRs.Fields("refno").Value & ";" & "Y" & ";"
                                 MastList.Items.Add(lst)
                                 If ReportFilters.Item(14) = "Y" Then
                                     sSql = "select vchcode,vchtype,dated,narration,amount "
@@ -665,7 +665,7 @@ Partial Public Class MixReport
                                     sSql = sSql & "  from masteropening  where refno='" & Replace(mstrClsRs.Fields("refno").Value & "", "'", "''") & "' and CurrCode=" & mstrClsRs.Fields("mulcurr").Value & " and method = 'Adj. Ref.' and mastercode=" & mstrClsRs.Fields("mastercode").Value & ""
                                     Dim clsRsMast As ADODB.Recordset
                                     clsRsMast = New ADODB.Recordset
-                                    clsRsMast = objExecuteQuery.RunSqlQueryReturn(sSql, 1)
+                                    clsRsMast = QueryExecutor.RunSqlQueryReturn(sSql, 1)
                                     While Not clsRsMast.EOF
 
                                         mm(0) = ""
@@ -703,7 +703,7 @@ Partial Public Class MixReport
                                             intJ = intJ + 1
                                         End If
 
-                                        mm(intJ) = objMasterService.Vchtype2ShortName(clsRsMast.Fields("vchtype").Value)
+                                        mm(intJ) = MasterData.Vchtype2ShortName(clsRsMast.Fields("vchtype").Value)
                                         intJ = intJ + 1
                                         If AppGlobals.Comp_CompanyDateType = strCDT_AD Then
                                             mm(intJ) = ADDateToAC(clsRsMast.Fields("dated").Value)
@@ -730,7 +730,7 @@ Partial Public Class MixReport
                                         If dayDiff - ledgday > 0 Then
                                             lst.ForeColor = System.Drawing.Color.Red
                                         End If
-                                        lst.Tag = "tempvalue1;BillReferenceDetails;Y;" & objMasterService.MasterCode2Name(mstrClsRs.Fields("mastercode").Value) & ";" & mstrClsRs.Fields("refno").Value & ";" & "Y" & ";"
+                                        lst.Tag = "tempvalue1;BillReferenceDetails;Y;" & MasterData.MasterCode2Name(mstrClsRs.Fields("mastercode").Value) & ";" & mstrClsRs.Fields("refno").Value & ";" & "Y" & ";"
                                         MastList.Items.Add(lst)
                                         clsRsMast.MoveNext()
                                     End While
@@ -791,7 +791,7 @@ Partial Public Class MixReport
                     ' Item(2) is included.
                     strCriteria = strCriteria & " and mastercode in (select code from master1 where mastertype=2 and (name='" & Replace(ReportFilters.Item(2) & "", "'", "''") & "' or alias='" & Replace(ReportFilters.Item(2) & "", "'", "''") & "'))  order by dated,vchcode "
                     clsRsData = New ADODB.Recordset
-                    clsRsData = objExecuteQuery.RunSqlQueryReturn(strCriteria, 1)
+                    clsRsData = QueryExecutor.RunSqlQueryReturn(strCriteria, 1)
                     i = 1
                     Dim dayDiff As Object
                     While Not clsRsData.EOF
@@ -826,7 +826,7 @@ Partial Public Class MixReport
                         End If
                         If dayDiff >= ReportFilters.Item(11) Then
                             mm(0) = clsRsData.Fields("refno").Value
-                            mm(1) = objMasterService.Vchtype2ShortName(clsRsData.Fields("vchtype").Value)
+                            mm(1) = MasterData.Vchtype2ShortName(clsRsData.Fields("vchtype").Value)
                             If AppGlobals.Comp_CompanyDateType = strCDT_AD Then
                                 mm(2) = ADDateToAC(clsRsData.Fields("dated").Value)
                             Else
@@ -957,7 +957,7 @@ Partial Public Class MixReport
                     sql = sql & "  ,(select sum(amount) from masteropening where mastercode=master1.code  and vchtype=0) as refamt1"
                     sql = sql & "  from master1 where code in (select code from master1 where mastertype=2 and (name='" & Replace(ReportFilters.Item(2) & "", "'", "''") & "' or alias='" & Replace(ReportFilters.Item(2) & "", "'", "''") & "'))"
                     clsRsData = New ADODB.Recordset
-                    clsRsData = objExecuteQuery.RunSqlQueryReturn(sql, 1)
+                    clsRsData = QueryExecutor.RunSqlQueryReturn(sql, 1)
                     i = 1
                     While Not clsRsData.EOF
                         PrgressBar.Value = (i / clsRsData.RecordCount) * 100
@@ -1046,7 +1046,7 @@ Partial Public Class MixReport
                     ' vchtype. The date range is not applied here.
                     sql = " select vchtype,sum(amount) as amt ,mastercode ,(select v12 from master1 where code=masteropening.mastercode) as opning from masteropening where vchtype=0 and mastercode in (select code from master1 where mastertype=2 and (name='" & Replace(ReportFilters.Item(2) & "", "'", "''") & "' or alias='" & Replace(ReportFilters.Item(2) & "", "'", "''") & "')) and method = 'new ref.' group by mastercode ,vchtype"
                     clsRsData = New ADODB.Recordset
-                    clsRsData = objExecuteQuery.RunSqlQueryReturn(sql, 1)
+                    clsRsData = QueryExecutor.RunSqlQueryReturn(sql, 1)
                     i = 1
                     While Not clsRsData.EOF
                         PrgressBar.Value = (i / clsRsData.RecordCount) * 100
@@ -1071,8 +1071,8 @@ Partial Public Class MixReport
                         ' to exactly 0 are not listed.
                         ParentCode1 = (clsRsData.Fields("opning").Value + clsRsData.Fields("amt").Value)
                         If ParentCode1 <> 0 Then
-                            mm(0) = objMasterService.Vchtype2ShortName(clsRsData.Fields("vchtype").Value)
-                            mm(1) = objMasterService.Vchtype2ShortName(clsRsData.Fields("vchtype").Value)
+                            mm(0) = MasterData.Vchtype2ShortName(clsRsData.Fields("vchtype").Value)
+                            mm(1) = MasterData.Vchtype2ShortName(clsRsData.Fields("vchtype").Value)
 
                             ' The date cell comes from GetQuarterEndDate and is always dd-MM-yyyy,
                             ' without the AD conversion used elsewhere.
@@ -1119,7 +1119,7 @@ Partial Public Class MixReport
                     sqlhhf = sqlhhf & "  and dated >= " & FormatSDate(CDate(ReportFilters.Item(7)), 0, False) & " and dated <= " & FormatSDate(CDate(ReportFilters.Item(8)), 0, False) & ""
                     Dim clsRsData1 As ADODB.Recordset
                     clsRsData1 = New ADODB.Recordset
-                    clsRsData1 = objExecuteQuery.RunSqlQueryReturn(sqlhhf, 1)
+                    clsRsData1 = QueryExecutor.RunSqlQueryReturn(sqlhhf, 1)
                     While Not clsRsData1.EOF
                         mm(0) = ""
                         mm(1) = ""
@@ -1148,7 +1148,7 @@ Partial Public Class MixReport
 
 
                             mm(0) = Trim(clsRsData1.Fields("vchno").Value)
-                            mm(1) = objMasterService.Vchtype2ShortName(clsRsData1.Fields("vchtype").Value)
+                            mm(1) = MasterData.Vchtype2ShortName(clsRsData1.Fields("vchtype").Value)
                             If AppGlobals.Comp_CompanyDateType = strCDT_AD Then
                                 mm(2) = ADDateToAC(clsRsData1.Fields("dated").Value)
                             Else
@@ -1190,7 +1190,7 @@ Partial Public Class MixReport
 
                     sql = "SELECT  top 1 v3 , dated from tran2 where mastercode1 in (select code from master1 where mastertype=2 and (name='" & Replace(ReportFilters.Item(2) & "", "'", "''") & "' or alias='" & Replace(ReportFilters.Item(2) & "", "'", "''") & "')) and vchtype=14  order by vchcode desc "
                     clsRsData = New ADODB.Recordset
-                    clsRsData = objExecuteQuery.RunSqlQueryReturn(sql, 1)
+                    clsRsData = QueryExecutor.RunSqlQueryReturn(sql, 1)
                     While Not clsRsData.EOF
 
                         ' With no matching receipt, Lbl_Footer4 keeps whatever text it had before.
@@ -1207,7 +1207,7 @@ Partial Public Class MixReport
                     ' This is the balance as of the To date. A negative balance is shown with its
                     ' sign flipped and marked Dr; zero or positive is marked Cr. For example,
                     ' -1200 reads as 1200 Dr.
-                    Dim dblAmt As Double = objMasterService.GetAccountBalance(objMasterService.MasterName2Code(ReportFilters.Item(2), 2, 0), ReportFilters.Item(8), 0, True, False)
+                    Dim dblAmt As Double = MasterData.GetAccountBalance(MasterData.MasterName2Code(ReportFilters.Item(2), 2, 0), ReportFilters.Item(8), 0, True, False)
                     If dblAmt < 0 Then
                         Lbl_Footer3.Text = "(Ledger Balance : " & Strmulcurr & " " & FormatAmt(dblAmt * -1, 2) & " Dr)"
                     Else
@@ -1307,14 +1307,14 @@ Partial Public Class MixReport
                     ' comma-separated list of codes; an empty value gives "in ()".
                     strCriteria = strCriteria & " where mastercode in (" & AppGlobals.TempSelectedAccount & ") "
                 ElseIf ReportFilters.Item(0) = "CATEGORY" Then
-                    strCriteria = strCriteria & " where mastercode in (select mastercode from mastercategory where catecode=" & objMasterService.MasterName2Code(ReportFilters.Item(2), 101, 0) & ") "
+                    strCriteria = strCriteria & " where mastercode in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters.Item(2), 101, 0) & ") "
                 End If
 
                 strCriteria = strCriteria & "  group by mastercode) as v order by pname "
 
                 clsRsData = New ADODB.Recordset
 
-                clsRsData = objExecuteQuery.RunSqlQueryReturn(strCriteria, 1)
+                clsRsData = QueryExecutor.RunSqlQueryReturn(strCriteria, 1)
                 If clsRsData.RecordCount > 0 Then
 
                     ' clsRsData holds the account list until its MoveNext at the end of this loop,
@@ -1330,7 +1330,7 @@ Partial Public Class MixReport
                         strAbstractAccount = "select v4 from master1 where code = " & clsRsData.Fields("mastercode").Value & ""
                         Dim clsRsMast As ADODB.Recordset
                         clsRsMast = New ADODB.Recordset
-                        clsRsMast = objExecuteQuery.RunSqlQueryReturn(strAbstractAccount, 1)
+                        clsRsMast = QueryExecutor.RunSqlQueryReturn(strAbstractAccount, 1)
                         If clsRsMast.RecordCount > 0 Then
                             ledgday = clsRsMast.Fields("v4").Value
                         End If
@@ -1351,12 +1351,12 @@ Partial Public Class MixReport
                             If ReportFilters.Item(3) = "ALL" Then
                                 sql = sql & ""
                             ElseIf ReportFilters.Item(3) = "ONE" Then
-                                sql = sql & "  and refgrp= " & objMasterService.MasterName2Code(ReportFilters.Item(5), 115, 0) & ""
+                                sql = sql & "  and refgrp= " & MasterData.MasterName2Code(ReportFilters.Item(5), 115, 0) & ""
                             End If
                         End If
                         If AppStartUp.SalesManBroker Then
                             If ReportFilters.Item(16) = "Y" Then
-                                sql = sql & " and (saleman1=" & objMasterService.MasterName2Code(ReportFilters.Item(20), 19, 0) & " or saleman2=" & objMasterService.MasterName2Code(ReportFilters.Item(20), 19, 0) & " or saleman3=" & objMasterService.MasterName2Code(ReportFilters.Item(20), 19, 0) & ") "
+                                sql = sql & " and (saleman1=" & MasterData.MasterName2Code(ReportFilters.Item(20), 19, 0) & " or saleman2=" & MasterData.MasterName2Code(ReportFilters.Item(20), 19, 0) & " or saleman3=" & MasterData.MasterName2Code(ReportFilters.Item(20), 19, 0) & ") "
                             End If
                         End If
                         sql = sql & "  and dated >= " & FormatSDate(CDate(ReportFilters.Item(7)), 0, False) & " and dated <= " & FormatSDate(CDate(ReportFilters.Item(8)), 0, False) & ""
@@ -1366,7 +1366,7 @@ Partial Public Class MixReport
                         Dim intJ As Object
                         Dim tmpRef As String
                         mstrClsRs = New ADODB.Recordset
-                        mstrClsRs = objExecuteQuery.RunSqlQueryReturn(sql, 1)
+                        mstrClsRs = QueryExecutor.RunSqlQueryReturn(sql, 1)
                         tmpRef = ""
                         intJ = 0
                         Dim dblTmpAmount As Double = 0
@@ -1405,7 +1405,7 @@ Partial Public Class MixReport
                             mm(16) = ""
                             mm(17) = ""
                             If mstrClsRs.Fields("enabmulcurr").Value = -1 Then
-                                Strmulcurr = objMasterService.MasterCode2Name(mstrClsRs.Fields("mulcurr").Value)
+                                Strmulcurr = MasterData.MasterCode2Name(mstrClsRs.Fields("mulcurr").Value)
                             Else
                                 Strmulcurr = ""
                             End If
@@ -1431,7 +1431,7 @@ Partial Public Class MixReport
                                         ' query; Item(10) does not change it here.
                                         mm(0) = clsRsData.Fields("pname").Value
                                         mm(1) = mstrClsRs.Fields("refno").Value
-                                        mm(2) = objMasterService.Vchtype2ShortName(mstrClsRs.Fields("vchtype").Value)
+                                        mm(2) = MasterData.Vchtype2ShortName(mstrClsRs.Fields("vchtype").Value)
                                         If AppGlobals.Comp_CompanyDateType = strCDT_AD Then
                                             mm(3) = ADDateToAC(mstrClsRs.Fields("dated").Value)
                                         Else
@@ -1568,7 +1568,7 @@ Partial Public Class MixReport
                                         lst.ForeColor = System.Drawing.Color.Red
                                     End If
 
-                                    lst.Tag = "tempvalue1;BillReferenceDetails;Y;" & objMasterService.MasterCode2Name(mstrClsRs.Fields("mastercode").Value) & ";" & mstrClsRs.Fields("refno").Value & ";" & "Y" & ";"
+                                    lst.Tag = "tempvalue1;BillReferenceDetails;Y;" & MasterData.MasterCode2Name(mstrClsRs.Fields("mastercode").Value) & ";" & mstrClsRs.Fields("refno").Value & ";" & "Y" & ";"
                                     MastList.Items.Add(lst)
                                     If ReportFilters.Item(14) = "Y" Then
                                         sSql = "select vchcode,vchtype,dated,narration,amount "
@@ -1576,7 +1576,7 @@ Partial Public Class MixReport
                                         sSql = sSql & "  from masteropening  where refno='" & Replace(mstrClsRs.Fields("refno").Value & "", "'", "''") & "' and CurrCode=" & mstrClsRs.Fields("mulcurr").Value & " and method = 'Adj. Ref.' and mastercode=" & mstrClsRs.Fields("mastercode").Value & ""
                                         Dim clsRsMast1 As ADODB.Recordset
                                         clsRsMast1 = New ADODB.Recordset
-                                        clsRsMast1 = objExecuteQuery.RunSqlQueryReturn(sSql, 1)
+                                        clsRsMast1 = QueryExecutor.RunSqlQueryReturn(sSql, 1)
                                         While Not clsRsMast1.EOF
 
                                             ' The padding covers every bill column, Narration
@@ -1618,7 +1618,7 @@ Partial Public Class MixReport
                                                 mm(intJ) = ""
                                                 intJ = intJ + 1
                                             End If
-                                            mm(intJ) = objMasterService.Vchtype2ShortName(clsRsMast1.Fields("vchtype").Value)
+                                            mm(intJ) = MasterData.Vchtype2ShortName(clsRsMast1.Fields("vchtype").Value)
                                             intJ = intJ + 1
                                             If AppGlobals.Comp_CompanyDateType = strCDT_AD Then
                                                 mm(intJ) = ADDateToAC(clsRsMast1.Fields("dated").Value)
@@ -1649,7 +1649,7 @@ Partial Public Class MixReport
                                                 lst.ForeColor = System.Drawing.Color.Red
                                             End If
 
-                                            lst.Tag = "tempvalue1;BillReferenceDetails;Y;" & objMasterService.MasterCode2Name(mstrClsRs.Fields("mastercode").Value) & ";" & mstrClsRs.Fields("refno").Value & ";" & "Y" & ";"
+                                            lst.Tag = "tempvalue1;BillReferenceDetails;Y;" & MasterData.MasterCode2Name(mstrClsRs.Fields("mastercode").Value) & ";" & mstrClsRs.Fields("refno").Value & ";" & "Y" & ";"
                                             MastList.Items.Add(lst)
                                             clsRsMast1.MoveNext()
                                         End While
@@ -1659,7 +1659,7 @@ Partial Public Class MixReport
                                         If EndDate <> mstrClsRs.Fields("refno").Value & "@@@@@" & Strmulcurr & "@@@@@" & mstrClsRs.Fields("refcode").Value Then
                                             mm(0) = clsRsData.Fields("pname").Value
                                             mm(1) = mstrClsRs.Fields("refno").Value
-                                            mm(2) = objMasterService.Vchtype2ShortName(mstrClsRs.Fields("vchtype").Value)
+                                            mm(2) = MasterData.Vchtype2ShortName(mstrClsRs.Fields("vchtype").Value)
                                             If AppGlobals.Comp_CompanyDateType = strCDT_AD Then
                                                 mm(3) = ADDateToAC(mstrClsRs.Fields("dated").Value)
                                             Else
@@ -1793,7 +1793,7 @@ Partial Public Class MixReport
                                         If dayDiff - ledgday > 0 Then
                                             lst.ForeColor = System.Drawing.Color.Red
                                         End If
-                                        lst.Tag = "tempvalue1;BillReferenceDetails;Y;" & objMasterService.MasterCode2Name(mstrClsRs.Fields("mastercode").Value) & ";" & mstrClsRs.Fields("refno").Value & ";" & "Y" & ";"
+                                        lst.Tag = "tempvalue1;BillReferenceDetails;Y;" & MasterData.MasterCode2Name(mstrClsRs.Fields("mastercode").Value) & ";" & mstrClsRs.Fields("refno").Value & ";" & "Y" & ";"
                                         MastList.Items.Add(lst)
                                         If ReportFilters.Item(14) = "Y" Then
                                             sSql = "select vchcode,vchtype,dated,narration,amount "
@@ -1801,7 +1801,7 @@ Partial Public Class MixReport
                                             sSql = sSql & "  from masteropening  where refno='" & Replace(mstrClsRs.Fields("refno").Value & "", "'", "''") & "' and CurrCode=" & mstrClsRs.Fields("mulcurr").Value & " and method = 'Adj. Ref.' and mastercode=" & mstrClsRs.Fields("mastercode").Value & ""
                                             Dim clsRsMast1 As ADODB.Recordset
                                             clsRsMast1 = New ADODB.Recordset
-                                            clsRsMast1 = objExecuteQuery.RunSqlQueryReturn(sSql, 1)
+                                            clsRsMast1 = QueryExecutor.RunSqlQueryReturn(sSql, 1)
                                             While Not clsRsMast1.EOF
 
                                                 mm(0) = ""
@@ -1840,7 +1840,7 @@ Partial Public Class MixReport
                                                     mm(intJ) = ""
                                                     intJ = intJ + 1
                                                 End If
-                                                mm(intJ) = objMasterService.Vchtype2ShortName(clsRsMast1.Fields("vchtype").Value)
+                                                mm(intJ) = MasterData.Vchtype2ShortName(clsRsMast1.Fields("vchtype").Value)
                                                 intJ = intJ + 1
                                                 If AppGlobals.Comp_CompanyDateType = strCDT_AD Then
                                                     mm(intJ) = ADDateToAC(clsRsMast1.Fields("dated").Value)
@@ -1864,7 +1864,7 @@ Partial Public Class MixReport
                                                     lst.ForeColor = System.Drawing.Color.Red
                                                 End If
 
-                                                lst.Tag = "tempvalue1;BillReferenceDetails;Y;" & objMasterService.MasterCode2Name(mstrClsRs.Fields("mastercode").Value) & ";" & mstrClsRs.Fields("refno").Value & ";" & "Y" & ";"
+                                                lst.Tag = "tempvalue1;BillReferenceDetails;Y;" & MasterData.MasterCode2Name(mstrClsRs.Fields("mastercode").Value) & ";" & mstrClsRs.Fields("refno").Value & ";" & "Y" & ";"
                                                 MastList.Items.Add(lst)
                                                 clsRsMast1.MoveNext()
                                             End While
@@ -2028,7 +2028,7 @@ Partial Public Class MixReport
                             strCriteria = strCriteria & " and mastercode in (" & clsRsData.Fields("mastercode").Value & ")  order by dated,vchcode "
                             Dim clsrsdata1 As ADODB.Recordset
                             clsrsdata1 = New ADODB.Recordset
-                            clsrsdata1 = objExecuteQuery.RunSqlQueryReturn(strCriteria, 1)
+                            clsrsdata1 = QueryExecutor.RunSqlQueryReturn(strCriteria, 1)
                             i = 1
 
 
@@ -2064,7 +2064,7 @@ Partial Public Class MixReport
                                 If dayDiff >= ReportFilters.Item(11) Then
                                     ' The Account cell stays blank on payable rows.
                                     mm(1) = clsrsdata1.Fields("refno").Value
-                                    mm(2) = objMasterService.Vchtype2ShortName(clsrsdata1.Fields("vchtype").Value)
+                                    mm(2) = MasterData.Vchtype2ShortName(clsrsdata1.Fields("vchtype").Value)
                                     If AppGlobals.Comp_CompanyDateType = strCDT_AD Then
                                         mm(3) = ADDateToAC(clsrsdata1.Fields("dated").Value)
                                     Else
@@ -2236,7 +2236,7 @@ Partial Public Class MixReport
                             ' place on the account list.
                             Dim clsRsOnAccount As ADODB.Recordset
                             clsRsOnAccount = New ADODB.Recordset
-                            clsRsOnAccount = objExecuteQuery.RunSqlQueryReturn(sql, 1)
+                            clsRsOnAccount = QueryExecutor.RunSqlQueryReturn(sql, 1)
                             i = 1
                             While Not clsRsOnAccount.EOF
                                 PrgressBar.Value = (i / clsRsOnAccount.RecordCount) * 100
@@ -2319,7 +2319,7 @@ Partial Public Class MixReport
 
                             sql = " select vchtype,sum(amount) as amt ,mastercode ,(select v12 from master1 where code=masteropening.mastercode) as opning from masteropening where vchtype=0 and mastercode in (" & clsRsData.Fields("mastercode").Value & ") and method = 'new ref.' group by mastercode ,vchtype"
                             clsRsOnAccount = New ADODB.Recordset
-                            clsRsOnAccount = objExecuteQuery.RunSqlQueryReturn(sql, 1)
+                            clsRsOnAccount = QueryExecutor.RunSqlQueryReturn(sql, 1)
                             i = 1
                             While Not clsRsOnAccount.EOF
                                 PrgressBar.Value = (i / clsRsOnAccount.RecordCount) * 100
@@ -2346,9 +2346,9 @@ Partial Public Class MixReport
                                 ParentCode1 = (clsRsOnAccount.Fields("opning").Value + clsRsOnAccount.Fields("amt").Value)
                                 If ParentCode1 <> 0 Then
                                     mm(0) = ""
-                                    mm(1) = objMasterService.Vchtype2ShortName(clsRsOnAccount.Fields("vchtype").Value)
+                                    mm(1) = MasterData.Vchtype2ShortName(clsRsOnAccount.Fields("vchtype").Value)
 
-                                    mm(2) = objMasterService.Vchtype2ShortName(clsRsOnAccount.Fields("vchtype").Value)
+                                    mm(2) = MasterData.Vchtype2ShortName(clsRsOnAccount.Fields("vchtype").Value)
                                     mm(3) = Microsoft.VisualBasic.Format(CDate(GetQuarterEndDate("01-01-2010")), "dd-MM-yyyy")
                                     ' This uses the same sign rule as the single-account branch,
                                     ' so both branches show a value of zero or less. Here the
@@ -2377,7 +2377,7 @@ Partial Public Class MixReport
                             sqlhhf = sqlhhf & " and dated >= " & FormatSDate(CDate(ReportFilters.Item(7)), 0, False) & " and dated <= " & FormatSDate(CDate(ReportFilters.Item(8)), 0, False) & ""
                             Dim clsRsData1 As ADODB.Recordset
                             clsRsData1 = New ADODB.Recordset
-                            clsRsData1 = objExecuteQuery.RunSqlQueryReturn(sqlhhf, 1)
+                            clsRsData1 = QueryExecutor.RunSqlQueryReturn(sqlhhf, 1)
                             While Not clsRsData1.EOF
                                 mm(0) = ""
                                 mm(1) = ""
@@ -2404,7 +2404,7 @@ Partial Public Class MixReport
 
                                     mm(0) = ""
                                     mm(1) = Trim(clsRsData1.Fields("vchno").Value)
-                                    mm(2) = objMasterService.Vchtype2ShortName(clsRsData1.Fields("vchtype").Value)
+                                    mm(2) = MasterData.Vchtype2ShortName(clsRsData1.Fields("vchtype").Value)
                                     If AppGlobals.Comp_CompanyDateType = strCDT_AD Then
                                         mm(3) = ADDateToAC(clsRsData1.Fields("dated").Value)
                                     Else

@@ -205,9 +205,9 @@ Partial Public Class MixReport
             ' The multi-account branch reads master1 column v4 for the same purpose, while this
             ' branch reads v3.
             DueDayMin = 0
-            tmpSQL = "select v3 from master1 where code = " & MasterSvc.MasterName2Code(ReportFilters(2), 2, 0)
+            tmpSQL = "select v3 from master1 where code = " & MasterData.MasterName2Code(ReportFilters(2), 2, 0)
             rstSQL = New ADODB.Recordset
-            rstSQL = QueryExec.RunSqlQueryReturn(tmpSQL, 1)
+            rstSQL = QueryExecutor.RunSqlQueryReturn(tmpSQL, 1)
             If rstSQL.RecordCount > 0 Then
                 DueDayMin = rstSQL.Fields("v3").Value
             End If
@@ -265,7 +265,7 @@ Partial Public Class MixReport
                     ' The reference group filter applies only when reference groups are enabled
                     ' and ReportFilters(3) is "ONE". In that case ReportFilters(5) must hold the
                     ' group name.
-                    TempStr = TempStr & "  and refgrp= " & MasterSvc.MasterName2Code(ReportFilters(5), 115, 0)
+                    TempStr = TempStr & "  and refgrp= " & MasterData.MasterName2Code(ReportFilters(5), 115, 0)
                 End If
             End If
             If AppConfig.SalesManBroker Then
@@ -273,7 +273,7 @@ Partial Public Class MixReport
                     ' A reference matches the chosen salesman in any of its three salesman slots.
                     ' ReportFilters(20) holds the salesman name and is only read when
                     ' ReportFilters(16) is "Y".
-                    TempStr = TempStr & " and (saleman1=" & MasterSvc.MasterName2Code(ReportFilters(20), 19, 0) & " or saleman2=" & MasterSvc.MasterName2Code(ReportFilters(20), 19, 0) & " or saleman3=" & MasterSvc.MasterName2Code(ReportFilters(20), 19, 0) & ") "
+                    TempStr = TempStr & " and (saleman1=" & MasterData.MasterName2Code(ReportFilters(20), 19, 0) & " or saleman2=" & MasterData.MasterName2Code(ReportFilters(20), 19, 0) & " or saleman3=" & MasterData.MasterName2Code(ReportFilters(20), 19, 0) & ") "
                 End If
             End If
 
@@ -286,11 +286,11 @@ Partial Public Class MixReport
             ' date, refcode, currency order. Per-currency totals likewise break whenever the
             ' currency differs from the previous row. With rows in date order, one currency can
             ' therefore get several total lines.
-            TempStr = TempStr & " and mastercode in (" & MasterSvc.MasterName2Code(ReportFilters(2), 2, 0) & ") order by dated,refcode,CurrCode "
+            TempStr = TempStr & " and mastercode in (" & MasterData.MasterName2Code(ReportFilters(2), 2, 0) & ") order by dated,refcode,CurrCode "
 
 
             rstBillsReceivableDetails = New ADODB.Recordset
-            rstBillsReceivableDetails = QueryExec.RunSqlQueryReturn(TempStr, 1)
+            rstBillsReceivableDetails = QueryExecutor.RunSqlQueryReturn(TempStr, 1)
 
             PrevRefNo = ""
             dayansajmt = 0
@@ -318,7 +318,7 @@ Partial Public Class MixReport
                 ' amount is used.
                 StrRecBillAdvnc = "select sum(amount) as refamt from masteropening where method='Append Ref.' and amount>0 and refno='" & Replace(rstBillsReceivableDetails.Fields("refno").Value & "", "'", "''") & "' and mastercode=" & rstBillsReceivableDetails.Fields("mastercode").Value
                 rststrRecBillAdvnc = New ADODB.Recordset
-                rststrRecBillAdvnc = QueryExec.RunSqlQueryReturn(StrRecBillAdvnc, 1)
+                rststrRecBillAdvnc = QueryExecutor.RunSqlQueryReturn(StrRecBillAdvnc, 1)
                 If rststrRecBillAdvnc.RecordCount > 0 Then
                     If Not IsDBNull(rststrRecBillAdvnc.Fields("refamt").Value) Then
                         ' RefAmtPrv is a Double, so the sum keeps its fraction when it is shown.
@@ -356,7 +356,7 @@ Partial Public Class MixReport
                 ' master's name is then put before every amount. Otherwise the symbol is empty and
                 ' amounts start with a single space.
                 If rstBillsReceivableDetails.Fields("enabmulcurr").Value = -1 Then
-                    MulCurrSymbol = MasterSvc.MasterCode2Name(rstBillsReceivableDetails.Fields("mulcurr").Value)
+                    MulCurrSymbol = MasterData.MasterCode2Name(rstBillsReceivableDetails.Fields("mulcurr").Value)
                 Else
                     MulCurrSymbol = ""
                 End If
@@ -397,7 +397,7 @@ Partial Public Class MixReport
                         ' but it still carries a Tag and may be coloured red.
                         If Not DateFrom = rstBillsReceivableDetails.Fields("refno").Value & "@@@@@" & MulCurrSymbol & "@@@@@" & rstBillsReceivableDetails.Fields("refcode").Value Then
                             TmpInsert(0) = rstBillsReceivableDetails.Fields("refno").Value
-                            TmpInsert(1) = MasterSvc.Vchtype2ShortName(rstBillsReceivableDetails.Fields("vchtype").Value)
+                            TmpInsert(1) = MasterData.Vchtype2ShortName(rstBillsReceivableDetails.Fields("vchtype").Value)
                             If AppGlobals.Comp_CompanyDateType = ConvertDateType Then
                                 TmpInsert(2) = ConvertDisplayDate(rstBillsReceivableDetails.Fields("dated").Value)
                             Else
@@ -555,7 +555,7 @@ Partial Public Class MixReport
                         ' The Tag is "tempvalue1;BillReferenceDetails;Y;<account>;<refno>;Y;".
                         ' Fields are joined with ';' and nothing is escaped, so an account name or
                         ' ref no containing ';' adds an extra field.
-                        itmX.Tag = "tempvalue1" & ";BillReferenceDetails;" & "Y" & ";" & (MasterSvc.MasterCode2Name(rstBillsReceivableDetails.Fields("mastercode").Value) & ";") & rstBillsReceivableDetails.Fields("refno").Value & ";" & "Y" & ";"
+                        itmX.Tag = "tempvalue1" & ";BillReferenceDetails;" & "Y" & ";" & (MasterData.MasterCode2Name(rstBillsReceivableDetails.Fields("mastercode").Value) & ";") & rstBillsReceivableDetails.Fields("refno").Value & ";" & "Y" & ";"
                         MastList.Items.Add(itmX)
 
                         ' adjustment details of the reference
@@ -567,7 +567,7 @@ Partial Public Class MixReport
                             StrAdjTran2 = StrAdjTran2 + " ,(select seriescode from tran1 where vchcode=masteropening.vchcode ) as seriescode "
                             StrAdjTran2 = StrAdjTran2 & "  from masteropening  where refno='" & Replace(rstBillsReceivableDetails.Fields("refno").Value & "", "'", "''") & "' and refcode=" & rstBillsReceivableDetails.Fields("refcode").Value & " and CurrCode=" & rstBillsReceivableDetails.Fields("mulcurr").Value & " and method = 'Adj. Ref.' and mastercode=" & rstBillsReceivableDetails.Fields("mastercode").Value & ""
                             rstAdjTran2 = New ADODB.Recordset
-                            rstAdjTran2 = QueryExec.RunSqlQueryReturn(StrAdjTran2, 1)
+                            rstAdjTran2 = QueryExecutor.RunSqlQueryReturn(StrAdjTran2, 1)
                             ' Adjustment rows leave the bill cells blank and place Adj By, Dated,
                             ' Clr. Days and Adj. Amt after them. Those columns exist only when
                             ' ReportFilters(14) is "Y", which is the only case where this loop
@@ -612,7 +612,7 @@ Partial Public Class MixReport
                                 End If
 
 
-                                TmpInsert(dayansajmt) = MasterSvc.Vchtype2ShortName(rstAdjTran2.Fields("vchtype").Value)
+                                TmpInsert(dayansajmt) = MasterData.Vchtype2ShortName(rstAdjTran2.Fields("vchtype").Value)
                                 dayansajmt = dayansajmt + 1
                                 If AppGlobals.Comp_CompanyDateType = ConvertDateType Then
                                     TmpInsert(dayansajmt) = ConvertDisplayDate(rstAdjTran2.Fields("dated").Value)
@@ -645,7 +645,7 @@ Partial Public Class MixReport
                                 If DueDaysOne - DueDayMin > 0 Then
                                     itmX.ForeColor = Color.Red
                                 End If
-                                itmX.Tag = "tempvalue1" & ";BillReferenceDetails;" & "Y" & ";" & (MasterSvc.MasterCode2Name(rstBillsReceivableDetails.Fields("mastercode").Value) & ";") & rstBillsReceivableDetails.Fields("refno").Value & ";" & "Y" & ";"
+                                itmX.Tag = "tempvalue1" & ";BillReferenceDetails;" & "Y" & ";" & (MasterData.MasterCode2Name(rstBillsReceivableDetails.Fields("mastercode").Value) & ";") & rstBillsReceivableDetails.Fields("refno").Value & ";" & "Y" & ";"
                                 MastList.Items.Add(itmX)
                                 rstAdjTran2.MoveNext()
                             Loop
@@ -656,7 +656,7 @@ Partial Public Class MixReport
                         ' The appended-reference sum in RefAmtPrv is not used.
                         If Not DateFrom = rstBillsReceivableDetails.Fields("refno").Value & "@@@@@" & MulCurrSymbol & "@@@@@" & rstBillsReceivableDetails.Fields("refcode").Value Then
                             TmpInsert(0) = rstBillsReceivableDetails.Fields("refno").Value
-                            TmpInsert(1) = MasterSvc.Vchtype2ShortName(rstBillsReceivableDetails.Fields("vchtype").Value)
+                            TmpInsert(1) = MasterData.Vchtype2ShortName(rstBillsReceivableDetails.Fields("vchtype").Value)
                             If AppGlobals.Comp_CompanyDateType = ConvertDateType Then
                                 TmpInsert(2) = ConvertDisplayDate(rstBillsReceivableDetails.Fields("dated").Value)
                             Else
@@ -790,7 +790,7 @@ Partial Public Class MixReport
                         If DueDaysOne - DueDayMin > 0 Then
                             itmX.ForeColor = Color.Red
                         End If
-                        itmX.Tag = "tempvalue1" & ";BillReferenceDetails;" & "Y" & ";" & (MasterSvc.MasterCode2Name(rstBillsReceivableDetails.Fields("mastercode").Value) & ";") & rstBillsReceivableDetails.Fields("refno").Value & ";" & "Y" & ";"
+                        itmX.Tag = "tempvalue1" & ";BillReferenceDetails;" & "Y" & ";" & (MasterData.MasterCode2Name(rstBillsReceivableDetails.Fields("mastercode").Value) & ";") & rstBillsReceivableDetails.Fields("refno").Value & ";" & "Y" & ";"
                         MastList.Items.Add(itmX)
 
 
@@ -801,7 +801,7 @@ Partial Public Class MixReport
                             StrAdjTran2 = StrAdjTran2 + " ,(select seriescode from tran1 where vchcode=masteropening.vchcode ) as seriescode "
                             StrAdjTran2 = StrAdjTran2 & "  from masteropening  where refno='" & Replace(rstBillsReceivableDetails.Fields("refno").Value & "", "'", "''") & "' and refcode=" & rstBillsReceivableDetails.Fields("refcode").Value & " and CurrCode=" & rstBillsReceivableDetails.Fields("mulcurr").Value & " and method = 'Adj. Ref.' and mastercode=" & rstBillsReceivableDetails.Fields("mastercode").Value & ""
                             rstAdjTran2 = New ADODB.Recordset
-                            rstAdjTran2 = QueryExec.RunSqlQueryReturn(StrAdjTran2, 1)
+                            rstAdjTran2 = QueryExecutor.RunSqlQueryReturn(StrAdjTran2, 1)
 
                             Do While Not rstAdjTran2.EOF
                                 TmpInsert(0) = ""
@@ -839,7 +839,7 @@ Partial Public Class MixReport
                                     dayansajmt = dayansajmt + 1
                                 End If
 
-                                TmpInsert(dayansajmt) = MasterSvc.Vchtype2ShortName(rstAdjTran2.Fields("vchtype").Value)
+                                TmpInsert(dayansajmt) = MasterData.Vchtype2ShortName(rstAdjTran2.Fields("vchtype").Value)
                                 dayansajmt = dayansajmt + 1
                                 If AppGlobals.Comp_CompanyDateType = ConvertDateType Then
                                     TmpInsert(dayansajmt) = ConvertDisplayDate(rstAdjTran2.Fields("dated").Value)
@@ -865,7 +865,7 @@ Partial Public Class MixReport
                                 If DueDaysOne - DueDayMin > 0 Then
                                     itmX.ForeColor = Color.Red
                                 End If
-                                itmX.Tag = "tempvalue1" & ";BillReferenceDetails;" & "Y" & ";" & (MasterSvc.MasterCode2Name(rstBillsReceivableDetails.Fields("mastercode").Value) & ";") & rstBillsReceivableDetails.Fields("refno").Value & ";" & "Y" & ";"
+                                itmX.Tag = "tempvalue1" & ";BillReferenceDetails;" & "Y" & ";" & (MasterData.MasterCode2Name(rstBillsReceivableDetails.Fields("mastercode").Value) & ";") & rstBillsReceivableDetails.Fields("refno").Value & ";" & "Y" & ";"
                                 MastList.Items.Add(itmX)
                                 rstAdjTran2.MoveNext()
                             Loop
@@ -1009,7 +1009,7 @@ Partial Public Class MixReport
 
 
                 rstBillsReceivableDetails = New ADODB.Recordset
-                rstBillsReceivableDetails = QueryExec.RunSqlQueryReturn(TempStr, 1)
+                rstBillsReceivableDetails = QueryExecutor.RunSqlQueryReturn(TempStr, 1)
 
                 PrgressBarIntValue = 1
                 Do While Not rstBillsReceivableDetails.EOF
@@ -1043,7 +1043,7 @@ Partial Public Class MixReport
                     ' whether or not their pending balance is zero.
                     If DueDays >= ReportFilters(11) Then
                         TmpInsert(0) = rstBillsReceivableDetails.Fields("refno").Value
-                        TmpInsert(1) = MasterSvc.Vchtype2ShortName(rstBillsReceivableDetails.Fields("vchtype").Value)
+                        TmpInsert(1) = MasterData.Vchtype2ShortName(rstBillsReceivableDetails.Fields("vchtype").Value)
                         If AppGlobals.Comp_CompanyDateType = ConvertDateType Then
                             TmpInsert(2) = ConvertDisplayDate(rstBillsReceivableDetails.Fields("dated").Value)
                         Else
@@ -1164,7 +1164,7 @@ Partial Public Class MixReport
                 TempStr = TempStr & "  from master1 where code in (select code from master1 where mastertype=2 and (name='" & Replace(ReportFilters(2) & "", "'", "''") & "' or alias='" & Replace(ReportFilters(2) & "", "'", "''") & "'))"
 
                 rstBillsReceivableDetails = New ADODB.Recordset
-                rstBillsReceivableDetails = QueryExec.RunSqlQueryReturn(TempStr, 1)
+                rstBillsReceivableDetails = QueryExecutor.RunSqlQueryReturn(TempStr, 1)
                 PrgressBarIntValue = 1
                 Do While Not rstBillsReceivableDetails.EOF
 
@@ -1248,7 +1248,7 @@ Partial Public Class MixReport
                 ' This sums, per account, the opening-entry references (vchtype = 0, 'new ref.')
                 ' and adds the account's opening v12 to the result.
                 rstBillsReceivableDetails = New ADODB.Recordset
-                rstBillsReceivableDetails = QueryExec.RunSqlQueryReturn(TempStr, 1)
+                rstBillsReceivableDetails = QueryExecutor.RunSqlQueryReturn(TempStr, 1)
                 PrgressBarIntValue = 1
                 Do While Not rstBillsReceivableDetails.EOF
 
@@ -1278,8 +1278,8 @@ Partial Public Class MixReport
                     ' negated and a negative one is shown as it is, so the cell is never positive.
                     ' For example, 500 + (-200) = 300 shows as -300, and -300 stays -300.
                     If Not tmpsalesman = 0 Then
-                        TmpInsert(0) = MasterSvc.Vchtype2ShortName(rstBillsReceivableDetails.Fields("vchtype").Value)
-                        TmpInsert(1) = MasterSvc.Vchtype2ShortName(rstBillsReceivableDetails.Fields("vchtype").Value)
+                        TmpInsert(0) = MasterData.Vchtype2ShortName(rstBillsReceivableDetails.Fields("vchtype").Value)
+                        TmpInsert(1) = MasterData.Vchtype2ShortName(rstBillsReceivableDetails.Fields("vchtype").Value)
                         TmpInsert(2) = Format(OpeningDate(""), "dd-MM-yyyy")
                         If tmpsalesman > 0 Then
                             TmpInsert(3) = MulCurrSymbol & " " & FormatAmt(tmpsalesman * (-1), 2)
@@ -1304,7 +1304,7 @@ Partial Public Class MixReport
                 StrAdjTran2 = StrAdjTran2 + "  and dated >= " & DateConversion(CDate(ReportFilters(7)), 0, False) & " and dated <= " & DateConversion(CDate(ReportFilters(8)), 0, False) & ""
 
                 rstAdjTran2 = New ADODB.Recordset
-                rstAdjTran2 = QueryExec.RunSqlQueryReturn(StrAdjTran2, 1)
+                rstAdjTran2 = QueryExecutor.RunSqlQueryReturn(StrAdjTran2, 1)
                 Do While Not rstAdjTran2.EOF
                     TmpInsert(0) = ""
                     TmpInsert(1) = ""
@@ -1334,7 +1334,7 @@ Partial Public Class MixReport
                     ' A voucher whose residual is zero gets no line.
                     If Not tmpsalesman1 = 0 Then
                         TmpInsert(0) = Trim(rstAdjTran2.Fields("vchno").Value)
-                        TmpInsert(1) = MasterSvc.Vchtype2ShortName(rstAdjTran2.Fields("vchtype").Value)
+                        TmpInsert(1) = MasterData.Vchtype2ShortName(rstAdjTran2.Fields("vchtype").Value)
                         If AppGlobals.Comp_CompanyDateType = ConvertDateType Then
                             TmpInsert(2) = ConvertDisplayDate(rstAdjTran2.Fields("dated").Value)
                         Else
@@ -1362,7 +1362,7 @@ Partial Public Class MixReport
                 StrRecBillVouchers = "SELECT  top 1 v3 , dated from tran2 where mastercode1 in (select code from master1 where mastertype=2 and (name='" & Replace(ReportFilters(2) & "", "'", "''") & "' or alias='" & Replace(ReportFilters(2) & "", "'", "''") & "')) and vchtype=" & 19 & "  order by vchcode desc "
 
                 rststrRecBillVouchers = New ADODB.Recordset
-                rststrRecBillVouchers = QueryExec.RunSqlQueryReturn(StrRecBillVouchers, 1)
+                rststrRecBillVouchers = QueryExecutor.RunSqlQueryReturn(StrRecBillVouchers, 1)
 
                 ' TOP 1 with ORDER BY vchcode DESC gives at most one row: the one with the highest
                 ' vchcode, not necessarily the latest date. With no match, the footer text is left
@@ -1377,7 +1377,7 @@ Partial Public Class MixReport
             ' is shown as Dr with the sign removed, otherwise as Cr. For example, -750 shows as
             ' "750.00 Dr" and 0 shows as Cr.
             If ReportFilters(12) = "Y" Then
-                ClosingBalAmt = MasterSvc.GetAccountBalance(MasterSvc.MasterName2Code(ReportFilters(2), 2, 0), ReportFilters(8), 0, True, False)
+                ClosingBalAmt = MasterData.GetAccountBalance(MasterData.MasterName2Code(ReportFilters(2), 2, 0), ReportFilters(8), 0, True, False)
                 If ClosingBalAmt < 0 Then
                     Lbl_Footer3.Text = "(Ledger Balance : " & MulCurrSymbol & " " & FormatAmt(ClosingBalAmt * (-1), 2) & " Dr)"
                 Else
@@ -1478,11 +1478,11 @@ Partial Public Class MixReport
             ElseIf ReportFilters(0) = "CATEGORY" Then
                 ' Accounts are taken from mastercategory for the category named in
                 ' ReportFilters(2).
-                rststr = rststr & " where mastercode in (select mastercode from mastercategory where catecode=" & MasterSvc.MasterName2Code(ReportFilters(2), 101, 0) & ") "
+                rststr = rststr & " where mastercode in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters(2), 101, 0) & ") "
             End If
             rststr = rststr & "  group by mastercode) as v order by pname "
             rstres = New ADODB.Recordset
-            rstres = QueryExec.RunSqlQueryReturn(rststr, 1)
+            rstres = QueryExecutor.RunSqlQueryReturn(rststr, 1)
 
             ' With no matching accounts, no rows are added and only the closing steps run.
             If rstres.RecordCount > 0 Then
@@ -1492,7 +1492,7 @@ Partial Public Class MixReport
                     DueDayMin = 0
                     TempStr1 = "select v4 from master1 where code = " & rstres.Fields("mastercode").Value & ""
                     tmprstbill = New ADODB.Recordset
-                    tmprstbill = QueryExec.RunSqlQueryReturn(TempStr1, 1)
+                    tmprstbill = QueryExecutor.RunSqlQueryReturn(TempStr1, 1)
                     If tmprstbill.RecordCount > 0 Then
                         DueDayMin = tmprstbill.Fields("v4").Value
                     End If
@@ -1518,12 +1518,12 @@ Partial Public Class MixReport
                         If ReportFilters(3) = "ALL" Then
                             TempStr = TempStr & ""
                         ElseIf ReportFilters(3) = "ONE" Then
-                            TempStr = TempStr & "  and refgrp= " & MasterSvc.MasterName2Code(ReportFilters(5), 115, 0)
+                            TempStr = TempStr & "  and refgrp= " & MasterData.MasterName2Code(ReportFilters(5), 115, 0)
                         End If
                     End If
                     If AppConfig.SalesManBroker Then
                         If ReportFilters(16) = "Y" Then
-                            TempStr = TempStr & " and (saleman1=" & MasterSvc.MasterName2Code(ReportFilters(20), 19, 0) & " or saleman2=" & MasterSvc.MasterName2Code(ReportFilters(20), 19, 0) & " or saleman3=" & MasterSvc.MasterName2Code(ReportFilters(20), 19, 0) & ") "
+                            TempStr = TempStr & " and (saleman1=" & MasterData.MasterName2Code(ReportFilters(20), 19, 0) & " or saleman2=" & MasterData.MasterName2Code(ReportFilters(20), 19, 0) & " or saleman3=" & MasterData.MasterName2Code(ReportFilters(20), 19, 0) & ") "
                         End If
                     End If
 
@@ -1535,7 +1535,7 @@ Partial Public Class MixReport
 
 
                     rstBillsReceivableDetails = New ADODB.Recordset
-                    rstBillsReceivableDetails = QueryExec.RunSqlQueryReturn(TempStr, 1)
+                    rstBillsReceivableDetails = QueryExecutor.RunSqlQueryReturn(TempStr, 1)
 
                     ' These resets keep one account's totals and currency tracking from carrying
                     ' into the next account.
@@ -1559,7 +1559,7 @@ Partial Public Class MixReport
                         ' also matched on ref no and account.
                         StrRecBillAdvnc = "select sum(amount) as refamt from masteropening where method='append ref.' and amount>0 and refno='" & Replace(rstBillsReceivableDetails.Fields("refno").Value & "", "'", "''") & "' and mastercode=" & rstBillsReceivableDetails.Fields("mastercode").Value
                         rststrRecBillAdvnc = New ADODB.Recordset
-                        rststrRecBillAdvnc = QueryExec.RunSqlQueryReturn(StrRecBillAdvnc, 1)
+                        rststrRecBillAdvnc = QueryExecutor.RunSqlQueryReturn(StrRecBillAdvnc, 1)
 
                         If rststrRecBillAdvnc.RecordCount > 0 Then
                             If IsDBNull(rststrRecBillAdvnc.Fields("refamt").Value) Then
@@ -1596,7 +1596,7 @@ Partial Public Class MixReport
                         ' The currency symbol is worked out per row from the account's
                         ' multi-currency flag. A blank symbol leaves amounts with a leading space.
                         If rstBillsReceivableDetails.Fields("enabmulcurr").Value = -1 Then
-                            MulCurrSymbol = MasterSvc.MasterCode2Name(rstBillsReceivableDetails.Fields("mulcurr").Value)
+                            MulCurrSymbol = MasterData.MasterCode2Name(rstBillsReceivableDetails.Fields("mulcurr").Value)
                         Else
                             MulCurrSymbol = ""
                         End If
@@ -1626,7 +1626,7 @@ Partial Public Class MixReport
                                 If Not DateFrom = rstBillsReceivableDetails.Fields("refno").Value & "@@@@@" & MulCurrSymbol & "@@@@@" & rstBillsReceivableDetails.Fields("refcode").Value Then
                                     CenterStr(0) = rstres.Fields("pname").Value
                                     CenterStr(1) = rstBillsReceivableDetails.Fields("refno").Value
-                                    CenterStr(2) = MasterSvc.Vchtype2ShortName(rstBillsReceivableDetails.Fields("vchtype").Value)
+                                    CenterStr(2) = MasterData.Vchtype2ShortName(rstBillsReceivableDetails.Fields("vchtype").Value)
                                     If AppGlobals.Comp_CompanyDateType = ConvertDateType Then
                                         CenterStr(3) = ConvertDisplayDate(rstBillsReceivableDetails.Fields("dated").Value)
                                     Else
@@ -1778,7 +1778,7 @@ Partial Public Class MixReport
                                 End If
                                 ' The Tag layout matches the single-account bill rows, so the same
                                 ' handler can read both.
-                                itmX.Tag = "tempvalue1" & ";BillReferenceDetails;" & "Y" & ";" & (MasterSvc.MasterCode2Name(rstBillsReceivableDetails.Fields("mastercode").Value) & ";") & rstBillsReceivableDetails.Fields("refno").Value & ";" & "Y" & ";"
+                                itmX.Tag = "tempvalue1" & ";BillReferenceDetails;" & "Y" & ";" & (MasterData.MasterCode2Name(rstBillsReceivableDetails.Fields("mastercode").Value) & ";") & rstBillsReceivableDetails.Fields("refno").Value & ";" & "Y" & ";"
                                 MastList.Items.Add(itmX)
 
                                 ' adjustment details of the reference
@@ -1790,7 +1790,7 @@ Partial Public Class MixReport
                                     StrAdjTran2 = StrAdjTran2 & "  from masteropening  where refno='" & Replace(rstBillsReceivableDetails.Fields("refno").Value & "", "'", "''") & "' and refcode=" & rstBillsReceivableDetails.Fields("refcode").Value & " and CurrCode=" & rstBillsReceivableDetails.Fields("mulcurr").Value & " and method = 'Adj. Ref.' and mastercode=" & rstBillsReceivableDetails.Fields("mastercode").Value & ""
 
                                     rstAdjTran2 = New ADODB.Recordset
-                                    rstAdjTran2 = QueryExec.RunSqlQueryReturn(StrAdjTran2, 1)
+                                    rstAdjTran2 = QueryExecutor.RunSqlQueryReturn(StrAdjTran2, 1)
 
                                     Do While Not rstAdjTran2.EOF
                                         CenterStr(0) = ""
@@ -1831,7 +1831,7 @@ Partial Public Class MixReport
                                         End If
 
 
-                                        CenterStr(dayansajmt) = MasterSvc.Vchtype2ShortName(rstAdjTran2.Fields("vchtype").Value)
+                                        CenterStr(dayansajmt) = MasterData.Vchtype2ShortName(rstAdjTran2.Fields("vchtype").Value)
                                         dayansajmt = dayansajmt + 1
                                         If AppGlobals.Comp_CompanyDateType = ConvertDateType Then
                                             CenterStr(dayansajmt) = ConvertDisplayDate(rstAdjTran2.Fields("dated").Value)
@@ -1859,7 +1859,7 @@ Partial Public Class MixReport
                                         If dateLessDueDayAmt - DueDayMin > 0 Then
                                             itmX.ForeColor = Color.Red
                                         End If
-                                        itmX.Tag = "tempvalue1" & ";BillReferenceDetails;" & "Y" & ";" & (MasterSvc.MasterCode2Name(rstBillsReceivableDetails.Fields("mastercode").Value) & ";") & rstBillsReceivableDetails.Fields("refno").Value & ";" & "Y" & ";"
+                                        itmX.Tag = "tempvalue1" & ";BillReferenceDetails;" & "Y" & ";" & (MasterData.MasterCode2Name(rstBillsReceivableDetails.Fields("mastercode").Value) & ";") & rstBillsReceivableDetails.Fields("refno").Value & ";" & "Y" & ";"
                                         MastList.Items.Add(itmX)
                                         rstAdjTran2.MoveNext()
                                     Loop
@@ -1871,7 +1871,7 @@ Partial Public Class MixReport
                                 If Not DateFrom = rstBillsReceivableDetails.Fields("refno").Value & "@@@@@" & MulCurrSymbol & "@@@@@" & rstBillsReceivableDetails.Fields("refcode").Value Then
                                     CenterStr(0) = rstres.Fields("pname").Value
                                     CenterStr(1) = rstBillsReceivableDetails.Fields("refno").Value
-                                    CenterStr(2) = MasterSvc.Vchtype2ShortName(rstBillsReceivableDetails.Fields("vchtype").Value)
+                                    CenterStr(2) = MasterData.Vchtype2ShortName(rstBillsReceivableDetails.Fields("vchtype").Value)
                                     If AppGlobals.Comp_CompanyDateType = ConvertDateType Then
                                         CenterStr(3) = ConvertDisplayDate(rstBillsReceivableDetails.Fields("dated").Value)
                                     Else
@@ -2013,7 +2013,7 @@ Partial Public Class MixReport
                                 If dateLessDueDayAmt - DueDayMin > 0 Then
                                     itmX.ForeColor = Color.Red
                                 End If
-                                itmX.Tag = "tempvalue1" & ";BillReferenceDetails;" & "Y" & ";" & (MasterSvc.MasterCode2Name(rstBillsReceivableDetails.Fields("mastercode").Value) & ";") & rstBillsReceivableDetails.Fields("refno").Value & ";" & "Y" & ";"
+                                itmX.Tag = "tempvalue1" & ";BillReferenceDetails;" & "Y" & ";" & (MasterData.MasterCode2Name(rstBillsReceivableDetails.Fields("mastercode").Value) & ";") & rstBillsReceivableDetails.Fields("refno").Value & ";" & "Y" & ";"
                                 MastList.Items.Add(itmX)
 
                                 ' adjustment details of the reference
@@ -2023,7 +2023,7 @@ Partial Public Class MixReport
                                     StrAdjTran2 = StrAdjTran2 & "  from masteropening  where refno='" & Replace(rstBillsReceivableDetails.Fields("refno").Value & "", "'", "''") & "' and refcode=" & rstBillsReceivableDetails.Fields("refcode").Value & " and CurrCode=" & rstBillsReceivableDetails.Fields("mulcurr").Value & " and method = 'Adj. Ref.' and mastercode=" & rstBillsReceivableDetails.Fields("mastercode").Value & ""
 
                                     rstAdjTran2 = New ADODB.Recordset
-                                    rstAdjTran2 = QueryExec.RunSqlQueryReturn(StrAdjTran2, 1)
+                                    rstAdjTran2 = QueryExecutor.RunSqlQueryReturn(StrAdjTran2, 1)
 
                                     Do While Not rstAdjTran2.EOF
                                         CenterStr(0) = ""
@@ -2062,7 +2062,7 @@ Partial Public Class MixReport
                                             dayansajmt = dayansajmt + 1
                                         End If
 
-                                        CenterStr(dayansajmt) = MasterSvc.Vchtype2ShortName(rstAdjTran2.Fields("vchtype").Value)
+                                        CenterStr(dayansajmt) = MasterData.Vchtype2ShortName(rstAdjTran2.Fields("vchtype").Value)
                                         dayansajmt = dayansajmt + 1
                                         If AppGlobals.Comp_CompanyDateType = ConvertDateType Then
                                             CenterStr(dayansajmt) = ConvertDisplayDate(rstAdjTran2.Fields("dated").Value)
@@ -2088,7 +2088,7 @@ Partial Public Class MixReport
                                         If dateLessDueDayAmt - DueDayMin > 0 Then
                                             itmX.ForeColor = Color.Red
                                         End If
-                                        itmX.Tag = "tempvalue1" & ";BillReferenceDetails;" & "Y" & ";" & (MasterSvc.MasterCode2Name(rstBillsReceivableDetails.Fields("mastercode").Value) & ";") & rstBillsReceivableDetails.Fields("refno").Value & ";" & "Y" & ";"
+                                        itmX.Tag = "tempvalue1" & ";BillReferenceDetails;" & "Y" & ";" & (MasterData.MasterCode2Name(rstBillsReceivableDetails.Fields("mastercode").Value) & ";") & rstBillsReceivableDetails.Fields("refno").Value & ";" & "Y" & ";"
                                         MastList.Items.Add(itmX)
                                         rstAdjTran2.MoveNext()
                                     Loop
@@ -2220,7 +2220,7 @@ Partial Public Class MixReport
 
 
                         rstBillsReceivableDetails = New ADODB.Recordset
-                        rstBillsReceivableDetails = QueryExec.RunSqlQueryReturn(TempStr, 1)
+                        rstBillsReceivableDetails = QueryExecutor.RunSqlQueryReturn(TempStr, 1)
                         PrgressBarIntValue = 1
                         Do While Not rstBillsReceivableDetails.EOF
 
@@ -2254,7 +2254,7 @@ Partial Public Class MixReport
                                 ' Receivable rows leave the Account cell empty, so only payable
                                 ' lines show the account name.
                                 CenterStr(1) = rstBillsReceivableDetails.Fields("refno").Value
-                                CenterStr(2) = MasterSvc.Vchtype2ShortName(rstBillsReceivableDetails.Fields("vchtype").Value)
+                                CenterStr(2) = MasterData.Vchtype2ShortName(rstBillsReceivableDetails.Fields("vchtype").Value)
                                 If AppGlobals.Comp_CompanyDateType = ConvertDateType Then
                                     CenterStr(3) = ConvertDisplayDate(rstBillsReceivableDetails.Fields("dated").Value)
                                 Else
@@ -2369,7 +2369,7 @@ Partial Public Class MixReport
                         TempStr = TempStr & "  from master1 where code in (" & rstres.Fields("mastercode").Value & ")"
 
                         rstBillsReceivableDetails = New ADODB.Recordset
-                        rstBillsReceivableDetails = QueryExec.RunSqlQueryReturn(TempStr, 1)
+                        rstBillsReceivableDetails = QueryExecutor.RunSqlQueryReturn(TempStr, 1)
                         PrgressBarIntValue = 1
                         Do While Not rstBillsReceivableDetails.EOF
                             PrgressBar.Value = PrgressBarIntValue / rstBillsReceivableDetails.RecordCount * 100
@@ -2448,7 +2448,7 @@ Partial Public Class MixReport
                         ' The sum plus the opening v12 is shown only when nonzero, and the cell is
                         ' never positive.
                         rstBillsReceivableDetails = New ADODB.Recordset
-                        rstBillsReceivableDetails = QueryExec.RunSqlQueryReturn(TempStr, 1)
+                        rstBillsReceivableDetails = QueryExecutor.RunSqlQueryReturn(TempStr, 1)
                         PrgressBarIntValue = 1
                         Do While Not rstBillsReceivableDetails.EOF
                             PrgressBar.Value = PrgressBarIntValue / rstBillsReceivableDetails.RecordCount * 100
@@ -2477,8 +2477,8 @@ Partial Public Class MixReport
 
                             If Not tmpsalesman = 0 Then
                                 CenterStr(0) = ""
-                                CenterStr(1) = MasterSvc.Vchtype2ShortName(rstBillsReceivableDetails.Fields("vchtype").Value)
-                                CenterStr(2) = MasterSvc.Vchtype2ShortName(rstBillsReceivableDetails.Fields("vchtype").Value)
+                                CenterStr(1) = MasterData.Vchtype2ShortName(rstBillsReceivableDetails.Fields("vchtype").Value)
+                                CenterStr(2) = MasterData.Vchtype2ShortName(rstBillsReceivableDetails.Fields("vchtype").Value)
                                 CenterStr(3) = Format(OpeningDate(""), "dd-MM-yyyy")
                                 If tmpsalesman > 0 Then
                                     CenterStr(4) = MulCurrSymbol & " " & FormatAmt(tmpsalesman * (-1), 2)
@@ -2501,7 +2501,7 @@ Partial Public Class MixReport
                         StrAdjTran2 = StrAdjTran2 + "   and dated >= " & DateConversion(CDate(ReportFilters(7)), 0, False) & " and dated <= " & DateConversion(CDate(ReportFilters(8)), 0, False) & ""
 
                         rstAdjTran2 = New ADODB.Recordset
-                        rstAdjTran2 = QueryExec.RunSqlQueryReturn(StrAdjTran2, 1)
+                        rstAdjTran2 = QueryExecutor.RunSqlQueryReturn(StrAdjTran2, 1)
                         Do While Not rstAdjTran2.EOF
                             CenterStr(0) = ""
                             CenterStr(1) = ""
@@ -2529,7 +2529,7 @@ Partial Public Class MixReport
                             If Not tmpsalesman1 = 0 Then
                                 CenterStr(0) = ""
                                 CenterStr(1) = Trim(rstAdjTran2.Fields("vchno").Value)
-                                CenterStr(2) = MasterSvc.Vchtype2ShortName(rstAdjTran2.Fields("vchtype").Value)
+                                CenterStr(2) = MasterData.Vchtype2ShortName(rstAdjTran2.Fields("vchtype").Value)
                                 If AppGlobals.Comp_CompanyDateType = ConvertDateType Then
                                     CenterStr(3) = ConvertDisplayDate(rstAdjTran2.Fields("dated").Value)
                                 Else

@@ -45,26 +45,26 @@ Partial Public Class MixReport
             MastList.Columns.Add("Party Name", 100, HorizontalAlignment.Center)
             ' Parameter columns sit between Party Name and Clear Qty. The row builder writes cells
             ' in the same order.
-            If (CompanyConfig.udtInvParameterDet.NumberofParameter = 1) Then
-                MastList.Columns.Add(CompanyConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Center)
-            ElseIf (CompanyConfig.udtInvParameterDet.NumberofParameter = 2) Then
-                MastList.Columns.Add(CompanyConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Center)
-                MastList.Columns.Add(CompanyConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Center)
-            ElseIf (CompanyConfig.udtInvParameterDet.NumberofParameter = 3) Then
-                MastList.Columns.Add(CompanyConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Center)
-                MastList.Columns.Add(CompanyConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Center)
-                MastList.Columns.Add(CompanyConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 100, HorizontalAlignment.Center)
-            ElseIf (CompanyConfig.udtInvParameterDet.NumberofParameter = 4) Then
-                MastList.Columns.Add(CompanyConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Center)
-                MastList.Columns.Add(CompanyConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Center)
-                MastList.Columns.Add(CompanyConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 100, HorizontalAlignment.Center)
-                MastList.Columns.Add(CompanyConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption4, 100, HorizontalAlignment.Center)
-            ElseIf (CompanyConfig.udtInvParameterDet.NumberofParameter = 5) Then
-                MastList.Columns.Add(CompanyConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Center)
-                MastList.Columns.Add(CompanyConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Center)
-                MastList.Columns.Add(CompanyConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 100, HorizontalAlignment.Center)
-                MastList.Columns.Add(CompanyConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption4, 100, HorizontalAlignment.Center)
-                MastList.Columns.Add(CompanyConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption5, 100, HorizontalAlignment.Center)
+            If (InventorySettings.udtInvParameterDet.NumberofParameter = 1) Then
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Center)
+            ElseIf (InventorySettings.udtInvParameterDet.NumberofParameter = 2) Then
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Center)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Center)
+            ElseIf (InventorySettings.udtInvParameterDet.NumberofParameter = 3) Then
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Center)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Center)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 100, HorizontalAlignment.Center)
+            ElseIf (InventorySettings.udtInvParameterDet.NumberofParameter = 4) Then
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Center)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Center)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 100, HorizontalAlignment.Center)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption4, 100, HorizontalAlignment.Center)
+            ElseIf (InventorySettings.udtInvParameterDet.NumberofParameter = 5) Then
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Center)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Center)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 100, HorizontalAlignment.Center)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption4, 100, HorizontalAlignment.Center)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption5, 100, HorizontalAlignment.Center)
             End If
             MastList.Columns.Add("Clear Qty.", 100, HorizontalAlignment.Right)
             MastList.Columns.Add("Open Job Card No", 100, HorizontalAlignment.Center)
@@ -226,7 +226,7 @@ Partial Public Class MixReport
             mastItems = mastItems & " ,RefNo,Para1,Para2,Para3,Para4,Para5,Dated,T4,T5 from VchItemRef as v where method = 2 and VchType = 1300  and RecType = " & RecType & ""
             mastItems = mastItems & " and Dated >= " & GetSQLDate(ReportFilters(1), 0, False) & " and  Dated <=" & GetSQLDate(ReportFilters(2), 0, False)
             mastItems = mastItems & " order by Dated"
-            mrs = QueryRunner.RunSqlQueryReturn(mastItems, 1)
+            mrs = QueryExecutor.RunSqlQueryReturn(mastItems, 1)
             FieldCount = 0
             ' Nothing is listed unless RecordCount is positive. A recordset that reports -1 or 0
             ' adds no rows, and the bar is simply hidden at the end.
@@ -282,7 +282,7 @@ Partial Public Class MixReport
                         ' match.
                         mastItems = mastItems & "and RefCode In (select RefCode  from VchItemRef where Method=1 and VchType = " & VchType & ") and ltrim(T4) = '" & Replace(Trim(LastItmVal), "'", "''")
                         mastItems = mastItems & "' and Dated >= " & GetSQLDate(ReportFilters(1), 0, False) & " and  Dated <=" & GetSQLDate(ReportFilters(2), 0, False)
-                        mrs1 = QueryRunner.RunSqlQueryReturn(mastItems, 1)
+                        mrs1 = QueryExecutor.RunSqlQueryReturn(mastItems, 1)
                         ' RefNo, process, item and parameters are taken from the first row of each
                         ' run of repeats. Later repeats in the same run are not read.
                         If Not IsDBNull(mrs.Fields("RefNo").Value) Then
@@ -342,97 +342,97 @@ Partial Public Class MixReport
                         ' the number and order of parameter cells must equal the number of
                         ' parameter columns added. A count outside 1 to 5 adds neither columns nor
                         ' cells.
-                        If (CompanyConfig.udtInvParameterDet.NumberofParameter = 1) Then
+                        If (InventorySettings.udtInvParameterDet.NumberofParameter = 1) Then
                             If Not IsDBNull(mrs.Fields("Para1").Value) Then
-                                aryItems(FieldCount) = MasterNames.MasterParameterCode2Name(mrs.Fields("Para1").Value)
+                                aryItems(FieldCount) = MasterData.MasterParameterCode2Name(mrs.Fields("Para1").Value)
                             Else
                                 aryItems(FieldCount) = ""
                             End If
                             FieldCount = FieldCount + 1
-                        ElseIf (CompanyConfig.udtInvParameterDet.NumberofParameter = 2) Then
+                        ElseIf (InventorySettings.udtInvParameterDet.NumberofParameter = 2) Then
                             If Not IsDBNull(mrs.Fields("Para1").Value) Then
-                                aryItems(FieldCount) = MasterNames.MasterParameterCode2Name(mrs.Fields("Para1").Value)
+                                aryItems(FieldCount) = MasterData.MasterParameterCode2Name(mrs.Fields("Para1").Value)
                             Else
                                 aryItems(FieldCount) = ""
                             End If
                             FieldCount = FieldCount + 1
                             If Not IsDBNull(mrs.Fields("Para2").Value) Then
-                                aryItems(FieldCount) = MasterNames.MasterParameterCode2Name(mrs.Fields("Para2").Value)
+                                aryItems(FieldCount) = MasterData.MasterParameterCode2Name(mrs.Fields("Para2").Value)
                             Else
                                 aryItems(FieldCount) = ""
                             End If
                             FieldCount = FieldCount + 1
-                        ElseIf (CompanyConfig.udtInvParameterDet.NumberofParameter = 3) Then
+                        ElseIf (InventorySettings.udtInvParameterDet.NumberofParameter = 3) Then
                             If Not IsDBNull(mrs.Fields("Para1").Value) Then
-                                aryItems(FieldCount) = MasterNames.MasterParameterCode2Name(mrs.Fields("Para1").Value)
+                                aryItems(FieldCount) = MasterData.MasterParameterCode2Name(mrs.Fields("Para1").Value)
                             Else
                                 aryItems(FieldCount) = ""
                             End If
                             FieldCount = FieldCount + 1
                             If Not IsDBNull(mrs.Fields("Para2").Value) Then
-                                aryItems(FieldCount) = MasterNames.MasterParameterCode2Name(mrs.Fields("Para2").Value)
+                                aryItems(FieldCount) = MasterData.MasterParameterCode2Name(mrs.Fields("Para2").Value)
                             Else
                                 aryItems(FieldCount) = ""
                             End If
                             FieldCount = FieldCount + 1
                             If Not IsDBNull(mrs.Fields("Para3").Value) Then
-                                aryItems(FieldCount) = MasterNames.MasterParameterCode2Name(mrs.Fields("Para3").Value)
+                                aryItems(FieldCount) = MasterData.MasterParameterCode2Name(mrs.Fields("Para3").Value)
                             Else
                                 aryItems(FieldCount) = ""
                             End If
                             FieldCount = FieldCount + 1
-                        ElseIf (CompanyConfig.udtInvParameterDet.NumberofParameter = 4) Then
+                        ElseIf (InventorySettings.udtInvParameterDet.NumberofParameter = 4) Then
                             If Not IsDBNull(mrs.Fields("Para1").Value) Then
-                                aryItems(FieldCount) = MasterNames.MasterParameterCode2Name(mrs.Fields("Para1").Value)
+                                aryItems(FieldCount) = MasterData.MasterParameterCode2Name(mrs.Fields("Para1").Value)
                             Else
                                 aryItems(FieldCount) = ""
                             End If
                             FieldCount = FieldCount + 1
                             If Not IsDBNull(mrs.Fields("Para2").Value) Then
-                                aryItems(FieldCount) = MasterNames.MasterParameterCode2Name(mrs.Fields("Para2").Value)
+                                aryItems(FieldCount) = MasterData.MasterParameterCode2Name(mrs.Fields("Para2").Value)
                             Else
                                 aryItems(FieldCount) = ""
                             End If
                             FieldCount = FieldCount + 1
                             If Not IsDBNull(mrs.Fields("Para3").Value) Then
-                                aryItems(FieldCount) = MasterNames.MasterParameterCode2Name(mrs.Fields("Para3").Value)
+                                aryItems(FieldCount) = MasterData.MasterParameterCode2Name(mrs.Fields("Para3").Value)
                             Else
                                 aryItems(FieldCount) = ""
                             End If
                             FieldCount = FieldCount + 1
                             If Not IsDBNull(mrs.Fields("Para4").Value) Then
-                                aryItems(FieldCount) = MasterNames.MasterParameterCode2Name(mrs.Fields("Para4").Value)
+                                aryItems(FieldCount) = MasterData.MasterParameterCode2Name(mrs.Fields("Para4").Value)
                             Else
                                 aryItems(FieldCount) = ""
                             End If
                             FieldCount = FieldCount + 1
-                        ElseIf (CompanyConfig.udtInvParameterDet.NumberofParameter = 5) Then
+                        ElseIf (InventorySettings.udtInvParameterDet.NumberofParameter = 5) Then
                             If Not IsDBNull(mrs.Fields("Para1").Value) Then
-                                aryItems(FieldCount) = MasterNames.MasterParameterCode2Name(mrs.Fields("Para1").Value)
+                                aryItems(FieldCount) = MasterData.MasterParameterCode2Name(mrs.Fields("Para1").Value)
                             Else
                                 aryItems(FieldCount) = ""
                             End If
                             FieldCount = FieldCount + 1
                             If Not IsDBNull(mrs.Fields("Para2").Value) Then
-                                aryItems(FieldCount) = MasterNames.MasterParameterCode2Name(mrs.Fields("Para2").Value)
+                                aryItems(FieldCount) = MasterData.MasterParameterCode2Name(mrs.Fields("Para2").Value)
                             Else
                                 aryItems(FieldCount) = ""
                             End If
                             FieldCount = FieldCount + 1
                             If Not IsDBNull(mrs.Fields("Para3").Value) Then
-                                aryItems(FieldCount) = MasterNames.MasterParameterCode2Name(mrs.Fields("Para3").Value)
+                                aryItems(FieldCount) = MasterData.MasterParameterCode2Name(mrs.Fields("Para3").Value)
                             Else
                                 aryItems(FieldCount) = ""
                             End If
                             FieldCount = FieldCount + 1
                             If Not IsDBNull(mrs.Fields("Para4").Value) Then
-                                aryItems(FieldCount) = MasterNames.MasterParameterCode2Name(mrs.Fields("Para4").Value)
+                                aryItems(FieldCount) = MasterData.MasterParameterCode2Name(mrs.Fields("Para4").Value)
                             Else
                                 aryItems(FieldCount) = ""
                             End If
                             FieldCount = FieldCount + 1
                             If Not IsDBNull(mrs.Fields("Para5").Value) Then
-                                aryItems(FieldCount) = MasterNames.MasterParameterCode2Name(mrs.Fields("Para5").Value)
+                                aryItems(FieldCount) = MasterData.MasterParameterCode2Name(mrs.Fields("Para5").Value)
                             Else
                                 aryItems(FieldCount) = ""
                             End If

@@ -77,7 +77,7 @@ Partial Public Class MixReport
             MastList.FullRowSelect = True
 
             Lbl_Header2.Text = "HSN No. : " & ReportFilters(8)
-            Lbl_Header3.Text = "Unit : " & ReportFilters(6) & " (" & MasterServiceObj.MasterCode2Name(ReportFilters(7)) & ")"
+            Lbl_Header3.Text = "Unit : " & ReportFilters(6) & " (" & MasterData.MasterCode2Name(ReportFilters(7)) & ")"
             If ReportFilters(1) = "ALL" Then
                 Lbl_Header4.Text = "All Accounts"
             ElseIf ReportFilters(1) = "GROUP" Then
@@ -143,7 +143,7 @@ Partial Public Class MixReport
             ElseIf ReportFilters(1) = "GROUP" Then
                 qur = qur & "  and partycode in (select code from master1 where parentgrp in (" & QuotedStr(ReportFilters(2), False) & "-1))"
             ElseIf ReportFilters(1) = "ONE" Then
-                qur = qur & "  and partycode in (" & MasterServiceObj.MasterName2Code(ReportFilters(3), 2, 0) & ")"
+                qur = qur & "  and partycode in (" & MasterData.MasterName2Code(ReportFilters(3), 2, 0) & ")"
             ElseIf ReportFilters(1) = "SELECTED" Then
                 qur = qur & " and partycode in (" & AppGlobals.TempSelectedAccount & ")"
             End If

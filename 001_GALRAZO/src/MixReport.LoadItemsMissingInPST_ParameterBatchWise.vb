@@ -139,7 +139,7 @@ Partial Public Class MixReport
         ' grpcode exists only as a column of derived table v, which is why the group filter sits
         ' outside it.
         tmpQRY = tmpQRY & " where grpcode in (select code from master1 where b7<>0 and V21=1 and mastertype=5) order by Iname"
-        MRS1 = cmd.RunSqlQueryReturn(tmpQRY, 1)
+        MRS1 = QueryExecutor.RunSqlQueryReturn(tmpQRY, 1)
         Do While Not MRS1.EOF
             If AppGlobals.reportAbort = True Then Exit Do
             PrgressBar.Value = (prgcnt / MRS1.RecordCount) * 100 : prgcnt = prgcnt + 1

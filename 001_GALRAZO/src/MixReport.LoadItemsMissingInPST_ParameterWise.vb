@@ -31,8 +31,8 @@ Partial Public Class MixReport
             ' Any value of ReportFilters(7) other than the four listed leaves only the main stock
             ' column. "All" adds alt and sub only when InvSettings enables those units.
             If ReportFilters(7) = "All" Then
-                If InvSettings.AltUnit = True Then tmpaltcol = True
-                If InvSettings.SubUnit = True Then tmpsubcol = True
+                If InventorySettings.AltUnit = True Then tmpaltcol = True
+                If InventorySettings.SubUnit = True Then tmpsubcol = True
             ElseIf ReportFilters(7) = "Main" Then
                 tmpmaincol = True
             ElseIf ReportFilters(7) = "Alternate" Then
@@ -52,26 +52,26 @@ Partial Public Class MixReport
             If ReportFilters(5) = "Y" Then MastList.Columns.Add("Location", 150, HorizontalAlignment.Left)
             ' A NumberofParameter outside 1 to 5 adds no parameter columns. The fill block at the
             ' matching place skips them in the same way.
-            If InvSettings.udtInvParameterDet.NumberofParameter = 1 Then
-                MastList.Columns.Add(InvSettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
-            ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 2 Then
-                MastList.Columns.Add(InvSettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
-                MastList.Columns.Add(InvSettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
-            ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 3 Then
-                MastList.Columns.Add(InvSettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
-                MastList.Columns.Add(InvSettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
-                MastList.Columns.Add(InvSettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 100, HorizontalAlignment.Left)
-            ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 4 Then
-                MastList.Columns.Add(InvSettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
-                MastList.Columns.Add(InvSettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
-                MastList.Columns.Add(InvSettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 100, HorizontalAlignment.Left)
-                MastList.Columns.Add(InvSettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption4, 100, HorizontalAlignment.Left)
-            ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 5 Then
-                MastList.Columns.Add(InvSettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
-                MastList.Columns.Add(InvSettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
-                MastList.Columns.Add(InvSettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 100, HorizontalAlignment.Left)
-                MastList.Columns.Add(InvSettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption4, 100, HorizontalAlignment.Left)
-                MastList.Columns.Add(InvSettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption5, 100, HorizontalAlignment.Left)
+            If InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
+            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
+            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 100, HorizontalAlignment.Left)
+            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 100, HorizontalAlignment.Left)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption4, 100, HorizontalAlignment.Left)
+            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 100, HorizontalAlignment.Left)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption4, 100, HorizontalAlignment.Left)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption5, 100, HorizontalAlignment.Left)
             End If
             If tmpmaincol Then MastList.Columns.Add("Book Stock (Main)", 100, HorizontalAlignment.Right)
             If tmpaltcol Then MastList.Columns.Add("Book Stock (Alt)", 100, HorizontalAlignment.Right)
@@ -245,7 +245,7 @@ Partial Public Class MixReport
                     ' from MasterParameterCode2Name. A NULL parameter leaves both the name and the
                     ' code empty.
                     Dim tmppara1 As String = "", tmppara2 As String = "", tmppara3 As String = "", tmppara4 As String = "", tmppara5 As String = ""
-                    If InvSettings.udtInvParameterDet.NumberofParameter = 1 Then
+                    If InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
                         If IsDBNull(tmprscnt.Fields("para1").Value) = False Then
                             tmpFill(Ind) = ParameterMaster.MasterParameterCode2Name(tmprscnt.Fields("para1").Value)
                         End If
@@ -253,7 +253,7 @@ Partial Public Class MixReport
                             tmppara1 = tmprscnt.Fields("para1").Value
                         End If
                         Ind += 1
-                    ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 2 Then
+                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
                         If IsDBNull(tmprscnt.Fields("para1").Value) = False Then
                             tmpFill(Ind) = ParameterMaster.MasterParameterCode2Name(tmprscnt.Fields("para1").Value)
                         End If
@@ -268,7 +268,7 @@ Partial Public Class MixReport
                             tmppara2 = tmprscnt.Fields("para2").Value
                         End If
                         Ind += 1
-                    ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 3 Then
+                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
                         If IsDBNull(tmprscnt.Fields("para1").Value) = False Then
                             tmpFill(Ind) = ParameterMaster.MasterParameterCode2Name(tmprscnt.Fields("para1").Value)
                         End If
@@ -290,7 +290,7 @@ Partial Public Class MixReport
                             tmppara3 = tmprscnt.Fields("para3").Value
                         End If
                         Ind += 1
-                    ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 4 Then
+                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
                         If IsDBNull(tmprscnt.Fields("para1").Value) = False Then
                             tmpFill(Ind) = ParameterMaster.MasterParameterCode2Name(tmprscnt.Fields("para1").Value)
                         End If
@@ -319,7 +319,7 @@ Partial Public Class MixReport
                             tmppara4 = tmprscnt.Fields("para4").Value
                         End If
                         Ind += 1
-                    ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 5 Then
+                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
                         If IsDBNull(tmprscnt.Fields("para1").Value) = False Then
                             tmpFill(Ind) = ParameterMaster.MasterParameterCode2Name(tmprscnt.Fields("para1").Value)
                         End If

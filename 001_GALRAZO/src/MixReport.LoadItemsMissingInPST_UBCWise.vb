@@ -196,7 +196,7 @@ Partial Public Class MixReport
             ' computed column of v. The item filter is applied inside, on tb2.itemcode.
             Rptstr = Rptstr & " where grpcode in (select code from master1 where b7<>0 and V21=0 and mastertype=5) order by Iname"
 
-            Rsrep = DbQuery.RunSqlQueryReturn(Rptstr, 1)
+            Rsrep = QueryExecutor.RunSqlQueryReturn(Rptstr, 1)
             While Not Rsrep.EOF
                 ' Abort is checked before each record. Rows already added stay in the list.
                 If Company.reportAbort = True Then Exit While

@@ -85,7 +85,7 @@ Partial Public Class MixReport
         S = S & " order by dated  "
         '###################################
         Dim Rs2 As New ADODB.Recordset
-        Rs2 = Query.RunSqlQueryReturn(S, 1)
+        Rs2 = QueryExecutor.RunSqlQueryReturn(S, 1)
         TmpI = 1
         Do While Not Rs2.EOF
             If reportAbort = True Then Exit Do
@@ -148,7 +148,7 @@ Partial Public Class MixReport
                 Dim S7 As String = "Select" : S7 = S7 + " (select name from master1 as m where m.code=OpenJobCardOpn.mastercode1) as Party_name"
                 S7 = S7 & " from OpenJobCardOpn where vchcode=" & Rs2.Fields("vchcode").Value & " and trantype=2 order by srno"
                 Dim RsPartyName As New ADODB.Recordset
-                RsPartyName = Query.RunSqlQueryReturn(S7, 1)
+                RsPartyName = QueryExecutor.RunSqlQueryReturn(S7, 1)
                 Do While Not RsPartyName.EOF
 
                     ' GoTo leaves both the detail loop and the outer loop in one step, which Exit
@@ -171,7 +171,7 @@ Partial Public Class MixReport
                 S7 = S7 & " from OpenJobCardOpnParam where vchcode=" & Rs2.Fields("vchcode").Value & " order by srno"
 
                 Dim RsPara As New ADODB.Recordset
-                RsPara = Query.RunSqlQueryReturn(S7, 1)
+                RsPara = QueryExecutor.RunSqlQueryReturn(S7, 1)
                 Do While Not RsPara.EOF
                     If reportAbort = True Then RsPara.Close() : GoTo EndReport
                     F(0) = "" : F(1) = "" : F(2) = ""

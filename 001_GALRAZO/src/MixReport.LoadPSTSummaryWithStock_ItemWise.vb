@@ -145,7 +145,7 @@ Partial Public Class MixReport
         If ReportFilters.Item(8) = "ONE" Then
             ' The location filter is applied only here; the book-stock subqueries follow it
             ' through the join on mastercode2.
-            strSql += " and mastercode2=" & MasterSvc.MasterName2Code(ReportFilters.Item(10), 11, 0) & " "
+            strSql += " and mastercode2=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11, 0) & " "
         ElseIf ReportFilters.Item(8) = "ALL" Then
             strSql += ""
         ElseIf ReportFilters.Item(8) = "GROUP" Then
@@ -217,7 +217,7 @@ Partial Public Class MixReport
         strSql += " ) AS op"
         strSql += " ON op.mastercode1 = s.mastercode1 "
         strSql += " AND op.mastercode2 = s.mastercode2;"
-        rsList1 = cn.RunSqlQueryReturn(strSql, 1)
+        rsList1 = QueryExecutor.RunSqlQueryReturn(strSql, 1)
         Do While rsList1.EOF = False
             If AppGlobals.reportAbort = True Then GoTo statusChk
             ' Percentage of rows read, e.g. row 5 of 20 gives 25.
@@ -265,38 +265,38 @@ Partial Public Class MixReport
                 ' Each addition is rounded to the currency decimal places, e.g. with 2 places
                 ' 0.004 + 0.004 stays 0.00.
                 If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                Throw_Total_Footer(i) = FormatDecimal(CDbl(Throw_Total_Footer(i)) + MStk, CurrencySetting.CurrencyDecimalPlace)
+                Throw_Total_Footer(i) = FormatDecimal(CDbl(Throw_Total_Footer(i)) + MStk, DefaultInfoSettings.CurrencyDecimalPlace)
                 i = i + 1
                 If Not IsDBNull(rsList1.Fields("MUnit").Value) Then TmpStr(i) = rsList1.Fields("MUnit").Value
                 i = i + 1
                 If blnMainUnit = True Then
                     TmpStr(i) = FormatDecimal(MBStk, 2)
                     If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                    Throw_Total_Footer(i) = FormatDecimal(CDbl(Throw_Total_Footer(i)) + MBStk, CurrencySetting.CurrencyDecimalPlace)
+                    Throw_Total_Footer(i) = FormatDecimal(CDbl(Throw_Total_Footer(i)) + MBStk, DefaultInfoSettings.CurrencyDecimalPlace)
                     i = i + 1
                     TmpStr(i) = FormatDecimal(MDiff, 2)
                     If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                    Throw_Total_Footer(i) = FormatDecimal(CDbl(Throw_Total_Footer(i)) + MDiff, CurrencySetting.CurrencyDecimalPlace)
+                    Throw_Total_Footer(i) = FormatDecimal(CDbl(Throw_Total_Footer(i)) + MDiff, DefaultInfoSettings.CurrencyDecimalPlace)
                     i = i + 1
                 End If
                 If blnAltUnit = True Then
                     TmpStr(i) = FormatDecimal(ABStk, 2)
                     If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                    Throw_Total_Footer(i) = FormatDecimal(CDbl(Throw_Total_Footer(i)) + ABStk, CurrencySetting.CurrencyDecimalPlace)
+                    Throw_Total_Footer(i) = FormatDecimal(CDbl(Throw_Total_Footer(i)) + ABStk, DefaultInfoSettings.CurrencyDecimalPlace)
                     i = i + 1
                     TmpStr(i) = FormatDecimal(ADiff, 2)
                     If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                    Throw_Total_Footer(i) = FormatDecimal(CDbl(Throw_Total_Footer(i)) + ADiff, CurrencySetting.CurrencyDecimalPlace)
+                    Throw_Total_Footer(i) = FormatDecimal(CDbl(Throw_Total_Footer(i)) + ADiff, DefaultInfoSettings.CurrencyDecimalPlace)
                     i = i + 1
                 End If
                 If blnSubUnit = True Then
                     TmpStr(i) = FormatDecimal(SBStk, 2)
                     If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                    Throw_Total_Footer(i) = FormatDecimal(CDbl(Throw_Total_Footer(i)) + SBStk, CurrencySetting.CurrencyDecimalPlace)
+                    Throw_Total_Footer(i) = FormatDecimal(CDbl(Throw_Total_Footer(i)) + SBStk, DefaultInfoSettings.CurrencyDecimalPlace)
                     i = i + 1
                     TmpStr(i) = FormatDecimal(SDiff, 2)
                     If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                    Throw_Total_Footer(i) = FormatDecimal(CDbl(Throw_Total_Footer(i)) + SDiff, CurrencySetting.CurrencyDecimalPlace)
+                    Throw_Total_Footer(i) = FormatDecimal(CDbl(Throw_Total_Footer(i)) + SDiff, DefaultInfoSettings.CurrencyDecimalPlace)
                     i = i + 1
                 End If
                 ' All 16 TmpStr entries become subitems; those past the defined columns stay

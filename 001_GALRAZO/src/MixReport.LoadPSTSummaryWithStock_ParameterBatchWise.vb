@@ -30,8 +30,8 @@ Partial Public Class MixReport
         ' False, so only PST Stock and Unit follow the descriptive columns.
         If ReportFilters.Item(11) = "All" Then
             tMainStock = True
-            If CompConfig.AltUnit = True Then tAltStock = True
-            If CompConfig.SubUnit = True Then tSubstock = True
+            If InventorySettings.AltUnit = True Then tAltStock = True
+            If InventorySettings.SubUnit = True Then tSubstock = True
         ElseIf ReportFilters.Item(11) = "Main" Then
             tMainStock = True
         ElseIf ReportFilters.Item(11) = "Alternate" Then
@@ -58,26 +58,26 @@ Partial Public Class MixReport
         MastList.Columns.Add("Batch No", 100, HorizontalAlignment.Left)
         ' A NumberofParameter outside 1 to 5 adds no parameter columns. The loop follows the same
         ' rule, so columns stay aligned.
-        If CompConfig.udtInvParameterDet.NumberofParameter = 1 Then
-            MastList.Columns.Add(CompConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
-        ElseIf CompConfig.udtInvParameterDet.NumberofParameter = 2 Then
-            MastList.Columns.Add(CompConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
-            MastList.Columns.Add(CompConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
-        ElseIf CompConfig.udtInvParameterDet.NumberofParameter = 3 Then
-            MastList.Columns.Add(CompConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
-            MastList.Columns.Add(CompConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
-            MastList.Columns.Add(CompConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 100, HorizontalAlignment.Left)
-        ElseIf CompConfig.udtInvParameterDet.NumberofParameter = 4 Then
-            MastList.Columns.Add(CompConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
-            MastList.Columns.Add(CompConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
-            MastList.Columns.Add(CompConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 100, HorizontalAlignment.Left)
-            MastList.Columns.Add(CompConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption4, 100, HorizontalAlignment.Left)
-        ElseIf CompConfig.udtInvParameterDet.NumberofParameter = 5 Then
-            MastList.Columns.Add(CompConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
-            MastList.Columns.Add(CompConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
-            MastList.Columns.Add(CompConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 100, HorizontalAlignment.Left)
-            MastList.Columns.Add(CompConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption4, 100, HorizontalAlignment.Left)
-            MastList.Columns.Add(CompConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption5, 100, HorizontalAlignment.Left)
+        If InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
+            MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
+        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
+            MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
+            MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
+        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
+            MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
+            MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
+            MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 100, HorizontalAlignment.Left)
+        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
+            MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
+            MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
+            MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 100, HorizontalAlignment.Left)
+            MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption4, 100, HorizontalAlignment.Left)
+        ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
+            MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
+            MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
+            MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 100, HorizontalAlignment.Left)
+            MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption4, 100, HorizontalAlignment.Left)
+            MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption5, 100, HorizontalAlignment.Left)
         End If
         MastList.Columns.Add("PST Stock", 100, HorizontalAlignment.Right)
         MastList.Columns.Add("Unit", 70, HorizontalAlignment.Left)
@@ -215,7 +215,7 @@ Partial Public Class MixReport
         ' These branches match the ones that set Lbl_Header5. ONE uses the location name in
         ' ReportFilters(10), GROUP the category in ReportFilters(9).
         If ReportFilters.Item(8) = "ONE" Then
-            Strsql = Strsql & " and mastercode1=" & MasterSvc.MasterName2Code(ReportFilters.Item(10), 11, 0) & " "
+            Strsql = Strsql & " and mastercode1=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11, 0) & " "
         ElseIf ReportFilters.Item(8) = "ALL" Then
             Strsql = Strsql
         ElseIf ReportFilters.Item(8) = "GROUP" Then
@@ -229,7 +229,7 @@ Partial Public Class MixReport
         End If
 
         Strsql = Strsql & " group by itemcode,mastercode1,para1,para2,para3,para4,para5,batchno ) as v where   grpcode in (select code from master1 where b7<>0 and V21=1 and mastertype=5)"
-        RecItem = QueryRunner.RunSqlQueryReturn(Strsql, 1)
+        RecItem = QueryExecutor.RunSqlQueryReturn(Strsql, 1)
 
         Do While RecItem.EOF = False
             ' Stops at the next row once reportAbort is set. Rows already added stay in the list.
@@ -352,9 +352,9 @@ Partial Public Class MixReport
 
                 End If
                 Throw_NoofColumns = Throw_NoofColumns + 1
-                If CompConfig.udtInvParameterDet.NumberofParameter = 1 Then
+                If InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
                     If IsDBNull(RecItem.Fields("para1").Value) = False Then
-                        Throw_Header_Tot(Throw_NoofColumns) = MasterSvc.MasterParameterCode2Name(RecItem.Fields("para1").Value)
+                        Throw_Header_Tot(Throw_NoofColumns) = MasterData.MasterParameterCode2Name(RecItem.Fields("para1").Value)
                     End If
                     If IsDBNull(RecItem.Fields("para1").Value) = False Then
                         tPara1 = RecItem.Fields("para1").Value
@@ -362,10 +362,10 @@ Partial Public Class MixReport
                     End If
                     Throw_NoofColumns = Throw_NoofColumns + 1
 
-                ElseIf CompConfig.udtInvParameterDet.NumberofParameter = 2 Then
+                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
 
                     If IsDBNull(RecItem.Fields("para1").Value) = False Then
-                        Throw_Header_Tot(Throw_NoofColumns) = MasterSvc.MasterParameterCode2Name(RecItem.Fields("para1").Value)
+                        Throw_Header_Tot(Throw_NoofColumns) = MasterData.MasterParameterCode2Name(RecItem.Fields("para1").Value)
                     End If
                     If IsDBNull(RecItem.Fields("para1").Value) = False Then
                         tPara1 = RecItem.Fields("para1").Value
@@ -374,7 +374,7 @@ Partial Public Class MixReport
                     Throw_NoofColumns = Throw_NoofColumns + 1
 
                     If IsDBNull(RecItem.Fields("para2").Value) = False Then
-                        Throw_Header_Tot(Throw_NoofColumns) = MasterSvc.MasterParameterCode2Name(RecItem.Fields("para2").Value)
+                        Throw_Header_Tot(Throw_NoofColumns) = MasterData.MasterParameterCode2Name(RecItem.Fields("para2").Value)
                     End If
                     If IsDBNull(RecItem.Fields("para2").Value) = False Then
                         tPara2 = RecItem.Fields("para2").Value
@@ -382,10 +382,10 @@ Partial Public Class MixReport
                     End If
                     Throw_NoofColumns = Throw_NoofColumns + 1
 
-                ElseIf CompConfig.udtInvParameterDet.NumberofParameter = 3 Then
+                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
 
                     If IsDBNull(RecItem.Fields("para1").Value) = False Then
-                        Throw_Header_Tot(Throw_NoofColumns) = MasterSvc.MasterParameterCode2Name(RecItem.Fields("para1").Value)
+                        Throw_Header_Tot(Throw_NoofColumns) = MasterData.MasterParameterCode2Name(RecItem.Fields("para1").Value)
                     End If
                     If IsDBNull(RecItem.Fields("para1").Value) = False Then
                         tPara1 = RecItem.Fields("para1").Value
@@ -394,7 +394,7 @@ Partial Public Class MixReport
                     Throw_NoofColumns = Throw_NoofColumns + 1
 
                     If IsDBNull(RecItem.Fields("para2").Value) = False Then
-                        Throw_Header_Tot(Throw_NoofColumns) = MasterSvc.MasterParameterCode2Name(RecItem.Fields("para2").Value)
+                        Throw_Header_Tot(Throw_NoofColumns) = MasterData.MasterParameterCode2Name(RecItem.Fields("para2").Value)
                     End If
                     If IsDBNull(RecItem.Fields("para2").Value) = False Then
                         tPara2 = RecItem.Fields("para2").Value
@@ -403,7 +403,7 @@ Partial Public Class MixReport
                     Throw_NoofColumns = Throw_NoofColumns + 1
 
                     If IsDBNull(RecItem.Fields("para3").Value) = False Then
-                        Throw_Header_Tot(Throw_NoofColumns) = MasterSvc.MasterParameterCode2Name(RecItem.Fields("para3").Value)
+                        Throw_Header_Tot(Throw_NoofColumns) = MasterData.MasterParameterCode2Name(RecItem.Fields("para3").Value)
                     End If
                     If IsDBNull(RecItem.Fields("para3").Value) = False Then
                         tPara3 = RecItem.Fields("para3").Value
@@ -411,10 +411,10 @@ Partial Public Class MixReport
                     End If
                     Throw_NoofColumns = Throw_NoofColumns + 1
 
-                ElseIf CompConfig.udtInvParameterDet.NumberofParameter = 4 Then
+                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
 
                     If IsDBNull(RecItem.Fields("para1").Value) = False Then
-                        Throw_Header_Tot(Throw_NoofColumns) = MasterSvc.MasterParameterCode2Name(RecItem.Fields("para1").Value)
+                        Throw_Header_Tot(Throw_NoofColumns) = MasterData.MasterParameterCode2Name(RecItem.Fields("para1").Value)
                     End If
                     If IsDBNull(RecItem.Fields("para1").Value) = False Then
                         tPara1 = RecItem.Fields("para1").Value
@@ -423,7 +423,7 @@ Partial Public Class MixReport
                     Throw_NoofColumns = Throw_NoofColumns + 1
 
                     If IsDBNull(RecItem.Fields("para2").Value) = False Then
-                        Throw_Header_Tot(Throw_NoofColumns) = MasterSvc.MasterParameterCode2Name(RecItem.Fields("para2").Value)
+                        Throw_Header_Tot(Throw_NoofColumns) = MasterData.MasterParameterCode2Name(RecItem.Fields("para2").Value)
                     End If
                     If IsDBNull(RecItem.Fields("para2").Value) = False Then
                         tPara2 = RecItem.Fields("para2").Value
@@ -432,7 +432,7 @@ Partial Public Class MixReport
                     Throw_NoofColumns = Throw_NoofColumns + 1
 
                     If IsDBNull(RecItem.Fields("para3").Value) = False Then
-                        Throw_Header_Tot(Throw_NoofColumns) = MasterSvc.MasterParameterCode2Name(RecItem.Fields("para3").Value)
+                        Throw_Header_Tot(Throw_NoofColumns) = MasterData.MasterParameterCode2Name(RecItem.Fields("para3").Value)
                     End If
                     If IsDBNull(RecItem.Fields("para3").Value) = False Then
                         tPara3 = RecItem.Fields("para3").Value
@@ -441,7 +441,7 @@ Partial Public Class MixReport
                     Throw_NoofColumns = Throw_NoofColumns + 1
 
                     If IsDBNull(RecItem.Fields("para4").Value) = False Then
-                        Throw_Header_Tot(Throw_NoofColumns) = MasterSvc.MasterParameterCode2Name(RecItem.Fields("para4").Value)
+                        Throw_Header_Tot(Throw_NoofColumns) = MasterData.MasterParameterCode2Name(RecItem.Fields("para4").Value)
                     End If
                     If IsDBNull(RecItem.Fields("para4").Value) = False Then
                         tPara4 = RecItem.Fields("para4").Value
@@ -449,10 +449,10 @@ Partial Public Class MixReport
                     End If
                     Throw_NoofColumns = Throw_NoofColumns + 1
 
-                ElseIf CompConfig.udtInvParameterDet.NumberofParameter = 5 Then
+                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
 
                     If IsDBNull(RecItem.Fields("para1").Value) = False Then
-                        Throw_Header_Tot(Throw_NoofColumns) = MasterSvc.MasterParameterCode2Name(RecItem.Fields("para1").Value)
+                        Throw_Header_Tot(Throw_NoofColumns) = MasterData.MasterParameterCode2Name(RecItem.Fields("para1").Value)
                     End If
                     If IsDBNull(RecItem.Fields("para1").Value) = False Then
                         tPara1 = RecItem.Fields("para1").Value
@@ -461,7 +461,7 @@ Partial Public Class MixReport
                     Throw_NoofColumns = Throw_NoofColumns + 1
 
                     If IsDBNull(RecItem.Fields("para2").Value) = False Then
-                        Throw_Header_Tot(Throw_NoofColumns) = MasterSvc.MasterParameterCode2Name(RecItem.Fields("para2").Value)
+                        Throw_Header_Tot(Throw_NoofColumns) = MasterData.MasterParameterCode2Name(RecItem.Fields("para2").Value)
                     End If
                     If IsDBNull(RecItem.Fields("para2").Value) = False Then
                         tPara2 = RecItem.Fields("para2").Value
@@ -470,7 +470,7 @@ Partial Public Class MixReport
                     Throw_NoofColumns = Throw_NoofColumns + 1
 
                     If IsDBNull(RecItem.Fields("para3").Value) = False Then
-                        Throw_Header_Tot(Throw_NoofColumns) = MasterSvc.MasterParameterCode2Name(RecItem.Fields("para3").Value)
+                        Throw_Header_Tot(Throw_NoofColumns) = MasterData.MasterParameterCode2Name(RecItem.Fields("para3").Value)
                     End If
                     If IsDBNull(RecItem.Fields("para3").Value) = False Then
                         tPara3 = RecItem.Fields("para3").Value
@@ -479,7 +479,7 @@ Partial Public Class MixReport
                     Throw_NoofColumns = Throw_NoofColumns + 1
 
                     If IsDBNull(RecItem.Fields("para4").Value) = False Then
-                        Throw_Header_Tot(Throw_NoofColumns) = MasterSvc.MasterParameterCode2Name(RecItem.Fields("para4").Value)
+                        Throw_Header_Tot(Throw_NoofColumns) = MasterData.MasterParameterCode2Name(RecItem.Fields("para4").Value)
                     End If
                     If IsDBNull(RecItem.Fields("para4").Value) = False Then
                         tPara4 = RecItem.Fields("para4").Value
@@ -488,7 +488,7 @@ Partial Public Class MixReport
                     Throw_NoofColumns = Throw_NoofColumns + 1
 
                     If IsDBNull(RecItem.Fields("para5").Value) = False Then
-                        Throw_Header_Tot(Throw_NoofColumns) = MasterSvc.MasterParameterCode2Name(RecItem.Fields("para5").Value)
+                        Throw_Header_Tot(Throw_NoofColumns) = MasterData.MasterParameterCode2Name(RecItem.Fields("para5").Value)
                     End If
                     If IsDBNull(RecItem.Fields("para5").Value) = False Then
                         tPara5 = RecItem.Fields("para5").Value
@@ -507,7 +507,7 @@ Partial Public Class MixReport
                 If Len(Trim(Throw_Total_Footer(Throw_NoofColumns))) = 0 Then
                     Throw_Total_Footer(Throw_NoofColumns) = 0
                 End If
-                Throw_Total_Footer(Throw_NoofColumns) = roundamt(CDbl(Throw_Total_Footer(Throw_NoofColumns)) + MainStk, CurrencyConfig.CurrencyDecimalPlace)
+                Throw_Total_Footer(Throw_NoofColumns) = roundamt(CDbl(Throw_Total_Footer(Throw_NoofColumns)) + MainStk, DefaultInfoSettings.CurrencyDecimalPlace)
                 Throw_NoofColumns = Throw_NoofColumns + 1
                 If IsDBNull(RecItem.Fields("MUnit").Value) = False Then
                     Throw_Header_Tot(Throw_NoofColumns) = RecItem.Fields("MUnit").Value
@@ -521,14 +521,14 @@ Partial Public Class MixReport
                     If Len(Trim(Throw_Total_Footer(Throw_NoofColumns))) = 0 Then
                         Throw_Total_Footer(Throw_NoofColumns) = 0
                     End If
-                    Throw_Total_Footer(Throw_NoofColumns) = roundamt(CDbl(Throw_Total_Footer(Throw_NoofColumns)) + mMStk, CurrencyConfig.CurrencyDecimalPlace)
+                    Throw_Total_Footer(Throw_NoofColumns) = roundamt(CDbl(Throw_Total_Footer(Throw_NoofColumns)) + mMStk, DefaultInfoSettings.CurrencyDecimalPlace)
                     Throw_NoofColumns = Throw_NoofColumns + 1
 
                     Throw_Header_Tot(Throw_NoofColumns) = roundamt(tNoOfMainDif, 2)
                     If Len(Trim(Throw_Total_Footer(Throw_NoofColumns))) = 0 Then
                         Throw_Total_Footer(Throw_NoofColumns) = 0
                     End If
-                    Throw_Total_Footer(Throw_NoofColumns) = roundamt(CDbl(Throw_Total_Footer(Throw_NoofColumns)) + tNoOfMainDif, CurrencyConfig.CurrencyDecimalPlace)
+                    Throw_Total_Footer(Throw_NoofColumns) = roundamt(CDbl(Throw_Total_Footer(Throw_NoofColumns)) + tNoOfMainDif, DefaultInfoSettings.CurrencyDecimalPlace)
                     Throw_NoofColumns = Throw_NoofColumns + 1
 
                 End If
@@ -538,14 +538,14 @@ Partial Public Class MixReport
                     If Len(Trim(Throw_Total_Footer(Throw_NoofColumns))) = 0 Then
                         Throw_Total_Footer(Throw_NoofColumns) = 0
                     End If
-                    Throw_Total_Footer(Throw_NoofColumns) = roundamt(CDbl(Throw_Total_Footer(Throw_NoofColumns)) + mAStk, CurrencyConfig.CurrencyDecimalPlace)
+                    Throw_Total_Footer(Throw_NoofColumns) = roundamt(CDbl(Throw_Total_Footer(Throw_NoofColumns)) + mAStk, DefaultInfoSettings.CurrencyDecimalPlace)
                     Throw_NoofColumns = Throw_NoofColumns + 1
 
                     Throw_Header_Tot(Throw_NoofColumns) = roundamt(tNoOfAltDif, 2)
                     If Len(Trim(Throw_Total_Footer(Throw_NoofColumns))) = 0 Then
                         Throw_Total_Footer(Throw_NoofColumns) = 0
                     End If
-                    Throw_Total_Footer(Throw_NoofColumns) = roundamt(CDbl(Throw_Total_Footer(Throw_NoofColumns)) + tNoOfAltDif, CurrencyConfig.CurrencyDecimalPlace)
+                    Throw_Total_Footer(Throw_NoofColumns) = roundamt(CDbl(Throw_Total_Footer(Throw_NoofColumns)) + tNoOfAltDif, DefaultInfoSettings.CurrencyDecimalPlace)
                     Throw_NoofColumns = Throw_NoofColumns + 1
                 End If
 
@@ -554,13 +554,13 @@ Partial Public Class MixReport
                     If Len(Trim(Throw_Total_Footer(Throw_NoofColumns))) = 0 Then
                         Throw_Total_Footer(Throw_NoofColumns) = 0
                     End If
-                    Throw_Total_Footer(Throw_NoofColumns) = roundamt(CDbl(Throw_Total_Footer(Throw_NoofColumns)) + mSStk, CurrencyConfig.CurrencyDecimalPlace)
+                    Throw_Total_Footer(Throw_NoofColumns) = roundamt(CDbl(Throw_Total_Footer(Throw_NoofColumns)) + mSStk, DefaultInfoSettings.CurrencyDecimalPlace)
                     Throw_NoofColumns = Throw_NoofColumns + 1
                     Throw_Header_Tot(Throw_NoofColumns) = roundamt(tNoOfSubDif, 2)
                     If Len(Trim(Throw_Total_Footer(Throw_NoofColumns))) = 0 Then
                         Throw_Total_Footer(Throw_NoofColumns) = 0
                     End If
-                    Throw_Total_Footer(Throw_NoofColumns) = roundamt(CDbl(Throw_Total_Footer(Throw_NoofColumns)) + tNoOfSubDif, CurrencyConfig.CurrencyDecimalPlace)
+                    Throw_Total_Footer(Throw_NoofColumns) = roundamt(CDbl(Throw_Total_Footer(Throw_NoofColumns)) + tNoOfSubDif, DefaultInfoSettings.CurrencyDecimalPlace)
                     Throw_NoofColumns = Throw_NoofColumns + 1
                 End If
 

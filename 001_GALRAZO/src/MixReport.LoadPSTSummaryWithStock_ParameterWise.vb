@@ -65,10 +65,10 @@ Partial Public Class MixReport
             ' all.
             If ReportFilters(11) = "All" Then
                 BStock = True
-                If InvConfig.AltUnit = True Then
+                If InventorySettings.AltUnit = True Then
                     AStock = True
                 End If
-                If InvConfig.SubUnit = True Then
+                If InventorySettings.SubUnit = True Then
                     SStock = True
                 End If
             ElseIf ReportFilters(11) = "Main" Then
@@ -89,26 +89,26 @@ Partial Public Class MixReport
             End If
             ' One caption column per configured parameter. A count outside 1 to 5 adds none, which
             ' matches the row filling below.
-            If InvConfig.udtInvParameterDet.NumberofParameter = 1 Then
-                MastList.Columns.Add(InvConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
-            ElseIf InvConfig.udtInvParameterDet.NumberofParameter = 2 Then
-                MastList.Columns.Add(InvConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
-                MastList.Columns.Add(InvConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
-            ElseIf InvConfig.udtInvParameterDet.NumberofParameter = 3 Then
-                MastList.Columns.Add(InvConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
-                MastList.Columns.Add(InvConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
-                MastList.Columns.Add(InvConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 100, HorizontalAlignment.Left)
-            ElseIf InvConfig.udtInvParameterDet.NumberofParameter = 4 Then
-                MastList.Columns.Add(InvConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
-                MastList.Columns.Add(InvConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
-                MastList.Columns.Add(InvConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 100, HorizontalAlignment.Left)
-                MastList.Columns.Add(InvConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption4, 100, HorizontalAlignment.Left)
-            ElseIf InvConfig.udtInvParameterDet.NumberofParameter = 5 Then
-                MastList.Columns.Add(InvConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
-                MastList.Columns.Add(InvConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
-                MastList.Columns.Add(InvConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 100, HorizontalAlignment.Left)
-                MastList.Columns.Add(InvConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption4, 100, HorizontalAlignment.Left)
-                MastList.Columns.Add(InvConfig.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption5, 100, HorizontalAlignment.Left)
+            If InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
+            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
+            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 100, HorizontalAlignment.Left)
+            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 100, HorizontalAlignment.Left)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption4, 100, HorizontalAlignment.Left)
+            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 100, HorizontalAlignment.Left)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption4, 100, HorizontalAlignment.Left)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption5, 100, HorizontalAlignment.Left)
             End If
 
             MastList.Columns.Add("PST Stock", 100, HorizontalAlignment.Right)
@@ -208,7 +208,7 @@ Partial Public Class MixReport
             ' Only items with mastertype 6 and b5 = 0, b6 non-zero, b7 = 0, b8 = 0 are counted.
             sqlstring = sqlstring + " and itemcode in (select code from master1 where b5=0 and b6<>0 and b7=0 and b8=0 and mastertype=6)"
             If ReportFilters(8) = "ONE" Then
-                sqlstring = sqlstring + " and mastercode1=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " "
+                sqlstring = sqlstring + " and mastercode1=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " "
             ElseIf ReportFilters(8) = "ALL" Then
                 sqlstring = sqlstring + ""
             ElseIf ReportFilters(8) = "GROUP" Then
@@ -222,7 +222,7 @@ Partial Public Class MixReport
             ' This also drops rows whose grpcode is NULL.
             sqlstring = sqlstring + " group by itemcode,mastercode1,para1,para2,para3,para4,para5 ) as v where   grpcode in (select code from master1 where (b7<>0 and V21=2) and mastertype=5)"
 
-            rsSale = QueryExec.RunSqlQueryReturn(sqlstring, 1)
+            rsSale = QueryExecutor.RunSqlQueryReturn(sqlstring, 1)
             While rsSale.EOF = False
                 ' This method never clears reportAbort and sets it to True on exit. Unless it is
                 ' cleared before this loop, no rows are added.
@@ -313,54 +313,54 @@ Partial Public Class MixReport
                     ' Raw parameter codes are kept for the drill-down Tag, while the cells show
                     ' names looked up from them.
                     Para1 = "" : Para2 = "" : Para3 = "" : Para4 = "" : Para5 = ""
-                    If InvConfig.udtInvParameterDet.NumberofParameter = 1 Then
-                        If IsDBNull(rsSale.Fields("para1").Value) = False Then Shownstrg(tempnum) = MasterSvc.MasterParameterCode2Name(rsSale.Fields("para1").Value)
+                    If InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
+                        If IsDBNull(rsSale.Fields("para1").Value) = False Then Shownstrg(tempnum) = MasterData.MasterParameterCode2Name(rsSale.Fields("para1").Value)
                         If IsDBNull(rsSale.Fields("para1").Value) = False Then Para1 = rsSale.Fields("para1").Value
                         tempnum = tempnum + 1
-                    ElseIf InvConfig.udtInvParameterDet.NumberofParameter = 2 Then
-                        If IsDBNull(rsSale.Fields("para1").Value) = False Then Shownstrg(tempnum) = MasterSvc.MasterParameterCode2Name(rsSale.Fields("para1").Value)
+                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
+                        If IsDBNull(rsSale.Fields("para1").Value) = False Then Shownstrg(tempnum) = MasterData.MasterParameterCode2Name(rsSale.Fields("para1").Value)
                         If IsDBNull(rsSale.Fields("para1").Value) = False Then Para1 = rsSale.Fields("para1").Value
                         tempnum = tempnum + 1
-                        If IsDBNull(rsSale.Fields("para2").Value) = False Then Shownstrg(tempnum) = MasterSvc.MasterParameterCode2Name(rsSale.Fields("para2").Value)
+                        If IsDBNull(rsSale.Fields("para2").Value) = False Then Shownstrg(tempnum) = MasterData.MasterParameterCode2Name(rsSale.Fields("para2").Value)
                         If IsDBNull(rsSale.Fields("para2").Value) = False Then Para2 = rsSale.Fields("para2").Value
                         tempnum = tempnum + 1
-                    ElseIf InvConfig.udtInvParameterDet.NumberofParameter = 3 Then
-                        If IsDBNull(rsSale.Fields("para1").Value) = False Then Shownstrg(tempnum) = MasterSvc.MasterParameterCode2Name(rsSale.Fields("para1").Value)
+                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
+                        If IsDBNull(rsSale.Fields("para1").Value) = False Then Shownstrg(tempnum) = MasterData.MasterParameterCode2Name(rsSale.Fields("para1").Value)
                         If IsDBNull(rsSale.Fields("para1").Value) = False Then Para1 = rsSale.Fields("para1").Value
                         tempnum = tempnum + 1
-                        If IsDBNull(rsSale.Fields("para2").Value) = False Then Shownstrg(tempnum) = MasterSvc.MasterParameterCode2Name(rsSale.Fields("para2").Value)
+                        If IsDBNull(rsSale.Fields("para2").Value) = False Then Shownstrg(tempnum) = MasterData.MasterParameterCode2Name(rsSale.Fields("para2").Value)
                         If IsDBNull(rsSale.Fields("para2").Value) = False Then Para2 = rsSale.Fields("para2").Value
                         tempnum = tempnum + 1
-                        If IsDBNull(rsSale.Fields("para3").Value) = False Then Shownstrg(tempnum) = MasterSvc.MasterParameterCode2Name(rsSale.Fields("para3").Value)
+                        If IsDBNull(rsSale.Fields("para3").Value) = False Then Shownstrg(tempnum) = MasterData.MasterParameterCode2Name(rsSale.Fields("para3").Value)
                         If IsDBNull(rsSale.Fields("para3").Value) = False Then Para3 = rsSale.Fields("para3").Value
                         tempnum = tempnum + 1
-                    ElseIf InvConfig.udtInvParameterDet.NumberofParameter = 4 Then
-                        If IsDBNull(rsSale.Fields("para1").Value) = False Then Shownstrg(tempnum) = MasterSvc.MasterParameterCode2Name(rsSale.Fields("para1").Value)
+                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
+                        If IsDBNull(rsSale.Fields("para1").Value) = False Then Shownstrg(tempnum) = MasterData.MasterParameterCode2Name(rsSale.Fields("para1").Value)
                         If IsDBNull(rsSale.Fields("para1").Value) = False Then Para1 = rsSale.Fields("para1").Value
                         tempnum = tempnum + 1
-                        If IsDBNull(rsSale.Fields("para2").Value) = False Then Shownstrg(tempnum) = MasterSvc.MasterParameterCode2Name(rsSale.Fields("para2").Value)
+                        If IsDBNull(rsSale.Fields("para2").Value) = False Then Shownstrg(tempnum) = MasterData.MasterParameterCode2Name(rsSale.Fields("para2").Value)
                         If IsDBNull(rsSale.Fields("para2").Value) = False Then Para2 = rsSale.Fields("para2").Value
                         tempnum = tempnum + 1
-                        If IsDBNull(rsSale.Fields("para3").Value) = False Then Shownstrg(tempnum) = MasterSvc.MasterParameterCode2Name(rsSale.Fields("para3").Value)
+                        If IsDBNull(rsSale.Fields("para3").Value) = False Then Shownstrg(tempnum) = MasterData.MasterParameterCode2Name(rsSale.Fields("para3").Value)
                         If IsDBNull(rsSale.Fields("para3").Value) = False Then Para3 = rsSale.Fields("para3").Value
                         tempnum = tempnum + 1
-                        If IsDBNull(rsSale.Fields("para4").Value) = False Then Shownstrg(tempnum) = MasterSvc.MasterParameterCode2Name(rsSale.Fields("para4").Value)
+                        If IsDBNull(rsSale.Fields("para4").Value) = False Then Shownstrg(tempnum) = MasterData.MasterParameterCode2Name(rsSale.Fields("para4").Value)
                         If IsDBNull(rsSale.Fields("para4").Value) = False Then Para4 = rsSale.Fields("para4").Value
                         tempnum = tempnum + 1
-                    ElseIf InvConfig.udtInvParameterDet.NumberofParameter = 5 Then
-                        If IsDBNull(rsSale.Fields("para1").Value) = False Then Shownstrg(tempnum) = MasterSvc.MasterParameterCode2Name(rsSale.Fields("para1").Value)
+                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
+                        If IsDBNull(rsSale.Fields("para1").Value) = False Then Shownstrg(tempnum) = MasterData.MasterParameterCode2Name(rsSale.Fields("para1").Value)
                         If IsDBNull(rsSale.Fields("para1").Value) = False Then Para1 = rsSale.Fields("para1").Value
                         tempnum = tempnum + 1
-                        If IsDBNull(rsSale.Fields("para2").Value) = False Then Shownstrg(tempnum) = MasterSvc.MasterParameterCode2Name(rsSale.Fields("para2").Value)
+                        If IsDBNull(rsSale.Fields("para2").Value) = False Then Shownstrg(tempnum) = MasterData.MasterParameterCode2Name(rsSale.Fields("para2").Value)
                         If IsDBNull(rsSale.Fields("para2").Value) = False Then Para2 = rsSale.Fields("para2").Value
                         tempnum = tempnum + 1
-                        If IsDBNull(rsSale.Fields("para3").Value) = False Then Shownstrg(tempnum) = MasterSvc.MasterParameterCode2Name(rsSale.Fields("para3").Value)
+                        If IsDBNull(rsSale.Fields("para3").Value) = False Then Shownstrg(tempnum) = MasterData.MasterParameterCode2Name(rsSale.Fields("para3").Value)
                         If IsDBNull(rsSale.Fields("para3").Value) = False Then Para3 = rsSale.Fields("para3").Value
                         tempnum = tempnum + 1
-                        If IsDBNull(rsSale.Fields("para4").Value) = False Then Shownstrg(tempnum) = MasterSvc.MasterParameterCode2Name(rsSale.Fields("para4").Value)
+                        If IsDBNull(rsSale.Fields("para4").Value) = False Then Shownstrg(tempnum) = MasterData.MasterParameterCode2Name(rsSale.Fields("para4").Value)
                         If IsDBNull(rsSale.Fields("para4").Value) = False Then Para4 = rsSale.Fields("para4").Value
                         tempnum = tempnum + 1
-                        If IsDBNull(rsSale.Fields("para5").Value) = False Then Shownstrg(tempnum) = MasterSvc.MasterParameterCode2Name(rsSale.Fields("para5").Value)
+                        If IsDBNull(rsSale.Fields("para5").Value) = False Then Shownstrg(tempnum) = MasterData.MasterParameterCode2Name(rsSale.Fields("para5").Value)
                         If IsDBNull(rsSale.Fields("para5").Value) = False Then Para5 = rsSale.Fields("para5").Value
                         tempnum = tempnum + 1
                     End If

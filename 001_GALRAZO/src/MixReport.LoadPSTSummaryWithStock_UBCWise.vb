@@ -26,10 +26,10 @@ Partial Public Class MixReport
 
             If ReportFilters.Item(11) = "All" Then
                 Stock1 = True
-                If InvSettings.AltUnit = True Then
+                If InventorySettings.AltUnit = True Then
                     Stock2 = True
                 End If
-                If InvSettings.SubUnit = True Then
+                If InventorySettings.SubUnit = True Then
                     Stock3 = True
                 End If
             ElseIf ReportFilters.Item(11) = "Main" Then
@@ -56,27 +56,27 @@ Partial Public Class MixReport
                 MastList.Columns.Add("Location", 150, HorizontalAlignment.Left)
             End If
             MastList.Columns.Add("UBC", 100, HorizontalAlignment.Left)
-            If InvSettings.udtInvParameterDet.NumberofParameter = 1 Then
-                MastList.Columns.Add(InvSettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
-            ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 2 Then
-                MastList.Columns.Add(InvSettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
-                MastList.Columns.Add(InvSettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
+            If InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
+            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
 
-            ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 3 Then
-                MastList.Columns.Add(InvSettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
-                MastList.Columns.Add(InvSettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
-                MastList.Columns.Add(InvSettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 100, HorizontalAlignment.Left)
-            ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 4 Then
-                MastList.Columns.Add(InvSettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
-                MastList.Columns.Add(InvSettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
-                MastList.Columns.Add(InvSettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 100, HorizontalAlignment.Left)
-                MastList.Columns.Add(InvSettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption4, 100, HorizontalAlignment.Left)
-            ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 5 Then
-                MastList.Columns.Add(InvSettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
-                MastList.Columns.Add(InvSettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
-                MastList.Columns.Add(InvSettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 100, HorizontalAlignment.Left)
-                MastList.Columns.Add(InvSettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption4, 100, HorizontalAlignment.Left)
-                MastList.Columns.Add(InvSettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption5, 100, HorizontalAlignment.Left)
+            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 100, HorizontalAlignment.Left)
+            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 100, HorizontalAlignment.Left)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption4, 100, HorizontalAlignment.Left)
+            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 100, HorizontalAlignment.Left)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 100, HorizontalAlignment.Left)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 100, HorizontalAlignment.Left)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption4, 100, HorizontalAlignment.Left)
+                MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption5, 100, HorizontalAlignment.Left)
             End If
 
             MastList.Columns.Add("PST Stock", 100, HorizontalAlignment.Right)
@@ -264,7 +264,7 @@ Partial Public Class MixReport
             End If
             SQry = SQry & " group by itemcode,mastercode1,para1,para2,para3,para4,para5,bcn ) as v where   grpcode in (select code from master1 where b7<>0 and V21=0 and mastertype=5)"
 
-            rsRecordset = ExecQuery.RunSqlQueryReturn(SQry, 1)
+            rsRecordset = QueryExecutor.RunSqlQueryReturn(SQry, 1)
 
             While rsRecordset.EOF = False
                 If AppGlobals.reportAbort = True Then
@@ -382,7 +382,7 @@ Partial Public Class MixReport
                     End If
                     Kloop = Kloop + 1
 
-                    If InvSettings.udtInvParameterDet.NumberofParameter = 1 Then
+                    If InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
                         If Not IsDBNull(rsRecordset.Fields("para1").Value) Then
                             Values(Kloop) = mbuss.MasterParameterCode2Name(rsRecordset.Fields("para1").Value)
                         End If
@@ -391,7 +391,7 @@ Partial Public Class MixReport
                         End If
                         Kloop = Kloop + 1
 
-                    ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 2 Then
+                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
                         If Not IsDBNull(rsRecordset.Fields("para1").Value) Then
                             Values(Kloop) = mbuss.MasterParameterCode2Name(rsRecordset.Fields("para1").Value)
                         End If
@@ -407,7 +407,7 @@ Partial Public Class MixReport
                             Ubc_tmp2 = rsRecordset.Fields("para2").Value
                         End If
                         Kloop = Kloop + 1
-                    ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 3 Then
+                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
                         If Not IsDBNull(rsRecordset.Fields("para1").Value) Then
                             Values(Kloop) = mbuss.MasterParameterCode2Name(rsRecordset.Fields("para1").Value)
                         End If
@@ -430,7 +430,7 @@ Partial Public Class MixReport
                         End If
                         Kloop = Kloop + 1
 
-                    ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 4 Then
+                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
                         If Not IsDBNull(rsRecordset.Fields("para1").Value) Then
                             Values(Kloop) = mbuss.MasterParameterCode2Name(rsRecordset.Fields("para1").Value)
                         End If
@@ -459,7 +459,7 @@ Partial Public Class MixReport
                             Ubc_tmp4 = rsRecordset.Fields("para4").Value
                         End If
                         Kloop = Kloop + 1
-                    ElseIf InvSettings.udtInvParameterDet.NumberofParameter = 5 Then
+                    ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
                         If Not IsDBNull(rsRecordset.Fields("para1").Value) Then
                             Values(Kloop) = mbuss.MasterParameterCode2Name(rsRecordset.Fields("para1").Value)
                         End If
@@ -502,7 +502,7 @@ Partial Public Class MixReport
                     If Len(Trim(Throw_Total_Footer(Kloop))) = 0 Then
                         Throw_Total_Footer(Kloop) = 0
                     End If
-                    Throw_Total_Footer(Kloop) = ERound(Throw_Total_Footer(Kloop) + pMainQty, CompanySettings.CurrencyDecimalPlace)
+                    Throw_Total_Footer(Kloop) = ERound(Throw_Total_Footer(Kloop) + pMainQty, DefaultInfoSettings.CurrencyDecimalPlace)
                     Kloop = Kloop + 1
 
                     If Not IsDBNull(rsRecordset.Fields("MUnit").Value) Then
@@ -517,14 +517,14 @@ Partial Public Class MixReport
                         If Len(Trim(Throw_Total_Footer(Kloop))) = 0 Then
                             Throw_Total_Footer(Kloop) = 0
                         End If
-                        Throw_Total_Footer(Kloop) = ERound(Throw_Total_Footer(Kloop) + MStock, CompanySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(Kloop) = ERound(Throw_Total_Footer(Kloop) + MStock, DefaultInfoSettings.CurrencyDecimalPlace)
                         Kloop = Kloop + 1
                         Values(Kloop) = ERound(DiffMStock, 2)
 
                         If Len(Trim(Throw_Total_Footer(Kloop))) = 0 Then
                             Throw_Total_Footer(Kloop) = 0
                         End If
-                        Throw_Total_Footer(Kloop) = ERound(Throw_Total_Footer(Kloop) + (DiffMStock), CompanySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(Kloop) = ERound(Throw_Total_Footer(Kloop) + (DiffMStock), DefaultInfoSettings.CurrencyDecimalPlace)
                         Kloop = Kloop + 1
                     End If
                     If Stock2 = True Then
@@ -533,14 +533,14 @@ Partial Public Class MixReport
                         If Len(Trim(Throw_Total_Footer(Kloop))) = 0 Then
                             Throw_Total_Footer(Kloop) = 0
                         End If
-                        Throw_Total_Footer(Kloop) = ERound(Throw_Total_Footer(Kloop) + AStock, CompanySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(Kloop) = ERound(Throw_Total_Footer(Kloop) + AStock, DefaultInfoSettings.CurrencyDecimalPlace)
                         Kloop = Kloop + 1
                         Values(Kloop) = ERound(DiffAStock, 2)
 
                         If Len(Trim(Throw_Total_Footer(Kloop))) = 0 Then
                             Throw_Total_Footer(Kloop) = 0
                         End If
-                        Throw_Total_Footer(Kloop) = ERound(Throw_Total_Footer(Kloop) + DiffAStock, CompanySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(Kloop) = ERound(Throw_Total_Footer(Kloop) + DiffAStock, DefaultInfoSettings.CurrencyDecimalPlace)
                         Kloop = Kloop + 1
                     End If
                     If Stock3 = True Then
@@ -549,14 +549,14 @@ Partial Public Class MixReport
                         If Len(Trim(Throw_Total_Footer(Kloop))) = 0 Then
                             Throw_Total_Footer(Kloop) = 0
                         End If
-                        Throw_Total_Footer(Kloop) = ERound(Throw_Total_Footer(Kloop) + SStock, CompanySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(Kloop) = ERound(Throw_Total_Footer(Kloop) + SStock, DefaultInfoSettings.CurrencyDecimalPlace)
                         Kloop = Kloop + 1
                         Values(Kloop) = ERound(DiffSStock, 2)
 
                         If Len(Trim(Throw_Total_Footer(Kloop))) = 0 Then
                             Throw_Total_Footer(Kloop) = 0
                         End If
-                        Throw_Total_Footer(Kloop) = ERound(Throw_Total_Footer(Kloop) + DiffSStock, CompanySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(Kloop) = ERound(Throw_Total_Footer(Kloop) + DiffSStock, DefaultInfoSettings.CurrencyDecimalPlace)
                         Kloop = Kloop + 1
                     End If
 

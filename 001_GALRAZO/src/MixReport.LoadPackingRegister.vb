@@ -111,7 +111,7 @@ Partial Public Class MixReport
                     OptHead19 = "Op19"
                     OptHead20 = "Op20"
                 Else
-                    CurrVchSeriesConfig = AppGlobals.ObjVchSerCon.LoadVoucherSeriesConfig(AppGlobals.ObjMaster.MasterSeriesName2Code(CStr(ReportFilters(6)), 9), "OptionalWindow", 0)
+                    CurrVchSeriesConfig = AppGlobals.Configuration.LoadVoucherSeriesConfig(AppGlobals.MasterData.MasterSeriesName2Code(CStr(ReportFilters(6)), 9), "OptionalWindow", 0)
                     ' OptFld = N turns on the first N optional fields, from 1 up to N. Any value
                     ' outside 1 to 20, including 0, leaves them all off, so no optional columns or
                     ' query fields are added.
@@ -504,7 +504,7 @@ Partial Public Class MixReport
             ' the database returns them.
             conc_master1 = conc_master1 & " order by dated"
             rsTmp = New Recordset
-            rsTmp = AppGlobals.ObjExecQuery.RunSqlQueryReturn(conc_master1, 1)
+            rsTmp = AppGlobals.QueryExecutor.RunSqlQueryReturn(conc_master1, 1)
             ' The period in the header follows the company date type. Gregorian companies use
             ' utf_Date; all others show dd-MM-yyyy.
             If AppGlobals.Comp_CompanyDateType = DTTYPE_GREGORIAN Then
@@ -571,7 +571,7 @@ Partial Public Class MixReport
                     rowVal(SRCount) = If(IsDBNull(rsTmp.Fields("ItemName").Value), "", CStr(rsTmp.Fields("ItemName").Value))
                     SRCount += 1
                 End If
-                rowVal(SRCount) = utf_Amt(rsTmp.Fields("quantity").Value, AppGlobals.CompSettings.QtyDecimal)
+                rowVal(SRCount) = utf_Amt(rsTmp.Fields("quantity").Value, AppGlobals.InventorySettings.QtyDecimal)
                 ' A blank or whitespace footer entry is set to 0 before the sum, because CDbl
                 ' cannot convert an empty string. Totals are added onto whatever the array already
                 ' holds, so this method does not start them from zero itself.
@@ -581,7 +581,7 @@ Partial Public Class MixReport
                 ' not 1.00. CDbl is applied directly, so quantity and amt must not be null here.
                 Throw_Total_Footer(SRCount) = Decimal_Round((CDbl(Throw_Total_Footer(SRCount)) + CDbl(rsTmp.Fields("quantity").Value)), 2)
                 SRCount += 1
-                rowVal(SRCount) = utf_Amt(rsTmp.Fields("amt").Value, AppGlobals.CompSettings.QtyDecimal)
+                rowVal(SRCount) = utf_Amt(rsTmp.Fields("amt").Value, AppGlobals.InventorySettings.QtyDecimal)
                 If Len(Trim(Throw_Total_Footer(SRCount))) = 0 Then Throw_Total_Footer(SRCount) = 0
                 Throw_Total_Footer(SRCount) = Decimal_Round((CDbl(Throw_Total_Footer(SRCount)) + CDbl(rsTmp.Fields("amt").Value)), 2)
                 SRCount += 1
@@ -601,121 +601,121 @@ Partial Public Class MixReport
                 ' keeps every later optional field under its own column heading.
                 If OFC_Op1 = True Then
                     If Not IsDBNull(rsTmp.Fields("opf1").Value) Then
-                        rowVal(SRCount) = AppGlobals.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf1").Value)
+                        rowVal(SRCount) = AppGlobals.MasterData.MasterOptFldCode2Name(rsTmp.Fields("opf1").Value)
                     End If
                     SRCount = SRCount + 1
                 End If
                 If OFC_Op2 = True Then
                     If Not IsDBNull(rsTmp.Fields("opf2").Value) Then
-                        rowVal(SRCount) = AppGlobals.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf2").Value)
+                        rowVal(SRCount) = AppGlobals.MasterData.MasterOptFldCode2Name(rsTmp.Fields("opf2").Value)
                     End If
                     SRCount = SRCount + 1
                 End If
                 If OFC_Op3 = True Then
                     If Not IsDBNull(rsTmp.Fields("opf3").Value) Then
-                        rowVal(SRCount) = AppGlobals.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf3").Value)
+                        rowVal(SRCount) = AppGlobals.MasterData.MasterOptFldCode2Name(rsTmp.Fields("opf3").Value)
                     End If
                     SRCount = SRCount + 1
                 End If
                 If OFC_Op4 = True Then
                     If Not IsDBNull(rsTmp.Fields("opf4").Value) Then
-                        rowVal(SRCount) = AppGlobals.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf4").Value)
+                        rowVal(SRCount) = AppGlobals.MasterData.MasterOptFldCode2Name(rsTmp.Fields("opf4").Value)
                     End If
                     SRCount = SRCount + 1
                 End If
                 If OFC_Op5 = True Then
                     If Not IsDBNull(rsTmp.Fields("opf5").Value) Then
-                        rowVal(SRCount) = AppGlobals.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf5").Value)
+                        rowVal(SRCount) = AppGlobals.MasterData.MasterOptFldCode2Name(rsTmp.Fields("opf5").Value)
                     End If
                     SRCount = SRCount + 1
                 End If
                 If OFC_Op6 = True Then
                     If Not IsDBNull(rsTmp.Fields("opf6").Value) Then
-                        rowVal(SRCount) = AppGlobals.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf6").Value)
+                        rowVal(SRCount) = AppGlobals.MasterData.MasterOptFldCode2Name(rsTmp.Fields("opf6").Value)
                     End If
                     SRCount = SRCount + 1
                 End If
                 If OFC_Op7 = True Then
                     If Not IsDBNull(rsTmp.Fields("opf7").Value) Then
-                        rowVal(SRCount) = AppGlobals.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf7").Value)
+                        rowVal(SRCount) = AppGlobals.MasterData.MasterOptFldCode2Name(rsTmp.Fields("opf7").Value)
                     End If
                     SRCount = SRCount + 1
                 End If
                 If OFC_Op8 = True Then
                     If Not IsDBNull(rsTmp.Fields("opf8").Value) Then
-                        rowVal(SRCount) = AppGlobals.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf8").Value)
+                        rowVal(SRCount) = AppGlobals.MasterData.MasterOptFldCode2Name(rsTmp.Fields("opf8").Value)
                     End If
                     SRCount = SRCount + 1
                 End If
                 If OFC_Op9 = True Then
                     If Not IsDBNull(rsTmp.Fields("opf9").Value) Then
-                        rowVal(SRCount) = AppGlobals.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf9").Value)
+                        rowVal(SRCount) = AppGlobals.MasterData.MasterOptFldCode2Name(rsTmp.Fields("opf9").Value)
                     End If
                     SRCount = SRCount + 1
                 End If
                 If OFC_Op10 = True Then
                     If Not IsDBNull(rsTmp.Fields("opf10").Value) Then
-                        rowVal(SRCount) = AppGlobals.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf10").Value)
+                        rowVal(SRCount) = AppGlobals.MasterData.MasterOptFldCode2Name(rsTmp.Fields("opf10").Value)
                     End If
                     SRCount = SRCount + 1
                 End If
                 If OFC_Op11 = True Then
                     If Not IsDBNull(rsTmp.Fields("opf11").Value) Then
-                        rowVal(SRCount) = AppGlobals.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf11").Value)
+                        rowVal(SRCount) = AppGlobals.MasterData.MasterOptFldCode2Name(rsTmp.Fields("opf11").Value)
                     End If
                     SRCount = SRCount + 1
                 End If
                 If OFC_Op12 = True Then
                     If Not IsDBNull(rsTmp.Fields("opf12").Value) Then
-                        rowVal(SRCount) = AppGlobals.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf12").Value)
+                        rowVal(SRCount) = AppGlobals.MasterData.MasterOptFldCode2Name(rsTmp.Fields("opf12").Value)
                     End If
                     SRCount = SRCount + 1
                 End If
                 If OFC_Op13 = True Then
                     If Not IsDBNull(rsTmp.Fields("opf13").Value) Then
-                        rowVal(SRCount) = AppGlobals.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf13").Value)
+                        rowVal(SRCount) = AppGlobals.MasterData.MasterOptFldCode2Name(rsTmp.Fields("opf13").Value)
                     End If
                     SRCount = SRCount + 1
                 End If
                 If OFC_Op14 = True Then
                     If Not IsDBNull(rsTmp.Fields("opf14").Value) Then
-                        rowVal(SRCount) = AppGlobals.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf14").Value)
+                        rowVal(SRCount) = AppGlobals.MasterData.MasterOptFldCode2Name(rsTmp.Fields("opf14").Value)
                     End If
                     SRCount = SRCount + 1
                 End If
                 If OFC_Op15 = True Then
                     If Not IsDBNull(rsTmp.Fields("opf15").Value) Then
-                        rowVal(SRCount) = AppGlobals.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf15").Value)
+                        rowVal(SRCount) = AppGlobals.MasterData.MasterOptFldCode2Name(rsTmp.Fields("opf15").Value)
                     End If
                     SRCount = SRCount + 1
                 End If
                 If OFC_Op16 = True Then
                     If Not IsDBNull(rsTmp.Fields("opf16").Value) Then
-                        rowVal(SRCount) = AppGlobals.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf16").Value)
+                        rowVal(SRCount) = AppGlobals.MasterData.MasterOptFldCode2Name(rsTmp.Fields("opf16").Value)
                     End If
                     SRCount = SRCount + 1
                 End If
                 If OFC_Op17 = True Then
                     If Not IsDBNull(rsTmp.Fields("opf17").Value) Then
-                        rowVal(SRCount) = AppGlobals.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf17").Value)
+                        rowVal(SRCount) = AppGlobals.MasterData.MasterOptFldCode2Name(rsTmp.Fields("opf17").Value)
                     End If
                     SRCount = SRCount + 1
                 End If
                 If OFC_Op18 = True Then
                     If Not IsDBNull(rsTmp.Fields("opf18").Value) Then
-                        rowVal(SRCount) = AppGlobals.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf18").Value)
+                        rowVal(SRCount) = AppGlobals.MasterData.MasterOptFldCode2Name(rsTmp.Fields("opf18").Value)
                     End If
                     SRCount = SRCount + 1
                 End If
                 If OFC_Op19 = True Then
                     If Not IsDBNull(rsTmp.Fields("opf19").Value) Then
-                        rowVal(SRCount) = AppGlobals.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf19").Value)
+                        rowVal(SRCount) = AppGlobals.MasterData.MasterOptFldCode2Name(rsTmp.Fields("opf19").Value)
                     End If
                     SRCount = SRCount + 1
                 End If
                 If OFC_Op20 = True Then
                     If Not IsDBNull(rsTmp.Fields("opf20").Value) Then
-                        rowVal(SRCount) = AppGlobals.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf20").Value)
+                        rowVal(SRCount) = AppGlobals.MasterData.MasterOptFldCode2Name(rsTmp.Fields("opf20").Value)
                     End If
                     SRCount = SRCount + 1
                 End If

@@ -60,7 +60,7 @@ Partial Public Class MixReport
             ' Groups nested more than 21 levels down are not collected.
             For mastersearchcnt = 0 To 20
                 masterrecsearch = New ADODB.Recordset
-                masterrecsearch = QueryRunner.RunSqlQueryReturn("select code from master1 where mastertype=1 and parentgrp in (" & sndsearch & ")", 1)
+                masterrecsearch = QueryExecutor.RunSqlQueryReturn("select code from master1 where mastertype=1 and parentgrp in (" & sndsearch & ")", 1)
                 ' Resetting to "-1" keeps the IN list valid, so a pass with no new groups matches
                 ' nothing.
                 sndsearch = "-1"
@@ -83,7 +83,7 @@ Partial Public Class MixReport
             SqlStr = SqlStr & " "
 
             MstRec = New ADODB.Recordset
-            MstRec = QueryRunner.RunSqlQueryReturn(SqlStr, 1)
+            MstRec = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
             Dim RecStart As Integer
 
             i = 1
@@ -107,14 +107,14 @@ Partial Public Class MixReport
 
                     ' A party is listed only when GSTVAL returns more than two characters, and
                     ' that text becomes the reason column.
-                    If Len(GSTVAL(CStr(MstRec.Fields("t10").Value), MasterHelper.MasterCode2Name(MstRec.Fields("v10").Value), Val(MstRec.Fields("statecode").Value))) > 2 Then
+                    If Len(GSTVAL(CStr(MstRec.Fields("t10").Value), MasterData.MasterCode2Name(MstRec.Fields("v10").Value), Val(MstRec.Fields("statecode").Value))) > 2 Then
 
                         ' RecStart counts only listed rows, so serial numbers stay contiguous.
                         DispText(0) = RecStart
                         DispText(1) = MstRec.Fields("name").Value
-                        DispText(2) = MasterHelper.MasterCode2Name(MstRec.Fields("v10").Value)
+                        DispText(2) = MasterData.MasterCode2Name(MstRec.Fields("v10").Value)
                         DispText(3) = MstRec.Fields("t10").Value
-                        DispText(4) = GSTVAL(CStr(MstRec.Fields("t10").Value), MasterHelper.MasterCode2Name(MstRec.Fields("v10").Value), Val(MstRec.Fields("statecode").Value))
+                        DispText(4) = GSTVAL(CStr(MstRec.Fields("t10").Value), MasterData.MasterCode2Name(MstRec.Fields("v10").Value), Val(MstRec.Fields("statecode").Value))
 
                         L = New ListViewItem(DispText)
                         L.Tag = MstRec.Fields("code").Value & ";"

@@ -11,8 +11,8 @@ Partial Public Class MixReport
         ' abort and cleanup flags are set, which stops a listing that is still running. Otherwise
         ' ReportReload is set and the ledger is built.
         If RefreshReport.Checked = True And ReportReload = True Then
-            gCompany.tmpentercnt = True
-            gCompany.reportAbort = True
+            Company.tmpentercnt = True
+            Company.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -27,7 +27,7 @@ Partial Public Class MixReport
         Dim _EnableExpiry As Double = 0
         Dim _qrystr As String = "select b1 from LoyalityConfig"
         Dim _Postrs As New ADODB.Recordset
-        _Postrs = gDbTran.RunSqlQueryReturn(_qrystr, 1)
+        _Postrs = QueryExecutor.RunSqlQueryReturn(_qrystr, 1)
         iCounter = 1
         While _Postrs.EOF = False
             ' Expiry is enabled if any LoyalityConfig row has b1 true. With no rows it stays off,
@@ -65,7 +65,7 @@ Partial Public Class MixReport
         MastList.FullRowSelect = True
 
         Lbl_Header2.Text = "Account Name : " & ReportFilters(0)
-        If gCompany.Comp_CompanyDateType = BS Then
+        If Company.Comp_CompanyDateType = BS Then
             Lbl_Header3.Text = "Date From : " & ConvertDateToBSDate(ReportFilters(1)) & " To : " & ConvertDateToBSDate(ReportFilters(2))
         Else
             Lbl_Header3.Text = "Date From : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
@@ -92,7 +92,7 @@ Partial Public Class MixReport
         ' and can thus be disabled..A better way is to use this order just to fetch all vch which have a custv line and then once individially work on them
 
         'Get Report Setting before generating
-        Dim qrystr As String = "Select Sum(Points) as OpnPoints From VchPoints Where MasterCode1=" & gMasterService.MasterName2Code(ReportFilters(0), Mastercode, 0) & " "
+        Dim qrystr As String = "Select Sum(Points) as OpnPoints From VchPoints Where MasterCode1=" & MasterData.MasterName2Code(ReportFilters(0), Mastercode, 0) & " "
         'we will keep this part as optional...Then this report EOP and account EOP may not match
         qrystr = qrystr & " and dated < " & FormatDateForSql(ReportFilters(1), 0, False) & ""
         ' Opening points count rows with B1=0, and rows with B1=-1 only if their DueDate is on or
@@ -100,7 +100,7 @@ Partial Public Class MixReport
         qrystr = qrystr & " and (B1=0 Or (B1=-1 " '' Added point Exipry Condition
         qrystr = qrystr & " and DueDate >= " & FormatDateForSql(ReportFilters(1), 0, False) & " )) "
         Dim ObjHeaderRs As New ADODB.Recordset
-        ObjHeaderRs = gDbTran.RunSqlQueryReturn(qrystr, 1)
+        ObjHeaderRs = QueryExecutor.RunSqlQueryReturn(qrystr, 1)
 
         Dim lHOpBal As Double = 0
 
@@ -120,7 +120,7 @@ Partial Public Class MixReport
         StrQuery = StrQuery & " (SELECT seriescode   FROM tran1   WHERE tran1.vchcode = vchpoints.vchcode) AS series FROM vchpoints"
         ' The range includes both ends. The opening query uses dated < start, so no row is counted
         ' twice.
-        StrQuery = StrQuery & "  WHERE mastercode1 IN (" & gMasterService.MasterName2Code(ReportFilters(0), Mastercode, 0) & ") AND method IN (1) AND dated >= " & FormatDateForSql(ReportFilters(1), 0, False) & " AND dated <= " & FormatDateForSql(ReportFilters(2), 0, False) & ""
+        StrQuery = StrQuery & "  WHERE mastercode1 IN (" & MasterData.MasterName2Code(ReportFilters(0), Mastercode, 0) & ") AND method IN (1) AND dated >= " & FormatDateForSql(ReportFilters(1), 0, False) & " AND dated <= " & FormatDateForSql(ReportFilters(2), 0, False) & ""
         StrQuery = StrQuery & " GROUP BY  dated,  vchcode, mastercode1, vchtype, d3, method"
         If _EnableExpiry = 1 Then StrQuery = StrQuery & " ,duedate"
         StrQuery = StrQuery & " Union all "
@@ -131,7 +131,7 @@ Partial Public Class MixReport
         If _EnableExpiry = 1 Then StrQuery = StrQuery & " '' as duedate, "
         StrQuery = StrQuery & "   NULL  AS amount, SUM(points)   AS pointss, SUM(pointsval) AS pointsvals,"
         StrQuery = StrQuery & "   (SELECT seriescode  FROM tran1  WHERE tran1.vchcode = vchpoints.vchcode) AS series  FROM vchpoints"
-        StrQuery = StrQuery & " WHERE mastercode1 IN (" & gMasterService.MasterName2Code(ReportFilters(0), Mastercode, 0) & ")"
+        StrQuery = StrQuery & " WHERE mastercode1 IN (" & MasterData.MasterName2Code(ReportFilters(0), Mastercode, 0) & ")"
         StrQuery = StrQuery & "  AND method IN (2) AND dated >= " & FormatDateForSql(ReportFilters(1), 0, False) & " AND dated <= " & FormatDateForSql(ReportFilters(2), 0, False) & " "
         StrQuery = StrQuery & " GROUP BY  dated, vchcode, mastercode1, vchtype, method )"
         StrQuery = StrQuery & " as v"
@@ -142,11 +142,11 @@ Partial Public Class MixReport
         Dim last_vch_code As Long = -999999 'assuming -999999 as the min value vch code will ever be takne as
 
         Dim ObjLedgerRs As New ADODB.Recordset
-        ObjLedgerRs = gDbTran.RunSqlQueryReturn(StrQuery, 1)
+        ObjLedgerRs = QueryExecutor.RunSqlQueryReturn(StrQuery, 1)
         iCounter = 1
         While ObjLedgerRs.EOF = False
             ' The abort flag is checked for each row. Rows already added stay in the list.
-            If gCompany.reportAbort Then Exit While
+            If Company.reportAbort Then Exit While
             PrgressBar.Value = (iCounter / ObjLedgerRs.RecordCount) * 100
             iCounter = iCounter + 1
             ' Ledgcols is reused for every row. Slots 0 to 10 cover the widest layout of 11
@@ -158,7 +158,7 @@ Partial Public Class MixReport
             If IsDBNull(ObjLedgerRs.Fields("pointss").Value) = False Then l_LineCrAmt = ObjLedgerRs.Fields("pointss").Value
             If IsDBNull(ObjLedgerRs.Fields("pointsvals").Value) = False Then l_LineCrAmt1 = ObjLedgerRs.Fields("pointsvals").Value
             If IsDBNull(ObjLedgerRs.Fields("D3").Value) = False Then l_LineCrAmt2 = ObjLedgerRs.Fields("D3").Value
-            If gCompany.Comp_CompanyDateType = BS Then
+            If Company.Comp_CompanyDateType = BS Then
                 ' l_CrAmount is used as the running column index into both Ledgcols and
                 ' Throw_Total_Footer.
                 Ledgcols(l_CrAmount) = ConvertDateToBSDate(ObjLedgerRs.Fields("dated").Value)
@@ -175,15 +175,15 @@ Partial Public Class MixReport
                 Ledgcols(l_CrAmount) = "Manual Points"
                 l_CrAmount = l_CrAmount + 1
             End If
-            Ledgcols(l_CrAmount) = gMasterService.Vchtype2ShortName(ObjLedgerRs.Fields("vchtype").Value)
+            Ledgcols(l_CrAmount) = MasterData.Vchtype2ShortName(ObjLedgerRs.Fields("vchtype").Value)
 
             l_CrAmount = l_CrAmount + 1
             If l_LineDrAmt <> 0 Then
-                Ledgcols(l_CrAmount) = ADDLED(l_LineDrAmt, gCurrency.CurrencyDecimalPlace)
+                Ledgcols(l_CrAmount) = ADDLED(l_LineDrAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                 ' A blank footer slot is seeded with 0 so the addition below does not start from
                 ' an empty string.
                 If Len(Trim(Throw_Total_Footer(l_CrAmount))) = 0 Then Throw_Total_Footer(l_CrAmount) = 0
-                Throw_Total_Footer(l_CrAmount) = ADDLED(Throw_Total_Footer(l_CrAmount) + l_LineDrAmt, gCurrency.CurrencyDecimalPlace)
+                Throw_Total_Footer(l_CrAmount) = ADDLED(Throw_Total_Footer(l_CrAmount) + l_LineDrAmt, DefaultInfoSettings.CurrencyDecimalPlace)
             End If
             l_CrAmount = l_CrAmount + 1
             ' The percentage is shown only when d3 is nonzero.
@@ -237,7 +237,7 @@ Partial Public Class MixReport
             ' An expiry date is written only for earned rows. On redeemed rows that slot stays
             ' blank from the reset above.
             If _EnableExpiry = 1 And ObjLedgerRs.Fields("method").Value = 1 Then
-                If gCompany.Comp_CompanyDateType = BS Then
+                If Company.Comp_CompanyDateType = BS Then
                     Ledgcols(l_CrAmount) = ConvertDateToBSDate(ObjLedgerRs.Fields("duedate").Value)
                 Else
                     Ledgcols(l_CrAmount) = Format(CDate(ObjLedgerRs.Fields("duedate").Value), "dd-MM-yyyy")
@@ -256,8 +256,8 @@ Partial Public Class MixReport
         End If
 
         ' This runs after both paths and leaves the abort flag set once the report ends.
-        gCompany.tmpentercnt = True
-        gCompany.reportAbort = True
+        Company.tmpentercnt = True
+        Company.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -53,7 +53,7 @@ Partial Public Class MixReport
         ' a column name in every later query, so it must keep its leading operator.
         If AccountSettings.EnableSubAccount Then
 
-            vSubAcc = " in (" & MasterSvc.MasterName2Code(ReportFilters(0), 2) & " )"
+            vSubAcc = " in (" & MasterData.MasterName2Code(ReportFilters(0), 2) & " )"
 
             sqlsr = "Select v16 , v17  from master2 where mastertype = 2 and code  " & vSubAcc & ""
 
@@ -75,13 +75,13 @@ Partial Public Class MixReport
                         ' v17 is placed verbatim inside in ( ), so it must hold a comma-separated
                         ' list of codes.
                         vSubAcc = " in (" & rs_AcLedger.Fields("v17").Value & " )"
-                        vMaster = "  in (" & MasterSvc.MasterName2Code(ReportFilters(0), 2) & ") "
+                        vMaster = "  in (" & MasterData.MasterName2Code(ReportFilters(0), 2) & ") "
                     End If
 
                     isSubAccount = True
                 Else
                     If IsDBNull(rs_AcLedger.Fields("v17").Value) = False Then
-                        vSubAcc = " in (" & MasterSvc.MasterName2Code(ReportFilters(0), 2) & " )"
+                        vSubAcc = " in (" & MasterData.MasterName2Code(ReportFilters(0), 2) & " )"
                     End If
                 End If
 
@@ -89,7 +89,7 @@ Partial Public Class MixReport
         Else
             ' Without sub accounts, the filter is a plain equality on the one account code, and
             ' vMaster stays empty, so the v24 filter is not added.
-            vSubAcc = " = " & MasterSvc.MasterName2Code(ReportFilters(0), 2) & " "
+            vSubAcc = " = " & MasterData.MasterName2Code(ReportFilters(0), 2) & " "
 
         End If
         LableHading.Text = "Account Reconcilation Ledger"
@@ -148,9 +148,9 @@ Partial Public Class MixReport
         MastList.Columns.Add("Type", 70, HorizontalAlignment.Left)
         MastList.Columns.Add("Vch No", 100, HorizontalAlignment.Left)
         MastList.Columns.Add("Account", 250, HorizontalAlignment.Left)
-        MastList.Columns.Add("Debit(" & CurrencySettings.CurrencySymbol & ")", 150, HorizontalAlignment.Right)
-        MastList.Columns.Add("Credit(" & CurrencySettings.CurrencySymbol & ")", 150, HorizontalAlignment.Right)
-        MastList.Columns.Add("Balance(" & CurrencySettings.CurrencySymbol & ")", 150, HorizontalAlignment.Right)
+        MastList.Columns.Add("Debit(" & DefaultInfoSettings.CurrencySymbol & ")", 150, HorizontalAlignment.Right)
+        MastList.Columns.Add("Credit(" & DefaultInfoSettings.CurrencySymbol & ")", 150, HorizontalAlignment.Right)
+        MastList.Columns.Add("Balance(" & DefaultInfoSettings.CurrencySymbol & ")", 150, HorizontalAlignment.Right)
 
         MastList.Columns.Add("Interest Debit", 140, HorizontalAlignment.Right)
         MastList.Columns.Add("Interest Credit", 140, HorizontalAlignment.Right)
@@ -192,7 +192,7 @@ Partial Public Class MixReport
         Dim rsMaster2 As ADODB.Recordset
         Dim MyAdd1, MyAdd2, MyAdd3, MyAdd4, MyAdd5, MyAdd6 As String
 
-        sqlstr_MasterAddress = "select T2  as add1,T3 as add2,T4 as add3,T7 as pan1  from Master1 where Code  = " & MasterSvc.MasterName2Code(ReportFilters(0), 2)
+        sqlstr_MasterAddress = "select T2  as add1,T3 as add2,T4 as add3,T7 as pan1  from Master1 where Code  = " & MasterData.MasterName2Code(ReportFilters(0), 2)
 
         rsMaster2 = New ADODB.Recordset
 
@@ -219,7 +219,7 @@ Partial Public Class MixReport
 
         End If
 
-        sSql = "select defgrp from master1 where code =" & MasterSvc.MasterName2Code(ReportFilters(0), 2) & ""
+        sSql = "select defgrp from master1 where code =" & MasterData.MasterName2Code(ReportFilters(0), 2) & ""
         Dim lngopeningbalance As Double
         lngopeningbalance = 0
         rs_AcLedger = BalanceRecalc.RunSqlQueryReturn(sSql, 1)
@@ -296,8 +296,8 @@ Partial Public Class MixReport
         End While
 
         If Lable11.Text = "Show DrCr" Then
-            Lbl_Header5.Text = "Opening Balance : " & FR(lngbal, CurrencySettings.CurrencyDecimalPlace) & ""
-            Lbl_Footer4.Text = "Closing Amt. : " & FR(lngbal, CurrencySettings.CurrencyDecimalPlace) & ""
+            Lbl_Header5.Text = "Opening Balance : " & FR(lngbal, DefaultInfoSettings.CurrencyDecimalPlace) & ""
+            Lbl_Footer4.Text = "Closing Amt. : " & FR(lngbal, DefaultInfoSettings.CurrencyDecimalPlace) & ""
 
         Else
 
@@ -305,11 +305,11 @@ Partial Public Class MixReport
             ' starts equal to the opening, so a period with no rows still shows a closing amount.
             ' When Lable11 reads "Show DrCr", the signed value is shown with no suffix instead.
             If lngbal < 0 Then
-                Lbl_Header5.Text = "Opening Balance : " & FR(lngbal * -1, CurrencySettings.CurrencyDecimalPlace) & " Dr."
-                Lbl_Footer4.Text = "Closing Amt. : " & FR(lngbal * -1, CurrencySettings.CurrencyDecimalPlace) & " Dr."
+                Lbl_Header5.Text = "Opening Balance : " & FR(lngbal * -1, DefaultInfoSettings.CurrencyDecimalPlace) & " Dr."
+                Lbl_Footer4.Text = "Closing Amt. : " & FR(lngbal * -1, DefaultInfoSettings.CurrencyDecimalPlace) & " Dr."
             Else
-                Lbl_Header5.Text = "Opening Balance : " & FR(lngbal, CurrencySettings.CurrencyDecimalPlace) & " Cr."
-                Lbl_Footer4.Text = "Closing Amt. : " & FR(lngbal, CurrencySettings.CurrencyDecimalPlace) & " Cr."
+                Lbl_Header5.Text = "Opening Balance : " & FR(lngbal, DefaultInfoSettings.CurrencyDecimalPlace) & " Cr."
+                Lbl_Footer4.Text = "Closing Amt. : " & FR(lngbal, DefaultInfoSettings.CurrencyDecimalPlace) & " Cr."
             End If
 
         End If
@@ -594,7 +594,7 @@ Partial Public Class MixReport
 
                                     End If
 
-                                    Lang_StrPrint = Lang_StrPrint & " : " & FR(amtQty, CurrencySettings.CurrencyDecimalPlace)
+                                    Lang_StrPrint = Lang_StrPrint & " : " & FR(amtQty, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If IsDBNull(rs_Ledger2.Fields("v151").Value) = False Then
                                         If amtQty <> 0 Then
                                             ' A zero quantity leaves the rate at 0 instead of
@@ -603,10 +603,10 @@ Partial Public Class MixReport
                                         End If
                                     End If
 
-                                    Lang_StrPrint = Lang_StrPrint & " @ " & FR(ratePerunitQty, CurrencySettings.CurrencyDecimalPlace)
+                                    Lang_StrPrint = Lang_StrPrint & " @ " & FR(ratePerunitQty, DefaultInfoSettings.CurrencyDecimalPlace)
 
                                     If IsDBNull(rs_Ledger2.Fields("v151").Value) = False Then
-                                        Lang_StrPrint = Lang_StrPrint & " = " & FR(rs_Ledger2.Fields("v151").Value, CurrencySettings.CurrencyDecimalPlace)
+                                        Lang_StrPrint = Lang_StrPrint & " = " & FR(rs_Ledger2.Fields("v151").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     End If
 
 
@@ -616,19 +616,19 @@ Partial Public Class MixReport
                                     ' amount. Otherwise it prints "@ v7" and the size of v3 after
                                     ' "% =". For example, v7 5 and v3 -50 print " @ 5 % = 50".
                                     If rs_Ledger2.Fields("v7").Value = 0 Then
-                                        Lang_StrPrint = Lang_StrPrint & " " & FR(rs_Ledger2.Fields("v1").Value + rs_Ledger2.Fields("v2").Value, CurrencySettings.CurrencyDecimalPlace)
+                                        Lang_StrPrint = Lang_StrPrint & " " & FR(rs_Ledger2.Fields("v1").Value + rs_Ledger2.Fields("v2").Value, DefaultInfoSettings.CurrencyDecimalPlace)
 
                                     ElseIf rs_Ledger2.Fields("v7").Value <> 0 Then
 
                                         If IsDBNull(rs_Ledger2.Fields("v7").Value) = False Then
-                                            Lang_StrPrint = Lang_StrPrint & " @ " & FR(rs_Ledger2.Fields("v7").Value, CurrencySettings.CurrencyDecimalPlace)
+                                            Lang_StrPrint = Lang_StrPrint & " @ " & FR(rs_Ledger2.Fields("v7").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                         End If
 
                                         If IsDBNull(rs_Ledger2.Fields("v3").Value) = False Then
                                             If rs_Ledger2.Fields("v3").Value < 0 Then
-                                                Lang_StrPrint = Lang_StrPrint & " % = " & FR(rs_Ledger2.Fields("v3").Value * -1, CurrencySettings.CurrencyDecimalPlace)
+                                                Lang_StrPrint = Lang_StrPrint & " % = " & FR(rs_Ledger2.Fields("v3").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                             Else
-                                                Lang_StrPrint = Lang_StrPrint & " % = " & FR(rs_Ledger2.Fields("v3").Value, CurrencySettings.CurrencyDecimalPlace)
+                                                Lang_StrPrint = Lang_StrPrint & " % = " & FR(rs_Ledger2.Fields("v3").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                             End If
                                         End If
 
@@ -682,7 +682,7 @@ Partial Public Class MixReport
 
                                 End If
 
-                                tmpRvcollen(3 + cntcol) = "**** Total Qty = " & FR(amtQty, CurrencySettings.CurrencyDecimalPlace) & " Unit : Amt. = " & FR(rs_Ledger2.Fields("amount").Value, CurrencySettings.CurrencyDecimalPlace) & " **** "
+                                tmpRvcollen(3 + cntcol) = "**** Total Qty = " & FR(amtQty, DefaultInfoSettings.CurrencyDecimalPlace) & " Unit : Amt. = " & FR(rs_Ledger2.Fields("amount").Value, DefaultInfoSettings.CurrencyDecimalPlace) & " **** "
                                 InsertInList(MastList, tmpRvcollen, 0, 1, 1, 1, 0)
 
                                 lvItem = New ListViewItem(tmpRvcollen)
@@ -722,11 +722,11 @@ Partial Public Class MixReport
                                 ' prints it negated with Cr., so a stored -800 shows as 800 Cr.
                                 If rs_Ledger2.Fields("dc").Value = enDrCr.Dr Then
                                     If IsDBNull(rs_Ledger2.Fields("amount").Value) = False Then
-                                        Lang_StrPrint = Lang_StrPrint & FR(rs_Ledger2.Fields("amount").Value, CurrencySettings.CurrencyDecimalPlace) & " Dr. "
+                                        Lang_StrPrint = Lang_StrPrint & FR(rs_Ledger2.Fields("amount").Value, DefaultInfoSettings.CurrencyDecimalPlace) & " Dr. "
                                     End If
                                 Else
                                     If IsDBNull(rs_Ledger2.Fields("amount").Value) = False Then
-                                        Lang_StrPrint = Lang_StrPrint & FR(rs_Ledger2.Fields("amount").Value * -1, CurrencySettings.CurrencyDecimalPlace) & " Cr. "
+                                        Lang_StrPrint = Lang_StrPrint & FR(rs_Ledger2.Fields("amount").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace) & " Cr. "
                                     End If
                                 End If
                                 ' The due date is printed only when present, using the company
@@ -782,7 +782,7 @@ Partial Public Class MixReport
                                     While rsotherinfo.EOF = False
 
                                         If Len(Trim(rsotherinfo.Fields("opt").Value)) > 0 Then
-                                            tmpRvcollen(3 + cntcol) = rs_Ledger2.Fields("caption").Value & " : " & MasterSvc.MasterOptFldCode2Name(rsotherinfo.Fields("opt").Value)
+                                            tmpRvcollen(3 + cntcol) = rs_Ledger2.Fields("caption").Value & " : " & MasterData.MasterOptFldCode2Name(rsotherinfo.Fields("opt").Value)
                                             InsertInList(MastList, tmpRvcollen, 0, 1, 1, 1, 0)
                                             lvItem = New ListViewItem(tmpRvcollen)
                                             lvItem.ForeColor = Color.Chocolate
@@ -886,7 +886,7 @@ Partial Public Class MixReport
                     If IsDBNull(rs_Ledger.Fields("Vchamt").Value) = False Then
                         ' vchamtnew is used only for the zero test. The Debit, Credit and balance
                         ' columns below work from the raw Vchamt.
-                        vchamtnew = FR(rs_Ledger.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
+                        vchamtnew = FR(rs_Ledger.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     End If
 
                     ' A row whose amount gives 0 through FR produces no main row at all. It moves
@@ -956,18 +956,18 @@ Partial Public Class MixReport
                             ' -200 shows Debit 200 and balance 700 Dr. A following row of +1000
                             ' then shows Credit 1000 and balance 300 Cr.
                             If rs_Ledger.Fields("Vchamt").Value < 0 Then
-                                tmpRvcollen(4 + cntcol) = FR(rs_Ledger.Fields("Vchamt").Value * -1, CurrencySettings.CurrencyDecimalPlace)
+                                tmpRvcollen(4 + cntcol) = FR(rs_Ledger.Fields("Vchamt").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                 ' Footer totals are kept as text. A blank entry is seeded with 0
                                 ' so CDbl can read it, and each new sum is passed through FR again
                                 ' before it is stored back.
                                 If Len(Trim(Throw_Total_Footer(4 + cntcol))) = 0 Then Throw_Total_Footer(4 + cntcol) = 0
-                                Throw_Total_Footer(4 + cntcol) = FR(CDbl(Throw_Total_Footer(4 + cntcol)) + CDbl(rs_Ledger.Fields("Vchamt").Value * -1), CurrencySettings.CurrencyDecimalPlace)
+                                Throw_Total_Footer(4 + cntcol) = FR(CDbl(Throw_Total_Footer(4 + cntcol)) + CDbl(rs_Ledger.Fields("Vchamt").Value * -1), DefaultInfoSettings.CurrencyDecimalPlace)
                                 tmpRvcollen(5 + cntcol) = " "
                             Else
                                 tmpRvcollen(4 + cntcol) = " "
-                                tmpRvcollen(5 + cntcol) = FR(rs_Ledger.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
+                                tmpRvcollen(5 + cntcol) = FR(rs_Ledger.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(5 + cntcol))) = 0 Then Throw_Total_Footer(5 + cntcol) = 0
-                                Throw_Total_Footer(5 + cntcol) = FR(CDbl(Throw_Total_Footer(5 + cntcol)) + CDbl(rs_Ledger.Fields("Vchamt").Value), CurrencySettings.CurrencyDecimalPlace)
+                                Throw_Total_Footer(5 + cntcol) = FR(CDbl(Throw_Total_Footer(5 + cntcol)) + CDbl(rs_Ledger.Fields("Vchamt").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
 
                             ' A NULL amount leaves the running balance unchanged.
@@ -977,14 +977,14 @@ Partial Public Class MixReport
                         ' The closing label is rewritten on every main row. After the loop, or
                         ' after an abort, it therefore holds the balance of the last row shown.
                         If Lable11.Text = "Show DrCr" Then
-                            tmpRvcollen(6 + cntcol) = FR(lngAmt, CurrencySettings.CurrencyDecimalPlace) & ""
+                            tmpRvcollen(6 + cntcol) = FR(lngAmt, DefaultInfoSettings.CurrencyDecimalPlace) & ""
                             Lbl_Footer4.Text = "Closing Amt. : " & tmpRvcollen(6 + cntcol)
                         Else
                             If lngAmt < 0 Then
-                                tmpRvcollen(6 + cntcol) = FR(lngAmt * -1, CurrencySettings.CurrencyDecimalPlace) & " Dr."
+                                tmpRvcollen(6 + cntcol) = FR(lngAmt * -1, DefaultInfoSettings.CurrencyDecimalPlace) & " Dr."
                                 Lbl_Footer4.Text = "Closing Amt. : " & tmpRvcollen(6 + cntcol)
                             Else
-                                tmpRvcollen(6 + cntcol) = FR(lngAmt, CurrencySettings.CurrencyDecimalPlace) & " Cr."
+                                tmpRvcollen(6 + cntcol) = FR(lngAmt, DefaultInfoSettings.CurrencyDecimalPlace) & " Cr."
                                 Lbl_Footer4.Text = "Closing Amt. : " & tmpRvcollen(6 + cntcol)
                             End If
                         End If
@@ -1178,37 +1178,37 @@ Partial Public Class MixReport
 
                             End If
 
-                            Lang_StrPrint = Lang_StrPrint & " : " & FR(amtQty, CurrencySettings.CurrencyDecimalPlace)
+                            Lang_StrPrint = Lang_StrPrint & " : " & FR(amtQty, DefaultInfoSettings.CurrencyDecimalPlace)
                             If IsDBNull(rs_Ledger2.Fields("v151").Value) = False Then
                                 If amtQty <> 0 Then
                                     ratePerunitQty = rs_Ledger2.Fields("v151").Value / amtQty
                                 End If
                             End If
 
-                            Lang_StrPrint = Lang_StrPrint & " @ " & FR(ratePerunitQty, CurrencySettings.CurrencyDecimalPlace)
+                            Lang_StrPrint = Lang_StrPrint & " @ " & FR(ratePerunitQty, DefaultInfoSettings.CurrencyDecimalPlace)
 
 
                             If IsDBNull(rs_Ledger2.Fields("v151").Value) = False Then
-                                Lang_StrPrint = Lang_StrPrint & " = " & FR(rs_Ledger2.Fields("v151").Value, CurrencySettings.CurrencyDecimalPlace)
+                                Lang_StrPrint = Lang_StrPrint & " = " & FR(rs_Ledger2.Fields("v151").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
 
 
                         ElseIf rs_Ledger2.Fields("trantype").Value = enDetailSrNoType.AddLessAmt Then
 
                             If rs_Ledger2.Fields("v7").Value = 0 Then
-                                Lang_StrPrint = Lang_StrPrint & " " & FR(rs_Ledger2.Fields("v1").Value + rs_Ledger2.Fields("v2").Value, CurrencySettings.CurrencyDecimalPlace)
+                                Lang_StrPrint = Lang_StrPrint & " " & FR(rs_Ledger2.Fields("v1").Value + rs_Ledger2.Fields("v2").Value, DefaultInfoSettings.CurrencyDecimalPlace)
 
                             ElseIf rs_Ledger2.Fields("v7").Value <> 0 Then
 
                                 If IsDBNull(rs_Ledger2.Fields("v7").Value) = False Then
-                                    Lang_StrPrint = Lang_StrPrint & " @ " & FR(rs_Ledger2.Fields("v7").Value, CurrencySettings.CurrencyDecimalPlace)
+                                    Lang_StrPrint = Lang_StrPrint & " @ " & FR(rs_Ledger2.Fields("v7").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 End If
 
                                 If IsDBNull(rs_Ledger2.Fields("v3").Value) = False Then
                                     If rs_Ledger2.Fields("v3").Value < 0 Then
-                                        Lang_StrPrint = Lang_StrPrint & " % = " & FR(rs_Ledger2.Fields("v3").Value * -1, CurrencySettings.CurrencyDecimalPlace)
+                                        Lang_StrPrint = Lang_StrPrint & " % = " & FR(rs_Ledger2.Fields("v3").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                     Else
-                                        Lang_StrPrint = Lang_StrPrint & " % = " & FR(rs_Ledger2.Fields("v3").Value, CurrencySettings.CurrencyDecimalPlace)
+                                        Lang_StrPrint = Lang_StrPrint & " % = " & FR(rs_Ledger2.Fields("v3").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     End If
                                 End If
 
@@ -1256,7 +1256,7 @@ Partial Public Class MixReport
                             End If
 
                         End If
-                        tmpRvcollen(3 + cntcol) = "**** Total Qty = " & FR(amtQty, CurrencySettings.CurrencyDecimalPlace) & " Unit : Amt. = " & FR(rs_Ledger2.Fields("amount").Value, CurrencySettings.CurrencyDecimalPlace) & " **** "
+                        tmpRvcollen(3 + cntcol) = "**** Total Qty = " & FR(amtQty, DefaultInfoSettings.CurrencyDecimalPlace) & " Unit : Amt. = " & FR(rs_Ledger2.Fields("amount").Value, DefaultInfoSettings.CurrencyDecimalPlace) & " **** "
                         InsertInList(MastList, tmpRvcollen, 0, 1, 1, 1, 0)
 
 
@@ -1295,11 +1295,11 @@ Partial Public Class MixReport
                         End If
                         If rs_Ledger2.Fields("dc").Value = enDrCr.Dr Then
                             If IsDBNull(rs_Ledger2.Fields("amount").Value) = False Then
-                                Lang_StrPrint = Lang_StrPrint & FR(rs_Ledger2.Fields("amount").Value, CurrencySettings.CurrencyDecimalPlace) & " Dr. "
+                                Lang_StrPrint = Lang_StrPrint & FR(rs_Ledger2.Fields("amount").Value, DefaultInfoSettings.CurrencyDecimalPlace) & " Dr. "
                             End If
                         Else
                             If IsDBNull(rs_Ledger2.Fields("amount").Value) = False Then
-                                Lang_StrPrint = Lang_StrPrint & FR(rs_Ledger2.Fields("amount").Value * -1, CurrencySettings.CurrencyDecimalPlace) & " Cr. "
+                                Lang_StrPrint = Lang_StrPrint & FR(rs_Ledger2.Fields("amount").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace) & " Cr. "
                             End If
                         End If
                         If IsDBNull(rs_Ledger2.Fields("duedate").Value) = False Then
@@ -1347,7 +1347,7 @@ Partial Public Class MixReport
                             While rsotherinfo.EOF = False
 
                                 If Len(Trim(rsotherinfo.Fields("opt").Value)) > 0 Then
-                                    tmpRvcollen(3 + cntcol) = rs_Ledger2.Fields("caption").Value & " : " & MasterSvc.MasterOptFldCode2Name(rsotherinfo.Fields("opt").Value)
+                                    tmpRvcollen(3 + cntcol) = rs_Ledger2.Fields("caption").Value & " : " & MasterData.MasterOptFldCode2Name(rsotherinfo.Fields("opt").Value)
                                     InsertInList(MastList, tmpRvcollen, 0, 1, 1, 1, 0)
                                     lvItem = New ListViewItem(tmpRvcollen)
                                     lvItem.ForeColor = Color.Chocolate
@@ -1606,34 +1606,34 @@ Partial Public Class MixReport
 
                                     End If
 
-                                    Lang_StrPrint = Lang_StrPrint & " : " & FR(amtQty, CurrencySettings.CurrencyDecimalPlace)
+                                    Lang_StrPrint = Lang_StrPrint & " : " & FR(amtQty, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If amtQty <> 0 AndAlso IsDBNull(rs_Ledger2.Fields("v151").Value) = False Then
                                         ratePerunitQty = rs_Ledger2.Fields("v151").Value / amtQty
                                     End If
 
-                                    Lang_StrPrint = Lang_StrPrint & " @ " & FR(ratePerunitQty, CurrencySettings.CurrencyDecimalPlace)
+                                    Lang_StrPrint = Lang_StrPrint & " @ " & FR(ratePerunitQty, DefaultInfoSettings.CurrencyDecimalPlace)
 
 
                                     If IsDBNull(rs_Ledger2.Fields("v151").Value) = False Then
-                                        Lang_StrPrint = Lang_StrPrint & " = " & FR(rs_Ledger2.Fields("v151").Value, CurrencySettings.CurrencyDecimalPlace)
+                                        Lang_StrPrint = Lang_StrPrint & " = " & FR(rs_Ledger2.Fields("v151").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     End If
 
                                 ElseIf rs_Ledger2.Fields("trantype").Value = enDetailSrNoType.AddLessAmt Then
 
                                     If rs_Ledger2.Fields("v7").Value = 0 Then
-                                        Lang_StrPrint = Lang_StrPrint & " " & FR(rs_Ledger2.Fields("v1").Value + rs_Ledger2.Fields("v2").Value, CurrencySettings.CurrencyDecimalPlace)
+                                        Lang_StrPrint = Lang_StrPrint & " " & FR(rs_Ledger2.Fields("v1").Value + rs_Ledger2.Fields("v2").Value, DefaultInfoSettings.CurrencyDecimalPlace)
 
                                     ElseIf rs_Ledger2.Fields("v7").Value <> 0 Then
 
                                         If IsDBNull(rs_Ledger2.Fields("v7").Value) = False Then
-                                            Lang_StrPrint = Lang_StrPrint & " @ " & FR(rs_Ledger2.Fields("v7").Value, CurrencySettings.CurrencyDecimalPlace)
+                                            Lang_StrPrint = Lang_StrPrint & " @ " & FR(rs_Ledger2.Fields("v7").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                         End If
 
                                         If IsDBNull(rs_Ledger2.Fields("v3").Value) = False Then
                                             If rs_Ledger2.Fields("v3").Value < 0 Then
-                                                Lang_StrPrint = Lang_StrPrint & " % = " & FR(rs_Ledger2.Fields("v3").Value * -1, CurrencySettings.CurrencyDecimalPlace)
+                                                Lang_StrPrint = Lang_StrPrint & " % = " & FR(rs_Ledger2.Fields("v3").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                             Else
-                                                Lang_StrPrint = Lang_StrPrint & " % = " & FR(rs_Ledger2.Fields("v3").Value, CurrencySettings.CurrencyDecimalPlace)
+                                                Lang_StrPrint = Lang_StrPrint & " % = " & FR(rs_Ledger2.Fields("v3").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                             End If
                                         End If
                                     End If
@@ -1686,7 +1686,7 @@ Partial Public Class MixReport
 
                                 End If
 
-                                tmpRvcollen(3 + cntcol) = "**** Total Qty = " & FR(amtQty, CurrencySettings.CurrencyDecimalPlace) & " Unit : Amt. = " & FR(rs_Ledger2.Fields("amount").Value, CurrencySettings.CurrencyDecimalPlace) & " **** "
+                                tmpRvcollen(3 + cntcol) = "**** Total Qty = " & FR(amtQty, DefaultInfoSettings.CurrencyDecimalPlace) & " Unit : Amt. = " & FR(rs_Ledger2.Fields("amount").Value, DefaultInfoSettings.CurrencyDecimalPlace) & " **** "
                                 InsertInList(MastList, tmpRvcollen, 0, 1, 1, 1, 0)
 
                                 lvItem = New ListViewItem(tmpRvcollen)
@@ -1717,11 +1717,11 @@ Partial Public Class MixReport
                                 End If
                                 If rs_Ledger2.Fields("dc").Value = enDrCr.Dr Then
                                     If IsDBNull(rs_Ledger2.Fields("amount").Value) = False Then
-                                        Lang_StrPrint = Lang_StrPrint & FR(rs_Ledger2.Fields("amount").Value, CurrencySettings.CurrencyDecimalPlace) & " Dr. "
+                                        Lang_StrPrint = Lang_StrPrint & FR(rs_Ledger2.Fields("amount").Value, DefaultInfoSettings.CurrencyDecimalPlace) & " Dr. "
                                     End If
                                 Else
                                     If IsDBNull(rs_Ledger2.Fields("amount").Value) = False Then
-                                        Lang_StrPrint = Lang_StrPrint & FR(rs_Ledger2.Fields("amount").Value * -1, CurrencySettings.CurrencyDecimalPlace) & " Cr. "
+                                        Lang_StrPrint = Lang_StrPrint & FR(rs_Ledger2.Fields("amount").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace) & " Cr. "
                                     End If
                                 End If
                                 If IsDBNull(rs_Ledger2.Fields("duedate").Value) = False Then
@@ -1767,7 +1767,7 @@ Partial Public Class MixReport
                                     While rsotherinfo.EOF = False
 
                                         If Len(Trim(rsotherinfo.Fields("opt").Value)) > 0 Then
-                                            tmpRvcollen(3 + cntcol) = rs_Ledger2.Fields("caption").Value & " : " & MasterSvc.MasterOptFldCode2Name(rsotherinfo.Fields("opt").Value)
+                                            tmpRvcollen(3 + cntcol) = rs_Ledger2.Fields("caption").Value & " : " & MasterData.MasterOptFldCode2Name(rsotherinfo.Fields("opt").Value)
                                             InsertInList(MastList, tmpRvcollen, 0, 1, 1, 1, 0)
                                             lvItem = New ListViewItem(tmpRvcollen)
                                             lvItem.ForeColor = Color.Chocolate
@@ -1883,7 +1883,7 @@ Partial Public Class MixReport
                         ' The type column here comes from Vchtype2ShortName applied to the vchtype
                         ' code.
                         If IsDBNull(rs_Ledger.Fields("vchtype").Value) = False Then
-                            tmpRvcollen(1 + cntcol) = MasterSvc.Vchtype2ShortName(CLng(rs_Ledger.Fields("vchtype").Value))
+                            tmpRvcollen(1 + cntcol) = MasterData.Vchtype2ShortName(CLng(rs_Ledger.Fields("vchtype").Value))
                         End If
 
                         If IsDBNull(rs_Ledger.Fields("vchno").Value) = False Then
@@ -1897,24 +1897,24 @@ Partial Public Class MixReport
                         ' Each line's own v8 is shown with its side, so -300 prints as 300 Dr. and
                         ' 300 as 300 Cr.
                         If rs_Ledger.Fields("v8").Value < 0 Then
-                            PartyNarr = PartyNarr & " : " & FR(rs_Ledger.Fields("v8").Value * -1, CurrencySettings.CurrencyDecimalPlace) & " Dr."
+                            PartyNarr = PartyNarr & " : " & FR(rs_Ledger.Fields("v8").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace) & " Dr."
                         Else
-                            PartyNarr = PartyNarr & " : " & FR(rs_Ledger.Fields("v8").Value, CurrencySettings.CurrencyDecimalPlace) & " Cr."
+                            PartyNarr = PartyNarr & " : " & FR(rs_Ledger.Fields("v8").Value, DefaultInfoSettings.CurrencyDecimalPlace) & " Cr."
                         End If
                         tmpRvcollen(3 + cntcol) = PartyNarr
 
                         ' Footer totals grow only on a voucher's first line, so each voucher is
                         ' counted once.
                         If IsDBNull(rs_Ledger.Fields("dramount").Value) = False Then
-                            tmpRvcollen(4 + cntcol) = FR(rs_Ledger.Fields("dramount").Value, CurrencySettings.CurrencyDecimalPlace)
+                            tmpRvcollen(4 + cntcol) = FR(rs_Ledger.Fields("dramount").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(4 + cntcol))) = 0 Then Throw_Total_Footer(4 + cntcol) = 0
-                            Throw_Total_Footer(4 + cntcol) = FR(CDbl(Throw_Total_Footer(4 + cntcol)) + CDbl(rs_Ledger.Fields("dramount").Value), CurrencySettings.CurrencyDecimalPlace)
+                            Throw_Total_Footer(4 + cntcol) = FR(CDbl(Throw_Total_Footer(4 + cntcol)) + CDbl(rs_Ledger.Fields("dramount").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                         End If
 
                         If IsDBNull(rs_Ledger.Fields("Cramount").Value) = False Then
-                            tmpRvcollen(5 + cntcol) = FR(rs_Ledger.Fields("Cramount").Value, CurrencySettings.CurrencyDecimalPlace)
+                            tmpRvcollen(5 + cntcol) = FR(rs_Ledger.Fields("Cramount").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(5 + cntcol))) = 0 Then Throw_Total_Footer(5 + cntcol) = 0
-                            Throw_Total_Footer(5 + cntcol) = FR(CDbl(Throw_Total_Footer(5 + cntcol)) + CDbl(rs_Ledger.Fields("Cramount").Value), CurrencySettings.CurrencyDecimalPlace)
+                            Throw_Total_Footer(5 + cntcol) = FR(CDbl(Throw_Total_Footer(5 + cntcol)) + CDbl(rs_Ledger.Fields("Cramount").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                         End If
 
                         ' For example, an opening of -500 and a voucher whose account lines sum v8
@@ -1926,11 +1926,11 @@ Partial Public Class MixReport
                         ' This layout always prints the Dr./Cr. suffix; the Show DrCr setting is
                         ' not read here.
                         If lngAmt < 0 Then
-                            tmpRvcollen(6 + cntcol) = FR(lngAmt * -1, CurrencySettings.CurrencyDecimalPlace) & " Dr."
-                            Lbl_Footer4.Text = "Closing Amt. : " & FR(lngAmt * -1, CurrencySettings.CurrencyDecimalPlace) & " Dr."
+                            tmpRvcollen(6 + cntcol) = FR(lngAmt * -1, DefaultInfoSettings.CurrencyDecimalPlace) & " Dr."
+                            Lbl_Footer4.Text = "Closing Amt. : " & FR(lngAmt * -1, DefaultInfoSettings.CurrencyDecimalPlace) & " Dr."
                         Else
-                            tmpRvcollen(6 + cntcol) = FR(lngAmt, CurrencySettings.CurrencyDecimalPlace) & " Cr."
-                            Lbl_Footer4.Text = "Closing Amt. : " & FR(lngAmt, CurrencySettings.CurrencyDecimalPlace) & " Cr."
+                            tmpRvcollen(6 + cntcol) = FR(lngAmt, DefaultInfoSettings.CurrencyDecimalPlace) & " Cr."
+                            Lbl_Footer4.Text = "Closing Amt. : " & FR(lngAmt, DefaultInfoSettings.CurrencyDecimalPlace) & " Cr."
                         End If
 
                         Dim cnt As Integer = 7
@@ -1971,9 +1971,9 @@ Partial Public Class MixReport
                         End If
 
                         If rs_Ledger.Fields("v8").Value < 0 Then
-                            PartyNarr = PartyNarr & " : " & FR(rs_Ledger.Fields("v8").Value * -1, CurrencySettings.CurrencyDecimalPlace) & " Dr."
+                            PartyNarr = PartyNarr & " : " & FR(rs_Ledger.Fields("v8").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace) & " Dr."
                         Else
-                            PartyNarr = PartyNarr & " : " & FR(rs_Ledger.Fields("v8").Value, CurrencySettings.CurrencyDecimalPlace) & " Cr."
+                            PartyNarr = PartyNarr & " : " & FR(rs_Ledger.Fields("v8").Value, DefaultInfoSettings.CurrencyDecimalPlace) & " Cr."
                         End If
                         tmpRvcollen(3 + cntcol) = PartyNarr
                         ' Continuation lines leave Debit, Credit and Balance empty, so the
@@ -2126,35 +2126,35 @@ Partial Public Class MixReport
 
                             End If
 
-                            Lang_StrPrint = Lang_StrPrint & " : " & FR(amtQty, CurrencySettings.CurrencyDecimalPlace)
+                            Lang_StrPrint = Lang_StrPrint & " : " & FR(amtQty, DefaultInfoSettings.CurrencyDecimalPlace)
                             If amtQty <> 0 AndAlso IsDBNull(rs_Ledger2.Fields("v151").Value) = False Then
                                 ratePerunitQty = rs_Ledger2.Fields("v151").Value / amtQty
                             End If
 
-                            Lang_StrPrint = Lang_StrPrint & " @ " & FR(ratePerunitQty, CurrencySettings.CurrencyDecimalPlace)
+                            Lang_StrPrint = Lang_StrPrint & " @ " & FR(ratePerunitQty, DefaultInfoSettings.CurrencyDecimalPlace)
 
 
                             If IsDBNull(rs_Ledger2.Fields("v151").Value) = False Then
-                                Lang_StrPrint = Lang_StrPrint & " = " & FR(rs_Ledger2.Fields("v151").Value, CurrencySettings.CurrencyDecimalPlace)
+                                Lang_StrPrint = Lang_StrPrint & " = " & FR(rs_Ledger2.Fields("v151").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
 
 
                         ElseIf rs_Ledger2.Fields("trantype").Value = enDetailSrNoType.AddLessAmt Then
 
                             If rs_Ledger2.Fields("v7").Value = 0 Then
-                                Lang_StrPrint = Lang_StrPrint & " " & FR(rs_Ledger2.Fields("v1").Value + rs_Ledger2.Fields("v2").Value, CurrencySettings.CurrencyDecimalPlace)
+                                Lang_StrPrint = Lang_StrPrint & " " & FR(rs_Ledger2.Fields("v1").Value + rs_Ledger2.Fields("v2").Value, DefaultInfoSettings.CurrencyDecimalPlace)
 
                             ElseIf rs_Ledger2.Fields("v7").Value <> 0 Then
 
                                 If IsDBNull(rs_Ledger2.Fields("v7").Value) = False Then
-                                    Lang_StrPrint = Lang_StrPrint & " @ " & FR(rs_Ledger2.Fields("v7").Value, CurrencySettings.CurrencyDecimalPlace)
+                                    Lang_StrPrint = Lang_StrPrint & " @ " & FR(rs_Ledger2.Fields("v7").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 End If
 
                                 If IsDBNull(rs_Ledger2.Fields("v3").Value) = False Then
                                     If rs_Ledger2.Fields("v3").Value < 0 Then
-                                        Lang_StrPrint = Lang_StrPrint & " % = " & FR(rs_Ledger2.Fields("v3").Value * -1, CurrencySettings.CurrencyDecimalPlace)
+                                        Lang_StrPrint = Lang_StrPrint & " % = " & FR(rs_Ledger2.Fields("v3").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                     Else
-                                        Lang_StrPrint = Lang_StrPrint & " % = " & FR(rs_Ledger2.Fields("v3").Value, CurrencySettings.CurrencyDecimalPlace)
+                                        Lang_StrPrint = Lang_StrPrint & " % = " & FR(rs_Ledger2.Fields("v3").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     End If
                                 End If
                             End If
@@ -2207,7 +2207,7 @@ Partial Public Class MixReport
 
                         End If
 
-                        tmpRvcollen(3 + cntcol) = "**** Total Qty = " & FR(amtQty, CurrencySettings.CurrencyDecimalPlace) & " Unit : Amt. = " & FR(rs_Ledger2.Fields("amount").Value, CurrencySettings.CurrencyDecimalPlace) & " **** "
+                        tmpRvcollen(3 + cntcol) = "**** Total Qty = " & FR(amtQty, DefaultInfoSettings.CurrencyDecimalPlace) & " Unit : Amt. = " & FR(rs_Ledger2.Fields("amount").Value, DefaultInfoSettings.CurrencyDecimalPlace) & " **** "
                         InsertInList(MastList, tmpRvcollen, 0, 1, 1, 1, 0)
 
                         lvItem = New ListViewItem(tmpRvcollen)
@@ -2240,11 +2240,11 @@ Partial Public Class MixReport
                         End If
                         If rs_Ledger2.Fields("dc").Value = enDrCr.Dr Then
                             If IsDBNull(rs_Ledger2.Fields("amount").Value) = False Then
-                                Lang_StrPrint = Lang_StrPrint & FR(rs_Ledger2.Fields("amount").Value, CurrencySettings.CurrencyDecimalPlace) & " Dr. "
+                                Lang_StrPrint = Lang_StrPrint & FR(rs_Ledger2.Fields("amount").Value, DefaultInfoSettings.CurrencyDecimalPlace) & " Dr. "
                             End If
                         Else
                             If IsDBNull(rs_Ledger2.Fields("amount").Value) = False Then
-                                Lang_StrPrint = Lang_StrPrint & FR(rs_Ledger2.Fields("amount").Value * -1, CurrencySettings.CurrencyDecimalPlace) & " Cr. "
+                                Lang_StrPrint = Lang_StrPrint & FR(rs_Ledger2.Fields("amount").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace) & " Cr. "
                             End If
                         End If
                         If IsDBNull(rs_Ledger2.Fields("duedate").Value) = False Then
@@ -2290,7 +2290,7 @@ Partial Public Class MixReport
                             While rsotherinfo.EOF = False
 
                                 If Len(Trim(rsotherinfo.Fields("opt").Value)) > 0 Then
-                                    tmpRvcollen(3 + cntcol) = rs_Ledger2.Fields("caption").Value & " : " & MasterSvc.MasterOptFldCode2Name(rsotherinfo.Fields("opt").Value)
+                                    tmpRvcollen(3 + cntcol) = rs_Ledger2.Fields("caption").Value & " : " & MasterData.MasterOptFldCode2Name(rsotherinfo.Fields("opt").Value)
                                     InsertInList(MastList, tmpRvcollen, 0, 1, 1, 1, 0)
                                     lvItem = New ListViewItem(tmpRvcollen)
                                     lvItem.ForeColor = Color.Chocolate

@@ -72,7 +72,7 @@ Partial Public Class MixReport
         Dim x As Long
         If ReportFilters(0) = "ONE" Then
             x = 0
-            MastSql = MastSql & " and code = " & MasterServ.MasterName2Code(ReportFilters(2), 6, x) & ""
+            MastSql = MastSql & " and code = " & MasterData.MasterName2Code(ReportFilters(2), 6, x) & ""
         ElseIf ReportFilters(0) = "GROUP" Then
             ' The trailing -1 closes the IN list, so an empty result from GroupCodeAll still gives
             ' valid SQL.
@@ -81,12 +81,12 @@ Partial Public Class MixReport
             MastSql = MastSql & " and code in (" & AppGlobals.TempSelectedItem & ") "
         ElseIf ReportFilters(0) = "CATEGORY" Then
             x = 0
-            MastSql = MastSql & " and code in (select mastercode from mastercategory where catecode = " & MasterServ.MasterName2Code(ReportFilters(2), 121, x) & ")"
+            MastSql = MastSql & " and code in (select mastercode from mastercategory where catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121, x) & ")"
         End If
         MastSql = MastSql & " order by name"
         Dim mastcnt As Integer = 1
         Dim MastRs As New ADODB.Recordset
-        MastRs = QueryExec.RunSqlQueryReturn(MastSql, 1)
+        MastRs = QueryExecutor.RunSqlQueryReturn(MastSql, 1)
         ReportRowNo = 1
         Dim comm As Double
         Dim total As Double
@@ -126,7 +126,7 @@ Partial Public Class MixReport
 
 
             Dim tmp As New ADODB.Recordset
-            tmp = QueryExec.RunSqlQueryReturn(Sql, 1)
+            tmp = QueryExecutor.RunSqlQueryReturn(Sql, 1)
             Do While tmp.EOF = False
                 msgline(0) = ""
                 msgline(1) = ""

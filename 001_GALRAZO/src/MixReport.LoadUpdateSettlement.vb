@@ -109,16 +109,16 @@ Dim ICnt As Long
                 ' The series name is turned into a code for the chosen voucher type, so the same
                 ' name can map to different codes per type.
                 If ReportFilters(0) = "Sales" Then
-                    strSQLQuery = strSQLQuery & " and  vchtype = " & VchType.Sales & " and seriescode = " & gMaster.MasterSeriesName2Code(ReportFilters(1), VchType.Sales) & " "
+                    strSQLQuery = strSQLQuery & " and  vchtype = " & VchType.Sales & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(1), VchType.Sales) & " "
                 End If
                 If ReportFilters(0) = "Purchase" Then
-                    strSQLQuery = strSQLQuery & " and  vchtype = " & VchType.purchase & "  and seriescode = " & gMaster.MasterSeriesName2Code(ReportFilters(1), VchType.purchase) & " "
+                    strSQLQuery = strSQLQuery & " and  vchtype = " & VchType.purchase & "  and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(1), VchType.purchase) & " "
                 End If
                 If ReportFilters(0) = "Purchase Return" Then
-                    strSQLQuery = strSQLQuery & " and  vchtype = " & VchType.PurchaseReturn & " and seriescode = " & gMaster.MasterSeriesName2Code(ReportFilters(1), VchType.PurchaseReturn) & " "
+                    strSQLQuery = strSQLQuery & " and  vchtype = " & VchType.PurchaseReturn & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(1), VchType.PurchaseReturn) & " "
                 End If
                 If ReportFilters(0) = "Sale Return" Then
-                    strSQLQuery = strSQLQuery & " and  vchtype = " & VchType.SalesReturn & " and seriescode = " & gMaster.MasterSeriesName2Code(ReportFilters(1), VchType.SalesReturn) & " "
+                    strSQLQuery = strSQLQuery & " and  vchtype = " & VchType.SalesReturn & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(1), VchType.SalesReturn) & " "
                 End If
             End If
 
@@ -126,7 +126,7 @@ Dim ICnt As Long
 
             Dim Rs2 As Recordset
             Rs2 = New Recordset
-            Rs2 = gCon.RunSqlQueryReturn(strSQLQuery, 1)
+            Rs2 = QueryExecutor.RunSqlQueryReturn(strSQLQuery, 1)
             ICnt = 1
             Dim Filtertrue As Boolean
 

@@ -182,9 +182,9 @@ Partial Public Class MixReport
             ' Items are the masters of mastertype 6 whose parentgrp equals the code of group
             ' ReportFilters(0). Only direct children of that group match. Ordering by name sets
             ' the row order of the list. The group code is placed straight into the SQL text.
-            StrSQLQuery += " from master1 where parentgrp = " & objMasterService.MasterName2Code(ReportFilters(0), 5, 0) & " and mastertype=6 order by name "
+            StrSQLQuery += " from master1 where parentgrp = " & MasterData.MasterName2Code(ReportFilters(0), 5, 0) & " and mastertype=6 order by name "
             rsPartyAcList = New ADODB.Recordset
-            rsPartyAcList = objExecuteQuery.RunSqlQueryReturn(StrSQLQuery, 1)
+            rsPartyAcList = QueryExecutor.RunSqlQueryReturn(StrSQLQuery, 1)
 
             ProgressCount = 1
             While Not rsPartyAcList.EOF
@@ -280,12 +280,12 @@ Partial Public Class MixReport
                     ' The second master's name is turned into a code again for every item, but the
                     ' result is the same for the whole run because ReportFilters(2) does not
                     ' change inside the loop.
-                    StrSubQuery = StrSubQuery & " from tran2   where mastercode2 = " & objMasterService.MasterName2Code(ReportFilters(2), 11, 0) & " and mastercode1 in (" & rsPartyAcList.Fields("code").Value & ") and vchtype in (9,3) and trantype=1 "
+                    StrSubQuery = StrSubQuery & " from tran2   where mastercode2 = " & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & " and mastercode1 in (" & rsPartyAcList.Fields("code").Value & ") and vchtype in (9,3) and trantype=1 "
                     StrSubQuery += " group by month (dated) "
                 End If
 
                 Dim rsMonthList As ADODB.Recordset = New ADODB.Recordset
-                rsMonthList = objExecuteQuery.RunSqlQueryReturn(StrSubQuery, 1)
+                rsMonthList = QueryExecutor.RunSqlQueryReturn(StrSubQuery, 1)
                 ' Each row returned is one calendar month number with its summed quantity and
                 ' amount. The query has no date range and groups by month number only, so rows
                 ' from any year with that month number all land in the same column. The twelve

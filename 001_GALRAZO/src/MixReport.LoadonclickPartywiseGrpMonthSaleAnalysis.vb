@@ -243,9 +243,9 @@ Partial Public Class MixReport
             ' mastertype is 2. They are listed by name, which sets the row order of the
             ' report. The group name is turned into a code by MasterName2Code and placed
             ' directly into the SQL text.
-            _groupcode = "select code,name from master1 where parentgrp = " & objMasterService.MasterName2Code(ReportFilters(0), 1, 0) & " and mastertype=2 order by name "
+            _groupcode = "select code,name from master1 where parentgrp = " & MasterData.MasterName2Code(ReportFilters(0), 1, 0) & " and mastertype=2 order by name "
             rs = New Recordset
-            rs = objExecuteQuery.RunSqlQueryReturn(_groupcode, 1)
+            rs = QueryExecutor.RunSqlQueryReturn(_groupcode, 1)
 
             ' reportCounter starts at 1 and is advanced after the progress update. The bar
             ' therefore shows 1/n of 100 for the first party and reaches 100 on the last.
@@ -357,14 +357,14 @@ Partial Public Class MixReport
                     ' Same query, plus a match of tran1.v2 against the code of the master
                     ' named in ReportFilters(2), looked up with MasterName2Code type 11. The
                     ' lookup runs again for every party.
-                    RepotStrQuery &= " where tran2.trantype=1 and tran1.v1 in (" & rs.Fields("code").Value & ") and tran1.v2 in (" & objMasterService.MasterName2Code(ReportFilters(2), 11, 0) & ") and tran1.vchtype in (9,3) group by month(tran2.dated)  "
+                    RepotStrQuery &= " where tran2.trantype=1 and tran1.v1 in (" & rs.Fields("code").Value & ") and tran1.v2 in (" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ") and tran1.vchtype in (9,3) group by month(tran2.dated)  "
 
                 End If
 
                 ' One query runs per party, so a group with n parties costs n+1 database round
                 ' trips.
                 Dim tmp As New ADODB.Recordset
-                tmp = objExecuteQuery.RunSqlQueryReturn(RepotStrQuery, 1)
+                tmp = QueryExecutor.RunSqlQueryReturn(RepotStrQuery, 1)
 
                 ' The query groups by month, so each month number appears at most once in tmp.
                 ' That is why each MF pair is assigned rather than added. TotalQ and TotalA

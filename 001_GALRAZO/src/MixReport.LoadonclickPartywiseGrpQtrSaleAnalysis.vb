@@ -99,7 +99,7 @@ Partial Public Class MixReport
             ' One row is produced per party of the group, in name order. The group name is turned
             ' into its code here. If no party matches, the loop never runs and the list keeps only
             ' its headers.
-            Link_Warehouse_Code_Query = "select code,name from master1 where parentgrp = " & MasterSvc.MasterName2Code(ReportFilters(0), 1, 0) & " and mastertype=2 order by name "
+            Link_Warehouse_Code_Query = "select code,name from master1 where parentgrp = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 1, 0) & " and mastertype=2 order by name "
             Dim TmpRecordset As ADODB.Recordset
             TmpRecordset = New ADODB.Recordset
             TmpRecordset = QueryExecutor.RunSqlQueryReturn(Link_Warehouse_Code_Query, 1)
@@ -175,7 +175,7 @@ Partial Public Class MixReport
                     TmCmd = TmCmd & " FROM Tran2   LEFT JOIN Tran1  ON tran2.vchcode= tran1.vchcode "
                     ' The second master's name from ReportFilters(2) is converted to its code, and
                     ' that code is spliced into the SQL text.
-                    TmCmd = TmCmd & " where tran2.trantype=1 and tran1.v1 in (" & TmpRecordset.Fields("code").Value & ") and tran1.v2 in (" & MasterSvc.MasterName2Code(ReportFilters(2), 11, 0) & ") and " _
+                    TmCmd = TmCmd & " where tran2.trantype=1 and tran1.v1 in (" & TmpRecordset.Fields("code").Value & ") and tran1.v2 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ") and " _
                         & "tran1.vchtype in (9,3) group by month(tran2.dated)  "
                 End If
                 Dim tmprs_ As Recordset

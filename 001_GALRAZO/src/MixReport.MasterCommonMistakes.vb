@@ -56,7 +56,7 @@ Partial Public Class MixReport
         strQuery = strQuery & " ,(select Format(v2, '00') from master1 as m1 where m1.mastertype=56 and m1.code=master1.v10) as scode2"
         strQuery = strQuery & " from master1 where parentgrp in (" & QueryCondition & ") and mastertype=2 order by name "
         Dim objrs As New ADODB.Recordset
-        objrs = cExecutequery.RunSqlQueryReturn(strQuery, 1)
+        objrs = QueryExecutor.RunSqlQueryReturn(strQuery, 1)
         intcount = 1
         Dim SRNo As Integer = 1
         Dim State_Code As Integer = 0
@@ -281,7 +281,7 @@ Partial Public Class MixReport
         Dim strQuery As String = "select code,name,t5,v1,v40,(select description from hsncodedesc where hsncode=master1.t5 and unit=master1.v1) as descpti " _
         & " from master1 where mastertype=6 and (t5='' or t5 like '%[^a-zA-Z.]%' or v40=403) order by name"
         Dim objrs As New ADODB.Recordset
-        objrs = cExecutequery.RunSqlQueryReturn(strQuery, 1)
+        objrs = QueryExecutor.RunSqlQueryReturn(strQuery, 1)
         intcount = 1
         Dim SRNo As Integer = 1
         If objrs.RecordCount > 0 Then
@@ -391,7 +391,7 @@ Partial Public Class MixReport
         ' A NULL t1 does not equal '', so units whose t1 is NULL are not listed.
         Dim strQuery As String = "select code,name,t1 from master1 where mastertype=8 and t1=''"
         Dim objrs As New ADODB.Recordset
-        objrs = cExecutequery.RunSqlQueryReturn(strQuery, 1)
+        objrs = QueryExecutor.RunSqlQueryReturn(strQuery, 1)
         intcount = 1
         Dim SRNo As Integer = 1
         If objrs.RecordCount > 0 Then
@@ -464,7 +464,7 @@ Partial Public Class MixReport
         ' A NULL v2 does not equal 0, so states whose v2 is NULL are not listed.
         Dim strQuery As String = "select code,name from master1 where mastertype=56 and v2=0  "
         Dim objrs As New ADODB.Recordset
-        objrs = cExecutequery.RunSqlQueryReturn(strQuery, 1)
+        objrs = QueryExecutor.RunSqlQueryReturn(strQuery, 1)
         intcount = 1
         Dim SRNo As Integer = 1
         If objrs.RecordCount > 0 Then

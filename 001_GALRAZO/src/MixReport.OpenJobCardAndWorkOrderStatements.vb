@@ -46,11 +46,11 @@ Partial Public Class MixReport
                 MastList.Columns.Add("Main Unit", 100, HorizontalAlignment.Left)
                 ' When both settings are off, "Both" yields the same column count as the
                 ' single-unit case.
-                If AppGlobals.Trinity.AltUnit = True Then
+                If AppGlobals.InventorySettings.AltUnit = True Then
                     MastList.Columns.Add("Qty.", 100, HorizontalAlignment.Right)
                     MastList.Columns.Add("Alt Unit", 100, HorizontalAlignment.Left)
                 End If
-                If AppGlobals.Trinity.SubUnit = True Then
+                If AppGlobals.InventorySettings.SubUnit = True Then
                     MastList.Columns.Add("Qty.", 100, HorizontalAlignment.Right)
                     MastList.Columns.Add("Sub Unit", 100, HorizontalAlignment.Left)
                 End If
@@ -68,7 +68,7 @@ Partial Public Class MixReport
             Dim oRs1 As New ADODB.Recordset
             Sq1 = "select vchno,vchcode from tran1 " & _
                   " where vchtype=" & 42 & " and vchcode=" & SqlNumericLiteral(ReportFilters.Item(0)) & ""
-            oRs1 = AppGlobals.ExecQuery.RunSqlQueryReturn(Sq1, 1)
+            oRs1 = AppGlobals.QueryExecutor.RunSqlQueryReturn(Sq1, 1)
             Do While Not oRs1.EOF
                 oRs1.MoveNext()
             Loop
@@ -104,21 +104,21 @@ Partial Public Class MixReport
             MastList.Columns.Add("Item Name", 200, HorizontalAlignment.Left)
             ' Values other than 1 to 5 add no parameter columns. The row-filling code below
             ' uses the same tests, so headers and cells stay aligned.
-            If AppGlobals.Trinity.udtInvParameterDet.NumberofParameter = 1 Then
+            If AppGlobals.InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
                 MastList.Columns.Add("Param 1", 150, HorizontalAlignment.Left) '- Param1 
-            ElseIf AppGlobals.Trinity.udtInvParameterDet.NumberofParameter = 2 Then
+            ElseIf AppGlobals.InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
                 MastList.Columns.Add("Param 1", 150, HorizontalAlignment.Left) '- Param1 
                 MastList.Columns.Add("Param 2", 150, HorizontalAlignment.Left) '- Param2
-            ElseIf AppGlobals.Trinity.udtInvParameterDet.NumberofParameter = 3 Then
+            ElseIf AppGlobals.InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
                 MastList.Columns.Add("Param 1", 150, HorizontalAlignment.Left) '- Param1 
                 MastList.Columns.Add("Param 2", 150, HorizontalAlignment.Left) '- Param2
                 MastList.Columns.Add("Param 3", 150, HorizontalAlignment.Left) '- Param3
-            ElseIf AppGlobals.Trinity.udtInvParameterDet.NumberofParameter = 4 Then
+            ElseIf AppGlobals.InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
                 MastList.Columns.Add("Param 1", 150, HorizontalAlignment.Left) '- Param1 
                 MastList.Columns.Add("Param 2", 150, HorizontalAlignment.Left) '- Param2
                 MastList.Columns.Add("Param 3", 150, HorizontalAlignment.Left) '- Param3
                 MastList.Columns.Add("Param 4", 150, HorizontalAlignment.Left) '- Param4
-            ElseIf AppGlobals.Trinity.udtInvParameterDet.NumberofParameter = 5 Then
+            ElseIf AppGlobals.InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
                 MastList.Columns.Add("Param 1", 150, HorizontalAlignment.Left) '- Param1 
                 MastList.Columns.Add("Param 2", 150, HorizontalAlignment.Left) '- Param2
                 MastList.Columns.Add("Param 3", 150, HorizontalAlignment.Left) '- Param3
@@ -141,7 +141,7 @@ Partial Public Class MixReport
                         " and v5=" & SqlNumericLiteral(ReportFilters.Item(2)) & " and v6=" & SqlNumericLiteral(ReportFilters.Item(3)) & " and ltrim(t3)='' and method=1 " & _
                         " order by srno"
             Dim oRsWorkOrder As New ADODB.Recordset
-            oRsWorkOrder = AppGlobals.ExecQuery.RunSqlQueryReturn(Sq1, 1)
+            oRsWorkOrder = AppGlobals.QueryExecutor.RunSqlQueryReturn(Sq1, 1)
             ' Starting at 1 means the first row already shows progress and the last row gives
             ' exactly 100.
             PgIndex = 1
@@ -175,33 +175,33 @@ Partial Public Class MixReport
                 Indexer = Indexer + 1
                 Pattern(Indexer) = Trim(oRsWorkOrder.Fields("vchno").Value)
                 Indexer = Indexer + 1
-                Pattern(Indexer) = AppGlobals.CommonFunc.Vchtype2LongName(oRsWorkOrder.Fields("vchtype").Value)
+                Pattern(Indexer) = AppGlobals.MasterData.Vchtype2LongName(oRsWorkOrder.Fields("vchtype").Value)
                 Indexer = Indexer + 1
                 Pattern(Indexer) = oRsWorkOrder.Fields("Iname").Value
                 Indexer = Indexer + 1
 
                 ' Each branch writes as many parameter cells as the header added, leaving
                 ' Indexer at the Qty column.
-                If AppGlobals.Trinity.udtInvParameterDet.NumberofParameter = 1 Then
-                    Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("Para1").Value) : Indexer = Indexer + 1           '- Param1 
-                ElseIf AppGlobals.Trinity.udtInvParameterDet.NumberofParameter = 2 Then
-                    Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("Para1").Value) : Indexer = Indexer + 1           '- Param1 
-                    Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("para2").Value) : Indexer = Indexer + 1          '- Param2
-                ElseIf AppGlobals.Trinity.udtInvParameterDet.NumberofParameter = 3 Then
-                    Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("Para1").Value) : Indexer = Indexer + 1           '- Param1 
-                    Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("para2").Value) : Indexer = Indexer + 1          '- Param2
-                    Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("para3").Value) : Indexer = Indexer + 1          '- Param3
-                ElseIf AppGlobals.Trinity.udtInvParameterDet.NumberofParameter = 4 Then
-                    Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("Para1").Value) : Indexer = Indexer + 1           '- Param1 
-                    Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("para2").Value) : Indexer = Indexer + 1          '- Param2
-                    Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("para3").Value) : Indexer = Indexer + 1          '- Param3
-                    Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("para4").Value) : Indexer = Indexer + 1          '- Param4
-                ElseIf AppGlobals.Trinity.udtInvParameterDet.NumberofParameter = 5 Then
-                    Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("Para1").Value) : Indexer = Indexer + 1          '- Param1 
-                    Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("para2").Value) : Indexer = Indexer + 1          '- Param2
-                    Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("para3").Value) : Indexer = Indexer + 1          '- Param3
-                    Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("para4").Value) : Indexer = Indexer + 1          '- Param4
-                    Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("para5").Value) : Indexer = Indexer + 1          '- Param5
+                If AppGlobals.InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
+                    Pattern(Indexer) = AppGlobals.MasterData.MasterParameterCode2Name(oRsWorkOrder.Fields("Para1").Value) : Indexer = Indexer + 1           '- Param1 
+                ElseIf AppGlobals.InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
+                    Pattern(Indexer) = AppGlobals.MasterData.MasterParameterCode2Name(oRsWorkOrder.Fields("Para1").Value) : Indexer = Indexer + 1           '- Param1 
+                    Pattern(Indexer) = AppGlobals.MasterData.MasterParameterCode2Name(oRsWorkOrder.Fields("para2").Value) : Indexer = Indexer + 1          '- Param2
+                ElseIf AppGlobals.InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
+                    Pattern(Indexer) = AppGlobals.MasterData.MasterParameterCode2Name(oRsWorkOrder.Fields("Para1").Value) : Indexer = Indexer + 1           '- Param1 
+                    Pattern(Indexer) = AppGlobals.MasterData.MasterParameterCode2Name(oRsWorkOrder.Fields("para2").Value) : Indexer = Indexer + 1          '- Param2
+                    Pattern(Indexer) = AppGlobals.MasterData.MasterParameterCode2Name(oRsWorkOrder.Fields("para3").Value) : Indexer = Indexer + 1          '- Param3
+                ElseIf AppGlobals.InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
+                    Pattern(Indexer) = AppGlobals.MasterData.MasterParameterCode2Name(oRsWorkOrder.Fields("Para1").Value) : Indexer = Indexer + 1           '- Param1 
+                    Pattern(Indexer) = AppGlobals.MasterData.MasterParameterCode2Name(oRsWorkOrder.Fields("para2").Value) : Indexer = Indexer + 1          '- Param2
+                    Pattern(Indexer) = AppGlobals.MasterData.MasterParameterCode2Name(oRsWorkOrder.Fields("para3").Value) : Indexer = Indexer + 1          '- Param3
+                    Pattern(Indexer) = AppGlobals.MasterData.MasterParameterCode2Name(oRsWorkOrder.Fields("para4").Value) : Indexer = Indexer + 1          '- Param4
+                ElseIf AppGlobals.InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
+                    Pattern(Indexer) = AppGlobals.MasterData.MasterParameterCode2Name(oRsWorkOrder.Fields("Para1").Value) : Indexer = Indexer + 1          '- Param1 
+                    Pattern(Indexer) = AppGlobals.MasterData.MasterParameterCode2Name(oRsWorkOrder.Fields("para2").Value) : Indexer = Indexer + 1          '- Param2
+                    Pattern(Indexer) = AppGlobals.MasterData.MasterParameterCode2Name(oRsWorkOrder.Fields("para3").Value) : Indexer = Indexer + 1          '- Param3
+                    Pattern(Indexer) = AppGlobals.MasterData.MasterParameterCode2Name(oRsWorkOrder.Fields("para4").Value) : Indexer = Indexer + 1          '- Param4
+                    Pattern(Indexer) = AppGlobals.MasterData.MasterParameterCode2Name(oRsWorkOrder.Fields("para5").Value) : Indexer = Indexer + 1          '- Param5
                 End If
                 ' Only MainQty is shown, even though AltQty and SubQty are also selected.
                 Pattern(Indexer) = DblDisplay(oRsWorkOrder.Fields("MainQty").Value, 2) : Indexer = Indexer + 1
@@ -219,7 +219,7 @@ Partial Public Class MixReport
                 Sq2 = Sq2 & " from vchitemref where refcode=" & SqlNumericLiteral(oRsWorkOrder.Fields("refcode").Value) & _
                             " and ltrim(t3)='' and method=2  "
                 Dim oRsWork As New ADODB.Recordset
-                oRsWork = AppGlobals.ExecQuery.RunSqlQueryReturn(Sq2, 1)
+                oRsWork = AppGlobals.QueryExecutor.RunSqlQueryReturn(Sq2, 1)
                 Do While Not oRsWork.EOF
                     ' Cleared again because the order line row has just been built from this
                     ' same array.
@@ -238,33 +238,33 @@ Partial Public Class MixReport
                     Indexer = Indexer + 1
                     Pattern(Indexer) = Trim(oRsWork.Fields("vchno").Value)
                     Indexer = Indexer + 1
-                    Pattern(Indexer) = AppGlobals.CommonFunc.Vchtype2LongName(oRsWork.Fields("vchtype").Value)
+                    Pattern(Indexer) = AppGlobals.MasterData.Vchtype2LongName(oRsWork.Fields("vchtype").Value)
                     Indexer = Indexer + 1
                     Pattern(Indexer) = oRsWork.Fields("Iname").Value
                     Indexer = Indexer + 1
 
                     ' This must match the header branches, in the same way as the order line
                     ' cells.
-                    If AppGlobals.Trinity.udtInvParameterDet.NumberofParameter = 1 Then
-                        Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("Para1").Value) : Indexer = Indexer + 1           '- Param1 
-                    ElseIf AppGlobals.Trinity.udtInvParameterDet.NumberofParameter = 2 Then
-                        Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("Para1").Value) : Indexer = Indexer + 1           '- Param1 
-                        Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("para2").Value) : Indexer = Indexer + 1          '- Param2
-                    ElseIf AppGlobals.Trinity.udtInvParameterDet.NumberofParameter = 3 Then
-                        Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("Para1").Value) : Indexer = Indexer + 1           '- Param1 
-                        Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("para2").Value) : Indexer = Indexer + 1          '- Param2
-                        Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("para3").Value) : Indexer = Indexer + 1          '- Param3
-                    ElseIf AppGlobals.Trinity.udtInvParameterDet.NumberofParameter = 4 Then
-                        Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("Para1").Value) : Indexer = Indexer + 1           '- Param1 
-                        Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("para2").Value) : Indexer = Indexer + 1          '- Param2
-                        Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("para3").Value) : Indexer = Indexer + 1          '- Param3
-                        Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("para4").Value) : Indexer = Indexer + 1          '- Param4
-                    ElseIf AppGlobals.Trinity.udtInvParameterDet.NumberofParameter = 5 Then
-                        Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("Para1").Value) : Indexer = Indexer + 1          '- Param1 
-                        Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("para2").Value) : Indexer = Indexer + 1          '- Param2
-                        Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("para3").Value) : Indexer = Indexer + 1          '- Param3
-                        Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("para4").Value) : Indexer = Indexer + 1          '- Param4
-                        Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("para5").Value) : Indexer = Indexer + 1          '- Param5
+                    If AppGlobals.InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
+                        Pattern(Indexer) = AppGlobals.MasterData.MasterParameterCode2Name(oRsWork.Fields("Para1").Value) : Indexer = Indexer + 1           '- Param1 
+                    ElseIf AppGlobals.InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
+                        Pattern(Indexer) = AppGlobals.MasterData.MasterParameterCode2Name(oRsWork.Fields("Para1").Value) : Indexer = Indexer + 1           '- Param1 
+                        Pattern(Indexer) = AppGlobals.MasterData.MasterParameterCode2Name(oRsWork.Fields("para2").Value) : Indexer = Indexer + 1          '- Param2
+                    ElseIf AppGlobals.InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
+                        Pattern(Indexer) = AppGlobals.MasterData.MasterParameterCode2Name(oRsWork.Fields("Para1").Value) : Indexer = Indexer + 1           '- Param1 
+                        Pattern(Indexer) = AppGlobals.MasterData.MasterParameterCode2Name(oRsWork.Fields("para2").Value) : Indexer = Indexer + 1          '- Param2
+                        Pattern(Indexer) = AppGlobals.MasterData.MasterParameterCode2Name(oRsWork.Fields("para3").Value) : Indexer = Indexer + 1          '- Param3
+                    ElseIf AppGlobals.InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
+                        Pattern(Indexer) = AppGlobals.MasterData.MasterParameterCode2Name(oRsWork.Fields("Para1").Value) : Indexer = Indexer + 1           '- Param1 
+                        Pattern(Indexer) = AppGlobals.MasterData.MasterParameterCode2Name(oRsWork.Fields("para2").Value) : Indexer = Indexer + 1          '- Param2
+                        Pattern(Indexer) = AppGlobals.MasterData.MasterParameterCode2Name(oRsWork.Fields("para3").Value) : Indexer = Indexer + 1          '- Param3
+                        Pattern(Indexer) = AppGlobals.MasterData.MasterParameterCode2Name(oRsWork.Fields("para4").Value) : Indexer = Indexer + 1          '- Param4
+                    ElseIf AppGlobals.InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
+                        Pattern(Indexer) = AppGlobals.MasterData.MasterParameterCode2Name(oRsWork.Fields("Para1").Value) : Indexer = Indexer + 1          '- Param1 
+                        Pattern(Indexer) = AppGlobals.MasterData.MasterParameterCode2Name(oRsWork.Fields("para2").Value) : Indexer = Indexer + 1          '- Param2
+                        Pattern(Indexer) = AppGlobals.MasterData.MasterParameterCode2Name(oRsWork.Fields("para3").Value) : Indexer = Indexer + 1          '- Param3
+                        Pattern(Indexer) = AppGlobals.MasterData.MasterParameterCode2Name(oRsWork.Fields("para4").Value) : Indexer = Indexer + 1          '- Param4
+                        Pattern(Indexer) = AppGlobals.MasterData.MasterParameterCode2Name(oRsWork.Fields("para5").Value) : Indexer = Indexer + 1          '- Param5
                     End If
                     Pattern(Indexer) = DblDisplay(oRsWork.Fields("MainQty").Value, 2) : Indexer = Indexer + 1
                     itm = New System.Windows.Forms.ListViewItem(Pattern)

@@ -53,9 +53,9 @@ Partial Public Class MixReport
             ' ReportFilters(5), looked up as master type 6 and mapped to its parameter group. For
             ' GROUP it is ReportFilters(4), looked up as master type 5. Any other scope keeps -1.
             If ReportFilters(3) = "ONE" Then
-                ParameterCode = objMasterService.MasterCode2ParGrpCode(objMasterService.MasterName2Code(ReportFilters(5), 6, 0))
+                ParameterCode = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(5), 6, 0))
             ElseIf ReportFilters(3) = "GROUP" Then
-                ParameterCode = objMasterService.MasterName2Code(ReportFilters(4), 5, 0)
+                ParameterCode = MasterData.MasterName2Code(ReportFilters(4), 5, 0)
             End If
 
             udtItemGrpMstr = MasterItemGrp.LoadItemGrpMaster(ParameterCode)
@@ -278,10 +278,10 @@ Partial Public Class MixReport
             ElseIf ReportFilters(0) = "GROUP" Then
                 ' Names are turned into master codes before they go into the SQL. Type 1 is used
                 ' for the account group and type 2 for a single account.
-                ref = ref & " and partygrp = " & objMasterService.MasterName2Code(ReportFilters(1), 1, 0) & "   "
+                ref = ref & " and partygrp = " & MasterData.MasterName2Code(ReportFilters(1), 1, 0) & "   "
             ElseIf ReportFilters(0) = "ONE" Then
 
-                ref = ref & " and partycode = " & objMasterService.MasterName2Code(ReportFilters(2), 2, 0) & "   "
+                ref = ref & " and partycode = " & MasterData.MasterName2Code(ReportFilters(2), 2, 0) & "   "
 
             ElseIf ReportFilters(0) = "SELECTED" Then
                 ' AppGlobals.TempSelectedAccount is inserted into the IN list as it stands. It must
@@ -290,21 +290,21 @@ Partial Public Class MixReport
             ElseIf ReportFilters(0) = "CATEGORY" Then
                 ' CATEGORY matches parties through mastercategory. The category name is resolved
                 ' with master type 101 here and type 121 for items below.
-                ref = ref & " and partycode in(select mastercode from mastercategory where catecode in (" & objMasterService.MasterName2Code(ReportFilters(2), 101, 0) & "))   "
+                ref = ref & " and partycode in(select mastercode from mastercategory where catecode in (" & MasterData.MasterName2Code(ReportFilters(2), 101, 0) & "))   "
             End If
 
             If ReportFilters(3) = "ALL" Then
                 ref = ref & ""
             ElseIf ReportFilters(3) = "GROUP" Then
-                ref = ref & " and itemgrp = " & objMasterService.MasterName2Code(ReportFilters(4), 5, 0) & "   "
+                ref = ref & " and itemgrp = " & MasterData.MasterName2Code(ReportFilters(4), 5, 0) & "   "
             ElseIf ReportFilters(3) = "ONE" Then
-                ref = ref & " and itemcode = " & objMasterService.MasterName2Code(ReportFilters(5), 6, 0) & "   "
+                ref = ref & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(5), 6, 0) & "   "
             ElseIf ReportFilters(3) = "SELECTED" Then
                 ' AppGlobals.TempSelectedItem is inserted as it stands. It must be a
                 ' comma-separated list of item codes.
                 ref = ref & " and itemcode in ( " & AppGlobals.TempSelectedItem & ")    "
             ElseIf ReportFilters(3) = "CATEGORY" Then
-                ref = ref & " and itemcode in(select mastercode from mastercategory where catecode in (" & objMasterService.MasterName2Code(ReportFilters(5), 121, 0) & "))   "
+                ref = ref & " and itemcode in(select mastercode from mastercategory where catecode in (" & MasterData.MasterName2Code(ReportFilters(5), 121, 0) & "))   "
             End If
 
             ' Both ends of the date range are inclusive. The date filter applies only when
@@ -318,7 +318,7 @@ Partial Public Class MixReport
 
 
             rs = New Recordset
-            rs = objExecuteQuery.RunSqlQueryReturn(ref, 0)
+            rs = QueryExecutor.RunSqlQueryReturn(ref, 0)
             ' tmpcounter counts rows from 1 for the progress bar.
             tmpcounter = 1
             Do While rs.EOF = False
@@ -372,9 +372,9 @@ Partial Public Class MixReport
                     If rs.Fields("type").Value = 1 Then
                         Records(i) = "Party - Item Wise"
                         i = i + 1
-                        Records(i) = objMasterService.MasterCode2Name(rs.Fields("partycode").Value)
+                        Records(i) = MasterData.MasterCode2Name(rs.Fields("partycode").Value)
                         i = i + 1
-                        Records(i) = objMasterService.MasterCode2Name(rs.Fields("itemcode").Value)
+                        Records(i) = MasterData.MasterCode2Name(rs.Fields("itemcode").Value)
                         i = i + 1
                         Records(i) = ""
                         i = i + 1
@@ -383,22 +383,22 @@ Partial Public Class MixReport
                     ElseIf rs.Fields("type").Value = 2 Then
                         Records(i) = "Party - Item Group Wise"
                         i = i + 1
-                        Records(i) = objMasterService.MasterCode2Name(rs.Fields("partycode").Value)
+                        Records(i) = MasterData.MasterCode2Name(rs.Fields("partycode").Value)
                         i = i + 1
                         Records(i) = ""
                         i = i + 1
                         Records(i) = ""
                         i = i + 1
-                        Records(i) = objMasterService.MasterCode2Name(rs.Fields("itemgrp").Value)
+                        Records(i) = MasterData.MasterCode2Name(rs.Fields("itemgrp").Value)
                         i = i + 1
                     ElseIf rs.Fields("type").Value = 3 Then
                         Records(i) = "Party Group - Item Wise"
                         i = i + 1
                         Records(i) = ""
                         i = i + 1
-                        Records(i) = objMasterService.MasterCode2Name(rs.Fields("itemcode").Value)
+                        Records(i) = MasterData.MasterCode2Name(rs.Fields("itemcode").Value)
                         i = i + 1
-                        Records(i) = objMasterService.MasterCode2Name(rs.Fields("partygrp").Value)
+                        Records(i) = MasterData.MasterCode2Name(rs.Fields("partygrp").Value)
                         i = i + 1
                         Records(i) = ""
                         i = i + 1
@@ -409,16 +409,16 @@ Partial Public Class MixReport
                         i = i + 1
                         Records(i) = ""
                         i = i + 1
-                        Records(i) = objMasterService.MasterCode2Name(rs.Fields("partygrp").Value)
+                        Records(i) = MasterData.MasterCode2Name(rs.Fields("partygrp").Value)
                         i = i + 1
-                        Records(i) = objMasterService.MasterCode2Name(rs.Fields("itemgrp").Value)
+                        Records(i) = MasterData.MasterCode2Name(rs.Fields("itemgrp").Value)
                         i = i + 1
                     ElseIf rs.Fields("type").Value = 5 Then
                         Records(i) = "Party - Item Parameter Wise"
                         i = i + 1
-                        Records(i) = objMasterService.MasterCode2Name(rs.Fields("partycode").Value)
+                        Records(i) = MasterData.MasterCode2Name(rs.Fields("partycode").Value)
                         i = i + 1
-                        Records(i) = objMasterService.MasterCode2Name(rs.Fields("itemcode").Value)
+                        Records(i) = MasterData.MasterCode2Name(rs.Fields("itemcode").Value)
                         i = i + 1
                         Records(i) = ""
                         i = i + 1
@@ -429,9 +429,9 @@ Partial Public Class MixReport
                         i = i + 1
                         Records(i) = ""
                         i = i + 1
-                        Records(i) = objMasterService.MasterCode2Name(rs.Fields("itemcode").Value)
+                        Records(i) = MasterData.MasterCode2Name(rs.Fields("itemcode").Value)
                         i = i + 1
-                        Records(i) = objMasterService.MasterCode2Name(rs.Fields("partygrp").Value)
+                        Records(i) = MasterData.MasterCode2Name(rs.Fields("partygrp").Value)
                         i = i + 1
                         Records(i) = ""
                         i = i + 1
@@ -440,145 +440,145 @@ Partial Public Class MixReport
                     ' The parameter values follow the same SrNo as the P headers. They are shown
                     ' as names through MasterParameterCode2Name.
                     If udtMasterConfig.SrNo = 1 Then
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter1").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter1").Value)
                         i = i + 1
                     ElseIf udtMasterConfig.SrNo = 2 Then
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter1").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter1").Value)
                         i = i + 1
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter2").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter2").Value)
                         i = i + 1
                     ElseIf udtMasterConfig.SrNo = 3 Then
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter1").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter1").Value)
                         i = i + 1
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter2").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter2").Value)
                         i = i + 1
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter3").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter3").Value)
                         i = i + 1
                     ElseIf udtMasterConfig.SrNo = 4 Then
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter1").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter1").Value)
                         i = i + 1
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter2").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter2").Value)
                         i = i + 1
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter3").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter3").Value)
                         i = i + 1
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter4").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter4").Value)
                         i = i + 1
                     ElseIf udtMasterConfig.SrNo = 5 Then
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter1").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter1").Value)
                         i = i + 1
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter2").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter2").Value)
                         i = i + 1
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter3").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter3").Value)
                         i = i + 1
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter4").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter4").Value)
                         i = i + 1
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter5").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter5").Value)
                         i = i + 1
                     End If
 
                 ElseIf ReportFilters(9) = "Party - Item Wise" Then
-                    Records(i) = objMasterService.MasterCode2Name(rs.Fields("partycode").Value)
+                    Records(i) = MasterData.MasterCode2Name(rs.Fields("partycode").Value)
                     i = i + 1
-                    Records(i) = objMasterService.MasterCode2Name(rs.Fields("itemcode").Value)
+                    Records(i) = MasterData.MasterCode2Name(rs.Fields("itemcode").Value)
                     i = i + 1
 
                 ElseIf ReportFilters(9) = "Party - Item Group Wise" Then
-                    Records(i) = objMasterService.MasterCode2Name(rs.Fields("partycode").Value)
+                    Records(i) = MasterData.MasterCode2Name(rs.Fields("partycode").Value)
                     i = i + 1
-                    Records(i) = objMasterService.MasterCode2Name(rs.Fields("itemgrp").Value)
+                    Records(i) = MasterData.MasterCode2Name(rs.Fields("itemgrp").Value)
                     i = i + 1
 
                 ElseIf ReportFilters(9) = "Party Group - Item Wise" Then
-                    Records(i) = objMasterService.MasterCode2Name(rs.Fields("partygrp").Value)
+                    Records(i) = MasterData.MasterCode2Name(rs.Fields("partygrp").Value)
                     i = i + 1
-                    Records(i) = objMasterService.MasterCode2Name(rs.Fields("itemcode").Value)
+                    Records(i) = MasterData.MasterCode2Name(rs.Fields("itemcode").Value)
                     i = i + 1
                 ElseIf ReportFilters(9) = "Party Group - Item Group" Then
-                    Records(i) = objMasterService.MasterCode2Name(rs.Fields("partygrp").Value)
+                    Records(i) = MasterData.MasterCode2Name(rs.Fields("partygrp").Value)
                     i = i + 1
-                    Records(i) = objMasterService.MasterCode2Name(rs.Fields("itemgrp").Value)
+                    Records(i) = MasterData.MasterCode2Name(rs.Fields("itemgrp").Value)
                     i = i + 1
                 ElseIf ReportFilters(9) = "Party - Item Parameter Wise" Then
-                    Records(i) = objMasterService.MasterCode2Name(rs.Fields("partycode").Value)
+                    Records(i) = MasterData.MasterCode2Name(rs.Fields("partycode").Value)
                     i = i + 1
-                    Records(i) = objMasterService.MasterCode2Name(rs.Fields("itemcode").Value)
+                    Records(i) = MasterData.MasterCode2Name(rs.Fields("itemcode").Value)
                     i = i + 1
                     If udtMasterConfig.SrNo = 1 Then
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter1").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter1").Value)
                         i = i + 1
                     ElseIf udtMasterConfig.SrNo = 2 Then
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter1").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter1").Value)
                         i = i + 1
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter2").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter2").Value)
                         i = i + 1
                     ElseIf udtMasterConfig.SrNo = 3 Then
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter1").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter1").Value)
                         i = i + 1
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter2").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter2").Value)
                         i = i + 1
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter3").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter3").Value)
                         i = i + 1
                     ElseIf udtMasterConfig.SrNo = 4 Then
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter1").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter1").Value)
                         i = i + 1
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter2").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter2").Value)
                         i = i + 1
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter3").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter3").Value)
                         i = i + 1
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter4").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter4").Value)
                         i = i + 1
                     ElseIf udtMasterConfig.SrNo = 5 Then
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter1").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter1").Value)
                         i = i + 1
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter2").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter2").Value)
                         i = i + 1
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter3").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter3").Value)
                         i = i + 1
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter4").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter4").Value)
                         i = i + 1
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter5").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter5").Value)
                         i = i + 1
                     End If
 
                 ElseIf ReportFilters(9) = "Party Group - Item Parameter Wise" Then
-                    Records(i) = objMasterService.MasterCode2Name(rs.Fields("partygrp").Value)
+                    Records(i) = MasterData.MasterCode2Name(rs.Fields("partygrp").Value)
                     i = i + 1
-                    Records(i) = objMasterService.MasterCode2Name(rs.Fields("itemcode").Value)
+                    Records(i) = MasterData.MasterCode2Name(rs.Fields("itemcode").Value)
                     i = i + 1
                     If udtMasterConfig.SrNo = 1 Then
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter1").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter1").Value)
                         i = i + 1
                     ElseIf udtMasterConfig.SrNo = 2 Then
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter1").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter1").Value)
                         i = i + 1
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter2").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter2").Value)
                         i = i + 1
                     ElseIf udtMasterConfig.SrNo = 3 Then
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter1").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter1").Value)
                         i = i + 1
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter2").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter2").Value)
                         i = i + 1
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter3").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter3").Value)
                         i = i + 1
                     ElseIf udtMasterConfig.SrNo = 4 Then
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter1").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter1").Value)
                         i = i + 1
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter2").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter2").Value)
                         i = i + 1
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter3").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter3").Value)
                         i = i + 1
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter4").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter4").Value)
                         i = i + 1
                     ElseIf udtMasterConfig.SrNo = 5 Then
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter1").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter1").Value)
                         i = i + 1
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter2").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter2").Value)
                         i = i + 1
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter3").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter3").Value)
                         i = i + 1
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter4").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter4").Value)
                         i = i + 1
-                        Records(i) = objMasterService.MasterParameterCode2Name(rs.Fields("parameter5").Value)
+                        Records(i) = MasterData.MasterParameterCode2Name(rs.Fields("parameter5").Value)
                         i = i + 1
                     End If
                 End If

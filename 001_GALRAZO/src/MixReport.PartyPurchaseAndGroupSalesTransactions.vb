@@ -161,7 +161,7 @@ Partial Public Class MixReport
             whr_qry = whr_qry & " and mastercode1 in (" & TempSelectedItem & ")  "
         ElseIf ReportFilters(1) = "CATEGORY" Then
             ' The category is looked up by name with master type 121.
-            whr_qry = whr_qry & " and mastercode1 in (select mastercode from mastercategory where catecode = " & GMasterService.MasterName2Code(ReportFilters(3), 121, 0) & ")"
+            whr_qry = whr_qry & " and mastercode1 in (select mastercode from mastercategory where catecode = " & MasterData.MasterName2Code(ReportFilters(3), 121, 0) & ")"
         End If
 
         If ReportFilters(4) = "ONE" Then

@@ -288,7 +288,7 @@ Partial Public Class MixReport
 					recordstring &= " FROM Tran2   LEFT JOIN Tran1  ON tran2.vchcode= tran1.vchcode "
 					' Same query as above, narrowed to the party named in ReportFilters(1), whose
 					' code is spliced into a second IN list.
-					recordstring &= " where tran2.trantype=1 and tran1.v1 in (" & monthcodeincome & ") and tran1.v2 in (" & master2.MasterName2Code(ReportFilters(1), 11, 0) & ") and tran1.vchtype in (9,3) group by month(tran2.dated)  "
+					recordstring &= " where tran2.trantype=1 and tran1.v1 in (" & monthcodeincome & ") and tran1.v2 in (" & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & ") and tran1.vchtype in (9,3) group by month(tran2.dated)  "
 				End If
 				mqrs = New ADODB.Recordset
 				mqrs = global_manager.RunSqlQueryReturn(recordstring, 1)

@@ -153,7 +153,7 @@ Partial Public Class MixReport
         ssql = "select code , name as nme from master1 where mastertype=1 order by name "
         Dim GetRecordSet1 As ADODB.Recordset
         GetRecordSet = New ADODB.Recordset
-        GetRecordSet = objExecuteQuery.RunSqlQueryReturn(ssql, 1)
+        GetRecordSet = QueryExecutor.RunSqlQueryReturn(ssql, 1)
         ReportProgress = 1
         Do While GetRecordSet.EOF = False
 
@@ -239,11 +239,11 @@ Partial Public Class MixReport
                 SSQL1 = SSQL1 & " FROM Tran2   LEFT JOIN Tran1  ON tran2.vchcode= tran1.vchcode "
                 ' The party name is turned into a code by MasterName2Code, and the result is
                 ' placed into the SQL text as returned.
-                SSQL1 = SSQL1 & " where tran2.trantype=1 and tran1.v1 in (" & tAcgroup & ") and tran1.v2 in (" & objMasterService.MasterName2Code(CStr(ReportFilters(1)), 11, 0) & ") and tran1.vchtype in (9,3) group by month(tran2.dated)  "
+                SSQL1 = SSQL1 & " where tran2.trantype=1 and tran1.v1 in (" & tAcgroup & ") and tran1.v2 in (" & MasterData.MasterName2Code(CStr(ReportFilters(1)), 11, 0) & ") and tran1.vchtype in (9,3) group by month(tran2.dated)  "
 
             End If
             GetRecordSet1 = New ADODB.Recordset
-            GetRecordSet1 = objExecuteQuery.RunSqlQueryReturn(SSQL1, 1)
+            GetRecordSet1 = QueryExecutor.RunSqlQueryReturn(SSQL1, 1)
             ' Each returned month number is compared with all twelve Months entries. A month
             ' occurs once in Months(0..11), so each row is added once: to the quarter given by its
             ' position (0–2 first, 3–5 second, 6–8 third, 9–11 fourth) and to the year totals.

@@ -55,7 +55,7 @@ Partial Public Class MixReport
         ' The opening balance sums every VchPoints entry of the account dated before the from
         ' date, across all voucher types and methods.
         SQLstring = "select  sum(points) as opn   from VchPoints  where " & _
-            "  Mastercode1 = " & MasterSrv.MasterName2Code(ReportFilters(0), 2, 0) & "  " & _
+            "  Mastercode1 = " & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & "  " & _
             " and dated < " & MyDateString(CDate(ReportFilters(1)), 0, False) & ""
         MastRs = New ADODB.Recordset
         MastRs = QueryExecutor.RunSqlQueryReturn(SQLstring, 1)
@@ -85,7 +85,7 @@ Partial Public Class MixReport
          ",(select sum(pointsVal) from vchpoints as vp1 where vp1.vchcode=vchpoints.vchcode and vp1.method=1) as eranedval" & _
         ",(select sum(pointsVal) from vchpoints as vp1 where vp1.vchcode=vchpoints.vchcode and vp1.method=2) as redeemval" & _
         " from Vchpoints where vchtype=9" & _
-            " and Mastercode1 = " & MasterSrv.MasterName2Code(ReportFilters(0), 2, 0) & "  " & _
+            " and Mastercode1 = " & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & "  " & _
             " and dated >= " & MyDateString(CDate(ReportFilters(1)), 0, False) & "  " & _
             "  and dated <= " & MyDateString(CDate(ReportFilters(2)), 0, False) & ""
         ' Grouping gives one row per voucher, even when it has several point lines. Ordering by
@@ -139,7 +139,7 @@ Partial Public Class MixReport
             xlistitems(j) = Trim(MastRs.Fields("vchno").Value)
             j = j + 1
             'VchType
-            xlistitems(j) = MasterSrv.Vchtype2ShortName(MastRs.Fields("vchtype").Value)
+            xlistitems(j) = MasterData.Vchtype2ShortName(MastRs.Fields("vchtype").Value)
 
             j = j + 1
 
@@ -283,7 +283,7 @@ Partial Public Class MixReport
         Dim SQLstring, tmpstr1 As String
         Dim MastRs As ADODB.Recordset
         SQLstring = "select  sum(points) as opn   from VchPoints  where" & _
-            "  Mastercode1 = " & MasterSrv.MasterName2Code(ReportFilters(0), 2, 0) & "  " & _
+            "  Mastercode1 = " & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & "  " & _
             " and dated < " & MyDateString(CDate(ReportFilters(1)), 0, False) & ""
         MastRs = New ADODB.Recordset
         MastRs = QueryExecutor.RunSqlQueryReturn(SQLstring, 1)
@@ -306,7 +306,7 @@ Partial Public Class MixReport
         ",PointsVal,points"
         ' Val turns a non-numeric filter into 0.
         tmpstr1 = tmpstr1 & " from Vchpoints where vchcode=" & Val(ReportFilters(4)) & " and vchtype=9"
-        tmpstr1 = tmpstr1 & " and Mastercode1 = " & MasterSrv.MasterName2Code(ReportFilters(0), 2, 0) & "  " & _
+        tmpstr1 = tmpstr1 & " and Mastercode1 = " & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & "  " & _
             " and dated >= " & MyDateString(CDate(ReportFilters(1)), 0, False) & "  " & _
             "  and dated <= " & MyDateString(CDate(ReportFilters(2)), 0, False) & ""
         ' Filtering by account and date range as well means lines of the voucher outside the range
@@ -354,7 +354,7 @@ Partial Public Class MixReport
             xlistitems(j) = Trim(MastRs.Fields("vchno").Value)
             j = j + 1
             'VchType
-            xlistitems(j) = MasterSrv.Vchtype2ShortName(MastRs.Fields("vchtype").Value)
+            xlistitems(j) = MasterData.Vchtype2ShortName(MastRs.Fields("vchtype").Value)
 
             j = j + 1
 

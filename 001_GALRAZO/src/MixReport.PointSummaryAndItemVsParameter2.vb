@@ -95,7 +95,7 @@ Partial Public Class MixReport
                 strQuery1 = strQuery1 & " and mastercode1  in (select m1.code from master1 as m1 where m1.parentgrp in (" & GetGroupMaterCode(CStr(ReportFilters(1)), False) & "-1))"
 
             ElseIf ReportFilters(0) = "ONE" Then
-                strQuery1 = strQuery1 & " and mastercode1 = " & AppGlobals.Masters.MasterName2Code(CStr(ReportFilters(2)), 2, 0)
+                strQuery1 = strQuery1 & " and mastercode1 = " & AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters(2)), 2, 0)
             ElseIf ReportFilters(0) = "SELECTED" Then
                 ' TempSelectedAccount is inserted as SQL text. It must hold at least one
                 ' comma-separated code, or "in ( )" is invalid.
@@ -106,7 +106,7 @@ Partial Public Class MixReport
             strQuery1 = strQuery1 & "   group by mastercode1,vchtype"
 
             Dim rbooksget1 As New ADODB.Recordset
-            rbooksget1 = AppGlobals.Query.RunSqlQueryReturn(strQuery1, 1)
+            rbooksget1 = AppGlobals.QueryExecutor.RunSqlQueryReturn(strQuery1, 1)
 
             If ReportFilters(0) = "ALL" Then
                 Lbl_Header2.Text = "All Account"
@@ -149,7 +149,7 @@ Partial Public Class MixReport
                 Item_Colm(dblIndex) = rbooksget1.Fields("Partyname").Value
                 dblIndex = dblIndex + 1
                 If IsDBNull(rbooksget1.Fields("Vchtype").Value) = False Then
-                    Item_Colm(dblIndex) = AppGlobals.Masters.Vchtype2ShortName(rbooksget1.Fields("vchtype").Value)
+                    Item_Colm(dblIndex) = AppGlobals.MasterData.Vchtype2ShortName(rbooksget1.Fields("vchtype").Value)
                 End If
                 dblIndex = dblIndex + 1
                 If IsDBNull(rbooksget1.Fields("opn").Value) = False Then
@@ -237,7 +237,7 @@ Partial Public Class MixReport
             ' Vchtype 39 is excluded only when jobwork transfer quantity is off. Otherwise those
             ' vouchers are compared too.
             Dim StrNonJobworksale As String = ""
-            If AppGlobals.Settings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+            If AppGlobals.InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
                 StrNonJobworksale = " vchtype not in(12,13,26,27,30,31,32,36) "
             Else
                 StrNonJobworksale = " vchtype not in(12,13,26,27,30,31,32,39,36) "
@@ -280,15 +280,15 @@ Partial Public Class MixReport
             strQuery1 = strQuery1 & "  from tran2 where " & StrNonJobworksale & " "
             ' A name that does not resolve still yields a code, and the query then matches
             ' whatever that code selects.
-            strQuery1 = strQuery1 & "  and mastercode1=" & AppGlobals.Masters.MasterName2Code(CStr(ReportFilters(1)), 6, 0)
-            strQuery1 = strQuery1 & " and mastercode2= " & AppGlobals.Masters.MasterName2Code(CStr(ReportFilters(2)), 11, 0)
+            strQuery1 = strQuery1 & "  and mastercode1=" & AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters(1)), 6, 0)
+            strQuery1 = strQuery1 & " and mastercode2= " & AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters(2)), 11, 0)
             strQuery1 = strQuery1 + "" + " and dated < = " & SqlFormatter.DBFormat(CDate(ReportFilters(0)), 0, False) & ""
             ' Rows are grouped by srno, so each voucher line is compared on its own and one
             ' voucher can appear more than once. A line with no parameter rows has a NULL
             ' itempara_qty, and is listed as well when it has a quantity.
             strQuery1 = strQuery1 & " group by vchcode,VchNo,Dated,VchType,seriescode,srno ) as v where (item_qty<>itempara_qty or (itempara_qty is null and item_qty<>0)) order by Dated,vchno,vchcode"
             Dim rbooksget1 As New ADODB.Recordset
-            rbooksget1 = AppGlobals.Query.RunSqlQueryReturn(strQuery1, 1)
+            rbooksget1 = AppGlobals.QueryExecutor.RunSqlQueryReturn(strQuery1, 1)
             cnt = 1
             Do While Not rbooksget1.EOF
                 If AppGlobals.reportAbort = True Then Exit Do
@@ -311,7 +311,7 @@ Partial Public Class MixReport
                 dblIndex = dblIndex + 1
                 Item_Colm(dblIndex) = Trim(rbooksget1.Fields("vchno").Value)
                 dblIndex = dblIndex + 1
-                Item_Colm(dblIndex) = AppGlobals.Masters.Vchtype2LongName(rbooksget1.Fields("VchType").Value)
+                Item_Colm(dblIndex) = AppGlobals.MasterData.Vchtype2LongName(rbooksget1.Fields("VchType").Value)
                 dblIndex = dblIndex + 1
                 Item_Colm(dblIndex) = NumberToWords.RoundText(rbooksget1.Fields("item_qty").Value, 2)
                 dblIndex = dblIndex + 1

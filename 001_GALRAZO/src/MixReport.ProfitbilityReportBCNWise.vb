@@ -102,7 +102,7 @@ Partial Public Class MixReport
             Dim SaleQty As Object
 
             If ReportFilters(0) = "ONE" Then
-                GROUPlist = " in (select code from master1  where code = " & MasterSvc.MasterName2Code(ReportFilters(2), 2, 0) & " ) "
+                GROUPlist = " in (select code from master1  where code = " & MasterData.MasterName2Code(ReportFilters(2), 2, 0) & " ) "
             ElseIf ReportFilters(0) = "GROUP" Then
                 ' The returned list is followed directly by -1, so it must be empty or end with a
                 ' comma for the IN list to parse.
@@ -116,7 +116,7 @@ Partial Public Class MixReport
             End If
 
             If ReportFilters(3) = "ONE" Then
-                ItemList = " in (select code from master1  where code = " & MasterSvc.MasterName2Code(ReportFilters(5), 6, 0) & " ) "
+                ItemList = " in (select code from master1  where code = " & MasterData.MasterName2Code(ReportFilters(5), 6, 0) & " ) "
             ElseIf ReportFilters(3) = "GROUP" Then
                 ItemList = " in (select code from master1  where parentgrp  in (" & FindAllUnderThisUnderlyingItemGroup(ReportFilters(4)) & "-1) ) "
             ElseIf ReportFilters(3) = "ALL" Then
@@ -139,7 +139,7 @@ Partial Public Class MixReport
             pb = pb & "  order by VchDate,vchcode,itemsrno,srno"
 
             Dim RSPL, RSPL1, RSP2, RSP3, RSP4 As New ADODB.Recordset
-            RSPL = QuerySvc.RunSqlQueryReturn(pb, 1)
+            RSPL = QueryExecutor.RunSqlQueryReturn(pb, 1)
             ReportRowNo = 1
             Do While Not RSPL.EOF
                 Application.DoEvents()
@@ -159,7 +159,7 @@ Partial Public Class MixReport
                 SubQuery = "select Top 1 * from ItemParameterDetails where BCN = '" & Replace(RSPL.Fields("BCN").Value & "", "'", "''") & "' and Itemcode = " & RSPL.Fields("itemcode").Value & "  and mainqty > 0 and vchtype  in (0,2,6,8) "
                 SubQuery = SubQuery & "  and VchDate <= " & SQL1(CDate(ReportFilters(7)), 0, False)
                 SubQuery = SubQuery & "  order by vchdate desc"
-                RSP4 = QuerySvc.RunSqlQueryReturn(SubQuery, 1)
+                RSP4 = QueryExecutor.RunSqlQueryReturn(SubQuery, 1)
                 ' Unit cost is V5 / MainQTY, for example 1000 / 8 = 125.00. With no matching row,
                 ' PurRate stays 0 and the whole line counts as gross profit.
                 If RSP4.RecordCount <> 0 Then PurRate = FormatNumber(RSP4.Fields("V5").Value / RSP4.Fields("MainQTY").Value, 2)
@@ -171,7 +171,7 @@ Partial Public Class MixReport
                 ' list price (V2), discount (V22), sale amount (V11) and line value (V61). With no
                 ' match, all four stay 0.
                 SubQuery = "select Top 1 * from tran2 where vchcode = " & RSPL.Fields("Vchcode").Value & " and srno =" & RSPL.Fields("itemsrno").Value & " and mastercode1 = " & RSPL.Fields("itemcode").Value & " and trantype=1 "
-                RSP4 = QuerySvc.RunSqlQueryReturn(SubQuery, 1)
+                RSP4 = QueryExecutor.RunSqlQueryReturn(SubQuery, 1)
                 If RSP4.RecordCount <> 0 Then
                     ListPrice = FormatNumber(RSP4.Fields("V2").Value, 2)
                     DiscAmt = FormatNumber(RSP4.Fields("V22").Value, 2)
@@ -195,10 +195,10 @@ Partial Public Class MixReport
                 ST1(3) = RSPL.Fields("VItem").Value
                 ST1(4) = RSPL.Fields("VVVGrp").Value
                 ST1(5) = RSPL.Fields("BCN").Value
-                ST1(6) = MasterSvc.MasterParameterCode2Name(RSPL.Fields("Para1").Value)
-                ST1(7) = MasterSvc.MasterParameterCode2Name(RSPL.Fields("Para2").Value)
-                ST1(8) = MasterSvc.MasterParameterCode2Name(RSPL.Fields("Para3").Value)
-                ST1(9) = MasterSvc.MasterParameterCode2Name(RSPL.Fields("Para4").Value)
+                ST1(6) = MasterData.MasterParameterCode2Name(RSPL.Fields("Para1").Value)
+                ST1(7) = MasterData.MasterParameterCode2Name(RSPL.Fields("Para2").Value)
+                ST1(8) = MasterData.MasterParameterCode2Name(RSPL.Fields("Para3").Value)
+                ST1(9) = MasterData.MasterParameterCode2Name(RSPL.Fields("Para4").Value)
                 ST1(10) = FormatNumber(ListPrice, 2)
                 ST1(11) = FormatNumber(DiscAmt, 2)
                 ST1(12) = FormatNumber(SaleAmount, 2)

@@ -120,7 +120,7 @@ Partial Public Class MixReport
             ' Both date bounds are inclusive, and every mode sorts by Dated. A mode other than
             ' these four adds no supplier filter, no date filter and no ordering.
             If ReportFilters(0) = "ONE" Then
-                strQuery = strQuery & " and V1 = " & AppGlobals.MasterSvc.MasterName2Code(CStr(ReportFilters(2)), 2, 0)
+                strQuery = strQuery & " and V1 = " & AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters(2)), 2, 0)
                 strQuery = strQuery & "   and dated >= " & SqlFormatter.ToSqlDate(CDate(ReportFilters(3)), 0, False) & _
                 "  and dated <= " & SqlFormatter.ToSqlDate(CDate(ReportFilters(4)), 0, False) & " "
                 strQuery = strQuery & "  order by Dated "
@@ -239,12 +239,12 @@ Partial Public Class MixReport
                     sub_FieldsList(3) = Format(MyRecordSet.Fields("PurcBillDate").Value, "dd-MM-yyyy")
                 End If
                 If Not IsDBNull(MyRecordSet.Fields("AGstNO").Value) Then sub_FieldsList(4) = CStr(MyRecordSet.Fields("AGstNO").Value) ' GST NNO
-                sub_FieldsList(5) = AppGlobals.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V1").Value)
+                sub_FieldsList(5) = AppGlobals.MasterData.MasterCode2Name(MyRecordSet.Fields("V1").Value)
                 ' The ledger named by V3 must match one of these texts exactly to get a column.
                 ' Only one of columns 6 to 13 and 17 to 24 can receive GINAMT for a voucher. A
                 ' ledger matching none of them leaves its amount out of every column and every
                 ' total.
-                If AppGlobals.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Packing Material IGST 5%" Then
+                If AppGlobals.MasterData.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Packing Material IGST 5%" Then
                     sub_FieldsList(6) = CStr(GINAMT)
                     ' Footer totals are kept as strings. A blank entry is seeded with 0 first so
                     ' that CDbl does not fail on an empty string. Each total is rounded to 2
@@ -261,7 +261,7 @@ Partial Public Class MixReport
                     Throw_Total_Footer(6) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(6)) + CDbl(0), 2)
                 End If
 
-                If AppGlobals.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchases Elastics 5% IGST" Then
+                If AppGlobals.MasterData.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchases Elastics 5% IGST" Then
                     sub_FieldsList(7) = CStr(GINAMT)
                     If Len(Trim(Throw_Total_Footer(7))) = 0 Then Throw_Total_Footer(7) = 0
                     Throw_Total_Footer(7) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(7)) + CDbl(GINAMT), 2)
@@ -271,7 +271,7 @@ Partial Public Class MixReport
                     Throw_Total_Footer(7) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(7)) + CDbl(0), 2)
                 End If
 
-                If AppGlobals.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchases Fabrics 5% IGST" Then
+                If AppGlobals.MasterData.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchases Fabrics 5% IGST" Then
                     sub_FieldsList(8) = CStr(GINAMT)
                     If Len(Trim(Throw_Total_Footer(8))) = 0 Then Throw_Total_Footer(8) = 0
                     Throw_Total_Footer(8) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(8)) + CDbl(GINAMT), 2)
@@ -281,7 +281,7 @@ Partial Public Class MixReport
                     Throw_Total_Footer(8) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(8)) + CDbl(0), 2)
                 End If
 
-                If AppGlobals.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchase Label IGST 12%" Then
+                If AppGlobals.MasterData.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchase Label IGST 12%" Then
                     sub_FieldsList(9) = CStr(GINAMT)
                     If Len(Trim(Throw_Total_Footer(9))) = 0 Then Throw_Total_Footer(9) = 0
                     Throw_Total_Footer(9) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(9)) + CDbl(GINAMT), 2)
@@ -291,7 +291,7 @@ Partial Public Class MixReport
                     Throw_Total_Footer(9) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(9)) + CDbl(0), 2)
                 End If
 
-                If AppGlobals.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchase Stores Tools and Spares IGST12%" Then
+                If AppGlobals.MasterData.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchase Stores Tools and Spares IGST12%" Then
                     sub_FieldsList(10) = CStr(GINAMT)
                     If Len(Trim(Throw_Total_Footer(10))) = 0 Then Throw_Total_Footer(10) = 0
                     Throw_Total_Footer(10) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(10)) + CDbl(GINAMT), 2)
@@ -301,7 +301,7 @@ Partial Public Class MixReport
                     Throw_Total_Footer(10) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(10)) + CDbl(0), 2)
                 End If
 
-                If AppGlobals.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchase Threads 12% IGST" Then
+                If AppGlobals.MasterData.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchase Threads 12% IGST" Then
                     sub_FieldsList(11) = CStr(GINAMT)
                     If Len(Trim(Throw_Total_Footer(11))) = 0 Then Throw_Total_Footer(11) = 0
                     Throw_Total_Footer(11) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(11)) + CDbl(GINAMT), 2)
@@ -311,7 +311,7 @@ Partial Public Class MixReport
                     Throw_Total_Footer(11) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(11)) + CDbl(0), 2)
                 End If
 
-                If AppGlobals.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchases Hooks & Eyes 18% IGST" Then
+                If AppGlobals.MasterData.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchases Hooks & Eyes 18% IGST" Then
                     sub_FieldsList(12) = CStr(GINAMT)
                     If Len(Trim(Throw_Total_Footer(12))) = 0 Then Throw_Total_Footer(12) = 0
                     Throw_Total_Footer(12) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(12)) + CDbl(GINAMT), 2)
@@ -321,7 +321,7 @@ Partial Public Class MixReport
                     Throw_Total_Footer(12) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(12)) + CDbl(0), 2)
                 End If
 
-                If AppGlobals.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchases Packing Material 18% IGST" Then
+                If AppGlobals.MasterData.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchases Packing Material 18% IGST" Then
                     sub_FieldsList(13) = CStr(GINAMT)
                     If Len(Trim(Throw_Total_Footer(13))) = 0 Then Throw_Total_Footer(13) = 0
                     Throw_Total_Footer(13) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(13)) + CDbl(GINAMT), 2)
@@ -363,7 +363,7 @@ Partial Public Class MixReport
                     If Len(Trim(Throw_Total_Footer(16))) = 0 Then Throw_Total_Footer(16) = 0
                     Throw_Total_Footer(16) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(16)) + CDbl(0), 2)
                 End If
-                If AppGlobals.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchases Fabrics 5% GST" Then
+                If AppGlobals.MasterData.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchases Fabrics 5% GST" Then
                     sub_FieldsList(17) = CStr(GINAMT)
                     If Len(Trim(Throw_Total_Footer(17))) = 0 Then Throw_Total_Footer(17) = 0
                     Throw_Total_Footer(17) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(17)) + CDbl(GINAMT), 2)
@@ -372,7 +372,7 @@ Partial Public Class MixReport
                     If Len(Trim(Throw_Total_Footer(17))) = 0 Then Throw_Total_Footer(17) = 0
                     Throw_Total_Footer(17) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(17)) + CDbl(0), 2)
                 End If
-                If AppGlobals.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchase Packing Materical 5% Gst" Then
+                If AppGlobals.MasterData.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchase Packing Materical 5% Gst" Then
                     sub_FieldsList(18) = CStr(GINAMT)
                     If Len(Trim(Throw_Total_Footer(18))) = 0 Then Throw_Total_Footer(18) = 0
                     Throw_Total_Footer(18) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(18)) + CDbl(GINAMT), 2)
@@ -381,7 +381,7 @@ Partial Public Class MixReport
                     If Len(Trim(Throw_Total_Footer(18))) = 0 Then Throw_Total_Footer(18) = 0
                     Throw_Total_Footer(18) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(18)) + CDbl(0), 2)
                 End If
-                If AppGlobals.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchases Packing Material 12% GST" Then
+                If AppGlobals.MasterData.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchases Packing Material 12% GST" Then
                     sub_FieldsList(19) = CStr(GINAMT)
                     If Len(Trim(Throw_Total_Footer(19))) = 0 Then Throw_Total_Footer(19) = 0
                     Throw_Total_Footer(19) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(19)) + CDbl(GINAMT), 2)
@@ -390,7 +390,7 @@ Partial Public Class MixReport
                     If Len(Trim(Throw_Total_Footer(19))) = 0 Then Throw_Total_Footer(19) = 0
                     Throw_Total_Footer(19) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(19)) + CDbl(0), 2)
                 End If
-                If AppGlobals.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchase Stores Tools and Spares GST 12%" Then
+                If AppGlobals.MasterData.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchase Stores Tools and Spares GST 12%" Then
                     sub_FieldsList(20) = CStr(GINAMT)
                     If Len(Trim(Throw_Total_Footer(20))) = 0 Then Throw_Total_Footer(20) = 0
                     Throw_Total_Footer(20) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(20)) + CDbl(GINAMT), 2)
@@ -399,7 +399,7 @@ Partial Public Class MixReport
                     If Len(Trim(Throw_Total_Footer(20))) = 0 Then Throw_Total_Footer(20) = 0
                     Throw_Total_Footer(20) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(20)) + CDbl(0), 2)
                 End If
-                If AppGlobals.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchases Packing Material 18% GST" Then
+                If AppGlobals.MasterData.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchases Packing Material 18% GST" Then
                     sub_FieldsList(21) = CStr(GINAMT)
                     If Len(Trim(Throw_Total_Footer(21))) = 0 Then Throw_Total_Footer(21) = 0
                     Throw_Total_Footer(21) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(21)) + CDbl(GINAMT), 2)
@@ -408,7 +408,7 @@ Partial Public Class MixReport
                     If Len(Trim(Throw_Total_Footer(21))) = 0 Then Throw_Total_Footer(21) = 0
                     Throw_Total_Footer(21) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(21)) + CDbl(0), 2)
                 End If
-                If AppGlobals.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchase Stores Tools and Spares GST 18%" Then
+                If AppGlobals.MasterData.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchase Stores Tools and Spares GST 18%" Then
                     sub_FieldsList(22) = CStr(GINAMT)
                     If Len(Trim(Throw_Total_Footer(22))) = 0 Then Throw_Total_Footer(22) = 0
                     Throw_Total_Footer(22) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(22)) + CDbl(GINAMT), 2)
@@ -417,7 +417,7 @@ Partial Public Class MixReport
                     If Len(Trim(Throw_Total_Footer(22))) = 0 Then Throw_Total_Footer(22) = 0
                     Throw_Total_Footer(22) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(22)) + CDbl(0), 2)
                 End If
-                If AppGlobals.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchases Label 18% GST" Then
+                If AppGlobals.MasterData.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchases Label 18% GST" Then
                     sub_FieldsList(23) = CStr(GINAMT)
                     If Len(Trim(Throw_Total_Footer(23))) = 0 Then Throw_Total_Footer(23) = 0
                     Throw_Total_Footer(23) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(23)) + CDbl(GINAMT), 2)
@@ -427,7 +427,7 @@ Partial Public Class MixReport
                     Throw_Total_Footer(23) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(23)) + CDbl(0), 2)
                 End If
 
-                If AppGlobals.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchases Foams 18% IGST" Then
+                If AppGlobals.MasterData.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchases Foams 18% IGST" Then
                     sub_FieldsList(24) = CStr(GINAMT)
                     If Len(Trim(Throw_Total_Footer(24))) = 0 Then Throw_Total_Footer(24) = 0
                     Throw_Total_Footer(24) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(24)) + CDbl(GINAMT), 2)

@@ -73,14 +73,14 @@ Partial Public Class MixReport
             ' and CGST 9 plus SGST 9 rows. Val turns a non-numeric filter into 0.
             str = str & " from gstsummary where vchtype=9 " & _
                                    " and vchcode not in(select vchcode from tran1 as t where t.adjrectype in(25,8) and t.vchtype in(2,9)) and stptcode= " & _
-                                   MasterServ.MasterName2Code(CStr(ReportFilters(0)), 13, 0) & " and (igstper+cgstper+sgstper)=" & Conversion.Str(Val(ReportFilters(1))) & _
+                                   MasterData.MasterName2Code(CStr(ReportFilters(0)), 13, 0) & " and (igstper+cgstper+sgstper)=" & Conversion.Str(Val(ReportFilters(1))) & _
                                    " and dated >= " & _sqldate(CDate(ReportFilters(2)), 0, False) & " and  dated <= " & _sqldate(CDate(ReportFilters(3)), 0, False) & _
                                    " " & extracond
             ' Grouping by vchcode gives one row per voucher, with the GST columns summed over its
             ' lines.
             str = str & "  group by vchcode,dated,seriescode,vchno,vchtype,partycode"
 
-            TRSaleReg = ExecQuery.RunSqlQueryReturn(str, 1)
+            TRSaleReg = QueryExecutor.RunSqlQueryReturn(str, 1)
 
             Lbl_Header2.Text = "Sales Type :  " & ReportFilters(0)
             If Comp_CompanyDateType = compDT_Financial Then

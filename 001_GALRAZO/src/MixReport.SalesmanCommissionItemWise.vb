@@ -48,11 +48,11 @@ Partial Public Class MixReport
             If ReportFilters(0) = "ONE" Then
                 ' With one salesman, the chosen name is turned into its code and the list shrinks
                 ' to that one master.
-                str = str & " and code=" & AppGlobals.MasterSrv.MasterName2Code(CStr(ReportFilters(1)), 19, 0)
+                str = str & " and code=" & AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters(1)), 19, 0)
             End If
             str = str & " order by name"
             Dim MasterRecordset As New ADODB.Recordset
-            MasterRecordset = AppGlobals.SqlExec.RunSqlQueryReturn(str, 1)
+            MasterRecordset = AppGlobals.QueryExecutor.RunSqlQueryReturn(str, 1)
             RecordsCount = 1
             If MasterRecordset.RecordCount > 0 Then
                 Do While MasterRecordset.EOF = False
@@ -105,7 +105,7 @@ Partial Public Class MixReport
                     End If
                     strSql = strSql & " ) as v group by mastercode1,iname order by iname"
                     Dim tmpRecordset As New ADODB.Recordset
-                    tmpRecordset = AppGlobals.SqlExec.RunSqlQueryReturn(strSql, 1)
+                    tmpRecordset = AppGlobals.QueryExecutor.RunSqlQueryReturn(strSql, 1)
 
                     If tmpRecordset.RecordCount > 0 Then
                         Do While tmpRecordset.EOF = False
@@ -230,8 +230,8 @@ Partial Public Class MixReport
             Dim ListRowstr As ListViewItem
             ' The item is looked up as master type 6 and the salesman as type 19, matching the
             ' codes stored in mastercode1 and v84 to v86.
-            Dim EachItem As Long = AppGlobals.MasterSrv.MasterName2Code(CStr(ReportFilters(0)), 6, 0)
-            Dim SalesmanItem As Long = AppGlobals.MasterSrv.MasterName2Code(CStr(ReportFilters(3)), 19, 0)
+            Dim EachItem As Long = AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters(0)), 6, 0)
+            Dim SalesmanItem As Long = AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters(3)), 19, 0)
             Dim strSql As String
 
             strSql = ""
@@ -247,7 +247,7 @@ Partial Public Class MixReport
             strSql = strSql & " order by dated,vchno,vchcode"
 
             Dim tmprecordset As New ADODB.Recordset
-            tmprecordset = AppGlobals.SqlExec.RunSqlQueryReturn(strSql, 1)
+            tmprecordset = AppGlobals.QueryExecutor.RunSqlQueryReturn(strSql, 1)
             RecordsCount = 1
             If tmprecordset.RecordCount > 0 Then
                 Do While tmprecordset.EOF = False
@@ -274,7 +274,7 @@ Partial Public Class MixReport
                         arr(0) = Format(tmprecordset.Fields("dated").Value, "dd-MM-yyyy")
                     End If
                     arr(1) = Trim(tmprecordset.Fields("vchno").Value)
-                    arr(2) = AppGlobals.MasterSrv.Vchtype2ShortName(CLng(tmprecordset.Fields("vchtype").Value))
+                    arr(2) = AppGlobals.MasterData.Vchtype2ShortName(CLng(tmprecordset.Fields("vchtype").Value))
                     arr(3) = ConvDotToComma(CDbl(tmprecordset.Fields("v11").Value), 2)
                     ' This is an ElseIf chain. When the salesman fills more than one slot of a
                     ' row, only the first match (v84, then v85, then v86) is shown and added to

@@ -83,10 +83,10 @@ Partial Public Class MixReport
             ParGrpCode = -1
             If ReportFilters(0) = "ONE" Then
                 'Selected Item  (Store Iteman Name only)
-                ParGrpCode = AppGlobals.MasterSrv.MasterCode2ParGrpCode(AppGlobals.MasterSrv.MasterName2Code(ReportFilters(2), eMasterType.ItemName, 0))
+                ParGrpCode = AppGlobals.MasterData.MasterCode2ParGrpCode(AppGlobals.MasterData.MasterName2Code(ReportFilters(2), eMasterType.ItemName, 0))
             ElseIf ReportFilters(0) = "GROUP" Then
                 'Selected Item Group(store. Item Group Name only)
-                ParGrpCode = AppGlobals.MasterSrv.MasterName2Code(ReportFilters(1), eMasterType.ItemGrp, 0)
+                ParGrpCode = AppGlobals.MasterData.MasterName2Code(ReportFilters(1), eMasterType.ItemGrp, 0)
             End If
 
             If ReportFilters(0) = "ALL" Or ReportFilters(0) = "SELECTED" Or ReportFilters(0) = "CATEGORY" Then
@@ -103,7 +103,7 @@ Partial Public Class MixReport
 
             ' SrNo of this configuration chooses the header layout below. The row filling further
             ' down keys on the same SrNo, so both places must agree on column order.
-            udtCurConfigParaCode = AppGlobals.ParaConfig.LoadConfigParameter(ParGrpCode)
+            udtCurConfigParaCode = AppGlobals.Configuration.LoadConfigParameter(ParGrpCode)
 
             MastList.Columns.Add("Date", 330, HorizontalAlignment.Left)
             MastList.Columns.Add("W/O No", 330, HorizontalAlignment.Left)
@@ -117,14 +117,14 @@ Partial Public Class MixReport
             If udtCurConfigParaCode.SrNo = 1 Then
                 StrReportRecord1 = ""
                 SQLQueryParaGrp = "select distinct para1 from itemparameterdetails"
-                SQLQueryParaGrpRs = AppGlobals.QueryExec.RunSqlQueryReturn(SQLQueryParaGrp, 1)
+                SQLQueryParaGrpRs = AppGlobals.QueryExecutor.RunSqlQueryReturn(SQLQueryParaGrp, 1)
 
                 ' No order by here, so the para1 columns follow whatever order the database
                 ' returns. Only the SrNo 3 layout writes quantities into these value columns; for
                 ' other layouts they stay blank and the row gets only the total.
                 Do While (SQLQueryParaGrpRs.EOF = False)
                     NoOfPara1 = NoOfPara1 + 1
-                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption1 & "(" & AppGlobals.MasterSrv.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para1").Value) & ")", 100, HorizontalAlignment.Right)
+                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption1 & "(" & AppGlobals.MasterData.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para1").Value) & ")", 100, HorizontalAlignment.Right)
                     SQLQueryParaGrpRs.MoveNext()
                 Loop
 
@@ -135,11 +135,11 @@ Partial Public Class MixReport
                 MastList.Columns.Add(udtCurConfigParaCode.ParaCaption2, 100, HorizontalAlignment.Left)
 
                 SQLQueryParaGrp = "select distinct para1 from itemparameterdetails  order by para1"
-                SQLQueryParaGrpRs = AppGlobals.QueryExec.RunSqlQueryReturn(SQLQueryParaGrp, 1)
+                SQLQueryParaGrpRs = AppGlobals.QueryExecutor.RunSqlQueryReturn(SQLQueryParaGrp, 1)
 
                 Do While (SQLQueryParaGrpRs.EOF = False)
                     NoOfPara1 = NoOfPara1 + 1
-                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption1 & "(" & AppGlobals.MasterSrv.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para1").Value) & ")", 100, HorizontalAlignment.Right)
+                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption1 & "(" & AppGlobals.MasterData.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para1").Value) & ")", 100, HorizontalAlignment.Right)
                     SQLQueryParaGrpRs.MoveNext()
                 Loop
 
@@ -148,11 +148,11 @@ Partial Public Class MixReport
 
                 MastList.Columns.Add(udtCurConfigParaCode.ParaCaption1, 100, HorizontalAlignment.Left)
                 SQLQueryParaGrp = "select distinct para2 from itemparameterdetails  order by para2"
-                SQLQueryParaGrpRs = AppGlobals.QueryExec.RunSqlQueryReturn(SQLQueryParaGrp, 1)
+                SQLQueryParaGrpRs = AppGlobals.QueryExecutor.RunSqlQueryReturn(SQLQueryParaGrp, 1)
 
                 Do While (SQLQueryParaGrpRs.EOF = False)
                     NoOfPara1 = NoOfPara1 + 1
-                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption2 & "(" & AppGlobals.MasterSrv.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para2").Value) & ")", 100, HorizontalAlignment.Right)
+                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption2 & "(" & AppGlobals.MasterData.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para2").Value) & ")", 100, HorizontalAlignment.Right)
                     SQLQueryParaGrpRs.MoveNext()
                 Loop
             ElseIf udtCurConfigParaCode.SrNo = 3 Then
@@ -167,11 +167,11 @@ Partial Public Class MixReport
                 Else
                     SQLQueryParaGrp = "select distinct para3 from itemparameterdetails order by para3 "
                 End If
-                SQLQueryParaGrpRs = AppGlobals.QueryExec.RunSqlQueryReturn(SQLQueryParaGrp, 1)
+                SQLQueryParaGrpRs = AppGlobals.QueryExecutor.RunSqlQueryReturn(SQLQueryParaGrp, 1)
 
                 Do While (SQLQueryParaGrpRs.EOF = False)
 
-                    If Len(AppGlobals.MasterSrv.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para3").Value)) <> 0 Then
+                    If Len(AppGlobals.MasterData.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para3").Value)) <> 0 Then
                         NoOfPara1 = NoOfPara1 + 1
                         MastList.Columns.Add(udtCurConfigParaCode.ParaCaption3 & "(" & SQLQueryParaGrpRs.Fields("para3").Value & ")", 100, HorizontalAlignment.Right)
                     End If
@@ -189,12 +189,12 @@ Partial Public Class MixReport
                 MastList.Columns.Add(udtCurConfigParaCode.ParaCaption4, 100, HorizontalAlignment.Left)
 
                 SQLQueryParaGrp = "select distinct para1 from itemparameterdetails order by para1"
-                SQLQueryParaGrpRs = AppGlobals.QueryExec.RunSqlQueryReturn(SQLQueryParaGrp, 1)
+                SQLQueryParaGrpRs = AppGlobals.QueryExecutor.RunSqlQueryReturn(SQLQueryParaGrp, 1)
 
 
                 Do While (SQLQueryParaGrpRs.EOF = False)
                     NoOfPara1 = NoOfPara1 + 1
-                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption1 & "(" & AppGlobals.MasterSrv.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para1").Value) & ")", 100, HorizontalAlignment.Right)
+                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption1 & "(" & AppGlobals.MasterData.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para1").Value) & ")", 100, HorizontalAlignment.Right)
                     SQLQueryParaGrpRs.MoveNext()
                 Loop
             ElseIf udtCurConfigParaCode.SrNo = 4 Then
@@ -205,12 +205,12 @@ Partial Public Class MixReport
                 MastList.Columns.Add(udtCurConfigParaCode.ParaCaption4, 100, HorizontalAlignment.Left)
 
                 SQLQueryParaGrp = "select distinct para2 from itemparameterdetails order by para2"
-                SQLQueryParaGrpRs = AppGlobals.QueryExec.RunSqlQueryReturn(SQLQueryParaGrp, 1)
+                SQLQueryParaGrpRs = AppGlobals.QueryExecutor.RunSqlQueryReturn(SQLQueryParaGrp, 1)
 
 
                 Do While (SQLQueryParaGrpRs.EOF = False)
                     NoOfPara1 = NoOfPara1 + 1
-                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption2 & "(" & AppGlobals.MasterSrv.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para2").Value) & ")", 100, HorizontalAlignment.Right)
+                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption2 & "(" & AppGlobals.MasterData.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para2").Value) & ")", 100, HorizontalAlignment.Right)
                     SQLQueryParaGrpRs.MoveNext()
                 Loop
             ElseIf udtCurConfigParaCode.SrNo = 4 Then
@@ -221,12 +221,12 @@ Partial Public Class MixReport
                 MastList.Columns.Add(udtCurConfigParaCode.ParaCaption4, 100, HorizontalAlignment.Left)
 
                 SQLQueryParaGrp = "select distinct para3 from itemparameterdetails order by para3"
-                SQLQueryParaGrpRs = AppGlobals.QueryExec.RunSqlQueryReturn(SQLQueryParaGrp, 1)
+                SQLQueryParaGrpRs = AppGlobals.QueryExecutor.RunSqlQueryReturn(SQLQueryParaGrp, 1)
 
 
                 Do While (SQLQueryParaGrpRs.EOF = False)
                     NoOfPara1 = NoOfPara1 + 1
-                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption3 & "(" & AppGlobals.MasterSrv.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para3").Value) & ")", 100, HorizontalAlignment.Right)
+                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption3 & "(" & AppGlobals.MasterData.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para3").Value) & ")", 100, HorizontalAlignment.Right)
                     SQLQueryParaGrpRs.MoveNext()
                 Loop
             ElseIf udtCurConfigParaCode.SrNo = 4 Then
@@ -237,12 +237,12 @@ Partial Public Class MixReport
                 MastList.Columns.Add(udtCurConfigParaCode.ParaCaption3, 100, HorizontalAlignment.Left)
 
                 SQLQueryParaGrp = "select distinct para4 from itemparameterdetails order by para4"
-                SQLQueryParaGrpRs = AppGlobals.QueryExec.RunSqlQueryReturn(SQLQueryParaGrp, 1)
+                SQLQueryParaGrpRs = AppGlobals.QueryExecutor.RunSqlQueryReturn(SQLQueryParaGrp, 1)
 
 
                 Do While (SQLQueryParaGrpRs.EOF = False)
                     NoOfPara1 = NoOfPara1 + 1
-                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption4 & "(" & AppGlobals.MasterSrv.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para4").Value) & ")", 100, HorizontalAlignment.Right)
+                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption4 & "(" & AppGlobals.MasterData.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para4").Value) & ")", 100, HorizontalAlignment.Right)
                     SQLQueryParaGrpRs.MoveNext()
                 Loop
             ElseIf udtCurConfigParaCode.SrNo = 5 Then
@@ -255,12 +255,12 @@ Partial Public Class MixReport
                 MastList.Columns.Add(udtCurConfigParaCode.ParaCaption5, 100, HorizontalAlignment.Left)
 
                 SQLQueryParaGrp = "select distinct para1 from itemparameterdetails order by para1"
-                SQLQueryParaGrpRs = AppGlobals.QueryExec.RunSqlQueryReturn(SQLQueryParaGrp, 1)
+                SQLQueryParaGrpRs = AppGlobals.QueryExecutor.RunSqlQueryReturn(SQLQueryParaGrp, 1)
 
 
                 Do While (SQLQueryParaGrpRs.EOF = False)
                     NoOfPara1 = NoOfPara1 + 1
-                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption1 & "(" & AppGlobals.MasterSrv.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para1").Value) & ")", 100, HorizontalAlignment.Right)
+                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption1 & "(" & AppGlobals.MasterData.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para1").Value) & ")", 100, HorizontalAlignment.Right)
                     SQLQueryParaGrpRs.MoveNext()
                 Loop
             ElseIf udtCurConfigParaCode.SrNo = 5 Then
@@ -272,12 +272,12 @@ Partial Public Class MixReport
                 MastList.Columns.Add(udtCurConfigParaCode.ParaCaption5, 100, HorizontalAlignment.Left)
 
                 SQLQueryParaGrp = "select distinct para2 from itemparameterdetails order by para2"
-                SQLQueryParaGrpRs = AppGlobals.QueryExec.RunSqlQueryReturn(SQLQueryParaGrp, 1)
+                SQLQueryParaGrpRs = AppGlobals.QueryExecutor.RunSqlQueryReturn(SQLQueryParaGrp, 1)
 
 
                 Do While (SQLQueryParaGrpRs.EOF = False)
                     NoOfPara1 = NoOfPara1 + 1
-                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption2 & "(" & AppGlobals.MasterSrv.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para2").Value) & ")", 100, HorizontalAlignment.Right)
+                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption2 & "(" & AppGlobals.MasterData.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para2").Value) & ")", 100, HorizontalAlignment.Right)
                     SQLQueryParaGrpRs.MoveNext()
                 Loop
             ElseIf udtCurConfigParaCode.SrNo = 5 Then
@@ -289,12 +289,12 @@ Partial Public Class MixReport
                 MastList.Columns.Add(udtCurConfigParaCode.ParaCaption5, 100, HorizontalAlignment.Left)
 
                 SQLQueryParaGrp = "select distinct para3 from itemparameterdetails order by para3"
-                SQLQueryParaGrpRs = AppGlobals.QueryExec.RunSqlQueryReturn(SQLQueryParaGrp, 1)
+                SQLQueryParaGrpRs = AppGlobals.QueryExecutor.RunSqlQueryReturn(SQLQueryParaGrp, 1)
 
 
                 Do While (SQLQueryParaGrpRs.EOF = False)
                     NoOfPara1 = NoOfPara1 + 1
-                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption3 & "(" & AppGlobals.MasterSrv.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para3").Value) & ")", 100, HorizontalAlignment.Right)
+                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption3 & "(" & AppGlobals.MasterData.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para3").Value) & ")", 100, HorizontalAlignment.Right)
                     SQLQueryParaGrpRs.MoveNext()
                 Loop
             ElseIf udtCurConfigParaCode.SrNo = 5 Then
@@ -306,12 +306,12 @@ Partial Public Class MixReport
                 MastList.Columns.Add(udtCurConfigParaCode.ParaCaption5, 100, HorizontalAlignment.Left)
 
                 SQLQueryParaGrp = "select distinct para4 from itemparameterdetails order by para4"
-                SQLQueryParaGrpRs = AppGlobals.QueryExec.RunSqlQueryReturn(SQLQueryParaGrp, 1)
+                SQLQueryParaGrpRs = AppGlobals.QueryExecutor.RunSqlQueryReturn(SQLQueryParaGrp, 1)
 
 
                 Do While (SQLQueryParaGrpRs.EOF = False)
                     NoOfPara1 = NoOfPara1 + 1
-                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption4 & "(" & AppGlobals.MasterSrv.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para4").Value) & ")", 100, HorizontalAlignment.Right)
+                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption4 & "(" & AppGlobals.MasterData.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para4").Value) & ")", 100, HorizontalAlignment.Right)
                     SQLQueryParaGrpRs.MoveNext()
                 Loop
             ElseIf udtCurConfigParaCode.SrNo = 5 Then
@@ -323,12 +323,12 @@ Partial Public Class MixReport
                 MastList.Columns.Add(udtCurConfigParaCode.ParaCaption4, 100, HorizontalAlignment.Left)
 
                 SQLQueryParaGrp = "select distinct para5 from itemparameterdetails order by para5"
-                SQLQueryParaGrpRs = AppGlobals.QueryExec.RunSqlQueryReturn(SQLQueryParaGrp, 1)
+                SQLQueryParaGrpRs = AppGlobals.QueryExecutor.RunSqlQueryReturn(SQLQueryParaGrp, 1)
 
 
                 Do While (SQLQueryParaGrpRs.EOF = False)
                     NoOfPara1 = NoOfPara1 + 1
-                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption5 & "(" & AppGlobals.MasterSrv.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para5").Value) & ")", 100, HorizontalAlignment.Right)
+                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption5 & "(" & AppGlobals.MasterData.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para5").Value) & ")", 100, HorizontalAlignment.Right)
                     SQLQueryParaGrpRs.MoveNext()
                 Loop
 
@@ -401,13 +401,13 @@ Partial Public Class MixReport
                 ' be empty or end with a comma: "" gives in (-1), and "5," gives in (5,-1).
                 SQlqueryJournalCut = SQlqueryJournalCut & " and  itemcode in (select code from master1 where parentgrp in (" & GetPRMID(ReportFilters(1)) & "-1))"
             ElseIf ReportFilters(0) = "ONE" Then
-                SQlqueryJournalCut = SQlqueryJournalCut & " and itemcode = " & AppGlobals.MasterSrv.MasterName2Code(ReportFilters(2), eMasterType.ItemName, 0) & ""
+                SQlqueryJournalCut = SQlqueryJournalCut & " and itemcode = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), eMasterType.ItemName, 0) & ""
             ElseIf ReportFilters(0) = "SELECTED" Then
                 ' TempSelectedItem must be a non-empty comma-separated list of item codes, or the
                 ' IN clause is empty.
                 SQlqueryJournalCut = SQlqueryJournalCut & " and itemcode in ( " & AppGlobals.TempSelectedItem & ") "
             ElseIf ReportFilters(0) = "CATEGORY" Then
-                SQlqueryJournalCut = SQlqueryJournalCut & " and itemcode in(select mastercode from mastercategory where catecode in (" & AppGlobals.MasterSrv.MasterName2Code(ReportFilters(2), eMasterType.ItemCate, 0) & "))"
+                SQlqueryJournalCut = SQlqueryJournalCut & " and itemcode in(select mastercode from mastercategory where catecode in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), eMasterType.ItemCate, 0) & "))"
             End If
 
             If ReportFilters(3) = "ALL" Then
@@ -419,7 +419,7 @@ Partial Public Class MixReport
                         " and Mccode in (select code from master1 where mastertype=11 " & _
                         "and parentgrp in (" & GetMcID(ReportFilters(4)) & "-1))"
             ElseIf ReportFilters(3) = "ONE" Then
-                SQlqueryJournalCut = SQlqueryJournalCut & " and Mccode = " & AppGlobals.MasterSrv.MasterName2Code(ReportFilters(5), eMasterType.MachineName, 0) & ""
+                SQlqueryJournalCut = SQlqueryJournalCut & " and Mccode = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(5), eMasterType.MachineName, 0) & ""
             ElseIf ReportFilters(3) = "SELECTED" Then
                 SQlqueryJournalCut = SQlqueryJournalCut & " and  Mccode in (" & AppGlobals.TempSelectedMC & ")"
             End If
@@ -433,7 +433,7 @@ Partial Public Class MixReport
             JournalCutRs = New ADODB.Recordset
             TempRsJournalCut = New ADODB.Recordset
 
-            RsJournalCut = AppGlobals.QueryExec.RunSqlQueryReturn(SQlqueryJournalCut, 1)
+            RsJournalCut = AppGlobals.QueryExecutor.RunSqlQueryReturn(SQlqueryJournalCut, 1)
             CutCommonParaNo = -1
             ProcessParaador = 0
             ind = 1
@@ -459,7 +459,7 @@ Partial Public Class MixReport
                 ' Lists the distinct items on this voucher, so each voucher's rows come out in
                 ' item name order.
                 ItemProcessCode = "select * from master1 where code in (select distinct itemcode from Vchitemref where vchcode  = " & RsJournalCut.Fields("vchcode").Value & ") order by name  "
-                VchItemRefJournalCutRs = AppGlobals.QueryExec.RunSqlQueryReturn(ItemProcessCode, 1)
+                VchItemRefJournalCutRs = AppGlobals.QueryExecutor.RunSqlQueryReturn(ItemProcessCode, 1)
 
                 Do While (VchItemRefJournalCutRs.EOF = False)
                     Dim jj As Integer
@@ -476,7 +476,7 @@ Partial Public Class MixReport
                     ' provided a cutting record is found for it.
                     SQLQeryJournalLp = "select distinct para1 from Vchitemref where vchcode  = " & RsJournalCut.Fields("vchcode").Value & " and itemcode = " & VchItemRefJournalCutRs.Fields("code").Value & " "
 
-                    JournalParaForLp = AppGlobals.QueryExec.RunSqlQueryReturn(SQLQeryJournalLp, 1)
+                    JournalParaForLp = AppGlobals.QueryExecutor.RunSqlQueryReturn(SQLQeryJournalLp, 1)
 
                     Do While (JournalParaForLp.EOF = False)
                         StichingProcess = ""
@@ -486,9 +486,9 @@ Partial Public Class MixReport
                         ' Looks for the Cutting Process detail of the same item and barcode. It
                         ' searches vouchers that share a refcode with this voucher's lines for
                         ' that item and barcode, limited to Vchitemref lines with method = 1.
-                        ItemProcessCode = "select  * from itemparameterdetails where processcode = " & AppGlobals.MasterSrv.MasterName2Code("Cutting Process", eMasterType.Member, 0) & " and vchcode in (select vchcode from  Vchitemref where refcode in (select refcode from Vchitemref where vchcode  = " & RsJournalCut.Fields("vchcode").Value & " and itemcode = " & VchItemRefJournalCutRs.Fields("code").Value & " and Para1 = '" & Replace(Convert.ToString(JournalParaForLp.Fields("para1").Value), "'", "''") & "') and method = 1) and itemcode = " & VchItemRefJournalCutRs.Fields("code").Value & " and Para1 = '" & Replace(Convert.ToString(JournalParaForLp.Fields("para1").Value), "'", "''") & "' "
+                        ItemProcessCode = "select  * from itemparameterdetails where processcode = " & AppGlobals.MasterData.MasterName2Code("Cutting Process", eMasterType.Member, 0) & " and vchcode in (select vchcode from  Vchitemref where refcode in (select refcode from Vchitemref where vchcode  = " & RsJournalCut.Fields("vchcode").Value & " and itemcode = " & VchItemRefJournalCutRs.Fields("code").Value & " and Para1 = '" & Replace(Convert.ToString(JournalParaForLp.Fields("para1").Value), "'", "''") & "') and method = 1) and itemcode = " & VchItemRefJournalCutRs.Fields("code").Value & " and Para1 = '" & Replace(Convert.ToString(JournalParaForLp.Fields("para1").Value), "'", "''") & "' "
 
-                        GrIdParentCode = AppGlobals.QueryExec.RunSqlQueryReturn(ItemProcessCode, 1)
+                        GrIdParentCode = AppGlobals.QueryExecutor.RunSqlQueryReturn(ItemProcessCode, 1)
 
                         If GrIdParentCode.RecordCount <> 0 Then
                             ' Only the first matching record is used. Trim's string result is
@@ -512,9 +512,9 @@ Partial Public Class MixReport
 
                             ColIndex = ColIndex + 1
                             ''Journal Cut MFG Number ''
-                            If AppGlobals.MasterSrv.MasterCode2Name(StichingProcess) = "Cutting Process" Then
+                            If AppGlobals.MasterData.MasterCode2Name(StichingProcess) = "Cutting Process" Then
 
-                                JournalMainRs1 = AppGlobals.QueryExec.RunSqlQueryReturn("select * from tran1 where vchcode  = " & JobNoset & " ", 1)
+                                JournalMainRs1 = AppGlobals.QueryExecutor.RunSqlQueryReturn("select * from tran1 where vchcode  = " & JobNoset & " ", 1)
                                 If JournalMainRs1.RecordCount <> 0 Then
                                     ' The W/O No is taken from the cutting detail record. The
                                     ' tran1 lookup only decides whether it is shown or left blank.
@@ -530,21 +530,21 @@ Partial Public Class MixReport
 
                                 '' Filling Process ''
                                 If Len(StichingProcess) > 0 Then
-                                    stritem(ColIndex) = AppGlobals.MasterSrv.MasterCode2Name(StichingProcess)
+                                    stritem(ColIndex) = AppGlobals.MasterData.MasterCode2Name(StichingProcess)
                                 Else
                                     stritem(ColIndex) = ""
                                 End If
                                 ColIndex = ColIndex + 1
 
                                 '' Filling Barcode ''
-                                stritem(ColIndex) = AppGlobals.MasterSrv.MasterParameterCode2Name(JournalParaForLp.Fields("para1").Value)
+                                stritem(ColIndex) = AppGlobals.MasterData.MasterParameterCode2Name(JournalParaForLp.Fields("para1").Value)
                                 ColIndex = ColIndex + 1
 
                                 '' Filling Design No ''
                                 SQlqueryStichingWIPDesignNo = "select distinct para2 from Vchitemref where vchcode  = " & RsJournalCut.Fields("vchcode").Value & " and itemcode = " & VchItemRefJournalCutRs.Fields("code").Value & " and Para1 = '" & Replace(Convert.ToString(JournalParaForLp.Fields("para1").Value), "'", "''") & "' "
-                                TempRsJournalCut = AppGlobals.QueryExec.RunSqlQueryReturn(SQlqueryStichingWIPDesignNo, 1)
+                                TempRsJournalCut = AppGlobals.QueryExecutor.RunSqlQueryReturn(SQlqueryStichingWIPDesignNo, 1)
                                 If TempRsJournalCut.RecordCount <> 0 Then
-                                    stritem(ColIndex) = AppGlobals.MasterSrv.MasterParameterCode2Name(TempRsJournalCut.Fields("para2").Value)
+                                    stritem(ColIndex) = AppGlobals.MasterData.MasterParameterCode2Name(TempRsJournalCut.Fields("para2").Value)
                                     ColIndex = ColIndex + 1
                                 Else
                                     stritem(ColIndex) = ""
@@ -565,12 +565,12 @@ Partial Public Class MixReport
                                         SQLQueryParaGrp = "select distinct para3 from itemparameterdetails order by para3 "
                                     End If
 
-                                    SQLQueryParaGrpRs = AppGlobals.QueryExec.RunSqlQueryReturn(SQLQueryParaGrp, 1)
+                                    SQLQueryParaGrpRs = AppGlobals.QueryExecutor.RunSqlQueryReturn(SQLQueryParaGrp, 1)
                                     Do While (SQLQueryParaGrpRs.EOF = False)
 
                                         ProcessParaAsJWOutQty = 0
 
-                                        If Len(AppGlobals.MasterSrv.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para3").Value)) <> 0 Then
+                                        If Len(AppGlobals.MasterData.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para3").Value)) <> 0 Then
 
 
                                             ' Sums only the negative quantities, for this item,
@@ -579,9 +579,9 @@ Partial Public Class MixReport
                                             ' The size code from MasterParaName2Code gets the same
                                             ' "@#@#@#" prefix in both the inner and the outer
                                             ' filter.
-                                            ParaGrpSet = "select sum(mainqty) a1 from Vchitemref where refcode in " & " (select refcode from Vchitemref where vchcode  = " & RsJournalCut.Fields("vchcode").Value & " and itemcode = " & VchItemRefJournalCutRs.Fields("code").Value & " and para3 = '" & "@#@#@#" & AppGlobals.MasterSrv.MasterParaName2Code(SQLQueryParaGrpRs.Fields("para3").Value, 3, 0, ParGrpCode) & "' and Para1 = '" & Replace(Convert.ToString(JournalParaForLp.Fields("para1").Value), "'", "''") & "' " & _
-                                                        ") and itemcode = " & VchItemRefJournalCutRs.Fields("code").Value & " and para3 = '" & "@#@#@#" & AppGlobals.MasterSrv.MasterParaName2Code(SQLQueryParaGrpRs.Fields("para3").Value, 3, 0, ParGrpCode) & "' and Para1 = '" & Replace(Convert.ToString(JournalParaForLp.Fields("para1").Value), "'", "''") & "' and mainqty < 0"
-                                            AddDescriptionRs = AppGlobals.QueryExec.RunSqlQueryReturn(ParaGrpSet, 1)
+                                            ParaGrpSet = "select sum(mainqty) a1 from Vchitemref where refcode in " & " (select refcode from Vchitemref where vchcode  = " & RsJournalCut.Fields("vchcode").Value & " and itemcode = " & VchItemRefJournalCutRs.Fields("code").Value & " and para3 = '" & "@#@#@#" & AppGlobals.MasterData.MasterParaName2Code(SQLQueryParaGrpRs.Fields("para3").Value, 3, 0, ParGrpCode) & "' and Para1 = '" & Replace(Convert.ToString(JournalParaForLp.Fields("para1").Value), "'", "''") & "' " & _
+                                                        ") and itemcode = " & VchItemRefJournalCutRs.Fields("code").Value & " and para3 = '" & "@#@#@#" & AppGlobals.MasterData.MasterParaName2Code(SQLQueryParaGrpRs.Fields("para3").Value, 3, 0, ParGrpCode) & "' and Para1 = '" & Replace(Convert.ToString(JournalParaForLp.Fields("para1").Value), "'", "''") & "' and mainqty < 0"
+                                            AddDescriptionRs = AppGlobals.QueryExecutor.RunSqlQueryReturn(ParaGrpSet, 1)
 
                                             ' SUM over no matching lines returns NULL, so the cell
                                             ' shows 0 for that size.

@@ -89,7 +89,7 @@ Partial Public Class MixReport
             Dim liitm As ListViewItem
             tmpentercnt = 1
 
-            rsRep = db.RunSqlQueryReturn(qryRep, 1)
+            rsRep = QueryExecutor.RunSqlQueryReturn(qryRep, 1)
             If rsRep.RecordCount > 0 Then
                 Do While Not rsRep.EOF
                     ' Another handler can set reportAbort to stop the load. Rows added before the
@@ -110,7 +110,7 @@ Partial Public Class MixReport
                     Else
                         rowstr(0) = Format(rsRep.Fields("dated").Value, "dd-MM-yyyy")
                     End If
-                    rowstr(1) = CommonFunc.Vchtype2ShortName(rsRep.Fields("vchtype").Value)
+                    rowstr(1) = MasterData.Vchtype2ShortName(rsRep.Fields("vchtype").Value)
                     rowstr(2) = Trim(rsRep.Fields("vchno").Value)
                     rowstr(3) = rsRep.Fields("pname").Value
 
@@ -224,7 +224,7 @@ Partial Public Class MixReport
                 qryRep = "select code,name,mastertype,g1,v12,parentgrp from master1 as m where m.mastertype in(2,6) and m.g1=0"
             End If
             Dim liitm As ListViewItem
-            rsRep = db.RunSqlQueryReturn(qryRep, 1)
+            rsRep = QueryExecutor.RunSqlQueryReturn(qryRep, 1)
             tmpentercnt = 1
 
             If rsRep.RecordCount > 0 Then
@@ -237,7 +237,7 @@ Partial Public Class MixReport
                     ' Fetches at most one creator and time record per master.
                     qryRep = "select top 1 t1 as addedby,t2 as addedtime from mastervchapproval as m where m.code=" & rsRep.Fields("code").Value & ""
                     Dim rsRep2 As New Recordset()
-                    rsRep2 = db.RunSqlQueryReturn(qryRep, 1)
+                    rsRep2 = QueryExecutor.RunSqlQueryReturn(qryRep, 1)
                     If rsRep2.RecordCount > 1 Then
                         Do While Not rsRep2.EOF
 
@@ -249,7 +249,7 @@ Partial Public Class MixReport
                                 rowstr(0) = "Item"
                             End If
                             rowstr(1) = rsRep.Fields("name").Value
-                            rowstr(2) = CommonFunc.MasterCode2Name(rsRep.Fields("parentgrp").Value)
+                            rowstr(2) = MasterData.MasterCode2Name(rsRep.Fields("parentgrp").Value)
                             rowstr(3) = ammounttranslation(rsRep.Fields("v12").Value, Lable11)
                             ' For g1 = 1 the text depends on the filter: "UnApproved" under "To Be
                             ' Approved", otherwise "UnVerified".
@@ -285,7 +285,7 @@ Partial Public Class MixReport
                             rowstr(0) = "Item"
                         End If
                         rowstr(1) = rsRep.Fields("name").Value
-                        rowstr(2) = CommonFunc.MasterCode2Name(rsRep.Fields("parentgrp").Value)
+                        rowstr(2) = MasterData.MasterCode2Name(rsRep.Fields("parentgrp").Value)
                         rowstr(3) = ammounttranslation(rsRep.Fields("v12").Value, Lable11)
                         If rsRep.Fields("g1").Value = 1 Then
                             If ReportFilters(1) = "To Be Approved" Then

@@ -51,7 +51,7 @@ Partial Public Class MixReport
 
 
         TmpRs = New ADODB.Recordset
-        TmpRs = gConnection.RunSqlQueryReturn(reportsql, 1)
+        TmpRs = QueryExecutor.RunSqlQueryReturn(reportsql, 1)
 
         kk = 1
         While TmpRs.EOF = False
@@ -289,7 +289,7 @@ nextStage:
         reportsql &= " order by dated,vchno,vchcode"
 
         TmpRs = New ADODB.Recordset
-        TmpRs = gConnection.RunSqlQueryReturn(reportsql, 1)
+        TmpRs = QueryExecutor.RunSqlQueryReturn(reportsql, 1)
 
         kk = 1
         While TmpRs.EOF = False

@@ -57,7 +57,7 @@ Partial Public Class MixReport
             Dim Lvi As ListViewItem
 
             tmpqr = "select Name from UserControl"
-            RSMaster = ExecQuery.RunSqlQueryReturn(tmpqr, 0)
+            RSMaster = QueryExecutor.RunSqlQueryReturn(tmpqr, 0)
             cnt = 1
             While RSMaster.EOF = False
                 If AppGlobals.reportAbort = True Then Exit While 'Exit Loop If Back Button is Pressed
@@ -152,7 +152,7 @@ Partial Public Class MixReport
             tmpqr = "select code,mastertype,name,(select name from master1 as m where m.code =master1.v1) as pname," _
                     & "(select name from master1 as m where m.code =master1.v2) as unit,v5 as qty " _
                     & " from master1 where mastertype=215"
-            RSData = ExecQuery.RunSqlQueryReturn(tmpqr, 1)
+            RSData = QueryExecutor.RunSqlQueryReturn(tmpqr, 1)
             ' Items are cleared only after the header query has run, so the old rows stay visible
             ' until then.
             MastList.Items.Clear()
@@ -195,7 +195,7 @@ Partial Public Class MixReport
                 tmpqr = tmpqr & " (select name from master1  where code = BomMaster.unit  ) as unit "
                 tmpqr = tmpqr & " from BomMaster where BomCode =" & RSData.Fields("code").Value & " and type in(1,2)"
 
-                RSDetail = ExecQuery.RunSqlQueryReturn(tmpqr, 1)
+                RSDetail = QueryExecutor.RunSqlQueryReturn(tmpqr, 1)
                 While RSDetail.EOF = False
                     ' Columns 0 to 2 stay blank on detail rows, so they read as belonging to the
                     ' header row above.
@@ -226,7 +226,7 @@ Partial Public Class MixReport
                 tmp_char = " select type ,(select name from master1 where code =BomMaster.masterCode )as product ,qty  "
                 tmp_char = tmp_char & " from BomMaster where BomCode =" & RSData.Fields("code").Value & " and type = 3"
 
-                RSTemp = ExecQuery.RunSqlQueryReturn(tmp_char, 1)
+                RSTemp = QueryExecutor.RunSqlQueryReturn(tmp_char, 1)
                 While RSTemp.EOF = False
                     columnvalue(0) = ""
                     columnvalue(1) = ""
@@ -329,7 +329,7 @@ Partial Public Class MixReport
             tmpqr = tmpqr & " ,(select name from master1 as m1 where m1.mastertype=6 and m1.code=m.v1) as itemproduce"
             tmpqr = tmpqr & " ,v2,(select name from master1 as m1 where m1.mastertype=8 and m1.code=m.v2) as unit "
             tmpqr = tmpqr & " from master1 as m where m.mastertype=15 order by name"
-            RSMaster = ExecQuery.RunSqlQueryReturn(tmpqr, 1)
+            RSMaster = QueryExecutor.RunSqlQueryReturn(tmpqr, 1)
             cnt = 1
             masterid = -1
             While RSMaster.EOF = False
@@ -372,7 +372,7 @@ Partial Public Class MixReport
                 ' There is no type filter here, so every bommaster row of this BOM is listed.
                 tmpqr = tmpqr & "  from bommaster as b where b.bomcode=" & RSMaster.Fields("code").Value & " "
 
-                RsData = ExecQuery.RunSqlQueryReturn(tmpqr, 1)
+                RsData = QueryExecutor.RunSqlQueryReturn(tmpqr, 1)
                 While RsData.EOF = False
                     columnvalue(0) = ""
                     columnvalue(1) = ""

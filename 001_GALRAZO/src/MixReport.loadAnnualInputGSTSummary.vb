@@ -176,7 +176,7 @@ Partial Public Class MixReport
         Dim RSData As New ADODB.Recordset
         ' RunSqlQueryReturn is called with the same second argument for both the row query and the
         ' totals query.
-        RSData = objExecuteQuery.RunSqlQueryReturn(SqlQuery, 1)
+        RSData = QueryExecutor.RunSqlQueryReturn(SqlQuery, 1)
         While RSData.EOF = False
             DataSource(0) = ""
             DataSource(1) = ""
@@ -391,7 +391,7 @@ Partial Public Class MixReport
             End If
         End If
         Dim RsTotal As New ADODB.Recordset
-        RsTotal = objExecuteQuery.RunSqlQueryReturn(SqlQuery1, 1)
+        RsTotal = QueryExecutor.RunSqlQueryReturn(SqlQuery1, 1)
         ' cnt is reset here before use so that the progress
         ' ratio starts at the first total row.
         cnt = 1

@@ -127,7 +127,7 @@ Partial Public Class MixReport
                 Else
                     StockValueCol(0) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
                 End If
-                StockValueCol(1) = vchFunctions.Vchtype2ShortName(CLng(rs.Fields("vchtype").Value))
+                StockValueCol(1) = MasterData.Vchtype2ShortName(CLng(rs.Fields("vchtype").Value))
                 ' For this voucher type the reference number is shown in place of the voucher
                 ' number.
                 If rs.Fields("vchtype").Value = VchType.debitNoteStM Then

@@ -140,7 +140,7 @@ Partial Public Class MixReport
                 " and  entrydate1<=" & FormatDate(CDate(ReportFilters(2)), 0, False) & ""
             End If
             rsmast = New ADODB.Recordset
-            rsmast = ExecQuery.RunSqlQueryReturn(SQLQuery, 1)
+            rsmast = QueryExecutor.RunSqlQueryReturn(SQLQuery, 1)
             srno = 1
 
             Do While Not rsmast.EOF = True
@@ -181,7 +181,7 @@ Partial Public Class MixReport
                 ",(select name from master1 as m where m.code in(select v1 from tran1 as t where t.vchcode=" & rsmast.Fields("vchcode").Value & ")) as pname" & _
                 ",(select name from master1 as m where m.code=tran2.v4) as unit,v145 as qty,v151 as amount from tran2 where trantype=1 " & _
                 " and vchcode=" & rsmast.Fields("vchcode").Value & ""
-                RsTran = ExecQuery.RunSqlQueryReturn(TranQry, 1)
+                RsTran = QueryExecutor.RunSqlQueryReturn(TranQry, 1)
                 ' A voucher with no item lines gets one row with zero quantity, price and item
                 ' amount, and an empty series and party. In this branch only methods 4 and 5 get
                 ' an action label.
@@ -203,7 +203,7 @@ Partial Public Class MixReport
                             ElseIf rsmast.Fields("method").Value = 3 Then
                                 str(3) = "Regenerate"
                             End If
-                            str(4) = VoucherHelper.Vchtype2ShortName(rsmast.Fields("tranmasttype").Value)
+                            str(4) = MasterData.Vchtype2ShortName(rsmast.Fields("tranmasttype").Value)
                             str(5) = RsTran.Fields("series").Value
                             If IsDBNull(rsmast.Fields("vchno").Value) Then
                                 str(6) = ""
@@ -269,7 +269,7 @@ Partial Public Class MixReport
                                 ElseIf rsmast.Fields("method").Value = 3 Then
                                     str(3) = "Regenerate"
                                 End If
-                                str(4) = VoucherHelper.Vchtype2ShortName(rsmast.Fields("tranmasttype").Value)
+                                str(4) = MasterData.Vchtype2ShortName(rsmast.Fields("tranmasttype").Value)
                                 str(5) = RsTran.Fields("series").Value
                                 If IsDBNull(rsmast.Fields("vchno").Value) Then
                                     str(6) = ""
@@ -368,7 +368,7 @@ Partial Public Class MixReport
                     ElseIf rsmast.Fields("method").Value = 5 Then
                         str(3) = "Cancel"
                     End If
-                    str(4) = VoucherHelper.Vchtype2ShortName(rsmast.Fields("tranmasttype").Value)
+                    str(4) = MasterData.Vchtype2ShortName(rsmast.Fields("tranmasttype").Value)
                     str(5) = ""
                     If IsDBNull(rsmast.Fields("vchno").Value) Then
                         str(6) = ""

@@ -245,7 +245,7 @@ Partial Public Class MixReport
                             Field(11) = rsRepStk.Fields("unit").Value
 
                             Field(12) = ConvDecimal(CDbl(rate), 2)
-                            Field(13) = ConvDecimal(CDbl(rsRepStk.Fields("iamt").Value), _CompanySetting.CurrencyDecimalPlace)
+                            Field(13) = ConvDecimal(CDbl(rsRepStk.Fields("iamt").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                             ' Amounts appear only on the voucher's first line, so they are not
                             ' repeated per item.
                             Field(14) = ""
@@ -257,13 +257,13 @@ Partial Public Class MixReport
                             Field(10) = ConvDecimal(CDbl(rsRepStk.Fields("qty").Value), _StockSetting.QtyDecimal)
                             Field(11) = rsRepStk.Fields("unit").Value
                             Field(12) = ConvDecimal(CDbl(rate), 2)
-                            Field(13) = ConvDecimal(CDbl(rsRepStk.Fields("iamt").Value), _CompanySetting.CurrencyDecimalPlace)
+                            Field(13) = ConvDecimal(CDbl(rsRepStk.Fields("iamt").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                             If (IsDBNull(rs.Fields("orgamt").Value)) Then
                                 Field(14) = ""
                             Else
-                                Field(14) = ConvDecimal(CDbl(rs.Fields("orgamt").Value), _CompanySetting.CurrencyDecimalPlace)
+                                Field(14) = ConvDecimal(CDbl(rs.Fields("orgamt").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
-                            Field(15) = ConvDecimal(CDbl(rs.Fields("vchamount").Value), _CompanySetting.CurrencyDecimalPlace)
+                            Field(15) = ConvDecimal(CDbl(rs.Fields("vchamount").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                         End If
                         ii = ii + 1
                         itmList1 = New System.Windows.Forms.ListViewItem(Field)
@@ -283,9 +283,9 @@ Partial Public Class MixReport
                     If (IsDBNull(rs.Fields("orgamt").Value)) Then
                         Field(9) = ""
                     Else
-                        Field(9) = ConvDecimal(CDbl(rs.Fields("orgamt").Value), _CompanySetting.CurrencyDecimalPlace)
+                        Field(9) = ConvDecimal(CDbl(rs.Fields("orgamt").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                     End If
-                    Field(10) = ConvDecimal(CDbl(rs.Fields("vchamount").Value), _CompanySetting.CurrencyDecimalPlace)
+                    Field(10) = ConvDecimal(CDbl(rs.Fields("vchamount").Value), DefaultInfoSettings.CurrencyDecimalPlace)
 
                     itmList1 = New System.Windows.Forms.ListViewItem(Field)
                     If rs.Fields("method").Value = 1 Then

@@ -95,20 +95,20 @@ Partial Public Class MixReport
             ElseIf ReportFilters(2) = "GROUP" Then
                 StrQuery = StrQuery & " and  Mastercode2 in (select code from master1 where parentgrp in (" & InsertSingleCode(ReportFilters(3)) & "-1))"
             ElseIf ReportFilters(2) = "ONE" Then
-                StrQuery = StrQuery & " and Mastercode2 = " & objMasterService.MasterName2Code(ReportFilters(4), 6, 0) & " "
+                StrQuery = StrQuery & " and Mastercode2 = " & MasterData.MasterName2Code(ReportFilters(4), 6, 0) & " "
             ElseIf ReportFilters(2) = "SELECTED" Then
                 StrQuery = StrQuery & " and Mastercode2 in ( " & TempSelectedItem & ") "
             ElseIf ReportFilters(2) = "CATEGORY" Then
-                StrQuery = StrQuery & " and mastercode2 in (select mastercode from mastercategory where  catecode = " & objMasterService.MasterName2Code(ReportFilters(4), 121, 0) & ")"
+                StrQuery = StrQuery & " and mastercode2 in (select mastercode from mastercategory where  catecode = " & MasterData.MasterName2Code(ReportFilters(4), 121, 0) & ")"
             End If
             If ReportFilters(0) = "Y" Then
-                StrQuery = StrQuery & " and MasterCode1= " & objMasterService.MasterName2Code(ReportFilters(1), 11, 0) & " "
+                StrQuery = StrQuery & " and MasterCode1= " & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " "
             End If
 
             StrQuery = StrQuery & "  ) as v order by Dated,Iname,vchtype,Batchno"
 
             RS = New Recordset
-            RS = objExecuteQuery.RunSqlQueryReturn(StrQuery, 1)
+            RS = QueryExecutor.RunSqlQueryReturn(StrQuery, 1)
             bk_Sno = 1
 
             Do While RS.EOF = False
@@ -152,7 +152,7 @@ Partial Public Class MixReport
                     LineData(i) = ("OpnBl")
                     i = i + 1
                 Else
-                    If Not IsDBNull(RS.Fields("VchType").Value) Then LineData(i) = objMasterService.Vchtype2ShortName(RS.Fields("VchType").Value)
+                    If Not IsDBNull(RS.Fields("VchType").Value) Then LineData(i) = MasterData.Vchtype2ShortName(RS.Fields("VchType").Value)
                     i = i + 1
                 End If
 

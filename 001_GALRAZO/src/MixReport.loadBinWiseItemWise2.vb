@@ -121,39 +121,39 @@ Partial Public Class MixReport
             fst += ",(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=masterbinitem.mastercode and mastertype=6)) as IMunit"
             fst += ",(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=masterbinitem.mastercode and mastertype=6)) as IAunit"
             fst += ",(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=masterbinitem.mastercode and mastertype=6)) as ISunit"
-            fst = fst & ",(select sum(v6) from masterbinitem as m5 where m5.vchtype not in(12,13,26,27,30,31,32) and m5.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m5.mastercode2=" & MasterSvc.MasterName2Code(CStr(ReportFilters.Item(6)), 130, 0) & " and m5.mastercode=masterbinitem.mastercode "
+            fst = fst & ",(select sum(v6) from masterbinitem as m5 where m5.vchtype not in(12,13,26,27,30,31,32) and m5.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m5.mastercode2=" & MasterData.MasterName2Code(CStr(ReportFilters.Item(6)), 130, 0) & " and m5.mastercode=masterbinitem.mastercode "
             fst = fst & " and dated <=  " & DateForSql(CDate(ReportFilters.Item(0)), 0, False) & ""
             fst += "   ) as IVqty"
         ElseIf ReportFilters.Item(4) = "Under MC" Then
-            fst = fst & ",(select sum(v1) from masterbinitem as m2 where m2.vchtype not in(12,13,26,27,30,31,32) and m2.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1)  and m2.mastercode2=" & MasterSvc.MasterName2Code(CStr(ReportFilters.Item(6)), 130, 0) & " and m2.mastercode1=" & MasterSvc.MasterName2Code(CStr(ReportFilters.Item(5)), 11, 0) & " and m2.mastercode=masterbinitem.mastercode "
+            fst = fst & ",(select sum(v1) from masterbinitem as m2 where m2.vchtype not in(12,13,26,27,30,31,32) and m2.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1)  and m2.mastercode2=" & MasterData.MasterName2Code(CStr(ReportFilters.Item(6)), 130, 0) & " and m2.mastercode1=" & MasterData.MasterName2Code(CStr(ReportFilters.Item(5)), 11, 0) & " and m2.mastercode=masterbinitem.mastercode "
             fst = fst & " and dated <=  " & DateForSql(CDate(ReportFilters.Item(0)), 0, False) & ""
             fst += "  ) as IMqty"
-            fst = fst & ",(select sum(v2) from masterbinitem as m3 where m3.vchtype not in(12,13,26,27,30,31,32) and m3.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1)  and m3.mastercode2=" & MasterSvc.MasterName2Code(CStr(ReportFilters.Item(6)), 130, 0) & " and m3.mastercode1=" & MasterSvc.MasterName2Code(CStr(ReportFilters.Item(5)), 11, 0) & " and m3.mastercode=masterbinitem.mastercode "
+            fst = fst & ",(select sum(v2) from masterbinitem as m3 where m3.vchtype not in(12,13,26,27,30,31,32) and m3.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1)  and m3.mastercode2=" & MasterData.MasterName2Code(CStr(ReportFilters.Item(6)), 130, 0) & " and m3.mastercode1=" & MasterData.MasterName2Code(CStr(ReportFilters.Item(5)), 11, 0) & " and m3.mastercode=masterbinitem.mastercode "
             fst = fst & " and dated <=  " & DateForSql(CDate(ReportFilters.Item(0)), 0, False) & ""
             fst += " ) as IAqty"
-            fst = fst & ",(select sum(v3) from masterbinitem as m4 where m4.vchtype not in(12,13,26,27,30,31,32) and m4.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m4.mastercode2=" & MasterSvc.MasterName2Code(CStr(ReportFilters.Item(6)), 130, 0) & " and m4.mastercode1=" & MasterSvc.MasterName2Code(CStr(ReportFilters.Item(5)), 11, 0) & " and m4.mastercode=masterbinitem.mastercode "
+            fst = fst & ",(select sum(v3) from masterbinitem as m4 where m4.vchtype not in(12,13,26,27,30,31,32) and m4.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m4.mastercode2=" & MasterData.MasterName2Code(CStr(ReportFilters.Item(6)), 130, 0) & " and m4.mastercode1=" & MasterData.MasterName2Code(CStr(ReportFilters.Item(5)), 11, 0) & " and m4.mastercode=masterbinitem.mastercode "
             fst = fst & " and dated <=  " & DateForSql(CDate(ReportFilters.Item(0)), 0, False) & ""
             fst += "  ) as ISqty"
             fst += ",(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=masterbinitem.mastercode and mastertype=6)) as IMunit"
             fst += ",(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=masterbinitem.mastercode and mastertype=6)) as IAunit"
             fst += ",(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=masterbinitem.mastercode and mastertype=6)) as ISunit"
-            fst = fst & ",(select sum(v6) from masterbinitem as m5 where m5.vchtype not in(12,13,26,27,30,31,32) and m5.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m5.mastercode2=" & MasterSvc.MasterName2Code(CStr(ReportFilters.Item(6)), 130, 0) & " and m5.mastercode1=" & MasterSvc.MasterName2Code(CStr(ReportFilters.Item(5)), 11, 0) & " and m5.mastercode=masterbinitem.mastercode "
+            fst = fst & ",(select sum(v6) from masterbinitem as m5 where m5.vchtype not in(12,13,26,27,30,31,32) and m5.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m5.mastercode2=" & MasterData.MasterName2Code(CStr(ReportFilters.Item(6)), 130, 0) & " and m5.mastercode1=" & MasterData.MasterName2Code(CStr(ReportFilters.Item(5)), 11, 0) & " and m5.mastercode=masterbinitem.mastercode "
             fst = fst & " and dated <=  " & DateForSql(CDate(ReportFilters.Item(0)), 0, False) & ""
             fst += " ) as IVqty"
         ElseIf ReportFilters.Item(4) = "ONE" Then
-            fst = fst & ",(select sum(v1) from masterbinitem as m2 where m2.vchtype not in(12,13,26,27,30,31,32) and m2.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1)  and m2.mastercode2=" & MasterSvc.MasterName2Code(CStr(ReportFilters.Item(6)), 130, 0) & " and m2.mastercode1=masterbinitem.mastercode1 and m2.mastercode=masterbinitem.mastercode "
+            fst = fst & ",(select sum(v1) from masterbinitem as m2 where m2.vchtype not in(12,13,26,27,30,31,32) and m2.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1)  and m2.mastercode2=" & MasterData.MasterName2Code(CStr(ReportFilters.Item(6)), 130, 0) & " and m2.mastercode1=masterbinitem.mastercode1 and m2.mastercode=masterbinitem.mastercode "
             fst = fst & "  and dated <=  " & DateForSql(CDate(ReportFilters.Item(0)), 0, False) & ""
             fst += " ) as IMqty"
-            fst = fst & ",(select sum(v2) from masterbinitem as m3 where m3.vchtype not in(12,13,26,27,30,31,32) and m3.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1)  and m3.mastercode2=" & MasterSvc.MasterName2Code(CStr(ReportFilters.Item(6)), 130, 0) & " and m3.mastercode1=masterbinitem.mastercode1 and m3.mastercode=masterbinitem.mastercode "
+            fst = fst & ",(select sum(v2) from masterbinitem as m3 where m3.vchtype not in(12,13,26,27,30,31,32) and m3.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1)  and m3.mastercode2=" & MasterData.MasterName2Code(CStr(ReportFilters.Item(6)), 130, 0) & " and m3.mastercode1=masterbinitem.mastercode1 and m3.mastercode=masterbinitem.mastercode "
             fst = fst & " and dated <=  " & DateForSql(CDate(ReportFilters.Item(0)), 0, False) & ""
             fst += " ) as IAqty"
-            fst = fst & ",(select sum(v3) from masterbinitem as m4 where m4.vchtype not in(12,13,26,27,30,31,32) and m4.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m4.mastercode2=" & MasterSvc.MasterName2Code(CStr(ReportFilters.Item(6)), 130, 0) & " and m4.mastercode1=masterbinitem.mastercode1 and m4.mastercode=masterbinitem.mastercode "
+            fst = fst & ",(select sum(v3) from masterbinitem as m4 where m4.vchtype not in(12,13,26,27,30,31,32) and m4.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m4.mastercode2=" & MasterData.MasterName2Code(CStr(ReportFilters.Item(6)), 130, 0) & " and m4.mastercode1=masterbinitem.mastercode1 and m4.mastercode=masterbinitem.mastercode "
             fst = fst & " and dated <=  " & DateForSql(CDate(ReportFilters.Item(0)), 0, False) & ""
             fst += "  ) as ISqty"
             fst += ",(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=masterbinitem.mastercode and mastertype=6)) as IMunit"
             fst += ",(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=masterbinitem.mastercode and mastertype=6)) as IAunit"
             fst += ",(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=masterbinitem.mastercode and mastertype=6)) as ISunit"
-            fst = fst & ",(select sum(v6) from masterbinitem as m5 where m5.vchtype not in(12,13,26,27,30,31,32) and m5.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m5.mastercode2=" & MasterSvc.MasterName2Code(CStr(ReportFilters.Item(6)), 130, 0) & " and m5.mastercode=masterbinitem.mastercode "
+            fst = fst & ",(select sum(v6) from masterbinitem as m5 where m5.vchtype not in(12,13,26,27,30,31,32) and m5.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m5.mastercode2=" & MasterData.MasterName2Code(CStr(ReportFilters.Item(6)), 130, 0) & " and m5.mastercode=masterbinitem.mastercode "
             fst = fst & " and dated <=  " & DateForSql(CDate(ReportFilters.Item(0)), 0, False) & ""
             fst += " ) as IVqty"
         End If
@@ -164,26 +164,26 @@ Partial Public Class MixReport
         ' Every row is limited to the bin named in item 6, whatever item 4 says. With "ALL" or
         ' "Under MC" the report still covers one bin, and items 4 and 5 only change how the
         ' quantities are summed and filtered.
-        fst = fst & "and mastercode2=" & MasterSvc.MasterName2Code(CStr(ReportFilters.Item(6)), 130, 0) & "  "
+        fst = fst & "and mastercode2=" & MasterData.MasterName2Code(CStr(ReportFilters.Item(6)), 130, 0) & "  "
         If ReportFilters.Item(1) = "ALL" Then
             fst += ""
         ElseIf ReportFilters.Item(1) = "GROUP" Then
             fst += " and  mastercode in (select code from master1 where parentgrp in (" & CreateString(CStr(ReportFilters.Item(2))) & "-1))"
         ElseIf ReportFilters.Item(1) = "ONE" Then
-            fst = fst & " and mastercode = " & MasterSvc.MasterName2Code(CStr(ReportFilters.Item(3)), 6, 0) & " "
+            fst = fst & " and mastercode = " & MasterData.MasterName2Code(CStr(ReportFilters.Item(3)), 6, 0) & " "
         ElseIf ReportFilters.Item(1) = "SELECTED" Then
             ' TempSelectedItem is inserted as is inside IN (...), so it must hold a non-empty
             ' comma-separated list of item codes.
             fst += " and mastercode in ( " & AppGlobals.TempSelectedItem & ") "
         ElseIf ReportFilters.Item(1) = "CATEGORY" Then
-            fst = fst & " and mastercode in (select mastercode from mastercategory where  catecode = " & MasterSvc.MasterName2Code(CStr(ReportFilters.Item(3)), 121, 0) & ")"
+            fst = fst & " and mastercode in (select mastercode from mastercategory where  catecode = " & MasterData.MasterName2Code(CStr(ReportFilters.Item(3)), 121, 0) & ")"
         End If
         If ReportFilters.Item(4) = "ALL" Then
             fst += ""
         ElseIf ReportFilters.Item(4) = "Under MC" Then
-            fst = fst & " and mastercode1 = " & MasterSvc.MasterName2Code(CStr(ReportFilters.Item(5)), 11, 0) & " "
+            fst = fst & " and mastercode1 = " & MasterData.MasterName2Code(CStr(ReportFilters.Item(5)), 11, 0) & " "
         ElseIf ReportFilters.Item(4) = "ONE" Then
-            fst = fst & " and mastercode2 = " & MasterSvc.MasterName2Code(CStr(ReportFilters.Item(6)), 130, 0) & " "
+            fst = fst & " and mastercode2 = " & MasterData.MasterName2Code(CStr(ReportFilters.Item(6)), 130, 0) & " "
         End If
 
         ' There is one result row per item, MC and bin combination, so an item held under two MCs
@@ -193,7 +193,7 @@ Partial Public Class MixReport
         ' The grouped query is wrapped so that it can be sorted by the computed IName alias.
         fst += " ) as v order by Iname"
         Dim rsmain As New ADODB.Recordset
-        rsmain = QueryExec.RunSqlQueryReturn(fst, 1)
+        rsmain = QueryExecutor.RunSqlQueryReturn(fst, 1)
 
         tmpRowCounter = 1
         While rsmain.EOF = False
@@ -216,7 +216,7 @@ Partial Public Class MixReport
             PCS = 0
             ' This is the costed value of this item, MC and bin as of the report date. The price
             ' columns below divide it by each quantity.
-            IValue = MasterSvc.ItemBinCosting(CLng(rsmain.Fields("mastercode").Value), CLng(rsmain.Fields("mastercode1").Value), CDate(ReportFilters.Item(0)), 0, CLng(rsmain.Fields("mastercode2").Value), 0)
+            IValue = MasterData.ItemBinCosting(CLng(rsmain.Fields("mastercode").Value), CLng(rsmain.Fields("mastercode1").Value), CDate(ReportFilters.Item(0)), 0, CLng(rsmain.Fields("mastercode2").Value), 0)
             ' Items whose main quantity in the bin is zero or null are left out of the list entirely.
             ' IValue has already been computed for them.
             If Not IsDBNull(rsmain.Fields.Item("IMqty").Value) AndAlso rsmain.Fields.Item("IMqty").Value <> 0 Then

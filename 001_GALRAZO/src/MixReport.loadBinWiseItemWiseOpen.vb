@@ -165,19 +165,19 @@ Partial Public Class MixReport
                 If ReportFilters(8) = "Y" Then
                     ' The location code is looked up by name as master type 11. It is resolved
                     ' again for every subquery and once more in the WHERE clause.
-                    stk_qry += ",(select sum(v1) from masterbinitem as m4 where m4." & query & " and m4.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m4.mastercode2=masterbinitem.mastercode2 and m4.mastercode1=" & objMaster.MasterName2Code(ReportFilters(5), 11, 0) & " and m4.mastercode=masterbinitem.mastercode "
+                    stk_qry += ",(select sum(v1) from masterbinitem as m4 where m4." & query & " and m4.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m4.mastercode2=masterbinitem.mastercode2 and m4.mastercode1=" & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & " and m4.mastercode=masterbinitem.mastercode "
                     stk_qry += " and m4.dated < " & Save.DateFormat(CDate(ReportFilters(0)), 0, False) & ""
                     stk_qry += " ) as Mqty1"
-                    stk_qry += ",(select sum(v2) from masterbinitem as m5 where m5." & query & " and m5.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m5.mastercode2=masterbinitem.mastercode2 and m5.mastercode1= " & objMaster.MasterName2Code(ReportFilters(5), 11, 0) & " and m5.mastercode=masterbinitem.mastercode "
+                    stk_qry += ",(select sum(v2) from masterbinitem as m5 where m5." & query & " and m5.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m5.mastercode2=masterbinitem.mastercode2 and m5.mastercode1= " & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & " and m5.mastercode=masterbinitem.mastercode "
                     stk_qry += " and m5.dated < " & Save.DateFormat(CDate(ReportFilters(0)), 0, False) & ""
                     stk_qry += "   ) as Aqty1"
-                    stk_qry += ",(select sum(v3) from masterbinitem as m6 where m6." & query & " and m6.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m6.mastercode2=masterbinitem.mastercode2 and m6.mastercode1 = " & objMaster.MasterName2Code(ReportFilters(5), 11, 0) & " and m6.mastercode=masterbinitem.mastercode "
+                    stk_qry += ",(select sum(v3) from masterbinitem as m6 where m6." & query & " and m6.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m6.mastercode2=masterbinitem.mastercode2 and m6.mastercode1 = " & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & " and m6.mastercode=masterbinitem.mastercode "
                     stk_qry += " and m6.dated < " & Save.DateFormat(CDate(ReportFilters(0)), 0, False) & ""
                     stk_qry += "    ) as Sqty1"
                     stk_qry += ",(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=masterbinitem.mastercode and mastertype=6)) as Munit"
                     stk_qry += ",(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=masterbinitem.mastercode and mastertype=6)) as Aunit"
                     stk_qry += ",(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=masterbinitem.mastercode and mastertype=6)) as Sunit"
-                    stk_qry += ",(select sum(v6) from masterbinitem as m7 where m7." & query & " and m7.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m7.mastercode2=masterbinitem.mastercode2 and m7.mastercode1 = " & objMaster.MasterName2Code(ReportFilters(5), 11, 0) & " and m7.mastercode=masterbinitem.mastercode "
+                    stk_qry += ",(select sum(v6) from masterbinitem as m7 where m7." & query & " and m7.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m7.mastercode2=masterbinitem.mastercode2 and m7.mastercode1 = " & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & " and m7.mastercode=masterbinitem.mastercode "
                     stk_qry += " and m7.dated < " & Save.DateFormat(CDate(ReportFilters(0)), 0, False) & ""
                     stk_qry += "   ) as Amt1"
                 Else
@@ -201,19 +201,19 @@ Partial Public Class MixReport
                 If ReportFilters(8) = "Y" Then
                     ' With one bin selected, the bin code is looked up by name as master type 130
                     ' instead of being taken from the row.
-                    stk_qry += ",(select sum(v1) from masterbinitem as m4 where m4." & query & " and m4.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m4.mastercode2 = " & objMaster.MasterName2Code(ReportFilters(6), 130, 0) & " and m4.mastercode1=masterbinitem.mastercode1 and m4.mastercode=masterbinitem.mastercode "
+                    stk_qry += ",(select sum(v1) from masterbinitem as m4 where m4." & query & " and m4.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m4.mastercode2 = " & MasterData.MasterName2Code(ReportFilters(6), 130, 0) & " and m4.mastercode1=masterbinitem.mastercode1 and m4.mastercode=masterbinitem.mastercode "
                     stk_qry += " and m4.dated < " & Save.DateFormat(CDate(ReportFilters(0)), 0, False) & ""
                     stk_qry += " ) as Mqty1"
-                    stk_qry += ",(select sum(v2) from masterbinitem as m5 where m5." & query & " and m5.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m5.mastercode2 = " & objMaster.MasterName2Code(ReportFilters(6), 130, 0) & " and m5.mastercode1=masterbinitem.mastercode1 and m5.mastercode=masterbinitem.mastercode "
+                    stk_qry += ",(select sum(v2) from masterbinitem as m5 where m5." & query & " and m5.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m5.mastercode2 = " & MasterData.MasterName2Code(ReportFilters(6), 130, 0) & " and m5.mastercode1=masterbinitem.mastercode1 and m5.mastercode=masterbinitem.mastercode "
                     stk_qry += " and m5.dated < " & Save.DateFormat(CDate(ReportFilters(0)), 0, False) & ""
                     stk_qry += " ) as Aqty1"
-                    stk_qry += ",(select sum(v3) from masterbinitem as m6 where m6." & query & " and m6.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and  m6.mastercode2 = " & objMaster.MasterName2Code(ReportFilters(6), 130, 0) & " and m6.mastercode1=masterbinitem.mastercode1 and m6.mastercode=masterbinitem.mastercode "
+                    stk_qry += ",(select sum(v3) from masterbinitem as m6 where m6." & query & " and m6.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and  m6.mastercode2 = " & MasterData.MasterName2Code(ReportFilters(6), 130, 0) & " and m6.mastercode1=masterbinitem.mastercode1 and m6.mastercode=masterbinitem.mastercode "
                     stk_qry += " and m6.dated < " & Save.DateFormat(CDate(ReportFilters(0)), 0, False) & ""
                     stk_qry += " ) as Sqty1"
                     stk_qry += ",(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=masterbinitem.mastercode and mastertype=6)) as Munit"
                     stk_qry += ",(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=masterbinitem.mastercode and mastertype=6)) as Aunit"
                     stk_qry += ",(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=masterbinitem.mastercode and mastertype=6)) as Sunit"
-                    stk_qry += ",(select sum(v6) from masterbinitem as m7 where m7." & query & " and m7.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m7.mastercode2 = " & objMaster.MasterName2Code(ReportFilters(6), 130, 0) & " and m7.mastercode1=masterbinitem.mastercode1 and m7.mastercode=masterbinitem.mastercode "
+                    stk_qry += ",(select sum(v6) from masterbinitem as m7 where m7." & query & " and m7.vchcode not in(select vchcode from tran2 as t where t.rectype=16 and t.trantype=1) and m7.mastercode2 = " & MasterData.MasterName2Code(ReportFilters(6), 130, 0) & " and m7.mastercode1=masterbinitem.mastercode1 and m7.mastercode=masterbinitem.mastercode "
                     stk_qry += " and m7.dated < " & Save.DateFormat(CDate(ReportFilters(0)), 0, False) & ""
                     stk_qry += "   ) as Amt1"
                 Else
@@ -246,27 +246,27 @@ Partial Public Class MixReport
                 ' The -1 follows the returned group codes inside the IN list.
                 stk_qry += " and  mastercode in (select code from master1 where parentgrp in (" & pGroupWithSub((ReportFilters(2))) & "-1))"
             ElseIf ReportFilters(1) = "ONE" Then
-                stk_qry += " and mastercode = " & objMaster.MasterName2Code(ReportFilters(3), 6, 0) & " "
+                stk_qry += " and mastercode = " & MasterData.MasterName2Code(ReportFilters(3), 6, 0) & " "
             ElseIf ReportFilters(1) = "SELECTED" Then
                 ' AppGlobals.TempSelectedItem must already hold a non-empty, comma-separated list of item
                 ' codes. An empty value leaves the IN list empty and the SQL invalid.
                 stk_qry += " and mastercode in ( " & AppGlobals.TempSelectedItem & ") "
             ElseIf ReportFilters(1) = "CATEGORY" Then
-                stk_qry += " and mastercode in (select mastercode from mastercategory where  catecode = " & objMaster.MasterName2Code(ReportFilters(3), 121, 0) & ")"
+                stk_qry += " and mastercode in (select mastercode from mastercategory where  catecode = " & MasterData.MasterName2Code(ReportFilters(3), 121, 0) & ")"
             End If
 
             If ReportFilters(4) = "ALL" Then
                 stk_qry += "" & ""
             ElseIf ReportFilters(4) = "Under MC" Then
-                stk_qry += " and mastercode1 = " & objMaster.MasterName2Code(ReportFilters(5), 11, 0) & " "
+                stk_qry += " and mastercode1 = " & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & " "
             ElseIf ReportFilters(4) = "ONE" Then
-                stk_qry += " and mastercode2 = " & objMaster.MasterName2Code(ReportFilters(6), 130, 0) & " "
+                stk_qry += " and mastercode2 = " & MasterData.MasterName2Code(ReportFilters(6), 130, 0) & " "
             End If
             stk_qry += " group by mastercode1,mastercode2,mastercode"
             stk_qry += " ) as v group by mastercode1,mastercode2,Binname,mcname,munit,aunit,sunit  order by BinName,MCName"
 
             rsStk = New ADODB.Recordset
-            rsStk = objExecQuery.RunSqlQueryReturn(stk_qry, 1)
+            rsStk = QueryExecutor.RunSqlQueryReturn(stk_qry, 1)
             ' Row counter for the progress bar, starting at 1. For example, with 50 rows the first
             ' row shows 2% and the last shows 100%. RecordCount must be known to the recordset for
             ' this to work.
@@ -403,11 +403,11 @@ Partial Public Class MixReport
                         ElseIf ReportFilters(1) = "GROUP" Then
                             StkItem += " and  mastercode in (select code from master1 where parentgrp in (" & pGroupWithSub((ReportFilters(2))) & "-1))"
                         ElseIf ReportFilters(1) = "ONE" Then
-                            StkItem += " and mastercode = " & objMaster.MasterName2Code(ReportFilters(3), 6, 0) & " "
+                            StkItem += " and mastercode = " & MasterData.MasterName2Code(ReportFilters(3), 6, 0) & " "
                         ElseIf ReportFilters(1) = "SELECTED" Then
                             StkItem += " and mastercode in ( " & AppGlobals.TempSelectedItem & ") "
                         ElseIf ReportFilters(1) = "CATEGORY" Then
-                            StkItem += " and mastercode in (select mastercode from mastercategory where  catecode = " & objMaster.MasterName2Code(ReportFilters(3), 121, 0) & ")"
+                            StkItem += " and mastercode in (select mastercode from mastercategory where  catecode = " & MasterData.MasterName2Code(ReportFilters(3), 121, 0) & ")"
                         End If
                         ' The inner grouping gives one line per item. The outer select only lets
                         ' the result be sorted by item name.
@@ -415,7 +415,7 @@ Partial Public Class MixReport
                         StkItem += " ) as v order by Iname"
                         Dim rsstkItem As ADODB.Recordset
                         rsstkItem = New ADODB.Recordset
-                        rsstkItem = objExecQuery.RunSqlQueryReturn(StkItem, 1)
+                        rsstkItem = QueryExecutor.RunSqlQueryReturn(StkItem, 1)
                         While rsstkItem.EOF <> True
 
                             Lst(0) = ""
@@ -439,7 +439,7 @@ Partial Public Class MixReport
                             ' the report date, not from the summed amounts. Because of this, item
                             ' values need not add up to the bin row's value. The cost is fetched
                             ' even for items whose quantity turns out to be zero.
-                            Est = objMaster.ItemBinCosting(rsstkItem.Fields("mastercode").Value, rsStk.Fields("mastercode1").Value, CDate(objMaster.getLongDate(Format(DTSTD, "dd-MM-yyyy"))), 0, rsStk.Fields("mastercode2").Value, 0)
+                            Est = MasterData.ItemBinCosting(rsstkItem.Fields("mastercode").Value, rsStk.Fields("mastercode1").Value, CDate(MasterData.getLongDate(Format(DTSTD, "dd-MM-yyyy"))), 0, rsStk.Fields("mastercode2").Value, 0)
                             ' Items with zero main quantity in this bin are left out.
                             If rsstkItem.Fields("IMqty").Value <> 0 Then
 

@@ -58,7 +58,7 @@ Partial Public Class MixReport
 		If ReportFilters(11) = "Y" Then ViewAmt = True
 
 
-		Dim ItemCode As Long = Masters.MasterName2Code(ReportFilters(0), 6, 0)
+		Dim ItemCode As Long = MasterData.MasterName2Code(ReportFilters(0), 6, 0)
 
 
 		Dim RsMast As ADODB.Recordset = New ADODB.Recordset
@@ -73,7 +73,7 @@ Partial Public Class MixReport
 		SqlStr = SqlStr & ",v8,(select m1.name from master1 as m1 where m1.code=master1.v8) as SUnit"
 
 		SqlStr = SqlStr & " from master1  where mastertype=6 and  code=" & ItemCode & "  "
-		RsMast = CMD.RunSqlQueryReturn(SqlStr, 1)
+		RsMast = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
 		If RsMast.RecordCount > 0 Then
 			Do While Not RsMast.EOF
 				If Not IsDBNull(RsMast.Fields("MUnit").Value) Then tmpQtyUnit = RsMast.Fields("MUnit").Value
@@ -154,8 +154,8 @@ Partial Public Class MixReport
 			If ReportFilters(4) = "ALL" Then
 				Condn4 = ""
 			End If
-			If ReportFilters(4) = "Under MC" Then Condn4 = " and mccode = " & Masters.MasterName2Code(ReportFilters(5), 11, 0) & " "
-			If ReportFilters(4) = "ONE" Then Condn4 = " and Bincode = " & Masters.MasterName2Code(ReportFilters(6), 130, 0) & " "
+			If ReportFilters(4) = "Under MC" Then Condn4 = " and mccode = " & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & " "
+			If ReportFilters(4) = "ONE" Then Condn4 = " and Bincode = " & MasterData.MasterName2Code(ReportFilters(6), 130, 0) & " "
 		End If
 
 
@@ -170,8 +170,8 @@ Partial Public Class MixReport
 			Condn5 = " and mccode in (select code from master1 where mastertype=11 and parentgrp in (" & GetAllChrGrp(ReportFilters(2)) & "-1))"
 			Condn6 = " and mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & GetAllChrGrp(ReportFilters(2)) & "-1))"
 		ElseIf ReportFilters(1) = "ONE" Then
-			Condn5 = " and mccode = " & Masters.MasterName2Code(ReportFilters(3), 11, 0) & " "
-			Condn6 = " and mastercode2 = " & Masters.MasterName2Code(ReportFilters(3), 11, 0) & " "
+			Condn5 = " and mccode = " & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & " "
+			Condn6 = " and mastercode2 = " & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & " "
 		ElseIf ReportFilters(1) = "SELECTED" Then
 			Condn5 = " and mccode in (" & AppGlobals.TempSelectedMC & ")"
 			Condn6 = " and mastercode2 in (" & AppGlobals.TempSelectedMC & ")"
@@ -185,7 +185,7 @@ Partial Public Class MixReport
 		Dim SubAltOpQty As Double = 0
 		SqlStr = " select sum(v1) as MOpQty,sum(v2) as AOpQty,sum(v3) as SOpQty,sum(v4) as OpAmt"
 		SqlStr = SqlStr & " from MasterOpnItem where mastercode1=" & ItemCode & " " & Condn6 & ""
-		RsMast = CMD.RunSqlQueryReturn(SqlStr, 1)
+		RsMast = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
 		If RsMast.RecordCount > 0 Then
 			Do While Not RsMast.EOF
 				If Not IsDBNull(RsMast.Fields("MOpQty").Value) Then MainOpQty = RsMast.Fields("MOpQty").Value
@@ -198,7 +198,7 @@ Partial Public Class MixReport
 
 		SqlStr = " select sum(v145) as MOpQty,sum(v146) as AOpQty,sum(v147) as SOpQty,sum(v151) as OpAmt"
 		SqlStr = SqlStr & " from tran2  where " & Condn2 & " and  trantype=1 " & Condn3 & " and  mastercode1=" & ItemCode & " " & Condn6 & ""
-		RsMast = CMD.RunSqlQueryReturn(SqlStr, 1)
+		RsMast = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
 		If RsMast.RecordCount > 0 Then
 			Do While Not RsMast.EOF
 				If Not IsDBNull(RsMast.Fields("MOpQty").Value) Then MainOpQty = MainOpQty + RsMast.Fields("MOpQty").Value
@@ -247,7 +247,7 @@ Partial Public Class MixReport
 		' rows and the running balance grows before it is reduced.
 		SqlStr = SqlStr & " order by dated,Mqty desc,vchno,vchcode,Vchtype,VchItemSrno"
 
-		RsMast = CMD.RunSqlQueryReturn(SqlStr, 1)
+		RsMast = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
 
 
 		' These start at the opening balance and become the running balance after each row.
@@ -307,7 +307,7 @@ Partial Public Class MixReport
 				tmpArr(tmpCtr) = Format(RsMast.Fields("dated").Value, "dd-MM-yyyy")
 				tmpCtr = tmpCtr + 1
 			End If
-			tmpArr(tmpCtr) = Masters.Vchtype2ShortName(RsMast.Fields("vchtype").Value)
+			tmpArr(tmpCtr) = MasterData.Vchtype2ShortName(RsMast.Fields("vchtype").Value)
 			tmpCtr = tmpCtr + 1
 			tmpArr(tmpCtr) = Trim(RsMast.Fields("vchno").Value)
 			tmpCtr = tmpCtr + 1

@@ -147,8 +147,8 @@ Partial Public Class MixReport
             SQuery += ",MainQty,AltQty,SubQty,GrdTag_GrdAmount"
             ' The main filter is griditemcode, the item chosen in filter 0. The bundle filter
             ' below narrows by itemcode.
-            SQuery += " from masterbundle where griditemcode=" & MasterServ.MasterName2Code(CStr(ReportFilters.Item(0)), 6, 0) & " "
-            If ReportFilters.Item(12) = "Y" Then SQuery += " and itemcode = " & MasterServ.MasterName2Code(CStr(ReportFilters.Item(13)), 6, 0) & " "
+            SQuery += " from masterbundle where griditemcode=" & MasterData.MasterName2Code(CStr(ReportFilters.Item(0)), 6, 0) & " "
+            If ReportFilters.Item(12) = "Y" Then SQuery += " and itemcode = " & MasterData.MasterName2Code(CStr(ReportFilters.Item(13)), 6, 0) & " "
             If ReportFilters.Item(1) = "ALL" Then
                 SQuery += ""
             ElseIf ReportFilters.Item(1) = "GROUP" Then
@@ -156,7 +156,7 @@ Partial Public Class MixReport
                 ' list open for it, or the IN list will not parse.
                 SQuery += " and mccode in (select code from master1 where mastertype=11 and parentgrp in (" & MastGrpStr(ReportFilters.Item(2)) & "-1))"
             ElseIf ReportFilters.Item(1) = "ONE" Then
-                SQuery += " and mccode in (" & MasterServ.MasterName2Code(CStr(ReportFilters.Item(3)), 11, 0) & ")"
+                SQuery += " and mccode in (" & MasterData.MasterName2Code(CStr(ReportFilters.Item(3)), 11, 0) & ")"
             ElseIf ReportFilters.Item(1) = "SELECTED" Then
                 ' TempSelectedMC is inserted as-is inside IN (...). It must be a comma-separated
                 ' list of codes, because an empty value produces an empty IN list, which SQL
@@ -165,13 +165,13 @@ Partial Public Class MixReport
             End If
             ' Bin conditions apply only when bins are enabled. "Under MC" adds another mccode
             ' condition, ANDed with the MC scope above.
-            If CompanyConfig.EnableBin Then
+            If InventorySettings.EnableBin Then
                 If ReportFilters.Item(4) = "ALL" Then
                     SQuery += ""
                 ElseIf ReportFilters.Item(4) = "Under MC" Then
-                    SQuery += " and mccode = " & MasterServ.MasterName2Code(CStr(ReportFilters.Item(5)), 11, 0) & " "
+                    SQuery += " and mccode = " & MasterData.MasterName2Code(CStr(ReportFilters.Item(5)), 11, 0) & " "
                 ElseIf ReportFilters.Item(4) = "ONE" Then
-                    SQuery += " and Bincode = " & MasterServ.MasterName2Code(CStr(ReportFilters.Item(6)), 130, 0) & " "
+                    SQuery += " and Bincode = " & MasterData.MasterName2Code(CStr(ReportFilters.Item(6)), 130, 0) & " "
                 End If
             End If
 
@@ -198,25 +198,25 @@ Partial Public Class MixReport
             SQuery += ",MainQty,AltQty,SubQty,GrdTag_GrdAmount"
             ' Must stay identical to the first half's filters, apart from the voucher-type
             ' condition.
-            SQuery += " from masterbundle where griditemcode=" & MasterServ.MasterName2Code(CStr(ReportFilters.Item(0)), 6, 0) & " "
-            If ReportFilters.Item(12) = "Y" Then SQuery += " and itemcode = " & MasterServ.MasterName2Code(CStr(ReportFilters.Item(13)), 6, 0) & " "
+            SQuery += " from masterbundle where griditemcode=" & MasterData.MasterName2Code(CStr(ReportFilters.Item(0)), 6, 0) & " "
+            If ReportFilters.Item(12) = "Y" Then SQuery += " and itemcode = " & MasterData.MasterName2Code(CStr(ReportFilters.Item(13)), 6, 0) & " "
 
             If ReportFilters.Item(1) = "ALL" Then
                 SQuery += ""
             ElseIf ReportFilters.Item(1) = "GROUP" Then
                 SQuery += " and mccode in (select code from master1 where mastertype=11 and parentgrp in (" & MastGrpStr(ReportFilters.Item(2)) & "-1))"
             ElseIf ReportFilters.Item(1) = "ONE" Then
-                SQuery += " and mccode in (" & MasterServ.MasterName2Code(CStr(ReportFilters.Item(3)), 11, 0) & ")"
+                SQuery += " and mccode in (" & MasterData.MasterName2Code(CStr(ReportFilters.Item(3)), 11, 0) & ")"
             ElseIf ReportFilters.Item(1) = "SELECTED" Then
                 SQuery += " and mccode in (" & AppGlobals.TempSelectedMC & ")"
             End If
-            If CompanyConfig.EnableBin Then
+            If InventorySettings.EnableBin Then
                 If ReportFilters.Item(4) = "ALL" Then
                     SQuery += ""
                 ElseIf ReportFilters.Item(4) = "Under MC" Then
-                    SQuery += " and mccode = " & MasterServ.MasterName2Code(CStr(ReportFilters.Item(5)), 11, 0) & " "
+                    SQuery += " and mccode = " & MasterData.MasterName2Code(CStr(ReportFilters.Item(5)), 11, 0) & " "
                 ElseIf ReportFilters.Item(4) = "ONE" Then
-                    SQuery += " and Bincode = " & MasterServ.MasterName2Code(CStr(ReportFilters.Item(6)), 130, 0) & " "
+                    SQuery += " and Bincode = " & MasterData.MasterName2Code(CStr(ReportFilters.Item(6)), 130, 0) & " "
                 End If
             End If
             SQuery += " and dated>=" & FromDateFormat(CDate(ReportFilters.Item(7)), 0, False) & " and dated<=" & FromDateFormat(CDate(ReportFilters.Item(8)), 0, False) & ""
@@ -278,7 +278,7 @@ Partial Public Class MixReport
                     cmd1(rowindex) = Format(rsListing.Fields("dated").Value, "dd-MM-yyyy")
                 End If
                 rowindex = rowindex + 1
-                cmd1(rowindex) = MasterServ.Vchtype2ShortName(rsListing.Fields("vchtype").Value)
+                cmd1(rowindex) = MasterData.Vchtype2ShortName(rsListing.Fields("vchtype").Value)
                 rowindex = rowindex + 1
                 cmd1(rowindex) = Trim(rsListing.Fields("vchno").Value)
                 rowindex = rowindex + 1
@@ -576,19 +576,19 @@ Partial Public Class MixReport
                 MastList.Items.Add(LineItem)
                 ' Detail lines need both the company setting and filter 14. They are added
                 ' directly under the voucher row they belong to.
-                If CompanyConfig.ParameterDetails Then
+                If InventorySettings.ParameterDetails Then
                     If ReportFilters(14) = "Y" Then
                         Dim LimitType As Integer
                         ' This depends only on the selected item, so it has the same value for
                         ' every row.
-                        LimitType = MasterSetting.LoadItemGrpMaster(MasterServ.MasterCode2ParGrpCode(MasterServ.MasterName2Code(CStr(ReportFilters.Item(0)), 6, 0))).ParameterConfigType
+                        LimitType = MasterSetting.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(CStr(ReportFilters.Item(0)), 6, 0))).ParameterConfigType
                         Dim Paracntquery As String
                         ' Type 0 reads the configuration stored under itemgrpcode -1. Any other
                         ' type reads the configuration of the item's parent group.
                         If LimitType = 0 Then
                             Paracntquery = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                         Else
-                            Paracntquery = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & MasterServ.MasterName2Code(CStr(ReportFilters.Item(0)), 6, 0) & ")"
+                            Paracntquery = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & MasterData.MasterName2Code(CStr(ReportFilters.Item(0)), 6, 0) & ")"
                         End If
                         Dim ParaCntsrs As New ADODB.Recordset
                         ParaCntsrs = RsGroup.RunSqlQueryReturn(Paracntquery, 1)
@@ -603,8 +603,8 @@ Partial Public Class MixReport
                             ' value leaves the detail cell blank, but the line is still added.
                             Paracnt = ParaCntsrs.Fields("numberofparameter").Value
 
-                            Dim q1 As String = "Select para1,para2,para3,para4,para5, mainqty,(select name from master1 as ms where ms.code in (select v1 from master1 as m where m.code=" & MasterServ.MasterName2Code(CStr(ReportFilters.Item(0)), 6, 0) & ")) as munit"
-                            q1 = q1 + " from VchBundleParameterDetails where itemcode=" & MasterServ.MasterName2Code(CStr(ReportFilters.Item(0)), 6, 0) & " "
+                            Dim q1 As String = "Select para1,para2,para3,para4,para5, mainqty,(select name from master1 as ms where ms.code in (select v1 from master1 as m where m.code=" & MasterData.MasterName2Code(CStr(ReportFilters.Item(0)), 6, 0) & ")) as munit"
+                            q1 = q1 + " from VchBundleParameterDetails where itemcode=" & MasterData.MasterName2Code(CStr(ReportFilters.Item(0)), 6, 0) & " "
                             ' Detail rows are tied to this voucher row by vchcode, vchtype and
                             ' ItemSrno = VchItemSrno.
                             q1 = q1 + " and vchcode=" & rsListing.Fields("Vchcode").Value & " and vchtype=" & rsListing.Fields("vchtype").Value & " and ItemSrno=" & rsListing.Fields("VchItemSrno").Value & " "
@@ -615,7 +615,7 @@ Partial Public Class MixReport
                             ElseIf ReportFilters.Item(1) = "GROUP" Then
                                 q1 += " and  mastercode1 in (select code from master1 where parentgrp in (" & MastGrpStr(ReportFilters.Item(2)) & "-1))"
                             ElseIf ReportFilters.Item(1) = "ONE" Then
-                                q1 += " and mastercode1 = " & MasterServ.MasterName2Code(CStr(ReportFilters.Item(3)), 11, 0) & " "
+                                q1 += " and mastercode1 = " & MasterData.MasterName2Code(CStr(ReportFilters.Item(3)), 11, 0) & " "
                             ElseIf ReportFilters.Item(1) = "SELECTED" Then
                                 q1 += " and mastercode1 in ( " & AppGlobals.TempSelectedMC & ") "
                             End If
@@ -644,27 +644,27 @@ Partial Public Class MixReport
                                             ' Each part is the configured label from p1–p5, then
                                             ' the parameter's name, then the quantity and its unit
                                             ' in parentheses.
-                                            cmd1(3) = "P1(" & ParaCntsrs.Fields("p1").Value & ")" & " : " & MasterServ.MasterParameterCode2Name(rs1.Fields("para1").Value) & " , Qty : " & Common_ProperCheckNo2(rs1.Fields("mainqty").Value, 2) & "(" & rs1.Fields("munit").Value & ")"
+                                            cmd1(3) = "P1(" & ParaCntsrs.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs1.Fields("para1").Value) & " , Qty : " & Common_ProperCheckNo2(rs1.Fields("mainqty").Value, 2) & "(" & rs1.Fields("munit").Value & ")"
                                         ElseIf Paracnt = 2 Then
-                                            cmd1(3) = "P1(" & ParaCntsrs.Fields("p1").Value & ")" & " : " & MasterServ.MasterParameterCode2Name(rs1.Fields("para1").Value) & " , P2(" & ParaCntsrs.Fields("p2").Value & ")" & " : " & MasterServ.MasterParameterCode2Name(rs1.Fields("para2").Value) & " , Qty : " & Common_ProperCheckNo2(rs1.Fields("mainqty").Value, 2) & "(" & rs1.Fields("munit").Value & ")"
+                                            cmd1(3) = "P1(" & ParaCntsrs.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs1.Fields("para1").Value) & " , P2(" & ParaCntsrs.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs1.Fields("para2").Value) & " , Qty : " & Common_ProperCheckNo2(rs1.Fields("mainqty").Value, 2) & "(" & rs1.Fields("munit").Value & ")"
                                         ElseIf Paracnt = 3 Then
-                                            cmd1(3) = "P1(" & ParaCntsrs.Fields("p1").Value & ")" & " : " & MasterServ.MasterParameterCode2Name(rs1.Fields("para1").Value) & " , P2(" & ParaCntsrs.Fields("p2").Value & ")" & " : " & MasterServ.MasterParameterCode2Name(rs1.Fields("para2").Value) & " , P3(" & ParaCntsrs.Fields("p3").Value & ")" & " : " & MasterServ.MasterParameterCode2Name(rs1.Fields("para3").Value) & " , Qty : " & Common_ProperCheckNo2(rs1.Fields("mainqty").Value, 2) & "(" & rs1.Fields("munit").Value & ")"
+                                            cmd1(3) = "P1(" & ParaCntsrs.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs1.Fields("para1").Value) & " , P2(" & ParaCntsrs.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs1.Fields("para2").Value) & " , P3(" & ParaCntsrs.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs1.Fields("para3").Value) & " , Qty : " & Common_ProperCheckNo2(rs1.Fields("mainqty").Value, 2) & "(" & rs1.Fields("munit").Value & ")"
                                         ElseIf Paracnt = 4 Then
-                                            cmd1(3) = "P1(" & ParaCntsrs.Fields("p1").Value & ")" & " : " & MasterServ.MasterParameterCode2Name(rs1.Fields("para1").Value) & " , P2(" & ParaCntsrs.Fields("p2").Value & ")" & " : " & MasterServ.MasterParameterCode2Name(rs1.Fields("para2").Value) & " , P3(" & ParaCntsrs.Fields("p3").Value & ")" & " : " & MasterServ.MasterParameterCode2Name(rs1.Fields("para3").Value) & " , P4(" & ParaCntsrs.Fields("p4").Value & ")" & " : " & MasterServ.MasterParameterCode2Name(rs1.Fields("para4").Value) & " , Qty : " & Common_ProperCheckNo2(rs1.Fields("mainqty").Value, 2) & "(" & rs1.Fields("munit").Value & ")"
+                                            cmd1(3) = "P1(" & ParaCntsrs.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs1.Fields("para1").Value) & " , P2(" & ParaCntsrs.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs1.Fields("para2").Value) & " , P3(" & ParaCntsrs.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs1.Fields("para3").Value) & " , P4(" & ParaCntsrs.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs1.Fields("para4").Value) & " , Qty : " & Common_ProperCheckNo2(rs1.Fields("mainqty").Value, 2) & "(" & rs1.Fields("munit").Value & ")"
                                         ElseIf Paracnt = 5 Then
-                                            cmd1(3) = "P1(" & ParaCntsrs.Fields("p1").Value & ")" & " : " & MasterServ.MasterParameterCode2Name(rs1.Fields("para1").Value) & " , P2(" & ParaCntsrs.Fields("p2").Value & ")" & " : " & MasterServ.MasterParameterCode2Name(rs1.Fields("para2").Value) & " , P3(" & ParaCntsrs.Fields("p3").Value & ")" & " : " & MasterServ.MasterParameterCode2Name(rs1.Fields("para3").Value) & " , P4(" & ParaCntsrs.Fields("p4").Value & ")" & " : " & MasterServ.MasterParameterCode2Name(rs1.Fields("para4").Value) & " , P5(" & ParaCntsrs.Fields("p5").Value & ")" & " : " & MasterServ.MasterParameterCode2Name(rs1.Fields("para5").Value) & " , Qty : " & Common_ProperCheckNo2(rs1.Fields("mainqty").Value, 2) & "(" & rs1.Fields("munit").Value & ")"
+                                            cmd1(3) = "P1(" & ParaCntsrs.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs1.Fields("para1").Value) & " , P2(" & ParaCntsrs.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs1.Fields("para2").Value) & " , P3(" & ParaCntsrs.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs1.Fields("para3").Value) & " , P4(" & ParaCntsrs.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs1.Fields("para4").Value) & " , P5(" & ParaCntsrs.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs1.Fields("para5").Value) & " , Qty : " & Common_ProperCheckNo2(rs1.Fields("mainqty").Value, 2) & "(" & rs1.Fields("munit").Value & ")"
                                         End If
                                     Else
                                         If Paracnt = 1 Then
-                                            cmd1(3) = "P1(" & ParaCntsrs.Fields("p1").Value & ")" & " : " & MasterServ.MasterParameterCode2Name(rs1.Fields("para1").Value) & " , Qty : " & Common_ProperCheckNo2(rs1.Fields("mainqty").Value * -1, 2) & "(" & rs1.Fields("munit").Value & ")"
+                                            cmd1(3) = "P1(" & ParaCntsrs.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs1.Fields("para1").Value) & " , Qty : " & Common_ProperCheckNo2(rs1.Fields("mainqty").Value * -1, 2) & "(" & rs1.Fields("munit").Value & ")"
                                         ElseIf Paracnt = 2 Then
-                                            cmd1(3) = "P1(" & ParaCntsrs.Fields("p1").Value & ")" & " : " & MasterServ.MasterParameterCode2Name(rs1.Fields("para1").Value) & " , P2(" & ParaCntsrs.Fields("p2").Value & ")" & " : " & MasterServ.MasterParameterCode2Name(rs1.Fields("para2").Value) & " , Qty : " & Common_ProperCheckNo2(rs1.Fields("mainqty").Value * -1, 2) & "(" & rs1.Fields("munit").Value & ")"
+                                            cmd1(3) = "P1(" & ParaCntsrs.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs1.Fields("para1").Value) & " , P2(" & ParaCntsrs.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs1.Fields("para2").Value) & " , Qty : " & Common_ProperCheckNo2(rs1.Fields("mainqty").Value * -1, 2) & "(" & rs1.Fields("munit").Value & ")"
                                         ElseIf Paracnt = 3 Then
-                                            cmd1(3) = "P1(" & ParaCntsrs.Fields("p1").Value & ")" & " : " & MasterServ.MasterParameterCode2Name(rs1.Fields("para1").Value) & " , P2(" & ParaCntsrs.Fields("p2").Value & ")" & " : " & MasterServ.MasterParameterCode2Name(rs1.Fields("para2").Value) & " , P3(" & ParaCntsrs.Fields("p3").Value & ")" & " : " & MasterServ.MasterParameterCode2Name(rs1.Fields("para3").Value) & " , Qty : " & Common_ProperCheckNo2(rs1.Fields("mainqty").Value * -1, 2) & "(" & rs1.Fields("munit").Value & ")"
+                                            cmd1(3) = "P1(" & ParaCntsrs.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs1.Fields("para1").Value) & " , P2(" & ParaCntsrs.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs1.Fields("para2").Value) & " , P3(" & ParaCntsrs.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs1.Fields("para3").Value) & " , Qty : " & Common_ProperCheckNo2(rs1.Fields("mainqty").Value * -1, 2) & "(" & rs1.Fields("munit").Value & ")"
                                         ElseIf Paracnt = 4 Then
-                                            cmd1(3) = "P1(" & ParaCntsrs.Fields("p1").Value & ")" & " : " & MasterServ.MasterParameterCode2Name(rs1.Fields("para1").Value) & " , P2(" & ParaCntsrs.Fields("p2").Value & ")" & " : " & MasterServ.MasterParameterCode2Name(rs1.Fields("para2").Value) & " , P3(" & ParaCntsrs.Fields("p3").Value & ")" & " : " & MasterServ.MasterParameterCode2Name(rs1.Fields("para3").Value) & " , P4(" & ParaCntsrs.Fields("p4").Value & ")" & " : " & MasterServ.MasterParameterCode2Name(rs1.Fields("para4").Value) & " , Qty : " & Common_ProperCheckNo2(rs1.Fields("mainqty").Value * -1, 2) & "(" & rs1.Fields("munit").Value & ")"
+                                            cmd1(3) = "P1(" & ParaCntsrs.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs1.Fields("para1").Value) & " , P2(" & ParaCntsrs.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs1.Fields("para2").Value) & " , P3(" & ParaCntsrs.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs1.Fields("para3").Value) & " , P4(" & ParaCntsrs.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs1.Fields("para4").Value) & " , Qty : " & Common_ProperCheckNo2(rs1.Fields("mainqty").Value * -1, 2) & "(" & rs1.Fields("munit").Value & ")"
                                         ElseIf Paracnt = 5 Then
-                                            cmd1(3) = "P1(" & ParaCntsrs.Fields("p1").Value & ")" & " : " & MasterServ.MasterParameterCode2Name(rs1.Fields("para1").Value) & " , P2(" & ParaCntsrs.Fields("p2").Value & ")" & " : " & MasterServ.MasterParameterCode2Name(rs1.Fields("para2").Value) & " , P3(" & ParaCntsrs.Fields("p3").Value & ")" & " : " & MasterServ.MasterParameterCode2Name(rs1.Fields("para3").Value) & " , P4(" & ParaCntsrs.Fields("p4").Value & ")" & " : " & MasterServ.MasterParameterCode2Name(rs1.Fields("para4").Value) & " , P5(" & ParaCntsrs.Fields("p5").Value & ")" & " : " & MasterServ.MasterParameterCode2Name(rs1.Fields("para5").Value) & " , Qty : " & Common_ProperCheckNo2(rs1.Fields("mainqty").Value * -1, 2) & "(" & rs1.Fields("munit").Value & ")"
+                                            cmd1(3) = "P1(" & ParaCntsrs.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs1.Fields("para1").Value) & " , P2(" & ParaCntsrs.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs1.Fields("para2").Value) & " , P3(" & ParaCntsrs.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs1.Fields("para3").Value) & " , P4(" & ParaCntsrs.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs1.Fields("para4").Value) & " , P5(" & ParaCntsrs.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rs1.Fields("para5").Value) & " , Qty : " & Common_ProperCheckNo2(rs1.Fields("mainqty").Value * -1, 2) & "(" & rs1.Fields("munit").Value & ")"
                                         End If
                                     End If
                                     LineItem = New ListViewItem(cmd1)

@@ -177,14 +177,14 @@ Partial Public Class MixReport
             ' has to end in a form that -1 can follow as another entry.
             tmpParentCode = "  and mastercode2 in (select code from master1 where parentgrp in (" & GetMasterCodes(ReportFilters(3)) & "-1))"
         ElseIf ReportFilters(2) = "ONE" Then
-            tmpParentCode = " and mastercode2 in (" & MasterSrv.MasterName2Code(CStr(ReportFilters(4)), 11, 0) & ")"
+            tmpParentCode = " and mastercode2 in (" & MasterData.MasterName2Code(CStr(ReportFilters(4)), 11, 0) & ")"
         ElseIf ReportFilters(2) = "SELECTED" Then
             tmpParentCode = "   and mastercode2 in (" & AppGlobals.TempSelectedMC & ")"
         End If
 
         Dim Rs_SelectedMaterials As New ADODB.Recordset
         ' Index 1 is passed to every query helper call in this method.
-        Rs_SelectedMaterials = QueryExec.RunSqlQueryReturn(SqlItemName, 1)
+        Rs_SelectedMaterials = QueryExecutor.RunSqlQueryReturn(SqlItemName, 1)
         Dim tmpTranAND As String = ""
         ProgressCounter = 1
 
@@ -263,9 +263,9 @@ Partial Public Class MixReport
 
             SqlItemName = SqlItemName & " order by name"
 
-            Rs_ReportLoadData = QueryExec.RunSqlQueryReturn(SqlItemName, 1)
+            Rs_ReportLoadData = QueryExecutor.RunSqlQueryReturn(SqlItemName, 1)
             ' ReportLoadData is emptied before the rows for this group are inserted.
-            QueryExec.RunTmpSqlQueryExecute("delete from ReportLoadData", 1)
+            QueryExecutor.RunTmpSqlQueryExecute("delete from ReportLoadData", 1)
 
             Do While Rs_ReportLoadData.EOF = False
                 ' Every accumulator is reset per item because several of them are built with +=.
@@ -367,7 +367,7 @@ Partial Public Class MixReport
                 If ReportFilters(7) = "Y" Then
                     SqlItemName = "select code from master1 as m where m.mastertype=11 and m.b1=-1"
                     Dim Rs_Col As New ADODB.Recordset
-                    Rs_Col = QueryExec.RunSqlQueryReturn(SqlItemName, 1)
+                    Rs_Col = QueryExecutor.RunSqlQueryReturn(SqlItemName, 1)
                     openamt = 0
                     clamt = 0
                     If Rs_Col.RecordCount > 0 Then
@@ -375,7 +375,7 @@ Partial Public Class MixReport
                             ' openamt is the sum of ItemCostingValue over every mastertype 11
                             ' record with b1 = -1, evaluated at TmpClosingDate, which is the range
                             ' end date.
-                            openamt = openamt + MasterSrv.ItemCostingValue(CLng(Rs_ReportLoadData.Fields("code").Value), CLng(Rs_Col.Fields("code").Value), TmpClosingDate)
+                            openamt = openamt + MasterData.ItemCostingValue(CLng(Rs_ReportLoadData.Fields("code").Value), CLng(Rs_Col.Fields("code").Value), TmpClosingDate)
                             Rs_Col.MoveNext()
                         End While
                     End If
@@ -389,13 +389,13 @@ Partial Public Class MixReport
                     ' Only negative rates are flipped to positive and rounded to ItemPriceDecimal.
                     ' Positive rates keep their full precision.
                     If opnamt < 0 Then
-                        opnamt = Numberdecimal(opnamt * -1, ItemSettings.ItemPriceDecimal)
+                        opnamt = Numberdecimal(opnamt * -1, InventorySettings.ItemPriceDecimal)
                     End If
                     If closingrate < 0 Then
-                        closingrate = Numberdecimal(closingrate * -1, ItemSettings.ItemPriceDecimal)
+                        closingrate = Numberdecimal(closingrate * -1, InventorySettings.ItemPriceDecimal)
                     End If
                     If costinrate < 0 Then
-                        costinrate = Numberdecimal(costinrate * -1, ItemSettings.ItemPriceDecimal)
+                        costinrate = Numberdecimal(costinrate * -1, InventorySettings.ItemPriceDecimal)
                     End If
                 End If
 
@@ -440,7 +440,7 @@ Partial Public Class MixReport
                 Next
                 SqlItemName += " )"
 
-                QueryExec.RunTmpSqlQueryExecute(SqlItemName, 1)
+                QueryExecutor.RunTmpSqlQueryExecute(SqlItemName, 1)
 
                 Rs_ReportLoadData.MoveNext()
             Loop
@@ -454,7 +454,7 @@ Partial Public Class MixReport
         SqlItemName = SqlItemName & "sum(v10) as amtout, sum(v4) as clqty,sum(v12) as costingamt from reportloaddata group by t2,t4 "
         ' The summary is read through the Tmp query helper, the same one used for the delete and
         ' the inserts into ReportLoadData.
-        Rs_ReportLoadData = QueryExec.RunTmpSqlQueryReturn(SqlItemName, 1)
+        Rs_ReportLoadData = QueryExecutor.RunTmpSqlQueryReturn(SqlItemName, 1)
 
         While Rs_ReportLoadData.EOF = False
             ' Report_Col is reused for every row, so the cells that could hold a value are
@@ -541,13 +541,13 @@ Partial Public Class MixReport
 
                 If ReportFilters(7) = "Y" Then
                     If (Rs_ReportLoadData.Fields("opnqty").Value + Rs_ReportLoadData.Fields("clqty").Value) < 0 Then
-                        Report_Col(k) = Numberdecimal(Rs_ReportLoadData.Fields("costingamt").Value * -1, CurrencySettings.CurrencyDecimalPlace)
+                        Report_Col(k) = Numberdecimal(Rs_ReportLoadData.Fields("costingamt").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(k))) = 0 Then Throw_Total_Footer(k) = 0
-                        Throw_Total_Footer(k) = Numberdecimal(CDbl(Throw_Total_Footer(k)) + CDbl(Report_Col(k)), CurrencySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(k) = Numberdecimal(CDbl(Throw_Total_Footer(k)) + CDbl(Report_Col(k)), DefaultInfoSettings.CurrencyDecimalPlace)
                     Else
-                        Report_Col(k) = Numberdecimal(Rs_ReportLoadData.Fields("costingamt").Value, CurrencySettings.CurrencyDecimalPlace)
+                        Report_Col(k) = Numberdecimal(Rs_ReportLoadData.Fields("costingamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(k))) = 0 Then Throw_Total_Footer(k) = 0
-                        Throw_Total_Footer(k) = Numberdecimal(CDbl(Throw_Total_Footer(k)) + CDbl(Report_Col(k)), CurrencySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(k) = Numberdecimal(CDbl(Throw_Total_Footer(k)) + CDbl(Report_Col(k)), DefaultInfoSettings.CurrencyDecimalPlace)
                     End If
                     k = k + 1
                 End If
@@ -627,13 +627,13 @@ Partial Public Class MixReport
 
                     If ReportFilters(7) = "Y" Then
                         If (Rs_ReportLoadData.Fields("opnqty").Value + Rs_ReportLoadData.Fields("clqty").Value) < 0 Then
-                            Report_Col(k) = Numberdecimal(Rs_ReportLoadData.Fields("costingamt").Value * -1, CurrencySettings.CurrencyDecimalPlace)
+                            Report_Col(k) = Numberdecimal(Rs_ReportLoadData.Fields("costingamt").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(k))) = 0 Then Throw_Total_Footer(k) = 0
-                            Throw_Total_Footer(k) = Numberdecimal(CDbl(Throw_Total_Footer(k)) + CDbl(Report_Col(k)), CurrencySettings.CurrencyDecimalPlace)
+                            Throw_Total_Footer(k) = Numberdecimal(CDbl(Throw_Total_Footer(k)) + CDbl(Report_Col(k)), DefaultInfoSettings.CurrencyDecimalPlace)
                         Else
-                            Report_Col(k) = Numberdecimal(Rs_ReportLoadData.Fields("costingamt").Value, CurrencySettings.CurrencyDecimalPlace)
+                            Report_Col(k) = Numberdecimal(Rs_ReportLoadData.Fields("costingamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(k))) = 0 Then Throw_Total_Footer(k) = 0
-                            Throw_Total_Footer(k) = Numberdecimal(CDbl(Throw_Total_Footer(k)) + CDbl(Report_Col(k)), CurrencySettings.CurrencyDecimalPlace)
+                            Throw_Total_Footer(k) = Numberdecimal(CDbl(Throw_Total_Footer(k)) + CDbl(Report_Col(k)), DefaultInfoSettings.CurrencyDecimalPlace)
                         End If
                         k = k + 1
                     End If

@@ -130,9 +130,9 @@ Partial Public Class MixReport
         ElseIf ReportFilters.Item(2) = "ONE" Then
             ' RefCode is reset before each lookup so both calls start from the same value.
             RefCode = 0
-            MasterName = " and mastercode2 in (" & MasterSrv.MasterName2Code(ReportFilters.Item(4), 11, RefCode) & ") "
+            MasterName = " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters.Item(4), 11, RefCode) & ") "
             RefCode = 0
-            OpnMasterName = " and code = " & MasterSrv.MasterName2Code(ReportFilters.Item(4), 11, RefCode)
+            OpnMasterName = " and code = " & MasterData.MasterName2Code(ReportFilters.Item(4), 11, RefCode)
         ElseIf ReportFilters.Item(2) = "SELECTED" Then
             ' TempSelectedMC is inserted into the SQL as it stands, so it must be a
             ' comma-separated list of codes.
@@ -270,7 +270,7 @@ Partial Public Class MixReport
                     Opn_Amt = 0
                     If ItemClosingRecord.RecordCount > 0 Then
                         While ItemClosingRecord.EOF = False
-                            Amt_Cl = Amt_Cl + MasterSrv.ItemCostingValue(ItemRs.Fields("code").Value, ItemClosingRecord.Fields("code").Value, TempClosingDate)
+                            Amt_Cl = Amt_Cl + MasterData.ItemCostingValue(ItemRs.Fields("code").Value, ItemClosingRecord.Fields("code").Value, TempClosingDate)
                             ItemClosingRecord.MoveNext()
                         End While
                     End If
@@ -426,15 +426,15 @@ Partial Public Class MixReport
                     X = X + 1
                     If ReportFilters.Item(7) = "Y" Then
                         If ItemRs.Fields("opnqty").Value + ItemRs.Fields("clqty").Value < 0 Then
-                            ArrItem(X) = FormatA(ItemRs.Fields("costingamt").Value * -1, CurrencySetting.CurrencyDecimalPlace)
+                            ArrItem(X) = FormatA(ItemRs.Fields("costingamt").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(X))) = 0 Then Throw_Total_Footer(X) = 0
                             ' The total adds the already formatted cell value, so the footer
                             ' equals the sum of the figures on screen at CurrencyDecimalPlace.
-                            Throw_Total_Footer(X) = FormatA(CDbl(Throw_Total_Footer(X)) + CDbl(ArrItem(X)), CurrencySetting.CurrencyDecimalPlace)
+                            Throw_Total_Footer(X) = FormatA(CDbl(Throw_Total_Footer(X)) + CDbl(ArrItem(X)), DefaultInfoSettings.CurrencyDecimalPlace)
                         Else
-                            ArrItem(X) = FormatA(ItemRs.Fields("costingamt").Value, CurrencySetting.CurrencyDecimalPlace)
+                            ArrItem(X) = FormatA(ItemRs.Fields("costingamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(X))) = 0 Then Throw_Total_Footer(X) = 0
-                            Throw_Total_Footer(X) = FormatA(CDbl(Throw_Total_Footer(X)) + CDbl(ArrItem(X)), CurrencySetting.CurrencyDecimalPlace)
+                            Throw_Total_Footer(X) = FormatA(CDbl(Throw_Total_Footer(X)) + CDbl(ArrItem(X)), DefaultInfoSettings.CurrencyDecimalPlace)
                         End If
                         X = X + 1
                     End If
@@ -501,13 +501,13 @@ Partial Public Class MixReport
                 X = X + 1
                 If ReportFilters.Item(7) = "Y" Then
                     If ItemRs.Fields("opnqty").Value + ItemRs.Fields("clqty").Value < 0 Then
-                        ArrItem(X) = FormatA(ItemRs.Fields("costingamt").Value * -1, CurrencySetting.CurrencyDecimalPlace)
+                        ArrItem(X) = FormatA(ItemRs.Fields("costingamt").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(X))) = 0 Then Throw_Total_Footer(X) = 0
-                        Throw_Total_Footer(X) = FormatA(CDbl(Throw_Total_Footer(X)) + CDbl(ArrItem(X)), CurrencySetting.CurrencyDecimalPlace)
+                        Throw_Total_Footer(X) = FormatA(CDbl(Throw_Total_Footer(X)) + CDbl(ArrItem(X)), DefaultInfoSettings.CurrencyDecimalPlace)
                     Else
-                        ArrItem(X) = FormatA(ItemRs.Fields("costingamt").Value, CurrencySetting.CurrencyDecimalPlace)
+                        ArrItem(X) = FormatA(ItemRs.Fields("costingamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(X))) = 0 Then Throw_Total_Footer(X) = 0
-                        Throw_Total_Footer(X) = FormatA(CDbl(Throw_Total_Footer(X)) + CDbl(ArrItem(X)), CurrencySetting.CurrencyDecimalPlace)
+                        Throw_Total_Footer(X) = FormatA(CDbl(Throw_Total_Footer(X)) + CDbl(ArrItem(X)), DefaultInfoSettings.CurrencyDecimalPlace)
                     End If
                     X = X + 1
                 End If

@@ -129,7 +129,7 @@ Partial Public Class MixReport
                 ' a comma.
                 Sqlstring_5 = Sqlstring_5 & " and parentgrp in (" & GetMachineGroupList(ReportFilters(4)) & "-1)"
             ElseIf ReportFilters(3) = "ONE" Then
-                Sqlstring_5 = Sqlstring_5 & " and Code = " & gMaster.MasterName2Code(ReportFilters(5), 11, 0) & " "
+                Sqlstring_5 = Sqlstring_5 & " and Code = " & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & " "
             ElseIf ReportFilters(3) = "SELECTED" Then
                 ' TempSelectedMC must be a non-empty comma-separated code list, or the IN clause
                 ' is invalid.
@@ -224,7 +224,7 @@ Partial Public Class MixReport
                     ElseIf ReportFilters(0) = "SELECTED" Then
                         SqlStr3 = SqlStr3 & " and M1.code in (" & AppGlobals.TempSelectedItem & ") "
                     ElseIf ReportFilters(0) = "CATEGORY" Then
-                        SqlStr3 = SqlStr3 & " and M1.code in (" & gMaster.MasterName2Code(ReportFilters(2), 121, 0) & ")"
+                        SqlStr3 = SqlStr3 & " and M1.code in (" & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & ")"
                     End If
 
                     SqlStr3 = SqlStr3 & ") as M order by M.ItemName"
@@ -346,7 +346,7 @@ Partial Public Class MixReport
 
                             ' The value column uses the costing value for item, machine and as-on
                             ' date, not the summed tAmt.
-                            ClosingAmount = gMaster.ItemCostingValue(rsItem.Fields("code").Value, rs_Mc.Fields("code").Value, date_4)
+                            ClosingAmount = MasterData.ItemCostingValue(rsItem.Fields("code").Value, rs_Mc.Fields("code").Value, date_4)
 
                             ' Rows for the same item code that follow one another share one
                             ' costing value, which is counted on the first of them only. LastIName

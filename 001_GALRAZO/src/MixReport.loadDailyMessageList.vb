@@ -114,7 +114,7 @@ Partial Public Class MixReport
         ' Rows are sorted by date, then by voucher type within a date.
         querystring = querystring & " order by date,vchtype "
         Dim rsMastList As New Recordset
-        rsMastList = Cn.RunSqlQueryReturn(querystring, 1)
+        rsMastList = QueryExecutor.RunSqlQueryReturn(querystring, 1)
         ' The counter starts at 1 so the bar reaches 100 on the last record. For example, with 4
         ' records it shows 25, 50, 75, 100.
         i = 1

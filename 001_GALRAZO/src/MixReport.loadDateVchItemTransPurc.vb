@@ -163,7 +163,7 @@ Partial Public Class MixReport
             ElseIf ReportFilters(1) = "SELECTED" Then
                 DataRowSql = DataRowSql & " and  vchcode in (select vchcode  from tran1 where v1 in (" & TempSelectedAccount & ")) "
             ElseIf ReportFilters(1) = "CATEGORY" Then
-                DataRowSql = DataRowSql & " and  vchcode in (select vchcode  from tran1 where v1 in (select mastercode from mastercategory where catecode=" & MasterServiceObj.MasterName2Code(ReportFilters(3), 101, 0) & ")) "
+                DataRowSql = DataRowSql & " and  vchcode in (select vchcode  from tran1 where v1 in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters(3), 101, 0) & ")) "
 
             End If
 
@@ -183,7 +183,7 @@ Partial Public Class MixReport
             DataRowSql = DataRowSql & " order by dated,vchno,vchcode "
             DataRowSql = DataRowSql & "  "
             DataRowSql = DataRowSql & "  "
-            rs1 = ExecuteQueryObj.RunSqlQueryReturn(DataRowSql, 1)
+            rs1 = QueryExecutor.RunSqlQueryReturn(DataRowSql, 1)
             Dim ReportLine As String
             ReportLine = ""
             ' Progress is RecCount / RecordCount * 100. With 4 rows it shows 25, 50, 75, 100.

@@ -34,10 +34,10 @@ Partial Public Class MixReport
 		End If
 		' This condition must match the one guarding the cess cells below. Otherwise the cells
 		' shift one column away from their headers and footer slots.
-		If AppGlobals.Comp_EnableCess = True Or CompanyOptions.EnableCess = True Then
+		If AppGlobals.Comp_EnableCess = True Or GstInfoSettings.EnableCess = True Then
 			MastList.Columns.Add("Cess ", 150, System.Windows.Forms.HorizontalAlignment.Right)
 		End If
-		If AppGlobals.Comp_EnableACess = True Or CompanyOptions.EnableAddCess = True Then
+		If AppGlobals.Comp_EnableACess = True Or GstInfoSettings.EnableAddCess = True Then
 			MastList.Columns.Add("Acess ", 150, System.Windows.Forms.HorizontalAlignment.Right)
 		End If
 		MastList.Columns.Add("Total Tax ", 150, System.Windows.Forms.HorizontalAlignment.Right)
@@ -229,7 +229,7 @@ Partial Public Class MixReport
 				TotRowData(Cnt) = FormatAmount(0, 2)
 				Cnt = Cnt + 1
 			End If
-			If AppGlobals.Comp_EnableCess = True Or CompanyOptions.EnableCess = True Then
+			If AppGlobals.Comp_EnableCess = True Or GstInfoSettings.EnableCess = True Then
 				If Not IsDBNull(RsT1.Fields("cess").Value) Then
 					TotRowData(Cnt) = FormatAmount(RsT1.Fields("cess").Value, 2)
 					If Len(Trim(Throw_Total_Footer(Cnt))) = 0 Then
@@ -242,7 +242,7 @@ Partial Public Class MixReport
 					Cnt = Cnt + 1
 				End If
 			End If
-			If AppGlobals.Comp_EnableACess = True Or CompanyOptions.EnableAddCess = True Then
+			If AppGlobals.Comp_EnableACess = True Or GstInfoSettings.EnableAddCess = True Then
 				If Not IsDBNull(RsT1.Fields("acess").Value) Then
 					TotRowData(Cnt) = FormatAmount(RsT1.Fields("acess").Value, 2)
 					If Len(Trim(Throw_Total_Footer(Cnt))) = 0 Then

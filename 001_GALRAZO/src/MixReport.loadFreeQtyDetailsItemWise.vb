@@ -31,7 +31,7 @@ Partial Public Class MixReport
             ReloadFooter(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             ReloadFooter(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
-            If InvSettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+            If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
                 Condstr = " and ip.vchtype not in(12,13,26,27,30,31,32,5,36) and ip.type<>4 and ip.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) "
                 Cond = " and vchtype not in(12,13,26,27,30,31,32,5,36) and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) "
             Else
@@ -167,42 +167,42 @@ Partial Public Class MixReport
             End If
             If ReportFilters(3) = "ONE" Then
                 If ReportFilters(9) = "All" Then
-                    ReadW = ReadW & " (select sum(v66) from tran2 as ip where ip.v66<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters(5), 11, 0) & ") as msqty1,"
-                    ReadW = ReadW & " (select sum(v145) from tran2 as ip where ip.v145<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters(5), 11, 0) & ") as mstqty1,"
-                    ReadW = ReadW & " (select sum(v66) from tran2 as ip where ip.v66>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters(5), 11, 0) & ") as mpqty1,"
-                    ReadW = ReadW & " (select sum(v145) from tran2 as ip where ip.v145>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters(5), 11, 0) & ") as mptqty1,"
+                    ReadW = ReadW & " (select sum(v66) from tran2 as ip where ip.v66<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & ") as msqty1,"
+                    ReadW = ReadW & " (select sum(v145) from tran2 as ip where ip.v145<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & ") as mstqty1,"
+                    ReadW = ReadW & " (select sum(v66) from tran2 as ip where ip.v66>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & ") as mpqty1,"
+                    ReadW = ReadW & " (select sum(v145) from tran2 as ip where ip.v145>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & ") as mptqty1,"
                     ReadW = ReadW & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=tran2.mastercode1  and m.mastertype=6))as munit ,"
-                    ReadW = ReadW & " (select sum(v69) from tran2 as ip where ip.v69<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters(5), 11, 0) & ") as asqty1,"
-                    ReadW = ReadW & " (select sum(v146) from tran2 as ip where ip.v146<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters(5), 11, 0) & ") as astqty1,"
-                    ReadW = ReadW & " (select sum(v69) from tran2 as ip where ip.v69>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters(5), 11, 0) & ") as apqty1,"
-                    ReadW = ReadW & " (select sum(v146) from tran2 as ip where ip.v146>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters(5), 11, 0) & ") as aptqty1,"
+                    ReadW = ReadW & " (select sum(v69) from tran2 as ip where ip.v69<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & ") as asqty1,"
+                    ReadW = ReadW & " (select sum(v146) from tran2 as ip where ip.v146<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & ") as astqty1,"
+                    ReadW = ReadW & " (select sum(v69) from tran2 as ip where ip.v69>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & ") as apqty1,"
+                    ReadW = ReadW & " (select sum(v146) from tran2 as ip where ip.v146>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & ") as aptqty1,"
                     ReadW = ReadW & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=tran2.mastercode1  and m.mastertype=6))as aunit, "
-                    ReadW = ReadW & " (select sum(v72) from tran2 as ip where ip.v72<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters(5), 11, 0) & ") as ssqty1,"
-                    ReadW = ReadW & " (select sum(v147) from tran2 as ip where ip.v147<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters(5), 11, 0) & ") as sstqty1,"
-                    ReadW = ReadW & " (select sum(v72) from tran2 as ip where ip.v72>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters(5), 11, 0) & ") as spqty1,"
-                    ReadW = ReadW & " (select sum(v147) from tran2 as ip where ip.v147>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters(5), 11, 0) & ") as sptqty1,"
+                    ReadW = ReadW & " (select sum(v72) from tran2 as ip where ip.v72<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & ") as ssqty1,"
+                    ReadW = ReadW & " (select sum(v147) from tran2 as ip where ip.v147<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & ") as sstqty1,"
+                    ReadW = ReadW & " (select sum(v72) from tran2 as ip where ip.v72>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & ") as spqty1,"
+                    ReadW = ReadW & " (select sum(v147) from tran2 as ip where ip.v147>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & ") as sptqty1,"
                     ReadW = ReadW & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=tran2.mastercode1  and m.mastertype=6))as sunit "
                 ElseIf ReportFilters(9) = "Main" Then
-                    ReadW = ReadW & " (select sum(v66) from tran2 as ip where ip.v66<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters(5), 11, 0) & ") as sqty1,"
-                    ReadW = ReadW & " (select sum(v145) from tran2 as ip where ip.v145<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters(5), 11, 0) & ") as stqty1,"
-                    ReadW = ReadW & " (select sum(v66) from tran2 as ip where ip.v66>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters(5), 11, 0) & ") as pqty1,"
-                    ReadW = ReadW & " (select sum(v145) from tran2 as ip where ip.v145>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters(5), 11, 0) & ") as ptqty1,"
+                    ReadW = ReadW & " (select sum(v66) from tran2 as ip where ip.v66<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & ") as sqty1,"
+                    ReadW = ReadW & " (select sum(v145) from tran2 as ip where ip.v145<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & ") as stqty1,"
+                    ReadW = ReadW & " (select sum(v66) from tran2 as ip where ip.v66>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & ") as pqty1,"
+                    ReadW = ReadW & " (select sum(v145) from tran2 as ip where ip.v145>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & ") as ptqty1,"
                     ReadW = ReadW & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=tran2.mastercode1  and m.mastertype=6))as unit "
                 ElseIf ReportFilters(9) = "Alternate" Then
-                    ReadW = ReadW & " (select sum(v69) from tran2 as ip where ip.v69<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters(5), 11, 0) & ") as sqty1,"
-                    ReadW = ReadW & " (select sum(v146) from tran2 as ip where ip.v146<0 and  ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters(5), 11, 0) & ") as stqty1,"
-                    ReadW = ReadW & " (select sum(v69) from tran2 as ip where ip.v69>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters(5), 11, 0) & ") as pqty1,"
-                    ReadW = ReadW & " (select sum(v146) from tran2 as ip where ip.v146>0 and  ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters(5), 11, 0) & ") as ptqty1,"
+                    ReadW = ReadW & " (select sum(v69) from tran2 as ip where ip.v69<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & ") as sqty1,"
+                    ReadW = ReadW & " (select sum(v146) from tran2 as ip where ip.v146<0 and  ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & ") as stqty1,"
+                    ReadW = ReadW & " (select sum(v69) from tran2 as ip where ip.v69>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & ") as pqty1,"
+                    ReadW = ReadW & " (select sum(v146) from tran2 as ip where ip.v146>0 and  ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & ") as ptqty1,"
                     ReadW = ReadW & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=tran2.mastercode1  and m.mastertype=6))as unit "
                 ElseIf ReportFilters(9) = "Sub" Then
-                    ReadW = ReadW & " (select sum(v72) from tran2 as ip where ip.v72<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters(5), 11, 0) & ") as sqty1,"
-                    ReadW = ReadW & " (select sum(v147) from tran2 as ip where ip.v147<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters(5), 11, 0) & ") as stqty1,"
-                    ReadW = ReadW & " (select sum(v72) from tran2 as ip where ip.v72>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters(5), 11, 0) & ") as pqty1,"
-                    ReadW = ReadW & " (select sum(v147) from tran2 as ip where ip.v147>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters(5), 11, 0) & ") as ptqty1,"
+                    ReadW = ReadW & " (select sum(v72) from tran2 as ip where ip.v72<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & ") as sqty1,"
+                    ReadW = ReadW & " (select sum(v147) from tran2 as ip where ip.v147<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & ") as stqty1,"
+                    ReadW = ReadW & " (select sum(v72) from tran2 as ip where ip.v72>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & ") as pqty1,"
+                    ReadW = ReadW & " (select sum(v147) from tran2 as ip where ip.v147>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & ") as ptqty1,"
                     ReadW = ReadW & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=tran2.mastercode1  and m.mastertype=6))as unit "
                 End If
-                ReadW = ReadW & ",(select sum(v151) from tran2 as ip where (ip.v145<0 or ip.v146<0 or ip.v147<0) and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters(5), 11, 0) & ") as samt "
-                ReadW = ReadW & ",(select sum(v151) from tran2 as ip where (ip.v145>0 or ip.v146>0 or ip.v147>0) and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterSvc.MasterName2Code(ReportFilters(5), 11, 0) & ") as pamt "
+                ReadW = ReadW & ",(select sum(v151) from tran2 as ip where (ip.v145<0 or ip.v146<0 or ip.v147<0) and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & ") as samt "
+                ReadW = ReadW & ",(select sum(v151) from tran2 as ip where (ip.v145>0 or ip.v146>0 or ip.v147>0) and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2=" & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & ") as pamt "
 
             ElseIf ReportFilters(3) = "GROUP" Then
                 If ReportFilters(9) = "All" Then
@@ -327,11 +327,11 @@ Partial Public Class MixReport
             ElseIf ReportFilters(0) = "GROUP" Then
                 ReadW = ReadW & "  and  mastercode1 in (select code from master1 where parentgrp in (" & ItemGroupName2Codes(ReportFilters(1)) & "-1))"
             ElseIf ReportFilters(0) = "ONE" Then
-                ReadW = ReadW + "  and mastercode1 = " & MasterSvc.MasterName2Code(ReportFilters(2), 6, 0) & ""
+                ReadW = ReadW + "  and mastercode1 = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & ""
             ElseIf ReportFilters(0) = "SELECTED" Then
                 ReadW = ReadW & "  and mastercode1 in ( " & AppGlobals.TempSelectedItem & ") "
             ElseIf ReportFilters(0) = "CATEGORY" Then
-                ReadW = ReadW + "  and mastercode1 in(select mastercode from mastercategory where catecode in (" & MasterSvc.MasterName2Code(ReportFilters(2), 121, 0) & "))"
+                ReadW = ReadW + "  and mastercode1 in(select mastercode from mastercategory where catecode in (" & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & "))"
             End If
             If ReportFilters(3) = "ALL" Then
                 ReadW = ReadW + ""
@@ -353,7 +353,7 @@ Partial Public Class MixReport
             Puramt = 0
             salamt = 0
             rs = New ADODB.Recordset
-            rs = QueryExec.RunSqlQueryReturn(ReadW, 1)
+            rs = QueryExecutor.RunSqlQueryReturn(ReadW, 1)
             rptint = 1
             Dim Val As Long
             Dim Val2 As Long
@@ -394,21 +394,21 @@ Partial Public Class MixReport
                             ArrayHead(K) = rs.Fields("munit").Value
                             K = K + 1
                             If Not IsDBNull(rs.Fields("mptqty1").Value) Then
-                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("mptqty1").Value), InvSettings.QtyDecimal)
+                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("mptqty1").Value), InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                     Throw_Total_Footer(K) = 0
                                 End If
-                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("mptqty1").Value), InvSettings.QtyDecimal)
+                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("mptqty1").Value), InventorySettings.QtyDecimal)
                                 K = K + 1
                                 If IsDBNull(rs.Fields("mpqty1").Value) Then
                                     ArrayHead(K) = ""
                                     K = K + 1
                                 Else
-                                    ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("mpqty1").Value), InvSettings.QtyDecimal)
+                                    ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("mpqty1").Value), InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                         Throw_Total_Footer(K) = 0
                                     End If
-                                    Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("mpqty1").Value), InvSettings.QtyDecimal)
+                                    Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("mpqty1").Value), InventorySettings.QtyDecimal)
                                     K = K + 1
                                 End If
                             Else
@@ -418,18 +418,18 @@ Partial Public Class MixReport
                                 K = K + 1
                             End If
                             If Not IsDBNull(rs.Fields("mstqty1").Value) Then
-                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("mstqty1").Value * -1), InvSettings.QtyDecimal)
+                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("mstqty1").Value * -1), InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                     Throw_Total_Footer(K) = 0
                                 End If
-                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("mstqty1").Value * -1), InvSettings.QtyDecimal)
+                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("mstqty1").Value * -1), InventorySettings.QtyDecimal)
                                 K = K + 1
                                 If Not IsDBNull(rs.Fields("msqty1").Value) Then
-                                    ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("msqty1").Value * -1), InvSettings.QtyDecimal)
+                                    ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("msqty1").Value * -1), InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                         Throw_Total_Footer(K) = 0
                                     End If
-                                    Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("msqty1").Value * -1), InvSettings.QtyDecimal)
+                                    Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("msqty1").Value * -1), InventorySettings.QtyDecimal)
                                 End If
                                 K = K + 1
                             Else
@@ -461,21 +461,21 @@ Partial Public Class MixReport
                             ArrayHead(K) = IIf(IsDBNull(rs.Fields("aunit").Value), "", rs.Fields("aunit").Value)
                             K = K + 1
                             If Not IsDBNull(rs.Fields("aptqty1").Value) Then
-                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("aptqty1").Value), InvSettings.QtyDecimal)
+                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("aptqty1").Value), InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                     Throw_Total_Footer(K) = 0
                                 End If
-                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("aptqty1").Value), InvSettings.QtyDecimal)
+                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("aptqty1").Value), InventorySettings.QtyDecimal)
                                 K = K + 1
                                 If IsDBNull(rs.Fields("apqty1").Value) Then
                                     ArrayHead(K) = ""
                                     K = K + 1
                                 Else
-                                    ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("apqty1").Value), InvSettings.QtyDecimal)
+                                    ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("apqty1").Value), InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                         Throw_Total_Footer(K) = 0
                                     End If
-                                    Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("apqty1").Value), InvSettings.QtyDecimal)
+                                    Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("apqty1").Value), InventorySettings.QtyDecimal)
                                     K = K + 1
                                 End If
                             Else
@@ -485,18 +485,18 @@ Partial Public Class MixReport
                                 K = K + 1
                             End If
                             If Not IsDBNull(rs.Fields("astqty1").Value) Then
-                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("astqty1").Value * -1), InvSettings.QtyDecimal)
+                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("astqty1").Value * -1), InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                     Throw_Total_Footer(K) = 0
                                 End If
-                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("astqty1").Value * -1), InvSettings.QtyDecimal)
+                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("astqty1").Value * -1), InventorySettings.QtyDecimal)
                                 K = K + 1
                                 If Not IsDBNull(rs.Fields("asqty1").Value) Then
-                                    ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("asqty1").Value * -1), InvSettings.QtyDecimal)
+                                    ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("asqty1").Value * -1), InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                         Throw_Total_Footer(K) = 0
                                     End If
-                                    Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("asqty1").Value * -1), InvSettings.QtyDecimal)
+                                    Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("asqty1").Value * -1), InventorySettings.QtyDecimal)
                                 End If
                                 K = K + 1
                             Else
@@ -528,21 +528,21 @@ Partial Public Class MixReport
                             ArrayHead(K) = IIf(IsDBNull(rs.Fields("sunit").Value), "", rs.Fields("sunit").Value)
                             K = K + 1
                             If Not IsDBNull(rs.Fields("sptqty1").Value) Then
-                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("sptqty1").Value), InvSettings.QtyDecimal)
+                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("sptqty1").Value), InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                     Throw_Total_Footer(K) = 0
                                 End If
-                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("sptqty1").Value), InvSettings.QtyDecimal)
+                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("sptqty1").Value), InventorySettings.QtyDecimal)
                                 K = K + 1
                                 If IsDBNull(rs.Fields("spqty1").Value) Then
                                     ArrayHead(K) = ""
                                     K = K + 1
                                 Else
-                                    ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("spqty1").Value), InvSettings.QtyDecimal)
+                                    ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("spqty1").Value), InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                         Throw_Total_Footer(K) = 0
                                     End If
-                                    Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("spqty1").Value), InvSettings.QtyDecimal)
+                                    Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("spqty1").Value), InventorySettings.QtyDecimal)
                                     K = K + 1
                                 End If
                             Else
@@ -552,18 +552,18 @@ Partial Public Class MixReport
                                 K = K + 1
                             End If
                             If Not IsDBNull(rs.Fields("sstqty1").Value) Then
-                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("sstqty1").Value * -1), InvSettings.QtyDecimal)
+                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("sstqty1").Value * -1), InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                     Throw_Total_Footer(K) = 0
                                 End If
-                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("sstqty1").Value * -1), InvSettings.QtyDecimal)
+                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("sstqty1").Value * -1), InventorySettings.QtyDecimal)
                                 K = K + 1
                                 If Not IsDBNull(rs.Fields("ssqty1").Value) Then
-                                    ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("ssqty1").Value * -1), InvSettings.QtyDecimal)
+                                    ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("ssqty1").Value * -1), InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                         Throw_Total_Footer(K) = 0
                                     End If
-                                    Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("ssqty1").Value * -1), InvSettings.QtyDecimal)
+                                    Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("ssqty1").Value * -1), InventorySettings.QtyDecimal)
                                 End If
                                 K = K + 1
                             Else
@@ -596,21 +596,21 @@ Partial Public Class MixReport
                             ArrayHead(K) = rs.Fields("unit").Value
                             K = K + 1
                             If Not IsDBNull(rs.Fields("ptqty1").Value) Then
-                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("ptqty1").Value), InvSettings.QtyDecimal)
+                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("ptqty1").Value), InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                     Throw_Total_Footer(K) = 0
                                 End If
-                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("ptqty1").Value), InvSettings.QtyDecimal)
+                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("ptqty1").Value), InventorySettings.QtyDecimal)
                                 K = K + 1
                                 If IsDBNull(rs.Fields("pqty1").Value) Then
                                     ArrayHead(K) = ""
                                     K = K + 1
                                 Else
-                                    ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("pqty1").Value), InvSettings.QtyDecimal)
+                                    ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("pqty1").Value), InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                         Throw_Total_Footer(K) = 0
                                     End If
-                                    Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("pqty1").Value), InvSettings.QtyDecimal)
+                                    Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("pqty1").Value), InventorySettings.QtyDecimal)
                                     K = K + 1
                                 End If
                             Else
@@ -620,21 +620,21 @@ Partial Public Class MixReport
                                 K = K + 1
                             End If
                             If Not IsDBNull(rs.Fields("stqty1").Value) Then
-                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("stqty1").Value * -1), InvSettings.QtyDecimal)
+                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("stqty1").Value * -1), InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                     Throw_Total_Footer(K) = 0
                                 End If
-                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("stqty1").Value * -1), InvSettings.QtyDecimal)
+                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("stqty1").Value * -1), InventorySettings.QtyDecimal)
                                 K = K + 1
                                 If IsDBNull(rs.Fields("sqty1").Value) Then
                                     ArrayHead(K) = ""
                                     K = K + 1
                                 Else
-                                    ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("sqty1").Value * -1), InvSettings.QtyDecimal)
+                                    ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("sqty1").Value * -1), InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                         Throw_Total_Footer(K) = 0
                                     End If
-                                    Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("sqty1").Value * -1), InvSettings.QtyDecimal)
+                                    Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("sqty1").Value * -1), InventorySettings.QtyDecimal)
                                     K = K + 1
                                 End If
                             Else
@@ -683,21 +683,21 @@ Partial Public Class MixReport
                             ArrayHead(K) = rs.Fields("munit").Value
                             K = K + 1
                             If Not IsDBNull(rs.Fields("mptqty1").Value) Then
-                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("mptqty1").Value), InvSettings.QtyDecimal)
+                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("mptqty1").Value), InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                     Throw_Total_Footer(K) = 0
                                 End If
-                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("mptqty1").Value), InvSettings.QtyDecimal)
+                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("mptqty1").Value), InventorySettings.QtyDecimal)
                                 K = K + 1
                                 If IsDBNull(rs.Fields("mpqty1").Value) Then
                                     ArrayHead(K) = ""
                                     K = K + 1
                                 Else
-                                    ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("mpqty1").Value), InvSettings.QtyDecimal)
+                                    ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("mpqty1").Value), InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                         Throw_Total_Footer(K) = 0
                                     End If
-                                    Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("mpqty1").Value), InvSettings.QtyDecimal)
+                                    Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("mpqty1").Value), InventorySettings.QtyDecimal)
                                     K = K + 1
                                 End If
                             Else
@@ -707,21 +707,21 @@ Partial Public Class MixReport
                                 K = K + 1
                             End If
                             If Not IsDBNull(rs.Fields("mstqty1").Value) Then
-                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("mstqty1").Value * -1), InvSettings.QtyDecimal)
+                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("mstqty1").Value * -1), InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                     Throw_Total_Footer(K) = 0
                                 End If
-                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("mstqty1").Value * -1), InvSettings.QtyDecimal)
+                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("mstqty1").Value * -1), InventorySettings.QtyDecimal)
                                 K = K + 1
                                 If IsDBNull(rs.Fields("msqty1").Value) Then
                                     ArrayHead(K) = ""
                                     K = K + 1
                                 Else
-                                    ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("msqty1").Value * -1), InvSettings.QtyDecimal)
+                                    ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("msqty1").Value * -1), InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                         Throw_Total_Footer(K) = 0
                                     End If
-                                    Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("msqty1").Value * -1), InvSettings.QtyDecimal)
+                                    Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("msqty1").Value * -1), InventorySettings.QtyDecimal)
                                     K = K + 1
                                 End If
                             Else
@@ -769,11 +769,11 @@ Partial Public Class MixReport
                                     ArrayHead(K) = ""
                                     K = K + 1
                                 Else
-                                    ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("apqty1").Value), InvSettings.QtyDecimal)
+                                    ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("apqty1").Value), InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                         Throw_Total_Footer(K) = 0
                                     End If
-                                    Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("apqty1").Value), InvSettings.QtyDecimal)
+                                    Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("apqty1").Value), InventorySettings.QtyDecimal)
                                     K = K + 1
                                 End If
                             Else
@@ -783,21 +783,21 @@ Partial Public Class MixReport
                                 K = K + 1
                             End If
                             If Not IsDBNull(rs.Fields("astqty1").Value) Then
-                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("astqty1").Value * -1), InvSettings.QtyDecimal)
+                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("astqty1").Value * -1), InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                     Throw_Total_Footer(K) = 0
                                 End If
-                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("astqty1").Value * -1), InvSettings.QtyDecimal)
+                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("astqty1").Value * -1), InventorySettings.QtyDecimal)
                                 K = K + 1
                                 If IsDBNull(rs.Fields("asqty1").Value) Then
                                     ArrayHead(K) = ""
                                     K = K + 1
                                 Else
-                                    ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("asqty1").Value * -1), InvSettings.QtyDecimal)
+                                    ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("asqty1").Value * -1), InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                         Throw_Total_Footer(K) = 0
                                     End If
-                                    Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("asqty1").Value * -1), InvSettings.QtyDecimal)
+                                    Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("asqty1").Value * -1), InventorySettings.QtyDecimal)
                                     K = K + 1
                                 End If
                             Else
@@ -835,21 +835,21 @@ Partial Public Class MixReport
                             ArrayHead(K) = IIf(IsDBNull(rs.Fields("sunit").Value), "", rs.Fields("sunit").Value)
                             K = K + 1
                             If Not IsDBNull(rs.Fields("sptqty1").Value) Then
-                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("sptqty1").Value), InvSettings.QtyDecimal)
+                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("sptqty1").Value), InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                     Throw_Total_Footer(K) = 0
                                 End If
-                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("sptqty1").Value), InvSettings.QtyDecimal)
+                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("sptqty1").Value), InventorySettings.QtyDecimal)
                                 K = K + 1
                                 If IsDBNull(rs.Fields("spqty1").Value) Then
                                     ArrayHead(K) = ""
                                     K = K + 1
                                 Else
-                                    ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("spqty1").Value), InvSettings.QtyDecimal)
+                                    ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("spqty1").Value), InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                         Throw_Total_Footer(K) = 0
                                     End If
-                                    Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("spqty1").Value), InvSettings.QtyDecimal)
+                                    Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("spqty1").Value), InventorySettings.QtyDecimal)
                                     K = K + 1
                                 End If
                             Else
@@ -859,21 +859,21 @@ Partial Public Class MixReport
                                 K = K + 1
                             End If
                             If Not IsDBNull(rs.Fields("sstqty1").Value) Then
-                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("sstqty1").Value * -1), InvSettings.QtyDecimal)
+                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("sstqty1").Value * -1), InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                     Throw_Total_Footer(K) = 0
                                 End If
-                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("sstqty1").Value * -1), InvSettings.QtyDecimal)
+                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("sstqty1").Value * -1), InventorySettings.QtyDecimal)
                                 K = K + 1
                                 If IsDBNull(rs.Fields("ssqty1").Value) Then
                                     ArrayHead(K) = ""
                                     K = K + 1
                                 Else
-                                    ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("ssqty1").Value * -1), InvSettings.QtyDecimal)
+                                    ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("ssqty1").Value * -1), InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                         Throw_Total_Footer(K) = 0
                                     End If
-                                    Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("ssqty1").Value * -1), InvSettings.QtyDecimal)
+                                    Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("ssqty1").Value * -1), InventorySettings.QtyDecimal)
                                     K = K + 1
                                 End If
                             Else
@@ -912,21 +912,21 @@ Partial Public Class MixReport
                             ArrayHead(K) = rs.Fields("unit").Value
                             K = K + 1
                             If Not IsDBNull(rs.Fields("ptqty1").Value) Then
-                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("ptqty1").Value), InvSettings.QtyDecimal)
+                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("ptqty1").Value), InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                     Throw_Total_Footer(K) = 0
                                 End If
-                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("ptqty1").Value), InvSettings.QtyDecimal)
+                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("ptqty1").Value), InventorySettings.QtyDecimal)
                                 K = K + 1
                                 If IsDBNull(rs.Fields("pqty1").Value) Then
                                     ArrayHead(K) = ""
                                     K = K + 1
                                 Else
-                                    ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("pqty1").Value), InvSettings.QtyDecimal)
+                                    ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("pqty1").Value), InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                         Throw_Total_Footer(K) = 0
                                     End If
-                                    Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("pqty1").Value), InvSettings.QtyDecimal)
+                                    Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("pqty1").Value), InventorySettings.QtyDecimal)
                                     K = K + 1
                                 End If
                             Else
@@ -936,18 +936,18 @@ Partial Public Class MixReport
                                 K = K + 1
                             End If
                             If Not IsDBNull(rs.Fields("stqty1").Value) Then
-                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("stqty1").Value * -1), InvSettings.QtyDecimal)
+                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("stqty1").Value * -1), InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                     Throw_Total_Footer(K) = 0
                                 End If
-                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("stqty1").Value * -1), InvSettings.QtyDecimal)
+                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("stqty1").Value * -1), InventorySettings.QtyDecimal)
                                 K = K + 1
                                 If Not IsDBNull(rs.Fields("sqty1").Value) Then
-                                    ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("sqty1").Value * -1), InvSettings.QtyDecimal)
+                                    ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("sqty1").Value * -1), InventorySettings.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                         Throw_Total_Footer(K) = 0
                                     End If
-                                    Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("sqty1").Value * -1), InvSettings.QtyDecimal)
+                                    Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("sqty1").Value * -1), InventorySettings.QtyDecimal)
                                 End If
                                 K = K + 1
                             Else
@@ -1008,21 +1008,21 @@ Partial Public Class MixReport
                         ArrayHead(K) = rs.Fields("munit").Value
                         K = K + 1
                         If Not IsDBNull(rs.Fields("mptqty1").Value) Then
-                            ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("mptqty1").Value), InvSettings.QtyDecimal)
+                            ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("mptqty1").Value), InventorySettings.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                 Throw_Total_Footer(K) = 0
                             End If
-                            Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("mptqty1").Value), InvSettings.QtyDecimal)
+                            Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("mptqty1").Value), InventorySettings.QtyDecimal)
                             K = K + 1
                             If IsDBNull(rs.Fields("mpqty1").Value) Then
                                 ArrayHead(K) = ""
                                 K = K + 1
                             Else
-                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("mpqty1").Value), InvSettings.QtyDecimal)
+                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("mpqty1").Value), InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                     Throw_Total_Footer(K) = 0
                                 End If
-                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("mpqty1").Value), InvSettings.QtyDecimal)
+                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("mpqty1").Value), InventorySettings.QtyDecimal)
                                 K = K + 1
                             End If
                         Else
@@ -1032,21 +1032,21 @@ Partial Public Class MixReport
                             K = K + 1
                         End If
                         If Not IsDBNull(rs.Fields("mstqty1").Value) Then
-                            ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("mstqty1").Value * -1), InvSettings.QtyDecimal)
+                            ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("mstqty1").Value * -1), InventorySettings.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                 Throw_Total_Footer(K) = 0
                             End If
-                            Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("mstqty1").Value * -1), InvSettings.QtyDecimal)
+                            Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("mstqty1").Value * -1), InventorySettings.QtyDecimal)
                             K = K + 1
                             If IsDBNull(rs.Fields("msqty1").Value) Then
                                 ArrayHead(K) = ""
                                 K = K + 1
                             Else
-                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("msqty1").Value * -1), InvSettings.QtyDecimal)
+                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("msqty1").Value * -1), InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                     Throw_Total_Footer(K) = 0
                                 End If
-                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("msqty1").Value * -1), InvSettings.QtyDecimal)
+                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("msqty1").Value * -1), InventorySettings.QtyDecimal)
                                 K = K + 1
                             End If
                         Else
@@ -1078,21 +1078,21 @@ Partial Public Class MixReport
                         ArrayHead(K) = IIf(IsDBNull(rs.Fields("aunit").Value), "", rs.Fields("aunit").Value)
                         K = K + 1
                         If Not IsDBNull(rs.Fields("aptqty1").Value) Then
-                            ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("aptqty1").Value), InvSettings.QtyDecimal)
+                            ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("aptqty1").Value), InventorySettings.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                 Throw_Total_Footer(K) = 0
                             End If
-                            Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("aptqty1").Value), InvSettings.QtyDecimal)
+                            Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("aptqty1").Value), InventorySettings.QtyDecimal)
                             K = K + 1
                             If IsDBNull(rs.Fields("apqty1").Value) Then
                                 ArrayHead(K) = ""
                                 K = K + 1
                             Else
-                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("apqty1").Value), InvSettings.QtyDecimal)
+                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("apqty1").Value), InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                     Throw_Total_Footer(K) = 0
                                 End If
-                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("apqty1").Value), InvSettings.QtyDecimal)
+                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("apqty1").Value), InventorySettings.QtyDecimal)
                                 K = K + 1
                             End If
                         Else
@@ -1102,21 +1102,21 @@ Partial Public Class MixReport
                             K = K + 1
                         End If
                         If Not IsDBNull(rs.Fields("astqty1").Value) Then
-                            ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("astqty1").Value * -1), InvSettings.QtyDecimal)
+                            ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("astqty1").Value * -1), InventorySettings.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                 Throw_Total_Footer(K) = 0
                             End If
-                            Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("astqty1").Value * -1), InvSettings.QtyDecimal)
+                            Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("astqty1").Value * -1), InventorySettings.QtyDecimal)
                             K = K + 1
                             If IsDBNull(rs.Fields("asqty1").Value) Then
                                 ArrayHead(K) = ""
                                 K = K + 1
                             Else
-                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("asqty1").Value * -1), InvSettings.QtyDecimal)
+                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("asqty1").Value * -1), InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                     Throw_Total_Footer(K) = 0
                                 End If
-                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("asqty1").Value * -1), InvSettings.QtyDecimal)
+                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("asqty1").Value * -1), InventorySettings.QtyDecimal)
                                 K = K + 1
                             End If
                         Else
@@ -1148,21 +1148,21 @@ Partial Public Class MixReport
                         ArrayHead(K) = IIf(IsDBNull(rs.Fields("sunit").Value), "", rs.Fields("sunit").Value)
                         K = K + 1
                         If Not IsDBNull(rs.Fields("sptqty1").Value) Then
-                            ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("sptqty1").Value), InvSettings.QtyDecimal)
+                            ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("sptqty1").Value), InventorySettings.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                 Throw_Total_Footer(K) = 0
                             End If
-                            Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("sptqty1").Value), InvSettings.QtyDecimal)
+                            Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("sptqty1").Value), InventorySettings.QtyDecimal)
                             K = K + 1
                             If IsDBNull(rs.Fields("spqty1").Value) Then
                                 ArrayHead(K) = ""
                                 K = K + 1
                             Else
-                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("spqty1").Value), InvSettings.QtyDecimal)
+                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("spqty1").Value), InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                     Throw_Total_Footer(K) = 0
                                 End If
-                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("spqty1").Value), InvSettings.QtyDecimal)
+                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("spqty1").Value), InventorySettings.QtyDecimal)
                                 K = K + 1
                             End If
                         Else
@@ -1172,7 +1172,7 @@ Partial Public Class MixReport
                             K = K + 1
                         End If
                         If Not IsDBNull(rs.Fields("sstqty1").Value) Then
-                            ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("sstqty1").Value * -1), InvSettings.QtyDecimal)
+                            ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("sstqty1").Value * -1), InventorySettings.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                 Throw_Total_Footer(K) = 0
                             End If
@@ -1186,7 +1186,7 @@ Partial Public Class MixReport
                                 If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                     Throw_Total_Footer(K) = 0
                                 End If
-                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("ssqty1").Value * -1), InvSettings.QtyDecimal)
+                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("ssqty1").Value * -1), InventorySettings.QtyDecimal)
                                 K = K + 1
                             End If
                         Else
@@ -1219,21 +1219,21 @@ Partial Public Class MixReport
                         ArrayHead(K) = rs.Fields("unit").Value
                         K = K + 1
                         If Not IsDBNull(rs.Fields("ptqty1").Value) Then
-                            ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("ptqty1").Value), InvSettings.QtyDecimal)
+                            ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("ptqty1").Value), InventorySettings.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                 Throw_Total_Footer(K) = 0
                             End If
-                            Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("ptqty1").Value), InvSettings.QtyDecimal)
+                            Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("ptqty1").Value), InventorySettings.QtyDecimal)
                             K = K + 1
                             If IsDBNull(rs.Fields("pqty1").Value) Then
                                 ArrayHead(K) = ""
                                 K = K + 1
                             Else
-                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("pqty1").Value), InvSettings.QtyDecimal)
+                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("pqty1").Value), InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                     Throw_Total_Footer(K) = 0
                                 End If
-                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("pqty1").Value), InvSettings.QtyDecimal)
+                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("pqty1").Value), InventorySettings.QtyDecimal)
                                 K = K + 1
                             End If
                         Else
@@ -1243,21 +1243,21 @@ Partial Public Class MixReport
                             K = K + 1
                         End If
                         If Not IsDBNull(rs.Fields("stqty1").Value) Then
-                            ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("stqty1").Value * -1), InvSettings.QtyDecimal)
+                            ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("stqty1").Value * -1), InventorySettings.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                 Throw_Total_Footer(K) = 0
                             End If
-                            Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("stqty1").Value * -1), InvSettings.QtyDecimal)
+                            Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("stqty1").Value * -1), InventorySettings.QtyDecimal)
                             K = K + 1
                             If IsDBNull(rs.Fields("sqty1").Value) Then
                                 ArrayHead(K) = ""
                                 K = K + 1
                             Else
-                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("sqty1").Value * -1), InvSettings.QtyDecimal)
+                                ArrayHead(K) = FormatDecimal(CDbl(rs.Fields("sqty1").Value * -1), InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(K))) = 0 Then
                                     Throw_Total_Footer(K) = 0
                                 End If
-                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("sqty1").Value * -1), InvSettings.QtyDecimal)
+                                Throw_Total_Footer(K) = FormatDecimal(CDbl(Throw_Total_Footer(K)) + CDbl(rs.Fields("sqty1").Value * -1), InventorySettings.QtyDecimal)
                                 K = K + 1
                             End If
                         Else

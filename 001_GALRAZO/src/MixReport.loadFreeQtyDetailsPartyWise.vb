@@ -420,7 +420,7 @@ Partial Public Class MixReport
             Dim opnqty1, opnqty2, inwardqty1, inwardqty2 As Double
             opnqty1 = 0 : opnqty2 = 0 : inwardqty1 = 0 : inwardqty2 = 0
             Dim rsDetail As New ADODB.Recordset, vtr As Long, I As Long
-            rsDetail = gDbTrans.RunSqlQueryReturn(TrQry, 1)
+            rsDetail = QueryExecutor.RunSqlQueryReturn(TrQry, 1)
 
             Dim amtofgrpaccount As Double
             Dim stritem As String
@@ -505,9 +505,9 @@ Partial Public Class MixReport
 
                             If ReportFilters(11) = "Y" Then
                                 If IsDBNull(rsDetail.Fields("pamt").Value) = False Then
-                                    ItemDetail(colno) = gFormatNumber(rsDetail.Fields("pamt").Value, gCurrencyInfo.CurrencyDecimalPlace)
+                                    ItemDetail(colno) = gFormatNumber(rsDetail.Fields("pamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(colno))) = 0 Then Throw_Total_Footer(colno) = 0
-                                    Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("pamt").Value), gCurrencyInfo.CurrencyDecimalPlace)
+                                    Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("pamt").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                                     colno = colno + 1
                                 Else
                                     ItemDetail(colno) = ""
@@ -516,9 +516,9 @@ Partial Public Class MixReport
                             End If
                             If ReportFilters(11) = "Y" Then
                                 If IsDBNull(rsDetail.Fields("samt").Value) = False Then
-                                    ItemDetail(colno) = gFormatNumber(rsDetail.Fields("samt").Value, gCurrencyInfo.CurrencyDecimalPlace)
+                                    ItemDetail(colno) = gFormatNumber(rsDetail.Fields("samt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(colno))) = 0 Then Throw_Total_Footer(colno) = 0
-                                    Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("samt").Value), gCurrencyInfo.CurrencyDecimalPlace)
+                                    Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("samt").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                                     colno = colno + 1
                                 Else
                                     ItemDetail(colno) = ""
@@ -574,9 +574,9 @@ Partial Public Class MixReport
 
                             If ReportFilters(11) = "Y" Then
                                 If IsDBNull(rsDetail.Fields("pamt").Value) = False Then
-                                    ItemDetail(colno) = gFormatNumber(rsDetail.Fields("pamt").Value, gCurrencyInfo.CurrencyDecimalPlace)
+                                    ItemDetail(colno) = gFormatNumber(rsDetail.Fields("pamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(colno))) = 0 Then Throw_Total_Footer(colno) = 0
-                                    Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("pamt").Value), gCurrencyInfo.CurrencyDecimalPlace)
+                                    Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("pamt").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                                     colno = colno + 1
                                 Else
                                     ItemDetail(colno) = ""
@@ -585,9 +585,9 @@ Partial Public Class MixReport
                             End If
                             If ReportFilters(11) = "Y" Then
                                 If IsDBNull(rsDetail.Fields("samt").Value) = False Then
-                                    ItemDetail(colno) = gFormatNumber(rsDetail.Fields("samt").Value, gCurrencyInfo.CurrencyDecimalPlace)
+                                    ItemDetail(colno) = gFormatNumber(rsDetail.Fields("samt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(colno))) = 0 Then Throw_Total_Footer(colno) = 0
-                                    Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("samt").Value), gCurrencyInfo.CurrencyDecimalPlace)
+                                    Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("samt").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                                     colno = colno + 1
                                 Else
                                     ItemDetail(colno) = ""
@@ -641,9 +641,9 @@ Partial Public Class MixReport
                             End If
                             If ReportFilters(11) = "Y" Then
                                 If IsDBNull(rsDetail.Fields("pamt").Value) = False Then
-                                    ItemDetail(colno) = gFormatNumber(rsDetail.Fields("pamt").Value, gCurrencyInfo.CurrencyDecimalPlace)
+                                    ItemDetail(colno) = gFormatNumber(rsDetail.Fields("pamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(colno))) = 0 Then Throw_Total_Footer(colno) = 0
-                                    Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("pamt").Value), gCurrencyInfo.CurrencyDecimalPlace)
+                                    Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("pamt").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                                 Else
                                     ItemDetail(colno) = ""
                                 End If
@@ -651,9 +651,9 @@ Partial Public Class MixReport
                             End If
                             If ReportFilters(11) = "Y" Then
                                 If IsDBNull(rsDetail.Fields("samt").Value) = False Then
-                                    ItemDetail(colno) = gFormatNumber(rsDetail.Fields("samt").Value, gCurrencyInfo.CurrencyDecimalPlace)
+                                    ItemDetail(colno) = gFormatNumber(rsDetail.Fields("samt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(colno))) = 0 Then Throw_Total_Footer(colno) = 0
-                                    Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("samt").Value), gCurrencyInfo.CurrencyDecimalPlace)
+                                    Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("samt").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                                 Else
                                     ItemDetail(colno) = ""
                                 End If
@@ -710,9 +710,9 @@ Partial Public Class MixReport
                                     ItemDetail(colno) = ""
                                     colno = colno + 1
                                 Else
-                                    ItemDetail(colno) = gFormatNumber(rsDetail.Fields("pamt").Value, gCurrencyInfo.CurrencyDecimalPlace)
+                                    ItemDetail(colno) = gFormatNumber(rsDetail.Fields("pamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(colno))) = 0 Then Throw_Total_Footer(colno) = 0
-                                    Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("pamt").Value), gCurrencyInfo.CurrencyDecimalPlace)
+                                    Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("pamt").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                                     colno = colno + 1
                                 End If
                             End If
@@ -721,9 +721,9 @@ Partial Public Class MixReport
                                     ItemDetail(colno) = ""
                                     colno = colno + 1
                                 Else
-                                    ItemDetail(colno) = gFormatNumber(rsDetail.Fields("samt").Value, gCurrencyInfo.CurrencyDecimalPlace)
+                                    ItemDetail(colno) = gFormatNumber(rsDetail.Fields("samt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(colno))) = 0 Then Throw_Total_Footer(colno) = 0
-                                    Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("samt").Value), gCurrencyInfo.CurrencyDecimalPlace)
+                                    Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("samt").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                                     colno = colno + 1
                                 End If
                             End If
@@ -783,9 +783,9 @@ Partial Public Class MixReport
 
                             If ReportFilters(11) = "Y" Then
                                 If IsDBNull(rsDetail.Fields("pamt").Value) = False Then
-                                    ItemDetail(colno) = gFormatNumber(rsDetail.Fields("pamt").Value, gCurrencyInfo.CurrencyDecimalPlace)
+                                    ItemDetail(colno) = gFormatNumber(rsDetail.Fields("pamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(colno))) = 0 Then Throw_Total_Footer(colno) = 0
-                                    Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("pamt").Value), gCurrencyInfo.CurrencyDecimalPlace)
+                                    Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("pamt").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                                     colno = colno + 1
                                 Else
                                     ItemDetail(colno) = ""
@@ -794,9 +794,9 @@ Partial Public Class MixReport
                             End If
                             If ReportFilters(11) = "Y" Then
                                 If IsDBNull(rsDetail.Fields("samt").Value) = False Then
-                                    ItemDetail(colno) = gFormatNumber(rsDetail.Fields("samt").Value, gCurrencyInfo.CurrencyDecimalPlace)
+                                    ItemDetail(colno) = gFormatNumber(rsDetail.Fields("samt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(colno))) = 0 Then Throw_Total_Footer(colno) = 0
-                                    Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("samt").Value), gCurrencyInfo.CurrencyDecimalPlace)
+                                    Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("samt").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                                     colno = colno + 1
                                 Else
                                     ItemDetail(colno) = ""
@@ -855,9 +855,9 @@ Partial Public Class MixReport
                                     ItemDetail(colno) = ""
                                     colno = colno + 1
                                 Else
-                                    ItemDetail(colno) = gFormatNumber(rsDetail.Fields("pamt").Value, gCurrencyInfo.CurrencyDecimalPlace)
+                                    ItemDetail(colno) = gFormatNumber(rsDetail.Fields("pamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(colno))) = 0 Then Throw_Total_Footer(colno) = 0
-                                    Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("pamt").Value), gCurrencyInfo.CurrencyDecimalPlace)
+                                    Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("pamt").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                                     colno = colno + 1
                                 End If
                             End If
@@ -866,9 +866,9 @@ Partial Public Class MixReport
                                     ItemDetail(colno) = ""
                                     colno = colno + 1
                                 Else
-                                    ItemDetail(colno) = gFormatNumber(rsDetail.Fields("samt").Value, gCurrencyInfo.CurrencyDecimalPlace)
+                                    ItemDetail(colno) = gFormatNumber(rsDetail.Fields("samt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(colno))) = 0 Then Throw_Total_Footer(colno) = 0
-                                    Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("samt").Value), gCurrencyInfo.CurrencyDecimalPlace)
+                                    Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("samt").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                                     colno = colno + 1
                                 End If
                             End If
@@ -921,9 +921,9 @@ Partial Public Class MixReport
                                     ItemDetail(colno) = ""
                                     colno = colno + 1
                                 Else
-                                    ItemDetail(colno) = gFormatNumber(rsDetail.Fields("pamt").Value, gCurrencyInfo.CurrencyDecimalPlace)
+                                    ItemDetail(colno) = gFormatNumber(rsDetail.Fields("pamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(colno))) = 0 Then Throw_Total_Footer(colno) = 0
-                                    Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("pamt").Value), gCurrencyInfo.CurrencyDecimalPlace)
+                                    Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("pamt").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                                     colno = colno + 1
                                 End If
                             End If
@@ -932,9 +932,9 @@ Partial Public Class MixReport
                                     ItemDetail(colno) = ""
                                     colno = colno + 1
                                 Else
-                                    ItemDetail(colno) = gFormatNumber(rsDetail.Fields("samt").Value, gCurrencyInfo.CurrencyDecimalPlace)
+                                    ItemDetail(colno) = gFormatNumber(rsDetail.Fields("samt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(colno))) = 0 Then Throw_Total_Footer(colno) = 0
-                                    Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("samt").Value), gCurrencyInfo.CurrencyDecimalPlace)
+                                    Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("samt").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                                     colno = colno + 1
                                 End If
                             End If
@@ -989,9 +989,9 @@ Partial Public Class MixReport
                                     ItemDetail(colno) = ""
                                     colno = colno + 1
                                 Else
-                                    ItemDetail(colno) = gFormatNumber(rsDetail.Fields("pamt").Value, gCurrencyInfo.CurrencyDecimalPlace)
+                                    ItemDetail(colno) = gFormatNumber(rsDetail.Fields("pamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(colno))) = 0 Then Throw_Total_Footer(colno) = 0
-                                    Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("pamt").Value), gCurrencyInfo.CurrencyDecimalPlace)
+                                    Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("pamt").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                                     colno = colno + 1
                                 End If
                             End If
@@ -1000,9 +1000,9 @@ Partial Public Class MixReport
                                     ItemDetail(colno) = ""
                                     colno = colno + 1
                                 Else
-                                    ItemDetail(colno) = gFormatNumber(rsDetail.Fields("samt").Value, gCurrencyInfo.CurrencyDecimalPlace)
+                                    ItemDetail(colno) = gFormatNumber(rsDetail.Fields("samt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(colno))) = 0 Then Throw_Total_Footer(colno) = 0
-                                    Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("samt").Value), gCurrencyInfo.CurrencyDecimalPlace)
+                                    Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("samt").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                                     colno = colno + 1
                                 End If
                             End If
@@ -1068,9 +1068,9 @@ Partial Public Class MixReport
 
                         If ReportFilters(11) = "Y" Then
                             If IsDBNull(rsDetail.Fields("pamt").Value) = False Then
-                                ItemDetail(colno) = gFormatNumber(rsDetail.Fields("pamt").Value, gCurrencyInfo.CurrencyDecimalPlace)
+                                ItemDetail(colno) = gFormatNumber(rsDetail.Fields("pamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(colno))) = 0 Then Throw_Total_Footer(colno) = 0
-                                Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("pamt").Value), gCurrencyInfo.CurrencyDecimalPlace)
+                                Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("pamt").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                                 colno = colno + 1
                             Else
                                 ItemDetail(colno) = ""
@@ -1079,9 +1079,9 @@ Partial Public Class MixReport
                         End If
                         If ReportFilters(11) = "Y" Then
                             If IsDBNull(rsDetail.Fields("samt").Value) = False Then
-                                ItemDetail(colno) = gFormatNumber(rsDetail.Fields("samt").Value, gCurrencyInfo.CurrencyDecimalPlace)
+                                ItemDetail(colno) = gFormatNumber(rsDetail.Fields("samt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(colno))) = 0 Then Throw_Total_Footer(colno) = 0
-                                Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("samt").Value), gCurrencyInfo.CurrencyDecimalPlace)
+                                Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("samt").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                                 colno = colno + 1
                             Else
                                 ItemDetail(colno) = ""
@@ -1137,9 +1137,9 @@ Partial Public Class MixReport
 
                         If ReportFilters(11) = "Y" Then
                             If IsDBNull(rsDetail.Fields("pamt").Value) = False Then
-                                ItemDetail(colno) = gFormatNumber(rsDetail.Fields("pamt").Value, gCurrencyInfo.CurrencyDecimalPlace)
+                                ItemDetail(colno) = gFormatNumber(rsDetail.Fields("pamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(colno))) = 0 Then Throw_Total_Footer(colno) = 0
-                                Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("pamt").Value), gCurrencyInfo.CurrencyDecimalPlace)
+                                Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("pamt").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                                 colno = colno + 1
                             Else
                                 ItemDetail(colno) = ""
@@ -1148,9 +1148,9 @@ Partial Public Class MixReport
                         End If
                         If ReportFilters(11) = "Y" Then
                             If IsDBNull(rsDetail.Fields("samt").Value) = False Then
-                                ItemDetail(colno) = gFormatNumber(rsDetail.Fields("samt").Value, gCurrencyInfo.CurrencyDecimalPlace)
+                                ItemDetail(colno) = gFormatNumber(rsDetail.Fields("samt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(colno))) = 0 Then Throw_Total_Footer(colno) = 0
-                                Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("samt").Value), gCurrencyInfo.CurrencyDecimalPlace)
+                                Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("samt").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                                 colno = colno + 1
                             Else
                                 ItemDetail(colno) = ""
@@ -1203,9 +1203,9 @@ Partial Public Class MixReport
                         End If
                         If ReportFilters(11) = "Y" Then
                             If IsDBNull(rsDetail.Fields("pamt").Value) = False Then
-                                ItemDetail(colno) = gFormatNumber(rsDetail.Fields("pamt").Value, gCurrencyInfo.CurrencyDecimalPlace)
+                                ItemDetail(colno) = gFormatNumber(rsDetail.Fields("pamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(colno))) = 0 Then Throw_Total_Footer(colno) = 0
-                                Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("pamt").Value), gCurrencyInfo.CurrencyDecimalPlace)
+                                Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("pamt").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                                 colno = colno + 1
                             Else
                                 ItemDetail(colno) = ""
@@ -1214,9 +1214,9 @@ Partial Public Class MixReport
                         End If
                         If ReportFilters(11) = "Y" Then
                             If IsDBNull(rsDetail.Fields("samt").Value) = False Then
-                                ItemDetail(colno) = gFormatNumber(rsDetail.Fields("samt").Value, gCurrencyInfo.CurrencyDecimalPlace)
+                                ItemDetail(colno) = gFormatNumber(rsDetail.Fields("samt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(colno))) = 0 Then Throw_Total_Footer(colno) = 0
-                                Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("samt").Value), gCurrencyInfo.CurrencyDecimalPlace)
+                                Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("samt").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                                 colno = colno + 1
                             Else
                                 ItemDetail(colno) = ""
@@ -1274,9 +1274,9 @@ Partial Public Class MixReport
                                 ItemDetail(colno) = ""
                                 colno = colno + 1
                             Else
-                                ItemDetail(colno) = gFormatNumber(rsDetail.Fields("pamt").Value, gCurrencyInfo.CurrencyDecimalPlace)
+                                ItemDetail(colno) = gFormatNumber(rsDetail.Fields("pamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(colno))) = 0 Then Throw_Total_Footer(colno) = 0
-                                Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("pamt").Value), gCurrencyInfo.CurrencyDecimalPlace)
+                                Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("pamt").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                                 colno = colno + 1
                             End If
                         End If
@@ -1285,9 +1285,9 @@ Partial Public Class MixReport
                                 ItemDetail(colno) = ""
                                 colno = colno + 1
                             Else
-                                ItemDetail(colno) = gFormatNumber(rsDetail.Fields("samt").Value, gCurrencyInfo.CurrencyDecimalPlace)
+                                ItemDetail(colno) = gFormatNumber(rsDetail.Fields("samt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(colno))) = 0 Then Throw_Total_Footer(colno) = 0
-                                Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("samt").Value), gCurrencyInfo.CurrencyDecimalPlace)
+                                Throw_Total_Footer(colno) = gFormatNumber(Throw_Total_Footer(colno) + CDbl(rsDetail.Fields("samt").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                                 colno = colno + 1
                             End If
                         End If

@@ -85,7 +85,7 @@ Partial Public Class MixReport
         ' NULL, because SQL addition with NULL yields NULL.
         Dim SqlString As String = "select sum(taxamt) as taxableamt ,sum(igstamt) as igst,sum(cgstamt) as cgst,sum(sgstamt) as sgst,(sum(igstamt)+sum(cgstamt)+sum(sgstamt)) as totaltax from gstsummary where (vchtype in (2) or vchcode in(select vchcode from  tran1 as t where (t.t1='Registered Expense (B2B)' or t.t1='RCM/Unreg. Expense' or t.t1='Tax Paid Expense (B2C)') and t.vchtype in(16)) or vchcode in(select vchcode from  tran1 as t where t.t1='Registered Expense (B2B)' and t.vchtype in(19)))" & WhereQry
         Dim Source As New ADODB.Recordset
-        Source = Cn.RunSqlQueryReturn(SqlString, 1)
+        Source = QueryExecutor.RunSqlQueryReturn(SqlString, 1)
         Dim PurchTaxableAmt As Double
         Dim PurchIGSTAmt As Double
         Dim PurchCGSTAmt As Double
@@ -189,7 +189,7 @@ Partial Public Class MixReport
             IGSTSqlStr = " select sum(taxamt) as taxableamt,vchtype,LocalInterState,igstper,(cgstper+sgstper) as CSgstper,sum(igstamt) as igst,(sum(cgstamt) + sum(sgstamt) ) as CSgst,sum(cgstamt) as cgst ,sum(sgstamt) as sgst, (sum(igstamt) + sum(cgstamt) + sum(sgstamt) ) as totalgst  "
             IGSTSqlStr = IGSTSqlStr & "  from gstsummary where (vchtype in (2) or vchcode in(select vchcode from  tran1 as t where (t.t1='Registered Expense (B2B)' or t.t1='RCM/Unreg. Expense' or t.t1='Tax Paid Expense (B2C)') and t.vchtype in(16)) or vchcode in(select vchcode from  tran1 as t where t.t1='Registered Expense (B2B)' and t.vchtype in(19))) " & WhereQry & " group by igstper,cgstper,sgstper,LocalInterState,vchtype order by (cgstper+sgstper+igstper) "
             Dim IGSTSource As New ADODB.Recordset
-            IGSTSource = Cn.RunSqlQueryReturn(IGSTSqlStr, 1)
+            IGSTSource = QueryExecutor.RunSqlQueryReturn(IGSTSqlStr, 1)
             Do While Not IGSTSource.EOF
                 values(0) = "" : values(1) = "" : values(2) = "" : values(3) = "" : values(4) = "" : values(5) = "" : values(6) = ""
                 ' Labels are chosen by the IGST amount, not the IGST rate. A non-zero IGST sum
@@ -275,7 +275,7 @@ Partial Public Class MixReport
         ' not negated, unlike the sales-side sections.
         DrNoteOnPurchSqlStr = "select sum(taxamt) as taxableamt ,sum(igstamt) as igst,sum(cgstamt) as cgst,sum(sgstamt) as sgst,(sum(igstamt)+sum(cgstamt)+sum(sgstamt)) as totaltax from gstsummary where (vchtype in (10) or vchcode in(select vchcode from  tran1 as t where t.t1 in('Cr. Note Received against Purchase','Dr. Note Received against Purchase') and t.vchtype in(17,18)))" & WhereQry
         Dim DrNoteOnPurchSource As New ADODB.Recordset
-        DrNoteOnPurchSource = Cn.RunSqlQueryReturn(DrNoteOnPurchSqlStr, 1)
+        DrNoteOnPurchSource = QueryExecutor.RunSqlQueryReturn(DrNoteOnPurchSqlStr, 1)
         Dim DrNotePurchTaxableAmt As Double
         Dim DrNotePurchIGSTAmt As Double
         Dim DrNotePurchCGSTAmt As Double
@@ -357,7 +357,7 @@ Partial Public Class MixReport
             DrNoteIGSTSqlStr = " select sum(taxamt) as taxableamt,vchtype,LocalInterState,igstper,(cgstper+sgstper) as CSgstper,sum(igstamt) as igst,(sum(cgstamt) + sum(sgstamt) ) as CSgst,sum(cgstamt) as cgst ,sum(sgstamt) as sgst, (sum(igstamt) + sum(cgstamt) + sum(sgstamt) ) as totalgst  "
             DrNoteIGSTSqlStr = DrNoteIGSTSqlStr & "  from gstsummary where (vchtype in (10) or vchcode in(select vchcode from  tran1 as t where t.t1 in('Cr. Note Received against Purchase','Dr. Note Received against Purchase') and t.vchtype in(17,18))) " & WhereQry & " group by igstper,cgstper,sgstper,vchtype,LocalInterState order by (cgstper+sgstper+igstper) "
             Dim DrNoteIGSTSource As New ADODB.Recordset
-            DrNoteIGSTSource = Cn.RunSqlQueryReturn(DrNoteIGSTSqlStr, 1)
+            DrNoteIGSTSource = QueryExecutor.RunSqlQueryReturn(DrNoteIGSTSqlStr, 1)
             Do While Not DrNoteIGSTSource.EOF
                 values(0) = "" : values(1) = "" : values(2) = "" : values(3) = "" : values(4) = "" : values(5) = "" : values(6) = ""
                 If DrNoteIGSTSource.Fields("igst").Value <> 0 Then
@@ -414,7 +414,7 @@ Partial Public Class MixReport
         ' is therefore shown, totalled and kept in Bill amounts as 500.
         OutputGSTStr = "select sum(taxamt*-1) as taxableamt ,sum(igstamt*-1) as igst,sum(cgstamt*-1) as cgst,sum(sgstamt*-1) as sgst,((sum(igstamt*-1)+sum(cgstamt*-1)+sum(sgstamt*-1)) ) as totaltax from gstsummary where vchtype in (9) " & WhereQry1
         Dim OutputGSTSource As New ADODB.Recordset
-        OutputGSTSource = Cn.RunSqlQueryReturn(OutputGSTStr, 1)
+        OutputGSTSource = QueryExecutor.RunSqlQueryReturn(OutputGSTStr, 1)
         ' This header text stays only if the run is aborted in the output or sales-note loop. On a
         ' full run it is replaced by the date-type-aware header set after the RCM query.
         Lbl_Header2.Text = "From : " & ReportFilters(0) & " To : " & ReportFilters(1)
@@ -499,7 +499,7 @@ Partial Public Class MixReport
             OutputIGSTSqlStr = " select sum(taxamt*-1) as taxableamt,igstper,vchtype,LocalInterState,(cgstper+sgstper) as CSgstper,sum(igstamt*-1) as igst,((sum(cgstamt*-1) + sum(sgstamt*-1) ) ) as CSgst,sum(cgstamt*-1) as cgst ,sum(sgstamt*-1) as sgst, ((sum(igstamt*-1) + sum(cgstamt*-1) + sum(sgstamt*-1) ) ) as totalgst  "
             OutputIGSTSqlStr = OutputIGSTSqlStr & "  from gstsummary where vchtype in (9) " & WhereQry1 & " group by igstper,cgstper,sgstper,LocalInterState,vchtype order by (cgstper+sgstper+igstper)"
             Dim OutputIGSTSource As New ADODB.Recordset
-            OutputIGSTSource = Cn.RunSqlQueryReturn(OutputIGSTSqlStr, 1)
+            OutputIGSTSource = QueryExecutor.RunSqlQueryReturn(OutputIGSTSqlStr, 1)
             Do While Not OutputIGSTSource.EOF
                 values(0) = "" : values(1) = "" : values(2) = "" : values(3) = "" : values(4) = "" : values(5) = "" : values(6) = ""
                 If OutputIGSTSource.Fields("igst").Value <> 0 Then
@@ -571,7 +571,7 @@ Partial Public Class MixReport
         ' issued against sale. They are filtered with WhereQry1, like Output GST.
         DrNoteOnSaleStr = "select sum(taxamt) as taxableamt ,sum(igstamt) as igst,sum(cgstamt) as cgst,sum(sgstamt) as sgst,(sum(igstamt)+sum(cgstamt)+sum(sgstamt)) as totaltax from gstsummary where (vchtype in (3) or vchcode in(select vchcode from  tran1 as t where t.t1 in('Dr. Note Issued against Sale','Cr. Note Issued against Sale') and t.vchtype in(17,18))) " & WhereQry1 & ""
         Dim DrNoteOnSaleSource As New ADODB.Recordset
-        DrNoteOnSaleSource = Cn.RunSqlQueryReturn(DrNoteOnSaleStr, 1)
+        DrNoteOnSaleSource = QueryExecutor.RunSqlQueryReturn(DrNoteOnSaleStr, 1)
         Dim DrNoteSaleTaxableAmt As Double
         Dim DrNoteSaleIGSTAmt As Double
         Dim DrNoteSaleCGSTAmt As Double
@@ -656,7 +656,7 @@ Partial Public Class MixReport
             DrNoteIGSTSqlStr = " select sum(taxamt*-1) as taxableamt,vchtype,LocalInterState,igstper,(cgstper+sgstper) as CSgstper,sum(igstamt*-1) as igst,(sum(cgstamt*-1) + sum(sgstamt*-1) ) as CSgst,sum(cgstamt*-1) as cgst ,sum(sgstamt*-1) as sgst, (sum(igstamt*-1) + sum(cgstamt*-1) + sum(sgstamt*-1) ) as totalgst  "
             DrNoteIGSTSqlStr = DrNoteIGSTSqlStr & "  from gstsummary where (vchtype in (3) or vchcode in(select vchcode from  tran1 as t where t.t1 in('Dr. Note Issued against Sale','Cr. Note Issued against Sale') and t.vchtype in(17,18))) " & WhereQry1 & " group by igstper,cgstper,sgstper,vchtype,LocalInterState order by (cgstper+sgstper+igstper)"
             Dim DrNoteIGSTSource As New ADODB.Recordset
-            DrNoteIGSTSource = Cn.RunSqlQueryReturn(DrNoteIGSTSqlStr, 1)
+            DrNoteIGSTSource = QueryExecutor.RunSqlQueryReturn(DrNoteIGSTSqlStr, 1)
             Do While Not DrNoteIGSTSource.EOF
                 values(0) = "" : values(1) = "" : values(2) = "" : values(3) = "" : values(4) = "" : values(5) = "" : values(6) = ""
                 If DrNoteIGSTSource.Fields("igst").Value <> 0 Then
@@ -728,7 +728,7 @@ Partial Public Class MixReport
         ' bar.
         RcmOutputGSTSqlStr = "select sum(taxamt*-1) as taxableamt ,sum(igstamt*-1) as igst,sum(cgstamt*-1) as cgst,sum(sgstamt*-1) as sgst,((sum(igstamt)+sum(cgstamt)+sum(sgstamt))*-1) as totaltax from gstsummary where vchcode in(select vchcode from  tran1 as t where t.t1='Consolidated RCM Payable')" & WhereQry1
         Dim RcmOutputGSTSource As New ADODB.Recordset
-        RcmOutputGSTSource = Cn.RunSqlQueryReturn(RcmOutputGSTSqlStr, 1)
+        RcmOutputGSTSource = QueryExecutor.RunSqlQueryReturn(RcmOutputGSTSqlStr, 1)
         ' When both date types are enabled, the header goes through AsOnDate. Otherwise it uses
         ' CDate, so ReportFilters(0) and (1) must be parseable dates here.
         If AppGlobals.Comp_CompanyDateType = vbCompanyDateTypeBoth Then
@@ -814,7 +814,7 @@ Partial Public Class MixReport
             RcmOutputIGSTSqlStr = " select sum(taxamt*-1) as taxableamt,igstper,vchtype,LocalInterState,(cgstper+sgstper) as CSgstper,sum(igstamt*-1) as igst,((sum(cgstamt) + sum(sgstamt) )*-1) as CSgst,sum(cgstamt*-1) as cgst ,sum(sgstamt*-1) as sgst, ((sum(igstamt) + sum(cgstamt) + sum(sgstamt) )*-1) as totalgst  "
             RcmOutputIGSTSqlStr = RcmOutputIGSTSqlStr & "  from gstsummary where vchcode in(select vchcode from  tran1 as t where t.t1='Consolidated RCM Payable') " & WhereQry1 & " group by igstper,cgstper,sgstper,LocalInterState,vchtype order by (cgstper+sgstper+igstper)"
             Dim RcmOutputIGSTSource As New ADODB.Recordset
-            RcmOutputIGSTSource = Cn.RunSqlQueryReturn(RcmOutputIGSTSqlStr, 1)
+            RcmOutputIGSTSource = QueryExecutor.RunSqlQueryReturn(RcmOutputIGSTSqlStr, 1)
             Do While Not RcmOutputIGSTSource.EOF
                 values(0) = "" : values(1) = "" : values(2) = "" : values(3) = "" : values(4) = "" : values(5) = "" : values(6) = ""
                 If RcmOutputIGSTSource.Fields("igst").Value <> 0 Then
@@ -904,7 +904,7 @@ Partial Public Class MixReport
             Dim Opigst As New ADODB.Recordset
             ' The ledgers summed are master1 rows with mastertype 2, parentgrp 118 and v6 = 1,
             ' split by v25: 0 for IGST, 1 for CGST, 2 for SGST. Each query sums v1 over its group.
-            Opigst = Cn.RunSqlQueryReturn("select sum(v1) as igstopnamt from master1 as m where m.mastertype=2 and m.parentgrp=118 and m.v25=0 and m.v6=1", 1)
+            Opigst = QueryExecutor.RunSqlQueryReturn("select sum(v1) as igstopnamt from master1 as m where m.mastertype=2 and m.parentgrp=118 and m.v25=0 and m.v6=1", 1)
             ' A sum over no matching ledgers is NULL, so the amount stays 0 unless a non-NULL sum
             ' comes back.
             If Opigst.RecordCount > 0 Then
@@ -914,7 +914,7 @@ Partial Public Class MixReport
             End If
 
             Dim Opcgst As New ADODB.Recordset
-            Opcgst = Cn.RunSqlQueryReturn("select sum(v1) as cgstopnamt from master1 as m where m.mastertype=2 and m.parentgrp=118 and m.v25=1 and m.v6=1", 1)
+            Opcgst = QueryExecutor.RunSqlQueryReturn("select sum(v1) as cgstopnamt from master1 as m where m.mastertype=2 and m.parentgrp=118 and m.v25=1 and m.v6=1", 1)
             If Opcgst.RecordCount > 0 Then
                 If IsDBNull(Opcgst.Fields("cgstopnamt").Value) = False Then
                     OPCGSTAmt = Opcgst.Fields("cgstopnamt").Value
@@ -922,7 +922,7 @@ Partial Public Class MixReport
             End If
 
             Dim Opsgst As New ADODB.Recordset
-            Opsgst = Cn.RunSqlQueryReturn("select sum(v1) as sgstopnamt from master1 as m where m.mastertype=2 and m.parentgrp=118 and m.v25=2 and m.v6=1", 1)
+            Opsgst = QueryExecutor.RunSqlQueryReturn("select sum(v1) as sgstopnamt from master1 as m where m.mastertype=2 and m.parentgrp=118 and m.v25=2 and m.v6=1", 1)
             If Opsgst.RecordCount > 0 Then
                 If IsDBNull(Opsgst.Fields("sgstopnamt").Value) = False Then
                     OPSGSTAmt = Opsgst.Fields("sgstopnamt").Value
@@ -1078,7 +1078,7 @@ Partial Public Class MixReport
         billbokstr = billbokstr & " group by seriescode,vchcode,vchno,dated,vchtype,mastercode1 "
         billbokstr = billbokstr & "  ) as v   "
 
-        billbokrcrd = Cn.RunSqlQueryReturn(billbokstr, 1)
+        billbokrcrd = QueryExecutor.RunSqlQueryReturn(billbokstr, 1)
         Dim _R1OPBAL As Double
         Dim _R1OPBALDEB As Double
         Dim _R1OPBALCRE As Double
@@ -1102,7 +1102,7 @@ Partial Public Class MixReport
         ' reads.
         strbal1 = strbal1 & " group by mastercode1"
         Dim rstbal1 As New ADODB.Recordset
-        rstbal1 = Cn.RunSqlQueryReturn(strbal1, 1)
+        rstbal1 = QueryExecutor.RunSqlQueryReturn(strbal1, 1)
         Do While Not rstbal1.EOF
             _R1OPBAL = _R1OPBAL + rstbal1.Fields("balance").Value
             rstbal1.MoveNext()
@@ -1165,7 +1165,7 @@ Partial Public Class MixReport
         billbokstr1 = billbokstr1 & " group by seriescode,vchcode,vchno,dated,vchtype,mastercode1 "
         billbokstr1 = billbokstr1 & " ) as v    "
 
-        billbokrcrd1 = Cn.RunSqlQueryReturn(billbokstr1, 1)
+        billbokrcrd1 = QueryExecutor.RunSqlQueryReturn(billbokstr1, 1)
         Dim _R1OPBAL1 As Double
         Dim _R1OPBALDEB1 As Double
         Dim _R1OPBALCRE1 As Double
@@ -1183,7 +1183,7 @@ Partial Public Class MixReport
         strbal11 = strbal11 & " and mastercode1 in(select code from master1 as m where m.mastertype=2 and m.parentgrp=118 and m.v25=1)"
         strbal11 = strbal11 & " group by mastercode1"
         Dim rstbal11 As New ADODB.Recordset
-        rstbal11 = Cn.RunSqlQueryReturn(strbal11, 1)
+        rstbal11 = QueryExecutor.RunSqlQueryReturn(strbal11, 1)
         Do While Not rstbal11.EOF
             _R1OPBAL1 = _R1OPBAL1 + rstbal11.Fields("balance").Value
             rstbal11.MoveNext()
@@ -1243,7 +1243,7 @@ Partial Public Class MixReport
         billbokstr15 = billbokstr15 & " group by seriescode,vchcode,vchno,dated,vchtype,mastercode1 "
         billbokstr15 = billbokstr15 & " ) as v   "
 
-        billbokrcrd15 = Cn.RunSqlQueryReturn(billbokstr15, 1)
+        billbokrcrd15 = QueryExecutor.RunSqlQueryReturn(billbokstr15, 1)
         Dim _R1OPBAL15 As Double
         Dim _R1OPBALDEB15 As Double
         Dim _R1OPBALCRE15 As Double
@@ -1260,7 +1260,7 @@ Partial Public Class MixReport
         strbal15 = strbal15 & " and mastercode1 in(select code from master1 as m where m.mastertype=2 and m.parentgrp=118 and m.v25=2)"
         strbal15 = strbal15 & " group by mastercode1"
         Dim rstbal15 As New ADODB.Recordset
-        rstbal15 = Cn.RunSqlQueryReturn(strbal15, 1)
+        rstbal15 = QueryExecutor.RunSqlQueryReturn(strbal15, 1)
         Do While Not rstbal15.EOF
             _R1OPBAL15 = _R1OPBAL15 + rstbal15.Fields("balance").Value
             rstbal15.MoveNext()
@@ -1343,7 +1343,7 @@ Partial Public Class MixReport
         billbokstr122 = billbokstr122 & " group by seriescode,vchcode,vchno,dated,vchtype,mastercode1 "
         billbokstr122 = billbokstr122 & " ) as v "
 
-        billbokrcrd122 = Cn.RunSqlQueryReturn(billbokstr122, 1)
+        billbokrcrd122 = QueryExecutor.RunSqlQueryReturn(billbokstr122, 1)
         Dim _R1OPBAL122 As Double
         Dim _R1OPBALDEB122 As Double
         Dim _R1OPBALCRE122 As Double
@@ -1360,7 +1360,7 @@ Partial Public Class MixReport
         strbal122 = strbal122 & " and mastercode1 in(select code from master1 as m where m.mastertype=2 and m.parentgrp=118 and m.v25=3)"
         strbal122 = strbal122 & " group by mastercode1"
         Dim rstbal122 As New ADODB.Recordset
-        rstbal122 = Cn.RunSqlQueryReturn(strbal122, 1)
+        rstbal122 = QueryExecutor.RunSqlQueryReturn(strbal122, 1)
         Do While Not rstbal122.EOF
             _R1OPBAL122 = _R1OPBAL122 + rstbal122.Fields("balance").Value
             rstbal122.MoveNext()
@@ -1421,7 +1421,7 @@ Partial Public Class MixReport
         billbokstr133 = billbokstr133 & " group by seriescode,vchcode,vchno,dated,vchtype,mastercode1 "
         billbokstr133 = billbokstr133 & " ) as v    "
 
-        billbokrcrd133 = Cn.RunSqlQueryReturn(billbokstr133, 1)
+        billbokrcrd133 = QueryExecutor.RunSqlQueryReturn(billbokstr133, 1)
         Dim _R1OPBAL133 As Double
         Dim _R1OPBALDEB133 As Double
         Dim _R1OPBALCRE133 As Double
@@ -1438,7 +1438,7 @@ Partial Public Class MixReport
         strbal133 = strbal133 & " and mastercode1 in(select code from master1 as m where m.mastertype=2 and m.parentgrp=118 and m.v25=4)"
         strbal133 = strbal133 & " group by mastercode1"
         Dim rstbal133 As New ADODB.Recordset
-        rstbal133 = Cn.RunSqlQueryReturn(strbal133, 1)
+        rstbal133 = QueryExecutor.RunSqlQueryReturn(strbal133, 1)
         Do While Not rstbal133.EOF
             _R1OPBAL133 = _R1OPBAL133 + rstbal133.Fields("balance").Value
             rstbal133.MoveNext()
@@ -1497,7 +1497,7 @@ Partial Public Class MixReport
         billbokstr1331 = billbokstr1331 & " group by seriescode,vchcode,vchno,dated,vchtype,mastercode1 "
         billbokstr1331 = billbokstr1331 & " ) as v    "
 
-        billbokrcrd1331 = Cn.RunSqlQueryReturn(billbokstr1331, 1)
+        billbokrcrd1331 = QueryExecutor.RunSqlQueryReturn(billbokstr1331, 1)
         Dim _R1OPBAL1331 As Double
         Dim _R1OPBALDEB1331 As Double
         Dim _R1OPBALCRE1331 As Double
@@ -1514,7 +1514,7 @@ Partial Public Class MixReport
         strbal1331 = strbal1331 & "and mastercode1 in(select code from master1 as m where m.mastertype=2 and m.parentgrp=118 and m.v25=5)"
         strbal1331 = strbal1331 & " group by mastercode1"
         Dim rstbal1331 As New ADODB.Recordset
-        rstbal1331 = Cn.RunSqlQueryReturn(strbal1331, 1)
+        rstbal1331 = QueryExecutor.RunSqlQueryReturn(strbal1331, 1)
         Do While Not rstbal1331.EOF
             _R1OPBAL1331 = _R1OPBAL1331 + rstbal1331.Fields("balance").Value
             rstbal1331.MoveNext()

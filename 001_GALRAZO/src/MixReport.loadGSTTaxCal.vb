@@ -60,7 +60,7 @@ Partial Public Class MixReport
         ' Opening balances come from masters of type 2 under group 118 with v6=1. v25 picks the
         ' head: 0 fills IGST here, 1 CGST and 2 SGST below.
         textqry = "select sum(v1) as igstopnamt from master1 as m where m.mastertype=2 and m.parentgrp=118 and m.v25=0 and m.v6=1"
-        rsOpening = ObjExecuteQuery.RunSqlQueryReturn(textqry, 1)
+        rsOpening = QueryExecutor.RunSqlQueryReturn(textqry, 1)
         ' SUM with no matching rows gives one NULL row. The NULL check leaves the balance at zero.
         If rsOpening.RecordCount > 0 Then
             If Not IsDBNull(rsOpening.Fields("igstopnamt").Value) Then
@@ -70,7 +70,7 @@ Partial Public Class MixReport
         Dim rsOpeningC As ADODB.Recordset
         rsOpeningC = CType(New ADODB.Recordset, ADODB.Recordset)
         textqry = "select sum(v1) as cgstopnamt from master1 as m where m.mastertype=2 and m.parentgrp=118 and m.v25=1 and m.v6=1"
-        rsOpeningC = ObjExecuteQuery.RunSqlQueryReturn(textqry, 1)
+        rsOpeningC = QueryExecutor.RunSqlQueryReturn(textqry, 1)
         If rsOpeningC.RecordCount > 0 Then
             If Not IsDBNull(rsOpeningC.Fields("cgstopnamt").Value) Then
                 OpclCGSTAmt = CDbl(rsOpeningC.Fields("cgstopnamt").Value)
@@ -80,7 +80,7 @@ Partial Public Class MixReport
         Dim rsOpeningS As ADODB.Recordset
         rsOpeningS = CType(New ADODB.Recordset, ADODB.Recordset)
         textqry = "select sum(v1) as sgstopnamt from master1 as m where m.mastertype=2 and m.parentgrp=118 and m.v25=2 and m.v6=1"
-        rsOpeningS = ObjExecuteQuery.RunSqlQueryReturn(textqry, 1)
+        rsOpeningS = QueryExecutor.RunSqlQueryReturn(textqry, 1)
         If rsOpeningS.RecordCount > 0 Then
             If Not IsDBNull(rsOpeningS.Fields("sgstopnamt").Value) Then
                 OpclSGSTAmt = CDbl(rsOpeningS.Fields("sgstopnamt").Value)
@@ -113,7 +113,7 @@ Partial Public Class MixReport
         qry = qry & " and dated <= " & FormatDateTime(CDate(ReportFilters.Item(1)), 0, False)
         qry = qry & ""
         rs = CType(New ADODB.Recordset, ADODB.Recordset)
-        rs = ObjExecuteQuery.RunSqlQueryReturn(qry, 1)
+        rs = QueryExecutor.RunSqlQueryReturn(qry, 1)
         ProgRow = 1
         While rs.EOF = False
             ' Lets a refresh started from another call stop this one mid-read. The goto still runs
@@ -182,7 +182,7 @@ Partial Public Class MixReport
         qry1 = qry1 & " and dated <= " & FormatDateTime(CDate(ReportFilters.Item(1)), 0, False)
         qry1 = qry1 & ""
         rs1 = CType(New ADODB.Recordset, ADODB.Recordset)
-        rs1 = ObjExecuteQuery.RunSqlQueryReturn(qry1, 1)
+        rs1 = QueryExecutor.RunSqlQueryReturn(qry1, 1)
         ProgRow = 1
         While rs1.EOF = False
             If reportAbort = True Then GoTo AbortReportLoading

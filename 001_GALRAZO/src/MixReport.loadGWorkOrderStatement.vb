@@ -445,7 +445,7 @@ Partial Public Class MixReport
         End If
 
         rsMain = New ADODB.Recordset
-        rsMain = G_ExecuteQuery.RunSqlQueryReturn(FilterQRY, 1)
+        rsMain = QueryExecutor.RunSqlQueryReturn(FilterQRY, 1)
 
         Itr = 1
         Dim RsLast30Purchase As ADODB.Recordset

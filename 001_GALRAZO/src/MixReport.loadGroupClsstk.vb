@@ -74,18 +74,18 @@ Partial Public Class MixReport
             Dim oItm As ListViewItem
             VQuery = "Select v10 from config where mastercode=1"
             Rs = New Recordset
-            Rs = AppGlobals.Query.RunSqlQueryReturn(VQuery, 1)
+            Rs = AppGlobals.QueryExecutor.RunSqlQueryReturn(VQuery, 1)
             If Rs.RecordCount > 0 Then vamt = Rs.Fields("v10").Value
             Dim vItemCostValue As Integer = 0
             ' Selects the valuation branch further down: 0 walks inward layers, 1 and 2 use the
             ' latest voucher of type 2 or 9, 3 uses ItemCostingValue per location, and 5 uses v31
             ' from the item master.
-            vItemCostValue = AppGlobals.Config.StkValueMethod
+            vItemCostValue = AppGlobals.InventorySettings.StkValueMethod
             Dim strpq As String, strtran As String = ""
             Dim aQuery As String = ""
             ' Every stock query appends strpq. The only difference is voucher type 39, which is
             ' counted only when the job work transfer quantity option is on.
-            If AppGlobals.Config.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty Then
+            If AppGlobals.InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty Then
                 strpq = "vchtype not in(12,13,26,27,28,29,30,31,32,36)"
             Else
                 strpq = "vchtype not in(12,13,26,27,28,29,30,31,32,39,36)"
@@ -95,10 +95,10 @@ Partial Public Class MixReport
             strtran = " and vchcode in (select vchcode from tran1 where v40 <> 0) "
             ' Sub-groups are the mastertype 5 masters directly under the chosen group. Each gets
             ' one summary row before the items.
-            aQuery = "select code,name from master1 where  parentgrp in (" & AppGlobals.Masters.MasterName2Code(ReportFilters(1), 5, 0) & ") and mastertype=5 "
+            aQuery = "select code,name from master1 where  parentgrp in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 5, 0) & ") and mastertype=5 "
             Dim oRs1 As Recordset
             oRs1 = New Recordset
-            oRs1 = AppGlobals.Query.RunSqlQueryReturn(aQuery, 1)
+            oRs1 = AppGlobals.QueryExecutor.RunSqlQueryReturn(aQuery, 1)
             ' The counter starts at 1, so the bar reaches 100 on the last row. For example, with 4
             ' sub-groups it shows 25, 50, 75 and 100.
             ReportRowCounter = 1
@@ -165,10 +165,10 @@ Partial Public Class MixReport
                 ElseIf ReportFilters(3) = "ONE" Then
                     ' "ONE" limits opening stock to the selected location through mastercode2.
                     ' Every later query uses the same location code.
-                    VQuery = VQuery & " (select sum(Main.v1) from masteropnitem as Main where Main.mastercode1=master1.code and Main.mastercode2 = " & AppGlobals.Masters.MasterName2Code(ReportFilters(4), 11, 0) & ") as MainOpeningStock ,"
-                    VQuery = VQuery & " (select sum(Alt.v2) from masteropnitem as Alt where Alt.mastercode1=master1.code and Alt.mastercode2 = " & AppGlobals.Masters.MasterName2Code(ReportFilters(4), 11, 0) & ") as AltOpeningStock ,"
-                    VQuery = VQuery & " (select sum(Sub.v3) from masteropnitem as Sub where Sub.mastercode1=master1.code and Sub.mastercode2 = " & AppGlobals.Masters.MasterName2Code(ReportFilters(4), 11, 0) & ") as SubOpeningStock ,"
-                    VQuery = VQuery & " (select sum(opn.v4) from masteropnitem as opn where opn.mastercode1=master1.code and opn.mastercode2 = " & AppGlobals.Masters.MasterName2Code(ReportFilters(4), 11, 0) & ") as OpeningValue ,"
+                    VQuery = VQuery & " (select sum(Main.v1) from masteropnitem as Main where Main.mastercode1=master1.code and Main.mastercode2 = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 11, 0) & ") as MainOpeningStock ,"
+                    VQuery = VQuery & " (select sum(Alt.v2) from masteropnitem as Alt where Alt.mastercode1=master1.code and Alt.mastercode2 = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 11, 0) & ") as AltOpeningStock ,"
+                    VQuery = VQuery & " (select sum(Sub.v3) from masteropnitem as Sub where Sub.mastercode1=master1.code and Sub.mastercode2 = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 11, 0) & ") as SubOpeningStock ,"
+                    VQuery = VQuery & " (select sum(opn.v4) from masteropnitem as opn where opn.mastercode1=master1.code and opn.mastercode2 = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 11, 0) & ") as OpeningValue ,"
                 End If
                 VQuery = VQuery & " v25 as MRP ,  "
                 VQuery = VQuery & " (select m.name from master1 as m where m.code= master1.parentgrp) as ParentGrp,"
@@ -191,13 +191,13 @@ Partial Public Class MixReport
                 ElseIf ReportFilters(3) = "ONE" Then
                     ' In "ONE" mode, movement is restricted to the location through mastercode2,
                     ' matching the opening stock filter above.
-                    VQuery = VQuery & " (select sum(main.v145) from tran2 as main where main." & strpq & " and main.type<>4 and main.rectype<>16 and main.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8,10) and t.vchtype in(9,2,10,3)) and  main.mastercode1=master1.code and main.mastercode2 = " & AppGlobals.Masters.MasterName2Code(ReportFilters(4), 11, 0) & "  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8,10) and  vchtype in (9,2,3,10)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  " & strtran & " and main.dated <= " & gRepDateFormat(CDate(ReportFilters(0)), 0, False) & ""
+                    VQuery = VQuery & " (select sum(main.v145) from tran2 as main where main." & strpq & " and main.type<>4 and main.rectype<>16 and main.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8,10) and t.vchtype in(9,2,10,3)) and  main.mastercode1=master1.code and main.mastercode2 = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 11, 0) & "  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8,10) and  vchtype in (9,2,3,10)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  " & strtran & " and main.dated <= " & gRepDateFormat(CDate(ReportFilters(0)), 0, False) & ""
                     VQuery = VQuery & " group by main.mastercode1) as mainqty, "
-                    VQuery = VQuery & " (select sum(alt.v146) from tran2 as alt where alt." & strpq & " and alt.type<>4 and alt.rectype<>16 and alt.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8,10) and t.vchtype in(9,2,10,3)) and  alt.mastercode1=master1.code and alt.mastercode2 = " & AppGlobals.Masters.MasterName2Code(ReportFilters(4), 11, 0) & "  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8,10) and  vchtype in (9,2,3,10)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  " & strtran & " and alt.dated <= " & gRepDateFormat(CDate(ReportFilters(0)), 0, False) & " "
+                    VQuery = VQuery & " (select sum(alt.v146) from tran2 as alt where alt." & strpq & " and alt.type<>4 and alt.rectype<>16 and alt.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8,10) and t.vchtype in(9,2,10,3)) and  alt.mastercode1=master1.code and alt.mastercode2 = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 11, 0) & "  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8,10) and  vchtype in (9,2,3,10)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  " & strtran & " and alt.dated <= " & gRepDateFormat(CDate(ReportFilters(0)), 0, False) & " "
                     VQuery = VQuery & " group by alt.mastercode1) as altqty, "
-                    VQuery = VQuery & " (select sum(sub.v147) from tran2 as sub where sub." & strpq & " and sub.type<>4 and sub.rectype<>16 and sub.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8,10) and t.vchtype in(9,2,10,3)) and  sub.mastercode1=master1.code and sub.mastercode2 = " & AppGlobals.Masters.MasterName2Code(ReportFilters(4), 11, 0) & "  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8,10) and  vchtype in (9,2,3,10)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  " & strtran & " and sub.dated <= " & gRepDateFormat(CDate(ReportFilters(0)), 0, False) & ""
+                    VQuery = VQuery & " (select sum(sub.v147) from tran2 as sub where sub." & strpq & " and sub.type<>4 and sub.rectype<>16 and sub.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8,10) and t.vchtype in(9,2,10,3)) and  sub.mastercode1=master1.code and sub.mastercode2 = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 11, 0) & "  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8,10) and  vchtype in (9,2,3,10)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  " & strtran & " and sub.dated <= " & gRepDateFormat(CDate(ReportFilters(0)), 0, False) & ""
                     VQuery = VQuery & " group by sub.mastercode1) as subqty, "
-                    VQuery = VQuery & " (select sum(Amt.v151) from tran2 as Amt where Amt." & strpq & " and Amt.type<>4 and Amt.rectype<>16 and Amt.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8,10) and t.vchtype in(9,2,10,3)) and  Amt.mastercode1=master1.code and Amt.mastercode2 = " & AppGlobals.Masters.MasterName2Code(ReportFilters(4), 11, 0) & " and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8,10) and  vchtype in (9,2,3,10)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  " & strtran & " and Amt.dated <= " & gRepDateFormat(CDate(ReportFilters(0)), 0, False) & " "
+                    VQuery = VQuery & " (select sum(Amt.v151) from tran2 as Amt where Amt." & strpq & " and Amt.type<>4 and Amt.rectype<>16 and Amt.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8,10) and t.vchtype in(9,2,10,3)) and  Amt.mastercode1=master1.code and Amt.mastercode2 = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 11, 0) & " and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8,10) and  vchtype in (9,2,3,10)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  " & strtran & " and Amt.dated <= " & gRepDateFormat(CDate(ReportFilters(0)), 0, False) & " "
                     VQuery = VQuery & " group by Amt.mastercode1) as tAmt, "
                 End If
                 ' Unit names are looked up through the item's v1, v4 and v8 codes. Only mainUnit
@@ -209,7 +209,7 @@ Partial Public Class MixReport
                 ' Only items whose parentgrp is the selected group itself are listed. Items under
                 ' its sub-groups are covered by the GroupStockSummary rows above.
                 VQuery = VQuery & " where mastertype=6 and b18=-1"
-                VQuery = VQuery & " and parentgrp in (" & AppGlobals.Masters.MasterName2Code(ReportFilters(1), 5, 0) & ") "
+                VQuery = VQuery & " and parentgrp in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 5, 0) & ") "
                 VQuery = VQuery & " order by name"
             Else
                 ' The outer select groups on every non-summed column. Both halves carry identical
@@ -222,10 +222,10 @@ Partial Public Class MixReport
                     VQuery = VQuery & " (select sum(Sub.v3) from masteropnitem as Sub where Sub.mastercode1=master1.code ) as SubOpeningStock ,"
                     VQuery = VQuery & " (select sum(opn.v4) from masteropnitem as opn where opn.mastercode1=master1.code ) as OpeningValue ,"
                 ElseIf ReportFilters(3) = "ONE" Then
-                    VQuery = VQuery & " (select sum(Main.v1) from masteropnitem as Main where Main.mastercode1=master1.code and Main.mastercode2 = " & AppGlobals.Masters.MasterName2Code(ReportFilters(4), 11, 0) & ") as MainOpeningStock ,"
-                    VQuery = VQuery & " (select sum(Alt.v2) from masteropnitem as Alt where Alt.mastercode1=master1.code and Alt.mastercode2 = " & AppGlobals.Masters.MasterName2Code(ReportFilters(4), 11, 0) & ") as AltOpeningStock ,"
-                    VQuery = VQuery & " (select sum(Sub.v3) from masteropnitem as Sub where Sub.mastercode1=master1.code and Sub.mastercode2 = " & AppGlobals.Masters.MasterName2Code(ReportFilters(4), 11, 0) & ") as SubOpeningStock ,"
-                    VQuery = VQuery & " (select sum(opn.v4) from masteropnitem as opn where opn.mastercode1=master1.code and opn.mastercode2 = " & AppGlobals.Masters.MasterName2Code(ReportFilters(4), 11, 0) & ") as OpeningValue ,"
+                    VQuery = VQuery & " (select sum(Main.v1) from masteropnitem as Main where Main.mastercode1=master1.code and Main.mastercode2 = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 11, 0) & ") as MainOpeningStock ,"
+                    VQuery = VQuery & " (select sum(Alt.v2) from masteropnitem as Alt where Alt.mastercode1=master1.code and Alt.mastercode2 = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 11, 0) & ") as AltOpeningStock ,"
+                    VQuery = VQuery & " (select sum(Sub.v3) from masteropnitem as Sub where Sub.mastercode1=master1.code and Sub.mastercode2 = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 11, 0) & ") as SubOpeningStock ,"
+                    VQuery = VQuery & " (select sum(opn.v4) from masteropnitem as opn where opn.mastercode1=master1.code and opn.mastercode2 = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 11, 0) & ") as OpeningValue ,"
                 End If
                 VQuery = VQuery & " v25 as MRP ,  "
                 VQuery = VQuery & " (select m.name from master1 as m where m.code= master1.parentgrp) as ParentGrp,"
@@ -239,13 +239,13 @@ Partial Public Class MixReport
                     VQuery = VQuery & "(select sum(Amt.v151) from tran2 as Amt where Amt." & strpq & " and Amt.type<>4 and Amt.rectype<>16 and Amt.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8,10) and t.vchtype in(9,2,10,3)) and  Amt.mastercode1=master1.code and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8,10) and  vchtype in (9,2,3,10)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))   " & strtran & " and Amt.dated <=   " & gRepDateFormat(CDate(ReportFilters(0)), 0, False) & "  "
                     VQuery = VQuery & " group by Amt.mastercode1)  as tAmt1,"
                 ElseIf ReportFilters(3) = "ONE" Then
-                    VQuery = VQuery & " (select sum(main.v145) from tran2 as main where main." & strpq & " and main.type<>4 and main.rectype<>16 and main.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8,10) and t.vchtype in(9,2)) and  main.mastercode1=master1.code and main.mastercode2 = " & AppGlobals.Masters.MasterName2Code(ReportFilters(4), 11, 0) & " and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8,10) and  vchtype in (9,2,3,10)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))   " & strtran & " and main.dated <= " & gRepDateFormat(CDate(ReportFilters(0)), 0, False) & ""
+                    VQuery = VQuery & " (select sum(main.v145) from tran2 as main where main." & strpq & " and main.type<>4 and main.rectype<>16 and main.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8,10) and t.vchtype in(9,2)) and  main.mastercode1=master1.code and main.mastercode2 = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 11, 0) & " and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8,10) and  vchtype in (9,2,3,10)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))   " & strtran & " and main.dated <= " & gRepDateFormat(CDate(ReportFilters(0)), 0, False) & ""
                     VQuery = VQuery & " group by main.mastercode1) as mainqty1, "
-                    VQuery = VQuery & " (select sum(alt.v146) from tran2 as alt where alt." & strpq & " and alt.type<>4 and alt.rectype<>16 and alt.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8,10) and t.vchtype in(9,2)) and  alt.mastercode1=master1.code and alt.mastercode2 = " & AppGlobals.Masters.MasterName2Code(ReportFilters(4), 11, 0) & "  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8,10) and  vchtype in (9,2,3,10)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  " & strtran & " and alt.dated <= " & gRepDateFormat(CDate(ReportFilters(0)), 0, False) & " "
+                    VQuery = VQuery & " (select sum(alt.v146) from tran2 as alt where alt." & strpq & " and alt.type<>4 and alt.rectype<>16 and alt.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8,10) and t.vchtype in(9,2)) and  alt.mastercode1=master1.code and alt.mastercode2 = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 11, 0) & "  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8,10) and  vchtype in (9,2,3,10)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  " & strtran & " and alt.dated <= " & gRepDateFormat(CDate(ReportFilters(0)), 0, False) & " "
                     VQuery = VQuery & " group by alt.mastercode1) as altqty1, "
-                    VQuery = VQuery & " (select sum(sub.v147) from tran2 as sub where sub." & strpq & " and sub.type<>4 and sub.rectype<>16 and sub.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8,10) and t.vchtype in(9,2)) and  sub.mastercode1=master1.code and sub.mastercode2 = " & AppGlobals.Masters.MasterName2Code(ReportFilters(4), 11, 0) & "  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8,10) and  vchtype in (9,2,3,10)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  " & strtran & " and sub.dated <= " & gRepDateFormat(CDate(ReportFilters(0)), 0, False) & " "
+                    VQuery = VQuery & " (select sum(sub.v147) from tran2 as sub where sub." & strpq & " and sub.type<>4 and sub.rectype<>16 and sub.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8,10) and t.vchtype in(9,2)) and  sub.mastercode1=master1.code and sub.mastercode2 = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 11, 0) & "  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8,10) and  vchtype in (9,2,3,10)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  " & strtran & " and sub.dated <= " & gRepDateFormat(CDate(ReportFilters(0)), 0, False) & " "
                     VQuery = VQuery & " group by sub.mastercode1) as subqty1, "
-                    VQuery = VQuery & " (select sum(Amt.v151) from tran2 as Amt where Amt." & strpq & " and Amt.type<>4 and Amt.rectype<>16 and Amt.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8,10) and t.vchtype in(9,2)) and  Amt.mastercode1=master1.code and Amt.mastercode2 = " & AppGlobals.Masters.MasterName2Code(ReportFilters(4), 11, 0) & "  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8,10) and  vchtype in (9,2,3,10)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  " & strtran & " and Amt.dated <= " & gRepDateFormat(CDate(ReportFilters(0)), 0, False) & " "
+                    VQuery = VQuery & " (select sum(Amt.v151) from tran2 as Amt where Amt." & strpq & " and Amt.type<>4 and Amt.rectype<>16 and Amt.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8,10) and t.vchtype in(9,2)) and  Amt.mastercode1=master1.code and Amt.mastercode2 = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 11, 0) & "  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8,10) and  vchtype in (9,2,3,10)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  " & strtran & " and Amt.dated <= " & gRepDateFormat(CDate(ReportFilters(0)), 0, False) & " "
                     VQuery = VQuery & " group by Amt.mastercode1) as tAmt1, "
                 End If
                 VQuery = VQuery & " (select m.name from master1 as m where m.code= master1.v1) as mainUnit, "
@@ -255,7 +255,7 @@ Partial Public Class MixReport
                 ' In this mode, items with v45 equal to 4 are also left out, in both halves of the
                 ' union.
                 VQuery = VQuery & " where mastertype=6 and b18=-1 and v45<>4 "
-                VQuery = VQuery & " and parentgrp in (" & AppGlobals.Masters.MasterName2Code(ReportFilters(1), 5, 0) & ") "
+                VQuery = VQuery & " and parentgrp in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 5, 0) & ") "
                 VQuery = VQuery & " "
                 VQuery = VQuery & " union all "
                 VQuery = VQuery & "select name as ItemName ,code,"
@@ -265,10 +265,10 @@ Partial Public Class MixReport
                     VQuery = VQuery & " (select sum(Sub.v3) from masteropnitem as Sub where Sub.mastercode1=master1.code ) as SubOpeningStock ,"
                     VQuery = VQuery & " (select sum(opn.v4) from masteropnitem as opn where opn.mastercode1=master1.code ) as OpeningValue ,"
                 ElseIf ReportFilters(3) = "ONE" Then
-                    VQuery = VQuery & " (select sum(Main.v1) from masteropnitem as Main where Main.mastercode1=master1.code and Main.mastercode2 = " & AppGlobals.Masters.MasterName2Code(ReportFilters(4), 11, 0) & ") as MainOpeningStock ,"
-                    VQuery = VQuery & " (select sum(Alt.v2) from masteropnitem as Alt where Alt.mastercode1=master1.code and Alt.mastercode2 = " & AppGlobals.Masters.MasterName2Code(ReportFilters(4), 11, 0) & ") as AltOpeningStock ,"
-                    VQuery = VQuery & " (select sum(Sub.v3) from masteropnitem as Sub where Sub.mastercode1=master1.code and Sub.mastercode2 = " & AppGlobals.Masters.MasterName2Code(ReportFilters(4), 11, 0) & ") as SubOpeningStock ,"
-                    VQuery = VQuery & " (select sum(opn.v4) from masteropnitem as opn where opn.mastercode1=master1.code and opn.mastercode2 = " & AppGlobals.Masters.MasterName2Code(ReportFilters(4), 11, 0) & ") as OpeningValue ,"
+                    VQuery = VQuery & " (select sum(Main.v1) from masteropnitem as Main where Main.mastercode1=master1.code and Main.mastercode2 = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 11, 0) & ") as MainOpeningStock ,"
+                    VQuery = VQuery & " (select sum(Alt.v2) from masteropnitem as Alt where Alt.mastercode1=master1.code and Alt.mastercode2 = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 11, 0) & ") as AltOpeningStock ,"
+                    VQuery = VQuery & " (select sum(Sub.v3) from masteropnitem as Sub where Sub.mastercode1=master1.code and Sub.mastercode2 = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 11, 0) & ") as SubOpeningStock ,"
+                    VQuery = VQuery & " (select sum(opn.v4) from masteropnitem as opn where opn.mastercode1=master1.code and opn.mastercode2 = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 11, 0) & ") as OpeningValue ,"
                 End If
                 VQuery = VQuery & " v25 as MRP ,  "
                 VQuery = VQuery & " (select m.name from master1 as m where m.code= master1.parentgrp) as ParentGrp,"
@@ -287,13 +287,13 @@ Partial Public Class MixReport
                 ElseIf ReportFilters(3) = "ONE" Then
                     ' In "ONE" mode, masterbundle rows are filtered by mccode. This plays the role
                     ' mastercode2 plays in tran2.
-                    VQuery = VQuery & " (select sum(main.mainqty) from masterbundle as main where main." & strpq & " and main.vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and  main." & strpq & " and main.griditemcode=master1.code and main.mccode = " & AppGlobals.Masters.MasterName2Code(ReportFilters(4), 11, 0) & " and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8,10) and  vchtype in (9,2,3,10)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))   " & strtran & " and main.dated <= " & gRepDateFormat(CDate(ReportFilters(0)), 0, False) & " "
+                    VQuery = VQuery & " (select sum(main.mainqty) from masterbundle as main where main." & strpq & " and main.vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and  main." & strpq & " and main.griditemcode=master1.code and main.mccode = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 11, 0) & " and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8,10) and  vchtype in (9,2,3,10)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))   " & strtran & " and main.dated <= " & gRepDateFormat(CDate(ReportFilters(0)), 0, False) & " "
                     VQuery = VQuery & " group by main.griditemcode) as mainqty1, "
-                    VQuery = VQuery & " (select sum(alt.altqty) from masterbundle as alt where alt." & strpq & " and alt.vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and  alt." & strpq & " and alt.griditemcode=master1.code and alt.mccode = " & AppGlobals.Masters.MasterName2Code(ReportFilters(4), 11, 0) & "  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8,10) and  vchtype in (9,2,3,10)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  " & strtran & " and alt.dated <= " & gRepDateFormat(CDate(ReportFilters(0)), 0, False) & " "
+                    VQuery = VQuery & " (select sum(alt.altqty) from masterbundle as alt where alt." & strpq & " and alt.vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and  alt." & strpq & " and alt.griditemcode=master1.code and alt.mccode = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 11, 0) & "  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8,10) and  vchtype in (9,2,3,10)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  " & strtran & " and alt.dated <= " & gRepDateFormat(CDate(ReportFilters(0)), 0, False) & " "
                     VQuery = VQuery & "group by alt.griditemcode) as altqty1, "
-                    VQuery = VQuery & " (select sum(sub.subqty) from masterbundle as sub where sub." & strpq & " and sub.vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and  sub." & strpq & " and sub.griditemcode=master1.code and sub.mccode = " & AppGlobals.Masters.MasterName2Code(ReportFilters(4), 11, 0) & "  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8,10) and  vchtype in (9,2,3,10)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  " & strtran & " and sub.dated <= " & gRepDateFormat(CDate(ReportFilters(0)), 0, False) & " "
+                    VQuery = VQuery & " (select sum(sub.subqty) from masterbundle as sub where sub." & strpq & " and sub.vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and  sub." & strpq & " and sub.griditemcode=master1.code and sub.mccode = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 11, 0) & "  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8,10) and  vchtype in (9,2,3,10)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  " & strtran & " and sub.dated <= " & gRepDateFormat(CDate(ReportFilters(0)), 0, False) & " "
                     VQuery = VQuery & " group by sub.griditemcode) as subqty1, "
-                    VQuery = VQuery & " (select sum(Amt.GrdTag_GrdAmount) from masterbundle as Amt  where Amt." & strpq & " and Amt.vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and  Amt." & strpq & " and Amt.griditemcode=master1.code and Amt.mccode = " & AppGlobals.Masters.MasterName2Code(ReportFilters(4), 11, 0) & "  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8,10) and  vchtype in (9,2,3,10)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  " & strtran & " and Amt.dated <= " & gRepDateFormat(CDate(ReportFilters(0)), 0, False) & " "
+                    VQuery = VQuery & " (select sum(Amt.GrdTag_GrdAmount) from masterbundle as Amt  where Amt." & strpq & " and Amt.vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and  Amt." & strpq & " and Amt.griditemcode=master1.code and Amt.mccode = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 11, 0) & "  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8,10) and  vchtype in (9,2,3,10)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  " & strtran & " and Amt.dated <= " & gRepDateFormat(CDate(ReportFilters(0)), 0, False) & " "
                     VQuery = VQuery & "group by Amt.griditemcode) as tAmt1, "
                 End If
                 VQuery = VQuery & " (select m.name from master1 as m where m.code= master1.v1) as mainUnit, "
@@ -301,7 +301,7 @@ Partial Public Class MixReport
                 VQuery = VQuery & "(select s.name from master1 as s where s.code= master1.v8) as subUnit "
                 VQuery = VQuery & " from master1  "
                 VQuery = VQuery & " where mastertype=6 and b18=-1 and v45<>4 "
-                VQuery = VQuery & " and parentgrp in (" & AppGlobals.Masters.MasterName2Code(ReportFilters(1), 5, 0) & ") "
+                VQuery = VQuery & " and parentgrp in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 5, 0) & ") "
                 ' The outer grouping turns the *1 columns back into mainqty, altqty, subqty and
                 ' tamt. These are the names the row loop reads in both modes.
                 VQuery = VQuery & ")as v group by ItemName,code,MainOpeningStock,AltOpeningStock,SubOpeningStock,OpeningValue,mrp,parentgrp,mainunit,altunit,subunit"
@@ -310,7 +310,7 @@ Partial Public Class MixReport
             '''Mixtran Values
             Dim rs1 As Recordset
             rs1 = New Recordset
-            rs1 = AppGlobals.Query.RunSqlQueryReturn(VQuery, 1)
+            rs1 = AppGlobals.QueryExecutor.RunSqlQueryReturn(VQuery, 1)
             ReportRowCounter = 1
 
             While Not rs1.EOF
@@ -359,7 +359,7 @@ Partial Public Class MixReport
                 End If
                 ' When items have their own valuation method, none of the branches below runs.
                 ' Then startAmt stays the opening-plus-movement amount from above.
-                If AppGlobals.Config.SeparateStkValuationMethodForItems = False Then
+                If AppGlobals.InventorySettings.SeparateStkValuationMethodForItems = False Then
                     Dim [cStr] As String = ""
 
                     If vItemCostValue = 1 Then
@@ -369,7 +369,7 @@ Partial Public Class MixReport
                             [cStr] = "select top 1 v145,v146,v147,v151 from tran2 where " & strpq & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and mastercode1=" & rs1.Fields("code").Value & " and vchtype=2  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
                             [cStr] = [cStr] & " and dated <= " & gRepDateFormat(CDate(ReportFilters(0)), 0, False) & " "
                             If ReportFilters(3) = "ONE" Then
-                                [cStr] = [cStr] & " and mastercode2=" & AppGlobals.Masters.MasterName2Code(ReportFilters(4), 11, 0) & " "
+                                [cStr] = [cStr] & " and mastercode2=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 11, 0) & " "
                             ElseIf ReportFilters(3) = "ALL" Then
                                 [cStr] = [cStr] & " "
                             End If
@@ -378,7 +378,7 @@ Partial Public Class MixReport
                             [cStr] = "select * from (select top 1 v145,v146,v147,v151 from tran2 where " & strpq & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  mastercode1=" & rs1.Fields("code").Value & " and vchtype=2  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
                             [cStr] = [cStr] & " and dated <= " & gRepDateFormat(CDate(ReportFilters(0)), 0, False) & " "
                             If ReportFilters(3) = "ONE" Then
-                                [cStr] = [cStr] & " and mastercode2=" & AppGlobals.Masters.MasterName2Code(ReportFilters(4), 11, 0) & " "
+                                [cStr] = [cStr] & " and mastercode2=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 11, 0) & " "
                             ElseIf ReportFilters(3) = "ALL" Then
                                 [cStr] = [cStr] & " "
                             End If
@@ -391,7 +391,7 @@ Partial Public Class MixReport
                             [cStr] = [cStr] & "  select * from (select top 1 mainqty,altqty,subqty,GrdTag_GrdAmount from masterbundle where " & strpq & " and vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  griditemcode=" & rs1.Fields("code").Value & " and vchtype=2  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
                             [cStr] = [cStr] & " and dated <= " & gRepDateFormat(CDate(ReportFilters(0)), 0, False) & " "
                             If ReportFilters(3) = "ONE" Then
-                                [cStr] = [cStr] & " and mccode=" & AppGlobals.Masters.MasterName2Code(ReportFilters(4), 11, 0) & " "
+                                [cStr] = [cStr] & " and mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 11, 0) & " "
                             ElseIf ReportFilters(3) = "ALL" Then
                                 [cStr] = [cStr] & " "
                             End If
@@ -399,7 +399,7 @@ Partial Public Class MixReport
                         End If
                         Dim rsPurch As Recordset
                         rsPurch = New Recordset
-                        rsPurch = AppGlobals.Query.RunSqlQueryReturn([cStr], 1)
+                        rsPurch = AppGlobals.QueryExecutor.RunSqlQueryReturn([cStr], 1)
                         If rsPurch.RecordCount > 0 Then
                             ' Every returned row is read. When both halves return a row, the one
                             ' read last sets the rate. Rows with a NULL v145 leave the rate
@@ -432,7 +432,7 @@ Partial Public Class MixReport
                         [cStr] = "select v31 from master1 where code=" & rs1.Fields("code").Value & " "
                         Dim rsstk As Recordset
                         rsstk = New Recordset
-                        rsstk = AppGlobals.Query.RunSqlQueryReturn([cStr], 1)
+                        rsstk = AppGlobals.QueryExecutor.RunSqlQueryReturn([cStr], 1)
                         If rsstk.RecordCount > 0 Then
                             While Not rsstk.EOF
                                 ' For example, v31 of 12.5 with 8 in stock gives 100.
@@ -452,7 +452,7 @@ Partial Public Class MixReport
                             [cStr] = [cStr] & " and dated <= " & gRepDateFormat(CDate(ReportFilters(0)), 0, False) & "  "
 
                             If ReportFilters(3) = "ONE" Then
-                                [cStr] = [cStr] & " and mastercode2=" & AppGlobals.Masters.MasterName2Code(ReportFilters(4), 11, 0) & " "
+                                [cStr] = [cStr] & " and mastercode2=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 11, 0) & " "
                             ElseIf ReportFilters(3) = "ALL" Then
                                 [cStr] = [cStr] & " "
                             End If
@@ -462,7 +462,7 @@ Partial Public Class MixReport
                             [cStr] = [cStr] & " and dated <= " & gRepDateFormat(CDate(ReportFilters(0)), 0, False) & "  "
 
                             If ReportFilters(3) = "ONE" Then
-                                [cStr] = [cStr] & " and mastercode2=" & AppGlobals.Masters.MasterName2Code(ReportFilters(4), 11, 0) & " "
+                                [cStr] = [cStr] & " and mastercode2=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 11, 0) & " "
                             ElseIf ReportFilters(3) = "ALL" Then
                                 [cStr] = [cStr] & " "
                             End If
@@ -472,7 +472,7 @@ Partial Public Class MixReport
                             [cStr] = [cStr] & "  select * from (select top 1 mainqty,altqty,subqty,GrdTag_GrdAmount from masterbundle where " & strpq & " and vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  griditemcode=" & rs1.Fields("code").Value & " and vchtype=9  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
                             [cStr] = [cStr] & " and dated <= " & gRepDateFormat(CDate(ReportFilters(0)), 0, False) & " "
                             If ReportFilters(3) = "ONE" Then
-                                [cStr] = [cStr] & " and mccode=" & AppGlobals.Masters.MasterName2Code(ReportFilters(4), 11, 0) & " "
+                                [cStr] = [cStr] & " and mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 11, 0) & " "
                             ElseIf ReportFilters(3) = "ALL" Then
                                 [cStr] = [cStr] & " "
                             End If
@@ -480,7 +480,7 @@ Partial Public Class MixReport
                         End If
                         Dim rsPurch As Recordset
                         rsPurch = New Recordset
-                        rsPurch = AppGlobals.Query.RunSqlQueryReturn([cStr], 1)
+                        rsPurch = AppGlobals.QueryExecutor.RunSqlQueryReturn([cStr], 1)
                         If rsPurch.RecordCount > 0 Then
                             While Not rsPurch.EOF
                                 If Not IsDBNull(rsPurch.Fields("v145").Value) Then
@@ -511,7 +511,7 @@ Partial Public Class MixReport
                             ' consumed.
                             [cStr] = " select * from ( select v1,v4,0 as vchcode from masteropnitem where mastercode1=" & rs1.Fields("code").Value & ""
                             If ReportFilters(3) = "ONE" Then
-                                [cStr] = [cStr] & " and mastercode2=" & AppGlobals.Masters.MasterName2Code(ReportFilters(4), 11, 0) & " "
+                                [cStr] = [cStr] & " and mastercode2=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 11, 0) & " "
                             ElseIf ReportFilters(3) = "ALL" Then
                                 [cStr] = [cStr] & " "
                             End If
@@ -519,7 +519,7 @@ Partial Public Class MixReport
                             [cStr] = [cStr] & " select  v145,v151,vchcode from tran2 where " & strpq & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  mastercode1=" & rs1.Fields("code").Value & " and vchtype=2  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
                             [cStr] = [cStr] & " and dated <= " & gRepDateFormat(CDate(ReportFilters(0)), 0, False) & ""
                             If ReportFilters(3) = "ONE" Then
-                                [cStr] = [cStr] & " and mastercode2=" & AppGlobals.Masters.MasterName2Code(ReportFilters(4), 11, 0) & " "
+                                [cStr] = [cStr] & " and mastercode2=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 11, 0) & " "
                             ElseIf ReportFilters(3) = "ALL" Then
                                 [cStr] = [cStr] & " "
                             End If
@@ -530,7 +530,7 @@ Partial Public Class MixReport
                         Else
                             [cStr] = " select * from ( select v1,v4,0 as vchcode from masteropnitem where mastercode1=" & rs1.Fields("code").Value & ""
                             If ReportFilters(3) = "ONE" Then
-                                [cStr] = [cStr] & " and mastercode2=" & AppGlobals.Masters.MasterName2Code(ReportFilters(4), 11, 0) & " "
+                                [cStr] = [cStr] & " and mastercode2=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 11, 0) & " "
                             ElseIf ReportFilters(3) = "ALL" Then
                                 [cStr] = [cStr] & " "
                             End If
@@ -538,7 +538,7 @@ Partial Public Class MixReport
                             [cStr] = [cStr] & " select  v145,v151,vchcode from tran2 where " & strpq & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  mastercode1=" & rs1.Fields("code").Value & " and vchtype=2 and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))   "
                             [cStr] = [cStr] & " and dated <= " & gRepDateFormat(CDate(ReportFilters(0)), 0, False) & ""
                             If ReportFilters(3) = "ONE" Then
-                                [cStr] = [cStr] & " and mastercode2=" & AppGlobals.Masters.MasterName2Code(ReportFilters(4), 11, 0) & " "
+                                [cStr] = [cStr] & " and mastercode2=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 11, 0) & " "
                             ElseIf ReportFilters(3) = "ALL" Then
                                 [cStr] = [cStr] & " "
                             End If
@@ -546,7 +546,7 @@ Partial Public Class MixReport
                             [cStr] = [cStr] & "  select mainqty,GrdTag_GrdAmount,vchcode from masterbundle where " & strpq & " and vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  griditemcode=" & rs1.Fields("code").Value & " and vchtype=2 and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
                             [cStr] = [cStr] & " and dated <= " & gRepDateFormat(CDate(ReportFilters(0)), 0, False) & " "
                             If ReportFilters(3) = "ONE" Then
-                                [cStr] = [cStr] & " and mccode=" & AppGlobals.Masters.MasterName2Code(ReportFilters(4), 11, 0) & " "
+                                [cStr] = [cStr] & " and mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 11, 0) & " "
                             ElseIf ReportFilters(3) = "ALL" Then
                                 [cStr] = [cStr] & " "
                             End If
@@ -554,7 +554,7 @@ Partial Public Class MixReport
                         End If
 
                         Dim rsPurch As Recordset = New Recordset
-                        rsPurch = AppGlobals.Query.RunSqlQueryReturn([cStr], 1)
+                        rsPurch = AppGlobals.QueryExecutor.RunSqlQueryReturn([cStr], 1)
 
                         Dim tStk As Double
                         tStk = 0
@@ -596,13 +596,13 @@ Partial Public Class MixReport
                         If ReportFilters(3) = "ONE" Then
                             ' "ONE" limits the loop to the selected location. "ALL" runs it once
                             ' for every mastertype 11 master with b1 set to -1.
-                            [cStr] = [cStr] & " and code=" & AppGlobals.Masters.MasterName2Code(ReportFilters(4), 11, 0) & " "
+                            [cStr] = [cStr] & " and code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 11, 0) & " "
                         ElseIf ReportFilters(3) = "ALL" Then
                             [cStr] = [cStr] & " "
                         End If
                         Dim rsmc As Recordset
                         rsmc = New Recordset
-                        rsmc = AppGlobals.Query.RunSqlQueryReturn([cStr], 1)
+                        rsmc = AppGlobals.QueryExecutor.RunSqlQueryReturn([cStr], 1)
                         Dim ItemLoc As Double = 0
                         Dim ItemTRate As Double = 0
                         Dim ItemStk As Double = 0
@@ -631,7 +631,7 @@ Partial Public Class MixReport
                                 End If
                                 Dim rsipc As Recordset
                                 rsipc = New Recordset
-                                rsipc = AppGlobals.Query.RunSqlQueryReturn(cStr1, 1)
+                                rsipc = AppGlobals.QueryExecutor.RunSqlQueryReturn(cStr1, 1)
                                 ItemTRate = 0
                                 ItemStk = 0
                                 While Not rsipc.EOF
@@ -666,7 +666,7 @@ Partial Public Class MixReport
                                 End If
                                 ' The per-location value comes from ItemCostingValue. It replaces
                                 ' whatever ItemLoc held from the loop above.
-                                ItemLoc = AppGlobals.Masters.ItemCostingValue(rs1.Fields("code").Value, rsmc.Fields("code").Value, tempLocrate)
+                                ItemLoc = AppGlobals.MasterData.ItemCostingValue(rs1.Fields("code").Value, rsmc.Fields("code").Value, tempLocrate)
                                 ' The first location for an item starts a new total and later
                                 ' locations add to it. ItemCostRate is declared for the whole
                                 ' method, so without this reset the previous item's value would

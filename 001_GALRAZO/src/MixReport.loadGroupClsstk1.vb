@@ -61,9 +61,9 @@ Partial Public Class MixReport
             Dim incvallistitem As ListViewItem
             Dim sql As String = ""
             ' Filters on the selected group's own code, so this outer loop runs at most once.
-            sql = "select code , name from master1 where mastertype in (5,6) and code=" & objMasterService.MasterName2Code(CStr(ReportFilters(1)), 5, 0) & " order by name"
+            sql = "select code , name from master1 where mastertype in (5,6) and code=" & MasterData.MasterName2Code(CStr(ReportFilters(1)), 5, 0) & " order by name"
             Dim Master1Rs As New ADODB.Recordset
-            Master1Rs = objExecuteQuery.RunSqlQueryReturn(sql, 1)
+            Master1Rs = QueryExecutor.RunSqlQueryReturn(sql, 1)
             rowpos = 1
             Do While Not Master1Rs.EOF
                 ' Abort is tested only once per top-level row; the group and item loops below run
@@ -83,7 +83,7 @@ Partial Public Class MixReport
                 Dim uname As String
                 sql = "select code, name, mastertype from master1 where mastertype in (5,6) and parentgrp=" & Master1Rs.Fields("code").Value & " order by name"
                 Dim group As New ADODB.Recordset
-                group = objExecuteQuery.RunSqlQueryReturn(sql, 1)
+                group = QueryExecutor.RunSqlQueryReturn(sql, 1)
                 rowpos = 1
                 Do While Not group.EOF
                     ' A child of mastertype 5 gets one summary row, and a child of mastertype 6
@@ -110,7 +110,7 @@ Partial Public Class MixReport
                             sql = sql & " and  mastercode2 in (select code from master1 where mastertype=11 and (name='" & filterName & "' or alias='" & filterName & "'))) as m"
                         End If
                         Dim itemrs As New ADODB.Recordset
-                        itemrs = objExecuteQuery.RunSqlQueryReturn(sql, 1)
+                        itemrs = QueryExecutor.RunSqlQueryReturn(sql, 1)
                         rowpos = 1
                         If itemrs.RecordCount > 0 Then
                             Do While Not itemrs.EOF
@@ -177,7 +177,7 @@ Partial Public Class MixReport
                         End If
 
                         Dim isrs As New ADODB.Recordset
-                        isrs = objExecuteQuery.RunSqlQueryReturn(isql, 1)
+                        isrs = QueryExecutor.RunSqlQueryReturn(isql, 1)
                         rowpos = 1
                         Dim sql2 As String
                         Do While Not isrs.EOF
@@ -227,7 +227,7 @@ Partial Public Class MixReport
                             End If
 
                             Dim itemrs1 As New ADODB.Recordset
-                            itemrs1 = objExecuteQuery.RunSqlQueryReturn(sql2, 1)
+                            itemrs1 = QueryExecutor.RunSqlQueryReturn(sql2, 1)
                             rowpos = 1
                             Do While Not itemrs1.EOF
                                 arr(0) = itemrs1.Fields("Iname").Value

@@ -82,7 +82,7 @@ Partial Public Class MixReport
             tempdate = DateAdd(Microsoft.VisualBasic.DateInterval.Day, -1, CDate(ReportFilters.Item(0)))
             Tempsql = "Select v10 from config where mastercode=1"
             RS4 = New ADODB.Recordset
-            RS4 = objExecuteQuery.RunSqlQueryReturn(Tempsql, 1)
+            RS4 = QueryExecutor.RunSqlQueryReturn(Tempsql, 1)
             If RS4.RecordCount > 0 Then
                 Dim Co_decimalCnt As Long
                 Co_decimalCnt = RS4.Fields("v10").Value
@@ -101,9 +101,9 @@ Partial Public Class MixReport
             End If
             ' These are the direct subgroups of the chosen group; each gets one summary row before
             ' the items.
-            Tempsql = "select code,name from master1 where  parentgrp in (" & objMasterService.MasterName2Code(ReportFilters(1), 5, 0) & ") and mastertype=5 "
+            Tempsql = "select code,name from master1 where  parentgrp in (" & MasterData.MasterName2Code(ReportFilters(1), 5, 0) & ") and mastertype=5 "
             RSR1 = New ADODB.Recordset
-            RSR1 = objExecuteQuery.RunSqlQueryReturn(Tempsql, 1)
+            RSR1 = QueryExecutor.RunSqlQueryReturn(Tempsql, 1)
             ' rptgrpcount is shared by both loops and reset to 1 before each, so the progress bar
             ' restarts for the item pass.
             rptgrpcount = 1
@@ -167,10 +167,10 @@ Partial Public Class MixReport
                     Tempsql = Tempsql & " (select sum(Sub.v3) from masteropnitem as Sub where Sub.mastercode1=master1.code ) as SubOpeningStock ,"
                     Tempsql = Tempsql & " (select sum(opn.v4) from masteropnitem as opn where opn.mastercode1=master1.code ) as OpeningValue ,"
                 ElseIf ReportFilters.Item(3) = "ONE" Then
-                    Tempsql = Tempsql & " (select sum(Main.v1) from masteropnitem as Main where Main.mastercode1=master1.code and Main.mastercode2 = " & objMasterService.MasterName2Code(ReportFilters(4), 11, 0) & ") as MainOpeningStock ,"
-                    Tempsql = Tempsql & " (select sum(Alt.v2) from masteropnitem as Alt where Alt.mastercode1=master1.code and Alt.mastercode2 = " & objMasterService.MasterName2Code(ReportFilters(4), 11, 0) & ") as AltOpeningStock ,"
-                    Tempsql = Tempsql & " (select sum(Sub.v3) from masteropnitem as Sub where Sub.mastercode1=master1.code and Sub.mastercode2 = " & objMasterService.MasterName2Code(ReportFilters(4), 11, 0) & ") as SubOpeningStock ,"
-                    Tempsql = Tempsql & " (select sum(opn.v4) from masteropnitem as opn where opn.mastercode1=master1.code and opn.mastercode2 = " & objMasterService.MasterName2Code(ReportFilters(4), 11, 0) & ") as OpeningValue ,"
+                    Tempsql = Tempsql & " (select sum(Main.v1) from masteropnitem as Main where Main.mastercode1=master1.code and Main.mastercode2 = " & MasterData.MasterName2Code(ReportFilters(4), 11, 0) & ") as MainOpeningStock ,"
+                    Tempsql = Tempsql & " (select sum(Alt.v2) from masteropnitem as Alt where Alt.mastercode1=master1.code and Alt.mastercode2 = " & MasterData.MasterName2Code(ReportFilters(4), 11, 0) & ") as AltOpeningStock ,"
+                    Tempsql = Tempsql & " (select sum(Sub.v3) from masteropnitem as Sub where Sub.mastercode1=master1.code and Sub.mastercode2 = " & MasterData.MasterName2Code(ReportFilters(4), 11, 0) & ") as SubOpeningStock ,"
+                    Tempsql = Tempsql & " (select sum(opn.v4) from masteropnitem as opn where opn.mastercode1=master1.code and opn.mastercode2 = " & MasterData.MasterName2Code(ReportFilters(4), 11, 0) & ") as OpeningValue ,"
                 End If
                 Tempsql = Tempsql & " v25 as MRP ,  "
                 Tempsql = Tempsql & " (select m.name from master1 as m where m.code= master1.parentgrp) as ParentGrp,"
@@ -195,17 +195,17 @@ Partial Public Class MixReport
                     Tempsql = Tempsql & " group by Amt.mastercode1)  as tAmt,"
 
                 ElseIf ReportFilters.Item(3) = "ONE" Then
-                    Tempsql = Tempsql & " (select sum(main.v145) from tran2 as main where main." & jobworkqtycondition & " and main.type<>4 and main.rectype<>16 and main.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  main.mastercode1=master1.code and main.mastercode2 = " & objMasterService.MasterName2Code(ReportFilters(4), 11, 0) & " "
+                    Tempsql = Tempsql & " (select sum(main.v145) from tran2 as main where main." & jobworkqtycondition & " and main.type<>4 and main.rectype<>16 and main.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  main.mastercode1=master1.code and main.mastercode2 = " & MasterData.MasterName2Code(ReportFilters(4), 11, 0) & " "
                     ' With ONE, only movements dated before the as-on day are counted.
                     Tempsql = Tempsql & " and main.dated < " & CompanyDate(CDate(ReportFilters.Item(0)), 0, False) & " "
                     Tempsql = Tempsql & " group by main.mastercode1) as mainqty, "
-                    Tempsql = Tempsql & " (select sum(alt.v146) from tran2 as alt where alt." & jobworkqtycondition & " and alt.type<>4 and alt.rectype<>16 and alt.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  alt.mastercode1=master1.code and alt.mastercode2 = " & objMasterService.MasterName2Code(ReportFilters(4), 11, 0) & " "
+                    Tempsql = Tempsql & " (select sum(alt.v146) from tran2 as alt where alt." & jobworkqtycondition & " and alt.type<>4 and alt.rectype<>16 and alt.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  alt.mastercode1=master1.code and alt.mastercode2 = " & MasterData.MasterName2Code(ReportFilters(4), 11, 0) & " "
                     Tempsql = Tempsql & " and alt.dated < " & CompanyDate(CDate(ReportFilters.Item(0)), 0, False) & " "
                     Tempsql = Tempsql & " group by alt.mastercode1) as altqty, "
-                    Tempsql = Tempsql & " (select sum(sub.v147) from tran2 as sub where sub." & jobworkqtycondition & " and sub.type<>4 and sub.rectype<>16 and sub.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  sub.mastercode1=master1.code and sub.mastercode2 = " & objMasterService.MasterName2Code(ReportFilters(4), 11, 0) & " "
+                    Tempsql = Tempsql & " (select sum(sub.v147) from tran2 as sub where sub." & jobworkqtycondition & " and sub.type<>4 and sub.rectype<>16 and sub.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  sub.mastercode1=master1.code and sub.mastercode2 = " & MasterData.MasterName2Code(ReportFilters(4), 11, 0) & " "
                     Tempsql = Tempsql & " and sub.dated < " & CompanyDate(CDate(ReportFilters.Item(0)), 0, False) & " "
                     Tempsql = Tempsql & " group by sub.mastercode1) as subqty, "
-                    Tempsql = Tempsql & " (select sum(Amt.v151) from tran2 as Amt where Amt." & jobworkqtycondition & " and Amt.type<>4 and Amt.rectype<>16 and Amt.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  Amt.mastercode1=master1.code and Amt.mastercode2 = " & objMasterService.MasterName2Code(ReportFilters(4), 11, 0) & " "
+                    Tempsql = Tempsql & " (select sum(Amt.v151) from tran2 as Amt where Amt." & jobworkqtycondition & " and Amt.type<>4 and Amt.rectype<>16 and Amt.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  Amt.mastercode1=master1.code and Amt.mastercode2 = " & MasterData.MasterName2Code(ReportFilters(4), 11, 0) & " "
                     Tempsql = Tempsql & " and Amt.dated < " & CompanyDate(CDate(ReportFilters.Item(0)), 0, False) & " "
                     Tempsql = Tempsql & " group by Amt.mastercode1) as tAmt, "
                 End If
@@ -214,7 +214,7 @@ Partial Public Class MixReport
                 Tempsql = Tempsql & "(select s.name from master1 as s where s.code= master1.v8) as subUnit "
                 Tempsql = Tempsql & " from master1  "
                 Tempsql = Tempsql & " where mastertype=6 and b18=-1"
-                Tempsql = Tempsql & " and parentgrp in (" & objMasterService.MasterName2Code(ReportFilters(1), 5, 0) & ") "
+                Tempsql = Tempsql & " and parentgrp in (" & MasterData.MasterName2Code(ReportFilters(1), 5, 0) & ") "
                 Tempsql = Tempsql & " order by name"
             Else
                 ' Both halves give an item the same opening-stock, MRP, group and unit columns.
@@ -230,10 +230,10 @@ Partial Public Class MixReport
                     Tempsql = Tempsql & " (select sum(Sub.v3) from masteropnitem as Sub where Sub.mastercode1=master1.code ) as SubOpeningStock ,"
                     Tempsql = Tempsql & " (select sum(opn.v4) from masteropnitem as opn where opn.mastercode1=master1.code ) as OpeningValue ,"
                 ElseIf ReportFilters.Item(3) = "ONE" Then
-                    Tempsql = Tempsql & " (select sum(Main.v1) from masteropnitem as Main where Main.mastercode1=master1.code and Main.mastercode2 = " & objMasterService.MasterName2Code(ReportFilters(4), 11, 0) & ") as MainOpeningStock ,"
-                    Tempsql = Tempsql & " (select sum(Alt.v2) from masteropnitem as Alt where Alt.mastercode1=master1.code and Alt.mastercode2 = " & objMasterService.MasterName2Code(ReportFilters(4), 11, 0) & ") as AltOpeningStock ,"
-                    Tempsql = Tempsql & " (select sum(Sub.v3) from masteropnitem as Sub where Sub.mastercode1=master1.code and Sub.mastercode2 = " & objMasterService.MasterName2Code(ReportFilters(4), 11, 0) & ") as SubOpeningStock ,"
-                    Tempsql = Tempsql & " (select sum(opn.v4) from masteropnitem as opn where opn.mastercode1=master1.code and opn.mastercode2 = " & objMasterService.MasterName2Code(ReportFilters(4), 11, 0) & ") as OpeningValue ,"
+                    Tempsql = Tempsql & " (select sum(Main.v1) from masteropnitem as Main where Main.mastercode1=master1.code and Main.mastercode2 = " & MasterData.MasterName2Code(ReportFilters(4), 11, 0) & ") as MainOpeningStock ,"
+                    Tempsql = Tempsql & " (select sum(Alt.v2) from masteropnitem as Alt where Alt.mastercode1=master1.code and Alt.mastercode2 = " & MasterData.MasterName2Code(ReportFilters(4), 11, 0) & ") as AltOpeningStock ,"
+                    Tempsql = Tempsql & " (select sum(Sub.v3) from masteropnitem as Sub where Sub.mastercode1=master1.code and Sub.mastercode2 = " & MasterData.MasterName2Code(ReportFilters(4), 11, 0) & ") as SubOpeningStock ,"
+                    Tempsql = Tempsql & " (select sum(opn.v4) from masteropnitem as opn where opn.mastercode1=master1.code and opn.mastercode2 = " & MasterData.MasterName2Code(ReportFilters(4), 11, 0) & ") as OpeningValue ,"
                 End If
                 Tempsql = Tempsql & " v25 as MRP ,  "
                 Tempsql = Tempsql & " (select m.name from master1 as m where m.code= master1.parentgrp) as ParentGrp,"
@@ -251,16 +251,16 @@ Partial Public Class MixReport
                     Tempsql = Tempsql & " and Amt.dated <=   " & CompanyDate(CDate(ReportFilters.Item(0)), 0, False) & " "
                     Tempsql = Tempsql & " group by Amt.mastercode1)  as tAmt1,"
                 ElseIf ReportFilters.Item(3) = "ONE" Then
-                    Tempsql = Tempsql & " (select sum(main.v145) from tran2 as main where main." & jobworkqtycondition & " and main.type<>4 and main.rectype<>16 and main.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  main.mastercode1=master1.code and main.mastercode2 = " & objMasterService.MasterName2Code(ReportFilters(4), 11, 0) & " "
+                    Tempsql = Tempsql & " (select sum(main.v145) from tran2 as main where main." & jobworkqtycondition & " and main.type<>4 and main.rectype<>16 and main.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  main.mastercode1=master1.code and main.mastercode2 = " & MasterData.MasterName2Code(ReportFilters(4), 11, 0) & " "
                     Tempsql = Tempsql & " and main.dated < " & CompanyDate(CDate(ReportFilters.Item(0)), 0, False) & " "
                     Tempsql = Tempsql & " group by main.mastercode1) as mainqty1, "
-                    Tempsql = Tempsql & " (select sum(alt.v146) from tran2 as alt where alt." & jobworkqtycondition & " and alt.type<>4 and alt.rectype<>16 and alt.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  alt.mastercode1=master1.code and alt.mastercode2 = " & objMasterService.MasterName2Code(ReportFilters(4), 11, 0) & " "
+                    Tempsql = Tempsql & " (select sum(alt.v146) from tran2 as alt where alt." & jobworkqtycondition & " and alt.type<>4 and alt.rectype<>16 and alt.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  alt.mastercode1=master1.code and alt.mastercode2 = " & MasterData.MasterName2Code(ReportFilters(4), 11, 0) & " "
                     Tempsql = Tempsql & " and alt.dated < " & CompanyDate(CDate(ReportFilters.Item(0)), 0, False) & " "
                     Tempsql = Tempsql & " group by alt.mastercode1) as altqty1, "
-                    Tempsql = Tempsql & " (select sum(sub.v147) from tran2 as sub where sub." & jobworkqtycondition & " and sub.type<>4 and sub.rectype<>16 and sub.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  sub.mastercode1=master1.code and sub.mastercode2 = " & objMasterService.MasterName2Code(ReportFilters(4), 11, 0) & " "
+                    Tempsql = Tempsql & " (select sum(sub.v147) from tran2 as sub where sub." & jobworkqtycondition & " and sub.type<>4 and sub.rectype<>16 and sub.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  sub.mastercode1=master1.code and sub.mastercode2 = " & MasterData.MasterName2Code(ReportFilters(4), 11, 0) & " "
                     Tempsql = Tempsql & " and sub.dated < " & CompanyDate(CDate(ReportFilters.Item(0)), 0, False) & ""
                     Tempsql = Tempsql & " group by sub.mastercode1) as subqty1, "
-                    Tempsql = Tempsql & " (select sum(Amt.v151) from tran2 as Amt where Amt." & jobworkqtycondition & " and Amt.type<>4 and Amt.rectype<>16 and Amt.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  Amt.mastercode1=master1.code and Amt.mastercode2 = " & objMasterService.MasterName2Code(ReportFilters(4), 11, 0) & " "
+                    Tempsql = Tempsql & " (select sum(Amt.v151) from tran2 as Amt where Amt." & jobworkqtycondition & " and Amt.type<>4 and Amt.rectype<>16 and Amt.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  Amt.mastercode1=master1.code and Amt.mastercode2 = " & MasterData.MasterName2Code(ReportFilters(4), 11, 0) & " "
                     Tempsql = Tempsql & " and Amt.dated < " & CompanyDate(CDate(ReportFilters.Item(0)), 0, False) & ""
                     Tempsql = Tempsql & " group by Amt.mastercode1) as tAmt1, "
                 End If
@@ -271,7 +271,7 @@ Partial Public Class MixReport
                 ' Items with v45 = 4 are left out of both halves in this shape. The "N" shape has
                 ' no such condition.
                 Tempsql = Tempsql & " where mastertype=6 and b18=-1 and v45<>4 "
-                Tempsql = Tempsql & " and parentgrp in (" & objMasterService.MasterName2Code(ReportFilters(1), 5, 0) & ") "
+                Tempsql = Tempsql & " and parentgrp in (" & MasterData.MasterName2Code(ReportFilters(1), 5, 0) & ") "
                 Tempsql = Tempsql & " union all "
                 Tempsql = Tempsql & "select name as ItemName ,code,"
                 If ReportFilters.Item(3) = "ALL" Then
@@ -280,10 +280,10 @@ Partial Public Class MixReport
                     Tempsql = Tempsql & " (select sum(Sub.v3) from masteropnitem as Sub where Sub.mastercode1=master1.code ) as SubOpeningStock ,"
                     Tempsql = Tempsql & " (select sum(opn.v4) from masteropnitem as opn where opn.mastercode1=master1.code ) as OpeningValue ,"
                 ElseIf ReportFilters.Item(3) = "ONE" Then
-                    Tempsql = Tempsql & " (select sum(Main.v1) from masteropnitem as Main where Main.mastercode1=master1.code and Main.mastercode2 = " & objMasterService.MasterName2Code(ReportFilters(4), 11, 0) & ") as MainOpeningStock ,"
-                    Tempsql = Tempsql & " (select sum(Alt.v2) from masteropnitem as Alt where Alt.mastercode1=master1.code and Alt.mastercode2 = " & objMasterService.MasterName2Code(ReportFilters(4), 11, 0) & ") as AltOpeningStock ,"
-                    Tempsql = Tempsql & " (select sum(Sub.v3) from masteropnitem as Sub where Sub.mastercode1=master1.code and Sub.mastercode2 = " & objMasterService.MasterName2Code(ReportFilters(4), 11, 0) & ") as SubOpeningStock ,"
-                    Tempsql = Tempsql & " (select sum(opn.v4) from masteropnitem as opn where opn.mastercode1=master1.code and opn.mastercode2 = " & objMasterService.MasterName2Code(ReportFilters(4), 11, 0) & ") as OpeningValue ,"
+                    Tempsql = Tempsql & " (select sum(Main.v1) from masteropnitem as Main where Main.mastercode1=master1.code and Main.mastercode2 = " & MasterData.MasterName2Code(ReportFilters(4), 11, 0) & ") as MainOpeningStock ,"
+                    Tempsql = Tempsql & " (select sum(Alt.v2) from masteropnitem as Alt where Alt.mastercode1=master1.code and Alt.mastercode2 = " & MasterData.MasterName2Code(ReportFilters(4), 11, 0) & ") as AltOpeningStock ,"
+                    Tempsql = Tempsql & " (select sum(Sub.v3) from masteropnitem as Sub where Sub.mastercode1=master1.code and Sub.mastercode2 = " & MasterData.MasterName2Code(ReportFilters(4), 11, 0) & ") as SubOpeningStock ,"
+                    Tempsql = Tempsql & " (select sum(opn.v4) from masteropnitem as opn where opn.mastercode1=master1.code and opn.mastercode2 = " & MasterData.MasterName2Code(ReportFilters(4), 11, 0) & ") as OpeningValue ,"
                 End If
                 Tempsql = Tempsql & " v25 as MRP ,  "
                 Tempsql = Tempsql & " (select m.name from master1 as m where m.code= master1.parentgrp) as ParentGrp,"
@@ -304,16 +304,16 @@ Partial Public Class MixReport
                     Tempsql = Tempsql & " group by Amt.griditemcode)  as tAmt1,"
 
                 ElseIf ReportFilters.Item(3) = "ONE" Then
-                    Tempsql = Tempsql & " (select sum(main.mainqty) from masterbundle as main where main." & jobworkqtycondition & " and main.vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and  main." & jobworkqtycondition & " and main.griditemcode=master1.code and main.mccode = " & objMasterService.MasterName2Code(ReportFilters(4), 11, 0) & " "
+                    Tempsql = Tempsql & " (select sum(main.mainqty) from masterbundle as main where main." & jobworkqtycondition & " and main.vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and  main." & jobworkqtycondition & " and main.griditemcode=master1.code and main.mccode = " & MasterData.MasterName2Code(ReportFilters(4), 11, 0) & " "
                     Tempsql = Tempsql & " and main.dated < " & CompanyDate(CDate(ReportFilters.Item(0)), 0, False) & " "
                     Tempsql = Tempsql & " group by main.griditemcode) as mainqty1, "
-                    Tempsql = Tempsql & " (select sum(alt.altqty) from masterbundle as alt where alt." & jobworkqtycondition & " and alt.vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and  alt." & jobworkqtycondition & " and alt.griditemcode=master1.code and alt.mccode = " & objMasterService.MasterName2Code(ReportFilters(4), 11, 0) & " "
+                    Tempsql = Tempsql & " (select sum(alt.altqty) from masterbundle as alt where alt." & jobworkqtycondition & " and alt.vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and  alt." & jobworkqtycondition & " and alt.griditemcode=master1.code and alt.mccode = " & MasterData.MasterName2Code(ReportFilters(4), 11, 0) & " "
                     Tempsql = Tempsql & " and alt.dated < " & CompanyDate(CDate(ReportFilters.Item(0)), 0, False) & " "
                     Tempsql = Tempsql & "  group by alt.griditemcode) as altqty1, "
-                    Tempsql = Tempsql & " (select sum(sub.subqty) from masterbundle as sub where sub." & jobworkqtycondition & " and sub.vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and  sub." & jobworkqtycondition & " and sub.griditemcode=master1.code and sub.mccode = " & objMasterService.MasterName2Code(ReportFilters(4), 11, 0) & " "
+                    Tempsql = Tempsql & " (select sum(sub.subqty) from masterbundle as sub where sub." & jobworkqtycondition & " and sub.vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and  sub." & jobworkqtycondition & " and sub.griditemcode=master1.code and sub.mccode = " & MasterData.MasterName2Code(ReportFilters(4), 11, 0) & " "
                     Tempsql = Tempsql & " and sub.dated < " & CompanyDate(CDate(ReportFilters.Item(0)), 0, False) & " "
                     Tempsql = Tempsql & " group by sub.griditemcode) as subqty1, "
-                    Tempsql = Tempsql & " (select sum(Amt.GrdTag_GrdAmount) from masterbundle as Amt  where Amt." & jobworkqtycondition & " and Amt.vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and  Amt." & jobworkqtycondition & " and Amt.griditemcode=master1.code and Amt.mccode = " & objMasterService.MasterName2Code(ReportFilters(4), 11, 0) & " "
+                    Tempsql = Tempsql & " (select sum(Amt.GrdTag_GrdAmount) from masterbundle as Amt  where Amt." & jobworkqtycondition & " and Amt.vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and  Amt." & jobworkqtycondition & " and Amt.griditemcode=master1.code and Amt.mccode = " & MasterData.MasterName2Code(ReportFilters(4), 11, 0) & " "
                     Tempsql = Tempsql & " and Amt.dated < " & CompanyDate(CDate(ReportFilters.Item(0)), 0, False) & ""
                     Tempsql = Tempsql & " group by Amt.griditemcode) as tAmt1, "
                 End If
@@ -322,14 +322,14 @@ Partial Public Class MixReport
                 Tempsql = Tempsql & "(select s.name from master1 as s where s.code= master1.v8) as subUnit "
                 Tempsql = Tempsql & " from master1  "
                 Tempsql = Tempsql & " where mastertype=6 and b18=-1 and v45<>4 "
-                Tempsql = Tempsql & " and parentgrp in (" & objMasterService.MasterName2Code(ReportFilters(1), 5, 0) & ") "
+                Tempsql = Tempsql & " and parentgrp in (" & MasterData.MasterName2Code(ReportFilters(1), 5, 0) & ") "
 
                 Tempsql = Tempsql & ")as v group by ItemName,code,MainOpeningStock,AltOpeningStock,SubOpeningStock,OpeningValue,mrp,parentgrp,mainunit,altunit,subunit"
 
                 Tempsql = Tempsql & " order by ItemName"
             End If
             RS1 = New ADODB.Recordset
-            RS1 = objExecuteQuery.RunSqlQueryReturn(Tempsql, 1)
+            RS1 = QueryExecutor.RunSqlQueryReturn(Tempsql, 1)
             rptgrpcount = 1
             While Not RS1.EOF
                 PrgressBar.Value = (rptgrpcount / RS1.RecordCount) * 100
@@ -390,7 +390,7 @@ Partial Public Class MixReport
                             ItemRatetempsql = "select top 1 v145,v146,v147,v151 from tran2 where " & jobworkqtycondition & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and mastercode1=" & RS1.Fields("code").Value & " and vchtype=2 "
                             ItemRatetempsql = ItemRatetempsql & " and dated < " & CompanyDate(CDate(ReportFilters.Item(0)), 0, False) & " "
                             If ReportFilters.Item(3) = "ONE" Then
-                                ItemRatetempsql = ItemRatetempsql & " and mastercode2=" & objMasterService.MasterName2Code(ReportFilters(4), 11, 0) & " "
+                                ItemRatetempsql = ItemRatetempsql & " and mastercode2=" & MasterData.MasterName2Code(ReportFilters(4), 11, 0) & " "
                             ElseIf ReportFilters.Item(3) = "ALL" Then
                                 ItemRatetempsql = ItemRatetempsql & " "
                             End If
@@ -399,7 +399,7 @@ Partial Public Class MixReport
                             ItemRatetempsql = "select * from (select top 1 v145,v146,v147,v151 from tran2 where " & jobworkqtycondition & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  mastercode1=" & RS1.Fields("code").Value & " and vchtype=2 "
                             ItemRatetempsql = ItemRatetempsql & " and dated < " & CompanyDate(CDate(ReportFilters.Item(0)), 0, False) & " "
                             If ReportFilters.Item(3) = "ONE" Then
-                                ItemRatetempsql = ItemRatetempsql & " and mastercode2=" & objMasterService.MasterName2Code(ReportFilters(4), 11, 0) & " "
+                                ItemRatetempsql = ItemRatetempsql & " and mastercode2=" & MasterData.MasterName2Code(ReportFilters(4), 11, 0) & " "
                             ElseIf ReportFilters.Item(3) = "ALL" Then
                                 ItemRatetempsql = ItemRatetempsql & " "
                             End If
@@ -411,13 +411,13 @@ Partial Public Class MixReport
                             ItemRatetempsql = ItemRatetempsql & "  select top 1 mainqty,altqty,subqty,GrdTag_GrdAmount from masterbundle where " & jobworkqtycondition & " and vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  griditemcode=" & RS1.Fields("code").Value & " and vchtype=2 "
                             ItemRatetempsql = ItemRatetempsql & " and dated < " & CompanyDate(CDate(ReportFilters.Item(0)), 0, False) & " "
                             If ReportFilters.Item(3) = "ONE" Then
-                                ItemRatetempsql = ItemRatetempsql & " and mccode=" & objMasterService.MasterName2Code(ReportFilters(4), 11, 0) & " "
+                                ItemRatetempsql = ItemRatetempsql & " and mccode=" & MasterData.MasterName2Code(ReportFilters(4), 11, 0) & " "
                             ElseIf ReportFilters.Item(3) = "ALL" Then
                                 ItemRatetempsql = ItemRatetempsql & " "
                             End If
                         End If
                         Dim RSR2 As New ADODB.Recordset
-                        RSR2 = objExecuteQuery.RunSqlQueryReturn(ItemRatetempsql, 1)
+                        RSR2 = QueryExecutor.RunSqlQueryReturn(ItemRatetempsql, 1)
                         ' If no line is found, the average rate worked out above is kept, not
                         ' zero. Opening value is used when the rate is zero or not a finite number.
                         If RSR2.RecordCount > 0 Then
@@ -443,7 +443,7 @@ Partial Public Class MixReport
                         ' the item row is not found, the starting value from above is kept.
                         ItemRatetempsql = "select v31 from master1 where code=" & RS1.Fields("code").Value & " "
                         Dim rs10 As New ADODB.Recordset
-                        rs10 = objExecuteQuery.RunSqlQueryReturn(ItemRatetempsql, 1)
+                        rs10 = QueryExecutor.RunSqlQueryReturn(ItemRatetempsql, 1)
                         If rs10.RecordCount > 0 Then
                             While Not rs10.EOF
                                 totalvalue = rs10.Fields("v31").Value * totalopnstk
@@ -457,7 +457,7 @@ Partial Public Class MixReport
                             ItemRatetempsql = "select top 1 v145,v146,v147,v151 from tran2 where " & jobworkqtycondition & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  mastercode1=" & RS1.Fields("code").Value & " and vchtype=9 "
                             ItemRatetempsql = ItemRatetempsql & " and dated < " & CompanyDate(CDate(ReportFilters.Item(0)), 0, False) & "  "
                             If ReportFilters.Item(3) = "ONE" Then
-                                ItemRatetempsql = ItemRatetempsql & " and mastercode2=" & objMasterService.MasterName2Code(ReportFilters(4), 11, 0) & " "
+                                ItemRatetempsql = ItemRatetempsql & " and mastercode2=" & MasterData.MasterName2Code(ReportFilters(4), 11, 0) & " "
                             ElseIf ReportFilters.Item(3) = "ALL" Then
                                 ItemRatetempsql = ItemRatetempsql & " "
                             End If
@@ -466,7 +466,7 @@ Partial Public Class MixReport
                             ItemRatetempsql = "select * from (select top 1 v145,v146,v147,v151 from tran2 where " & jobworkqtycondition & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  mastercode1=" & RS1.Fields("code").Value & " and vchtype=9 "
                             ItemRatetempsql = ItemRatetempsql & " and dated < " & CompanyDate(CDate(ReportFilters.Item(0)), 0, False) & "  "
                             If ReportFilters.Item(3) = "ONE" Then
-                                ItemRatetempsql = ItemRatetempsql & " and mastercode2=" & objMasterService.MasterName2Code(ReportFilters(4), 11, 0) & " "
+                                ItemRatetempsql = ItemRatetempsql & " and mastercode2=" & MasterData.MasterName2Code(ReportFilters(4), 11, 0) & " "
                             ElseIf ReportFilters.Item(3) = "ALL" Then
                                 ItemRatetempsql = ItemRatetempsql & " "
                             End If
@@ -475,14 +475,14 @@ Partial Public Class MixReport
                             ItemRatetempsql = ItemRatetempsql & "  select top 1 mainqty,altqty,subqty,GrdTag_GrdAmount from masterbundle where " & jobworkqtycondition & " and vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  griditemcode=" & RS1.Fields("code").Value & " and vchtype=9 "
                             ItemRatetempsql = ItemRatetempsql & " and dated < " & CompanyDate(CDate(ReportFilters.Item(0)), 0, False) & " "
                             If ReportFilters.Item(3) = "ONE" Then
-                                ItemRatetempsql = ItemRatetempsql & " and mccode=" & objMasterService.MasterName2Code(ReportFilters(4), 11, 0) & " "
+                                ItemRatetempsql = ItemRatetempsql & " and mccode=" & MasterData.MasterName2Code(ReportFilters(4), 11, 0) & " "
                             ElseIf ReportFilters.Item(3) = "ALL" Then
                                 ItemRatetempsql = ItemRatetempsql & " "
                             End If
                         End If
 
                         Dim RSR2 As New ADODB.Recordset
-                        RSR2 = objExecuteQuery.RunSqlQueryReturn(ItemRatetempsql, 1)
+                        RSR2 = QueryExecutor.RunSqlQueryReturn(ItemRatetempsql, 1)
                         If RSR2.RecordCount > 0 Then
                             While Not RSR2.EOF
                                 If Not IsDBNull(RSR2.Fields("v145").Value) Then
@@ -510,7 +510,7 @@ Partial Public Class MixReport
                         If ReportFilters.Item(2) = "N" Then
                             ItemRatetempsql = " select * from ( select v1,v4,0 as vchcode from masteropnitem where mastercode1=" & RS1.Fields("code").Value & ""
                             If ReportFilters.Item(3) = "ONE" Then
-                                ItemRatetempsql = ItemRatetempsql & " and mastercode2=" & objMasterService.MasterName2Code(ReportFilters(4), 11, 0) & " "
+                                ItemRatetempsql = ItemRatetempsql & " and mastercode2=" & MasterData.MasterName2Code(ReportFilters(4), 11, 0) & " "
                             ElseIf ReportFilters.Item(3) = "ALL" Then
                                 ItemRatetempsql = ItemRatetempsql & " "
                             End If
@@ -518,7 +518,7 @@ Partial Public Class MixReport
                             ItemRatetempsql = ItemRatetempsql & " select  v145,v151,vchcode from tran2 where " & jobworkqtycondition & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  mastercode1=" & RS1.Fields("code").Value & " and vchtype=2 "
                             ItemRatetempsql = ItemRatetempsql & " and dated < " & CompanyDate(CDate(ReportFilters.Item(0)), 0, False) & ""
                             If ReportFilters.Item(3) = "ONE" Then
-                                ItemRatetempsql = ItemRatetempsql & " and mastercode2=" & objMasterService.MasterName2Code(ReportFilters(4), 11, 0) & " "
+                                ItemRatetempsql = ItemRatetempsql & " and mastercode2=" & MasterData.MasterName2Code(ReportFilters(4), 11, 0) & " "
                             ElseIf ReportFilters.Item(3) = "ALL" Then
                                 ItemRatetempsql = ItemRatetempsql & " "
                             End If
@@ -528,7 +528,7 @@ Partial Public Class MixReport
                         Else
                             ItemRatetempsql = " select * from ( select v1,v4,0 as vchcode from masteropnitem where mastercode1=" & RS1.Fields("code").Value & ""
                             If ReportFilters.Item(3) = "ONE" Then
-                                ItemRatetempsql = ItemRatetempsql & " and mastercode2=" & objMasterService.MasterName2Code(ReportFilters(4), 11, 0) & " "
+                                ItemRatetempsql = ItemRatetempsql & " and mastercode2=" & MasterData.MasterName2Code(ReportFilters(4), 11, 0) & " "
                             ElseIf ReportFilters.Item(3) = "ALL" Then
                                 ItemRatetempsql = ItemRatetempsql & " "
                             End If
@@ -536,7 +536,7 @@ Partial Public Class MixReport
                             ItemRatetempsql = ItemRatetempsql & " select  v145,v151,vchcode from tran2 where " & jobworkqtycondition & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  mastercode1=" & RS1.Fields("code").Value & " and vchtype=2 "
                             ItemRatetempsql = ItemRatetempsql & " and dated < " & CompanyDate(CDate(ReportFilters.Item(0)), 0, False) & ""
                             If ReportFilters.Item(3) = "ONE" Then
-                                ItemRatetempsql = ItemRatetempsql & " and mastercode2=" & objMasterService.MasterName2Code(ReportFilters(4), 11, 0) & " "
+                                ItemRatetempsql = ItemRatetempsql & " and mastercode2=" & MasterData.MasterName2Code(ReportFilters(4), 11, 0) & " "
                             ElseIf ReportFilters.Item(3) = "ALL" Then
                                 ItemRatetempsql = ItemRatetempsql & " "
                             End If
@@ -544,7 +544,7 @@ Partial Public Class MixReport
                             ItemRatetempsql = ItemRatetempsql & "  select mainqty,GrdTag_GrdAmount,vchcode from masterbundle where " & jobworkqtycondition & " and vchcode in(select vchcode from tran2 as t where t.rectype<>16 and t.trantype=1) and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and  griditemcode=" & RS1.Fields("code").Value & " and vchtype=2 "
                             ItemRatetempsql = ItemRatetempsql & " and dated < " & CompanyDate(CDate(ReportFilters.Item(0)), 0, False) & " "
                             If ReportFilters.Item(3) = "ONE" Then
-                                ItemRatetempsql = ItemRatetempsql & " and mccode=" & objMasterService.MasterName2Code(ReportFilters(4), 11, 0) & " "
+                                ItemRatetempsql = ItemRatetempsql & " and mccode=" & MasterData.MasterName2Code(ReportFilters(4), 11, 0) & " "
                             ElseIf ReportFilters.Item(3) = "ALL" Then
                                 ItemRatetempsql = ItemRatetempsql & " "
                             End If
@@ -553,7 +553,7 @@ Partial Public Class MixReport
 
 
                         Dim RSR2 As New ADODB.Recordset
-                        RSR2 = objExecuteQuery.RunSqlQueryReturn(ItemRatetempsql, 1)
+                        RSR2 = QueryExecutor.RunSqlQueryReturn(ItemRatetempsql, 1)
                         Dim totalqty As Double
                         Dim totalqty1 As Double
                         totalqty = 0
@@ -588,13 +588,13 @@ Partial Public Class MixReport
 
 
                         If ReportFilters.Item(3) = "ONE" Then
-                            ItemRateGrouptempsql = ItemRateGrouptempsql & " and code=" & objMasterService.MasterName2Code(ReportFilters(4), 11, 0) & " "
+                            ItemRateGrouptempsql = ItemRateGrouptempsql & " and code=" & MasterData.MasterName2Code(ReportFilters(4), 11, 0) & " "
                         ElseIf ReportFilters.Item(3) = "ALL" Then
                             ItemRateGrouptempsql = ItemRateGrouptempsql & " "
                         End If
 
                         Dim RSR2 As New ADODB.Recordset
-                        RSR2 = objExecuteQuery.RunSqlQueryReturn(ItemRateGrouptempsql, 1)
+                        RSR2 = QueryExecutor.RunSqlQueryReturn(ItemRateGrouptempsql, 1)
                         Dim ItemGroupValue As Double
                         Dim opnmainqtyingrop As Double
                         Dim totalopnstkinGoup As Double
@@ -628,7 +628,7 @@ Partial Public Class MixReport
                                 End If
 
                                 Dim RSR3 As New ADODB.Recordset
-                                RSR3 = objExecuteQuery.RunSqlQueryReturn(Tmpselcetdqury, 1)
+                                RSR3 = QueryExecutor.RunSqlQueryReturn(Tmpselcetdqury, 1)
 
                                 opnmainqtyingrop = 0
                                 totalopnstkinGoup = 0
@@ -661,7 +661,7 @@ Partial Public Class MixReport
                                 Else
                                     ItemCostDate = tempdate
                                 End If
-                                ItemGroupValue = objMasterService.ItemCostingValue(RS1.Fields("code").Value, RSR2.Fields("code").Value, ItemCostDate)
+                                ItemGroupValue = MasterData.ItemCostingValue(RS1.Fields("code").Value, RSR2.Fields("code").Value, ItemCostDate)
                                 ' TmpgrpCode starts at -1 for each item, so the first location
                                 ' sets the sum and later locations add to it. Example: 300 at one
                                 ' location and 200 at another give 500. If the location query

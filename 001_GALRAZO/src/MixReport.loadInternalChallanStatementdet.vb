@@ -58,17 +58,17 @@ Partial Public Class MixReport
             ' The item code comes from the item name (master type 6), then its parent group, whose
             ' ParameterConfigType decides which parameterconfig row supplies the parameter
             ' captions.
-            ItemGrp = gMasterConfig.LoadItemGrpMaster(gMasterService.MasterCode2ParGrpCode(gMasterService.MasterName2Code(ReportFilters(0), 6, 0)))
+            ItemGrp = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(0), 6, 0)))
             ' Type 0 reads the parameterconfig row stored under itemgrpcode -1; any other type
             ' reads the row for the item's parent group.
             If ItemGrp.ParameterConfigType = 0 Then
                 ParaSql = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
             Else
-                ParaSql = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & gMasterService.MasterName2Code(ReportFilters(0), 6, 0) & ")"
+                ParaSql = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ")"
             End If
 
             Dim Rs As New ADODB.Recordset
-            Rs = gExecuteQuery.RunSqlQueryReturn(ParaSql, 1)
+            Rs = QueryExecutor.RunSqlQueryReturn(ParaSql, 1)
             ' Columns and rows are built only inside this loop, so when parameterconfig has no
             ' matching row the list ends with no columns and no rows.
             While Not Rs.EOF
@@ -166,14 +166,14 @@ Partial Public Class MixReport
                     ' duedate instead of dated, and both ends of the range are inclusive. Single
                     ' quotes in the voucher number are doubled so the value stays one SQL string
                     ' literal.
-                    Filter = " V1.Method=1 and V1.vchno='" & Replace(ReportFilters(6) & "", "'", "''") & "'" & "  and V1.itemcode = " & gMasterService.MasterName2Code(ReportFilters(0), 6, 0) & " and V1.rectype in (44) and V1.duedate>=" & SQLdate(ReportFilters(1), 0, False) & " and V1.duedate<= " & SQLdate(ReportFilters(2), 0, False) & "  "
+                    Filter = " V1.Method=1 and V1.vchno='" & Replace(ReportFilters(6) & "", "'", "''") & "'" & "  and V1.itemcode = " & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and V1.rectype in (44) and V1.duedate>=" & SQLdate(ReportFilters(1), 0, False) & " and V1.duedate<= " & SQLdate(ReportFilters(2), 0, False) & "  "
                     ' Adjustment lines use the same item and the same date column and range as the
                     ' issues, so an adjustment dated outside the range is not listed even when its
                     ' issue is.
-                    BarFilter = " V2.Method=2 and V2.itemcode = " & gMasterService.MasterName2Code(ReportFilters(0), 6, 0) & " and V2.duedate>=" & SQLdate(ReportFilters(1), 0, False) & " and V2.duedate<=" & SQLdate(ReportFilters(2), 0, False) & "  "
+                    BarFilter = " V2.Method=2 and V2.itemcode = " & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and V2.duedate>=" & SQLdate(ReportFilters(1), 0, False) & " and V2.duedate<=" & SQLdate(ReportFilters(2), 0, False) & "  "
                 Else
-                    Filter = " V1.Method=1 and V1.vchno='" & Replace(ReportFilters(6) & "", "'", "''") & "'" & "  and V1.itemcode = " & gMasterService.MasterName2Code(ReportFilters(0), 6, 0) & " and V1.rectype in (" & 44 & ") and V1.dated>=" & SQLdate(ReportFilters(1), 0, False) & " and V1.dated<= " & SQLdate(ReportFilters(2), 0, False) & "  "
-                    BarFilter = " V2.Method=2 and V2.itemcode = " & gMasterService.MasterName2Code(ReportFilters(0), 6, 0) & " and V2.dated>=" & SQLdate(ReportFilters(1), 0, False) & " and V2.dated<=" & SQLdate(ReportFilters(2), 0, False) & "  "
+                    Filter = " V1.Method=1 and V1.vchno='" & Replace(ReportFilters(6) & "", "'", "''") & "'" & "  and V1.itemcode = " & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and V1.rectype in (" & 44 & ") and V1.dated>=" & SQLdate(ReportFilters(1), 0, False) & " and V1.dated<= " & SQLdate(ReportFilters(2), 0, False) & "  "
+                    BarFilter = " V2.Method=2 and V2.itemcode = " & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and V2.dated>=" & SQLdate(ReportFilters(1), 0, False) & " and V2.dated<=" & SQLdate(ReportFilters(2), 0, False) & "  "
                 End If
 
                 If ReportFilters(4) = "All" Then
@@ -270,7 +270,7 @@ Partial Public Class MixReport
                 Altunitqty = 0
                 TotalsubMainqty = 0
                 Dim rsdet As New ADODB.Recordset
-                rsdet = gExecuteQuery.RunSqlQueryReturn(fld12, 1)
+                rsdet = QueryExecutor.RunSqlQueryReturn(fld12, 1)
                 ' RowProgress counts issue rows for the progress bar and starts at 1 so the first
                 ' row already shows progress.
                 RowProgress = 1
@@ -340,44 +340,44 @@ Partial Public Class MixReport
                     i = i + 1
                     RetData1(i) = Trim(rsdet.Fields("vchno").Value)
                     i = i + 1
-                    RetData1(i) = gMasterService.Vchtype2ShortName(rsdet.Fields("vchtype").Value)
+                    RetData1(i) = MasterData.Vchtype2ShortName(rsdet.Fields("vchtype").Value)
                     i = i + 1
                     ' Same test as for the headers: exactly as many cells must be added as
                     ' parameter columns, or every later cell lands under the wrong heading.
                     If Rs.Fields("numberofparameter").Value = 1 Then
-                        RetData1(i) = gMasterService.MasterParameterCode2Name(rsdet.Fields("para1").Value)
+                        RetData1(i) = MasterData.MasterParameterCode2Name(rsdet.Fields("para1").Value)
                         i = i + 1
                     ElseIf Rs.Fields("numberofparameter").Value = 2 Then
-                        RetData1(i) = gMasterService.MasterParameterCode2Name(rsdet.Fields("para1").Value)
+                        RetData1(i) = MasterData.MasterParameterCode2Name(rsdet.Fields("para1").Value)
                         i = i + 1
-                        RetData1(i) = gMasterService.MasterParameterCode2Name(rsdet.Fields("para2").Value)
+                        RetData1(i) = MasterData.MasterParameterCode2Name(rsdet.Fields("para2").Value)
                         i = i + 1
                     ElseIf Rs.Fields("numberofparameter").Value = 3 Then
-                        RetData1(i) = gMasterService.MasterParameterCode2Name(rsdet.Fields("para1").Value)
+                        RetData1(i) = MasterData.MasterParameterCode2Name(rsdet.Fields("para1").Value)
                         i = i + 1
-                        RetData1(i) = gMasterService.MasterParameterCode2Name(rsdet.Fields("para2").Value)
+                        RetData1(i) = MasterData.MasterParameterCode2Name(rsdet.Fields("para2").Value)
                         i = i + 1
-                        RetData1(i) = gMasterService.MasterParameterCode2Name(rsdet.Fields("para3").Value)
+                        RetData1(i) = MasterData.MasterParameterCode2Name(rsdet.Fields("para3").Value)
                         i = i + 1
                     ElseIf Rs.Fields("numberofparameter").Value = 4 Then
-                        RetData1(i) = gMasterService.MasterParameterCode2Name(rsdet.Fields("para1").Value)
+                        RetData1(i) = MasterData.MasterParameterCode2Name(rsdet.Fields("para1").Value)
                         i = i + 1
-                        RetData1(i) = gMasterService.MasterParameterCode2Name(rsdet.Fields("para2").Value)
+                        RetData1(i) = MasterData.MasterParameterCode2Name(rsdet.Fields("para2").Value)
                         i = i + 1
-                        RetData1(i) = gMasterService.MasterParameterCode2Name(rsdet.Fields("para3").Value)
+                        RetData1(i) = MasterData.MasterParameterCode2Name(rsdet.Fields("para3").Value)
                         i = i + 1
-                        RetData1(i) = gMasterService.MasterParameterCode2Name(rsdet.Fields("para4").Value)
+                        RetData1(i) = MasterData.MasterParameterCode2Name(rsdet.Fields("para4").Value)
                         i = i + 1
                     ElseIf Rs.Fields("numberofparameter").Value = 5 Then
-                        RetData1(i) = gMasterService.MasterParameterCode2Name(rsdet.Fields("para1").Value)
+                        RetData1(i) = MasterData.MasterParameterCode2Name(rsdet.Fields("para1").Value)
                         i = i + 1
-                        RetData1(i) = gMasterService.MasterParameterCode2Name(rsdet.Fields("para2").Value)
+                        RetData1(i) = MasterData.MasterParameterCode2Name(rsdet.Fields("para2").Value)
                         i = i + 1
-                        RetData1(i) = gMasterService.MasterParameterCode2Name(rsdet.Fields("para3").Value)
+                        RetData1(i) = MasterData.MasterParameterCode2Name(rsdet.Fields("para3").Value)
                         i = i + 1
-                        RetData1(i) = gMasterService.MasterParameterCode2Name(rsdet.Fields("para4").Value)
+                        RetData1(i) = MasterData.MasterParameterCode2Name(rsdet.Fields("para4").Value)
                         i = i + 1
-                        RetData1(i) = gMasterService.MasterParameterCode2Name(rsdet.Fields("para5").Value)
+                        RetData1(i) = MasterData.MasterParameterCode2Name(rsdet.Fields("para5").Value)
                         i = i + 1
                     End If
                     If ReportFilters(4) = "All" Then
@@ -611,7 +611,7 @@ Partial Public Class MixReport
                     fldnamehead = fldnamehead & " ( " & BarFilter & " and V2.refcode=" & rsdet.Fields("refcode").Value & ")"
                     fldnamehead = fldnamehead & " ) as v  Group BY dated,vchno,v4,v5,v6,t1,para1,para2,para3,para4,para5,itemcode,vchcode,refcode,refno,vchtype,partycode "
                     Dim rsc As New ADODB.Recordset
-                    rsc = gExecuteQuery.RunSqlQueryReturn(fldnamehead, 1)
+                    rsc = QueryExecutor.RunSqlQueryReturn(fldnamehead, 1)
 
                     ' Adjustment rows are added straight after their issue row, so each voucher
                     ' reads as one block in the list.
@@ -666,43 +666,43 @@ Partial Public Class MixReport
                         i = i + 1
                         RetData1(i) = Trim(rsc.Fields("vchno").Value)
                         i = i + 1
-                        RetData1(i) = gMasterService.Vchtype2ShortName(rsc.Fields("vchtype").Value)
+                        RetData1(i) = MasterData.Vchtype2ShortName(rsc.Fields("vchtype").Value)
                         i = i + 1
 
                         If Rs.Fields("numberofparameter").Value = 1 Then
-                            RetData1(i) = gMasterService.MasterParameterCode2Name(rsc.Fields("para1").Value)
+                            RetData1(i) = MasterData.MasterParameterCode2Name(rsc.Fields("para1").Value)
                             i = i + 1
                         ElseIf Rs.Fields("numberofparameter").Value = 2 Then
-                            RetData1(i) = gMasterService.MasterParameterCode2Name(rsc.Fields("para1").Value)
+                            RetData1(i) = MasterData.MasterParameterCode2Name(rsc.Fields("para1").Value)
                             i = i + 1
-                            RetData1(i) = gMasterService.MasterParameterCode2Name(rsc.Fields("para2").Value)
+                            RetData1(i) = MasterData.MasterParameterCode2Name(rsc.Fields("para2").Value)
                             i = i + 1
                         ElseIf Rs.Fields("numberofparameter").Value = 3 Then
-                            RetData1(i) = gMasterService.MasterParameterCode2Name(rsc.Fields("para1").Value)
+                            RetData1(i) = MasterData.MasterParameterCode2Name(rsc.Fields("para1").Value)
                             i = i + 1
-                            RetData1(i) = gMasterService.MasterParameterCode2Name(rsc.Fields("para2").Value)
+                            RetData1(i) = MasterData.MasterParameterCode2Name(rsc.Fields("para2").Value)
                             i = i + 1
-                            RetData1(i) = gMasterService.MasterParameterCode2Name(rsc.Fields("para3").Value)
+                            RetData1(i) = MasterData.MasterParameterCode2Name(rsc.Fields("para3").Value)
                             i = i + 1
                         ElseIf Rs.Fields("numberofparameter").Value = 4 Then
-                            RetData1(i) = gMasterService.MasterParameterCode2Name(rsc.Fields("para1").Value)
+                            RetData1(i) = MasterData.MasterParameterCode2Name(rsc.Fields("para1").Value)
                             i = i + 1
-                            RetData1(i) = gMasterService.MasterParameterCode2Name(rsc.Fields("para2").Value)
+                            RetData1(i) = MasterData.MasterParameterCode2Name(rsc.Fields("para2").Value)
                             i = i + 1
-                            RetData1(i) = gMasterService.MasterParameterCode2Name(rsc.Fields("para3").Value)
+                            RetData1(i) = MasterData.MasterParameterCode2Name(rsc.Fields("para3").Value)
                             i = i + 1
-                            RetData1(i) = gMasterService.MasterParameterCode2Name(rsc.Fields("para4").Value)
+                            RetData1(i) = MasterData.MasterParameterCode2Name(rsc.Fields("para4").Value)
                             i = i + 1
                         ElseIf Rs.Fields("numberofparameter").Value = 5 Then
-                            RetData1(i) = gMasterService.MasterParameterCode2Name(rsc.Fields("para1").Value)
+                            RetData1(i) = MasterData.MasterParameterCode2Name(rsc.Fields("para1").Value)
                             i = i + 1
-                            RetData1(i) = gMasterService.MasterParameterCode2Name(rsc.Fields("para2").Value)
+                            RetData1(i) = MasterData.MasterParameterCode2Name(rsc.Fields("para2").Value)
                             i = i + 1
-                            RetData1(i) = gMasterService.MasterParameterCode2Name(rsc.Fields("para3").Value)
+                            RetData1(i) = MasterData.MasterParameterCode2Name(rsc.Fields("para3").Value)
                             i = i + 1
-                            RetData1(i) = gMasterService.MasterParameterCode2Name(rsc.Fields("para4").Value)
+                            RetData1(i) = MasterData.MasterParameterCode2Name(rsc.Fields("para4").Value)
                             i = i + 1
-                            RetData1(i) = gMasterService.MasterParameterCode2Name(rsc.Fields("para5").Value)
+                            RetData1(i) = MasterData.MasterParameterCode2Name(rsc.Fields("para5").Value)
                             i = i + 1
                         End If
                         If ReportFilters(4) = "All" Then
@@ -1044,11 +1044,11 @@ Partial Public Class MixReport
             Lbl_Header4.Text = "Item Name : " & ReportFilters(0)
             ' Same issue and adjustment filters as in the parameter branch.
             If ReportFilters(5) = "Due" Then
-                Filter = " V1.Method=1 and V1.vchno='" & Replace(ReportFilters(6) & "", "'", "''") & "'" & "  and V1.itemcode = " & gMasterService.MasterName2Code(ReportFilters(0), 6, 0) & " and V1.rectype in (44) and V1.duedate>=" & SQLdate(ReportFilters(1), 0, False) & " and V1.duedate<= " & SQLdate(ReportFilters(2), 0, False) & "  "
-                BarFilter = " V2.Method=2 and V2.itemcode = " & gMasterService.MasterName2Code(ReportFilters(0), 6, 0) & " and V2.duedate>=" & SQLdate(ReportFilters(1), 0, False) & " and V2.duedate<=" & SQLdate(ReportFilters(2), 0, False) & "  "
+                Filter = " V1.Method=1 and V1.vchno='" & Replace(ReportFilters(6) & "", "'", "''") & "'" & "  and V1.itemcode = " & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and V1.rectype in (44) and V1.duedate>=" & SQLdate(ReportFilters(1), 0, False) & " and V1.duedate<= " & SQLdate(ReportFilters(2), 0, False) & "  "
+                BarFilter = " V2.Method=2 and V2.itemcode = " & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and V2.duedate>=" & SQLdate(ReportFilters(1), 0, False) & " and V2.duedate<=" & SQLdate(ReportFilters(2), 0, False) & "  "
             Else
-                Filter = " V1.Method=1 and V1.vchno='" & Replace(ReportFilters(6) & "", "'", "''") & "'" & "  and V1.itemcode = " & gMasterService.MasterName2Code(ReportFilters(0), 6, 0) & " and V1.rectype in (" & 44 & ") and V1.dated>=" & SQLdate(ReportFilters(1), 0, False) & " and V1.dated<= " & SQLdate(ReportFilters(2), 0, False) & "  "
-                BarFilter = " V2.Method=2 and V2.itemcode = " & gMasterService.MasterName2Code(ReportFilters(0), 6, 0) & " and V2.dated>=" & SQLdate(ReportFilters(1), 0, False) & " and V2.dated<=" & SQLdate(ReportFilters(2), 0, False) & "  "
+                Filter = " V1.Method=1 and V1.vchno='" & Replace(ReportFilters(6) & "", "'", "''") & "'" & "  and V1.itemcode = " & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and V1.rectype in (" & 44 & ") and V1.dated>=" & SQLdate(ReportFilters(1), 0, False) & " and V1.dated<= " & SQLdate(ReportFilters(2), 0, False) & "  "
+                BarFilter = " V2.Method=2 and V2.itemcode = " & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and V2.dated>=" & SQLdate(ReportFilters(1), 0, False) & " and V2.dated<=" & SQLdate(ReportFilters(2), 0, False) & "  "
             End If
 
             '--------------fetch Perticulars------------------------------'
@@ -1137,7 +1137,7 @@ Partial Public Class MixReport
             Altunitqty = 0
             TotalsubMainqty = 0
             Dim rsdet As New ADODB.Recordset
-            rsdet = gExecuteQuery.RunSqlQueryReturn(fld12, 1)
+            rsdet = QueryExecutor.RunSqlQueryReturn(fld12, 1)
             RowProgress = 1
             While Not rsdet.EOF
                 If AppGlobals.reportAbort Then GoTo Send
@@ -1193,7 +1193,7 @@ Partial Public Class MixReport
                 i = i + 1
                 RetData1(i) = Trim(rsdet.Fields("vchno").Value)
                 i = i + 1
-                RetData1(i) = gMasterService.Vchtype2ShortName(rsdet.Fields("vchtype").Value)
+                RetData1(i) = MasterData.Vchtype2ShortName(rsdet.Fields("vchtype").Value)
                 i = i + 1
                 If ReportFilters(4) = "All" Then
                     If Not IsDBNull(rsdet.Fields("mqty").Value) Then
@@ -1416,7 +1416,7 @@ Partial Public Class MixReport
                 fld12 = fld12 & " ( " & BarFilter & " and V2.refcode=" & rsdet.Fields("refcode").Value & ")"
                 fld12 = fld12 & " ) as v  Group BY dated,vchno,v4,v5,v6,t1,itemcode,vchcode,refcode,refno,vchtype,partycode "
                 Dim rsdet1 As New ADODB.Recordset
-                rsdet1 = gExecuteQuery.RunSqlQueryReturn(fld12, 1)
+                rsdet1 = QueryExecutor.RunSqlQueryReturn(fld12, 1)
                 While Not rsdet1.EOF
                     RetData1(0) = ""
                     RetData1(1) = ""
@@ -1468,7 +1468,7 @@ Partial Public Class MixReport
                     i = i + 1
                     RetData1(i) = Trim(rsdet1.Fields("vchno").Value)
                     i = i + 1
-                    RetData1(i) = gMasterService.Vchtype2ShortName(rsdet1.Fields("vchtype").Value)
+                    RetData1(i) = MasterData.Vchtype2ShortName(rsdet1.Fields("vchtype").Value)
                     i = i + 1
 
                     If ReportFilters(4) = "All" Then

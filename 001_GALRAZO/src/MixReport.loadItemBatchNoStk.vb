@@ -40,17 +40,17 @@ Partial Public Class MixReport
         Dim MaintainExp As Boolean
         ' Read once into locals. Both the columns and the cells test these flags, so they must
         ' keep the same value from the header to the last row.
-        If CompSettings.udtInvBatchDet.MaintainManuFacturingDate Then
+        If InventorySettings.udtInvBatchDet.MaintainManuFacturingDate Then
             MaintainMfg = True
         Else
             MaintainMfg = False
         End If
-        If CompSettings.udtInvBatchDet.MaintainExpDate Then
+        If InventorySettings.udtInvBatchDet.MaintainExpDate Then
             MaintainExp = True
         Else
             MaintainExp = False
         End If
-        If CompSettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty Then
+        If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty Then
             ' The two lists differ only in 39. With job-work transfer quantity enabled, vouchers
             ' of type 39 stay in the stock figures; otherwise they are excluded as well.
             ExcludeVchtypes = "12,13,26,27,30,31,32,36"
@@ -80,15 +80,15 @@ Partial Public Class MixReport
         ' PriceFld 1 adds one price column, 2 adds two, and any other value adds three. The cell
         ' fill in the loop follows the same rule.
         If ReportFilters(11) = "Y" Then
-            If CompSettings.udtInvBatchDet.PriceFld = 1 Then
-                MastList.Columns.Add(CompSettings.udtInvBatchDet.BatchSalePriceName1, 100, HorizontalAlignment.Right)
-            ElseIf CompSettings.udtInvBatchDet.PriceFld = 2 Then
-                MastList.Columns.Add(CompSettings.udtInvBatchDet.BatchSalePriceName1, 100, HorizontalAlignment.Right)
-                MastList.Columns.Add(CompSettings.udtInvBatchDet.BatchSalePriceName2, 100, HorizontalAlignment.Right)
+            If InventorySettings.udtInvBatchDet.PriceFld = 1 Then
+                MastList.Columns.Add(InventorySettings.udtInvBatchDet.BatchSalePriceName1, 100, HorizontalAlignment.Right)
+            ElseIf InventorySettings.udtInvBatchDet.PriceFld = 2 Then
+                MastList.Columns.Add(InventorySettings.udtInvBatchDet.BatchSalePriceName1, 100, HorizontalAlignment.Right)
+                MastList.Columns.Add(InventorySettings.udtInvBatchDet.BatchSalePriceName2, 100, HorizontalAlignment.Right)
             Else
-                MastList.Columns.Add(CompSettings.udtInvBatchDet.BatchSalePriceName1, 100, HorizontalAlignment.Right)
-                MastList.Columns.Add(CompSettings.udtInvBatchDet.BatchSalePriceName2, 100, HorizontalAlignment.Right)
-                MastList.Columns.Add(CompSettings.udtInvBatchDet.BatchSalePriceName3, 100, HorizontalAlignment.Right)
+                MastList.Columns.Add(InventorySettings.udtInvBatchDet.BatchSalePriceName1, 100, HorizontalAlignment.Right)
+                MastList.Columns.Add(InventorySettings.udtInvBatchDet.BatchSalePriceName2, 100, HorizontalAlignment.Right)
+                MastList.Columns.Add(InventorySettings.udtInvBatchDet.BatchSalePriceName3, 100, HorizontalAlignment.Right)
             End If
         End If
         If ReportFilters(13) = "Y" Then MastList.Columns.Add("Narration", 100, HorizontalAlignment.Left)
@@ -100,34 +100,34 @@ Partial Public Class MixReport
         If ReportFilters(17) = "Y" Then
             ' NoOfDescription 1 to 20 adds Desc1 up to that number. A value of 0 or above 20 adds
             ' no description columns, and the cell fill in the loop then writes none either.
-            If CompSettings.udtInvBatchDet.NoOfDescription = 1 Then
+            If InventorySettings.udtInvBatchDet.NoOfDescription = 1 Then
                 MastList.Columns.Add("Desc1", 100, HorizontalAlignment.Right)
-            ElseIf CompSettings.udtInvBatchDet.NoOfDescription = 2 Then
+            ElseIf InventorySettings.udtInvBatchDet.NoOfDescription = 2 Then
                 MastList.Columns.Add("Desc1", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc2", 100, HorizontalAlignment.Right)
-            ElseIf CompSettings.udtInvBatchDet.NoOfDescription = 3 Then
+            ElseIf InventorySettings.udtInvBatchDet.NoOfDescription = 3 Then
                 MastList.Columns.Add("Desc1", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc2", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc3", 100, HorizontalAlignment.Right)
-            ElseIf CompSettings.udtInvBatchDet.NoOfDescription = 4 Then
+            ElseIf InventorySettings.udtInvBatchDet.NoOfDescription = 4 Then
                 MastList.Columns.Add("Desc1", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc2", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc3", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc4", 100, HorizontalAlignment.Right)
-            ElseIf CompSettings.udtInvBatchDet.NoOfDescription = 5 Then
+            ElseIf InventorySettings.udtInvBatchDet.NoOfDescription = 5 Then
                 MastList.Columns.Add("Desc1", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc2", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc3", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc4", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc5", 100, HorizontalAlignment.Right)
-            ElseIf CompSettings.udtInvBatchDet.NoOfDescription = 6 Then
+            ElseIf InventorySettings.udtInvBatchDet.NoOfDescription = 6 Then
                 MastList.Columns.Add("Desc1", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc2", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc3", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc4", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc5", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc6", 100, HorizontalAlignment.Right)
-            ElseIf CompSettings.udtInvBatchDet.NoOfDescription = 7 Then
+            ElseIf InventorySettings.udtInvBatchDet.NoOfDescription = 7 Then
                 MastList.Columns.Add("Desc1", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc2", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc3", 100, HorizontalAlignment.Right)
@@ -135,7 +135,7 @@ Partial Public Class MixReport
                 MastList.Columns.Add("Desc5", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc6", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc7", 100, HorizontalAlignment.Right)
-            ElseIf CompSettings.udtInvBatchDet.NoOfDescription = 8 Then
+            ElseIf InventorySettings.udtInvBatchDet.NoOfDescription = 8 Then
                 MastList.Columns.Add("Desc1", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc2", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc3", 100, HorizontalAlignment.Right)
@@ -144,7 +144,7 @@ Partial Public Class MixReport
                 MastList.Columns.Add("Desc6", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc7", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc8", 100, HorizontalAlignment.Right)
-            ElseIf CompSettings.udtInvBatchDet.NoOfDescription = 9 Then
+            ElseIf InventorySettings.udtInvBatchDet.NoOfDescription = 9 Then
                 MastList.Columns.Add("Desc1", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc2", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc3", 100, HorizontalAlignment.Right)
@@ -154,7 +154,7 @@ Partial Public Class MixReport
                 MastList.Columns.Add("Desc7", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc8", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc9", 100, HorizontalAlignment.Right)
-            ElseIf CompSettings.udtInvBatchDet.NoOfDescription = 10 Then
+            ElseIf InventorySettings.udtInvBatchDet.NoOfDescription = 10 Then
                 MastList.Columns.Add("Desc1", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc2", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc3", 100, HorizontalAlignment.Right)
@@ -165,7 +165,7 @@ Partial Public Class MixReport
                 MastList.Columns.Add("Desc8", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc9", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc10", 100, HorizontalAlignment.Right)
-            ElseIf CompSettings.udtInvBatchDet.NoOfDescription = 11 Then
+            ElseIf InventorySettings.udtInvBatchDet.NoOfDescription = 11 Then
                 MastList.Columns.Add("Desc1", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc2", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc3", 100, HorizontalAlignment.Right)
@@ -177,7 +177,7 @@ Partial Public Class MixReport
                 MastList.Columns.Add("Desc9", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc10", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc11", 100, HorizontalAlignment.Right)
-            ElseIf CompSettings.udtInvBatchDet.NoOfDescription = 12 Then
+            ElseIf InventorySettings.udtInvBatchDet.NoOfDescription = 12 Then
                 MastList.Columns.Add("Desc1", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc2", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc3", 100, HorizontalAlignment.Right)
@@ -190,7 +190,7 @@ Partial Public Class MixReport
                 MastList.Columns.Add("Desc10", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc11", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc12", 100, HorizontalAlignment.Right)
-            ElseIf CompSettings.udtInvBatchDet.NoOfDescription = 13 Then
+            ElseIf InventorySettings.udtInvBatchDet.NoOfDescription = 13 Then
                 MastList.Columns.Add("Desc1", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc2", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc3", 100, HorizontalAlignment.Right)
@@ -204,7 +204,7 @@ Partial Public Class MixReport
                 MastList.Columns.Add("Desc11", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc12", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc13", 100, HorizontalAlignment.Right)
-            ElseIf CompSettings.udtInvBatchDet.NoOfDescription = 14 Then
+            ElseIf InventorySettings.udtInvBatchDet.NoOfDescription = 14 Then
                 MastList.Columns.Add("Desc1", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc2", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc3", 100, HorizontalAlignment.Right)
@@ -219,7 +219,7 @@ Partial Public Class MixReport
                 MastList.Columns.Add("Desc12", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc13", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc14", 100, HorizontalAlignment.Right)
-            ElseIf CompSettings.udtInvBatchDet.NoOfDescription = 15 Then
+            ElseIf InventorySettings.udtInvBatchDet.NoOfDescription = 15 Then
                 MastList.Columns.Add("Desc1", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc2", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc3", 100, HorizontalAlignment.Right)
@@ -235,7 +235,7 @@ Partial Public Class MixReport
                 MastList.Columns.Add("Desc13", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc14", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc15", 100, HorizontalAlignment.Right)
-            ElseIf CompSettings.udtInvBatchDet.NoOfDescription = 16 Then
+            ElseIf InventorySettings.udtInvBatchDet.NoOfDescription = 16 Then
                 MastList.Columns.Add("Desc1", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc2", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc3", 100, HorizontalAlignment.Right)
@@ -252,7 +252,7 @@ Partial Public Class MixReport
                 MastList.Columns.Add("Desc14", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc15", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc16", 100, HorizontalAlignment.Right)
-            ElseIf CompSettings.udtInvBatchDet.NoOfDescription = 17 Then
+            ElseIf InventorySettings.udtInvBatchDet.NoOfDescription = 17 Then
                 MastList.Columns.Add("Desc1", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc2", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc3", 100, HorizontalAlignment.Right)
@@ -270,7 +270,7 @@ Partial Public Class MixReport
                 MastList.Columns.Add("Desc15", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc16", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc17", 100, HorizontalAlignment.Right)
-            ElseIf CompSettings.udtInvBatchDet.NoOfDescription = 18 Then
+            ElseIf InventorySettings.udtInvBatchDet.NoOfDescription = 18 Then
                 MastList.Columns.Add("Desc1", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc2", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc3", 100, HorizontalAlignment.Right)
@@ -289,7 +289,7 @@ Partial Public Class MixReport
                 MastList.Columns.Add("Desc16", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc17", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc18", 100, HorizontalAlignment.Right)
-            ElseIf CompSettings.udtInvBatchDet.NoOfDescription = 19 Then
+            ElseIf InventorySettings.udtInvBatchDet.NoOfDescription = 19 Then
                 MastList.Columns.Add("Desc1", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc2", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc3", 100, HorizontalAlignment.Right)
@@ -309,7 +309,7 @@ Partial Public Class MixReport
                 MastList.Columns.Add("Desc17", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc18", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc19", 100, HorizontalAlignment.Right)
-            ElseIf CompSettings.udtInvBatchDet.NoOfDescription = 20 Then
+            ElseIf InventorySettings.udtInvBatchDet.NoOfDescription = 20 Then
                 MastList.Columns.Add("Desc1", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc2", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Desc3", 100, HorizontalAlignment.Right)
@@ -419,14 +419,14 @@ Partial Public Class MixReport
         Temptran2 = "-999"
         ' In SQL, AND binds before OR. A voucher is therefore excluded either when both its
         ' adjrectype and vchtype are listed, or when its SeriesCode is listed, whatever its type.
-        Rs = QueryExec.RunSqlQueryReturn("select vchcode from tran1 where adjrectype in (25,8,10) and  vchtype in (9,2,3,10)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)", 1)
+        Rs = QueryExecutor.RunSqlQueryReturn("select vchcode from tran1 where adjrectype in (25,8,10) and  vchtype in (9,2,3,10)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)", 1)
         If Rs.RecordCount > 0 Then
             While Rs.EOF = False
                 Temptran1 = Temptran1 & "," & Rs.Fields("vchcode").Value
                 Rs.MoveNext()
             End While
         End If
-        Rs = QueryExec.RunSqlQueryReturn("select vchcode from tran2 as t where t.adjrectype in(25,8,10) and t.vchtype in(9,2,10,3)", 1)
+        Rs = QueryExecutor.RunSqlQueryReturn("select vchcode from tran2 as t where t.adjrectype in(25,8,10) and t.vchtype in(9,2,10,3)", 1)
         If Rs.RecordCount > 0 Then
             While Rs.EOF = False
                 Temptran2 = Temptran2 & "," & Rs.Fields("vchcode").Value
@@ -495,7 +495,7 @@ Partial Public Class MixReport
             ' a comma. The "-1" keeps the IN list non-empty when the group has no codes.
             tmpsql = tmpsql + " and b2.MasterCode1 in (select code from master1 where parentgrp in (" & MCGroupCodes(ReportFilters(6)) & "-1))"
         ElseIf ReportFilters(5) = "ONE" Then
-            tmpsql = tmpsql + " and b2.MasterCode1= " & MasterSvc.MasterName2Code(ReportFilters(7), 11, 0) & ""
+            tmpsql = tmpsql + " and b2.MasterCode1= " & MasterData.MasterName2Code(ReportFilters(7), 11, 0) & ""
         ElseIf ReportFilters(5) = "SELECTED" Then
             ' AppGlobals.TempSelectedMC is inserted as is and must be a non-empty comma-separated
             ' list of codes. An empty value leaves "in ( )", which SQL rejects.
@@ -508,20 +508,20 @@ Partial Public Class MixReport
             ' closing the list.
             tmpsql = tmpsql + " and  b2.mastercode2 in (select code from master1 where parentgrp in (" & ItemGroupCodes(ReportFilters(2)) & "-1))"
         ElseIf ReportFilters(1) = "ONE" Then
-            tmpsql = tmpsql + " and b2.mastercode2 = " & MasterSvc.MasterName2Code(ReportFilters(3), 6, 0) & " "
+            tmpsql = tmpsql + " and b2.mastercode2 = " & MasterData.MasterName2Code(ReportFilters(3), 6, 0) & " "
         ElseIf ReportFilters(1) = "SELECTED" Then
             ' AppGlobals.TempSelectedItem follows the same rule as the selected location list.
             tmpsql = tmpsql & " and b2.mastercode2 in ( " & AppGlobals.TempSelectedItem & ") "
         ElseIf ReportFilters(1) = "CATEGORY" Then
             ' In CATEGORY mode, ReportFilters(3) holds the category name, the same slot the ONE
             ' mode uses for the item name.
-            tmpsql = tmpsql + " and b2.mastercode2 in (select mastercode from mastercategory where " & " catecode = " & MasterSvc.MasterName2Code(ReportFilters(3), 121, 0) & ")"
+            tmpsql = tmpsql + " and b2.mastercode2 in (select mastercode from mastercategory where " & " catecode = " & MasterData.MasterName2Code(ReportFilters(3), 121, 0) & ")"
         End If
         ' Rows of one item under one location stay next to each other. The item-change test in the
         ' "N" layout depends on this ordering.
         tmpsql = tmpsql & "  ORDER BY b2.MasterCode1, b2.MasterCode2 "
 
-        Rs = QueryExec.RunSqlQueryReturn(tmpsql, 1)
+        Rs = QueryExecutor.RunSqlQueryReturn(tmpsql, 1)
         RptRowCount = 1
 
         ' Painting is suspended while rows are added; the matching EndUpdate runs at exitnow on
@@ -577,13 +577,13 @@ Partial Public Class MixReport
                 ' MasterCode1.
                 tmpsql = "select code from master1 as m where m.mastertype=11 and m.b1=-1"
                 Dim rs1 As New Recordset
-                rs1 = QueryExec.RunSqlQueryReturn(tmpsql, 1)
+                rs1 = QueryExecutor.RunSqlQueryReturn(tmpsql, 1)
                 If rs1.RecordCount > 0 Then
                     While rs1.EOF = False
                         ' Tempamt is the item's costing value and fills Total Amt. Batchamt is
                         ' limited to this batch number and fills Amount.
-                        Tempamt = Tempamt + MasterSvc.ItemCostingValue(Rs.Fields("MasterCode2").Value, rs1.Fields("code").Value, SDate)
-                        Batchamt = Batchamt + MasterSvc.ItemBatchCostingValue(Rs.Fields("MasterCode2").Value, rs1.Fields("code").Value, SDate, 0, Batchno, 0)
+                        Tempamt = Tempamt + MasterData.ItemCostingValue(Rs.Fields("MasterCode2").Value, rs1.Fields("code").Value, SDate)
+                        Batchamt = Batchamt + MasterData.ItemBatchCostingValue(Rs.Fields("MasterCode2").Value, rs1.Fields("code").Value, SDate, 0, Batchno, 0)
                         rs1.MoveNext()
                     End While
                 End If
@@ -737,10 +737,10 @@ Partial Public Class MixReport
             If ReportFilters(11) = "Y" Then
                 ' PriceFld 1 gives one price, 2 gives two, and any other value gives all three,
                 ' matching the columns added for ReportFilters(11).
-                If CompSettings.udtInvBatchDet.PriceFld = 1 Then
+                If InventorySettings.udtInvBatchDet.PriceFld = 1 Then
                     Row(Sno) = FormatNum(BatchSalPrice1, 2)
                     Sno = Sno + 1
-                ElseIf CompSettings.udtInvBatchDet.PriceFld = 2 Then
+                ElseIf InventorySettings.udtInvBatchDet.PriceFld = 2 Then
                     Row(Sno) = FormatNum(BatchSalPrice1, 2)
                     Sno = Sno + 1
                     Row(Sno) = FormatNum(BatchSalPrice2, 2)
@@ -782,28 +782,28 @@ Partial Public Class MixReport
                 DRC = DRC & " and  BinCode=" & Rs.Fields("BinCode").Value & " and batchno='" & Replace(Rs.Fields("batchno").Value & "", "'", "''") & "' "
                 DRC = DRC & " and  ManufactureName=" & Rs.Fields("ManufactureName").Value & " and SupplierName=" & Rs.Fields("SupplierName").Value & ""
                 Dim rs1 As New Recordset
-                rs1 = QueryExec.RunSqlQueryReturn(DRC, 1)
+                rs1 = QueryExecutor.RunSqlQueryReturn(DRC, 1)
                 ' When no entry matches, no description cells are written and Sno does not
                 ' advance.
                 If rs1.RecordCount > 0 Then
                     ' The count written here must equal the count of Desc columns added for the
                     ' same NoOfDescription.
-                    If CompSettings.udtInvBatchDet.NoOfDescription = 1 Then
+                    If InventorySettings.udtInvBatchDet.NoOfDescription = 1 Then
                         Row(Sno) = rs1.Fields("desc1").Value
                         Sno = Sno + 1
-                    ElseIf CompSettings.udtInvBatchDet.NoOfDescription = 2 Then
+                    ElseIf InventorySettings.udtInvBatchDet.NoOfDescription = 2 Then
                         Row(Sno) = rs1.Fields("desc1").Value
                         Sno = Sno + 1
                         Row(Sno) = rs1.Fields("desc2").Value
                         Sno = Sno + 1
-                    ElseIf CompSettings.udtInvBatchDet.NoOfDescription = 3 Then
+                    ElseIf InventorySettings.udtInvBatchDet.NoOfDescription = 3 Then
                         Row(Sno) = rs1.Fields("desc1").Value
                         Sno = Sno + 1
                         Row(Sno) = rs1.Fields("desc2").Value
                         Sno = Sno + 1
                         Row(Sno) = rs1.Fields("desc3").Value
                         Sno = Sno + 1
-                    ElseIf CompSettings.udtInvBatchDet.NoOfDescription = 4 Then
+                    ElseIf InventorySettings.udtInvBatchDet.NoOfDescription = 4 Then
                         Row(Sno) = rs1.Fields("desc1").Value
                         Sno = Sno + 1
                         Row(Sno) = rs1.Fields("desc2").Value
@@ -812,7 +812,7 @@ Partial Public Class MixReport
                         Sno = Sno + 1
                         Row(Sno) = rs1.Fields("desc4").Value
                         Sno = Sno + 1
-                    ElseIf CompSettings.udtInvBatchDet.NoOfDescription = 5 Then
+                    ElseIf InventorySettings.udtInvBatchDet.NoOfDescription = 5 Then
                         Row(Sno) = rs1.Fields("desc1").Value
                         Sno = Sno + 1
                         Row(Sno) = rs1.Fields("desc2").Value
@@ -823,7 +823,7 @@ Partial Public Class MixReport
                         Sno = Sno + 1
                         Row(Sno) = rs1.Fields("desc5").Value
                         Sno = Sno + 1
-                    ElseIf CompSettings.udtInvBatchDet.NoOfDescription = 6 Then
+                    ElseIf InventorySettings.udtInvBatchDet.NoOfDescription = 6 Then
                         Row(Sno) = rs1.Fields("desc1").Value
                         Sno = Sno + 1
                         Row(Sno) = rs1.Fields("desc2").Value
@@ -836,7 +836,7 @@ Partial Public Class MixReport
                         Sno = Sno + 1
                         Row(Sno) = rs1.Fields("desc6").Value
                         Sno = Sno + 1
-                    ElseIf CompSettings.udtInvBatchDet.NoOfDescription = 7 Then
+                    ElseIf InventorySettings.udtInvBatchDet.NoOfDescription = 7 Then
                         Row(Sno) = rs1.Fields("desc1").Value
                         Sno = Sno + 1
                         Row(Sno) = rs1.Fields("desc2").Value
@@ -851,7 +851,7 @@ Partial Public Class MixReport
                         Sno = Sno + 1
                         Row(Sno) = rs1.Fields("desc7").Value
                         Sno = Sno + 1
-                    ElseIf CompSettings.udtInvBatchDet.NoOfDescription = 8 Then
+                    ElseIf InventorySettings.udtInvBatchDet.NoOfDescription = 8 Then
                         Row(Sno) = rs1.Fields("desc1").Value
                         Sno = Sno + 1
                         Row(Sno) = rs1.Fields("desc2").Value
@@ -868,7 +868,7 @@ Partial Public Class MixReport
                         Sno = Sno + 1
                         Row(Sno) = rs1.Fields("desc8").Value
                         Sno = Sno + 1
-                    ElseIf CompSettings.udtInvBatchDet.NoOfDescription = 9 Then
+                    ElseIf InventorySettings.udtInvBatchDet.NoOfDescription = 9 Then
                         Row(Sno) = rs1.Fields("desc1").Value
                         Sno = Sno + 1
                         Row(Sno) = rs1.Fields("desc2").Value
@@ -887,7 +887,7 @@ Partial Public Class MixReport
                         Sno = Sno + 1
                         Row(Sno) = rs1.Fields("desc9").Value
                         Sno = Sno + 1
-                    ElseIf CompSettings.udtInvBatchDet.NoOfDescription = 10 Then
+                    ElseIf InventorySettings.udtInvBatchDet.NoOfDescription = 10 Then
                         Row(Sno) = rs1.Fields("desc1").Value
                         Sno = Sno + 1
                         Row(Sno) = rs1.Fields("desc2").Value
@@ -908,7 +908,7 @@ Partial Public Class MixReport
                         Sno = Sno + 1
                         Row(Sno) = rs1.Fields("desc10").Value
                         Sno = Sno + 1
-                    ElseIf CompSettings.udtInvBatchDet.NoOfDescription = 11 Then
+                    ElseIf InventorySettings.udtInvBatchDet.NoOfDescription = 11 Then
                         Row(Sno) = rs1.Fields("desc1").Value
                         Sno = Sno + 1
                         Row(Sno) = rs1.Fields("desc2").Value
@@ -931,7 +931,7 @@ Partial Public Class MixReport
                         Sno = Sno + 1
                         Row(Sno) = rs1.Fields("desc11").Value
                         Sno = Sno + 1
-                    ElseIf CompSettings.udtInvBatchDet.NoOfDescription = 12 Then
+                    ElseIf InventorySettings.udtInvBatchDet.NoOfDescription = 12 Then
                         Row(Sno) = rs1.Fields("desc1").Value
                         Sno = Sno + 1
                         Row(Sno) = rs1.Fields("desc2").Value
@@ -956,7 +956,7 @@ Partial Public Class MixReport
                         Sno = Sno + 1
                         Row(Sno) = rs1.Fields("desc12").Value
                         Sno = Sno + 1
-                    ElseIf CompSettings.udtInvBatchDet.NoOfDescription = 13 Then
+                    ElseIf InventorySettings.udtInvBatchDet.NoOfDescription = 13 Then
                         Row(Sno) = rs1.Fields("desc1").Value
                         Sno = Sno + 1
                         Row(Sno) = rs1.Fields("desc2").Value
@@ -983,7 +983,7 @@ Partial Public Class MixReport
                         Sno = Sno + 1
                         Row(Sno) = rs1.Fields("desc13").Value
                         Sno = Sno + 1
-                    ElseIf CompSettings.udtInvBatchDet.NoOfDescription = 14 Then
+                    ElseIf InventorySettings.udtInvBatchDet.NoOfDescription = 14 Then
                         Row(Sno) = rs1.Fields("desc1").Value
                         Sno = Sno + 1
                         Row(Sno) = rs1.Fields("desc2").Value
@@ -1012,7 +1012,7 @@ Partial Public Class MixReport
                         Sno = Sno + 1
                         Row(Sno) = rs1.Fields("desc14").Value
                         Sno = Sno + 1
-                    ElseIf CompSettings.udtInvBatchDet.NoOfDescription = 15 Then
+                    ElseIf InventorySettings.udtInvBatchDet.NoOfDescription = 15 Then
                         Row(Sno) = rs1.Fields("desc1").Value
                         Sno = Sno + 1
                         Row(Sno) = rs1.Fields("desc2").Value
@@ -1043,7 +1043,7 @@ Partial Public Class MixReport
                         Sno = Sno + 1
                         Row(Sno) = rs1.Fields("desc15").Value
                         Sno = Sno + 1
-                    ElseIf CompSettings.udtInvBatchDet.NoOfDescription = 16 Then
+                    ElseIf InventorySettings.udtInvBatchDet.NoOfDescription = 16 Then
                         Row(Sno) = rs1.Fields("desc1").Value
                         Sno = Sno + 1
                         Row(Sno) = rs1.Fields("desc2").Value
@@ -1076,7 +1076,7 @@ Partial Public Class MixReport
                         Sno = Sno + 1
                         Row(Sno) = rs1.Fields("desc16").Value
                         Sno = Sno + 1
-                    ElseIf CompSettings.udtInvBatchDet.NoOfDescription = 17 Then
+                    ElseIf InventorySettings.udtInvBatchDet.NoOfDescription = 17 Then
                         Row(Sno) = rs1.Fields("desc1").Value
                         Sno = Sno + 1
                         Row(Sno) = rs1.Fields("desc2").Value
@@ -1111,7 +1111,7 @@ Partial Public Class MixReport
                         Sno = Sno + 1
                         Row(Sno) = rs1.Fields("desc17").Value
                         Sno = Sno + 1
-                    ElseIf CompSettings.udtInvBatchDet.NoOfDescription = 18 Then
+                    ElseIf InventorySettings.udtInvBatchDet.NoOfDescription = 18 Then
                         Row(Sno) = rs1.Fields("desc1").Value
                         Sno = Sno + 1
                         Row(Sno) = rs1.Fields("desc2").Value
@@ -1148,7 +1148,7 @@ Partial Public Class MixReport
                         Sno = Sno + 1
                         Row(Sno) = rs1.Fields("desc18").Value
                         Sno = Sno + 1
-                    ElseIf CompSettings.udtInvBatchDet.NoOfDescription = 19 Then
+                    ElseIf InventorySettings.udtInvBatchDet.NoOfDescription = 19 Then
                         Row(Sno) = rs1.Fields("desc1").Value
                         Sno = Sno + 1
                         Row(Sno) = rs1.Fields("desc2").Value
@@ -1187,7 +1187,7 @@ Partial Public Class MixReport
                         Sno = Sno + 1
                         Row(Sno) = rs1.Fields("desc19").Value
                         Sno = Sno + 1
-                    ElseIf CompSettings.udtInvBatchDet.NoOfDescription = 20 Then
+                    ElseIf InventorySettings.udtInvBatchDet.NoOfDescription = 20 Then
                         Row(Sno) = rs1.Fields("desc1").Value
                         Sno = Sno + 1
                         Row(Sno) = rs1.Fields("desc2").Value

@@ -113,7 +113,7 @@ Partial Public Class MixReport
 
         mqrys = mqrys & " "
 
-        rspurchase = objExecQuery.RunSqlQueryReturn(mqrys, 1)
+        rspurchase = QueryExecutor.RunSqlQueryReturn(mqrys, 1)
         Dim totaRecord As String = ""
         Dim rctr As Object = 0
         tmpcnt = 1
@@ -155,7 +155,7 @@ Partial Public Class MixReport
             If ReportFilters(11) = "Y" And ReportFilters(12) = "Y" Then
                 If (Not IsDBNull(rspurchase.Fields("amt").Value) And Not IsDBNull(rspurchase.Fields("qty").Value)) AndAlso rspurchase.Fields("qty").Value <> 0 Then
                     Dim mrate As Object = ReturnHigherDecimalPlace(rspurchase.Fields("amt").Value / rspurchase.Fields("qty").Value, 2)
-                    mItemArr(rctr) = ReturnHigherDecimalPlace(CDbl(mrate), objItemSetting.ItemPriceDecimal)
+                    mItemArr(rctr) = ReturnHigherDecimalPlace(CDbl(mrate), InventorySettings.ItemPriceDecimal)
                     If Len(Trim(Throw_Total_Footer(rctr))) = 0 Then
                         Throw_Total_Footer(rctr) = 0
                     End If
@@ -168,7 +168,7 @@ Partial Public Class MixReport
             End If
             If ReportFilters(11) = "Y" Then
                 If Not IsDBNull(rspurchase.Fields("amt").Value) Then
-                    mItemArr(rctr) = ReturnHigherDecimalPlace(rspurchase.Fields("amt").Value, objCurrencySetting.CurrencyDecimalPlace)
+                    mItemArr(rctr) = ReturnHigherDecimalPlace(rspurchase.Fields("amt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(rctr))) = 0 Then
                         Throw_Total_Footer(rctr) = 0
                     End If

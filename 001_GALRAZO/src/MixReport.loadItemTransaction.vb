@@ -27,7 +27,7 @@ Partial Public Class MixReport
             ' than starting another.
             ReportReload = True
 
-            LableHading.Text = "Item Transaction" & " - " & MasterHelper.Vchtype2LongName(ReportFilters.Item(5)) & " "
+            LableHading.Text = "Item Transaction" & " - " & MasterData.Vchtype2LongName(ReportFilters.Item(5)) & " "
             MastList.Items.Clear()
             MastList.Columns.Clear()
             MastList.Refresh()
@@ -63,9 +63,9 @@ Partial Public Class MixReport
             End If
 
             Query = "select dated,vchcode,vchtype,vchno,seriescode,(select name from master1 where code in (select v1 from tran1 where vchcode=tran2.vchcode)) as pName,v145,(select name from master1 where code=tran2.v4) as unit,v151 from tran2 "
-            Query = Query & " where vchtype=" & Val(ReportFilters.Item(5)) & " and rectype <>16 and mastercode1=" & MasterHelper.MasterName2Code(CStr(ReportFilters.Item(0)), 6, 0) & " "
+            Query = Query & " where vchtype=" & Val(ReportFilters.Item(5)) & " and rectype <>16 and mastercode1=" & MasterData.MasterName2Code(CStr(ReportFilters.Item(0)), 6, 0) & " "
             If ReportFilters.Item(1) = "Y" Then
-                Query = Query & " And mastercode2 = " & MasterHelper.MasterName2Code(CStr(ReportFilters.Item(2)), 11, 0) & " "
+                Query = Query & " And mastercode2 = " & MasterData.MasterName2Code(CStr(ReportFilters.Item(2)), 11, 0) & " "
             End If
             Query = Query & " and dated >= " & Format2Date(CDate(ReportFilters.Item(3)), 0, False) & " and dated <= " & Format2Date(CDate(ReportFilters.Item(4)), 0, False) & ""
 
@@ -85,7 +85,7 @@ Partial Public Class MixReport
             Query = Query & "  order by dated,vchno,vchcode "
 
             rsreport = New ADODB.Recordset
-            rsreport = QueryRunner.RunSqlQueryReturn(Query, 1)
+            rsreport = QueryExecutor.RunSqlQueryReturn(Query, 1)
 
             LastFoundr = 1
             While rsreport.EOF = False

@@ -72,7 +72,7 @@ Partial Public Class MixReport
 
             ' With job-work transfer qty enabled, voucher type 39 stays in the stock figures;
             ' otherwise it is left out with the other types.
-            If InvSettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty Then
+            If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty Then
                 vta = "vchtype not in(12,13,26,27,30,31,32,36)"
             Else
                 vta = "vchtype not in(12,13,26,27,30,31,32,39,36)"
@@ -121,7 +121,7 @@ Partial Public Class MixReport
 
             Dim rsReport As ADODB.Recordset
             rsReport = New ADODB.Recordset
-            rsReport = sqlExec.RunSqlQueryReturn(sqlStr, 1)
+            rsReport = QueryExecutor.RunSqlQueryReturn(sqlStr, 1)
             delvchtype = 1
             Do While (Not rsReport.EOF)
                 DispNar(0) = ""

@@ -179,11 +179,11 @@ Partial Public Class MixReport
                 If IsDBNull(rsfetch.Fields("party").Value) = False Then ViewArray(1) = rsfetch.Fields("party").Value
                 If IsDBNull(rsfetch.Fields("vchno").Value) = False Then ViewArray(2) = Trim(rsfetch.Fields("vchno").Value)
 
-                ViewArray(3) = FormatDecimal(temp2_qty, ItemSettings.QtyDecimal)
+                ViewArray(3) = FormatDecimal(temp2_qty, InventorySettings.QtyDecimal)
                 ' Footer totals are kept as formatted strings, and a blank cell counts as 0. Index
                 ' 3 is the quantity column.
                 If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = "0"
-                Throw_Total_Footer(3) = FormatDecimal(CDbl(Throw_Total_Footer(3)) + temp2_qty, ItemSettings.QtyDecimal)
+                Throw_Total_Footer(3) = FormatDecimal(CDbl(Throw_Total_Footer(3)) + temp2_qty, InventorySettings.QtyDecimal)
                 If IsDBNull(rsfetch.Fields("mainunit").Value) = False Then _
                          ViewArray(4) = rsfetch.Fields("mainunit").Value
 
@@ -195,7 +195,7 @@ Partial Public Class MixReport
                     ' Unit price is amount over quantity, rounded to currency decimals. For
                     ' example, an amount of 250 over a quantity of 4 gives 62.5. It is shown with
                     ' 2 decimals whatever the currency setting is.
-                    SalePrice = FormatDecimal(temp_rate / temp2_qty, CurrencySettings.CurrencyDecimalPlace)
+                    SalePrice = FormatDecimal(temp_rate / temp2_qty, DefaultInfoSettings.CurrencyDecimalPlace)
 
                     If SalePrice > 0 Then
                         ViewArray(CInt(itemvar)) = FormatDecimal(SalePrice, 2)
@@ -206,19 +206,19 @@ Partial Public Class MixReport
                     End If
 
                 Else
-                    ViewArray(CInt(itemvar)) = FormatDecimal(0.0, CurrencySettings.CurrencyDecimalPlace)
+                    ViewArray(CInt(itemvar)) = FormatDecimal(0.0, DefaultInfoSettings.CurrencyDecimalPlace)
                     itemvar = itemvar + 1
 
                 End If
 
 
-                ViewArray(CInt(itemvar)) = FormatDecimal(temp_rate, CurrencySettings.CurrencyDecimalPlace)
+                ViewArray(CInt(itemvar)) = FormatDecimal(temp_rate, DefaultInfoSettings.CurrencyDecimalPlace)
 
 
                 ' Column 6 of the footer collects the running amount total, rounded to currency
                 ' decimals after each row.
                 If Len(Trim(Throw_Total_Footer(itemvar))) = 0 Then Throw_Total_Footer(itemvar) = "0"
-                Throw_Total_Footer(CInt(itemvar)) = FormatDecimal(CDbl(Throw_Total_Footer(CInt(itemvar))) + temp_rate, CurrencySettings.CurrencyDecimalPlace)
+                Throw_Total_Footer(CInt(itemvar)) = FormatDecimal(CDbl(Throw_Total_Footer(CInt(itemvar))) + temp_rate, DefaultInfoSettings.CurrencyDecimalPlace)
 
                 Dim lvi17 As New ListViewItem(ViewArray)
 

@@ -50,16 +50,16 @@ Partial Public Class MixReport
                 ' The header query lists the distinct rates per tax kind. Only rates above zero
                 ' get columns. The per1 alias set here names the rate column for all three parts
                 ' of the union.
-                SqlStr = "  select  1 as RecType, igstper as per1 from gstsummary    where  igstper>0 and itemcode= " & MasterServiceObj.MasterName2Code(ReportFilters(2), 6) & " and vchtype in (9)  "
+                SqlStr = "  select  1 as RecType, igstper as per1 from gstsummary    where  igstper>0 and itemcode= " & MasterData.MasterName2Code(ReportFilters(2), 6) & " and vchtype in (9)  "
                 ' Both date bounds are inclusive.
                 SqlStr = SqlStr & " and dated >= " & Date2StrQ(CDate(ReportFilters(3))) & " and  dated <= " & Date2StrQ(CDate(ReportFilters(4))) & " "
                 SqlStr = SqlStr + " group by igstper   "
 
-                SqlStr = SqlStr + " Union All    select 2 as RecType,CGSTPer  from gstsummary    where  CGSTPer>0 and itemcode= " & MasterServiceObj.MasterName2Code(ReportFilters(2), 6) & " and vchtype in (9) "
+                SqlStr = SqlStr + " Union All    select 2 as RecType,CGSTPer  from gstsummary    where  CGSTPer>0 and itemcode= " & MasterData.MasterName2Code(ReportFilters(2), 6) & " and vchtype in (9) "
                 SqlStr = SqlStr & " and dated >= " & Date2StrQ(CDate(ReportFilters(3))) & " and  dated <= " & Date2StrQ(CDate(ReportFilters(4))) & " "
                 SqlStr = SqlStr + " group by CGSTPer   "
 
-                SqlStr = SqlStr + " Union All    select 3 as RecType ,SGSTPer  from gstsummary    where  SGSTPer>0 and itemcode= " & MasterServiceObj.MasterName2Code(ReportFilters(2), 6) & " and vchtype in (9) "
+                SqlStr = SqlStr + " Union All    select 3 as RecType ,SGSTPer  from gstsummary    where  SGSTPer>0 and itemcode= " & MasterData.MasterName2Code(ReportFilters(2), 6) & " and vchtype in (9) "
                 SqlStr = SqlStr & " and dated >= " & Date2StrQ(CDate(ReportFilters(3))) & " and  dated <= " & Date2StrQ(CDate(ReportFilters(4))) & " "
                 ' Sorting by rectype then per1 fixes the column order. For example, IGST 12 and
                 ' 18, CGST 6 and 9, then SGST 6 and 9 give IGST 12, IGST 18, CGST 6, CGST 9, SGST
@@ -67,16 +67,16 @@ Partial Public Class MixReport
                 SqlStr = SqlStr + " group by SGSTPer  order by rectype,per1 "
 
             Else
-                SqlStr = "  select  1 as RecType, igstper as per1 from gstsummary    where  igstper>0 and itemcode= " & MasterServiceObj.MasterName2Code(ReportFilters(2), 6) & " and vchtype in (9,3) "
+                SqlStr = "  select  1 as RecType, igstper as per1 from gstsummary    where  igstper>0 and itemcode= " & MasterData.MasterName2Code(ReportFilters(2), 6) & " and vchtype in (9,3) "
                 SqlStr = SqlStr & " and dated >= " & Date2StrQ(CDate(ReportFilters(3))) & " and  dated <= " & Date2StrQ(CDate(ReportFilters(4))) & " "
                 SqlStr = SqlStr + " group by igstper   "
 
 
-                SqlStr = SqlStr + " Union All    select 2 as RecType,CGSTPer  from gstsummary    where  CGSTPer>0 and itemcode= " & MasterServiceObj.MasterName2Code(ReportFilters(2), 6) & " and vchtype in (9,3) "
+                SqlStr = SqlStr + " Union All    select 2 as RecType,CGSTPer  from gstsummary    where  CGSTPer>0 and itemcode= " & MasterData.MasterName2Code(ReportFilters(2), 6) & " and vchtype in (9,3) "
                 SqlStr = SqlStr & " and dated >= " & Date2StrQ(CDate(ReportFilters(3))) & " and  dated <= " & Date2StrQ(CDate(ReportFilters(4))) & " "
                 SqlStr = SqlStr + " group by CGSTPer   "
 
-                SqlStr = SqlStr + " Union All    select 3 as RecType ,SGSTPer  from gstsummary    where  SGSTPer>0 and itemcode= " & MasterServiceObj.MasterName2Code(ReportFilters(2), 6) & " and vchtype in (9,3) "
+                SqlStr = SqlStr + " Union All    select 3 as RecType ,SGSTPer  from gstsummary    where  SGSTPer>0 and itemcode= " & MasterData.MasterName2Code(ReportFilters(2), 6) & " and vchtype in (9,3) "
                 SqlStr = SqlStr & " and dated >= " & Date2StrQ(CDate(ReportFilters(3))) & " and  dated <= " & Date2StrQ(CDate(ReportFilters(4))) & " "
                 SqlStr = SqlStr + " group by SGSTPer  order by rectype,per1 "
 
@@ -170,28 +170,28 @@ Partial Public Class MixReport
             If ReportFilters(5) = "N" Then
                 ' A category is matched through mastercategory, so an item appears once for each
                 ' of its codes listed there under that category code.
-                SqlStr = "  select  1 as RecType, igstper as per1 from gstsummary    where  igstper>0 and itemcode in (select mastercode from mastercategory where catecode = " & MasterServiceObj.MasterName2Code(ReportFilters(2), 121) & ") and vchtype in (9)  "
+                SqlStr = "  select  1 as RecType, igstper as per1 from gstsummary    where  igstper>0 and itemcode in (select mastercode from mastercategory where catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121) & ") and vchtype in (9)  "
                 SqlStr = SqlStr & " and dated >= " & Date2StrQ(CDate(ReportFilters(3))) & " and  dated <= " & Date2StrQ(CDate(ReportFilters(4))) & " "
                 SqlStr = SqlStr + " group by igstper   "
 
-                SqlStr = SqlStr + " Union All    select 2 as RecType,CGSTPer  from gstsummary    where  CGSTPer>0 and itemcode in (select mastercode from mastercategory where catecode = " & MasterServiceObj.MasterName2Code(ReportFilters(2), 121) & ") and vchtype in (9) "
+                SqlStr = SqlStr + " Union All    select 2 as RecType,CGSTPer  from gstsummary    where  CGSTPer>0 and itemcode in (select mastercode from mastercategory where catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121) & ") and vchtype in (9) "
                 SqlStr = SqlStr & " and dated >= " & Date2StrQ(CDate(ReportFilters(3))) & " and  dated <= " & Date2StrQ(CDate(ReportFilters(4))) & " "
                 SqlStr = SqlStr + " group by CGSTPer   "
 
-                SqlStr = SqlStr + " Union All    select 3 as RecType ,SGSTPer  from gstsummary    where  SGSTPer>0 and itemcode in (select mastercode from mastercategory where catecode = " & MasterServiceObj.MasterName2Code(ReportFilters(2), 121) & ") and vchtype in (9) "
+                SqlStr = SqlStr + " Union All    select 3 as RecType ,SGSTPer  from gstsummary    where  SGSTPer>0 and itemcode in (select mastercode from mastercategory where catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121) & ") and vchtype in (9) "
                 SqlStr = SqlStr & " and dated >= " & Date2StrQ(CDate(ReportFilters(3))) & " and  dated <= " & Date2StrQ(CDate(ReportFilters(4))) & " "
                 SqlStr = SqlStr + " group by SGSTPer  order by rectype,per1 "
             Else
 
-                SqlStr = "  select  1 as RecType, igstper as per1 from gstsummary    where  igstper>0 and itemcode in (select mastercode from mastercategory where catecode = " & MasterServiceObj.MasterName2Code(ReportFilters(2), 121) & ") and vchtype in (9,3) "
+                SqlStr = "  select  1 as RecType, igstper as per1 from gstsummary    where  igstper>0 and itemcode in (select mastercode from mastercategory where catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121) & ") and vchtype in (9,3) "
                 SqlStr = SqlStr & " and dated >= " & Date2StrQ(CDate(ReportFilters(3))) & " and  dated <= " & Date2StrQ(CDate(ReportFilters(4))) & " "
                 SqlStr = SqlStr + " group by igstper   "
 
-                SqlStr = SqlStr + " Union All    select 2 as RecType,CGSTPer  from gstsummary    where  CGSTPer>0 and itemcode in (select mastercode from mastercategory where catecode = " & MasterServiceObj.MasterName2Code(ReportFilters(2), 121) & ") and vchtype in (9,3) "
+                SqlStr = SqlStr + " Union All    select 2 as RecType,CGSTPer  from gstsummary    where  CGSTPer>0 and itemcode in (select mastercode from mastercategory where catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121) & ") and vchtype in (9,3) "
                 SqlStr = SqlStr & " and dated >= " & Date2StrQ(CDate(ReportFilters(3))) & " and  dated <= " & Date2StrQ(CDate(ReportFilters(4))) & " "
                 SqlStr = SqlStr + " group by CGSTPer   "
 
-                SqlStr = SqlStr + " Union All    select 3 as RecType ,SGSTPer  from gstsummary    where  SGSTPer>0 and itemcode in (select mastercode from mastercategory where catecode = " & MasterServiceObj.MasterName2Code(ReportFilters(2), 121) & ") and vchtype in (9,3) "
+                SqlStr = SqlStr + " Union All    select 3 as RecType ,SGSTPer  from gstsummary    where  SGSTPer>0 and itemcode in (select mastercode from mastercategory where catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121) & ") and vchtype in (9,3) "
                 SqlStr = SqlStr & " and dated >= " & Date2StrQ(CDate(ReportFilters(3))) & " and  dated <= " & Date2StrQ(CDate(ReportFilters(4))) & " "
                 SqlStr = SqlStr + " group by SGSTPer  order by rectype,per1 "
 
@@ -200,7 +200,7 @@ Partial Public Class MixReport
 
         End If
         rsListHead = New ADODB.Recordset
-        rsListHead = ExecuteQueryObj.RunSqlQueryReturn(SqlStr, 1)
+        rsListHead = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
         rowcount = 0
         Temp_rowcount = 0
         ' Each rate yields two headers. With RecordCount 3, the upper bound is 6, giving 7 slots:
@@ -298,13 +298,13 @@ Partial Public Class MixReport
                 ' The taxable column is sum(taxamt) and taxva is the summed tax of that kind. The
                 ' aliases itmname, per1, taxva and taxable are given only in the first select, and
                 ' a UNION takes its column names from the first select.
-                tempStr = " select  1 as rectype, itemcode ,(select name from master1 where code =gstsummary.itemcode  ) as itmname, igstper as per1,sum(igstamt) as taxva,sum(taxamt) as taxable  from gstsummary where igstper <>0 and itemcode= " & MasterServiceObj.MasterName2Code(ReportFilters(2), 6) & " and vchtype in (9) "
+                tempStr = " select  1 as rectype, itemcode ,(select name from master1 where code =gstsummary.itemcode  ) as itmname, igstper as per1,sum(igstamt) as taxva,sum(taxamt) as taxable  from gstsummary where igstper <>0 and itemcode= " & MasterData.MasterName2Code(ReportFilters(2), 6) & " and vchtype in (9) "
                 tempStr = tempStr & " and dated >= " & Date2StrQ(CDate(ReportFilters(3))) & " and  dated <= " & Date2StrQ(CDate(ReportFilters(4))) & " "
                 tempStr = tempStr + " group by igstper ,itemcode "
-                tempStr = tempStr + " union all  select  2 as rectype,itemcode,(select name from master1 where code =gstsummary.itemcode  ) as itmname,cgstper as per1 ,sum(cgstamt),sum(taxamt)  from gstsummary where cgstper <>0 and itemcode= " & MasterServiceObj.MasterName2Code(ReportFilters(2), 6) & " and vchtype in (9) "
+                tempStr = tempStr + " union all  select  2 as rectype,itemcode,(select name from master1 where code =gstsummary.itemcode  ) as itmname,cgstper as per1 ,sum(cgstamt),sum(taxamt)  from gstsummary where cgstper <>0 and itemcode= " & MasterData.MasterName2Code(ReportFilters(2), 6) & " and vchtype in (9) "
                 tempStr = tempStr & " and dated >= " & Date2StrQ(CDate(ReportFilters(3))) & " and  dated <= " & Date2StrQ(CDate(ReportFilters(4))) & " "
                 tempStr += " group by cgstper ,itemcode  "
-                tempStr = tempStr + " union all  select   3 as rectype, itemcode,(select name from master1 where code =gstsummary.itemcode  ) as itmname,sgstper as per1 ,sum(sgstamt),sum(taxamt)  from gstsummary where sgstper <>0 and itemcode= " & MasterServiceObj.MasterName2Code(ReportFilters(2), 6) & " and vchtype in (9) "
+                tempStr = tempStr + " union all  select   3 as rectype, itemcode,(select name from master1 where code =gstsummary.itemcode  ) as itmname,sgstper as per1 ,sum(sgstamt),sum(taxamt)  from gstsummary where sgstper <>0 and itemcode= " & MasterData.MasterName2Code(ReportFilters(2), 6) & " and vchtype in (9) "
                 tempStr = tempStr & " and dated >= " & Date2StrQ(CDate(ReportFilters(3))) & " and  dated <= " & Date2StrQ(CDate(ReportFilters(4))) & " "
                 ' Ordering by itemcode keeps each item's rows consecutive, which the row-building
                 ' loop below depends on. Without it, one item would be split across several list
@@ -312,15 +312,15 @@ Partial Public Class MixReport
                 tempStr = tempStr + " group by sgstper ,itemcode   order by itemcode , rectype"
 
             Else
-                tempStr = " select  1 as rectype, itemcode,(select name from master1 where code =gstsummary.itemcode  ) as itmname , igstper as per1,sum(igstamt) as taxva,sum(taxamt) as taxable  from gstsummary where igstper <>0 and itemcode= " & MasterServiceObj.MasterName2Code(ReportFilters(2), 6) & " and vchtype in (9,3) "
+                tempStr = " select  1 as rectype, itemcode,(select name from master1 where code =gstsummary.itemcode  ) as itmname , igstper as per1,sum(igstamt) as taxva,sum(taxamt) as taxable  from gstsummary where igstper <>0 and itemcode= " & MasterData.MasterName2Code(ReportFilters(2), 6) & " and vchtype in (9,3) "
                 tempStr = tempStr & " and dated >= " & Date2StrQ(CDate(ReportFilters(3))) & " and  dated <= " & Date2StrQ(CDate(ReportFilters(4))) & " "
                 tempStr = tempStr + " group by igstper ,itemcode "
 
-                tempStr = tempStr + " union all  select  2 as rectype,itemcode,(select name from master1 where code =gstsummary.itemcode  ) as itmname,cgstper as per1 ,sum(cgstamt),sum(taxamt)  from gstsummary where cgstper <>0 and itemcode= " & MasterServiceObj.MasterName2Code(ReportFilters(2), 6) & " and vchtype in (9,3) "
+                tempStr = tempStr + " union all  select  2 as rectype,itemcode,(select name from master1 where code =gstsummary.itemcode  ) as itmname,cgstper as per1 ,sum(cgstamt),sum(taxamt)  from gstsummary where cgstper <>0 and itemcode= " & MasterData.MasterName2Code(ReportFilters(2), 6) & " and vchtype in (9,3) "
                 tempStr = tempStr & " and dated >= " & Date2StrQ(CDate(ReportFilters(3))) & " and  dated <= " & Date2StrQ(CDate(ReportFilters(4))) & " "
                 tempStr = tempStr + " group by cgstper ,itemcode  "
 
-                tempStr = tempStr + " union all  select   3 as rectype, itemcode,(select name from master1 where code =gstsummary.itemcode  ) as itmname,sgstper as per1 ,sum(sgstamt),sum(taxamt)  from gstsummary where sgstper <>0 and itemcode= " & MasterServiceObj.MasterName2Code(ReportFilters(2), 6) & " and vchtype in (9,3) "
+                tempStr = tempStr + " union all  select   3 as rectype, itemcode,(select name from master1 where code =gstsummary.itemcode  ) as itmname,sgstper as per1 ,sum(sgstamt),sum(taxamt)  from gstsummary where sgstper <>0 and itemcode= " & MasterData.MasterName2Code(ReportFilters(2), 6) & " and vchtype in (9,3) "
                 tempStr = tempStr & " and dated >= " & Date2StrQ(CDate(ReportFilters(3))) & " and  dated <= " & Date2StrQ(CDate(ReportFilters(4))) & " "
                 tempStr = tempStr + " group by sgstper ,itemcode   order by itemcode , rectype"
 
@@ -396,23 +396,23 @@ Partial Public Class MixReport
 
         ElseIf ReportFilters(0) = "CATEGORY" Then
             If ReportFilters(5) = "N" Then
-                tempStr = " select  1 as rectype, itemcode ,(select name from master1 where code =gstsummary.itemcode  ) as itmname, igstper as per1,sum(igstamt) as taxva,sum(taxamt) as taxable  from gstsummary where igstper <>0 and itemcode in (select mastercode from mastercategory where catecode = " & MasterServiceObj.MasterName2Code(ReportFilters(2), 121) & ") and vchtype in (9) "
+                tempStr = " select  1 as rectype, itemcode ,(select name from master1 where code =gstsummary.itemcode  ) as itmname, igstper as per1,sum(igstamt) as taxva,sum(taxamt) as taxable  from gstsummary where igstper <>0 and itemcode in (select mastercode from mastercategory where catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121) & ") and vchtype in (9) "
                 tempStr = tempStr & " and dated >= " & Date2StrQ(CDate(ReportFilters(3))) & " and  dated <= " & Date2StrQ(CDate(ReportFilters(4))) & " "
                 tempStr = tempStr + " group by igstper ,itemcode "
-                tempStr = tempStr + " union all  select  2 as rectype,itemcode,(select name from master1 where code =gstsummary.itemcode  ) as itmname,cgstper as per1 ,sum(cgstamt),sum(taxamt)  from gstsummary where cgstper <>0 and itemcode in (select mastercode from mastercategory where catecode = " & MasterServiceObj.MasterName2Code(ReportFilters(2), 121) & ") and vchtype in (9) "
+                tempStr = tempStr + " union all  select  2 as rectype,itemcode,(select name from master1 where code =gstsummary.itemcode  ) as itmname,cgstper as per1 ,sum(cgstamt),sum(taxamt)  from gstsummary where cgstper <>0 and itemcode in (select mastercode from mastercategory where catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121) & ") and vchtype in (9) "
                 tempStr = tempStr & " and dated >= " & Date2StrQ(CDate(ReportFilters(3))) & " and  dated <= " & Date2StrQ(CDate(ReportFilters(4))) & " "
                 tempStr = tempStr + " group by cgstper ,itemcode  "
-                tempStr = tempStr + " union all  select   3 as rectype, itemcode,(select name from master1 where code =gstsummary.itemcode  ) as itmname,sgstper as per1 ,sum(sgstamt),sum(taxamt)  from gstsummary where sgstper <>0 and itemcode in (select mastercode from mastercategory where catecode = " & MasterServiceObj.MasterName2Code(ReportFilters(2), 121) & ") and vchtype in (9) "
+                tempStr = tempStr + " union all  select   3 as rectype, itemcode,(select name from master1 where code =gstsummary.itemcode  ) as itmname,sgstper as per1 ,sum(sgstamt),sum(taxamt)  from gstsummary where sgstper <>0 and itemcode in (select mastercode from mastercategory where catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121) & ") and vchtype in (9) "
                 tempStr = tempStr & " and dated >= " & Date2StrQ(CDate(ReportFilters(3))) & " and  dated <= " & Date2StrQ(CDate(ReportFilters(4))) & " "
                 tempStr = tempStr + " group by sgstper ,itemcode   order by itemcode , rectype"
             Else
-                tempStr = " select  1 as rectype, itemcode,(select name from master1 where code =gstsummary.itemcode  ) as itmname , igstper as per1,sum(igstamt) as taxva,sum(taxamt) as taxable  from gstsummary where igstper <>0 and itemcode in (select mastercode from mastercategory where catecode = " & MasterServiceObj.MasterName2Code(ReportFilters(2), 121) & ") and vchtype in (9,3) "
+                tempStr = " select  1 as rectype, itemcode,(select name from master1 where code =gstsummary.itemcode  ) as itmname , igstper as per1,sum(igstamt) as taxva,sum(taxamt) as taxable  from gstsummary where igstper <>0 and itemcode in (select mastercode from mastercategory where catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121) & ") and vchtype in (9,3) "
                 tempStr = tempStr & " and dated >= " & Date2StrQ(CDate(ReportFilters(3))) & " and  dated <= " & Date2StrQ(CDate(ReportFilters(4))) & " "
                 tempStr = tempStr + " group by igstper ,itemcode "
-                tempStr = tempStr + " union all  select  2 as rectype,itemcode,(select name from master1 where code =gstsummary.itemcode  ) as itmname,cgstper as per1 ,sum(cgstamt),sum(taxamt)  from gstsummary where cgstper <>0 and itemcode in (select mastercode from mastercategory where catecode = " & MasterServiceObj.MasterName2Code(ReportFilters(2), 121) & ") and vchtype in (9,3) "
+                tempStr = tempStr + " union all  select  2 as rectype,itemcode,(select name from master1 where code =gstsummary.itemcode  ) as itmname,cgstper as per1 ,sum(cgstamt),sum(taxamt)  from gstsummary where cgstper <>0 and itemcode in (select mastercode from mastercategory where catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121) & ") and vchtype in (9,3) "
                 tempStr = tempStr & " and dated >= " & Date2StrQ(CDate(ReportFilters(3))) & " and  dated <= " & Date2StrQ(CDate(ReportFilters(4))) & " "
                 tempStr = tempStr + " group by cgstper ,itemcode  "
-                tempStr = tempStr + " union all  select   3 as rectype, itemcode,(select name from master1 where code =gstsummary.itemcode  ) as itmname,sgstper as per1 ,sum(sgstamt),sum(taxamt)  from gstsummary where sgstper <>0 and itemcode in (select mastercode from mastercategory where catecode = " & MasterServiceObj.MasterName2Code(ReportFilters(2), 121) & ") and vchtype in (9,3) "
+                tempStr = tempStr + " union all  select   3 as rectype, itemcode,(select name from master1 where code =gstsummary.itemcode  ) as itmname,sgstper as per1 ,sum(sgstamt),sum(taxamt)  from gstsummary where sgstper <>0 and itemcode in (select mastercode from mastercategory where catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121) & ") and vchtype in (9,3) "
                 tempStr = tempStr & " and dated >= " & Date2StrQ(CDate(ReportFilters(3))) & " and  dated <= " & Date2StrQ(CDate(ReportFilters(4))) & " "
                 tempStr = tempStr + " group by sgstper ,itemcode   order by itemcode , rectype"
             End If
@@ -424,7 +424,7 @@ Partial Public Class MixReport
         ' row, since there is no previous item. It fits in a Long.
         CurrentCode = 999999999999999999
         rsListData = New ADODB.Recordset
-        rsListData = ExecuteQueryObj.RunSqlQueryReturn(tempStr, 1)
+        rsListData = QueryExecutor.RunSqlQueryReturn(tempStr, 1)
         reportcount = 1
         While rsListData.EOF = False
             If AppGlobals.reportAbort = True Then

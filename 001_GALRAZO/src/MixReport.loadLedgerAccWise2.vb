@@ -129,7 +129,7 @@ Partial Public Class MixReport
 
             If ReportFilters(0) = "ONE" Then
 
-                account = " = " & ObjMasterService.MasterName2Code(ReportFilters(2), 2, 0) & " "
+                account = " = " & MasterData.MasterName2Code(ReportFilters(2), 2, 0) & " "
 
 
             Else
@@ -191,11 +191,11 @@ Partial Public Class MixReport
                 ' of -1200 and +700 gives -5500. The header text survives only if no voucher row
                 ' follows. The footer is always replaced by the running total after the loop.
                 If ReportFilters(12) = "N" Then
-                    Opening = "select sum(v12) as opn from (select v12 from master1 where code=" & ObjMasterService.MasterName2Code(ReportFilters(2), 2, 0) & " union all select v8 from tran2 where mastercode1=" & ObjMasterService.MasterName2Code(ReportFilters(2), 2, 0) & " "
+                    Opening = "select sum(v12) as opn from (select v12 from master1 where code=" & MasterData.MasterName2Code(ReportFilters(2), 2, 0) & " union all select v8 from tran2 where mastercode1=" & MasterData.MasterName2Code(ReportFilters(2), 2, 0) & " "
                     Opening = Opening & " and dated < " & Change_Date_To_SQL_FORMAT(CDate(ReportFilters(3)), 0, False) & ""
                     Opening = Opening & "   )"
                     RsT_Opening = New ADODB.Recordset
-                    RsT_Opening = ObjExecuteQuery.RunSqlQueryReturn(Opening, 1) '----- open and open query redq
+                    RsT_Opening = QueryExecutor.RunSqlQueryReturn(Opening, 1) '----- open and open query redq
                     While RsT_Opening.EOF = False
                         Lbl_Header5.Text = "Opening Balance : " & Curr_2Print(RsT_Opening.Fields("opn").Value, LBL11)
                         Lbl_Footer4.Text = " Closing Amt. : " & Curr_2Print(RsT_Opening.Fields("opn").Value, LBL11)
@@ -208,7 +208,7 @@ Partial Public Class MixReport
 
 
             RST = New ADODB.Recordset
-            RST = ObjExecuteQuery.RunSqlQueryReturn(v, 1)
+            RST = QueryExecutor.RunSqlQueryReturn(v, 1)
             TmpRecCount = 1
             While RST.EOF = False
                 ' Percent of rows done. Example: row 3 of 40 gives 7.5, which the conversion to
@@ -285,7 +285,7 @@ Partial Public Class MixReport
                     If ReportFilters(13) = "N" Then tempopening = tempopening & " and t3 <>'PDC' "
                     tempopening = tempopening & " group by mastercode1"
                     RecT = New ADODB.Recordset
-                    RecT = ObjExecuteQuery.RunSqlQueryReturn(tempopening, 1)
+                    RecT = QueryExecutor.RunSqlQueryReturn(tempopening, 1)
                     tempBal = 0
                     ' sign starts from master1.v12, read here as opBal. It becomes the account's
                     ' opening and the starting point of its running balance.
@@ -378,7 +378,7 @@ Partial Public Class MixReport
                 temp3 = temp3 & " order by dated,vchcode,trantype,srno"
 
                 RecT = New ADODB.Recordset
-                RecT = ObjExecuteQuery.RunSqlQueryReturn(temp3, 1) '---thsi is the recordsdet for these passing var in that quey
+                RecT = QueryExecutor.RunSqlQueryReturn(temp3, 1) '---thsi is the recordsdet for these passing var in that quey
 
                 While RecT.EOF = False
                     'these are the columns
@@ -405,7 +405,7 @@ Partial Public Class MixReport
 
 
                         ' The Type column shows the series alias here, not the vchtype.
-                        value(1) = ObjMasterService.MasterCode2Alias(RecT.Fields("SeriesCode").Value)
+                        value(1) = MasterData.MasterCode2Alias(RecT.Fields("SeriesCode").Value)
 
                         value(2) = Trim(RecT.Fields("vchno").Value)
 
@@ -481,7 +481,7 @@ Partial Public Class MixReport
                     temp2 = temp2 & " where  vchcode=" & RST.Fields("vchcode").Value & "  "
                     Dim RecT2 As ADODB.Recordset
                     RecT2 = New ADODB.Recordset
-                    RecT2 = ObjExecuteQuery.RunSqlQueryReturn(temp2, 1)
+                    RecT2 = QueryExecutor.RunSqlQueryReturn(temp2, 1)
                     While RecT2.EOF = False
 
                         If Len(RecT2.Fields("narration1").Value) > 0 Then
@@ -509,7 +509,7 @@ Partial Public Class MixReport
                     temp2 = temp2 & " where  vchcode=" & RST.Fields("vchcode").Value & "  "
                     Dim RecT3 As ADODB.Recordset
                     RecT3 = New ADODB.Recordset
-                    RecT3 = ObjExecuteQuery.RunSqlQueryReturn(temp2, 1)
+                    RecT3 = QueryExecutor.RunSqlQueryReturn(temp2, 1)
                     While RecT3.EOF = False
 
                         If Len(RecT3.Fields("narration2").Value) > 0 Then
@@ -547,7 +547,7 @@ Partial Public Class MixReport
 
                     Dim RecT2 As ADODB.Recordset
                     RecT2 = New ADODB.Recordset
-                    RecT2 = ObjExecuteQuery.RunSqlQueryReturn(temp2, 1)
+                    RecT2 = QueryExecutor.RunSqlQueryReturn(temp2, 1)
                     While RecT2.EOF = False
                         value(0) = ""
                         value(1) = ""
@@ -589,7 +589,7 @@ Partial Public Class MixReport
                     temp2 = temp2 & " group by vchcode"
 
                     RecT2 = New ADODB.Recordset
-                    RecT2 = ObjExecuteQuery.RunSqlQueryReturn(temp2, 1)
+                    RecT2 = QueryExecutor.RunSqlQueryReturn(temp2, 1)
                     While RecT2.EOF = False
                         value(0) = ""
                         value(1) = ""
@@ -616,7 +616,7 @@ Partial Public Class MixReport
                     temp2 = temp2 & " where  vchcode=" & RST.Fields("vchcode").Value & "  "
                     Dim RecT2 As ADODB.Recordset
                     RecT2 = New ADODB.Recordset
-                    RecT2 = ObjExecuteQuery.RunSqlQueryReturn(temp2, 1)
+                    RecT2 = QueryExecutor.RunSqlQueryReturn(temp2, 1)
                     While RecT2.EOF = False
                         value(0) = ""
                         value(1) = ""
@@ -652,7 +652,7 @@ Partial Public Class MixReport
                     temp2 = temp2 & " where  mastercode=" & RST.Fields("SeriesCode").Value & "  "
                     Dim RecT2 As ADODB.Recordset
                     RecT2 = New ADODB.Recordset
-                    RecT2 = ObjExecuteQuery.RunSqlQueryReturn(temp2, 1)
+                    RecT2 = QueryExecutor.RunSqlQueryReturn(temp2, 1)
                     Dim srno As String = "aaaaaaaaaa"
                     While RecT2.EOF = False
                         value(0) = ""
@@ -672,7 +672,7 @@ Partial Public Class MixReport
 
                         Dim RstOptional As ADODB.Recordset
                         RstOptional = New ADODB.Recordset
-                        RstOptional = ObjExecuteQuery.RunSqlQueryReturn(Sql_Optional, 1)
+                        RstOptional = QueryExecutor.RunSqlQueryReturn(Sql_Optional, 1)
 
                         While RstOptional.EOF = False
                             value(3) = RecT2.Fields("caption").Value & " : " & RstOptional.Fields("opt").Value
@@ -780,7 +780,7 @@ Partial Public Class MixReport
             End If
             sql_Head = sql_Head & ",(select v12 from master1 where code=t.mastercode1) as opbal"
             sql_Head = sql_Head & " ,(select v6 from master1 where code=t.mastercode1) as DrCr "
-            sql_Head = sql_Head & " from tran2 as t where t.mastercode1 = " & ObjMasterService.MasterName2Code(ReportFilters(2), 2, 0) & " "
+            sql_Head = sql_Head & " from tran2 as t where t.mastercode1 = " & MasterData.MasterName2Code(ReportFilters(2), 2, 0) & " "
             If ReportFilters(13) = "N" Then sql_Head = sql_Head & " and t.t3 <>'PDC' "
 
             sql_Head = sql_Head & " and t.dated >= " & Change_Date_To_SQL_FORMAT(CDate(ReportFilters(3)), 0, False) & " and t.dated <= " & Change_Date_To_SQL_FORMAT(CDate(ReportFilters(4)), 0, False) & ""
@@ -796,12 +796,12 @@ Partial Public Class MixReport
                     ' Same opening sum as in the full layout, with PDC rows included. Both labels
                     ' are overwritten on every row below, so this text remains only for a period
                     ' with no postings.
-                    Dim OpnQuery As String = "select sum(v12) as opn from (select v12 from master1 where code=" & ObjMasterService.MasterName2Code(ReportFilters(2), 2, 0) & " union all select v8 from tran2 where mastercode1=" & ObjMasterService.MasterName2Code(ReportFilters(2), 2, 0) & ""
+                    Dim OpnQuery As String = "select sum(v12) as opn from (select v12 from master1 where code=" & MasterData.MasterName2Code(ReportFilters(2), 2, 0) & " union all select v8 from tran2 where mastercode1=" & MasterData.MasterName2Code(ReportFilters(2), 2, 0) & ""
                     OpnQuery = OpnQuery & "  and dated < " & Change_Date_To_SQL_FORMAT(CDate(ReportFilters(3)), 0, False) & ""
                     OpnQuery = OpnQuery & "  )"
 
                     Dim RST_From_Opening As New ADODB.Recordset
-                    RST_From_Opening = ObjExecuteQuery.RunSqlQueryReturn(OpnQuery, 1) ''running for the query which hasv opening
+                    RST_From_Opening = QueryExecutor.RunSqlQueryReturn(OpnQuery, 1) ''running for the query which hasv opening
                     While RST_From_Opening.EOF = False
                         Lbl_Header5.Text = "Opening Balance : " & Curr_2Print(RST_From_Opening.Fields("opn").Value, LBL11)
                         Lbl_Footer4.Text = " Closing Amt. : " & Curr_2Print(RST_From_Opening.Fields("opn").Value, LBL11)
@@ -813,7 +813,7 @@ Partial Public Class MixReport
 
             Dim RST As ADODB.Recordset
             RST = New ADODB.Recordset
-            RST = ObjExecuteQuery.RunSqlQueryReturn(sql_Head, 1)
+            RST = QueryExecutor.RunSqlQueryReturn(sql_Head, 1)
 
             Dim Pre_RefBal As String = ""
             Dim Sub_TotalAmt As Double = 0
@@ -834,13 +834,13 @@ Partial Public Class MixReport
                 SQL_RecBal = SQL_RecBal & " from tran2 where "
                 SQL_RecBal = SQL_RecBal & " dated < " & Change_Date_To_SQL_FORMAT(CDate(ReportFilters(3)), 0, False) & "" & " "
 
-                SQL_RecBal = SQL_RecBal & "and mastercode1 = " & ObjMasterService.MasterName2Code(ReportFilters(2), 2, 0) & " "
+                SQL_RecBal = SQL_RecBal & "and mastercode1 = " & MasterData.MasterName2Code(ReportFilters(2), 2, 0) & " "
 
                 If ReportFilters(13) = "N" Then SQL_RecBal = SQL_RecBal & " and t3 <>'PDC' "
                 SQL_RecBal = SQL_RecBal & " group by mastercode1"
 
                 Dim RST_RecBal As New ADODB.Recordset
-                RST_RecBal = ObjExecuteQuery.RunSqlQueryReturn(SQL_RecBal, 1)
+                RST_RecBal = QueryExecutor.RunSqlQueryReturn(SQL_RecBal, 1)
                 Dim temp1 As Object = 0
 
                 Dim tempOpen As Object = 0
@@ -890,7 +890,7 @@ Partial Public Class MixReport
                     End If
                     ' The Type column shows the voucher type's short name here, whereas the other
                     ' layouts show the series alias.
-                    value(1) = ObjMasterService.Vchtype2ShortName(RST.Fields("vtype").Value)
+                    value(1) = MasterData.Vchtype2ShortName(RST.Fields("vtype").Value)
                     value(2) = Trim(RST.Fields("vno").Value)
 
 
@@ -914,9 +914,9 @@ Partial Public Class MixReport
                     End If
                 Else
                     If ReportFilters(5) = "Name" Or ReportFilters(5) = "PrintName" Then
-                        value(3) = ObjMasterService.MasterCode2Name(RST.Fields("account").Value)
+                        value(3) = MasterData.MasterCode2Name(RST.Fields("account").Value)
                     ElseIf ReportFilters(5) = "Alias" Then
-                        value(3) = ObjMasterService.MasterCode2Alias(RST.Fields("account").Value)
+                        value(3) = MasterData.MasterCode2Alias(RST.Fields("account").Value)
                     End If
                 End If
 
@@ -980,7 +980,7 @@ Partial Public Class MixReport
                     temp2 = temp2 & " where  vchcode=" & RST.Fields("vchcode").Value & "  "
                     Dim RecT2 As ADODB.Recordset
                     RecT2 = New ADODB.Recordset
-                    RecT2 = ObjExecuteQuery.RunSqlQueryReturn(temp2, 1)
+                    RecT2 = QueryExecutor.RunSqlQueryReturn(temp2, 1)
                     TmpRecCount = 1
                     While RecT2.EOF = False
                         PrgressBar.Value = (TmpRecCount / RecT2.RecordCount) * 100
@@ -1012,7 +1012,7 @@ Partial Public Class MixReport
                     temp2 = temp2 & " where  vchcode=" & RST.Fields("vchcode").Value & "  "
                     Dim RecT3 As ADODB.Recordset
                     RecT3 = New ADODB.Recordset
-                    RecT3 = ObjExecuteQuery.RunSqlQueryReturn(temp2, 1)
+                    RecT3 = QueryExecutor.RunSqlQueryReturn(temp2, 1)
                     TmpRecCount = 1
                     While RecT3.EOF = False
                         PrgressBar.Value = (TmpRecCount / RecT3.RecordCount) * 100
@@ -1049,7 +1049,7 @@ Partial Public Class MixReport
 
                     Dim RecT2 As ADODB.Recordset
                     RecT2 = New ADODB.Recordset
-                    RecT2 = ObjExecuteQuery.RunSqlQueryReturn(temp2, 1)
+                    RecT2 = QueryExecutor.RunSqlQueryReturn(temp2, 1)
 
                     While RecT2.EOF = False
                         value(0) = ""
@@ -1088,7 +1088,7 @@ Partial Public Class MixReport
                     temp2 = temp2 & " and dated >= " & Change_Date_To_SQL_FORMAT(CDate(ReportFilters(3)), 0, False) & " and dated <= " & Change_Date_To_SQL_FORMAT(CDate(ReportFilters(4)), 0, False) & ""
                     temp2 = temp2 & " group by vchcode"
                     RecT2 = New ADODB.Recordset
-                    RecT2 = ObjExecuteQuery.RunSqlQueryReturn(temp2, 1)
+                    RecT2 = QueryExecutor.RunSqlQueryReturn(temp2, 1)
                     While RecT2.EOF = False
                         value(0) = ""
                         value(1) = ""
@@ -1116,7 +1116,7 @@ Partial Public Class MixReport
                     temp2 = temp2 & " where  vchcode=" & RST.Fields("vchcode").Value & "  "
                     Dim RecT2 As ADODB.Recordset
                     RecT2 = New ADODB.Recordset
-                    RecT2 = ObjExecuteQuery.RunSqlQueryReturn(temp2, 1)
+                    RecT2 = QueryExecutor.RunSqlQueryReturn(temp2, 1)
                     While RecT2.EOF = False
 
                         value(0) = ""
@@ -1152,7 +1152,7 @@ Partial Public Class MixReport
                     temp2 = temp2 & " where  mastercode=" & RST.Fields("SeriesCode").Value & "  "
                     Dim RecT2 As ADODB.Recordset
                     RecT2 = New ADODB.Recordset
-                    RecT2 = ObjExecuteQuery.RunSqlQueryReturn(temp2, 1)
+                    RecT2 = QueryExecutor.RunSqlQueryReturn(temp2, 1)
                     Dim OptSrNo As String = "aaaaaaaaaa"
                     While RecT2.EOF = False
 
@@ -1170,7 +1170,7 @@ Partial Public Class MixReport
                         Sql_Optional = Sql_Optional & " where  vchcode=" & RST.Fields("vchcode").Value & "  "
                         Dim RstOptional As ADODB.Recordset
                         RstOptional = New ADODB.Recordset
-                        RstOptional = ObjExecuteQuery.RunSqlQueryReturn(Sql_Optional, 1)
+                        RstOptional = QueryExecutor.RunSqlQueryReturn(Sql_Optional, 1)
 
 
                         While RstOptional.EOF = False
@@ -1245,7 +1245,7 @@ Partial Public Class MixReport
 
             Dim RST As ADODB.Recordset
             RST = New ADODB.Recordset
-            RST = ObjExecuteQuery.RunSqlQueryReturn(sql_Head, 1)
+            RST = QueryExecutor.RunSqlQueryReturn(sql_Head, 1)
 
             Dim Pre_RefBal As String = ""
             TmpRecCount = 1
@@ -1309,7 +1309,7 @@ Partial Public Class MixReport
                     SQL_RecBal = SQL_RecBal & " group by mastercode1"
 
                     Dim RST_RecBal As New ADODB.Recordset
-                    RST_RecBal = ObjExecuteQuery.RunSqlQueryReturn(SQL_RecBal, 1)
+                    RST_RecBal = QueryExecutor.RunSqlQueryReturn(SQL_RecBal, 1)
                     Dim temp1 As Object = 0
                     ' OpeningBalance and SrNo both end as master1.v12 plus the pre-period sum.
                     ' OpeningBalance feeds the opening row; SrNo feeds the running balance.
@@ -1382,7 +1382,7 @@ Partial Public Class MixReport
                 Else
                     value(0) = Format(RST.Fields("dated").Value, "dd-MM-yyyy")
                 End If
-                value(1) = ObjMasterService.MasterCode2Alias(RST.Fields("SeriesCode").Value)
+                value(1) = MasterData.MasterCode2Alias(RST.Fields("SeriesCode").Value)
                 value(2) = Trim(RST.Fields("vchno").Value)
 
                 If IsDBNull(RST.Fields("account").Value) = True Then
@@ -1393,9 +1393,9 @@ Partial Public Class MixReport
                     End If
                 Else
                     If ReportFilters(5) = "Name" Or ReportFilters(5) = "PrintName" Then
-                        value(3) = ObjMasterService.MasterCode2Name(RST.Fields("account").Value)
+                        value(3) = MasterData.MasterCode2Name(RST.Fields("account").Value)
                     ElseIf ReportFilters(5) = "Alias" Then
-                        value(3) = ObjMasterService.MasterCode2Alias(RST.Fields("account").Value)
+                        value(3) = MasterData.MasterCode2Alias(RST.Fields("account").Value)
                     End If
                 End If
 
@@ -1431,7 +1431,7 @@ Partial Public Class MixReport
                     temp2 = temp2 & " where  vchcode=" & RST.Fields("vchcode").Value & "  "
                     Dim RecT2 As ADODB.Recordset
                     RecT2 = New ADODB.Recordset
-                    RecT2 = ObjExecuteQuery.RunSqlQueryReturn(temp2, 1)
+                    RecT2 = QueryExecutor.RunSqlQueryReturn(temp2, 1)
 
                     While RecT2.EOF = False
                         If Len(RecT2.Fields("narration1").Value) > 0 Then
@@ -1458,7 +1458,7 @@ Partial Public Class MixReport
                     temp2 = temp2 & " where  vchcode=" & RST.Fields("vchcode").Value & "  "
                     Dim RecT3 As ADODB.Recordset
                     RecT3 = New ADODB.Recordset
-                    RecT3 = ObjExecuteQuery.RunSqlQueryReturn(temp2, 1)
+                    RecT3 = QueryExecutor.RunSqlQueryReturn(temp2, 1)
                     While RecT3.EOF = False
                         If Len(RecT3.Fields("narration2").Value) > 0 Then
                             value(0) = ""
@@ -1491,7 +1491,7 @@ Partial Public Class MixReport
 
                     Dim RecT2 As ADODB.Recordset
                     RecT2 = New ADODB.Recordset
-                    RecT2 = ObjExecuteQuery.RunSqlQueryReturn(temp2, 1)
+                    RecT2 = QueryExecutor.RunSqlQueryReturn(temp2, 1)
 
                     While RecT2.EOF = False
                         value(0) = ""
@@ -1528,7 +1528,7 @@ Partial Public Class MixReport
                     temp2 = temp2 & " group by vchcode"
 
                     RecT2 = New ADODB.Recordset
-                    RecT2 = ObjExecuteQuery.RunSqlQueryReturn(temp2, 1)
+                    RecT2 = QueryExecutor.RunSqlQueryReturn(temp2, 1)
                     While RecT2.EOF = False
                         value(0) = ""
                         value(1) = ""
@@ -1555,7 +1555,7 @@ Partial Public Class MixReport
                     temp2 = temp2 & " where  vchcode=" & RST.Fields("vchcode").Value & "  "
                     Dim RecT2 As ADODB.Recordset
                     RecT2 = New ADODB.Recordset
-                    RecT2 = ObjExecuteQuery.RunSqlQueryReturn(temp2, 1)
+                    RecT2 = QueryExecutor.RunSqlQueryReturn(temp2, 1)
                     While RecT2.EOF = False
                         value(0) = ""
                         value(1) = ""
@@ -1590,7 +1590,7 @@ Partial Public Class MixReport
                     temp2 = temp2 & " where  mastercode=" & RST.Fields("SeriesCode").Value & "  "
                     Dim RecT2 As ADODB.Recordset
                     RecT2 = New ADODB.Recordset
-                    RecT2 = ObjExecuteQuery.RunSqlQueryReturn(temp2, 1)
+                    RecT2 = QueryExecutor.RunSqlQueryReturn(temp2, 1)
                     Dim OptSrNo As String = "aaaaaaaaaa"
                     While RecT2.EOF = False
                         value(0) = ""
@@ -1610,7 +1610,7 @@ Partial Public Class MixReport
 
                         Dim RstOptional As ADODB.Recordset
                         RstOptional = New ADODB.Recordset
-                        RstOptional = ObjExecuteQuery.RunSqlQueryReturn(Sql_Optional, 1)
+                        RstOptional = QueryExecutor.RunSqlQueryReturn(Sql_Optional, 1)
 
                         While RstOptional.EOF = False
 

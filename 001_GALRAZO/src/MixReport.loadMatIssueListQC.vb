@@ -99,7 +99,7 @@ Partial Public Class MixReport
             If ReportFilters.Item(0) = "--All Series--" Then
                 Qry = Qry & ""
             Else
-                Qry = Qry & " and seriescode = " & objMasterService.MasterSeriesName2Code(ReportFilters.Item(0), 11) & "  "
+                Qry = Qry & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(0), 11) & "  "
             End If
             ' Both date ends are inclusive. The same series and date filter is repeated in every
             ' query below and must stay identical across them.
@@ -111,14 +111,14 @@ Partial Public Class MixReport
             If ReportFilters.Item(0) = "--All Series--" Then
                 Qry = Qry & ""
             Else
-                Qry = Qry & " and seriescode = " & objMasterService.MasterSeriesName2Code(ReportFilters.Item(0), 11) & "  "
+                Qry = Qry & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(0), 11) & "  "
             End If
             Qry = Qry & " and dated>= " & Date2ISO(CDate(ReportFilters.Item(1)), 0, False) & " and dated<=" & Date2ISO(CDate(ReportFilters.Item(2)), 0, False)
             Qry = Qry & "  group by vchcode ) as v  "
 
 
             RsTmp = New ADODB.Recordset
-            RsTmp = objExecuteQuery.RunSqlQueryReturn(Qry, 1)
+            RsTmp = QueryExecutor.RunSqlQueryReturn(Qry, 1)
 
             ' crctnt stays 0 if no row comes back.
             If RsTmp.RecordCount > 0 Then
@@ -141,7 +141,7 @@ Partial Public Class MixReport
             If ReportFilters.Item(0) = "--All Series--" Then
                 sSql = sSql & ""
             Else
-                sSql = sSql & " and seriescode = " & objMasterService.MasterSeriesName2Code(ReportFilters.Item(0), 11) & "  "
+                sSql = sSql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(0), 11) & "  "
             End If
             sSql = sSql & " and dated>= " & Date2ISO(CDate(ReportFilters.Item(1)), 0, False) & " and dated<=" & Date2ISO(CDate(ReportFilters.Item(2)), 0, False)
             sSql = sSql & " union all "
@@ -156,7 +156,7 @@ Partial Public Class MixReport
             If ReportFilters.Item(0) = "--All Series--" Then
                 sSql = sSql & ""
             Else
-                sSql = sSql & " and seriescode = " & objMasterService.MasterSeriesName2Code(ReportFilters.Item(0), 11) & "  "
+                sSql = sSql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(0), 11) & "  "
             End If
             sSql = sSql & " and dated>= " & Date2ISO(CDate(ReportFilters.Item(1)), 0, False) & " and dated<=" & Date2ISO(CDate(ReportFilters.Item(2)), 0, False)
             ' Cancelled placeholder rows carry srno 0, so within one voucher they sort ahead of
@@ -164,7 +164,7 @@ Partial Public Class MixReport
             sSql = sSql & "  ) as v order by dated,vchno,vchcode,srno "
 
             RsTmp1 = New ADODB.Recordset
-            RsTmp1 = objExecuteQuery.RunSqlQueryReturn(sSql, 1)
+            RsTmp1 = QueryExecutor.RunSqlQueryReturn(sSql, 1)
             Dim pvno As String
             pvno = ""
             ' Header4 and Header5 are set after this call, so the texts assigned below are the
@@ -267,7 +267,7 @@ Partial Public Class MixReport
                 XFieldPos = XFieldPos + 1
                 '  Qty
                 If RsTmp1.Fields.Item("qty").Value > 0 Then
-                    itArr(XFieldPos) = FormatNumDec(RsTmp1.Fields.Item("qty").Value, objItemConfig.QtyDecimal)
+                    itArr(XFieldPos) = FormatNumDec(RsTmp1.Fields.Item("qty").Value, InventorySettings.QtyDecimal)
                     ' Throw_Total_Footer is indexed by column position, so it needs an entry for
                     ' every column index used, up to 9. A blank entry counts as 0. After each
                     ' addition the running total goes through RoundNumDec with 2 places, whatever
@@ -276,18 +276,18 @@ Partial Public Class MixReport
                     Throw_Total_Footer(XFieldPos) = RoundNumDec(CDbl(Throw_Total_Footer(XFieldPos)) + RsTmp1.Fields.Item("qty").Value, 2)
                     XFieldPos = XFieldPos + 1
                 Else
-                    itArr(XFieldPos) = FormatNumDec((RsTmp1.Fields.Item("qty").Value * -1), objItemConfig.QtyDecimal)
+                    itArr(XFieldPos) = FormatNumDec((RsTmp1.Fields.Item("qty").Value * -1), InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(XFieldPos))) = 0 Then Throw_Total_Footer(XFieldPos) = 0
                     Throw_Total_Footer(XFieldPos) = RoundNumDec(CDbl(Throw_Total_Footer(XFieldPos)) + (RsTmp1.Fields.Item("qty").Value * -1), 2)
                     XFieldPos = XFieldPos + 1
                 End If
                 ' Unit
-                itArr(XFieldPos) = objMasterService.MasterCode2Name(RsTmp1.Fields.Item("unit").Value)
+                itArr(XFieldPos) = MasterData.MasterCode2Name(RsTmp1.Fields.Item("unit").Value)
                 XFieldPos = XFieldPos + 1
 
                 If ReportFilters(6) = "Y" Then
                     ' rate
-                    itArr(XFieldPos) = RoundNumDec(RsTmp1.Fields.Item("price").Value, objItemConfig.ItemPriceDecimal)
+                    itArr(XFieldPos) = RoundNumDec(RsTmp1.Fields.Item("price").Value, InventorySettings.ItemPriceDecimal)
                     If Len(Trim(Throw_Total_Footer(XFieldPos))) = 0 Then Throw_Total_Footer(XFieldPos) = 0
                     ' The Price footer sums the prices of all rows, e.g. prices 10 and 12.5 give
                     ' 22.5.
@@ -295,7 +295,7 @@ Partial Public Class MixReport
                     XFieldPos = XFieldPos + 1
 
                     ' amt
-                    itArr(XFieldPos) = RoundNumDec(RsTmp1.Fields.Item("amount").Value, objCompanyConfig.CurrencyDecimalPlace)
+                    itArr(XFieldPos) = RoundNumDec(RsTmp1.Fields.Item("amount").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(XFieldPos))) = 0 Then Throw_Total_Footer(XFieldPos) = 0
                     Throw_Total_Footer(XFieldPos) = RoundNumDec(CDbl(Throw_Total_Footer(XFieldPos)) + RsTmp1.Fields.Item("amount").Value, 2)
                 End If
@@ -316,7 +316,7 @@ Partial Public Class MixReport
                     Qry = "select serialno,vchtype,mainqty,v3 from itemserialnumer where itemcode=" & RsTmp1.Fields.Item("mastercode1").Value & " and vchtype=" & 11 & " and vchcode=" & RsTmp1.Fields.Item("vchcode").Value & ""
                     Qry = Qry & "  and dated>= " & Date2ISO(CDate(ReportFilters.Item(1)), 0, False) & " and dated<=" & Date2ISO(CDate(ReportFilters.Item(2)), 0, False)
                     RsTmp = New ADODB.Recordset
-                    RsTmp = objExecuteQuery.RunSqlQueryReturn(Qry, 1)
+                    RsTmp = QueryExecutor.RunSqlQueryReturn(Qry, 1)
 
                     If RsTmp.RecordCount > 0 Then
 
@@ -408,7 +408,7 @@ Partial Public Class MixReport
                     Qry = "select batchno,vchtype,mainqty,v3 from batchdetails where mastercode2=" & RsTmp1.Fields.Item("mastercode1").Value & " and vchtype=" & 11 & " and vchcode=" & RsTmp1.Fields.Item("vchcode").Value & " "
                     Qry = Qry & "  and dated>= " & Date2ISO(CDate(ReportFilters.Item(1)), 0, False) & " and dated<=" & Date2ISO(CDate(ReportFilters.Item(2)), 0, False)
                     RsTmp = New ADODB.Recordset
-                    RsTmp = objExecuteQuery.RunSqlQueryReturn(Qry, 1)
+                    RsTmp = QueryExecutor.RunSqlQueryReturn(Qry, 1)
 
                     If RsTmp.RecordCount > 0 Then
 
@@ -501,14 +501,14 @@ Partial Public Class MixReport
                     Dim jkmv As ADODB.Recordset
                     Dim jl As Object
                     Dim ckpin As MasterConfig.udtMasterItemGrp
-                    ckpin = objMasterConfig.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(RsTmp1.Fields.Item("mastercode1").Value))
+                    ckpin = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(RsTmp1.Fields.Item("mastercode1").Value))
                     If ckpin.ParameterConfigType = 0 Then
                         Qry = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                     Else
                         Qry = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & RsTmp1.Fields.Item("mastercode1").Value & ")"
                     End If
                     parano1 = New Recordset
-                    parano1 = objExecuteQuery.RunSqlQueryReturn(Qry, 1)
+                    parano1 = QueryExecutor.RunSqlQueryReturn(Qry, 1)
                     ' Each parameterconfig row returned produces its own heading and block of
                     ' detail rows. If more than one config row comes back, the details repeat.
                     Do While parano1.EOF = False
@@ -532,7 +532,7 @@ Partial Public Class MixReport
                         Qry2 = Qry2 & " and vchcode=" & RsTmp1.Fields.Item("Vchcode").Value & " and vchtype=" & 11 & " "
                         Qry2 = Qry2 & " and dated>= " & Date2ISO(CDate(ReportFilters.Item(1)), 0, False) & " and dated<=" & Date2ISO(CDate(ReportFilters.Item(2)), 0, False)
                         jkmv = New ADODB.Recordset
-                        jkmv = objExecuteQuery.RunSqlQueryReturn(Qry2, 1)
+                        jkmv = QueryExecutor.RunSqlQueryReturn(Qry2, 1)
 
                         If jkmv.RecordCount > 0 Then
 
@@ -584,36 +584,36 @@ Partial Public Class MixReport
                                 ' P2(<p2>) : <para2 name> , Qty : 4(<unit name>)".
                                 If jkmv.Fields.Item("mainqty").Value >= 0 Then
                                     If jl = 1 Then
-                                        itArr(XFieldPos) = "P1(" & parano1.Fields.Item("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(jkmv.Fields.Item("para1").Value) & " , Qty : " & RoundNumDec(jkmv.Fields.Item("mainqty").Value, 2) & "(" & jkmv.Fields.Item("munit").Value & ")"
+                                        itArr(XFieldPos) = "P1(" & parano1.Fields.Item("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(jkmv.Fields.Item("para1").Value) & " , Qty : " & RoundNumDec(jkmv.Fields.Item("mainqty").Value, 2) & "(" & jkmv.Fields.Item("munit").Value & ")"
                                         XFieldPos = XFieldPos + 1
                                     ElseIf jl = 2 Then
-                                        itArr(XFieldPos) = "P1(" & parano1.Fields.Item("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(jkmv.Fields.Item("para1").Value) & " , P2(" & parano1.Fields.Item("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(jkmv.Fields.Item("para2").Value) & " , Qty : " & RoundNumDec(jkmv.Fields.Item("mainqty").Value, 2) & "(" & jkmv.Fields.Item("munit").Value & ")"
+                                        itArr(XFieldPos) = "P1(" & parano1.Fields.Item("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(jkmv.Fields.Item("para1").Value) & " , P2(" & parano1.Fields.Item("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(jkmv.Fields.Item("para2").Value) & " , Qty : " & RoundNumDec(jkmv.Fields.Item("mainqty").Value, 2) & "(" & jkmv.Fields.Item("munit").Value & ")"
                                         XFieldPos = XFieldPos + 1
                                     ElseIf jl = 3 Then
-                                        itArr(XFieldPos) = "P1(" & parano1.Fields.Item("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(jkmv.Fields.Item("para1").Value) & " , P2(" & parano1.Fields.Item("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(jkmv.Fields.Item("para2").Value) & " , P3(" & parano1.Fields.Item("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(jkmv.Fields.Item("para3").Value) & " , Qty : " & RoundNumDec(jkmv.Fields.Item("mainqty").Value, 2) & "(" & jkmv.Fields.Item("munit").Value & ")"
+                                        itArr(XFieldPos) = "P1(" & parano1.Fields.Item("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(jkmv.Fields.Item("para1").Value) & " , P2(" & parano1.Fields.Item("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(jkmv.Fields.Item("para2").Value) & " , P3(" & parano1.Fields.Item("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(jkmv.Fields.Item("para3").Value) & " , Qty : " & RoundNumDec(jkmv.Fields.Item("mainqty").Value, 2) & "(" & jkmv.Fields.Item("munit").Value & ")"
                                         XFieldPos = XFieldPos + 1
                                     ElseIf jl = 4 Then
-                                        itArr(XFieldPos) = "P1(" & parano1.Fields.Item("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(jkmv.Fields.Item("para1").Value) & " , P2(" & parano1.Fields.Item("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(jkmv.Fields.Item("para2").Value) & " , P3(" & parano1.Fields.Item("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(jkmv.Fields.Item("para3").Value) & " , P4(" & parano1.Fields.Item("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(jkmv.Fields.Item("para4").Value) & " , Qty : " & RoundNumDec(jkmv.Fields.Item("mainqty").Value, 2) & "(" & jkmv.Fields.Item("munit").Value & ")"
+                                        itArr(XFieldPos) = "P1(" & parano1.Fields.Item("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(jkmv.Fields.Item("para1").Value) & " , P2(" & parano1.Fields.Item("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(jkmv.Fields.Item("para2").Value) & " , P3(" & parano1.Fields.Item("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(jkmv.Fields.Item("para3").Value) & " , P4(" & parano1.Fields.Item("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(jkmv.Fields.Item("para4").Value) & " , Qty : " & RoundNumDec(jkmv.Fields.Item("mainqty").Value, 2) & "(" & jkmv.Fields.Item("munit").Value & ")"
                                         XFieldPos = XFieldPos + 1
                                     ElseIf jl = 5 Then
-                                        itArr(XFieldPos) = "P1(" & parano1.Fields.Item("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(jkmv.Fields.Item("para1").Value) & " , P2(" & parano1.Fields.Item("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(jkmv.Fields.Item("para2").Value) & " , P3(" & parano1.Fields.Item("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(jkmv.Fields.Item("para3").Value) & " , P4(" & parano1.Fields.Item("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(jkmv.Fields.Item("para4").Value) & " , P5(" & parano1.Fields.Item("p5").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(jkmv.Fields.Item("para5").Value) & " , Qty : " & RoundNumDec(jkmv.Fields.Item("mainqty").Value, 2) & "(" & jkmv.Fields.Item("munit").Value & ")"
+                                        itArr(XFieldPos) = "P1(" & parano1.Fields.Item("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(jkmv.Fields.Item("para1").Value) & " , P2(" & parano1.Fields.Item("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(jkmv.Fields.Item("para2").Value) & " , P3(" & parano1.Fields.Item("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(jkmv.Fields.Item("para3").Value) & " , P4(" & parano1.Fields.Item("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(jkmv.Fields.Item("para4").Value) & " , P5(" & parano1.Fields.Item("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(jkmv.Fields.Item("para5").Value) & " , Qty : " & RoundNumDec(jkmv.Fields.Item("mainqty").Value, 2) & "(" & jkmv.Fields.Item("munit").Value & ")"
                                         XFieldPos = XFieldPos + 1
                                     End If
                                 Else
                                     If jl = 1 Then
-                                        itArr(XFieldPos) = "P1(" & parano1.Fields.Item("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(jkmv.Fields.Item("para1").Value) & " , Qty : " & RoundNumDec(jkmv.Fields.Item("mainqty").Value * -1, 2) & "(" & jkmv.Fields.Item("munit").Value & ")"
+                                        itArr(XFieldPos) = "P1(" & parano1.Fields.Item("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(jkmv.Fields.Item("para1").Value) & " , Qty : " & RoundNumDec(jkmv.Fields.Item("mainqty").Value * -1, 2) & "(" & jkmv.Fields.Item("munit").Value & ")"
                                         XFieldPos = XFieldPos + 1
                                     ElseIf jl = 2 Then
-                                        itArr(XFieldPos) = "P1(" & parano1.Fields.Item("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(jkmv.Fields.Item("para1").Value) & " , P2(" & parano1.Fields.Item("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(jkmv.Fields.Item("para2").Value) & " , Qty : " & RoundNumDec(jkmv.Fields.Item("mainqty").Value * -1, 2) & "(" & jkmv.Fields.Item("munit").Value & ")"
+                                        itArr(XFieldPos) = "P1(" & parano1.Fields.Item("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(jkmv.Fields.Item("para1").Value) & " , P2(" & parano1.Fields.Item("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(jkmv.Fields.Item("para2").Value) & " , Qty : " & RoundNumDec(jkmv.Fields.Item("mainqty").Value * -1, 2) & "(" & jkmv.Fields.Item("munit").Value & ")"
                                         XFieldPos = XFieldPos + 1
                                     ElseIf jl = 3 Then
-                                        itArr(XFieldPos) = "P1(" & parano1.Fields.Item("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(jkmv.Fields.Item("para1").Value) & " , P2(" & parano1.Fields.Item("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(jkmv.Fields.Item("para2").Value) & " , P3(" & parano1.Fields.Item("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(jkmv.Fields.Item("para3").Value) & " , Qty : " & RoundNumDec(jkmv.Fields.Item("mainqty").Value * -1, 2) & "(" & jkmv.Fields.Item("munit").Value & ")"
+                                        itArr(XFieldPos) = "P1(" & parano1.Fields.Item("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(jkmv.Fields.Item("para1").Value) & " , P2(" & parano1.Fields.Item("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(jkmv.Fields.Item("para2").Value) & " , P3(" & parano1.Fields.Item("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(jkmv.Fields.Item("para3").Value) & " , Qty : " & RoundNumDec(jkmv.Fields.Item("mainqty").Value * -1, 2) & "(" & jkmv.Fields.Item("munit").Value & ")"
                                         XFieldPos = XFieldPos + 1
                                     ElseIf jl = 4 Then
-                                        itArr(XFieldPos) = "P1(" & parano1.Fields.Item("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(jkmv.Fields.Item("para1").Value) & " , P2(" & parano1.Fields.Item("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(jkmv.Fields.Item("para2").Value) & " , P3(" & parano1.Fields.Item("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(jkmv.Fields.Item("para3").Value) & " , P4(" & parano1.Fields.Item("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(jkmv.Fields.Item("para4").Value) & " , Qty : " & RoundNumDec(jkmv.Fields.Item("mainqty").Value * -1, 2) & "(" & jkmv.Fields.Item("munit").Value & ")"
+                                        itArr(XFieldPos) = "P1(" & parano1.Fields.Item("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(jkmv.Fields.Item("para1").Value) & " , P2(" & parano1.Fields.Item("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(jkmv.Fields.Item("para2").Value) & " , P3(" & parano1.Fields.Item("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(jkmv.Fields.Item("para3").Value) & " , P4(" & parano1.Fields.Item("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(jkmv.Fields.Item("para4").Value) & " , Qty : " & RoundNumDec(jkmv.Fields.Item("mainqty").Value * -1, 2) & "(" & jkmv.Fields.Item("munit").Value & ")"
                                         XFieldPos = XFieldPos + 1
                                     ElseIf jl = 5 Then
-                                        itArr(XFieldPos) = "P1(" & parano1.Fields.Item("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(jkmv.Fields.Item("para1").Value) & " , P2(" & parano1.Fields.Item("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(jkmv.Fields.Item("para2").Value) & " , P3(" & parano1.Fields.Item("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(jkmv.Fields.Item("para3").Value) & " , P4(" & parano1.Fields.Item("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(jkmv.Fields.Item("para4").Value) & " , P5(" & parano1.Fields.Item("p5").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(jkmv.Fields.Item("para5").Value) & " , Qty : " & RoundNumDec(jkmv.Fields.Item("mainqty").Value * -1, 2) & "(" & jkmv.Fields.Item("munit").Value & ")"
+                                        itArr(XFieldPos) = "P1(" & parano1.Fields.Item("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(jkmv.Fields.Item("para1").Value) & " , P2(" & parano1.Fields.Item("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(jkmv.Fields.Item("para2").Value) & " , P3(" & parano1.Fields.Item("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(jkmv.Fields.Item("para3").Value) & " , P4(" & parano1.Fields.Item("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(jkmv.Fields.Item("para4").Value) & " , P5(" & parano1.Fields.Item("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(jkmv.Fields.Item("para5").Value) & " , Qty : " & RoundNumDec(jkmv.Fields.Item("mainqty").Value * -1, 2) & "(" & jkmv.Fields.Item("munit").Value & ")"
                                         XFieldPos = XFieldPos + 1
                                     End If
 
@@ -645,7 +645,7 @@ Partial Public Class MixReport
                     Qry = "select mrp,vchtype,mainqty,v3 from itemmrpwisedetails where itemcode=" & RsTmp1.Fields.Item("mastercode1").Value & " and vchtype=" & 11 & " and vchcode=" & RsTmp1.Fields.Item("vchcode").Value & " "
                     Qry = Qry & " and dated>= " & Date2ISO(CDate(ReportFilters.Item(1)), 0, False) & " and dated<=" & Date2ISO(CDate(ReportFilters.Item(2)), 0, False)
                     RsTmp = New ADODB.Recordset
-                    RsTmp = objExecuteQuery.RunSqlQueryReturn(Qry, 1)
+                    RsTmp = QueryExecutor.RunSqlQueryReturn(Qry, 1)
 
                     If RsTmp.RecordCount > 0 Then
 

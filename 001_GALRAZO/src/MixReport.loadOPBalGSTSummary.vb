@@ -67,7 +67,7 @@ Partial Public Class MixReport
             ' amounts, so the two can differ: one ledger at 500 Dr. gives 0.00 Cr. in footer 1 and
             ' 500.00 Dr. in footer 3.
             If OPBal_IGST < 0 Then OPBal_IGST = 0
-            ReportCol(0) = "IGST" : ReportCol(1) = FormatAmount(OPBal_IGST, CurrencyInfo.CurrencyDecimalPlace) & " Cr."
+            ReportCol(0) = "IGST" : ReportCol(1) = FormatAmount(OPBal_IGST, DefaultInfoSettings.CurrencyDecimalPlace) & " Cr."
             If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
             ' The running total is kept as text. Each addition reparses it with CDbl and rounds it
             ' to 2 places through FormatAmount, while list rows use CurrencyDecimalPlace.
@@ -103,9 +103,9 @@ Partial Public Class MixReport
                         ' Zero counts as a credit. A debit is shown as a positive amount with "
                         ' Dr.".
                         If ReportTable.Fields("OpnIGST1").Value >= 0 Then
-                            ReportCol(3) = FormatAmount(ReportTable.Fields("OpnIGST1").Value, CurrencyInfo.CurrencyDecimalPlace) & " Cr."
+                            ReportCol(3) = FormatAmount(ReportTable.Fields("OpnIGST1").Value, DefaultInfoSettings.CurrencyDecimalPlace) & " Cr."
                         ElseIf ReportTable.Fields("OpnIGST1").Value < 0 Then
-                            ReportCol(3) = FormatAmount(CDbl(ReportTable.Fields("OpnIGST1").Value) * -1, CurrencyInfo.CurrencyDecimalPlace) & " Dr."
+                            ReportCol(3) = FormatAmount(CDbl(ReportTable.Fields("OpnIGST1").Value) * -1, DefaultInfoSettings.CurrencyDecimalPlace) & " Dr."
                         End If
 
                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
@@ -146,7 +146,7 @@ Partial Public Class MixReport
         If ReportTable.RecordCount > 0 Then
             If Not IsDBNull(ReportTable.Fields("OpnCGST").Value) Then OPBal_CGST = ReportTable.Fields("OpnCGST").Value
             If OPBal_CGST < 0 Then OPBal_CGST = 0
-            ReportCol(0) = "CGST" : ReportCol(1) = FormatAmount(OPBal_CGST, CurrencyInfo.CurrencyDecimalPlace) & " Cr."
+            ReportCol(0) = "CGST" : ReportCol(1) = FormatAmount(OPBal_CGST, DefaultInfoSettings.CurrencyDecimalPlace) & " Cr."
             If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
             Throw_Total_Footer(1) = FormatAmount(CDbl(Throw_Total_Footer(1)) + OPBal_CGST, 2)
 
@@ -170,9 +170,9 @@ Partial Public Class MixReport
                     If Not IsDBNull(ReportTable.Fields("name1").Value) Then ReportCol(2) = ReportTable.Fields("name1").Value
                     If Not IsDBNull(ReportTable.Fields("OpnCGST1").Value) Then
                         If ReportTable.Fields("OpnCGST1").Value >= 0 Then
-                            ReportCol(3) = FormatAmount(ReportTable.Fields("OpnCGST1").Value, CurrencyInfo.CurrencyDecimalPlace) & " Cr."
+                            ReportCol(3) = FormatAmount(ReportTable.Fields("OpnCGST1").Value, DefaultInfoSettings.CurrencyDecimalPlace) & " Cr."
                         ElseIf ReportTable.Fields("OpnCGST1").Value < 0 Then
-                            ReportCol(3) = FormatAmount(CDbl(ReportTable.Fields("OpnCGST1").Value) * -1, CurrencyInfo.CurrencyDecimalPlace) & " Dr."
+                            ReportCol(3) = FormatAmount(CDbl(ReportTable.Fields("OpnCGST1").Value) * -1, DefaultInfoSettings.CurrencyDecimalPlace) & " Dr."
                         End If
 
                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
@@ -213,7 +213,7 @@ Partial Public Class MixReport
             Else
                 ReportCol(0) = "SGST"
             End If
-            ReportCol(1) = FormatAmount(OPBal_SGST, CurrencyInfo.CurrencyDecimalPlace) & " Cr."
+            ReportCol(1) = FormatAmount(OPBal_SGST, DefaultInfoSettings.CurrencyDecimalPlace) & " Cr."
             If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
             Throw_Total_Footer(1) = FormatAmount(CDbl(Throw_Total_Footer(1)) + OPBal_SGST, 2)
 
@@ -237,9 +237,9 @@ Partial Public Class MixReport
                     If Not IsDBNull(ReportTable.Fields("name1").Value) Then ReportCol(2) = ReportTable.Fields("name1").Value
                     If Not IsDBNull(ReportTable.Fields("OpnSGST1").Value) Then
                         If ReportTable.Fields("OpnSGST1").Value >= 0 Then
-                            ReportCol(3) = FormatAmount(ReportTable.Fields("OpnSGST1").Value, CurrencyInfo.CurrencyDecimalPlace) & " Cr."
+                            ReportCol(3) = FormatAmount(ReportTable.Fields("OpnSGST1").Value, DefaultInfoSettings.CurrencyDecimalPlace) & " Cr."
                         ElseIf ReportTable.Fields("OpnSGST1").Value < 0 Then
-                            ReportCol(3) = FormatAmount(CDbl(ReportTable.Fields("OpnSGST1").Value) * -1, CurrencyInfo.CurrencyDecimalPlace) & " Dr."
+                            ReportCol(3) = FormatAmount(CDbl(ReportTable.Fields("OpnSGST1").Value) * -1, DefaultInfoSettings.CurrencyDecimalPlace) & " Dr."
                         End If
 
                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
@@ -277,7 +277,7 @@ Partial Public Class MixReport
             If ReportTable.RecordCount > 0 Then
                 If Not IsDBNull(ReportTable.Fields("OpnCess").Value) Then OPBal_Cess = ReportTable.Fields("OpnCess").Value
                 If OPBal_Cess < 0 Then OPBal_Cess = 0
-                ReportCol(0) = "CESS" : ReportCol(1) = FormatAmount(OPBal_Cess, CurrencyInfo.CurrencyDecimalPlace) & " Cr."
+                ReportCol(0) = "CESS" : ReportCol(1) = FormatAmount(OPBal_Cess, DefaultInfoSettings.CurrencyDecimalPlace) & " Cr."
                 If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
                 Throw_Total_Footer(1) = FormatAmount(CDbl(Throw_Total_Footer(1)) + OPBal_Cess, 2)
 
@@ -301,9 +301,9 @@ Partial Public Class MixReport
                         If Not IsDBNull(ReportTable.Fields("name1").Value) Then ReportCol(2) = ReportTable.Fields("name1").Value
                         If Not IsDBNull(ReportTable.Fields("OpnCess1").Value) Then
                             If ReportTable.Fields("OpnCess1").Value >= 0 Then
-                                ReportCol(3) = FormatAmount(ReportTable.Fields("OpnCess1").Value, CurrencyInfo.CurrencyDecimalPlace) & " Cr."
+                                ReportCol(3) = FormatAmount(ReportTable.Fields("OpnCess1").Value, DefaultInfoSettings.CurrencyDecimalPlace) & " Cr."
                             ElseIf ReportTable.Fields("OpnCess1").Value < 0 Then
-                                ReportCol(3) = FormatAmount(CDbl(ReportTable.Fields("OpnCess1").Value) * -1, CurrencyInfo.CurrencyDecimalPlace) & " Dr."
+                                ReportCol(3) = FormatAmount(CDbl(ReportTable.Fields("OpnCess1").Value) * -1, DefaultInfoSettings.CurrencyDecimalPlace) & " Dr."
                             End If
 
                             If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
@@ -342,7 +342,7 @@ Partial Public Class MixReport
             If ReportTable.RecordCount > 0 Then
                 If Not IsDBNull(ReportTable.Fields("OpnACess").Value) Then OPBal_ACess = ReportTable.Fields("OpnACess").Value
                 If OPBal_ACess < 0 Then OPBal_ACess = 0
-                ReportCol(0) = "ACESS" : ReportCol(1) = FormatAmount(OPBal_ACess, CurrencyInfo.CurrencyDecimalPlace) & " Cr."
+                ReportCol(0) = "ACESS" : ReportCol(1) = FormatAmount(OPBal_ACess, DefaultInfoSettings.CurrencyDecimalPlace) & " Cr."
                 If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
                 Throw_Total_Footer(1) = FormatAmount(CDbl(Throw_Total_Footer(1)) + OPBal_ACess, 2)
 
@@ -366,9 +366,9 @@ Partial Public Class MixReport
                         If Not IsDBNull(ReportTable.Fields("name1").Value) Then ReportCol(2) = ReportTable.Fields("name1").Value
                         If Not IsDBNull(ReportTable.Fields("OpnACess1").Value) Then
                             If ReportTable.Fields("OpnACess1").Value >= 0 Then
-                                ReportCol(3) = FormatAmount(ReportTable.Fields("OpnACess1").Value, CurrencyInfo.CurrencyDecimalPlace) & " Cr."
+                                ReportCol(3) = FormatAmount(ReportTable.Fields("OpnACess1").Value, DefaultInfoSettings.CurrencyDecimalPlace) & " Cr."
                             ElseIf ReportTable.Fields("OpnACess1").Value < 0 Then
-                                ReportCol(3) = FormatAmount(CDbl(ReportTable.Fields("OpnACess1").Value) * -1, CurrencyInfo.CurrencyDecimalPlace) & " Dr."
+                                ReportCol(3) = FormatAmount(CDbl(ReportTable.Fields("OpnACess1").Value) * -1, DefaultInfoSettings.CurrencyDecimalPlace) & " Dr."
                             End If
 
                             If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0

@@ -81,7 +81,7 @@ Partial Public Class MixReport
             Sql = Sql & " and dated >= " & Date2StrQ(CDate(ReportFilters.Item(4)), 0, False) & "  and dated <= " & Date2StrQ(CDate(ReportFilters.Item(5)), 0, False) & ""
             Sql = Sql & " order by Dated,vchno,vchcode,srno"
             Dim rs_main As New ADODB.Recordset
-            rs_main = QueryRunner.RunSqlQueryReturn(Sql, 1)
+            rs_main = QueryExecutor.RunSqlQueryReturn(Sql, 1)
             ' This starting value matches no voucher code, so the first row always shows its date,
             ' number and type.
             Dim tmp_vchcode_Total As Double = 999999999999999.0

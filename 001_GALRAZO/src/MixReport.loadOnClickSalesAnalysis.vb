@@ -49,15 +49,15 @@ Partial Public Class MixReport
         ' GST for one item line is the sum of its three components from the voucher's summary,
         ' with the sign flipped.
         Qry = Qry & " (select (igstamt + sgstamt + cgstamt) * -1  from gstsummary where vchcode = tran2.vchcode  and vchtype = tran2.vchtype and itemcode = tran2.Mastercode1 ) as Gst"
-        Qry = Qry & " from tran2 where trantype=1  and mastercode1 in (" & AppGlobals.gMasterService.MasterName2Code(CStr(ReportFilters(1)), 6, 0) & ") "
+        Qry = Qry & " from tran2 where trantype=1  and mastercode1 in (" & AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters(1)), 6, 0) & ") "
         If ReportFilters(6) = "Sales Only" Then
-            Qry = Qry & " and vchtype in (9) and Vchcode in (select vchcode from tran1 where vchtype in (9) and v1 in (" & AppGlobals.gMasterService.MasterName2Code(CStr(ReportFilters(0)), 2, 0) & ")" _
+            Qry = Qry & " and vchtype in (9) and Vchcode in (select vchcode from tran1 where vchtype in (9) and v1 in (" & AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters(0)), 2, 0) & ")" _
                         & " and dated >= " + GetSqlDate1(CDate(ReportFilters(4)), 0, False) + "  and dated <= " + GetSqlDate1(CDate(ReportFilters(5)), 0, False) & ") "
         ElseIf ReportFilters(6) = "Sales Return Only" Then
-            Qry = Qry & " and vchtype in (3) and Vchcode in (select vchcode from tran1 where vchtype in (3) and v1 in (" & AppGlobals.gMasterService.MasterName2Code(CStr(ReportFilters(0)), 2, 0) & ")" _
+            Qry = Qry & " and vchtype in (3) and Vchcode in (select vchcode from tran1 where vchtype in (3) and v1 in (" & AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters(0)), 2, 0) & ")" _
                         & " and dated >= " + GetSqlDate1(CDate(ReportFilters(4)), 0, False) + "  and dated <= " + GetSqlDate1(CDate(ReportFilters(5)), 0, False) & ") "
         ElseIf ReportFilters(6) = "Sales And Sales Return" Or ReportFilters(6) = "Nett Sale" Then
-            Qry = Qry & " and vchtype in (9,3)  and Vchcode in (select vchcode from tran1 where vchtype in (9,3) and v1 in (" & AppGlobals.gMasterService.MasterName2Code(CStr(ReportFilters(0)), 2, 0) & ")" _
+            Qry = Qry & " and vchtype in (9,3)  and Vchcode in (select vchcode from tran1 where vchtype in (9,3) and v1 in (" & AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters(0)), 2, 0) & ")" _
                         & "and dated >= " + GetSqlDate1(CDate(ReportFilters(4)), 0, False) + "  and dated <= " + GetSqlDate1(CDate(ReportFilters(5)), 0, False) & ")"
         End If
         ' The date range is applied to tran2 as well as inside the tran1 subquery. If mode 6
@@ -67,7 +67,7 @@ Partial Public Class MixReport
         '*************End of the Query
         Dim Rs_Set As New ADODB.Recordset
 
-        Rs_Set = AppGlobals.gQueryExecuteService.RunSqlQueryReturn(Qry, 1)
+        Rs_Set = AppGlobals.QueryExecutor.RunSqlQueryReturn(Qry, 1)
         '*****Run Query*****
         Dim tmpCommon As Double = 999999999999999
         Dim tmpDrCr As Double
@@ -92,7 +92,7 @@ Partial Public Class MixReport
                     Md_Row_Footer(0) = VB.Format(Rs_Set.Fields("dated").Value, "dd-MM-yyyy")
                 End If
                 Md_Row_Footer(1) = Trim(Rs_Set.Fields("vchno").Value)
-                Md_Row_Footer(2) = AppGlobals.gMasterService.Vchtype2ShortName(Rs_Set.Fields("vchtype").Value)
+                Md_Row_Footer(2) = AppGlobals.MasterData.Vchtype2ShortName(Rs_Set.Fields("vchtype").Value)
             Else
                 Md_Row_Footer(0) = "" : Md_Row_Footer(1) = "" : Md_Row_Footer(2) = ""
             End If

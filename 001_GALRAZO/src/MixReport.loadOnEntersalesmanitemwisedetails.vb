@@ -170,7 +170,7 @@ Partial Public Class MixReport
             ' With ONE, a voucher is kept if the named salesman (master type 19) sits in any of
             ' the three slots v84, v85 or v86.
             If ReportFilters.Item(0) = "ONE" Then
-                sqlstring = sqlstring & " and (v84= " & (MasterSvc.MasterName2Code(ReportFilters.Item(1), 19, 0)) & " or v85= " & (MasterSvc.MasterName2Code(ReportFilters.Item(1), 19, 0)) & " or v86= " & (MasterSvc.MasterName2Code(ReportFilters.Item(1), 19, 0)) & ") "
+                sqlstring = sqlstring & " and (v84= " & (MasterData.MasterName2Code(ReportFilters.Item(1), 19, 0)) & " or v85= " & (MasterData.MasterName2Code(ReportFilters.Item(1), 19, 0)) & " or v86= " & (MasterData.MasterName2Code(ReportFilters.Item(1), 19, 0)) & ") "
             End If
             ' The party, item and unit subqueries depend only on vchcode and mastercode1, so they
             ' stay valid under this grouping.
@@ -252,7 +252,7 @@ Partial Public Class MixReport
                         If ReportFilters.Item(0) = "ONE" Then
                             ' With ONE, this slot keeps only the named salesman, so other salesmen
                             ' on the same voucher are not listed.
-                            SqlString3 = SqlString3 & " and v84= " & (MasterSvc.MasterName2Code(ReportFilters.Item(1), 19, 0))
+                            SqlString3 = SqlString3 & " and v84= " & (MasterData.MasterName2Code(ReportFilters.Item(1), 19, 0))
                         End If
 
                         ' UNION ALL keeps every slot row, so two slots with the same salesman and
@@ -288,7 +288,7 @@ Partial Public Class MixReport
                             End If
                         End If
                         If ReportFilters.Item(0) = "ONE" Then
-                            SqlString3 = SqlString3 & " and v85= " & (MasterSvc.MasterName2Code(ReportFilters.Item(1), 19, 0))
+                            SqlString3 = SqlString3 & " and v85= " & (MasterData.MasterName2Code(ReportFilters.Item(1), 19, 0))
 
                         End If
 
@@ -322,7 +322,7 @@ Partial Public Class MixReport
                             End If
                         End If
                         If ReportFilters.Item(0) = "ONE" Then
-                            SqlString3 = SqlString3 & " and v86= " & (MasterSvc.MasterName2Code(ReportFilters.Item(1), 19, 0))
+                            SqlString3 = SqlString3 & " and v86= " & (MasterData.MasterName2Code(ReportFilters.Item(1), 19, 0))
 
                         End If
 
@@ -361,7 +361,7 @@ Partial Public Class MixReport
                             End If
                         End If
                         If ReportFilters.Item(0) = "ONE" Then
-                            SqlString3 = SqlString3 & " and v84= " & (MasterSvc.MasterName2Code(ReportFilters.Item(1), 19, 0))
+                            SqlString3 = SqlString3 & " and v84= " & (MasterData.MasterName2Code(ReportFilters.Item(1), 19, 0))
 
                         End If
 
@@ -398,7 +398,7 @@ Partial Public Class MixReport
                             End If
                         End If
                         If ReportFilters.Item(0) = "ONE" Then
-                            SqlString3 = SqlString3 & " and v85= " & (MasterSvc.MasterName2Code(ReportFilters.Item(1), 19, 0))
+                            SqlString3 = SqlString3 & " and v85= " & (MasterData.MasterName2Code(ReportFilters.Item(1), 19, 0))
                         End If
 
 
@@ -434,7 +434,7 @@ Partial Public Class MixReport
                             End If
                         End If
                         If ReportFilters.Item(0) = "ONE" Then
-                            SqlString3 = SqlString3 & " and v86= " & (MasterSvc.MasterName2Code(ReportFilters.Item(1), 19, 0))
+                            SqlString3 = SqlString3 & " and v86= " & (MasterData.MasterName2Code(ReportFilters.Item(1), 19, 0))
 
                         End If
 
@@ -471,7 +471,7 @@ Partial Public Class MixReport
                                 TotalTaxValue = TotalTaxValue + 1
                             End If
 
-                            Datarow(TotalTaxValue) = MasterSvc.Vchtype2ShortName(rs2.Fields("vchtype").Value)
+                            Datarow(TotalTaxValue) = MasterData.Vchtype2ShortName(rs2.Fields("vchtype").Value)
                             TotalTaxValue = TotalTaxValue + 1
                             Datarow(TotalTaxValue) = Trim(rs2.Fields("vchno").Value)
                             TotalTaxValue = TotalTaxValue + 1

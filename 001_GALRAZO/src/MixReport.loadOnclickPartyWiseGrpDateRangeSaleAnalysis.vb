@@ -109,7 +109,7 @@ Partial Public Class MixReport
             ' Only master1 rows of mastertype 2 whose parentgrp is the chosen group's code are
             ' taken, and nothing below them is walked. There is no ORDER BY, so grid rows follow
             ' the order in which the database returns these codes.
-            rsSubgroupMaster = ExecuteQueryObj.RunSqlQueryReturn("select code from master1 where mastertype=2 and parentgrp= " & MasterServiceObj.MasterName2Code(ReportFilters(0), 1, 0), 1)
+            rsSubgroupMaster = QueryExecutor.RunSqlQueryReturn("select code from master1 where mastertype=2 and parentgrp= " & MasterData.MasterName2Code(ReportFilters(0), 1, 0), 1)
 
             While Not rsSubgroupMaster.EOF
                 ' "N" means no MC filter. The other branch adds the MC code from ReportFilters(2)
@@ -147,25 +147,25 @@ Partial Public Class MixReport
                     ReportQuery = "   SELECT tran1.v1, sum(tran2.v145) AS netqty, sum(tran2.v3) AS netamt,"
                     ' In this branch every sum, both counts and the outer WHERE carry the same MC
                     ' code, so all columns describe the same subset of lines.
-                    ReportQuery = ReportQuery & "(select sum(tran2.v145 *-1) from tran2   where  tran2.dated >= " & DateSerial4Sql(CDate(ReportFilters(3)), 0, False) & " and tran2.dated <= " & DateSerial4Sql(CDate(ReportFilters(4)), 0, False) & " and tran2.mastercode2 = " & MasterServiceObj.MasterName2Code(ReportFilters(2), 11, 0) & " and   tran2.vchcode in (select t1.vchcode from tran1 as t1 where t1.vchtype=9 and t1.v1 =tran1.v1  ) and tran2.trantype=1   ) as saleqty, "
-                    ReportQuery = ReportQuery & "(select sum(tran2.v3 *-1) from tran2   where  tran2.dated >= " & DateSerial4Sql(CDate(ReportFilters(3)), 0, False) & " and tran2.dated <= " & DateSerial4Sql(CDate(ReportFilters(4)), 0, False) & " and tran2.mastercode2 = " & MasterServiceObj.MasterName2Code(ReportFilters(2), 11, 0) & " and  tran2.vchcode in (select t1.vchcode from tran1 as t1 where t1.vchtype=9 and t1.v1 =tran1.v1  ) and tran2.trantype=1   ) as saleamt, "
-                    ReportQuery = ReportQuery & "(select sum(tran2.v145) from tran2       where  tran2.dated >= " & DateSerial4Sql(CDate(ReportFilters(3)), 0, False) & " and tran2.dated <= " & DateSerial4Sql(CDate(ReportFilters(4)), 0, False) & " and tran2.mastercode2 = " & MasterServiceObj.MasterName2Code(ReportFilters(2), 11, 0) & " and tran2.vchcode in (select t1.vchcode from tran1 as t1 where t1.vchtype=3 and t1.v1 =tran1.v1  ) and tran2.trantype=1   ) as salertnqty, "
-                    ReportQuery = ReportQuery & "(select sum(tran2.v3) from tran2       where  tran2.dated >= " & DateSerial4Sql(CDate(ReportFilters(3)), 0, False) & " and tran2.dated <= " & DateSerial4Sql(CDate(ReportFilters(4)), 0, False) & " and tran2.mastercode2 = " & MasterServiceObj.MasterName2Code(ReportFilters(2), 11, 0) & " and  tran2.vchcode in (select t1.vchcode from tran1 as t1 where t1.vchtype=3 and t1.v1 =tran1.v1  ) and tran2.trantype=1   ) as salertnamt, "
+                    ReportQuery = ReportQuery & "(select sum(tran2.v145 *-1) from tran2   where  tran2.dated >= " & DateSerial4Sql(CDate(ReportFilters(3)), 0, False) & " and tran2.dated <= " & DateSerial4Sql(CDate(ReportFilters(4)), 0, False) & " and tran2.mastercode2 = " & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & " and   tran2.vchcode in (select t1.vchcode from tran1 as t1 where t1.vchtype=9 and t1.v1 =tran1.v1  ) and tran2.trantype=1   ) as saleqty, "
+                    ReportQuery = ReportQuery & "(select sum(tran2.v3 *-1) from tran2   where  tran2.dated >= " & DateSerial4Sql(CDate(ReportFilters(3)), 0, False) & " and tran2.dated <= " & DateSerial4Sql(CDate(ReportFilters(4)), 0, False) & " and tran2.mastercode2 = " & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & " and  tran2.vchcode in (select t1.vchcode from tran1 as t1 where t1.vchtype=9 and t1.v1 =tran1.v1  ) and tran2.trantype=1   ) as saleamt, "
+                    ReportQuery = ReportQuery & "(select sum(tran2.v145) from tran2       where  tran2.dated >= " & DateSerial4Sql(CDate(ReportFilters(3)), 0, False) & " and tran2.dated <= " & DateSerial4Sql(CDate(ReportFilters(4)), 0, False) & " and tran2.mastercode2 = " & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & " and tran2.vchcode in (select t1.vchcode from tran1 as t1 where t1.vchtype=3 and t1.v1 =tran1.v1  ) and tran2.trantype=1   ) as salertnqty, "
+                    ReportQuery = ReportQuery & "(select sum(tran2.v3) from tran2       where  tran2.dated >= " & DateSerial4Sql(CDate(ReportFilters(3)), 0, False) & " and tran2.dated <= " & DateSerial4Sql(CDate(ReportFilters(4)), 0, False) & " and tran2.mastercode2 = " & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & " and  tran2.vchcode in (select t1.vchcode from tran1 as t1 where t1.vchtype=3 and t1.v1 =tran1.v1  ) and tran2.trantype=1   ) as salertnamt, "
                     ' Voucher counts apply the MC code to the header field t.v2, not to
                     ' tran2.mastercode2, and are dated on tran1.dated. A voucher counts once
                     ' however many lines it has.
-                    ReportQuery = ReportQuery & "(select count(t.vchcode) from tran1 as t where t.v2 = " & MasterServiceObj.MasterName2Code(ReportFilters(2), 11, 0) & " and t.v1=tran1.v1 and t.vchtype=9 and t.dated >= " & DateSerial4Sql(CDate(ReportFilters(3)), 0, False) & " and t.dated <= " & DateSerial4Sql(CDate(ReportFilters(4)), 0, False) & " ) as salevch, "
-                    ReportQuery = ReportQuery & "(select count(t.vchcode) from tran1 as t where t.v2 = " & MasterServiceObj.MasterName2Code(ReportFilters(2), 11, 0) & " and t.v1=tran1.v1 and t.vchtype=3 and t.dated >= " & DateSerial4Sql(CDate(ReportFilters(3)), 0, False) & " and t.dated <= " & DateSerial4Sql(CDate(ReportFilters(4)), 0, False) & " ) as sreturnvch, "
+                    ReportQuery = ReportQuery & "(select count(t.vchcode) from tran1 as t where t.v2 = " & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & " and t.v1=tran1.v1 and t.vchtype=9 and t.dated >= " & DateSerial4Sql(CDate(ReportFilters(3)), 0, False) & " and t.dated <= " & DateSerial4Sql(CDate(ReportFilters(4)), 0, False) & " ) as salevch, "
+                    ReportQuery = ReportQuery & "(select count(t.vchcode) from tran1 as t where t.v2 = " & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & " and t.v1=tran1.v1 and t.vchtype=3 and t.dated >= " & DateSerial4Sql(CDate(ReportFilters(3)), 0, False) & " and t.dated <= " & DateSerial4Sql(CDate(ReportFilters(4)), 0, False) & " ) as sreturnvch, "
                     ReportQuery = ReportQuery + "(select name from master1 where code= tran1.v1) AS accgrp"
                     ReportQuery = ReportQuery + " FROM tran1 LEFT JOIN tran2 ON tran1.vchcode=tran2.vchcode"
                     ReportQuery = ReportQuery & " WHERE tran2.trantype = 1 and tran1.dated >= " & DateSerial4Sql(CDate(ReportFilters(3)), 0, False) & " and tran1.dated <= " & DateSerial4Sql(CDate(ReportFilters(4)), 0, False) & " "
-                    ReportQuery = ReportQuery + " and tran2.vchtype in (9,3) and tran1.v1 = " & rsSubgroupMaster.Fields("code").Value & " and tran2.mastercode2 = " & MasterServiceObj.MasterName2Code(ReportFilters(2), 11, 0) & ""
+                    ReportQuery = ReportQuery + " and tran2.vchtype in (9,3) and tran1.v1 = " & rsSubgroupMaster.Fields("code").Value & " and tran2.mastercode2 = " & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ""
                     ReportQuery = ReportQuery + " GROUP BY tran1.v1 "
 
                 End If
                 Dim rsTranGrp As ADODB.Recordset
                 rsTranGrp = New ADODB.Recordset
-                rsTranGrp = ExecuteQueryObj.RunSqlQueryReturn(ReportQuery, 1)
+                rsTranGrp = QueryExecutor.RunSqlQueryReturn(ReportQuery, 1)
                 cntr = 1
                 While Not rsTranGrp.EOF
                     ' The flag is tested once per fetched row. The GoTo skips MoveNext and all

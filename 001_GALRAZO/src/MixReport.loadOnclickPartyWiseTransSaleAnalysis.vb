@@ -102,7 +102,7 @@ Partial Public Class MixReport
             End If
 
             Rsrep = New ADODB.Recordset
-            Rsrep = objExecQuery.RunSqlQueryReturn(MainStr, 1)
+            Rsrep = QueryExecutor.RunSqlQueryReturn(MainStr, 1)
             Lbl_Header2.Text = "Party Name : " & ReportFilters(0)
 
             If AppGlobals.Comp_CompanyDateType = M_EngDate Then

@@ -148,7 +148,7 @@ Partial Public Class MixReport
             ' pname alias.
             SQLStr = SQLStr & " from tran1 where vchtype in (9,3) group by v1) as v order by pname"
             SalesQrymast = New ADODB.Recordset
-            SalesQrymast = AppGlobals.QueryRunner.RunSqlQueryReturn(SQLStr, 1)
+            SalesQrymast = AppGlobals.QueryExecutor.RunSqlQueryReturn(SQLStr, 1)
             ' The counter starts at 1 and is read before it is raised, so the bar ends at 100.
             ' With 4 parties it shows 25, 50, 75, 100.
             ReportRowCounter = 1
@@ -195,7 +195,7 @@ Partial Public Class MixReport
                 SQLStr = SQLStr & ",(select count(vchcode) FROM (SELECT DISTINCT vchcode  FROM tran2  WHERE mastercode1 in ("
 
 
-                SQLStr = SQLStr & AppGlobals.Masters.MasterName2Code(ReportFilters(0), 6, 0) & ") and vchtype=9 and vchcode in (select vchcode from tran1 where v1 in ("
+                SQLStr = SQLStr & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ") and vchtype=9 and vchcode in (select vchcode from tran1 where v1 in ("
 
                 SQLStr = SQLStr & SalesQrymast.Fields.Item("v1").Value
                 ' The date range is applied to tran1.dated of the voucher header inside each
@@ -209,13 +209,13 @@ Partial Public Class MixReport
                 ' limited to mastercode2 codes for the location named in ReportFilters(2).
                 If ReportFilters(1) = "Y" Then
                     SQLStr = SQLStr & " and mastercode2 in ("
-                    SQLStr = SQLStr & AppGlobals.Masters.MasterName2Code(ReportFilters(2), 11, 0) & ")) as m ) as salevch"
+                    SQLStr = SQLStr & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as m ) as salevch"
                 ElseIf ReportFilters(1) = "N" Then
                     SQLStr = SQLStr & ") as m ) as salevch"
                 End If
 
                 SQLStr = SQLStr & ",(select count(vchcode) FROM (SELECT DISTINCT vchcode  FROM tran2  WHERE mastercode1 in ("
-                SQLStr = SQLStr & AppGlobals.Masters.MasterName2Code(ReportFilters(0), 6, 0) & ") and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in ("
+                SQLStr = SQLStr & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ") and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in ("
 
                 SQLStr = SQLStr & SalesQrymast.Fields.Item("v1").Value
                 SQLStr = SQLStr & ") and  vchtype in (3)  and dated >= " & funcCnvDate(CDate(ReportFilters(3)), 0, False)
@@ -223,7 +223,7 @@ Partial Public Class MixReport
                 SQLStr = SQLStr & "  and dated <= " & funcCnvDate(CDate(ReportFilters(4)), 0, False) & ") "
                 If ReportFilters(1) = "Y" Then
                     SQLStr = SQLStr & " and mastercode2 in ("
-                    SQLStr = SQLStr & AppGlobals.Masters.MasterName2Code(ReportFilters(2), 11, 0) & ")) as v ) as srtnvch"
+                    SQLStr = SQLStr & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as v ) as srtnvch"
                 ElseIf ReportFilters(1) = "N" Then
                     SQLStr = SQLStr & ") as v ) as srtnvch"
                 End If
@@ -232,7 +232,7 @@ Partial Public Class MixReport
                 ' The quantity, amount and GST sums all keep only trantype=1 lines of tran2, and
                 ' vchtype 9 and 3 split them between the sale and return figures.
                 SQLStr = SQLStr & ",(select sum(v145) FROM tran2  WHERE mastercode1 in ("
-                SQLStr = SQLStr & AppGlobals.Masters.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=9 " _
+                SQLStr = SQLStr & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=9 " _
                      & " and vchcode in (select vchcode from tran1 where v1 in ("
 
                 SQLStr = SQLStr & SalesQrymast.Fields.Item("v1").Value
@@ -240,13 +240,13 @@ Partial Public Class MixReport
                 SQLStr = SQLStr & "  and dated <= " & funcCnvDate(CDate(ReportFilters(4)), 0, False) & ")"
                 If ReportFilters(1) = "Y" Then
                     SQLStr = SQLStr & " and mastercode2 in ("
-                    SQLStr = SQLStr & AppGlobals.Masters.MasterName2Code(ReportFilters(2), 11, 0) & ")) as saleqty"
+                    SQLStr = SQLStr & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as saleqty"
                 ElseIf ReportFilters(1) = "N" Then
                     SQLStr = SQLStr & ") as saleqty"
                 End If
 
                 SQLStr = SQLStr & ",(select sum(v145) FROM tran2  WHERE mastercode1 in ("
-                SQLStr = SQLStr & AppGlobals.Masters.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=3" _
+                SQLStr = SQLStr & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=3" _
                      & " and vchcode in (select vchcode from tran1 where v1 in ("
 
                 SQLStr = SQLStr & SalesQrymast.Fields.Item("v1").Value
@@ -254,7 +254,7 @@ Partial Public Class MixReport
                 SQLStr = SQLStr & "  and dated <= " & funcCnvDate(CDate(ReportFilters(4)), 0, False) & ") "
                 If ReportFilters(1) = "Y" Then
                     SQLStr = SQLStr & " and mastercode2 in ("
-                    SQLStr = SQLStr & AppGlobals.Masters.MasterName2Code(ReportFilters(2), 11, 0) & ")) as srtnqty"
+                    SQLStr = SQLStr & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as srtnqty"
                 ElseIf ReportFilters(1) = "N" Then
                     SQLStr = SQLStr & ") as srtnqty"
                 End If
@@ -263,7 +263,7 @@ Partial Public Class MixReport
                 ' minus returns computed here. It is net only as far as the two types carry
                 ' opposite signs in v145.
                 SQLStr = SQLStr & ",(select sum(v145) FROM tran2  WHERE mastercode1 in ("
-                SQLStr = SQLStr & AppGlobals.Masters.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1" _
+                SQLStr = SQLStr & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1" _
                      & " and vchcode in (select vchcode from tran1 where v1 in ("
 
                 SQLStr = SQLStr & SalesQrymast.Fields.Item("v1").Value
@@ -271,7 +271,7 @@ Partial Public Class MixReport
                 SQLStr = SQLStr & "  and dated <= " & funcCnvDate(CDate(ReportFilters(4)), 0, False) & ")"
                 If ReportFilters(1) = "Y" Then
                     SQLStr = SQLStr & " and mastercode2 in ("
-                    SQLStr = SQLStr & AppGlobals.Masters.MasterName2Code(ReportFilters(2), 11, 0) & ")) as nettsaleqty"
+                    SQLStr = SQLStr & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as nettsaleqty"
                 ElseIf ReportFilters(1) = "N" Then
                     SQLStr = SQLStr & ") as nettsaleqty"
                 End If
@@ -280,7 +280,7 @@ Partial Public Class MixReport
                 ' Amount". v11 sums feed the names ending in 1, which are used for "Item Basic
                 ' Amount". See the selection further down.
                 SQLStr = SQLStr & ",(select sum(v3) FROM tran2  WHERE mastercode1 in ("
-                SQLStr = SQLStr & AppGlobals.Masters.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=9" _
+                SQLStr = SQLStr & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=9" _
                     & " and vchcode in (select vchcode from tran1 where v1 in ("
 
                 SQLStr = SQLStr & SalesQrymast.Fields.Item("v1").Value
@@ -288,13 +288,13 @@ Partial Public Class MixReport
                 SQLStr = SQLStr & "  and dated <= " & funcCnvDate(CDate(ReportFilters(4)), 0, False) & ")"
                 If ReportFilters(1) = "Y" Then
                     SQLStr = SQLStr & " and mastercode2 in ("
-                    SQLStr = SQLStr & AppGlobals.Masters.MasterName2Code(ReportFilters(2), 11, 0) & ")) as saleamt"
+                    SQLStr = SQLStr & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as saleamt"
                 ElseIf ReportFilters(1) = "N" Then
                     SQLStr = SQLStr & ") as saleamt"
                 End If
 
                 SQLStr = SQLStr & ",(select sum(v11) FROM tran2  WHERE mastercode1 in ("
-                SQLStr = SQLStr & AppGlobals.Masters.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=9" _
+                SQLStr = SQLStr & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=9" _
                     & " and vchcode in (select vchcode from tran1 where v1 in ("
 
                 SQLStr = SQLStr & SalesQrymast.Fields.Item("v1").Value
@@ -302,13 +302,13 @@ Partial Public Class MixReport
                 SQLStr = SQLStr & "  and dated <= " & funcCnvDate(CDate(ReportFilters(4)), 0, False) & ")"
                 If ReportFilters(1) = "Y" Then
                     SQLStr = SQLStr & " and mastercode2 in ("
-                    SQLStr = SQLStr & AppGlobals.Masters.MasterName2Code(ReportFilters(2), 11, 0) & ")) as saleamt1"
+                    SQLStr = SQLStr & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as saleamt1"
                 ElseIf ReportFilters(1) = "N" Then
                     SQLStr = SQLStr & ") as saleamt1"
                 End If
 
                 SQLStr = SQLStr & ",(select sum(v3) FROM tran2  WHERE mastercode1 in ("
-                SQLStr = SQLStr & AppGlobals.Masters.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=3" _
+                SQLStr = SQLStr & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=3" _
                     & " and vchcode in (select vchcode from tran1 where v1 in ("
 
                 SQLStr = SQLStr & SalesQrymast.Fields.Item("v1").Value
@@ -316,14 +316,14 @@ Partial Public Class MixReport
                 SQLStr = SQLStr & "  and dated <= " & funcCnvDate(CDate(ReportFilters(4)), 0, False) & ")"
                 If ReportFilters(1) = "Y" Then
                     SQLStr = SQLStr & " and mastercode2 in ("
-                    SQLStr = SQLStr & AppGlobals.Masters.MasterName2Code(ReportFilters(2), 11, 0) & ")) as srtnamt"
+                    SQLStr = SQLStr & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as srtnamt"
                 ElseIf ReportFilters(1) = "N" Then
                     SQLStr = SQLStr & ") as srtnamt"
                 End If
 
 
                 SQLStr = SQLStr & ",(select sum(v11) FROM tran2  WHERE mastercode1 in ("
-                SQLStr = SQLStr & AppGlobals.Masters.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=3" _
+                SQLStr = SQLStr & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=3" _
                     & " and vchcode in (select vchcode from tran1 where v1 in ("
 
                 SQLStr = SQLStr & SalesQrymast.Fields.Item("v1").Value
@@ -331,13 +331,13 @@ Partial Public Class MixReport
                 SQLStr = SQLStr & "  and dated <= " & funcCnvDate(CDate(ReportFilters(4)), 0, False) & ")"
                 If ReportFilters(1) = "Y" Then
                     SQLStr = SQLStr & " and mastercode2 in ("
-                    SQLStr = SQLStr & AppGlobals.Masters.MasterName2Code(ReportFilters(2), 11, 0) & ")) as srtnamt1"
+                    SQLStr = SQLStr & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as srtnamt1"
                 ElseIf ReportFilters(1) = "N" Then
                     SQLStr = SQLStr & ") as srtnamt1"
                 End If
 
                 SQLStr = SQLStr & ",(select sum(v3) FROM tran2  WHERE mastercode1 in ("
-                SQLStr = SQLStr & AppGlobals.Masters.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1" _
+                SQLStr = SQLStr & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1" _
                     & " and vchcode in (select vchcode from tran1 where v1 in ("
 
                 SQLStr = SQLStr & SalesQrymast.Fields.Item("v1").Value
@@ -345,13 +345,13 @@ Partial Public Class MixReport
                 SQLStr = SQLStr & "  and dated <= " & funcCnvDate(CDate(ReportFilters(4)), 0, False) & ")"
                 If ReportFilters(1) = "Y" Then
                     SQLStr = SQLStr & " and mastercode2 in ("
-                    SQLStr = SQLStr & AppGlobals.Masters.MasterName2Code(ReportFilters(2), 11, 0) & ")) as nettsaleamt"
+                    SQLStr = SQLStr & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as nettsaleamt"
                 ElseIf ReportFilters(1) = "N" Then
                     SQLStr = SQLStr & ") as nettsaleamt"
                 End If
 
                 SQLStr = SQLStr & ",(select sum(v11) FROM tran2  WHERE mastercode1 in ("
-                SQLStr = SQLStr & AppGlobals.Masters.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1" _
+                SQLStr = SQLStr & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1" _
                     & " and vchcode in (select vchcode from tran1 where v1 in ("
 
                 SQLStr = SQLStr & SalesQrymast.Fields.Item("v1").Value
@@ -359,7 +359,7 @@ Partial Public Class MixReport
                 SQLStr = SQLStr & "  and dated <= " & funcCnvDate(CDate(ReportFilters(4)), 0, False) & ")"
                 If ReportFilters(1) = "Y" Then
                     SQLStr = SQLStr & " and mastercode2 in ("
-                    SQLStr = SQLStr & AppGlobals.Masters.MasterName2Code(ReportFilters(2), 11, 0) & ")) as nettsaleamt1"
+                    SQLStr = SQLStr & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as nettsaleamt1"
                 ElseIf ReportFilters(1) = "N" Then
                     SQLStr = SQLStr & ") as nettsaleamt1"
                 End If
@@ -367,7 +367,7 @@ Partial Public Class MixReport
                 ' GST is summed as v15+v16+v17 per line. In SQL a NULL in any of the three makes
                 ' that line's sum NULL, and SUM then skips the line.
                 SQLStr = SQLStr & ",(select sum(v15+v16+v17) FROM tran2  WHERE mastercode1 in ("
-                SQLStr = SQLStr & AppGlobals.Masters.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=9" _
+                SQLStr = SQLStr & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=9" _
                     & " and vchcode in (select vchcode from tran1 where v1 in ("
 
                 SQLStr = SQLStr & SalesQrymast.Fields.Item("v1").Value
@@ -375,13 +375,13 @@ Partial Public Class MixReport
                 SQLStr = SQLStr & "  and dated <= " & funcCnvDate(CDate(ReportFilters(4)), 0, False) & ")"
                 If ReportFilters(1) = "Y" Then
                     SQLStr = SQLStr & " and mastercode2 in ("
-                    SQLStr = SQLStr & AppGlobals.Masters.MasterName2Code(ReportFilters(2), 11, 0) & ")) as salegstamt"
+                    SQLStr = SQLStr & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as salegstamt"
                 ElseIf ReportFilters(1) = "N" Then
                     SQLStr = SQLStr & ") as salegstamt"
                 End If
 
                 SQLStr = SQLStr & ",(select sum(v15+v16+v17) FROM tran2  WHERE mastercode1 in ("
-                SQLStr = SQLStr & AppGlobals.Masters.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=3" _
+                SQLStr = SQLStr & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=3" _
                      & " and vchcode in (select vchcode from tran1 where v1 in ("
 
                 SQLStr = SQLStr & SalesQrymast.Fields.Item("v1").Value
@@ -389,7 +389,7 @@ Partial Public Class MixReport
                 SQLStr = SQLStr & "  and dated <= " & funcCnvDate(CDate(ReportFilters(4)), 0, False) & ")"
                 If ReportFilters(1) = "Y" Then
                     SQLStr = SQLStr & " and mastercode2 in ("
-                    SQLStr = SQLStr & AppGlobals.Masters.MasterName2Code(ReportFilters(2), 11, 0) & ")) as srtngstamt"
+                    SQLStr = SQLStr & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as srtngstamt"
                 ElseIf ReportFilters(1) = "N" Then
                     SQLStr = SQLStr & ") as srtngstamt"
                 End If
@@ -401,17 +401,17 @@ Partial Public Class MixReport
                 SQLStr = SQLStr & " FROM tran2 as t " _
                     & " WHERE t.mastercode1 in ("
 
-                SQLStr = SQLStr & AppGlobals.Masters.MasterName2Code(ReportFilters(0), 6, 0) & ") and t.trantype=1 and t.vchtype in (9,3) " _
+                SQLStr = SQLStr & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ") and t.trantype=1 and t.vchtype in (9,3) " _
                     & " and t.dated >= " & funcCnvDate(CDate(ReportFilters(3)), 0, False)
 
                 SQLStr = SQLStr & "  and t.dated <= " & funcCnvDate(CDate(ReportFilters(4)), 0, False) & "" & ""
                 If ReportFilters(1) = "Y" Then
                     SQLStr = SQLStr & " and t.mastercode2 in ("
-                    SQLStr = SQLStr & AppGlobals.Masters.MasterName2Code(ReportFilters(2), 11, 0) & ")"
+                    SQLStr = SQLStr & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")"
                 End If
 
                 SalesQrytran = New ADODB.Recordset
-                SalesQrytran = AppGlobals.QueryRunner.RunSqlQueryReturn(SQLStr, 1)
+                SalesQrytran = AppGlobals.QueryExecutor.RunSqlQueryReturn(SQLStr, 1)
                 ' DISTINCT mastercode1 gives one row per matched item code. Each row carries
                 ' identical subquery values, so the loop overwrites rather than adds, and the last
                 ' row's figures are the ones kept.

@@ -117,7 +117,7 @@ Partial Public Class MixReport
             masterBal = "select (" & ReportFilters(6) & ") as Itemname,code,(select m.name from master1 as m where m.code=master1.v1) as unit from master1 where mastertype=6 and code in (select mastercode1 from tran2 where vchtype in (3,9)) order by " & ReportFilters(6) & ""
 
             Dim MastrBalrec As New ADODB.Recordset
-            MastrBalrec = gconnection.RunSqlQueryReturn(masterBal, 1)
+            MastrBalrec = QueryExecutor.RunSqlQueryReturn(masterBal, 1)
             Dim salevch As Double, srtnvch As Double, saleQty As Double, srtnQty As Double, nettsaleQty As Double, saleamt As Double, srtnamt As Double, nettsaleamt As Double, salegstamt As Double, srtngstamt As Double, j As Integer
 
             i = 1
@@ -141,91 +141,91 @@ Partial Public Class MixReport
 
                 detail_sqlitestr = "select DISTINCT mastercode1 "
 
-                detail_sqlitestr = detail_sqlitestr & ",(select count(vchcode) FROM (SELECT DISTINCT vchcode  FROM tran2  WHERE mastercode1 in (" & MastrBalrec.Fields("code").Value & ") and vchtype=9 and vchcode in (select vchcode from tran1 where v1 in (" & gMasterService.MasterName2Code(ReportFilters(0), 2, 0) & ") and "
+                detail_sqlitestr = detail_sqlitestr & ",(select count(vchcode) FROM (SELECT DISTINCT vchcode  FROM tran2  WHERE mastercode1 in (" & MastrBalrec.Fields("code").Value & ") and vchtype=9 and vchcode in (select vchcode from tran1 where v1 in (" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ") and "
                 detail_sqlitestr = detail_sqlitestr & " vchtype in (9) and dated >= " & FuncDateSetColumn(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FuncDateSetColumn(CDate(ReportFilters(4)), 0, False) & ") "
 
                 If ReportFilters(1) = "Y" Then
-                    detail_sqlitestr = detail_sqlitestr & " and mastercode2 in (" & gMasterService.MasterName2Code(CStr(ReportFilters(2)), 11, 0) & "))  as m ) as salevch"
+                    detail_sqlitestr = detail_sqlitestr & " and mastercode2 in (" & MasterData.MasterName2Code(CStr(ReportFilters(2)), 11, 0) & "))  as m ) as salevch"
                 ElseIf ReportFilters(1) = "N" Then
                     detail_sqlitestr = detail_sqlitestr & ")  as m ) as salevch"
                 End If
-                detail_sqlitestr = detail_sqlitestr & ",(select count(vchcode) FROM (SELECT DISTINCT vchcode  FROM tran2  WHERE mastercode1 in (" & MastrBalrec.Fields("code").Value & ") and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & gMasterService.MasterName2Code(ReportFilters(0), 2, 0) & ") and "
+                detail_sqlitestr = detail_sqlitestr & ",(select count(vchcode) FROM (SELECT DISTINCT vchcode  FROM tran2  WHERE mastercode1 in (" & MastrBalrec.Fields("code").Value & ") and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ") and "
                 detail_sqlitestr = detail_sqlitestr & " vchtype in (3)  and dated >= " & FuncDateSetColumn(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FuncDateSetColumn(CDate(ReportFilters(4)), 0, False) & ") "
 
                 If ReportFilters(1) = "Y" Then
-                    detail_sqlitestr = detail_sqlitestr & " and mastercode2 in (" & gMasterService.MasterName2Code(CStr(ReportFilters(2)), 11, 0) & ")) as v ) as srtnvch"
+                    detail_sqlitestr = detail_sqlitestr & " and mastercode2 in (" & MasterData.MasterName2Code(CStr(ReportFilters(2)), 11, 0) & ")) as v ) as srtnvch"
                 ElseIf ReportFilters(1) = "N" Then
                     detail_sqlitestr = detail_sqlitestr & ") as v ) as srtnvch"
                 End If
 
                 'Saleqty in cr only
-                detail_sqlitestr = detail_sqlitestr & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & MastrBalrec.Fields("code").Value & ") and trantype=1 and vchtype=9  and vchcode in (select vchcode from tran1 where v1 in (" & gMasterService.MasterName2Code(ReportFilters(0), 2, 0) & ")"
+                detail_sqlitestr = detail_sqlitestr & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & MastrBalrec.Fields("code").Value & ") and trantype=1 and vchtype=9  and vchcode in (select vchcode from tran1 where v1 in (" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ")"
                 detail_sqlitestr = detail_sqlitestr & " and  vchtype in (9)  and dated >= " & FuncDateSetColumn(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FuncDateSetColumn(CDate(ReportFilters(4)), 0, False) & ")"
                 If ReportFilters(1) = "Y" Then
-                    detail_sqlitestr = detail_sqlitestr & " and mastercode2 in (" & gMasterService.MasterName2Code(CStr(ReportFilters(2)), 11, 0) & ")) as saleqty"
+                    detail_sqlitestr = detail_sqlitestr & " and mastercode2 in (" & MasterData.MasterName2Code(CStr(ReportFilters(2)), 11, 0) & ")) as saleqty"
                 ElseIf ReportFilters(1) = "N" Then
                     detail_sqlitestr = detail_sqlitestr & ") as saleqty"
                 End If
 
-                detail_sqlitestr = detail_sqlitestr & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & MastrBalrec.Fields("code").Value & ") and trantype=1 and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & gMasterService.MasterName2Code(ReportFilters(0), 2, 0) & ")"
+                detail_sqlitestr = detail_sqlitestr & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & MastrBalrec.Fields("code").Value & ") and trantype=1 and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ")"
                 detail_sqlitestr = detail_sqlitestr & " and  vchtype in (3) and dated >= " & FuncDateSetColumn(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FuncDateSetColumn(CDate(ReportFilters(4)), 0, False) & ") "
 
                 If ReportFilters(1) = "Y" Then
-                    detail_sqlitestr = detail_sqlitestr & " and mastercode2 in (" & gMasterService.MasterName2Code(CStr(ReportFilters(2)), 11, 0) & ")) as srtnqty"
+                    detail_sqlitestr = detail_sqlitestr & " and mastercode2 in (" & MasterData.MasterName2Code(CStr(ReportFilters(2)), 11, 0) & ")) as srtnqty"
                 ElseIf ReportFilters(1) = "N" Then
                     detail_sqlitestr = detail_sqlitestr & ") as srtnqty"
                 End If
 
                 'nettsaleQty in cr only
-                detail_sqlitestr = detail_sqlitestr & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & MastrBalrec.Fields("code").Value & ") and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (" & gMasterService.MasterName2Code(ReportFilters(0), 2, 0) & ")"
+                detail_sqlitestr = detail_sqlitestr & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & MastrBalrec.Fields("code").Value & ") and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ")"
                 detail_sqlitestr = detail_sqlitestr & " and  vchtype in (9,3) and dated >= " & FuncDateSetColumn(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FuncDateSetColumn(CDate(ReportFilters(4)), 0, False) & ")"
                 If ReportFilters(1) = "Y" Then
-                    detail_sqlitestr = detail_sqlitestr & " and mastercode2 in (" & gMasterService.MasterName2Code(CStr(ReportFilters(2)), 11, 0) & ")) as nettsaleqty"
+                    detail_sqlitestr = detail_sqlitestr & " and mastercode2 in (" & MasterData.MasterName2Code(CStr(ReportFilters(2)), 11, 0) & ")) as nettsaleqty"
                 ElseIf ReportFilters(1) = "N" Then
                     detail_sqlitestr = detail_sqlitestr & ") as nettsaleqty"
                 End If
 
                 'saleamount in cr only
-                detail_sqlitestr = detail_sqlitestr & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & MastrBalrec.Fields("code").Value & ") and trantype=1 and vchtype=9 and vchcode in (select vchcode from tran1 where v1 in (" & gMasterService.MasterName2Code(ReportFilters(0), 2, 0) & ")"
+                detail_sqlitestr = detail_sqlitestr & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & MastrBalrec.Fields("code").Value & ") and trantype=1 and vchtype=9 and vchcode in (select vchcode from tran1 where v1 in (" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ")"
                 detail_sqlitestr = detail_sqlitestr & " and  vchtype in (9) and dated >= " & FuncDateSetColumn(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FuncDateSetColumn(CDate(ReportFilters(4)), 0, False) & ")"
                 If ReportFilters(1) = "Y" Then
-                    detail_sqlitestr = detail_sqlitestr & " and mastercode2 in (" & gMasterService.MasterName2Code(CStr(ReportFilters(2)), 11, 0) & ")) as saleamt"
+                    detail_sqlitestr = detail_sqlitestr & " and mastercode2 in (" & MasterData.MasterName2Code(CStr(ReportFilters(2)), 11, 0) & ")) as saleamt"
                 ElseIf ReportFilters(1) = "N" Then
                     detail_sqlitestr = detail_sqlitestr & ") as saleamt"
                 End If
 
-                detail_sqlitestr = detail_sqlitestr & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & MastrBalrec.Fields("code").Value & ") and trantype=1 and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & gMasterService.MasterName2Code(ReportFilters(0), 2, 0) & ")"
+                detail_sqlitestr = detail_sqlitestr & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & MastrBalrec.Fields("code").Value & ") and trantype=1 and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ")"
                 detail_sqlitestr = detail_sqlitestr & " and  vchtype in (3) and dated >= " & FuncDateSetColumn(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FuncDateSetColumn(CDate(ReportFilters(4)), 0, False) & ")"
 
                 If ReportFilters(1) = "Y" Then
-                    detail_sqlitestr = detail_sqlitestr & " and mastercode2 in (" & gMasterService.MasterName2Code(CStr(ReportFilters(2)), 11, 0) & ")) as srtnamt"
+                    detail_sqlitestr = detail_sqlitestr & " and mastercode2 in (" & MasterData.MasterName2Code(CStr(ReportFilters(2)), 11, 0) & ")) as srtnamt"
                 ElseIf ReportFilters(1) = "N" Then
                     detail_sqlitestr = detail_sqlitestr & ") as srtnamt"
                 End If
 
                 'nettsaleamt in cr only
-                detail_sqlitestr = detail_sqlitestr & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & MastrBalrec.Fields("code").Value & ") and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (" & gMasterService.MasterName2Code(ReportFilters(0), 2, 0) & ")"
+                detail_sqlitestr = detail_sqlitestr & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & MastrBalrec.Fields("code").Value & ") and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ")"
                 detail_sqlitestr = detail_sqlitestr & " and  vchtype in (9,3) and dated >= " & FuncDateSetColumn(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FuncDateSetColumn(CDate(ReportFilters(4)), 0, False) & ")"
                 If ReportFilters(1) = "Y" Then
-                    detail_sqlitestr = detail_sqlitestr & " and mastercode2 in (" & gMasterService.MasterName2Code(CStr(ReportFilters(2)), 11, 0) & ")) as nettsaleamt"
+                    detail_sqlitestr = detail_sqlitestr & " and mastercode2 in (" & MasterData.MasterName2Code(CStr(ReportFilters(2)), 11, 0) & ")) as nettsaleamt"
                 ElseIf ReportFilters(1) = "N" Then
                     detail_sqlitestr = detail_sqlitestr & ") as nettsaleamt"
                 End If
 
                 'saleGSTamount in cr only
-                detail_sqlitestr = detail_sqlitestr & ",(select sum(v15+v16+v17) FROM tran2  WHERE mastercode1 in (" & MastrBalrec.Fields("code").Value & ") and trantype=1 and vchtype=9 and vchcode in (select vchcode from tran1 where v1 in (" & gMasterService.MasterName2Code(ReportFilters(0), 2, 0) & ")"
+                detail_sqlitestr = detail_sqlitestr & ",(select sum(v15+v16+v17) FROM tran2  WHERE mastercode1 in (" & MastrBalrec.Fields("code").Value & ") and trantype=1 and vchtype=9 and vchcode in (select vchcode from tran1 where v1 in (" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ")"
                 detail_sqlitestr = detail_sqlitestr & " and  vchtype in (9) and dated >= " & FuncDateSetColumn(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FuncDateSetColumn(CDate(ReportFilters(4)), 0, False) & ")"
                 If ReportFilters(1) = "Y" Then
-                    detail_sqlitestr = detail_sqlitestr & " and mastercode2 in (" & gMasterService.MasterName2Code(CStr(ReportFilters(2)), 11, 0) & ")) as salegstamt"
+                    detail_sqlitestr = detail_sqlitestr & " and mastercode2 in (" & MasterData.MasterName2Code(CStr(ReportFilters(2)), 11, 0) & ")) as salegstamt"
                 ElseIf ReportFilters(1) = "N" Then
                     detail_sqlitestr = detail_sqlitestr & ") as salegstamt"
                 End If
 
-                detail_sqlitestr = detail_sqlitestr & ",(select sum(v15+v16+v17) FROM tran2  WHERE mastercode1 in (" & MastrBalrec.Fields("code").Value & ") and trantype=1 and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & gMasterService.MasterName2Code(ReportFilters(0), 2, 0) & ")"
+                detail_sqlitestr = detail_sqlitestr & ",(select sum(v15+v16+v17) FROM tran2  WHERE mastercode1 in (" & MastrBalrec.Fields("code").Value & ") and trantype=1 and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ")"
                 detail_sqlitestr = detail_sqlitestr & " and  vchtype in (3) and dated >= " & FuncDateSetColumn(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FuncDateSetColumn(CDate(ReportFilters(4)), 0, False) & ")"
 
                 If ReportFilters(1) = "Y" Then
-                    detail_sqlitestr = detail_sqlitestr & " and mastercode2 in (" & gMasterService.MasterName2Code(CStr(ReportFilters(2)), 11, 0) & ")) as srtngstamt"
+                    detail_sqlitestr = detail_sqlitestr & " and mastercode2 in (" & MasterData.MasterName2Code(CStr(ReportFilters(2)), 11, 0) & ")) as srtngstamt"
                 ElseIf ReportFilters(1) = "N" Then
                     detail_sqlitestr = detail_sqlitestr & ") as srtngstamt"
                 End If
@@ -234,11 +234,11 @@ Partial Public Class MixReport
                 detail_sqlitestr = detail_sqlitestr & " and t.dated >= " & FuncDateSetColumn(CDate(ReportFilters(3)), 0, False) & "  and t.dated <= " & FuncDateSetColumn(CDate(ReportFilters(4)), 0, False) & ""
 
                 If ReportFilters(1) = "Y" Then
-                    detail_sqlitestr = detail_sqlitestr & " and t.mastercode2 in (" & gMasterService.MasterName2Code(CStr(ReportFilters(2)), 11, 0) & ")"
+                    detail_sqlitestr = detail_sqlitestr & " and t.mastercode2 in (" & MasterData.MasterName2Code(CStr(ReportFilters(2)), 11, 0) & ")"
                 End If
 
                 Dim Detailsalerecord As New ADODB.Recordset
-                Detailsalerecord = gconnection.RunSqlQueryReturn(detail_sqlitestr, 1)
+                Detailsalerecord = QueryExecutor.RunSqlQueryReturn(detail_sqlitestr, 1)
                 If Detailsalerecord.RecordCount > 0 Then
                     While Detailsalerecord.EOF = False
 

@@ -42,7 +42,7 @@ Partial Public Class MixReport
             If ReportFilters(10) = "Y" Then
                 sSql = " select code,name as process from master1 where mastertype = 206 order by name,code"
                 rs = New ADODB.Recordset
-                rs = gExecQuery.RunSqlQueryReturn(sSql, 1)
+                rs = QueryExecutor.RunSqlQueryReturn(sSql, 1)
                 Dim i As Integer
                 Dim cnt As Integer = 0
                 Dim clno As Integer = 0
@@ -68,7 +68,7 @@ Partial Public Class MixReport
                 Dim sSql_Para As String
                 sSql_Para = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode=-1"
                 rs_Para = New ADODB.Recordset
-                rs_Para = gExecQuery.RunSqlQueryReturn(sSql_Para, 1)
+                rs_Para = QueryExecutor.RunSqlQueryReturn(sSql_Para, 1)
                 ' Headers and rows are built once for each parameterconfig row with itemgrpcode
                 ' -1. If there is no such row, this path adds no columns and no rows. The p1 to p5
                 ' values of the current row become the parameter headers.
@@ -466,7 +466,7 @@ Partial Public Class MixReport
                     ' yet. The first record skips the reset below and goes straight to the fill.
                     Dim Lastitem As Long = 999999999999999999
                     Dim rs23111 As New ADODB.Recordset
-                    rs23111 = gExecQuery.RunSqlQueryReturn(sql_string, 1)
+                    rs23111 = QueryExecutor.RunSqlQueryReturn(sql_string, 1)
                     tmn = 1
                     Dim TotAQty, TotPQty As Double
                     Dim itemqty1, itemqty2 As Double
@@ -748,7 +748,7 @@ Partial Public Class MixReport
                 ' rows are built exactly once.
                 sSql = " select code,name as process from master1 where mastertype = 206 order by name,code"
                 rs = New ADODB.Recordset
-                rs = gExecQuery.RunSqlQueryReturn(sSql, 1)
+                rs = QueryExecutor.RunSqlQueryReturn(sSql, 1)
                 Dim i As Integer
                 Dim cnt As Integer = 0
                 Dim clno As Integer = 0
@@ -1093,7 +1093,7 @@ Partial Public Class MixReport
                 Dim Lastitem As Long = 999999999999999999
                 Dim WorkOrderDetailReportRS111 As New ADODB.Recordset
 
-                WorkOrderDetailReportRS111 = gExecQuery.RunSqlQueryReturn(sql_string, 1)
+                WorkOrderDetailReportRS111 = QueryExecutor.RunSqlQueryReturn(sql_string, 1)
                 tmn = 1
                 Dim TotAQty, TotPQty As Double
                 Dim itemqty1, itemqty2 As Double

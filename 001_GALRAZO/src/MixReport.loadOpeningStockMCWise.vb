@@ -99,7 +99,7 @@ Partial Public Class MixReport
             Dim StkValuationdate As Long = 0
             Dim Sql As String = "Select v10 from config where mastercode=1"
             Dim rsAudit As New ADODB.Recordset
-            rsAudit = MainDb.RunSqlQueryReturn(Sql, 1)
+            rsAudit = QueryExecutor.RunSqlQueryReturn(Sql, 1)
             If rsAudit.RecordCount > 0 Then
                 StkValuationdate = CLng(rsAudit.Fields("v10").Value)
             End If
@@ -144,7 +144,7 @@ Partial Public Class MixReport
                 Sql1 = Sql1 & " and parentgrp in (" & GetMCGrpCodes(ReportFilters(4)) & "-1)"
 
             ElseIf ReportFilters(3) = "ONE" Then
-                Sql1 = Sql1 & " and Code = " & MasterSvc.MasterName2Code(ReportFilters(5), 11, 0) & " "
+                Sql1 = Sql1 & " and Code = " & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & " "
 
             ElseIf ReportFilters(3) = "SELECTED" Then
                 Sql1 = Sql1 & " and Code in ( " & AppGlobals.TempSelectedMC & ") "
@@ -152,7 +152,7 @@ Partial Public Class MixReport
             End If
             Sql1 = Sql1 & " order by name "
             rsmaster1 = New ADODB.Recordset
-            rsmaster1 = MainDb.RunSqlQueryReturn(Sql1, 1)
+            rsmaster1 = QueryExecutor.RunSqlQueryReturn(Sql1, 1)
 
 
             Dim Value_MainQty As Double
@@ -217,7 +217,7 @@ Partial Public Class MixReport
                     ' is excluded as a whole, here and in the movement queries below.
                     Sql = Sql & " select mastercode1 from tran2 where " & temp_NotVchTypes & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and mastercode2=" & rsmaster1.Fields("code").Value & " and trantype=1) as v group by mastercode1 order by mastercode1"
                     rsmaster2 = New ADODB.Recordset
-                    rsmaster2 = MainDb.RunSqlQueryReturn(Sql, 1)
+                    rsmaster2 = QueryExecutor.RunSqlQueryReturn(Sql, 1)
 
                     Dim k As Integer
 
@@ -281,7 +281,7 @@ Partial Public Class MixReport
                                 Sql = Sql & " and code in (" & AppGlobals.TempSelectedItem & ") "
 
                             ElseIf ReportFilters(0) = "CATEGORY" Then
-                                Sql = Sql & " and code in (select mastercode from mastercategory where  catecode = " & MasterSvc.MasterName2Code(ReportFilters(2), 121, 0) & ")"
+                                Sql = Sql & " and code in (select mastercode from mastercategory where  catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & ")"
 
                             End If
                             Sql = Sql & " order by name"
@@ -328,7 +328,7 @@ Partial Public Class MixReport
                                 Sql = Sql & " and code in (" & AppGlobals.TempSelectedItem & ") "
 
                             ElseIf ReportFilters(0) = "CATEGORY" Then
-                                Sql = Sql & " and code in (select mastercode from mastercategory where  catecode = " & MasterSvc.MasterName2Code(ReportFilters(2), 121, 0) & ")"
+                                Sql = Sql & " and code in (select mastercode from mastercategory where  catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & ")"
 
                             End If
                             Sql = Sql & " union all "
@@ -375,7 +375,7 @@ Partial Public Class MixReport
                                 Sql = Sql & " and code in (" & AppGlobals.TempSelectedItem & ") "
 
                             ElseIf ReportFilters(0) = "CATEGORY" Then
-                                Sql = Sql & " and code in (select mastercode from mastercategory where  catecode = " & MasterSvc.MasterName2Code(ReportFilters(2), 121, 0) & ")"
+                                Sql = Sql & " and code in (select mastercode from mastercategory where  catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & ")"
 
                             End If
                             ' The opening columns are identical in both halves and sit in the
@@ -386,7 +386,7 @@ Partial Public Class MixReport
                         End If
 
                         rsmaster3 = New ADODB.Recordset
-                        rsmaster3 = MainDb.RunSqlQueryReturn(Sql, 1)
+                        rsmaster3 = QueryExecutor.RunSqlQueryReturn(Sql, 1)
 
                         Do While rsmaster3.EOF = False
                             Temp4(0) = ""
@@ -486,7 +486,7 @@ Partial Public Class MixReport
                                     End If
 
                                     Dim rstemp As ADODB.Recordset = New ADODB.Recordset
-                                    rstemp = MainDb.RunSqlQueryReturn(tempSql, 1)
+                                    rstemp = QueryExecutor.RunSqlQueryReturn(tempSql, 1)
                                     If rstemp.RecordCount > 0 Then
                                         Do While rstemp.EOF = False
                                             If IsDBNull(rstemp.Fields("v145").Value) = False Then
@@ -515,7 +515,7 @@ Partial Public Class MixReport
                                 ElseIf stkvalchoice = 5 Then 'User defined rate 
                                     tempSql = "select v31 from master1 where code=" & rsmaster3.Fields("code").Value & " "
                                     Dim rstemp As ADODB.Recordset = New ADODB.Recordset
-                                    rstemp = MainDb.RunSqlQueryReturn(tempSql, 1)
+                                    rstemp = QueryExecutor.RunSqlQueryReturn(tempSql, 1)
                                     If rstemp.RecordCount > 0 Then
                                         Do While rstemp.EOF = False
                                             ' The value is the item's v31 rate times main
@@ -546,7 +546,7 @@ Partial Public Class MixReport
                                         tempSql = tempSql & " and mccode=" & rsmaster1.Fields("code").Value & " "
                                     End If
                                     Dim rstemp As ADODB.Recordset = New ADODB.Recordset
-                                    rstemp = MainDb.RunSqlQueryReturn(tempSql, 1)
+                                    rstemp = QueryExecutor.RunSqlQueryReturn(tempSql, 1)
                                     If rstemp.RecordCount > 0 Then
                                         Do While rstemp.EOF = False
                                             If IsDBNull(rstemp.Fields("v145").Value) = False Then
@@ -601,7 +601,7 @@ Partial Public Class MixReport
                                         tempSql = tempSql & "   ) as v order by vchcode desc"
                                     End If
                                     Dim rstemp As ADODB.Recordset = New ADODB.Recordset
-                                    rstemp = MainDb.RunSqlQueryReturn(tempSql, 1)
+                                    rstemp = QueryExecutor.RunSqlQueryReturn(tempSql, 1)
                                     Dim tAmount As Double = 0
                                     Dim remainingQty As Double = Value_MainQty
                                     If rstemp.RecordCount > 0 Then
@@ -660,7 +660,7 @@ Partial Public Class MixReport
                                         tempSql = tempSql & "  order by dated,vchtype,vchcode  "
                                     End If
                                     Dim rstemp As ADODB.Recordset = New ADODB.Recordset
-                                    rstemp = MainDb.RunSqlQueryReturn(tempSql, 1)
+                                    rstemp = QueryExecutor.RunSqlQueryReturn(tempSql, 1)
                                     Dim tstockqty As Double = 0
                                     Dim tstockamount As Double = 0
                                     Dim toamt As Double = 0

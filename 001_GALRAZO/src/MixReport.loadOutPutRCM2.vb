@@ -101,7 +101,7 @@ Partial Public Class MixReport
             sql1 = sql1 & " order by dated,vchno,vchcode"
 
             Dim RSData As New Recordset
-            RSData = ExQuery.RunSqlQueryReturn(sql1, 1)
+            RSData = QueryExecutor.RunSqlQueryReturn(sql1, 1)
             Try
 
             Dim ColumnNo As Integer = 0
@@ -135,7 +135,7 @@ Partial Public Class MixReport
                     StrArr(ColumnNo) = Format(RSData.Fields("dated").Value, "dd-MM-yyyy")
                 End If
                 ColumnNo = ColumnNo + 1
-                StrArr(ColumnNo) = CommonFunc.Vchtype2ShortName(CLng(RSData.Fields("vchtype").Value))
+                StrArr(ColumnNo) = MasterData.Vchtype2ShortName(CLng(RSData.Fields("vchtype").Value))
                 ColumnNo = ColumnNo + 1
                 StrArr(ColumnNo) = Trim(CStr(RSData.Fields("vchno").Value))
                 ColumnNo = ColumnNo + 1

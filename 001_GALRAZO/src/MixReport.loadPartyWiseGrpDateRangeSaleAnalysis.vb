@@ -243,14 +243,14 @@ Partial Public Class MixReport
             ' With a centre selected, line quantities and amounts are limited on
             ' tran2.mastercode2. The centre name is turned into its code by MasterName2Code
             ' separately for each condition.
-            Query += "(select sum(tran2.v145 *-1) from tran2   where  tran2.dated >= " & Date_Code(CDate(ReportFilters.Item(2)), 0, False) & " and tran2.dated <= " & Date_Code(CDate(ReportFilters.Item(3)), 0, False) & " and tran2.mastercode2 = " & objMasterService.MasterName2Code(ReportFilters.Item(1), 11, 0) & " and   tran2.vchcode in (select t1.vchcode from tran1 as t1 where t1.vchtype=9 and t1.v1 =tran1.v1  ) and tran2.trantype=1   ) as saleqty, "
-            Query += "(select sum(tran2.v3 *-1) from tran2   where  tran2.dated >= " & Date_Code(CDate(ReportFilters.Item(2)), 0, False) & " and tran2.dated <= " & Date_Code(CDate(ReportFilters.Item(3)), 0, False) & " and tran2.mastercode2 = " & objMasterService.MasterName2Code(ReportFilters.Item(1), 11, 0) & " and  tran2.vchcode in (select t1.vchcode from tran1 as t1 where t1.vchtype=9 and t1.v1 =tran1.v1  ) and tran2.trantype=1   ) as saleamt, "
-            Query += "(select sum(tran2.v145) from tran2       where  tran2.dated >= " & Date_Code(CDate(ReportFilters.Item(2)), 0, False) & " and tran2.dated <= " & Date_Code(CDate(ReportFilters.Item(3)), 0, False) & " and tran2.mastercode2 = " & objMasterService.MasterName2Code(ReportFilters.Item(1), 11, 0) & " and tran2.vchcode in (select t1.vchcode from tran1 as t1 where t1.vchtype=3 and t1.v1 =tran1.v1  ) and tran2.trantype=1   ) as salertnqty, "
-            Query += "(select sum(tran2.v3) from tran2       where  tran2.dated >= " & Date_Code(CDate(ReportFilters.Item(2)), 0, False) & " and tran2.dated <= " & Date_Code(CDate(ReportFilters.Item(3)), 0, False) & " and tran2.mastercode2 = " & objMasterService.MasterName2Code(ReportFilters.Item(1), 11, 0) & " and  tran2.vchcode in (select t1.vchcode from tran1 as t1 where t1.vchtype=3 and t1.v1 =tran1.v1  ) and tran2.trantype=1   ) as salertnamt, "
+            Query += "(select sum(tran2.v145 *-1) from tran2   where  tran2.dated >= " & Date_Code(CDate(ReportFilters.Item(2)), 0, False) & " and tran2.dated <= " & Date_Code(CDate(ReportFilters.Item(3)), 0, False) & " and tran2.mastercode2 = " & MasterData.MasterName2Code(ReportFilters.Item(1), 11, 0) & " and   tran2.vchcode in (select t1.vchcode from tran1 as t1 where t1.vchtype=9 and t1.v1 =tran1.v1  ) and tran2.trantype=1   ) as saleqty, "
+            Query += "(select sum(tran2.v3 *-1) from tran2   where  tran2.dated >= " & Date_Code(CDate(ReportFilters.Item(2)), 0, False) & " and tran2.dated <= " & Date_Code(CDate(ReportFilters.Item(3)), 0, False) & " and tran2.mastercode2 = " & MasterData.MasterName2Code(ReportFilters.Item(1), 11, 0) & " and  tran2.vchcode in (select t1.vchcode from tran1 as t1 where t1.vchtype=9 and t1.v1 =tran1.v1  ) and tran2.trantype=1   ) as saleamt, "
+            Query += "(select sum(tran2.v145) from tran2       where  tran2.dated >= " & Date_Code(CDate(ReportFilters.Item(2)), 0, False) & " and tran2.dated <= " & Date_Code(CDate(ReportFilters.Item(3)), 0, False) & " and tran2.mastercode2 = " & MasterData.MasterName2Code(ReportFilters.Item(1), 11, 0) & " and tran2.vchcode in (select t1.vchcode from tran1 as t1 where t1.vchtype=3 and t1.v1 =tran1.v1  ) and tran2.trantype=1   ) as salertnqty, "
+            Query += "(select sum(tran2.v3) from tran2       where  tran2.dated >= " & Date_Code(CDate(ReportFilters.Item(2)), 0, False) & " and tran2.dated <= " & Date_Code(CDate(ReportFilters.Item(3)), 0, False) & " and tran2.mastercode2 = " & MasterData.MasterName2Code(ReportFilters.Item(1), 11, 0) & " and  tran2.vchcode in (select t1.vchcode from tran1 as t1 where t1.vchtype=3 and t1.v1 =tran1.v1  ) and tran2.trantype=1   ) as salertnamt, "
             ' Voucher counts are limited on the header field t.v2 rather than tran2.mastercode2,
             ' using the same centre code.
-            Query += "(select count(t.vchcode) from tran1 as t where t.v2 = " & objMasterService.MasterName2Code(ReportFilters.Item(1), 11, 0) & " and t.v1=tran1.v1 and t.vchtype=9 and t.dated >= " & Date_Code(CDate(ReportFilters.Item(2)), 0, False) & " and t.dated <= " & Date_Code(CDate(ReportFilters.Item(3)), 0, False) & " ) as salevch, "
-            Query += "(select count(t.vchcode) from tran1 as t where t.v2 = " & objMasterService.MasterName2Code(ReportFilters.Item(1), 11, 0) & " and t.v1=tran1.v1 and t.vchtype=3 and t.dated >= " & Date_Code(CDate(ReportFilters.Item(2)), 0, False) & " and t.dated <= " & Date_Code(CDate(ReportFilters.Item(3)), 0, False) & " ) as sreturnvch, "
+            Query += "(select count(t.vchcode) from tran1 as t where t.v2 = " & MasterData.MasterName2Code(ReportFilters.Item(1), 11, 0) & " and t.v1=tran1.v1 and t.vchtype=9 and t.dated >= " & Date_Code(CDate(ReportFilters.Item(2)), 0, False) & " and t.dated <= " & Date_Code(CDate(ReportFilters.Item(3)), 0, False) & " ) as salevch, "
+            Query += "(select count(t.vchcode) from tran1 as t where t.v2 = " & MasterData.MasterName2Code(ReportFilters.Item(1), 11, 0) & " and t.v1=tran1.v1 and t.vchtype=3 and t.dated >= " & Date_Code(CDate(ReportFilters.Item(2)), 0, False) & " and t.dated <= " & Date_Code(CDate(ReportFilters.Item(3)), 0, False) & " ) as sreturnvch, "
 
 
             Query += "(select name from master1 where code=(select parentgrp from master1 where code= tran1.v1)) AS accgrp"
@@ -259,7 +259,7 @@ Partial Public Class MixReport
             Query += " WHERE tran2.trantype = 1 and tran1.dated >= " & Date_Code(CDate(ReportFilters.Item(2)), 0, False) & " and tran1.dated <= " & Date_Code(CDate(ReportFilters.Item(3)), 0, False) & " "
             ' The main per-party query is also limited to the centre, so a party with no lines
             ' there drops out of the report entirely.
-            Query += " and tran2.vchtype in (9,3) and tran2.mastercode2 = " & objMasterService.MasterName2Code(ReportFilters.Item(1), 11, 0) & ""
+            Query += " and tran2.vchtype in (9,3) and tran2.mastercode2 = " & MasterData.MasterName2Code(ReportFilters.Item(1), 11, 0) & ""
             Query += " GROUP BY tran1.v1 order by tran1.v1 "
             Query += "  ) as v group by accgrp"
 
@@ -267,7 +267,7 @@ Partial Public Class MixReport
 
         rs = New Recordset
 
-        rs = objExecuteQuery.RunSqlQueryReturn(Query, 1)
+        rs = QueryExecutor.RunSqlQueryReturn(Query, 1)
         RowCounter = 1
         Do Until rs.EOF
 

@@ -108,7 +108,7 @@ Partial Public Class MixReport
         sql &= "  from tran2 where trantype = 1 "
 
         ' ALL Filters
-        sql &= " and v80 = " & ObjMaster.MasterName2Code(CStr(ReportFilters(0)), 2, 0)
+        sql &= " and v80 = " & MasterData.MasterName2Code(CStr(ReportFilters(0)), 2, 0)
 
         ' Applying Report Date Filter
 
@@ -120,7 +120,7 @@ Partial Public Class MixReport
 
         Dim rsEntry1 As New ADODB.Recordset
 
-        rsEntry1 = ObjQuery.RunSqlQueryReturn(sql, 1)
+        rsEntry1 = QueryExecutor.RunSqlQueryReturn(sql, 1)
 
         ReportRowNo = 1
 
@@ -191,7 +191,7 @@ Partial Public Class MixReport
 
 
                     If IsDBNull(rsEntry1.Fields("vehicle").Value) = False Then
-                        Values1(MainIndex) = Trim(ObjMaster.MasterOptFldCode2Name(rsEntry1.Fields("vehicle").Value))
+                        Values1(MainIndex) = Trim(MasterData.MasterOptFldCode2Name(rsEntry1.Fields("vehicle").Value))
                     End If
                     MainIndex = MainIndex + 1
 

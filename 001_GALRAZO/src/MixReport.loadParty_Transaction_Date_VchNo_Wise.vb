@@ -125,7 +125,7 @@ Partial Public Class MixReport
                 ' code or the SQL has an empty list.
                 SqlStr1 = SqlStr1 & "  and mastercode1 in (" & AppGlobals.TempSelectedItem & ") "
             ElseIf (ReportFilters(1) = "CATEGORY") Then
-                SqlStr1 = SqlStr1 & " and mastercode1 in (select mastercode from mastercategory where catecode = " & MasterSvc.MasterName2Code(ReportFilters(3), 121, 0) & ")"
+                SqlStr1 = SqlStr1 & " and mastercode1 in (select mastercode from mastercategory where catecode = " & MasterData.MasterName2Code(ReportFilters(3), 121, 0) & ")"
             End If
 
 
@@ -149,7 +149,7 @@ Partial Public Class MixReport
             End If
             SqlStr1 = SqlStr1 & " group by dated,vchcode ,vchno,vchtype,seriescode order by dated,vchno,vchcode    "
 
-            RSReport = QueryExec.RunSqlQueryReturn(SqlStr1, 1)
+            RSReport = QueryExecutor.RunSqlQueryReturn(SqlStr1, 1)
 
             TmpString = ""
             tmpcnt = 1

@@ -29,7 +29,7 @@ Partial Public Class MixReport
 
         clearheading(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
-        Dim masterGroupUDT As MasterConfig.udtMasterItemGrp = objMasterConfig.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(objMasterService.MasterName2Code(ReportFilters(0), 6, 0)))
+        Dim masterGroupUDT As MasterConfig.udtMasterItemGrp = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(0), 6, 0)))
         Dim Str As String
         ' When ParameterConfigType is 0, the parameter setup comes from the parameterconfig row
         ' keyed -1 instead of the item's parent group.
@@ -37,10 +37,10 @@ Partial Public Class MixReport
             Str = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
         Else
             ' The item's parent group, read from master1, selects its parameter configuration.
-            Str = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & objMasterService.MasterName2Code(ReportFilters(0), 6, 0) & ")"
+            Str = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ")"
         End If
         Dim PVrs As ADODB.Recordset = New ADODB.Recordset
-        PVrs = objExecuteQuery.RunSqlQueryReturn(Str, 1)
+        PVrs = QueryExecutor.RunSqlQueryReturn(Str, 1)
         ' Each parameterconfig row adds a full set of headers and a full pass of data rows. If no
         ' row matches, the list gets no columns and no rows, and the method still ends through
         ' EndReport.
@@ -105,7 +105,7 @@ Partial Public Class MixReport
                 ' With AltUnit on, Both mode shows a main and an alternate block. With SubUnit on,
                 ' it adds a main and a sub block. With both settings on, the main block appears
                 ' twice, in the same order the row loop fills it.
-                If objCompanySetting.AltUnit = True Then
+                If InventorySettings.AltUnit = True Then
                     MastList.Columns.Add("Main Unit", 80, HorizontalAlignment.Left)
                     MastList.Columns.Add("Generated Qty", 100, HorizontalAlignment.Right)
                     MastList.Columns.Add("Consumed Qty", 100, HorizontalAlignment.Right)
@@ -119,7 +119,7 @@ Partial Public Class MixReport
                     MastList.Columns.Add("Pending Qty", 100, HorizontalAlignment.Right)
                 End If
 
-                If objCompanySetting.SubUnit = True Then
+                If InventorySettings.SubUnit = True Then
                     MastList.Columns.Add("Main Unit", 80, HorizontalAlignment.Left)
                     MastList.Columns.Add("Generated Qty", 100, HorizontalAlignment.Right)
                     MastList.Columns.Add("Consumed Qty", 100, HorizontalAlignment.Right)
@@ -205,7 +205,7 @@ Partial Public Class MixReport
                 query = query & " 0 as recsqty1, 0 as sclqty,"
                 query = query & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as sunit "
             ElseIf ReportFilters(5) = "Both" Then
-                If objCompanySetting.AltUnit = True Then
+                If InventorySettings.AltUnit = True Then
                     query = query & " (select sum(mainqty) from vchitemref as ip where ip.vchtype=0 and ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5" & Qur & " and ip.v6=1)as mopqty,"
                     query = query & " (select sum(mainqty) from vchitemref as ip where ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5 and ip.vchtype<>0   and ip.method=1" & Qur & " and ip.v6=1) as mqty1,"
                     query = query & " 0 as recmqty1, 0 as mclqty,"
@@ -215,8 +215,8 @@ Partial Public Class MixReport
                     query = query & " 0 as recaqty1, 0 as aclqty,"
                     query = query & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as aunit "
                 End If
-                If objCompanySetting.SubUnit = True Then
-                    If objCompanySetting.AltUnit = True Then
+                If InventorySettings.SubUnit = True Then
+                    If InventorySettings.AltUnit = True Then
                         query = query & ", "
                     Else
                         query = query & " (select sum(mainqty) from vchitemref as ip where ip.vchtype=0 and ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5" & Qur & " and ip.v6=1)as mopqty,"
@@ -261,7 +261,7 @@ Partial Public Class MixReport
 
             ' The item name is turned into its code again here, with the same call used for the
             ' parameter lookup. Headers and rows therefore refer to the same item.
-            query = query & " and itemcode = " & objMasterService.MasterName2Code(ReportFilters(0), 6, 0) & ""
+            query = query & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ""
             ' The group list names every non-aggregated column selected. Each output row is then
             ' one voucher line (itemsrno) of one parameter combination.
             query = query & " group by itemcode,para1,para2,para3,para4,para5,vchcode,vchno,refno,refcode,method,vchtype,duedate,v4,v5,t1,v6,dated,bincode,itemsrno,mccode) as v"
@@ -286,7 +286,7 @@ Partial Public Class MixReport
                 query = query & " 0 as recsqty1, 0 as sclqty,"
                 query = query & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as sunit "
             ElseIf ReportFilters(5) = "Both" Then
-                If objCompanySetting.AltUnit = True Then
+                If InventorySettings.AltUnit = True Then
                     query = query & " (select sum(mainqty) from vchitemref as ip where ip.vchtype=0 and ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5" & Qur & " and ip.v6=2)as mopqty,"
                     query = query & " (select sum(mainqty) from vchitemref as ip where ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5 and ip.vchtype<>0   and ip.method=1" & Qur & " and ip.v6=2) as mqty1,"
                     query = query & " 0 as recmqty1, 0 as mclqty,"
@@ -296,8 +296,8 @@ Partial Public Class MixReport
                     query = query & " 0 as recaqty1, 0 as aclqty,"
                     query = query & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as aunit "
                 End If
-                If objCompanySetting.SubUnit = True Then
-                    If objCompanySetting.AltUnit = True Then
+                If InventorySettings.SubUnit = True Then
+                    If InventorySettings.AltUnit = True Then
                         query = query & ", "
                     Else
                         query = query & " (select sum(mainqty) from vchitemref as ip where ip.vchtype=0 and ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5" & Qur & " and ip.v6=2)as mopqty,"
@@ -335,7 +335,7 @@ Partial Public Class MixReport
             ' the outer filter, the reference filter and every sum.
             query = query & "  from vchitemref where method=1 and rectype in (" & 41 & ")" & Qur1 & " and v6=2 and v4=" & V4Filter & " and v5=" & V5Filter & " and refcode in(select refcode from vchitemref as v where v.vchno='" & "" & Replace(CStr(ReportFilters(7)), "'", "''") & "" & "'" & " and v.rectype in (" & 41 & ") and v.v6=2 and v.v4=" & V4Filter & " and v.v5=" & V5Filter & " )"
 
-            query = query & " and itemcode = " & objMasterService.MasterName2Code(ReportFilters(0), 6, 0) & ""
+            query = query & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ""
             query = query & " group by itemcode,para1,para2,para3,para4,para5,vchcode,vchno,refno,refcode,method,vchtype,duedate,v4,v5,t1,v6,dated,bincode,itemsrno,mccode) as v"
             query = query & " union all "
 
@@ -360,7 +360,7 @@ Partial Public Class MixReport
                 query = query & " (select sum(subqty) from vchitemref as ip where  ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5" & Qur & " and ip.v6=1) as sclqty,"
                 query = query & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as sunit "
             ElseIf ReportFilters(5) = "Both" Then
-                If objCompanySetting.AltUnit = True Then
+                If InventorySettings.AltUnit = True Then
                     query = query & " 0 as mopqty,0 as mqty1,"
                     query = query & " (select sum(mainqty) from vchitemref as ip where  ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5 and ip.vchtype<>0   and ip.method=2 " & Qur & " and ip.v6=1)as recmqty1,"
                     query = query & " (select sum(mainqty) from vchitemref as ip where  ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5" & Qur & " and ip.v6=1) as mclqty,"
@@ -370,8 +370,8 @@ Partial Public Class MixReport
                     query = query & " (select sum(altqty) from vchitemref as ip where  ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5" & Qur & " and ip.v6=1) as aclqty,"
                     query = query & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as aunit "
                 End If
-                If objCompanySetting.SubUnit = True Then
-                    If objCompanySetting.AltUnit = True Then
+                If InventorySettings.SubUnit = True Then
+                    If InventorySettings.AltUnit = True Then
                         query = query & ", "
                     Else
                         query = query & " 0 as mopqty,0 as mqty1,"
@@ -409,7 +409,7 @@ Partial Public Class MixReport
             ' zero. The first two list method 1 lines and leave received and pending at zero.
             query = query & "  from vchitemref where method=2 and rectype in (" & 41 & ")" & Qur1 & " and v6=1 and v4=" & V4Filter & " and v5=" & V5Filter & " and refcode in(select refcode from vchitemref as v where v.vchno='" & "" & Replace(CStr(ReportFilters(7)), "'", "''") & "" & "'" & " and v.rectype in (" & 41 & ") and v.v6=1 and v.v4=" & V4Filter & " and v.v5=" & V5Filter & " )"
 
-            query = query & " and itemcode = " & objMasterService.MasterName2Code(ReportFilters(0), 6, 0) & ""
+            query = query & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ""
 
             query = query & " group by itemcode,para1,para2,para3,para4,para5,vchcode,vchno,refno,refcode,method,vchtype,duedate,v4,v5,t1,v6,dated,bincode,itemsrno,mccode) as v"
             query = query & " union all "
@@ -430,7 +430,7 @@ Partial Public Class MixReport
                 query = query & " (select sum(subqty) from vchitemref as ip where  ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5" & Qur & " and ip.v6=2) as sclqty,"
                 query = query & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as sunit "
             ElseIf ReportFilters(5) = "Both" Then
-                If objCompanySetting.AltUnit = True Then
+                If InventorySettings.AltUnit = True Then
                     query = query & " 0 as mopqty,0 as mqty1,"
                     query = query & " (select sum(mainqty) from vchitemref as ip where  ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5 and ip.vchtype<>0   and ip.method=2 " & Qur & " and ip.v6=2)as recmqty1,"
                     query = query & " (select sum(mainqty) from vchitemref as ip where  ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5" & Qur & " and ip.v6=2) as mclqty,"
@@ -440,8 +440,8 @@ Partial Public Class MixReport
                     query = query & " (select sum(altqty) from vchitemref as ip where  ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5" & Qur & " and ip.v6=2) as aclqty,"
                     query = query & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as aunit "
                 End If
-                If objCompanySetting.SubUnit = True Then
-                    If objCompanySetting.AltUnit = True Then
+                If InventorySettings.SubUnit = True Then
+                    If InventorySettings.AltUnit = True Then
                         query = query & ", "
                     Else
                         query = query & " 0 as mopqty,0 as mqty1,"
@@ -477,13 +477,13 @@ Partial Public Class MixReport
 
             query = query & "  from vchitemref where method=2 and rectype in (" & 41 & ")" & Qur1 & " and v6=2 and v4=" & V4Filter & " and v5=" & V5Filter & " and refcode in(select refcode from vchitemref as v where v.vchno='" & "" & Replace(CStr(ReportFilters(7)), "'", "''") & "" & "'" & " and v.rectype in (" & 41 & ") and v.v6=2 and v.v4=" & V4Filter & " and v.v5=" & V5Filter & " )"
 
-            query = query & " and itemcode = " & objMasterService.MasterName2Code(ReportFilters(0), 6, 0) & ""
+            query = query & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ""
             query = query & " group by itemcode,para1,para2,para3,para4,para5,vchcode,vchno,refno,refcode,method,vchtype,duedate,v4,v5,t1,v6,dated,bincode,itemsrno,mccode) as v order by dated,refno,refcode,method,vchcode,itemsrno"
             Dim ApparelQty As Double = 0
             Dim ApparelQty1 As Double = 0
 
             Dim PVrs2 As ADODB.Recordset = New ADODB.Recordset
-            PVrs2 = objExecuteQuery.RunSqlQueryReturn(query, 1)
+            PVrs2 = QueryExecutor.RunSqlQueryReturn(query, 1)
             tmpsrno = 1
             While PVrs2.EOF = False
                 ' reportAbort is left True on every exit from this method, and nothing here sets
@@ -588,44 +588,44 @@ Partial Public Class MixReport
                 ' The trimmed voucher number goes under the W.O. No. heading.
                 Throw_Total(q) = Trim(PVrs2.Fields("vchno").Value)
                 q = q + 1
-                Throw_Total(q) = objMasterService.Vchtype2ShortName(PVrs2.Fields("vchtype").Value)
+                Throw_Total(q) = MasterData.Vchtype2ShortName(PVrs2.Fields("vchtype").Value)
                 q = q + 1
                 ' This reads the current parameterconfig row, the same one that chose the
                 ' parameter headers for this pass.
                 If PVrs.Fields("numberofparameter").Value = 1 Then
-                    Throw_Total(q) = objMasterService.MasterParameterCode2Name(PVrs2.Fields("para1").Value)
+                    Throw_Total(q) = MasterData.MasterParameterCode2Name(PVrs2.Fields("para1").Value)
                     q = q + 1
                 ElseIf PVrs.Fields("numberofparameter").Value = 2 Then
-                    Throw_Total(q) = objMasterService.MasterParameterCode2Name(PVrs2.Fields("para1").Value)
+                    Throw_Total(q) = MasterData.MasterParameterCode2Name(PVrs2.Fields("para1").Value)
                     q = q + 1
-                    Throw_Total(q) = objMasterService.MasterParameterCode2Name(PVrs2.Fields("para2").Value)
+                    Throw_Total(q) = MasterData.MasterParameterCode2Name(PVrs2.Fields("para2").Value)
                     q = q + 1
                 ElseIf PVrs.Fields("numberofparameter").Value = 3 Then
-                    Throw_Total(q) = objMasterService.MasterParameterCode2Name(PVrs2.Fields("para1").Value)
+                    Throw_Total(q) = MasterData.MasterParameterCode2Name(PVrs2.Fields("para1").Value)
                     q = q + 1
-                    Throw_Total(q) = objMasterService.MasterParameterCode2Name(PVrs2.Fields("para2").Value)
+                    Throw_Total(q) = MasterData.MasterParameterCode2Name(PVrs2.Fields("para2").Value)
                     q = q + 1
-                    Throw_Total(q) = objMasterService.MasterParameterCode2Name(PVrs2.Fields("para3").Value)
+                    Throw_Total(q) = MasterData.MasterParameterCode2Name(PVrs2.Fields("para3").Value)
                     q = q + 1
                 ElseIf PVrs.Fields("numberofparameter").Value = 4 Then
-                    Throw_Total(q) = objMasterService.MasterParameterCode2Name(PVrs2.Fields("para1").Value)
+                    Throw_Total(q) = MasterData.MasterParameterCode2Name(PVrs2.Fields("para1").Value)
                     q = q + 1
-                    Throw_Total(q) = objMasterService.MasterParameterCode2Name(PVrs2.Fields("para2").Value)
+                    Throw_Total(q) = MasterData.MasterParameterCode2Name(PVrs2.Fields("para2").Value)
                     q = q + 1
-                    Throw_Total(q) = objMasterService.MasterParameterCode2Name(PVrs2.Fields("para3").Value)
+                    Throw_Total(q) = MasterData.MasterParameterCode2Name(PVrs2.Fields("para3").Value)
                     q = q + 1
-                    Throw_Total(q) = objMasterService.MasterParameterCode2Name(PVrs2.Fields("para4").Value)
+                    Throw_Total(q) = MasterData.MasterParameterCode2Name(PVrs2.Fields("para4").Value)
                     q = q + 1
                 ElseIf PVrs.Fields("numberofparameter").Value = 5 Then
-                    Throw_Total(q) = objMasterService.MasterParameterCode2Name(PVrs2.Fields("para1").Value)
+                    Throw_Total(q) = MasterData.MasterParameterCode2Name(PVrs2.Fields("para1").Value)
                     q = q + 1
-                    Throw_Total(q) = objMasterService.MasterParameterCode2Name(PVrs2.Fields("para2").Value)
+                    Throw_Total(q) = MasterData.MasterParameterCode2Name(PVrs2.Fields("para2").Value)
                     q = q + 1
-                    Throw_Total(q) = objMasterService.MasterParameterCode2Name(PVrs2.Fields("para3").Value)
+                    Throw_Total(q) = MasterData.MasterParameterCode2Name(PVrs2.Fields("para3").Value)
                     q = q + 1
-                    Throw_Total(q) = objMasterService.MasterParameterCode2Name(PVrs2.Fields("para4").Value)
+                    Throw_Total(q) = MasterData.MasterParameterCode2Name(PVrs2.Fields("para4").Value)
                     q = q + 1
-                    Throw_Total(q) = objMasterService.MasterParameterCode2Name(PVrs2.Fields("para5").Value)
+                    Throw_Total(q) = MasterData.MasterParameterCode2Name(PVrs2.Fields("para5").Value)
                     q = q + 1
                 End If
                 ' If the unit's quantity sum is null, its block gets five blank cells. This keeps
@@ -786,7 +786,7 @@ Partial Public Class MixReport
                 ElseIf ReportFilters(5) = "Both" Then
                     ' This must follow the same AltUnit-then-SubUnit order as the Both headers.
                     ' Otherwise cells fall under the wrong unit.
-                    If objCompanySetting.AltUnit = True Then
+                    If InventorySettings.AltUnit = True Then
                         If IsDBNull(PVrs2.Fields("mqty1").Value) = False Then
                             Throw_Total(q) = PVrs2.Fields("munit").Value
                             q = q + 1
@@ -880,7 +880,7 @@ Partial Public Class MixReport
                             q = q + 1
                         End If
                     End If
-                    If objCompanySetting.SubUnit = True Then
+                    If InventorySettings.SubUnit = True Then
                         If IsDBNull(PVrs2.Fields("mqty1").Value) = False Then
                             Throw_Total(q) = PVrs2.Fields("munit").Value
                             q = q + 1

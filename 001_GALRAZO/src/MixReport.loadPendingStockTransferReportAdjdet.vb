@@ -231,7 +231,7 @@ Partial Public Class MixReport
             oldNewaqty = 0.0
             oldNewsqty = 0.0
             Rs = New ADODB.Recordset
-            Rs = ExecQuery.RunSqlQueryReturn(strQuery)
+            Rs = QueryExecutor.RunSqlQueryReturn(strQuery)
             ' tmpentercnt counts the rows processed so far and drives the progress bar below.
             tmpentercnt = 1
             While Not Rs.EOF
@@ -706,7 +706,7 @@ Partial Public Class MixReport
                 QueryStringTar = QueryStringTar + " ) as v  Group BY dated,vchno,v4,v5,v6,t1,itemcode,vchcode,refcode,refno,vchtype,partycode "
 
                 Dim ItemRs As New ADODB.Recordset
-                ItemRs = ExecQuery.RunSqlQueryReturn(QueryStringTar)
+                ItemRs = QueryExecutor.RunSqlQueryReturn(QueryStringTar)
                 ' Adjustment rows are added directly after their voucher row, so the list reads
                 ' voucher, then its adjustments.
                 While Not ItemRs.EOF

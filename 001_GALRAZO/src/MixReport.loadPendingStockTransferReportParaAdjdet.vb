@@ -79,7 +79,7 @@ Partial Public Class MixReport
             strSql = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" + CStr(msRelObj.MasterName2Code(ReportFilters.Item(0), 6, 0)) + ")"
         End If
         rsCfg = New ADODB.Recordset
-        rsCfg = ExecQry.RunSqlQueryReturn(strSql, 1)
+        rsCfg = QueryExecutor.RunSqlQueryReturn(strSql, 1)
         ' Each parameterconfig row adds a complete set of columns and runs the whole data query
         ' again. If no row is found, no columns and no data rows are produced.
         Do While rsCfg.EOF = False
@@ -300,7 +300,7 @@ Partial Public Class MixReport
             Dim op_Total_Sqty As Double = 0
             Dim rsSub As ADODB.Recordset
             rsSub = New ADODB.Recordset
-            rsSub = ExecQry.RunSqlQueryReturn(xl, 1)
+            rsSub = QueryExecutor.RunSqlQueryReturn(xl, 1)
             straptemp = 1
             Do While rsSub.EOF = False
                 ' Checked once per main row. The adjustment loop has no such check, so an abort
@@ -839,7 +839,7 @@ Partial Public Class MixReport
                 Dim rsSub1 As ADODB.Recordset
                 rsSub1 = New ADODB.Recordset
 
-                rsSub1 = ExecQry.RunSqlQueryReturn(xl, 1)
+                rsSub1 = QueryExecutor.RunSqlQueryReturn(xl, 1)
 
                 Do While rsSub1.EOF = False
                     cnt(0) = ""

@@ -45,15 +45,15 @@ Partial Public Class MixReport
 
         ' The parameter layout comes from the item's group, so the item name must resolve to a
         ' master code before anything else is built.
-        macode = objMasterConfig.LoadItemGrpMaster(objMaster.MasterCode2ParGrpCode(objMaster.MasterName2Code(ReportFilters.Item(0), UDT.MasterType.Item, 0)))
+        macode = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters.Item(0), UDT.MasterType.Item, 0)))
         ' SINGLE configuration reads the parameterconfig row stored under group code -1; otherwise
         ' the row belongs to the item's parent group.
         If macode.ParameterConfigType = UDT.MasterParameterConfigType.SINGLE Then
             paraitemsql = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
         Else
-            paraitemsql = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & objMaster.MasterName2Code(ReportFilters.Item(0), UDT.MasterType.Item, 0) & ")"
+            paraitemsql = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & MasterData.MasterName2Code(ReportFilters.Item(0), UDT.MasterType.Item, 0) & ")"
         End If
-        ParaQry = objExecuteQuery.RunSqlQueryReturn(paraitemsql, 1)
+        ParaQry = QueryExecutor.RunSqlQueryReturn(paraitemsql, 1)
         ' Each parameterconfig row adds a full set of columns and a full pass over the data. If no
         ' row matches, the list stays empty with no columns.
         Do Until ParaQry.EOF
@@ -155,16 +155,16 @@ Partial Public Class MixReport
                 ' The voucher number is the only free text placed inside quotes, so its single
                 ' quotes are doubled. Val turns the numeric filters into numbers, and non-numeric
                 ' text becomes 0.
-                SWhereOneverall = " V1.Method=1 and V1.vchno='" & Replace(CStr(ReportFilters.Item(7)), "'", "''") & "'" & " and V1.itemcode = " & objMaster.MasterName2Code(ReportFilters.Item(0), UDT.MasterType.Item, 0) & " and V1.rectype in (" & 41 & ") and V1.t3='1' and V1.duedate>=" & CDateDbString(CDate(ReportFilters.Item(2)), 0, False) & " and V1.duedate<= " & CDateDbString(CDate(ReportFilters.Item(3)), 0, False) & " and V1.v4=" & Val(ReportFilters.Item(1)) & " and V1.v5=" & Val(ReportFilters.Item(8)) & " and V1.v6 in(1,2) "
+                SWhereOneverall = " V1.Method=1 and V1.vchno='" & Replace(CStr(ReportFilters.Item(7)), "'", "''") & "'" & " and V1.itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(0), UDT.MasterType.Item, 0) & " and V1.rectype in (" & 41 & ") and V1.t3='1' and V1.duedate>=" & CDateDbString(CDate(ReportFilters.Item(2)), 0, False) & " and V1.duedate<= " & CDateDbString(CDate(ReportFilters.Item(3)), 0, False) & " and V1.v4=" & Val(ReportFilters.Item(1)) & " and V1.v5=" & Val(ReportFilters.Item(8)) & " and V1.v6 in(1,2) "
                 ' The receipt filter repeats the entry filter on Method=2 rows and does not
                 ' restrict the voucher number. Each receipt query narrows it further to one
                 ' refcode.
-                SWhereOneOverallRef = " V2.Method=2 and V2.itemcode = " & objMaster.MasterName2Code(ReportFilters.Item(0), UDT.MasterType.Item, 0) & " and V2.rectype in (" & 41 & ") and V2.t3='1' and V2.duedate>=" & CDateDbString(CDate(ReportFilters.Item(2)), 0, False) & " and V2.duedate<=" & CDateDbString(CDate(ReportFilters.Item(3)), 0, False) & " and V2.v4=" & Val(ReportFilters.Item(1)) & " and V2.v5=" & Val(ReportFilters.Item(8)) & " and V2.v6 in(1,2) "
-                advitemcode = "  and t.refcode=V1.refcode and t.itemcode = " & objMaster.MasterName2Code(ReportFilters.Item(0), UDT.MasterType.Item, 0) & " and t.rectype in (" & 41 & ") and t.t3='1' and t.duedate>=" & CDateDbString(CDate(ReportFilters.Item(2)), 0, False) & " and t.duedate<=" & CDateDbString(CDate(ReportFilters.Item(3)), 0, False) & " and t.v4=" & Val(ReportFilters.Item(1)) & " and t.v5=" & Val(ReportFilters.Item(8)) & " and t.v6 in(1,2) "
+                SWhereOneOverallRef = " V2.Method=2 and V2.itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(0), UDT.MasterType.Item, 0) & " and V2.rectype in (" & 41 & ") and V2.t3='1' and V2.duedate>=" & CDateDbString(CDate(ReportFilters.Item(2)), 0, False) & " and V2.duedate<=" & CDateDbString(CDate(ReportFilters.Item(3)), 0, False) & " and V2.v4=" & Val(ReportFilters.Item(1)) & " and V2.v5=" & Val(ReportFilters.Item(8)) & " and V2.v6 in(1,2) "
+                advitemcode = "  and t.refcode=V1.refcode and t.itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(0), UDT.MasterType.Item, 0) & " and t.rectype in (" & 41 & ") and t.t3='1' and t.duedate>=" & CDateDbString(CDate(ReportFilters.Item(2)), 0, False) & " and t.duedate<=" & CDateDbString(CDate(ReportFilters.Item(3)), 0, False) & " and t.v4=" & Val(ReportFilters.Item(1)) & " and t.v5=" & Val(ReportFilters.Item(8)) & " and t.v6 in(1,2) "
             Else
-                SWhereOneverall = " V1.Method=1 and V1.vchno='" & Replace(CStr(ReportFilters.Item(7)), "'", "''") & "'" & " and V1.itemcode = " & objMaster.MasterName2Code(ReportFilters.Item(0), UDT.MasterType.Item, 0) & " and V1.rectype in (" & 41 & ") and V1.t3='1' and V1.dated>=" & CDateDbString(CDate(ReportFilters.Item(2)), 0, False) & " and V1.dated<= " & CDateDbString(CDate(ReportFilters.Item(3)), 0, False) & " and V1.v4=" & Val(ReportFilters.Item(1)) & " and V1.v5=" & Val(ReportFilters.Item(8)) & " and V1.v6 in(1,2) "
-                SWhereOneOverallRef = " V2.Method=2 and V2.itemcode = " & objMaster.MasterName2Code(ReportFilters.Item(0), UDT.MasterType.Item, 0) & " and V2.rectype in (" & 41 & ") and V2.t3='1' and V2.dated>=" & CDateDbString(CDate(ReportFilters.Item(2)), 0, False) & " and V2.dated<=" & CDateDbString(CDate(ReportFilters.Item(3)), 0, False) & " and V2.v4=" & Val(ReportFilters.Item(1)) & " and V2.v5=" & Val(ReportFilters.Item(8)) & " and V2.v6 in(1,2) "
-                advitemcode = "  and t.refcode=V1.refcode and t.itemcode = " & objMaster.MasterName2Code(ReportFilters.Item(0), UDT.MasterType.Item, 0) & " and t.rectype in (" & 41 & ") and t.t3='1' and t.dated>=" & CDateDbString(CDate(ReportFilters.Item(2)), 0, False) & " and t.dated<=" & CDateDbString(CDate(ReportFilters.Item(3)), 0, False) & " and t.v4=" & Val(ReportFilters.Item(1)) & " and t.v5=" & Val(ReportFilters.Item(8)) & " and t.v6 in(1,2) "
+                SWhereOneverall = " V1.Method=1 and V1.vchno='" & Replace(CStr(ReportFilters.Item(7)), "'", "''") & "'" & " and V1.itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(0), UDT.MasterType.Item, 0) & " and V1.rectype in (" & 41 & ") and V1.t3='1' and V1.dated>=" & CDateDbString(CDate(ReportFilters.Item(2)), 0, False) & " and V1.dated<= " & CDateDbString(CDate(ReportFilters.Item(3)), 0, False) & " and V1.v4=" & Val(ReportFilters.Item(1)) & " and V1.v5=" & Val(ReportFilters.Item(8)) & " and V1.v6 in(1,2) "
+                SWhereOneOverallRef = " V2.Method=2 and V2.itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(0), UDT.MasterType.Item, 0) & " and V2.rectype in (" & 41 & ") and V2.t3='1' and V2.dated>=" & CDateDbString(CDate(ReportFilters.Item(2)), 0, False) & " and V2.dated<=" & CDateDbString(CDate(ReportFilters.Item(3)), 0, False) & " and V2.v4=" & Val(ReportFilters.Item(1)) & " and V2.v5=" & Val(ReportFilters.Item(8)) & " and V2.v6 in(1,2) "
+                advitemcode = "  and t.refcode=V1.refcode and t.itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(0), UDT.MasterType.Item, 0) & " and t.rectype in (" & 41 & ") and t.t3='1' and t.dated>=" & CDateDbString(CDate(ReportFilters.Item(2)), 0, False) & " and t.dated<=" & CDateDbString(CDate(ReportFilters.Item(3)), 0, False) & " and t.v4=" & Val(ReportFilters.Item(1)) & " and t.v5=" & Val(ReportFilters.Item(8)) & " and t.v6 in(1,2) "
             End If
             ' "one" picks raw quantity columns from V1, and "two" sums them and looks up unit
             ' names. The main, alternate and sub unit names come from the v1, v4 and v8 columns of
@@ -251,7 +251,7 @@ Partial Public Class MixReport
             Dim SubRatio As Double = 1
             Dim PMainRatio As Double = 0, PAltRatio As Double = 0, PSubRatio As Double = 0
             Dim TotalMasterRep As New ADODB.Recordset
-            TotalMasterRep = objExecuteQuery.RunSqlQueryReturn(QryStr, 1)
+            TotalMasterRep = QueryExecutor.RunSqlQueryReturn(QryStr, 1)
             irow = 1
             Do Until TotalMasterRep.EOF
                 ' The flag can be set from the UI between rows. ReportEnd leaves it True, so it
@@ -333,44 +333,44 @@ Partial Public Class MixReport
                 End If
                 ReceiptData(p) = Trim(TotalMasterRep.Fields("vchno").Value)
                 p = p + 1
-                ReceiptData(p) = objMaster.Vchtype2ShortName(TotalMasterRep.Fields("vchtype").Value)
+                ReceiptData(p) = MasterData.Vchtype2ShortName(TotalMasterRep.Fields("vchtype").Value)
                 p = p + 1
                 ' Parameter codes are shown as names, in the same count as the header loop used
                 ' for this ParaQry row.
                 If ParaQry.Fields("numberofparameter").Value = 1 Then
-                    ReceiptData(p) = objMaster.MasterParameterCode2Name(TotalMasterRep.Fields("para1").Value)
+                    ReceiptData(p) = MasterData.MasterParameterCode2Name(TotalMasterRep.Fields("para1").Value)
                     p = p + 1
                 ElseIf ParaQry.Fields("numberofparameter").Value = 2 Then
-                    ReceiptData(p) = objMaster.MasterParameterCode2Name(TotalMasterRep.Fields("para1").Value)
+                    ReceiptData(p) = MasterData.MasterParameterCode2Name(TotalMasterRep.Fields("para1").Value)
                     p = p + 1
-                    ReceiptData(p) = objMaster.MasterParameterCode2Name(TotalMasterRep.Fields("para2").Value)
+                    ReceiptData(p) = MasterData.MasterParameterCode2Name(TotalMasterRep.Fields("para2").Value)
                     p = p + 1
                 ElseIf ParaQry.Fields("numberofparameter").Value = 3 Then
-                    ReceiptData(p) = objMaster.MasterParameterCode2Name(TotalMasterRep.Fields("para1").Value)
+                    ReceiptData(p) = MasterData.MasterParameterCode2Name(TotalMasterRep.Fields("para1").Value)
                     p = p + 1
-                    ReceiptData(p) = objMaster.MasterParameterCode2Name(TotalMasterRep.Fields("para2").Value)
+                    ReceiptData(p) = MasterData.MasterParameterCode2Name(TotalMasterRep.Fields("para2").Value)
                     p = p + 1
-                    ReceiptData(p) = objMaster.MasterParameterCode2Name(TotalMasterRep.Fields("para3").Value)
+                    ReceiptData(p) = MasterData.MasterParameterCode2Name(TotalMasterRep.Fields("para3").Value)
                     p = p + 1
                 ElseIf ParaQry.Fields("numberofparameter").Value = 4 Then
-                    ReceiptData(p) = objMaster.MasterParameterCode2Name(TotalMasterRep.Fields("para1").Value)
+                    ReceiptData(p) = MasterData.MasterParameterCode2Name(TotalMasterRep.Fields("para1").Value)
                     p = p + 1
-                    ReceiptData(p) = objMaster.MasterParameterCode2Name(TotalMasterRep.Fields("para2").Value)
+                    ReceiptData(p) = MasterData.MasterParameterCode2Name(TotalMasterRep.Fields("para2").Value)
                     p = p + 1
-                    ReceiptData(p) = objMaster.MasterParameterCode2Name(TotalMasterRep.Fields("para3").Value)
+                    ReceiptData(p) = MasterData.MasterParameterCode2Name(TotalMasterRep.Fields("para3").Value)
                     p = p + 1
-                    ReceiptData(p) = objMaster.MasterParameterCode2Name(TotalMasterRep.Fields("para4").Value)
+                    ReceiptData(p) = MasterData.MasterParameterCode2Name(TotalMasterRep.Fields("para4").Value)
                     p = p + 1
                 ElseIf ParaQry.Fields("numberofparameter").Value = 5 Then
-                    ReceiptData(p) = objMaster.MasterParameterCode2Name(TotalMasterRep.Fields("para1").Value)
+                    ReceiptData(p) = MasterData.MasterParameterCode2Name(TotalMasterRep.Fields("para1").Value)
                     p = p + 1
-                    ReceiptData(p) = objMaster.MasterParameterCode2Name(TotalMasterRep.Fields("para2").Value)
+                    ReceiptData(p) = MasterData.MasterParameterCode2Name(TotalMasterRep.Fields("para2").Value)
                     p = p + 1
-                    ReceiptData(p) = objMaster.MasterParameterCode2Name(TotalMasterRep.Fields("para3").Value)
+                    ReceiptData(p) = MasterData.MasterParameterCode2Name(TotalMasterRep.Fields("para3").Value)
                     p = p + 1
-                    ReceiptData(p) = objMaster.MasterParameterCode2Name(TotalMasterRep.Fields("para4").Value)
+                    ReceiptData(p) = MasterData.MasterParameterCode2Name(TotalMasterRep.Fields("para4").Value)
                     p = p + 1
-                    ReceiptData(p) = objMaster.MasterParameterCode2Name(TotalMasterRep.Fields("para5").Value)
+                    ReceiptData(p) = MasterData.MasterParameterCode2Name(TotalMasterRep.Fields("para5").Value)
                     p = p + 1
                 End If
                 ' Each unit block writes exactly five cells, blank or not. This keeps p aligned
@@ -758,7 +758,7 @@ Partial Public Class MixReport
                 QryStr = QryStr + " ( " + SWhereOneOverallRef + " and V2.refcode=" & TotalMasterRep.Fields("refcode").Value & ")"
                 QryStr = QryStr + " ) as v  Group BY dated,vchno,v4,v5,v6,t1,itemcode,vchcode,refcode,refno,vchtype,para1,para2,para3,para4,para5,partycode "
                 Dim ts As New ADODB.Recordset
-                ts = objExecuteQuery.RunSqlQueryReturn(QryStr, 1)
+                ts = QueryExecutor.RunSqlQueryReturn(QryStr, 1)
                 ' Each receipt gets its own row under the entry, using the same column layout.
                 Do Until ts.EOF
 
@@ -818,42 +818,42 @@ Partial Public Class MixReport
                     End If
                     ReceiptData(p) = Trim(ts.Fields("vchno").Value)
                     p = p + 1
-                    ReceiptData(p) = objMaster.Vchtype2ShortName(ts.Fields("vchtype").Value)
+                    ReceiptData(p) = MasterData.Vchtype2ShortName(ts.Fields("vchtype").Value)
                     p = p + 1
                     If ParaQry.Fields("numberofparameter").Value = 1 Then
-                        ReceiptData(p) = objMaster.MasterParameterCode2Name(ts.Fields("para1").Value)
+                        ReceiptData(p) = MasterData.MasterParameterCode2Name(ts.Fields("para1").Value)
                         p = p + 1
                     ElseIf ParaQry.Fields("numberofparameter").Value = 2 Then
-                        ReceiptData(p) = objMaster.MasterParameterCode2Name(ts.Fields("para1").Value)
+                        ReceiptData(p) = MasterData.MasterParameterCode2Name(ts.Fields("para1").Value)
                         p = p + 1
-                        ReceiptData(p) = objMaster.MasterParameterCode2Name(ts.Fields("para2").Value)
+                        ReceiptData(p) = MasterData.MasterParameterCode2Name(ts.Fields("para2").Value)
                         p = p + 1
                     ElseIf ParaQry.Fields("numberofparameter").Value = 3 Then
-                        ReceiptData(p) = objMaster.MasterParameterCode2Name(ts.Fields("para1").Value)
+                        ReceiptData(p) = MasterData.MasterParameterCode2Name(ts.Fields("para1").Value)
                         p = p + 1
-                        ReceiptData(p) = objMaster.MasterParameterCode2Name(ts.Fields("para2").Value)
+                        ReceiptData(p) = MasterData.MasterParameterCode2Name(ts.Fields("para2").Value)
                         p = p + 1
-                        ReceiptData(p) = objMaster.MasterParameterCode2Name(ts.Fields("para3").Value)
+                        ReceiptData(p) = MasterData.MasterParameterCode2Name(ts.Fields("para3").Value)
                         p = p + 1
                     ElseIf ParaQry.Fields("numberofparameter").Value = 4 Then
-                        ReceiptData(p) = objMaster.MasterParameterCode2Name(ts.Fields("para1").Value)
+                        ReceiptData(p) = MasterData.MasterParameterCode2Name(ts.Fields("para1").Value)
                         p = p + 1
-                        ReceiptData(p) = objMaster.MasterParameterCode2Name(ts.Fields("para2").Value)
+                        ReceiptData(p) = MasterData.MasterParameterCode2Name(ts.Fields("para2").Value)
                         p = p + 1
-                        ReceiptData(p) = objMaster.MasterParameterCode2Name(ts.Fields("para3").Value)
+                        ReceiptData(p) = MasterData.MasterParameterCode2Name(ts.Fields("para3").Value)
                         p = p + 1
-                        ReceiptData(p) = objMaster.MasterParameterCode2Name(ts.Fields("para4").Value)
+                        ReceiptData(p) = MasterData.MasterParameterCode2Name(ts.Fields("para4").Value)
                         p = p + 1
                     ElseIf ParaQry.Fields("numberofparameter").Value = 5 Then
-                        ReceiptData(p) = objMaster.MasterParameterCode2Name(ts.Fields("para1").Value)
+                        ReceiptData(p) = MasterData.MasterParameterCode2Name(ts.Fields("para1").Value)
                         p = p + 1
-                        ReceiptData(p) = objMaster.MasterParameterCode2Name(ts.Fields("para2").Value)
+                        ReceiptData(p) = MasterData.MasterParameterCode2Name(ts.Fields("para2").Value)
                         p = p + 1
-                        ReceiptData(p) = objMaster.MasterParameterCode2Name(ts.Fields("para3").Value)
+                        ReceiptData(p) = MasterData.MasterParameterCode2Name(ts.Fields("para3").Value)
                         p = p + 1
-                        ReceiptData(p) = objMaster.MasterParameterCode2Name(ts.Fields("para4").Value)
+                        ReceiptData(p) = MasterData.MasterParameterCode2Name(ts.Fields("para4").Value)
                         p = p + 1
-                        ReceiptData(p) = objMaster.MasterParameterCode2Name(ts.Fields("para5").Value)
+                        ReceiptData(p) = MasterData.MasterParameterCode2Name(ts.Fields("para5").Value)
                         p = p + 1
                     End If
 

@@ -132,14 +132,14 @@ Partial Public Class MixReport
                 ' the rest of the filter is identical. Method=1 rows form the parent vouchers, and
                 ' Method=2 rows, fetched per parent by refcode, are the vouchers that consume
                 ' them.
-                partFilter = " V1.Method=1 and V1.vchno='" & Replace(ReportFilters(7) & "", "'", "''") & "" & "'" & " and V1.itemcode = " & MasterSrv.MasterName2Code(ReportFilters(0), 6, 0) & " and V1.rectype in (" & 41 & ") and V1.t3='1' and V1.duedate>=" & Math1.BlankIfNull(CDate(ReportFilters(2)), 0, False) & " and V1.duedate<= " & Math1.BlankIfNull(CDate(ReportFilters(3)), 0, False) & " and V1.v4=" & Val(ReportFilters(1) & "") & " and V1.v5=" & Val(ReportFilters(8) & "") & " and V1.v6 in(1,2) "
-                itemfilter1 = " V2.Method=2 and V2.itemcode = " & MasterSrv.MasterName2Code(ReportFilters(0), 6, 0) & " and V2.rectype in (" & 41 & ") and V2.t3='1' and V2.duedate>=" & Math1.BlankIfNull(CDate(ReportFilters(2)), 0, False) & " and V2.duedate<=" & Math1.BlankIfNull(CDate(ReportFilters(3)), 0, False) & " and V2.v4=" & Val(ReportFilters(1) & "") & " and V2.v5=" & Val(ReportFilters(8) & "") & " and V2.v6 in(1,2) "
-                itemfilter2 = "  and t.refcode=V1.refcode and t.itemcode = " & MasterSrv.MasterName2Code(ReportFilters(0), 6, 0) & " and t.rectype in (" & 41 & ") and t.t3='1' and t.duedate>=" & Math1.BlankIfNull(CDate(ReportFilters(2)), 0, False) & " and t.duedate<=" & Math1.BlankIfNull(CDate(ReportFilters(3)), 0, False) & " and t.v4=" & Val(ReportFilters(1) & "") & " and t.v5=" & Val(ReportFilters(8) & "") & " and t.v6 in(1,2) "
+                partFilter = " V1.Method=1 and V1.vchno='" & Replace(ReportFilters(7) & "", "'", "''") & "" & "'" & " and V1.itemcode = " & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and V1.rectype in (" & 41 & ") and V1.t3='1' and V1.duedate>=" & Math1.BlankIfNull(CDate(ReportFilters(2)), 0, False) & " and V1.duedate<= " & Math1.BlankIfNull(CDate(ReportFilters(3)), 0, False) & " and V1.v4=" & Val(ReportFilters(1) & "") & " and V1.v5=" & Val(ReportFilters(8) & "") & " and V1.v6 in(1,2) "
+                itemfilter1 = " V2.Method=2 and V2.itemcode = " & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and V2.rectype in (" & 41 & ") and V2.t3='1' and V2.duedate>=" & Math1.BlankIfNull(CDate(ReportFilters(2)), 0, False) & " and V2.duedate<=" & Math1.BlankIfNull(CDate(ReportFilters(3)), 0, False) & " and V2.v4=" & Val(ReportFilters(1) & "") & " and V2.v5=" & Val(ReportFilters(8) & "") & " and V2.v6 in(1,2) "
+                itemfilter2 = "  and t.refcode=V1.refcode and t.itemcode = " & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and t.rectype in (" & 41 & ") and t.t3='1' and t.duedate>=" & Math1.BlankIfNull(CDate(ReportFilters(2)), 0, False) & " and t.duedate<=" & Math1.BlankIfNull(CDate(ReportFilters(3)), 0, False) & " and t.v4=" & Val(ReportFilters(1) & "") & " and t.v5=" & Val(ReportFilters(8) & "") & " and t.v6 in(1,2) "
 
             Else
-                partFilter = " V1.Method=1 and V1.vchno='" & Replace(ReportFilters(7) & "", "'", "''") & "" & "'" & " and V1.itemcode = " & MasterSrv.MasterName2Code(ReportFilters(0), 6, 0) & " and V1.rectype in (" & 41 & ") and V1.t3='1' and V1.dated>=" & Math1.BlankIfNull(CDate(ReportFilters(2)), 0, False) & " and V1.dated<= " & Math1.BlankIfNull(CDate(ReportFilters(3)), 0, False) & " and V1.v4=" & Val(ReportFilters(1) & "") & " and V1.v5=" & Val(ReportFilters(8) & "") & " and V1.v6 in(1,2) "
-                itemfilter1 = " V2.Method=2 and V2.itemcode = " & MasterSrv.MasterName2Code(ReportFilters(0), 6, 0) & " and V2.rectype in (" & 41 & ") and V2.t3='1' and V2.dated>=" & Math1.BlankIfNull(CDate(ReportFilters(2)), 0, False) & " and V2.dated<=" & Math1.BlankIfNull(CDate(ReportFilters(3)), 0, False) & " and V2.v4=" & Val(ReportFilters(1) & "") & " and V2.v5=" & Val(ReportFilters(8) & "") & " and V2.v6 in(1,2) "
-                itemfilter2 = "  and t.refcode=V1.refcode and t.itemcode = " & MasterSrv.MasterName2Code(ReportFilters(0), 6, 0) & " and t.rectype in (" & 41 & ") and t.t3='1' and t.dated>=" & Math1.BlankIfNull(CDate(ReportFilters(2)), 0, False) & " and t.dated<=" & Math1.BlankIfNull(CDate(ReportFilters(3)), 0, False) & " and t.v4=" & Val(ReportFilters(1) & "") & " and t.v5=" & Val(ReportFilters(8) & "") & " and t.v6 in(1,2) "
+                partFilter = " V1.Method=1 and V1.vchno='" & Replace(ReportFilters(7) & "", "'", "''") & "" & "'" & " and V1.itemcode = " & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and V1.rectype in (" & 41 & ") and V1.t3='1' and V1.dated>=" & Math1.BlankIfNull(CDate(ReportFilters(2)), 0, False) & " and V1.dated<= " & Math1.BlankIfNull(CDate(ReportFilters(3)), 0, False) & " and V1.v4=" & Val(ReportFilters(1) & "") & " and V1.v5=" & Val(ReportFilters(8) & "") & " and V1.v6 in(1,2) "
+                itemfilter1 = " V2.Method=2 and V2.itemcode = " & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and V2.rectype in (" & 41 & ") and V2.t3='1' and V2.dated>=" & Math1.BlankIfNull(CDate(ReportFilters(2)), 0, False) & " and V2.dated<=" & Math1.BlankIfNull(CDate(ReportFilters(3)), 0, False) & " and V2.v4=" & Val(ReportFilters(1) & "") & " and V2.v5=" & Val(ReportFilters(8) & "") & " and V2.v6 in(1,2) "
+                itemfilter2 = "  and t.refcode=V1.refcode and t.itemcode = " & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and t.rectype in (" & 41 & ") and t.t3='1' and t.dated>=" & Math1.BlankIfNull(CDate(ReportFilters(2)), 0, False) & " and t.dated<=" & Math1.BlankIfNull(CDate(ReportFilters(3)), 0, False) & " and t.v4=" & Val(ReportFilters(1) & "") & " and t.v5=" & Val(ReportFilters(8) & "") & " and t.v6 in(1,2) "
 
             End If
             If ReportFilters(5) = "All" Then
@@ -241,7 +241,7 @@ Partial Public Class MixReport
 
             ' The parent recordset must report RecordCount, because the progress value divides by
             ' it.
-            ReportRecordcount = QuerySrv.RunSqlQueryReturn(TempQuery, 1)
+            ReportRecordcount = QueryExecutor.RunSqlQueryReturn(TempQuery, 1)
             ReportRowNo = 1
             While ReportRecordcount.EOF = False
                 ' The abort flag is checked once per parent row. The children of the parent
@@ -322,7 +322,7 @@ Partial Public Class MixReport
                 x = x + 1
                 ' CLng throws if vchtype is NULL, so every listed row needs a voucher type.
                 VchTypeT = CLng(ReportRecordcount.Fields("vchtype").Value)
-                Value(x) = MasterSrv.Vchtype2ShortName(VchTypeT)
+                Value(x) = MasterData.Vchtype2ShortName(VchTypeT)
                 x = x + 1
                 If ReportFilters(5) = "All" Then
                     ' Each unit block must advance x by exactly five cells: unit, generated,
@@ -679,7 +679,7 @@ Partial Public Class MixReport
 
                 ' The child rows are added directly under their parent, so the list order is each
                 ' parent followed by its consumers.
-                ReportRecordcount1 = QuerySrv.RunSqlQueryReturn(TempQuery, 1)
+                ReportRecordcount1 = QueryExecutor.RunSqlQueryReturn(TempQuery, 1)
                 While ReportRecordcount1.EOF = False
                     Value(0) = ""
                     Value(1) = ""
@@ -738,7 +738,7 @@ Partial Public Class MixReport
                     Value(x) = VB.Trim(ReportRecordcount1.Fields("vchno").Value)
                     x = x + 1
                     VchTypeT = CLng(ReportRecordcount1.Fields("vchtype").Value)
-                    Value(x) = MasterSrv.Vchtype2ShortName(VchTypeT)
+                    Value(x) = MasterData.Vchtype2ShortName(VchTypeT)
                     x = x + 1
                     If ReportFilters(5) = "All" Then
                         If IsDBNull(ReportRecordcount1.Fields("mqty").Value) = False Then

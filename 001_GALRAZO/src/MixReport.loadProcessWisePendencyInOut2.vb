@@ -166,30 +166,30 @@ Partial Public Class MixReport
             ColNo = 0
 
             If ReportFilters.Item(2) = "All Parameter" Then
-                st(ColNo) = objMaster.MasterParameterCode2Name(Rs.Fields("para1").Value & "")
+                st(ColNo) = MasterData.MasterParameterCode2Name(Rs.Fields("para1").Value & "")
                 ColNo = ColNo + 1
-                st(ColNo) = objMaster.MasterParameterCode2Name(Rs.Fields("para2").Value & "")
+                st(ColNo) = MasterData.MasterParameterCode2Name(Rs.Fields("para2").Value & "")
                 ColNo = ColNo + 1
-                st(ColNo) = objMaster.MasterParameterCode2Name(Rs.Fields("para3").Value & "")
+                st(ColNo) = MasterData.MasterParameterCode2Name(Rs.Fields("para3").Value & "")
                 ColNo = ColNo + 1
-                st(ColNo) = objMaster.MasterParameterCode2Name(Rs.Fields("para4").Value & "")
+                st(ColNo) = MasterData.MasterParameterCode2Name(Rs.Fields("para4").Value & "")
                 ColNo = ColNo + 1
-                st(ColNo) = objMaster.MasterParameterCode2Name(Rs.Fields("para5").Value & "")
+                st(ColNo) = MasterData.MasterParameterCode2Name(Rs.Fields("para5").Value & "")
                 ColNo = ColNo + 1
             ElseIf ReportFilters.Item(2) = "Parameter 1" Then
-                st(ColNo) = objMaster.MasterParameterCode2Name(Rs.Fields("para1").Value & "")
+                st(ColNo) = MasterData.MasterParameterCode2Name(Rs.Fields("para1").Value & "")
                 ColNo = ColNo + 1
             ElseIf ReportFilters.Item(2) = "Parameter 2" Then
-                st(ColNo) = objMaster.MasterParameterCode2Name(Rs.Fields("para2").Value & "")
+                st(ColNo) = MasterData.MasterParameterCode2Name(Rs.Fields("para2").Value & "")
                 ColNo = ColNo + 1
             ElseIf ReportFilters.Item(2) = "Parameter 3" Then
-                st(ColNo) = objMaster.MasterParameterCode2Name(Rs.Fields("para3").Value & "")
+                st(ColNo) = MasterData.MasterParameterCode2Name(Rs.Fields("para3").Value & "")
                 ColNo = ColNo + 1
             ElseIf ReportFilters.Item(2) = "Parameter 4" Then
-                st(ColNo) = objMaster.MasterParameterCode2Name(Rs.Fields("para4").Value & "")
+                st(ColNo) = MasterData.MasterParameterCode2Name(Rs.Fields("para4").Value & "")
                 ColNo = ColNo + 1
             ElseIf ReportFilters.Item(2) = "Parameter 5" Then
-                st(ColNo) = objMaster.MasterParameterCode2Name(Rs.Fields("para5").Value & "")
+                st(ColNo) = MasterData.MasterParameterCode2Name(Rs.Fields("para5").Value & "")
                 ColNo = ColNo + 1
             End If
 

@@ -65,8 +65,8 @@ Partial Public Class MixReport
             StrSql = StrSql & " from master1 as m where m.code=tran2.mastercode1)as Iname,(select name from master1 as m where m.code in(select v4 from tran2 as t where t.trantype=1 and t.mastercode1=tran2.mastercode1)) as unit,"
             If ReportFilters.Item(7) = "Y" Then
                 If ReportFilters.Item(0) = "ONE" Then
-                    StrSql = StrSql & " (select sum(v145) from tran2 as ip where ip.mastercode1=tran2.mastercode1 and ip.mastercode2=" & objMaster.MasterName2Code(ReportFilters.Item(2), 11, 0) & "  and ip.vchcode=tran2.vchcode ) as qty,(select sum(v145) from tran2 as ip where ip.vchtype in(9) and ip.mastercode1=tran2.mastercode1 and ip.mastercode2=" & objMaster.MasterName2Code(ReportFilters.Item(2), 11, 0) & " and ip.vchcode=tran2.vchcode) as sqty, (select sum(v1) from masteropnitem as ip where ip.mastercode1=tran2.mastercode1 and ip.mastercode2=" & objMaster.MasterName2Code(ReportFilters.Item(2), 11, 0) & " ) as oqty"
-                    StrSql = StrSql & " ,(select sum(v151) from tran2 as ip where ip.vchtype in(9) and ip.mastercode1=tran2.mastercode1 and ip.mastercode2=" & objMaster.MasterName2Code(ReportFilters.Item(2), 11, 0) & "  and ip.vchcode=tran2.vchcode ) as samt,(select sum(v151) from tran2 as ip where ip.vchtype=2 and ip.mastercode1=tran2.mastercode1 and ip.mastercode2=" & objMaster.MasterName2Code(ReportFilters.Item(2), 11, 0) & " ) as pamt,(select sum(v4) from masteropnitem as ip where ip.mastercode1=tran2.mastercode1 and ip.mastercode2=" & objMaster.MasterName2Code(ReportFilters.Item(2), 11, 0) & " ) as oamt"
+                    StrSql = StrSql & " (select sum(v145) from tran2 as ip where ip.mastercode1=tran2.mastercode1 and ip.mastercode2=" & MasterData.MasterName2Code(ReportFilters.Item(2), 11, 0) & "  and ip.vchcode=tran2.vchcode ) as qty,(select sum(v145) from tran2 as ip where ip.vchtype in(9) and ip.mastercode1=tran2.mastercode1 and ip.mastercode2=" & MasterData.MasterName2Code(ReportFilters.Item(2), 11, 0) & " and ip.vchcode=tran2.vchcode) as sqty, (select sum(v1) from masteropnitem as ip where ip.mastercode1=tran2.mastercode1 and ip.mastercode2=" & MasterData.MasterName2Code(ReportFilters.Item(2), 11, 0) & " ) as oqty"
+                    StrSql = StrSql & " ,(select sum(v151) from tran2 as ip where ip.vchtype in(9) and ip.mastercode1=tran2.mastercode1 and ip.mastercode2=" & MasterData.MasterName2Code(ReportFilters.Item(2), 11, 0) & "  and ip.vchcode=tran2.vchcode ) as samt,(select sum(v151) from tran2 as ip where ip.vchtype=2 and ip.mastercode1=tran2.mastercode1 and ip.mastercode2=" & MasterData.MasterName2Code(ReportFilters.Item(2), 11, 0) & " ) as pamt,(select sum(v4) from masteropnitem as ip where ip.mastercode1=tran2.mastercode1 and ip.mastercode2=" & MasterData.MasterName2Code(ReportFilters.Item(2), 11, 0) & " ) as oamt"
                 ElseIf ReportFilters.Item(0) = "GROUP" Then
                     StrSql = StrSql & " (select sum(v145) from tran2 as ip where ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & funcMasterGroupSet(ReportFilters.Item(1)) & "-1))  and ip.vchcode=tran2.vchcode ) as qty,(select sum(v145) from tran2 as ip where  ip.vchtype in(9) and ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & funcMasterGroupSet(ReportFilters.Item(1)) & "-1))   and ip.vchcode=tran2.vchcode) as sqty,(select sum(v1) from masteropnitem as ip where ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & funcMasterGroupSet(ReportFilters.Item(1)) & "-1)) ) as oqty"
                     StrSql = StrSql & " ,(select sum(v151) from tran2 as ip where ip.vchtype in(9) and ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & funcMasterGroupSet(ReportFilters.Item(1)) & "-1))  and ip.vchcode=tran2.vchcode ) as samt,(select sum(v151) from tran2 as ip where ip.vchtype=2 and ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & funcMasterGroupSet(ReportFilters.Item(1)) & "-1))   and ip.vchcode=tran2.vchcode) as pamt,(select sum(v4) from masteropnitem as ip where ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & funcMasterGroupSet(ReportFilters.Item(1)) & "-1)) ) as oamt"
@@ -81,8 +81,8 @@ Partial Public Class MixReport
                 StrSql = StrSql & " and dated>=" & CDateFPS(CDate(ReportFilters.Item(5)), 0, False) & " and dated<=" & CDateFPS(CDate(ReportFilters.Item(6)), 0, False) & " "
             Else
                 If ReportFilters.Item(0) = "ONE" Then
-                    StrSql = StrSql & " (select sum(v145) from tran2 as ip where ip.mastercode1=tran2.mastercode1 and ip.mastercode2=" & objMaster.MasterName2Code(ReportFilters.Item(2), 11, 0) & "  and ip.vchcode=tran2.vchcode ) as qty,(select sum(v145) from tran2 as ip where ip.vchtype in(9) and ip.mastercode1=tran2.mastercode1 and ip.mastercode2=" & objMaster.MasterName2Code(ReportFilters.Item(2), 11, 0) & " and ip.vchcode=tran2.vchcode) as sqty, (select sum(v1) from masteropnitem as ip where ip.mastercode1=tran2.mastercode1 and ip.mastercode2=" & objMaster.MasterName2Code(ReportFilters.Item(2), 11, 0) & " ) as oqty"
-                    StrSql = StrSql & " ,(select sum(v151) from tran2 as ip where ip.vchtype in(9) and ip.mastercode1=tran2.mastercode1 and ip.mastercode2=" & objMaster.MasterName2Code(ReportFilters.Item(2), 11, 0) & "  and ip.vchcode=tran2.vchcode ) as samt,(select sum(v151) from tran2 as ip where ip.vchtype=2 and ip.mastercode1=tran2.mastercode1 and ip.mastercode2=" & objMaster.MasterName2Code(ReportFilters.Item(2), 11, 0) & " ) as pamt,(select sum(v4) from masteropnitem as ip where ip.mastercode1=tran2.mastercode1 and ip.mastercode2=" & objMaster.MasterName2Code(ReportFilters.Item(2), 11, 0) & " ) as oamt"
+                    StrSql = StrSql & " (select sum(v145) from tran2 as ip where ip.mastercode1=tran2.mastercode1 and ip.mastercode2=" & MasterData.MasterName2Code(ReportFilters.Item(2), 11, 0) & "  and ip.vchcode=tran2.vchcode ) as qty,(select sum(v145) from tran2 as ip where ip.vchtype in(9) and ip.mastercode1=tran2.mastercode1 and ip.mastercode2=" & MasterData.MasterName2Code(ReportFilters.Item(2), 11, 0) & " and ip.vchcode=tran2.vchcode) as sqty, (select sum(v1) from masteropnitem as ip where ip.mastercode1=tran2.mastercode1 and ip.mastercode2=" & MasterData.MasterName2Code(ReportFilters.Item(2), 11, 0) & " ) as oqty"
+                    StrSql = StrSql & " ,(select sum(v151) from tran2 as ip where ip.vchtype in(9) and ip.mastercode1=tran2.mastercode1 and ip.mastercode2=" & MasterData.MasterName2Code(ReportFilters.Item(2), 11, 0) & "  and ip.vchcode=tran2.vchcode ) as samt,(select sum(v151) from tran2 as ip where ip.vchtype=2 and ip.mastercode1=tran2.mastercode1 and ip.mastercode2=" & MasterData.MasterName2Code(ReportFilters.Item(2), 11, 0) & " ) as pamt,(select sum(v4) from masteropnitem as ip where ip.mastercode1=tran2.mastercode1 and ip.mastercode2=" & MasterData.MasterName2Code(ReportFilters.Item(2), 11, 0) & " ) as oamt"
                 ElseIf ReportFilters.Item(0) = "GROUP" Then
                     StrSql = StrSql & " (select sum(v145) from tran2 as ip where ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & funcMasterGroupSet(ReportFilters.Item(1)) & "-1))  and ip.vchcode=tran2.vchcode ) as qty,(select sum(v145) from tran2 as ip where  ip.vchtype in(9) and ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & funcMasterGroupSet(ReportFilters.Item(1)) & "-1))   and ip.vchcode=tran2.vchcode) as sqty,(select sum(v1) from masteropnitem as ip where ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & funcMasterGroupSet(ReportFilters.Item(1)) & "-1)) ) as oqty"
                     StrSql = StrSql & " ,(select sum(v151) from tran2 as ip where ip.vchtype in(9) and ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & funcMasterGroupSet(ReportFilters.Item(1)) & "-1))  and ip.vchcode=tran2.vchcode ) as samt,(select sum(v151) from tran2 as ip where ip.vchtype=2 and ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & funcMasterGroupSet(ReportFilters.Item(1)) & "-1))   and ip.vchcode=tran2.vchcode) as pamt,(select sum(v4) from masteropnitem as ip where ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & funcMasterGroupSet(ReportFilters.Item(1)) & "-1)) ) as oamt"
@@ -101,7 +101,7 @@ Partial Public Class MixReport
             If ReportFilters.Item(3) = "--All Series--" Then
                 StrSql = StrSql & ""
             Else
-                StrSql = StrSql & " and seriescode = " & objMaster.MasterSeriesName2Code(ReportFilters.Item(3), 9) & "  "
+                StrSql = StrSql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(3), 9) & "  "
             End If
 
             If ReportFilters.Item(0) = "ALL" Then
@@ -117,7 +117,7 @@ Partial Public Class MixReport
             StrSql = StrSql & " group by mastercode1,mastercode2,vchno,dated,vchcode,vchtype,seriescode ) as v order by Iname,dated,vchno,vchcode,vchtype,mastercode1,mastercode2,seriescode"
             Dim RS As ADODB.Recordset
             RS = New Recordset
-            RS = objExecuteQuery.RunSqlQueryReturn(StrSql, 1)
+            RS = QueryExecutor.RunSqlQueryReturn(StrSql, 1)
             count1 = 1
             Dim BillQty As Double, Opqty As Double, I_Name As String, Totqty As Double, Retqty As Double, Opamt As Double
             Dim Salamt As Double, Totamt As Double, Retamt As Double, oqty As Double, oamt As Double, Result As Double, qty As Double, amt As Double, Costamt As Double
@@ -168,7 +168,7 @@ Partial Public Class MixReport
                     oqty = RS.Fields("oqty").Value
                 End If
                 amt = oqty + qty
-                Costamt = objMaster.ItemCosting(RS.Fields("mastercode1").Value, RS.Fields("mastercode2").Value, ReportFilters.Item(6), 0, RS.Fields("vchcode").Value, 0)
+                Costamt = MasterData.ItemCosting(RS.Fields("mastercode1").Value, RS.Fields("mastercode2").Value, ReportFilters.Item(6), 0, RS.Fields("vchcode").Value, 0)
                 Costamt = CDbl(ConDow(Costamt * amt, 2))
 
                 If IsDBNull(RS.Fields("oamt").Value) Then
@@ -199,7 +199,7 @@ Partial Public Class MixReport
                     Throw_Values(j) = Format(RS.Fields("dated").Value, "dd-MM-yyyy")
                 End If
                 j = j + 1
-                Throw_Values(j) = objMaster.Vchtype2ShortName(RS.Fields("vchtype").Value)
+                Throw_Values(j) = MasterData.Vchtype2ShortName(RS.Fields("vchtype").Value)
                 j = j + 1
                 Throw_Values(j) = Trim(RS.Fields("vchno").Value)
                 j = j + 1

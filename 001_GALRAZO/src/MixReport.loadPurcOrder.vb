@@ -49,9 +49,9 @@ Partial Public Class MixReport
 		End If
 		tmpTds = -1
 		If ReportFilters(0) = "ONE" Then
-			tmpTds = myMaster.MasterCode2ParGrpCode(myMaster.MasterName2Code(ReportFilters(2), 6, 0))
+			tmpTds = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6, 0))
 		ElseIf ReportFilters(0) = "GROUP" Then
-			tmpTds = myMaster.MasterName2Code(ReportFilters(1), 5, 0)
+			tmpTds = MasterData.MasterName2Code(ReportFilters(1), 5, 0)
 		End If
 		Dim tmpItemGrpmst As MasterConfig.udtMasterItemGrp
 		tmpItemGrpmst = myProfile.LoadItemGrpMaster(tmpTds)
@@ -254,9 +254,9 @@ Partial Public Class MixReport
 		End If
 		If ReportFilters(25) = "Y" Then
 			If ReportFilters(12) = "--All Series--" Then
-				objVoucherSeriesConfig = myAcConfig.LoadVoucherSeriesConfig(myMaster.MasterSeriesName2Code("Main", MasterConfig.eMasterType.SeriesName), "OptionalWindow", 0)
+				objVoucherSeriesConfig = myAcConfig.LoadVoucherSeriesConfig(MasterData.MasterSeriesName2Code("Main", MasterConfig.eMasterType.SeriesName), "OptionalWindow", 0)
 			Else
-				objVoucherSeriesConfig = myAcConfig.LoadVoucherSeriesConfig(myMaster.MasterSeriesName2Code(ReportFilters(12), MasterConfig.eMasterType.SeriesName), "OptionalWindow", 0)
+				objVoucherSeriesConfig = myAcConfig.LoadVoucherSeriesConfig(MasterData.MasterSeriesName2Code(ReportFilters(12), MasterConfig.eMasterType.SeriesName), "OptionalWindow", 0)
 			End If
 			If objVoucherSeriesConfig.OptFld = 1 Then Operationsel1 = True
 			If objVoucherSeriesConfig.OptFld = 2 Then Operationsel1 = True : Operationsel2 = True
@@ -503,37 +503,37 @@ Partial Public Class MixReport
 		If ReportFilters(12) = "--All Series--" Then
 			Query += ""
 		Else
-			Query += " and vchcode in (select vchcode from tran1 as t where t.seriescode = " & myMaster.MasterSeriesName2Code(ReportFilters(12), MasterConfig.eMasterType.SeriesName) & ")  "
+			Query += " and vchcode in (select vchcode from tran1 as t where t.seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(12), MasterConfig.eMasterType.SeriesName) & ")  "
 		End If
 		If ReportFilters(3) = "ALL" Then
 			Query += ""
 		ElseIf ReportFilters(3) = "GROUP" Then
 			Query += " and  itemcode in (select code from master1 where parentgrp in (" & funcMasGrp(ReportFilters(4)) & "-1))"
 		ElseIf ReportFilters(3) = "ONE" Then
-			Query += " and itemcode = " & myMaster.MasterName2Code(ReportFilters(5), MasterConfig.eMasterType.Item, 0) & ""
+			Query += " and itemcode = " & MasterData.MasterName2Code(ReportFilters(5), MasterConfig.eMasterType.Item, 0) & ""
 		ElseIf ReportFilters(3) = "SELECTED" Then
 			Query += " and itemcode in ( " & AppGlobals.TempSelectedItem & ") "
 		ElseIf ReportFilters(3) = "CATEGORY" Then
-			Query += " and itemcode in(select mastercode from mastercategory where catecode in (" & myMaster.MasterName2Code(ReportFilters(5), MasterConfig.eMasterType.Category, 0) & "))"
+			Query += " and itemcode in(select mastercode from mastercategory where catecode in (" & MasterData.MasterName2Code(ReportFilters(5), MasterConfig.eMasterType.Category, 0) & "))"
 		End If
 		If ReportFilters(0) = "ALL" Then
 			Query += ""
 		ElseIf ReportFilters(0) = "GROUP" Then
 			Query += " and partycode in (select code from master1 where mastertype=2 and parentgrp in (" & funcAccGrp(ReportFilters(1), False) & "-1))"
 		ElseIf ReportFilters(0) = "ONE" Then
-			Query += " and partycode = " & myMaster.MasterName2Code(ReportFilters(2), MasterConfig.eMasterType.Account, 0) & " "
+			Query += " and partycode = " & MasterData.MasterName2Code(ReportFilters(2), MasterConfig.eMasterType.Account, 0) & " "
 		ElseIf ReportFilters(0) = "SELECTED" Then
 			Query += " and partycode in (" & AppGlobals.TempSelectedAccount & ")"
 		ElseIf ReportFilters(0) = "CATEGORY" Then
-			Query += " and partycode in(select mastercode from mastercategory where catecode in (" & myMaster.MasterName2Code(ReportFilters(2), MasterConfig.eMasterType.Customers, 0) & "))"
+			Query += " and partycode in(select mastercode from mastercategory where catecode in (" & MasterData.MasterName2Code(ReportFilters(2), MasterConfig.eMasterType.Customers, 0) & "))"
 		End If
 		If objInvConfig.EnableBin = True Then
 			If ReportFilters(9) = "ALL" Then
 				Query += ""
 			ElseIf ReportFilters(9) = "Under MC" Then
-				Query += " and mccode = " & myMaster.MasterName2Code(ReportFilters(10), MasterConfig.eMasterType.MCName, 0) & " "
+				Query += " and mccode = " & MasterData.MasterName2Code(ReportFilters(10), MasterConfig.eMasterType.MCName, 0) & " "
 			ElseIf ReportFilters(9) = "ONE" Then
-				Query += " and Bincode = " & myMaster.MasterName2Code(ReportFilters(11), MasterConfig.eMasterType.Bin, 0) & " "
+				Query += " and Bincode = " & MasterData.MasterName2Code(ReportFilters(11), MasterConfig.eMasterType.Bin, 0) & " "
 			End If
 		End If
 		If ReportFilters(6) = "ALL" Then
@@ -541,14 +541,14 @@ Partial Public Class MixReport
 		ElseIf ReportFilters(6) = "GROUP" Then
 			Query += " and mccode in (select code from master1 where mastertype=11 and parentgrp in (" & funcMCGrp(ReportFilters(7)) & "-1))"
 		ElseIf ReportFilters(6) = "ONE" Then
-			Query += " and mccode = " & myMaster.MasterName2Code(ReportFilters(8), MasterConfig.eMasterType.MCName, 0) & " "
+			Query += " and mccode = " & MasterData.MasterName2Code(ReportFilters(8), MasterConfig.eMasterType.MCName, 0) & " "
 		ElseIf ReportFilters(6) = "SELECTED" Then
 			Query += " and mccode in (" & AppGlobals.TempSelectedMC & ")"
 		End If
 		Query += " group by refcode,vchcode,vchno,vchtype,partycode,rectype,ItemSrNo,itemcode,mccode,bincode,dated,refno,para1,para2,para3,para4,para5,para6,para7,para8,para9,para10,para11,para12,PostApprovalStatus order by dated,vchno,vchcode"
 		Dim rstSJO As New Recordset
 		Dim rstTemp As New Recordset
-		rstSJO = objExecuteQuery.RunSqlQueryReturn(Query, 1)
+		rstSJO = QueryExecutor.RunSqlQueryReturn(Query, 1)
 		ReportRowCounter = 1
 		MastList.BeginUpdate()
 		Do While rstSJO.EOF = False
@@ -560,7 +560,7 @@ Partial Public Class MixReport
 				test1234 = ""
 				If ReportFilters(26) = "Y" Then
 					ResultString = "select narration1,narration2 from tran1 where Vchcode = " & rstSJO.Fields("Vchcode").Value & ""
-					RcRs = objExecuteQuery.RunSqlQueryReturn(ResultString, 1)
+					RcRs = QueryExecutor.RunSqlQueryReturn(ResultString, 1)
 					If RcRs.RecordCount > 0 Then
 						test123 = RcRs.Fields("narration1").Value
 						test1234 = RcRs.Fields("narration2").Value
@@ -568,7 +568,7 @@ Partial Public Class MixReport
 				End If
 				If ReportFilters(25) = "Y" Then
 					ResultString2 = "select * from Tran1 Where Vchcode = " & rstSJO.Fields("Vchcode").Value & ""
-					rstTemp = objExecuteQuery.RunSqlQueryReturn(ResultString2, 1)
+					rstTemp = QueryExecutor.RunSqlQueryReturn(ResultString2, 1)
 					If rstTemp.RecordCount > 0 Then
 						TempVchseries = rstTemp.Fields("seriescode").Value
 					End If
@@ -606,13 +606,13 @@ Partial Public Class MixReport
 					Op11 = ""
 
 					ResultString2 = "select * from VchOtherInfo Where Vchcode = " & rstSJO.Fields("Vchcode").Value & ""
-					rstTemp = objExecuteQuery.RunSqlQueryReturn(ResultString2, 1)
+					rstTemp = QueryExecutor.RunSqlQueryReturn(ResultString2, 1)
 					If rstTemp.RecordCount > 0 Then
 						If objVoucherSeriesConfig.udtMasterOptionalFld(0).Type = 1 Then
 							If objVoucherSeriesConfig.udtMasterOptionalFld(0).MaintainDatabase = False Then
 								Op1 = rstTemp.Fields("Op1").Value
 							ElseIf objVoucherSeriesConfig.udtMasterOptionalFld(0).MaintainDatabase = True Then
-								Op1 = myMaster.MasterCode2Name(Replace(Replace(rstTemp.Fields("Op1").Value, "#", ""), "@", ""))
+								Op1 = MasterData.MasterCode2Name(Replace(Replace(rstTemp.Fields("Op1").Value, "#", ""), "@", ""))
 							End If
 						Else
 							Op1 = rstTemp.Fields("Op1").Value
@@ -621,7 +621,7 @@ Partial Public Class MixReport
 							If objVoucherSeriesConfig.udtMasterOptionalFld(1).MaintainDatabase = False Then
 								Op2 = rstTemp.Fields("Op2").Value
 							ElseIf objVoucherSeriesConfig.udtMasterOptionalFld(1).MaintainDatabase = True Then
-								Op2 = myMaster.MasterCode2Name(Replace(Replace(rstTemp.Fields("Op2").Value, "#", ""), "@", ""))
+								Op2 = MasterData.MasterCode2Name(Replace(Replace(rstTemp.Fields("Op2").Value, "#", ""), "@", ""))
 							End If
 						Else
 							Op2 = rstTemp.Fields("Op2").Value
@@ -630,7 +630,7 @@ Partial Public Class MixReport
 							If objVoucherSeriesConfig.udtMasterOptionalFld(2).MaintainDatabase = False Then
 								Op3 = rstTemp.Fields("Op3").Value
 							ElseIf objVoucherSeriesConfig.udtMasterOptionalFld(2).MaintainDatabase = True Then
-								Op3 = myMaster.MasterCode2Name(Replace(Replace(rstTemp.Fields("Op3").Value, "#", ""), "@", ""))
+								Op3 = MasterData.MasterCode2Name(Replace(Replace(rstTemp.Fields("Op3").Value, "#", ""), "@", ""))
 							End If
 						Else
 							Op3 = rstTemp.Fields("Op3").Value
@@ -639,7 +639,7 @@ Partial Public Class MixReport
 							If objVoucherSeriesConfig.udtMasterOptionalFld(3).MaintainDatabase = False Then
 								Op4 = rstTemp.Fields("Op4").Value
 							ElseIf objVoucherSeriesConfig.udtMasterOptionalFld(3).MaintainDatabase = True Then
-								Op4 = myMaster.MasterCode2Name(Replace(Replace(rstTemp.Fields("Op4").Value, "#", ""), "@", ""))
+								Op4 = MasterData.MasterCode2Name(Replace(Replace(rstTemp.Fields("Op4").Value, "#", ""), "@", ""))
 							End If
 						Else
 							Op4 = rstTemp.Fields("Op4").Value
@@ -648,7 +648,7 @@ Partial Public Class MixReport
 							If objVoucherSeriesConfig.udtMasterOptionalFld(4).MaintainDatabase = False Then
 								Op5 = rstTemp.Fields("Op5").Value
 							ElseIf objVoucherSeriesConfig.udtMasterOptionalFld(4).MaintainDatabase = True Then
-								Op5 = myMaster.MasterCode2Name(Replace(Replace(rstTemp.Fields("Op5").Value, "#", ""), "@", ""))
+								Op5 = MasterData.MasterCode2Name(Replace(Replace(rstTemp.Fields("Op5").Value, "#", ""), "@", ""))
 							End If
 						Else
 							Op5 = rstTemp.Fields("Op5").Value
@@ -657,7 +657,7 @@ Partial Public Class MixReport
 							If objVoucherSeriesConfig.udtMasterOptionalFld(5).MaintainDatabase = False Then
 								Op6 = rstTemp.Fields("Op6").Value
 							ElseIf objVoucherSeriesConfig.udtMasterOptionalFld(5).MaintainDatabase = True Then
-								Op6 = myMaster.MasterCode2Name(Replace(Replace(rstTemp.Fields("Op6").Value, "#", ""), "@", ""))
+								Op6 = MasterData.MasterCode2Name(Replace(Replace(rstTemp.Fields("Op6").Value, "#", ""), "@", ""))
 							End If
 						Else
 							Op6 = rstTemp.Fields("Op6").Value
@@ -666,7 +666,7 @@ Partial Public Class MixReport
 							If objVoucherSeriesConfig.udtMasterOptionalFld(6).MaintainDatabase = False Then
 								Op7 = rstTemp.Fields("Op7").Value
 							ElseIf objVoucherSeriesConfig.udtMasterOptionalFld(6).MaintainDatabase = True Then
-								Op7 = myMaster.MasterCode2Name(Replace(Replace(rstTemp.Fields("Op7").Value, "#", ""), "@", ""))
+								Op7 = MasterData.MasterCode2Name(Replace(Replace(rstTemp.Fields("Op7").Value, "#", ""), "@", ""))
 							End If
 						Else
 							Op7 = rstTemp.Fields("Op7").Value
@@ -675,7 +675,7 @@ Partial Public Class MixReport
 							If objVoucherSeriesConfig.udtMasterOptionalFld(7).MaintainDatabase = False Then
 								Op8 = rstTemp.Fields("Op8").Value
 							ElseIf objVoucherSeriesConfig.udtMasterOptionalFld(7).MaintainDatabase = True Then
-								Op8 = myMaster.MasterCode2Name(Replace(Replace(rstTemp.Fields("Op8").Value, "#", ""), "@", ""))
+								Op8 = MasterData.MasterCode2Name(Replace(Replace(rstTemp.Fields("Op8").Value, "#", ""), "@", ""))
 							End If
 						Else
 							Op8 = rstTemp.Fields("Op8").Value
@@ -684,7 +684,7 @@ Partial Public Class MixReport
 							If objVoucherSeriesConfig.udtMasterOptionalFld(8).MaintainDatabase = False Then
 								Op9 = rstTemp.Fields("Op9").Value
 							ElseIf objVoucherSeriesConfig.udtMasterOptionalFld(8).MaintainDatabase = True Then
-								Op9 = myMaster.MasterCode2Name(Replace(Replace(rstTemp.Fields("Op9").Value, "#", ""), "@", ""))
+								Op9 = MasterData.MasterCode2Name(Replace(Replace(rstTemp.Fields("Op9").Value, "#", ""), "@", ""))
 							End If
 						Else
 							Op9 = rstTemp.Fields("Op9").Value
@@ -693,7 +693,7 @@ Partial Public Class MixReport
 							If objVoucherSeriesConfig.udtMasterOptionalFld(9).MaintainDatabase = False Then
 								Op10 = rstTemp.Fields("Op10").Value
 							ElseIf objVoucherSeriesConfig.udtMasterOptionalFld(9).MaintainDatabase = True Then
-								Op10 = myMaster.MasterCode2Name(Replace(Replace(rstTemp.Fields("Op10").Value, "#", ""), "@", ""))
+								Op10 = MasterData.MasterCode2Name(Replace(Replace(rstTemp.Fields("Op10").Value, "#", ""), "@", ""))
 							End If
 						Else
 							Op10 = rstTemp.Fields("Op10").Value
@@ -702,7 +702,7 @@ Partial Public Class MixReport
 							If objVoucherSeriesConfig.udtMasterOptionalFld(10).MaintainDatabase = False Then
 								Op11 = rstTemp.Fields("Op11").Value
 							ElseIf objVoucherSeriesConfig.udtMasterOptionalFld(10).MaintainDatabase = True Then
-								Op11 = myMaster.MasterCode2Name(Replace(Replace(rstTemp.Fields("Op11").Value, "#", ""), "@", ""))
+								Op11 = MasterData.MasterCode2Name(Replace(Replace(rstTemp.Fields("Op11").Value, "#", ""), "@", ""))
 							End If
 						Else
 							Op11 = rstTemp.Fields("Op11").Value
@@ -711,7 +711,7 @@ Partial Public Class MixReport
 							If objVoucherSeriesConfig.udtMasterOptionalFld(11).MaintainDatabase = False Then
 								Op12 = rstTemp.Fields("Op12").Value
 							ElseIf objVoucherSeriesConfig.udtMasterOptionalFld(11).MaintainDatabase = True Then
-								Op12 = myMaster.MasterCode2Name(Replace(Replace(rstTemp.Fields("Op12").Value, "#", ""), "@", ""))
+								Op12 = MasterData.MasterCode2Name(Replace(Replace(rstTemp.Fields("Op12").Value, "#", ""), "@", ""))
 							End If
 						Else
 							Op12 = rstTemp.Fields("Op12").Value
@@ -720,7 +720,7 @@ Partial Public Class MixReport
 							If objVoucherSeriesConfig.udtMasterOptionalFld(12).MaintainDatabase = False Then
 								Op13 = rstTemp.Fields("Op13").Value
 							ElseIf objVoucherSeriesConfig.udtMasterOptionalFld(12).MaintainDatabase = True Then
-								Op13 = myMaster.MasterCode2Name(Replace(Replace(rstTemp.Fields("Op13").Value, "#", ""), "@", ""))
+								Op13 = MasterData.MasterCode2Name(Replace(Replace(rstTemp.Fields("Op13").Value, "#", ""), "@", ""))
 							End If
 						Else
 							Op13 = rstTemp.Fields("Op13").Value
@@ -729,7 +729,7 @@ Partial Public Class MixReport
 							If objVoucherSeriesConfig.udtMasterOptionalFld(13).MaintainDatabase = False Then
 								Op14 = rstTemp.Fields("Op14").Value
 							ElseIf objVoucherSeriesConfig.udtMasterOptionalFld(13).MaintainDatabase = True Then
-								Op14 = myMaster.MasterCode2Name(Replace(Replace(rstTemp.Fields("Op14").Value, "#", ""), "@", ""))
+								Op14 = MasterData.MasterCode2Name(Replace(Replace(rstTemp.Fields("Op14").Value, "#", ""), "@", ""))
 							End If
 						Else
 							Op14 = rstTemp.Fields("Op14").Value
@@ -738,7 +738,7 @@ Partial Public Class MixReport
 							If objVoucherSeriesConfig.udtMasterOptionalFld(14).MaintainDatabase = False Then
 								Op15 = rstTemp.Fields("Op15").Value
 							ElseIf objVoucherSeriesConfig.udtMasterOptionalFld(14).MaintainDatabase = True Then
-								Op15 = myMaster.MasterCode2Name(Replace(Replace(rstTemp.Fields("Op15").Value, "#", ""), "@", ""))
+								Op15 = MasterData.MasterCode2Name(Replace(Replace(rstTemp.Fields("Op15").Value, "#", ""), "@", ""))
 							End If
 						Else
 							Op15 = rstTemp.Fields("Op15").Value
@@ -747,7 +747,7 @@ Partial Public Class MixReport
 							If objVoucherSeriesConfig.udtMasterOptionalFld(15).MaintainDatabase = False Then
 								Op16 = rstTemp.Fields("Op16").Value
 							ElseIf objVoucherSeriesConfig.udtMasterOptionalFld(15).MaintainDatabase = True Then
-								Op16 = myMaster.MasterCode2Name(Replace(Replace(rstTemp.Fields("Op16").Value, "#", ""), "@", ""))
+								Op16 = MasterData.MasterCode2Name(Replace(Replace(rstTemp.Fields("Op16").Value, "#", ""), "@", ""))
 							End If
 						Else
 							Op16 = rstTemp.Fields("Op16").Value
@@ -756,7 +756,7 @@ Partial Public Class MixReport
 							If objVoucherSeriesConfig.udtMasterOptionalFld(16).MaintainDatabase = False Then
 								Op17 = rstTemp.Fields("Op17").Value
 							ElseIf objVoucherSeriesConfig.udtMasterOptionalFld(16).MaintainDatabase = True Then
-								Op17 = myMaster.MasterCode2Name(Replace(Replace(rstTemp.Fields("Op17").Value, "#", ""), "@", ""))
+								Op17 = MasterData.MasterCode2Name(Replace(Replace(rstTemp.Fields("Op17").Value, "#", ""), "@", ""))
 							End If
 						Else
 							Op17 = rstTemp.Fields("Op17").Value
@@ -765,7 +765,7 @@ Partial Public Class MixReport
 							If objVoucherSeriesConfig.udtMasterOptionalFld(17).MaintainDatabase = False Then
 								Op18 = rstTemp.Fields("Op18").Value
 							ElseIf objVoucherSeriesConfig.udtMasterOptionalFld(17).MaintainDatabase = True Then
-								Op18 = myMaster.MasterCode2Name(Replace(Replace(rstTemp.Fields("Op18").Value, "#", ""), "@", ""))
+								Op18 = MasterData.MasterCode2Name(Replace(Replace(rstTemp.Fields("Op18").Value, "#", ""), "@", ""))
 							End If
 						Else
 							Op18 = rstTemp.Fields("Op18").Value
@@ -774,7 +774,7 @@ Partial Public Class MixReport
 							If objVoucherSeriesConfig.udtMasterOptionalFld(18).MaintainDatabase = False Then
 								Op19 = rstTemp.Fields("Op19").Value
 							ElseIf objVoucherSeriesConfig.udtMasterOptionalFld(18).MaintainDatabase = True Then
-								Op19 = myMaster.MasterCode2Name(Replace(Replace(rstTemp.Fields("Op19").Value, "#", ""), "@", ""))
+								Op19 = MasterData.MasterCode2Name(Replace(Replace(rstTemp.Fields("Op19").Value, "#", ""), "@", ""))
 							End If
 						Else
 							Op19 = rstTemp.Fields("Op19").Value
@@ -783,7 +783,7 @@ Partial Public Class MixReport
 							If objVoucherSeriesConfig.udtMasterOptionalFld(19).MaintainDatabase = False Then
 								Op20 = rstTemp.Fields("Op20").Value
 							ElseIf objVoucherSeriesConfig.udtMasterOptionalFld(19).MaintainDatabase = True Then
-								Op20 = myMaster.MasterCode2Name(Replace(Replace(rstTemp.Fields("Op20").Value, "#", ""), "@", ""))
+								Op20 = MasterData.MasterCode2Name(Replace(Replace(rstTemp.Fields("Op20").Value, "#", ""), "@", ""))
 							End If
 						Else
 							Op20 = rstTemp.Fields("Op20").Value
@@ -869,33 +869,33 @@ Partial Public Class MixReport
 			If Not IsDBNull(rstSJO.Fields("aunit").Value) Then tmpaunit = rstSJO.Fields("aunit").Value
 			If Not IsDBNull(rstSJO.Fields("sunit").Value) Then tmpsunit = rstSJO.Fields("sunit").Value
 
-			If Not IsDBNull(rstSJO.Fields("mordqty").Value) Then tmpmordqty = funcFormat(rstSJO.Fields("mordqty").Value, objCompanyConfig.CurrencyDecimalPlace)
-			If Not IsDBNull(rstSJO.Fields("mclrqty").Value) Then tmpmclrqty = funcFormat(rstSJO.Fields("mclrqty").Value, objCompanyConfig.CurrencyDecimalPlace)
-			If Not IsDBNull(rstSJO.Fields("mpenqty").Value) Then tmpmpenqty = funcFormat(rstSJO.Fields("mpenqty").Value, objCompanyConfig.CurrencyDecimalPlace)
+			If Not IsDBNull(rstSJO.Fields("mordqty").Value) Then tmpmordqty = funcFormat(rstSJO.Fields("mordqty").Value, DefaultInfoSettings.CurrencyDecimalPlace)
+			If Not IsDBNull(rstSJO.Fields("mclrqty").Value) Then tmpmclrqty = funcFormat(rstSJO.Fields("mclrqty").Value, DefaultInfoSettings.CurrencyDecimalPlace)
+			If Not IsDBNull(rstSJO.Fields("mpenqty").Value) Then tmpmpenqty = funcFormat(rstSJO.Fields("mpenqty").Value, DefaultInfoSettings.CurrencyDecimalPlace)
 
-			If Not IsDBNull(rstSJO.Fields("aordqty").Value) Then tmpaordqty = funcFormat(rstSJO.Fields("aordqty").Value, objCompanyConfig.CurrencyDecimalPlace)
-			If Not IsDBNull(rstSJO.Fields("aclrqty").Value) Then tmpaclrqty = funcFormat(rstSJO.Fields("aclrqty").Value, objCompanyConfig.CurrencyDecimalPlace)
-			If Not IsDBNull(rstSJO.Fields("apenqty").Value) Then tmpapenqty = funcFormat(rstSJO.Fields("apenqty").Value, objCompanyConfig.CurrencyDecimalPlace)
+			If Not IsDBNull(rstSJO.Fields("aordqty").Value) Then tmpaordqty = funcFormat(rstSJO.Fields("aordqty").Value, DefaultInfoSettings.CurrencyDecimalPlace)
+			If Not IsDBNull(rstSJO.Fields("aclrqty").Value) Then tmpaclrqty = funcFormat(rstSJO.Fields("aclrqty").Value, DefaultInfoSettings.CurrencyDecimalPlace)
+			If Not IsDBNull(rstSJO.Fields("apenqty").Value) Then tmpapenqty = funcFormat(rstSJO.Fields("apenqty").Value, DefaultInfoSettings.CurrencyDecimalPlace)
 
-			If Not IsDBNull(rstSJO.Fields("sordqty").Value) Then tmpsordqty = funcFormat(rstSJO.Fields("sordqty").Value, objCompanyConfig.CurrencyDecimalPlace)
-			If Not IsDBNull(rstSJO.Fields("sclrqty").Value) Then tmpsclrqty = funcFormat(rstSJO.Fields("sclrqty").Value, objCompanyConfig.CurrencyDecimalPlace)
-			If Not IsDBNull(rstSJO.Fields("spenqty").Value) Then tmpspenqty = funcFormat(rstSJO.Fields("spenqty").Value, objCompanyConfig.CurrencyDecimalPlace)
+			If Not IsDBNull(rstSJO.Fields("sordqty").Value) Then tmpsordqty = funcFormat(rstSJO.Fields("sordqty").Value, DefaultInfoSettings.CurrencyDecimalPlace)
+			If Not IsDBNull(rstSJO.Fields("sclrqty").Value) Then tmpsclrqty = funcFormat(rstSJO.Fields("sclrqty").Value, DefaultInfoSettings.CurrencyDecimalPlace)
+			If Not IsDBNull(rstSJO.Fields("spenqty").Value) Then tmpspenqty = funcFormat(rstSJO.Fields("spenqty").Value, DefaultInfoSettings.CurrencyDecimalPlace)
 
-			If Not IsDBNull(rstSJO.Fields("amt").Value) Then tmpAmount = funcFormat(rstSJO.Fields("amt").Value, objCompanyConfig.CurrencyDecimalPlace)
+			If Not IsDBNull(rstSJO.Fields("amt").Value) Then tmpAmount = funcFormat(rstSJO.Fields("amt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
 			tmprefcode = rstSJO.Fields("refcode").Value
-			tmpPrice = funcFormat(tmpAmount / tmpmordqty, objCompanyConfig.CurrencyDecimalPlace)
-			If Not IsDBNull(rstSJO.Fields("Para1").Value) Then tmpPara1 = myMaster.MasterParameterCode2Name(rstSJO.Fields("Para1").Value)
-			If Not IsDBNull(rstSJO.Fields("Para2").Value) Then tmpPara2 = myMaster.MasterParameterCode2Name(rstSJO.Fields("Para2").Value)
-			If Not IsDBNull(rstSJO.Fields("Para3").Value) Then tmpPara3 = myMaster.MasterParameterCode2Name(rstSJO.Fields("Para3").Value)
-			If Not IsDBNull(rstSJO.Fields("Para4").Value) Then tmpPara4 = myMaster.MasterParameterCode2Name(rstSJO.Fields("Para4").Value)
-			If Not IsDBNull(rstSJO.Fields("Para5").Value) Then tmpPara5 = myMaster.MasterParameterCode2Name(rstSJO.Fields("Para5").Value)
-			If Not IsDBNull(rstSJO.Fields("Para6").Value) Then tmpPara6 = myMaster.MasterParameterCode2Name(rstSJO.Fields("Para6").Value)
-			If Not IsDBNull(rstSJO.Fields("Para7").Value) Then tmpPara7 = myMaster.MasterParameterCode2Name(rstSJO.Fields("Para7").Value)
-			If Not IsDBNull(rstSJO.Fields("Para8").Value) Then tmpPara8 = myMaster.MasterParameterCode2Name(rstSJO.Fields("Para8").Value)
-			If Not IsDBNull(rstSJO.Fields("Para9").Value) Then tmpPara9 = myMaster.MasterParameterCode2Name(rstSJO.Fields("Para9").Value)
-			If Not IsDBNull(rstSJO.Fields("Para10").Value) Then tmpPara10 = myMaster.MasterParameterCode2Name(rstSJO.Fields("Para10").Value)
-			If Not IsDBNull(rstSJO.Fields("Para11").Value) Then tmpPara11 = myMaster.MasterParameterCode2Name(rstSJO.Fields("Para11").Value)
-			If Not IsDBNull(rstSJO.Fields("Para12").Value) Then tmpPara12 = myMaster.MasterParameterCode2Name(rstSJO.Fields("Para12").Value)
+			tmpPrice = funcFormat(tmpAmount / tmpmordqty, DefaultInfoSettings.CurrencyDecimalPlace)
+			If Not IsDBNull(rstSJO.Fields("Para1").Value) Then tmpPara1 = MasterData.MasterParameterCode2Name(rstSJO.Fields("Para1").Value)
+			If Not IsDBNull(rstSJO.Fields("Para2").Value) Then tmpPara2 = MasterData.MasterParameterCode2Name(rstSJO.Fields("Para2").Value)
+			If Not IsDBNull(rstSJO.Fields("Para3").Value) Then tmpPara3 = MasterData.MasterParameterCode2Name(rstSJO.Fields("Para3").Value)
+			If Not IsDBNull(rstSJO.Fields("Para4").Value) Then tmpPara4 = MasterData.MasterParameterCode2Name(rstSJO.Fields("Para4").Value)
+			If Not IsDBNull(rstSJO.Fields("Para5").Value) Then tmpPara5 = MasterData.MasterParameterCode2Name(rstSJO.Fields("Para5").Value)
+			If Not IsDBNull(rstSJO.Fields("Para6").Value) Then tmpPara6 = MasterData.MasterParameterCode2Name(rstSJO.Fields("Para6").Value)
+			If Not IsDBNull(rstSJO.Fields("Para7").Value) Then tmpPara7 = MasterData.MasterParameterCode2Name(rstSJO.Fields("Para7").Value)
+			If Not IsDBNull(rstSJO.Fields("Para8").Value) Then tmpPara8 = MasterData.MasterParameterCode2Name(rstSJO.Fields("Para8").Value)
+			If Not IsDBNull(rstSJO.Fields("Para9").Value) Then tmpPara9 = MasterData.MasterParameterCode2Name(rstSJO.Fields("Para9").Value)
+			If Not IsDBNull(rstSJO.Fields("Para10").Value) Then tmpPara10 = MasterData.MasterParameterCode2Name(rstSJO.Fields("Para10").Value)
+			If Not IsDBNull(rstSJO.Fields("Para11").Value) Then tmpPara11 = MasterData.MasterParameterCode2Name(rstSJO.Fields("Para11").Value)
+			If Not IsDBNull(rstSJO.Fields("Para12").Value) Then tmpPara12 = MasterData.MasterParameterCode2Name(rstSJO.Fields("Para12").Value)
 
 			If ReportFilters(20) = "Y" Then
 				If tmpmpenqty <> 0 Or tmpapenqty <> 0 Or tmpspenqty <> 0 Then
@@ -990,175 +990,175 @@ Partial Public Class MixReport
 					If ReportFilters(17) = "Main" Then
 						Render_Data(Kch1) = tmpmunit
 						Kch1 = Kch1 + 1
-						Render_Data(Kch1) = funcFormat(tmpmordqty, objCompanyConfig.CurrencyDecimalPlace)
+						Render_Data(Kch1) = funcFormat(tmpmordqty, DefaultInfoSettings.CurrencyDecimalPlace)
 						If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpmordqty, objCompanyConfig.CurrencyDecimalPlace)
+						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpmordqty, DefaultInfoSettings.CurrencyDecimalPlace)
 						Kch1 = Kch1 + 1
-						Render_Data(Kch1) = funcFormat(tmpmclrqty * -1, objCompanyConfig.CurrencyDecimalPlace)
+						Render_Data(Kch1) = funcFormat(tmpmclrqty * -1, DefaultInfoSettings.CurrencyDecimalPlace)
 						If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpmclrqty * -1, objCompanyConfig.CurrencyDecimalPlace)
+						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpmclrqty * -1, DefaultInfoSettings.CurrencyDecimalPlace)
 						Kch1 = Kch1 + 1
 						If tmpmpenqty < 0 Then
 							Render_Data(Kch1) = funcQtyFormat(0, objInvConfig.QtyDecimal)
 						Else
-							Render_Data(Kch1) = funcFormat(tmpmpenqty, objCompanyConfig.CurrencyDecimalPlace)
+							Render_Data(Kch1) = funcFormat(tmpmpenqty, DefaultInfoSettings.CurrencyDecimalPlace)
 							If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-							Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpmpenqty, objCompanyConfig.CurrencyDecimalPlace)
+							Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpmpenqty, DefaultInfoSettings.CurrencyDecimalPlace)
 						End If
 						Kch1 = Kch1 + 1
 						If ReportFilters(18) = "Y" Then
-							Render_Data(Kch1) = funcFormat(tmpPrice, objCompanyConfig.CurrencyDecimalPlace)
+							Render_Data(Kch1) = funcFormat(tmpPrice, DefaultInfoSettings.CurrencyDecimalPlace)
 							If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-							Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpPrice, objCompanyConfig.CurrencyDecimalPlace)
+							Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpPrice, DefaultInfoSettings.CurrencyDecimalPlace)
 							Kch1 = Kch1 + 1
-							Render_Data(Kch1) = funcFormat(tmpAmount, objCompanyConfig.CurrencyDecimalPlace)
+							Render_Data(Kch1) = funcFormat(tmpAmount, DefaultInfoSettings.CurrencyDecimalPlace)
 							If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-							Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpAmount, objCompanyConfig.CurrencyDecimalPlace)
+							Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpAmount, DefaultInfoSettings.CurrencyDecimalPlace)
 							Kch1 = Kch1 + 1
 						End If
 					ElseIf ReportFilters(17) = "Alternate" Then
 						Render_Data(Kch1) = tmpaunit
 						Kch1 = Kch1 + 1
-						Render_Data(Kch1) = funcFormat(tmpaordqty, objCompanyConfig.CurrencyDecimalPlace)
+						Render_Data(Kch1) = funcFormat(tmpaordqty, DefaultInfoSettings.CurrencyDecimalPlace)
 						If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpaordqty, objCompanyConfig.CurrencyDecimalPlace)
+						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpaordqty, DefaultInfoSettings.CurrencyDecimalPlace)
 						Kch1 = Kch1 + 1
-						Render_Data(Kch1) = funcFormat(tmpaclrqty * -1, objCompanyConfig.CurrencyDecimalPlace)
+						Render_Data(Kch1) = funcFormat(tmpaclrqty * -1, DefaultInfoSettings.CurrencyDecimalPlace)
 						If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpaclrqty * -1, objCompanyConfig.CurrencyDecimalPlace)
+						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpaclrqty * -1, DefaultInfoSettings.CurrencyDecimalPlace)
 						Kch1 = Kch1 + 1
 						If tmpapenqty < 0 Then
 							Render_Data(Kch1) = funcQtyFormat(0, objInvConfig.QtyDecimal)
 						Else
-							Render_Data(Kch1) = funcFormat(tmpapenqty, objCompanyConfig.CurrencyDecimalPlace)
+							Render_Data(Kch1) = funcFormat(tmpapenqty, DefaultInfoSettings.CurrencyDecimalPlace)
 							If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-							Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpapenqty, objCompanyConfig.CurrencyDecimalPlace)
+							Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpapenqty, DefaultInfoSettings.CurrencyDecimalPlace)
 						End If
 						Kch1 = Kch1 + 1
 						If ReportFilters(18) = "Y" Then
-							Render_Data(Kch1) = funcFormat(tmpAmount / tmpaordqty, objCompanyConfig.CurrencyDecimalPlace)
+							Render_Data(Kch1) = funcFormat(tmpAmount / tmpaordqty, DefaultInfoSettings.CurrencyDecimalPlace)
 							If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-							Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpAmount / tmpaordqty, objCompanyConfig.CurrencyDecimalPlace)
+							Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpAmount / tmpaordqty, DefaultInfoSettings.CurrencyDecimalPlace)
 							Kch1 = Kch1 + 1
-							Render_Data(Kch1) = funcFormat(tmpAmount, objCompanyConfig.CurrencyDecimalPlace)
+							Render_Data(Kch1) = funcFormat(tmpAmount, DefaultInfoSettings.CurrencyDecimalPlace)
 							If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-							Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpAmount, objCompanyConfig.CurrencyDecimalPlace)
+							Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpAmount, DefaultInfoSettings.CurrencyDecimalPlace)
 							Kch1 = Kch1 + 1
 						End If
 					ElseIf ReportFilters(17) = "Sub" Then
 						Render_Data(Kch1) = tmpsunit
 						Kch1 = Kch1 + 1
-						Render_Data(Kch1) = funcFormat(tmpsordqty, objCompanyConfig.CurrencyDecimalPlace)
+						Render_Data(Kch1) = funcFormat(tmpsordqty, DefaultInfoSettings.CurrencyDecimalPlace)
 						If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpsordqty, objCompanyConfig.CurrencyDecimalPlace)
+						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpsordqty, DefaultInfoSettings.CurrencyDecimalPlace)
 						Kch1 = Kch1 + 1
-						Render_Data(Kch1) = funcFormat(tmpsclrqty * -1, objCompanyConfig.CurrencyDecimalPlace)
+						Render_Data(Kch1) = funcFormat(tmpsclrqty * -1, DefaultInfoSettings.CurrencyDecimalPlace)
 						If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpsclrqty * -1, objCompanyConfig.CurrencyDecimalPlace)
+						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpsclrqty * -1, DefaultInfoSettings.CurrencyDecimalPlace)
 						Kch1 = Kch1 + 1
 						If tmpspenqty < 0 Then
 							Render_Data(Kch1) = funcQtyFormat(0, objInvConfig.QtyDecimal)
 						Else
-							Render_Data(Kch1) = funcFormat(tmpspenqty, objCompanyConfig.CurrencyDecimalPlace)
+							Render_Data(Kch1) = funcFormat(tmpspenqty, DefaultInfoSettings.CurrencyDecimalPlace)
 							If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-							Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpspenqty, objCompanyConfig.CurrencyDecimalPlace)
+							Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpspenqty, DefaultInfoSettings.CurrencyDecimalPlace)
 						End If
 						Kch1 = Kch1 + 1
 						If ReportFilters(18) = "Y" Then
-							Render_Data(Kch1) = funcFormat(tmpAmount / tmpsordqty, objCompanyConfig.CurrencyDecimalPlace)
+							Render_Data(Kch1) = funcFormat(tmpAmount / tmpsordqty, DefaultInfoSettings.CurrencyDecimalPlace)
 							If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-							Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpAmount / tmpsordqty, objCompanyConfig.CurrencyDecimalPlace)
+							Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpAmount / tmpsordqty, DefaultInfoSettings.CurrencyDecimalPlace)
 							Kch1 = Kch1 + 1
-							Render_Data(Kch1) = funcFormat(tmpAmount, objCompanyConfig.CurrencyDecimalPlace)
+							Render_Data(Kch1) = funcFormat(tmpAmount, DefaultInfoSettings.CurrencyDecimalPlace)
 							If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-							Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpAmount, objCompanyConfig.CurrencyDecimalPlace)
+							Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpAmount, DefaultInfoSettings.CurrencyDecimalPlace)
 							Kch1 = Kch1 + 1
 						End If
 					ElseIf ReportFilters(17) = "All" Then
 						Render_Data(Kch1) = tmpmunit
 						Kch1 = Kch1 + 1
-						Render_Data(Kch1) = funcFormat(tmpmordqty, objCompanyConfig.CurrencyDecimalPlace)
+						Render_Data(Kch1) = funcFormat(tmpmordqty, DefaultInfoSettings.CurrencyDecimalPlace)
 						If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpmordqty, objCompanyConfig.CurrencyDecimalPlace)
+						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpmordqty, DefaultInfoSettings.CurrencyDecimalPlace)
 						Kch1 = Kch1 + 1
-						Render_Data(Kch1) = funcFormat(tmpmclrqty * -1, objCompanyConfig.CurrencyDecimalPlace)
+						Render_Data(Kch1) = funcFormat(tmpmclrqty * -1, DefaultInfoSettings.CurrencyDecimalPlace)
 						If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpmclrqty * -1, objCompanyConfig.CurrencyDecimalPlace)
+						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpmclrqty * -1, DefaultInfoSettings.CurrencyDecimalPlace)
 						Kch1 = Kch1 + 1
 						If tmpmpenqty < 0 Then
 							Render_Data(Kch1) = funcQtyFormat(0, objInvConfig.QtyDecimal)
 						Else
-							Render_Data(Kch1) = funcFormat(tmpmpenqty, objCompanyConfig.CurrencyDecimalPlace)
+							Render_Data(Kch1) = funcFormat(tmpmpenqty, DefaultInfoSettings.CurrencyDecimalPlace)
 							If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-							Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpmpenqty, objCompanyConfig.CurrencyDecimalPlace)
+							Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpmpenqty, DefaultInfoSettings.CurrencyDecimalPlace)
 						End If
 						Kch1 = Kch1 + 1
 						If ReportFilters(18) = "Y" Then
-							Render_Data(Kch1) = funcFormat(tmpPrice, objCompanyConfig.CurrencyDecimalPlace)
+							Render_Data(Kch1) = funcFormat(tmpPrice, DefaultInfoSettings.CurrencyDecimalPlace)
 							If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-							Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpPrice, objCompanyConfig.CurrencyDecimalPlace)
+							Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpPrice, DefaultInfoSettings.CurrencyDecimalPlace)
 							Kch1 = Kch1 + 1
-							Render_Data(Kch1) = funcFormat(tmpAmount, objCompanyConfig.CurrencyDecimalPlace)
+							Render_Data(Kch1) = funcFormat(tmpAmount, DefaultInfoSettings.CurrencyDecimalPlace)
 							If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-							Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpAmount, objCompanyConfig.CurrencyDecimalPlace)
+							Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpAmount, DefaultInfoSettings.CurrencyDecimalPlace)
 							Kch1 = Kch1 + 1
 						End If
 
 						Render_Data(Kch1) = tmpaunit
 						Kch1 = Kch1 + 1
-						Render_Data(Kch1) = funcFormat(tmpaordqty, objCompanyConfig.CurrencyDecimalPlace)
+						Render_Data(Kch1) = funcFormat(tmpaordqty, DefaultInfoSettings.CurrencyDecimalPlace)
 						If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpaordqty, objCompanyConfig.CurrencyDecimalPlace)
+						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpaordqty, DefaultInfoSettings.CurrencyDecimalPlace)
 						Kch1 = Kch1 + 1
-						Render_Data(Kch1) = funcFormat(tmpaclrqty * -1, objCompanyConfig.CurrencyDecimalPlace)
+						Render_Data(Kch1) = funcFormat(tmpaclrqty * -1, DefaultInfoSettings.CurrencyDecimalPlace)
 						If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpaclrqty * -1, objCompanyConfig.CurrencyDecimalPlace)
+						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpaclrqty * -1, DefaultInfoSettings.CurrencyDecimalPlace)
 						Kch1 = Kch1 + 1
 						If tmpapenqty < 0 Then
 							Render_Data(Kch1) = funcQtyFormat(0, objInvConfig.QtyDecimal)
 						Else
-							Render_Data(Kch1) = funcFormat(tmpapenqty, objCompanyConfig.CurrencyDecimalPlace)
+							Render_Data(Kch1) = funcFormat(tmpapenqty, DefaultInfoSettings.CurrencyDecimalPlace)
 							If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-							Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpapenqty, objCompanyConfig.CurrencyDecimalPlace)
+							Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpapenqty, DefaultInfoSettings.CurrencyDecimalPlace)
 						End If
 						Kch1 = Kch1 + 1
 						If ReportFilters(18) = "Y" Then
-							Render_Data(Kch1) = funcFormat(tmpAmount / tmpaordqty, objCompanyConfig.CurrencyDecimalPlace)
+							Render_Data(Kch1) = funcFormat(tmpAmount / tmpaordqty, DefaultInfoSettings.CurrencyDecimalPlace)
 							If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-							Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpAmount / tmpaordqty, objCompanyConfig.CurrencyDecimalPlace)
+							Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpAmount / tmpaordqty, DefaultInfoSettings.CurrencyDecimalPlace)
 							Kch1 = Kch1 + 1
-							Render_Data(Kch1) = funcFormat(tmpAmount, objCompanyConfig.CurrencyDecimalPlace)
+							Render_Data(Kch1) = funcFormat(tmpAmount, DefaultInfoSettings.CurrencyDecimalPlace)
 							If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-							Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpAmount, objCompanyConfig.CurrencyDecimalPlace)
+							Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpAmount, DefaultInfoSettings.CurrencyDecimalPlace)
 							Kch1 = Kch1 + 1
 						End If
 
 						Render_Data(Kch1) = tmpsunit
 						Kch1 = Kch1 + 1
-						Render_Data(Kch1) = funcFormat(tmpsordqty, objCompanyConfig.CurrencyDecimalPlace)
+						Render_Data(Kch1) = funcFormat(tmpsordqty, DefaultInfoSettings.CurrencyDecimalPlace)
 						If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpsordqty, objCompanyConfig.CurrencyDecimalPlace)
+						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpsordqty, DefaultInfoSettings.CurrencyDecimalPlace)
 						Kch1 = Kch1 + 1
-						Render_Data(Kch1) = funcFormat(tmpsclrqty * -1, objCompanyConfig.CurrencyDecimalPlace)
+						Render_Data(Kch1) = funcFormat(tmpsclrqty * -1, DefaultInfoSettings.CurrencyDecimalPlace)
 						If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpsclrqty * -1, objCompanyConfig.CurrencyDecimalPlace)
+						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpsclrqty * -1, DefaultInfoSettings.CurrencyDecimalPlace)
 						Kch1 = Kch1 + 1
 						If tmpspenqty < 0 Then
 							Render_Data(Kch1) = funcQtyFormat(0, objInvConfig.QtyDecimal)
 						Else
-							Render_Data(Kch1) = funcFormat(tmpspenqty, objCompanyConfig.CurrencyDecimalPlace)
+							Render_Data(Kch1) = funcFormat(tmpspenqty, DefaultInfoSettings.CurrencyDecimalPlace)
 							If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-							Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpspenqty, objCompanyConfig.CurrencyDecimalPlace)
+							Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpspenqty, DefaultInfoSettings.CurrencyDecimalPlace)
 						End If
 						Kch1 = Kch1 + 1
 						If ReportFilters(18) = "Y" Then
-							Render_Data(Kch1) = funcFormat(tmpAmount / tmpsordqty, objCompanyConfig.CurrencyDecimalPlace)
+							Render_Data(Kch1) = funcFormat(tmpAmount / tmpsordqty, DefaultInfoSettings.CurrencyDecimalPlace)
 							If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-							Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpAmount / tmpsordqty, objCompanyConfig.CurrencyDecimalPlace)
+							Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpAmount / tmpsordqty, DefaultInfoSettings.CurrencyDecimalPlace)
 							Kch1 = Kch1 + 1
-							Render_Data(Kch1) = funcFormat(tmpAmount, objCompanyConfig.CurrencyDecimalPlace)
+							Render_Data(Kch1) = funcFormat(tmpAmount, DefaultInfoSettings.CurrencyDecimalPlace)
 							If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-							Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpAmount, objCompanyConfig.CurrencyDecimalPlace)
+							Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpAmount, DefaultInfoSettings.CurrencyDecimalPlace)
 							Kch1 = Kch1 + 1
 						End If
 					End If
@@ -1219,7 +1219,7 @@ Partial Public Class MixReport
 					End If
 					Call ChangeColor(MastList, Render_Data, rstSJO.Fields("Vchcode").Value, 1, 1, 1, rstSJO.Fields("PartyCode").Value)
 					Dim Itm As New ListViewItem(Render_Data)
-					Itm.Tag = "PurcOrderParadet;" & myMaster.MasterCode2Name(rstSJO.Fields("partycode").Value) & ";" & myMaster.MasterCode2Name(rstSJO.Fields("itemcode").Value) & ";" & myMaster.MasterCode2Name(rstSJO.Fields("mccode").Value) & ";" & myMaster.MasterCode2Name(rstSJO.Fields("bincode").Value) & ";" & rstSJO.Fields("vchcode").Value & ";" & ReportFilters(13) & ";" & ReportFilters(14) & ";" & ReportFilters(15) & ";" & ReportFilters(17) & ";" & ReportFilters(18) & ";" & rstSJO.Fields("para1").Value & ";" & rstSJO.Fields("para2").Value & ";" & rstSJO.Fields("para3").Value & ";" & rstSJO.Fields("para4").Value & ";" & rstSJO.Fields("para5").Value & ";" & rstSJO.Fields("rectype").Value & ";"
+					Itm.Tag = "PurcOrderParadet;" & MasterData.MasterCode2Name(rstSJO.Fields("partycode").Value) & ";" & MasterData.MasterCode2Name(rstSJO.Fields("itemcode").Value) & ";" & MasterData.MasterCode2Name(rstSJO.Fields("mccode").Value) & ";" & MasterData.MasterCode2Name(rstSJO.Fields("bincode").Value) & ";" & rstSJO.Fields("vchcode").Value & ";" & ReportFilters(13) & ";" & ReportFilters(14) & ";" & ReportFilters(15) & ";" & ReportFilters(17) & ";" & ReportFilters(18) & ";" & rstSJO.Fields("para1").Value & ";" & rstSJO.Fields("para2").Value & ";" & rstSJO.Fields("para3").Value & ";" & rstSJO.Fields("para4").Value & ";" & rstSJO.Fields("para5").Value & ";" & rstSJO.Fields("rectype").Value & ";"
 					If ReportFilters(24) = "Y" And rstSJO.Fields("PostApprovalStatus").Value = 0 Then
 						Itm.ForeColor = Color.Maroon
 					End If
@@ -1231,7 +1231,7 @@ Partial Public Class MixReport
 						ResultString1 += " from VchItemRef where refcode=" & tmprefcode & " and method=2 "
 						ResultString1 += " group by refcode,vchcode,vchno,vchtype,partycode,itemcode,mccode,bincode,dated" & " order by dated,vchno,vchcode"
 						Dim rstSJOdetAdj As New Recordset
-						rstSJOdetAdj = objExecuteQuery.RunSqlQueryReturn(ResultString1, 1)
+						rstSJOdetAdj = QueryExecutor.RunSqlQueryReturn(ResultString1, 1)
 						Do While rstSJOdetAdj.EOF = False
 							If AppGlobals.reportAbort Then GoTo L6
 							Render_Data(0) = ""
@@ -1456,26 +1456,26 @@ Partial Public Class MixReport
 							End If
 							Render_Data(Kh1) = tmpDated
 							Kh1 = Kh1 + 1
-							Render_Data(Kh1) = Trim(tmpVchno) & "/" & myMaster.Vchtype2ShortName(tmpVchtypeAdj)
+							Render_Data(Kh1) = Trim(tmpVchno) & "/" & MasterData.Vchtype2ShortName(tmpVchtypeAdj)
 							Kh1 = Kh1 + 1
 							If objInvConfig.udtInvPurchaseOrderDet.EnablePurchOrderOpenOrder = True Then
-								Render_Data(Kh1) = myMaster.MasterCode2Name(rstSJOdetAdj.Fields("Partycode").Value)
+								Render_Data(Kh1) = MasterData.MasterCode2Name(rstSJOdetAdj.Fields("Partycode").Value)
 								Kh1 = Kh1 + 1
 							End If
-							Render_Data(Kh1) = funcFormat(tmpmclrqtyAdj * -1, objCompanyConfig.CurrencyDecimalPlace)
+							Render_Data(Kh1) = funcFormat(tmpmclrqtyAdj * -1, DefaultInfoSettings.CurrencyDecimalPlace)
 							If Len(Trim(Throw_Total_Footer(Kh1))) = 0 Then Throw_Total_Footer(Kh1) = 0
-							Throw_Total_Footer(Kh1) = funcFormat(Throw_Total_Footer(Kh1) + tmpmclrqtyAdj * -1, objCompanyConfig.CurrencyDecimalPlace)
+							Throw_Total_Footer(Kh1) = funcFormat(Throw_Total_Footer(Kh1) + tmpmclrqtyAdj * -1, DefaultInfoSettings.CurrencyDecimalPlace)
 							Kh1 = Kh1 + 1
-							Render_Data(Kh1) = funcFormat(tmpAmountAdj * -1, objCompanyConfig.CurrencyDecimalPlace)
+							Render_Data(Kh1) = funcFormat(tmpAmountAdj * -1, DefaultInfoSettings.CurrencyDecimalPlace)
 							If Len(Trim(Throw_Total_Footer(Kh1))) = 0 Then Throw_Total_Footer(Kh1) = 0
-							Throw_Total_Footer(Kh1) = funcFormat(Throw_Total_Footer(Kh1) + tmpAmountAdj * -1, objCompanyConfig.CurrencyDecimalPlace)
+							Throw_Total_Footer(Kh1) = funcFormat(Throw_Total_Footer(Kh1) + tmpAmountAdj * -1, DefaultInfoSettings.CurrencyDecimalPlace)
 							Kh1 = Kh1 + 1
 							Render_Data(Kh1) = ""
 							Kh1 = Kh1 + 1
 							Call ChangeColor(MastList, Render_Data, rstSJO.Fields("Vchcode").Value, 1, 1, 1, rstSJO.Fields("PartyCode").Value)
 							Dim Itma As New ListViewItem(Render_Data)
 							MastList.Items.Add(Itma)
-							Itma.Tag = "PurcOrderParadet;" & myMaster.MasterCode2Name(rstSJO.Fields("partycode").Value) & ";" & myMaster.MasterCode2Name(rstSJO.Fields("itemcode").Value) & ";" & myMaster.MasterCode2Name(rstSJO.Fields("mccode").Value) & ";" & myMaster.MasterCode2Name(rstSJO.Fields("bincode").Value) & ";" & rstSJO.Fields("vchcode").Value & ";" & ReportFilters(13) & ";" & ReportFilters(14) & ";" & ReportFilters(15) & ";" & ReportFilters(17) & ";" & ReportFilters(18) & ";" & rstSJO.Fields("para1").Value & ";" & rstSJO.Fields("para2").Value & ";" & rstSJO.Fields("para3").Value & ";" & rstSJO.Fields("para4").Value & ";" & rstSJO.Fields("para5").Value & ";" & rstSJO.Fields("rectype").Value & ";"
+							Itma.Tag = "PurcOrderParadet;" & MasterData.MasterCode2Name(rstSJO.Fields("partycode").Value) & ";" & MasterData.MasterCode2Name(rstSJO.Fields("itemcode").Value) & ";" & MasterData.MasterCode2Name(rstSJO.Fields("mccode").Value) & ";" & MasterData.MasterCode2Name(rstSJO.Fields("bincode").Value) & ";" & rstSJO.Fields("vchcode").Value & ";" & ReportFilters(13) & ";" & ReportFilters(14) & ";" & ReportFilters(15) & ";" & ReportFilters(17) & ";" & ReportFilters(18) & ";" & rstSJO.Fields("para1").Value & ";" & rstSJO.Fields("para2").Value & ";" & rstSJO.Fields("para3").Value & ";" & rstSJO.Fields("para4").Value & ";" & rstSJO.Fields("para5").Value & ";" & rstSJO.Fields("rectype").Value & ";"
 							rstSJOdetAdj.MoveNext()
 						Loop
 					End If
@@ -1600,67 +1600,67 @@ Partial Public Class MixReport
 				If ReportFilters(17) = "Main" Then
 					Render_Data(Kch1) = tmpmunit
 					Kch1 = Kch1 + 1
-					Render_Data(Kch1) = funcFormat(tmpmordqty, objCompanyConfig.CurrencyDecimalPlace)
+					Render_Data(Kch1) = funcFormat(tmpmordqty, DefaultInfoSettings.CurrencyDecimalPlace)
 					If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-					Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpmordqty, objCompanyConfig.CurrencyDecimalPlace)
+					Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpmordqty, DefaultInfoSettings.CurrencyDecimalPlace)
 					Kch1 = Kch1 + 1
-					Render_Data(Kch1) = funcFormat(tmpmclrqty * -1, objCompanyConfig.CurrencyDecimalPlace)
+					Render_Data(Kch1) = funcFormat(tmpmclrqty * -1, DefaultInfoSettings.CurrencyDecimalPlace)
 					If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-					Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpmclrqty * -1, objCompanyConfig.CurrencyDecimalPlace)
+					Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpmclrqty * -1, DefaultInfoSettings.CurrencyDecimalPlace)
 					Kch1 = Kch1 + 1
 					If tmpmpenqty < 0 Then
 						Render_Data(Kch1) = funcQtyFormat(0, objInvConfig.QtyDecimal)
 					Else
-						Render_Data(Kch1) = funcFormat(tmpmpenqty, objCompanyConfig.CurrencyDecimalPlace)
+						Render_Data(Kch1) = funcFormat(tmpmpenqty, DefaultInfoSettings.CurrencyDecimalPlace)
 						If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpmpenqty, objCompanyConfig.CurrencyDecimalPlace)
+						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpmpenqty, DefaultInfoSettings.CurrencyDecimalPlace)
 					End If
 					Kch1 = Kch1 + 1
 					If ReportFilters(18) = "Y" Then
-						Render_Data(Kch1) = funcFormat(tmpPrice, objCompanyConfig.CurrencyDecimalPlace)
+						Render_Data(Kch1) = funcFormat(tmpPrice, DefaultInfoSettings.CurrencyDecimalPlace)
 						If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpPrice, objCompanyConfig.CurrencyDecimalPlace)
+						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpPrice, DefaultInfoSettings.CurrencyDecimalPlace)
 						Kch1 = Kch1 + 1
-						Render_Data(Kch1) = funcFormat(tmpAmount, objCompanyConfig.CurrencyDecimalPlace)
+						Render_Data(Kch1) = funcFormat(tmpAmount, DefaultInfoSettings.CurrencyDecimalPlace)
 						If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpAmount, objCompanyConfig.CurrencyDecimalPlace)
+						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpAmount, DefaultInfoSettings.CurrencyDecimalPlace)
 						Kch1 = Kch1 + 1
 					End If
 				ElseIf ReportFilters(17) = "Alternate" Then
 					Render_Data(Kch1) = tmpaunit
 					Kch1 = Kch1 + 1
-					Render_Data(Kch1) = funcFormat(tmpaordqty, objCompanyConfig.CurrencyDecimalPlace)
+					Render_Data(Kch1) = funcFormat(tmpaordqty, DefaultInfoSettings.CurrencyDecimalPlace)
 					If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-					Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpaordqty, objCompanyConfig.CurrencyDecimalPlace)
+					Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpaordqty, DefaultInfoSettings.CurrencyDecimalPlace)
 					Kch1 = Kch1 + 1
-					Render_Data(Kch1) = funcFormat(tmpaclrqty * -1, objCompanyConfig.CurrencyDecimalPlace)
+					Render_Data(Kch1) = funcFormat(tmpaclrqty * -1, DefaultInfoSettings.CurrencyDecimalPlace)
 					If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-					Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpaclrqty * -1, objCompanyConfig.CurrencyDecimalPlace)
+					Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpaclrqty * -1, DefaultInfoSettings.CurrencyDecimalPlace)
 					Kch1 = Kch1 + 1
 					If tmpapenqty < 0 Then
 						Render_Data(Kch1) = funcQtyFormat(0, objInvConfig.QtyDecimal)
 					Else
-						Render_Data(Kch1) = funcFormat(tmpapenqty, objCompanyConfig.CurrencyDecimalPlace)
+						Render_Data(Kch1) = funcFormat(tmpapenqty, DefaultInfoSettings.CurrencyDecimalPlace)
 						If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpapenqty, objCompanyConfig.CurrencyDecimalPlace)
+						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpapenqty, DefaultInfoSettings.CurrencyDecimalPlace)
 					End If
 					Kch1 = Kch1 + 1
 					If ReportFilters(18) = "Y" Then
-						Render_Data(Kch1) = funcFormat(tmpAmount / tmpaordqty, objCompanyConfig.CurrencyDecimalPlace)
+						Render_Data(Kch1) = funcFormat(tmpAmount / tmpaordqty, DefaultInfoSettings.CurrencyDecimalPlace)
 						If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpAmount / tmpaordqty, objCompanyConfig.CurrencyDecimalPlace)
+						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpAmount / tmpaordqty, DefaultInfoSettings.CurrencyDecimalPlace)
 						Kch1 = Kch1 + 1
-						Render_Data(Kch1) = funcFormat(tmpAmount, objCompanyConfig.CurrencyDecimalPlace)
+						Render_Data(Kch1) = funcFormat(tmpAmount, DefaultInfoSettings.CurrencyDecimalPlace)
 						If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpAmount, objCompanyConfig.CurrencyDecimalPlace)
+						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpAmount, DefaultInfoSettings.CurrencyDecimalPlace)
 						Kch1 = Kch1 + 1
 					End If
 				ElseIf ReportFilters(17) = "Sub" Then
 					Render_Data(Kch1) = tmpsunit
 					Kch1 = Kch1 + 1
-					Render_Data(Kch1) = funcFormat(tmpsordqty, objCompanyConfig.CurrencyDecimalPlace)
+					Render_Data(Kch1) = funcFormat(tmpsordqty, DefaultInfoSettings.CurrencyDecimalPlace)
 					If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-					Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpsordqty, objCompanyConfig.CurrencyDecimalPlace)
+					Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpsordqty, DefaultInfoSettings.CurrencyDecimalPlace)
 					Kch1 = Kch1 + 1
 					Render_Data(Kch1) = funcFormat(tmpsclrqty * -1, 2)
 					If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
@@ -1669,106 +1669,106 @@ Partial Public Class MixReport
 					If tmpspenqty < 0 Then
 						Render_Data(Kch1) = funcQtyFormat(0, objInvConfig.QtyDecimal)
 					Else
-						Render_Data(Kch1) = funcFormat(tmpspenqty, objCompanyConfig.CurrencyDecimalPlace)
+						Render_Data(Kch1) = funcFormat(tmpspenqty, DefaultInfoSettings.CurrencyDecimalPlace)
 						If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpspenqty, objCompanyConfig.CurrencyDecimalPlace)
+						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpspenqty, DefaultInfoSettings.CurrencyDecimalPlace)
 					End If
 					Kch1 = Kch1 + 1
 					If ReportFilters(18) = "Y" Then
-						Render_Data(Kch1) = funcFormat(tmpAmount / tmpsordqty, objCompanyConfig.CurrencyDecimalPlace)
+						Render_Data(Kch1) = funcFormat(tmpAmount / tmpsordqty, DefaultInfoSettings.CurrencyDecimalPlace)
 						If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpAmount / tmpsordqty, objCompanyConfig.CurrencyDecimalPlace)
+						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpAmount / tmpsordqty, DefaultInfoSettings.CurrencyDecimalPlace)
 						Kch1 = Kch1 + 1
-						Render_Data(Kch1) = funcFormat(tmpAmount, objCompanyConfig.CurrencyDecimalPlace)
+						Render_Data(Kch1) = funcFormat(tmpAmount, DefaultInfoSettings.CurrencyDecimalPlace)
 						If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpAmount, objCompanyConfig.CurrencyDecimalPlace)
+						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpAmount, DefaultInfoSettings.CurrencyDecimalPlace)
 						Kch1 = Kch1 + 1
 					End If
 				ElseIf ReportFilters(17) = "All" Then
 					Render_Data(Kch1) = tmpmunit
 					Kch1 = Kch1 + 1
-					Render_Data(Kch1) = funcFormat(tmpmordqty, objCompanyConfig.CurrencyDecimalPlace)
+					Render_Data(Kch1) = funcFormat(tmpmordqty, DefaultInfoSettings.CurrencyDecimalPlace)
 					If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-					Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpmordqty, objCompanyConfig.CurrencyDecimalPlace)
+					Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpmordqty, DefaultInfoSettings.CurrencyDecimalPlace)
 					Kch1 = Kch1 + 1
-					Render_Data(Kch1) = funcFormat(tmpmclrqty * -1, objCompanyConfig.CurrencyDecimalPlace)
+					Render_Data(Kch1) = funcFormat(tmpmclrqty * -1, DefaultInfoSettings.CurrencyDecimalPlace)
 					If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-					Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpmclrqty * -1, objCompanyConfig.CurrencyDecimalPlace)
+					Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpmclrqty * -1, DefaultInfoSettings.CurrencyDecimalPlace)
 					Kch1 = Kch1 + 1
 					If tmpmpenqty < 0 Then
 						Render_Data(Kch1) = funcQtyFormat(0, objInvConfig.QtyDecimal)
 					Else
-						Render_Data(Kch1) = funcFormat(tmpmpenqty, objCompanyConfig.CurrencyDecimalPlace)
+						Render_Data(Kch1) = funcFormat(tmpmpenqty, DefaultInfoSettings.CurrencyDecimalPlace)
 						If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpmpenqty, objCompanyConfig.CurrencyDecimalPlace)
+						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpmpenqty, DefaultInfoSettings.CurrencyDecimalPlace)
 					End If
 					Kch1 = Kch1 + 1
 					If ReportFilters(18) = "Y" Then
-						Render_Data(Kch1) = funcFormat(tmpPrice, objCompanyConfig.CurrencyDecimalPlace)
+						Render_Data(Kch1) = funcFormat(tmpPrice, DefaultInfoSettings.CurrencyDecimalPlace)
 						If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpPrice, objCompanyConfig.CurrencyDecimalPlace)
+						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpPrice, DefaultInfoSettings.CurrencyDecimalPlace)
 						Kch1 = Kch1 + 1
-						Render_Data(Kch1) = funcFormat(tmpAmount, objCompanyConfig.CurrencyDecimalPlace)
+						Render_Data(Kch1) = funcFormat(tmpAmount, DefaultInfoSettings.CurrencyDecimalPlace)
 						If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpAmount, objCompanyConfig.CurrencyDecimalPlace)
+						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpAmount, DefaultInfoSettings.CurrencyDecimalPlace)
 						Kch1 = Kch1 + 1
 					End If
 
 					Render_Data(Kch1) = tmpaunit
 					Kch1 = Kch1 + 1
-					Render_Data(Kch1) = funcFormat(tmpaordqty, objCompanyConfig.CurrencyDecimalPlace)
+					Render_Data(Kch1) = funcFormat(tmpaordqty, DefaultInfoSettings.CurrencyDecimalPlace)
 					If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-					Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpaordqty, objCompanyConfig.CurrencyDecimalPlace)
+					Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpaordqty, DefaultInfoSettings.CurrencyDecimalPlace)
 					Kch1 = Kch1 + 1
-					Render_Data(Kch1) = funcFormat(tmpaclrqty * -1, objCompanyConfig.CurrencyDecimalPlace)
+					Render_Data(Kch1) = funcFormat(tmpaclrqty * -1, DefaultInfoSettings.CurrencyDecimalPlace)
 					If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-					Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpaclrqty * -1, objCompanyConfig.CurrencyDecimalPlace)
+					Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpaclrqty * -1, DefaultInfoSettings.CurrencyDecimalPlace)
 					Kch1 = Kch1 + 1
 					If tmpapenqty < 0 Then
 						Render_Data(Kch1) = funcQtyFormat(0, objInvConfig.QtyDecimal)
 					Else
-						Render_Data(Kch1) = funcFormat(tmpapenqty, objCompanyConfig.CurrencyDecimalPlace)
+						Render_Data(Kch1) = funcFormat(tmpapenqty, DefaultInfoSettings.CurrencyDecimalPlace)
 						If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpapenqty, objCompanyConfig.CurrencyDecimalPlace)
+						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpapenqty, DefaultInfoSettings.CurrencyDecimalPlace)
 					End If
 					Kch1 = Kch1 + 1
 					If ReportFilters(18) = "Y" Then
-						Render_Data(Kch1) = funcFormat(tmpAmount / tmpaordqty, objCompanyConfig.CurrencyDecimalPlace)
+						Render_Data(Kch1) = funcFormat(tmpAmount / tmpaordqty, DefaultInfoSettings.CurrencyDecimalPlace)
 						If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpAmount / tmpaordqty, objCompanyConfig.CurrencyDecimalPlace)
+						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpAmount / tmpaordqty, DefaultInfoSettings.CurrencyDecimalPlace)
 						Kch1 = Kch1 + 1
-						Render_Data(Kch1) = funcFormat(tmpAmount, objCompanyConfig.CurrencyDecimalPlace)
+						Render_Data(Kch1) = funcFormat(tmpAmount, DefaultInfoSettings.CurrencyDecimalPlace)
 						If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpAmount, objCompanyConfig.CurrencyDecimalPlace)
+						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpAmount, DefaultInfoSettings.CurrencyDecimalPlace)
 						Kch1 = Kch1 + 1
 					End If
 
 					Render_Data(Kch1) = tmpsunit
 					Kch1 = Kch1 + 1
-					Render_Data(Kch1) = funcFormat(tmpsordqty, objCompanyConfig.CurrencyDecimalPlace)
+					Render_Data(Kch1) = funcFormat(tmpsordqty, DefaultInfoSettings.CurrencyDecimalPlace)
 					If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-					Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpsordqty, objCompanyConfig.CurrencyDecimalPlace)
+					Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpsordqty, DefaultInfoSettings.CurrencyDecimalPlace)
 					Kch1 = Kch1 + 1
-					Render_Data(Kch1) = funcFormat(tmpsclrqty * -1, objCompanyConfig.CurrencyDecimalPlace)
+					Render_Data(Kch1) = funcFormat(tmpsclrqty * -1, DefaultInfoSettings.CurrencyDecimalPlace)
 					If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-					Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpsclrqty * -1, objCompanyConfig.CurrencyDecimalPlace)
+					Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpsclrqty * -1, DefaultInfoSettings.CurrencyDecimalPlace)
 					Kch1 = Kch1 + 1
 					If tmpspenqty < 0 Then
 						Render_Data(Kch1) = funcQtyFormat(0, objInvConfig.QtyDecimal)
 					Else
-						Render_Data(Kch1) = funcFormat(tmpspenqty, objCompanyConfig.CurrencyDecimalPlace)
+						Render_Data(Kch1) = funcFormat(tmpspenqty, DefaultInfoSettings.CurrencyDecimalPlace)
 						If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpspenqty, objCompanyConfig.CurrencyDecimalPlace)
+						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpspenqty, DefaultInfoSettings.CurrencyDecimalPlace)
 					End If
 					Kch1 = Kch1 + 1
 					If ReportFilters(18) = "Y" Then
-						Render_Data(Kch1) = funcFormat(tmpAmount / tmpsordqty, objCompanyConfig.CurrencyDecimalPlace)
+						Render_Data(Kch1) = funcFormat(tmpAmount / tmpsordqty, DefaultInfoSettings.CurrencyDecimalPlace)
 						If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpAmount / tmpsordqty, objCompanyConfig.CurrencyDecimalPlace)
+						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpAmount / tmpsordqty, DefaultInfoSettings.CurrencyDecimalPlace)
 						Kch1 = Kch1 + 1
-						Render_Data(Kch1) = funcFormat(tmpAmount, objCompanyConfig.CurrencyDecimalPlace)
+						Render_Data(Kch1) = funcFormat(tmpAmount, DefaultInfoSettings.CurrencyDecimalPlace)
 						If Len(Trim(Throw_Total_Footer(Kch1))) = 0 Then Throw_Total_Footer(Kch1) = 0
-						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpAmount, objCompanyConfig.CurrencyDecimalPlace)
+						Throw_Total_Footer(Kch1) = funcFormat(Throw_Total_Footer(Kch1) + tmpAmount, DefaultInfoSettings.CurrencyDecimalPlace)
 						Kch1 = Kch1 + 1
 					End If
 				End If
@@ -1809,7 +1809,7 @@ Partial Public Class MixReport
 				End If
 				Call ChangeColor(MastList, Render_Data, rstSJO.Fields("Vchcode").Value, 1, 1, 1, rstSJO.Fields("PartyCode").Value)
 				Dim Itm As New ListViewItem(Render_Data)
-				Itm.Tag = "PurcOrderParadet;" & myMaster.MasterCode2Name(rstSJO.Fields("partycode").Value) & ";" & myMaster.MasterCode2Name(rstSJO.Fields("itemcode").Value) & ";" & myMaster.MasterCode2Name(rstSJO.Fields("mccode").Value) & ";" & myMaster.MasterCode2Name(rstSJO.Fields("bincode").Value) & ";" & rstSJO.Fields("vchcode").Value & ";" & ReportFilters(13) & ";" & ReportFilters(14) & ";" & ReportFilters(15) & ";" & ReportFilters(17) & ";" & ReportFilters(18) & ";" & rstSJO.Fields("para1").Value & ";" & rstSJO.Fields("para2").Value & ";" & rstSJO.Fields("para3").Value & ";" & rstSJO.Fields("para4").Value & ";" & rstSJO.Fields("para5").Value & ";" & rstSJO.Fields("rectype").Value & ";"
+				Itm.Tag = "PurcOrderParadet;" & MasterData.MasterCode2Name(rstSJO.Fields("partycode").Value) & ";" & MasterData.MasterCode2Name(rstSJO.Fields("itemcode").Value) & ";" & MasterData.MasterCode2Name(rstSJO.Fields("mccode").Value) & ";" & MasterData.MasterCode2Name(rstSJO.Fields("bincode").Value) & ";" & rstSJO.Fields("vchcode").Value & ";" & ReportFilters(13) & ";" & ReportFilters(14) & ";" & ReportFilters(15) & ";" & ReportFilters(17) & ";" & ReportFilters(18) & ";" & rstSJO.Fields("para1").Value & ";" & rstSJO.Fields("para2").Value & ";" & rstSJO.Fields("para3").Value & ";" & rstSJO.Fields("para4").Value & ";" & rstSJO.Fields("para5").Value & ";" & rstSJO.Fields("rectype").Value & ";"
 				If ReportFilters(24) = "Y" And rstSJO.Fields("PostApprovalStatus").Value = 0 Then
 					Itm.ForeColor = Color.Maroon
 				End If
@@ -1821,7 +1821,7 @@ Partial Public Class MixReport
 					ResultString1 += " from VchItemRef where refcode=" & tmprefcode & " and method=2 "
 					ResultString1 += "   group by refcode,vchcode,vchno,vchtype,partycode,itemcode,mccode,bincode,dated" & " order by dated,vchno,vchcode"
 					Dim rstSJOdetAdj As New Recordset
-					rstSJOdetAdj = objExecuteQuery.RunSqlQueryReturn(ResultString1, 1)
+					rstSJOdetAdj = QueryExecutor.RunSqlQueryReturn(ResultString1, 1)
 					Do While rstSJOdetAdj.EOF = False
 						If AppGlobals.reportAbort Then GoTo L6
 						Render_Data(0) = ""
@@ -2074,26 +2074,26 @@ Partial Public Class MixReport
 						End If
 						Render_Data(Kh1) = tmpDated
 						Kh1 = Kh1 + 1
-						Render_Data(Kh1) = Trim(tmpVchno) & "/" & myMaster.Vchtype2ShortName(tmpVchtypeAdj)
+						Render_Data(Kh1) = Trim(tmpVchno) & "/" & MasterData.Vchtype2ShortName(tmpVchtypeAdj)
 						Kh1 = Kh1 + 1
 						If objInvConfig.udtInvPurchaseOrderDet.EnablePurchOrderOpenOrder = True Then
-							Render_Data(Kh1) = myMaster.MasterCode2Name(rstSJOdetAdj.Fields("Partycode").Value)
+							Render_Data(Kh1) = MasterData.MasterCode2Name(rstSJOdetAdj.Fields("Partycode").Value)
 							Kh1 = Kh1 + 1
 						End If
-						Render_Data(Kh1) = funcFormat(tmpmclrqtyAdj * -1, objCompanyConfig.CurrencyDecimalPlace)
+						Render_Data(Kh1) = funcFormat(tmpmclrqtyAdj * -1, DefaultInfoSettings.CurrencyDecimalPlace)
 						If Len(Trim(Throw_Total_Footer(Kh1))) = 0 Then Throw_Total_Footer(Kh1) = 0
-						Throw_Total_Footer(Kh1) = funcFormat(Throw_Total_Footer(Kh1) + tmpmclrqtyAdj * -1, objCompanyConfig.CurrencyDecimalPlace)
+						Throw_Total_Footer(Kh1) = funcFormat(Throw_Total_Footer(Kh1) + tmpmclrqtyAdj * -1, DefaultInfoSettings.CurrencyDecimalPlace)
 						Kh1 = Kh1 + 1
-						Render_Data(Kh1) = funcFormat(tmpAmountAdj * -1, objCompanyConfig.CurrencyDecimalPlace)
+						Render_Data(Kh1) = funcFormat(tmpAmountAdj * -1, DefaultInfoSettings.CurrencyDecimalPlace)
 						If Len(Trim(Throw_Total_Footer(Kh1))) = 0 Then Throw_Total_Footer(Kh1) = 0
-						Throw_Total_Footer(Kh1) = funcFormat(Throw_Total_Footer(Kh1) + tmpAmountAdj * -1, objCompanyConfig.CurrencyDecimalPlace)
+						Throw_Total_Footer(Kh1) = funcFormat(Throw_Total_Footer(Kh1) + tmpAmountAdj * -1, DefaultInfoSettings.CurrencyDecimalPlace)
 						Kh1 = Kh1 + 1
 						Render_Data(Kh1) = ""
 						Kh1 = Kh1 + 1
 						Call ChangeColor(MastList, Render_Data, rstSJO.Fields("Vchcode").Value, 1, 1, 1, rstSJO.Fields("PartyCode").Value)
 						Dim Itma As New ListViewItem(Render_Data)
 						MastList.Items.Add(Itma)
-						Itma.Tag = "PurcOrderParadet;" & myMaster.MasterCode2Name(rstSJO.Fields("partycode").Value) & ";" & myMaster.MasterCode2Name(rstSJO.Fields("itemcode").Value) & ";" & myMaster.MasterCode2Name(rstSJO.Fields("mccode").Value) & ";" & myMaster.MasterCode2Name(rstSJO.Fields("bincode").Value) & ";" & rstSJO.Fields("vchcode").Value & ";" & ReportFilters(13) & ";" & ReportFilters(14) & ";" & ReportFilters(15) & ";" & ReportFilters(17) & ";" & ReportFilters(18) & ";" & rstSJO.Fields("para1").Value & ";" & rstSJO.Fields("para2").Value & ";" & rstSJO.Fields("para3").Value & ";" & rstSJO.Fields("para4").Value & ";" & rstSJO.Fields("para5").Value & ";" & rstSJO.Fields("rectype").Value & ";"
+						Itma.Tag = "PurcOrderParadet;" & MasterData.MasterCode2Name(rstSJO.Fields("partycode").Value) & ";" & MasterData.MasterCode2Name(rstSJO.Fields("itemcode").Value) & ";" & MasterData.MasterCode2Name(rstSJO.Fields("mccode").Value) & ";" & MasterData.MasterCode2Name(rstSJO.Fields("bincode").Value) & ";" & rstSJO.Fields("vchcode").Value & ";" & ReportFilters(13) & ";" & ReportFilters(14) & ";" & ReportFilters(15) & ";" & ReportFilters(17) & ";" & ReportFilters(18) & ";" & rstSJO.Fields("para1").Value & ";" & rstSJO.Fields("para2").Value & ";" & rstSJO.Fields("para3").Value & ";" & rstSJO.Fields("para4").Value & ";" & rstSJO.Fields("para5").Value & ";" & rstSJO.Fields("rectype").Value & ";"
 						rstSJOdetAdj.MoveNext()
 					Loop
 				End If

@@ -77,7 +77,7 @@ Partial Public Class MixReport
             If ReportFilters(0) = "--All Series--" Then
                 SQuery = SQuery & ""
             Else
-                SQuery = SQuery & " and seriescode = " & gMasterService.MasterSeriesName2Code(ReportFilters(0), enumTranType.PurchaseRequisitionPrint) & "  "
+                SQuery = SQuery & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(0), enumTranType.PurchaseRequisitionPrint) & "  "
             End If
             ' Both ends of the date range are inclusive.
             SQuery = SQuery & " and dated >= " & getDateForDB(CDate(ReportFilters(1)), 0, False) & _
@@ -205,7 +205,7 @@ Partial Public Class MixReport
                     Throw_Total_Footer(rowCount) = funManageDecimalPlace(CDbl(Throw_Total_Footer(rowCount)) + CDbl(RsList.Fields("qty").Value * -1), 2)
                     rowCount = rowCount + 1
                 End If
-                strArrAccount(rowCount) = gMasterService.MasterCode2Name(RsList.Fields("unit").Value)
+                strArrAccount(rowCount) = MasterData.MasterCode2Name(RsList.Fields("unit").Value)
                 rowCount = rowCount + 1
 
                 If ReportFilters(6) = "Y" Then
@@ -217,7 +217,7 @@ Partial Public Class MixReport
                     rowCount = rowCount + 1
 
                     ' Amount is the last column, so rowCount is not advanced after it.
-                    strArrAccount(rowCount) = funManageDecimalPlace(CDbl(RsList.Fields("amount").Value), gCompany.CurrencyDecimalPlace)
+                    strArrAccount(rowCount) = funManageDecimalPlace(CDbl(RsList.Fields("amount").Value), Company.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(rowCount))) = 0 Then Throw_Total_Footer(rowCount) = 0
                     Throw_Total_Footer(rowCount) = funManageDecimalPlace(CDbl(Throw_Total_Footer(rowCount)) + CDbl(RsList.Fields("amount").Value), 2)
                 End If
@@ -412,7 +412,7 @@ Partial Public Class MixReport
 
 
                 If ReportFilters(10) = "Y" Then
-                    Dim udtMasterItemGrp As MasterConfig.udtMasterItemGrp = gMasterConfig.LoadItemGrpMaster(gMasterService.MasterCode2ParGrpCode(RsList.Fields("mastercode1").Value))
+                    Dim udtMasterItemGrp As MasterConfig.udtMasterItemGrp = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(RsList.Fields("mastercode1").Value))
                     Dim strParameterConfig As String
                     ' ParameterConfigType 0 reads the configuration stored under itemgrpcode -1.
                     ' Any other value reads the configuration of the item's parent group.
@@ -495,36 +495,36 @@ Partial Public Class MixReport
                                     ' 2.00(unit)". Labels come from the configuration row, and
                                     ' values are parameter codes turned into names.
                                     If objNoofparameter = 1 Then
-                                        strArrAccount(rowCount) = "P1(" & NoofparameterRS.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(RsBatch.Fields("para1").Value) & " , Qty : " & funManageDecimalPlace(CDbl(RsBatch.Fields("mainqty").Value), 2) & "(" & RsBatch.Fields("munit").Value & ")"
+                                        strArrAccount(rowCount) = "P1(" & NoofparameterRS.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsBatch.Fields("para1").Value) & " , Qty : " & funManageDecimalPlace(CDbl(RsBatch.Fields("mainqty").Value), 2) & "(" & RsBatch.Fields("munit").Value & ")"
                                         rowCount = rowCount + 1
                                     ElseIf objNoofparameter = 2 Then
-                                        strArrAccount(rowCount) = "P1(" & NoofparameterRS.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(RsBatch.Fields("para1").Value) & " , P2(" & NoofparameterRS.Fields("p2").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(RsBatch.Fields("para2").Value) & " , Qty : " & funManageDecimalPlace(CDbl(RsBatch.Fields("mainqty").Value), 2) & "(" & RsBatch.Fields("munit").Value & ")"
+                                        strArrAccount(rowCount) = "P1(" & NoofparameterRS.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsBatch.Fields("para1").Value) & " , P2(" & NoofparameterRS.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsBatch.Fields("para2").Value) & " , Qty : " & funManageDecimalPlace(CDbl(RsBatch.Fields("mainqty").Value), 2) & "(" & RsBatch.Fields("munit").Value & ")"
                                         rowCount = rowCount + 1
                                     ElseIf objNoofparameter = 3 Then
-                                        strArrAccount(rowCount) = "P1(" & NoofparameterRS.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(RsBatch.Fields("para1").Value) & " , P2(" & NoofparameterRS.Fields("p2").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(RsBatch.Fields("para2").Value) & " , P3(" & NoofparameterRS.Fields("p3").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(RsBatch.Fields("para3").Value) & " , Qty : " & funManageDecimalPlace(CDbl(RsBatch.Fields("mainqty").Value), 2) & "(" & RsBatch.Fields("munit").Value & ")"
+                                        strArrAccount(rowCount) = "P1(" & NoofparameterRS.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsBatch.Fields("para1").Value) & " , P2(" & NoofparameterRS.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsBatch.Fields("para2").Value) & " , P3(" & NoofparameterRS.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsBatch.Fields("para3").Value) & " , Qty : " & funManageDecimalPlace(CDbl(RsBatch.Fields("mainqty").Value), 2) & "(" & RsBatch.Fields("munit").Value & ")"
                                         rowCount = rowCount + 1
                                     ElseIf objNoofparameter = 4 Then
-                                        strArrAccount(rowCount) = "P1(" & NoofparameterRS.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(RsBatch.Fields("para1").Value) & " , P2(" & NoofparameterRS.Fields("p2").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(RsBatch.Fields("para2").Value) & " , P3(" & NoofparameterRS.Fields("p3").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(RsBatch.Fields("para3").Value) & " , P4(" & NoofparameterRS.Fields("p4").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(RsBatch.Fields("para4").Value) & " , Qty : " & funManageDecimalPlace(CDbl(RsBatch.Fields("mainqty").Value), 2) & "(" & RsBatch.Fields("munit").Value & ")"
+                                        strArrAccount(rowCount) = "P1(" & NoofparameterRS.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsBatch.Fields("para1").Value) & " , P2(" & NoofparameterRS.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsBatch.Fields("para2").Value) & " , P3(" & NoofparameterRS.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsBatch.Fields("para3").Value) & " , P4(" & NoofparameterRS.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsBatch.Fields("para4").Value) & " , Qty : " & funManageDecimalPlace(CDbl(RsBatch.Fields("mainqty").Value), 2) & "(" & RsBatch.Fields("munit").Value & ")"
                                         rowCount = rowCount + 1
                                     ElseIf objNoofparameter = 5 Then
-                                        strArrAccount(rowCount) = "P1(" & NoofparameterRS.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(RsBatch.Fields("para1").Value) & " , P2(" & NoofparameterRS.Fields("p2").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(RsBatch.Fields("para2").Value) & " , P3(" & NoofparameterRS.Fields("p3").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(RsBatch.Fields("para3").Value) & " , P4(" & NoofparameterRS.Fields("p4").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(RsBatch.Fields("para4").Value) & " , P5(" & NoofparameterRS.Fields("p5").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(RsBatch.Fields("para5").Value) & " , Qty : " & funManageDecimalPlace(CDbl(RsBatch.Fields("mainqty").Value), 2) & "(" & RsBatch.Fields("munit").Value & ")"
+                                        strArrAccount(rowCount) = "P1(" & NoofparameterRS.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsBatch.Fields("para1").Value) & " , P2(" & NoofparameterRS.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsBatch.Fields("para2").Value) & " , P3(" & NoofparameterRS.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsBatch.Fields("para3").Value) & " , P4(" & NoofparameterRS.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsBatch.Fields("para4").Value) & " , P5(" & NoofparameterRS.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsBatch.Fields("para5").Value) & " , Qty : " & funManageDecimalPlace(CDbl(RsBatch.Fields("mainqty").Value), 2) & "(" & RsBatch.Fields("munit").Value & ")"
                                         rowCount = rowCount + 1
                                     End If
                                 Else
                                     If objNoofparameter = 1 Then
-                                        strArrAccount(rowCount) = "P1(" & NoofparameterRS.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(RsBatch.Fields("para1").Value) & " , Qty : " & funManageDecimalPlace(CDbl(RsBatch.Fields("mainqty").Value * -1), 2) & "(" & RsBatch.Fields("munit").Value & ")"
+                                        strArrAccount(rowCount) = "P1(" & NoofparameterRS.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsBatch.Fields("para1").Value) & " , Qty : " & funManageDecimalPlace(CDbl(RsBatch.Fields("mainqty").Value * -1), 2) & "(" & RsBatch.Fields("munit").Value & ")"
                                         rowCount = rowCount + 1
                                     ElseIf objNoofparameter = 2 Then
-                                        strArrAccount(rowCount) = "P1(" & NoofparameterRS.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(RsBatch.Fields("para1").Value) & " , P2(" & NoofparameterRS.Fields("p2").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(RsBatch.Fields("para2").Value) & " , Qty : " & funManageDecimalPlace(CDbl(RsBatch.Fields("mainqty").Value * -1), 2) & "(" & RsBatch.Fields("munit").Value & ")"
+                                        strArrAccount(rowCount) = "P1(" & NoofparameterRS.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsBatch.Fields("para1").Value) & " , P2(" & NoofparameterRS.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsBatch.Fields("para2").Value) & " , Qty : " & funManageDecimalPlace(CDbl(RsBatch.Fields("mainqty").Value * -1), 2) & "(" & RsBatch.Fields("munit").Value & ")"
                                         rowCount = rowCount + 1
                                     ElseIf objNoofparameter = 3 Then
-                                        strArrAccount(rowCount) = "P1(" & NoofparameterRS.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(RsBatch.Fields("para1").Value) & " , P2(" & NoofparameterRS.Fields("p2").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(RsBatch.Fields("para2").Value) & " , P3(" & NoofparameterRS.Fields("p3").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(RsBatch.Fields("para3").Value) & " , Qty : " & funManageDecimalPlace(CDbl(RsBatch.Fields("mainqty").Value * -1), 2) & "(" & RsBatch.Fields("munit").Value & ")"
+                                        strArrAccount(rowCount) = "P1(" & NoofparameterRS.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsBatch.Fields("para1").Value) & " , P2(" & NoofparameterRS.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsBatch.Fields("para2").Value) & " , P3(" & NoofparameterRS.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsBatch.Fields("para3").Value) & " , Qty : " & funManageDecimalPlace(CDbl(RsBatch.Fields("mainqty").Value * -1), 2) & "(" & RsBatch.Fields("munit").Value & ")"
                                         rowCount = rowCount + 1
                                     ElseIf objNoofparameter = 4 Then
-                                        strArrAccount(rowCount) = "P1(" & NoofparameterRS.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(RsBatch.Fields("para1").Value) & " , P2(" & NoofparameterRS.Fields("p2").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(RsBatch.Fields("para2").Value) & " , P3(" & NoofparameterRS.Fields("p3").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(RsBatch.Fields("para3").Value) & " , P4(" & NoofparameterRS.Fields("p4").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(RsBatch.Fields("para4").Value) & " , Qty : " & funManageDecimalPlace(CDbl(RsBatch.Fields("mainqty").Value * -1), 2) & "(" & RsBatch.Fields("munit").Value & ")"
+                                        strArrAccount(rowCount) = "P1(" & NoofparameterRS.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsBatch.Fields("para1").Value) & " , P2(" & NoofparameterRS.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsBatch.Fields("para2").Value) & " , P3(" & NoofparameterRS.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsBatch.Fields("para3").Value) & " , P4(" & NoofparameterRS.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsBatch.Fields("para4").Value) & " , Qty : " & funManageDecimalPlace(CDbl(RsBatch.Fields("mainqty").Value * -1), 2) & "(" & RsBatch.Fields("munit").Value & ")"
                                         rowCount = rowCount + 1
                                     ElseIf objNoofparameter = 5 Then
-                                        strArrAccount(rowCount) = "P1(" & NoofparameterRS.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(RsBatch.Fields("para1").Value) & " , P2(" & NoofparameterRS.Fields("p2").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(RsBatch.Fields("para2").Value) & " , P3(" & NoofparameterRS.Fields("p3").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(RsBatch.Fields("para3").Value) & " , P4(" & NoofparameterRS.Fields("p4").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(RsBatch.Fields("para4").Value) & " , P5(" & NoofparameterRS.Fields("p5").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(RsBatch.Fields("para5").Value) & " , Qty : " & funManageDecimalPlace(CDbl(RsBatch.Fields("mainqty").Value * -1), 2) & "(" & RsBatch.Fields("munit").Value & ")"
+                                        strArrAccount(rowCount) = "P1(" & NoofparameterRS.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsBatch.Fields("para1").Value) & " , P2(" & NoofparameterRS.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsBatch.Fields("para2").Value) & " , P3(" & NoofparameterRS.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsBatch.Fields("para3").Value) & " , P4(" & NoofparameterRS.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsBatch.Fields("para4").Value) & " , P5(" & NoofparameterRS.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsBatch.Fields("para5").Value) & " , Qty : " & funManageDecimalPlace(CDbl(RsBatch.Fields("mainqty").Value * -1), 2) & "(" & RsBatch.Fields("munit").Value & ")"
                                         rowCount = rowCount + 1
                                     End If
                                 End If

@@ -43,7 +43,7 @@ Partial Public Class MixReport
             End If
 
             Dim RsPartyList As New ADODB.Recordset
-            RsPartyList = SqlExecutor.RunSqlQueryReturn(Filter, 1)
+            RsPartyList = QueryExecutor.RunSqlQueryReturn(Filter, 1)
             Dim Counter, GrCounter, NumberOfColumn As Integer
             ' With amounts each supplier gets a quantity and an "Amount" column. For example, 3
             ' suppliers give 6 columns.
@@ -165,7 +165,7 @@ Partial Public Class MixReport
             Dim GroupQty As Double = 0
             Dim GroupAmount As Double = 0
             Dim WholeData As New ADODB.Recordset
-            WholeData = SqlExecutor.RunSqlQueryReturn(MainFilter, 1)
+            WholeData = QueryExecutor.RunSqlQueryReturn(MainFilter, 1)
             ProgressIndex = 1
             If WholeData.RecordCount > 0 Then
                 While WholeData.EOF = False
@@ -286,7 +286,7 @@ Partial Public Class MixReport
                         MainFilter = MainFilter & "select 0 as mqty,0,0,0 as amount from masteropnitem where mastercode1=" & WholeData.Fields("mastercode1").Value & ""
                     End If
                     Dim WholeSum As New ADODB.Recordset
-                    WholeSum = SqlExecutor.RunSqlQueryReturn(Sql, 1)
+                    WholeSum = QueryExecutor.RunSqlQueryReturn(Sql, 1)
                     Dim TotalQty As Double
                     Dim TotalAmount As Double
                     ' An aggregate without group by returns one row, so this runs once. Null sums

@@ -161,7 +161,7 @@ Partial Public Class MixReport
                 sSql = "select code,name,t5 as hsncode , (select name from master1 as m1  where code = master1.v1)as unit from master1 where parentgrp=" & objGPack.MasterName2Code(ReportFilters(12), 5, 0) & ""
                 rsrep1 = New ADODB.Recordset
                 ' rsrep1 drives the outer loop, one report row at most per item.
-                rsrep1 = objQuery.RunSqlQueryReturn(sSql, 1)
+                rsrep1 = QueryExecutor.RunSqlQueryReturn(sSql, 1)
 
                 ' i counts items from 1 for the progress bar.
                 i = 1
@@ -292,7 +292,7 @@ Partial Public Class MixReport
                     End If
 
                     rsrep2 = New ADODB.Recordset
-                    rsrep2 = objQuery.RunSqlQueryReturn(sSql, 1)
+                    rsrep2 = QueryExecutor.RunSqlQueryReturn(sSql, 1)
 
                     ' The query groups by DISTINCT mastercode1 and restricts it to one item code,
                     ' so it returns at most one row. When the item has no type 1 tran2 rows of

@@ -69,9 +69,9 @@ Partial Public Class MixReport
 
         ' The items are the type 6 masters whose parent group is the group named in
         ' ReportFilters(6).
-        jk = "select code, name from master1 where mastertype=6 and parentgrp=" & MasterSvc.MasterName2Code(CStr(ReportFilters(6)), 5, 0) & ""
+        jk = "select code, name from master1 where mastertype=6 and parentgrp=" & MasterData.MasterName2Code(CStr(ReportFilters(6)), 5, 0) & ""
         Dim rs As New ADODB.Recordset
-        rs = QueryRunner.RunSqlQueryReturn(jk, 1)
+        rs = QueryExecutor.RunSqlQueryReturn(jk, 1)
         ReportRecordCounter = 1
         Do While Not rs.EOF
 
@@ -95,7 +95,7 @@ Partial Public Class MixReport
             ' A party filter limits the rows to entries whose mastercode2 is the chosen party's
             ' code.
             If ReportFilters(0) = "Y" Then
-                jk += " and mastercode2 in (" & MasterSvc.MasterName2Code(CStr(ReportFilters(1)), 11, 0) & ")"
+                jk += " and mastercode2 in (" & MasterData.MasterName2Code(CStr(ReportFilters(1)), 11, 0) & ")"
             End If
             If DatabaseModel = "Acc_Model" Then
                 ' Rows are grouped by unit (v4) as well as month, so one month can give several
@@ -107,7 +107,7 @@ Partial Public Class MixReport
             jk += " ) as v order by mastercode1 "
 
             Dim rs3 As New ADODB.Recordset
-            rs3 = QueryRunner.RunSqlQueryReturn(jk, 1)
+            rs3 = QueryExecutor.RunSqlQueryReturn(jk, 1)
 
             ' 999999999999999999 marks that no purchase row of the current item has been read. It
             ' is declared inside the item loop, so it is set again for each item.
@@ -223,7 +223,7 @@ Partial Public Class MixReport
                     End If
 
                     itm = New ListViewItem(datastring)
-                    itm.Tag = "ItemPurchaseTrans;" & MasterSvc.MasterCode2Name(CLng(rs3("mastercode1").Value)) & ";" & "ALL" & ";" & ";" & ";" & "ONE" & ";" & ReportFilters(1) & ";" & "NAME" & ";" & "MAIN" & ";" & ReportFilters(3) & ";" & ReportFilters(3) & ";"
+                    itm.Tag = "ItemPurchaseTrans;" & MasterData.MasterCode2Name(CLng(rs3("mastercode1").Value)) & ";" & "ALL" & ";" & ";" & ";" & "ONE" & ";" & ReportFilters(1) & ";" & "NAME" & ";" & "MAIN" & ";" & ReportFilters(3) & ";" & ReportFilters(3) & ";"
                     GroupCode = rs("code").Value
                     If GroupCode = 999999999999999999 Or GroupCode <> rs("code").Value Then
                         MastList.Items.Add(itm)

@@ -129,26 +129,26 @@ Partial Public Class MixReport
                     ' empty or end with a comma for the IN list to parse.
                     strSql = strSql & " and  Mastercode1 in (select code from master1 where parentgrp in (" & Convert2Ledger_Code(ReportFilters.Item(1)) & "-1))"
                 ElseIf ReportFilters.Item(0) = "ONE" Then
-                    strSql = strSql & " and Mastercode1 = " & MasterServices.MasterName2Code(ReportFilters.Item(2), 6, 0) & ""
+                    strSql = strSql & " and Mastercode1 = " & MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0) & ""
                 ElseIf ReportFilters.Item(0) = "SELECTED" Then
                     ' TempSelectedItem is placed straight into the IN list. An empty value
                     ' leaves "in ( )", which does not parse.
                     strSql = strSql & " and Mastercode1 in ( " & AppGlobals.TempSelectedItem & ") "
                 ElseIf ReportFilters.Item(0) = "CATEGORY" Then
-                    strSql = strSql & " and Mastercode1 in (select mastercode from mastercategory where catecode=" & MasterServices.MasterName2Code(ReportFilters.Item(2), 121, 0) & ") "
+                    strSql = strSql & " and Mastercode1 in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters.Item(2), 121, 0) & ") "
                 End If
                 If ReportFilters.Item(3) = "ALL" Then
                     strSql = strSql & ""
                 ElseIf ReportFilters.Item(3) = "GROUP" Then
                     strSql = strSql & " and  v150 in (select code from master1 where Parentgrp in (" & MultiParent2Ledger_Code(ReportFilters.Item(4), False) & "-1))"
                 ElseIf ReportFilters.Item(3) = "ONE" Then
-                    strSql = strSql & " and v150 = " & MasterServices.MasterName2Code(ReportFilters.Item(5), 2, 0) & ""
+                    strSql = strSql & " and v150 = " & MasterData.MasterName2Code(ReportFilters.Item(5), 2, 0) & ""
                 ElseIf ReportFilters.Item(3) = "SELECTED" Then
                     ' TempSelectedAccount is placed straight into the IN list, under the same
                     ' rule as TempSelectedItem.
                     strSql = strSql & " and v150 in ( " & AppGlobals.TempSelectedAccount & ") "
                 ElseIf ReportFilters.Item(3) = "CATEGORY" Then
-                    strSql = strSql & " and v150 in (select mastercode from mastercategory where catecode=" & MasterServices.MasterName2Code(ReportFilters.Item(4), 101, 0) & ") "
+                    strSql = strSql & " and v150 in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters.Item(4), 101, 0) & ") "
                 End If
                 ' "Nett Purchase" and "Purchase And Purchase Return" produce the same filter.
                 ' Any other value adds no voucher type condition.
@@ -162,7 +162,7 @@ Partial Public Class MixReport
                     strSql = strSql & " and vchtype=10"
                 End If
                 If ReportFilters.Item(6) = "Y" Then
-                    strSql = strSql & " and mastercode2 in (" & MasterServices.MasterName2Code(ReportFilters.Item(7), 11, 0) & ")"
+                    strSql = strSql & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters.Item(7), 11, 0) & ")"
                 End If
                 strSql = strSql & "  group by mastercode1,v150"
                 ' Adds opening-stock items for the MC with zero figures, so items without
@@ -170,7 +170,7 @@ Partial Public Class MixReport
                 ' in the same order, with v150 as 0. The ORDER BY applies to the whole union.
                 If (ReportFilters.Item(13) = "Y") Then
                     strSql = strSql & " union all"
-                    strSql = strSql & " select mastercode1,(select name from master1 as m where m.code=masteropnitem.mastercode1) as Iname,mastercode2,0,(select name from master1 as ms where ms.code in (select v8 from master1 as t where t.code=masteropnitem.mastercode1)) as unit,0,0,0,0 from masteropnitem where mastercode2 in (" & MasterServices.MasterName2Code(ReportFilters.Item(7), 11, 0) & ") order by mastercode1"
+                    strSql = strSql & " select mastercode1,(select name from master1 as m where m.code=masteropnitem.mastercode1) as Iname,mastercode2,0,(select name from master1 as ms where ms.code in (select v8 from master1 as t where t.code=masteropnitem.mastercode1)) as unit,0,0,0,0 from masteropnitem where mastercode2 in (" & MasterData.MasterName2Code(ReportFilters.Item(7), 11, 0) & ") order by mastercode1"
                 Else
                     strSql = strSql & " order by mastercode1"
                 End If
@@ -238,7 +238,7 @@ Partial Public Class MixReport
                                 For ic As Integer = 2 To MastList.Columns.Count - 2
                                     ' A row whose supplier name matches no header, such as an
                                     ' opening-stock row with v150 0, fills no supplier cell.
-                                    If MastList.Columns.Item(ic).Text = MasterServices.MasterCode2Name(rsmastBal.Fields("v150").Value) Then
+                                    If MastList.Columns.Item(ic).Text = MasterData.MasterCode2Name(rsmastBal.Fields("v150").Value) Then
                                         ' Filter 11 picks the unit: Main uses v145, Alternate
                                         ' v146, Sub v147. Any other value leaves the cell
                                         ' blank.
@@ -256,7 +256,7 @@ Partial Public Class MixReport
                                 Next
                             Else
                                 For ic As Integer = 2 To MastList.Columns.Count - 1
-                                    If MastList.Columns.Item(ic).Text = MasterServices.MasterCode2Name(rsmastBal.Fields("v150").Value) Then
+                                    If MastList.Columns.Item(ic).Text = MasterData.MasterCode2Name(rsmastBal.Fields("v150").Value) Then
                                         If ReportFilters.Item(11) = "Main" Then
                                             SubAry(ic) = ReportFunctions.IndianFormat(rsmastBal.Fields("mqty").Value, 2)
                                         ElseIf ReportFilters.Item(11) = "Alternate" Then

@@ -34,9 +34,9 @@ Partial Public Class MixReport
 
             ' Supplier columns come from this query, which matches the single code for the name in
             ' Item(5). When Item(3) is ONE, the supplier filter below uses that same name.
-            query = "select code,name from master1 as m where m.code = " & objMasterService.MasterName2Code(ReportFilters.Item(5), 2) & " and mastertype=2"
+            query = "select code,name from master1 as m where m.code = " & MasterData.MasterName2Code(ReportFilters.Item(5), 2) & " and mastertype=2"
             Dim RsTmp As New ADODB.Recordset
-            RsTmp = objExecuteQuery.RunSqlQueryReturn(query, 1)
+            RsTmp = QueryExecutor.RunSqlQueryReturn(query, 1)
             I = 0 : K = 0
             If ReportFilters.Item(12) = "Y" Then
                 RsCount = RsTmp.RecordCount * 2
@@ -116,22 +116,22 @@ Partial Public Class MixReport
             ElseIf ReportFilters.Item(0) = "GROUP" Then
                 query = query & " and  Mastercode1 in (select code from master1 where parentgrp in (" & TagGroupName(ReportFilters.Item(1)) & "-1))"
             ElseIf ReportFilters.Item(0) = "ONE" Then
-                query = query & " and Mastercode1 = " & objMasterService.MasterName2Code(ReportFilters.Item(2), 6) & ""
+                query = query & " and Mastercode1 = " & MasterData.MasterName2Code(ReportFilters.Item(2), 6) & ""
             ElseIf ReportFilters.Item(0) = "SELECTED" Then
                 query = query & " and Mastercode1 in ( " & MDIMain.TempSelectedItem & ") "
             ElseIf ReportFilters.Item(0) = "CATEGORY" Then
-                query = query & " and Mastercode1 in (select mastercode from mastercategory where catecode=" & objMasterService.MasterName2Code(ReportFilters.Item(2), 121) & ") "
+                query = query & " and Mastercode1 in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters.Item(2), 121) & ") "
             End If
             If ReportFilters.Item(3) = "ALL" Then
                 query = query & ""
             ElseIf ReportFilters.Item(3) = "GROUP" Then
                 query = query & " and  v150 in (select code from master1 where Parentgrp in (" & TagGrpName(ReportFilters.Item(4), False) & "-1))"
             ElseIf ReportFilters.Item(3) = "ONE" Then
-                query = query & " and v150 = " & objMasterService.MasterName2Code(ReportFilters.Item(5), 2) & ""
+                query = query & " and v150 = " & MasterData.MasterName2Code(ReportFilters.Item(5), 2) & ""
             ElseIf ReportFilters.Item(3) = "SELECTED" Then
                 query = query & " and v150 in ( " & MDIMain.TempSelectedAccount & ") "
             ElseIf ReportFilters.Item(3) = "CATEGORY" Then
-                query = query & " and v150 in (select mastercode from mastercategory where catecode=" & objMasterService.MasterName2Code(ReportFilters.Item(5), 101) & ") "
+                query = query & " and v150 in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters.Item(5), 101) & ") "
             End If
 
             ' The first two choices both include voucher types 2 and 10. A value not listed here
@@ -147,7 +147,7 @@ Partial Public Class MixReport
             End If
 
             If ReportFilters.Item(6) = "Y" Then
-                query = query & " and mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters.Item(7), 11) & ")"
+                query = query & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters.Item(7), 11) & ")"
             End If
             ' Grouping by item, MC and supplier gives one row per combination, and the loop merges
             ' these rows per item.
@@ -157,7 +157,7 @@ Partial Public Class MixReport
             '=======================================
             If ReportFilters.Item(13) = "Y" Then
                 query = query & " union all"
-                query = query & " select mastercode1,(select name from master1 as m where m.code=masteropnitem.mastercode1) as Iname,mastercode2,0,(select name from master1 as ms where ms.code in (select v8 from master1 as t where t.code=masteropnitem.mastercode1)) as unit,0,0,0,0 from masteropnitem where mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters.Item(7), 11) & ") order by mastercode1"
+                query = query & " select mastercode1,(select name from master1 as m where m.code=masteropnitem.mastercode1) as Iname,mastercode2,0,(select name from master1 as ms where ms.code in (select v8 from master1 as t where t.code=masteropnitem.mastercode1)) as unit,0,0,0,0 from masteropnitem where mastercode2 in (" & MasterData.MasterName2Code(ReportFilters.Item(7), 11) & ") order by mastercode1"
             Else
                 query = query & " order by mastercode1"
             End If
@@ -166,7 +166,7 @@ Partial Public Class MixReport
             ' starts a line but adds nothing to the list.
             tmp_code = 3333333333333333333
             Dim RsTmp_SUB As New ADODB.Recordset
-            RsTmp_SUB = objExecuteQuery.RunSqlQueryReturn(query, 1)
+            RsTmp_SUB = QueryExecutor.RunSqlQueryReturn(query, 1)
             Module1.tmprsrecordcount1 = 1
             If RsTmp_SUB.RecordCount > 0 Then
                 While RsTmp_SUB.EOF <> True
@@ -225,7 +225,7 @@ Partial Public Class MixReport
                             ' picks the quantity: Main is v145, Alternate v146 and Sub v147. Any
                             ' other value leaves the column blank.
                             For ColNo = 2 To MastList.Columns.Count - 2
-                                If MastList.Columns(ColNo).Text = objMasterService.MasterCode2Name(RsTmp_SUB.Fields("v150").Value) Then
+                                If MastList.Columns(ColNo).Text = MasterData.MasterCode2Name(RsTmp_SUB.Fields("v150").Value) Then
                                     If ReportFilters.Item(11) = "Main" Then
                                         ItemTotalArr(ColNo) = gprdw(RsTmp_SUB.Fields("mqty").Value, 2)
                                         ItemTotalArr(ColNo + 1) = gprdw(RsTmp_SUB.Fields("amount").Value, 2)
@@ -240,7 +240,7 @@ Partial Public Class MixReport
                             Next
                         Else
                             For ColNo = 2 To MastList.Columns.Count - 1
-                                If MastList.Columns(ColNo).Text = objMasterService.MasterCode2Name(RsTmp_SUB.Fields("v150").Value) Then
+                                If MastList.Columns(ColNo).Text = MasterData.MasterCode2Name(RsTmp_SUB.Fields("v150").Value) Then
                                     If ReportFilters.Item(11) = "Main" Then
                                         ItemTotalArr(ColNo) = gprdw(RsTmp_SUB.Fields("mqty").Value, 2)
                                     ElseIf ReportFilters.Item(11) = "Alternate" Then
@@ -263,7 +263,7 @@ Partial Public Class MixReport
                         query = query & "select 0 as mqty,0,0,0 as amount from masteropnitem where mastercode1=" & RsTmp_SUB.Fields("mastercode1").Value & ""
                     End If
                     Dim rsclosing As New ADODB.Recordset
-                    rsclosing = objExecuteQuery.RunSqlQueryReturn(TempStr, 1)
+                    rsclosing = QueryExecutor.RunSqlQueryReturn(TempStr, 1)
                     While rsclosing.EOF <> True
                         ' SUM over no rows returns NULL. If either sum is NULL, both values fall
                         ' back to 0. Only the last row read is kept.

@@ -33,7 +33,7 @@ Partial Public Class MixReport
             'Selected Master --------------------------------------------------
             Dim sql As String = "select code,name from master1 as m where m.code in(" & TempSelectedAccount & ") and mastertype=2"
             Dim rsSelectedMaster As New ADODB.Recordset
-            rsSelectedMaster = QueryExec.RunSqlQueryReturn(sql, 1)
+            rsSelectedMaster = QueryExecutor.RunSqlQueryReturn(sql, 1)
             Dim i As Integer = 0
             Dim j As Integer = 0
             Dim k As Integer
@@ -126,7 +126,7 @@ Partial Public Class MixReport
 
             ElseIf ReportFilters(0) = "ONE" Then
 
-                Sql1 = Sql1 & " and Mastercode1 = " & MasterSvc.MasterName2Code(ReportFilters(2), 6, 0) & ""
+                Sql1 = Sql1 & " and Mastercode1 = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & ""
 
             ElseIf ReportFilters(0) = "SELECTED" Then
 
@@ -134,7 +134,7 @@ Partial Public Class MixReport
 
             ElseIf ReportFilters(0) = "CATEGORY" Then
 
-                Sql1 = Sql1 & " and Mastercode1 in (select mastercode from mastercategory where catecode=" & MasterSvc.MasterName2Code(ReportFilters(2), 121, 0) & ") "
+                Sql1 = Sql1 & " and Mastercode1 in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & ") "
 
             End If
 
@@ -143,11 +143,11 @@ Partial Public Class MixReport
             ElseIf ReportFilters(3) = "GROUP" Then
                 Sql1 = Sql1 & " and  v150 in (select code from master1 where Parentgrp in (" & GetSubGroupCodes(ReportFilters(4), False) & "-1))"
             ElseIf ReportFilters(3) = "ONE" Then
-                Sql1 = Sql1 & " and v150 = " & MasterSvc.MasterName2Code(ReportFilters(5), 2, 0) & ""
+                Sql1 = Sql1 & " and v150 = " & MasterData.MasterName2Code(ReportFilters(5), 2, 0) & ""
             ElseIf ReportFilters(3) = "SELECTED" Then
                 Sql1 = Sql1 & " and v150 in ( " & TempSelectedAccount & ") "
             ElseIf ReportFilters(3) = "CATEGORY" Then
-                Sql1 = Sql1 & " and v150 in (select mastercode from mastercategory where catecode=" & MasterSvc.MasterName2Code(ReportFilters(4), 101, 0) & ") "
+                Sql1 = Sql1 & " and v150 in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters(4), 101, 0) & ") "
             End If
             If ReportFilters(14) = "Nett Purchase" Then
                 ' Both choices take vchtype 2 and 10 alike.
@@ -160,14 +160,14 @@ Partial Public Class MixReport
                 Sql1 = Sql1 & " and vchtype=10"
             End If
             If ReportFilters(6) = "Y" Then
-                Sql1 = Sql1 & " and mastercode2 in (" & MasterSvc.MasterName2Code((ReportFilters(7)), 11, 0) & ")"
+                Sql1 = Sql1 & " and mastercode2 in (" & MasterData.MasterName2Code((ReportFilters(7)), 11, 0) & ")"
             End If
             Sql1 = Sql1 & "  group by mastercode1,v150"
             If ReportFilters(13) = "Y" Then
                 Sql1 = Sql1 & " union all"
                 ' Adds a zero row for each opening item of the chosen MC so such items still get a
                 ' row; it always reads ReportFilters(7), whatever ReportFilters(6) holds.
-                Sql1 = Sql1 & " select mastercode1,(select name from master1 as m where m.code=masteropnitem.mastercode1) as Iname,mastercode2,0,(select name from master1 as ms where ms.code in (select v8 from master1 as t where t.code=masteropnitem.mastercode1)) as unit,0,0,0,0 from masteropnitem where mastercode2 in (" & MasterSvc.MasterName2Code((ReportFilters(7)), 11, 0) & ") order by mastercode1"
+                Sql1 = Sql1 & " select mastercode1,(select name from master1 as m where m.code=masteropnitem.mastercode1) as Iname,mastercode2,0,(select name from master1 as ms where ms.code in (select v8 from master1 as t where t.code=masteropnitem.mastercode1)) as unit,0,0,0,0 from masteropnitem where mastercode2 in (" & MasterData.MasterName2Code((ReportFilters(7)), 11, 0) & ") order by mastercode1"
             Else
                 Sql1 = Sql1 & " order by mastercode1"
             End If
@@ -176,7 +176,7 @@ Partial Public Class MixReport
             Dim LastCode As Int64 = 3333333333333333333
 
             Dim rsTemp As New ADODB.Recordset
-            rsTemp = QueryExec.RunSqlQueryReturn(Sql1, 1)
+            rsTemp = QueryExecutor.RunSqlQueryReturn(Sql1, 1)
             RowCount = 1
 
             If rsTemp.RecordCount > 0 Then
@@ -230,7 +230,7 @@ Partial Public Class MixReport
                                 ' Columns are found by matching header text with the supplier
                                 ' name, so a row lands in every column whose header equals that
                                 ' name.
-                                If MastList.Columns(col).Text = MasterSvc.MasterCode2Name(rsTemp.Fields("v150").Value) Then
+                                If MastList.Columns(col).Text = MasterData.MasterCode2Name(rsTemp.Fields("v150").Value) Then
                                     If ReportFilters(11) = "Main" Then
                                         SubTotal(col) = FormatValue(rsTemp.Fields("mqty").Value, 2)
                                         SubTotal(col + 1) = FormatValue(rsTemp.Fields("amount").Value, 2)
@@ -245,7 +245,7 @@ Partial Public Class MixReport
                             Next
                         Else
                             For col As Integer = 2 To MastList.Columns.Count - 1
-                                If MastList.Columns(col).Text = MasterSvc.MasterCode2Name(rsTemp.Fields("v150").Value) Then
+                                If MastList.Columns(col).Text = MasterData.MasterCode2Name(rsTemp.Fields("v150").Value) Then
                                     If ReportFilters(11) = "Main" Then
                                         SubTotal(col) = FormatValue(rsTemp.Fields("mqty").Value, 2)
                                     ElseIf ReportFilters(11) = "Alternate" Then
@@ -274,7 +274,7 @@ Partial Public Class MixReport
                     End If
 
                     Dim rsTempAmount As New ADODB.Recordset
-                    rsTempAmount = QueryExec.RunSqlQueryReturn(sql6, 1)
+                    rsTempAmount = QueryExecutor.RunSqlQueryReturn(sql6, 1)
 
                     ' Only the last row read is kept; if either sum is NULL both quantity and
                     ' amount become 0.

@@ -120,7 +120,7 @@ Partial Public Class MixReport
         Dim rowPgroups As New ADODB.Recordset
         Dim Rnoc As Integer
 
-        rowPgroups = QueryRunner.RunSqlQueryReturn(SqlStr, 1)
+        rowPgroups = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
         Dim Salevch, SrtnVch, SaleQty, Srtnqty, NettSaleQty, saleamt, salegstamt, srtngstamt, SrtnAmt, NettPurAmt As Double
         Dim Recoeditable As Boolean
         AppGlobals.ProgressCounter = 1
@@ -140,7 +140,7 @@ Partial Public Class MixReport
             ' PartySql.
             Dim sql As String = "select v1 from tran1 where vchtype in (2,10) and v1 in (select code from master1 where parentgrp in (" & rowPgroups.Fields("pgrpode").Value & ")) group by v1"
             Dim rowaccounts As New ADODB.Recordset
-            rowaccounts = QueryRunner.RunSqlQueryReturn(sql, 1)
+            rowaccounts = QueryExecutor.RunSqlQueryReturn(sql, 1)
             Do Until rowaccounts.EOF = True
 
                 Dim PartySql = ""
@@ -150,7 +150,7 @@ Partial Public Class MixReport
                 ' require trantype=1.
                 PartySql &= ",(select count(vchcode) FROM (SELECT DISTINCT vchcode "
                 PartySql &= " FROM tran2 " &
-                " WHERE mastercode1 in (" & MasterServ.MasterName2Code(ReportFilters(0), 6, 0) & ") and vchtype=2 and vchcode in (select vchcode from tran1 where v1 in (" & rowaccounts.Fields("v1").Value & ") and " &
+                " WHERE mastercode1 in (" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ") and vchtype=2 and vchcode in (select vchcode from tran1 where v1 in (" & rowaccounts.Fields("v1").Value & ") and " &
                                         " vchtype in (2)" &
                                         " and dated >= " & Cdctf(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & Cdctf(CDate(ReportFilters(4)), 0, False) & ") "
 
@@ -159,43 +159,43 @@ Partial Public Class MixReport
                 ' unbalanced. The mastercode2 condition sits inside the tran2 subquery, so it
                 ' filters the item lines themselves, not the vouchers.
                 If ReportFilters(1) = "Y" Then
-                    PartySql &= (" and mastercode2 in (" & MasterServ.MasterName2Code(ReportFilters(2), 11, 0) & ")) as m ) as salevch")
+                    PartySql &= (" and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as m ) as salevch")
                 ElseIf ReportFilters(1) = "N" Then
                     PartySql &= (") as m ) as salevch")
                 End If
                 PartySql &= ",(select count(vchcode) FROM (SELECT DISTINCT vchcode "
                 PartySql &= " FROM tran2 " &
-               " WHERE mastercode1 in (" & MasterServ.MasterName2Code(ReportFilters(0), 6, 0) & ") and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (" & rowaccounts.Fields("v1").Value & ") and " &
+               " WHERE mastercode1 in (" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ") and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (" & rowaccounts.Fields("v1").Value & ") and " &
                                        " vchtype in (10) " &
                                        " and dated >= " & Cdctf(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & Cdctf(CDate(ReportFilters(4)), 0, False) & ") "
 
 
                 If ReportFilters(1) = "Y" Then
-                    PartySql &= (" and mastercode2 in (" & MasterServ.MasterName2Code(ReportFilters(2), 11, 0) & ")) as v ) as srtnvch")
+                    PartySql &= (" and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as v ) as srtnvch")
                 ElseIf ReportFilters(1) = "N" Then
                     PartySql &= (") as v ) as srtnvch")
 
                 End If
 
                 PartySql &= ",(select sum(v145) FROM tran2 " &
-               " WHERE mastercode1 in (" & MasterServ.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=2 " &
+               " WHERE mastercode1 in (" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=2 " &
                 " and vchcode in (select vchcode from tran1 where v1 in (" & rowaccounts.Fields("v1").Value & ") and " &
                                        " vchtype in (2) " &
                                         " and dated >= " & Cdctf(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & Cdctf(CDate(ReportFilters(4)), 0, False) & ")"
                 If ReportFilters(1) = "Y" Then
-                    PartySql &= (" and mastercode2 in (" & MasterServ.MasterName2Code(ReportFilters(2), 11, 0) & ")) as saleqty")
+                    PartySql &= (" and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as saleqty")
                 ElseIf ReportFilters(1) = "N" Then
                     PartySql &= (") as saleqty")
 
                 End If
 
                 PartySql &= ",(select sum(v145) FROM tran2 " &
-               " WHERE mastercode1 in (" & MasterServ.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=10" &
+               " WHERE mastercode1 in (" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=10" &
                 " and vchcode in (select vchcode from tran1 where v1 in (" & rowaccounts.Fields("v1").Value & ") and " &
                                        " vchtype in (10)" &
                                         " and dated >= " & Cdctf(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & Cdctf(CDate(ReportFilters(4)), 0, False) & ") "
                 If ReportFilters(1) = "Y" Then
-                    PartySql &= (" and mastercode2 in (" & MasterServ.MasterName2Code(ReportFilters(2), 11, 0) & ")) as srtnqty")
+                    PartySql &= (" and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as srtnqty")
 
                 ElseIf ReportFilters(1) = "N" Then
                     PartySql &= (") as srtnqty")
@@ -204,7 +204,7 @@ Partial Public Class MixReport
                 '*************** net sale Qty
 
                 PartySql &= ",(select sum(v145) FROM tran2 " &
-               " WHERE mastercode1 in (" & MasterServ.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1" &
+               " WHERE mastercode1 in (" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1" &
                 " and vchcode in (select vchcode from tran1 where v1 in (" & rowaccounts.Fields("v1").Value & ") and " &
                                        " vchtype in (2,10)" &
                                         " and dated >= " & Cdctf(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & Cdctf(CDate(ReportFilters(4)), 0, False) & ")"
@@ -212,31 +212,31 @@ Partial Public Class MixReport
                 ' returns offset each other only through the sign stored in v145; nothing is
                 ' subtracted here.
                 If ReportFilters(1) = "Y" Then
-                    PartySql &= (" and mastercode2 in (" & MasterServ.MasterName2Code(ReportFilters(2), 11, 0) & ")) as nettsaleqty")
+                    PartySql &= (" and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as nettsaleqty")
                 ElseIf ReportFilters(1) = "N" Then
                     PartySql &= (") as nettsaleqty")
                 End If
 
                 '*******sale Amt
                 PartySql &= ",(select sum(v3) FROM tran2 " &
-               " WHERE mastercode1 in (" & MasterServ.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=2" &
+               " WHERE mastercode1 in (" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=2" &
                 " and vchcode in (select vchcode from tran1 where v1 in (" & rowaccounts.Fields("v1").Value & ") and " &
                                        " vchtype in (2)" &
                                         " and dated >= " & Cdctf(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & Cdctf(CDate(ReportFilters(4)), 0, False) & ")"
                 If ReportFilters(1) = "Y" Then
-                    PartySql &= (" and mastercode2 in (" & MasterServ.MasterName2Code(ReportFilters(2), 11, 0) & ")) as saleamt")
+                    PartySql &= (" and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as saleamt")
                 ElseIf ReportFilters(1) = "N" Then
                     PartySql &= (") as saleamt")
                 End If
 
                 '********** Srtn Amt
                 PartySql &= ",(select sum(v3) FROM tran2 " &
-               " WHERE mastercode1 in (" & MasterServ.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=10" &
+               " WHERE mastercode1 in (" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=10" &
                 " and vchcode in (select vchcode from tran1 where v1 in (" & rowaccounts.Fields("v1").Value & ") and " &
                                        " vchtype in (10)" &
                                         " and dated >= " & Cdctf(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & Cdctf(CDate(ReportFilters(4)), 0, False) & ")"
                 If ReportFilters(1) = "Y" Then
-                    PartySql &= (" and mastercode2 in (" & MasterServ.MasterName2Code(ReportFilters(2), 11, 0) & ")) as srtnamt")
+                    PartySql &= (" and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as srtnamt")
 
                 ElseIf ReportFilters(1) = "N" Then
                     PartySql &= (") as srtnamt")
@@ -244,12 +244,12 @@ Partial Public Class MixReport
 
                 '****net sale Amt
                 PartySql &= ",(select sum(v3) FROM tran2 " &
-               " WHERE mastercode1 in (" & MasterServ.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1" &
+               " WHERE mastercode1 in (" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1" &
                 " and vchcode in (select vchcode from tran1 where v1 in (" & rowaccounts.Fields("v1").Value & ") and " &
                                        " vchtype in (2,10)" &
                                         " and dated >= " & Cdctf(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & Cdctf(CDate(ReportFilters(4)), 0, False) & ")"
                 If ReportFilters(1) = "Y" Then
-                    PartySql &= (" and mastercode2 in (" & MasterServ.MasterName2Code(ReportFilters(2), 11, 0) & ")) as nettsaleamt")
+                    PartySql &= (" and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as nettsaleamt")
                 ElseIf ReportFilters(1) = "N" Then
                     PartySql &= (") as nettsaleamt")
                 End If
@@ -257,25 +257,25 @@ Partial Public Class MixReport
 
                 '*****GST Amt
                 PartySql &= ",(select sum(v15+v16+v17) FROM tran2 " &
-               " WHERE mastercode1 in (" & MasterServ.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=2" &
+               " WHERE mastercode1 in (" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=2" &
                 " and vchcode in (select vchcode from tran1 where v1 in (" & rowaccounts.Fields("v1").Value & ") and " &
                                        " vchtype in (2)" &
                                         " and dated >= " & Cdctf(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & Cdctf(CDate(ReportFilters(4)), 0, False) & ")"
                 ' The GST subquery above sums v15+v16+v17 per line. A NULL in any of the three
                 ' makes that line's value NULL, and SUM skips it.
                 If ReportFilters(1) = "Y" Then
-                    PartySql &= (" and mastercode2 in (" & MasterServ.MasterName2Code(ReportFilters(2), 11, 0) & ")) as salegstamt")
+                    PartySql &= (" and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as salegstamt")
                 ElseIf ReportFilters(1) = "N" Then
                     PartySql &= (") as salegstamt")
                 End If
 
                 PartySql &= ",(select sum(v15+v16+v17) FROM tran2 " &
-               " WHERE mastercode1 in (" & MasterServ.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=10" &
+               " WHERE mastercode1 in (" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=10" &
                 " and vchcode in (select vchcode from tran1 where v1 in (" & rowaccounts.Fields("v1").Value & ") and " &
                                        " vchtype in (10)" &
                                         " and dated >= " & Cdctf(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & Cdctf(CDate(ReportFilters(4)), 0, False) & ")"
                 If ReportFilters(1) = "Y" Then
-                    PartySql &= (" and mastercode2 in (" & MasterServ.MasterName2Code(ReportFilters(2), 11, 0) & ")) as srtngstamt")
+                    PartySql &= (" and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as srtngstamt")
 
                 ElseIf ReportFilters(1) = "N" Then
                     PartySql &= (") as srtngstamt")
@@ -287,16 +287,16 @@ Partial Public Class MixReport
                 ' type 2 or 10 line in the date range (and material center, when set), no row
                 ' comes back and this party adds nothing to the group.
                 PartySql = PartySql & " FROM tran2 as t " &
-                    " WHERE t.mastercode1 in (" & MasterServ.MasterName2Code(ReportFilters(0), 6, 0) & ") and t.trantype=1 and t.vchtype in (2,10) " &
+                    " WHERE t.mastercode1 in (" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ") and t.trantype=1 and t.vchtype in (2,10) " &
                     " and t.dated >= " & Cdctf(CDate(ReportFilters(3)), 0, False) & "  and t.dated <= " & Cdctf(CDate(ReportFilters(4)), 0, False) & ""
 
                 If ReportFilters(1) = "Y" Then
-                    PartySql &= " and t.mastercode2 in (" & MasterServ.MasterName2Code(ReportFilters(2), 11, 0) & ")"
+                    PartySql &= " and t.mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")"
                 End If
 
 
                 Dim rowParty As New ADODB.Recordset
-                rowParty = QueryRunner.RunSqlQueryReturn(PartySql, 1)
+                rowParty = QueryExecutor.RunSqlQueryReturn(PartySql, 1)
                 Do Until rowParty.EOF = True
                     If Not IsDBNull(rowParty.Fields("salevch").Value) Then Salevch = Salevch + rowParty.Fields("salevch").Value
                     If Not IsDBNull(rowParty.Fields("srtnvch").Value) Then SrtnVch = SrtnVch + rowParty.Fields("srtnvch").Value

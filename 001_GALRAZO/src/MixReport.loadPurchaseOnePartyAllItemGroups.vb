@@ -101,7 +101,7 @@ Partial Public Class MixReport
             Dim GrandAmt4 As Double
             Dim GrandAmt5 As Double
             Dim recCount As Integer
-            Rs = AppGlobals.mydb.RunSqlQueryReturn(iGroup, 1)
+            Rs = AppGlobals.QueryExecutor.RunSqlQueryReturn(iGroup, 1)
             ReportCounter = 1
             While Rs.EOF <> True
                 If AppGlobals.reportAbort Then Exit While
@@ -121,88 +121,88 @@ Partial Public Class MixReport
                 Dim iitem As String
                 iitem = "select code from master1 where mastertype=6 and parentgrp in (" & Rs.Fields("code").Value & ")"
                 Dim Rsitem As New ADODB.Recordset
-                Rsitem = AppGlobals.mydb.RunSqlQueryReturn(iitem, 1)
+                Rsitem = AppGlobals.QueryExecutor.RunSqlQueryReturn(iitem, 1)
                 While Rsitem.EOF <> True
                     Dim iSaleQty As String
                     iSaleQty = "select DISTINCT mastercode1 " & _
                     ",(select count(vchcode) FROM (SELECT DISTINCT vchcode " & _
                     " FROM tran2 " & _
-                    " WHERE mastercode1 in (" & Rsitem.Fields("code").Value & ") and vchtype=2 and vchcode in (select vchcode from tran1 where v1 in (" & AppGlobals.mastersvc.MasterName2Code(ReportFilters(0), 2, 0) & ") and  vchtype in (2) and dated >= " & FormatDate2String(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FormatDate2String(CDate(ReportFilters(4)), 0, False) & ") "
+                    " WHERE mastercode1 in (" & Rsitem.Fields("code").Value & ") and vchtype=2 and vchcode in (select vchcode from tran1 where v1 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ") and  vchtype in (2) and dated >= " & FormatDate2String(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FormatDate2String(CDate(ReportFilters(4)), 0, False) & ") "
                     If ReportFilters(1) = "Y" Then
-                        iSaleQty += " and mastercode2 in (" & AppGlobals.mastersvc.MasterName2Code(ReportFilters(2), 11, 0) & ")) as m ) as salevch"
+                        iSaleQty += " and mastercode2 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as m ) as salevch"
                     ElseIf ReportFilters(1) = "N" Then
                         iSaleQty += ") as m ) as salevch"
                     End If
 
                     iSaleQty += ",(select count(vchcode) FROM (SELECT DISTINCT vchcode " & _
                     " FROM tran2 " & _
-                    " WHERE mastercode1 in (" & Rsitem.Fields("code").Value & ") and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (" & AppGlobals.mastersvc.MasterName2Code(ReportFilters(0), 2, 0) & ") and  vchtype in (10)  and dated >= " & FormatDate2String(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FormatDate2String(CDate(ReportFilters(4)), 0, False) & ") "
+                    " WHERE mastercode1 in (" & Rsitem.Fields("code").Value & ") and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ") and  vchtype in (10)  and dated >= " & FormatDate2String(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FormatDate2String(CDate(ReportFilters(4)), 0, False) & ") "
                     If ReportFilters(1) = "Y" Then
-                        iSaleQty += " and mastercode2 in (" & AppGlobals.mastersvc.MasterName2Code(ReportFilters(2), 11, 0) & ")) as v ) as srtnvch"
+                        iSaleQty += " and mastercode2 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as v ) as srtnvch"
                     ElseIf ReportFilters(1) = "N" Then
                         iSaleQty += ") as v ) as srtnvch"
                     End If
 
                     iSaleQty += ",(select sum(v145) FROM tran2 " & _
-                    " WHERE mastercode1 in (" & Rsitem.Fields("code").Value & ") and trantype=1 and vchtype=2  and vchcode in (select vchcode from tran1 where v1 in (" & AppGlobals.mastersvc.MasterName2Code(ReportFilters(0), 2, 0) & ") and  vchtype in (2)  and dated >= " & FormatDate2String(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FormatDate2String(CDate(ReportFilters(4)), 0, False) & ")"
+                    " WHERE mastercode1 in (" & Rsitem.Fields("code").Value & ") and trantype=1 and vchtype=2  and vchcode in (select vchcode from tran1 where v1 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ") and  vchtype in (2)  and dated >= " & FormatDate2String(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FormatDate2String(CDate(ReportFilters(4)), 0, False) & ")"
                     If ReportFilters(1) = "Y" Then
-                        iSaleQty += " and mastercode2 in (" & AppGlobals.mastersvc.MasterName2Code(ReportFilters(2), 11, 0) & ")) as saleqty"
+                        iSaleQty += " and mastercode2 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as saleqty"
                     ElseIf ReportFilters(1) = "N" Then
                         iSaleQty += ") as saleqty"
                     End If
 
                     iSaleQty += ",(select sum(v145) FROM tran2 " & _
-                    " WHERE mastercode1 in (" & Rsitem.Fields("code").Value & ") and trantype=1 and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (" & AppGlobals.mastersvc.MasterName2Code(ReportFilters(0), 2, 0) & ") and  vchtype in (10) and dated >= " & FormatDate2String(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FormatDate2String(CDate(ReportFilters(4)), 0, False) & ") "
+                    " WHERE mastercode1 in (" & Rsitem.Fields("code").Value & ") and trantype=1 and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ") and  vchtype in (10) and dated >= " & FormatDate2String(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FormatDate2String(CDate(ReportFilters(4)), 0, False) & ") "
                     If ReportFilters(1) = "Y" Then
-                        iSaleQty += " and mastercode2 in (" & AppGlobals.mastersvc.MasterName2Code(ReportFilters(2), 11, 0) & ")) as srtnqty"
+                        iSaleQty += " and mastercode2 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as srtnqty"
                     ElseIf ReportFilters(1) = "N" Then
                         iSaleQty += ") as srtnqty"
                     End If
                     iSaleQty += ",(select sum(v145) FROM tran2 " & _
-                    " WHERE mastercode1 in (" & Rsitem.Fields("code").Value & ") and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (" & AppGlobals.mastersvc.MasterName2Code(ReportFilters(0), 2, 0) & ") and  vchtype in (2,10) and dated >= " & FormatDate2String(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FormatDate2String(CDate(ReportFilters(4)), 0, False) & ")"
+                    " WHERE mastercode1 in (" & Rsitem.Fields("code").Value & ") and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ") and  vchtype in (2,10) and dated >= " & FormatDate2String(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FormatDate2String(CDate(ReportFilters(4)), 0, False) & ")"
 
                     If ReportFilters(1) = "Y" Then
-                        iSaleQty += " and mastercode2 in (" & AppGlobals.mastersvc.MasterName2Code(ReportFilters(2), 11, 0) & ")) as nettsaleqty"
+                        iSaleQty += " and mastercode2 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as nettsaleqty"
                     ElseIf ReportFilters(1) = "N" Then
                         iSaleQty += ") as nettsaleqty"
                     End If
 
                     iSaleQty += ",(select sum(v3) FROM tran2 " & _
-                    " WHERE mastercode1 in (" & Rsitem.Fields("code").Value & ") and trantype=1 and vchtype=2 and vchcode in (select vchcode from tran1 where v1 in (" & AppGlobals.mastersvc.MasterName2Code(ReportFilters(0), 2, 0) & ") and  vchtype in (2) and dated >= " & FormatDate2String(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FormatDate2String(CDate(ReportFilters(4)), 0, False) & ")"
+                    " WHERE mastercode1 in (" & Rsitem.Fields("code").Value & ") and trantype=1 and vchtype=2 and vchcode in (select vchcode from tran1 where v1 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ") and  vchtype in (2) and dated >= " & FormatDate2String(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FormatDate2String(CDate(ReportFilters(4)), 0, False) & ")"
 
                     If ReportFilters(1) = "Y" Then
-                        iSaleQty += " and mastercode2 in (" & AppGlobals.mastersvc.MasterName2Code(ReportFilters(2), 11, 0) & ")) as saleamt"
+                        iSaleQty += " and mastercode2 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as saleamt"
                     ElseIf ReportFilters(1) = "N" Then
                         iSaleQty += ") as saleamt"
                     End If
 
                     iSaleQty += ",(select sum(v3) FROM tran2 " & _
-                    " WHERE mastercode1 in (" & Rsitem.Fields("code").Value & ") and trantype=1 and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (" & AppGlobals.mastersvc.MasterName2Code(ReportFilters(0), 2, 0) & ") and  vchtype in (10) and dated >= " & FormatDate2String(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FormatDate2String(CDate(ReportFilters(4)), 0, False) & ")"
+                    " WHERE mastercode1 in (" & Rsitem.Fields("code").Value & ") and trantype=1 and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ") and  vchtype in (10) and dated >= " & FormatDate2String(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FormatDate2String(CDate(ReportFilters(4)), 0, False) & ")"
                     If ReportFilters(1) = "Y" Then
-                        iSaleQty += " and mastercode2 in (" & AppGlobals.mastersvc.MasterName2Code(ReportFilters(2), 11, 0) & ")) as srtnamt"
+                        iSaleQty += " and mastercode2 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as srtnamt"
                     ElseIf ReportFilters(1) = "N" Then
                         iSaleQty += ") as srtnamt"
                     End If
                     iSaleQty += ",(select sum(v3) FROM tran2 " & _
-                    " WHERE mastercode1 in (" & Rsitem.Fields("code").Value & ") and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (" & AppGlobals.mastersvc.MasterName2Code(ReportFilters(0), 2, 0) & ") and  vchtype in (2,10) and dated >= " & FormatDate2String(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FormatDate2String(CDate(ReportFilters(4)), 0, False) & ")"
+                    " WHERE mastercode1 in (" & Rsitem.Fields("code").Value & ") and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ") and  vchtype in (2,10) and dated >= " & FormatDate2String(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FormatDate2String(CDate(ReportFilters(4)), 0, False) & ")"
                     If ReportFilters(1) = "Y" Then
-                        iSaleQty += " and mastercode2 in (" & AppGlobals.mastersvc.MasterName2Code(ReportFilters(2), 11, 0) & ")) as nettsaleamt"
+                        iSaleQty += " and mastercode2 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as nettsaleamt"
                     ElseIf ReportFilters(1) = "N" Then
                         iSaleQty += ") as nettsaleamt"
                     End If
 
                     iSaleQty += ",(select sum(v15+v16+v17) FROM tran2 " & _
-                    " WHERE mastercode1 in (" & Rsitem.Fields("code").Value & ") and trantype=1 and vchtype=2 and vchcode in (select vchcode from tran1 where v1 in (" & AppGlobals.mastersvc.MasterName2Code(ReportFilters(0), 2, 0) & ") and  vchtype in (2) and dated >= " & FormatDate2String(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FormatDate2String(CDate(ReportFilters(4)), 0, False) & ")"
+                    " WHERE mastercode1 in (" & Rsitem.Fields("code").Value & ") and trantype=1 and vchtype=2 and vchcode in (select vchcode from tran1 where v1 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ") and  vchtype in (2) and dated >= " & FormatDate2String(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FormatDate2String(CDate(ReportFilters(4)), 0, False) & ")"
                     If ReportFilters(1) = "Y" Then
-                        iSaleQty += " and mastercode2 in (" & AppGlobals.mastersvc.MasterName2Code(ReportFilters(2), 11, 0) & ")) as salegstamt"
+                        iSaleQty += " and mastercode2 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as salegstamt"
                     ElseIf ReportFilters(1) = "N" Then
                         iSaleQty += ") as salegstamt"
                     End If
 
                     iSaleQty += ",(select sum(v15+v16+v17) FROM tran2 " & _
-                    " WHERE mastercode1 in (" & Rsitem.Fields("code").Value & ") and trantype=1 and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (" & AppGlobals.mastersvc.MasterName2Code(ReportFilters(0), 2, 0) & ") and  vchtype in (10) and dated >= " & FormatDate2String(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FormatDate2String(CDate(ReportFilters(4)), 0, False) & ")"
+                    " WHERE mastercode1 in (" & Rsitem.Fields("code").Value & ") and trantype=1 and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ") and  vchtype in (10) and dated >= " & FormatDate2String(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FormatDate2String(CDate(ReportFilters(4)), 0, False) & ")"
                     If ReportFilters(1) = "Y" Then
-                        iSaleQty += " and mastercode2 in (" & AppGlobals.mastersvc.MasterName2Code(ReportFilters(2), 11, 0) & ")) as srtngstamt"
+                        iSaleQty += " and mastercode2 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as srtngstamt"
                     ElseIf ReportFilters(1) = "N" Then
                         iSaleQty += ") as srtngstamt"
                     End If
@@ -210,10 +210,10 @@ Partial Public Class MixReport
                     iSaleQty += " FROM tran2 as t " & _
                     " WHERE t.mastercode1 in (" & Rsitem.Fields("code").Value & ") and t.trantype=1 and t.vchtype in (2,10)  and t.dated >= " & FormatDate2String(CDate(ReportFilters(3)), 0, False) & "  and t.dated <= " & FormatDate2String(CDate(ReportFilters(4)), 0, False) & ""
                     If ReportFilters(1) = "Y" Then
-                        iSaleQty += " and t.mastercode2 in (" & AppGlobals.mastersvc.MasterName2Code(ReportFilters(2), 11, 0) & ")"
+                        iSaleQty += " and t.mastercode2 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")"
                     End If
                     Dim rssales As New ADODB.Recordset
-                    rssales = AppGlobals.mydb.RunSqlQueryReturn(iSaleQty, 1)
+                    rssales = AppGlobals.QueryExecutor.RunSqlQueryReturn(iSaleQty, 1)
                     While rssales.EOF <> True
                         If IsDBNull(rssales.Fields("salevch").Value) <> True Then SalesVch = SalesVch + rssales.Fields("salevch").Value
                         If IsDBNull(rssales.Fields("srtnvch").Value) <> True Then SalesRtnVch = SalesRtnVch + rssales.Fields("srtnvch").Value

@@ -39,11 +39,11 @@ Partial Public Class MixReport
             If ReportFilters(2) = "ALL" Then
                 masterslctquery = "select code, name from master1 as m where m.code in(select mastercode1 from tran2 as t where t.trantype=1 and t.vchtype in(2,10)) and mastertype=6"
             Else
-                masterslctquery = "select code,name from master1 as m where m.code in(" & (AppGlobals.Masters.MasterName2Code(ReportFilters(3), 5, 0)) & ") and mastertype=5"
+                masterslctquery = "select code,name from master1 as m where m.code in(" & (AppGlobals.MasterData.MasterName2Code(ReportFilters(3), 5, 0)) & ") and mastertype=5"
             End If
 
             Dim rsSlctMaster As New ADODB.Recordset
-            rsSlctMaster = AppGlobals.Query.RunSqlQueryReturn(masterslctquery, 1)
+            rsSlctMaster = AppGlobals.QueryExecutor.RunSqlQueryReturn(masterslctquery, 1)
 
             Dim i As Integer = 0
             Dim j As Integer = 0
@@ -145,7 +145,7 @@ Partial Public Class MixReport
             If ReportFilters(2) = "ALL" Then
                 mastquery = mastquery & ""
             ElseIf ReportFilters(2) = "GROUP" Then
-                mastquery = mastquery & " and mastercode1 in(select code from master1 where parentgrp = " & (AppGlobals.Masters.MasterName2Code(ReportFilters(3), 5, 0)) & ")"
+                mastquery = mastquery & " and mastercode1 in(select code from master1 where parentgrp = " & (AppGlobals.MasterData.MasterName2Code(ReportFilters(3), 5, 0)) & ")"
             End If
 
             If ReportFilters(6) = "Voucher-Wise" Then
@@ -170,7 +170,7 @@ Partial Public Class MixReport
             End If
 
             If ReportFilters(4) = "Y" Then
-                mastquery = mastquery & " and mastercode2 in (" & (AppGlobals.Masters.MasterName2Code(ReportFilters(5), 11, 0)) & ")"
+                mastquery = mastquery & " and mastercode2 in (" & (AppGlobals.MasterData.MasterName2Code(ReportFilters(5), 11, 0)) & ")"
             End If
 
             ' Party breaks are found by comparing consecutive rows, so all rows of one party
@@ -179,7 +179,7 @@ Partial Public Class MixReport
 
             If ReportFilters(13) = "Y" Then
                 mastquery = mastquery & " union all"
-                mastquery = mastquery & " select mastercode1,(select name from master1 as m where m.code=masteropnitem.mastercode1) as Iname,mastercode2,0,(select name from master1 as ms where ms.code in (select v8 from master1 as t where t.code=masteropnitem.mastercode1)) as unit,0,0,0,0 from masteropnitem where mastercode2 in (" & (AppGlobals.Masters.MasterName2Code(ReportFilters(5), 11, 0)) & ") order by mastercode1"
+                mastquery = mastquery & " select mastercode1,(select name from master1 as m where m.code=masteropnitem.mastercode1) as Iname,mastercode2,0,(select name from master1 as ms where ms.code in (select v8 from master1 as t where t.code=masteropnitem.mastercode1)) as unit,0,0,0,0 from masteropnitem where mastercode2 in (" & (AppGlobals.MasterData.MasterName2Code(ReportFilters(5), 11, 0)) & ") order by mastercode1"
             Else
                 mastquery = mastquery & " order by mastercode1"
             End If
@@ -193,7 +193,7 @@ Partial Public Class MixReport
             Dim QtyAmount As Long = 0
 
             Dim rsQty As New ADODB.Recordset
-            rsQty = AppGlobals.Query.RunSqlQueryReturn(mastquery, 1)
+            rsQty = AppGlobals.QueryExecutor.RunSqlQueryReturn(mastquery, 1)
 
             AppGlobals.ReportSerialNo = 1
 
@@ -265,7 +265,7 @@ Partial Public Class MixReport
                         If ReportFilters(12) = "Y" Then
                             For colIdx = 2 To MastList.Columns.Count - 2
                                 If ReportFilters(2) = "ALL" Then
-                                    If MastList.Columns(colIdx).Text = AppGlobals.Masters.MasterCode2Name(rsQty.Fields("mastercode1").Value) Then
+                                    If MastList.Columns(colIdx).Text = AppGlobals.MasterData.MasterCode2Name(rsQty.Fields("mastercode1").Value) Then
                                         ' QtyOrder holds the code of the last matched row.
                                         ' When the same item or group comes again, the stored
                                         ' quantity and amount are added to this row's values.
@@ -281,7 +281,7 @@ Partial Public Class MixReport
                                         QtyOrder = rsQty.Fields("mastercode1").Value
                                     End If
                                 Else
-                                    If MastList.Columns(colIdx).Text = AppGlobals.Masters.MasterCode2Name(rsQty.Fields("grp").Value) Then
+                                    If MastList.Columns(colIdx).Text = AppGlobals.MasterData.MasterCode2Name(rsQty.Fields("grp").Value) Then
                                         If QtyOrder <> rsQty.Fields("grp").Value Then
                                             arrCol(colIdx) = NumberToWords.FormatNumeric(rsQty.Fields("mqty").Value, 2)
                                             QtyPLusVal = NumberToWords.FormatNumeric(rsQty.Fields("mqty").Value, 2)
@@ -298,7 +298,7 @@ Partial Public Class MixReport
                         Else
                             For colIdx = 2 To MastList.Columns.Count - 1
                                 If ReportFilters(2) = "ALL" Then
-                                    If MastList.Columns(colIdx).Text = AppGlobals.Masters.MasterCode2Name(rsQty.Fields("mastercode1").Value) Then
+                                    If MastList.Columns(colIdx).Text = AppGlobals.MasterData.MasterCode2Name(rsQty.Fields("mastercode1").Value) Then
                                         If QtyOrder <> rsQty.Fields("mastercode1").Value Then
                                             arrCol(colIdx) = NumberToWords.FormatNumeric(rsQty.Fields("mqty").Value, 2)
                                             QtyPLusVal = NumberToWords.FormatNumeric(rsQty.Fields("mqty").Value, 2)
@@ -308,7 +308,7 @@ Partial Public Class MixReport
                                         QtyOrder = rsQty.Fields("mastercode1").Value
                                     End If
                                 Else
-                                    If MastList.Columns(colIdx).Text = AppGlobals.Masters.MasterCode2Name(rsQty.Fields("grp").Value) Then
+                                    If MastList.Columns(colIdx).Text = AppGlobals.MasterData.MasterCode2Name(rsQty.Fields("grp").Value) Then
                                         If QtyOrder <> rsQty.Fields("grp").Value Then
                                             arrCol(colIdx) = NumberToWords.FormatNumeric(rsQty.Fields("mqty").Value, 2)
                                             QtyPLusVal = NumberToWords.FormatNumeric(rsQty.Fields("mqty").Value, 2)
@@ -351,7 +351,7 @@ Partial Public Class MixReport
                     End If
 
                     Dim rsQty1 As New ADODB.Recordset
-                    rsQty1 = AppGlobals.Query.RunSqlQueryReturn(mastquery1, 1)
+                    rsQty1 = AppGlobals.QueryExecutor.RunSqlQueryReturn(mastquery1, 1)
 
                     Dim Qty As Double
                     Dim Amount As Double

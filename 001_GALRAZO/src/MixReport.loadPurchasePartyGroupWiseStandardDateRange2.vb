@@ -115,10 +115,10 @@ Partial Public Class MixReport
 
             ' Only suppliers with at least one purchase line (vchtype 2) ever get a row, whatever
             ' its date. A supplier with returns only is not listed.
-            MastStr = "select code,name from master1 where mastertype=2 and code in(select v150 from tran2 as t where t.trantype=1 and t.vchtype=2) and parentgrp in (" & objMasterService.MasterName2Code(ReportFilters(10), 1, 0) & ")"
+            MastStr = "select code,name from master1 where mastertype=2 and code in(select v150 from tran2 as t where t.trantype=1 and t.vchtype=2) and parentgrp in (" & MasterData.MasterName2Code(ReportFilters(10), 1, 0) & ")"
 
             Recordset1 = New ADODB.Recordset
-            Recordset1 = objExecuteQuery.RunSqlQueryReturn(MastStr, 1)
+            Recordset1 = QueryExecutor.RunSqlQueryReturn(MastStr, 1)
 
             LoopCount = 1
             ' ADO reports -1 when the cursor type cannot count records. In that case no rows are
@@ -153,7 +153,7 @@ Partial Public Class MixReport
                     ' without its closing text, and the built query will not run. "Y" restricts
                     ' every subquery to the item groups named in ReportFilters(1).
                     If ReportFilters(0) = "Y" Then
-                        MastStr = MastStr + " and mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters(1), 11, 0) & ")) as m ) as salevch"
+                        MastStr = MastStr + " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & ")) as m ) as salevch"
                     ElseIf ReportFilters(0) = "N" Then
                         MastStr = MastStr + ") as m ) as salevch"
                     End If
@@ -161,7 +161,7 @@ Partial Public Class MixReport
                     MastStr = MastStr + ",(select count(vchcode) FROM (SELECT DISTINCT vchcode  FROM tran2  WHERE v150 in (" & Recordset1.Fields("code").Value & ") and vchtype=10 and vchcode in (select vchcode from tran1 where vchtype in (10)  and dated >= " & AccountingDateFormat(CDate(ReportFilters(2)), 0, False) & "  and dated <= " & AccountingDateFormat(CDate(ReportFilters(3)), 0, False) & ") "
 
                     If ReportFilters(0) = "Y" Then
-                        MastStr = MastStr + " and mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters(1), 11, 0) & ")) as v ) as srtnvch"
+                        MastStr = MastStr + " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & ")) as v ) as srtnvch"
                     ElseIf ReportFilters(0) = "N" Then
                         MastStr = MastStr + ") as v ) as srtnvch"
                     End If
@@ -170,7 +170,7 @@ Partial Public Class MixReport
                     MastStr = MastStr + ",(select sum(v145) FROM tran2  WHERE v150 in (" & Recordset1.Fields("code").Value & ") and trantype=1 and vchtype=2  and vchcode in (select vchcode from tran1 where vchtype in (2) and dated >= " & AccountingDateFormat(CDate(ReportFilters(2)), 0, False) & "  and dated <= " & AccountingDateFormat(CDate(ReportFilters(3)), 0, False) & ")"
 
                     If ReportFilters(0) = "Y" Then
-                        MastStr = MastStr + " and mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters(1), 11, 0) & ")) as saleqty"
+                        MastStr = MastStr + " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & ")) as saleqty"
                     ElseIf ReportFilters(0) = "N" Then
                         MastStr = MastStr + ") as saleqty"
                     End If
@@ -180,7 +180,7 @@ Partial Public Class MixReport
 
 
                     If ReportFilters(0) = "Y" Then
-                        MastStr = MastStr + " and mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters(1), 11, 0) & ")) as srtnqty"
+                        MastStr = MastStr + " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & ")) as srtnqty"
                     ElseIf ReportFilters(0) = "N" Then
                         MastStr = MastStr + ") as srtnqty"
                     End If
@@ -192,7 +192,7 @@ Partial Public Class MixReport
                     MastStr = MastStr + ",(select sum(v145) FROM tran2  WHERE v150 in (" & Recordset1.Fields("code").Value & ") and trantype=1 and vchcode in (select vchcode from tran1 where vchtype in (2,10) and dated >= " & AccountingDateFormat(CDate(ReportFilters(2)), 0, False) & "  and dated <= " & AccountingDateFormat(CDate(ReportFilters(3)), 0, False) & ")"
 
                     If ReportFilters(0) = "Y" Then
-                        MastStr = MastStr + " and mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters(1), 11, 0) & ")) as nettsaleqty"
+                        MastStr = MastStr + " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & ")) as nettsaleqty"
                     ElseIf ReportFilters(0) = "N" Then
                         MastStr = MastStr + ") as nettsaleqty"
                     End If
@@ -202,7 +202,7 @@ Partial Public Class MixReport
 
 
                     If ReportFilters(0) = "Y" Then
-                        MastStr = MastStr + " and mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters(1), 11, 0) & ")) as saleamt"
+                        MastStr = MastStr + " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & ")) as saleamt"
                     ElseIf ReportFilters(0) = "N" Then
                         MastStr = MastStr + ") as saleamt"
                     End If
@@ -211,7 +211,7 @@ Partial Public Class MixReport
                     MastStr = MastStr + ",(select sum(v3) FROM tran2  WHERE v150 in (" & Recordset1.Fields("code").Value & ") and trantype=1 and vchtype=10 and vchcode in (select vchcode from tran1 where vchtype in (10) and dated >= " & AccountingDateFormat(CDate(ReportFilters(2)), 0, False) & "  and dated <= " & AccountingDateFormat(CDate(ReportFilters(3)), 0, False) & ")"
 
                     If ReportFilters(0) = "Y" Then
-                        MastStr = MastStr + " and mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters(1), 11, 0) & ")) as srtnamt"
+                        MastStr = MastStr + " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & ")) as srtnamt"
                     ElseIf ReportFilters(0) = "N" Then
                         MastStr = MastStr + ") as srtnamt"
                     End If
@@ -221,7 +221,7 @@ Partial Public Class MixReport
 
 
                     If ReportFilters(0) = "Y" Then
-                        MastStr = MastStr + " and mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters(1), 11, 0) & ")) as nettsaleamt"
+                        MastStr = MastStr + " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & ")) as nettsaleamt"
                     ElseIf ReportFilters(0) = "N" Then
                         MastStr = MastStr + ") as nettsaleamt"
                     End If
@@ -238,12 +238,12 @@ Partial Public Class MixReport
 
                     If ReportFilters(0) = "Y" Then
 
-                        MastStr = MastStr + " and t.mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters(1), 11, 0) & ")"
+                        MastStr = MastStr + " and t.mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & ")"
 
                     End If
 
                     Recordset2 = New ADODB.Recordset
-                    Recordset2 = objExecuteQuery.RunSqlQueryReturn(MastStr, 1)
+                    Recordset2 = QueryExecutor.RunSqlQueryReturn(MastStr, 1)
                     ' At most one row arrives here, so each total is set once rather than summed
                     ' across rows.
                     Do While Recordset2.EOF = False

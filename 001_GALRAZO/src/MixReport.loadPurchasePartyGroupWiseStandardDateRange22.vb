@@ -144,7 +144,7 @@ Partial Public Class MixReport
             ' These figures are per group and are zeroed at the top of every pass.
             Dim purcvch, srtnvch, purcqty, srtnqty, nettpurchaseqty, purcamount, srtnamount, nettpurchaseamount, tmpqty, tmpamount As Double
             Dim colCnt As Integer
-            rsSale = cmd.RunSqlQueryReturn(sSql, 1)
+            rsSale = QueryExecutor.RunSqlQueryReturn(sSql, 1)
 
             ' The counter starts at 1 so that the last group brings the bar to 100.
             tmpentercnt = 1
@@ -217,7 +217,7 @@ Partial Public Class MixReport
                 sSql3 = sSql3 & " ) as v"
 
                 Dim rsreport2 As New ADODB.Recordset
-                rsreport2 = cmd.RunSqlQueryReturn(sSql3, 1)
+                rsreport2 = QueryExecutor.RunSqlQueryReturn(sSql3, 1)
 
                 ' An aggregate query without GROUP BY returns one row. When no voucher matches,
                 ' the counts come back 0 and the sums come back NULL.

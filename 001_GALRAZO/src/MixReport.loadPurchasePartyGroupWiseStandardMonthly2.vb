@@ -108,9 +108,9 @@ Partial Public Class MixReport
         Dim Qry1, CNT As String
         ' Picks every type 2 master under the chosen group that has at least one tran2 row with
         ' trantype 1 and vchtype 2 or 10. One list row is built per code returned.
-        Qry1 = "select code from master1 where mastertype=2 and code in(select v150 from tran2 as t where t.trantype=1 and t.vchtype in (2,10)) and parentgrp in (" & MasterSrv.MasterName2Code(ReportFilters(4), 1, 0) & ")"
+        Qry1 = "select code from master1 where mastertype=2 and code in(select v150 from tran2 as t where t.trantype=1 and t.vchtype in (2,10)) and parentgrp in (" & MasterData.MasterName2Code(ReportFilters(4), 1, 0) & ")"
         Dim RSetCNT2 As New ADODB.Recordset
-        RSetCNT2 = QuerySrv.RunSqlQueryReturn(Qry1, 1)
+        RSetCNT2 = QueryExecutor.RunSqlQueryReturn(Qry1, 1)
         ReportProgressCount = 1
         ' Rows are read only when RecordCount is positive. A count of -1, which ADO reports when
         ' it cannot tell the count, produces an empty report.
@@ -139,14 +139,14 @@ Partial Public Class MixReport
                 CNT = CNT & "(select code from master1 as m where m.code in (" & RSetCNT2.Fields("code").Value & "))as partycode "
                 CNT = CNT & "from tran2 where vchtype in (2,10) and v150=" & RSetCNT2.Fields("code").Value & " and trantype=1"
                 If ReportFilters(0) = "Y" Then
-                    CNT = CNT & "  and mastercode2 in (" & MasterSrv.MasterName2Code(ReportFilters(1), 11, 0) & ")"
+                    CNT = CNT & "  and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & ")"
                 End If
                 ' Grouping is by calendar month alone, so the same month of different years falls
                 ' into one row and one column. Months whose quantity sums to 0 are dropped, and
                 ' their amount is dropped with them.
                 CNT = CNT & " group by month(tran2.dated)) as v where v.qty<>0"
                 Dim RSetCNT As New ADODB.Recordset
-                RSetCNT = QuerySrv.RunSqlQueryReturn(CNT, 1)
+                RSetCNT = QueryExecutor.RunSqlQueryReturn(CNT, 1)
                 Dim Compare1 As String = ""
                 ' This value marks that no party has been read yet. A party whose code equals it
                 ' would be treated the same way.
@@ -419,7 +419,7 @@ Partial Public Class MixReport
                         ' Semicolon-separated fields in a fixed order, with the party name looked
                         ' up from partycode. The eighth field carries ReportFilters(1) even when
                         ' the MC filter is off.
-                        row.Tag = "PartyPurchaseTrans;" & MasterSrv.MasterCode2Name(RSetCNT.Fields("partycode").Value) & ";" & "ALL;" & ";" & ";" & "ONE;" & ";" & ReportFilters(1) & ";" & "Name" & ";" & "Main" & ";" & "Y" & ";" & "Y" & ";"
+                        row.Tag = "PartyPurchaseTrans;" & MasterData.MasterCode2Name(RSetCNT.Fields("partycode").Value) & ";" & "ALL;" & ";" & ";" & "ONE;" & ";" & ReportFilters(1) & ";" & "Name" & ";" & "Main" & ";" & "Y" & ";" & "Y" & ";"
                         tmpCode1 = RSetCNT.Fields("partycode").Value
                         If tmpCode1 = 999999999999999999 Or tmpCode1 <> RSetCNT.Fields("partycode").Value Then
                             MastList.Items.Add(row)

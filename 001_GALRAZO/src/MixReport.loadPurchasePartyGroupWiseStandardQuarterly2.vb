@@ -96,7 +96,7 @@ Partial Public Class MixReport
         ' (trantype 1, vchtype 2 or 10).
         Dim SourceSql As String = "select code,name from master1 where mastertype=2 and code in(select v150 from tran2 as t where t.trantype=1 and t.vchtype in (2,10)) and parentgrp in (" & AccountMaster.MasterName2Code(ReportFilters.Item(4), 1, 0) & ")"
         Dim Sourcerecord As New ADODB.Recordset
-        Sourcerecord = ExeQuery.RunSqlQueryReturn(SourceSql, 1)
+        Sourcerecord = QueryExecutor.RunSqlQueryReturn(SourceSql, 1)
         bki = 1
         If Sourcerecord.RecordCount > 0 Then
             While Not Sourcerecord.EOF
@@ -168,7 +168,7 @@ Partial Public Class MixReport
                 End If
                 rs = rs & " group by month(tran2.dated)) as v where v.qty<>0"
                 If LedgLed.State = ADODB.ObjectStateEnum.adStateOpen Then LedgLed.Close()
-                LedgLed = ExeQuery.RunSqlQueryReturn(rs, 1)
+                LedgLed = QueryExecutor.RunSqlQueryReturn(rs, 1)
 
                 Dim month As String = ""
                 ' mcode is set to the sentinel here, then to the current code below before the

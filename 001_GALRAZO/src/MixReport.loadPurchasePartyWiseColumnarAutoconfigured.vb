@@ -34,17 +34,17 @@ Partial Public Class MixReport
             If ReportFilters(3) = "ALL" Then
                 tsql1 = "select code,name from master1 as m where m.code in(select mastercode1 from tran2 as t where t.trantype=1 and t.vchtype=2) and mastertype=6"
             ElseIf ReportFilters(3) = "GROUP" Then
-                tsql1 = "select code,name from master1 as m where m.Parentgrp=" & MasterSvc.MasterName2Code(ReportFilters(4), 6, 0) & " and mastertype=6"
+                tsql1 = "select code,name from master1 as m where m.Parentgrp=" & MasterData.MasterName2Code(ReportFilters(4), 6, 0) & " and mastertype=6"
             ElseIf ReportFilters(3) = "ONE" Then
-                tsql1 = "select code,name from master1 as m where m.code=" & MasterSvc.MasterName2Code(ReportFilters(5), 6, 0) & " and mastertype=6"
+                tsql1 = "select code,name from master1 as m where m.code=" & MasterData.MasterName2Code(ReportFilters(5), 6, 0) & " and mastertype=6"
             ElseIf ReportFilters(3) = "SELECTED" Then
                 tsql1 = "select code,name from master1 as m where m.code in(" & AppGlobals.TempSelectedItem & ") and mastertype=6"
             ElseIf ReportFilters(3) = "CATEGORY" Then
-                tsql1 = "select code,name from master1 as m where m.code in(select mastercode from mastercategory where catecode=" & MasterSvc.MasterName2Code(ReportFilters(5), 121, 0) & ") and mastertype=6"
+                tsql1 = "select code,name from master1 as m where m.code in(select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters(5), 121, 0) & ") and mastertype=6"
             End If
 
             Dim RsTempTable As New ADODB.Recordset
-            RsTempTable = QueryExec.RunSqlQueryReturn(tsql1, 1)
+            RsTempTable = QueryExecutor.RunSqlQueryReturn(tsql1, 1)
             Dim I, J As Integer
 
             I = 0
@@ -152,11 +152,11 @@ Partial Public Class MixReport
                 ' becomes in(-1).
                 tsql = tsql & " and  v150 in (select code from master1 where Parentgrp in (" & MastercodeString(ReportFilters(1), False) & "-1))"
             ElseIf ReportFilters(0) = "ONE" Then
-                tsql = tsql & " and v150 = " & MasterSvc.MasterName2Code(ReportFilters(2), 2, 0) & ""
+                tsql = tsql & " and v150 = " & MasterData.MasterName2Code(ReportFilters(2), 2, 0) & ""
             ElseIf ReportFilters(0) = "SELECTED" Then
                 tsql = tsql & " and v150 in ( " & AppGlobals.TempSelectedAccount & ") "
             ElseIf ReportFilters(0) = "CATEGORY" Then
-                tsql = tsql & " and v150 in (select mastercode from mastercategory where catecode=" & MasterSvc.MasterName2Code(ReportFilters(2), 101, 0) & ") "
+                tsql = tsql & " and v150 in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters(2), 101, 0) & ") "
             End If
 
 
@@ -165,11 +165,11 @@ Partial Public Class MixReport
             ElseIf ReportFilters(3) = "GROUP" Then
                 tsql = tsql & " and  Mastercode1 in (select code from master1 where parentgrp in (" & stritemgroupcodestring(ReportFilters(4)) & "-1))"
             ElseIf ReportFilters(3) = "ONE" Then
-                tsql = tsql & " and Mastercode1 = " & MasterSvc.MasterName2Code(ReportFilters(5), 6, 0) & ""
+                tsql = tsql & " and Mastercode1 = " & MasterData.MasterName2Code(ReportFilters(5), 6, 0) & ""
             ElseIf ReportFilters(3) = "SELECTED" Then
                 tsql = tsql & " and Mastercode1 in ( " & AppGlobals.TempSelectedItem & ") "
             ElseIf ReportFilters(3) = "CATEGORY" Then
-                tsql = tsql & " and Mastercode1 in (select mastercode from mastercategory where catecode=" & MasterSvc.MasterName2Code(ReportFilters(5), 121, 0) & ") "
+                tsql = tsql & " and Mastercode1 in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters(5), 121, 0) & ") "
             End If
 
             ' Nett and combined modes both take types 2 and 10. Any other value adds no
@@ -185,7 +185,7 @@ Partial Public Class MixReport
             End If
 
             If ReportFilters(6) = "Y" Then
-                tsql = tsql & " and mastercode2 in (" & MasterSvc.MasterName2Code(ReportFilters(7), 11, 0) & ")"
+                tsql = tsql & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(7), 11, 0) & ")"
             End If
 
             tsql = tsql & " group by mastercode1,v150"
@@ -204,7 +204,7 @@ Partial Public Class MixReport
             CurrentVchcode = 3333333333333333333
             RsTempTable.Close()
             RsTempTable = New ADODB.Recordset
-            RsTempTable = QueryExec.RunSqlQueryReturn(tsql, 1)
+            RsTempTable = QueryExecutor.RunSqlQueryReturn(tsql, 1)
 
             tmpcnt = 1
             If RsTempTable.RecordCount > 0 Then
@@ -267,7 +267,7 @@ Partial Public Class MixReport
                             ' name. With amounts, the loop stops one column early so index2 + 1
                             ' stays within the grid.
                             For index2 = 1 To MastList.Columns.Count - 2
-                                If MastList.Columns(index2).Text = MasterSvc.MasterCode2Name(RsTempTable.Fields("mastercode1").Value) Then
+                                If MastList.Columns(index2).Text = MasterData.MasterCode2Name(RsTempTable.Fields("mastercode1").Value) Then
                                     ' The unit choice only changes which quantity is shown. The
                                     ' amount is always the sum of v151.
                                     If ReportFilters(11) = "Main" Then
@@ -287,7 +287,7 @@ Partial Public Class MixReport
                         Else
 
                             For index2 = 1 To MastList.Columns.Count - 1
-                                If MastList.Columns(index2).Text = MasterSvc.MasterCode2Name(RsTempTable.Fields("mastercode1").Value) Then
+                                If MastList.Columns(index2).Text = MasterData.MasterCode2Name(RsTempTable.Fields("mastercode1").Value) Then
 
                                     If ReportFilters(11) = "Main" Then
                                         IT(index2) = FormatDecimal(RsTempTable.Fields("mqty").Value, 2)
@@ -322,7 +322,7 @@ Partial Public Class MixReport
                     End If
 
                     tmprec = New ADODB.Recordset
-                    tmprec = QueryExec.RunSqlQueryReturn(tmpstr, 1)
+                    tmprec = QueryExecutor.RunSqlQueryReturn(tmpstr, 1)
                     Do While Not tmprec.EOF
                         If Not IsDBNull(tmprec.Fields("mqty").Value) = True And Not IsDBNull(tmprec.Fields("amount").Value) = True Then
                             TotalQty = tmprec.Fields("mqty").Value

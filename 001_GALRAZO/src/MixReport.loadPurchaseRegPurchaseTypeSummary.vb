@@ -78,12 +78,12 @@ Partial Public Class MixReport
             ' The rate is matched against the sum of the three percentages, so 18 matches both
             ' IGST 18 and CGST 9 plus SGST 9. InvariantCulture writes the rate with a "." decimal
             ' point in any locale, so 2.5 never becomes "2,5" inside the SQL.
-            SQlStr = " from gstsummary where vchtype=2 and vchcode not in(select vchcode from tran1 as t where t.adjrectype in(25,8) and t.vchtype in(2,9)) and stptcode= " & MasterServ.MasterName2Code(ReportFilters(0), 14, 0) & " and (igstper+cgstper+sgstper)=" & Val(ReportFilters(1)).ToString(Globalization.CultureInfo.InvariantCulture) & " and dated >= " & CDateToStringFor_SQLExpressXXX(CDate(ReportFilters(2)), 0, False) & " and  dated <= " & CDateToStringFor_SQLExpressXXX(CDate(ReportFilters(3)), 0, False) & " " & BranchCodes
+            SQlStr = " from gstsummary where vchtype=2 and vchcode not in(select vchcode from tran1 as t where t.adjrectype in(25,8) and t.vchtype in(2,9)) and stptcode= " & MasterData.MasterName2Code(ReportFilters(0), 14, 0) & " and (igstper+cgstper+sgstper)=" & Val(ReportFilters(1)).ToString(Globalization.CultureInfo.InvariantCulture) & " and dated >= " & CDateToStringFor_SQLExpressXXX(CDate(ReportFilters(2)), 0, False) & " and  dated <= " & CDateToStringFor_SQLExpressXXX(CDate(ReportFilters(3)), 0, False) & " " & BranchCodes
             ' vchcode is in the group, so each voucher yields exactly one row with its amounts
             ' summed.
             SQlStr = SQlStr & "  group by vchcode,dated,seriescode,vchno,vchtype,partycode"
             MyRsTmp1 = New ADODB.Recordset
-            MyRsTmp1 = ExecQuery.RunSqlQueryReturn(SQlStrMain & SQlStr, 1)
+            MyRsTmp1 = QueryExecutor.RunSqlQueryReturn(SQlStrMain & SQlStr, 1)
 
             Lbl_Header2.Text = "Purchase Type :  " & ReportFilters(0)
             If AppGlobals.Comp_CompanyDateType = CompDateTypeBE Then

@@ -69,7 +69,7 @@ Partial Public Class MixReport
             ' left out.
             strsql = strsql + " from gstsummary where vchtype=10 and vchcode not in" & _
                   "(select vchcode from tran1 as t where t.adjrectype in(25,8) and t.vchtype in(2,9))" & _
-                  " and stptcode= " & MasterServiceObj.MasterName2Code(CStr(ReportFilters(0)), 14, 0) & " and (igstper+cgstper+sgstper)=" & Val(ReportFilters(1)).ToString(CultureInfo.InvariantCulture) & " and dated >= " & ConvertDateTo_Server_Locale(CDate(ReportFilters(2)), 0, False) & " and  dated <= " & ConvertDateTo_Server_Locale(CDate(ReportFilters(3)), 0, False) & " "
+                  " and stptcode= " & MasterData.MasterName2Code(CStr(ReportFilters(0)), 14, 0) & " and (igstper+cgstper+sgstper)=" & Val(ReportFilters(1)).ToString(CultureInfo.InvariantCulture) & " and dated >= " & ConvertDateTo_Server_Locale(CDate(ReportFilters(2)), 0, False) & " and  dated <= " & ConvertDateTo_Server_Locale(CDate(ReportFilters(3)), 0, False) & " "
             ' Grouping by vchcode gives one row per voucher, so each tax column is that voucher's
             ' total.
             strsql = strsql + "  group by vchcode,dated,seriescode,vchno,vchtype,partycode"

@@ -134,23 +134,23 @@ Partial Public Class MixReport
             If ReportFilters(5) = "--All Series--" Then       '--- ALL SERIES ---
                 strSqlQuery = strSqlQuery & ""
             Else
-                strSqlQuery = strSqlQuery & " and seriescode = " & MasterSrv.MasterSeriesName2Code(ReportFilters(5), 10) & "  "
+                strSqlQuery = strSqlQuery & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(5), 10) & "  "
             End If
             If ReportFilters(0) = "ONE" Then
                 'Add the Account Restriction in the Query
-                strSqlQuery = strSqlQuery & " and v1 in (" & MasterSrv.MasterName2Code(ReportFilters(2), 2, 0) & ")"
+                strSqlQuery = strSqlQuery & " and v1 in (" & MasterData.MasterName2Code(ReportFilters(2), 2, 0) & ")"
                 If ReportFilters(3) = "ONE" Then
-                    strSqlQuery = strSqlQuery & " and v3 in (" & MasterSrv.MasterName2Code(ReportFilters(4), 14, 0) & ")"
+                    strSqlQuery = strSqlQuery & " and v3 in (" & MasterData.MasterName2Code(ReportFilters(4), 14, 0) & ")"
                 End If
             ElseIf ReportFilters(0) = "ALL" Then
                 If ReportFilters(3) = "ONE" Then
-                    strSqlQuery = strSqlQuery & " and v3 in (" & MasterSrv.MasterName2Code(ReportFilters(4), 14, 0) & ")"
+                    strSqlQuery = strSqlQuery & " and v3 in (" & MasterData.MasterName2Code(ReportFilters(4), 14, 0) & ")"
                 End If
             ElseIf ReportFilters(0) = "GROUP" Then
                 'Add the Account Group Restriction in the Query
                 strSqlQuery = strSqlQuery & " and v1 in (" & GetGroupMemberCodes(ReportFilters(1), False) & "-1)"
                 If ReportFilters(3) = "ONE" Then
-                    strSqlQuery = strSqlQuery & " and v3 in (" & MasterSrv.MasterName2Code(ReportFilters(4), 14, 0) & ")"
+                    strSqlQuery = strSqlQuery & " and v3 in (" & MasterData.MasterName2Code(ReportFilters(4), 14, 0) & ")"
                 End If
 
                 ''SELECTED
@@ -158,14 +158,14 @@ Partial Public Class MixReport
                 'Add the Selected Accounts Restriction in the Query
                 strSqlQuery = strSqlQuery & " and v1 in (" & AppGlobals.TempSelectedAccount & ")"
                 If ReportFilters(3) = "ONE" Then
-                    strSqlQuery = strSqlQuery & " and v3 in (" & MasterSrv.MasterName2Code(ReportFilters(4), 14, 0) & ")"
+                    strSqlQuery = strSqlQuery & " and v3 in (" & MasterData.MasterName2Code(ReportFilters(4), 14, 0) & ")"
                 End If
 
                 ''CATEGORY WISE
             ElseIf ReportFilters(0) = "CATEGORY" Then
-                strSqlQuery = strSqlQuery & " and v1 in (select mastercode from mastercategory where catecode=" & MasterSrv.MasterName2Code(ReportFilters(2), 101, 0) & ")"
+                strSqlQuery = strSqlQuery & " and v1 in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters(2), 101, 0) & ")"
                 If ReportFilters(3) = "ONE" Then
-                    strSqlQuery = strSqlQuery & " and v3 in (" & MasterSrv.MasterName2Code(ReportFilters(4), 14, 0) & ")"
+                    strSqlQuery = strSqlQuery & " and v3 in (" & MasterData.MasterName2Code(ReportFilters(4), 14, 0) & ")"
                 End If
             End If
             ' Both ends of the date range are inclusive.
@@ -173,7 +173,7 @@ Partial Public Class MixReport
             ' This is the report order. Narration rows are added right after their voucher.
             strSqlQuery = strSqlQuery & " order by dated,vchno,vchcode"
             Dim tmpRs As New ADODB.Recordset
-            tmpRs = QueryExec.RunSqlQueryReturn(strSqlQuery, 1)
+            tmpRs = QueryExecutor.RunSqlQueryReturn(strSqlQuery, 1)
             ' tmprow starts at 1 and rises after each update, so 4 vouchers give 25, 50, 75 and
             ' 100, and the bar never passes 100.
             tmprow = 1
@@ -238,7 +238,7 @@ Partial Public Class MixReport
 
                         strqrygstlist = strqrygstlist & "  ) as v"
                         Dim tmprsgstlist As New ADODB.Recordset
-                        tmprsgstlist = QueryExec.RunSqlQueryReturn(strqrygstlist, 1)
+                        tmprsgstlist = QueryExecutor.RunSqlQueryReturn(strqrygstlist, 1)
                         While tmprsgstlist.EOF = False
                             ''INITIALIZE THE ARRAY VALUES
                             othloopi = 0
@@ -574,7 +574,7 @@ Partial Public Class MixReport
                         ' noofop is read from the series master and says how many op columns (op1,
                         ' op2, ...) of vchotherinfo to show. Each must exist in the table up to
                         ' that count.
-                        tmpNarration = QueryExec.RunSqlQueryReturn("select * ,(select v14 from master1 as m where m.code=" & tmpRs.Fields("seriescode").value & ") as noofop from vchotherinfo as m where m.vchcode=" & tmpRs.Fields("vchcode").value & "", 1)
+                        tmpNarration = QueryExecutor.RunSqlQueryReturn("select * ,(select v14 from master1 as m where m.code=" & tmpRs.Fields("seriescode").value & ") as noofop from vchotherinfo as m where m.vchcode=" & tmpRs.Fields("vchcode").value & "", 1)
                         Dim tmploopINarration As Integer
                         Dim noofOptionFields As Integer
                         Dim tmpNarrationValue As String = ""
@@ -591,9 +591,9 @@ Partial Public Class MixReport
                                 ' , C". With noofop 0 the loop does not run.
                                 For tmploopINarration = 1 To noofOptionFields
                                     If tmploopINarration = 1 Then
-                                        tmpNarrationValue = MasterSrv.MasterOptFldCode2Name(tmpNarration.Fields("op" & tmploopINarration & "").value)
+                                        tmpNarrationValue = MasterData.MasterOptFldCode2Name(tmpNarration.Fields("op" & tmploopINarration & "").value)
                                     Else
-                                        tmpNarrationValue = tmpNarrationValue & " , " & MasterSrv.MasterOptFldCode2Name(tmpNarration.Fields("op" & tmploopINarration & "").value)
+                                        tmpNarrationValue = tmpNarrationValue & " , " & MasterData.MasterOptFldCode2Name(tmpNarration.Fields("op" & tmploopINarration & "").value)
                                     End If
                                 Next
                                 ''MOVE THE RECORD POINTER

@@ -147,7 +147,7 @@ Partial Public Class MixReport
             QStr_Stk = "select sum(amount) as amtnew from closingstockvaluenew as n where "
             QStr_Stk = QStr_Stk & NbCon & " group by dated order by dated desc"
             rs_Stk = New Recordset
-            rs_Stk = QueryExec.RunSqlQueryReturn(QStr_Stk, 1)
+            rs_Stk = QueryExecutor.RunSqlQueryReturn(QStr_Stk, 1)
             If rs_Stk.RecordCount > 0 Then
                 If rs_Stk.Fields("amtnew").Value < 0 Then
                     ClossTrnsBal = rs_Stk.Fields("amtnew").Value * (-1)
@@ -159,7 +159,7 @@ Partial Public Class MixReport
             'Current Assets
             oprs = "select sum(v8) as trnstk,(select sum(v12) from master1 as m where m.parentgrp in(" & SubGroupLevelCode(102) & "-1) and m.parentgrp not in(115)) as opnstk from tran2 where " & NbCon & " and trantype = 0 and mastercode1 in (select code from master1 where parentgrp in (" & SubGroupLevelCode(102) & "-1) and parentgrp not in(115))"
             rsopr = New Recordset
-            rsopr = QueryExec.RunSqlQueryReturn(oprs, 1)
+            rsopr = QueryExecutor.RunSqlQueryReturn(oprs, 1)
             qty = 0
             ITrnsStk = 0
 
@@ -190,7 +190,7 @@ Partial Public Class MixReport
             'Current Liabilities
             QStr_Lib = "select sum(v8) as trnstk,(select sum(v12) from master1 as m where m.parentgrp in(" & SubGroupLevelCode(103) & "-1)) as opnstk from tran2 where " & NbCon & " and trantype = 0 and mastercode1 in (select code from master1 where parentgrp in (" & SubGroupLevelCode(103) & "-1))"
             rs_Lib = New Recordset
-            rs_Lib = QueryExec.RunSqlQueryReturn(QStr_Lib, 1)
+            rs_Lib = QueryExecutor.RunSqlQueryReturn(QStr_Lib, 1)
             PrYrStk = 0
 
             If rs_Lib.RecordCount > 0 Then
@@ -231,7 +231,7 @@ Partial Public Class MixReport
             ' debtor accounts up to the report date, as trnstk does.
             stchngsql = "select sum(v8) as trnstk,(select sum(v8) from tran2 as t where " & NbCon & " and t.trantype=0 and t.vchtype=9 and t.mastercode1 in(select code from master1 where parentgrp in (" & SubGroupLevelCode(116) & "-1))) as salestk,(select sum(v12) from master1 as m where m.parentgrp in(" & SubGroupLevelCode(116) & "-1)) as opnstk from tran2 where " & NbCon & " and trantype = 0 and mastercode1 in (select code from master1 where parentgrp in (" & SubGroupLevelCode(116) & "-1))"
             rsstchng = New Recordset
-            rsstchng = QueryExec.RunSqlQueryReturn(stchngsql, 1)
+            rsstchng = QueryExecutor.RunSqlQueryReturn(stchngsql, 1)
 
             AvrgCollPer = 0
             Sales = 0
@@ -287,7 +287,7 @@ Partial Public Class MixReport
             qstr_FA = ""
             qstr_FA = "select sum(v8) as trnstk,(select sum(v12) from master1 as m where m.parentgrp in(" & SubGroupLevelCode(104) & "-1)) as opnstk from tran2 where " & NbCon & " and trantype = 0 and mastercode1 in (select code from master1 where parentgrp in (" & SubGroupLevelCode(104) & "-1))"
             rs_FA = New Recordset
-            rs_FA = QueryExec.RunSqlQueryReturn(qstr_FA, 1)
+            rs_FA = QueryExecutor.RunSqlQueryReturn(qstr_FA, 1)
             DrBalFA = 0
             If rs_FA.RecordCount > 0 Then
                 If Not IsDBNull(rs_FA.Fields("Opnstk").Value) Then
@@ -318,7 +318,7 @@ Partial Public Class MixReport
             'Investments
             QStr_Inv = "select sum(v8) as trnstk,(select sum(v12) from master1 as m where m.parentgrp in(" & SubGroupLevelCode(105) & "-1)) as opnstk from tran2 where " & NbCon & " and trantype = 0 and mastercode1 in (select code from master1 where parentgrp in (" & SubGroupLevelCode(105) & "-1))"
             rs_Inv = New Recordset
-            rs_Inv = QueryExec.RunSqlQueryReturn(QStr_Inv, 1)
+            rs_Inv = QueryExecutor.RunSqlQueryReturn(QStr_Inv, 1)
             DrBalInv = 0
             If rs_Inv.RecordCount > 0 Then
                 If Not IsDBNull(rs_Inv.Fields("Opnstk").Value) Then
@@ -368,7 +368,7 @@ Partial Public Class MixReport
                 QStr_Exp &= " ) as v"
             End If
             rs_exp = New Recordset
-            rs_exp = QueryExec.RunSqlQueryReturn(QStr_Exp, 1)
+            rs_exp = QueryExecutor.RunSqlQueryReturn(QStr_Exp, 1)
             DrBalExp = 0
             If rs_exp.RecordCount > 0 Then
                 If Not IsDBNull(rs_exp.Fields("dAmt").Value) Then
@@ -390,7 +390,7 @@ Partial Public Class MixReport
                 qstr &= " ) as v"
             End If
             rs = New Recordset
-            rs = QueryExec.RunSqlQueryReturn(qstr, 1)
+            rs = QueryExecutor.RunSqlQueryReturn(qstr, 1)
             cAmt = ClossTrnsBal
             If rs.RecordCount > 0 Then
                 If Not IsDBNull(rs.Fields("cAmt").Value) Then
@@ -412,7 +412,7 @@ Partial Public Class MixReport
                 QStr_big = "select sum(o) as PurcAmt from ( select sum(v12) as o from master1 where  parentgrp in (" & SubGroupLevelCode(125) & "-1) union all select sum(v8) from tran2 where " & NbCon & " and (vchcode in(select vchcode from tran1 as t where t.v2 in(select code from master1 as m where m.mastertype=11 and m.b1=-1)) or vchcode in(select vchcode from tran1 as t where t.v2=0)) and mastercode1 in (select code from master1 where parentgrp in (" & SubGroupLevelCode(125) & "-1)))"
             End If
             rs_big = New Recordset
-            rs_big = QueryExec.RunSqlQueryReturn(QStr_big, 1)
+            rs_big = QueryExecutor.RunSqlQueryReturn(QStr_big, 1)
             TrnDrBalLon = 0
             If rs_big.RecordCount > 0 Then
                 If Not IsDBNull(rs_big.Fields("PurcAmt").Value) Then
@@ -427,7 +427,7 @@ Partial Public Class MixReport
                 QStr_Sls = "select sum(o) as saleAmt from ( select sum(v12) as o from master1 where  parentgrp in (" & SubGroupLevelCode(127) & "-1) union all select sum(v8) from tran2 where " & NbCon & " and vchcode in(select vchcode from tran1 as t where t.v2 in(select code from master1 as m where m.mastertype=11 and m.b1=-1)) and mastercode1 in (select code from master1 where parentgrp in (" & SubGroupLevelCode(127) & "-1)))"
             End If
             rs_sls = New Recordset
-            rs_sls = QueryExec.RunSqlQueryReturn(QStr_Sls, 1)
+            rs_sls = QueryExecutor.RunSqlQueryReturn(QStr_Sls, 1)
             TtlSDS = 0
             If rs_sls.RecordCount > 0 Then
                 If Not IsDBNull(rs_sls.Fields("saleAmt").Value) Then
@@ -453,7 +453,7 @@ Partial Public Class MixReport
             'Loans
             DrBalLonqry = "select sum(v8) as trnstk,(select sum(v12) from master1 as m where m.parentgrp in(" & SubGroupLevelCode(106) & "-1)) as opnstk from tran2 where " & NbCon & " and trantype = 0 and mastercode1 in (select code from master1 where parentgrp in (" & SubGroupLevelCode(106) & "-1))"
             rsDrBalLon = New Recordset
-            rsDrBalLon = QueryExec.RunSqlQueryReturn(DrBalLonqry, 1)
+            rsDrBalLon = QueryExecutor.RunSqlQueryReturn(DrBalLonqry, 1)
             DrBalLon = 0
             If rsDrBalLon.RecordCount > 0 Then
                 If Not IsDBNull(rsDrBalLon.Fields("Opnstk").Value) Then
@@ -474,7 +474,7 @@ Partial Public Class MixReport
             'Capital Account
             qstr_cap = "select sum(v8) as trnstk,(select sum(v12) from master1 as m where m.parentgrp in(" & SubGroupLevelCode(101) & "-1)) as opnstk from tran2 where " & NbCon & " and trantype = 0 and mastercode1 in (select code from master1 where parentgrp in (" & SubGroupLevelCode(101) & "-1))"
             rs_Cap = New Recordset
-            rs_Cap = QueryExec.RunSqlQueryReturn(qstr_cap, 1)
+            rs_Cap = QueryExecutor.RunSqlQueryReturn(qstr_cap, 1)
             CapAmt = 0
             If rs_Cap.RecordCount > 0 Then
                 If Not IsDBNull(rs_Cap.Fields("Opnstk").Value) Then
@@ -514,7 +514,7 @@ Partial Public Class MixReport
             'Income (Direct)
             QStr_Inc = "select sum(v8) as trnstk,(select sum(v12) from master1 as m where m.parentgrp in(" & SubGroupLevelCode(126) & "-1)) as opnstk from tran2 where " & NbCon & " and trantype = 0 and mastercode1 in (select code from master1 where parentgrp in (" & SubGroupLevelCode(126) & "-1))"
             rs_Inc = New Recordset
-            rs_Inc = QueryExec.RunSqlQueryReturn(QStr_Inc, 1)
+            rs_Inc = QueryExecutor.RunSqlQueryReturn(QStr_Inc, 1)
             IncAmt = 0
             If rs_Inc.RecordCount > 0 Then
                 If Not IsDBNull(rs_Inc.Fields("Opnstk").Value) Then

@@ -28,10 +28,10 @@ Partial Public Class MixReport
         If ReportFilters(2) = "ALL" Then
             mastQry = "select code,name from master1 as m where m.code in(select v150 from tran2 as t where t.trantype=1 and t.vchtype in(9,3)) and mastertype=2"
         ElseIf ReportFilters(2) = "GROUP" Then
-            mastQry = "select code,name from master1 as m where m.code in(" & objMasterService.MasterName2Code(ReportFilters(3), 1, 0) & ") and mastertype=1"
+            mastQry = "select code,name from master1 as m where m.code in(" & MasterData.MasterName2Code(ReportFilters(3), 1, 0) & ") and mastertype=1"
         End If
         Dim mastRs As New ADODB.Recordset
-        mastRs = objExecuteQuery.RunSqlQueryReturn(mastQry, 1)
+        mastRs = QueryExecutor.RunSqlQueryReturn(mastQry, 1)
         Dim itmCnt As Integer
         itmCnt = 0
         Dim totCount As Integer
@@ -115,7 +115,7 @@ Partial Public Class MixReport
         If ReportFilters(2) = "ALL" Then
             cmd = cmd & "v150 as partycode"
         ElseIf ReportFilters(2) = "GROUP" Then
-            cmd = cmd & "(select code from master1 where code=" & objMasterService.MasterName2Code(ReportFilters(3), 1, 0) & ")as partycode "
+            cmd = cmd & "(select code from master1 where code=" & MasterData.MasterName2Code(ReportFilters(3), 1, 0) & ")as partycode "
         End If
         cmd = cmd & " from tran2 where trantype=1 and"
 
@@ -139,7 +139,7 @@ Partial Public Class MixReport
             cmd = cmd & " and vchtype=3"
         End If
         If ReportFilters(4) = "Y" Then
-            cmd = cmd & " and mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters(5), 11, 0) & ")"
+            cmd = cmd & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & ")"
         End If
         If ReportFilters(2) = "GROUP" Then
             cmd = cmd & " and v150 in (select code from master1 where parentgrp in (" & getGroupsMaster(ReportFilters(3)) & "-1))"
@@ -149,7 +149,7 @@ Partial Public Class MixReport
             cmd = cmd & " union all"
             cmd = cmd & " select mastercode1,(select name from master1 as m where m.code=masteropnitem.mastercode1) as Iname,(select parentgrp from master1 where code=masteropnitem.mastercode1) as grp,mastercode2,0,(select name from master1 as m where m.code in(select parentgrp from master1 where code=masteropnitem.mastercode1)) as grpname,(select name from master1 as ms where ms.code in (select v8 from master1 as t where t.code=masteropnitem.mastercode1)) as unit,0,0,0,0 from masteropnitem"
             If ReportFilters(4) = "Y" Then
-                cmd = cmd & " where mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters(5), 11, 0) & ")"
+                cmd = cmd & " where mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & ")"
             End If
         End If
         cmd = cmd & " order by mastercode1"
@@ -163,7 +163,7 @@ Partial Public Class MixReport
         Dim totalItemAmt As Double
         totalItemAmt = 0
         Dim recSalItems As New ADODB.Recordset
-        recSalItems = objExecuteQuery.RunSqlQueryReturn(cmd, 1)
+        recSalItems = QueryExecutor.RunSqlQueryReturn(cmd, 1)
         reccnt = 1
         If recSalItems.RecordCount > 0 Then
             While Not (recSalItems.EOF)
@@ -214,7 +214,7 @@ Partial Public Class MixReport
                         For i As Integer = 2 To MastList.Columns.Count - 2
                             ' Customer columns are matched by header text against the customer's
                             ' name, not by code.
-                            If MastList.Columns(i).Text = objMasterService.MasterCode2Name(recSalItems.Fields("partycode").Value) Then
+                            If MastList.Columns(i).Text = MasterData.MasterCode2Name(recSalItems.Fields("partycode").Value) Then
                                 If ReportFilters(2) = "GROUP" Then
                                     If prevGroupCode <> recSalItems.Fields("grp").Value Then
                                         lstArr(i) = mathFormat(recSalItems.Fields("mqty").Value, 2)
@@ -239,7 +239,7 @@ Partial Public Class MixReport
                         ' Without amounts, the customer columns run up to and including the Total
                         ' Qty column.
                         For i As Integer = 2 To MastList.Columns.Count - 1
-                            If MastList.Columns(i).Text = objMasterService.MasterCode2Name(recSalItems.Fields("partycode").Value) Then
+                            If MastList.Columns(i).Text = MasterData.MasterCode2Name(recSalItems.Fields("partycode").Value) Then
                                 If ReportFilters(2) = "GROUP" Then
                                     If prevGroupCode <> recSalItems.Fields("grp").Value Then
                                         lstArr(i) = mathFormat(recSalItems.Fields("mqty").Value, 2)
@@ -277,7 +277,7 @@ Partial Public Class MixReport
                     cmd1 = cmd1 & " and vchtype=3"
                 End If
                 If ReportFilters(4) = "Y" Then
-                    cmd1 = cmd1 & " and mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters(5), 11, 0) & ")"
+                    cmd1 = cmd1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & ")"
                 End If
                 If ReportFilters(2) = "GROUP" Then
                     cmd1 = cmd1 & " and v150 in (select code from master1 where parentgrp in (" & getGroupsMaster(ReportFilters(3)) & "-1))"
@@ -294,7 +294,7 @@ Partial Public Class MixReport
                 Dim amt As Double
 
 
-                recOpnItems = objExecuteQuery.RunSqlQueryReturn(cmd1, 1)
+                recOpnItems = QueryExecutor.RunSqlQueryReturn(cmd1, 1)
                 ' The aggregate gives one row. A null sum, from no matching rows, shows as zero.
                 While Not (recOpnItems.EOF)
                     ' Quantity and amount are taken together. If either is null, both become zero.

@@ -111,7 +111,7 @@ Partial Public Class MixReport
             ' The literal -1 closes the IN list built from ReportFilters(12), so the text
             ' GetSqlValue returns must end with a separator. Groups are listed in name order.
             Dim StrSql As String = "select code,name from master1 where parentgrp in (" & GetSqlValue(ReportFilters(12)) & "-1) order by name"
-            Nrec = New Recordset : Nrec = QueryRunner.RunSqlQueryReturn(StrSql, 1)
+            Nrec = New Recordset : Nrec = QueryExecutor.RunSqlQueryReturn(StrSql, 1)
             ' Starts at 1 so the first group already shows progress.
             ReportRowCounter = 1
             While Nrec.EOF <> True
@@ -144,7 +144,7 @@ Partial Public Class MixReport
                 ' and changes what the filters apply to.
                 sql = sql & " from tran2 where mastercode1 in (select code from master1 WHERE mastercode1 in (" & Nrec.Fields("code").Value & ") and  vchtype in (9,3) " & " and dated >= " & CommonCode.getDateUsingSrNoType(CDate(ReportFilters(2)), 0, False) & "  and dated <= " & CommonCode.getDateUsingSrNoType(CDate(ReportFilters(3)), 0, False)
                 sql = sql & " )) as v group by vchtype,mastercode1 order by mastercode1"
-                Nrec1 = New Recordset : Nrec1 = QueryRunner.RunSqlQueryReturn(sql, 1)
+                Nrec1 = New Recordset : Nrec1 = QueryExecutor.RunSqlQueryReturn(sql, 1)
                 ' Totals are reset per group, so a vchtype with no rows for this group shows zero
                 ' rather than the previous group's figures.
                 MostSt = 0 : MorecSt = 0

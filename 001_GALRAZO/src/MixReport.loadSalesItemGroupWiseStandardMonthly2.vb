@@ -130,8 +130,8 @@ Partial Public Class MixReport
         ' This selects the child groups (mastertype 6) of the group named in ReportFilters(3),
         ' ordered by name, which sets the grid row order. It runs on that name even when
         ' ReportFilters(2) is "ALL".
-        sqlquery2 = "select code, name from master1 where mastertype=6 and parentgrp=" & MasterSrv.MasterName2Code(ReportFilters(3), 5, 0) & " order by name"       'hid group filter
-        mRs22 = cn.RunSqlQueryReturn(sqlquery2, 1)
+        sqlquery2 = "select code, name from master1 where mastertype=6 and parentgrp=" & MasterData.MasterName2Code(ReportFilters(3), 5, 0) & " order by name"       'hid group filter
+        mRs22 = QueryExecutor.RunSqlQueryReturn(sqlquery2, 1)
 
         ProgressCounter = 1
         While Not mRs22.EOF
@@ -159,7 +159,7 @@ Partial Public Class MixReport
             ' When ReportFilters(0) is "Y", rows are limited to the mastercode2 code of the name
             ' in ReportFilters(1). That same name is shown after "MC :" in the header.
             If ReportFilters(0) = "Y" Then
-                sSQL2 = sSQL2 & " and mastercode2 in (" & MasterSrv.MasterName2Code(ReportFilters(1), 11, 0) & ")"
+                sSQL2 = sSQL2 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & ")"
             End If
 
             If DbEngine = "Acc_Model" Then 'all case
@@ -175,7 +175,7 @@ Partial Public Class MixReport
             sSQL2 = sSQL2 & "  ) as v where v.qty <> 0  order by mastercode1 "
 
             Dim mRs2 As New ADODB.Recordset
-            mRs2 = cn.RunSqlQueryReturn(sSQL2, 1)
+            mRs2 = QueryExecutor.RunSqlQueryReturn(sSQL2, 1)
             ' The counter restarts for each group, so the bar tracks only the current group's
             ' rows. With 4 rows it steps 25, 50, 75, 100 and never passes 100.
             ProgressCounter = 1
@@ -566,7 +566,7 @@ Partial Public Class MixReport
                     ArrayList(25) = RoundNumber(FinalTotalSum * (-1), 2)
                     If ReportFilters(5) = "Y" Then ArrayList(26) = RoundNumber(AmtSum * (-1), 2)
 
-                    ItemNewRw = New ListViewItem(If(ReportFilters(5) = "Y", ArrayList, QtyOnlyRow(ArrayList))) : ItemNewRw.Tag = "itemSaleTrans;" & MasterSrv.MasterCode2Name(mRs22("code").Value) & ";ALL;" & ";" & ";" & ";" & "ONE;" & ReportFilters(1) & ";" & ";" & "" & ";" & "NAME" & ";" & "MAIN" & ";" & ReportFilters(5) & ";" & "" & ";" & ReportFilters(6) & ";"
+                    ItemNewRw = New ListViewItem(If(ReportFilters(5) = "Y", ArrayList, QtyOnlyRow(ArrayList))) : ItemNewRw.Tag = "itemSaleTrans;" & MasterData.MasterCode2Name(mRs22("code").Value) & ";ALL;" & ";" & ";" & ";" & "ONE;" & ReportFilters(1) & ";" & ";" & "" & ";" & "NAME" & ";" & "MAIN" & ";" & ReportFilters(5) & ";" & "" & ";" & ReportFilters(6) & ";"
                     For i1 As Integer = 3 To ReportFilters.Count - 1
                         ItemNewRw.Tag = ItemNewRw.Tag & ReportFilters(i1) & ";"
                     Next

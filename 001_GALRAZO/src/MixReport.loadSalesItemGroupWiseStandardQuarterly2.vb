@@ -88,7 +88,7 @@ Partial Public Class MixReport
         End If
         Lbl_Header5.Text = "Selected"
 
-        Dim qry As String = "select code, name from master1 where mastertype=6 and parentgrp=" & MasterServiceObj.MasterName2Code(ReportFilters(6), 5, 0) & " order by name"
+        Dim qry As String = "select code, name from master1 where mastertype=6 and parentgrp=" & MasterData.MasterName2Code(ReportFilters(6), 5, 0) & " order by name"
         rs = New ADODB.Recordset
         rs = QueryExecutor.RunSqlQueryReturn(qry, 1)
 
@@ -114,7 +114,7 @@ Partial Public Class MixReport
             ' With ReportFilters(0) = "Y", only rows whose mastercode2 is the MC named in
             ' ReportFilters(1) are counted.
             If ReportFilters(0) = "Y" Then
-                qry = qry & " and mastercode2 in (" & MasterServiceObj.MasterName2Code(ReportFilters(1), 11, 0) & ")"
+                qry = qry & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & ")"
             End If
 
             If Acc_Model = "Acc_Model" Then
@@ -397,7 +397,7 @@ Partial Public Class MixReport
                 ' "itemSaleTrans;<item>;ALL;;;ONE;<MC>;;NAME;Main;Y;Y;<filter 2>;" followed by
                 ' ReportFilters(3) onward, each with a trailing ";". Moving or dropping a field
                 ' shifts every field after it.
-                Show_ItemGrp.Tag = "itemSaleTrans;" & MasterServiceObj.MasterCode2Name(rs!code.Value) & ";ALL;" & ";" & ";ONE;" & ReportFilters(1) & ";;" & "NAME" & ";" & "Main" & ";" & "Y" & ";" & "Y" & ";" & ReportFilters(2) & ";"
+                Show_ItemGrp.Tag = "itemSaleTrans;" & MasterData.MasterCode2Name(rs!code.Value) & ";ALL;" & ";" & ";ONE;" & ReportFilters(1) & ";;" & "NAME" & ";" & "Main" & ";" & "Y" & ";" & "Y" & ";" & ReportFilters(2) & ";"
                 For tmp_cnt As Integer = 3 To ReportFilters.Count - 1
                     Show_ItemGrp.Tag = Show_ItemGrp.Tag & ReportFilters(tmp_cnt) & ";"
                 Next

@@ -118,7 +118,7 @@ Partial Public Class MixReport
             ' row.
             Sqlqry = "select pgrpode,pgrp from (select (select parentgrp from master1 where code in (tran1.v1) ) as pgrpode,(select name from master1 where code in (select parentgrp from master1 where code in (tran1.v1))) as pgrp from tran1 where vchtype in (9,3) ) as v group by pgrpode,pgrp order by pgrp"
             Dim rs1 As New ADODB.Recordset
-            rs1 = QueryExec.RunSqlQueryReturn(Sqlqry, 1)
+            rs1 = QueryExecutor.RunSqlQueryReturn(Sqlqry, 1)
 
             ' RowCounter is not declared in this method; it is reset here for each build.
             RowCounter = 1
@@ -157,7 +157,7 @@ Partial Public Class MixReport
                 Dim Sql As String = "select v1 from tran1 where vchtype in (9,3) and v1 in (select code from master1 where parentgrp in (" & rs1.Fields("pgrpode").Value & ")) group by v1"
 
                 Dim rs As New ADODB.Recordset
-                rs = QueryExec.RunSqlQueryReturn(Sql, 1)
+                rs = QueryExecutor.RunSqlQueryReturn(Sql, 1)
                 While rs.EOF = False
 
                     Sql = ""
@@ -166,19 +166,19 @@ Partial Public Class MixReport
 
                     ' Counts distinct vouchers, so a sale voucher with three lines of the item
                     ' counts once. Date bounds are inclusive on both ends.
-                    Sql = Sql & ",(select count(vchcode) FROM (SELECT DISTINCT vchcode  FROM tran2  WHERE mastercode1 in (" & MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & ") and vchtype=9 and vchcode in (select vchcode from tran1 where v1 in (" & rs("v1").Value & ") and  vchtype in (9) and dated >= " & DateIconv(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & DateIconv(CDate(ReportFilters(4)), 0, False) & ") "
+                    Sql = Sql & ",(select count(vchcode) FROM (SELECT DISTINCT vchcode  FROM tran2  WHERE mastercode1 in (" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ") and vchtype=9 and vchcode in (select vchcode from tran1 where v1 in (" & rs("v1").Value & ") and  vchtype in (9) and dated >= " & DateIconv(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & DateIconv(CDate(ReportFilters(4)), 0, False) & ") "
                     ' ReportFilters(1) must be exactly "Y" or "N". The closing parentheses and the
                     ' column alias are appended only in those two branches.
                     If ReportFilters(1) = "Y" Then
-                        Sql = Sql & " and mastercode2 in (" & MasterSvc.MasterName2Code(ReportFilters(2), 11, 0) & ")) as m ) as salevch"
+                        Sql = Sql & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as m ) as salevch"
                     ElseIf ReportFilters(1) = "N" Then
                         Sql = Sql & ") as m ) as salevch"
                     End If
 
                     ' Same count as salevch, for vchtype 3 vouchers of this party.
-                    Sql = Sql & ",(select count(vchcode) FROM (SELECT DISTINCT vchcode  FROM tran2  WHERE mastercode1 in (" & MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & ") and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & rs("v1").Value & ") and  vchtype in (3)  and dated >= " & DateIconv(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & DateIconv(CDate(ReportFilters(4)), 0, False) & ") "
+                    Sql = Sql & ",(select count(vchcode) FROM (SELECT DISTINCT vchcode  FROM tran2  WHERE mastercode1 in (" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ") and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & rs("v1").Value & ") and  vchtype in (3)  and dated >= " & DateIconv(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & DateIconv(CDate(ReportFilters(4)), 0, False) & ") "
                     If ReportFilters(1) = "Y" Then
-                        Sql = Sql & " and mastercode2 in (" & MasterSvc.MasterName2Code(ReportFilters(2), 11, 0) & ")) as v ) as srtnvch"
+                        Sql = Sql & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as v ) as srtnvch"
                     ElseIf ReportFilters(1) = "N" Then
                         Sql = Sql & ") as v ) as srtnvch"
                     End If
@@ -186,56 +186,56 @@ Partial Public Class MixReport
                     ' Quantity of the item on this party's sale vouchers, limited to trantype 1
                     ' lines. The material centre filter applies to mastercode2 of the tran2 line,
                     ' not to the voucher.
-                    Sql = Sql & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=9  and vchcode in (select vchcode from tran1 where v1 in (" & rs("v1").Value & ")" & " and  vchtype in (9)  and dated >= " & DateIconv(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & DateIconv(CDate(ReportFilters(4)), 0, False) & ")"
+                    Sql = Sql & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=9  and vchcode in (select vchcode from tran1 where v1 in (" & rs("v1").Value & ")" & " and  vchtype in (9)  and dated >= " & DateIconv(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & DateIconv(CDate(ReportFilters(4)), 0, False) & ")"
                     If ReportFilters(1) = "Y" Then
-                        Sql = Sql & " and mastercode2 in (" & MasterSvc.MasterName2Code(ReportFilters(2), 11, 0) & ")) as saleqty"
+                        Sql = Sql & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as saleqty"
                     ElseIf ReportFilters(1) = "N" Then
                         Sql = Sql & ") as saleqty"
                     End If
-                    Sql = Sql & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & rs("v1").Value & ")" & " and  vchtype in (3) and dated >= " & DateIconv(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & DateIconv(CDate(ReportFilters(4)), 0, False) & ") "
+                    Sql = Sql & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & rs("v1").Value & ")" & " and  vchtype in (3) and dated >= " & DateIconv(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & DateIconv(CDate(ReportFilters(4)), 0, False) & ") "
                     If ReportFilters(1) = "Y" Then
-                        Sql = Sql & " and mastercode2 in (" & MasterSvc.MasterName2Code(ReportFilters(2), 11, 0) & ")) as srtnqty"
+                        Sql = Sql & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as srtnqty"
                     ElseIf ReportFilters(1) = "N" Then
                         Sql = Sql & ") as srtnqty"
                     End If
                     ' Sale and return lines are summed together into one quantity. The nett figure
                     ' therefore depends on how the two voucher types are signed in v145.
-                    Sql = Sql & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (" & rs("v1").Value & ")" & " and  vchtype in (9,3) and dated >= " & DateIconv(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & DateIconv(CDate(ReportFilters(4)), 0, False) & ")"
+                    Sql = Sql & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (" & rs("v1").Value & ")" & " and  vchtype in (9,3) and dated >= " & DateIconv(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & DateIconv(CDate(ReportFilters(4)), 0, False) & ")"
                     If ReportFilters(1) = "Y" Then
-                        Sql = Sql & " and mastercode2 in (" & MasterSvc.MasterName2Code(ReportFilters(2), 11, 0) & ")) as nettsaleqty"
+                        Sql = Sql & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as nettsaleqty"
                     ElseIf ReportFilters(1) = "N" Then
                         Sql = Sql & ") as nettsaleqty"
                     End If
-                    Sql = Sql & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=9 and vchcode in (select vchcode from tran1 where v1 in (" & rs("v1").Value & ")" & " and  vchtype in (9) and dated >= " & DateIconv(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & DateIconv(CDate(ReportFilters(4)), 0, False) & ")"
+                    Sql = Sql & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=9 and vchcode in (select vchcode from tran1 where v1 in (" & rs("v1").Value & ")" & " and  vchtype in (9) and dated >= " & DateIconv(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & DateIconv(CDate(ReportFilters(4)), 0, False) & ")"
                     If ReportFilters(1) = "Y" Then
-                        Sql = Sql & " and mastercode2 in (" & MasterSvc.MasterName2Code(ReportFilters(2), 11, 0) & ")) as saleamt"
+                        Sql = Sql & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as saleamt"
                     ElseIf ReportFilters(1) = "N" Then
                         Sql = Sql & ") as saleamt"
                     End If
-                    Sql = Sql & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & rs("v1").Value & ")" & " and  vchtype in (3) and dated >= " & DateIconv(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & DateIconv(CDate(ReportFilters(4)), 0, False) & ")"
+                    Sql = Sql & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & rs("v1").Value & ")" & " and  vchtype in (3) and dated >= " & DateIconv(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & DateIconv(CDate(ReportFilters(4)), 0, False) & ")"
                     If ReportFilters(1) = "Y" Then
-                        Sql = Sql & " and mastercode2 in (" & MasterSvc.MasterName2Code(ReportFilters(2), 11, 0) & ")) as srtnamt"
+                        Sql = Sql & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as srtnamt"
                     ElseIf ReportFilters(1) = "N" Then
                         Sql = Sql & ") as srtnamt"
                     End If
                     ' Nett amount is built the same way as nettsaleqty, with v3 instead of v145.
-                    Sql = Sql & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (" & rs("v1").Value & ")" & " and  vchtype in (9,3) and dated >= " & DateIconv(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & DateIconv(CDate(ReportFilters(4)), 0, False) & ")"
+                    Sql = Sql & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (" & rs("v1").Value & ")" & " and  vchtype in (9,3) and dated >= " & DateIconv(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & DateIconv(CDate(ReportFilters(4)), 0, False) & ")"
                     If ReportFilters(1) = "Y" Then
-                        Sql = Sql & " and mastercode2 in (" & MasterSvc.MasterName2Code(ReportFilters(2), 11, 0) & ")) as nettsaleamt"
+                        Sql = Sql & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as nettsaleamt"
                     ElseIf ReportFilters(1) = "N" Then
                         Sql = Sql & ") as nettsaleamt"
                     End If
                     ' In SQL a row where any of v15, v16 or v17 is NULL gives a NULL sum, and SUM
                     ' skips that row entirely.
-                    Sql = Sql & ",(select sum(v15+v16+v17) FROM tran2  WHERE mastercode1 in (" & MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=9 and vchcode in (select vchcode from tran1 where v1 in (" & rs("v1").Value & ")" & " and  vchtype in (9) and dated >= " & DateIconv(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & DateIconv(CDate(ReportFilters(4)), 0, False) & ")"
+                    Sql = Sql & ",(select sum(v15+v16+v17) FROM tran2  WHERE mastercode1 in (" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=9 and vchcode in (select vchcode from tran1 where v1 in (" & rs("v1").Value & ")" & " and  vchtype in (9) and dated >= " & DateIconv(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & DateIconv(CDate(ReportFilters(4)), 0, False) & ")"
                     If ReportFilters(1) = "Y" Then
-                        Sql = Sql & " and mastercode2 in (" & MasterSvc.MasterName2Code(ReportFilters(2), 11, 0) & ")) as salegstamt"
+                        Sql = Sql & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as salegstamt"
                     ElseIf ReportFilters(1) = "N" Then
                         Sql = Sql & ") as salegstamt"
                     End If
-                    Sql = Sql & ",(select sum(v15+v16+v17) FROM tran2  WHERE mastercode1 in (" & MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & rs("v1").Value & ")" & " and  vchtype in (3) and dated >= " & DateIconv(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & DateIconv(CDate(ReportFilters(4)), 0, False) & ")"
+                    Sql = Sql & ",(select sum(v15+v16+v17) FROM tran2  WHERE mastercode1 in (" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & rs("v1").Value & ")" & " and  vchtype in (3) and dated >= " & DateIconv(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & DateIconv(CDate(ReportFilters(4)), 0, False) & ")"
                     If ReportFilters(1) = "Y" Then
-                        Sql = Sql & " and mastercode2 in (" & MasterSvc.MasterName2Code(ReportFilters(2), 11, 0) & ")) as srtngstamt"
+                        Sql = Sql & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as srtngstamt"
                     ElseIf ReportFilters(1) = "N" Then
                         Sql = Sql & ") as srtngstamt"
                     End If
@@ -243,10 +243,10 @@ Partial Public Class MixReport
                     ' The outer filter repeats the item, trantype, vchtype, date range and
                     ' material centre conditions. A party only contributes when the item actually
                     ' moved for it in the range.
-                    Sql = Sql & " FROM tran2 as t  WHERE t.mastercode1 in (" & MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & ") and t.trantype=1 and t.vchtype in (9,3) " & " and t.dated >= " & DateIconv(CDate(ReportFilters(3)), 0, False) & "  and t.dated <= " & DateIconv(CDate(ReportFilters(4)), 0, False) & ""
-                    If ReportFilters(1) = "Y" Then Sql = Sql & " and t.mastercode2 in (" & MasterSvc.MasterName2Code(ReportFilters(2), 11, 0) & ")" ' Material Center fil
+                    Sql = Sql & " FROM tran2 as t  WHERE t.mastercode1 in (" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ") and t.trantype=1 and t.vchtype in (9,3) " & " and t.dated >= " & DateIconv(CDate(ReportFilters(3)), 0, False) & "  and t.dated <= " & DateIconv(CDate(ReportFilters(4)), 0, False) & ""
+                    If ReportFilters(1) = "Y" Then Sql = Sql & " and t.mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")" ' Material Center fil
                     Dim rs2 As New ADODB.Recordset
-                    rs2 = QueryExec.RunSqlQueryReturn(Sql, 1)
+                    rs2 = QueryExecutor.RunSqlQueryReturn(Sql, 1)
                     While rs2.EOF = False
                         ' SUM and COUNT subqueries return NULL when no line matches. These checks
                         ' leave the total unchanged in that case.

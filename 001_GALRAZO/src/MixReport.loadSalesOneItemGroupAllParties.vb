@@ -141,82 +141,82 @@ Partial Public Class MixReport
 
                 Dim strsql As String = ""
                 strsql = "select DISTINCT mastercode1 "
-                strsql = strsql & ",(select count(vchcode) FROM (SELECT DISTINCT vchcode  FROM tran2  WHERE mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & MasterSrv.MasterName2Code(ReportFilters(0), 5, 0) & ")) and vchtype=9 and vchcode in (select vchcode from tran1 where v1 in (" & rsMasteName.Fields("v1").Value & ") and  vchtype in (9) and dated >= " & FromDateForDataBase(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FromDateForDataBase(CDate(ReportFilters(4)), 0, False) & ") "
+                strsql = strsql & ",(select count(vchcode) FROM (SELECT DISTINCT vchcode  FROM tran2  WHERE mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & MasterData.MasterName2Code(ReportFilters(0), 5, 0) & ")) and vchtype=9 and vchcode in (select vchcode from tran1 where v1 in (" & rsMasteName.Fields("v1").Value & ") and  vchtype in (9) and dated >= " & FromDateForDataBase(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FromDateForDataBase(CDate(ReportFilters(4)), 0, False) & ") "
                 If ReportFilters(1) = "Y" Then
-                    strsql = strsql & " and mastercode2 in (" & MasterSrv.MasterName2Code((ReportFilters(2)), 11, 0) & ")) as m ) as salevch"
+                    strsql = strsql & " and mastercode2 in (" & MasterData.MasterName2Code((ReportFilters(2)), 11, 0) & ")) as m ) as salevch"
                 ElseIf ReportFilters(1) = "N" Then
                     strsql = strsql & ") as m ) as salevch"
 
                 End If
                 '---------------------------------------------
-                strsql = strsql & ",(select count(vchcode) FROM (SELECT DISTINCT vchcode  FROM tran2  WHERE mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & MasterSrv.MasterName2Code(ReportFilters(0), 5, 0) & ")) and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & rsMasteName.Fields("v1").Value & ") and  vchtype in (3)  and dated >= " & FromDateForDataBase(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FromDateForDataBase(CDate(ReportFilters(4)), 0, False) & ") "
+                strsql = strsql & ",(select count(vchcode) FROM (SELECT DISTINCT vchcode  FROM tran2  WHERE mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & MasterData.MasterName2Code(ReportFilters(0), 5, 0) & ")) and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & rsMasteName.Fields("v1").Value & ") and  vchtype in (3)  and dated >= " & FromDateForDataBase(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FromDateForDataBase(CDate(ReportFilters(4)), 0, False) & ") "
                 If ReportFilters(1) = "Y" Then
-                    strsql = strsql & " and mastercode2 in (" & MasterSrv.MasterName2Code((ReportFilters(2)), 11, 0) & ")) as v ) as srtnvch"
+                    strsql = strsql & " and mastercode2 in (" & MasterData.MasterName2Code((ReportFilters(2)), 11, 0) & ")) as v ) as srtnvch"
                 ElseIf ReportFilters(1) = "N" Then
                     strsql = strsql & ") as v ) as srtnvch"
                 End If
                 '---------------------------------------------
-                strsql = strsql & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & MasterSrv.MasterName2Code(ReportFilters(0), 5, 0) & ")) and trantype=1 and vchtype=9  and vchcode in (select vchcode from tran1 where v1 in (" & rsMasteName.Fields("v1").Value & ") and  vchtype in (9)  and dated >= " & FromDateForDataBase(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FromDateForDataBase(CDate(ReportFilters(4)), 0, False) & ")"
+                strsql = strsql & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & MasterData.MasterName2Code(ReportFilters(0), 5, 0) & ")) and trantype=1 and vchtype=9  and vchcode in (select vchcode from tran1 where v1 in (" & rsMasteName.Fields("v1").Value & ") and  vchtype in (9)  and dated >= " & FromDateForDataBase(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FromDateForDataBase(CDate(ReportFilters(4)), 0, False) & ")"
                 If ReportFilters(1) = "Y" Then
-                    strsql = strsql & " and mastercode2 in (" & MasterSrv.MasterName2Code((ReportFilters(2)), 11, 0) & ")) as saleqty"
+                    strsql = strsql & " and mastercode2 in (" & MasterData.MasterName2Code((ReportFilters(2)), 11, 0) & ")) as saleqty"
                 ElseIf ReportFilters(1) = "N" Then
                     strsql = strsql & ") as saleqty"
                 End If
                 '---------------------------------------------
-                strsql = strsql & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & MasterSrv.MasterName2Code(ReportFilters(0), 5, 0) & ")) and trantype=1 and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & rsMasteName.Fields("v1").Value & ") and  vchtype in (3) and dated >= " & FromDateForDataBase(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FromDateForDataBase(CDate(ReportFilters(4)), 0, False) & ") "
+                strsql = strsql & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & MasterData.MasterName2Code(ReportFilters(0), 5, 0) & ")) and trantype=1 and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & rsMasteName.Fields("v1").Value & ") and  vchtype in (3) and dated >= " & FromDateForDataBase(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FromDateForDataBase(CDate(ReportFilters(4)), 0, False) & ") "
                 If ReportFilters(1) = "Y" Then
-                    strsql = strsql & " and mastercode2 in (" & MasterSrv.MasterName2Code((ReportFilters(2)), 11, 0) & ")) as srtnqty"
+                    strsql = strsql & " and mastercode2 in (" & MasterData.MasterName2Code((ReportFilters(2)), 11, 0) & ")) as srtnqty"
                 ElseIf ReportFilters(1) = "N" Then
                     strsql = strsql & ") as srtnqty"
                 End If
                 '---------------------------------------------
-                strsql = strsql & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & MasterSrv.MasterName2Code(ReportFilters(0), 5, 0) & ")) and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (" & rsMasteName.Fields("v1").Value & ") and  vchtype in (9,3) and dated >= " & FromDateForDataBase(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FromDateForDataBase(CDate(ReportFilters(4)), 0, False) & ")"
+                strsql = strsql & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & MasterData.MasterName2Code(ReportFilters(0), 5, 0) & ")) and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (" & rsMasteName.Fields("v1").Value & ") and  vchtype in (9,3) and dated >= " & FromDateForDataBase(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FromDateForDataBase(CDate(ReportFilters(4)), 0, False) & ")"
                 If ReportFilters(1) = "Y" Then
-                    strsql = strsql & " and mastercode2 in (" & MasterSrv.MasterName2Code((ReportFilters(2)), 11, 0) & ")) as nettsaleqty"
+                    strsql = strsql & " and mastercode2 in (" & MasterData.MasterName2Code((ReportFilters(2)), 11, 0) & ")) as nettsaleqty"
                 ElseIf ReportFilters(1) = "N" Then
                     strsql = strsql & ") as nettsaleqty"
                 End If
                 '---------------------------------------------
-                strsql = strsql & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & MasterSrv.MasterName2Code(ReportFilters(0), 5, 0) & ")) and trantype=1 and vchtype=9 and vchcode in (select vchcode from tran1 where v1 in (" & rsMasteName.Fields("v1").Value & ") and  vchtype in (9) and dated >= " & FromDateForDataBase(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FromDateForDataBase(CDate(ReportFilters(4)), 0, False) & ")"
+                strsql = strsql & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & MasterData.MasterName2Code(ReportFilters(0), 5, 0) & ")) and trantype=1 and vchtype=9 and vchcode in (select vchcode from tran1 where v1 in (" & rsMasteName.Fields("v1").Value & ") and  vchtype in (9) and dated >= " & FromDateForDataBase(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FromDateForDataBase(CDate(ReportFilters(4)), 0, False) & ")"
                 If ReportFilters(1) = "Y" Then
-                    strsql = strsql & " and mastercode2 in (" & MasterSrv.MasterName2Code((ReportFilters(2)), 11, 0) & ")) as saleamt"
+                    strsql = strsql & " and mastercode2 in (" & MasterData.MasterName2Code((ReportFilters(2)), 11, 0) & ")) as saleamt"
                 ElseIf ReportFilters(1) = "N" Then
                     strsql = strsql & ") as saleamt"
                 End If
                 '---------------------------------------------
-                strsql = strsql & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & MasterSrv.MasterName2Code(ReportFilters(0), 5, 0) & ")) and trantype=1 and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & rsMasteName.Fields("v1").Value & ") and  vchtype in (3) and dated >= " & FromDateForDataBase(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FromDateForDataBase(CDate(ReportFilters(4)), 0, False) & ")"
+                strsql = strsql & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & MasterData.MasterName2Code(ReportFilters(0), 5, 0) & ")) and trantype=1 and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & rsMasteName.Fields("v1").Value & ") and  vchtype in (3) and dated >= " & FromDateForDataBase(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FromDateForDataBase(CDate(ReportFilters(4)), 0, False) & ")"
                 If ReportFilters(1) = "Y" Then
-                    strsql = strsql & " and mastercode2 in (" & MasterSrv.MasterName2Code((ReportFilters(2)), 11, 0) & ")) as srtnamt"
+                    strsql = strsql & " and mastercode2 in (" & MasterData.MasterName2Code((ReportFilters(2)), 11, 0) & ")) as srtnamt"
                 ElseIf ReportFilters(1) = "N" Then
                     strsql = strsql & ") as srtnamt"
                 End If
                 '---------------------------------------------
-                strsql = strsql & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & MasterSrv.MasterName2Code(ReportFilters(0), 5, 0) & ")) and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (" & rsMasteName.Fields("v1").Value & ") and  vchtype in (9,3) and dated >= " & FromDateForDataBase(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FromDateForDataBase(CDate(ReportFilters(4)), 0, False) & ")"
+                strsql = strsql & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & MasterData.MasterName2Code(ReportFilters(0), 5, 0) & ")) and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (" & rsMasteName.Fields("v1").Value & ") and  vchtype in (9,3) and dated >= " & FromDateForDataBase(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FromDateForDataBase(CDate(ReportFilters(4)), 0, False) & ")"
                 If ReportFilters(1) = "Y" Then
-                    strsql = strsql & " and mastercode2 in (" & MasterSrv.MasterName2Code((ReportFilters(2)), 11, 0) & ")) as nettsaleamt"
+                    strsql = strsql & " and mastercode2 in (" & MasterData.MasterName2Code((ReportFilters(2)), 11, 0) & ")) as nettsaleamt"
                 ElseIf ReportFilters(1) = "N" Then
                     strsql = strsql & ") as nettsaleamt"
                 End If
                 '------------------------------------------
-                strsql = strsql & ",(select sum(v15+v16+v17) FROM tran2  WHERE mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & MasterSrv.MasterName2Code(ReportFilters(0), 5, 0) & ")) and trantype=1 and vchtype=9 and vchcode in (select vchcode from tran1 where v1 in (" & rsMasteName.Fields("v1").Value & ") and  vchtype in (9) and dated >= " & FromDateForDataBase(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FromDateForDataBase(CDate(ReportFilters(4)), 0, False) & ")"
+                strsql = strsql & ",(select sum(v15+v16+v17) FROM tran2  WHERE mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & MasterData.MasterName2Code(ReportFilters(0), 5, 0) & ")) and trantype=1 and vchtype=9 and vchcode in (select vchcode from tran1 where v1 in (" & rsMasteName.Fields("v1").Value & ") and  vchtype in (9) and dated >= " & FromDateForDataBase(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FromDateForDataBase(CDate(ReportFilters(4)), 0, False) & ")"
                 If ReportFilters(1) = "Y" Then
-                    strsql = strsql & " and mastercode2 in (" & MasterSrv.MasterName2Code((ReportFilters(2)), 11, 0) & ")) as salegstamt"
+                    strsql = strsql & " and mastercode2 in (" & MasterData.MasterName2Code((ReportFilters(2)), 11, 0) & ")) as salegstamt"
                 ElseIf ReportFilters(1) = "N" Then
                     strsql = strsql & ") as salegstamt"
                 End If
                 '-----------------------------------------------------------------------------------------
-                strsql = strsql & ",(select sum(v15+v16+v17) FROM tran2  WHERE mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & MasterSrv.MasterName2Code(ReportFilters(0), 5, 0) & ")) and trantype=1 and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & rsMasteName.Fields("v1").Value & ") and  vchtype in (3) and dated >= " & FromDateForDataBase(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FromDateForDataBase(CDate(ReportFilters(4)), 0, False) & ")"
+                strsql = strsql & ",(select sum(v15+v16+v17) FROM tran2  WHERE mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & MasterData.MasterName2Code(ReportFilters(0), 5, 0) & ")) and trantype=1 and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & rsMasteName.Fields("v1").Value & ") and  vchtype in (3) and dated >= " & FromDateForDataBase(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & FromDateForDataBase(CDate(ReportFilters(4)), 0, False) & ")"
                 If ReportFilters(1) = "Y" Then
-                    strsql = strsql & " and mastercode2 in (" & MasterSrv.MasterName2Code((ReportFilters(2)), 11, 0) & ")) as srtngstamt"
+                    strsql = strsql & " and mastercode2 in (" & MasterData.MasterName2Code((ReportFilters(2)), 11, 0) & ")) as srtngstamt"
                 ElseIf ReportFilters(1) = "N" Then
                     strsql = strsql & ") as srtngstamt"
                 End If
 
-                strsql = strsql & " FROM tran2 as t  WHERE t.mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & MasterSrv.MasterName2Code(ReportFilters(0), 5, 0) & "))"
+                strsql = strsql & " FROM tran2 as t  WHERE t.mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & MasterData.MasterName2Code(ReportFilters(0), 5, 0) & "))"
                 strsql = strsql & " and t.trantype=1 and t.vchtype in (9,3)  and t.dated >= " & FromDateForDataBase(CDate(ReportFilters(3)), 0, False) & "  and t.dated <= " & FromDateForDataBase(CDate(ReportFilters(4)), 0, False)
 
                 If ReportFilters(1) = "Y" Then
-                    strsql = strsql & " and t.mastercode2 in (" & MasterSrv.MasterName2Code((ReportFilters(2)), 11, 0) & ")"
+                    strsql = strsql & " and t.mastercode2 in (" & MasterData.MasterName2Code((ReportFilters(2)), 11, 0) & ")"
                 End If
 
                 rs = New Recordset
@@ -281,7 +281,7 @@ Partial Public Class MixReport
                         focusindex = focusindex + 1
                     End If
                     If ReportFilters(5) = "Nett Sale" Then
-                        ReportFooter(focusindex) = FormatDecimal(nnettsaleqty, CompanySettings.CurrencyDecimalPlace)
+                        ReportFooter(focusindex) = FormatDecimal(nnettsaleqty, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(focusindex))) = 0 Then Throw_Total_Footer(focusindex) = 0
                         Throw_Total_Footer(focusindex) = FormatDecimal(Throw_Total_Footer(focusindex) + CDbl(nnettsaleqty), 2)
                         focusindex = focusindex + 1

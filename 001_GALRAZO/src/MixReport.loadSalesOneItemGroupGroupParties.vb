@@ -115,10 +115,10 @@ Partial Public Class MixReport
             sSql &= "(select concat(T2 , ' ' , T3 , ' ' , T4 , ' ' , T5 ) from master1 where code in (tran1.v1)) as adress,"
         End If
         sSql &= "(select T10 from master1 where code in (tran1.v1)) as gstin"
-        sSql &= " from tran1 where vchtype in (9,3) and v1 in (select code from master1 where mastertype=2 and  parentgrp in (" & gMasterService.MasterName2Code(ReportFilters(0), 1, 0) & "))"
+        sSql &= " from tran1 where vchtype in (9,3) and v1 in (select code from master1 where mastertype=2 and  parentgrp in (" & MasterData.MasterName2Code(ReportFilters(0), 1, 0) & "))"
         sSql &= "  group by v1) as v order by pname"
         oRs = New ADODB.Recordset
-        oRs = gDbTransaction.RunSqlQueryReturn(sSql, 1)
+        oRs = QueryExecutor.RunSqlQueryReturn(sSql, 1)
 
         Dim SaleVch, SrtnVch, SaleQty, SrtnQty, NettSaleQty, SaleAmt, SrtnAmt, NettSaleAmt, SaleGstAmt, SrtnGstAmt As Double
         Dim mCount As Integer
@@ -139,96 +139,96 @@ Partial Public Class MixReport
             Dim sWhere As String = ""
 
             sWhere = "select DISTINCT mastercode1 "
-            sWhere &= ",(select count(vchcode) FROM (SELECT DISTINCT vchcode  FROM tran2  WHERE mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & gMasterService.MasterName2Code(ReportFilters(1), 5, 0) & ")) and vchtype=9 and vchcode in (select vchcode from tran1 where v1 in (" & oRs.Fields("v1").Value & ") and  vchtype in (9) "
+            sWhere &= ",(select count(vchcode) FROM (SELECT DISTINCT vchcode  FROM tran2  WHERE mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & MasterData.MasterName2Code(ReportFilters(1), 5, 0) & ")) and vchtype=9 and vchcode in (select vchcode from tran1 where v1 in (" & oRs.Fields("v1").Value & ") and  vchtype in (9) "
             sWhere &= " and dated >= " & aqf(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & aqf(CDate(ReportFilters(5)), 0, False) & " ) "
             If ReportFilters(2) = "Y" Then
-                sWhere &= " and mastercode2 in (" & gMasterService.MasterName2Code(ReportFilters(3), 11, 0) & ")) as m ) as salevch"
+                sWhere &= " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")) as m ) as salevch"
             ElseIf ReportFilters(2) = "N" Then
                 sWhere &= ") as m ) as salevch"
             End If
 
-            sWhere &= ",(select count(vchcode) FROM (SELECT DISTINCT vchcode  FROM tran2  WHERE mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & gMasterService.MasterName2Code(ReportFilters(1), 5, 0) & ")) and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & oRs.Fields("v1").Value & ") and  vchtype in (3)  "
+            sWhere &= ",(select count(vchcode) FROM (SELECT DISTINCT vchcode  FROM tran2  WHERE mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & MasterData.MasterName2Code(ReportFilters(1), 5, 0) & ")) and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & oRs.Fields("v1").Value & ") and  vchtype in (3)  "
             sWhere &= " and dated >= " & aqf(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & aqf(CDate(ReportFilters(5)), 0, False) & " ) "
             If ReportFilters(2) = "Y" Then
-                sWhere &= " and mastercode2 in (" & gMasterService.MasterName2Code(ReportFilters(3), 11, 0) & ")) as v ) as srtnvch"
+                sWhere &= " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")) as v ) as srtnvch"
             ElseIf ReportFilters(2) = "N" Then
                 sWhere &= ") as v ) as srtnvch"
             End If
 
-            sWhere &= ",(select sum(v145) FROM tran2  WHERE mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & gMasterService.MasterName2Code(ReportFilters(1), 5, 0) & ")) and trantype=1 and vchtype=9  and vchcode in (select vchcode from tran1 where v1 in (" & oRs.Fields("v1").Value & ") and  vchtype in (9)  "
+            sWhere &= ",(select sum(v145) FROM tran2  WHERE mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & MasterData.MasterName2Code(ReportFilters(1), 5, 0) & ")) and trantype=1 and vchtype=9  and vchcode in (select vchcode from tran1 where v1 in (" & oRs.Fields("v1").Value & ") and  vchtype in (9)  "
             sWhere &= " and dated >= " & aqf(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & aqf(CDate(ReportFilters(5)), 0, False) & " )"
             If ReportFilters(2) = "Y" Then
-                sWhere &= " and mastercode2 in (" & gMasterService.MasterName2Code(ReportFilters(3), 11, 0) & ")) as saleqty"
+                sWhere &= " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")) as saleqty"
             ElseIf ReportFilters(2) = "N" Then
                 sWhere &= ") as saleqty"
             End If
 
-            sWhere &= ",(select sum(v145) FROM tran2  WHERE mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & gMasterService.MasterName2Code(ReportFilters(1), 5, 0) & ")) and trantype=1 and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & oRs.Fields("v1").Value & ") and  vchtype in (3)"
+            sWhere &= ",(select sum(v145) FROM tran2  WHERE mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & MasterData.MasterName2Code(ReportFilters(1), 5, 0) & ")) and trantype=1 and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & oRs.Fields("v1").Value & ") and  vchtype in (3)"
             sWhere &= " and dated >= " & aqf(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & aqf(CDate(ReportFilters(5)), 0, False) & " ) "
             If ReportFilters(2) = "Y" Then
-                sWhere &= " and mastercode2 in (" & gMasterService.MasterName2Code(ReportFilters(3), 11, 0) & ")) as srtnqty"
+                sWhere &= " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")) as srtnqty"
             ElseIf ReportFilters(2) = "N" Then
                 sWhere &= ") as srtnqty"
             End If
 
-            sWhere &= ",(select sum(v145) FROM tran2  WHERE mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & gMasterService.MasterName2Code(ReportFilters(1), 5, 0) & ")) and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (" & oRs.Fields("v1").Value & ") and  vchtype in (9,3) "
+            sWhere &= ",(select sum(v145) FROM tran2  WHERE mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & MasterData.MasterName2Code(ReportFilters(1), 5, 0) & ")) and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (" & oRs.Fields("v1").Value & ") and  vchtype in (9,3) "
             sWhere &= " and dated >= " & aqf(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & aqf(CDate(ReportFilters(5)), 0, False) & " )"
             If ReportFilters(2) = "Y" Then
-                sWhere &= " and mastercode2 in (" & gMasterService.MasterName2Code(ReportFilters(3), 11, 0) & ")) as nettsaleqty"
+                sWhere &= " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")) as nettsaleqty"
             ElseIf ReportFilters(2) = "N" Then
                 sWhere &= ") as nettsaleqty"
             End If
 
-            sWhere &= ",(select sum(v3) FROM tran2  WHERE mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & gMasterService.MasterName2Code(ReportFilters(1), 5, 0) & ")) and trantype=1 and vchtype=9 and vchcode in (select vchcode from tran1 where v1 in (" & oRs.Fields("v1").Value & ") and  vchtype in (9) "
+            sWhere &= ",(select sum(v3) FROM tran2  WHERE mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & MasterData.MasterName2Code(ReportFilters(1), 5, 0) & ")) and trantype=1 and vchtype=9 and vchcode in (select vchcode from tran1 where v1 in (" & oRs.Fields("v1").Value & ") and  vchtype in (9) "
             sWhere &= " and dated >= " & aqf(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & aqf(CDate(ReportFilters(5)), 0, False) & " )"
             If ReportFilters(2) = "Y" Then
-                sWhere &= " and mastercode2 in (" & gMasterService.MasterName2Code(ReportFilters(3), 11, 0) & ")) as saleamt"
+                sWhere &= " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")) as saleamt"
             ElseIf ReportFilters(2) = "N" Then
                 sWhere &= ") as saleamt"
             End If
 
-            sWhere &= ",(select sum(v3) FROM tran2  WHERE mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & gMasterService.MasterName2Code(ReportFilters(1), 5, 0) & ")) and trantype=1 and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & oRs.Fields("v1").Value & ") and  vchtype in (3) "
+            sWhere &= ",(select sum(v3) FROM tran2  WHERE mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & MasterData.MasterName2Code(ReportFilters(1), 5, 0) & ")) and trantype=1 and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & oRs.Fields("v1").Value & ") and  vchtype in (3) "
             sWhere &= " and dated >= " & aqf(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & aqf(CDate(ReportFilters(5)), 0, False) & " )"
             If ReportFilters(2) = "Y" Then
-                sWhere &= " and mastercode2 in (" & gMasterService.MasterName2Code(ReportFilters(3), 11, 0) & ")) as srtnamt"
+                sWhere &= " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")) as srtnamt"
             ElseIf ReportFilters(2) = "N" Then
                 sWhere &= ") as srtnamt"
             End If
 
-            sWhere &= ",(select sum(actualamt) from GSTSummary as g where g.partycode in (" & oRs.Fields("v1").Value & ") and mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & gMasterService.MasterName2Code(ReportFilters(1), 5, 0) & "))  "
+            sWhere &= ",(select sum(actualamt) from GSTSummary as g where g.partycode in (" & oRs.Fields("v1").Value & ") and mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & MasterData.MasterName2Code(ReportFilters(1), 5, 0) & "))  "
             sWhere &= " and dated >= " & aqf(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & aqf(CDate(ReportFilters(5)), 0, False)
             If ReportFilters(2) = "Y" Then
-                sWhere &= " and mastercode2 in (" & gMasterService.MasterName2Code(ReportFilters(3), 11, 0) & ")) as nettsaleamt"
+                sWhere &= " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")) as nettsaleamt"
             ElseIf ReportFilters(2) = "N" Then
                 sWhere &= ") as nettsaleamt"
             End If
 
-            sWhere &= ",(select sum(v15+v16+v17) FROM tran2  WHERE mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & gMasterService.MasterName2Code(ReportFilters(1), 5, 0) & ")) and trantype=1 and vchtype=9 and vchcode in (select vchcode from tran1 where v1 in (" & oRs.Fields("v1").Value & ") and  vchtype in (9) "
+            sWhere &= ",(select sum(v15+v16+v17) FROM tran2  WHERE mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & MasterData.MasterName2Code(ReportFilters(1), 5, 0) & ")) and trantype=1 and vchtype=9 and vchcode in (select vchcode from tran1 where v1 in (" & oRs.Fields("v1").Value & ") and  vchtype in (9) "
             sWhere &= " and dated >= " & aqf(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & aqf(CDate(ReportFilters(5)), 0, False) & " )"
             If ReportFilters(2) = "Y" Then
-                sWhere &= " and mastercode2 in (" & gMasterService.MasterName2Code(ReportFilters(3), 11, 0) & ")) as salegstamt"
+                sWhere &= " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")) as salegstamt"
             ElseIf ReportFilters(2) = "N" Then
                 sWhere &= ") as salegstamt"
             End If
 
-            sWhere &= ",(select sum(v15+v16+v17) FROM tran2  WHERE mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & gMasterService.MasterName2Code(ReportFilters(1), 5, 0) & ")) and trantype=1 and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & oRs.Fields("v1").Value & ") and  vchtype in (3) "
+            sWhere &= ",(select sum(v15+v16+v17) FROM tran2  WHERE mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & MasterData.MasterName2Code(ReportFilters(1), 5, 0) & ")) and trantype=1 and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & oRs.Fields("v1").Value & ") and  vchtype in (3) "
             sWhere &= " and dated >= " & aqf(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & aqf(CDate(ReportFilters(5)), 0, False) & " )"
             If ReportFilters(2) = "Y" Then
-                sWhere &= " and mastercode2 in (" & gMasterService.MasterName2Code(ReportFilters(3), 11, 0) & ")) as srtngstamt"
+                sWhere &= " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")) as srtngstamt"
             ElseIf ReportFilters(2) = "N" Then
                 sWhere &= ") as srtngstamt"
             End If
 
-            sWhere &= " FROM tran2 as t  WHERE t.mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & gMasterService.MasterName2Code(ReportFilters(1), 5, 0) & ")) and t.trantype=1 and t.vchtype in (9,3) "
+            sWhere &= " FROM tran2 as t  WHERE t.mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & MasterData.MasterName2Code(ReportFilters(1), 5, 0) & ")) and t.trantype=1 and t.vchtype in (9,3) "
             sWhere &= " and t.dated >= " & aqf(CDate(ReportFilters(4)), 0, False) & "  and t.dated <= " & aqf(CDate(ReportFilters(5)), 0, False) & ""
 
             If ReportFilters(2) = "Y" Then
-                sWhere &= " and t.mastercode2 in (" & gMasterService.MasterName2Code(ReportFilters(3), 11, 0) & ")"
+                sWhere &= " and t.mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")"
             End If
 
             Dim rs As ADODB.Recordset
             rs = New ADODB.Recordset
-            rs = gDbTransaction.RunSqlQueryReturn(sWhere, 1)
+            rs = QueryExecutor.RunSqlQueryReturn(sWhere, 1)
             Do While Not rs.EOF
                 If IsDBNull(rs.Fields("salevch").Value) = False Then SaleVch = rs.Fields("salevch").Value
                 If IsDBNull(rs.Fields("srtnvch").Value) = False Then SrtnVch = rs.Fields("srtnvch").Value

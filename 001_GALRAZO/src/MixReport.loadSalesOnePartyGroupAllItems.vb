@@ -102,7 +102,7 @@ Partial Public Class MixReport
             Dim query As String = "select (" & ReportFilters(6) & ") as Itemname,code,(select m.name from master1 as m where m.code=master1.v1) as unit from master1 where mastertype=6 order by " & ReportFilters(6) & ""
 
             Dim rsrcdate As New ADODB.Recordset
-            rsrcdate = cn.RunSqlQueryReturn(query)
+            rsrcdate = QueryExecutor.RunSqlQueryReturn(query)
 
             iCnt = 1
             Do While rsrcdate.EOF = False
@@ -219,7 +219,7 @@ Partial Public Class MixReport
                 End If
 
                 Dim rstmp As New ADODB.Recordset
-                rstmp = cn.RunSqlQueryReturn(cndquery)
+                rstmp = QueryExecutor.RunSqlQueryReturn(cndquery)
                 Do While rstmp.EOF = False
 
                     If IsDBNull(rstmp.Fields("salevch").Value) = False Then salevch = rstmp.Fields("salevch").Value

@@ -329,7 +329,7 @@ Partial Public Class MixReport
 
                         ' With all series selected, the headings come from the config of the
                         ' series named "Main". Value types are still taken per voucher at 722.
-                        OptionFieldValue = VoucherConfig.LoadVoucherSeriesConfig(MasterData.MasterSeriesName2Code("Main", 12), "OptionalWindow", 0)
+                        OptionFieldValue = Configuration.LoadVoucherSeriesConfig(MasterData.MasterSeriesName2Code("Main", 12), "OptionalWindow", 0)
 
                         ' OptFld = n turns on the first n flags, PVal11 up to PVal(10 + n).
                         ' OptFld = 3 gives PVal11 to PVal13, captions 0 to 2 and columns Op1
@@ -403,7 +403,7 @@ Partial Public Class MixReport
 
                         ' A series name that MasterSeriesName2Code cannot resolve gives
                         ' whatever config that code yields, and the headings follow it.
-                        OptionFieldValue = VoucherConfig.LoadVoucherSeriesConfig(MasterData.MasterSeriesName2Code(CStr(ReportFilters(12)), 12), "OptionalWindow", 0)
+                        OptionFieldValue = Configuration.LoadVoucherSeriesConfig(MasterData.MasterSeriesName2Code(CStr(ReportFilters(12)), 12), "OptionalWindow", 0)
                         ' Same cumulative rule as the all-series branch, but here nothing is
                         ' on by default, so OptFld = 0 gives no optional columns.
                         If OptionFieldValue.OptFld = 1 Then
@@ -790,7 +790,7 @@ Partial Public Class MixReport
                 ' reused for the Tran1 and stock lookups.
                 RsTemp = New ADODB.Recordset
                 RsTemp4 = New ADODB.Recordset
-                RsTemp = QueryRunner.RunSqlQueryReturn(SqlStr, 1)
+                RsTemp = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
                 ' Row counter for the progress bar. It starts at 1, so the first row already
                 ' reports a share.
                 V = 1
@@ -810,7 +810,7 @@ Partial Public Class MixReport
                     ' used for the main row.
                     If ReportFilters(29) = "Y" Then
                         pfc1 = "select * from Tran1 Where Vchcode = " & RsTemp.Fields("Vchcode").Value & ""
-                        RsTemp4 = QueryRunner.RunSqlQueryReturn(pfc1, 1)
+                        RsTemp4 = QueryExecutor.RunSqlQueryReturn(pfc1, 1)
                         If RsTemp4.RecordCount > 0 Then
                             sono = RsTemp4.Fields("PurcBillNo").Value
                             sodate = RsTemp4.Fields("PurcBillDate").Value
@@ -848,7 +848,7 @@ Partial Public Class MixReport
                             ' from the previous voucher, so the previous voucher's series
                             ' config is used below.
                             pfc1 = "select * from Tran1 Where Vchcode = " & RsTemp.Fields("Vchcode").Value & ""
-                            PRS = QueryRunner.RunSqlQueryReturn(pfc1, 1)
+                            PRS = QueryExecutor.RunSqlQueryReturn(pfc1, 1)
 
                             If PRS.RecordCount > 0 Then
                                 Seriescode = PRS.Fields("seriescode").Value
@@ -858,13 +858,13 @@ Partial Public Class MixReport
                             ' config of this voucher's own series. Headings follow the
                             ' filtered series (or "Main" for all series), while each value is
                             ' decoded with its voucher's field types.
-                            OptionFieldValue = VoucherConfig.LoadVoucherSeriesConfig(Seriescode, "OptionalWindow", 0)
+                            OptionFieldValue = Configuration.LoadVoucherSeriesConfig(Seriescode, "OptionalWindow", 0)
 
                             ' VchOtherInfo holds the Op1 to Op20 values. With no row for the
                             ' voucher, name1 to Name20 stay as cleared above and the optional
                             ' cells print empty.
                             pfc1 = "select * from VchOtherInfo Where Vchcode = " & RsTemp.Fields("Vchcode").Value & ""
-                            PRS = QueryRunner.RunSqlQueryReturn(pfc1, 1)
+                            PRS = QueryExecutor.RunSqlQueryReturn(pfc1, 1)
 
                             If PRS.RecordCount > 0 Then
                                 name1 = ""
@@ -1920,7 +1920,7 @@ Partial Public Class MixReport
                             If ReportFilters(30) = "Y" Then
                                 TotalLederUseInStock = 0
                                 SqlStr = "select Top 1 BalQty  from TB_StockLedger where mastercode1 = " & RsTemp.Fields("itemcode").Value & " order by date desc"
-                                RsTemp4 = QueryRunner.RunSqlQueryReturn(SqlStr, 1)
+                                RsTemp4 = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
                                 If RsTemp4.RecordCount > 0 Then TotalLederUseInStock = RsTemp4.Fields("BalQty").Value
                                 MasterList(V3_H) = RoundToDecimalPlace(TotalLederUseInStock, CompanyInfo.CurrencyDecimalPlace)
                                 V3_H = V3_H + 1
@@ -1953,7 +1953,7 @@ Partial Public Class MixReport
                                 SqlStr = SqlStr & " from VchItemRef where vchcode=" & RsTemp.Fields("vchcode").Value & " and itemcode =" & RsTemp.Fields("itemcode").Value & " and method=1"
 
                                 Dim ADOVchAdjRef As ADODB.Recordset = New ADODB.Recordset
-                                ADOVchAdjRef = QueryRunner.RunSqlQueryReturn(SqlStr, 1)
+                                ADOVchAdjRef = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
 
                                 Do While ADOVchAdjRef.EOF = False
                                     If AppGlobals.reportAbort = True Then GoTo ReportEnd
@@ -1966,7 +1966,7 @@ Partial Public Class MixReport
                                     SqlStr = SqlStr & "    from VchItemRef where   method <>1 and refcode=" & ADOVchAdjRef.Fields("refcode").Value & "  group by dated,vchtype,vchcode,itemcode,narration,vchno,PartyCode"
 
                                     Dim ADOVchAdjRef1 As ADODB.Recordset = New ADODB.Recordset
-                                    ADOVchAdjRef1 = QueryRunner.RunSqlQueryReturn(SqlStr, 1)
+                                    ADOVchAdjRef1 = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
 
                                     Do While ADOVchAdjRef1.EOF = False
                                         If AppGlobals.reportAbort = True Then GoTo ReportEnd
@@ -2848,7 +2848,7 @@ Partial Public Class MixReport
                         If ReportFilters(30) = "Y" Then
                             TotalLederUseInStock = 0
                             SqlStr = "select Top 1 BalQty  from TB_StockLedger where mastercode1 = " & RsTemp.Fields("itemcode").Value & " order by date desc"
-                            RsTemp4 = QueryRunner.RunSqlQueryReturn(SqlStr, 1)
+                            RsTemp4 = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
                             If RsTemp4.RecordCount > 0 Then TotalLederUseInStock = RsTemp4.Fields("BalQty").Value
                             MasterList(V3_H) = RoundToDecimalPlace(TotalLederUseInStock, CompanyInfo.CurrencyDecimalPlace)
                             V3_H = V3_H + 1
@@ -2868,7 +2868,7 @@ Partial Public Class MixReport
                             SqlStr = "    Select RefCode,vchcode,itemcode"
                             SqlStr = SqlStr & " from VchItemRef where vchcode=" & RsTemp.Fields("vchcode").Value & " and itemcode =" & RsTemp.Fields("itemcode").Value & " and method=1"
                             Dim ADOVchAdjRef As ADODB.Recordset = New ADODB.Recordset
-                            ADOVchAdjRef = QueryRunner.RunSqlQueryReturn(SqlStr, 1)
+                            ADOVchAdjRef = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
 
                             Do While ADOVchAdjRef.EOF = False
                                 If AppGlobals.reportAbort = True Then GoTo ReportEnd
@@ -2879,7 +2879,7 @@ Partial Public Class MixReport
                                 SqlStr = SqlStr & "   , (select name from master1 where code = VchItemRef.itemcode) as Itmname  "
                                 SqlStr = SqlStr & "    from VchItemRef where   method <>1 and refcode=" & ADOVchAdjRef.Fields("refcode").Value & "  group by dated,vchtype,vchcode,itemcode,narration,PartyCode"
                                 Dim ADOVchAdjRef1 As ADODB.Recordset = New ADODB.Recordset
-                                ADOVchAdjRef1 = QueryRunner.RunSqlQueryReturn(SqlStr, 1)
+                                ADOVchAdjRef1 = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
 
                                 Do While ADOVchAdjRef1.EOF = False
                                     If AppGlobals.reportAbort = True Then GoTo ReportEnd

@@ -103,9 +103,9 @@ Partial Public Class MixReport
         ' "CATEGORY".
         CriteriaItemGrp = -1
         If ReportFilters.Item(0) = "ONE" Then
-            CriteriaItemGrp = objMaster.MasterCode2ParGrpCode(objMaster.MasterName2Code(ReportFilters.Item(2), EnumMasterType.Item, 0))
+            CriteriaItemGrp = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters.Item(2), EnumMasterType.Item, 0))
         ElseIf ReportFilters.Item(0) = "GROUP" Then
-            CriteriaItemGrp = objMaster.MasterName2Code(ReportFilters.Item(1), EnumMasterType.ItemGroup, 0)
+            CriteriaItemGrp = MasterData.MasterName2Code(ReportFilters.Item(1), EnumMasterType.ItemGroup, 0)
         End If
 
         udtItemGrpDet = objItemGroup.LoadItemGrpMaster(CriteriaItemGrp)
@@ -533,7 +533,7 @@ Partial Public Class MixReport
         If ReportFilters.Item(12) = "--All Series--" Then
             StrTemp = StrTemp & ""
         Else
-            StrTemp = StrTemp & " and vchcode in (select vchcode from tran1 as t where t.seriescode = " & objMaster.MasterSeriesName2Code(ReportFilters.Item(12), 12) & ")  "
+            StrTemp = StrTemp & " and vchcode in (select vchcode from tran1 as t where t.seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(12), 12) & ")  "
         End If
 
         If ReportFilters.Item(3) = "ALL" Then
@@ -544,13 +544,13 @@ Partial Public Class MixReport
             ' result gives in (-1).
             StrTemp = StrTemp & " and  itemcode in (select code from master1 where parentgrp in (" & GetGroupCode2((ReportFilters.Item(4))) & "-1))"
         ElseIf ReportFilters.Item(3) = "ONE" Then
-            StrTemp = StrTemp & " and itemcode = " & objMaster.MasterName2Code(ReportFilters.Item(5), EnumMasterType.Item, 0) & ""
+            StrTemp = StrTemp & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(5), EnumMasterType.Item, 0) & ""
         ElseIf ReportFilters.Item(3) = "SELECTED" Then
             ' TempSelectedItem is pasted as is into in (...). It must hold a non-empty,
             ' comma-separated list of item codes.
             StrTemp = StrTemp & " and itemcode in ( " & AppGlobals.TempSelectedItem & ") "
         ElseIf ReportFilters.Item(3) = "CATEGORY" Then
-            StrTemp = StrTemp & " and itemcode in(select mastercode from mastercategory where catecode in (" & objMaster.MasterName2Code(ReportFilters.Item(5), EnumMasterType.ItemCategory, 0) & "))"
+            StrTemp = StrTemp & " and itemcode in(select mastercode from mastercategory where catecode in (" & MasterData.MasterName2Code(ReportFilters.Item(5), EnumMasterType.ItemCategory, 0) & "))"
         End If
         If ReportFilters.Item(0) = "ALL" Then
             StrTemp = StrTemp & ""
@@ -566,7 +566,7 @@ Partial Public Class MixReport
             ' TempSelectedAccount must hold a non-empty, comma-separated list of account codes.
             StrTemp = StrTemp & " and partycode in (" & AppGlobals.TempSelectedAccount & ")"
         ElseIf ReportFilters.Item(0) = "CATEGORY" Then
-            StrTemp = StrTemp & " and partycode in(select mastercode from mastercategory where catecode in (" & objMaster.MasterName2Code(ReportFilters.Item(2), EnumMasterType.AccountCategory, 0) & "))"
+            StrTemp = StrTemp & " and partycode in(select mastercode from mastercategory where catecode in (" & MasterData.MasterName2Code(ReportFilters.Item(2), EnumMasterType.AccountCategory, 0) & "))"
         End If
 
         ' Bin filtering applies only when EnableBin is True. With "Under MC", rows are narrowed by
@@ -575,9 +575,9 @@ Partial Public Class MixReport
             If ReportFilters.Item(9) = "ALL" Then
                 StrTemp = StrTemp & ""
             ElseIf ReportFilters.Item(9) = "Under MC" Then
-                StrTemp = StrTemp & " and mccode = " & objMaster.MasterName2Code(ReportFilters.Item(10), EnumMasterType.AccountMachine, 0) & " "
+                StrTemp = StrTemp & " and mccode = " & MasterData.MasterName2Code(ReportFilters.Item(10), EnumMasterType.AccountMachine, 0) & " "
             ElseIf ReportFilters.Item(9) = "ONE" Then
-                StrTemp = StrTemp & " and Bincode = " & objMaster.MasterName2Code(ReportFilters.Item(11), EnumMasterType.Bin, 0) & " "
+                StrTemp = StrTemp & " and Bincode = " & MasterData.MasterName2Code(ReportFilters.Item(11), EnumMasterType.Bin, 0) & " "
             End If
         End If
 
@@ -605,7 +605,7 @@ Partial Public Class MixReport
         Records = New ADODB.Recordset
 
 
-        Records = objQuery.RunSqlQueryReturn(StrTemp, 1)
+        Records = QueryExecutor.RunSqlQueryReturn(StrTemp, 1)
 
         ReportRowCount = 1
 
@@ -971,52 +971,52 @@ Partial Public Class MixReport
                     End If
                     If ReportFilters.Item(22) = "Y" Then
                         If bytpara1 = True Then
-                            TmpStr(ColCnt) = objMaster.MasterParameterCode2Name(StrPara1)
+                            TmpStr(ColCnt) = MasterData.MasterParameterCode2Name(StrPara1)
                             ColCnt = ColCnt + 1
                         End If
                         If bytpara2 = True Then
-                            TmpStr(ColCnt) = objMaster.MasterParameterCode2Name(StrPara2)
+                            TmpStr(ColCnt) = MasterData.MasterParameterCode2Name(StrPara2)
                             ColCnt = ColCnt + 1
                         End If
                         If bytpara3 = True Then
-                            TmpStr(ColCnt) = objMaster.MasterParameterCode2Name(StrPara3)
+                            TmpStr(ColCnt) = MasterData.MasterParameterCode2Name(StrPara3)
                             ColCnt = ColCnt + 1
                         End If
                         If bytpara4 = True Then
-                            TmpStr(ColCnt) = objMaster.MasterParameterCode2Name(StrPara4)
+                            TmpStr(ColCnt) = MasterData.MasterParameterCode2Name(StrPara4)
                             ColCnt = ColCnt + 1
                         End If
 
                         If bytpara5 = True Then
-                            TmpStr(ColCnt) = objMaster.MasterParameterCode2Name(StrPara5)
+                            TmpStr(ColCnt) = MasterData.MasterParameterCode2Name(StrPara5)
                             ColCnt = ColCnt + 1
                         End If
                         If bytpara6 = True Then
-                            TmpStr(ColCnt) = objMaster.MasterParameterCode2Name(StrPara6)
+                            TmpStr(ColCnt) = MasterData.MasterParameterCode2Name(StrPara6)
                             ColCnt = ColCnt + 1
                         End If
                         If bytpara7 = True Then
-                            TmpStr(ColCnt) = objMaster.MasterParameterCode2Name(StrPara7)
+                            TmpStr(ColCnt) = MasterData.MasterParameterCode2Name(StrPara7)
                             ColCnt = ColCnt + 1
                         End If
                         If bytpara8 = True Then
-                            TmpStr(ColCnt) = objMaster.MasterParameterCode2Name(StrPara8)
+                            TmpStr(ColCnt) = MasterData.MasterParameterCode2Name(StrPara8)
                             ColCnt = ColCnt + 1
                         End If
                         If bytpara9 = True Then
-                            TmpStr(ColCnt) = objMaster.MasterParameterCode2Name(StrPara9)
+                            TmpStr(ColCnt) = MasterData.MasterParameterCode2Name(StrPara9)
                             ColCnt = ColCnt + 1
                         End If
                         If bytpara10 = True Then
-                            TmpStr(ColCnt) = objMaster.MasterParameterCode2Name(StrPara10)
+                            TmpStr(ColCnt) = MasterData.MasterParameterCode2Name(StrPara10)
                             ColCnt = ColCnt + 1
                         End If
                         If bytpara11 = True Then
-                            TmpStr(ColCnt) = objMaster.MasterParameterCode2Name(StrPara11)
+                            TmpStr(ColCnt) = MasterData.MasterParameterCode2Name(StrPara11)
                             ColCnt = ColCnt + 1
                         End If
                         If bytpara12 = True Then
-                            TmpStr(ColCnt) = objMaster.MasterParameterCode2Name(StrPara12)
+                            TmpStr(ColCnt) = MasterData.MasterParameterCode2Name(StrPara12)
                             ColCnt = ColCnt + 1
                         End If
                     End If
@@ -1402,7 +1402,7 @@ Partial Public Class MixReport
                     ' dates, and ReportFilters items 15, 17 and 18. After those come para1 to
                     ' para5 and refcode, with a trailing ";". Only the first five parameters are
                     ' included.
-                    NewVchline.Tag = "SalesOrderParadet" & ";" & objMaster.MasterCode2Name(Records.Fields("partycode").Value) & ";" & objMaster.MasterCode2Name(Records.Fields("itemcode").Value) & ";" & objMaster.MasterCode2Name(Records.Fields("mccode").Value) & ";" & objMaster.MasterCode2Name(Records.Fields("bincode").Value) & ";" & Records.Fields("vchcode").Value & ";" & ReportFilters.Item(13) & ";" & ReportFilters.Item(14) & ";" & ReportFilters.Item(15) & ";" & ReportFilters.Item(17) & ";" & ReportFilters.Item(18) & ";" & Records.Fields("para1").Value & ";" & Records.Fields("para2").Value & ";" & Records.Fields("para3").Value & ";" & Records.Fields("para4").Value & ";" & Records.Fields("para5").Value & ";" & Records.Fields("refcode").Value & ";"
+                    NewVchline.Tag = "SalesOrderParadet" & ";" & MasterData.MasterCode2Name(Records.Fields("partycode").Value) & ";" & MasterData.MasterCode2Name(Records.Fields("itemcode").Value) & ";" & MasterData.MasterCode2Name(Records.Fields("mccode").Value) & ";" & MasterData.MasterCode2Name(Records.Fields("bincode").Value) & ";" & Records.Fields("vchcode").Value & ";" & ReportFilters.Item(13) & ";" & ReportFilters.Item(14) & ";" & ReportFilters.Item(15) & ";" & ReportFilters.Item(17) & ";" & ReportFilters.Item(18) & ";" & Records.Fields("para1").Value & ";" & Records.Fields("para2").Value & ";" & Records.Fields("para3").Value & ";" & Records.Fields("para4").Value & ";" & Records.Fields("para5").Value & ";" & Records.Fields("refcode").Value & ";"
                     MastList.Items.Add(NewVchline)
                     ' In this branch, adjustment rows are fetched only when the pending alternate
                     ' quantity is nonzero. Each one lists a single clearing voucher under the
@@ -1421,7 +1421,7 @@ Partial Public Class MixReport
                             Dim TmpRecords3 As ADODB.Recordset
                             TmpRecords3 = New ADODB.Recordset
 
-                            TmpRecords3 = objQuery.RunSqlQueryReturn(StrSubTotalSql, 1)
+                            TmpRecords3 = QueryExecutor.RunSqlQueryReturn(StrSubTotalSql, 1)
                             While Not TmpRecords3.EOF
                                 ' GoTo L6 is how an abort inside the adjustment loop still reaches
                                 ' EndUpdate, the flag settings and hiding of the progress bar. An
@@ -1782,7 +1782,7 @@ Partial Public Class MixReport
                                 TmpStr(ColCnt) = StrNar
 
                                 ColCnt = ColCnt + 1
-                                TmpStr(ColCnt) = Trim(Vchno) & "/" & objMaster.Vchtype2ShortName(VchType)
+                                TmpStr(ColCnt) = Trim(Vchno) & "/" & MasterData.Vchtype2ShortName(VchType)
                                 ColCnt = ColCnt + 1
                                 ' The cleared quantity is stored negative, so it is negated to
                                 ' display in the same direction as the order quantity. For
@@ -1810,7 +1810,7 @@ Partial Public Class MixReport
 
                                 ' Setting Tag after Add still applies, because the list holds the
                                 ' same ListViewItem object.
-                                NewVchline.Tag = "SalesOrderParadet" & ";" & objMaster.MasterCode2Name(Records.Fields("partycode").Value) & ";" & objMaster.MasterCode2Name(Records.Fields("itemcode").Value) & ";" & objMaster.MasterCode2Name(Records.Fields("mccode").Value) & ";" & objMaster.MasterCode2Name(Records.Fields("bincode").Value) & ";" & Records.Fields("vchcode").Value & ";" & ReportFilters.Item(13) & ";" & ReportFilters.Item(14) & ";" & ReportFilters.Item(15) & ";" & ReportFilters.Item(17) & ";" & ReportFilters.Item(18) & ";" & Records.Fields("para1").Value & ";" & Records.Fields("para2").Value & ";" & Records.Fields("para3").Value & ";" & Records.Fields("para4").Value & ";" & Records.Fields("para5").Value & ";" & Records.Fields("refcode").Value & ";"
+                                NewVchline.Tag = "SalesOrderParadet" & ";" & MasterData.MasterCode2Name(Records.Fields("partycode").Value) & ";" & MasterData.MasterCode2Name(Records.Fields("itemcode").Value) & ";" & MasterData.MasterCode2Name(Records.Fields("mccode").Value) & ";" & MasterData.MasterCode2Name(Records.Fields("bincode").Value) & ";" & Records.Fields("vchcode").Value & ";" & ReportFilters.Item(13) & ";" & ReportFilters.Item(14) & ";" & ReportFilters.Item(15) & ";" & ReportFilters.Item(17) & ";" & ReportFilters.Item(18) & ";" & Records.Fields("para1").Value & ";" & Records.Fields("para2").Value & ";" & Records.Fields("para3").Value & ";" & Records.Fields("para4").Value & ";" & Records.Fields("para5").Value & ";" & Records.Fields("refcode").Value & ";"
 
                                 TmpRecords3.MoveNext()
 
@@ -1942,52 +1942,52 @@ Partial Public Class MixReport
                 End If
                 If ReportFilters.Item(22) = "Y" Then
                     If bytpara1 = True Then
-                        TmpStr(ColCnt) = objMaster.MasterParameterCode2Name(StrPara1)
+                        TmpStr(ColCnt) = MasterData.MasterParameterCode2Name(StrPara1)
                         ColCnt = ColCnt + 1
                     End If
                     If bytpara2 = True Then
-                        TmpStr(ColCnt) = objMaster.MasterParameterCode2Name(StrPara2)
+                        TmpStr(ColCnt) = MasterData.MasterParameterCode2Name(StrPara2)
                         ColCnt = ColCnt + 1
                     End If
                     If bytpara3 = True Then
-                        TmpStr(ColCnt) = objMaster.MasterParameterCode2Name(StrPara3)
+                        TmpStr(ColCnt) = MasterData.MasterParameterCode2Name(StrPara3)
                         ColCnt = ColCnt + 1
                     End If
                     If bytpara4 = True Then
-                        TmpStr(ColCnt) = objMaster.MasterParameterCode2Name(StrPara4)
+                        TmpStr(ColCnt) = MasterData.MasterParameterCode2Name(StrPara4)
                         ColCnt = ColCnt + 1
                     End If
 
                     If bytpara5 = True Then
-                        TmpStr(ColCnt) = objMaster.MasterParameterCode2Name(StrPara5)
+                        TmpStr(ColCnt) = MasterData.MasterParameterCode2Name(StrPara5)
                         ColCnt = ColCnt + 1
                     End If
                     If bytpara6 = True Then
-                        TmpStr(ColCnt) = objMaster.MasterParameterCode2Name(StrPara6)
+                        TmpStr(ColCnt) = MasterData.MasterParameterCode2Name(StrPara6)
                         ColCnt = ColCnt + 1
                     End If
                     If bytpara7 = True Then
-                        TmpStr(ColCnt) = objMaster.MasterParameterCode2Name(StrPara7)
+                        TmpStr(ColCnt) = MasterData.MasterParameterCode2Name(StrPara7)
                         ColCnt = ColCnt + 1
                     End If
                     If bytpara8 = True Then
-                        TmpStr(ColCnt) = objMaster.MasterParameterCode2Name(StrPara8)
+                        TmpStr(ColCnt) = MasterData.MasterParameterCode2Name(StrPara8)
                         ColCnt = ColCnt + 1
                     End If
                     If bytpara9 = True Then
-                        TmpStr(ColCnt) = objMaster.MasterParameterCode2Name(StrPara9)
+                        TmpStr(ColCnt) = MasterData.MasterParameterCode2Name(StrPara9)
                         ColCnt = ColCnt + 1
                     End If
                     If bytpara10 = True Then
-                        TmpStr(ColCnt) = objMaster.MasterParameterCode2Name(StrPara10)
+                        TmpStr(ColCnt) = MasterData.MasterParameterCode2Name(StrPara10)
                         ColCnt = ColCnt + 1
                     End If
                     If bytpara11 = True Then
-                        TmpStr(ColCnt) = objMaster.MasterParameterCode2Name(StrPara11)
+                        TmpStr(ColCnt) = MasterData.MasterParameterCode2Name(StrPara11)
                         ColCnt = ColCnt + 1
                     End If
                     If bytpara12 = True Then
-                        TmpStr(ColCnt) = objMaster.MasterParameterCode2Name(StrPara12)
+                        TmpStr(ColCnt) = MasterData.MasterParameterCode2Name(StrPara12)
                         ColCnt = ColCnt + 1
                     End If
                 End If
@@ -2361,7 +2361,7 @@ Partial Public Class MixReport
                 ' item.
                 PopulateDetailHeadingsInList(MastList, TmpStr, Records.Fields("Vchcode").Value, 1, 1, 1, Records.Fields("PartyCode").Value)
                 NewVchline = New ListViewItem(TmpStr)
-                NewVchline.Tag = "SalesOrderParadet" & ";" & objMaster.MasterCode2Name(Records.Fields("partycode").Value) & ";" & objMaster.MasterCode2Name(Records.Fields("itemcode").Value) & ";" & objMaster.MasterCode2Name(Records.Fields("mccode").Value) & ";" & objMaster.MasterCode2Name(Records.Fields("bincode").Value) & ";" & Records.Fields("vchcode").Value & ";" & ReportFilters.Item(13) & ";" & ReportFilters.Item(14) & ";" & ReportFilters.Item(15) & ";" & ReportFilters.Item(17) & ";" & ReportFilters.Item(18) & ";" & Records.Fields("para1").Value & ";" & Records.Fields("para2").Value & ";" & Records.Fields("para3").Value & ";" & Records.Fields("para4").Value & ";" & Records.Fields("para5").Value & ";" & Records.Fields("refcode").Value & ";"
+                NewVchline.Tag = "SalesOrderParadet" & ";" & MasterData.MasterCode2Name(Records.Fields("partycode").Value) & ";" & MasterData.MasterCode2Name(Records.Fields("itemcode").Value) & ";" & MasterData.MasterCode2Name(Records.Fields("mccode").Value) & ";" & MasterData.MasterCode2Name(Records.Fields("bincode").Value) & ";" & Records.Fields("vchcode").Value & ";" & ReportFilters.Item(13) & ";" & ReportFilters.Item(14) & ";" & ReportFilters.Item(15) & ";" & ReportFilters.Item(17) & ";" & ReportFilters.Item(18) & ";" & Records.Fields("para1").Value & ";" & Records.Fields("para2").Value & ";" & Records.Fields("para3").Value & ";" & Records.Fields("para4").Value & ";" & Records.Fields("para5").Value & ";" & Records.Fields("refcode").Value & ";"
                 MastList.Items.Add(NewVchline)
 
                 ' In this branch, adjustment rows are listed whenever ReportFilters item 19 is
@@ -2376,7 +2376,7 @@ Partial Public Class MixReport
                     Dim TmpRecords3 As ADODB.Recordset
                     TmpRecords3 = New ADODB.Recordset
 
-                    TmpRecords3 = objQuery.RunSqlQueryReturn(StrSubTotalSql, 1)
+                    TmpRecords3 = QueryExecutor.RunSqlQueryReturn(StrSubTotalSql, 1)
                     While Not TmpRecords3.EOF
                         ' An abort jumps to L6 for the same reason as in the pending-only branch,
                         ' so EndUpdate and the closing steps always run.
@@ -2716,12 +2716,12 @@ Partial Public Class MixReport
                             TmpStr(ColCnt) = Format(CDate(StrNar), "dd-MM-yyyy")
                         End If
                         ColCnt = ColCnt + 1
-                        TmpStr(ColCnt) = Trim(Vchno) & "/" & objMaster.Vchtype2ShortName(VchType)
+                        TmpStr(ColCnt) = Trim(Vchno) & "/" & MasterData.Vchtype2ShortName(VchType)
                         ColCnt = ColCnt + 1
                         ' The party cell is written under the same flag that adds the Adj. Party
                         ' heading, so the quantity and amount cells keep their columns.
                         If udtItemMasterConfigDetail.udtInvSaleOrderDet.EnableSaleOrderOpenOrder = True Then
-                            TmpStr(ColCnt) = objMaster.MasterCode2Name(TmpRecords3.Fields("Partycode").Value)
+                            TmpStr(ColCnt) = MasterData.MasterCode2Name(TmpRecords3.Fields("Partycode").Value)
                             ColCnt = ColCnt + 1
                         End If
                         ' The value is negated so the cleared quantity reads in the order's
@@ -2748,7 +2748,7 @@ Partial Public Class MixReport
                         NewVchline = New ListViewItem(TmpStr)
                         MastList.Items.Add(NewVchline)
 
-                        NewVchline.Tag = "SalesOrderParadet" & ";" & objMaster.MasterCode2Name(Records.Fields("partycode").Value) & ";" & objMaster.MasterCode2Name(Records.Fields("itemcode").Value) & ";" & objMaster.MasterCode2Name(Records.Fields("mccode").Value) & ";" & objMaster.MasterCode2Name(Records.Fields("bincode").Value) & ";" & Records.Fields("vchcode").Value & ";" & ReportFilters.Item(13) & ";" & ReportFilters.Item(14) & ";" & ReportFilters.Item(15) & ";" & ReportFilters.Item(17) & ";" & ReportFilters.Item(18) & ";" & Records.Fields("para1").Value & ";" & Records.Fields("para2").Value & ";" & Records.Fields("para3").Value & ";" & Records.Fields("para4").Value & ";" & Records.Fields("para5").Value & ";" & Records.Fields("refcode").Value & ";"
+                        NewVchline.Tag = "SalesOrderParadet" & ";" & MasterData.MasterCode2Name(Records.Fields("partycode").Value) & ";" & MasterData.MasterCode2Name(Records.Fields("itemcode").Value) & ";" & MasterData.MasterCode2Name(Records.Fields("mccode").Value) & ";" & MasterData.MasterCode2Name(Records.Fields("bincode").Value) & ";" & Records.Fields("vchcode").Value & ";" & ReportFilters.Item(13) & ";" & ReportFilters.Item(14) & ";" & ReportFilters.Item(15) & ";" & ReportFilters.Item(17) & ";" & ReportFilters.Item(18) & ";" & Records.Fields("para1").Value & ";" & Records.Fields("para2").Value & ";" & Records.Fields("para3").Value & ";" & Records.Fields("para4").Value & ";" & Records.Fields("para5").Value & ";" & Records.Fields("refcode").Value & ";"
 
                         TmpRecords3.MoveNext()
 

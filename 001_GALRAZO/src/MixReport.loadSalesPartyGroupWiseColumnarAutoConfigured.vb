@@ -37,7 +37,7 @@ Partial Public Class MixReport
             HeaderSqlString = "select code,name from master1 as m where m.code in(" & gLocalCodeName.MasterName2Code(ReportFilters.Item(3), 5, 0) & ") and mastertype=5"
         End If
 
-        RsTemp = New ADODB.Recordset : RsTemp = gExecuteQuery.RunSqlQueryReturn(HeaderSqlString, 1)
+        RsTemp = New ADODB.Recordset : RsTemp = QueryExecutor.RunSqlQueryReturn(HeaderSqlString, 1)
         RankCounter = 0
         Cntr1 = 0
 
@@ -160,7 +160,7 @@ Partial Public Class MixReport
 
         PrvCodeqty = 0 : PrvCodeamt = 0
 
-        rsitem = gExecuteQuery.RunSqlQueryReturn(SsqlString, 1)
+        rsitem = QueryExecutor.RunSqlQueryReturn(SsqlString, 1)
 
         PrgCnt = 1
         If rsitem.RecordCount > 0 Then
@@ -299,7 +299,7 @@ Partial Public Class MixReport
                     SsqlString = SsqlString & "select 0 as mqty,0,0,0 as amount,0 from masteropnitem where mastercode1=" & rsitem.Fields("mastercode1").Value & ""
                 End If
                 Dim rsitem1 As New ADODB.Recordset
-                rsitem1 = gExecuteQuery.RunSqlQueryReturn(tempstring, 1)
+                rsitem1 = QueryExecutor.RunSqlQueryReturn(tempstring, 1)
                 ' If several rows come back, the last one wins. A NULL in either sum sets both
                 ' quantity and amount to zero.
                 Do Until rsitem1.EOF()

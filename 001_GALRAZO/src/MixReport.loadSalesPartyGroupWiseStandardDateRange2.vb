@@ -45,7 +45,7 @@ Partial Public Class MixReport
         ' The party code is turned into a Long and written with invariant culture, so only a
         ' number goes into the SQL text. Rows are grouped per voucher and unit.
         SqlQuery = SqlQuery & " and v80=" & CLng(ReportFilters(10)).ToString(Globalization.CultureInfo.InvariantCulture) & " group by dated,vchno,vchcode,seriescode,v80,v4,vchtype ) as v order by dated,vchcode,vchno,vchtype"
-        d = New ADODB.Recordset : d = db.RunSqlQueryReturn(SqlQuery, 1) : tmpentercnt = 1
+        d = New ADODB.Recordset : d = QueryExecutor.RunSqlQueryReturn(SqlQuery, 1) : tmpentercnt = 1
 
         Do While d.EOF = False
             If AppGlobals.reportAbort = True Then Exit Do

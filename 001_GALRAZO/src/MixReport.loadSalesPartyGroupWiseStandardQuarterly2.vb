@@ -92,9 +92,9 @@ Partial Public Class MixReport
         ' Lists accounts with mastertype 2 under the chosen group that appear as v150 on at least
         ' one trantype 1 row with vchtype 9 or 3. Accounts without such rows are never fetched.
         CmnQry = "select code,name from master1 where mastertype=2 and code in(select v150 from tran2 as t where t.trantype=1 and t.vchtype in (9,3)) and " & _
-                 "parentgrp in (" & ObjMasterService.MasterName2Code(CStr(ReportFilters(4)), 1, 0) & ")"
+                 "parentgrp in (" & MasterData.MasterName2Code(CStr(ReportFilters(4)), 1, 0) & ")"
         rstMast = New Recordset
-        rstMast = ObjExecuteQuery.RunSqlQueryReturn(CmnQry, 1)
+        rstMast = QueryExecutor.RunSqlQueryReturn(CmnQry, 1)
 
         ' TotalRowsCount starts at 1 and the value is set before the increment, so the last
         ' account shows 100. Example: 4 accounts give 25, 50, 75, 100.
@@ -126,13 +126,13 @@ Partial Public Class MixReport
                 TmpSales = TmpSales & "from tran2 where vchtype in (9,3) and v150=" & rstMast.Fields("code").Value & " and trantype=1 "
 
                 If ReportFilters(0) = "Y" Then
-                    TmpSales = TmpSales & "  and mastercode2 in (" & ObjMasterService.MasterName2Code(CStr(ReportFilters(1)), 11, 0) & ")"
+                    TmpSales = TmpSales & "  and mastercode2 in (" & MasterData.MasterName2Code(CStr(ReportFilters(1)), 11, 0) & ")"
                 End If
                 ' Months whose summed quantity is zero are dropped, so their amounts never reach
                 ' any column or footer.
                 TmpSales = TmpSales & " group by month(tran2.dated)) as v where v.qty<>0"
 
-                rstTrans = ObjExecuteQuery.RunSqlQueryReturn(TmpSales, 1)
+                rstTrans = QueryExecutor.RunSqlQueryReturn(TmpSales, 1)
 
                 TmpQry = ""
 
@@ -282,7 +282,7 @@ Partial Public Class MixReport
                         Lst = New ListViewItem(RowData)
                         ' The Tag is a semicolon-separated string whose fields are identified only
                         ' by position. Adding or removing a field shifts every field after it.
-                        Lst.Tag = "partySaleTrans" & ";" & ObjMasterService.MasterCode2Name(rstMast.Fields("code").Value) & ";" & "ALL" & ";" & ";" & ";" & "ONE" & ";" & ";" & ReportFilters(1) & ";" & getMastName(4, False) & ";" & getMastName(3, False) & ";" & "Y" & ";" & "Y" & ";"
+                        Lst.Tag = "partySaleTrans" & ";" & MasterData.MasterCode2Name(rstMast.Fields("code").Value) & ";" & "ALL" & ";" & ";" & ";" & "ONE" & ";" & ";" & ReportFilters(1) & ";" & getMastName(4, False) & ";" & getMastName(3, False) & ";" & "Y" & ";" & "Y" & ";"
 
                         If MastID = 999999999999999999 Or MastID <> rstMast.Fields("code").Value Then
                             MastList.Items.Add(Lst)

@@ -43,17 +43,17 @@ Partial Public Class MixReport
             ' With "ALL", only items that appear on a vchtype 9 voucher get a column.
             Query = "select code,name from master1 as m where m.code in(select mastercode1 from tran2 as t where t.trantype=1 and t.vchtype=9) and mastertype=6"
         ElseIf ReportFilters(3) = "GROUP" Then
-            Query = "select code,name from master1 as m where m.Parentgrp=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(4), 6, 0) & " and mastertype=6"
+            Query = "select code,name from master1 as m where m.Parentgrp=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), 6, 0) & " and mastertype=6"
         ElseIf ReportFilters(3) = "ONE" Then
-            Query = "select code,name from master1 as m where m.code=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(5), 6, 0) & " and mastertype=6"
+            Query = "select code,name from master1 as m where m.code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(5), 6, 0) & " and mastertype=6"
         ElseIf ReportFilters(3) = "SELECTED" Then
             Query = "select code,name from master1 as m where m.code in(" & AppGlobals.TempSelectedItem & ") and mastertype=6"
         ElseIf ReportFilters(3) = "CATEGORY" Then
-            Query = "select code,name from master1 as m where m.code in(select mastercode from mastercategory where catecode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(5), 121, 0) & ") and mastertype=6"
+            Query = "select code,name from master1 as m where m.code in(select mastercode from mastercategory where catecode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(5), 121, 0) & ") and mastertype=6"
         End If
 
         RS_Master = New ADODB.Recordset
-        RS_Master = AppGlobals.QueryExec.RunSqlQueryReturn(Query, 1)
+        RS_Master = AppGlobals.QueryExecutor.RunSqlQueryReturn(Query, 1)
 
         'find column count
         Dim i As Integer
@@ -175,11 +175,11 @@ Partial Public Class MixReport
             ' The trailing -1 keeps the IN list non-empty when the group string adds nothing.
             qty += " and  v150 in (select code from master1 where Parentgrp in (" & GetMasterGrpString(ReportFilters(1), False) & "-1))"
         ElseIf ReportFilters(0) = "ONE" Then
-            qty += " and v150 = " & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(2), 2, 0)
+            qty += " and v150 = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 2, 0)
         ElseIf ReportFilters(0) = "SELECTED" Then
             qty += " and v150 in ( " & AppGlobals.TempSelectedAccount & ") "
         ElseIf ReportFilters(0) = "CATEGORY" Then
-            qty += " and v150 in (select mastercode from mastercategory where catecode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(2), 101, 0) & ") "
+            qty += " and v150 in (select mastercode from mastercategory where catecode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 101, 0) & ") "
         End If
 
 
@@ -188,11 +188,11 @@ Partial Public Class MixReport
         ElseIf ReportFilters(3) = "GROUP" Then
             qty += " and  Mastercode1 in (select code from master1 where parentgrp in (" & GetMastItemString(ReportFilters(4)) & "-1))"
         ElseIf ReportFilters(3) = "ONE" Then
-            qty += " and Mastercode1 = " & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(5), 6, 0)
+            qty += " and Mastercode1 = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(5), 6, 0)
         ElseIf ReportFilters(3) = "SELECTED" Then
             qty += " and Mastercode1 in ( " & AppGlobals.TempSelectedItem & ") "
         ElseIf ReportFilters(3) = "CATEGORY" Then
-            qty += " and Mastercode1 in (select mastercode from mastercategory where catecode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(5), 121, 0) & ") "
+            qty += " and Mastercode1 in (select mastercode from mastercategory where catecode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(5), 121, 0) & ") "
         End If
 
         ' "Nett Sale" and "Sales And Sales Return" give the same filter. Any other value adds no
@@ -209,7 +209,7 @@ Partial Public Class MixReport
 
 
         If ReportFilters(6) = "Y" Then
-            qty += " and mastercode2 in (" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(7), 11, 0) & ")"
+            qty += " and mastercode2 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(7), 11, 0) & ")"
         End If
 
         qty += " group by mastercode1,v150"
@@ -230,7 +230,7 @@ Partial Public Class MixReport
         HoldMaster1 = 3333333333333333333
 
         RSQty = New ADODB.Recordset
-        RSQty = AppGlobals.QueryExec.RunSqlQueryReturn(qty, 1)
+        RSQty = AppGlobals.QueryExecutor.RunSqlQueryReturn(qty, 1)
         reportprogresscount = 1
         If RSQty.RecordCount > 0 Then
 
@@ -284,7 +284,7 @@ Partial Public Class MixReport
                         For col As Integer = 1 To MastList.Columns.Count - 2
                             ' Columns are matched by header text against the item name, so items
                             ' sharing a name write into every column with that name.
-                            If MastList.Columns.Item(col).Text = AppGlobals.MasterSvc.MasterCode2Name(RSQty.Fields("mastercode1").Value) Then
+                            If MastList.Columns.Item(col).Text = AppGlobals.MasterData.MasterCode2Name(RSQty.Fields("mastercode1").Value) Then
                                 ' ReportFilters(11) selects v145, v146 or v147. With any other
                                 ' value no quantity is written.
                                 If ReportFilters(11) = "Main" Then
@@ -305,7 +305,7 @@ Partial Public Class MixReport
                         Next
                     Else
                         For col As Integer = 1 To MastList.Columns.Count - 1
-                            If MastList.Columns.Item(col).Text = AppGlobals.MasterSvc.MasterCode2Name(RSQty.Fields("mastercode1").Value) Then
+                            If MastList.Columns.Item(col).Text = AppGlobals.MasterData.MasterCode2Name(RSQty.Fields("mastercode1").Value) Then
                                 If ReportFilters(11) = "Main" Then
                                     Row(col) = FormatFixed(RSQty.Fields("mqty").Value, 2)
 
@@ -346,7 +346,7 @@ Partial Public Class MixReport
                 End If
 
                 rspartyqty = New ADODB.Recordset
-                rspartyqty = AppGlobals.QueryExec.RunSqlQueryReturn(partyqty, 1)
+                rspartyqty = AppGlobals.QueryExecutor.RunSqlQueryReturn(partyqty, 1)
 
 
                 Do While Not rspartyqty.EOF

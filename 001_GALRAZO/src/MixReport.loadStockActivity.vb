@@ -88,7 +88,7 @@ Partial Public Class MixReport
 
         Dim rsTrain As ADODB.Recordset = New ADODB.Recordset
         Dim rsTrainB As ADODB.Recordset = New ADODB.Recordset
-        rsTrain = ExecQry.RunSqlQueryReturn(SQL_Qry, 1)
+        rsTrain = QueryExecutor.RunSqlQueryReturn(SQL_Qry, 1)
         ReportRowNo = 1
 
         Do While Not rsTrain.EOF
@@ -121,7 +121,7 @@ Partial Public Class MixReport
             ' per day, in date order, for the replay.
             SQL_Qry = SQL_Qry & " from tran2 where mastercode1=" & rsTrain.Fields("Code").Value & " and dated< " & RetDateQryFrManat(CDate(ReportFilters.Item(0)), 0, False) & ""
             SQL_Qry = SQL_Qry & " group by Dated,mastercode1 order by Dated "
-            rsTrainB = ExecQry.RunSqlQueryReturn(SQL_Qry, 1)
+            rsTrainB = QueryExecutor.RunSqlQueryReturn(SQL_Qry, 1)
             If rsTrainB.RecordCount > 0 Then
                 Do While Not rsTrainB.EOF
 

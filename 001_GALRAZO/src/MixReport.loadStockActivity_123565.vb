@@ -138,7 +138,7 @@ Partial Public Class MixReport
             WstrQur = WstrQur & " from master1 where mastertype=6  order by name"
 
             UrRec = New ADODB.Recordset
-            UrRec = ExecQuery.RunSqlQueryReturn(WstrQur, 1)
+            UrRec = QueryExecutor.RunSqlQueryReturn(WstrQur, 1)
 
             i = 1
             Do While UrRec.EOF = False

@@ -119,15 +119,15 @@ Partial Public Class MixReport
             tmpSQL1 = tmpSQL1 & " and dated >=" & FormatedDate(CDate(ReportFilters.Item(0)), 0, False) & "  and dated <= " & FormatedDate(CDate(ReportFilters.Item(1)), 0, False) & ""
         End If
 
-        tmpSQL1 = tmpSQL1 & " and mastercode = " & MasterSrv.MasterName2Code(CStr(ReportFilters.Item(2)), 6, 0) & " "
+        tmpSQL1 = tmpSQL1 & " and mastercode = " & MasterData.MasterName2Code(CStr(ReportFilters.Item(2)), 6, 0) & " "
         ' Only "Under MC" and "ONE" narrow the rows. Any other bin choice lists every bin of the
         ' item.
         If ReportFilters.Item(3) = "ALL" Then
             tmpSQL1 = tmpSQL1 & ""
         ElseIf ReportFilters.Item(3) = "Under MC" Then
-            tmpSQL1 = tmpSQL1 & " and mastercode1 = " & MasterSrv.MasterName2Code(CStr(ReportFilters.Item(4)), 11, 0) & " "
+            tmpSQL1 = tmpSQL1 & " and mastercode1 = " & MasterData.MasterName2Code(CStr(ReportFilters.Item(4)), 11, 0) & " "
         ElseIf ReportFilters.Item(3) = "ONE" Then
-            tmpSQL1 = tmpSQL1 & " and mastercode2 = " & MasterSrv.MasterName2Code(CStr(ReportFilters.Item(5)), 130, 0) & " "
+            tmpSQL1 = tmpSQL1 & " and mastercode2 = " & MasterData.MasterName2Code(CStr(ReportFilters.Item(5)), 130, 0) & " "
         End If
         ' The running balance adds V1 and v6 in this order, so changing the sort changes every
         ' Balance and Value cell.
@@ -195,7 +195,7 @@ Partial Public Class MixReport
             If tmpRS1.Fields("VchType").Value = 0 Then
                 tmpitem(2) = "Opn"
             Else
-                tmpitem(2) = MasterSrv.Vchtype2ShortName(CLng(tmpRS1.Fields("VchType").Value))
+                tmpitem(2) = MasterData.Vchtype2ShortName(CLng(tmpRS1.Fields("VchType").Value))
             End If
 
             tmpitem(3) = tmpRS1.Fields("Bname").Value

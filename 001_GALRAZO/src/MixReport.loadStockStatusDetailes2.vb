@@ -180,7 +180,7 @@ Partial Public Class MixReport
                 TempQryStr = TempQryStr & " ,(select v4 from masteropnitem where mastercode1=master1.code and mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & tmpMC & "-1))) as openingAmt"
 
             ElseIf ReportFilters(3) = "ONE" Then
-                tmpMC = objMasterService.MasterName2Code(ReportFilters(5), 11, 0)
+                tmpMC = MasterData.MasterName2Code(ReportFilters(5), 11, 0)
                 TempQryStr = TempQryStr & " ,(select v1 from masteropnitem where mastercode1=master1.code and mastercode2 in (" & tmpMC & ")) as mopeningStock"
                 TempQryStr = TempQryStr & " ,(select v2 from masteropnitem where mastercode1=master1.code and mastercode2 in (" & tmpMC & ")) as aopeningStock"
                 TempQryStr = TempQryStr & " ,(select v3 from masteropnitem where mastercode1=master1.code and mastercode2 in (" & tmpMC & ")) as sopeningStock"
@@ -196,20 +196,20 @@ Partial Public Class MixReport
             TempQryStr = TempQryStr & " where mastertype=6 and b18=-1 "
 
             If ReportFilters(0) = "ONE" Then
-                TempQryStr = TempQryStr & " and code in (" & objMasterService.MasterName2Code(ReportFilters(2), 6, 0) & ")"
+                TempQryStr = TempQryStr & " and code in (" & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & ")"
             ElseIf ReportFilters(0) = "GROUP" Then
                 TempQryStr = TempQryStr & " and parentgrp in (" & GetItemGroupCodes(ReportFilters(1)) & "-1)"
             ElseIf ReportFilters(0) = "SELECTED" Then
                 TempQryStr = TempQryStr & " and code in (" & AppGlobals.TempSelectedItem & ")"
             ElseIf ReportFilters(0) = "CATEGORY" Then
-                TempQryStr = TempQryStr & " and code in (select mastercode from mastercategory where catecode = " & objMasterService.MasterName2Code(ReportFilters(2), 121, 0) & ")"
+                TempQryStr = TempQryStr & " and code in (select mastercode from mastercategory where catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & ")"
             End If
             If ReportFilters(13) = "Y" Then
                 TempQryStr = TempQryStr & " and v40 in ( select code from master1 where mastertype=25 and v2= " & ReportFilters(14) & ")"
             End If
             TempQryStr = TempQryStr & " order by " & ReportFilters(8) & " "
             AllItmRS = New ADODB.Recordset
-            AllItmRS = objExecuteQuery.RunSqlQueryReturn(TempQryStr, 1)
+            AllItmRS = QueryExecutor.RunSqlQueryReturn(TempQryStr, 1)
             Counter = 1
             RepText = ""
             Call Reportheading(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
@@ -502,7 +502,7 @@ Partial Public Class MixReport
                     End If
                     ourQryStr = ourQryStr & ") as v  group by mastercode1  order by mastercode1"
                     ToPurcRec = New ADODB.Recordset
-                    ToPurcRec = objExecuteQuery.RunSqlQueryReturn(ourQryStr, 1)
+                    ToPurcRec = QueryExecutor.RunSqlQueryReturn(ourQryStr, 1)
                     Do While ToPurcRec.EOF = False
                         If Not IsDBNull(ToPurcRec.Fields("MPRQty").Value) Then
                             MPRQty = ToPurcRec.Fields("MPRQty").Value
@@ -621,14 +621,14 @@ Partial Public Class MixReport
                         End If
                         Dim rsMC As ADODB.Recordset
                         rsMC = New ADODB.Recordset
-                        rsMC = objExecuteQuery.RunSqlQueryReturn(sMC, 1)
+                        rsMC = QueryExecutor.RunSqlQueryReturn(sMC, 1)
                         Dim ICV As Double = 0
                         Dim TOPS As Double = 0
                         Dim Temp_ItmCostTotVal As Double = 0
                         Dim prvItm As Long = -1
                         If rsMC.RecordCount > 0 Then
                             Do While rsMC.EOF = False
-                                ICV = objMasterService.ItemCostingValue(AllItmRS.Fields("code").Value, rsMC.Fields("code").Value, EntryDate)
+                                ICV = MasterData.ItemCostingValue(AllItmRS.Fields("code").Value, rsMC.Fields("code").Value, EntryDate)
                                 If prvItm <> AllItmRS.Fields("code").Value Then
                                     TOPS = ICV
                                 Else
@@ -895,7 +895,7 @@ Partial Public Class MixReport
 
 
                             LvLst = New ListViewItem(value)
-                            LvLst.Tag = "ClosingStockMCWise;" & "ONE" & ";" & ";" & objMasterService.MasterCode2Name(AllItmRS.Fields("code").Value) & ";"
+                            LvLst.Tag = "ClosingStockMCWise;" & "ONE" & ";" & ";" & MasterData.MasterCode2Name(AllItmRS.Fields("code").Value) & ";"
                             LvLst.Tag = LvLst.Tag & ReportFilters(3) & ";" & ReportFilters(4) & ";" & ReportFilters(5) & ";" & ReportFilters(7) & ";" & ReportFilters(8) & ";"
                             LvLst.Tag = LvLst.Tag & "Y" & ";" & "Y" & ";" & "Y" & ";" & "Y" & ";" & ReportFilters(11) & ";" & ReportFilters(15) & ";"
                             MastList.Items.Add(LvLst)
@@ -1046,7 +1046,7 @@ Partial Public Class MixReport
                                 sno = sno + 1
                             End If
                             LvLst = New ListViewItem(value)
-                            LvLst.Tag = "ClosingStockMCWise;" & "ONE" & ";" & ";" & objMasterService.MasterCode2Name(AllItmRS.Fields("code").Value) & ";"
+                            LvLst.Tag = "ClosingStockMCWise;" & "ONE" & ";" & ";" & MasterData.MasterCode2Name(AllItmRS.Fields("code").Value) & ";"
                             LvLst.Tag = LvLst.Tag & ReportFilters(3) & ";" & ReportFilters(4) & ";" & ReportFilters(5) & ";" & ReportFilters(7) & ";" & ReportFilters(8) & ";"
                             LvLst.Tag = LvLst.Tag & "Y" & ";" & "Y" & ";" & "N" & ";" & "N" & ";" & ReportFilters(11) & ";" & ReportFilters(15) & ";"
                             MastList.Items.Add(LvLst)

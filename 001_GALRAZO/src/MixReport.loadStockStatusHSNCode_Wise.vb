@@ -27,8 +27,8 @@ Partial Public Class MixReport
         ' so rows carry only the HSN code and, when enabled, the amounts.
         If ReportFilters.Item(6) = "All" Then
             showAll = True
-            If AppGlobals.StockMaintains.AltUnit Then showAlt = True
-            If AppGlobals.StockMaintains.SubUnit Then showSub = True
+            If AppGlobals.InventorySettings.AltUnit Then showAlt = True
+            If AppGlobals.InventorySettings.SubUnit Then showSub = True
         ElseIf ReportFilters.Item(6) = "Main" Then
             showAll = True
         ElseIf ReportFilters.Item(6) = "Alternate" Then
@@ -181,13 +181,13 @@ Partial Public Class MixReport
         SqlString &= " from master1  where mastertype=6 and  b18=-1 "
         ' The item and category names are turned into codes with MasterName2Code, using type 6 for
         ' items and 121 for categories.
-        If ReportFilters.Item(0) = "ONE" Then SqlString &= " and code =  " & AppGlobals.MasterServicex.MasterName2Code(ReportFilters.Item(2), 6) & ""
+        If ReportFilters.Item(0) = "ONE" Then SqlString &= " and code =  " & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(2), 6) & ""
         If ReportFilters.Item(0) = "ALL" Then SqlString &= " "
         If ReportFilters.Item(0) = "GROUP" Then SqlString &= " and parentgrp in (" & qx(ReportFilters.Item(1)) & "-1) "
         ' TempSelectedItem is placed inside IN() as written, so it must already hold a
         ' comma-separated code list before this runs.
         If ReportFilters.Item(0) = "SELECTED" Then SqlString &= " and code in ( " & AppGlobals.TempSelectedItem & ") "
-        If ReportFilters.Item(0) = "CATEGORY" Then SqlString &= " and code in (select mastercode from mastercategory where  catecode = " & AppGlobals.MasterServicex.MasterName2Code(ReportFilters.Item(2), 121) & ")"
+        If ReportFilters.Item(0) = "CATEGORY" Then SqlString &= " and code in (select mastercode from mastercategory where  catecode = " & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(2), 121) & ")"
         SqlString &= " order by t5"
 
         rsEntry = New Recordset
@@ -285,7 +285,7 @@ Partial Public Class MixReport
                 Invalue = 0
                 If rsTemp.RecordCount > 0 Then
                     Do While rsTemp.EOF = False
-                        Returnvalue = Returnvalue + AppGlobals.MasterServicex.ItemCostingValue(rsEntry.Fields("code").Value, rsTemp.Fields("code").Value, enddate)
+                        Returnvalue = Returnvalue + AppGlobals.MasterData.ItemCostingValue(rsEntry.Fields("code").Value, rsTemp.Fields("code").Value, enddate)
                         rsTemp.MoveNext()
                     Loop
                 End If
@@ -298,9 +298,9 @@ Partial Public Class MixReport
                 If SclosingQty <> 0 Then
                     Scostingvalue = Returnvalue / SclosingQty
                 End If
-                If costingvalue < 0 Then costingvalue = dFormat((costingvalue * -1), AppGlobals.StockMaintains.ItemPriceDecimal)
-                If Acostingvalue < 0 Then Acostingvalue = dFormat((Acostingvalue * -1), AppGlobals.StockMaintains.ItemPriceDecimal)
-                If Scostingvalue < 0 Then Scostingvalue = dFormat((Scostingvalue * -1), AppGlobals.StockMaintains.ItemPriceDecimal)
+                If costingvalue < 0 Then costingvalue = dFormat((costingvalue * -1), AppGlobals.InventorySettings.ItemPriceDecimal)
+                If Acostingvalue < 0 Then Acostingvalue = dFormat((Acostingvalue * -1), AppGlobals.InventorySettings.ItemPriceDecimal)
+                If Scostingvalue < 0 Then Scostingvalue = dFormat((Scostingvalue * -1), AppGlobals.InventorySettings.ItemPriceDecimal)
 
             End If
             ' in String
@@ -505,15 +505,15 @@ Partial Public Class MixReport
                 ' loop computed for the last item it processed, and that value decides whether
                 ' every HSN row's costing amount has its sign flipped.
                 If ClosingQty < 0 Then
-                    ItemArray(EntryCount) = dFormat(rsEntry.Fields("costingamt").Value * -1, AppGlobals.CurrencySettings.CurrencyDecimalPlace)
+                    ItemArray(EntryCount) = dFormat(rsEntry.Fields("costingamt").Value * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(EntryCount))) = 0 Then Throw_Total_Footer(EntryCount) = 0
                     ' The footer adds the already formatted cell, rounded to the currency decimal
                     ' places rather than 2.
-                    Throw_Total_Footer(EntryCount) = dFormat(CDbl(Throw_Total_Footer(EntryCount)) + CDbl(ItemArray(EntryCount)), AppGlobals.CurrencySettings.CurrencyDecimalPlace)
+                    Throw_Total_Footer(EntryCount) = dFormat(CDbl(Throw_Total_Footer(EntryCount)) + CDbl(ItemArray(EntryCount)), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                 Else
-                    ItemArray(EntryCount) = dFormat(rsEntry.Fields("costingamt").Value, AppGlobals.CurrencySettings.CurrencyDecimalPlace)
+                    ItemArray(EntryCount) = dFormat(rsEntry.Fields("costingamt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(EntryCount))) = 0 Then Throw_Total_Footer(EntryCount) = 0
-                    Throw_Total_Footer(EntryCount) = dFormat(CDbl(Throw_Total_Footer(EntryCount)) + CDbl(ItemArray(EntryCount)), AppGlobals.CurrencySettings.CurrencyDecimalPlace)
+                    Throw_Total_Footer(EntryCount) = dFormat(CDbl(Throw_Total_Footer(EntryCount)) + CDbl(ItemArray(EntryCount)), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
                 End If
                 EntryCount = EntryCount + 1

@@ -133,10 +133,10 @@ Partial Public Class MixReport
         SSRpt = SSRpt + " from master1  where mastertype=6 and  b18=-1 and t5= '" & Replace(CStr(ReportFilters(3)), "'", "''") & "'"
         SSRpt = SSRpt + " order by t5"
         Dim rsSSRpt As New ADODB.Recordset
-        rsSSRpt = AppGlobals.rsDBTmp.RunSqlQueryReturn(SSRpt, 1)
+        rsSSRpt = AppGlobals.QueryExecutor.RunSqlQueryReturn(SSRpt, 1)
         i = 1
         ' The staging table is emptied first because the grouping query reads every row in it.
-        AppGlobals.rsDBTmp.RunTmpSqlQueryExecute("delete from ReportLoadData", 1)
+        AppGlobals.QueryExecutor.RunTmpSqlQueryExecute("delete from ReportLoadData", 1)
         While (Not rsSSRpt.EOF)
             ' The grid is filled only after this loop, so an abort leaves the headers with no
             ' rows.
@@ -213,12 +213,12 @@ Partial Public Class MixReport
                 ' TillDate, and the values are summed. This query is repeated for each item.
                 Dim MainCost As String = "select code from master1 as m where m.mastertype=11 and m.b1=-1"
                 Dim rsMainCost As New ADODB.Recordset
-                rsMainCost = AppGlobals.rsDBTmp.RunSqlQueryReturn(MainCost, 1)
+                rsMainCost = AppGlobals.QueryExecutor.RunSqlQueryReturn(MainCost, 1)
                 ClsCOAmt = 0
                 ClCOAmt = 0
                 If rsMainCost.RecordCount > 0 Then
                     While (Not rsMainCost.EOF)
-                        ClsCOAmt = ClsCOAmt + AppGlobals.StockValuation.ItemCostingValue(rsSSRpt.Fields("code").Value, rsMainCost.Fields("code").Value, TillDate)
+                        ClsCOAmt = ClsCOAmt + AppGlobals.MasterData.ItemCostingValue(rsSSRpt.Fields("code").Value, rsMainCost.Fields("code").Value, TillDate)
                         rsMainCost.MoveNext()
                     End While
                 End If
@@ -228,9 +228,9 @@ Partial Public Class MixReport
                 If MainInQty <> 0 Then AvgClsRate = ClsCOAmt / MainInQty
                 If AltInQty <> 0 Then AvgClsRateAlt = ClsCOAmt / AltInQty
                 If SubInQty <> 0 Then AvgClsRateSub = ClsCOAmt / SubInQty
-                If AvgClsRate < 0 Then AvgClsRate = TruncateDecimal(AvgClsRate * -1, AppGlobals.ItemSettings.ItemPriceDecimal)
-                If AvgClsRateAlt < 0 Then AvgClsRateAlt = TruncateDecimal(AvgClsRateAlt * -1, AppGlobals.ItemSettings.ItemPriceDecimal)
-                If AvgClsRateSub < 0 Then AvgClsRateSub = TruncateDecimal(AvgClsRateSub * -1, AppGlobals.ItemSettings.ItemPriceDecimal)
+                If AvgClsRate < 0 Then AvgClsRate = TruncateDecimal(AvgClsRate * -1, AppGlobals.InventorySettings.ItemPriceDecimal)
+                If AvgClsRateAlt < 0 Then AvgClsRateAlt = TruncateDecimal(AvgClsRateAlt * -1, AppGlobals.InventorySettings.ItemPriceDecimal)
+                If AvgClsRateSub < 0 Then AvgClsRateSub = TruncateDecimal(AvgClsRateSub * -1, AppGlobals.InventorySettings.ItemPriceDecimal)
 
             End If
             ' The field names must match ReportLoadData columns, and the grouping query below
@@ -279,7 +279,7 @@ Partial Public Class MixReport
                 LI1 = Nothing
             Next
             SSRpt = SSRpt + " )"
-            AppGlobals.rsDBTmp.RunTmpSqlQueryExecute(SSRpt, 1)
+            AppGlobals.QueryExecutor.RunTmpSqlQueryExecute(SSRpt, 1)
             rsSSRpt.MoveNext()
         End While
         ' Rows are grouped by HSN code and item name, so items sharing a name merge into one line.
@@ -287,7 +287,7 @@ Partial Public Class MixReport
         SSRpt = "select t1 as hsncode, sum(v1 ) as opnqty, sum(v11) as opnamt, sum(v7) as qtyin, sum(v9 )as amtin, sum(v8) as qtyout,"
         SSRpt = SSRpt + "sum(v10) as amtout, sum(v4) as clqty,sum(v12) as costingamt,t2 as itemname from reportloaddata group by t1,t2  order by t2"
 
-        rsSSRpt = AppGlobals.rsDBTmp.RunTmpSqlQueryReturn(SSRpt, 1)
+        rsSSRpt = AppGlobals.QueryExecutor.RunTmpSqlQueryReturn(SSRpt, 1)
         While (Not rsSSRpt.EOF)
             LIText(0) = ""
             LIText(1) = ""
@@ -379,17 +379,17 @@ Partial Public Class MixReport
                 ' flipped. The footer adds the truncated text just shown, not the raw field, so
                 ' the total always equals the sum of the visible cells.
                 If rsSSRpt.Fields("opnqty").Value + rsSSRpt.Fields("clqty").Value < 0 Then
-                    LIText(AddTotalOfColumn) = TruncateDecimal(rsSSRpt.Fields("costingamt").Value * -1, AppGlobals.CompanySettings.CurrencyDecimalPlace)
+                    LIText(AddTotalOfColumn) = TruncateDecimal(rsSSRpt.Fields("costingamt").Value * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(AddTotalOfColumn))) = 0 Then
                         Throw_Total_Footer(AddTotalOfColumn) = 0
                     End If
-                    Throw_Total_Footer(AddTotalOfColumn) = TruncateDecimal(CDbl(Throw_Total_Footer(AddTotalOfColumn)) + CDbl(LIText(AddTotalOfColumn)), AppGlobals.CompanySettings.CurrencyDecimalPlace)
+                    Throw_Total_Footer(AddTotalOfColumn) = TruncateDecimal(CDbl(Throw_Total_Footer(AddTotalOfColumn)) + CDbl(LIText(AddTotalOfColumn)), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                 Else
-                    LIText(AddTotalOfColumn) = TruncateDecimal(rsSSRpt.Fields("costingamt").Value, AppGlobals.CompanySettings.CurrencyDecimalPlace)
+                    LIText(AddTotalOfColumn) = TruncateDecimal(rsSSRpt.Fields("costingamt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(AddTotalOfColumn))) = 0 Then
                         Throw_Total_Footer(AddTotalOfColumn) = 0
                     End If
-                    Throw_Total_Footer(AddTotalOfColumn) = TruncateDecimal(CDbl(Throw_Total_Footer(AddTotalOfColumn)) + CDbl(LIText(AddTotalOfColumn)), AppGlobals.CompanySettings.CurrencyDecimalPlace)
+                    Throw_Total_Footer(AddTotalOfColumn) = TruncateDecimal(CDbl(Throw_Total_Footer(AddTotalOfColumn)) + CDbl(LIText(AddTotalOfColumn)), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
 
                 AddTotalOfColumn = AddTotalOfColumn + 1

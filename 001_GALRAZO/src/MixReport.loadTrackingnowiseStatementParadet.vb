@@ -73,7 +73,7 @@ Partial Public Class MixReport
             MastList.Columns.Add("Pending Qty", 100, HorizontalAlignment.Right)
 
             MainUnitFlg = True
-            If CompSetting.AltUnit Then
+            If InventorySettings.AltUnit Then
                 MastList.Columns.Add("Alt Unit", 80, HorizontalAlignment.Left)
                 MastList.Columns.Add("Generated Qty", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Consumed Qty", 100, HorizontalAlignment.Right)
@@ -82,7 +82,7 @@ Partial Public Class MixReport
 
                 AltUnitFlg = True
             End If
-            If CompSetting.SubUnit Then
+            If InventorySettings.SubUnit Then
                 MastList.Columns.Add("Sub Unit", 80, HorizontalAlignment.Left)
                 MastList.Columns.Add("Generated Qty", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Consumed Qty", 100, HorizontalAlignment.Right)
@@ -121,8 +121,8 @@ Partial Public Class MixReport
             Lbl_Header2.Text = "Date From : " & Format(CDate(ReportFilters.Item(4)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(5)), "dd-MM-yyyy")
         End If
         Lbl_Header3.Text = "Tracking ID : " & ReportFilters.Item(0)
-        Lbl_Header4.Text = "Item Name : " & CommonFunc.MasterCode2Name(ReportFilters.Item(1))
-        Lbl_Header5.Text = "Process Name : " & CommonFunc.MasterCode2Name(ReportFilters.Item(2))
+        Lbl_Header4.Text = "Item Name : " & MasterData.MasterCode2Name(ReportFilters.Item(1))
+        Lbl_Header5.Text = "Process Name : " & MasterData.MasterCode2Name(ReportFilters.Item(2))
         ' A row uses at most slots 0 to 18, which is all three groups. The remaining slots stay
         ' blank.
         Dim arr(40) As String
@@ -184,7 +184,7 @@ Partial Public Class MixReport
             SNo = SNo + 1
             arr(SNo) = Trim(Rsmin.Fields("vchno").Value)
             SNo = SNo + 1
-            arr(SNo) = CommonFunc.Vchtype2ShortName(Rsmin.Fields("vchtype").Value)
+            arr(SNo) = MasterData.Vchtype2ShortName(Rsmin.Fields("vchtype").Value)
             SNo = SNo + 1
             arr(SNo) = Rsmin.Fields("refno").Value
             SNo = SNo + 1
@@ -338,7 +338,7 @@ Partial Public Class MixReport
                 SNo = SNo + 1
                 arr(SNo) = Trim(Tpm.Fields("vchno").Value)
                 SNo = SNo + 1
-                arr(SNo) = CommonFunc.Vchtype2ShortName(Tpm.Fields("vchtype").Value)
+                arr(SNo) = MasterData.Vchtype2ShortName(Tpm.Fields("vchtype").Value)
                 SNo = SNo + 1
                 arr(SNo) = Tpm.Fields("refno").Value
 

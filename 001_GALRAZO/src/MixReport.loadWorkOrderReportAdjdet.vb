@@ -45,7 +45,7 @@ Partial Public Class MixReport
 
                 TmpQuery = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode=-1"
                 Rs = New ADODB.Recordset
-                Rs = gExecuteQuery.RunSqlQueryReturn(TmpQuery, 1)
+                Rs = QueryExecutor.RunSqlQueryReturn(TmpQuery, 1)
                 Do While Rs.EOF = False
                     MastList.Columns.Add("Date", 100, HorizontalAlignment.Left)
                     MastList.Columns.Add("W.O No.", 100, HorizontalAlignment.Left)
@@ -285,7 +285,7 @@ Partial Public Class MixReport
                     itemid = 999999999999999999
                     dum = New ADODB.Recordset
 
-                    dum = gExecuteQuery.RunSqlQueryReturn(TmpStr, 1)
+                    dum = QueryExecutor.RunSqlQueryReturn(TmpStr, 1)
                     rowscount = 1
                     pQty = 0
                     wQty = 0
@@ -726,7 +726,7 @@ Partial Public Class MixReport
                 Dim dumo As ADODB.Recordset
                 dumo = New ADODB.Recordset
 
-                dumo = gExecuteQuery.RunSqlQueryReturn(TmpStr, 1)
+                dumo = QueryExecutor.RunSqlQueryReturn(TmpStr, 1)
                 rowscount = 1
                 Dim ostotalqty As Double
                 Dim ostotalmainqty As Double

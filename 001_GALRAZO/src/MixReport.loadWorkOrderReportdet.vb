@@ -91,7 +91,7 @@ Partial Public Class MixReport
         If ReportFilters(11) = "Y" Then
             Sqlstring = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode=-1"
             recset = New ADODB.Recordset
-            recset = cmd.RunSqlQueryReturn(Sqlstring, 1)
+            recset = QueryExecutor.RunSqlQueryReturn(Sqlstring, 1)
             Do While recset.EOF = False
                 MastList.Columns.Add("Date", 100, HorizontalAlignment.Left)
                 MastList.Columns.Add("Ref No.", 100, HorizontalAlignment.Left)
@@ -237,7 +237,7 @@ Partial Public Class MixReport
                 ' Filter 7 becomes a bracketed column name through SqlColumnName, because it is
                 ' spliced into the select rather than passed as a value.
                 Sqlstring = "select dated,refno,refcode,vchcode,vchtype,vchno," & parameters & "(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,v4 as process,v6,itemcode,mccode,(select " & SqlColumnName(ReportFilters(7)) & " from master1 where code in (" _
-                          & as1.MasterName2Code(ReportFilters(0), 6) & ")) as Iname"
+                          & MasterData.MasterName2Code(ReportFilters(0), 6) & ")) as Iname"
                 Sqlstring = Sqlstring & ",(select name from master1 where code =vchitemref.mccode) as mcname"
                 ' Filter 8 must be one of these three values. The row loop reads qty, aqty, pqty,
                 ' wqty and unit in every case.
@@ -247,29 +247,29 @@ Partial Public Class MixReport
                     ' and method-2 rows totalling -30 give qty 100, aqty 30 and pqty 70. Each sum
                     ' covers every matching row with the same refcode and process, not only the
                     ' grouped outer row.
-                    Sqlstring = Sqlstring & " ,(select sum(Mainqty) from vchitemref as v where v.itemcode in (" & as1.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode and v.method=1)as qty"
-                    Sqlstring = Sqlstring & " ,(select sum(Mainqty)*-1 from vchitemref as v where v.itemcode in (" & as1.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode and v.method=2)as aqty"
-                    Sqlstring = Sqlstring & " ,(select sum(Mainqty) from vchitemref as v where v.itemcode in (" & as1.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode)as pqty"
+                    Sqlstring = Sqlstring & " ,(select sum(Mainqty) from vchitemref as v where v.itemcode in (" & MasterData.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode and v.method=1)as qty"
+                    Sqlstring = Sqlstring & " ,(select sum(Mainqty)*-1 from vchitemref as v where v.itemcode in (" & MasterData.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode and v.method=2)as aqty"
+                    Sqlstring = Sqlstring & " ,(select sum(Mainqty) from vchitemref as v where v.itemcode in (" & MasterData.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode)as pqty"
                     ' The wastage sum always reads v1, whatever unit is chosen. It spans the same
                     ' refcode and process rows as the other sums.
-                    Sqlstring = Sqlstring & " ,(select sum(v1) from vchitemref as v where v.itemcode in (" & as1.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode)as wqty,"
+                    Sqlstring = Sqlstring & " ,(select sum(v1) from vchitemref as v where v.itemcode in (" & MasterData.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode)as wqty,"
                     ' The unit name is looked up through the item's own master record. Main reads
                     ' its v1, Alternate its v4 and Sub its v8.
-                    Sqlstring = Sqlstring & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code in (" & as1.MasterName2Code(ReportFilters(0), 6) & "))) as unit "
+                    Sqlstring = Sqlstring & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code in (" & MasterData.MasterName2Code(ReportFilters(0), 6) & "))) as unit "
 
                 ElseIf ReportFilters(8) = "Alternate" Then
-                    Sqlstring = Sqlstring & " ,(select sum(Altqty) from vchitemref as v where v.itemcode in (" & as1.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode and v.method=1)as qty"
-                    Sqlstring = Sqlstring & " ,(select sum(Altqty)*-1 from vchitemref as v where v.itemcode in (" & as1.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode and v.method=2)as aqty"
-                    Sqlstring = Sqlstring & " ,(select sum(Altqty) from vchitemref as v where v.itemcode in (" & as1.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode)as pqty"
-                    Sqlstring = Sqlstring & " ,(select sum(v1) from vchitemref as v where v.itemcode in (" & as1.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode)as wqty,"
-                    Sqlstring = Sqlstring & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code in (" & as1.MasterName2Code(ReportFilters(0), 6) & "))) as unit "
+                    Sqlstring = Sqlstring & " ,(select sum(Altqty) from vchitemref as v where v.itemcode in (" & MasterData.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode and v.method=1)as qty"
+                    Sqlstring = Sqlstring & " ,(select sum(Altqty)*-1 from vchitemref as v where v.itemcode in (" & MasterData.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode and v.method=2)as aqty"
+                    Sqlstring = Sqlstring & " ,(select sum(Altqty) from vchitemref as v where v.itemcode in (" & MasterData.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode)as pqty"
+                    Sqlstring = Sqlstring & " ,(select sum(v1) from vchitemref as v where v.itemcode in (" & MasterData.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode)as wqty,"
+                    Sqlstring = Sqlstring & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code in (" & MasterData.MasterName2Code(ReportFilters(0), 6) & "))) as unit "
 
                 ElseIf ReportFilters(8) = "Sub" Then
-                    Sqlstring = Sqlstring & " ,(select sum(Subqty) from vchitemref as v where v.itemcode in (" & as1.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode and v.method=1)as qty"
-                    Sqlstring = Sqlstring & " ,(select sum(Subqty)*-1 from vchitemref as v where v.itemcode in (" & as1.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode and v.method=2)as aqty"
-                    Sqlstring = Sqlstring & " ,(select sum(Subqty) from vchitemref as v where v.itemcode in (" & as1.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode)as pqty"
-                    Sqlstring = Sqlstring & " ,(select sum(v1) from vchitemref as v where v.itemcode in (" & as1.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode)as wqty,"
-                    Sqlstring = Sqlstring & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code in (" & as1.MasterName2Code(ReportFilters(0), 6) & "))) as unit "
+                    Sqlstring = Sqlstring & " ,(select sum(Subqty) from vchitemref as v where v.itemcode in (" & MasterData.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode and v.method=1)as qty"
+                    Sqlstring = Sqlstring & " ,(select sum(Subqty)*-1 from vchitemref as v where v.itemcode in (" & MasterData.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode and v.method=2)as aqty"
+                    Sqlstring = Sqlstring & " ,(select sum(Subqty) from vchitemref as v where v.itemcode in (" & MasterData.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode)as pqty"
+                    Sqlstring = Sqlstring & " ,(select sum(v1) from vchitemref as v where v.itemcode in (" & MasterData.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode)as wqty,"
+                    Sqlstring = Sqlstring & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code in (" & MasterData.MasterName2Code(ReportFilters(0), 6) & "))) as unit "
 
                 End If
 
@@ -277,13 +277,13 @@ Partial Public Class MixReport
                 ' narrowed by FilterQuery1, the single work order number and the item codes.
                 ' MasterName2Code's result is placed inside IN (...), so it must yield at least
                 ' one code.
-                Sqlstring = Sqlstring & " from vchitemref where vchtype=" & VchType.WorkOrder & " and rectype=" & RecType.WorkOrderRec & " and v4=" & as1.MasterName2Code(ReportFilters(13), 206) & " " & FilterQuery1 & ""
+                Sqlstring = Sqlstring & " from vchitemref where vchtype=" & VchType.WorkOrder & " and rectype=" & RecType.WorkOrderRec & " and v4=" & MasterData.MasterName2Code(ReportFilters(13), 206) & " " & FilterQuery1 & ""
                 ' Only the single work order number from filter 1 is listed. It is quote-escaped
                 ' but not padded, unlike the range bounds.
                 Sqlstring = Sqlstring & " and vchno in('" & SqlTextLiteral(ReportFilters(1)) & "')"
 
 
-                Sqlstring = Sqlstring & " and itemcode in (" & as1.MasterName2Code(ReportFilters(0), 6) & ")"
+                Sqlstring = Sqlstring & " and itemcode in (" & MasterData.MasterName2Code(ReportFilters(0), 6) & ")"
                 ' Every non-aggregated select column has to appear here, so the para columns are
                 ' grouped whenever they are selected.
                 Sqlstring = Sqlstring & " group by vchcode,vchno,vchtype,itemcode,mccode,dated,refno,refcode,v4," & parameters & "v6 order by dated,refno,v4"
@@ -295,7 +295,7 @@ Partial Public Class MixReport
                 rst = New ADODB.Recordset
                 itmcnt = 1
 
-                rst = cmd.RunSqlQueryReturn(Sqlstring, 1)
+                rst = QueryExecutor.RunSqlQueryReturn(Sqlstring, 1)
                 bki = 1
 
                 ClliengVal = 0
@@ -357,7 +357,7 @@ Partial Public Class MixReport
                         ColCnt = ColCnt + 1
                         ItemDetails(ColCnt) = CStr(rst.Fields("refno").Value)
                         ColCnt = ColCnt + 1
-                        ItemDetails(ColCnt) = as1.MasterCode2Name(rst.Fields("process").Value)
+                        ItemDetails(ColCnt) = MasterData.MasterCode2Name(rst.Fields("process").Value)
                         ColCnt = ColCnt + 1
                         If IsDBNull(rst.Fields("unit").Value) = False Then
                             ItemDetails(ColCnt) = CStr(rst.Fields("unit").Value)
@@ -377,39 +377,39 @@ Partial Public Class MixReport
 
                         End If
                         If InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
-                            ItemDetails(ColCnt) = as1.MasterParameterCode2Name(rst.Fields("para1").Value)
+                            ItemDetails(ColCnt) = MasterData.MasterParameterCode2Name(rst.Fields("para1").Value)
                             ColCnt = ColCnt + 1
                         ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
-                            ItemDetails(ColCnt) = as1.MasterParameterCode2Name(rst.Fields("para1").Value)
+                            ItemDetails(ColCnt) = MasterData.MasterParameterCode2Name(rst.Fields("para1").Value)
                             ColCnt = ColCnt + 1
-                            ItemDetails(ColCnt) = as1.MasterParameterCode2Name(rst.Fields("para2").Value)
+                            ItemDetails(ColCnt) = MasterData.MasterParameterCode2Name(rst.Fields("para2").Value)
                             ColCnt = ColCnt + 1
                         ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
-                            ItemDetails(ColCnt) = as1.MasterParameterCode2Name(rst.Fields("para1").Value)
+                            ItemDetails(ColCnt) = MasterData.MasterParameterCode2Name(rst.Fields("para1").Value)
                             ColCnt = ColCnt + 1
-                            ItemDetails(ColCnt) = as1.MasterParameterCode2Name(rst.Fields("para2").Value)
+                            ItemDetails(ColCnt) = MasterData.MasterParameterCode2Name(rst.Fields("para2").Value)
                             ColCnt = ColCnt + 1
-                            ItemDetails(ColCnt) = as1.MasterParameterCode2Name(rst.Fields("para3").Value)
+                            ItemDetails(ColCnt) = MasterData.MasterParameterCode2Name(rst.Fields("para3").Value)
                             ColCnt = ColCnt + 1
                         ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
-                            ItemDetails(ColCnt) = as1.MasterParameterCode2Name(rst.Fields("para1").Value)
+                            ItemDetails(ColCnt) = MasterData.MasterParameterCode2Name(rst.Fields("para1").Value)
                             ColCnt = ColCnt + 1
-                            ItemDetails(ColCnt) = as1.MasterParameterCode2Name(rst.Fields("para2").Value)
+                            ItemDetails(ColCnt) = MasterData.MasterParameterCode2Name(rst.Fields("para2").Value)
                             ColCnt = ColCnt + 1
-                            ItemDetails(ColCnt) = as1.MasterParameterCode2Name(rst.Fields("para3").Value)
+                            ItemDetails(ColCnt) = MasterData.MasterParameterCode2Name(rst.Fields("para3").Value)
                             ColCnt = ColCnt + 1
-                            ItemDetails(ColCnt) = as1.MasterParameterCode2Name(rst.Fields("para4").Value)
+                            ItemDetails(ColCnt) = MasterData.MasterParameterCode2Name(rst.Fields("para4").Value)
                             ColCnt = ColCnt + 1
                         ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
-                            ItemDetails(ColCnt) = as1.MasterParameterCode2Name(rst.Fields("para1").Value)
+                            ItemDetails(ColCnt) = MasterData.MasterParameterCode2Name(rst.Fields("para1").Value)
                             ColCnt = ColCnt + 1
-                            ItemDetails(ColCnt) = as1.MasterParameterCode2Name(rst.Fields("para2").Value)
+                            ItemDetails(ColCnt) = MasterData.MasterParameterCode2Name(rst.Fields("para2").Value)
                             ColCnt = ColCnt + 1
-                            ItemDetails(ColCnt) = as1.MasterParameterCode2Name(rst.Fields("para3").Value)
+                            ItemDetails(ColCnt) = MasterData.MasterParameterCode2Name(rst.Fields("para3").Value)
                             ColCnt = ColCnt + 1
-                            ItemDetails(ColCnt) = as1.MasterParameterCode2Name(rst.Fields("para4").Value)
+                            ItemDetails(ColCnt) = MasterData.MasterParameterCode2Name(rst.Fields("para4").Value)
                             ColCnt = ColCnt + 1
-                            ItemDetails(ColCnt) = as1.MasterParameterCode2Name(rst.Fields("para5").Value)
+                            ItemDetails(ColCnt) = MasterData.MasterParameterCode2Name(rst.Fields("para5").Value)
                             ColCnt = ColCnt + 1
                         End If
 
@@ -586,7 +586,7 @@ Partial Public Class MixReport
             End If
             LvItm = New ListViewItem
             Sqlstring = "select dated,refno,refcode,vchcode,vchtype,vchno,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,v4 as process,v6,itemcode,mccode,(select " & SqlColumnName(ReportFilters(7)) & " from master1 where code in (" _
-                      & as1.MasterName2Code(ReportFilters(0), 6) & ")) as Iname"
+                      & MasterData.MasterName2Code(ReportFilters(0), 6) & ")) as Iname"
             Sqlstring = Sqlstring & ",(select name from master1 where code =vchitemref.mccode) as mcname"
             ' Filter 8 must be Main, Alternate or Sub. Otherwise the qty, aqty, pqty, wqty and
             ' unit columns read in the loop are never selected.
@@ -594,34 +594,34 @@ Partial Public Class MixReport
                 ' These are the same qty, aqty, pqty and wqty sums as the parameter branch.
                 ' Example: method-1 rows of 100 and method-2 rows of -30 give qty 100, aqty 30 and
                 ' pqty 70.
-                Sqlstring = Sqlstring & " ,(select sum(Mainqty) from vchitemref as v where v.itemcode in (" & as1.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode and v.method=1)as qty"
-                Sqlstring = Sqlstring & " ,(select sum(Mainqty)*-1 from vchitemref as v where v.itemcode in (" & as1.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode and v.method=2)as aqty"
-                Sqlstring = Sqlstring & " ,(select sum(Mainqty) from vchitemref as v where v.itemcode in (" & as1.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode)as pqty"
-                Sqlstring = Sqlstring & " ,(select sum(v1) from vchitemref as v where v.itemcode in (" & as1.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode)as wqty,"
-                Sqlstring = Sqlstring & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code in (" & as1.MasterName2Code(ReportFilters(0), 6) & "))) as unit "
+                Sqlstring = Sqlstring & " ,(select sum(Mainqty) from vchitemref as v where v.itemcode in (" & MasterData.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode and v.method=1)as qty"
+                Sqlstring = Sqlstring & " ,(select sum(Mainqty)*-1 from vchitemref as v where v.itemcode in (" & MasterData.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode and v.method=2)as aqty"
+                Sqlstring = Sqlstring & " ,(select sum(Mainqty) from vchitemref as v where v.itemcode in (" & MasterData.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode)as pqty"
+                Sqlstring = Sqlstring & " ,(select sum(v1) from vchitemref as v where v.itemcode in (" & MasterData.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode)as wqty,"
+                Sqlstring = Sqlstring & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code in (" & MasterData.MasterName2Code(ReportFilters(0), 6) & "))) as unit "
 
             ElseIf ReportFilters(8) = "Alternate" Then
-                Sqlstring = Sqlstring & " ,(select sum(Altqty) from vchitemref as v where v.itemcode in (" & as1.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode and v.method=1)as qty"
-                Sqlstring = Sqlstring & " ,(select sum(Altqty)*-1 from vchitemref as v where v.itemcode in (" & as1.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode and v.method=2)as aqty"
-                Sqlstring = Sqlstring & " ,(select sum(Altqty) from vchitemref as v where v.itemcode in (" & as1.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode)as pqty"
-                Sqlstring = Sqlstring & " ,(select sum(v1) from vchitemref as v where v.itemcode in (" & as1.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode)as wqty,"
-                Sqlstring = Sqlstring & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code in (" & as1.MasterName2Code(ReportFilters(0), 6) & "))) as unit "
+                Sqlstring = Sqlstring & " ,(select sum(Altqty) from vchitemref as v where v.itemcode in (" & MasterData.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode and v.method=1)as qty"
+                Sqlstring = Sqlstring & " ,(select sum(Altqty)*-1 from vchitemref as v where v.itemcode in (" & MasterData.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode and v.method=2)as aqty"
+                Sqlstring = Sqlstring & " ,(select sum(Altqty) from vchitemref as v where v.itemcode in (" & MasterData.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode)as pqty"
+                Sqlstring = Sqlstring & " ,(select sum(v1) from vchitemref as v where v.itemcode in (" & MasterData.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode)as wqty,"
+                Sqlstring = Sqlstring & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code in (" & MasterData.MasterName2Code(ReportFilters(0), 6) & "))) as unit "
 
             ElseIf ReportFilters(8) = "Sub" Then
-                Sqlstring = Sqlstring & " ,(select sum(Subqty) from vchitemref as v where v.itemcode in (" & as1.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode and v.method=1)as qty"
-                Sqlstring = Sqlstring & " ,(select sum(Subqty)*-1 from vchitemref as v where v.itemcode in (" & as1.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode and v.method=2)as aqty"
-                Sqlstring = Sqlstring & " ,(select sum(Subqty) from vchitemref as v where v.itemcode in (" & as1.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode)as pqty"
-                Sqlstring = Sqlstring & " ,(select sum(v1) from vchitemref as v where v.itemcode in (" & as1.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode)as wqty,"
-                Sqlstring = Sqlstring & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code in (" & as1.MasterName2Code(ReportFilters(0), 6) & "))) as unit "
+                Sqlstring = Sqlstring & " ,(select sum(Subqty) from vchitemref as v where v.itemcode in (" & MasterData.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode and v.method=1)as qty"
+                Sqlstring = Sqlstring & " ,(select sum(Subqty)*-1 from vchitemref as v where v.itemcode in (" & MasterData.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode and v.method=2)as aqty"
+                Sqlstring = Sqlstring & " ,(select sum(Subqty) from vchitemref as v where v.itemcode in (" & MasterData.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode)as pqty"
+                Sqlstring = Sqlstring & " ,(select sum(v1) from vchitemref as v where v.itemcode in (" & MasterData.MasterName2Code(ReportFilters(0), 6) & ") and v.rectype=" & RecType.WorkOrderRec & FilterQuery & " and v.v4=vchitemref.v4 and v.refcode=vchitemref.refcode)as wqty,"
+                Sqlstring = Sqlstring & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code in (" & MasterData.MasterName2Code(ReportFilters(0), 6) & "))) as unit "
 
             End If
 
-            Sqlstring = Sqlstring & " from vchitemref where vchtype=" & VchType.WorkOrder & " and rectype=" & RecType.WorkOrderRec & " and v4=" & as1.MasterName2Code(ReportFilters(13), 206) & " " & FilterQuery1 & ""
+            Sqlstring = Sqlstring & " from vchitemref where vchtype=" & VchType.WorkOrder & " and rectype=" & RecType.WorkOrderRec & " and v4=" & MasterData.MasterName2Code(ReportFilters(13), 206) & " " & FilterQuery1 & ""
 
             Sqlstring = Sqlstring & " and vchno in('" & SqlTextLiteral(ReportFilters(1)) & "')"
 
 
-            Sqlstring = Sqlstring & " and itemcode in (" & as1.MasterName2Code(ReportFilters(0), 6) & ")"
+            Sqlstring = Sqlstring & " and itemcode in (" & MasterData.MasterName2Code(ReportFilters(0), 6) & ")"
             ' There are no para columns in this select, so none are grouped. Adding one to the
             ' select means adding it here too.
             Sqlstring = Sqlstring & " group by vchcode,vchno,itemcode,mccode,dated,refno,refcode,vchtype,v4,v6 order by dated,refno,v4"
@@ -634,7 +634,7 @@ Partial Public Class MixReport
             itmcnt = 1
 
 
-            rst = cmd.RunSqlQueryReturn(Sqlstring, 1)
+            rst = QueryExecutor.RunSqlQueryReturn(Sqlstring, 1)
             bki = 1
 
             ClliengVal = 0
@@ -687,7 +687,7 @@ Partial Public Class MixReport
                     ColCnt = ColCnt + 1
                     ItemDetails(ColCnt) = CStr(rst.Fields("refno").Value)
                     ColCnt = ColCnt + 1
-                    ItemDetails(ColCnt) = as1.MasterCode2Name(rst.Fields("process").Value)
+                    ItemDetails(ColCnt) = MasterData.MasterCode2Name(rst.Fields("process").Value)
                     ColCnt = ColCnt + 1
                     If IsDBNull(rst.Fields("unit").Value) = False Then
                         ItemDetails(ColCnt) = CStr(rst.Fields("unit").Value)

@@ -62,7 +62,7 @@ Partial Public Class MixReport
                 MastList.Columns.Add("Adj. Qty", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Pending Qty", 100, HorizontalAlignment.Right)
             ElseIf ReportFilters(5) = "Both" Then
-                If UnitSetup.AltUnit Then
+                If InventorySettings.AltUnit Then
                     MastList.Columns.Add("Main Unit", 80, HorizontalAlignment.Left)
                     MastList.Columns.Add("Generated Qty", 100, HorizontalAlignment.Right)
                     MastList.Columns.Add("Consumed Qty", 100, HorizontalAlignment.Right)
@@ -74,7 +74,7 @@ Partial Public Class MixReport
                     MastList.Columns.Add("Adj. Qty", 100, HorizontalAlignment.Right)
                     MastList.Columns.Add("Pending Qty", 100, HorizontalAlignment.Right)
                 End If
-                If UnitSetup.SubUnit Then
+                If InventorySettings.SubUnit Then
                     MastList.Columns.Add("Main Unit", 80, HorizontalAlignment.Left)
                     MastList.Columns.Add("Generated Qty", 100, HorizontalAlignment.Right)
                     MastList.Columns.Add("Consumed Qty", 100, HorizontalAlignment.Right)
@@ -141,13 +141,13 @@ Partial Public Class MixReport
             If ReportFilters(6) = "Due" Then
                 ' Doubling single quotes keeps a quote inside the voucher number from ending the
                 ' SQL string literal.
-                codeSelect = " V1.Method=1 and V1.vchno='" & Replace(ReportFilters(7) & "", "'", "''") & "'" & " and V1.refcode = " & refCodeFilter & " and V1.itemcode = " & MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and V1.rectype in (" & 41 & ") and V1.t3<>'1' and V1.duedate>=" & GetSqlDate1(CDate(ReportFilters(2)), 0, False) & " and V1.duedate<= " & GetSqlDate1(CDate(ReportFilters(3)), 0, False) & " and V1.v4=" & v4Filter & " and V1.v5=" & v5Filter & " and V1.v6 in(1,2) "
-                codef = " V2.Method=2 and V2.itemcode = " & MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and V2.rectype in (" & 41 & ") and V2.t3<>'1' and V2.duedate>=" & GetSqlDate1(CDate(ReportFilters(2)), 0, False) & " and V2.duedate<=" & GetSqlDate1(CDate(ReportFilters(3)), 0, False) & " and V2.v4=" & v4Filter & " and V2.v5=" & v5Filter & " and V2.v6 in(1,2) "
-                Vmstrg = "  and t.refcode=V1.refcode and t.itemcode = " & MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and t.rectype in (" & 41 & ") and t.t3<>'1' and t.duedate>=" & GetSqlDate1(CDate(ReportFilters(2)), 0, False) & " and t.duedate<=" & GetSqlDate1(CDate(ReportFilters(3)), 0, False) & " and t.v4=" & v4Filter & " and t.v5=" & v5Filter & " and t.v6 in(1,2) "
+                codeSelect = " V1.Method=1 and V1.vchno='" & Replace(ReportFilters(7) & "", "'", "''") & "'" & " and V1.refcode = " & refCodeFilter & " and V1.itemcode = " & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and V1.rectype in (" & 41 & ") and V1.t3<>'1' and V1.duedate>=" & GetSqlDate1(CDate(ReportFilters(2)), 0, False) & " and V1.duedate<= " & GetSqlDate1(CDate(ReportFilters(3)), 0, False) & " and V1.v4=" & v4Filter & " and V1.v5=" & v5Filter & " and V1.v6 in(1,2) "
+                codef = " V2.Method=2 and V2.itemcode = " & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and V2.rectype in (" & 41 & ") and V2.t3<>'1' and V2.duedate>=" & GetSqlDate1(CDate(ReportFilters(2)), 0, False) & " and V2.duedate<=" & GetSqlDate1(CDate(ReportFilters(3)), 0, False) & " and V2.v4=" & v4Filter & " and V2.v5=" & v5Filter & " and V2.v6 in(1,2) "
+                Vmstrg = "  and t.refcode=V1.refcode and t.itemcode = " & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and t.rectype in (" & 41 & ") and t.t3<>'1' and t.duedate>=" & GetSqlDate1(CDate(ReportFilters(2)), 0, False) & " and t.duedate<=" & GetSqlDate1(CDate(ReportFilters(3)), 0, False) & " and t.v4=" & v4Filter & " and t.v5=" & v5Filter & " and t.v6 in(1,2) "
             Else
-                codeSelect = " V1.Method=1 and V1.vchno='" & Replace(ReportFilters(7) & "", "'", "''") & "'" & " and V1.refcode = " & refCodeFilter & " and V1.itemcode = " & MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and V1.rectype in (" & 41 & ") and V1.t3<>'1' and V1.dated>=" & GetSqlDate1(CDate(ReportFilters(2)), 0, False) & " and V1.dated<= " & GetSqlDate1(CDate(ReportFilters(3)), 0, False) & " and V1.v4=" & v4Filter & " and V1.v5=" & v5Filter & " and V1.v6 in(1,2) "
-                codef = " V2.Method=2 and V2.itemcode = " & MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and V2.rectype in (" & 41 & ") and V2.t3<>'1' and V2.dated>=" & GetSqlDate1(CDate(ReportFilters(2)), 0, False) & " and V2.dated<=" & GetSqlDate1(CDate(ReportFilters(3)), 0, False) & " and V2.v4=" & v4Filter & " and V2.v5=" & v5Filter & " and V2.v6 in(1,2) "
-                Vmstrg = "  and t.refcode=V1.refcode and t.itemcode = " & MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and t.rectype in (" & 41 & ") and t.t3<>'1' and t.dated>=" & GetSqlDate1(CDate(ReportFilters(2)), 0, False) & " and t.dated<=" & GetSqlDate1(CDate(ReportFilters(3)), 0, False) & " and t.v4=" & v4Filter & " and t.v5=" & v5Filter & " and t.v6 in(1,2) "
+                codeSelect = " V1.Method=1 and V1.vchno='" & Replace(ReportFilters(7) & "", "'", "''") & "'" & " and V1.refcode = " & refCodeFilter & " and V1.itemcode = " & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and V1.rectype in (" & 41 & ") and V1.t3<>'1' and V1.dated>=" & GetSqlDate1(CDate(ReportFilters(2)), 0, False) & " and V1.dated<= " & GetSqlDate1(CDate(ReportFilters(3)), 0, False) & " and V1.v4=" & v4Filter & " and V1.v5=" & v5Filter & " and V1.v6 in(1,2) "
+                codef = " V2.Method=2 and V2.itemcode = " & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and V2.rectype in (" & 41 & ") and V2.t3<>'1' and V2.dated>=" & GetSqlDate1(CDate(ReportFilters(2)), 0, False) & " and V2.dated<=" & GetSqlDate1(CDate(ReportFilters(3)), 0, False) & " and V2.v4=" & v4Filter & " and V2.v5=" & v5Filter & " and V2.v6 in(1,2) "
+                Vmstrg = "  and t.refcode=V1.refcode and t.itemcode = " & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and t.rectype in (" & 41 & ") and t.t3<>'1' and t.dated>=" & GetSqlDate1(CDate(ReportFilters(2)), 0, False) & " and t.dated<=" & GetSqlDate1(CDate(ReportFilters(3)), 0, False) & " and t.v4=" & v4Filter & " and t.v5=" & v5Filter & " and t.v6 in(1,2) "
             End If
             ' MainQty brings V1 quantity columns into the inner query as mqty1, aqty1, sqty1 or
             ' qty1. DispTotQTYMF sums those aliases in the outer query, so both strings must name
@@ -162,17 +162,17 @@ Partial Public Class MixReport
                                ",(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=v.itemcode and m.mastertype=6))as aunit" & _
                                ",(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
             ElseIf ReportFilters(5) = "Both" Then
-                If UnitSetup.AltUnit Then
+                If InventorySettings.AltUnit Then
                     MainQty = ",V1.MainQty as mqty1,V1.AltQty as aqty1"
                     DispTotQTYMF = " ,sum(mqty1) as mqty " & " ,sum(aqty1) as aqty  " & _
                           ",(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit" & _
                           ",(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=v.itemcode and m.mastertype=6))as aunit"
                 End If
-                If UnitSetup.SubUnit And UnitSetup.AltUnit Then
+                If InventorySettings.SubUnit And InventorySettings.AltUnit Then
                     MainQty = MainQty & ",V1.SubQty as sqty1"
                     DispTotQTYMF = DispTotQTYMF & " ,sum(sqty1) as sqty" & _
                                   ",(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
-                ElseIf UnitSetup.SubUnit Then
+                ElseIf InventorySettings.SubUnit Then
                     MainQty = ",V1.MainQty as mqty1,V1.SubQty as sqty1"
                     DispTotQTYMF = " ,sum(mqty1) as mqty" & _
                                    " ,sum(sqty1) as sqty  " & _
@@ -202,17 +202,17 @@ Partial Public Class MixReport
                                ",(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=v.itemcode and m.mastertype=6))as aunit" & _
                                ",(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
             ElseIf ReportFilters(5) = "Both" Then
-                If UnitSetup.AltUnit Then
+                If InventorySettings.AltUnit Then
                     AltQty = ",V2.MainQty as mqty1,V2.AltQty as aqty1"
                     DispTotQTYAF = " ,sum(mqty1) as mqty " & " ,sum(aqty1) as aqty  " & _
                           ",(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit" & _
                           ",(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=v.itemcode and m.mastertype=6))as aunit"
                 End If
-                If UnitSetup.SubUnit And UnitSetup.AltUnit Then
+                If InventorySettings.SubUnit And InventorySettings.AltUnit Then
                     AltQty = AltQty & ",V2.SubQty as sqty1"
                     DispTotQTYAF = DispTotQTYAF & " ,sum(sqty1) as sqty" & _
                                   ",(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
-                ElseIf UnitSetup.SubUnit Then
+                ElseIf InventorySettings.SubUnit Then
                     AltQty = ",V2.MainQty as mqty1,V2.SubQty as sqty1"
                     DispTotQTYAF = " ,sum(mqty1) as mqty" & _
                                    " ,sum(sqty1) as sqty  " & _
@@ -262,7 +262,7 @@ Partial Public Class MixReport
             Dim rstItemSearch As New ADODB.Recordset
             ' This query runs once. Each reference row it returns then triggers one more query for
             ' that reference's adjustments.
-            rstItemSearch = QueryExec.RunSqlQueryReturn(Query, 1)
+            rstItemSearch = QueryExecutor.RunSqlQueryReturn(Query, 1)
             ProgressCounter = 1
             Do While rstItemSearch.EOF = False
                 ' reportAbort is set True at the end of this method, so it must be cleared before
@@ -332,7 +332,7 @@ Partial Public Class MixReport
                 strArr(itemrec) = Trim(rstItemSearch("vchno").value)
                 itemrec = itemrec + 1
                 ' The voucher type code is shown by its short name.
-                strArr(itemrec) = MasterSvc.Vchtype2ShortName(rstItemSearch("vchtype").value)
+                strArr(itemrec) = MasterData.Vchtype2ShortName(rstItemSearch("vchtype").value)
                 itemrec = itemrec + 1
                 If ReportFilters(5) = "All" Then
                     ' sum() gives NULL when none of the grouped rows has a value. The block then
@@ -470,7 +470,7 @@ Partial Public Class MixReport
                 ElseIf ReportFilters(5) = "Both" Then
                     ' "Both" reads the same mqty, aqty and sqty fields as "All", in the block
                     ' order set up in the headers.
-                    If UnitSetup.AltUnit Then
+                    If InventorySettings.AltUnit Then
                         If Not IsDBNull(rstItemSearch("mqty").value) Then
                             strArr(itemrec) = rstItemSearch("munit").value
                             itemrec = itemrec + 1
@@ -554,7 +554,7 @@ Partial Public Class MixReport
                             itemrec = itemrec + 1
                         End If
                     End If
-                    If UnitSetup.SubUnit Then
+                    If InventorySettings.SubUnit Then
                         If Not IsDBNull(rstItemSearch("mqty").value) Then
                             strArr(itemrec) = rstItemSearch("munit").value
                             itemrec = itemrec + 1
@@ -703,7 +703,7 @@ Partial Public Class MixReport
                 Query = Query & " ( " & codef & " and V2.refcode=" & rstItemSearch("refcode").value & ")"
                 Query = Query & " ) as v  Group BY dated,vchno,v4,v5,v6,t1,itemcode,vchcode,refcode,refno,vchtype,partycode "
                 Dim rstItemPreSearch As New ADODB.Recordset
-                rstItemPreSearch = QueryExec.RunSqlQueryReturn(Query, 1)
+                rstItemPreSearch = QueryExecutor.RunSqlQueryReturn(Query, 1)
                 Do While rstItemPreSearch.EOF = False
                     strArr(0) = ""
                     strArr(1) = ""
@@ -760,7 +760,7 @@ Partial Public Class MixReport
                     End If
                     strArr(itemrec) = Trim(rstItemPreSearch("vchno").value)
                     itemrec = itemrec + 1
-                    strArr(itemrec) = MasterSvc.Vchtype2ShortName(rstItemPreSearch("vchtype").value)
+                    strArr(itemrec) = MasterData.Vchtype2ShortName(rstItemPreSearch("vchtype").value)
                     itemrec = itemrec + 1
                     ' Adjustment rows keep the same five-cell-per-block layout as work order rows,
                     ' so cells and footer totals stay under the same headers.
@@ -904,7 +904,7 @@ Partial Public Class MixReport
                     ElseIf ReportFilters(5) = "Both" Then
                         ' Under "Both", the main unit balance is shared by the Alt. and Sub.
                         ' blocks, since both use pmqty and tot_pmqty.
-                        If UnitSetup.AltUnit Then
+                        If InventorySettings.AltUnit Then
                             If Not IsDBNull(rstItemPreSearch("mqty").value) Then
                                 strArr(itemrec) = rstItemPreSearch("munit").value
                                 itemrec = itemrec + 1
@@ -990,7 +990,7 @@ Partial Public Class MixReport
                                 itemrec = itemrec + 1
                             End If
                         End If
-                        If UnitSetup.SubUnit Then
+                        If InventorySettings.SubUnit Then
                             If Not IsDBNull(rstItemPreSearch("mqty").value) Then
                                 strArr(itemrec) = rstItemPreSearch("munit").value
                                 itemrec = itemrec + 1

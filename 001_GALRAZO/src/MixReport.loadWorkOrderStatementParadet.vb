@@ -34,7 +34,7 @@ Partial Public Class MixReport
             setLabel(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             ' The item group decides which parameterconfig row supplies the parameter column
             ' captions.
-            Dim pItemGrp As MasterConfig.udtMasterItemGrp = objDBClass.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(objMasterService.MasterName2Code(CType(ReportFilters(0), String), 6, 0)))
+            Dim pItemGrp As MasterConfig.udtMasterItemGrp = objDBClass.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(CType(ReportFilters(0), String), 6, 0)))
 
             Dim pSql As String = ""
             ' With ParameterConfigType 0 the lookup uses group code -1 instead of the item's
@@ -43,7 +43,7 @@ Partial Public Class MixReport
             If pItemGrp.ParameterConfigType = 0 Then
                 pSql = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
             Else
-                pSql = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & objMasterService.MasterName2Code(CType(ReportFilters(0), String), 6, 0) & ")"
+                pSql = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & MasterData.MasterName2Code(CType(ReportFilters(0), String), 6, 0) & ")"
             End If
             Dim pRSet As New ADODB.Recordset
             pRSet = objExec.RunSqlQueryReturn(pSql, 1)
@@ -103,7 +103,7 @@ Partial Public Class MixReport
                     MastList.Columns.Add("Adj. Qty", 100, HorizontalAlignment.Right)
                     MastList.Columns.Add("Pending Qty", 100, HorizontalAlignment.Right)
                 ElseIf ReportFilters(5) = "Both" Then
-                    If AppGlobals.gblPCS.AltUnit = True Then
+                    If AppGlobals.InventorySettings.AltUnit = True Then
                         MastList.Columns.Add("Main Unit", 80, HorizontalAlignment.Left)
                         MastList.Columns.Add("Generated Qty", 100, HorizontalAlignment.Right)
                         MastList.Columns.Add("Consumed Qty", 100, HorizontalAlignment.Right)
@@ -115,7 +115,7 @@ Partial Public Class MixReport
                         MastList.Columns.Add("Adj. Qty", 100, HorizontalAlignment.Right)
                         MastList.Columns.Add("Pending Qty", 100, HorizontalAlignment.Right)
                     End If
-                    If AppGlobals.gblPCS.SubUnit = True Then
+                    If AppGlobals.InventorySettings.SubUnit = True Then
                         MastList.Columns.Add("Main Unit", 80, HorizontalAlignment.Left)
                         MastList.Columns.Add("Generated Qty", 100, HorizontalAlignment.Right)
                         MastList.Columns.Add("Consumed Qty", 100, HorizontalAlignment.Right)
@@ -157,18 +157,18 @@ Partial Public Class MixReport
                     ' Order lines are Method=1 rows with the given voucher number. The number is
                     ' quoted with embedded apostrophes doubled, so a value like O'Neil stays one
                     ' literal. CLng on ReportFilters(1) and (8) throws if either is not numeric.
-                    sqlstr = " V1.Method=1 and V1.vchno='" & Replace(CStr(ReportFilters(7)), "'", "''") & "" & "'" & " and V1.itemcode = " & objMasterService.MasterName2Code(CType(ReportFilters(0), String), 6, 0) & " and V1.rectype in (" & VchType.JobOrderCreateMemo & ") and V1.t3<>'1' and V1.duedate>=" & SqlFormatter.ConvDateValue(CDate(ReportFilters(2)), 0, False) & " and V1.duedate<= " & SqlFormatter.ConvDateValue(CDate(ReportFilters(3)), 0, False) & " and V1.v4=" & CLng(ReportFilters(1)) & " and V1.v5=" & CLng(ReportFilters(8)) & " and V1.v6 in(1,2) "
+                    sqlstr = " V1.Method=1 and V1.vchno='" & Replace(CStr(ReportFilters(7)), "'", "''") & "" & "'" & " and V1.itemcode = " & MasterData.MasterName2Code(CType(ReportFilters(0), String), 6, 0) & " and V1.rectype in (" & VchType.JobOrderCreateMemo & ") and V1.t3<>'1' and V1.duedate>=" & SqlFormatter.ConvDateValue(CDate(ReportFilters(2)), 0, False) & " and V1.duedate<= " & SqlFormatter.ConvDateValue(CDate(ReportFilters(3)), 0, False) & " and V1.v4=" & CLng(ReportFilters(1)) & " and V1.v5=" & CLng(ReportFilters(8)) & " and V1.v6 in(1,2) "
                     ' Entries use the same item, date range, v4, v5 and v6 filters as the order
                     ' lines, but Method=2 and no voucher-number match. An entry outside the range
                     ' therefore never reduces the pending figure.
-                    qty11item = " V2.Method=2 and V2.itemcode = " & objMasterService.MasterName2Code(CType(ReportFilters(0), String), 6, 0) & " and V2.rectype in (" & VchType.JobOrderCreateMemo & ") and V2.t3<>'1' and V2.duedate>=" & SqlFormatter.ConvDateValue(CDate(ReportFilters(2)), 0, False) & " and V2.duedate<=" & SqlFormatter.ConvDateValue(CDate(ReportFilters(3)), 0, False) & " and V2.v4=" & CLng(ReportFilters(1)) & " and V2.v5=" & CLng(ReportFilters(8)) & " and V2.v6 in(1,2) "
+                    qty11item = " V2.Method=2 and V2.itemcode = " & MasterData.MasterName2Code(CType(ReportFilters(0), String), 6, 0) & " and V2.rectype in (" & VchType.JobOrderCreateMemo & ") and V2.t3<>'1' and V2.duedate>=" & SqlFormatter.ConvDateValue(CDate(ReportFilters(2)), 0, False) & " and V2.duedate<=" & SqlFormatter.ConvDateValue(CDate(ReportFilters(3)), 0, False) & " and V2.v4=" & CLng(ReportFilters(1)) & " and V2.v5=" & CLng(ReportFilters(8)) & " and V2.v6 in(1,2) "
 
-                    qty21item = "  and t.refcode=V1.refcode and t.itemcode = " & objMasterService.MasterName2Code(CType(ReportFilters(0), String), 6, 0) & " and t.rectype in (" & VchType.JobOrderCreateMemo & ") and t.t3<>'1' and t.duedate>=" & SqlFormatter.ConvDateValue(CDate(ReportFilters(2)), 0, False) & " and t.duedate<=" & SqlFormatter.ConvDateValue(CDate(ReportFilters(3)), 0, False) & " and t.v4=" & CLng(ReportFilters(1)) & " and t.v5=" & CLng(ReportFilters(8)) & " and t.v6 in(1,2) "
+                    qty21item = "  and t.refcode=V1.refcode and t.itemcode = " & MasterData.MasterName2Code(CType(ReportFilters(0), String), 6, 0) & " and t.rectype in (" & VchType.JobOrderCreateMemo & ") and t.t3<>'1' and t.duedate>=" & SqlFormatter.ConvDateValue(CDate(ReportFilters(2)), 0, False) & " and t.duedate<=" & SqlFormatter.ConvDateValue(CDate(ReportFilters(3)), 0, False) & " and t.v4=" & CLng(ReportFilters(1)) & " and t.v5=" & CLng(ReportFilters(8)) & " and t.v6 in(1,2) "
                 Else
-                    sqlstr = " V1.Method=1 and V1.vchno='" & Replace(CStr(ReportFilters(7)), "'", "''") & "" & "'" & " and V1.itemcode = " & objMasterService.MasterName2Code(CType(ReportFilters(0), String), 6, 0) & " and V1.rectype in (" & VchType.JobOrderCreateMemo & ") and V1.t3<>'1' and V1.dated>=" & SqlFormatter.ConvDateValue(CDate(ReportFilters(2)), 0, False) & " and V1.dated<= " & SqlFormatter.ConvDateValue(CDate(ReportFilters(3)), 0, False) & " and V1.v4=" & CLng(ReportFilters(1)) & " and V1.v5=" & CLng(ReportFilters(8)) & " and V1.v6 in(1,2) "
-                    qty11item = " V2.Method=2 and V2.itemcode = " & objMasterService.MasterName2Code(CType(ReportFilters(0), String), 6, 0) & " and V2.rectype in (" & VchType.JobOrderCreateMemo & ") and V2.t3<>'1' and V2.dated>=" & SqlFormatter.ConvDateValue(CDate(ReportFilters(2)), 0, False) & " and V2.dated<=" & SqlFormatter.ConvDateValue(CDate(ReportFilters(3)), 0, False) & " and V2.v4=" & CLng(ReportFilters(1)) & " and V2.v5=" & CLng(ReportFilters(8)) & " and V2.v6 in(1,2) "
+                    sqlstr = " V1.Method=1 and V1.vchno='" & Replace(CStr(ReportFilters(7)), "'", "''") & "" & "'" & " and V1.itemcode = " & MasterData.MasterName2Code(CType(ReportFilters(0), String), 6, 0) & " and V1.rectype in (" & VchType.JobOrderCreateMemo & ") and V1.t3<>'1' and V1.dated>=" & SqlFormatter.ConvDateValue(CDate(ReportFilters(2)), 0, False) & " and V1.dated<= " & SqlFormatter.ConvDateValue(CDate(ReportFilters(3)), 0, False) & " and V1.v4=" & CLng(ReportFilters(1)) & " and V1.v5=" & CLng(ReportFilters(8)) & " and V1.v6 in(1,2) "
+                    qty11item = " V2.Method=2 and V2.itemcode = " & MasterData.MasterName2Code(CType(ReportFilters(0), String), 6, 0) & " and V2.rectype in (" & VchType.JobOrderCreateMemo & ") and V2.t3<>'1' and V2.dated>=" & SqlFormatter.ConvDateValue(CDate(ReportFilters(2)), 0, False) & " and V2.dated<=" & SqlFormatter.ConvDateValue(CDate(ReportFilters(3)), 0, False) & " and V2.v4=" & CLng(ReportFilters(1)) & " and V2.v5=" & CLng(ReportFilters(8)) & " and V2.v6 in(1,2) "
 
-                    qty21item = "  and t.refcode=V1.refcode and t.itemcode = " & objMasterService.MasterName2Code(CType(ReportFilters(0), String), 6, 0) & " and t.rectype in (" & VchType.JobOrderCreateMemo & ") and t.t3<>'1' and t.dated>=" & SqlFormatter.ConvDateValue(CDate(ReportFilters(2)), 0, False) & " and t.dated<=" & SqlFormatter.ConvDateValue(CDate(ReportFilters(3)), 0, False) & " and t.v4=" & CLng(ReportFilters(1)) & " and t.v5=" & CLng(ReportFilters(8)) & " and t.v6 in(1,2) "
+                    qty21item = "  and t.refcode=V1.refcode and t.itemcode = " & MasterData.MasterName2Code(CType(ReportFilters(0), String), 6, 0) & " and t.rectype in (" & VchType.JobOrderCreateMemo & ") and t.t3<>'1' and t.dated>=" & SqlFormatter.ConvDateValue(CDate(ReportFilters(2)), 0, False) & " and t.dated<=" & SqlFormatter.ConvDateValue(CDate(ReportFilters(3)), 0, False) & " and t.v4=" & CLng(ReportFilters(1)) & " and t.v5=" & CLng(ReportFilters(8)) & " and t.v6 in(1,2) "
                 End If
                 Dim SQryfield1 As String
                 Dim SQryfield2 As String
@@ -183,14 +183,14 @@ Partial Public Class MixReport
                 ElseIf ReportFilters(5) = "Both" Then
                     ' With both AltUnit and SubUnit set, the SubUnit block below appends the sub
                     ' quantity to this one, so the query carries main, alternate and sub quantities.
-                    If AppGlobals.gblPCS.AltUnit = True Then
+                    If AppGlobals.InventorySettings.AltUnit = True Then
                         SQryfield1 = ",V1.MainQty as mqty1,V1.AltQty as aqty1"
                         strbillno = " ,sum(mqty1) as mqty  ,sum(aqty1) as aqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=v.itemcode and m.mastertype=6))as aunit"
                     End If
-                    If AppGlobals.gblPCS.SubUnit = True And AppGlobals.gblPCS.AltUnit = True Then
+                    If AppGlobals.InventorySettings.SubUnit = True And AppGlobals.InventorySettings.AltUnit = True Then
                         SQryfield1 = SQryfield1 & ",V1.SubQty as sqty1"
                         strbillno = strbillno & " ,sum(sqty1) as sqty ,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
-                    ElseIf AppGlobals.gblPCS.SubUnit = True Then
+                    ElseIf AppGlobals.InventorySettings.SubUnit = True Then
                         SQryfield1 = ",V1.MainQty as mqty1,V1.SubQty as sqty1"
                         strbillno = " ,sum(mqty1) as mqty ,sum(sqty1) as sqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
                     End If
@@ -211,14 +211,14 @@ Partial Public Class MixReport
                     ' and one stored as 30 is returned as -30.
                     qty31item = " ,sum(mqty1)*-1 as mqty  ,sum(aqty1)*-1 as aqty ,sum(sqty1)*-1 as sqty,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=v.itemcode and m.mastertype=6))as aunit,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
                 ElseIf ReportFilters(5) = "Both" Then
-                    If AppGlobals.gblPCS.AltUnit = True Then
+                    If AppGlobals.InventorySettings.AltUnit = True Then
                         SQryfield2 = ",V2.MainQty as mqty1,V2.AltQty as aqty1"
                         qty31item = " ,sum(mqty1)*-1 as mqty  ,sum(aqty1)*-1 as aqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=v.itemcode and m.mastertype=6))as aunit"
                     End If
-                    If AppGlobals.gblPCS.SubUnit = True And AppGlobals.gblPCS.AltUnit = True Then
+                    If AppGlobals.InventorySettings.SubUnit = True And AppGlobals.InventorySettings.AltUnit = True Then
                         SQryfield2 = SQryfield2 & ",V2.SubQty as sqty1"
                         qty31item = qty31item & " ,sum(sqty1)*-1 as sqty ,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
-                    ElseIf AppGlobals.gblPCS.SubUnit = True Then
+                    ElseIf AppGlobals.InventorySettings.SubUnit = True Then
                         SQryfield2 = ",V2.MainQty as mqty1,V2.SubQty as sqty1"
                         qty31item = " ,sum(mqty1)*-1 as mqty ,sum(sqty1)*-1 as sqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
                     End If
@@ -341,11 +341,11 @@ Partial Public Class MixReport
                             Qty11 = drs.Fields("mqty").Value
                             Qty21 = drs.Fields("aqty").Value
                             Qty31 = drs.Fields("sqty").Value
-                        ElseIf AppGlobals.gblPCS.AltUnit = True Then
+                        ElseIf AppGlobals.InventorySettings.AltUnit = True Then
                             Qty11 = drs.Fields("mqty").Value
                             Qty21 = drs.Fields("aqty").Value
-                            If AppGlobals.gblPCS.SubUnit = True Then Qty31 = drs.Fields("sqty").Value
-                        ElseIf AppGlobals.gblPCS.SubUnit = True Then
+                            If AppGlobals.InventorySettings.SubUnit = True Then Qty31 = drs.Fields("sqty").Value
+                        ElseIf AppGlobals.InventorySettings.SubUnit = True Then
                             Qty11 = drs.Fields("mqty").Value
                             Qty31 = drs.Fields("sqty").Value
                         End If
@@ -378,65 +378,65 @@ Partial Public Class MixReport
                     mVctr = mVctr + 1
 
 
-                    strSql(mVctr) = objMasterService.Vchtype2ShortName(drs.Fields("vchtype").Value)
+                    strSql(mVctr) = MasterData.Vchtype2ShortName(drs.Fields("vchtype").Value)
                     mVctr = mVctr + 1
 
                     ' Parameter cells hold names looked up from the stored codes, one per
                     ' configured parameter.
                     If (pRSet.Fields("numberofparameter").Value = 1) Then
 
-                        strSql(mVctr) = objMasterService.MasterParameterCode2Name(drs.Fields("para1").Value)
+                        strSql(mVctr) = MasterData.MasterParameterCode2Name(drs.Fields("para1").Value)
                         mVctr = mVctr + 1
 
 
                     ElseIf (pRSet.Fields("numberofparameter").Value = 2) Then
-                        strSql(mVctr) = objMasterService.MasterParameterCode2Name(drs.Fields("para1").Value)
+                        strSql(mVctr) = MasterData.MasterParameterCode2Name(drs.Fields("para1").Value)
                         mVctr = mVctr + 1
 
-                        strSql(mVctr) = objMasterService.MasterParameterCode2Name(drs.Fields("para2").Value)
+                        strSql(mVctr) = MasterData.MasterParameterCode2Name(drs.Fields("para2").Value)
                         mVctr = mVctr + 1
 
 
                     ElseIf (pRSet.Fields("numberofparameter").Value = 3) Then
-                        strSql(mVctr) = objMasterService.MasterParameterCode2Name(drs.Fields("para1").Value)
+                        strSql(mVctr) = MasterData.MasterParameterCode2Name(drs.Fields("para1").Value)
                         mVctr = mVctr + 1
 
-                        strSql(mVctr) = objMasterService.MasterParameterCode2Name(drs.Fields("para2").Value)
+                        strSql(mVctr) = MasterData.MasterParameterCode2Name(drs.Fields("para2").Value)
                         mVctr = mVctr + 1
 
-                        strSql(mVctr) = objMasterService.MasterParameterCode2Name(drs.Fields("para3").Value)
+                        strSql(mVctr) = MasterData.MasterParameterCode2Name(drs.Fields("para3").Value)
                         mVctr = mVctr + 1
 
 
                     ElseIf (pRSet.Fields("numberofparameter").Value = 4) Then
-                        strSql(mVctr) = objMasterService.MasterParameterCode2Name(drs.Fields("para1").Value)
+                        strSql(mVctr) = MasterData.MasterParameterCode2Name(drs.Fields("para1").Value)
                         mVctr = mVctr + 1
 
-                        strSql(mVctr) = objMasterService.MasterParameterCode2Name(drs.Fields("para2").Value)
+                        strSql(mVctr) = MasterData.MasterParameterCode2Name(drs.Fields("para2").Value)
                         mVctr = mVctr + 1
 
-                        strSql(mVctr) = objMasterService.MasterParameterCode2Name(drs.Fields("para3").Value)
+                        strSql(mVctr) = MasterData.MasterParameterCode2Name(drs.Fields("para3").Value)
                         mVctr = mVctr + 1
 
-                        strSql(mVctr) = objMasterService.MasterParameterCode2Name(drs.Fields("para4").Value)
+                        strSql(mVctr) = MasterData.MasterParameterCode2Name(drs.Fields("para4").Value)
                         mVctr = mVctr + 1
 
 
                     ElseIf (pRSet.Fields("numberofparameter").Value = 5) Then
-                        strSql(mVctr) = objMasterService.MasterParameterCode2Name(drs.Fields("para1").Value)
+                        strSql(mVctr) = MasterData.MasterParameterCode2Name(drs.Fields("para1").Value)
                         mVctr = mVctr + 1
 
 
-                        strSql(mVctr) = objMasterService.MasterParameterCode2Name(drs.Fields("para2").Value)
+                        strSql(mVctr) = MasterData.MasterParameterCode2Name(drs.Fields("para2").Value)
                         mVctr = mVctr + 1
 
-                        strSql(mVctr) = objMasterService.MasterParameterCode2Name(drs.Fields("para3").Value)
+                        strSql(mVctr) = MasterData.MasterParameterCode2Name(drs.Fields("para3").Value)
                         mVctr = mVctr + 1
 
-                        strSql(mVctr) = objMasterService.MasterParameterCode2Name(drs.Fields("para4").Value)
+                        strSql(mVctr) = MasterData.MasterParameterCode2Name(drs.Fields("para4").Value)
                         mVctr = mVctr + 1
 
-                        strSql(mVctr) = objMasterService.MasterParameterCode2Name(drs.Fields("para5").Value)
+                        strSql(mVctr) = MasterData.MasterParameterCode2Name(drs.Fields("para5").Value)
                         mVctr = mVctr + 1
 
                     End If
@@ -591,7 +591,7 @@ Partial Public Class MixReport
                     ElseIf ReportFilters(5) = "Both" Then
                         ' These cells mirror the header blocks for "Both": first main plus
                         ' alternate when AltUnit is set, then main plus sub when SubUnit is set.
-                        If AppGlobals.gblPCS.AltUnit = True Then
+                        If AppGlobals.InventorySettings.AltUnit = True Then
                             If Not IsDBNull(drs.Fields("mqty").Value) Then
                                 strSql(mVctr) = drs.Fields("munit").Value
                                 mVctr = mVctr + 1
@@ -679,7 +679,7 @@ Partial Public Class MixReport
                                 mVctr = mVctr + 1
                             End If
                         End If
-                        If AppGlobals.gblPCS.SubUnit = True Then
+                        If AppGlobals.InventorySettings.SubUnit = True Then
                             If Not IsDBNull(drs.Fields("mqty").Value) Then
                                 strSql(mVctr) = drs.Fields("munit").Value
                                 mVctr = mVctr + 1
@@ -902,60 +902,60 @@ Partial Public Class MixReport
                         strSql(mVctr) = Trim(vchdrs.Fields("vchno").Value)
                         mVctr = mVctr + 1
 
-                        strSql(mVctr) = objMasterService.Vchtype2ShortName(vchdrs.Fields("vchtype").Value)
+                        strSql(mVctr) = MasterData.Vchtype2ShortName(vchdrs.Fields("vchtype").Value)
                         mVctr = mVctr + 1
 
                         If (pRSet.Fields("numberofparameter").Value = 1) Then
-                            strSql(mVctr) = objMasterService.MasterParameterCode2Name(vchdrs.Fields("para1").Value)
+                            strSql(mVctr) = MasterData.MasterParameterCode2Name(vchdrs.Fields("para1").Value)
                             mVctr = mVctr + 1
                         ElseIf (pRSet.Fields("numberofparameter").Value = 2) Then
 
-                            strSql(mVctr) = objMasterService.MasterParameterCode2Name(vchdrs.Fields("para1").Value)
+                            strSql(mVctr) = MasterData.MasterParameterCode2Name(vchdrs.Fields("para1").Value)
                             mVctr = mVctr + 1
 
-                            strSql(mVctr) = objMasterService.MasterParameterCode2Name(vchdrs.Fields("para2").Value)
+                            strSql(mVctr) = MasterData.MasterParameterCode2Name(vchdrs.Fields("para2").Value)
                             mVctr = mVctr + 1
                         ElseIf (pRSet.Fields("numberofparameter").Value = 3) Then
-                            strSql(mVctr) = objMasterService.MasterParameterCode2Name(vchdrs.Fields("para1").Value)
+                            strSql(mVctr) = MasterData.MasterParameterCode2Name(vchdrs.Fields("para1").Value)
                             mVctr = mVctr + 1
 
-                            strSql(mVctr) = objMasterService.MasterParameterCode2Name(vchdrs.Fields("para2").Value)
+                            strSql(mVctr) = MasterData.MasterParameterCode2Name(vchdrs.Fields("para2").Value)
                             mVctr = mVctr + 1
 
-                            strSql(mVctr) = objMasterService.MasterParameterCode2Name(vchdrs.Fields("para3").Value)
+                            strSql(mVctr) = MasterData.MasterParameterCode2Name(vchdrs.Fields("para3").Value)
                             mVctr = mVctr + 1
 
 
                         ElseIf (pRSet.Fields("numberofparameter").Value = 4) Then
 
-                            strSql(mVctr) = objMasterService.MasterParameterCode2Name(vchdrs.Fields("para1").Value)
+                            strSql(mVctr) = MasterData.MasterParameterCode2Name(vchdrs.Fields("para1").Value)
                             mVctr = mVctr + 1
 
-                            strSql(mVctr) = objMasterService.MasterParameterCode2Name(vchdrs.Fields("para2").Value)
+                            strSql(mVctr) = MasterData.MasterParameterCode2Name(vchdrs.Fields("para2").Value)
                             mVctr = mVctr + 1
 
-                            strSql(mVctr) = objMasterService.MasterParameterCode2Name(vchdrs.Fields("para3").Value)
+                            strSql(mVctr) = MasterData.MasterParameterCode2Name(vchdrs.Fields("para3").Value)
                             mVctr = mVctr + 1
 
-                            strSql(mVctr) = objMasterService.MasterParameterCode2Name(vchdrs.Fields("para4").Value)
+                            strSql(mVctr) = MasterData.MasterParameterCode2Name(vchdrs.Fields("para4").Value)
                             mVctr = mVctr + 1
 
 
                         ElseIf (pRSet.Fields("numberofparameter").Value = 5) Then
 
-                            strSql(mVctr) = objMasterService.MasterParameterCode2Name(vchdrs.Fields("para1").Value)
+                            strSql(mVctr) = MasterData.MasterParameterCode2Name(vchdrs.Fields("para1").Value)
                             mVctr = mVctr + 1
 
-                            strSql(mVctr) = objMasterService.MasterParameterCode2Name(vchdrs.Fields("para2").Value)
+                            strSql(mVctr) = MasterData.MasterParameterCode2Name(vchdrs.Fields("para2").Value)
                             mVctr = mVctr + 1
 
-                            strSql(mVctr) = objMasterService.MasterParameterCode2Name(vchdrs.Fields("para3").Value)
+                            strSql(mVctr) = MasterData.MasterParameterCode2Name(vchdrs.Fields("para3").Value)
                             mVctr = mVctr + 1
 
-                            strSql(mVctr) = objMasterService.MasterParameterCode2Name(vchdrs.Fields("para4").Value)
+                            strSql(mVctr) = MasterData.MasterParameterCode2Name(vchdrs.Fields("para4").Value)
                             mVctr = mVctr + 1
 
-                            strSql(mVctr) = objMasterService.MasterParameterCode2Name(vchdrs.Fields("para5").Value)
+                            strSql(mVctr) = MasterData.MasterParameterCode2Name(vchdrs.Fields("para5").Value)
                             mVctr = mVctr + 1
 
                         End If
@@ -1078,7 +1078,7 @@ Partial Public Class MixReport
                                 mVctr = mVctr + 1
                             End If
                         ElseIf ReportFilters(5) = "Both" Then
-                            If AppGlobals.gblPCS.AltUnit = True Then
+                            If AppGlobals.InventorySettings.AltUnit = True Then
                                 If Not IsDBNull(vchdrs.Fields("mqty").Value) Then
                                     strSql(mVctr) = vchdrs.Fields("munit").Value
                                     mVctr = mVctr + 1
@@ -1148,7 +1148,7 @@ Partial Public Class MixReport
                                     mVctr = mVctr + 1
                                 End If
                             End If
-                            If AppGlobals.gblPCS.SubUnit = True Then
+                            If AppGlobals.InventorySettings.SubUnit = True Then
                                 If Not IsDBNull(vchdrs.Fields("mqty").Value) Then
                                     strSql(mVctr) = vchdrs.Fields("munit").Value
                                     mVctr = mVctr + 1

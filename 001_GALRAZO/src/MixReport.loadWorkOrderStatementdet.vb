@@ -73,7 +73,7 @@ Partial Public Class MixReport
 
                 ' In "Both" mode the company's unit settings decide which groups are shown. The
                 ' row code checks the same flags in the same order.
-                If CompanyConfig.AltUnit = True Then
+                If InventorySettings.AltUnit = True Then
                     MastList.Columns.Add("Main Unit", 80, HorizontalAlignment.Left)
                     MastList.Columns.Add("Generated Qty", 100, HorizontalAlignment.Right)
                     MastList.Columns.Add("Consumed Qty", 100, HorizontalAlignment.Right)
@@ -85,7 +85,7 @@ Partial Public Class MixReport
                     MastList.Columns.Add("Adj. Qty", 100, HorizontalAlignment.Right)
                     MastList.Columns.Add("Pending Qty", 100, HorizontalAlignment.Right)
                 End If
-                If CompanyConfig.SubUnit = True Then
+                If InventorySettings.SubUnit = True Then
                     MastList.Columns.Add("Main Unit", 80, HorizontalAlignment.Left)
                     MastList.Columns.Add("Generated Qty", 100, HorizontalAlignment.Right)
                     MastList.Columns.Add("Consumed Qty", 100, HorizontalAlignment.Right)
@@ -169,14 +169,14 @@ Partial Public Class MixReport
                 ' qty/unit) are the ones the row code reads.
                 msqty = " ,sum(mqty1) as mqty  ,sum(aqty1) as aqty ,sum(sqty1) as sqty,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=v.itemcode and m.mastertype=6))as aunit,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
             ElseIf ReportFilters(5) = "Both" Then
-                If CompanyConfig.AltUnit = True Then
+                If InventorySettings.AltUnit = True Then
                     msqtystr = ",V1.MainQty as mqty1,V1.AltQty as aqty1"
                     msqty = " ,sum(mqty1) as mqty  ,sum(aqty1) as aqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=v.itemcode and m.mastertype=6))as aunit"
                 End If
-                If CompanyConfig.SubUnit = True And CompanyConfig.AltUnit = True Then
+                If InventorySettings.SubUnit = True And InventorySettings.AltUnit = True Then
                     msqtystr = msqtystr & ",V1.SubQty as sqty1"
                     msqty = msqty & " ,sum(sqty1) as sqty ,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
-                ElseIf CompanyConfig.SubUnit = True Then
+                ElseIf InventorySettings.SubUnit = True Then
                     msqtystr = ",V1.MainQty as mqty1,V1.SubQty as sqty1"
                     msqty = " ,sum(mqty1) as mqty ,sum(sqty1) as sqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
                 End If
@@ -202,14 +202,14 @@ Partial Public Class MixReport
                 ' same field names.
                 msqtym = " ,sum(mqty1)*-1 as mqty  ,sum(aqty1)*-1 as aqty ,sum(sqty1)*-1 as sqty,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=v.itemcode and m.mastertype=6))as aunit,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
             ElseIf ReportFilters(5) = "Both" Then
-                If CompanyConfig.AltUnit = True Then
+                If InventorySettings.AltUnit = True Then
                     msqtystrm = ",V2.MainQty as mqty1,V2.AltQty as aqty1"
                     msqtym = " ,sum(mqty1)*-1 as mqty  ,sum(aqty1)*-1 as aqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=v.itemcode and m.mastertype=6))as aunit"
                 End If
-                If CompanyConfig.SubUnit = True And CompanyConfig.AltUnit = True Then
+                If InventorySettings.SubUnit = True And InventorySettings.AltUnit = True Then
                     msqtystrm = msqtystrm & ",V2.SubQty as sqty1"
                     msqtym = msqtym & " ,sum(sqty1)*-1 as sqty ,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
-                ElseIf CompanyConfig.SubUnit = True Then
+                ElseIf InventorySettings.SubUnit = True Then
                     msqtystrm = ",V2.MainQty as mqty1,V2.SubQty as sqty1"
                     msqtym = " ,sum(mqty1)*-1 as mqty ,sum(sqty1)*-1 as sqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
                 End If
@@ -266,7 +266,7 @@ Partial Public Class MixReport
 
 
             rs = New Recordset
-            rs = db.RunSqlQueryReturn(sql, 1)
+            rs = QueryExecutor.RunSqlQueryReturn(sql, 1)
             ' The counter starts at 1 so that the first row already counts as one done.
             tmpentercnt = 1
             Dim lvitem As ListViewItem
@@ -339,12 +339,12 @@ Partial Public Class MixReport
                         qty = rs.Fields("mqty").Value
                         aqty = rs.Fields("aqty").Value
                         subqty = rs.Fields("sqty").Value
-                    ElseIf CompanyConfig.AltUnit = True Then
+                    ElseIf InventorySettings.AltUnit = True Then
                         qty = rs.Fields("mqty").Value
                         aqty = rs.Fields("aqty").Value
-                        If CompanyConfig.SubUnit = True Then subqty = rs.Fields("sqty").Value
+                        If InventorySettings.SubUnit = True Then subqty = rs.Fields("sqty").Value
 
-                    ElseIf CompanyConfig.SubUnit = True Then
+                    ElseIf InventorySettings.SubUnit = True Then
                         qty = rs.Fields("mqty").Value
                         subqty = rs.Fields("sqty").Value
                     End If
@@ -532,7 +532,7 @@ Partial Public Class MixReport
                     End If
                 ElseIf ReportFilters(5) = "Both" Then
 
-                    If CompanyConfig.AltUnit = True Then
+                    If InventorySettings.AltUnit = True Then
                         If IsDBNull(rs.Fields("mqty").Value) = False Then
                             arr(i) = rs.Fields("munit").Value
                             i = i + 1
@@ -635,7 +635,7 @@ Partial Public Class MixReport
                             i = i + 1
                         End If
                     End If
-                    If CompanyConfig.SubUnit = True Then
+                    If InventorySettings.SubUnit = True Then
                         If IsDBNull(rs.Fields("mqty").Value) = False Then
                             arr(i) = rs.Fields("munit").Value
                             i = i + 1
@@ -812,7 +812,7 @@ Partial Public Class MixReport
 
                 Dim rsm As Recordset
                 rsm = New Recordset
-                rsm = db.RunSqlQueryReturn(sqlm, 1)
+                rsm = QueryExecutor.RunSqlQueryReturn(sqlm, 1)
 
 
                 ' This loop has no abort check. An abort waits until every issue of the current
@@ -1006,7 +1006,7 @@ Partial Public Class MixReport
                             i = i + 1
                         End If
                     ElseIf ReportFilters(5) = "Both" Then
-                        If CompanyConfig.AltUnit = True Then
+                        If InventorySettings.AltUnit = True Then
                             If IsDBNull(rsm.Fields("mqty").Value) = False Then
                                 arr(i) = rsm.Fields("munit").Value
                                 i = i + 1
@@ -1079,7 +1079,7 @@ Partial Public Class MixReport
                                 i = i + 1
                             End If
                         End If
-                        If CompanyConfig.SubUnit = True Then
+                        If InventorySettings.SubUnit = True Then
 
                             If IsDBNull(rsm.Fields("mqty").Value) = False Then
                                 arr(i) = rsm.Fields("munit").Value

@@ -57,12 +57,12 @@ Partial Public Class MixReport
         TmpStr = TmpStr & "(select igstamt+cgstamt+sgstamt from gstsummary where  itemcode=tran2.mastercode1 and vchcode=tran2.vchcode and srno=tran2.srno and dated >= " & ConvDateWRTCompType(CDate(ReportFilters(3)), 0, False) & " and dated <= " & ConvDateWRTCompType(CDate(ReportFilters(4)), 0, False) & " ) as gstamt"
         TmpStr = TmpStr & ",(select " & ReportFilters(5) & " from master1 where code = (select v1 from tran1 where vchcode=tran2.vchcode )) as partyname"
         TmpStr = TmpStr & " from tran2 where mastercode1= " & _
-        MasterSrv.MasterName2Code(ReportFilters(0), 6, 0) & " " & _
+        MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " " & _
         " and dated >= " & ConvDateWRTCompType(CDate(ReportFilters(3)), 0, False) & " " & _
         " and dated <= " & ConvDateWRTCompType(CDate(ReportFilters(4)), 0, False) & " "
         If ReportFilters(1) = "Y" Then
             TmpStr = TmpStr & " and Mastercode2 = " & _
-            MasterSrv.MasterName2Code(ReportFilters(2), 5, 0) & "  "
+            MasterData.MasterName2Code(ReportFilters(2), 5, 0) & "  "
         End If
         If ReportFilters(10) = "Sales And Sales Return" Then
             TmpStr = TmpStr & " and vchtype in (9,3) "
@@ -75,7 +75,7 @@ Partial Public Class MixReport
         TmpStr = TmpStr & " order by dated,vchno,vchcode,srno"
         'prepare Query for  Execute
         rscrd = New ADODB.Recordset
-        rscrd = cmd.RunSqlQueryReturn(TmpStr, 1)
+        rscrd = QueryExecutor.RunSqlQueryReturn(TmpStr, 1)
 
         Lbl_Header2.Text = "Item Name : " & ReportFilters(0)
         If AppGlobals.Comp_CompanyDateType = CompanyDateTypeEnglish Then

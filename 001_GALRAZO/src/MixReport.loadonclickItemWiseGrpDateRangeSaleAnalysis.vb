@@ -115,7 +115,7 @@ Partial Public Class MixReport
             SQLstring = "select code from master1 where mastertype=6 and parentgrp = " & mbox3.MasterName2Code(ReportFilters.Item(0), 5, 0) & " order by name "
             Dim selectrs As ADODB.Recordset
             selectrs = New ADODB.Recordset
-            selectrs = xquery.RunSqlQueryReturn(SQLstring, 1)
+            selectrs = QueryExecutor.RunSqlQueryReturn(SQLstring, 1)
 
             Do While selectrs.EOF = False
                 ' This is reset for each item. Every branch sets it before use, so no average
@@ -191,7 +191,7 @@ Partial Public Class MixReport
 
                 Dim rssumry As ADODB.Recordset
                 rssumry = New ADODB.Recordset
-                rssumry = xquery.RunSqlQueryReturn(sqlstrr, 1)
+                rssumry = QueryExecutor.RunSqlQueryReturn(sqlstrr, 1)
 
                 ' The row counter behind the progress bar is reset for every item.
                 pubvalue = 1

@@ -113,10 +113,10 @@ Partial Public Class MixReport
             ' Only items with mastertype 6 directly under the group are listed, sorted by name so
             ' the rows come out alphabetically. The unit name is looked up from master1 through
             ' the item's v1 code.
-            qrystr = "select code,name,(select m.name from master1 as m where m.code = master1.v1) as unit  from master1 where parentgrp = " & objMasterService.MasterName2Code(ReportFilters(0), 5, 0) & " and mastertype=6 order by name "
+            qrystr = "select code,name,(select m.name from master1 as m where m.code = master1.v1) as unit  from master1 where parentgrp = " & MasterData.MasterName2Code(ReportFilters(0), 5, 0) & " and mastertype=6 order by name "
 
             readv = New ADODB.Recordset
-            readv = objExecuteQuery.RunSqlQueryReturn(qrystr, 1)
+            readv = QueryExecutor.RunSqlQueryReturn(qrystr, 1)
             ProgressCounter = 1
             ' An empty item group skips the loop entirely. The progress division below therefore
             ' never runs with RecordCount at zero.
@@ -176,7 +176,7 @@ Partial Public Class MixReport
                 Else
                     qrystr2 = "select month(dated),sum(v145) as netqty,sum(v3) as netamt  "
 
-                    qrystr2 = qrystr2 & " from tran2   where mastercode2 = " & objMasterService.MasterName2Code(ReportFilters(2), 11, 0) & " and mastercode1 in (" & readv!code.Value & ") and vchtype in (9,3) and trantype=1 "
+                    qrystr2 = qrystr2 & " from tran2   where mastercode2 = " & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & " and mastercode1 in (" & readv!code.Value & ") and vchtype in (9,3) and trantype=1 "
 
                     qrystr2 = qrystr2 & " group by month (dated) "
 
@@ -185,7 +185,7 @@ Partial Public Class MixReport
                 transreadrec = New ADODB.Recordset
                 ' An item with no matching transactions leaves every sum at zero. It is then shown
                 ' only when ReportFilters(3) is "Y".
-                transreadrec = objExecuteQuery.RunSqlQueryReturn(qrystr2, 1)
+                transreadrec = QueryExecutor.RunSqlQueryReturn(qrystr2, 1)
                 Do While transreadrec.EOF = False
 
                     ' Qtrmonths indexes 0-2 feed Qtr1, 3-5 Qtr2, 6-8 Qtr3 and 9-11 Qtr4. The

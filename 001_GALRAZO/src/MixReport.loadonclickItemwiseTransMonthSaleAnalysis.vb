@@ -67,7 +67,7 @@ Partial Public Class MixReport
                 strquery = "select seriescode ,dated,vchtype,vchcode,vchno,sum(v145) as qty,sum(v2) as price ,sum(v3) as amt,  "
                 strquery = strquery & "(select name from master1 where code=tran2.v4) as unit , "
                 strquery = strquery & " (select name from master1 where code= (select v1 from tran1 where vchcode=tran2.vchcode)) as partyname "
-                strquery = strquery & " from tran2 where vchtype in (9,3) and trantype=1 and mastercode1= " & objMasterService.MasterName2Code(CStr(ReportFilters(0)), 6, 0) & " "
+                strquery = strquery & " from tran2 where vchtype in (9,3) and trantype=1 and mastercode1= " & MasterData.MasterName2Code(CStr(ReportFilters(0)), 6, 0) & " "
                 strquery = strquery & " and dated >= " & funSetDateForDB(CDate(ReportFilters(3)), 0, False) & " and dated <= " & funSetDateForDB(CDate(ReportFilters(4)), 0, False) & " "
                 strquery = strquery + " group by seriescode ,dated,vchtype,vchcode,vchno,v4 "
                 strquery = strquery + " order by dated,vchno,vchcode "
@@ -77,14 +77,14 @@ Partial Public Class MixReport
                 strquery = strquery & " (select name from master1 where code= (select v1 from tran1 where vchcode=tran2.vchcode)) as partyname "
                 ' Both master names are turned into codes and joined into the SQL text as they
                 ' are.
-                strquery = strquery & " from tran2 where vchtype in (9,3) and trantype=1 and mastercode1= " & objMasterService.MasterName2Code(CStr(ReportFilters(0)), 6, 0) & " and mastercode2 = " & objMasterService.MasterName2Code(CStr(ReportFilters(2)), 11, 0) & " "
+                strquery = strquery & " from tran2 where vchtype in (9,3) and trantype=1 and mastercode1= " & MasterData.MasterName2Code(CStr(ReportFilters(0)), 6, 0) & " and mastercode2 = " & MasterData.MasterName2Code(CStr(ReportFilters(2)), 11, 0) & " "
                 strquery = strquery & " and dated >= " & funSetDateForDB(CDate(ReportFilters(3)), 0, False) & " and dated <= " & funSetDateForDB(CDate(ReportFilters(4)), 0, False) & " "
                 strquery = strquery + " group by seriescode ,dated,vchtype,vchcode,vchno,v4 "
                 strquery = strquery + " order by dated,vchno,vchcode "
             End If
 
             rs1 = New Recordset
-            rs1 = objExecuteQuery.RunSqlQueryReturn(strquery, 1)
+            rs1 = QueryExecutor.RunSqlQueryReturn(strquery, 1)
 
             Lbl_Header2.Text = "Item Name : " & ReportFilters(0)
             If AppGlobals.Comp_CompanyDateType = compShortCalender Then

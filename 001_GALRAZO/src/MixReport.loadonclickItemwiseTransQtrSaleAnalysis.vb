@@ -90,7 +90,7 @@ Partial Public Class MixReport
 
             Dim RsTran2 As New Recordset
 
-            RsTran2 = QueryExec.RunSqlQueryReturn(strSqlQuery, 1)
+            RsTran2 = QueryExecutor.RunSqlQueryReturn(strSqlQuery, 1)
 
             Lbl_Header2.Text = "Item Name : " & ReportFilters(0)
             If AppGlobals.Comp_CompanyDateType = DateType_AD Then

@@ -52,7 +52,7 @@ Partial Public Class MixReport
                 SQRY = SQRY & " order by tran1.dated,tran1.vchno,tran1.vchcode "
             End If
             RSSQL = New ADODB.Recordset
-            RSSQL = QueryRunner.RunSqlQueryReturn(SQRY, 1)
+            RSSQL = QueryExecutor.RunSqlQueryReturn(SQRY, 1)
 
             Lbl_Header2.Text = "Party Name : " & ReportFilters(0)
             If AppGlobals.Comp_CompanyDateType = TDateTypeBS Then

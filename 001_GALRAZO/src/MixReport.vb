@@ -167,7 +167,7 @@ Partial Public Class MixReport
 
             lotsumm = New Recordset
             lotrun = New Recordset
-            lotrun = objExecuteQuery.RunSqlQueryReturn(strsql, 1)
+            lotrun = QueryExecutor.RunSqlQueryReturn(strsql, 1)
 
 
             lotcounter = 1
@@ -218,7 +218,7 @@ Partial Public Class MixReport
 
                 ' This runs once per report row, including repeated rows of the same lot.
                 strsql = " select  distinct  vchcode , vchtype" & vbTab & ",(select seriescode from tran1 where  vchcode = ItemParameterDetails.vchcode) as series  from ItemParameterDetails   where    lotno =  " & mchar(lotno)
-                lotsumm = objExecuteQuery.RunSqlQueryReturn(strsql, 1)
+                lotsumm = QueryExecutor.RunSqlQueryReturn(strsql, 1)
 
                 ' These variables are not reset between rows. A voucher type missing for this lot
                 ' keeps the value from an earlier row, and when a lot has several vouchers of one

@@ -76,10 +76,10 @@ Partial Public Class MixReport2
             SqlStr = SqlStr & " LEFT JOIN (SELECT ItemCode, RefCode, SUM(MainQty) AS AdjQty FROM VchItemRef WHERE Method = 2 AND VchType = 4"
             SqlStr = SqlStr & "    GROUP BY ItemCode, RefCode ) A ON A.ItemCode = VR.ItemCode AND A.RefCode = VR.RefCode) "
 
-            SqlStr = SqlStr & " where VchType = 4 And vr.ItemCode =" & objMasterService.MasterName2Code(ReportFilters.Item(1), 6, 0)
+            SqlStr = SqlStr & " where VchType = 4 And vr.ItemCode =" & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0)
             SqlStr = SqlStr & " And method = 1 And RecType = 66 "
             ' Val turns a non-numeric reference filter into 0.
-            SqlStr = SqlStr & " and PartyCode =" & objMasterService.MasterName2Code(ReportFilters.Item(0), 2, 0) & "  and vr.refcode =" & Val(ReportFilters.Item(8)) & " "
+            SqlStr = SqlStr & " and PartyCode =" & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & "  and vr.refcode =" & Val(ReportFilters.Item(8)) & " "
             SqlStr = SqlStr & " and dated between " & Date2StrQuery(CDate(ReportFilters(5)), 0, False) & "  and " & Date2StrQuery(CDate(ReportFilters(6)), 0, False)
 
             SqlStr = SqlStr & "   union all "
@@ -92,16 +92,16 @@ Partial Public Class MixReport2
             SqlStr = SqlStr & " LEFT JOIN (SELECT ItemCode, RefCode, SUM(MainQty) AS AdjQty FROM VchItemRef WHERE Method = 1 AND VchType = 11"
             SqlStr = SqlStr & "      GROUP BY ItemCode, RefCode ) A ON A.ItemCode = VR.ItemCode AND A.RefCode = VR.RefCode)"
 
-            SqlStr = SqlStr & " where VchType = 11 And vr.ItemCode =" & objMasterService.MasterName2Code(ReportFilters.Item(1), 6, 0)
+            SqlStr = SqlStr & " where VchType = 11 And vr.ItemCode =" & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0)
             SqlStr = SqlStr & " And method = 2 And RecType = 67  "
-            SqlStr = SqlStr & " and PartyCode =" & objMasterService.MasterName2Code(ReportFilters.Item(0), 2, 0) & "  and vr.refcode =" & Val(ReportFilters.Item(8)) & ""
+            SqlStr = SqlStr & " and PartyCode =" & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & "  and vr.refcode =" & Val(ReportFilters.Item(8)) & ""
             ' The outer filter drops zero-quantity rows, so every listed row fills exactly one of
             ' Ref. Qty or Adj. Qty.
             SqlStr = SqlStr & " and dated between " & Date2StrQuery(CDate(ReportFilters(5)), 0, False) & "  and " & Date2StrQuery(CDate(ReportFilters(6)), 0, False) & ") as v where MainQty <>0 "
 
 
             Dim rs As New ADODB.Recordset
-            rs = objExecuteQuery.RunSqlQueryReturn(SqlStr, 1)
+            rs = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
             Dim tmpentercnt As Long
             tmpentercnt = 1
             Do While rs.EOF = False
@@ -156,7 +156,7 @@ Partial Public Class MixReport2
 
 
 
-                Item(listCol) = objMasterService.Vchtype2ShortName(rs.Fields("vchtype").Value)
+                Item(listCol) = MasterData.Vchtype2ShortName(rs.Fields("vchtype").Value)
                 listCol = listCol + 1
                 vchcode = rs.Fields("vchcode").Value
                 refcode = rs.Fields("refcode").Value
@@ -275,13 +275,13 @@ Partial Public Class MixReport2
             sqlStr = sqlStr & " WHERE VR.VchType = 4 AND VR.Method = 1 and vr.RecType in(66) "
             sqlStr = sqlStr & " and  dated between " & Date2StrQuery(CDate(ReportFilters(5)), 0, False) & " and " & Date2StrQuery(CDate(ReportFilters(6)), 0, False)
             If ReportFilters.Item(0) <> "" AndAlso Array.IndexOf(New String() {"ALL", "GROUP", "ONE", "SELECTED", "CATEGORY"}, CStr(ReportFilters.Item(0))) < 0 Then
-                sqlStr = sqlStr & " and vr.PartyCode = " & objMasterService.MasterName2Code(ReportFilters.Item(0), 2, 0)
+                sqlStr = sqlStr & " and vr.PartyCode = " & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0)
             End If
             If ReportFilters.Item(1) <> "" AndAlso CStr(ReportFilters.Item(0)) <> "GROUP" Then
-                sqlStr = sqlStr & " and vr.itemCode = " & objMasterService.MasterName2Code(ReportFilters.Item(1), 6, 0)
+                sqlStr = sqlStr & " and vr.itemCode = " & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0)
             End If
             If ReportFilters.Item(4) <> "" Then
-                sqlStr = sqlStr & " and vr.mccode = " & objMasterService.MasterName2Code(ReportFilters.Item(4), 11, 0)
+                sqlStr = sqlStr & " and vr.mccode = " & MasterData.MasterName2Code(ReportFilters.Item(4), 11, 0)
             End If
 
 
@@ -303,7 +303,7 @@ Partial Public Class MixReport2
             End If
 
             sqlStr = sqlStr + " ) as v  group by v.Item_name,v.unit_name,v.Mc_name,v.Party_name "
-            RsSumGp = objExecuteQuery.RunSqlQueryReturn(sqlStr, 1)
+            RsSumGp = QueryExecutor.RunSqlQueryReturn(sqlStr, 1)
             Dim tmpentercnt As Long
             tmpentercnt = 1
             If ReportFilters.Item(0) = "ONE" Then
@@ -346,11 +346,11 @@ Partial Public Class MixReport2
                 ' currency decimal places.
                 Item(listCol) = FormatQuantity(RsSumGp.Fields("qty1").Value, objQtySettings.QtyDecimal)
                 If Len(Trim(Throw_Total_Footer(listCol))) = 0 Then Throw_Total_Footer(listCol) = 0
-                Throw_Total_Footer(listCol) = RoundValue(CDbl(Throw_Total_Footer(listCol)) + CDbl(RsSumGp.Fields("qty1").Value), objCurrencySettings.CurrencyDecimalPlace)
+                Throw_Total_Footer(listCol) = RoundValue(CDbl(Throw_Total_Footer(listCol)) + CDbl(RsSumGp.Fields("qty1").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                 listCol = listCol + 1
                 Item(listCol) = FormatQuantity(RsSumGp.Fields("Pending1").Value, objQtySettings.QtyDecimal)
                 If Len(Trim(Throw_Total_Footer(listCol))) = 0 Then Throw_Total_Footer(listCol) = 0
-                Throw_Total_Footer(listCol) = RoundValue(CDbl(Throw_Total_Footer(listCol)) + CDbl(RsSumGp.Fields("Pending1").Value), objCurrencySettings.CurrencyDecimalPlace)
+                Throw_Total_Footer(listCol) = RoundValue(CDbl(Throw_Total_Footer(listCol)) + CDbl(RsSumGp.Fields("Pending1").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                 listCol = listCol + 1
 
                 loaditemstoExpandableListview(MastList, Item, 0, 1, 1, 1, 0)

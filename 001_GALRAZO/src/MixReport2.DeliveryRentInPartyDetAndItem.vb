@@ -62,10 +62,10 @@ Partial Public Class MixReport2
             tmpstr = tmpstr & " LEFT JOIN (SELECT ItemCode, RefCode, SUM(MainQty) AS AdjQty FROM VchItemRef WHERE Method = 2 AND VchType = 4"
             tmpstr = tmpstr & "    GROUP BY ItemCode, RefCode ) A ON A.ItemCode = VR.ItemCode AND A.RefCode = VR.RefCode) "
 
-            tmpstr = tmpstr & " where VchType = 4 And vr.ItemCode =" & MasterSrv.MasterName2Code(ReportFilters(0), FieldType.ItemName, 0) & " And method = 1 And RecType = 66 " & _
-                        " and PartyCode =" & MasterSrv.MasterName2Code(ReportFilters(1), FieldType.PartyName, 0) & _
+            tmpstr = tmpstr & " where VchType = 4 And vr.ItemCode =" & MasterData.MasterName2Code(ReportFilters(0), FieldType.ItemName, 0) & " And method = 1 And RecType = 66 " & _
+                        " and PartyCode =" & MasterData.MasterName2Code(ReportFilters(1), FieldType.PartyName, 0) & _
                         " and dated between " & ConvertDateToSqlFormat(CDate(ReportFilters(5)), 0, False) & "  and " & ConvertDateToSqlFormat(CDate(ReportFilters(6)), 0, False)
-            If ReportFilters(4) <> "" Then tmpstr = tmpstr & " and vr.MCCode = " & MasterSrv.MasterName2Code(ReportFilters(4), FieldType.MachineName, 0)
+            If ReportFilters(4) <> "" Then tmpstr = tmpstr & " and vr.MCCode = " & MasterData.MasterName2Code(ReportFilters(4), FieldType.MachineName, 0)
 
             ' The second half mirrors the first for VchType 11: references are Method 2 with
             ' RecType 67, and adjustments are Method 1. The two halves keep this swapped
@@ -80,14 +80,14 @@ Partial Public Class MixReport2
 
             ' MainQty <> 0 drops empty rows. Ordering by RefCode and then Dated keeps each
             ' reference next to its own adjustments.
-            tmpstr = tmpstr & " where VchType = 11 And vr.ItemCode =" & MasterSrv.MasterName2Code(ReportFilters(0), FieldType.ItemName, 0) & " And method = 2 And RecType = 67  " & _
-                        " and PartyCode =" & MasterSrv.MasterName2Code(ReportFilters(1), FieldType.PartyName, 0) & _
+            tmpstr = tmpstr & " where VchType = 11 And vr.ItemCode =" & MasterData.MasterName2Code(ReportFilters(0), FieldType.ItemName, 0) & " And method = 2 And RecType = 67  " & _
+                        " and PartyCode =" & MasterData.MasterName2Code(ReportFilters(1), FieldType.PartyName, 0) & _
                         " and dated between " & ConvertDateToSqlFormat(CDate(ReportFilters(5)), 0, False) & "  and " & ConvertDateToSqlFormat(CDate(ReportFilters(6)), 0, False)
-            If ReportFilters(4) <> "" Then tmpstr = tmpstr & " and vr.MCCode = " & MasterSrv.MasterName2Code(ReportFilters(4), FieldType.MachineName, 0)
+            If ReportFilters(4) <> "" Then tmpstr = tmpstr & " and vr.MCCode = " & MasterData.MasterName2Code(ReportFilters(4), FieldType.MachineName, 0)
             tmpstr = tmpstr & ") as v where MainQty <>0 order by RefCode ,Dated "
 
             Dim RsAccount As New ADODB.Recordset
-            RsAccount = ExecQuery.RunSqlQueryReturn(tmpstr, 1)
+            RsAccount = QueryExecutor.RunSqlQueryReturn(tmpstr, 1)
 
             Dim run_i As Integer
             run_i = 1
@@ -144,7 +144,7 @@ Partial Public Class MixReport2
                     VchDet(i) = Trim(RsAccount.Fields("VchNo").Value)
                     i += 1
                 End If
-                VchDet(i) = MasterSrv.Vchtype2ShortName(RsAccount.Fields("vchtype").Value)
+                VchDet(i) = MasterData.Vchtype2ShortName(RsAccount.Fields("vchtype").Value)
                 i += 1
                 VchCode = RsAccount.Fields("vchcode").Value
                 RefCode = RsAccount.Fields("refcode").Value
@@ -274,13 +274,13 @@ Partial Public Class MixReport2
             ' Party, item and machine filters are added only when their value is not empty and
             ' is not used by the account mode.
             If ReportFilters(0) <> "" And ReportFilters(0) <> "ALL" And ReportFilters(0) <> "GROUP" And ReportFilters(0) <> "ONE" And ReportFilters(0) <> "SELECTED" Then
-                TStr = TStr & " and vr.PartyCode = " & MasterSrv.MasterName2Code(ReportFilters(0), FieldType.PartyName, 0)
+                TStr = TStr & " and vr.PartyCode = " & MasterData.MasterName2Code(ReportFilters(0), FieldType.PartyName, 0)
             End If
             If ReportFilters(1) <> "" And ReportFilters(0) <> "GROUP" Then
-                TStr = TStr & " and vr.itemCode = " & MasterSrv.MasterName2Code(ReportFilters(1), FieldType.ItemName, 0)
+                TStr = TStr & " and vr.itemCode = " & MasterData.MasterName2Code(ReportFilters(1), FieldType.ItemName, 0)
             End If
             If ReportFilters(4) <> "" Then
-                TStr = TStr & " and vr.mccode = " & MasterSrv.MasterName2Code(ReportFilters(4), FieldType.MachineName, 0)
+                TStr = TStr & " and vr.mccode = " & MasterData.MasterName2Code(ReportFilters(4), FieldType.MachineName, 0)
             End If
 
             ' Filter 0 also selects the account mode. ALL adds no condition.
@@ -303,7 +303,7 @@ Partial Public Class MixReport2
             TStr = TStr & " ) as v  group by v.Item_name,v.unit_name,v.Mc_name,v.Party_name "
 
 
-            RsStock = ExecQuery.RunSqlQueryReturn(TStr, 1)
+            RsStock = QueryExecutor.RunSqlQueryReturn(TStr, 1)
 
             Dim run_i As Integer
             run_i = 1
@@ -345,12 +345,12 @@ Partial Public Class MixReport2
 
                 MastDet(i) = RsStock.Fields("uname").Value
                 i += 1
-                MastDet(i) = FormatQty(RsStock.Fields("qty1").Value, ItemConfig.QtyDecimal)
+                MastDet(i) = FormatQty(RsStock.Fields("qty1").Value, InventorySettings.QtyDecimal)
                 If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = CStr(0)
                 Throw_Total_Footer(i) = myFormat(CDbl(Throw_Total_Footer(i)) + CDbl(RsStock.Fields("qty1").Value), CompanyInfo.CurrencyDecimalPlace)
                 i += 1
 
-                MastDet(i) = FormatQty(RsStock.Fields("Pending1").Value, ItemConfig.QtyDecimal)
+                MastDet(i) = FormatQty(RsStock.Fields("Pending1").Value, InventorySettings.QtyDecimal)
                 If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = CStr(0)
                 Throw_Total_Footer(i) = myFormat(CDbl(Throw_Total_Footer(i)) + CDbl(RsStock.Fields("Pending1").Value), CompanyInfo.CurrencyDecimalPlace)
                 i += 1

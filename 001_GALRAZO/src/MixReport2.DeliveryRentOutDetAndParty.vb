@@ -62,8 +62,8 @@ Partial Public Class MixReport2
             tmpStr = tmpStr & "    GROUP BY ItemCode, RefCode ) A ON A.ItemCode = VR.ItemCode AND A.RefCode = VR.RefCode) "
             ' Code type 6 resolves item names and code type 2 resolves party names. Both halves of
             ' the UNION must apply the same item, party and date filters.
-            tmpStr = tmpStr & " where VchType = 11 And vr.ItemCode =" & AppGlobals.MasterService.MasterName2Code(ReportFilters.Item(1), 6, 0) & " And method = 1 And RecType = 64 "
-            tmpStr = tmpStr & " and PartyCode =" & AppGlobals.MasterService.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and dated between "
+            tmpStr = tmpStr & " where VchType = 11 And vr.ItemCode =" & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0) & " And method = 1 And RecType = 64 "
+            tmpStr = tmpStr & " and PartyCode =" & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and dated between "
             tmpStr = tmpStr & Save_Date(CDate(ReportFilters.Item(5)), 0, False) & "  and " & Save_Date(CDate(ReportFilters.Item(6)), 0, False)
             tmpStr = tmpStr & "   union all "
             ' VchType is written as the literal 4 here, so both halves return the same column set
@@ -71,8 +71,8 @@ Partial Public Class MixReport2
             tmpStr = tmpStr & " select Dated,DueDate,VchNo,vchcode,4 as VchType,m1.Name as iname,vr.ItemCode,vr.refcode,(SELECT SeriesCode FROM Tran1 t WHERE t.VchCode = VR.VchCode) AS Series,  (SELECT Name FROM Master1 WHERE Code IN (SELECT v1 FROM Master1 WHERE MasterType = 6 AND Code = vr.ItemCode)) AS Unit_name,MainQty,MainQty + IIF(A.AdjQty IS NULL, 0, A.AdjQty) AS Pending,RefNo from (( VchItemRef as vr LEFT JOIN Master1 AS m1 ON VR.ItemCode = m1.Code) "
             tmpStr = tmpStr & " LEFT JOIN (SELECT ItemCode, RefCode, SUM(MainQty) AS AdjQty FROM VchItemRef WHERE Method = 1 AND VchType = 11"
             tmpStr = tmpStr & "      GROUP BY ItemCode, RefCode ) A ON A.ItemCode = VR.ItemCode AND A.RefCode = VR.RefCode)"
-            tmpStr = tmpStr & " where VchType = 4 And vr.ItemCode =" & AppGlobals.MasterService.MasterName2Code(ReportFilters.Item(1), 6, 0) & " And method = 2 And RecType = 65  "
-            tmpStr = tmpStr & " and PartyCode =" & AppGlobals.MasterService.MasterName2Code(ReportFilters.Item(0), 2, 0)
+            tmpStr = tmpStr & " where VchType = 4 And vr.ItemCode =" & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0) & " And method = 2 And RecType = 65  "
+            tmpStr = tmpStr & " and PartyCode =" & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0)
             ' The outer query drops zero-quantity rows, so each row fills exactly one of the two
             ' quantity columns.
             tmpStr = tmpStr & " and dated between " & Save_Date(CDate(ReportFilters.Item(5)), 0, False) & "  and " & Save_Date(CDate(ReportFilters.Item(6)), 0, False) & ") as v where MainQty <>0 "
@@ -115,7 +115,7 @@ Partial Public Class MixReport2
                     ListArr(Col) = Trim(Temp_Rs.Fields("VchNo").Value)
                     Col += 1
                 End If
-                ListArr(Col) = AppGlobals.MasterService.Vchtype2ShortName(Temp_Rs.Fields("vchtype").Value)
+                ListArr(Col) = AppGlobals.MasterData.Vchtype2ShortName(Temp_Rs.Fields("vchtype").Value)
                 Col = Col + 1
                 '----
                 tmpCode = Temp_Rs.Fields("vchcode").Value
@@ -238,9 +238,9 @@ Partial Public Class MixReport2
             tmpquery = tmpquery & " and  dated between " & Save_Date(CDate(ReportFilters.Item(5)), 0, False) & " and " & Save_Date(CDate(ReportFilters.Item(6)), 0, False)
             ' An empty filter item skips that filter. Item 4 holds the MC name, resolved with code
             ' type 11.
-            If ReportFilters.Item(0) <> "" AndAlso Array.IndexOf(New String() {"ALL", "GROUP", "ONE", "SELECTED", "CATEGORY"}, CStr(ReportFilters.Item(0))) < 0 Then tmpquery = tmpquery & " and vr.PartyCode = " & AppGlobals.MasterService.MasterName2Code(ReportFilters.Item(0), 2, 0)
-            If ReportFilters.Item(1) <> "" AndAlso CStr(ReportFilters.Item(0)) <> "GROUP" Then tmpquery = tmpquery & " and vr.itemCode = " & AppGlobals.MasterService.MasterName2Code(ReportFilters.Item(1), 6, 0)
-            If ReportFilters.Item(4) <> "" Then tmpquery = tmpquery & " and vr.mccode = " & AppGlobals.MasterService.MasterName2Code(ReportFilters.Item(4), 11, 0)
+            If ReportFilters.Item(0) <> "" AndAlso Array.IndexOf(New String() {"ALL", "GROUP", "ONE", "SELECTED", "CATEGORY"}, CStr(ReportFilters.Item(0))) < 0 Then tmpquery = tmpquery & " and vr.PartyCode = " & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0)
+            If ReportFilters.Item(1) <> "" AndAlso CStr(ReportFilters.Item(0)) <> "GROUP" Then tmpquery = tmpquery & " and vr.itemCode = " & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0)
+            If ReportFilters.Item(4) <> "" Then tmpquery = tmpquery & " and vr.mccode = " & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(4), 11, 0)
 
             If ReportFilters.Item(0) = "ALL" Then
                 tmpquery = tmpquery & ""
@@ -303,11 +303,11 @@ Partial Public Class MixReport2
 
                 ' Quantities display with QtyDecimal, but the footer totals are rounded with
                 ' CurrencyDecimalPlace.
-                ListArr(Col) = format_Number(Temp_Rs.Fields("qty1").Value, AppGlobals.InventoryConfig.QtyDecimal)
+                ListArr(Col) = format_Number(Temp_Rs.Fields("qty1").Value, AppGlobals.InventorySettings.QtyDecimal)
                 If Len(Trim(Throw_Total_Footer(Col))) = 0 Then Throw_Total_Footer(Col) = 0
                 Throw_Total_Footer(Col) = FormatDecimal(CDbl(Throw_Total_Footer(Col)) + CDbl(Temp_Rs.Fields("qty1").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                 Col += 1
-                ListArr(Col) = format_Number(Temp_Rs.Fields("Pending1").Value, AppGlobals.InventoryConfig.QtyDecimal)
+                ListArr(Col) = format_Number(Temp_Rs.Fields("Pending1").Value, AppGlobals.InventorySettings.QtyDecimal)
                 If Len(Trim(Throw_Total_Footer(Col))) = 0 Then Throw_Total_Footer(Col) = 0
                 Throw_Total_Footer(Col) = FormatDecimal(CDbl(Throw_Total_Footer(Col)) + CDbl(Temp_Rs.Fields("Pending1").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                 Col += 1

@@ -326,7 +326,7 @@ Partial Public Class MixReport2
                 LvwSubItem(LvwSubItemIndex) = rs.Fields("uname").Value
                 LvwSubItemIndex = LvwSubItemIndex + 1
 
-                LvwSubItem(LvwSubItemIndex) = convert_amonut_string_from_decimalpoint_setting(rs.Fields("qty1").Value, InventoryConfig.QtyDecimal)
+                LvwSubItem(LvwSubItemIndex) = convert_amonut_string_from_decimalpoint_setting(rs.Fields("qty1").Value, InventorySettings.QtyDecimal)
                 ' Footer slots 3 and 4 match the Ref. Qty and Pen. Qty columns.
                 If Len(Trim(Throw_Total_Footer(LvwSubItemIndex))) = 0 Then
                     Throw_Total_Footer(LvwSubItemIndex) = 0
@@ -335,7 +335,7 @@ Partial Public Class MixReport2
 
                 LvwSubItemIndex = LvwSubItemIndex + 1
 
-                LvwSubItem(LvwSubItemIndex) = convert_amonut_string_from_decimalpoint_setting(rs.Fields("Pending1").Value, InventoryConfig.QtyDecimal)
+                LvwSubItem(LvwSubItemIndex) = convert_amonut_string_from_decimalpoint_setting(rs.Fields("Pending1").Value, InventorySettings.QtyDecimal)
                 If Len(Trim(Throw_Total_Footer(LvwSubItemIndex))) = 0 Then
                     Throw_Total_Footer(LvwSubItemIndex) = 0
                 End If

@@ -49,7 +49,7 @@ Partial Public Class MixReport2
         End If
 
         ParaRecordSet = New ADODB.Recordset
-        ParaRecordSet = OBJQUERY.RunSqlQueryReturn(DynStr, 1)
+        ParaRecordSet = QueryExecutor.RunSqlQueryReturn(DynStr, 1)
 
         Dim ParaStrCode As Integer
         Do While Not ParaRecordSet.EOF
@@ -349,7 +349,7 @@ Partial Public Class MixReport2
             End If
             StockStr = StockStr & ParaDynStr & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,mccode,partycode,para1,para2,para3,para4,para5 order by dated,vchcode,vchno,refcode"
             StockRs = New ADODB.Recordset
-            StockRs = OBJQUERY.RunSqlQueryReturn(StockStr, 1)
+            StockRs = QueryExecutor.RunSqlQueryReturn(StockStr, 1)
             PrgressCnt = 1
             Do While Not StockRs.EOF
                 If AppGlobals.reportAbort Then GoTo lstEntry

@@ -62,31 +62,31 @@ Partial Public Class MixReport2
             ' and 9 rows use method 2 and RecType 67. Each part keeps only refcodes that share a
             ' voucher with the reference code in filter item 8, which Val turns into 0 when it is
             ' not numeric.
-            Qrystr = Qrystr & " where VchType = 4 and vr.refcode in ( select v.refcode  from vchitemref as v left join vchitemref  as v2 on v.vchcode = v2.vchcode  where v2.refcode= " & Val(ReportFilters.Item(8)) & " )  And vr.ItemCode =" & AppGlobals.Masters.MasterName2Code(ReportFilters.Item(1), 6, 0) & " And method = 1 And RecType = 66 "
-            Qrystr = Qrystr & " and PartyCode =" & AppGlobals.Masters.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and dated between " & SqlFormatter.CDDate1(CDate(ReportFilters.Item(5)), 0, False) & "  and " & SqlFormatter.CDDate1(CDate(ReportFilters.Item(6)), 0, False)
+            Qrystr = Qrystr & " where VchType = 4 and vr.refcode in ( select v.refcode  from vchitemref as v left join vchitemref  as v2 on v.vchcode = v2.vchcode  where v2.refcode= " & Val(ReportFilters.Item(8)) & " )  And vr.ItemCode =" & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0) & " And method = 1 And RecType = 66 "
+            Qrystr = Qrystr & " and PartyCode =" & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and dated between " & SqlFormatter.CDDate1(CDate(ReportFilters.Item(5)), 0, False) & "  and " & SqlFormatter.CDDate1(CDate(ReportFilters.Item(6)), 0, False)
             Qrystr = Qrystr & "   union all "
             Qrystr = Qrystr & " select Dated,DueDate,VchNo,vchcode, VchType,m1.Name as iname,vr.ItemCode,vr.refcode,(SELECT SeriesCode FROM Tran1 t WHERE t.VchCode = VR.VchCode) AS Series, " & _
                             " (SELECT Name FROM Master1 WHERE Code IN (SELECT v1 FROM Master1 WHERE MasterType = 6 AND Code = vr.ItemCode)) AS Unit_name,MainQty,MainQty + IIF(A.AdjQty IS NULL, 0, A.AdjQty) AS Pending,RefNo from (( VchItemRef as vr" & _
                             " LEFT JOIN Master1 AS m1 ON VR.ItemCode = m1.Code) "
             Qrystr = Qrystr & " LEFT JOIN (SELECT ItemCode, RefCode, SUM(MainQty) AS AdjQty FROM VchItemRef WHERE Method = 1 AND VchType = 4"
             Qrystr = Qrystr & "      GROUP BY ItemCode, RefCode ) A ON A.ItemCode = VR.ItemCode AND A.RefCode = VR.RefCode)"
-            Qrystr = Qrystr & " where VchType = 11 and vr.refcode in ( select v.refcode  from vchitemref as v left join vchitemref  as v2 on v.vchcode = v2.vchcode  where v2.refcode= " & Val(ReportFilters.Item(8)) & " ) And vr.ItemCode =" & AppGlobals.Masters.MasterName2Code(ReportFilters.Item(1), 6, 0) & " And method = 2 And RecType = 67  "
-            Qrystr = Qrystr & " and PartyCode =" & AppGlobals.Masters.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and dated between " & SqlFormatter.CDDate1(CDate(ReportFilters.Item(5)), 0, False) & "  and " & SqlFormatter.CDDate1(CDate(ReportFilters.Item(6)), 0, False)
+            Qrystr = Qrystr & " where VchType = 11 and vr.refcode in ( select v.refcode  from vchitemref as v left join vchitemref  as v2 on v.vchcode = v2.vchcode  where v2.refcode= " & Val(ReportFilters.Item(8)) & " ) And vr.ItemCode =" & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0) & " And method = 2 And RecType = 67  "
+            Qrystr = Qrystr & " and PartyCode =" & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and dated between " & SqlFormatter.CDDate1(CDate(ReportFilters.Item(5)), 0, False) & "  and " & SqlFormatter.CDDate1(CDate(ReportFilters.Item(6)), 0, False)
             Qrystr = Qrystr & "   union all "
             Qrystr = Qrystr & " select Dated,DueDate,VchNo,vchcode,VchType,m1.Name as iname,vr.ItemCode,vr.refcode,(SELECT SeriesCode FROM Tran1 t WHERE t.VchCode = VR.VchCode) AS Series, " & _
                             " (SELECT Name FROM Master1 WHERE Code IN (SELECT v1 FROM Master1 WHERE MasterType = 6 AND Code = vr.ItemCode)) AS Unit_name,MainQty,MainQty + IIF(A.AdjQty IS NULL, 0, A.AdjQty) AS Pending,RefNo from (( VchItemRef as vr" & _
                           " LEFT JOIN Master1 AS m1 ON VR.ItemCode = m1.Code) "
             Qrystr = Qrystr & " LEFT JOIN (SELECT ItemCode, RefCode, SUM(MainQty) AS AdjQty FROM VchItemRef WHERE Method = 1 AND VchType = 4"
             Qrystr = Qrystr & "      GROUP BY ItemCode, RefCode ) A ON A.ItemCode = VR.ItemCode AND A.RefCode = VR.RefCode)"
-            Qrystr = Qrystr & " where VchType = 9 and vr.refcode in ( select v.refcode  from vchitemref as v left join vchitemref  as v2 on v.vchcode = v2.vchcode  where v2.refcode= " & Val(ReportFilters.Item(8)) & " ) And vr.ItemCode =" & AppGlobals.Masters.MasterName2Code(ReportFilters.Item(1), 6, 0) & " And method = 2 And RecType = 67  "
-            Qrystr = Qrystr & " and PartyCode =" & AppGlobals.Masters.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and dated between " & SqlFormatter.CDDate1(CDate(ReportFilters.Item(5)), 0, False) & "  and " & SqlFormatter.CDDate1(CDate(ReportFilters.Item(6)), 0, False)
+            Qrystr = Qrystr & " where VchType = 9 and vr.refcode in ( select v.refcode  from vchitemref as v left join vchitemref  as v2 on v.vchcode = v2.vchcode  where v2.refcode= " & Val(ReportFilters.Item(8)) & " ) And vr.ItemCode =" & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0) & " And method = 2 And RecType = 67  "
+            Qrystr = Qrystr & " and PartyCode =" & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and dated between " & SqlFormatter.CDDate1(CDate(ReportFilters.Item(5)), 0, False) & "  and " & SqlFormatter.CDDate1(CDate(ReportFilters.Item(6)), 0, False)
             ' Rows with zero quantity are dropped after the union, so only real movements are
             ' listed.
             Qrystr = Qrystr & " ) as v where MainQty <>0 "
 
             Dim rst As ADODB.Recordset
             rst = New ADODB.Recordset
-            rst = AppGlobals.SqlExec.RunSqlQueryReturn(Qrystr, 1)
+            rst = AppGlobals.QueryExecutor.RunSqlQueryReturn(Qrystr, 1)
             Dim tmpcnt As Integer
             tmpcnt = 1
             While Not rst.EOF
@@ -138,7 +138,7 @@ Partial Public Class MixReport2
                     III = III + 1
                 End If
 
-                Colvalues(III) = AppGlobals.Masters.Vchtype2ShortName(rst.Fields("vchtype").Value)
+                Colvalues(III) = AppGlobals.MasterData.Vchtype2ShortName(rst.Fields("vchtype").Value)
                 III = III + 1
                 VchCode = rst.Fields("vchcode").Value
                 refcode = rst.Fields("refcode").Value

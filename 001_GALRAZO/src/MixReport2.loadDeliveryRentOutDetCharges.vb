@@ -67,9 +67,9 @@ Partial Public Class MixReport2
 
             ' Item and party names are turned into codes, using master types 6 and 2. The same
             ' item code is used in all three branches.
-            Qry = Qry & " where VchType = 11 And vr.ItemCode =" & objMasterService.MasterName2Code(ReportFilters(1), 6, 0)
+            Qry = Qry & " where VchType = 11 And vr.ItemCode =" & MasterData.MasterName2Code(ReportFilters(1), 6, 0)
             Qry = Qry & " And method = 1 And RecType = 64 "
-            Qry = Qry & " and PartyCode =" & objMasterService.MasterName2Code(ReportFilters(0), 2, 0)
+            Qry = Qry & " and PartyCode =" & MasterData.MasterName2Code(ReportFilters(0), 2, 0)
             ' BETWEEN includes both the from date and the to date.
             Qry = Qry & " and dated between " & adsf(CDate(ReportFilters(5)), 0, False) & "  and " & adsf(CDate(ReportFilters(6)), 0, False)
 
@@ -79,9 +79,9 @@ Partial Public Class MixReport2
             Qry = Qry & " LEFT JOIN (SELECT ItemCode, RefCode, SUM(MainQty) AS AdjQty FROM VchItemRef WHERE Method = 1 AND VchType = 11"
             Qry = Qry & "      GROUP BY ItemCode, RefCode ) A ON A.ItemCode = VR.ItemCode AND A.RefCode = VR.RefCode)"
 
-            Qry = Qry & " where VchType = 4 And vr.ItemCode =" & objMasterService.MasterName2Code(ReportFilters(1), 6, 0)
+            Qry = Qry & " where VchType = 4 And vr.ItemCode =" & MasterData.MasterName2Code(ReportFilters(1), 6, 0)
             Qry = Qry & " And method = 2 And RecType = 65  "
-            Qry = Qry & " and PartyCode =" & objMasterService.MasterName2Code(ReportFilters(0), 2, 0)
+            Qry = Qry & " and PartyCode =" & MasterData.MasterName2Code(ReportFilters(0), 2, 0)
             Qry = Qry & " and dated between " & adsf(CDate(ReportFilters(5)), 0, False) & "  and " & adsf(CDate(ReportFilters(6)), 0, False)
 
             Qry = Qry & "   union all "
@@ -89,9 +89,9 @@ Partial Public Class MixReport2
             Qry = Qry & " LEFT JOIN (SELECT ItemCode, RefCode, SUM(MainQty) AS AdjQty FROM VchItemRef WHERE Method = 1 AND VchType = 11"
             Qry = Qry & "      GROUP BY ItemCode, RefCode ) A ON A.ItemCode = VR.ItemCode AND A.RefCode = VR.RefCode)"
 
-            Qry = Qry & " where VchType = 9 And vr.ItemCode =" & objMasterService.MasterName2Code(ReportFilters(1), 6, 0)
+            Qry = Qry & " where VchType = 9 And vr.ItemCode =" & MasterData.MasterName2Code(ReportFilters(1), 6, 0)
             Qry = Qry & " And method = 2 And RecType = 65  "
-            Qry = Qry & " and PartyCode =" & objMasterService.MasterName2Code(ReportFilters(0), 2, 0)
+            Qry = Qry & " and PartyCode =" & MasterData.MasterName2Code(ReportFilters(0), 2, 0)
             Qry = Qry & " and dated between " & adsf(CDate(ReportFilters(5)), 0, False) & "  and " & adsf(CDate(ReportFilters(6)), 0, False)
 
             ' Rows with zero quantity are dropped here, so every row fills either the Ref. Qty or
@@ -101,7 +101,7 @@ Partial Public Class MixReport2
 
             Dim rsTmp As Recordset
             rsTmp = New Recordset
-            rsTmp = objExecuteQuery.RunSqlQueryReturn(Qry, 1)
+            rsTmp = QueryExecutor.RunSqlQueryReturn(Qry, 1)
 
             Dim cnt As Integer
             cnt = 1
@@ -155,7 +155,7 @@ Partial Public Class MixReport2
                     colIndex = colIndex + 1
                 End If
 
-                itm(colIndex) = objMasterService.Vchtype2ShortName(rsTmp.Fields("vchtype").Value)
+                itm(colIndex) = MasterData.Vchtype2ShortName(rsTmp.Fields("vchtype").Value)
                 colIndex = colIndex + 1
 
                 vno = rsTmp.Fields("vchcode").Value

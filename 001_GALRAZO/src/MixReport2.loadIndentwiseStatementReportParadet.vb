@@ -467,7 +467,7 @@ Partial Public Class MixReport2
             SQLItemStr &= " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,partycode,para1,para2,para3,para4,para5) as v order by Iname,refcode,dated"
 
             rs = New ADODB.Recordset
-            rs = ExecQuery.RunSqlQueryReturn(SQLItemStr, 1)
+            rs = QueryExecutor.RunSqlQueryReturn(SQLItemStr, 1)
             Dim Counter As Integer
             Counter = 1
             TmpPara2Code = -1 : TmpParaCode = -1

@@ -84,119 +84,119 @@ Partial Public Class MixReport2
             ' second takes method=2 rows, with the same item, machine, refcode and date filters.
             ' The sum subqueries are not tied to the outer voucher row. So every row in one half
             ' carries the same totals for the whole range, not that voucher's own quantity.
-            Strsql = "select * from(select dated,vchno,vchtype,refcode,refno,duedate,itemcode,bincode,mccode,(select name from master1 as m where m.code=vchitemref.mccode and m.mastertype=11) as mcname,(select name from master1 as m where m.code=vchitemref.bincode and m.mastertype=130) as binname,partycode,vchcode,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select name from master1 as m where m.code=" & MasterSvc.MasterName2Code(ReportFilters(0), 6) & ")as Iname,"
+            Strsql = "select * from(select dated,vchno,vchtype,refcode,refno,duedate,itemcode,bincode,mccode,(select name from master1 as m where m.code=vchitemref.mccode and m.mastertype=11) as mcname,(select name from master1 as m where m.code=vchitemref.bincode and m.mastertype=130) as binname,partycode,vchcode,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select name from master1 as m where m.code=" & MasterData.MasterName2Code(ReportFilters(0), 6) & ")as Iname,"
             ' Filter 8 must be "All", "Main", "Alternate" or "Sub". The select list gets its
             ' quantity and unit columns only from these branches, and the reading loop expects the
             ' matching field names.
             If ReportFilters(8) = "All" Then
                 'main
-                Strsql = Strsql & " (select sum(Mainqty) from vchitemref as ip where ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters(0), 6) & " and ip.rectype = " & 39 & ""
+                Strsql = Strsql & " (select sum(Mainqty) from vchitemref as ip where ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(0), 6) & " and ip.rectype = " & 39 & ""
                 Strsql = Strsql & "  and ip.dated>=" & DateToSqlString(CDate(ReportFilters(6)), 0, False) & " and ip.dated<=" & DateToSqlString(CDate(ReportFilters(7)), 0, False) & "  "
-                Strsql = Strsql & "  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(1), 11) & " and ip.vchtype<>0   and ip.method=1 " & _
+                Strsql = Strsql & "  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(1), 11) & " and ip.vchtype<>0   and ip.method=1 " & _
                                  " and ip.refcode=" & Val(ReportFilters(5)) & ")as recmqty1,"
                 ' The item master's v1, v4 and v8 hold the codes of its main, alternate and sub
                 ' units. This subquery turns the code in v1 into a unit name.
-                Strsql = Strsql & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=" & MasterSvc.MasterName2Code(ReportFilters(0), 6) & " and m.mastertype=6))as munit, "
+                Strsql = Strsql & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=" & MasterData.MasterName2Code(ReportFilters(0), 6) & " and m.mastertype=6))as munit, "
 
-                Strsql = Strsql & " (select sum(AltQty) from vchitemref as ip where ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters(0), 6) & " and ip.rectype = " & 39 & " "
+                Strsql = Strsql & " (select sum(AltQty) from vchitemref as ip where ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(0), 6) & " and ip.rectype = " & 39 & " "
                 Strsql = Strsql & "  and ip.dated>=" & DateToSqlString(CDate(ReportFilters(6)), 0, False) & " and ip.dated<=" & DateToSqlString(CDate(ReportFilters(7)), 0, False) & "  "
-                Strsql = Strsql & "   and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(1), 11) & " and ip.vchtype<>0   and ip.method=1 " & _
+                Strsql = Strsql & "   and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(1), 11) & " and ip.vchtype<>0   and ip.method=1 " & _
                                  " and ip.refcode=" & Val(ReportFilters(5)) & ")as recaqty1,"
-                Strsql = Strsql & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" & MasterSvc.MasterName2Code(ReportFilters(0), 6) & " and m.mastertype=6))as aunit, "
+                Strsql = Strsql & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" & MasterData.MasterName2Code(ReportFilters(0), 6) & " and m.mastertype=6))as aunit, "
 
-                Strsql = Strsql & " (select sum(SubQty) from vchitemref as ip where ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters(0), 6) & " and ip.rectype = " & 39 & " "
+                Strsql = Strsql & " (select sum(SubQty) from vchitemref as ip where ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(0), 6) & " and ip.rectype = " & 39 & " "
                 Strsql = Strsql & "  and ip.dated>=" & DateToSqlString(CDate(ReportFilters(6)), 0, False) & " and ip.dated<=" & DateToSqlString(CDate(ReportFilters(7)), 0, False) & "  "
-                Strsql = Strsql & "   and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(1), 11) & " and ip.vchtype<>0   and ip.method=1 " & _
+                Strsql = Strsql & "   and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(1), 11) & " and ip.vchtype<>0   and ip.method=1 " & _
                                  " and ip.refcode=" & Val(ReportFilters(5)) & ")as recsqty1,"
-                Strsql = Strsql & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=" & MasterSvc.MasterName2Code(ReportFilters(0), 6) & " and m.mastertype=6))as sunit "
+                Strsql = Strsql & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=" & MasterData.MasterName2Code(ReportFilters(0), 6) & " and m.mastertype=6))as sunit "
             ElseIf ReportFilters(8) = "Main" Then
-                Strsql = Strsql & " (select sum(Mainqty) from vchitemref as ip where ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters(0), 6) & " and ip.rectype = " & 39 & " "
+                Strsql = Strsql & " (select sum(Mainqty) from vchitemref as ip where ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(0), 6) & " and ip.rectype = " & 39 & " "
                 Strsql = Strsql & "  and ip.dated>=" & DateToSqlString(CDate(ReportFilters(6)), 0, False) & " and ip.dated<=" & DateToSqlString(CDate(ReportFilters(7)), 0, False) & "  "
-                Strsql = Strsql & "   and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(1), 11) & " and ip.vchtype<>0   and ip.method=1 " & _
+                Strsql = Strsql & "   and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(1), 11) & " and ip.vchtype<>0   and ip.method=1 " & _
                                  " and ip.refcode=" & Val(ReportFilters(5)) & ")as recqty1,"
-                Strsql = Strsql & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=" & MasterSvc.MasterName2Code(ReportFilters(0), 6) & " and m.mastertype=6))as unit "
+                Strsql = Strsql & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=" & MasterData.MasterName2Code(ReportFilters(0), 6) & " and m.mastertype=6))as unit "
             ElseIf ReportFilters(8) = "Alternate" Then
-                Strsql = Strsql & " (select sum(AltQty) from vchitemref as ip where ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters(0), 6) & " and ip.rectype = " & 39 & " "
+                Strsql = Strsql & " (select sum(AltQty) from vchitemref as ip where ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(0), 6) & " and ip.rectype = " & 39 & " "
                 Strsql = Strsql & "  and ip.dated>=" & DateToSqlString(CDate(ReportFilters(6)), 0, False) & " and ip.dated<=" & DateToSqlString(CDate(ReportFilters(7)), 0, False) & "  "
-                Strsql = Strsql & "    and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(1), 11) & " and ip.vchtype<>0   and ip.method=1 " & _
+                Strsql = Strsql & "    and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(1), 11) & " and ip.vchtype<>0   and ip.method=1 " & _
                                  " and ip.refcode=" & Val(ReportFilters(5)) & ")as recqty1,"
-                Strsql = Strsql & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" & MasterSvc.MasterName2Code(ReportFilters(0), 6) & " and m.mastertype=6))as unit "
+                Strsql = Strsql & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" & MasterData.MasterName2Code(ReportFilters(0), 6) & " and m.mastertype=6))as unit "
             ElseIf ReportFilters(8) = "Sub" Then
-                Strsql = Strsql & " (select sum(SubQty) from vchitemref as ip where ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters(0), 6) & " and ip.rectype = " & 39 & " "
+                Strsql = Strsql & " (select sum(SubQty) from vchitemref as ip where ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(0), 6) & " and ip.rectype = " & 39 & " "
                 Strsql = Strsql & "  and ip.dated>=" & DateToSqlString(CDate(ReportFilters(6)), 0, False) & " and ip.dated<=" & DateToSqlString(CDate(ReportFilters(7)), 0, False) & "  "
-                Strsql = Strsql & "  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(1), 11) & " and ip.vchtype<>0   and ip.method=1 " & _
+                Strsql = Strsql & "  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(1), 11) & " and ip.vchtype<>0   and ip.method=1 " & _
                                  " and ip.refcode=" & Val(ReportFilters(5)) & ")as recqty1,"
-                Strsql = Strsql & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=" & MasterSvc.MasterName2Code(ReportFilters(0), 6) & " and m.mastertype=6))as unit "
+                Strsql = Strsql & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=" & MasterData.MasterName2Code(ReportFilters(0), 6) & " and m.mastertype=6))as unit "
             End If
             ' The amount is summed under the same filters as the quantities in this half, so a
             ' rate worked out from the two uses matching rows.
-            Strsql = Strsql & ",(select sum(amount) from vchitemref as ip where ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters(0), 6) & " and ip.rectype = " & 39 & " "
+            Strsql = Strsql & ",(select sum(amount) from vchitemref as ip where ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(0), 6) & " and ip.rectype = " & 39 & " "
 
             Strsql = Strsql & "  and ip.dated>=" & DateToSqlString(CDate(ReportFilters(6)), 0, False) & " and ip.dated<=" & DateToSqlString(CDate(ReportFilters(7)), 0, False) & "  "
-            Strsql = Strsql & "  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(1), 11) & " and ip.vchtype<>0   and ip.method=1 " & _
+            Strsql = Strsql & "  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(1), 11) & " and ip.vchtype<>0   and ip.method=1 " & _
                              " and ip.refcode=" & Val(ReportFilters(5)) & ")as recamt"
-            Strsql = Strsql & "  from vchitemref where method=1 and rectype = " & 39 & " and itemcode=" & MasterSvc.MasterName2Code(ReportFilters(0), 6) & " and mccode=" & MasterSvc.MasterName2Code(ReportFilters(1), 11) & " and refcode=" & Val(ReportFilters(5)) & " "
-            Strsql = Strsql & "  and dated>=" & DateToSqlString(CDate(ReportFilters(6)), 0, False) & " and dated<=" & DateToSqlString(CDate(ReportFilters(7)), 0, False) & "  " & " and itemcode = " & MasterSvc.MasterName2Code(ReportFilters(0), 6) & ""
+            Strsql = Strsql & "  from vchitemref where method=1 and rectype = " & 39 & " and itemcode=" & MasterData.MasterName2Code(ReportFilters(0), 6) & " and mccode=" & MasterData.MasterName2Code(ReportFilters(1), 11) & " and refcode=" & Val(ReportFilters(5)) & " "
+            Strsql = Strsql & "  and dated>=" & DateToSqlString(CDate(ReportFilters(6)), 0, False) & " and dated<=" & DateToSqlString(CDate(ReportFilters(7)), 0, False) & "  " & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(0), 6) & ""
             ' Grouping by voucher and reference fields folds several item lines of one voucher
             ' into one report row.
             Strsql = Strsql & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,partycode) as v"
             ' UNION ALL keeps every row from both halves, so a voucher that has method=1 and
             ' method=2 lines shows up once in each half.
             Strsql = Strsql & " union all "
-            Strsql = Strsql & " select * from(select dated,vchno,vchtype,refcode,refno,duedate,itemcode,bincode,mccode,(select name from master1 as m where m.code=vchitemref.mccode and m.mastertype=11) as mcname,(select name from master1 as m where m.code=vchitemref.bincode and m.mastertype=130) as binname,partycode,vchcode,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select name from master1 as m where m.code=" & MasterSvc.MasterName2Code(ReportFilters(0), 6) & ")as Iname,"
+            Strsql = Strsql & " select * from(select dated,vchno,vchtype,refcode,refno,duedate,itemcode,bincode,mccode,(select name from master1 as m where m.code=vchitemref.mccode and m.mastertype=11) as mcname,(select name from master1 as m where m.code=vchitemref.bincode and m.mastertype=130) as binname,partycode,vchcode,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select name from master1 as m where m.code=" & MasterData.MasterName2Code(ReportFilters(0), 6) & ")as Iname,"
             If ReportFilters(8) = "All" Then
                 'main
-                Strsql = Strsql & " (select sum(Mainqty) from vchitemref as ip where ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters(0), 6) & " and ip.rectype = " & 39 & " "
+                Strsql = Strsql & " (select sum(Mainqty) from vchitemref as ip where ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(0), 6) & " and ip.rectype = " & 39 & " "
                 Strsql = Strsql & "  and ip.dated>=" & DateToSqlString(CDate(ReportFilters(6)), 0, False) & " and ip.dated<=" & DateToSqlString(CDate(ReportFilters(7)), 0, False) & "  "
-                Strsql = Strsql & "  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(1), 11) & " and ip.vchtype<>0   and ip.method=2 " & _
+                Strsql = Strsql & "  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(1), 11) & " and ip.vchtype<>0   and ip.method=2 " & _
                                  " and ip.refcode=" & Val(ReportFilters(5)) & ")as recmqty1,"
-                Strsql = Strsql & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=" & MasterSvc.MasterName2Code(ReportFilters(0), 6) & " and m.mastertype=6))as munit, "
+                Strsql = Strsql & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=" & MasterData.MasterName2Code(ReportFilters(0), 6) & " and m.mastertype=6))as munit, "
 
-                Strsql = Strsql & " (select sum(AltQty) from vchitemref as ip where ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters(0), 6) & " and ip.rectype = " & 39 & " "
+                Strsql = Strsql & " (select sum(AltQty) from vchitemref as ip where ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(0), 6) & " and ip.rectype = " & 39 & " "
                 Strsql = Strsql & "  and ip.dated>=" & DateToSqlString(CDate(ReportFilters(6)), 0, False) & " and ip.dated<=" & DateToSqlString(CDate(ReportFilters(7)), 0, False) & "  "
-                Strsql = Strsql & "  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(1), 11) & " and ip.vchtype<>0   and ip.method=2 " & _
+                Strsql = Strsql & "  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(1), 11) & " and ip.vchtype<>0   and ip.method=2 " & _
                 " and ip.refcode=" & Val(ReportFilters(5)) & ")as recaqty1,"
-                Strsql = Strsql & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" & MasterSvc.MasterName2Code(ReportFilters(0), 6) & " and m.mastertype=6))as aunit, "
+                Strsql = Strsql & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" & MasterData.MasterName2Code(ReportFilters(0), 6) & " and m.mastertype=6))as aunit, "
 
-                Strsql = Strsql & " (select sum(SubQty) from vchitemref as ip where ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters(0), 6) & " and ip.rectype = " & 39 & " "
+                Strsql = Strsql & " (select sum(SubQty) from vchitemref as ip where ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(0), 6) & " and ip.rectype = " & 39 & " "
                 Strsql = Strsql & "  and ip.dated>=" & DateToSqlString(CDate(ReportFilters(6)), 0, False) & " and ip.dated<=" & DateToSqlString(CDate(ReportFilters(7)), 0, False) & "  "
-                Strsql = Strsql & "  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(1), 11) & " and ip.vchtype<>0   and ip.method=2 " & _
+                Strsql = Strsql & "  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(1), 11) & " and ip.vchtype<>0   and ip.method=2 " & _
                 " and ip.refcode=" & Val(ReportFilters(5)) & ")as recsqty1,"
-                Strsql = Strsql & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=" & MasterSvc.MasterName2Code(ReportFilters(0), 6) & " and m.mastertype=6))as sunit "
+                Strsql = Strsql & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=" & MasterData.MasterName2Code(ReportFilters(0), 6) & " and m.mastertype=6))as sunit "
             ElseIf ReportFilters(8) = "Main" Then
-                Strsql = Strsql & " (select sum(Mainqty) from vchitemref as ip where ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters(0), 6) & " and ip.rectype = " & 39 & " "
+                Strsql = Strsql & " (select sum(Mainqty) from vchitemref as ip where ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(0), 6) & " and ip.rectype = " & 39 & " "
                 Strsql = Strsql & "  and ip.dated>=" & DateToSqlString(CDate(ReportFilters(6)), 0, False) & " and ip.dated<=" & DateToSqlString(CDate(ReportFilters(7)), 0, False) & "  "
-                Strsql = Strsql & "   and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(1), 11) & " and ip.vchtype<>0   and ip.method=2 " & _
+                Strsql = Strsql & "   and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(1), 11) & " and ip.vchtype<>0   and ip.method=2 " & _
                 " and ip.refcode=" & Val(ReportFilters(5)) & ")as recqty1,"
-                Strsql = Strsql & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=" & MasterSvc.MasterName2Code(ReportFilters(0), 6) & " and m.mastertype=6))as unit "
+                Strsql = Strsql & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=" & MasterData.MasterName2Code(ReportFilters(0), 6) & " and m.mastertype=6))as unit "
             ElseIf ReportFilters(8) = "Alternate" Then
-                Strsql = Strsql & " (select sum(AltQty) from vchitemref as ip where ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters(0), 6) & " and ip.rectype = " & 39 & " "
+                Strsql = Strsql & " (select sum(AltQty) from vchitemref as ip where ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(0), 6) & " and ip.rectype = " & 39 & " "
                 Strsql = Strsql & "  and ip.dated>=" & DateToSqlString(CDate(ReportFilters(6)), 0, False) & " and ip.dated<=" & DateToSqlString(CDate(ReportFilters(7)), 0, False) & "  "
-                Strsql = Strsql & "  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(1), 11) & " and ip.vchtype<>0   and ip.method=2 " & _
+                Strsql = Strsql & "  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(1), 11) & " and ip.vchtype<>0   and ip.method=2 " & _
                 " and ip.refcode=" & Val(ReportFilters(5)) & ")as recqty1,"
-                Strsql = Strsql & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" & MasterSvc.MasterName2Code(ReportFilters(0), 6) & " and m.mastertype=6))as unit "
+                Strsql = Strsql & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" & MasterData.MasterName2Code(ReportFilters(0), 6) & " and m.mastertype=6))as unit "
             ElseIf ReportFilters(8) = "Sub" Then
-                Strsql = Strsql & " (select sum(SubQty) from vchitemref as ip where ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters(0), 6) & " and ip.rectype = " & 39 & " "
+                Strsql = Strsql & " (select sum(SubQty) from vchitemref as ip where ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(0), 6) & " and ip.rectype = " & 39 & " "
                 Strsql = Strsql & "  and ip.dated>=" & DateToSqlString(CDate(ReportFilters(6)), 0, False) & " and ip.dated<=" & DateToSqlString(CDate(ReportFilters(7)), 0, False) & "  "
-                Strsql = Strsql & "  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(1), 11) & " and ip.vchtype<>0   and ip.method=2 " & _
+                Strsql = Strsql & "  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(1), 11) & " and ip.vchtype<>0   and ip.method=2 " & _
                 " and ip.refcode=" & Val(ReportFilters(5)) & ")as recqty1,"
-                Strsql = Strsql & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=" & MasterSvc.MasterName2Code(ReportFilters(0), 6) & " and m.mastertype=6))as unit "
+                Strsql = Strsql & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=" & MasterData.MasterName2Code(ReportFilters(0), 6) & " and m.mastertype=6))as unit "
             End If
-            Strsql = Strsql & ",(select sum(amount) from vchitemref as ip where ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters(0), 6) & " and ip.rectype = " & 39 & " "
+            Strsql = Strsql & ",(select sum(amount) from vchitemref as ip where ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(0), 6) & " and ip.rectype = " & 39 & " "
 
             Strsql = Strsql & "  and ip.dated>=" & DateToSqlString(CDate(ReportFilters(6)), 0, False) & " and ip.dated<=" & DateToSqlString(CDate(ReportFilters(7)), 0, False) & "  "
-            Strsql = Strsql & "  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(1), 11) & " and ip.vchtype<>0   and ip.method=2 " & _
+            Strsql = Strsql & "  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(1), 11) & " and ip.vchtype<>0   and ip.method=2 " & _
                              " and ip.refcode=" & Val(ReportFilters(5)) & ")as recamt"
             ' This half mirrors the first one exactly, except that method=2 is used throughout.
-            Strsql = Strsql & "  from vchitemref where method=2 and rectype = " & 39 & " and itemcode=" & MasterSvc.MasterName2Code(ReportFilters(0), 6) & " and mccode=" & MasterSvc.MasterName2Code(ReportFilters(1), 11) & " and refcode=" & Val(ReportFilters(5)) & ""
-            Strsql = Strsql & "  and dated>=" & DateToSqlString(CDate(ReportFilters(6)), 0, False) & " and dated<=" & DateToSqlString(CDate(ReportFilters(7)), 0, False) & "  " & " and itemcode = " & MasterSvc.MasterName2Code(ReportFilters(0), 6) & ""
+            Strsql = Strsql & "  from vchitemref where method=2 and rectype = " & 39 & " and itemcode=" & MasterData.MasterName2Code(ReportFilters(0), 6) & " and mccode=" & MasterData.MasterName2Code(ReportFilters(1), 11) & " and refcode=" & Val(ReportFilters(5)) & ""
+            Strsql = Strsql & "  and dated>=" & DateToSqlString(CDate(ReportFilters(6)), 0, False) & " and dated<=" & DateToSqlString(CDate(ReportFilters(7)), 0, False) & "  " & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(0), 6) & ""
 
             Strsql = Strsql & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,partycode) as v order by Iname,refcode,dated"
 
             rsTemp = New ADODB.Recordset
             ' Both halves of the query come back as one recordset. RecordCount is used as the
             ' progress denominator.
-            rsTemp = QuerySvc.RunSqlQueryReturn(Strsql, 1)
+            rsTemp = QueryExecutor.RunSqlQueryReturn(Strsql, 1)
             ' Rows are counted from 1 for the progress bar. Row 25 of 200 gives 12.5, and
             ' assigning that to the Integer Value rounds to even, giving 12.
             Dim ReportRowNo As Integer
@@ -239,7 +239,7 @@ Partial Public Class MixReport2
                 i = i + 1
                 Tstr(i) = Trim(rsTemp.Fields("vchno").Value)
                 i = i + 1
-                Tstr(i) = MasterSvc.Vchtype2ShortName(rsTemp.Fields("vchtype").Value)
+                Tstr(i) = MasterData.Vchtype2ShortName(rsTemp.Fields("vchtype").Value)
                 i = i + 1
                 Tstr(i) = rsTemp.Fields("Iname").Value
                 i = i + 1

@@ -27,7 +27,7 @@ Partial Public Class MixReport2
             Call ResetAllFooters(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
             ' ItemgrpMaster comes from the parameter group of the item named in ReportFilters(0).
-            Dim ItemgrpMaster As MasterConfig.udtMasterItemGrp = AppGlobals.MasterSettings.LoadItemGrpMaster(AppGlobals.MasterService.MasterCode2ParGrpCode(AppGlobals.MasterService.MasterName2Code(ReportFilters(0), 6, 0)))
+            Dim ItemgrpMaster As MasterConfig.udtMasterItemGrp = AppGlobals.MasterSettings.LoadItemGrpMaster(AppGlobals.MasterData.MasterCode2ParGrpCode(AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0)))
             Dim tmpCode2 As Long
             Dim Rowcnt As Integer
             Dim TmpStr As String
@@ -67,7 +67,7 @@ Partial Public Class MixReport2
             End If
             MastList.Columns.Add("Remarks", 100, HorizontalAlignment.Right)
 
-            Lbl_Header2.Text = "Unit : " & ReportFilters(8) & "Para 1 : " & AppGlobals.MasterService.MasterParameterCode2Name(ReportFilters(10)) & ",Para 2 : " & AppGlobals.MasterService.MasterParameterCode2Name(ReportFilters(11)) & ",Para 3 : " & AppGlobals.MasterService.MasterParameterCode2Name(ReportFilters(12)) & ",Para 4 : " & AppGlobals.MasterService.MasterParameterCode2Name(ReportFilters(13)) & ",Para 5 : " & AppGlobals.MasterService.MasterParameterCode2Name(ReportFilters(14))
+            Lbl_Header2.Text = "Unit : " & ReportFilters(8) & "Para 1 : " & AppGlobals.MasterData.MasterParameterCode2Name(ReportFilters(10)) & ",Para 2 : " & AppGlobals.MasterData.MasterParameterCode2Name(ReportFilters(11)) & ",Para 3 : " & AppGlobals.MasterData.MasterParameterCode2Name(ReportFilters(12)) & ",Para 4 : " & AppGlobals.MasterData.MasterParameterCode2Name(ReportFilters(13)) & ",Para 5 : " & AppGlobals.MasterData.MasterParameterCode2Name(ReportFilters(14))
 
             ' The scope keyword only changes this header text. The query below always resolves
             ' ReportFilters(0) as a single item name.
@@ -107,7 +107,7 @@ Partial Public Class MixReport2
             TmpStr = "select * from(select dated,vchno,vchtype,refcode,refno,duedate,itemcode,bincode,mccode,para1,para2,para3,para4,para5" &
             ",(select name from master1 as m where m.code=vchitemref.mccode and m.mastertype=11) as mcname" &
             ",(select name from master1 as m where m.code=vchitemref.bincode and m.mastertype=130) as binname" &
-            ",partycode,vchcode,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select name from master1 as m where m.code=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(0), 6, 0) & ")as Iname,"
+            ",partycode,vchcode,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select name from master1 as m where m.code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ")as Iname,"
 
             ' Each correlated subquery sums over every vchitemref row with the same item, machine,
             ' refcode, method and date range, and the same five para values as the outer row.
@@ -117,54 +117,54 @@ Partial Public Class MixReport2
             If ReportFilters(8) = "All" Then
                 ' The v1, v4 and v8 fields of the item's master1 row (mastertype 6) hold the codes
                 ' whose names appear as munit, aunit and sunit.
-                TmpStr = TmpStr & " (select sum(Mainqty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " " & _
+                TmpStr = TmpStr & " (select sum(Mainqty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " " & _
                             "  and ip.dated>=" & ConvDateDMY(CDate(ReportFilters(6)), 0, False) & " and ip.dated<=" & ConvDateDMY(CDate(ReportFilters(7)), 0, False) & "  " & _
-                            "  and ip.mccode=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCode & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5)as recmqty1," & _
-                            "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as munit, " & _
-                            " (select sum(AltQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " " & _
+                            "  and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCode & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5)as recmqty1," & _
+                            "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as munit, " & _
+                            " (select sum(AltQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " " & _
                             "  and ip.dated>=" & ConvDateDMY(CDate(ReportFilters(6)), 0, False) & " and ip.dated<=" & ConvDateDMY(CDate(ReportFilters(7)), 0, False) & "  " & _
-                            "  and ip.mccode=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCode & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5)as recaqty1," & _
-                            "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as aunit, " & _
-                             " (select sum(SubQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " " & _
+                            "  and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCode & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5)as recaqty1," & _
+                            "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as aunit, " & _
+                             " (select sum(SubQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " " & _
                             "  and ip.dated>=" & ConvDateDMY(CDate(ReportFilters(6)), 0, False) & " and ip.dated<=" & ConvDateDMY(CDate(ReportFilters(7)), 0, False) & "  " & _
-                            "  and ip.mccode=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCode & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5)as recsqty1," & _
-                            "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as sunit "
+                            "  and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCode & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5)as recsqty1," & _
+                            "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as sunit "
             ElseIf ReportFilters(8) = "Main" Then
                 ' A single-unit choice still returns the fixed aliases recqty1 and unit, whichever
                 ' unit column is summed. The row loop can then read the same field names for Main,
                 ' Alternate and Sub.
-                TmpStr = TmpStr & " (select sum(Mainqty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " " & _
+                TmpStr = TmpStr & " (select sum(Mainqty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " " & _
                            "  and ip.dated>=" & ConvDateDMY(CDate(ReportFilters(6)), 0, False) & " and ip.dated<=" & ConvDateDMY(CDate(ReportFilters(7)), 0, False) & "  " & _
-                            "  and ip.mccode=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCode & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5)as recqty1," & _
-                            "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
+                            "  and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCode & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5)as recqty1," & _
+                            "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
             ElseIf ReportFilters(8) = "Alternate" Then
-                TmpStr = TmpStr & " (select sum(AltQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " " & _
+                TmpStr = TmpStr & " (select sum(AltQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " " & _
                             "  and ip.dated>=" & ConvDateDMY(CDate(ReportFilters(6)), 0, False) & " and ip.dated<=" & ConvDateDMY(CDate(ReportFilters(7)), 0, False) & "  " & _
-                            "  and ip.mccode=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCode & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5)as recqty1," & _
-                            "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
+                            "  and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCode & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5)as recqty1," & _
+                            "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
             ElseIf ReportFilters(8) = "Sub" Then
-                TmpStr = TmpStr & " (select sum(SubQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " " & _
+                TmpStr = TmpStr & " (select sum(SubQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " " & _
                              "  and ip.dated>=" & ConvDateDMY(CDate(ReportFilters(6)), 0, False) & " and ip.dated<=" & ConvDateDMY(CDate(ReportFilters(7)), 0, False) & "  " & _
-                             "    and ip.mccode=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCode & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5)as recqty1," & _
-                             "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
+                             "    and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCode & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5)as recqty1," & _
+                             "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
             End If
 
             ' The amount is summed with the same filters as the quantity subqueries, so recamt and
             ' the quantity on a row cover the same set of rows, and their ratio is a per-unit
             ' rate.
-            TmpStr = TmpStr & ",(select sum(amount) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & "" &
+            TmpStr = TmpStr & ",(select sum(amount) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & "" &
                             "  and ip.dated>=" & ConvDateDMY(CDate(ReportFilters(6)), 0, False) & " and ip.dated<=" & ConvDateDMY(CDate(ReportFilters(7)), 0, False) & "  " &
-                            "   and ip.mccode=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCode & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5)as recamt"
+                            "   and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCode & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5)as recamt"
             ' ReportFilters(0) is resolved as a master type 6 name and ReportFilters(1) as a type
             ' 11 name. The same lookups feed every subquery, so all figures refer to the same item
             ' and machine.
-            TmpStr = TmpStr & "  from vchitemref where method=1 and rectype = " & 38 & " and itemcode=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(0), 6, 0) & " and mccode=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(1), 11, 0) & " and refcode=" & RefCode & " " &
+            TmpStr = TmpStr & "  from vchitemref where method=1 and rectype = " & 38 & " and itemcode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and refcode=" & RefCode & " " &
                             "  and dated>=" & ConvDateDMY(CDate(ReportFilters(6)), 0, False) & " and dated<=" & ConvDateDMY(CDate(ReportFilters(7)), 0, False) & "  " &
-                           " and itemcode = " & AppGlobals.MasterService.MasterName2Code(ReportFilters(0), 6, 0) & ""
+                           " and itemcode = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ""
 
             If ItemgrpMaster.ParameterConfigType = 0 Then
                 If ReportFilters(10) <> "" Then
-                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
+                    nparacode = AppGlobals.MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
                     If nparacode = 0 Then
                         TmpAStr = TmpAStr & " and para1 = '" & ReportFilters(10) & "'"
                     Else
@@ -172,7 +172,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(11) <> "" Then
-                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
+                    nparacode = AppGlobals.MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
                     If nparacode = 0 Then
                         TmpAStr = TmpAStr & " and para2 = '" & ReportFilters(11) & "'"
                     Else
@@ -180,7 +180,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(12) <> "" Then
-                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
+                    nparacode = AppGlobals.MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
                     If nparacode = 0 Then
                         TmpAStr = TmpAStr & " and para3 = '" & ReportFilters(12) & "'"
                     Else
@@ -188,7 +188,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(13) <> "" Then
-                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
+                    nparacode = AppGlobals.MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
                     If nparacode = 0 Then
                         TmpAStr = TmpAStr & " and para4 = '" & ReportFilters(13) & "'"
                     Else
@@ -196,7 +196,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(14) <> "" Then
-                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
+                    nparacode = AppGlobals.MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
                     If nparacode = 0 Then
                         TmpAStr = TmpAStr & " and para5 = '" & ReportFilters(14) & "'"
                     Else
@@ -205,9 +205,9 @@ Partial Public Class MixReport2
                 End If
 
             Else
-                tmpCode2 = AppGlobals.MasterService.MasterCode2ParGrpCode(AppGlobals.MasterService.MasterName2Code(ReportFilters(0), 6, 0))
+                tmpCode2 = AppGlobals.MasterData.MasterCode2ParGrpCode(AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0))
                 If ReportFilters(10) <> "" Then
-                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(10), 1, 0, tmpCode2)
+                    nparacode = AppGlobals.MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, tmpCode2)
                     If nparacode = 0 Then
                         TmpAStr = TmpAStr & " and para1 = '" & ReportFilters(10) & "'"
                     Else
@@ -215,7 +215,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(11) <> "" Then
-                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(11), 2, 0, tmpCode2)
+                    nparacode = AppGlobals.MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, tmpCode2)
                     If nparacode = 0 Then
                         TmpAStr = TmpAStr & " and para2 = '" & ReportFilters(11) & "'"
                     Else
@@ -223,7 +223,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(12) <> "" Then
-                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(12), 3, 0, tmpCode2)
+                    nparacode = AppGlobals.MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, tmpCode2)
                     If nparacode = 0 Then
                         TmpAStr = TmpAStr & " and para3 = '" & ReportFilters(12) & "'"
                     Else
@@ -231,7 +231,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(13) <> "" Then
-                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(13), 4, 0, tmpCode2)
+                    nparacode = AppGlobals.MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, tmpCode2)
                     If nparacode = 0 Then
                         TmpAStr = TmpAStr & " and para4 = '" & ReportFilters(13) & "'"
                     Else
@@ -239,7 +239,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(14) <> "" Then
-                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(14), 5, 0, tmpCode2)
+                    nparacode = AppGlobals.MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, tmpCode2)
                     If nparacode = 0 Then
                         TmpAStr = TmpAStr & " and para5 = '" & ReportFilters(14) & "'"
                     Else
@@ -261,49 +261,49 @@ Partial Public Class MixReport2
             TmpStr = TmpStr & " select * from(select dated,vchno,vchtype,refcode,refno,duedate,itemcode,bincode,mccode,para1,para2,para3,para4,para5" &
            ",(select name from master1 as m where m.code=vchitemref.mccode and m.mastertype=11) as mcname" &
            ",(select name from master1 as m where m.code=vchitemref.bincode and m.mastertype=130) as binname" &
-           ",partycode,vchcode,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select name from master1 as m where m.code=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(0), 6, 0) & ")as Iname,"
+           ",partycode,vchcode,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select name from master1 as m where m.code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ")as Iname,"
 
             If ReportFilters(8) = "All" Then
-                TmpStr = TmpStr & " (select sum(Mainqty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & "" & _
+                TmpStr = TmpStr & " (select sum(Mainqty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & "" & _
                             "  and ip.dated>=" & ConvDateDMY(CDate(ReportFilters(6)), 0, False) & " and ip.dated<=" & ConvDateDMY(CDate(ReportFilters(7)), 0, False) & "  " & _
-                           "   and ip.mccode=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCode & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5)as recmqty1," & _
-                           "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as munit, " & _
-                           " (select sum(AltQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " " & _
+                           "   and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCode & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5)as recmqty1," & _
+                           "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as munit, " & _
+                           " (select sum(AltQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " " & _
                            "  and ip.dated>=" & ConvDateDMY(CDate(ReportFilters(6)), 0, False) & " and ip.dated<=" & ConvDateDMY(CDate(ReportFilters(7)), 0, False) & "  " & _
-                           "   and ip.mccode=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCode & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5)as recaqty1," & _
-                           "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as aunit, " & _
-                             " (select sum(SubQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " " & _
+                           "   and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCode & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5)as recaqty1," & _
+                           "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as aunit, " & _
+                             " (select sum(SubQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " " & _
                            "  and ip.dated>=" & ConvDateDMY(CDate(ReportFilters(6)), 0, False) & " and ip.dated<=" & ConvDateDMY(CDate(ReportFilters(7)), 0, False) & "  " & _
-                           "   and ip.mccode=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCode & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5)as recsqty1," & _
-                           "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as sunit "
+                           "   and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCode & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5)as recsqty1," & _
+                           "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as sunit "
             ElseIf ReportFilters(8) = "Main" Then
-                TmpStr = TmpStr & " (select sum(Mainqty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " " & _
+                TmpStr = TmpStr & " (select sum(Mainqty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " " & _
                             "  and ip.dated>=" & ConvDateDMY(CDate(ReportFilters(6)), 0, False) & " and ip.dated<=" & ConvDateDMY(CDate(ReportFilters(7)), 0, False) & "  " & _
-                           "   and ip.mccode=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCode & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5)as recqty1," & _
-                            "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
+                           "   and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCode & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5)as recqty1," & _
+                            "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
             ElseIf ReportFilters(8) = "Alternate" Then
-                TmpStr = TmpStr & " (select sum(AltQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & "" & _
+                TmpStr = TmpStr & " (select sum(AltQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & "" & _
                              "  and ip.dated>=" & ConvDateDMY(CDate(ReportFilters(6)), 0, False) & " and ip.dated<=" & ConvDateDMY(CDate(ReportFilters(7)), 0, False) & "  " & _
-                            "  and ip.mccode=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCode & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5)as recqty1," & _
-                           "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
+                            "  and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCode & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5)as recqty1," & _
+                           "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
             ElseIf ReportFilters(8) = "Sub" Then
-                TmpStr = TmpStr & " (select sum(SubQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & "" & _
+                TmpStr = TmpStr & " (select sum(SubQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & "" & _
                             "  and ip.dated>=" & ConvDateDMY(CDate(ReportFilters(6)), 0, False) & " and ip.dated<=" & ConvDateDMY(CDate(ReportFilters(7)), 0, False) & "  " & _
-                            "  and ip.mccode=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCode & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5)as recqty1," & _
-                            "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
+                            "  and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCode & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5)as recqty1," & _
+                            "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
             End If
 
-            TmpStr = TmpStr & ",(select sum(amount) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " " &
+            TmpStr = TmpStr & ",(select sum(amount) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " " &
                            "  and ip.dated>=" & ConvDateDMY(CDate(ReportFilters(6)), 0, False) & " and ip.dated<=" & ConvDateDMY(CDate(ReportFilters(7)), 0, False) & "  " &
-                          "   and ip.mccode=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCode & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5)as recamt"
-            TmpStr = TmpStr & "  from vchitemref where method=2 and rectype = " & 38 & " and itemcode=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(0), 6, 0) & " and mccode=" & AppGlobals.MasterService.MasterName2Code(ReportFilters(1), 11, 0) & " and refcode=" & RefCode & " " &
+                          "   and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCode & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5)as recamt"
+            TmpStr = TmpStr & "  from vchitemref where method=2 and rectype = " & 38 & " and itemcode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and refcode=" & RefCode & " " &
                            "  and dated>=" & ConvDateDMY(CDate(ReportFilters(6)), 0, False) & " and dated<=" & ConvDateDMY(CDate(ReportFilters(7)), 0, False) & "  " &
-                           " and itemcode = " & AppGlobals.MasterService.MasterName2Code(ReportFilters(0), 6, 0) & ""
+                           " and itemcode = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ""
 
 
             If ItemgrpMaster.ParameterConfigType = 0 Then
                 If ReportFilters(10) <> "" Then
-                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
+                    nparacode = AppGlobals.MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
                     If nparacode = 0 Then
                         TmpAStr = TmpAStr & " and para1 = '" & ReportFilters(10) & "'"
                     Else
@@ -311,7 +311,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(11) <> "" Then
-                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
+                    nparacode = AppGlobals.MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
                     If nparacode = 0 Then
                         TmpAStr = TmpAStr & " and para2 = '" & ReportFilters(11) & "'"
                     Else
@@ -319,7 +319,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(12) <> "" Then
-                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
+                    nparacode = AppGlobals.MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
                     If nparacode = 0 Then
                         TmpAStr = TmpAStr & " and para3 = '" & ReportFilters(12) & "'"
                     Else
@@ -327,7 +327,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(13) <> "" Then
-                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
+                    nparacode = AppGlobals.MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
                     If nparacode = 0 Then
                         TmpAStr = TmpAStr & " and para4 = '" & ReportFilters(13) & "'"
                     Else
@@ -335,7 +335,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(14) <> "" Then
-                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
+                    nparacode = AppGlobals.MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
                     If nparacode = 0 Then
                         TmpAStr = TmpAStr & " and para5 = '" & ReportFilters(14) & "'"
                     Else
@@ -344,9 +344,9 @@ Partial Public Class MixReport2
                 End If
 
             Else
-                tmpCode2 = AppGlobals.MasterService.MasterCode2ParGrpCode(AppGlobals.MasterService.MasterName2Code(ReportFilters(0), 6, 0))
+                tmpCode2 = AppGlobals.MasterData.MasterCode2ParGrpCode(AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0))
                 If ReportFilters(10) <> "" Then
-                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(10), 1, 0, tmpCode2)
+                    nparacode = AppGlobals.MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, tmpCode2)
                     If nparacode = 0 Then
                         TmpAStr = TmpAStr & " and para1 = '" & ReportFilters(10) & "'"
                     Else
@@ -354,7 +354,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(11) <> "" Then
-                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(11), 2, 0, tmpCode2)
+                    nparacode = AppGlobals.MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, tmpCode2)
                     If nparacode = 0 Then
                         TmpAStr = TmpAStr & " and para2 = '" & ReportFilters(11) & "'"
                     Else
@@ -362,7 +362,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(12) <> "" Then
-                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(12), 3, 0, tmpCode2)
+                    nparacode = AppGlobals.MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, tmpCode2)
                     If nparacode = 0 Then
                         TmpAStr = TmpAStr & " and para3 = '" & ReportFilters(12) & "'"
                     Else
@@ -370,7 +370,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(13) <> "" Then
-                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(13), 4, 0, tmpCode2)
+                    nparacode = AppGlobals.MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, tmpCode2)
                     If nparacode = 0 Then
                         TmpAStr = TmpAStr & " and para4 = '" & ReportFilters(13) & "'"
                     Else
@@ -378,7 +378,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(14) <> "" Then
-                    nparacode = AppGlobals.MasterService.MasterParaName2Code(ReportFilters(14), 5, 0, tmpCode2)
+                    nparacode = AppGlobals.MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, tmpCode2)
                     If nparacode = 0 Then
                         TmpAStr = TmpAStr & " and para5 = '" & ReportFilters(14) & "'"
                     Else
@@ -441,7 +441,7 @@ Partial Public Class MixReport2
                 Rowcnt = Rowcnt + 1
                 ' The numeric voucher type is shown as its short name. The raw number is kept in
                 ' the Tag.
-                MastItems(Rowcnt) = AppGlobals.MasterService.Vchtype2ShortName(Rsmast.Fields("vchtype").Value)
+                MastItems(Rowcnt) = AppGlobals.MasterData.Vchtype2ShortName(Rsmast.Fields("vchtype").Value)
                 Rowcnt = Rowcnt + 1
                 MastItems(Rowcnt) = Rsmast.Fields("Iname").Value
                 Rowcnt = Rowcnt + 1

@@ -92,7 +92,7 @@ Partial Public Class MixReport2
             ' since the loop reads them by name from one result. Only method=1 here versus
             ' method=2 below differs. A column added to one select list has to be added to the
             ' other.
-            SqlStr += "select dated,vchno,vchtype,refcode,refno,duedate,itemcode,bincode,mccode,(select name from master1 as m where m.code=vchitemref.mccode and m.mastertype=11) as mcname,(select name from master1 as m where m.code=vchitemref.bincode and m.mastertype=130) as binname,partycode,vchcode,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select name from master1 as m where m.code=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & ")as Iname,"
+            SqlStr += "select dated,vchno,vchtype,refcode,refno,duedate,itemcode,bincode,mccode,(select name from master1 as m where m.code=vchitemref.mccode and m.mastertype=11) as mcname,(select name from master1 as m where m.code=vchitemref.bincode and m.mastertype=130) as binname,partycode,vchcode,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select name from master1 as m where m.code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ")as Iname,"
 
             ' ReportFilters(5) must be All, Main, Alternate or Sub, because this branch decides
             ' what follows Iname. All yields recmqty1, recaqty1 and recsqty1 with munit, aunit and
@@ -101,96 +101,96 @@ Partial Public Class MixReport2
                 ' These sums are limited to the outer row's voucher, so each row gets its own
                 ' totals within the item, cost centre, refcode and date filter. Unlike the
                 ' outer WHERE, they also leave out vchtype 0.
-                SqlStr += " (select sum(Mainqty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " "
+                SqlStr += " (select sum(Mainqty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " "
                 SqlStr += "  and ip.dated>=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
-                SqlStr += "  and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recmqty1,"
+                SqlStr += "  and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recmqty1,"
                 ' The item's own master row supplies the unit codes: v1 for the main unit, v4 for
                 ' the alternate and v8 for the sub unit.
-                SqlStr += "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as munit, "
-                SqlStr += " (select sum(AltQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " "
+                SqlStr += "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as munit, "
+                SqlStr += " (select sum(AltQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " "
                 SqlStr += "  and ip.dated>=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
-                SqlStr += "   and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recaqty1,"
-                SqlStr += "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as aunit, "
+                SqlStr += "   and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recaqty1,"
+                SqlStr += "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as aunit, "
 
-                SqlStr += " (select sum(SubQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " "
+                SqlStr += " (select sum(SubQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " "
                 SqlStr += "  and ip.dated>=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
-                SqlStr += "   and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recsqty1,"
-                SqlStr += "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as sunit "
+                SqlStr += "   and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recsqty1,"
+                SqlStr += "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as sunit "
             ElseIf ReportFilters(5) = "Main" Then
-                SqlStr += " (select sum(Mainqty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " "
+                SqlStr += " (select sum(Mainqty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " "
                 SqlStr += "  and ip.dated>=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
-                SqlStr += "  and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recqty1,"
-                SqlStr += "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
+                SqlStr += "  and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recqty1,"
+                SqlStr += "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
 
             ElseIf ReportFilters(5) = "Alternate" Then
-                SqlStr += " (select sum(AltQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " "
+                SqlStr += " (select sum(AltQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " "
                 SqlStr += "  and ip.dated>=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
-                SqlStr += "   and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recqty1,"
-                SqlStr += "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
+                SqlStr += "   and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recqty1,"
+                SqlStr += "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
             ElseIf ReportFilters(5) = "Sub" Then
-                SqlStr += " (select sum(SubQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " "
+                SqlStr += " (select sum(SubQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " "
                 SqlStr += "  and ip.dated>=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
-                SqlStr += "  and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recqty1,"
+                SqlStr += "  and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recqty1,"
 
-                SqlStr += "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
+                SqlStr += "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
             End If
-            SqlStr += ",(select sum(amount) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " "
+            SqlStr += ",(select sum(amount) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " "
             SqlStr += "  and ip.dated>=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
-            SqlStr += "   and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recamt"
-            SqlStr += "  from vchitemref where method=1 and rectype = " & 38 & " and itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and refcode=" & RefCodeValue & " "
+            SqlStr += "   and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recamt"
+            SqlStr += "  from vchitemref where method=1 and rectype = " & 38 & " and itemcode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and refcode=" & RefCodeValue & " "
             SqlStr += "  and dated>=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and dated<=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
-            SqlStr += " and itemcode = " & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & ""
+            SqlStr += " and itemcode = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ""
             ' Any column referenced as vchitemref.x in the select-list subqueries (mccode,
             ' bincode, vchcode, partycode) must stay in this GROUP BY. The derived table needs its
             ' alias.
             SqlStr += " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,partycode) as v "
             SqlStr += " union all "
 
-            SqlStr += " select * from(select dated,vchno,vchtype,refcode,refno,duedate,itemcode,bincode,mccode,(select name from master1 as m where m.code=vchitemref.mccode and m.mastertype=11) as mcname,(select name from master1 as m where m.code=vchitemref.bincode and m.mastertype=130) as binname,partycode,vchcode,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select name from master1 as m where m.code=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & ")as Iname,"
+            SqlStr += " select * from(select dated,vchno,vchtype,refcode,refno,duedate,itemcode,bincode,mccode,(select name from master1 as m where m.code=vchitemref.mccode and m.mastertype=11) as mcname,(select name from master1 as m where m.code=vchitemref.bincode and m.mastertype=130) as binname,partycode,vchcode,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select name from master1 as m where m.code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ")as Iname,"
 
             If ReportFilters(5) = "All" Then
-                SqlStr += " (select sum(Mainqty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & ""
+                SqlStr += " (select sum(Mainqty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & ""
                 SqlStr += "  and ip.dated>=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
-                SqlStr += "   and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recmqty1,"
-                SqlStr += "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as munit, "
+                SqlStr += "   and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recmqty1,"
+                SqlStr += "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as munit, "
 
-                SqlStr += " (select sum(AltQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " "
+                SqlStr += " (select sum(AltQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " "
                 SqlStr += "  and ip.dated>=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
-                SqlStr += "   and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recaqty1,"
-                SqlStr += "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as aunit, "
+                SqlStr += "   and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recaqty1,"
+                SqlStr += "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as aunit, "
 
-                SqlStr += " (select sum(SubQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & ""
+                SqlStr += " (select sum(SubQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & ""
                 SqlStr += "  and ip.dated>=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
-                SqlStr += "   and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recsqty1,"
-                SqlStr += "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as sunit "
+                SqlStr += "   and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recsqty1,"
+                SqlStr += "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as sunit "
             ElseIf ReportFilters(5) = "Main" Then
-                SqlStr += " (select sum(Mainqty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & ""
+                SqlStr += " (select sum(Mainqty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & ""
                 SqlStr += "  and ip.dated>=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
-                SqlStr += "   and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recqty1,"
-                SqlStr += "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
+                SqlStr += "   and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recqty1,"
+                SqlStr += "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
             ElseIf ReportFilters(5) = "Alternate" Then
-                SqlStr += " (select sum(AltQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & ""
+                SqlStr += " (select sum(AltQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & ""
                 SqlStr += "  and ip.dated>=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
-                SqlStr += "  and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recqty1,"
-                SqlStr += "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
+                SqlStr += "  and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recqty1,"
+                SqlStr += "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
             ElseIf ReportFilters(5) = "Sub" Then
-                SqlStr += " (select sum(SubQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " "
+                SqlStr += " (select sum(SubQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " "
                 SqlStr += "  and ip.dated>=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
-                SqlStr += "  and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recqty1,"
+                SqlStr += "  and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recqty1,"
 
-                SqlStr += "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
+                SqlStr += "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
             End If
-            SqlStr += ",(select sum(amount) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & ""
+            SqlStr += ",(select sum(amount) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & ""
             SqlStr += "  and ip.dated>=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
-            SqlStr += "   and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recamt"
-            SqlStr += "  from vchitemref where method=2 and rectype = " & 38 & " and itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and refcode=" & RefCodeValue & " "
+            SqlStr += "   and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recamt"
+            SqlStr += "  from vchitemref where method=2 and rectype = " & 38 & " and itemcode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and refcode=" & RefCodeValue & " "
             SqlStr += "  and dated>=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and dated<=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
-            SqlStr += " and itemcode = " & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & ""
+            SqlStr += " and itemcode = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ""
             SqlStr += " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,partycode) as v"
             Dim rs As ADODB.Recordset
 
             rs = New ADODB.Recordset
-            rs = AppGlobals.QueryRunner.RunSqlQueryReturn(SqlStr, 1)
+            rs = AppGlobals.QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
             Dim t1, t2 As Long
             Dim ReportRowNo As Integer
             ReportRowNo = 1
@@ -234,7 +234,7 @@ Partial Public Class MixReport2
                 i = i + 1
                 MyStr(i) = Trim(rs.Fields("vchno").Value)
                 i = i + 1
-                MyStr(i) = AppGlobals.MasterSvc.Vchtype2ShortName(CLng(rs.Fields("vchtype").Value))
+                MyStr(i) = AppGlobals.MasterData.Vchtype2ShortName(CLng(rs.Fields("vchtype").Value))
                 i = i + 1
                 MyStr(i) = rs.Fields("Iname").Value
                 i = i + 1

@@ -66,89 +66,89 @@ Partial Public Class MixReport2
             Dim LastMainqty As Long
             Dim LastAltqty As Long
 
-            tmpstr = "select * from(select dated,vchno,vchtype,refcode,refno,duedate,itemcode,bincode,mccode,(select name from master1 as m where m.code=vchitemref.mccode and m.mastertype=11) as mcname,(select name from master1 as m where m.code=vchitemref.bincode and m.mastertype=130) as binname,partycode,vchcode,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select name from master1 as m where m.code=" & MasterSrv.MasterName2Code(ReportFilters(0), 6, 0) & ")as Iname,"
+            tmpstr = "select * from(select dated,vchno,vchtype,refcode,refno,duedate,itemcode,bincode,mccode,(select name from master1 as m where m.code=vchitemref.mccode and m.mastertype=11) as mcname,(select name from master1 as m where m.code=vchitemref.bincode and m.mastertype=130) as binname,partycode,vchcode,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select name from master1 as m where m.code=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ")as Iname,"
             If ReportFilters(5) = "All" Then
-                tmpstr = tmpstr & " (select sum(Mainqty) from vchitemref as ip where ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 37 & " "
+                tmpstr = tmpstr & " (select sum(Mainqty) from vchitemref as ip where ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 37 & " "
                 tmpstr = tmpstr & "  and ip.dated>=" & FormatDateTime(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & FormatDateTime(CDate(ReportFilters(4)), 0, False) & "  "
-                tmpstr = tmpstr & "  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & ReportFilters(2) & ")as recmqty1,"
-                tmpstr = tmpstr & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=" & MasterSrv.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as munit, "
+                tmpstr = tmpstr & "  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & ReportFilters(2) & ")as recmqty1,"
+                tmpstr = tmpstr & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as munit, "
 
-                tmpstr = tmpstr & " (select sum(AltQty) from vchitemref as ip where ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 37 & " "
+                tmpstr = tmpstr & " (select sum(AltQty) from vchitemref as ip where ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 37 & " "
                 tmpstr = tmpstr & "  and ip.dated>=" & FormatDateTime(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & FormatDateTime(CDate(ReportFilters(4)), 0, False) & "  "
-                tmpstr = tmpstr & "  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & ReportFilters(2) & ")as recaqty1,"
-                tmpstr = tmpstr & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" & MasterSrv.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as aunit, "
+                tmpstr = tmpstr & "  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & ReportFilters(2) & ")as recaqty1,"
+                tmpstr = tmpstr & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as aunit, "
 
-                tmpstr = tmpstr & " (select sum(SubQty) from vchitemref as ip where ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 37 & " "
+                tmpstr = tmpstr & " (select sum(SubQty) from vchitemref as ip where ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 37 & " "
                 tmpstr = tmpstr & "  and ip.dated>=" & FormatDateTime(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & FormatDateTime(CDate(ReportFilters(4)), 0, False) & "  "
-                tmpstr = tmpstr & "  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & ReportFilters(2) & ")as recsqty1,"
-                tmpstr = tmpstr & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=" & MasterSrv.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as sunit "
+                tmpstr = tmpstr & "  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & ReportFilters(2) & ")as recsqty1,"
+                tmpstr = tmpstr & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as sunit "
             ElseIf ReportFilters(5) = "Main" Then
-                tmpstr = tmpstr & " (select sum(Mainqty) from vchitemref as ip where ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 37 & " "
+                tmpstr = tmpstr & " (select sum(Mainqty) from vchitemref as ip where ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 37 & " "
                 tmpstr = tmpstr & "  and ip.dated>=" & FormatDateTime(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & FormatDateTime(CDate(ReportFilters(4)), 0, False) & "  "
-                tmpstr = tmpstr & "  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & ReportFilters(2) & ")as recqty1,"
-                tmpstr = tmpstr & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=" & MasterSrv.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
+                tmpstr = tmpstr & "  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & ReportFilters(2) & ")as recqty1,"
+                tmpstr = tmpstr & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
             ElseIf ReportFilters(5) = "Alternate" Then
-                tmpstr = tmpstr & " (select sum(AltQty) from vchitemref as ip where ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 37 & " "
+                tmpstr = tmpstr & " (select sum(AltQty) from vchitemref as ip where ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 37 & " "
                 tmpstr = tmpstr & "  and ip.dated>=" & FormatDateTime(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & FormatDateTime(CDate(ReportFilters(4)), 0, False) & "  "
-                tmpstr = tmpstr & "  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & ReportFilters(2) & ")as recqty1,"
-                tmpstr = tmpstr & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" & MasterSrv.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
+                tmpstr = tmpstr & "  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & ReportFilters(2) & ")as recqty1,"
+                tmpstr = tmpstr & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
             ElseIf ReportFilters(5) = "Sub" Then
-                tmpstr = tmpstr & " (select sum(SubQty) from vchitemref as ip where ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 37 & " "
+                tmpstr = tmpstr & " (select sum(SubQty) from vchitemref as ip where ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 37 & " "
                 tmpstr = tmpstr & "  and ip.dated>=" & FormatDateTime(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & FormatDateTime(CDate(ReportFilters(4)), 0, False) & "  "
-                tmpstr = tmpstr & "   and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & ReportFilters(2) & ")as recqty1,"
-                tmpstr = tmpstr & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=" & MasterSrv.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
+                tmpstr = tmpstr & "   and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & ReportFilters(2) & ")as recqty1,"
+                tmpstr = tmpstr & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
             End If
-            tmpstr = tmpstr & ",(select sum(amount) from vchitemref as ip where ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 37
+            tmpstr = tmpstr & ",(select sum(amount) from vchitemref as ip where ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 37
             tmpstr = tmpstr & "  and ip.dated>=" & FormatDateTime(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & FormatDateTime(CDate(ReportFilters(4)), 0, False) & "  "
-            tmpstr = tmpstr & "  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & ReportFilters(2) & ")as recamt"
-            tmpstr = tmpstr & "  from vchitemref where method=1 and rectype = " & 37 & " and itemcode=" & MasterSrv.MasterName2Code(ReportFilters(0), 6, 0) & " and mccode=" & MasterSrv.MasterName2Code(ReportFilters(1), 11, 0) & " and refcode=" & ReportFilters(2) & " "
+            tmpstr = tmpstr & "  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & ReportFilters(2) & ")as recamt"
+            tmpstr = tmpstr & "  from vchitemref where method=1 and rectype = " & 37 & " and itemcode=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and mccode=" & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and refcode=" & ReportFilters(2) & " "
             tmpstr = tmpstr & "  and dated>=" & FormatDateTime(CDate(ReportFilters(3)), 0, False) & " and dated<=" & FormatDateTime(CDate(ReportFilters(4)), 0, False) & "  "
-            tmpstr = tmpstr & " and itemcode = " & MasterSrv.MasterName2Code(ReportFilters(0), 6, 0) & ""
+            tmpstr = tmpstr & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ""
             tmpstr = tmpstr & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,partycode) as v "
             tmpstr = tmpstr & " union all "
-            tmpstr = tmpstr & " select * from(select dated,vchno,vchtype,refcode,refno,duedate,itemcode,bincode,mccode,(select name from master1 as m where m.code=vchitemref.mccode and m.mastertype=11) as mcname,(select name from master1 as m where m.code=vchitemref.bincode and m.mastertype=130) as binname,partycode,vchcode,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select name from master1 as m where m.code=" & MasterSrv.MasterName2Code(ReportFilters(0), 6, 0) & ")as Iname,"
+            tmpstr = tmpstr & " select * from(select dated,vchno,vchtype,refcode,refno,duedate,itemcode,bincode,mccode,(select name from master1 as m where m.code=vchitemref.mccode and m.mastertype=11) as mcname,(select name from master1 as m where m.code=vchitemref.bincode and m.mastertype=130) as binname,partycode,vchcode,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select name from master1 as m where m.code=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ")as Iname,"
             If ReportFilters(5) = "All" Then
-                tmpstr = tmpstr & " (select sum(Mainqty) from vchitemref as ip where ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 37
+                tmpstr = tmpstr & " (select sum(Mainqty) from vchitemref as ip where ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 37
                 tmpstr = tmpstr & "  and ip.dated>=" & FormatDateTime(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & FormatDateTime(CDate(ReportFilters(4)), 0, False) & "  "
-                tmpstr = tmpstr & "  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & ReportFilters(2) & ")as recmqty1,"
-                tmpstr = tmpstr & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=" & MasterSrv.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as munit, "
-                tmpstr = tmpstr & " (select sum(AltQty) from vchitemref as ip where ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 37 & " "
+                tmpstr = tmpstr & "  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & ReportFilters(2) & ")as recmqty1,"
+                tmpstr = tmpstr & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as munit, "
+                tmpstr = tmpstr & " (select sum(AltQty) from vchitemref as ip where ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 37 & " "
                 tmpstr = tmpstr & "  and ip.dated>=" & FormatDateTime(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & FormatDateTime(CDate(ReportFilters(4)), 0, False) & "  "
-                tmpstr = tmpstr & "  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & ReportFilters(2) & ")as recaqty1,"
-                tmpstr = tmpstr & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" & MasterSrv.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as aunit, "
-                tmpstr = tmpstr & " (select sum(SubQty) from vchitemref as ip where ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 37 & " "
+                tmpstr = tmpstr & "  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & ReportFilters(2) & ")as recaqty1,"
+                tmpstr = tmpstr & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as aunit, "
+                tmpstr = tmpstr & " (select sum(SubQty) from vchitemref as ip where ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 37 & " "
                 tmpstr = tmpstr & "  and ip.dated>=" & FormatDateTime(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & FormatDateTime(CDate(ReportFilters(4)), 0, False) & "  "
 
-                tmpstr = tmpstr & "  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & ReportFilters(2) & ")as recsqty1,"
-                tmpstr = tmpstr & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=" & MasterSrv.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as sunit "
+                tmpstr = tmpstr & "  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & ReportFilters(2) & ")as recsqty1,"
+                tmpstr = tmpstr & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as sunit "
             ElseIf ReportFilters(5) = "Main" Then
-                tmpstr = tmpstr & " (select sum(Mainqty) from vchitemref as ip where ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 37 & " "
+                tmpstr = tmpstr & " (select sum(Mainqty) from vchitemref as ip where ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 37 & " "
                 tmpstr = tmpstr & "  and ip.dated>=" & FormatDateTime(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & FormatDateTime(CDate(ReportFilters(4)), 0, False) & "  "
 
-                tmpstr = tmpstr & "  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & ReportFilters(2) & ")as recqty1,"
-                tmpstr = tmpstr & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=" & MasterSrv.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
+                tmpstr = tmpstr & "  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & ReportFilters(2) & ")as recqty1,"
+                tmpstr = tmpstr & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
             ElseIf ReportFilters(5) = "Alternate" Then
-                tmpstr = tmpstr & " (select sum(AltQty) from vchitemref as ip where ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 37 & " "
+                tmpstr = tmpstr & " (select sum(AltQty) from vchitemref as ip where ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 37 & " "
                 tmpstr = tmpstr & "  and ip.dated>=" & FormatDateTime(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & FormatDateTime(CDate(ReportFilters(4)), 0, False) & "  "
-                tmpstr = tmpstr & "   and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & ReportFilters(2) & ")as recqty1,"
-                tmpstr = tmpstr & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" & MasterSrv.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
+                tmpstr = tmpstr & "   and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & ReportFilters(2) & ")as recqty1,"
+                tmpstr = tmpstr & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
             ElseIf ReportFilters(5) = "Sub" Then
-                tmpstr = tmpstr & " (select sum(SubQty) from vchitemref as ip where ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 37 & " "
+                tmpstr = tmpstr & " (select sum(SubQty) from vchitemref as ip where ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 37 & " "
                 tmpstr = tmpstr & "  and ip.dated>=" & FormatDateTime(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & FormatDateTime(CDate(ReportFilters(4)), 0, False) & "  "
-                tmpstr = tmpstr & "   and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & ReportFilters(2) & ")as recqty1,"
-                tmpstr = tmpstr & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=" & MasterSrv.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
+                tmpstr = tmpstr & "   and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & ReportFilters(2) & ")as recqty1,"
+                tmpstr = tmpstr & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
             End If
-            tmpstr = tmpstr & ",(select sum(amount) from vchitemref as ip where ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 37 & " "
+            tmpstr = tmpstr & ",(select sum(amount) from vchitemref as ip where ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 37 & " "
             tmpstr = tmpstr & "  and ip.dated>=" & FormatDateTime(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & FormatDateTime(CDate(ReportFilters(4)), 0, False) & "  "
-            tmpstr = tmpstr & "  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & ReportFilters(2) & ")as recamt"
-            tmpstr = tmpstr & "  from vchitemref where method=2 and rectype = " & 37 & " and itemcode=" & MasterSrv.MasterName2Code(ReportFilters(0), 6, 0) & " and mccode=" & MasterSrv.MasterName2Code(ReportFilters(1), 11, 0) & " and refcode=" & ReportFilters(2) & ""
+            tmpstr = tmpstr & "  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & ReportFilters(2) & ")as recamt"
+            tmpstr = tmpstr & "  from vchitemref where method=2 and rectype = " & 37 & " and itemcode=" & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " and mccode=" & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & " and refcode=" & ReportFilters(2) & ""
 
             tmpstr = tmpstr & "  and dated>=" & FormatDateTime(CDate(ReportFilters(3)), 0, False) & " and dated<=" & FormatDateTime(CDate(ReportFilters(4)), 0, False) & "  "
-            tmpstr = tmpstr & " and itemcode = " & MasterSrv.MasterName2Code(ReportFilters(0), 6, 0) & ""
+            tmpstr = tmpstr & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ""
             tmpstr = tmpstr & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,partycode) as v"
 
             tmpDt = New ADODB.Recordset
-            tmpDt = QueryExec.RunSqlQueryReturn(tmpstr, 1)
+            tmpDt = QueryExecutor.RunSqlQueryReturn(tmpstr, 1)
             Dim rowcnt As Integer
             rowcnt = 1
             LastMainqty = -1
@@ -182,7 +182,7 @@ Partial Public Class MixReport2
                 i = i + 1
                 Itm(i) = Trim(tmpDt.Fields("vchno").Value)
                 i = i + 1
-                Itm(i) = MasterSrv.Vchtype2ShortName(tmpDt.Fields("vchtype").Value)
+                Itm(i) = MasterData.Vchtype2ShortName(tmpDt.Fields("vchtype").Value)
                 i = i + 1
                 Itm(i) = tmpDt.Fields("Iname").Value
                 i = i + 1

@@ -61,18 +61,18 @@ Partial Public Class MixReport2
                 Case "GROUP"
                     SSQL += " and PartyCode in (select code from master1 where mastertype=2 and parentgrp in (" & myChildList(ReportFilters(1), False) & "-1))"
                 Case "ONE"
-                    SSQL += " and PartyCode = " & mas.MasterName2Code(ReportFilters(2), 2, 0) & ""
+                    SSQL += " and PartyCode = " & MasterData.MasterName2Code(ReportFilters(2), 2, 0) & ""
                 Case "SELECTED"
                     SSQL += " and PartyCode in (" & AppGlobals.TempSelectedAccount & ")"
                 Case "CATEGORY"
                     SSQL += " and PartyCode in(select mastercode from mastercategory where catecode in (" & _
-                             mas.MasterName2Code(ReportFilters(2), 101, 0) & "))"
+                             MasterData.MasterName2Code(ReportFilters(2), 101, 0) & "))"
             End Select
 
             '....order by
             SSQL += "  order by dated,vchno,vchcode "
 
-            RSFooterMast = SqlExec.RunSqlQueryReturn(SSQL, 1)
+            RSFooterMast = QueryExecutor.RunSqlQueryReturn(SSQL, 1)
             RecCnt = 1
 
 
@@ -105,10 +105,10 @@ Partial Public Class MixReport2
                 MRow(RPT_CNT) = Format(RSFooterMast.Fields("dated").Value, "dd-MM-yyyy")
                 RPT_CNT += 1
 
-                MRow(RPT_CNT) = mas.Vchtype2ShortName(RSFooterMast.Fields("Vchtype").Value)
+                MRow(RPT_CNT) = MasterData.Vchtype2ShortName(RSFooterMast.Fields("Vchtype").Value)
                 RPT_CNT += 1
 
-                MRow(RPT_CNT) = mas.MasterCode2Name(RSFooterMast.Fields("VICode").Value)
+                MRow(RPT_CNT) = MasterData.MasterCode2Name(RSFooterMast.Fields("VICode").Value)
                 RPT_CNT += 1
 
                 MRow(RPT_CNT) = FormatDecimal(RSFooterMast.Fields("Mainqty").Value, 2)
@@ -116,7 +116,7 @@ Partial Public Class MixReport2
 
                 ASsqL = "select * from vchitemref where vchtype  = 9 and rectype  = 12 and  refcode = " & RSFooterMast.Fields("Refcode").Value & ""
 
-                ARS = SqlExec.RunSqlQueryReturn(ASsqL, 1)
+                ARS = QueryExecutor.RunSqlQueryReturn(ASsqL, 1)
 
                 If ARS.RecordCount > 0 Then
 
@@ -126,10 +126,10 @@ Partial Public Class MixReport2
                     MRow(RPT_CNT) = Format(ARS.Fields("dated").Value, "dd-MM-yyyy")
                     RPT_CNT += 1
 
-                    MRow(RPT_CNT) = mas.Vchtype2ShortName(ARS.Fields("Vchtype").Value)
+                    MRow(RPT_CNT) = MasterData.Vchtype2ShortName(ARS.Fields("Vchtype").Value)
                     RPT_CNT += 1
 
-                    MRow(RPT_CNT) = mas.MasterCode2Name(ARS.Fields("itemCode").Value)
+                    MRow(RPT_CNT) = MasterData.MasterCode2Name(ARS.Fields("itemCode").Value)
                     RPT_CNT += 1
 
                     MRow(RPT_CNT) = FormatDecimal(ARS.Fields("Mainqty").Value * -1, 2)

@@ -51,25 +51,25 @@ Partial Public Class MixReport2
             Lbl_Header4.Text = "Process : " & ReportFilters(2)
             Dim ParaStr1 As String = ""
             If Len(Trim(ReportFilters(9))) > 0 Then
-                Lbl_Header5.Text = " ; Param1 : " & MasterSrv.MasterParameterCode2Name(ReportFilters(9))
+                Lbl_Header5.Text = " ; Param1 : " & MasterData.MasterParameterCode2Name(ReportFilters(9))
                 ' Single quotes are doubled so the filter value stays inside its SQL string
                 ' literal.
                 ParaStr1 = ParaStr1 & " and Para1 = '" & Replace(CStr(ReportFilters(9)), "'", "''") & "'"
             End If
             If Len(Trim(ReportFilters(10))) > 0 Then
-                Lbl_Header5.Text = Lbl_Header5.Text & " ; Param2 : " & MasterSrv.MasterParameterCode2Name(ReportFilters(10))
+                Lbl_Header5.Text = Lbl_Header5.Text & " ; Param2 : " & MasterData.MasterParameterCode2Name(ReportFilters(10))
                 ParaStr1 = ParaStr1 & " and Para2 = '" & Replace(CStr(ReportFilters(10)), "'", "''") & "'"
             End If
             If Len(Trim(ReportFilters(11))) > 0 Then
-                Lbl_Header5.Text = Lbl_Header5.Text & " ; Param3 : " & MasterSrv.MasterParameterCode2Name(ReportFilters(11))
+                Lbl_Header5.Text = Lbl_Header5.Text & " ; Param3 : " & MasterData.MasterParameterCode2Name(ReportFilters(11))
                 ParaStr1 = ParaStr1 & " and Para3 = '" & Replace(CStr(ReportFilters(11)), "'", "''") & "'"
             End If
             If Len(Trim(ReportFilters(12))) > 0 Then
-                Lbl_Header5.Text = Lbl_Header5.Text & " ; Param4 : " & MasterSrv.MasterParameterCode2Name(ReportFilters(12))
+                Lbl_Header5.Text = Lbl_Header5.Text & " ; Param4 : " & MasterData.MasterParameterCode2Name(ReportFilters(12))
                 ParaStr1 = ParaStr1 & " and Para4 = '" & Replace(CStr(ReportFilters(12)), "'", "''") & "'"
             End If
             If Len(Trim(ReportFilters(13))) > 0 Then
-                Lbl_Header5.Text = Lbl_Header5.Text & " ; Param5 : " & MasterSrv.MasterParameterCode2Name(ReportFilters(13))
+                Lbl_Header5.Text = Lbl_Header5.Text & " ; Param5 : " & MasterData.MasterParameterCode2Name(ReportFilters(13))
                 ParaStr1 = ParaStr1 & " and Para5 = '" & Replace(CStr(ReportFilters(13)), "'", "''") & "'"
             End If
 
@@ -91,7 +91,7 @@ Partial Public Class MixReport2
             ShortQry2 = ShortQry2 & " where refcode=" & Val(ReportFilters(8))
             ShortQry2 = ShortQry2 & " and rectype in (803) "
             ShortQry2 = ShortQry2 & " and method=1 "
-            RsTmp = ExecQry.RunSqlQueryReturn(ShortQry2, 1)
+            RsTmp = QueryExecutor.RunSqlQueryReturn(ShortQry2, 1)
             While RsTmp.EOF = False
                 Lbl_Header2.Text = "Job Id : " & RsTmp.Fields("jobid").Value
                 RsTmp.MoveNext()
@@ -109,12 +109,12 @@ Partial Public Class MixReport2
             ShortQry2 = ShortQry2 & " and dated>= " & FormatDate(CDate(ReportFilters(3)), 0, False) & " and dated<= " & FormatDate(CDate(ReportFilters(4)), 0, False)
             ShortQry2 = ShortQry2 & " and refcode=" & Val(ReportFilters(8))
             ShortQry2 = ShortQry2 & " and rectype in (803)  "
-            ShortQry2 = ShortQry2 & " and mastercode1=" & MasterSrv.MasterName2Code(ReportFilters(1), 6, 0)
-            ShortQry2 = ShortQry2 & " and mastercode2=" & MasterSrv.MasterName2Code(ReportFilters(0), 2, 0)
-            ShortQry2 = ShortQry2 & " and processid=" & MasterSrv.MasterName2Code(ReportFilters(2), 206, 0)
+            ShortQry2 = ShortQry2 & " and mastercode1=" & MasterData.MasterName2Code(ReportFilters(1), 6, 0)
+            ShortQry2 = ShortQry2 & " and mastercode2=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0)
+            ShortQry2 = ShortQry2 & " and processid=" & MasterData.MasterName2Code(ReportFilters(2), 206, 0)
             ShortQry2 = ShortQry2 & " " & ParaStr1
             ShortQry2 = ShortQry2 & " order by dated,vchno,vchcode,refcode"
-            RsTmp = ExecQry.RunSqlQueryReturn(ShortQry2, 1)
+            RsTmp = QueryExecutor.RunSqlQueryReturn(ShortQry2, 1)
             ' Counting starts at 1 so the last delivery drives the bar to 100. For example, the
             ' 5th of 20 rows gives 25.
             itemcount = 1
@@ -141,7 +141,7 @@ Partial Public Class MixReport2
                     StrarWrd(itmindex) = Format(RsTmp.Fields("dated").Value, "dd-MM-yyyy")
                 End If
                 itmindex = itmindex + 1
-                StrarWrd(itmindex) = Trim(RsTmp.Fields("vchno").Value) & " ; " & MasterSrv.Vchtype2ShortName(CLng(RsTmp.Fields("vchtype").Value))
+                StrarWrd(itmindex) = Trim(RsTmp.Fields("vchno").Value) & " ; " & MasterData.Vchtype2ShortName(CLng(RsTmp.Fields("vchtype").Value))
                 itmindex = itmindex + 1
                 If ReportFilters(14) = "Y" Then
                     If Not IsDBNull(RsTmp.Fields("trackingid").Value) Then StrarWrd(itmindex) = RsTmp.Fields("trackingid").Value
@@ -201,7 +201,7 @@ Partial Public Class MixReport2
                 ShortQry = ShortQry & " from vchjobdetails where method=2 and refcode=" & RsTmp.Fields("refcode").Value & ""
                 ShortQry = ShortQry & "  and rectype in (803)  "
                 ShortQry = ShortQry & " order by dated,vchno,vchcode,refcode"
-                RsTmp2 = ExecQry.RunSqlQueryReturn(ShortQry, 1)
+                RsTmp2 = QueryExecutor.RunSqlQueryReturn(ShortQry, 1)
 
                 While RsTmp2.EOF = False
                     For c = 0 To 39
@@ -215,7 +215,7 @@ Partial Public Class MixReport2
                         StrarWrd(itmindex) = Format(RsTmp2.Fields("dated").Value, "dd-MM-yyyy")
                     End If
                     itmindex = itmindex + 1
-                    StrarWrd(itmindex) = Trim(RsTmp2.Fields("vchno").Value) & " ; " & MasterSrv.Vchtype2ShortName(CLng(RsTmp2.Fields("vchtype").Value))
+                    StrarWrd(itmindex) = Trim(RsTmp2.Fields("vchno").Value) & " ; " & MasterData.Vchtype2ShortName(CLng(RsTmp2.Fields("vchtype").Value))
                     itmindex = itmindex + 1
                     If ReportFilters(14) = "Y" Then
                         If Not IsDBNull(RsTmp2.Fields("trackingid").Value) Then StrarWrd(itmindex) = RsTmp2.Fields("trackingid").Value

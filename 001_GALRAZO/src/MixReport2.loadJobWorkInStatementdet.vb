@@ -86,7 +86,7 @@ Partial Public Class MixReport2
             ' TOP 1 means this loop runs at most once. With no match the header keeps the raw
             ' ReportFilters(8) value.
             ProcessWiseJobUpdateMethod = "select top 1  refcode,jobid from vchjobdetails where refcode=" & Val(ReportFilters(8)) & " and rectype in (" & 803 & ")  and method=1 "
-            rsMast = objQuery.RunSqlQueryReturn(ProcessWiseJobUpdateMethod, 1)
+            rsMast = QueryExecutor.RunSqlQueryReturn(ProcessWiseJobUpdateMethod, 1)
             Do While rsMast.EOF = False
                 Lbl_Header2.Text = "Job Id : " & rsMast.Fields("jobid").Value
                 rsMast.MoveNext()
@@ -102,11 +102,11 @@ Partial Public Class MixReport2
             ProcessWiseJobUpdateMethod = ProcessWiseJobUpdateMethod & " and refcode=" & Val(ReportFilters(8)) & " and rectype in (" & 803 & ")  "
             ' Item, party and process names are converted to master codes, so a name must match a
             ' master record.
-            ProcessWiseJobUpdateMethod = ProcessWiseJobUpdateMethod & " and mastercode1=" & objMaster.MasterName2Code((ReportFilters(1)), 6, 0) & ""
-            ProcessWiseJobUpdateMethod = ProcessWiseJobUpdateMethod & " and mastercode2=" & objMaster.MasterName2Code((ReportFilters(0)), 2, 0) & ""
-            ProcessWiseJobUpdateMethod = ProcessWiseJobUpdateMethod & " and processid=" & objMaster.MasterName2Code((ReportFilters(2)), 206, 0) & ""
+            ProcessWiseJobUpdateMethod = ProcessWiseJobUpdateMethod & " and mastercode1=" & MasterData.MasterName2Code((ReportFilters(1)), 6, 0) & ""
+            ProcessWiseJobUpdateMethod = ProcessWiseJobUpdateMethod & " and mastercode2=" & MasterData.MasterName2Code((ReportFilters(0)), 2, 0) & ""
+            ProcessWiseJobUpdateMethod = ProcessWiseJobUpdateMethod & " and processid=" & MasterData.MasterName2Code((ReportFilters(2)), 206, 0) & ""
             ProcessWiseJobUpdateMethod = ProcessWiseJobUpdateMethod & " order by dated,vchno,vchcode,refcode"
-            rsMast = objQuery.RunSqlQueryReturn(ProcessWiseJobUpdateMethod, 1)
+            rsMast = QueryExecutor.RunSqlQueryReturn(ProcessWiseJobUpdateMethod, 1)
             reccnt = 1
             intItemCnt = 0
             latestclosing = 0
@@ -143,7 +143,7 @@ Partial Public Class MixReport2
                 End If
 
                 intItemCnt = intItemCnt + 1
-                Fld(intItemCnt) = Trim(rsMast.Fields("vchno").Value) & " ; " & objMaster.Vchtype2ShortName((rsMast.Fields("vchtype").Value))
+                Fld(intItemCnt) = Trim(rsMast.Fields("vchno").Value) & " ; " & MasterData.Vchtype2ShortName((rsMast.Fields("vchtype").Value))
                 intItemCnt = intItemCnt + 1
                 If ReportFilters(9) = "Y" Then
                     If Not IsDBNull(rsMast.Fields("trackingid").Value) Then
@@ -222,7 +222,7 @@ Partial Public Class MixReport2
                 ProcessWiseJobUpdateMethod = ProcessWiseJobUpdateMethod & " from vchjobdetails where method=2 and refcode=" & rsMast.Fields("refcode").Value & ""
                 ProcessWiseJobUpdateMethod = ProcessWiseJobUpdateMethod & "   and rectype in (" & 803 & ")  "
                 ProcessWiseJobUpdateMethod = ProcessWiseJobUpdateMethod & " order by dated,vchno,vchcode,refcode"
-                rsTran = objQuery.RunSqlQueryReturn(ProcessWiseJobUpdateMethod, 1)
+                rsTran = QueryExecutor.RunSqlQueryReturn(ProcessWiseJobUpdateMethod, 1)
                 Do While rsTran.EOF = False
                     For I As Integer = 0 To 39
                         Fld(I) = ""
@@ -239,7 +239,7 @@ Partial Public Class MixReport2
                     End If
 
                     intItemCnt = intItemCnt + 1
-                    Fld(intItemCnt) = Trim(rsTran.Fields("vchno").Value) & " ; " & objMaster.Vchtype2ShortName((rsTran.Fields("vchtype").Value))
+                    Fld(intItemCnt) = Trim(rsTran.Fields("vchno").Value) & " ; " & MasterData.Vchtype2ShortName((rsTran.Fields("vchtype").Value))
                     intItemCnt = intItemCnt + 1
                     If ReportFilters(9) = "Y" Then
                         If Not IsDBNull(rsTran.Fields("trackingid").Value) Then

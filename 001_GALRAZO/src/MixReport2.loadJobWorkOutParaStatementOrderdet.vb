@@ -54,7 +54,7 @@ Partial Public Class MixReport2
                 str = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & MastSer.MasterName2Code(ReportFilters.Item(1), 6, 0) & ")"
             End If
             Rsmaster = New ADODB.Recordset
-            Rsmaster = ExeQry.RunSqlQueryReturn(str, 1)
+            Rsmaster = QueryExecutor.RunSqlQueryReturn(str, 1)
             ' Each parameterconfig row appends a full set of columns and re-runs the voucher
             ' query, so two matching rows give every column and every voucher twice.
             Do While Rsmaster.EOF = False
@@ -232,7 +232,7 @@ Partial Public Class MixReport2
                 End If
 
                 Rsship = New ADODB.Recordset
-                Rsship = ExeQry.RunSqlQueryReturn(str, 1)
+                Rsship = QueryExecutor.RunSqlQueryReturn(str, 1)
 
                 ' The progress count restarts for each parameterconfig row.
                 itm_cnt = 1

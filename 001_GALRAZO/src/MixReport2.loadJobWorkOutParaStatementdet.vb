@@ -48,24 +48,24 @@ Partial Public Class MixReport2
             ' Each non-blank parameter adds a header note and an equality filter on its column;
             ' blank parameters add neither.
             If Len(Trim(ReportFilters(9))) > 0 Then
-                Lbl_Header5.Text = " ; Param1 : " & MasterSrv.MasterParameterCode2Name(ReportFilters(9))
+                Lbl_Header5.Text = " ; Param1 : " & MasterData.MasterParameterCode2Name(ReportFilters(9))
                 ' Single quotes are doubled so the code stays a valid SQL string literal.
                 CondStr = CondStr + " and Para1 = '" & Replace(ReportFilters(9), "'", "''") & "'"
             End If
             If Len(Trim(ReportFilters(10))) > 0 Then
-                Lbl_Header5.Text = Lbl_Header5.Text + " ; Param2 : " & MasterSrv.MasterParameterCode2Name(ReportFilters(10))
+                Lbl_Header5.Text = Lbl_Header5.Text + " ; Param2 : " & MasterData.MasterParameterCode2Name(ReportFilters(10))
                 CondStr = CondStr + " and Para2 = '" & Replace(ReportFilters(10), "'", "''") & "'"
             End If
             If Len(Trim(ReportFilters(11))) > 0 Then
-                Lbl_Header5.Text = Lbl_Header5.Text + " ; Param3 : " & MasterSrv.MasterParameterCode2Name(ReportFilters(11))
+                Lbl_Header5.Text = Lbl_Header5.Text + " ; Param3 : " & MasterData.MasterParameterCode2Name(ReportFilters(11))
                 CondStr = CondStr + " and Para3 = '" & Replace(ReportFilters(11), "'", "''") & "'"
             End If
             If Len(Trim(ReportFilters(12))) > 0 Then
-                Lbl_Header5.Text = Lbl_Header5.Text + " ; Param4 : " & MasterSrv.MasterParameterCode2Name(ReportFilters(12))
+                Lbl_Header5.Text = Lbl_Header5.Text + " ; Param4 : " & MasterData.MasterParameterCode2Name(ReportFilters(12))
                 CondStr = CondStr + " and Para4 = '" & Replace(ReportFilters(12), "'", "''") & "'"
             End If
             If Len(Trim(ReportFilters(13))) > 0 Then
-                Lbl_Header5.Text = Lbl_Header5.Text + " ; Param5 : " & MasterSrv.MasterParameterCode2Name(ReportFilters(13))
+                Lbl_Header5.Text = Lbl_Header5.Text + " ; Param5 : " & MasterData.MasterParameterCode2Name(ReportFilters(13))
                 CondStr = CondStr + " and Para5 = '" & Replace(ReportFilters(13), "'", "''") & "'"
             End If
             ' SelFields has 41 slots, while the widest layout uses 14, and only 0 to 39 are
@@ -76,7 +76,7 @@ Partial Public Class MixReport2
             ' Replaces the raw refcode in the Job Id header with the jobid of the first matching
             ' delivery. If none is found, the header keeps the filter value.
             SqlStr = "select top 1  refcode,jobid from vchjobdetails where refcode=" & Val(ReportFilters(8)) & " and rectype in (801) and method=1"
-            rsTmp = SqlExec.RunSqlQueryReturn(SqlStr, 1)
+            rsTmp = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
             Do While rsTmp.EOF = False
                 Lbl_Header2.Text = "Job Id : " & rsTmp.Fields("jobid").Value
                 rsTmp.MoveNext()
@@ -94,12 +94,12 @@ Partial Public Class MixReport2
             SqlStr = SqlStr & " and refcode=" & Val(ReportFilters(8)) & " and rectype in (801)  "
             ' Item, party and process names are turned into codes, and only rows matching all
             ' three are listed.
-            SqlStr = SqlStr & " and mastercode1=" & MasterSrv.MasterName2Code(ReportFilters(1), 6, 0) & ""
-            SqlStr = SqlStr & " and mastercode2=" & MasterSrv.MasterName2Code(ReportFilters(0), 2, 0) & ""
-            SqlStr = SqlStr & " and processid=" & MasterSrv.MasterName2Code(ReportFilters(2), 206, 0) & ""
+            SqlStr = SqlStr & " and mastercode1=" & MasterData.MasterName2Code(ReportFilters(1), 6, 0) & ""
+            SqlStr = SqlStr & " and mastercode2=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ""
+            SqlStr = SqlStr & " and processid=" & MasterData.MasterName2Code(ReportFilters(2), 206, 0) & ""
             SqlStr = SqlStr + " " + CondStr
             SqlStr = SqlStr + " order by dated,vchno,vchcode,refcode"
-            rsTmp = SqlExec.RunSqlQueryReturn(SqlStr, 1)
+            rsTmp = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
 
             Cnt = 1
             Dim Row As Integer = 0
@@ -118,7 +118,7 @@ Partial Public Class MixReport2
                 Else
                     SelFields(Row) = Format(rsTmp.Fields("dated").Value, "dd-MM-yyyy")
                 End If
-                Row = Row + 1 : SelFields(Row) = Trim(rsTmp.Fields("vchno").Value) & " ; " & MasterSrv.Vchtype2ShortName(rsTmp.Fields("vchtype").Value) : Row = Row + 1
+                Row = Row + 1 : SelFields(Row) = Trim(rsTmp.Fields("vchno").Value) & " ; " & MasterData.Vchtype2ShortName(rsTmp.Fields("vchtype").Value) : Row = Row + 1
                 If ReportFilters(14) = "Y" Then
                     If IsDBNull(rsTmp.Fields("trackingid").Value) = False Then SelFields(Row) = rsTmp.Fields("trackingid").Value
                     Row = Row + 1
@@ -179,7 +179,7 @@ Partial Public Class MixReport2
                 SqlStr = Sqlcommon + " from vchjobdetails where method=2 and refcode=" & rsTmp.Fields("refcode").Value & ""
                 SqlStr = SqlStr + "  and rectype in (801)  "
                 SqlStr = SqlStr + " order by dated,vchno,vchcode,refcode"
-                rsParentTmp = SqlExec.RunSqlQueryReturn(SqlStr, 1)
+                rsParentTmp = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
                 Do While rsParentTmp.EOF = False
                     For Dcnt As Integer = 0 To 39 : SelFields(Dcnt) = "" : Next
                     Row = 0
@@ -188,7 +188,7 @@ Partial Public Class MixReport2
                     Else
                         SelFields(Row) = Format(rsParentTmp.Fields("dated").Value, "dd-MM-yyyy")
                     End If
-                    Row = Row + 1 : SelFields(Row) = Trim(rsParentTmp.Fields("vchno").Value) & " ; " & MasterSrv.Vchtype2ShortName(rsParentTmp.Fields("vchtype").Value) : Row = Row + 1
+                    Row = Row + 1 : SelFields(Row) = Trim(rsParentTmp.Fields("vchno").Value) & " ; " & MasterData.Vchtype2ShortName(rsParentTmp.Fields("vchtype").Value) : Row = Row + 1
                     If ReportFilters(14) = "Y" Then
                         If IsDBNull(rsParentTmp.Fields("trackingid").Value) = False Then SelFields(Row) = rsParentTmp.Fields("trackingid").Value
                         Row = Row + 1

@@ -69,7 +69,7 @@ Partial Public Class MixReport2
             ' The header first shows the raw filter value and is replaced by the jobid of the
             ' first matching record, if there is one.
             sql = "select top 1  refcode,jobid from vchjobdetails where refcode=" & Val(ReportFilters(8)) & " and rectype in (" & 801 & ")  and method=1 "
-            mrs = ExecQuery.RunSqlQueryReturn(sql, 1)
+            mrs = QueryExecutor.RunSqlQueryReturn(sql, 1)
             While mrs.EOF = False
                 Lbl_Header2.Text = "Job Id : " & mrs.Fields("jobid").Value
                 mrs.MoveNext()
@@ -83,12 +83,12 @@ Partial Public Class MixReport2
             sql += " and dated>= " & by_DateClause(ReportFilters(3), 0, False)
             sql += " and dated<= " & by_DateClause(ReportFilters(4), 0, False)
             sql += " and refcode=" & Val(ReportFilters(8)) & " and rectype in (" & 801 & ")  "
-            sql += " and mastercode1=" & MasterSrv.MasterName2Code(ReportFilters(1), 6, 0)
-            sql += " and mastercode2=" & MasterSrv.MasterName2Code(ReportFilters(0), 2, 0)
-            sql += " and processid=" & MasterSrv.MasterName2Code(ReportFilters(2), 206, 0)
+            sql += " and mastercode1=" & MasterData.MasterName2Code(ReportFilters(1), 6, 0)
+            sql += " and mastercode2=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0)
+            sql += " and processid=" & MasterData.MasterName2Code(ReportFilters(2), 206, 0)
 
             sql += " order by dated,vchno,vchcode,refcode"
-            mrs = ExecQuery.RunSqlQueryReturn(sql, 1)
+            mrs = QueryExecutor.RunSqlQueryReturn(sql, 1)
             prgessCnt = 1
             Dim mCol As Integer = 0
             Dim mTotal_Qty As Double = 0
@@ -113,7 +113,7 @@ Partial Public Class MixReport2
                     ItemV(mCol) = Format(mrs.Fields("dated").Value, "dd-MM-yyyy")
                 End If
                 mCol = mCol + 1
-                ItemV(mCol) = Trim(mrs.Fields("vchno").Value) & " ; " & MasterSrv.Vchtype2ShortName(mrs.Fields("vchtype").Value)
+                ItemV(mCol) = Trim(mrs.Fields("vchno").Value) & " ; " & MasterData.Vchtype2ShortName(mrs.Fields("vchtype").Value)
                 mCol = mCol + 1
                 If ReportFilters(9) = "Y" Then
                     If Not IsDBNull(mrs.Fields("trackingid").Value) Then
@@ -194,7 +194,7 @@ Partial Public Class MixReport2
                 sql += " from vchjobdetails where method=2 and refcode=" & mrs.Fields("refcode").Value & ""
                 sql += " and rectype in (" & 801 & ")  "
                 sql += " order by dated,vchno,vchcode,refcode"
-                mrs1 = ExecQuery.RunSqlQueryReturn(sql, 1)
+                mrs1 = QueryExecutor.RunSqlQueryReturn(sql, 1)
                 While mrs1.EOF = False
                     For i As Integer = 0 To 39
                         ItemV(i) = ""
@@ -207,7 +207,7 @@ Partial Public Class MixReport2
                     End If
                     mCol = mCol + 1
 
-                    ItemV(mCol) = Trim(mrs1.Fields("vchno").Value) & " ; " & MasterSrv.Vchtype2ShortName(mrs1.Fields("vchtype").Value)
+                    ItemV(mCol) = Trim(mrs1.Fields("vchno").Value) & " ; " & MasterData.Vchtype2ShortName(mrs1.Fields("vchtype").Value)
                     mCol = mCol + 1
                     If ReportFilters(9) = "Y" Then
                         If Not IsDBNull(mrs1.Fields("trackingid").Value) Then

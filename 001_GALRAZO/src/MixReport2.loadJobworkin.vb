@@ -139,7 +139,7 @@ Partial Public Class MixReport2
             Dim prev_no As Long = -1
             Dim rc As ADODB.Recordset
             rc = New ADODB.Recordset
-            rc = bq.RunSqlQueryReturn(strqry)
+            rc = QueryExecutor.RunSqlQueryReturn(strqry)
             tmpentercnt = 1
             Do Until rc.EOF
                 If AppGlobals.reportAbort Then
@@ -338,7 +338,7 @@ Partial Public Class MixReport2
 
                 End If
                 rc = New ADODB.Recordset
-                rc = bq.RunSqlQueryReturn(ParameterSetupQuery)
+                rc = QueryExecutor.RunSqlQueryReturn(ParameterSetupQuery)
 
                 ' Each row of the configuration result adds a complete set of columns and runs the
                 ' voucher query again. Several rows therefore give repeated columns and repeated
@@ -473,7 +473,7 @@ Partial Public Class MixReport2
                     Dim prev_no As Long = -1
                     Dim rcFindUseBook As ADODB.Recordset
                     rcFindUseBook = New ADODB.Recordset
-                    rcFindUseBook = bq.RunSqlQueryReturn(strqry)
+                    rcFindUseBook = QueryExecutor.RunSqlQueryReturn(strqry)
                     ' The progress counter restarts with each configuration pass.
                     tmpentercnt = 1
                     Do Until rcFindUseBook.EOF

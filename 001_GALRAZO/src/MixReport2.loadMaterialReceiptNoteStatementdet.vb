@@ -142,7 +142,7 @@ Partial Public Class MixReport2
             ' ordering lists them by date, then by voucher.
             sSql &= " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,mccode,partycode order by dated,vchcode,vchno,refcode"
             objRs = New ADODB.Recordset
-            objRs = ExecQuery.RunSqlQueryReturn(sSql, 1)
+            objRs = QueryExecutor.RunSqlQueryReturn(sSql, 1)
             Dim sQtyFld As String = "qty1"
             Dim sTotFld As String = "tqty1"
             If ReportFilters.Item(8) = "All" Then

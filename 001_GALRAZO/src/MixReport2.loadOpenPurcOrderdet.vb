@@ -115,7 +115,7 @@ Partial Public Class MixReport2
         strsql = strsql & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,bincode,mccode,partycode) as v order by Iname,refcode,dated"
 
         ' tmpcnt counts processed order rows for the progress bar.
-        Dim rs As New Recordset : rs = SqlExec.RunSqlQueryReturn(strsql, 1) : tmpcnt = 1
+        Dim rs As New Recordset : rs = QueryExecutor.RunSqlQueryReturn(strsql, 1) : tmpcnt = 1
         While Not rs.EOF
             ' The abort flag is only checked once per order row. An abort takes effect after all
             ' adjustments of the current row have been added, and it must be False on entry or
@@ -166,7 +166,7 @@ Partial Public Class MixReport2
             strsql = strsql & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,partycode order by dated,vchno,refcode"
 
 
-            Dim rs1 As New Recordset : rs1 = SqlExec.RunSqlQueryReturn(strsql, 1)
+            Dim rs1 As New Recordset : rs1 = QueryExecutor.RunSqlQueryReturn(strsql, 1)
             While Not rs1.EOF
 
                 PrtArr(0) = "" : PrtArr(1) = "" : PrtArr(2) = "" : PrtArr(3) = "" : PrtArr(4) = "" : PrtArr(5) = "" : PrtArr(6) = "" : PrtArr(7) = "" : PrtArr(8) = "" : PrtArr(9) = "" : PrtArr(10) = "" : PrtArr(11) = "" : PrtArr(12) = "" : PrtArr(13) = "" : PrtArr(14) = "" : PrtArr(15) = ""
@@ -179,13 +179,13 @@ Partial Public Class MixReport2
                     ' The date format follows the company date setting.
                     If AppGlobals.Comp_CompanyDateType = CompanyDateType_English Then PrtArr(j) = FormatDateEnglish(CDate(rs1("dated").Value)) Else PrtArr(j) = Format(rs1("dated").Value, "dd-MM-yyyy")
                     j = j + 1
-                    PrtArr(j) = MasterFuncs.MasterCode2Name(rs1("partycode").Value)
+                    PrtArr(j) = MasterData.MasterCode2Name(rs1("partycode").Value)
                     j = j + 1
-                    PrtArr(j) = MasterFuncs.MasterCode2Name(rs1("itemcode").Value)
+                    PrtArr(j) = MasterData.MasterCode2Name(rs1("itemcode").Value)
                     j = j + 1
                     ' The voucher column shows the trimmed number, a slash and the short type
                     ' name.
-                    PrtArr(j) = Trim(rs1("vchno").Value) & "/" & MasterFuncs.Vchtype2ShortName(rs1("vchtype").Value)
+                    PrtArr(j) = Trim(rs1("vchno").Value) & "/" & MasterData.Vchtype2ShortName(rs1("vchtype").Value)
                     j = j + 1
                     ' The quantity is shown with its sign flipped. The same flipped value goes
                     ' into the footer, so the column and its total agree.

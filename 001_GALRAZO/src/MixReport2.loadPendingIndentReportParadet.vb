@@ -18,7 +18,7 @@ Partial Public Class MixReport2
             Call blankheaderfooter(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             Call blankheaderfooter(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
-            objMasterItemGrp = MasterCnfg.LoadItemGrpMaster(MasterSvc.MasterCode2ParGrpCode(MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0)))
+            objMasterItemGrp = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0)))
 
             Dim sql1 As String
             Dim objgroup() As String
@@ -59,11 +59,11 @@ Partial Public Class MixReport2
             If ReportFilters.Item(8) = "Y" Then MastList.Columns.Add("Amount", 100, HorizontalAlignment.Right)
 
             Lbl_Header2.Text = "Unit : " & ReportFilters.Item(7) & _
-                                "Para 1 : " & MasterSvc.MasterParameterCode2Name(ReportFilters.Item(9)) & _
-                                ",Para 2 : " & MasterSvc.MasterParameterCode2Name(ReportFilters.Item(10)) & _
-                                ",Para 3 : " & MasterSvc.MasterParameterCode2Name(ReportFilters.Item(11)) & _
-                                ",Para 4 : " & MasterSvc.MasterParameterCode2Name(ReportFilters.Item(12)) & _
-                                ",Para 5 : " & MasterSvc.MasterParameterCode2Name(ReportFilters.Item(13))
+                                "Para 1 : " & MasterData.MasterParameterCode2Name(ReportFilters.Item(9)) & _
+                                ",Para 2 : " & MasterData.MasterParameterCode2Name(ReportFilters.Item(10)) & _
+                                ",Para 3 : " & MasterData.MasterParameterCode2Name(ReportFilters.Item(11)) & _
+                                ",Para 4 : " & MasterData.MasterParameterCode2Name(ReportFilters.Item(12)) & _
+                                ",Para 5 : " & MasterData.MasterParameterCode2Name(ReportFilters.Item(13))
             Lbl_Header4.Text = "Item Name : " & ReportFilters.Item(1)
             Lbl_Header5.Text = "MC Name : " & ReportFilters.Item(0)
             If SysConfig.EnableBin = True Then
@@ -87,40 +87,40 @@ Partial Public Class MixReport2
                         "(select " & nameColumn & " from master1 as m where m.code=vchitemref.itemcode)as Iname,"
 
             If ReportFilters.Item(7) = "All" Then
-                sql1 = sql1 & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & 37 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterSvc.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0)
+                sql1 = sql1 & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & 37 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0)
                 sql1 = sql1 & "   and ip.refcode=vchitemref.refcode and ip.method=1 "
                 sql1 = sql1 & "  and ip.dated>=" & FormatDateSQLServer(CDate(ReportFilters.Item(4)), 0, False)
                 sql1 = sql1 & " and ip.dated<=" & FormatDateSQLServer(CDate(ReportFilters.Item(5)), 0, False) & " "
                 sql1 = sql1 & "  and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 ) as mqty1,"
                 sql1 = sql1 & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as munit, "
-                sql1 = sql1 & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & 37 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterSvc.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0)
+                sql1 = sql1 & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & 37 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0)
                 sql1 = sql1 & "   and ip.refcode=vchitemref.refcode and ip.method=1 "
                 sql1 = sql1 & "  and ip.dated>=" & FormatDateSQLServer(CDate(ReportFilters.Item(4)), 0, False)
                 sql1 = sql1 & " and ip.dated<=" & FormatDateSQLServer(CDate(ReportFilters.Item(5)), 0, False) & " "
                 sql1 = sql1 & "   and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as aqty1,"
                 sql1 = sql1 & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as aunit, "
-                sql1 = sql1 & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & 37 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterSvc.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0)
+                sql1 = sql1 & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & 37 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0)
                 sql1 = sql1 & "   and ip.refcode=vchitemref.refcode and ip.method=1 "
                 sql1 = sql1 & "  and ip.dated>=" & FormatDateSQLServer(CDate(ReportFilters.Item(4)), 0, False)
                 sql1 = sql1 & " and ip.dated<=" & FormatDateSQLServer(CDate(ReportFilters.Item(5)), 0, False) & " "
                 sql1 = sql1 & "  and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as sqty1,"
                 sql1 = sql1 & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as sunit "
             ElseIf ReportFilters.Item(7) = "Main" Then
-                sql1 = sql1 & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & 37 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterSvc.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0)
+                sql1 = sql1 & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & 37 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0)
                 sql1 = sql1 & "   and ip.refcode=vchitemref.refcode and ip.method=1 "
                 sql1 = sql1 & "  and ip.dated>=" & FormatDateSQLServer(CDate(ReportFilters.Item(4)), 0, False)
                 sql1 = sql1 & " and ip.dated<=" & FormatDateSQLServer(CDate(ReportFilters.Item(5)), 0, False) & " "
                 sql1 = sql1 & "  and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as qty1,"
                 sql1 = sql1 & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
             ElseIf ReportFilters.Item(7) = "Alternate" Then
-                sql1 = sql1 & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & 37 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterSvc.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0)
+                sql1 = sql1 & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & 37 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0)
                 sql1 = sql1 & "   and ip.refcode=vchitemref.refcode and ip.method=1 "
                 sql1 = sql1 & "  and ip.dated>=" & FormatDateSQLServer(CDate(ReportFilters.Item(4)), 0, False)
                 sql1 = sql1 & " and ip.dated<=" & FormatDateSQLServer(CDate(ReportFilters.Item(5)), 0, False) & " "
                 sql1 = sql1 & "  and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as qty1,"
                 sql1 = sql1 & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
             ElseIf ReportFilters.Item(7) = "Sub" Then
-                sql1 = sql1 & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & 37 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterSvc.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0)
+                sql1 = sql1 & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & 37 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0)
                 sql1 = sql1 & "   and ip.refcode=vchitemref.refcode and ip.method=1 "
                 sql1 = sql1 & "  and ip.dated>=" & FormatDateSQLServer(CDate(ReportFilters.Item(4)), 0, False)
                 sql1 = sql1 & " and ip.dated<=" & FormatDateSQLServer(CDate(ReportFilters.Item(5)), 0, False) & " "
@@ -128,25 +128,25 @@ Partial Public Class MixReport2
                 sql1 = sql1 & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
             End If
 
-            sql1 = sql1 & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & 37 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0  " & " and ip.bincode = " & MasterSvc.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0)
+            sql1 = sql1 & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & 37 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0  " & " and ip.bincode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0)
             sql1 = sql1 & " and ip.refcode=vchitemref.refcode and ip.method=1 "
             sql1 = sql1 & "  and ip.dated>=" & FormatDateSQLServer(CDate(ReportFilters.Item(4)), 0, False)
             sql1 = sql1 & " and ip.dated<=" & FormatDateSQLServer(CDate(ReportFilters.Item(5)), 0, False) & " "
             sql1 = sql1 & "  and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as amt"
-            sql1 = sql1 & "  from vchitemref where vchtype in(31) and method=1 and refcode=" & CStr(refCodeValue) & " and Bincode = " & MasterSvc.MasterName2Code(ReportFilters.Item(2), 130, 0) & "  and mccode = " & MasterSvc.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and itemcode = " & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and rectype = " & 37 & " "
+            sql1 = sql1 & "  from vchitemref where vchtype in(31) and method=1 and refcode=" & CStr(refCodeValue) & " and Bincode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 130, 0) & "  and mccode = " & MasterData.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and rectype = " & 37 & " "
             sql1 = sql1 & "  and dated>=" & FormatDateSQLServer(CDate(ReportFilters.Item(4)), 0, False)
             sql1 = sql1 & " and dated<=" & FormatDateSQLServer(CDate(ReportFilters.Item(5)), 0, False) & " "
 
             If ReportFilters.Item(3) = "--All Series--" Then
                 sql1 = sql1 & ""
             Else
-                sql1 = sql1 & " and vchcode in (select vchcode from tran1 as t where t.seriescode = " & MasterSvc.MasterSeriesName2Code(ReportFilters.Item(3), 12) & ")  "
+                sql1 = sql1 & " and vchcode in (select vchcode from tran1 as t where t.seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(3), 12) & ")  "
             End If
 
             If objMasterItemGrp.ParameterConfigType = 0 Then
 
                 If ReportFilters.Item(9) <> "" Then
-                    Result1 = MasterSvc.MasterParaName2Code(ReportFilters.Item(9), 1, 0, -1)
+                    Result1 = MasterData.MasterParaName2Code(ReportFilters.Item(9), 1, 0, -1)
                     If Result1 = 0 Then
                         mySeriesName = mySeriesName & " and para1 = '" & ReportFilters.Item(9) & "'"
                     Else
@@ -155,7 +155,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters.Item(10) <> "" Then
-                    Result1 = MasterSvc.MasterParaName2Code(ReportFilters.Item(10), 2, 0, -1)
+                    Result1 = MasterData.MasterParaName2Code(ReportFilters.Item(10), 2, 0, -1)
                     If Result1 = 0 Then
                         mySeriesName = mySeriesName & " and para2 = '" & ReportFilters.Item(10) & "'"
                     Else
@@ -164,7 +164,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters.Item(11) <> "" Then
-                    Result1 = MasterSvc.MasterParaName2Code(ReportFilters.Item(11), 3, 0, -1)
+                    Result1 = MasterData.MasterParaName2Code(ReportFilters.Item(11), 3, 0, -1)
                     If Result1 = 0 Then
                         mySeriesName = mySeriesName & " and para3 = '" & ReportFilters.Item(11) & "'"
                     Else
@@ -173,7 +173,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters.Item(12) <> "" Then
-                    Result1 = MasterSvc.MasterParaName2Code(ReportFilters.Item(12), 4, 0, -1)
+                    Result1 = MasterData.MasterParaName2Code(ReportFilters.Item(12), 4, 0, -1)
                     If Result1 = 0 Then
                         mySeriesName = mySeriesName & " and para4 = '" & ReportFilters.Item(12) & "'"
                     Else
@@ -182,7 +182,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters.Item(13) <> "" Then
-                    Result1 = MasterSvc.MasterParaName2Code(ReportFilters.Item(13), 5, 0, -1)
+                    Result1 = MasterData.MasterParaName2Code(ReportFilters.Item(13), 5, 0, -1)
                     If Result1 = 0 Then
                         mySeriesName = mySeriesName & " and para5 = '" & ReportFilters.Item(13) & "'"
                     Else
@@ -192,9 +192,9 @@ Partial Public Class MixReport2
 
             Else
 
-                Result2 = MasterSvc.MasterCode2ParGrpCode(MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0))
+                Result2 = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0))
                 If ReportFilters.Item(9) <> "" Then
-                    Result1 = MasterSvc.MasterParaName2Code(ReportFilters.Item(9), 1, 0, Result2)
+                    Result1 = MasterData.MasterParaName2Code(ReportFilters.Item(9), 1, 0, Result2)
                     If Result1 = 0 Then
                         mySeriesName = mySeriesName & " and para1 = '" & ReportFilters.Item(9) & "'"
                     Else
@@ -203,7 +203,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters.Item(10) <> "" Then
-                    Result1 = MasterSvc.MasterParaName2Code(ReportFilters.Item(10), 2, 0, Result2)
+                    Result1 = MasterData.MasterParaName2Code(ReportFilters.Item(10), 2, 0, Result2)
                     If Result1 = 0 Then
                         mySeriesName = mySeriesName & " and para2 = '" & ReportFilters.Item(10) & "'"
                     Else
@@ -212,7 +212,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters.Item(11) <> "" Then
-                    Result1 = MasterSvc.MasterParaName2Code(ReportFilters.Item(11), 3, 0, Result2)
+                    Result1 = MasterData.MasterParaName2Code(ReportFilters.Item(11), 3, 0, Result2)
                     If Result1 = 0 Then
                         mySeriesName = mySeriesName & " and para3 = '" & ReportFilters.Item(11) & "'"
                     Else
@@ -221,7 +221,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters.Item(12) <> "" Then
-                    Result1 = MasterSvc.MasterParaName2Code(ReportFilters.Item(12), 4, 0, Result2)
+                    Result1 = MasterData.MasterParaName2Code(ReportFilters.Item(12), 4, 0, Result2)
                     If Result1 = 0 Then
                         mySeriesName = mySeriesName & " and para4 = '" & ReportFilters.Item(12) & "'"
                     Else
@@ -230,7 +230,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters.Item(13) <> "" Then
-                    Result1 = MasterSvc.MasterParaName2Code(ReportFilters.Item(13), 5, 0, Result2)
+                    Result1 = MasterData.MasterParaName2Code(ReportFilters.Item(13), 5, 0, Result2)
                     If Result1 = 0 Then
                         mySeriesName = mySeriesName & " and para5 = '" & ReportFilters.Item(13) & "'"
                     Else
@@ -251,40 +251,40 @@ Partial Public Class MixReport2
                     "(select " & nameColumn & " from master1 as m where m.code=vchitemref.itemcode)as Iname,"
 
             If ReportFilters.Item(7) = "All" Then
-                sql1 = sql1 & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & 37 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterSvc.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0)
+                sql1 = sql1 & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & 37 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0)
                 sql1 = sql1 & "   and ip.refcode=vchitemref.refcode and ip.method=2 "
                 sql1 = sql1 & "  and ip.dated>=" & FormatDateSQLServer(CDate(ReportFilters.Item(4)), 0, False)
                 sql1 = sql1 & " and ip.dated<=" & FormatDateSQLServer(CDate(ReportFilters.Item(5)), 0, False) & " "
                 sql1 = sql1 & "  and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 ) as mqty1,"
                 sql1 = sql1 & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as munit, "
-                sql1 = sql1 & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & 37 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterSvc.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0)
+                sql1 = sql1 & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & 37 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0)
                 sql1 = sql1 & "   and ip.refcode=vchitemref.refcode and ip.method=2 "
                 sql1 = sql1 & "  and ip.dated>=" & FormatDateSQLServer(CDate(ReportFilters.Item(4)), 0, False)
                 sql1 = sql1 & " and ip.dated<=" & FormatDateSQLServer(CDate(ReportFilters.Item(5)), 0, False) & " "
                 sql1 = sql1 & "   and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as aqty1,"
                 sql1 = sql1 & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as aunit, "
-                sql1 = sql1 & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & 37 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterSvc.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0)
+                sql1 = sql1 & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & 37 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0)
                 sql1 = sql1 & "   and ip.refcode=vchitemref.refcode and ip.method=2 "
                 sql1 = sql1 & "  and ip.dated>=" & FormatDateSQLServer(CDate(ReportFilters.Item(4)), 0, False)
                 sql1 = sql1 & " and ip.dated<=" & FormatDateSQLServer(CDate(ReportFilters.Item(5)), 0, False) & " "
                 sql1 = sql1 & "   and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as sqty1,"
                 sql1 = sql1 & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as sunit "
             ElseIf ReportFilters.Item(7) = "Main" Then
-                sql1 = sql1 & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & 37 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterSvc.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0)
+                sql1 = sql1 & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & 37 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0)
                 sql1 = sql1 & "   and ip.refcode=vchitemref.refcode and ip.method=2 "
                 sql1 = sql1 & "  and ip.dated>=" & FormatDateSQLServer(CDate(ReportFilters.Item(4)), 0, False)
                 sql1 = sql1 & " and ip.dated<=" & FormatDateSQLServer(CDate(ReportFilters.Item(5)), 0, False) & " "
                 sql1 = sql1 & "  and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as qty1,"
                 sql1 = sql1 & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
             ElseIf ReportFilters.Item(7) = "Alternate" Then
-                sql1 = sql1 & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & 37 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterSvc.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0)
+                sql1 = sql1 & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & 37 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0)
                 sql1 = sql1 & "   and ip.refcode=vchitemref.refcode and ip.method=2 "
                 sql1 = sql1 & "  and ip.dated>=" & FormatDateSQLServer(CDate(ReportFilters.Item(4)), 0, False)
                 sql1 = sql1 & " and ip.dated<=" & FormatDateSQLServer(CDate(ReportFilters.Item(5)), 0, False) & " "
                 sql1 = sql1 & "  and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as qty1,"
                 sql1 = sql1 & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
             ElseIf ReportFilters.Item(7) = "Sub" Then
-                sql1 = sql1 & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & 37 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterSvc.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0)
+                sql1 = sql1 & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & 37 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0)
                 sql1 = sql1 & "   and ip.refcode=vchitemref.refcode and ip.method=2 "
                 sql1 = sql1 & "  and ip.dated>=" & FormatDateSQLServer(CDate(ReportFilters.Item(4)), 0, False)
                 sql1 = sql1 & " and ip.dated<=" & FormatDateSQLServer(CDate(ReportFilters.Item(5)), 0, False) & " "
@@ -292,18 +292,18 @@ Partial Public Class MixReport2
                 sql1 = sql1 & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
             End If
 
-            sql1 = sql1 & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & 37 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0  " & " and ip.bincode = " & MasterSvc.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0)
+            sql1 = sql1 & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & 37 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0  " & " and ip.bincode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0)
             sql1 = sql1 & " and ip.refcode=vchitemref.refcode and ip.method=1"
             sql1 = sql1 & "  and ip.dated>=" & FormatDateSQLServer(CDate(ReportFilters.Item(4)), 0, False)
             sql1 = sql1 & " and ip.dated<=" & FormatDateSQLServer(CDate(ReportFilters.Item(5)), 0, False) & " "
             sql1 = sql1 & "  and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as amt"
-            sql1 = sql1 & "  from vchitemref where method=2 and refcode=" & CStr(refCodeValue) & " and itemcode = " & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and rectype = " & 37 & " "
+            sql1 = sql1 & "  from vchitemref where method=2 and refcode=" & CStr(refCodeValue) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and rectype = " & 37 & " "
             sql1 = sql1 & "  and dated>=" & FormatDateSQLServer(CDate(ReportFilters.Item(4)), 0, False)
             sql1 = sql1 & " and dated<=" & FormatDateSQLServer(CDate(ReportFilters.Item(5)), 0, False) & " "
             sql1 = sql1 & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,partycode,para1,para2,para3,para4,para5"
 
             rs1 = New ADODB.Recordset
-            rs1 = QueryExec.RunSqlQueryReturn(sql1, 1)
+            rs1 = QueryExecutor.RunSqlQueryReturn(sql1, 1)
 
             Dim ReportRowCnt As Integer
             ReportRowCnt = 1
@@ -359,7 +359,7 @@ Partial Public Class MixReport2
                         objgroup(colX) = Trim(rs1.Fields("vchno").Value)
 
                         colX = colX + 1
-                        objgroup(colX) = MasterSvc.Vchtype2ShortName(CLng(rs1.Fields("vchtype").Value))
+                        objgroup(colX) = MasterData.Vchtype2ShortName(CLng(rs1.Fields("vchtype").Value))
 
                         colX = colX + 1
                         If myitemcode <> rs1.Fields("itemcode").Value Then

@@ -107,13 +107,13 @@ Partial Public Class MixReport2
                 MastList.Columns.Add("Indent Qty (MU)", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Adjust Qty (MU)", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Pending Qty (MU)", 100, HorizontalAlignment.Right)
-                If gCompany.AltUnit = True Then
+                If Company.AltUnit = True Then
                     MastList.Columns.Add("Alt. Unit", 80, HorizontalAlignment.Left)
                     MastList.Columns.Add("Indent Qty (AU)", 100, HorizontalAlignment.Right)
                     MastList.Columns.Add("Adjust Qty (AU)", 100, HorizontalAlignment.Right)
                     MastList.Columns.Add("Pending Qty (AU)", 100, HorizontalAlignment.Right)
                 End If
-                If gCompany.SubUnit = True Then
+                If Company.SubUnit = True Then
                     MastList.Columns.Add("Sub. Unit", 80, HorizontalAlignment.Left)
                     MastList.Columns.Add("Indent Qty (SU)", 100, HorizontalAlignment.Right)
                     MastList.Columns.Add("Adjust Qty (SU)", 100, HorizontalAlignment.Right)
@@ -233,7 +233,7 @@ Partial Public Class MixReport2
             str_PendingIndentReportPrdOrd &= " group by itemcode,ItemName,MCName,MUnitName,AUnitName,SUnitName " & str_ParaMaterGroupByFiled_added & " "
             str_PendingIndentReportPrdOrd &= " order by ItemName"
             Dim RsPendingIndentReportPrdOrd As New ADODB.Recordset
-            RsPendingIndentReportPrdOrd = gExecuteQuery.RunSqlQueryReturn(str_PendingIndentReportPrdOrd, 1)
+            RsPendingIndentReportPrdOrd = QueryExecutor.RunSqlQueryReturn(str_PendingIndentReportPrdOrd, 1)
             Dim int_rssrno As Integer
             int_rssrno = 1
             Do While RsPendingIndentReportPrdOrd.EOF = False
@@ -492,7 +492,7 @@ Partial Public Class MixReport2
                         tmppo += 1
                         ' These must test the same gCompany flags as the "Both" headers. Otherwise
                         ' the cells would shift against their columns and footer slots.
-                        If gCompany.AltUnit = True Then
+                        If Company.AltUnit = True Then
                             If IsDBNull(RsPendingIndentReportPrdOrd.Fields("AUnitName").Value) = False Then tmpstr(tmppo) = RsPendingIndentReportPrdOrd.Fields("AUnitName").Value
                             tmppo += 1
                             If IsDBNull(RsPendingIndentReportPrdOrd.Fields("AActQty1").Value) = False Then
@@ -514,7 +514,7 @@ Partial Public Class MixReport2
                             End If
                             tmppo += 1
                         End If
-                        If gCompany.SubUnit = True Then
+                        If Company.SubUnit = True Then
                             If IsDBNull(RsPendingIndentReportPrdOrd.Fields("SUnitName").Value) = False Then tmpstr(tmppo) = RsPendingIndentReportPrdOrd.Fields("SUnitName").Value
                             tmppo += 1
                             If IsDBNull(RsPendingIndentReportPrdOrd.Fields("SActQty1").Value) = False Then

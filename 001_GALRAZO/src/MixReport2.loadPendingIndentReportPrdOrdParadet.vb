@@ -44,24 +44,24 @@ Partial Public Class MixReport2
             ' neither header text nor a SQL condition.
             If ReportFilters(6) = "Y" Then
                 If Trim(Len(ReportFilters(7))) > 0 Then
-                    Lbl_Header2.Text = Lbl_Header2.Text & " ,Para 1 : " & MasterSvc.MasterParameterCode2Name(ReportFilters(7))
+                    Lbl_Header2.Text = Lbl_Header2.Text & " ,Para 1 : " & MasterData.MasterParameterCode2Name(ReportFilters(7))
                     ' Single quotes are doubled so the code stays inside the SQL string literal.
                     FilterPara = FilterPara & " and para1='" & Replace(ReportFilters(7), "'", "''") & "'"
                 End If
                 If Trim(Len(ReportFilters(8))) > 0 Then
-                    Lbl_Header2.Text = Lbl_Header2.Text & " ,Para 2 : " & MasterSvc.MasterParameterCode2Name(ReportFilters(8))
+                    Lbl_Header2.Text = Lbl_Header2.Text & " ,Para 2 : " & MasterData.MasterParameterCode2Name(ReportFilters(8))
                     FilterPara = FilterPara & " and para2='" & Replace(ReportFilters(8), "'", "''") & "'"
                 End If
                 If Trim(Len(ReportFilters(9))) > 0 Then
-                    Lbl_Header2.Text = Lbl_Header2.Text & " Para 3 : " & MasterSvc.MasterParameterCode2Name(ReportFilters(9))
+                    Lbl_Header2.Text = Lbl_Header2.Text & " Para 3 : " & MasterData.MasterParameterCode2Name(ReportFilters(9))
                     FilterPara = FilterPara & " and para3='" & Replace(ReportFilters(9), "'", "''") & "'"
                 End If
                 If Trim(Len(ReportFilters(10))) > 0 Then
-                    Lbl_Header2.Text = Lbl_Header2.Text & " ,Para 4 : " & MasterSvc.MasterParameterCode2Name(ReportFilters(10))
+                    Lbl_Header2.Text = Lbl_Header2.Text & " ,Para 4 : " & MasterData.MasterParameterCode2Name(ReportFilters(10))
                     FilterPara = FilterPara & " and para4='" & Replace(ReportFilters(10), "'", "''") & "'"
                 End If
                 If Trim(Len(ReportFilters(11))) > 0 Then
-                    Lbl_Header2.Text = Lbl_Header2.Text & " ,Para 5 : " & MasterSvc.MasterParameterCode2Name(ReportFilters(11))
+                    Lbl_Header2.Text = Lbl_Header2.Text & " ,Para 5 : " & MasterData.MasterParameterCode2Name(ReportFilters(11))
                     FilterPara = FilterPara & " and para5='" & Replace(ReportFilters(11), "'", "''") & "'"
                 End If
             End If
@@ -96,12 +96,12 @@ Partial Public Class MixReport2
                 MastList.Columns.Add("Pending Qty (MU)", 100, HorizontalAlignment.Right)
                 ' With Both, alternate and sub columns appear only when the unit setup enables
                 ' them. All shows all three sets regardless.
-                If UnitSetup.AltUnit = True Then
+                If InventorySettings.AltUnit = True Then
                     MastList.Columns.Add("Indent Qty (AU)", 100, HorizontalAlignment.Right)
                     MastList.Columns.Add("Adjust Qty (AU)", 100, HorizontalAlignment.Right)
                     MastList.Columns.Add("Pending Qty (AU)", 100, HorizontalAlignment.Right)
                 End If
-                If UnitSetup.SubUnit = True Then
+                If InventorySettings.SubUnit = True Then
                     MastList.Columns.Add("Indent Qty (SU)", 100, HorizontalAlignment.Right)
                     MastList.Columns.Add("Adjust Qty (SU)", 100, HorizontalAlignment.Right)
                     MastList.Columns.Add("Pending Qty (SU)", 100, HorizontalAlignment.Right)
@@ -135,8 +135,8 @@ Partial Public Class MixReport2
             stg = stg & "  and dated>=" & CDateFld(CDate(ReportFilters(2)), 0, False) & "  and dated<=" & CDateFld(CDate(ReportFilters(3)), 0, False)
             ' The names from the filters are turned into codes for the query, while the header
             ' labels keep showing the names.
-            stg = stg & " and itemcode=" & MasterSvc.MasterName2Code(ReportFilters(1), eMasterType.Item, _
-                            0) & " and partycode=" & MasterSvc.MasterName2Code(ReportFilters(0), eMasterType.Account, 0)
+            stg = stg & " and itemcode=" & MasterData.MasterName2Code(ReportFilters(1), eMasterType.Item, _
+                            0) & " and partycode=" & MasterData.MasterName2Code(ReportFilters(0), eMasterType.Account, 0)
 
             ' FilterPara is empty unless the flag is "Y", so this test and the earlier one must
             ' stay in step.
@@ -147,7 +147,7 @@ Partial Public Class MixReport2
             ' so rows on the same date keep a stable order.
             stg = stg & " order by dated,vchno,vchcode,refno"
 
-            Rs = QueryExec.RunSqlQueryReturn(stg, 1)
+            Rs = QueryExecutor.RunSqlQueryReturn(stg, 1)
             ReportRowIndex = 1
             Dim mainqty As Double = 0
             Dim altqty As Double = 0
@@ -253,7 +253,7 @@ Partial Public Class MixReport2
                     If Len(Trim(Throw_Total_Footer(J))) = 0 Then Throw_Total_Footer(J) = 0
                     Throw_Total_Footer(J) = New_Fn((Throw_Total_Footer(J)) + mainqty, 2) 'MainQty
                     J = J + 1
-                    If UnitSetup.AltUnit = True Then
+                    If InventorySettings.AltUnit = True Then
                         BrkVal(J) = New_Fn(Rs("AltQty").Value, 2)
                         altqty = Rs("AltQty").Value
 
@@ -268,7 +268,7 @@ Partial Public Class MixReport2
                         Throw_Total_Footer(J) = New_Fn((Throw_Total_Footer(J)) + altqty, 2) 'AltQty
                         J = J + 1
                     End If
-                    If UnitSetup.SubUnit = True Then
+                    If InventorySettings.SubUnit = True Then
                         BrkVal(J) = New_Fn(Rs("SubQty").Value, 2)
                         subqty = Rs("SubQty").Value
 
@@ -351,7 +351,7 @@ Partial Public Class MixReport2
 
                 Dim Rs4 As ADODB.Recordset = New ADODB.Recordset
                 ' One query runs per order row, so the build time grows with the number of orders.
-                Rs4 = QueryExec.RunSqlQueryReturn(str4, 1)
+                Rs4 = QueryExecutor.RunSqlQueryReturn(str4, 1)
 
                 While Not Rs4.EOF
 
@@ -440,7 +440,7 @@ Partial Public Class MixReport2
                         If Len(Trim(Throw_Total_Footer(J))) = 0 Then Throw_Total_Footer(J) = 0
                         Throw_Total_Footer(J) = New_Fn((Throw_Total_Footer(J)) + CDbl(Rs4("mainqty").Value), 2) 'MainQty
                         J = J + 1
-                        If UnitSetup.AltUnit = True Then
+                        If InventorySettings.AltUnit = True Then
                             BrkVal(J) = ""
                             J = J + 1
                             BrkVal(J) = New_Fn(Rs4("AltQty").Value * -1, 2)
@@ -455,7 +455,7 @@ Partial Public Class MixReport2
                             Throw_Total_Footer(J) = New_Fn((Throw_Total_Footer(J)) + CDbl(Rs4("AltQty").Value), 2) 'AltQty
                             J = J + 1
                         End If
-                        If UnitSetup.SubUnit = True Then
+                        If InventorySettings.SubUnit = True Then
                             BrkVal(J) = ""
                             J = J + 1
                             BrkVal(J) = New_Fn(Rs4("SubQty").Value * -1, 2)

@@ -125,7 +125,7 @@ Partial Public Class MixReport2
             Lbl_Header5.Text = "MC Name : " & ReportFilters(0)
             ' The bin header is shown only when bins are enabled, but the query always filters on
             ' the bin code resolved from ReportFilters(2).
-            If BCfg.EnableBin Then
+            If InventorySettings.EnableBin Then
                 Lbl_Header3.Text = "Bin Name : " & ReportFilters(2)
             End If
 
@@ -440,7 +440,7 @@ Partial Public Class MixReport2
             aa = New ADODB.Recordset
             ' RecordCount is used for the progress bar below, so the recordset returned here has
             ' to report a real count.
-            aa = EQ.RunSqlQueryReturn(str1, 1)
+            aa = QueryExecutor.RunSqlQueryReturn(str1, 1)
 
 
             Dim i As Integer

@@ -101,47 +101,47 @@ Partial Public Class MixReport2
             ' all rows of one refcode carry the same totals.
             sqa = "select dated,vchno,vchtype,refcode,refno,duedate,itemcode,bincode,(select name from master1 as m where m.code=vchitemref.bincode and m.mastertype=130) as binname,mccode,(select name from master1 as m where m.code=vchitemref.mccode and m.mastertype=11) as mcname,partycode,vchcode,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select " & nameColumn & " from master1 as m where m.code=vchitemref.partycode) as pname,(select " & nameColumn & " from master1 as m where m.code=vchitemref.itemcode)as Iname,"
             If ReportFilters.Item(7) = "All" Then
-                sqa = sqa & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & 38 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & as1.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & as1.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & as1.MasterName2Code(ReportFilters.Item(1), 6, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=1 "
+                sqa = sqa & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & 38 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=1 "
                 sqa = sqa & "  and ip.dated>=" & DateForSql(CDate(ReportFilters.Item(4)), 0, False) & " and ip.dated<=" & DateForSql(CDate(ReportFilters.Item(5)), 0, False) & "  "
                 sqa = sqa & "   ) as mqty1,"
                 ' The item master's v1, v4 and v8 fields hold the codes of the main, alternate and
                 ' sub unit. Each is looked up by name for the unit columns.
                 sqa = sqa & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as munit, "
 
-                sqa = sqa & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & 38 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & as1.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & as1.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & as1.MasterName2Code(ReportFilters.Item(1), 6, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=1 "
+                sqa = sqa & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & 38 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=1 "
                 sqa = sqa & "  and ip.dated>=" & DateForSql(CDate(ReportFilters.Item(4)), 0, False) & " and ip.dated<=" & DateForSql(CDate(ReportFilters.Item(5)), 0, False) & "  "
                 sqa = sqa & "  ) as aqty1,"
                 sqa = sqa & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as aunit, "
 
-                sqa = sqa & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & 38 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & as1.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & as1.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & as1.MasterName2Code(ReportFilters.Item(1), 6, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=1 "
+                sqa = sqa & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & 38 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=1 "
                 sqa = sqa & "  and ip.dated>=" & DateForSql(CDate(ReportFilters.Item(4)), 0, False) & " and ip.dated<=" & DateForSql(CDate(ReportFilters.Item(5)), 0, False) & "  "
                 sqa = sqa & "  ) as sqty1,"
                 sqa = sqa & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as sunit "
 
             ElseIf ReportFilters.Item(7) = "Main" Then
-                sqa = sqa & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & 38 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & as1.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & as1.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & as1.MasterName2Code(ReportFilters.Item(1), 6, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=1 "
+                sqa = sqa & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & 38 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=1 "
                 sqa = sqa & "  and ip.dated>=" & DateForSql(CDate(ReportFilters.Item(4)), 0, False) & " and ip.dated<=" & DateForSql(CDate(ReportFilters.Item(5)), 0, False) & "  "
                 sqa = sqa & "  ) as qty1,"
                 sqa = sqa & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
 
             ElseIf ReportFilters.Item(7) = "Alternate" Then
-                sqa = sqa & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & 38 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & as1.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & as1.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & as1.MasterName2Code(ReportFilters.Item(1), 6, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=1 "
+                sqa = sqa & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & 38 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=1 "
                 sqa = sqa & "  and ip.dated>=" & DateForSql(CDate(ReportFilters.Item(4)), 0, False) & " and ip.dated<=" & DateForSql(CDate(ReportFilters.Item(5)), 0, False) & "  "
                 sqa = sqa & "  ) as qty1,"
                 sqa = sqa & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
 
             ElseIf ReportFilters.Item(7) = "Sub" Then
-                sqa = sqa & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & 38 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & as1.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & as1.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & as1.MasterName2Code(ReportFilters.Item(1), 6, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=1 "
+                sqa = sqa & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & 38 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=1 "
                 sqa = sqa & "  and ip.dated>=" & DateForSql(CDate(ReportFilters.Item(4)), 0, False) & " and ip.dated<=" & DateForSql(CDate(ReportFilters.Item(5)), 0, False) & "  "
                 sqa = sqa & "  ) as qty1,"
                 sqa = sqa & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
             End If
-            sqa = sqa & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & 38 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & as1.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0   and ip.bincode = " & as1.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & as1.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.refcode=vchitemref.refcode and ip.method=1 "
+            sqa = sqa & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & 38 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0   and ip.bincode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.refcode=vchitemref.refcode and ip.method=1 "
             sqa = sqa & "  and ip.dated>=" & DateForSql(CDate(ReportFilters.Item(4)), 0, False) & " and ip.dated<=" & DateForSql(CDate(ReportFilters.Item(5)), 0, False) & "  "
             sqa = sqa & "  ) as amt"
             ' The outer filter uses the same bin, machine and item codes as the subqueries, so
             ' every summed line belongs to the machine, bin and item chosen in the filters.
-            sqa = sqa & "  from vchitemref where vchtype in(31) and method=1 and Bincode = " & as1.MasterName2Code(ReportFilters.Item(2), 130, 0) & "  and mccode = " & as1.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and itemcode = " & as1.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and rectype = " & 38 & " "
+            sqa = sqa & "  from vchitemref where vchtype in(31) and method=1 and Bincode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 130, 0) & "  and mccode = " & MasterData.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and rectype = " & 38 & " "
             ' For a company using compdatetypeprev dates, the outer bounds of this half go through
             ' ADDate before DateForSql.
             If AppGlobals.Comp_CompanyDateType = compdatetypeprev Then
@@ -155,7 +155,7 @@ Partial Public Class MixReport2
             If ReportFilters.Item(3) = "--All Series--" Then
                 sqa = sqa & ""
             Else
-                sqa = sqa & " and vchcode in (select vchcode from tran1 as t where t.seriescode = " & as1.MasterSeriesName2Code(ReportFilters.Item(3), 12) & ")  "
+                sqa = sqa & " and vchcode in (select vchcode from tran1 as t where t.seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(3), 12) & ")  "
             End If
             ' Grouping collapses the lines of one voucher and reference into a single output row.
             sqa = sqa & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,partycode"
@@ -167,50 +167,50 @@ Partial Public Class MixReport2
             If ReportFilters.Item(7) = "All" Then
                 ' In the second half the quantity sums take method=2 lines of any non-zero voucher
                 ' type, with no restriction to type 31.
-                sqa = sqa & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & 38 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & as1.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & as1.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & as1.MasterName2Code(ReportFilters.Item(1), 6, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=2 "
+                sqa = sqa & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & 38 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=2 "
                 sqa = sqa & "  and ip.dated>=" & DateForSql(CDate(ReportFilters.Item(4)), 0, False) & " and ip.dated<=" & DateForSql(CDate(ReportFilters.Item(5)), 0, False) & "  "
                 sqa = sqa & "  ) as mqty1,"
                 sqa = sqa & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as munit, "
-                sqa = sqa & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & 38 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & as1.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & as1.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & as1.MasterName2Code(ReportFilters.Item(1), 6, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=2 "
+                sqa = sqa & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & 38 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=2 "
                 sqa = sqa & "  and ip.dated>=" & DateForSql(CDate(ReportFilters.Item(4)), 0, False) & " and ip.dated<=" & DateForSql(CDate(ReportFilters.Item(5)), 0, False) & "  "
                 sqa = sqa & "  ) as aqty1,"
                 sqa = sqa & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as aunit, "
-                sqa = sqa & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & 38 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & as1.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & as1.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & as1.MasterName2Code(ReportFilters.Item(1), 6, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=2"
+                sqa = sqa & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & 38 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=2"
                 sqa = sqa & "  and ip.dated>=" & DateForSql(CDate(ReportFilters.Item(4)), 0, False) & " and ip.dated<=" & DateForSql(CDate(ReportFilters.Item(5)), 0, False) & "  "
                 sqa = sqa & "  ) as sqty1,"
                 sqa = sqa & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as sunit "
 
             ElseIf ReportFilters.Item(7) = "Main" Then
-                sqa = sqa & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & 38 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & as1.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & as1.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & as1.MasterName2Code(ReportFilters.Item(1), 6, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=2 "
+                sqa = sqa & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & 38 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=2 "
                 sqa = sqa & "  and ip.dated>=" & DateForSql(CDate(ReportFilters.Item(4)), 0, False) & " and ip.dated<=" & DateForSql(CDate(ReportFilters.Item(5)), 0, False) & "  "
                 sqa = sqa & "  ) as qty1,"
                 sqa = sqa & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
 
             ElseIf ReportFilters.Item(7) = "Alternate" Then
-                sqa = sqa & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & 38 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & as1.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & as1.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & as1.MasterName2Code(ReportFilters.Item(1), 6, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=2 "
+                sqa = sqa & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & 38 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=2 "
                 sqa = sqa & "  and ip.dated>=" & DateForSql(CDate(ReportFilters.Item(4)), 0, False) & " and ip.dated<=" & DateForSql(CDate(ReportFilters.Item(5)), 0, False) & "  "
                 sqa = sqa & "  ) as qty1,"
                 sqa = sqa & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
             ElseIf ReportFilters.Item(7) = "Sub" Then
-                sqa = sqa & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & 38 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & as1.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & as1.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & as1.MasterName2Code(ReportFilters.Item(1), 6, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=2 "
+                sqa = sqa & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & 38 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0 and ip.bincode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0) & "   and ip.refcode=vchitemref.refcode and ip.method=2 "
                 sqa = sqa & "  and ip.dated>=" & DateForSql(CDate(ReportFilters.Item(4)), 0, False) & " and ip.dated<=" & DateForSql(CDate(ReportFilters.Item(5)), 0, False) & "  "
                 sqa = sqa & "  ) as qty1,"
                 sqa = sqa & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
             End If
-            sqa = sqa & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & 38 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & as1.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0   and ip.bincode = " & as1.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & as1.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.refcode=vchitemref.refcode and ip.method=1 "
+            sqa = sqa & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(31) and ip.rectype = " & 38 & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and ip.vchtype<>0   and ip.bincode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 130, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.refcode=vchitemref.refcode and ip.method=1 "
             sqa = sqa & "  and ip.dated>=" & DateForSql(CDate(ReportFilters.Item(4)), 0, False) & " and ip.dated<=" & DateForSql(CDate(ReportFilters.Item(5)), 0, False) & "  "
             sqa = sqa & "  ) as amt"
-            sqa = sqa & "  from vchitemref where method=2 and Bincode = " & as1.MasterName2Code(ReportFilters.Item(2), 130, 0) & "  and mccode = " & as1.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and itemcode = " & as1.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and rectype = " & 38 & " "
+            sqa = sqa & "  from vchitemref where method=2 and Bincode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 130, 0) & "  and mccode = " & MasterData.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and rectype = " & 38 & " "
             sqa = sqa & "  and dated>=" & DateForSql(CDate(ReportFilters.Item(4)), 0, False) & " and dated<=" & DateForSql(CDate(ReportFilters.Item(5)), 0, False) & "  "
 
             If ReportFilters.Item(3) = "--All Series--" Then
                 sqa = sqa & ""
             Else
-                sqa = sqa & " and vchcode in (select vchcode from tran1 as t where t.seriescode = " & as1.MasterSeriesName2Code(ReportFilters.Item(3), 12) & ")  "
+                sqa = sqa & " and vchcode in (select vchcode from tran1 as t where t.seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(3), 12) & ")  "
             End If
             sqa = sqa & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,partycode"
             Dim rs As New ADODB.Recordset
-            rs = dbQuery.RunSqlQueryReturn(sqa, 1)
+            rs = QueryExecutor.RunSqlQueryReturn(sqa, 1)
             Dim rcnt As Integer
             rcnt = 1
             ' These hold the amt/quantity unit price from the most recent row that had a
@@ -281,7 +281,7 @@ Partial Public Class MixReport2
                         j = j + 1
                         itmArr(j) = Trim(rs.Fields("vchno").Value)
                         j = j + 1
-                        itmArr(j) = as1.Vchtype2ShortName(rs.Fields("vchtype").Value)
+                        itmArr(j) = MasterData.Vchtype2ShortName(rs.Fields("vchtype").Value)
                         j = j + 1
 
                         ' When itmcd matches this row's itemcode, the item name and every

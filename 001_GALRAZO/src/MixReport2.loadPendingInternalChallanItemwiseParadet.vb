@@ -36,7 +36,7 @@ Partial Public Class MixReport2
 
             ' ParameterConfigType decides how the parameter names are resolved below. When it is
             ' 0, lookups pass -1. Otherwise they pass the item's parameter group code.
-            itemGrpMaster = MasterCfg.LoadItemGrpMaster(MasterSrv.MasterCode2ParGrpCode(MasterSrv.MasterName2Code(ReportFilters(2), 6, 0)))
+            itemGrpMaster = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6, 0)))
             ' The column order set up here must match the order in which the loop fills colList
             ' through j. Throw_Total_Footer is indexed by the same j, so a column added or moved
             ' here must be matched in both branches of the loop, or values and totals land under
@@ -84,7 +84,7 @@ Partial Public Class MixReport2
 
             ' The header shows the names of all five parameter filters. Empty filters still get
             ' their "Para n :" label.
-            Lbl_Header3.Text = "Para 1 : " & MasterSrv.MasterParameterCode2Name(ReportFilters(10)) & ",Para 2 : " & MasterSrv.MasterParameterCode2Name(ReportFilters(11)) & ",Para 3 : " & MasterSrv.MasterParameterCode2Name(ReportFilters(12)) & ",Para 4 : " & MasterSrv.MasterParameterCode2Name(ReportFilters(13)) & ",Para 5 : " & MasterSrv.MasterParameterCode2Name(ReportFilters(14))
+            Lbl_Header3.Text = "Para 1 : " & MasterData.MasterParameterCode2Name(ReportFilters(10)) & ",Para 2 : " & MasterData.MasterParameterCode2Name(ReportFilters(11)) & ",Para 3 : " & MasterData.MasterParameterCode2Name(ReportFilters(12)) & ",Para 4 : " & MasterData.MasterParameterCode2Name(ReportFilters(13)) & ",Para 5 : " & MasterData.MasterParameterCode2Name(ReportFilters(14))
             ' Dates follow the company's date setting, either the MDY form or dd-MM-yyyy, here and
             ' in the row columns.
             If AppGlobals.Comp_CompanyDateType = DateTypeMDY Then
@@ -159,7 +159,7 @@ Partial Public Class MixReport2
 
             ' Item and party names are turned into codes with master types 6 and 11. The same item
             ' code is used for the unit-name lookups (mastertype=6).
-            sql = sql & " and itemcode = " & MasterSrv.MasterName2Code(ReportFilters(2), 6, 0) & "  " & " and partycode = " & MasterSrv.MasterName2Code(ReportFilters(0), 11, 0) & ""
+            sql = sql & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & "  " & " and partycode = " & MasterData.MasterName2Code(ReportFilters(0), 11, 0) & ""
 
             ' Single quotes in the reference number are doubled so the value stays inside the SQL
             ' string literal.
@@ -173,7 +173,7 @@ Partial Public Class MixReport2
             ' in Cond.
             If itemGrpMaster.ParameterConfigType = 0 Then
                 If ReportFilters(10) <> "" Then
-                    Dim para1 As Integer = MasterSrv.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
+                    Dim para1 As Integer = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
                     If para1 = 0 Then
                         Cond = Cond & " and para1 = '" & ReportFilters(10) & "'"
                     Else
@@ -182,7 +182,7 @@ Partial Public Class MixReport2
 
                 End If
                 If ReportFilters(11) <> "" Then
-                    Dim para2 As Integer = MasterSrv.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
+                    Dim para2 As Integer = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
                     If para2 = 0 Then
                         Cond = Cond & " and para2 = '" & ReportFilters(11) & "'"
                     Else
@@ -190,7 +190,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(12) <> "" Then
-                    Dim para3 As Integer = MasterSrv.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
+                    Dim para3 As Integer = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
                     If para3 = 0 Then
                         Cond = Cond & " and para3 = '" & ReportFilters(12) & "'"
                     Else
@@ -199,7 +199,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(13) <> "" Then
-                    Dim para4 As Integer = MasterSrv.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
+                    Dim para4 As Integer = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
                     If para4 = 0 Then
                         Cond = Cond & " and para4 = '" & ReportFilters(13) & "'"
                     Else
@@ -208,7 +208,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(14) <> "" Then
-                    Dim para5 As Integer = MasterSrv.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
+                    Dim para5 As Integer = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
                     If para5 = 0 Then
                         Cond = Cond & " and para5 = '" & ReportFilters(14) & "'"
                     Else
@@ -217,9 +217,9 @@ Partial Public Class MixReport2
                 End If
             Else
                 Dim itmGrp As Long = 0
-                itmGrp = MasterSrv.MasterCode2ParGrpCode(MasterSrv.MasterName2Code(ReportFilters(2), 6, 0))
+                itmGrp = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6, 0))
                 If ReportFilters(10) <> "" Then
-                    Dim para1 As Integer = MasterSrv.MasterParaName2Code(ReportFilters(10), 1, 0, itmGrp)
+                    Dim para1 As Integer = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, itmGrp)
                     If para1 = 0 Then
                         Cond = Cond & " and para1 = '" & ReportFilters(10) & "'"
                     Else
@@ -228,7 +228,7 @@ Partial Public Class MixReport2
 
                 End If
                 If ReportFilters(11) <> "" Then
-                    Dim para2 As Integer = MasterSrv.MasterParaName2Code(ReportFilters(11), 2, 0, itmGrp)
+                    Dim para2 As Integer = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, itmGrp)
                     If para2 = 0 Then
                         Cond = Cond & " and para2 = '" & ReportFilters(11) & "'"
                     Else
@@ -236,7 +236,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(12) <> "" Then
-                    Dim para3 As Integer = MasterSrv.MasterParaName2Code(ReportFilters(12), 3, 0, itmGrp)
+                    Dim para3 As Integer = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, itmGrp)
                     If para3 = 0 Then
                         Cond = Cond & " and para3 = '" & ReportFilters(12) & "'"
                     Else
@@ -245,7 +245,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(13) <> "" Then
-                    Dim para4 As Integer = MasterSrv.MasterParaName2Code(ReportFilters(13), 4, 0, itmGrp)
+                    Dim para4 As Integer = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, itmGrp)
                     If para4 = 0 Then
                         Cond = Cond & " and para4 = '" & ReportFilters(13) & "'"
                     Else
@@ -254,7 +254,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(14) <> "" Then
-                    Dim para5 As Integer = MasterSrv.MasterParaName2Code(ReportFilters(14), 5, 0, itmGrp)
+                    Dim para5 As Integer = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, itmGrp)
                     If para5 = 0 Then
                         Cond = Cond & " and para5 = '" & ReportFilters(14) & "'"
                     Else
@@ -339,13 +339,13 @@ Partial Public Class MixReport2
             Else
                 sql = sql & "  from vchitemref where method=2 and rectype = " & RecType & " and dated>=" & CDateSQL(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & CDateSQL(CDate(ReportFilters(4)), 0, False) & ""
             End If
-            sql = sql & " and itemcode = " & MasterSrv.MasterName2Code(ReportFilters(2), 6, 0) & "  " & " and partycode = " & MasterSrv.MasterName2Code(ReportFilters(0), 11, 0) & ""
+            sql = sql & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & "  " & " and partycode = " & MasterData.MasterName2Code(ReportFilters(0), 11, 0) & ""
             sql = sql & " and refno = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode = " & RefCode & "  and rectype = " & RecType & ""
             ' The same parameter conditions are built again for the adjustment half, appending to
             ' the same Cond string.
             If itemGrpMaster.ParameterConfigType = 0 Then
                 If ReportFilters(10) <> "" Then
-                    Dim para1 As Integer = MasterSrv.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
+                    Dim para1 As Integer = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
                     If para1 = 0 Then
                         Cond = Cond & " and para1 = '" & ReportFilters(10) & "'"
                     Else
@@ -354,7 +354,7 @@ Partial Public Class MixReport2
 
                 End If
                 If ReportFilters(11) <> "" Then
-                    Dim para2 As Integer = MasterSrv.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
+                    Dim para2 As Integer = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
                     If para2 = 0 Then
                         Cond = Cond & " and para2 = '" & ReportFilters(11) & "'"
                     Else
@@ -362,7 +362,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(12) <> "" Then
-                    Dim para3 As Integer = MasterSrv.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
+                    Dim para3 As Integer = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
                     If para3 = 0 Then
                         Cond = Cond & " and para3 = '" & ReportFilters(12) & "'"
                     Else
@@ -371,7 +371,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(13) <> "" Then
-                    Dim para4 As Integer = MasterSrv.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
+                    Dim para4 As Integer = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
                     If para4 = 0 Then
                         Cond = Cond & " and para4 = '" & ReportFilters(13) & "'"
                     Else
@@ -380,7 +380,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(14) <> "" Then
-                    Dim para5 As Integer = MasterSrv.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
+                    Dim para5 As Integer = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
                     If para5 = 0 Then
                         Cond = Cond & " and para5 = '" & ReportFilters(14) & "'"
                     Else
@@ -389,9 +389,9 @@ Partial Public Class MixReport2
                 End If
             Else
                 Dim itmGrp As Long = 0
-                itmGrp = MasterSrv.MasterCode2ParGrpCode(MasterSrv.MasterName2Code(ReportFilters(2), 6, 0))
+                itmGrp = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6, 0))
                 If ReportFilters(10) <> "" Then
-                    Dim para1 As Integer = MasterSrv.MasterParaName2Code(ReportFilters(10), 1, 0, itmGrp)
+                    Dim para1 As Integer = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, itmGrp)
                     If para1 = 0 Then
                         Cond = Cond & " and para1 = '" & ReportFilters(10) & "'"
                     Else
@@ -400,7 +400,7 @@ Partial Public Class MixReport2
 
                 End If
                 If ReportFilters(11) <> "" Then
-                    Dim para2 As Integer = MasterSrv.MasterParaName2Code(ReportFilters(11), 2, 0, itmGrp)
+                    Dim para2 As Integer = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, itmGrp)
                     If para2 = 0 Then
                         Cond = Cond & " and para2 = '" & ReportFilters(11) & "'"
                     Else
@@ -408,7 +408,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(12) <> "" Then
-                    Dim para3 As Integer = MasterSrv.MasterParaName2Code(ReportFilters(12), 3, 0, itmGrp)
+                    Dim para3 As Integer = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, itmGrp)
                     If para3 = 0 Then
                         Cond = Cond & " and para3 = '" & ReportFilters(12) & "'"
                     Else
@@ -417,7 +417,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(13) <> "" Then
-                    Dim para4 As Integer = MasterSrv.MasterParaName2Code(ReportFilters(13), 4, 0, itmGrp)
+                    Dim para4 As Integer = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, itmGrp)
                     If para4 = 0 Then
                         Cond = Cond & " and para4 = '" & ReportFilters(13) & "'"
                     Else
@@ -426,7 +426,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(14) <> "" Then
-                    Dim para5 As Integer = MasterSrv.MasterParaName2Code(ReportFilters(14), 5, 0, itmGrp)
+                    Dim para5 As Integer = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, itmGrp)
                     If para5 = 0 Then
                         Cond = Cond & " and para5 = '" & ReportFilters(14) & "'"
                     Else
@@ -458,7 +458,7 @@ Partial Public Class MixReport2
             Dim stlsum1 As Double = 0
             Dim tspurprice As Double = 0
             Dim rs As New ADODB.Recordset
-            rs = cn.RunSqlQueryReturn(sql, 1)
+            rs = QueryExecutor.RunSqlQueryReturn(sql, 1)
             ReportRowNo = 1
             Do While rs.EOF <> True
                 ' Rows already added stay in the list when the loop stops. This method never sets
@@ -505,7 +505,7 @@ Partial Public Class MixReport2
                     colList(j) = Trim(rs("vchno").Value)
 
                     j = j + 1
-                    colList(j) = MasterSrv.Vchtype2ShortName(rs("vchtype").Value)
+                    colList(j) = MasterData.Vchtype2ShortName(rs("vchtype").Value)
 
                     j = j + 1
                     colList(j) = rs("pname").Value
@@ -648,7 +648,7 @@ Partial Public Class MixReport2
                     colList(j) = Trim(rs("vchno").Value)
 
                     j = j + 1
-                    colList(j) = MasterSrv.Vchtype2ShortName(rs("vchtype").Value)
+                    colList(j) = MasterData.Vchtype2ShortName(rs("vchtype").Value)
 
                     j = j + 1
                     colList(j) = rs("pname").Value

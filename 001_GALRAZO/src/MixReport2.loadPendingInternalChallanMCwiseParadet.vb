@@ -55,7 +55,7 @@ Partial Public Class MixReport2
                                         , Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
 
-            ItemGrpConfig = objMasterConfig.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(objMasterService.MasterName2Code(ReportFilters(2), 6, 0)))
+            ItemGrpConfig = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6, 0)))
 
             ' Cells and footer totals below are placed by position, so this column order must
             ' match the order they are written into PItemArr.
@@ -99,11 +99,11 @@ Partial Public Class MixReport2
                 End If
             End If
 
-            Lbl_Header3.Text = "Para 1 : " & objMasterService.MasterParameterCode2Name(ReportFilters(10)) & _
-                                                ",Para 2 : " & objMasterService.MasterParameterCode2Name(ReportFilters(11)) & _
-                                                ",Para 3 : " & objMasterService.MasterParameterCode2Name(ReportFilters(12)) & _
-                                                ",Para 4 : " & objMasterService.MasterParameterCode2Name(ReportFilters(13)) & _
-                                                ",Para 5 : " & objMasterService.MasterParameterCode2Name(ReportFilters(14))
+            Lbl_Header3.Text = "Para 1 : " & MasterData.MasterParameterCode2Name(ReportFilters(10)) & _
+                                                ",Para 2 : " & MasterData.MasterParameterCode2Name(ReportFilters(11)) & _
+                                                ",Para 3 : " & MasterData.MasterParameterCode2Name(ReportFilters(12)) & _
+                                                ",Para 4 : " & MasterData.MasterParameterCode2Name(ReportFilters(13)) & _
+                                                ",Para 5 : " & MasterData.MasterParameterCode2Name(ReportFilters(14))
 
             ' With DDMMYYYY the stored text goes through DisplayDate. Otherwise it is parsed with
             ' CDate, which follows the current culture, and shown as dd-MM-yyyy.
@@ -202,10 +202,10 @@ Partial Public Class MixReport2
 
             ' The item and party names are resolved to numeric codes and written unquoted. The
             ' method 2 half repeats the same conditions.
-            SqlString = SqlString & " and itemcode = " & objMasterService.MasterName2Code(ReportFilters(2), 6, 0) & "  "
+            SqlString = SqlString & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & "  "
 
 
-            SqlString = SqlString & " and partycode = " & objMasterService.MasterName2Code(ReportFilters(0), 11, 0) & ""
+            SqlString = SqlString & " and partycode = " & MasterData.MasterName2Code(ReportFilters(0), 11, 0) & ""
 
             ' Single quotes in the reference number are doubled so it stays one SQL string
             ' literal.
@@ -218,7 +218,7 @@ Partial Public Class MixReport2
 
             If ItemGrpConfig.ParameterConfigType = 0 Then
                 If ReportFilters(10) <> "" Then
-                    ParaType = objMasterService.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
+                    ParaType = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
                     If ParaType = 0 Then
                         ParaFilter = ParaFilter + " and para1 = '" & ReportFilters(10) & "'"
                     Else
@@ -227,7 +227,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(11) <> "" Then
-                    ParaType = objMasterService.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
+                    ParaType = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
                     If ParaType = 0 Then
                         ParaFilter = ParaFilter + " and para2 = '" & ReportFilters(11) & "'"
                     Else
@@ -236,7 +236,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(12) <> "" Then
-                    ParaType = objMasterService.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
+                    ParaType = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
                     If ParaType = 0 Then
                         ParaFilter = ParaFilter + " and para3 = '" & ReportFilters(12) & "'"
                     Else
@@ -245,7 +245,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(13) <> "" Then
-                    ParaType = objMasterService.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
+                    ParaType = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
                     If ParaType = 0 Then
                         ParaFilter = ParaFilter + " and para4 = '" & ReportFilters(13) & "'"
                     Else
@@ -254,7 +254,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(14) <> "" Then
-                    ParaType = objMasterService.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
+                    ParaType = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
                     If ParaType = 0 Then
                         ParaFilter = ParaFilter + " and para5 = '" & ReportFilters(14) & "'"
                     Else
@@ -262,9 +262,9 @@ Partial Public Class MixReport2
                     End If
                 End If
             Else
-                ParaGroupCode1 = objMasterService.MasterCode2ParGrpCode(objMasterService.MasterName2Code(ReportFilters(2), 6, 0))
+                ParaGroupCode1 = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6, 0))
                 If ReportFilters(10) <> "" Then
-                    ParaType = objMasterService.MasterParaName2Code(ReportFilters(10), 1, 0, ParaGroupCode1)
+                    ParaType = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, ParaGroupCode1)
                     If ParaType = 0 Then
                         ParaFilter = ParaFilter + " and para1 = '" & ReportFilters(10) & "'"
                     Else
@@ -273,7 +273,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(11) <> "" Then
-                    ParaType = objMasterService.MasterParaName2Code(ReportFilters(11), 2, 0, ParaGroupCode1)
+                    ParaType = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, ParaGroupCode1)
                     If ParaType = 0 Then
                         ParaFilter = ParaFilter + " and para2 = '" & ReportFilters(11) & "'"
                     Else
@@ -282,7 +282,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(12) <> "" Then
-                    ParaType = objMasterService.MasterParaName2Code(ReportFilters(12), 3, 0, ParaGroupCode1)
+                    ParaType = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, ParaGroupCode1)
                     If ParaType = 0 Then
                         ParaFilter = ParaFilter + " and para3 = '" & ReportFilters(12) & "'"
                     Else
@@ -291,7 +291,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(13) <> "" Then
-                    ParaType = objMasterService.MasterParaName2Code(ReportFilters(13), 4, 0, ParaGroupCode1)
+                    ParaType = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, ParaGroupCode1)
                     If ParaType = 0 Then
                         ParaFilter = ParaFilter + " and para4 = '" & ReportFilters(13) & "'"
                     Else
@@ -300,7 +300,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(14) <> "" Then
-                    ParaType = objMasterService.MasterParaName2Code(ReportFilters(14), 5, 0, ParaGroupCode1)
+                    ParaType = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, ParaGroupCode1)
                     If ParaType = 0 Then
                         ParaFilter = ParaFilter + " and para5 = '" & ReportFilters(14) & "'"
                     Else
@@ -382,16 +382,16 @@ Partial Public Class MixReport2
                 SqlString = SqlString + "  from vchitemref where method=2 and rectype = " & RecTypeValue & " and dated>=" & SqlDate(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & SqlDate(CDate(ReportFilters(4)), 0, False) & ""
             End If
 
-            SqlString = SqlString & " and itemcode = " & objMasterService.MasterName2Code(ReportFilters(2), 6, 0) & "  "
+            SqlString = SqlString & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & "  "
 
 
-            SqlString = SqlString & " and partycode = " & objMasterService.MasterName2Code(ReportFilters(0), 11, 0) & ""
+            SqlString = SqlString & " and partycode = " & MasterData.MasterName2Code(ReportFilters(0), 11, 0) & ""
 
             SqlString = SqlString & " and refno = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode = " & RefCodeValue & "  and rectype = " & RecTypeValue & ""
 
             If ItemGrpConfig.ParameterConfigType = 0 Then
                 If ReportFilters(10) <> "" Then
-                    ParaType = objMasterService.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
+                    ParaType = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
                     If ParaType = 0 Then
                         ParaFilter = ParaFilter + " and para1 = '" & ReportFilters(10) & "'"
                     Else
@@ -400,7 +400,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(11) <> "" Then
-                    ParaType = objMasterService.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
+                    ParaType = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
                     If ParaType = 0 Then
                         ParaFilter = ParaFilter + " and para2 = '" & ReportFilters(11) & "'"
                     Else
@@ -409,7 +409,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(12) <> "" Then
-                    ParaType = objMasterService.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
+                    ParaType = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
                     If ParaType = 0 Then
                         ParaFilter = ParaFilter + " and para3 = '" & ReportFilters(12) & "'"
                     Else
@@ -418,7 +418,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(13) <> "" Then
-                    ParaType = objMasterService.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
+                    ParaType = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
                     If ParaType = 0 Then
                         ParaFilter = ParaFilter + " and para4 = '" & ReportFilters(13) & "'"
                     Else
@@ -427,7 +427,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(14) <> "" Then
-                    ParaType = objMasterService.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
+                    ParaType = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
                     If ParaType = 0 Then
                         ParaFilter = ParaFilter + " and para5 = '" & ReportFilters(14) & "'"
                     Else
@@ -435,9 +435,9 @@ Partial Public Class MixReport2
                     End If
                 End If
             Else
-                ParaGroupCode1 = objMasterService.MasterCode2ParGrpCode(objMasterService.MasterName2Code(ReportFilters(2), 6, 0))
+                ParaGroupCode1 = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6, 0))
                 If ReportFilters(10) <> "" Then
-                    ParaType = objMasterService.MasterParaName2Code(ReportFilters(10), 1, 0, ParaGroupCode1)
+                    ParaType = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, ParaGroupCode1)
                     If ParaType = 0 Then
                         ParaFilter = ParaFilter + " and para1 = '" & ReportFilters(10) & "'"
                     Else
@@ -446,7 +446,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(11) <> "" Then
-                    ParaType = objMasterService.MasterParaName2Code(ReportFilters(11), 2, 0, ParaGroupCode1)
+                    ParaType = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, ParaGroupCode1)
                     If ParaType = 0 Then
                         ParaFilter = ParaFilter + " and para2 = '" & ReportFilters(11) & "'"
                     Else
@@ -455,7 +455,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(12) <> "" Then
-                    ParaType = objMasterService.MasterParaName2Code(ReportFilters(12), 3, 0, ParaGroupCode1)
+                    ParaType = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, ParaGroupCode1)
                     If ParaType = 0 Then
                         ParaFilter = ParaFilter + " and para3 = '" & ReportFilters(12) & "'"
                     Else
@@ -464,7 +464,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(13) <> "" Then
-                    ParaType = objMasterService.MasterParaName2Code(ReportFilters(13), 4, 0, ParaGroupCode1)
+                    ParaType = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, ParaGroupCode1)
                     If ParaType = 0 Then
                         ParaFilter = ParaFilter + " and para4 = '" & ReportFilters(13) & "'"
                     Else
@@ -473,7 +473,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(14) <> "" Then
-                    ParaType = objMasterService.MasterParaName2Code(ReportFilters(14), 5, 0, ParaGroupCode1)
+                    ParaType = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, ParaGroupCode1)
                     If ParaType = 0 Then
                         ParaFilter = ParaFilter + " and para5 = '" & ReportFilters(14) & "'"
                     Else
@@ -505,7 +505,7 @@ Partial Public Class MixReport2
 
             TmpRs = New ADODB.Recordset
 
-            TmpRs = objExecuteQuery.RunSqlQueryReturn(SqlString, 1)
+            TmpRs = QueryExecutor.RunSqlQueryReturn(SqlString, 1)
 
             RecCnt = 1
 
@@ -595,7 +595,7 @@ Partial Public Class MixReport2
                     NoofColumn = NoofColumn + 1
                     PItemArr(NoofColumn) = Trim(TmpRs.Fields("vchno").Value)
                     NoofColumn = NoofColumn + 1
-                    PItemArr(NoofColumn) = objMasterService.Vchtype2ShortName(TmpRs.Fields("vchtype").Value)
+                    PItemArr(NoofColumn) = MasterData.Vchtype2ShortName(TmpRs.Fields("vchtype").Value)
                     NoofColumn = NoofColumn + 1
                     PItemArr(NoofColumn) = TmpRs.Fields("pname").Value
                     NoofColumn = NoofColumn + 1
@@ -746,7 +746,7 @@ Partial Public Class MixReport2
                     NoofColumn = NoofColumn + 1
                     PItemArr(NoofColumn) = Trim(TmpRs.Fields("vchno").Value)
                     NoofColumn = NoofColumn + 1
-                    PItemArr(NoofColumn) = objMasterService.Vchtype2ShortName(TmpRs.Fields("vchtype").Value)
+                    PItemArr(NoofColumn) = MasterData.Vchtype2ShortName(TmpRs.Fields("vchtype").Value)
                     NoofColumn = NoofColumn + 1
                     PItemArr(NoofColumn) = TmpRs.Fields("pname").Value
                     NoofColumn = NoofColumn + 1

@@ -47,7 +47,7 @@ Partial Public Class MixReport2
 
             Call ResetReportLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             Call ResetReportLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
-            MG = MasterCfg.LoadItemGrpMaster(MasterSvc.MasterCode2ParGrpCode(MasterSvc.MasterName2Code(ReportFilters(2), 6, 0)))
+            MG = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6, 0)))
             MastList.Columns.Add("Ref. No.", 80, HorizontalAlignment.Left)
             MastList.Columns.Add("Date", 100, HorizontalAlignment.Left)
             MastList.Columns.Add("Due Date", 100, HorizontalAlignment.Left)
@@ -95,7 +95,7 @@ Partial Public Class MixReport2
             End If
             ' The header lists the names for parameter filters 10 to 14 even when a filter is
             ' blank.
-            Lbl_Header3.Text = "Para 1 : " & MasterSvc.MasterParameterCode2Name(ReportFilters(10)) & ",Para 2 : " & MasterSvc.MasterParameterCode2Name(ReportFilters(11)) & ",Para 3 : " & MasterSvc.MasterParameterCode2Name(ReportFilters(12)) & ",Para 4 : " & MasterSvc.MasterParameterCode2Name(ReportFilters(13)) & ",Para 5 : " & MasterSvc.MasterParameterCode2Name(ReportFilters(14))
+            Lbl_Header3.Text = "Para 1 : " & MasterData.MasterParameterCode2Name(ReportFilters(10)) & ",Para 2 : " & MasterData.MasterParameterCode2Name(ReportFilters(11)) & ",Para 3 : " & MasterData.MasterParameterCode2Name(ReportFilters(12)) & ",Para 4 : " & MasterData.MasterParameterCode2Name(ReportFilters(13)) & ",Para 5 : " & MasterData.MasterParameterCode2Name(ReportFilters(14))
             If AppGlobals.Comp_CompanyDateType = SpecialDateType Then
                 Lbl_Header2.Text = "From : " & Convert2Dmy(ReportFilters(3)) & " To : " & Convert2Dmy(ReportFilters(4))
             Else
@@ -153,8 +153,8 @@ Partial Public Class MixReport2
             End If
             ' The item and party names are turned into codes here and again in the second half.
             ' Both halves must resolve to the same codes.
-            tstr = tstr & " and itemcode = " & MasterSvc.MasterName2Code(ReportFilters(2), 6, 0) & "  "
-            tstr = tstr & " and partycode = " & MasterSvc.MasterName2Code(ReportFilters(0), 11, 0) & ""
+            tstr = tstr & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & "  "
+            tstr = tstr & " and partycode = " & MasterData.MasterName2Code(ReportFilters(0), 11, 0) & ""
 
             ' Single quotes in the job id are doubled so that an apostrophe stays inside the SQL
             ' string literal.
@@ -163,7 +163,7 @@ Partial Public Class MixReport2
 
             If MG.ParameterConfigType = 0 Then
                 If ReportFilters(10) <> "" Then
-                    Para = MasterSvc.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
+                    Para = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
                     If Para = 0 Then
                         strFilter = strFilter & " and para1 = '" & ReportFilters(10) & "'"
                     Else
@@ -171,7 +171,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(11) <> "" Then
-                    Para = MasterSvc.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
+                    Para = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
                     If Para = 0 Then
                         strFilter = strFilter & " and para2 = '" & ReportFilters(11) & "'"
                     Else
@@ -179,7 +179,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(12) <> "" Then
-                    Para = MasterSvc.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
+                    Para = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
                     If Para = 0 Then
                         strFilter = strFilter & " and para3 = '" & ReportFilters(12) & "'"
                     Else
@@ -187,7 +187,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(13) <> "" Then
-                    Para = MasterSvc.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
+                    Para = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
                     If Para = 0 Then
                         strFilter = strFilter & " and para4 = '" & ReportFilters(13) & "'"
                     Else
@@ -195,7 +195,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(14) <> "" Then
-                    Para = MasterSvc.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
+                    Para = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
                     If Para = 0 Then
                         strFilter = strFilter & " and para5 = '" & ReportFilters(14) & "'"
                     Else
@@ -203,9 +203,9 @@ Partial Public Class MixReport2
                     End If
                 End If
             Else
-                GrpCode = MasterSvc.MasterCode2ParGrpCode(MasterSvc.MasterName2Code(ReportFilters(2), 6, 0))
+                GrpCode = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6, 0))
                 If ReportFilters(10) <> "" Then
-                    Para = MasterSvc.MasterParaName2Code(ReportFilters(10), 1, 0, GrpCode)
+                    Para = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, GrpCode)
                     If Para = 0 Then
                         strFilter = strFilter & " and para1 = '" & ReportFilters(10) & "'"
                     Else
@@ -213,7 +213,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(11) <> "" Then
-                    Para = MasterSvc.MasterParaName2Code(ReportFilters(11), 2, 0, GrpCode)
+                    Para = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, GrpCode)
                     If Para = 0 Then
                         strFilter = strFilter & " and para2 = '" & ReportFilters(11) & "'"
                     Else
@@ -221,7 +221,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(12) <> "" Then
-                    Para = MasterSvc.MasterParaName2Code(ReportFilters(12), 3, 0, GrpCode)
+                    Para = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, GrpCode)
                     If Para = 0 Then
                         strFilter = strFilter & " and para3 = '" & ReportFilters(12) & "'"
                     Else
@@ -229,7 +229,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(13) <> "" Then
-                    Para = MasterSvc.MasterParaName2Code(ReportFilters(13), 4, 0, GrpCode)
+                    Para = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, GrpCode)
                     If Para = 0 Then
                         strFilter = strFilter & " and para4 = '" & ReportFilters(13) & "'"
                     Else
@@ -237,7 +237,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(14) <> "" Then
-                    Para = MasterSvc.MasterParaName2Code(ReportFilters(14), 5, 0, GrpCode)
+                    Para = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, GrpCode)
                     If Para = 0 Then
                         strFilter = strFilter & " and para5 = '" & ReportFilters(14) & "'"
                     Else
@@ -298,15 +298,15 @@ Partial Public Class MixReport2
             Else
                 tstr = tstr & "  from trackfinishgoods where method=2 and rectype = " & RecTypeNo & " and dated>=" & Convert2YMD(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & Convert2YMD(CDate(ReportFilters(4)), 0, False) & ""
             End If
-            tstr = tstr & " and itemcode = " & MasterSvc.MasterName2Code(ReportFilters(2), 6, 0) & "  "
-            tstr = tstr & " and partycode = " & MasterSvc.MasterName2Code(ReportFilters(0), 11, 0) & ""
+            tstr = tstr & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & "  "
+            tstr = tstr & " and partycode = " & MasterData.MasterName2Code(ReportFilters(0), 11, 0) & ""
 
             tstr = tstr & " and jobid = '" & Replace(ReportFilters(1), "'", "''") & "' and refcode = " & RefCodeNo & "  and rectype = " & RecTypeNo & ""
 
 
             If MG.ParameterConfigType = 0 Then
                 If ReportFilters(10) <> "" Then
-                    Para = MasterSvc.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
+                    Para = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
                     If Para = 0 Then
                         strFilter = strFilter & " and para1 = '" & ReportFilters(10) & "'"
                     Else
@@ -314,7 +314,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(11) <> "" Then
-                    Para = MasterSvc.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
+                    Para = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
                     If Para = 0 Then
                         strFilter = strFilter & " and para2 = '" & ReportFilters(11) & "'"
                     Else
@@ -322,7 +322,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(12) <> "" Then
-                    Para = MasterSvc.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
+                    Para = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
                     If Para = 0 Then
                         strFilter = strFilter & " and para3 = '" & ReportFilters(12) & "'"
                     Else
@@ -330,7 +330,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(13) <> "" Then
-                    Para = MasterSvc.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
+                    Para = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
                     If Para = 0 Then
                         strFilter = strFilter & " and para4 = '" & ReportFilters(13) & "'"
                     Else
@@ -338,7 +338,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(14) <> "" Then
-                    Para = MasterSvc.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
+                    Para = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
                     If Para = 0 Then
                         strFilter = strFilter & " and para5 = '" & ReportFilters(14) & "'"
                     Else
@@ -346,9 +346,9 @@ Partial Public Class MixReport2
                     End If
                 End If
             Else
-                GrpCode = MasterSvc.MasterCode2ParGrpCode(MasterSvc.MasterName2Code(ReportFilters(2), 6, 0))
+                GrpCode = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6, 0))
                 If ReportFilters(10) <> "" Then
-                    Para = MasterSvc.MasterParaName2Code(ReportFilters(10), 1, 0, GrpCode)
+                    Para = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, GrpCode)
                     If Para = 0 Then
                         strFilter = strFilter & " and para1 = '" & ReportFilters(10) & "'"
                     Else
@@ -356,7 +356,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(11) <> "" Then
-                    Para = MasterSvc.MasterParaName2Code(ReportFilters(11), 2, 0, GrpCode)
+                    Para = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, GrpCode)
                     If Para = 0 Then
                         strFilter = strFilter & " and para2 = '" & ReportFilters(11) & "'"
                     Else
@@ -364,7 +364,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(12) <> "" Then
-                    Para = MasterSvc.MasterParaName2Code(ReportFilters(12), 3, 0, GrpCode)
+                    Para = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, GrpCode)
                     If Para = 0 Then
                         strFilter = strFilter & " and para3 = '" & ReportFilters(12) & "'"
                     Else
@@ -372,7 +372,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(13) <> "" Then
-                    Para = MasterSvc.MasterParaName2Code(ReportFilters(13), 4, 0, GrpCode)
+                    Para = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, GrpCode)
                     If Para = 0 Then
                         strFilter = strFilter & " and para4 = '" & ReportFilters(13) & "'"
                     Else
@@ -380,7 +380,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(14) <> "" Then
-                    Para = MasterSvc.MasterParaName2Code(ReportFilters(14), 5, 0, GrpCode)
+                    Para = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, GrpCode)
                     If Para = 0 Then
                         strFilter = strFilter & " and para5 = '" & ReportFilters(14) & "'"
                     Else
@@ -415,7 +415,7 @@ Partial Public Class MixReport2
             AdjQty3 = 0
 
             Dim RS5 As New ADODB.Recordset
-            RS5 = QueryRunner.RunSqlQueryReturn(tstr, 1)
+            RS5 = QueryExecutor.RunSqlQueryReturn(tstr, 1)
             ' ReportRowCount starts at 1 and is increased after the bar value is set. With 4 rows
             ' the bar shows 25, 50, 75 and 100.
             ReportRowCount = 1
@@ -500,11 +500,11 @@ Partial Public Class MixReport2
                     upc = upc + 1
                     ord(upc) = Trim(RS5.Fields("vchno").Value)
                     upc = upc + 1
-                    ord(upc) = MasterSvc.Vchtype2ShortName(RS5.Fields("vchtype").Value)
+                    ord(upc) = MasterData.Vchtype2ShortName(RS5.Fields("vchtype").Value)
                     upc = upc + 1
                     ord(upc) = RS5.Fields("pname").Value
                     upc = upc + 1
-                    ord(upc) = MasterSvc.MasterCode2Name(RS5.Fields("processcode").Value)
+                    ord(upc) = MasterData.MasterCode2Name(RS5.Fields("processcode").Value)
                     upc = upc + 1
                     If ReportFilters(6) = "All" Then
                         ord(upc) = RS5.Fields("munit").Value
@@ -631,11 +631,11 @@ Partial Public Class MixReport2
                     upc = upc + 1
                     ord(upc) = Trim(RS5.Fields("vchno").Value)
                     upc = upc + 1
-                    ord(upc) = MasterSvc.Vchtype2ShortName(RS5.Fields("vchtype").Value)
+                    ord(upc) = MasterData.Vchtype2ShortName(RS5.Fields("vchtype").Value)
                     upc = upc + 1
                     ord(upc) = RS5.Fields("pname").Value
                     upc = upc + 1
-                    ord(upc) = MasterSvc.MasterCode2Name(RS5.Fields("processcode").Value)
+                    ord(upc) = MasterData.MasterCode2Name(RS5.Fields("processcode").Value)
                     upc = upc + 1
                     If ReportFilters(6) = "All" Then
                         ord(upc) = RS5.Fields("munit").Value

@@ -200,8 +200,8 @@ Partial Public Class MixReport2
             End If
             ' Item and party names are turned into codes here. Both halves of the union repeat
             ' these same conditions, so they must be changed together.
-            QrySTR = QrySTR & " and itemcode = " & gMasterService.MasterName2Code(ReportFilters(2), 6, 0) & "  "
-            QrySTR = QrySTR & " and partycode = " & gMasterService.MasterName2Code(ReportFilters(0), 11, 0) & ""
+            QrySTR = QrySTR & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & "  "
+            QrySTR = QrySTR & " and partycode = " & MasterData.MasterName2Code(ReportFilters(0), 11, 0) & ""
             ' Single quotes in the job id are doubled, so it stays inside the SQL string literal.
             ' Appending "" turns a Nothing filter value into an empty string.
             QrySTR = QrySTR & " and jobid = '" & Replace(ReportFilters(1) & "", "'", "''") & "' and refcode = " & refCodeSql & "  and rectype = " & recTypeSql & ""
@@ -367,8 +367,8 @@ Partial Public Class MixReport2
                           " and dated>=" & GetSqlDate1(CDate(ReportFilters(3)), 0, False) & _
                           "  and dated<=" & GetSqlDate1(CDate(ReportFilters(4)), 0, False) & ""
             End If
-            QrySTR = QrySTR & " and itemcode = " & gMasterService.MasterName2Code(ReportFilters(2), 6, 0) & "  "
-            QrySTR = QrySTR & " and partycode = " & gMasterService.MasterName2Code(ReportFilters(0), 11, 0) & ""
+            QrySTR = QrySTR & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & "  "
+            QrySTR = QrySTR & " and partycode = " & MasterData.MasterName2Code(ReportFilters(0), 11, 0) & ""
             QrySTR = QrySTR & " and jobid = '" & Replace(ReportFilters(1) & "", "'", "''") & "' and refcode = " & refCodeSql & "  and rectype = " & recTypeSql & ""
             QrySTR = QrySTR & " group by dated,refcode,jobid,duedate,itemcode,method,partycode,seriescode,vchcode,processcode,vchno,vchtype order by dated,jobid,method"
 
@@ -390,7 +390,7 @@ Partial Public Class MixReport2
             Dim snbal As Double = 0
             Dim tlSQty As Double = 0
             Dim rsCnt As New ADODB.Recordset
-            rsCnt = gExecuteQuery.RunSqlQueryReturn(QrySTR, 1)
+            rsCnt = QueryExecutor.RunSqlQueryReturn(QrySTR, 1)
             ' Counting starts at 1, so the last row sets the bar to 100. For example, with 4 rows
             ' the bar reads 25, 50, 75 and 100.
             tmpCnt = 1
@@ -471,12 +471,12 @@ Partial Public Class MixReport2
                     colCnt = colCnt + 1
                     rowItems(colCnt) = Trim(rsCnt.Fields("vchno").Value)
                     colCnt = colCnt + 1
-                    rowItems(colCnt) = gMasterService.Vchtype2ShortName(rsCnt.Fields("vchtype").Value)
+                    rowItems(colCnt) = MasterData.Vchtype2ShortName(rsCnt.Fields("vchtype").Value)
                     colCnt = colCnt + 1
                     rowItems(colCnt) = (rsCnt.Fields("pname").Value)
                     colCnt = colCnt + 1
 
-                    rowItems(colCnt) = gMasterService.MasterCode2Name(rsCnt.Fields("processcode").Value)
+                    rowItems(colCnt) = MasterData.MasterCode2Name(rsCnt.Fields("processcode").Value)
                     colCnt = colCnt + 1
 
                     If ReportFilters(6) = "All" Then
@@ -595,12 +595,12 @@ Partial Public Class MixReport2
 
                     rowItems(colCnt) = Trim(rsCnt.Fields("vchno").Value)
                     colCnt = colCnt + 1
-                    rowItems(colCnt) = gMasterService.Vchtype2ShortName(rsCnt.Fields("vchtype").Value)
+                    rowItems(colCnt) = MasterData.Vchtype2ShortName(rsCnt.Fields("vchtype").Value)
                     colCnt = colCnt + 1
                     rowItems(colCnt) = rsCnt.Fields("pname").Value
                     colCnt = colCnt + 1
 
-                    rowItems(colCnt) = gMasterService.MasterCode2Name(rsCnt.Fields("processcode").Value)
+                    rowItems(colCnt) = MasterData.MasterCode2Name(rsCnt.Fields("processcode").Value)
                     colCnt = colCnt + 1
 
 

@@ -412,7 +412,7 @@ Partial Public Class MixReport2
         'RUN SQL QUERY AS RECORDSET
         Dim Table As ADODB.Recordset
         Table = New ADODB.Recordset
-        Table = QueryRunner.RunSqlQueryReturn(query, 1)
+        Table = QueryExecutor.RunSqlQueryReturn(query, 1)
         cnt = 1
         Dim iii As Integer
         While Not Table.EOF

@@ -34,7 +34,7 @@ Partial Public Class MixReport2
             ClearReportHeaderFooter(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
             Dim rs As ADODB.Recordset
-            Dim Mastertype As MasterConfig.udtMasterItemGrp = mconfig.LoadItemGrpMaster(master2.MasterCode2ParGrpCode(master2.MasterName2Code(ReportFilters.Item(2), 6, 0)))
+            Dim Mastertype As MasterConfig.udtMasterItemGrp = mconfig.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0)))
 
             ' These six columns are fixed, and arr(0) to arr(5) fill them in this order on both
             ' row kinds.
@@ -82,7 +82,7 @@ Partial Public Class MixReport2
                 End If
 
             End If
-            Lbl_Header3.Text = "Para 1 : " & master2.MasterParameterCode2Name(ReportFilters.Item(10)) & ",Para 2 : " & master2.MasterParameterCode2Name(ReportFilters.Item(11)) & ",Para 3 : " & master2.MasterParameterCode2Name(ReportFilters.Item(12)) & ",Para 4 : " & master2.MasterParameterCode2Name(ReportFilters.Item(13)) & ",Para 5 : " & master2.MasterParameterCode2Name(ReportFilters.Item(14))
+            Lbl_Header3.Text = "Para 1 : " & MasterData.MasterParameterCode2Name(ReportFilters.Item(10)) & ",Para 2 : " & MasterData.MasterParameterCode2Name(ReportFilters.Item(11)) & ",Para 3 : " & MasterData.MasterParameterCode2Name(ReportFilters.Item(12)) & ",Para 4 : " & MasterData.MasterParameterCode2Name(ReportFilters.Item(13)) & ",Para 5 : " & MasterData.MasterParameterCode2Name(ReportFilters.Item(14))
             ' Dates are shown the same way here as in the row cells: ConvertDateForDisplay under
             ' bActiveYear, otherwise dd-MM-yyyy.
             If CompanyInfo.Comp_CompanyDateType = bActiveYear Then
@@ -150,8 +150,8 @@ Partial Public Class MixReport2
             Else
                 Cmd = Cmd & "  from vchitemref where  method=1 and rectype = " & ReportFilters.Item(9) & "  and dated>=" & DateConvFunction(CDate(ReportFilters.Item(3)), 0, False) & "  and dated<=" & DateConvFunction(CDate(ReportFilters.Item(4)), 0, False) & ""
             End If
-            Cmd = Cmd & " and itemcode = " & master2.MasterName2Code(ReportFilters.Item(2), 6, 0) & "  "
-            Cmd = Cmd & " and partycode =  " & master2.MasterName2Code(ReportFilters.Item(0), 2, 0) & "" & ""
+            Cmd = Cmd & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0) & "  "
+            Cmd = Cmd & " and partycode =  " & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & "" & ""
             ' Single quotes in the reference number are doubled so it stays one SQL string
             ' literal. Items 8 and 9 are inserted unquoted, so they must be numeric text.
             Cmd = Cmd & " and refno = '" & Replace(ReportFilters.Item(1) & "", "'", "''") & "' and refcode = " & ReportFilters.Item(8) & "  and rectype = " & ReportFilters.Item(9) & ""
@@ -159,7 +159,7 @@ Partial Public Class MixReport2
             Cmd = Cmd & " and vchcode in(select vchcode from tran1 as t where t.matissrectype in(10))"
             If Mastertype.ParameterConfigType = 0 Then
                 If ReportFilters.Item(10) <> "" Then
-                    paraCode = master2.MasterParaName2Code(ReportFilters.Item(10), 1, 0, -1)
+                    paraCode = MasterData.MasterParaName2Code(ReportFilters.Item(10), 1, 0, -1)
                     If paraCode = 0 Then
                         paraCon = paraCon & " and para1 = '" & ReportFilters.Item(10) & "'"
                     Else
@@ -167,7 +167,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(11) <> "" Then
-                    paraCode = master2.MasterParaName2Code(ReportFilters.Item(11), 2, 0, -1)
+                    paraCode = MasterData.MasterParaName2Code(ReportFilters.Item(11), 2, 0, -1)
                     If paraCode = 0 Then
                         paraCon = paraCon & " and para2 = '" & ReportFilters.Item(11) & "'"
                     Else
@@ -175,7 +175,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(12) <> "" Then
-                    paraCode = master2.MasterParaName2Code(ReportFilters.Item(12), 3, 0, -1)
+                    paraCode = MasterData.MasterParaName2Code(ReportFilters.Item(12), 3, 0, -1)
                     If paraCode = 0 Then
                         paraCon = paraCon & " and para3 = '" & ReportFilters.Item(12) & "'"
                     Else
@@ -183,7 +183,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(13) <> "" Then
-                    paraCode = master2.MasterParaName2Code(ReportFilters.Item(13), 4, 0, -1)
+                    paraCode = MasterData.MasterParaName2Code(ReportFilters.Item(13), 4, 0, -1)
                     If paraCode = 0 Then
                         paraCon = paraCon & " and para4 = '" & ReportFilters.Item(13) & "'"
                     Else
@@ -191,7 +191,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(14) <> "" Then
-                    paraCode = master2.MasterParaName2Code(ReportFilters.Item(14), 5, 0, -1)
+                    paraCode = MasterData.MasterParaName2Code(ReportFilters.Item(14), 5, 0, -1)
                     If paraCode = 0 Then
                         paraCon = paraCon & " and para5 = '" & ReportFilters.Item(14) & "'"
                     Else
@@ -199,9 +199,9 @@ Partial Public Class MixReport2
                     End If
                 End If
             Else
-                paraGroup = master2.MasterCode2ParGrpCode(master2.MasterName2Code(ReportFilters.Item(2), 6, 0))
+                paraGroup = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0))
                 If ReportFilters.Item(10) <> "" Then
-                    paraCode = master2.MasterParaName2Code(ReportFilters.Item(10), 1, 0, paraGroup)
+                    paraCode = MasterData.MasterParaName2Code(ReportFilters.Item(10), 1, 0, paraGroup)
                     If paraCode = 0 Then
                         paraCon = paraCon & " and para1 = '" & ReportFilters.Item(10) & "'"
                     Else
@@ -209,7 +209,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(11) <> "" Then
-                    paraCode = master2.MasterParaName2Code(ReportFilters.Item(11), 2, 0, paraGroup)
+                    paraCode = MasterData.MasterParaName2Code(ReportFilters.Item(11), 2, 0, paraGroup)
                     If paraCode = 0 Then
                         paraCon = paraCon & " and para2 = '" & ReportFilters.Item(11) & "'"
                     Else
@@ -217,7 +217,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(12) <> "" Then
-                    paraCode = master2.MasterParaName2Code(ReportFilters.Item(12), 3, 0, paraGroup)
+                    paraCode = MasterData.MasterParaName2Code(ReportFilters.Item(12), 3, 0, paraGroup)
                     If paraCode = 0 Then
                         paraCon = paraCon & " and para3 = '" & ReportFilters.Item(12) & "'"
                     Else
@@ -225,7 +225,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(13) <> "" Then
-                    paraCode = master2.MasterParaName2Code(ReportFilters.Item(13), 4, 0, paraGroup)
+                    paraCode = MasterData.MasterParaName2Code(ReportFilters.Item(13), 4, 0, paraGroup)
                     If paraCode = 0 Then
                         paraCon = paraCon & " and para4 = '" & ReportFilters.Item(13) & "'"
                     Else
@@ -233,7 +233,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(14) <> "" Then
-                    paraCode = master2.MasterParaName2Code(ReportFilters.Item(14), 5, 0, paraGroup)
+                    paraCode = MasterData.MasterParaName2Code(ReportFilters.Item(14), 5, 0, paraGroup)
                     If paraCode = 0 Then
                         paraCon = paraCon & " and para5 = '" & ReportFilters.Item(14) & "'"
                     Else
@@ -301,12 +301,12 @@ Partial Public Class MixReport2
             Else
                 Cmd = Cmd & "  from vchitemref where method=2 and rectype = " & ReportFilters.Item(9) & " and dated>=" & DateConvFunction(CDate(ReportFilters.Item(3)), 0, False) & "  and dated<=" & DateConvFunction(CDate(ReportFilters.Item(4)), 0, False) & ""
             End If
-            Cmd = Cmd & " and itemcode = " & master2.MasterName2Code(ReportFilters.Item(2), 6, 0) & "  "
-            Cmd = Cmd & " and partycode =  " & master2.MasterName2Code(ReportFilters.Item(0), 2, 0) & "" & ""
+            Cmd = Cmd & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0) & "  "
+            Cmd = Cmd & " and partycode =  " & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & "" & ""
             Cmd = Cmd & " and refno = '" & Replace(ReportFilters.Item(1) & "", "'", "''") & "' and refcode = " & ReportFilters.Item(8) & "  and rectype = " & ReportFilters.Item(9) & ""
             If Mastertype.ParameterConfigType = 0 Then
                 If ReportFilters.Item(10) <> "" Then
-                    paraCode = master2.MasterParaName2Code(ReportFilters.Item(10), 1, 0, -1)
+                    paraCode = MasterData.MasterParaName2Code(ReportFilters.Item(10), 1, 0, -1)
                     If paraCode = 0 Then
                         paraCon = paraCon & " and para1 = '" & ReportFilters.Item(10) & "'"
                     Else
@@ -314,7 +314,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(11) <> "" Then
-                    paraCode = master2.MasterParaName2Code(ReportFilters.Item(11), 2, 0, -1)
+                    paraCode = MasterData.MasterParaName2Code(ReportFilters.Item(11), 2, 0, -1)
                     If paraCode = 0 Then
                         paraCon = paraCon & " and para2 = '" & ReportFilters.Item(11) & "'"
                     Else
@@ -322,7 +322,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(12) <> "" Then
-                    paraCode = master2.MasterParaName2Code(ReportFilters.Item(12), 3, 0, -1)
+                    paraCode = MasterData.MasterParaName2Code(ReportFilters.Item(12), 3, 0, -1)
                     If paraCode = 0 Then
                         paraCon = paraCon & " and para3 = '" & ReportFilters.Item(12) & "'"
                     Else
@@ -330,7 +330,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(13) <> "" Then
-                    paraCode = master2.MasterParaName2Code(ReportFilters.Item(13), 4, 0, -1)
+                    paraCode = MasterData.MasterParaName2Code(ReportFilters.Item(13), 4, 0, -1)
                     If paraCode = 0 Then
                         paraCon = paraCon & " and para4 = '" & ReportFilters.Item(13) & "'"
                     Else
@@ -338,7 +338,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(14) <> "" Then
-                    paraCode = master2.MasterParaName2Code(ReportFilters.Item(14), 5, 0, -1)
+                    paraCode = MasterData.MasterParaName2Code(ReportFilters.Item(14), 5, 0, -1)
                     If paraCode = 0 Then
                         paraCon = paraCon & " and para5 = '" & ReportFilters.Item(14) & "'"
                     Else
@@ -346,9 +346,9 @@ Partial Public Class MixReport2
                     End If
                 End If
             Else
-                paraGroup = master2.MasterCode2ParGrpCode(master2.MasterName2Code(ReportFilters.Item(2), 6, 0))
+                paraGroup = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0))
                 If ReportFilters.Item(10) <> "" Then
-                    paraCode = master2.MasterParaName2Code(ReportFilters.Item(10), 1, 0, paraGroup)
+                    paraCode = MasterData.MasterParaName2Code(ReportFilters.Item(10), 1, 0, paraGroup)
                     If paraCode = 0 Then
                         paraCon = paraCon & " and para1 = '" & ReportFilters.Item(10) & "'"
                     Else
@@ -356,7 +356,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(11) <> "" Then
-                    paraCode = master2.MasterParaName2Code(ReportFilters.Item(11), 2, 0, paraGroup)
+                    paraCode = MasterData.MasterParaName2Code(ReportFilters.Item(11), 2, 0, paraGroup)
                     If paraCode = 0 Then
                         paraCon = paraCon & " and para2 = '" & ReportFilters.Item(11) & "'"
                     Else
@@ -364,7 +364,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(12) <> "" Then
-                    paraCode = master2.MasterParaName2Code(ReportFilters.Item(12), 3, 0, paraGroup)
+                    paraCode = MasterData.MasterParaName2Code(ReportFilters.Item(12), 3, 0, paraGroup)
                     If paraCode = 0 Then
                         paraCon = paraCon & " and para3 = '" & ReportFilters.Item(12) & "'"
                     Else
@@ -372,7 +372,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(13) <> "" Then
-                    paraCode = master2.MasterParaName2Code(ReportFilters.Item(13), 4, 0, paraGroup)
+                    paraCode = MasterData.MasterParaName2Code(ReportFilters.Item(13), 4, 0, paraGroup)
                     If paraCode = 0 Then
                         paraCon = paraCon & " and para4 = '" & ReportFilters.Item(13) & "'"
                     Else
@@ -380,7 +380,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(14) <> "" Then
-                    paraCode = master2.MasterParaName2Code(ReportFilters.Item(14), 5, 0, paraGroup)
+                    paraCode = MasterData.MasterParaName2Code(ReportFilters.Item(14), 5, 0, paraGroup)
                     If paraCode = 0 Then
                         paraCon = paraCon & " and para5 = '" & ReportFilters.Item(14) & "'"
                     Else
@@ -416,7 +416,7 @@ Partial Public Class MixReport2
             Dim AdjustmentAmt31 As Double = 0
             rs = New ADODB.Recordset
 
-            rs = db.RunSqlQueryReturn(Cmd, 1)
+            rs = QueryExecutor.RunSqlQueryReturn(Cmd, 1)
             RecCount = 1
             While Not rs.EOF
                 ' The loop stops as soon as reportAbort is set, and the rows already added stay in
@@ -501,7 +501,7 @@ Partial Public Class MixReport2
                     I = I + 1
                     arr(I) = Trim(rs.Fields("vchno").Value)
                     I = I + 1
-                    arr(I) = master2.Vchtype2ShortName(rs.Fields("vchtype").Value)
+                    arr(I) = MasterData.Vchtype2ShortName(rs.Fields("vchtype").Value)
                     I = I + 1
                     arr(I) = rs.Fields("pname").Value
                     I = I + 1
@@ -620,7 +620,7 @@ Partial Public Class MixReport2
                     I = I + 1
                     arr(I) = Trim(rs.Fields("vchno").Value)
                     I = I + 1
-                    arr(I) = master2.Vchtype2ShortName(rs.Fields("vchtype").Value)
+                    arr(I) = MasterData.Vchtype2ShortName(rs.Fields("vchtype").Value)
                     I = I + 1
                     arr(I) = rs.Fields("pname").Value
                     I = I + 1

@@ -310,7 +310,7 @@ Partial Public Class MixReport2
             TmpLastAltPrice = 0 : TmpAltQty1 = 0 : TmpTotalAltPrice = 0 : TmpTotalAltQty = 0
             TmpLastSubPrice = 0 : TmpSubQty1 = 0 : TmpTotalSubPrice = 0 : TmpTotalSubQty = 0
 
-            rsTmpReg = QueryObj.RunSqlQueryReturn(sqlStr, 1)
+            rsTmpReg = QueryExecutor.RunSqlQueryReturn(sqlStr, 1)
             tmpentercnt = 1
             Do While rsTmpReg.EOF = False
                 If AppGlobals.reportAbort Then Exit Do

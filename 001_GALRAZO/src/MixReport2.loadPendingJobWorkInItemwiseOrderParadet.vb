@@ -29,7 +29,7 @@ Partial Public Class MixReport2
             Call Add_Header_Footer(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             ' The item is resolved by name with master type 6, and its parameter-group
             ' configuration decides below which lookup the parameter filters use.
-            Dim ParaConfig As MasterConfig.udtMasterItemGrp = AppGlobals.MasterSettings.LoadItemGrpMaster(AppGlobals.MasterService.MasterCode2ParGrpCode(AppGlobals.MasterService.MasterName2Code(CStr(ReportFilters.Item(2)), 6, 0)))
+            Dim ParaConfig As MasterConfig.udtMasterItemGrp = AppGlobals.MasterSettings.LoadItemGrpMaster(AppGlobals.MasterData.MasterCode2ParGrpCode(AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters.Item(2)), 6, 0)))
             .Columns.Add("Ref. No.", 80, HorizontalAlignment.Left)
             .Columns.Add("Date", 100, HorizontalAlignment.Left)
             .Columns.Add("Due Date", 100, HorizontalAlignment.Left)
@@ -74,7 +74,7 @@ Partial Public Class MixReport2
             End If
             ' The parameter header converts the codes held in ReportFilters(10) to (14) into
             ' names, one after another, in order.
-            Lbl_Header3.Text = ("Para 1 : " + AppGlobals.MasterService.MasterParameterCode2Name((CStr(ReportFilters.Item(10)))) + ",Para 2 : " + AppGlobals.MasterService.MasterParameterCode2Name((CStr(ReportFilters.Item(11)))) + ",Para 3 : " + AppGlobals.MasterService.MasterParameterCode2Name((CStr(ReportFilters.Item(12)))) + ",Para 4 : " + AppGlobals.MasterService.MasterParameterCode2Name((CStr(ReportFilters.Item(13)))) + ",Para 5 : " + AppGlobals.MasterService.MasterParameterCode2Name((CStr(ReportFilters.Item(14)))))
+            Lbl_Header3.Text = ("Para 1 : " + AppGlobals.MasterData.MasterParameterCode2Name((CStr(ReportFilters.Item(10)))) + ",Para 2 : " + AppGlobals.MasterData.MasterParameterCode2Name((CStr(ReportFilters.Item(11)))) + ",Para 3 : " + AppGlobals.MasterData.MasterParameterCode2Name((CStr(ReportFilters.Item(12)))) + ",Para 4 : " + AppGlobals.MasterData.MasterParameterCode2Name((CStr(ReportFilters.Item(13)))) + ",Para 5 : " + AppGlobals.MasterData.MasterParameterCode2Name((CStr(ReportFilters.Item(14)))))
             ' Both the header dates and the row dates follow the company date setting:
             ' year-month-day through get_DateINYMD, otherwise dd-MM-yyyy.
             If Comp_CompanyDateType = CompanyDateType_YYYYMMDD Then
@@ -143,8 +143,8 @@ Partial Public Class MixReport2
                 End If
                 ' The item is resolved with master type 6 and the party with master type 2. Both
                 ' codes are spliced in as bare numbers.
-                tmpdt = tmpdt + " and mastercode1 = " & AppGlobals.MasterService.MasterName2Code(CStr(ReportFilters.Item(2)), 6, 0) & "  "
-                tmpdt = tmpdt + " and mastercode2 = " & AppGlobals.MasterService.MasterName2Code(CStr(ReportFilters.Item(0)), 2, 0) & ""
+                tmpdt = tmpdt + " and mastercode1 = " & AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters.Item(2)), 6, 0) & "  "
+                tmpdt = tmpdt + " and mastercode2 = " & AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters.Item(0)), 2, 0) & ""
                 ' The job id is compared as text with its single quotes doubled. The reference
                 ' code is inserted as a bare number because it has already passed through CLng.
                 tmpdt = tmpdt & " and jobid = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode = " & refCodeFilter & "  and rectype in(" & vchNatureType.Material_Out & ")"
@@ -160,7 +160,7 @@ Partial Public Class MixReport2
                         ' When the lookup returns 0, the filter compares the column with the typed
                         ' text. Otherwise it compares with the stored form: the fixed prefix
                         ' followed by the returned code.
-                        paraid = AppGlobals.MasterService.MasterParaName2Code(CStr(ReportFilters.Item(10)), 1, 0, -1)
+                        paraid = AppGlobals.MasterData.MasterParaName2Code(CStr(ReportFilters.Item(10)), 1, 0, -1)
                         If paraid = 0 Then
                             ' Single quotes in the typed value are doubled so the value stays a
                             ' single SQL string literal.
@@ -171,7 +171,7 @@ Partial Public Class MixReport2
                     End If
 
                     If CStr(ReportFilters.Item(11)) <> "" Then
-                        paraid = AppGlobals.MasterService.MasterParaName2Code(CStr(ReportFilters.Item(11)), 2, 0, -1)
+                        paraid = AppGlobals.MasterData.MasterParaName2Code(CStr(ReportFilters.Item(11)), 2, 0, -1)
                         If paraid = 0 Then
                             lotPWiseFilter = lotPWiseFilter + " and para2 = '" & Replace(CStr(ReportFilters(11)), "'", "''") & "'"
                         Else
@@ -180,7 +180,7 @@ Partial Public Class MixReport2
                     End If
 
                     If CStr(ReportFilters.Item(12)) <> "" Then
-                        paraid = AppGlobals.MasterService.MasterParaName2Code(CStr(ReportFilters.Item(12)), 3, 0, -1)
+                        paraid = AppGlobals.MasterData.MasterParaName2Code(CStr(ReportFilters.Item(12)), 3, 0, -1)
                         If paraid = 0 Then
                             lotPWiseFilter = lotPWiseFilter + " and para3 = '" & Replace(CStr(ReportFilters(12)), "'", "''") & "'"
                         Else
@@ -189,7 +189,7 @@ Partial Public Class MixReport2
                     End If
 
                     If CStr(ReportFilters.Item(13)) <> "" Then
-                        paraid = AppGlobals.MasterService.MasterParaName2Code(CStr(ReportFilters.Item(13)), 4, 0, -1)
+                        paraid = AppGlobals.MasterData.MasterParaName2Code(CStr(ReportFilters.Item(13)), 4, 0, -1)
                         If paraid = 0 Then
                             lotPWiseFilter = lotPWiseFilter + " and para4 = '" & Replace(CStr(ReportFilters(13)), "'", "''") & "'"
                         Else
@@ -198,7 +198,7 @@ Partial Public Class MixReport2
                     End If
 
                     If CStr(ReportFilters.Item(14)) <> "" Then
-                        paraid = AppGlobals.MasterService.MasterParaName2Code(CStr(ReportFilters.Item(14)), 5, 0, -1)
+                        paraid = AppGlobals.MasterData.MasterParaName2Code(CStr(ReportFilters.Item(14)), 5, 0, -1)
                         If paraid = 0 Then
                             lotPWiseFilter = lotPWiseFilter + " and para5 = '" & Replace(CStr(ReportFilters(14)), "'", "''") & "'"
                         Else
@@ -209,9 +209,9 @@ Partial Public Class MixReport2
                     ' In any configuration other than Normal, parameter names are looked up within
                     ' the item's parameter group. The same name can then resolve to a different
                     ' code than under Normal.
-                    paraGrpCode = AppGlobals.MasterService.MasterCode2ParGrpCode(AppGlobals.MasterService.MasterName2Code(CStr(ReportFilters.Item(2)), 6, 0))
+                    paraGrpCode = AppGlobals.MasterData.MasterCode2ParGrpCode(AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters.Item(2)), 6, 0))
                     If CStr(ReportFilters.Item(10)) <> "" Then
-                        paraid = AppGlobals.MasterService.MasterParaName2Code(CStr(ReportFilters.Item(10)), 1, 0, paraGrpCode)
+                        paraid = AppGlobals.MasterData.MasterParaName2Code(CStr(ReportFilters.Item(10)), 1, 0, paraGrpCode)
                         If paraid = 0 Then
                             lotPWiseFilter = lotPWiseFilter + " and para1 = '" & Replace(CStr(ReportFilters(10)), "'", "''") & "'"
                         Else
@@ -220,7 +220,7 @@ Partial Public Class MixReport2
                     End If
 
                     If CStr(ReportFilters.Item(11)) <> "" Then
-                        paraid = AppGlobals.MasterService.MasterParaName2Code(CStr(ReportFilters.Item(11)), 2, 0, paraGrpCode)
+                        paraid = AppGlobals.MasterData.MasterParaName2Code(CStr(ReportFilters.Item(11)), 2, 0, paraGrpCode)
                         If paraid = 0 Then
                             lotPWiseFilter = lotPWiseFilter + " and para2 = '" & Replace(CStr(ReportFilters(11)), "'", "''") & "'"
                         Else
@@ -229,7 +229,7 @@ Partial Public Class MixReport2
                     End If
 
                     If CStr(ReportFilters.Item(12)) <> "" Then
-                        paraid = AppGlobals.MasterService.MasterParaName2Code(CStr(ReportFilters.Item(12)), 3, 0, paraGrpCode)
+                        paraid = AppGlobals.MasterData.MasterParaName2Code(CStr(ReportFilters.Item(12)), 3, 0, paraGrpCode)
                         If paraid = 0 Then
                             lotPWiseFilter = lotPWiseFilter + " and para3 = '" & Replace(CStr(ReportFilters(12)), "'", "''") & "'"
                         Else
@@ -238,7 +238,7 @@ Partial Public Class MixReport2
                     End If
 
                     If CStr(ReportFilters.Item(13)) <> "" Then
-                        paraid = AppGlobals.MasterService.MasterParaName2Code(CStr(ReportFilters.Item(13)), 4, 0, paraGrpCode)
+                        paraid = AppGlobals.MasterData.MasterParaName2Code(CStr(ReportFilters.Item(13)), 4, 0, paraGrpCode)
                         If paraid = 0 Then
                             lotPWiseFilter = lotPWiseFilter + " and para4 = '" & Replace(CStr(ReportFilters(13)), "'", "''") & "'"
                         Else
@@ -247,7 +247,7 @@ Partial Public Class MixReport2
                     End If
 
                     If CStr(ReportFilters.Item(14)) <> "" Then
-                        paraid = AppGlobals.MasterService.MasterParaName2Code(CStr(ReportFilters.Item(14)), 5, 0, paraGrpCode)
+                        paraid = AppGlobals.MasterData.MasterParaName2Code(CStr(ReportFilters.Item(14)), 5, 0, paraGrpCode)
                         If paraid = 0 Then
                             lotPWiseFilter = lotPWiseFilter + " and para5 = '" & Replace(CStr(ReportFilters(14)), "'", "''") & "'"
                         Else
@@ -313,12 +313,12 @@ Partial Public Class MixReport2
                     tmpdt = tmpdt & "  from vchjobdetails where method=2 and rectype in(" & vchNatureType.Material_Out & ") and dated>=" & Get_DateForDB(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & Get_DateForDB(CDate(ReportFilters(4)), 0, False) & ""
                 End If
 
-                tmpdt = tmpdt + " and mastercode1 = " & AppGlobals.MasterService.MasterName2Code(CStr(ReportFilters.Item(2)), 6, 0) & "  "
-                tmpdt = tmpdt + " and mastercode2 = " & AppGlobals.MasterService.MasterName2Code(CStr(ReportFilters.Item(0)), 2, 0) & ""
+                tmpdt = tmpdt + " and mastercode1 = " & AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters.Item(2)), 6, 0) & "  "
+                tmpdt = tmpdt + " and mastercode2 = " & AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters.Item(0)), 2, 0) & ""
                 tmpdt = tmpdt & " and jobid = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode = " & refCodeFilter & "  and rectype in(" & vchNatureType.Material_Issue & "," & vchNatureType.Material_Out & ")"
                 If ParaConfig.ParameterConfigType = MasterConfig.udtMasterItemGrp.ParameterConfigTypes.Normal Then
                     If CStr(ReportFilters.Item(10)) <> "" Then
-                        paraid = AppGlobals.MasterService.MasterParaName2Code(CStr(ReportFilters.Item(10)), 1, 0, -1)
+                        paraid = AppGlobals.MasterData.MasterParaName2Code(CStr(ReportFilters.Item(10)), 1, 0, -1)
                         If paraid = 0 Then
                             lotPWiseFilter = lotPWiseFilter + " and para1 = '" & Replace(CStr(ReportFilters(10)), "'", "''") & "'"
                         Else
@@ -327,7 +327,7 @@ Partial Public Class MixReport2
                     End If
 
                     If CStr(ReportFilters.Item(11)) <> "" Then
-                        paraid = AppGlobals.MasterService.MasterParaName2Code(CStr(ReportFilters.Item(11)), 2, 0, -1)
+                        paraid = AppGlobals.MasterData.MasterParaName2Code(CStr(ReportFilters.Item(11)), 2, 0, -1)
                         If paraid = 0 Then
                             lotPWiseFilter = lotPWiseFilter + " and para2 = '" & Replace(CStr(ReportFilters(11)), "'", "''") & "'"
                         Else
@@ -336,7 +336,7 @@ Partial Public Class MixReport2
                     End If
 
                     If CStr(ReportFilters.Item(12)) <> "" Then
-                        paraid = AppGlobals.MasterService.MasterParaName2Code(CStr(ReportFilters.Item(12)), 3, 0, -1)
+                        paraid = AppGlobals.MasterData.MasterParaName2Code(CStr(ReportFilters.Item(12)), 3, 0, -1)
                         If paraid = 0 Then
                             lotPWiseFilter = lotPWiseFilter + " and para3 = '" & Replace(CStr(ReportFilters(12)), "'", "''") & "'"
                         Else
@@ -345,7 +345,7 @@ Partial Public Class MixReport2
                     End If
 
                     If CStr(ReportFilters.Item(13)) <> "" Then
-                        paraid = AppGlobals.MasterService.MasterParaName2Code(CStr(ReportFilters.Item(13)), 4, 0, -1)
+                        paraid = AppGlobals.MasterData.MasterParaName2Code(CStr(ReportFilters.Item(13)), 4, 0, -1)
                         If paraid = 0 Then
                             lotPWiseFilter = lotPWiseFilter + " and para4 = '" & Replace(CStr(ReportFilters(13)), "'", "''") & "'"
                         Else
@@ -354,7 +354,7 @@ Partial Public Class MixReport2
                     End If
 
                     If CStr(ReportFilters.Item(14)) <> "" Then
-                        paraid = AppGlobals.MasterService.MasterParaName2Code(CStr(ReportFilters.Item(14)), 5, 0, -1)
+                        paraid = AppGlobals.MasterData.MasterParaName2Code(CStr(ReportFilters.Item(14)), 5, 0, -1)
                         If paraid = 0 Then
                             lotPWiseFilter = lotPWiseFilter + " and para5 = '" & Replace(CStr(ReportFilters(14)), "'", "''") & "'"
                         Else
@@ -362,9 +362,9 @@ Partial Public Class MixReport2
                         End If
                     End If
                 Else
-                    paraGrpCode = AppGlobals.MasterService.MasterCode2ParGrpCode(AppGlobals.MasterService.MasterName2Code(CStr(ReportFilters.Item(2)), 6, 0))
+                    paraGrpCode = AppGlobals.MasterData.MasterCode2ParGrpCode(AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters.Item(2)), 6, 0))
                     If CStr(ReportFilters.Item(10)) <> "" Then
-                        paraid = AppGlobals.MasterService.MasterParaName2Code(CStr(ReportFilters.Item(10)), 1, 0, paraGrpCode)
+                        paraid = AppGlobals.MasterData.MasterParaName2Code(CStr(ReportFilters.Item(10)), 1, 0, paraGrpCode)
                         If paraid = 0 Then
                             lotPWiseFilter = lotPWiseFilter + " and para1 = '" & Replace(CStr(ReportFilters(10)), "'", "''") & "'"
                         Else
@@ -373,7 +373,7 @@ Partial Public Class MixReport2
                     End If
 
                     If CStr(ReportFilters.Item(11)) <> "" Then
-                        paraid = AppGlobals.MasterService.MasterParaName2Code(CStr(ReportFilters.Item(11)), 2, 0, paraGrpCode)
+                        paraid = AppGlobals.MasterData.MasterParaName2Code(CStr(ReportFilters.Item(11)), 2, 0, paraGrpCode)
                         If paraid = 0 Then
                             lotPWiseFilter = lotPWiseFilter + " and para2 = '" & Replace(CStr(ReportFilters(11)), "'", "''") & "'"
                         Else
@@ -382,7 +382,7 @@ Partial Public Class MixReport2
                     End If
 
                     If CStr(ReportFilters.Item(12)) <> "" Then
-                        paraid = AppGlobals.MasterService.MasterParaName2Code(CStr(ReportFilters.Item(12)), 3, 0, paraGrpCode)
+                        paraid = AppGlobals.MasterData.MasterParaName2Code(CStr(ReportFilters.Item(12)), 3, 0, paraGrpCode)
                         If paraid = 0 Then
                             lotPWiseFilter = lotPWiseFilter + " and para3 = '" & Replace(CStr(ReportFilters(12)), "'", "''") & "'"
                         Else
@@ -391,7 +391,7 @@ Partial Public Class MixReport2
                     End If
 
                     If CStr(ReportFilters.Item(13)) <> "" Then
-                        paraid = AppGlobals.MasterService.MasterParaName2Code(CStr(ReportFilters.Item(13)), 4, 0, paraGrpCode)
+                        paraid = AppGlobals.MasterData.MasterParaName2Code(CStr(ReportFilters.Item(13)), 4, 0, paraGrpCode)
                         If paraid = 0 Then
                             lotPWiseFilter = lotPWiseFilter + " and para4 = '" & Replace(CStr(ReportFilters(13)), "'", "''") & "'"
                         Else
@@ -400,7 +400,7 @@ Partial Public Class MixReport2
                     End If
 
                     If CStr(ReportFilters.Item(14)) <> "" Then
-                        paraid = AppGlobals.MasterService.MasterParaName2Code(CStr(ReportFilters.Item(14)), 5, 0, paraGrpCode)
+                        paraid = AppGlobals.MasterData.MasterParaName2Code(CStr(ReportFilters.Item(14)), 5, 0, paraGrpCode)
                         If paraid = 0 Then
                             lotPWiseFilter = lotPWiseFilter + " and para5 = '" & Replace(CStr(ReportFilters(14)), "'", "''") & "'"
                         Else
@@ -442,13 +442,13 @@ Partial Public Class MixReport2
                 Else
                     tmpdt = tmpdt & "  from vchitemref where  method=1 and rectype in(" & vchNatureType.Material_Issue & "," & vchNatureType.Material_Issue & "," & vchNatureType.VchPurcExp & ") and vchtype in(" & allvchType & ")  and dated>=" & Get_DateForDB(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & Get_DateForDB(CDate(ReportFilters(4)), 0, False) & ""
                 End If
-                tmpdt = tmpdt + " and itemcode = " & AppGlobals.MasterService.MasterName2Code(CStr(ReportFilters.Item(2)), 6, 0) & "  "
-                tmpdt = tmpdt + " and partycode = " & AppGlobals.MasterService.MasterName2Code(CStr(ReportFilters.Item(0)), 2, 0) & ""
+                tmpdt = tmpdt + " and itemcode = " & AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters.Item(2)), 6, 0) & "  "
+                tmpdt = tmpdt + " and partycode = " & AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters.Item(0)), 2, 0) & ""
                 tmpdt = tmpdt & " and refno = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode = " & refCodeFilter & "  and rectype in(" & vchNatureType.Material_Issue & "," & vchNatureType.Material_Issue & "," & vchNatureType.VchPurcExp & ")"
                 tmpdt = tmpdt & " and vchcode in(select vchcode from tran1 as t where t.matissrectype in(" & vchNatureType.Material_Issue & ",4) or (t.matissrectype=12 and t.type=11))"
                 If ParaConfig.ParameterConfigType = MasterConfig.udtMasterItemGrp.ParameterConfigTypes.Normal Then
                     If CStr(ReportFilters.Item(10)) <> "" Then
-                        paraid = AppGlobals.MasterService.MasterParaName2Code(CStr(ReportFilters.Item(10)), 1, 0, -1)
+                        paraid = AppGlobals.MasterData.MasterParaName2Code(CStr(ReportFilters.Item(10)), 1, 0, -1)
                         If paraid = 0 Then
                             lotPWiseFilter = lotPWiseFilter + " and para1 = '" & Replace(CStr(ReportFilters(10)), "'", "''") & "'"
                         Else
@@ -457,7 +457,7 @@ Partial Public Class MixReport2
                     End If
 
                     If CStr(ReportFilters.Item(11)) <> "" Then
-                        paraid = AppGlobals.MasterService.MasterParaName2Code(CStr(ReportFilters.Item(11)), 2, 0, -1)
+                        paraid = AppGlobals.MasterData.MasterParaName2Code(CStr(ReportFilters.Item(11)), 2, 0, -1)
                         If paraid = 0 Then
                             lotPWiseFilter = lotPWiseFilter + " and para2 = '" & Replace(CStr(ReportFilters(11)), "'", "''") & "'"
                         Else
@@ -466,7 +466,7 @@ Partial Public Class MixReport2
                     End If
 
                     If CStr(ReportFilters.Item(12)) <> "" Then
-                        paraid = AppGlobals.MasterService.MasterParaName2Code(CStr(ReportFilters.Item(12)), 3, 0, -1)
+                        paraid = AppGlobals.MasterData.MasterParaName2Code(CStr(ReportFilters.Item(12)), 3, 0, -1)
                         If paraid = 0 Then
                             lotPWiseFilter = lotPWiseFilter + " and para3 = '" & Replace(CStr(ReportFilters(12)), "'", "''") & "'"
                         Else
@@ -475,7 +475,7 @@ Partial Public Class MixReport2
                     End If
 
                     If CStr(ReportFilters.Item(13)) <> "" Then
-                        paraid = AppGlobals.MasterService.MasterParaName2Code(CStr(ReportFilters.Item(13)), 4, 0, -1)
+                        paraid = AppGlobals.MasterData.MasterParaName2Code(CStr(ReportFilters.Item(13)), 4, 0, -1)
                         If paraid = 0 Then
                             lotPWiseFilter = lotPWiseFilter + " and para4 = '" & Replace(CStr(ReportFilters(13)), "'", "''") & "'"
                         Else
@@ -484,7 +484,7 @@ Partial Public Class MixReport2
                     End If
 
                     If CStr(ReportFilters.Item(14)) <> "" Then
-                        paraid = AppGlobals.MasterService.MasterParaName2Code(CStr(ReportFilters.Item(14)), 5, 0, -1)
+                        paraid = AppGlobals.MasterData.MasterParaName2Code(CStr(ReportFilters.Item(14)), 5, 0, -1)
                         If paraid = 0 Then
                             lotPWiseFilter = lotPWiseFilter + " and para5 = '" & Replace(CStr(ReportFilters(14)), "'", "''") & "'"
                         Else
@@ -492,9 +492,9 @@ Partial Public Class MixReport2
                         End If
                     End If
                 Else
-                    paraGrpCode = AppGlobals.MasterService.MasterCode2ParGrpCode(AppGlobals.MasterService.MasterName2Code(CStr(ReportFilters.Item(2)), 6, 0))
+                    paraGrpCode = AppGlobals.MasterData.MasterCode2ParGrpCode(AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters.Item(2)), 6, 0))
                     If CStr(ReportFilters.Item(10)) <> "" Then
-                        paraid = AppGlobals.MasterService.MasterParaName2Code(CStr(ReportFilters.Item(10)), 1, 0, paraGrpCode)
+                        paraid = AppGlobals.MasterData.MasterParaName2Code(CStr(ReportFilters.Item(10)), 1, 0, paraGrpCode)
                         If paraid = 0 Then
                             lotPWiseFilter = lotPWiseFilter + " and para1 = '" & Replace(CStr(ReportFilters(10)), "'", "''") & "'"
                         Else
@@ -503,7 +503,7 @@ Partial Public Class MixReport2
                     End If
 
                     If CStr(ReportFilters.Item(11)) <> "" Then
-                        paraid = AppGlobals.MasterService.MasterParaName2Code(CStr(ReportFilters.Item(11)), 2, 0, paraGrpCode)
+                        paraid = AppGlobals.MasterData.MasterParaName2Code(CStr(ReportFilters.Item(11)), 2, 0, paraGrpCode)
                         If paraid = 0 Then
                             lotPWiseFilter = lotPWiseFilter + " and para2 = '" & Replace(CStr(ReportFilters(11)), "'", "''") & "'"
                         Else
@@ -512,7 +512,7 @@ Partial Public Class MixReport2
                     End If
 
                     If CStr(ReportFilters.Item(12)) <> "" Then
-                        paraid = AppGlobals.MasterService.MasterParaName2Code(CStr(ReportFilters.Item(12)), 3, 0, paraGrpCode)
+                        paraid = AppGlobals.MasterData.MasterParaName2Code(CStr(ReportFilters.Item(12)), 3, 0, paraGrpCode)
                         If paraid = 0 Then
                             lotPWiseFilter = lotPWiseFilter + " and para3 = '" & Replace(CStr(ReportFilters(12)), "'", "''") & "'"
                         Else
@@ -521,7 +521,7 @@ Partial Public Class MixReport2
                     End If
 
                     If CStr(ReportFilters.Item(13)) <> "" Then
-                        paraid = AppGlobals.MasterService.MasterParaName2Code(CStr(ReportFilters.Item(13)), 4, 0, paraGrpCode)
+                        paraid = AppGlobals.MasterData.MasterParaName2Code(CStr(ReportFilters.Item(13)), 4, 0, paraGrpCode)
                         If paraid = 0 Then
                             lotPWiseFilter = lotPWiseFilter + " and para4 = '" & Replace(CStr(ReportFilters(13)), "'", "''") & "'"
                         Else
@@ -530,7 +530,7 @@ Partial Public Class MixReport2
                     End If
 
                     If CStr(ReportFilters.Item(14)) <> "" Then
-                        paraid = AppGlobals.MasterService.MasterParaName2Code(CStr(ReportFilters.Item(14)), 5, 0, paraGrpCode)
+                        paraid = AppGlobals.MasterData.MasterParaName2Code(CStr(ReportFilters.Item(14)), 5, 0, paraGrpCode)
                         If paraid = 0 Then
                             lotPWiseFilter = lotPWiseFilter + " and para5 = '" & Replace(CStr(ReportFilters(14)), "'", "''") & "'"
                         Else
@@ -582,12 +582,12 @@ Partial Public Class MixReport2
                     tmpdt = tmpdt & "  from vchitemref where method=2 and rectype in(" & vchNatureType.Material_Issue & "," & vchNatureType.Material_Issue & "," & vchNatureType.VchPurcExp & ") and dated>=" & Get_DateForDB(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & Get_DateForDB(CDate(ReportFilters(4)), 0, False) & ""
                 End If
 
-                tmpdt = tmpdt + " and itemcode = " & AppGlobals.MasterService.MasterName2Code(CStr(ReportFilters.Item(2)), 6, 0) & "  "
-                tmpdt = tmpdt + " and partycode = " & AppGlobals.MasterService.MasterName2Code(CStr(ReportFilters.Item(0)), 2, 0) & ""
+                tmpdt = tmpdt + " and itemcode = " & AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters.Item(2)), 6, 0) & "  "
+                tmpdt = tmpdt + " and partycode = " & AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters.Item(0)), 2, 0) & ""
                 tmpdt = tmpdt & " and refno = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode = " & refCodeFilter & "  and rectype in(" & vchNatureType.Material_Issue & "," & vchNatureType.Material_Issue & "," & vchNatureType.VchPurcExp & ")"
                 If ParaConfig.ParameterConfigType = MasterConfig.udtMasterItemGrp.ParameterConfigTypes.Normal Then
                     If CStr(ReportFilters.Item(10)) <> "" Then
-                        paraid = AppGlobals.MasterService.MasterParaName2Code(CStr(ReportFilters.Item(10)), 1, 0, -1)
+                        paraid = AppGlobals.MasterData.MasterParaName2Code(CStr(ReportFilters.Item(10)), 1, 0, -1)
                         If paraid = 0 Then
                             lotPWiseFilter = lotPWiseFilter + " and para1 = '" & Replace(CStr(ReportFilters(10)), "'", "''") & "'"
                         Else
@@ -596,7 +596,7 @@ Partial Public Class MixReport2
                     End If
 
                     If CStr(ReportFilters.Item(11)) <> "" Then
-                        paraid = AppGlobals.MasterService.MasterParaName2Code(CStr(ReportFilters.Item(11)), 2, 0, -1)
+                        paraid = AppGlobals.MasterData.MasterParaName2Code(CStr(ReportFilters.Item(11)), 2, 0, -1)
                         If paraid = 0 Then
                             lotPWiseFilter = lotPWiseFilter + " and para2 = '" & Replace(CStr(ReportFilters(11)), "'", "''") & "'"
                         Else
@@ -605,7 +605,7 @@ Partial Public Class MixReport2
                     End If
 
                     If CStr(ReportFilters.Item(12)) <> "" Then
-                        paraid = AppGlobals.MasterService.MasterParaName2Code(CStr(ReportFilters.Item(12)), 3, 0, -1)
+                        paraid = AppGlobals.MasterData.MasterParaName2Code(CStr(ReportFilters.Item(12)), 3, 0, -1)
                         If paraid = 0 Then
                             lotPWiseFilter = lotPWiseFilter + " and para3 = '" & Replace(CStr(ReportFilters(12)), "'", "''") & "'"
                         Else
@@ -614,7 +614,7 @@ Partial Public Class MixReport2
                     End If
 
                     If CStr(ReportFilters.Item(13)) <> "" Then
-                        paraid = AppGlobals.MasterService.MasterParaName2Code(CStr(ReportFilters.Item(13)), 4, 0, -1)
+                        paraid = AppGlobals.MasterData.MasterParaName2Code(CStr(ReportFilters.Item(13)), 4, 0, -1)
                         If paraid = 0 Then
                             lotPWiseFilter = lotPWiseFilter + " and para4 = '" & Replace(CStr(ReportFilters(13)), "'", "''") & "'"
                         Else
@@ -623,7 +623,7 @@ Partial Public Class MixReport2
                     End If
 
                     If CStr(ReportFilters.Item(14)) <> "" Then
-                        paraid = AppGlobals.MasterService.MasterParaName2Code(CStr(ReportFilters.Item(14)), 5, 0, -1)
+                        paraid = AppGlobals.MasterData.MasterParaName2Code(CStr(ReportFilters.Item(14)), 5, 0, -1)
                         If paraid = 0 Then
                             lotPWiseFilter = lotPWiseFilter + " and para5 = '" & Replace(CStr(ReportFilters(14)), "'", "''") & "'"
                         Else
@@ -631,9 +631,9 @@ Partial Public Class MixReport2
                         End If
                     End If
                 Else
-                    paraGrpCode = AppGlobals.MasterService.MasterCode2ParGrpCode(AppGlobals.MasterService.MasterName2Code(CStr(ReportFilters.Item(2)), 6, 0))
+                    paraGrpCode = AppGlobals.MasterData.MasterCode2ParGrpCode(AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters.Item(2)), 6, 0))
                     If CStr(ReportFilters.Item(10)) <> "" Then
-                        paraid = AppGlobals.MasterService.MasterParaName2Code(CStr(ReportFilters.Item(10)), 1, 0, paraGrpCode)
+                        paraid = AppGlobals.MasterData.MasterParaName2Code(CStr(ReportFilters.Item(10)), 1, 0, paraGrpCode)
                         If paraid = 0 Then
                             lotPWiseFilter = lotPWiseFilter + " and para1 = '" & Replace(CStr(ReportFilters(10)), "'", "''") & "'"
                         Else
@@ -642,7 +642,7 @@ Partial Public Class MixReport2
                     End If
 
                     If CStr(ReportFilters.Item(11)) <> "" Then
-                        paraid = AppGlobals.MasterService.MasterParaName2Code(CStr(ReportFilters.Item(11)), 2, 0, paraGrpCode)
+                        paraid = AppGlobals.MasterData.MasterParaName2Code(CStr(ReportFilters.Item(11)), 2, 0, paraGrpCode)
                         If paraid = 0 Then
                             lotPWiseFilter = lotPWiseFilter + " and para2 = '" & Replace(CStr(ReportFilters(11)), "'", "''") & "'"
                         Else
@@ -651,7 +651,7 @@ Partial Public Class MixReport2
                     End If
 
                     If CStr(ReportFilters.Item(12)) <> "" Then
-                        paraid = AppGlobals.MasterService.MasterParaName2Code(CStr(ReportFilters.Item(12)), 3, 0, paraGrpCode)
+                        paraid = AppGlobals.MasterData.MasterParaName2Code(CStr(ReportFilters.Item(12)), 3, 0, paraGrpCode)
                         If paraid = 0 Then
                             lotPWiseFilter = lotPWiseFilter + " and para3 = '" & Replace(CStr(ReportFilters(12)), "'", "''") & "'"
                         Else
@@ -660,7 +660,7 @@ Partial Public Class MixReport2
                     End If
 
                     If CStr(ReportFilters.Item(13)) <> "" Then
-                        paraid = AppGlobals.MasterService.MasterParaName2Code(CStr(ReportFilters.Item(13)), 4, 0, paraGrpCode)
+                        paraid = AppGlobals.MasterData.MasterParaName2Code(CStr(ReportFilters.Item(13)), 4, 0, paraGrpCode)
                         If paraid = 0 Then
                             lotPWiseFilter = lotPWiseFilter + " and para4 = '" & Replace(CStr(ReportFilters(13)), "'", "''") & "'"
                         Else
@@ -669,7 +669,7 @@ Partial Public Class MixReport2
                     End If
 
                     If CStr(ReportFilters.Item(14)) <> "" Then
-                        paraid = AppGlobals.MasterService.MasterParaName2Code(CStr(ReportFilters.Item(14)), 5, 0, paraGrpCode)
+                        paraid = AppGlobals.MasterData.MasterParaName2Code(CStr(ReportFilters.Item(14)), 5, 0, paraGrpCode)
                         If paraid = 0 Then
                             lotPWiseFilter = lotPWiseFilter + " and para5 = '" & Replace(CStr(ReportFilters(14)), "'", "''") & "'"
                         Else
@@ -790,7 +790,7 @@ Partial Public Class MixReport2
                         j = j + 1
                         ' The voucher type code is shown through its short name rather than as a
                         ' number.
-                        Rowdata(j) = AppGlobals.MasterService.Vchtype2ShortName((rsPartyBook.Fields("vchtype").Value))
+                        Rowdata(j) = AppGlobals.MasterData.Vchtype2ShortName((rsPartyBook.Fields("vchtype").Value))
                         j = j + 1
                         Rowdata(j) = rsPartyBook.Fields("pname").Value
                         j = j + 1
@@ -921,7 +921,7 @@ Partial Public Class MixReport2
                         j = j + 1
                         Rowdata(j) = Trim(rsPartyBook.Fields("vchno").Value)
                         j = j + 1
-                        Rowdata(j) = AppGlobals.MasterService.Vchtype2ShortName((rsPartyBook.Fields("vchtype").Value))
+                        Rowdata(j) = AppGlobals.MasterData.Vchtype2ShortName((rsPartyBook.Fields("vchtype").Value))
                         j = j + 1
                         Rowdata(j) = rsPartyBook.Fields("pname").Value
                         j = j + 1

@@ -161,9 +161,9 @@ Partial Public Class MixReport2
 
                 ' Item and party are matched by the codes looked up from their names in filters 2
                 ' and 0.
-                Query = Query & " and mastercode1 = " & MasterSvc.MasterName2Code(ReportFilters.Item(2), 6, 0) & "  "
+                Query = Query & " and mastercode1 = " & MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0) & "  "
 
-                Query = Query & " and mastercode2 = " & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
+                Query = Query & " and mastercode2 = " & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
 
 
                 ' Single quotes in the job id are doubled so the value stays one SQL string
@@ -233,9 +233,9 @@ Partial Public Class MixReport2
 
                 End If
 
-                Query = Query & " and mastercode1 = " & MasterSvc.MasterName2Code(ReportFilters.Item(2), 6, 0) & "  "
+                Query = Query & " and mastercode1 = " & MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0) & "  "
 
-                Query = Query & " and mastercode2 = " & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
+                Query = Query & " and mastercode2 = " & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
 
 
                 Query = Query & " and jobid = '" & Replace(ReportFilters.Item(1) & "", "'", "''") & "' and refcode = " & RefCode & "  and rectype in(" & 802 & ")"
@@ -286,9 +286,9 @@ Partial Public Class MixReport2
 
                 End If
 
-                Query = Query & " and itemcode = " & MasterSvc.MasterName2Code(ReportFilters.Item(2), 6, 0) & "  "
+                Query = Query & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0) & "  "
 
-                Query = Query & " and partycode = " & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
+                Query = Query & " and partycode = " & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
 
                 Query = Query & " and refno = '" & Replace(ReportFilters.Item(1) & "", "'", "''") & "' and refcode = " & RefCode & "  and rectype in(" & 803 & "," & 4 & ")"
                 Query = Query + " and vchcode in(select vchcode from tran1 as t where t.matissrectype in(4) or (t.matissrectype=12 and t.type=11))"
@@ -345,9 +345,9 @@ Partial Public Class MixReport2
 
                 End If
 
-                Query = Query & " and itemcode = " & MasterSvc.MasterName2Code(ReportFilters.Item(2), 6, 0) & "  "
+                Query = Query & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0) & "  "
 
-                Query = Query & " and partycode = " & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
+                Query = Query & " and partycode = " & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
 
                 Query = Query & " and refno = '" & Replace(ReportFilters.Item(1) & "", "'", "''") & "' and refcode = " & RefCode & "  and rectype in(" & 803 & "," & 4 & ")"
                 Query = Query + " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,vchno,vchtype order by dated,refno,method"
@@ -377,7 +377,7 @@ Partial Public Class MixReport2
             D17 = 0
 
             Rsmf = New ADODB.Recordset
-            Rsmf = QueryExec.RunSqlQueryReturn(Query, 1)
+            Rsmf = QueryExecutor.RunSqlQueryReturn(Query, 1)
             Dim ReportRowNo As Integer
             ReportRowNo = 1
             While Not Rsmf.EOF
@@ -472,7 +472,7 @@ Partial Public Class MixReport2
 
                     a(ColCount) = Trim(Rsmf.Fields("vchno").Value)
                     ColCount = ColCount + 1
-                    a(ColCount) = MasterSvc.Vchtype2ShortName(Rsmf.Fields("vchtype").Value)
+                    a(ColCount) = MasterData.Vchtype2ShortName(Rsmf.Fields("vchtype").Value)
                     ColCount = ColCount + 1
 
                     a(ColCount) = Rsmf.Fields("pname").Value
@@ -618,7 +618,7 @@ Partial Public Class MixReport2
 
                     a(ColCount) = Trim(Rsmf.Fields("vchno").Value)
                     ColCount = ColCount + 1
-                    a(ColCount) = MasterSvc.Vchtype2ShortName(Rsmf.Fields("vchtype").Value)
+                    a(ColCount) = MasterData.Vchtype2ShortName(Rsmf.Fields("vchtype").Value)
                     ColCount = ColCount + 1
 
                     a(ColCount) = Rsmf.Fields("pname").Value

@@ -39,7 +39,7 @@ Partial Public Class MixReport2
             generatemasHeadings(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             ' ParameterConfigType of the item's parameter group decides below whether parameter
             ' names resolve in group -1 or in the item's own group.
-            udtMaster = MasterCfg.LoadItemGrpMaster(MasterSvc.MasterCode2ParGrpCode(MasterSvc.MasterName2Code(ReportFilters(2), 6, 0)))
+            udtMaster = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6, 0)))
             MastList.Columns.Add("Ref. No.", 80, HorizontalAlignment.Left)
             MastList.Columns.Add("Date", 100, HorizontalAlignment.Left)
             MastList.Columns.Add("Due Date", 100, HorizontalAlignment.Left)
@@ -81,7 +81,7 @@ Partial Public Class MixReport2
                     MastList.Columns.Add("Amount", 100, HorizontalAlignment.Right)
                 End If
             End If
-            Lbl_Header3.Text = "Para 1 : " & MasterSvc.MasterParameterCode2Name(ReportFilters(10)) & ",Para 2 : " & MasterSvc.MasterParameterCode2Name(ReportFilters(11)) & ",Para 3 : " & MasterSvc.MasterParameterCode2Name(ReportFilters(12)) & ",Para 4 : " & MasterSvc.MasterParameterCode2Name(ReportFilters(13)) & ",Para 5 : " & MasterSvc.MasterParameterCode2Name(ReportFilters(14))
+            Lbl_Header3.Text = "Para 1 : " & MasterData.MasterParameterCode2Name(ReportFilters(10)) & ",Para 2 : " & MasterData.MasterParameterCode2Name(ReportFilters(11)) & ",Para 3 : " & MasterData.MasterParameterCode2Name(ReportFilters(12)) & ",Para 4 : " & MasterData.MasterParameterCode2Name(ReportFilters(13)) & ",Para 5 : " & MasterData.MasterParameterCode2Name(ReportFilters(14))
             ' Header dates go through BsToEn when the company date type is CompanyDateTypeBS, and
             ' use dd-MM-yyyy otherwise, the same as the row dates.
             If AppGlobals.Comp_CompanyDateType = CompanyDateTypeBS Then
@@ -152,8 +152,8 @@ Partial Public Class MixReport2
             Else
                 queryStr = queryStr & "  from vchjobdetails where  method=1 and rectype = " & recTypeFltr & "  and vchtype in(" & stkPostCode & ")  and dated>=" & funcToGetDateString(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & funcToGetDateString(CDate(ReportFilters(4)), 0, False) & ""
             End If
-            queryStr = queryStr & " and mastercode1 = " & MasterSvc.MasterName2Code(ReportFilters(2), 6, 0) & "  "
-            queryStr = queryStr & " and mastercode2 = " & MasterSvc.MasterName2Code(ReportFilters(0), 2, 0) & ""
+            queryStr = queryStr & " and mastercode1 = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & "  "
+            queryStr = queryStr & " and mastercode2 = " & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ""
             ' Doubling single quotes keeps the job id inside one SQL string literal.
             queryStr = queryStr & " and jobid = '" & Replace(ReportFilters(1) & "", "'", "''") & "'"
             queryStr = queryStr & " and refcode = " & refCodeFltr & ""
@@ -165,7 +165,7 @@ Partial Public Class MixReport2
             ' compared as is. Otherwise the stored form is '@#@#@#' followed by the code.
             If udtMaster.ParameterConfigType = 0 Then
                 If ReportFilters(10) <> "" Then
-                    pCode = MasterSvc.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
+                    pCode = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
                     If pCode = 0 Then
                         fltrString = fltrString & " and para1 = '" & ReportFilters(10) & "'"
                     Else
@@ -174,7 +174,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(11) <> "" Then
-                    pCode = MasterSvc.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
+                    pCode = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
                     If pCode = 0 Then
                         fltrString = fltrString & " and para2 = '" & ReportFilters(11) & "'"
                     Else
@@ -182,7 +182,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(12) <> "" Then
-                    pCode = MasterSvc.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
+                    pCode = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
                     If pCode = 0 Then
                         fltrString = fltrString & " and para3 = '" & ReportFilters(12) & "'"
                     Else
@@ -190,7 +190,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(13) <> "" Then
-                    pCode = MasterSvc.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
+                    pCode = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
                     If pCode = 0 Then
                         fltrString = fltrString & " and para4 = '" & ReportFilters(13) & "'"
                     Else
@@ -198,7 +198,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(14) <> "" Then
-                    pCode = MasterSvc.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
+                    pCode = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
                     If pCode = 0 Then
                         fltrString = fltrString & " and para5 = '" & ReportFilters(14) & "'"
                     Else
@@ -207,9 +207,9 @@ Partial Public Class MixReport2
                 End If
             Else
                 ' The item's parameter group code narrows the name lookup to that group.
-                fltrParaGrpCode = MasterSvc.MasterCode2ParGrpCode(MasterSvc.MasterName2Code(ReportFilters(2), 6, 0))
+                fltrParaGrpCode = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6, 0))
                 If ReportFilters(10) <> "" Then
-                    pCode = MasterSvc.MasterParaName2Code(ReportFilters(10), 1, 0, fltrParaGrpCode)
+                    pCode = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, fltrParaGrpCode)
                     If pCode = 0 Then
                         fltrString = fltrString & " and para1 = '" & ReportFilters(10) & "'"
                     Else
@@ -218,7 +218,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(11) <> "" Then
-                    pCode = MasterSvc.MasterParaName2Code(ReportFilters(11), 2, 0, fltrParaGrpCode)
+                    pCode = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, fltrParaGrpCode)
                     If pCode = 0 Then
                         fltrString = fltrString & " and para2 = '" & ReportFilters(11) & "'"
                     Else
@@ -226,7 +226,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(12) <> "" Then
-                    pCode = MasterSvc.MasterParaName2Code(ReportFilters(12), 3, 0, fltrParaGrpCode)
+                    pCode = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, fltrParaGrpCode)
                     If pCode = 0 Then
                         fltrString = fltrString & " and para3 = '" & ReportFilters(12) & "'"
                     Else
@@ -234,7 +234,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(13) <> "" Then
-                    pCode = MasterSvc.MasterParaName2Code(ReportFilters(13), 4, 0, fltrParaGrpCode)
+                    pCode = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, fltrParaGrpCode)
                     If pCode = 0 Then
                         fltrString = fltrString & " and para4 = '" & ReportFilters(13) & "'"
                     Else
@@ -242,7 +242,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(14) <> "" Then
-                    pCode = MasterSvc.MasterParaName2Code(ReportFilters(14), 5, 0, fltrParaGrpCode)
+                    pCode = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, fltrParaGrpCode)
                     If pCode = 0 Then
                         fltrString = fltrString & " and para5 = '" & ReportFilters(14) & "'"
                     Else
@@ -308,15 +308,15 @@ Partial Public Class MixReport2
             Else
                 queryStr = queryStr & "  from vchjobdetails where method=2 and rectype = " & recTypeFltr & " and dated>=" & funcToGetDateString(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & funcToGetDateString(CDate(ReportFilters(4)), 0, False) & ""
             End If
-            queryStr = queryStr & " and mastercode1 = " & MasterSvc.MasterName2Code(ReportFilters(2), 6, 0) & "  "
-            queryStr = queryStr & " and mastercode2 = " & MasterSvc.MasterName2Code(ReportFilters(0), 2, 0) & ""
+            queryStr = queryStr & " and mastercode1 = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & "  "
+            queryStr = queryStr & " and mastercode2 = " & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ""
             queryStr = queryStr & " and jobid = '" & Replace(ReportFilters(1) & "", "'", "''") & "'"
             queryStr = queryStr & " and refcode = " & refCodeFltr & ""
             queryStr = queryStr & "  and rectype = " & recTypeFltr & ""
 
             If udtMaster.ParameterConfigType = 0 Then
                 If ReportFilters(10) <> "" Then
-                    pCode = MasterSvc.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
+                    pCode = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
                     If pCode = 0 Then
                         fltrString = fltrString & " and para1 = '" & ReportFilters(10) & "'"
                     Else
@@ -325,7 +325,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(11) <> "" Then
-                    pCode = MasterSvc.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
+                    pCode = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
                     If pCode = 0 Then
                         fltrString = fltrString & " and para2 = '" & ReportFilters(11) & "'"
                     Else
@@ -333,7 +333,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(12) <> "" Then
-                    pCode = MasterSvc.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
+                    pCode = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
                     If pCode = 0 Then
                         fltrString = fltrString & " and para3 = '" & ReportFilters(12) & "'"
                     Else
@@ -341,7 +341,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(13) <> "" Then
-                    pCode = MasterSvc.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
+                    pCode = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
                     If pCode = 0 Then
                         fltrString = fltrString & " and para4 = '" & ReportFilters(13) & "'"
                     Else
@@ -349,7 +349,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(14) <> "" Then
-                    pCode = MasterSvc.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
+                    pCode = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
                     If pCode = 0 Then
                         fltrString = fltrString & " and para5 = '" & ReportFilters(14) & "'"
                     Else
@@ -357,9 +357,9 @@ Partial Public Class MixReport2
                     End If
                 End If
             Else
-                fltrParaGrpCode = MasterSvc.MasterCode2ParGrpCode(MasterSvc.MasterName2Code(ReportFilters(2), 6, 0))
+                fltrParaGrpCode = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6, 0))
                 If ReportFilters(10) <> "" Then
-                    pCode = MasterSvc.MasterParaName2Code(ReportFilters(10), 1, 0, fltrParaGrpCode)
+                    pCode = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, fltrParaGrpCode)
                     If pCode = 0 Then
                         fltrString = fltrString & " and para1 = '" & ReportFilters(10) & "'"
                     Else
@@ -368,7 +368,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(11) <> "" Then
-                    pCode = MasterSvc.MasterParaName2Code(ReportFilters(11), 2, 0, fltrParaGrpCode)
+                    pCode = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, fltrParaGrpCode)
                     If pCode = 0 Then
                         fltrString = fltrString & " and para2 = '" & ReportFilters(11) & "'"
                     Else
@@ -376,7 +376,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(12) <> "" Then
-                    pCode = MasterSvc.MasterParaName2Code(ReportFilters(12), 3, 0, fltrParaGrpCode)
+                    pCode = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, fltrParaGrpCode)
                     If pCode = 0 Then
                         fltrString = fltrString & " and para3 = '" & ReportFilters(12) & "'"
                     Else
@@ -384,7 +384,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(13) <> "" Then
-                    pCode = MasterSvc.MasterParaName2Code(ReportFilters(13), 4, 0, fltrParaGrpCode)
+                    pCode = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, fltrParaGrpCode)
                     If pCode = 0 Then
                         fltrString = fltrString & " and para4 = '" & ReportFilters(13) & "'"
                     Else
@@ -392,7 +392,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(14) <> "" Then
-                    pCode = MasterSvc.MasterParaName2Code(ReportFilters(14), 5, 0, fltrParaGrpCode)
+                    pCode = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, fltrParaGrpCode)
                     If pCode = 0 Then
                         fltrString = fltrString & " and para5 = '" & ReportFilters(14) & "'"
                     Else
@@ -415,7 +415,7 @@ Partial Public Class MixReport2
             aWise_totpendQty1 = 0
             sWise_totpendQty1 = 0
             rst = New ADODB.Recordset
-            rst = db.RunSqlQueryReturn(queryStr, 1)
+            rst = QueryExecutor.RunSqlQueryReturn(queryStr, 1)
             reccnt = 1
             While rst.EOF = False
                 ' The loop stops as soon as reportAbort is True. Both the abort branch and the end
@@ -501,7 +501,7 @@ Partial Public Class MixReport2
                         k2 = k2 + 1
                         strMaster(k2) = Trim(rst.Fields("vchno").Value)
                         k2 = k2 + 1
-                        strMaster(k2) = MasterSvc.Vchtype2ShortName(rst.Fields("vchtype").Value)
+                        strMaster(k2) = MasterData.Vchtype2ShortName(rst.Fields("vchtype").Value)
                         k2 = k2 + 1
                         strMaster(k2) = rst.Fields("pname").Value
                         k2 = k2 + 1
@@ -627,7 +627,7 @@ Partial Public Class MixReport2
                     k2 = k2 + 1
                     strMaster(k2) = Trim(rst.Fields("vchno").Value)
                     k2 = k2 + 1
-                    strMaster(k2) = MasterSvc.Vchtype2ShortName(rst.Fields("vchtype").Value)
+                    strMaster(k2) = MasterData.Vchtype2ShortName(rst.Fields("vchtype").Value)
                     k2 = k2 + 1
                     strMaster(k2) = rst.Fields("pname").Value
                     k2 = k2 + 1

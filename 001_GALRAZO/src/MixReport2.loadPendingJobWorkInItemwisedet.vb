@@ -158,8 +158,8 @@ Partial Public Class MixReport2
 
             ' mastercode1 is matched to the item named in ReportFilters(2), the name shown in the
             ' header, and mastercode2 to ReportFilters(0).
-            SqlStr = SqlStr & " and mastercode1 = " & AppGlobals.MasterSrv.MasterName2Code(ReportFilters(2), 6, 0) & "  "
-            SqlStr = SqlStr & " and mastercode2 = " & AppGlobals.MasterSrv.MasterName2Code(ReportFilters(0), 2, 0) & ""
+            SqlStr = SqlStr & " and mastercode1 = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 6, 0) & "  "
+            SqlStr = SqlStr & " and mastercode2 = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ""
             ' Doubling each single quote keeps it inside the SQL string literal, so A1'B is sent
             ' as 'A1''B'.
             SqlStr = SqlStr & " and jobid = '" & Replace(ReportFilters(1), "'", "''") & "' and refcode = " & jobRefCode & "  and rectype = " & jobRecType & ""
@@ -226,8 +226,8 @@ Partial Public Class MixReport2
                 SqlStr = SqlStr & "  from vchjobdetails where method=2 and rectype = " & jobRecType & " and dated>=" & SqlFormatter.FormatDate(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & SqlFormatter.FormatDate(CDate(ReportFilters(4)), 0, False) & ""
             End If
 
-            SqlStr = SqlStr & " and mastercode1 = " & AppGlobals.MasterSrv.MasterName2Code(ReportFilters(2), 6, 0) & "  "
-            SqlStr = SqlStr & " and mastercode2 = " & AppGlobals.MasterSrv.MasterName2Code(ReportFilters(0), 2, 0) & ""
+            SqlStr = SqlStr & " and mastercode1 = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 6, 0) & "  "
+            SqlStr = SqlStr & " and mastercode2 = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ""
             SqlStr = SqlStr & " and jobid = '" & Replace(ReportFilters(1), "'", "''") & "' and refcode = " & jobRefCode & "  and rectype = " & jobRecType & ""
             ' The order by covers both halves of the union. The running pending balance in the
             ' loop follows this order, and on the same date sent rows (method 1) come before
@@ -241,7 +241,7 @@ Partial Public Class MixReport2
             Dim TotalPurchaseQty22 As Double = 0, tSubTotalPurchaseQty22 As Double = 0, tTRunningBal22 As Double = 0, subTotalPurchaseQty22 As Double = 0
 
             Dim rsTmp As New ADODB.Recordset
-            rsTmp = AppGlobals.QueryExec.RunSqlQueryReturn(SqlStr, 1)
+            rsTmp = AppGlobals.QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
             tmpCounter = 1
             ' The loop stops at the next row once AppGlobals.reportAbort is True. The end of this method
             ' always sets it True, so the caller must reset it to False before a new load, or no
@@ -291,7 +291,7 @@ Partial Public Class MixReport2
                     gridsr += 1
                     Fields(gridsr) = Trim(rsTmp.Fields("vchno").Value)
                     gridsr += 1
-                    Fields(gridsr) = AppGlobals.MasterSrv.Vchtype2ShortName(rsTmp.Fields("vchtype").Value)
+                    Fields(gridsr) = AppGlobals.MasterData.Vchtype2ShortName(rsTmp.Fields("vchtype").Value)
                     gridsr += 1
                     Fields(gridsr) = rsTmp.Fields("pname").Value
                     gridsr += 1
@@ -408,7 +408,7 @@ Partial Public Class MixReport2
                     gridsr += 1
                     Fields(gridsr) = Trim(rsTmp.Fields("vchno").Value)
                     gridsr += 1
-                    Fields(gridsr) = AppGlobals.MasterSrv.Vchtype2ShortName(rsTmp.Fields("vchtype").Value)
+                    Fields(gridsr) = AppGlobals.MasterData.Vchtype2ShortName(rsTmp.Fields("vchtype").Value)
                     gridsr += 1
                     Fields(gridsr) = rsTmp.Fields("pname").Value
                     gridsr += 1

@@ -56,7 +56,7 @@ Partial Public Class MixReport2
             ' The item's parameter group config decides below how para names are looked up. A
             ' ParameterConfigType of 0 means a global lookup; any other value scopes the lookup to
             ' the item's parameter group.
-            ParameterConfigType = MasterCfg.LoadItemGrpMaster(MasterSrv.MasterCode2ParGrpCode(MasterSrv.MasterName2Code(ReportFilters(2), 6)))
+            ParameterConfigType = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6)))
             ' The row loop fills cells by position through Colcnt, so the order and the conditions
             ' of these column adds must match the sequence of cell writes for both order rows and
             ' adjustment rows.
@@ -107,7 +107,7 @@ Partial Public Class MixReport2
 
             ' The header lists the five para filters in order, taking Para 1 to Para 5 from
             ' ReportFilters(10) to ReportFilters(14).
-            Lbl_Header3.Text = "Para 1 : " & MasterSrv.MasterParameterCode2Name(ReportFilters(10)) & ",Para 2 : " & MasterSrv.MasterParameterCode2Name(ReportFilters(11)) & ",Para 3 : " & MasterSrv.MasterParameterCode2Name(ReportFilters(12)) & ",Para 4 : " & MasterSrv.MasterParameterCode2Name(ReportFilters(13)) & ",Para 5 : " & MasterSrv.MasterParameterCode2Name(ReportFilters(14))
+            Lbl_Header3.Text = "Para 1 : " & MasterData.MasterParameterCode2Name(ReportFilters(10)) & ",Para 2 : " & MasterData.MasterParameterCode2Name(ReportFilters(11)) & ",Para 3 : " & MasterData.MasterParameterCode2Name(ReportFilters(12)) & ",Para 4 : " & MasterData.MasterParameterCode2Name(ReportFilters(13)) & ",Para 5 : " & MasterData.MasterParameterCode2Name(ReportFilters(14))
             If AppGlobals.Comp_CompanyDateType = DatedDateType Then
                 Lbl_Header2.Text = "From : " & ConvertDate2Str(ReportFilters(3)) & " To : " & ConvertDate2Str(ReportFilters(4))
             Else
@@ -178,8 +178,8 @@ Partial Public Class MixReport2
                 End If
                 ' Item and party names are resolved to codes with master types 6 and 2. The same
                 ' lookups are repeated in the adjustment half.
-                BifurcatedQryStr = BifurcatedQryStr & " and mastercode1 = " & MasterSrv.MasterName2Code(ReportFilters(2), 6) & "  "
-                BifurcatedQryStr = BifurcatedQryStr & " and mastercode2 = " & MasterSrv.MasterName2Code(ReportFilters(0), 2) & ""
+                BifurcatedQryStr = BifurcatedQryStr & " and mastercode1 = " & MasterData.MasterName2Code(ReportFilters(2), 6) & "  "
+                BifurcatedQryStr = BifurcatedQryStr & " and mastercode2 = " & MasterData.MasterName2Code(ReportFilters(0), 2) & ""
                 ' Quotes in the job id are doubled so it stays a single SQL string literal. Val
                 ' turns a non-numeric ReportFilters(8) into 0. Combined with "rectype in(802)"
                 ' above, only rectype 802 rows pass.
@@ -192,7 +192,7 @@ Partial Public Class MixReport2
                 ' returns 0, the filter text itself is compared, with its quotes doubled.
                 If ParameterConfigType.ParameterConfigType = 0 Then
                     If ReportFilters(10) <> "" Then
-                        ParameterCode1 = MasterSrv.MasterParaName2Code(ReportFilters(10), 1)
+                        ParameterCode1 = MasterData.MasterParaName2Code(ReportFilters(10), 1)
                         If ParameterCode1 = 0 Then
                             ParaID1 = ParaID1 & " and para1 = '" & Replace(CStr(ReportFilters(10)), "'", "''") & "'"
                         Else
@@ -200,7 +200,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(11) <> "" Then
-                        ParameterCode1 = MasterSrv.MasterParaName2Code(ReportFilters(11), 2)
+                        ParameterCode1 = MasterData.MasterParaName2Code(ReportFilters(11), 2)
                         If ParameterCode1 = 0 Then
                             ParaID1 = ParaID1 & " and para2 = '" & Replace(CStr(ReportFilters(11)), "'", "''") & "'"
                         Else
@@ -208,7 +208,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(12) <> "" Then
-                        ParameterCode1 = MasterSrv.MasterParaName2Code(ReportFilters(12), 3)
+                        ParameterCode1 = MasterData.MasterParaName2Code(ReportFilters(12), 3)
                         If ParameterCode1 = 0 Then
                             ParaID1 = ParaID1 & " and para3 = '" & Replace(CStr(ReportFilters(12)), "'", "''") & "'"
                         Else
@@ -216,7 +216,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(13) <> "" Then
-                        ParameterCode1 = MasterSrv.MasterParaName2Code(ReportFilters(13), 4)
+                        ParameterCode1 = MasterData.MasterParaName2Code(ReportFilters(13), 4)
                         If ParameterCode1 = 0 Then
                             ParaID1 = ParaID1 & " and para4 = '" & Replace(CStr(ReportFilters(13)), "'", "''") & "'"
                         Else
@@ -224,7 +224,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(14) <> "" Then
-                        ParameterCode1 = MasterSrv.MasterParaName2Code(ReportFilters(14), 5)
+                        ParameterCode1 = MasterData.MasterParaName2Code(ReportFilters(14), 5)
                         If ParameterCode1 = 0 Then
                             ParaID1 = ParaID1 & " and para5 = '" & Replace(CStr(ReportFilters(14)), "'", "''") & "'"
                         Else
@@ -234,9 +234,9 @@ Partial Public Class MixReport2
                 Else
                     ' Here each name is looked up within the item's parameter group code, so the
                     ' same name can resolve to a group-specific code.
-                    ParaSpecificGrpCode = MasterSrv.MasterCode2ParGrpCode(MasterSrv.MasterName2Code(ReportFilters(2), 6))
+                    ParaSpecificGrpCode = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6))
                     If ReportFilters(10) <> "" Then
-                        ParameterCode1 = MasterSrv.MasterParaName2Code(ReportFilters(10), 1, , ParaSpecificGrpCode)
+                        ParameterCode1 = MasterData.MasterParaName2Code(ReportFilters(10), 1, , ParaSpecificGrpCode)
                         If ParameterCode1 = 0 Then
                             ParaID1 = ParaID1 & " and para1 = '" & Replace(CStr(ReportFilters(10)), "'", "''") & "'"
                         Else
@@ -244,7 +244,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(11) <> "" Then
-                        ParameterCode1 = MasterSrv.MasterParaName2Code(ReportFilters(11), 2, , ParaSpecificGrpCode)
+                        ParameterCode1 = MasterData.MasterParaName2Code(ReportFilters(11), 2, , ParaSpecificGrpCode)
                         If ParameterCode1 = 0 Then
                             ParaID1 = ParaID1 & " and para2 = '" & Replace(CStr(ReportFilters(11)), "'", "''") & "'"
                         Else
@@ -252,7 +252,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(12) <> "" Then
-                        ParameterCode1 = MasterSrv.MasterParaName2Code(ReportFilters(12), 3, , ParaSpecificGrpCode)
+                        ParameterCode1 = MasterData.MasterParaName2Code(ReportFilters(12), 3, , ParaSpecificGrpCode)
                         If ParameterCode1 = 0 Then
                             ParaID1 = ParaID1 & " and para3 = '" & Replace(CStr(ReportFilters(12)), "'", "''") & "'"
                         Else
@@ -260,7 +260,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(13) <> "" Then
-                        ParameterCode1 = MasterSrv.MasterParaName2Code(ReportFilters(13), 4, , ParaSpecificGrpCode)
+                        ParameterCode1 = MasterData.MasterParaName2Code(ReportFilters(13), 4, , ParaSpecificGrpCode)
                         If ParameterCode1 = 0 Then
                             ParaID1 = ParaID1 & " and para4 = '" & Replace(CStr(ReportFilters(13)), "'", "''") & "'"
                         Else
@@ -268,7 +268,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(14) <> "" Then
-                        ParameterCode1 = MasterSrv.MasterParaName2Code(ReportFilters(14), 5, , ParaSpecificGrpCode)
+                        ParameterCode1 = MasterData.MasterParaName2Code(ReportFilters(14), 5, , ParaSpecificGrpCode)
                         If ParameterCode1 = 0 Then
                             ParaID1 = ParaID1 & " and para5 = '" & Replace(CStr(ReportFilters(14)), "'", "''") & "'"
                         Else
@@ -334,12 +334,12 @@ Partial Public Class MixReport2
                 Else
                     BifurcatedQryStr = BifurcatedQryStr & "  from vchjobdetails where method=2 and rectype in(802) and dated>=" & ConvertDate2SqlStr(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & ConvertDate2SqlStr(CDate(ReportFilters(4)), 0, False) & ""
                 End If
-                BifurcatedQryStr = BifurcatedQryStr & " and mastercode1 = " & MasterSrv.MasterName2Code(ReportFilters(2), 6) & "  "
-                BifurcatedQryStr = BifurcatedQryStr & " and mastercode2 = " & MasterSrv.MasterName2Code(ReportFilters(0), 2) & ""
+                BifurcatedQryStr = BifurcatedQryStr & " and mastercode1 = " & MasterData.MasterName2Code(ReportFilters(2), 6) & "  "
+                BifurcatedQryStr = BifurcatedQryStr & " and mastercode2 = " & MasterData.MasterName2Code(ReportFilters(0), 2) & ""
                 BifurcatedQryStr = BifurcatedQryStr & " and jobid = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode = " & Val(ReportFilters(8)) & "  and rectype in(803,802)"
                 If ParameterConfigType.ParameterConfigType = 0 Then
                     If ReportFilters(10) <> "" Then
-                        ParameterCode1 = MasterSrv.MasterParaName2Code(ReportFilters(10), 1)
+                        ParameterCode1 = MasterData.MasterParaName2Code(ReportFilters(10), 1)
                         If ParameterCode1 = 0 Then
                             ParaID1 = ParaID1 & " and para1 = '" & Replace(CStr(ReportFilters(10)), "'", "''") & "'"
                         Else
@@ -347,7 +347,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(11) <> "" Then
-                        ParameterCode1 = MasterSrv.MasterParaName2Code(ReportFilters(11), 2)
+                        ParameterCode1 = MasterData.MasterParaName2Code(ReportFilters(11), 2)
                         If ParameterCode1 = 0 Then
                             ParaID1 = ParaID1 & " and para2 = '" & Replace(CStr(ReportFilters(11)), "'", "''") & "'"
                         Else
@@ -355,7 +355,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(12) <> "" Then
-                        ParameterCode1 = MasterSrv.MasterParaName2Code(ReportFilters(12), 3)
+                        ParameterCode1 = MasterData.MasterParaName2Code(ReportFilters(12), 3)
                         If ParameterCode1 = 0 Then
                             ParaID1 = ParaID1 & " and para3 = '" & Replace(CStr(ReportFilters(12)), "'", "''") & "'"
                         Else
@@ -363,7 +363,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(13) <> "" Then
-                        ParameterCode1 = MasterSrv.MasterParaName2Code(ReportFilters(13), 4)
+                        ParameterCode1 = MasterData.MasterParaName2Code(ReportFilters(13), 4)
                         If ParameterCode1 = 0 Then
                             ParaID1 = ParaID1 & " and para4 = '" & Replace(CStr(ReportFilters(13)), "'", "''") & "'"
                         Else
@@ -371,7 +371,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(14) <> "" Then
-                        ParameterCode1 = MasterSrv.MasterParaName2Code(ReportFilters(14), 5)
+                        ParameterCode1 = MasterData.MasterParaName2Code(ReportFilters(14), 5)
                         If ParameterCode1 = 0 Then
                             ParaID1 = ParaID1 & " and para5 = '" & Replace(CStr(ReportFilters(14)), "'", "''") & "'"
                         Else
@@ -379,9 +379,9 @@ Partial Public Class MixReport2
                         End If
                     End If
                 Else
-                    ParaSpecificGrpCode = MasterSrv.MasterCode2ParGrpCode(MasterSrv.MasterName2Code(ReportFilters(2), 6))
+                    ParaSpecificGrpCode = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6))
                     If ReportFilters(10) <> "" Then
-                        ParameterCode1 = MasterSrv.MasterParaName2Code(ReportFilters(10), 1, , ParaSpecificGrpCode)
+                        ParameterCode1 = MasterData.MasterParaName2Code(ReportFilters(10), 1, , ParaSpecificGrpCode)
                         If ParameterCode1 = 0 Then
                             ParaID1 = ParaID1 & " and para1 = '" & Replace(CStr(ReportFilters(10)), "'", "''") & "'"
                         Else
@@ -389,7 +389,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(11) <> "" Then
-                        ParameterCode1 = MasterSrv.MasterParaName2Code(ReportFilters(11), 2, , ParaSpecificGrpCode)
+                        ParameterCode1 = MasterData.MasterParaName2Code(ReportFilters(11), 2, , ParaSpecificGrpCode)
                         If ParameterCode1 = 0 Then
                             ParaID1 = ParaID1 & " and para2 = '" & Replace(CStr(ReportFilters(11)), "'", "''") & "'"
                         Else
@@ -397,7 +397,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(12) <> "" Then
-                        ParameterCode1 = MasterSrv.MasterParaName2Code(ReportFilters(12), 3, , ParaSpecificGrpCode)
+                        ParameterCode1 = MasterData.MasterParaName2Code(ReportFilters(12), 3, , ParaSpecificGrpCode)
                         If ParameterCode1 = 0 Then
                             ParaID1 = ParaID1 & " and para3 = '" & Replace(CStr(ReportFilters(12)), "'", "''") & "'"
                         Else
@@ -405,7 +405,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(13) <> "" Then
-                        ParameterCode1 = MasterSrv.MasterParaName2Code(ReportFilters(13), 4, , ParaSpecificGrpCode)
+                        ParameterCode1 = MasterData.MasterParaName2Code(ReportFilters(13), 4, , ParaSpecificGrpCode)
                         If ParameterCode1 = 0 Then
                             ParaID1 = ParaID1 & " and para4 = '" & Replace(CStr(ReportFilters(13)), "'", "''") & "'"
                         Else
@@ -413,7 +413,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(14) <> "" Then
-                        ParameterCode1 = MasterSrv.MasterParaName2Code(ReportFilters(14), 5, , ParaSpecificGrpCode)
+                        ParameterCode1 = MasterData.MasterParaName2Code(ReportFilters(14), 5, , ParaSpecificGrpCode)
                         If ParameterCode1 = 0 Then
                             ParaID1 = ParaID1 & " and para5 = '" & Replace(CStr(ReportFilters(14)), "'", "''") & "'"
                         Else
@@ -456,13 +456,13 @@ Partial Public Class MixReport2
                 Else
                     BifurcatedQryStr = BifurcatedQryStr & "  from vchitemref where  method=1 and rectype in(803,4)  and vchtype in(" & VchtypeStr & ")  and dated>=" & ConvertDate2SqlStr(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & ConvertDate2SqlStr(CDate(ReportFilters(4)), 0, False) & ""
                 End If
-                BifurcatedQryStr = BifurcatedQryStr & " and itemcode = " & MasterSrv.MasterName2Code(ReportFilters(2), 6) & "  "
-                BifurcatedQryStr = BifurcatedQryStr & " and partycode = " & MasterSrv.MasterName2Code(ReportFilters(0), 2) & ""
+                BifurcatedQryStr = BifurcatedQryStr & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6) & "  "
+                BifurcatedQryStr = BifurcatedQryStr & " and partycode = " & MasterData.MasterName2Code(ReportFilters(0), 2) & ""
                 BifurcatedQryStr = BifurcatedQryStr & " and refno = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode = " & Val(ReportFilters(8)) & "  and rectype in(803,4)"
                 BifurcatedQryStr = BifurcatedQryStr & " and vchcode in(select vchcode from tran1 as t where t.matissrectype in(4) or (t.matissrectype=12 and t.type=11))"
                 If ParameterConfigType.ParameterConfigType = 0 Then
                     If ReportFilters(10) <> "" Then
-                        ParameterCode1 = MasterSrv.MasterParaName2Code(ReportFilters(10), 1)
+                        ParameterCode1 = MasterData.MasterParaName2Code(ReportFilters(10), 1)
                         If ParameterCode1 = 0 Then
                             ParaID1 = ParaID1 & " and para1 = '" & Replace(CStr(ReportFilters(10)), "'", "''") & "'"
                         Else
@@ -470,7 +470,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(11) <> "" Then
-                        ParameterCode1 = MasterSrv.MasterParaName2Code(ReportFilters(11), 2)
+                        ParameterCode1 = MasterData.MasterParaName2Code(ReportFilters(11), 2)
                         If ParameterCode1 = 0 Then
                             ParaID1 = ParaID1 & " and para2 = '" & Replace(CStr(ReportFilters(11)), "'", "''") & "'"
                         Else
@@ -478,7 +478,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(12) <> "" Then
-                        ParameterCode1 = MasterSrv.MasterParaName2Code(ReportFilters(12), 3)
+                        ParameterCode1 = MasterData.MasterParaName2Code(ReportFilters(12), 3)
                         If ParameterCode1 = 0 Then
                             ParaID1 = ParaID1 & " and para3 = '" & Replace(CStr(ReportFilters(12)), "'", "''") & "'"
                         Else
@@ -486,7 +486,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(13) <> "" Then
-                        ParameterCode1 = MasterSrv.MasterParaName2Code(ReportFilters(13), 4)
+                        ParameterCode1 = MasterData.MasterParaName2Code(ReportFilters(13), 4)
                         If ParameterCode1 = 0 Then
                             ParaID1 = ParaID1 & " and para4 = '" & Replace(CStr(ReportFilters(13)), "'", "''") & "'"
                         Else
@@ -494,7 +494,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(14) <> "" Then
-                        ParameterCode1 = MasterSrv.MasterParaName2Code(ReportFilters(14), 5)
+                        ParameterCode1 = MasterData.MasterParaName2Code(ReportFilters(14), 5)
                         If ParameterCode1 = 0 Then
                             ParaID1 = ParaID1 & " and para5 = '" & Replace(CStr(ReportFilters(14)), "'", "''") & "'"
                         Else
@@ -502,9 +502,9 @@ Partial Public Class MixReport2
                         End If
                     End If
                 Else
-                    ParaSpecificGrpCode = MasterSrv.MasterCode2ParGrpCode(MasterSrv.MasterName2Code(ReportFilters(2), 6))
+                    ParaSpecificGrpCode = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6))
                     If ReportFilters(10) <> "" Then
-                        ParameterCode1 = MasterSrv.MasterParaName2Code(ReportFilters(10), 1, , ParaSpecificGrpCode)
+                        ParameterCode1 = MasterData.MasterParaName2Code(ReportFilters(10), 1, , ParaSpecificGrpCode)
                         If ParameterCode1 = 0 Then
                             ParaID1 = ParaID1 & " and para1 = '" & Replace(CStr(ReportFilters(10)), "'", "''") & "'"
                         Else
@@ -512,7 +512,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(11) <> "" Then
-                        ParameterCode1 = MasterSrv.MasterParaName2Code(ReportFilters(11), 2, , ParaSpecificGrpCode)
+                        ParameterCode1 = MasterData.MasterParaName2Code(ReportFilters(11), 2, , ParaSpecificGrpCode)
                         If ParameterCode1 = 0 Then
                             ParaID1 = ParaID1 & " and para2 = '" & Replace(CStr(ReportFilters(11)), "'", "''") & "'"
                         Else
@@ -520,7 +520,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(12) <> "" Then
-                        ParameterCode1 = MasterSrv.MasterParaName2Code(ReportFilters(12), 3, , ParaSpecificGrpCode)
+                        ParameterCode1 = MasterData.MasterParaName2Code(ReportFilters(12), 3, , ParaSpecificGrpCode)
                         If ParameterCode1 = 0 Then
                             ParaID1 = ParaID1 & " and para3 = '" & Replace(CStr(ReportFilters(12)), "'", "''") & "'"
                         Else
@@ -528,7 +528,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(13) <> "" Then
-                        ParameterCode1 = MasterSrv.MasterParaName2Code(ReportFilters(13), 4, , ParaSpecificGrpCode)
+                        ParameterCode1 = MasterData.MasterParaName2Code(ReportFilters(13), 4, , ParaSpecificGrpCode)
                         If ParameterCode1 = 0 Then
                             ParaID1 = ParaID1 & " and para4 = '" & Replace(CStr(ReportFilters(13)), "'", "''") & "'"
                         Else
@@ -536,7 +536,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(14) <> "" Then
-                        ParameterCode1 = MasterSrv.MasterParaName2Code(ReportFilters(14), 5, , ParaSpecificGrpCode)
+                        ParameterCode1 = MasterData.MasterParaName2Code(ReportFilters(14), 5, , ParaSpecificGrpCode)
                         If ParameterCode1 = 0 Then
                             ParaID1 = ParaID1 & " and para5 = '" & Replace(CStr(ReportFilters(14)), "'", "''") & "'"
                         Else
@@ -587,14 +587,14 @@ Partial Public Class MixReport2
                 Else
                     BifurcatedQryStr = BifurcatedQryStr & "  from vchitemref where method=2 and rectype in(803,4) and dated>=" & ConvertDate2SqlStr(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & ConvertDate2SqlStr(CDate(ReportFilters(4)), 0, False) & ""
                 End If
-                BifurcatedQryStr = BifurcatedQryStr & " and itemcode = " & MasterSrv.MasterName2Code(ReportFilters(2), 6) & "  "
-                BifurcatedQryStr = BifurcatedQryStr & " and partycode = " & MasterSrv.MasterName2Code(ReportFilters(0), 2) & ""
+                BifurcatedQryStr = BifurcatedQryStr & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6) & "  "
+                BifurcatedQryStr = BifurcatedQryStr & " and partycode = " & MasterData.MasterName2Code(ReportFilters(0), 2) & ""
                 BifurcatedQryStr = BifurcatedQryStr & " and refno = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode = " & Val(ReportFilters(8)) & "  and rectype in(803,4)"
 
 
                 If ParameterConfigType.ParameterConfigType = 0 Then
                     If ReportFilters(10) <> "" Then
-                        ParameterCode1 = MasterSrv.MasterParaName2Code(ReportFilters(10), 1)
+                        ParameterCode1 = MasterData.MasterParaName2Code(ReportFilters(10), 1)
                         If ParameterCode1 = 0 Then
                             ParaID1 = ParaID1 & " and para1 = '" & Replace(CStr(ReportFilters(10)), "'", "''") & "'"
                         Else
@@ -602,7 +602,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(11) <> "" Then
-                        ParameterCode1 = MasterSrv.MasterParaName2Code(ReportFilters(11), 2)
+                        ParameterCode1 = MasterData.MasterParaName2Code(ReportFilters(11), 2)
                         If ParameterCode1 = 0 Then
                             ParaID1 = ParaID1 & " and para2 = '" & Replace(CStr(ReportFilters(11)), "'", "''") & "'"
                         Else
@@ -610,7 +610,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(12) <> "" Then
-                        ParameterCode1 = MasterSrv.MasterParaName2Code(ReportFilters(12), 3)
+                        ParameterCode1 = MasterData.MasterParaName2Code(ReportFilters(12), 3)
                         If ParameterCode1 = 0 Then
                             ParaID1 = ParaID1 & " and para3 = '" & Replace(CStr(ReportFilters(12)), "'", "''") & "'"
                         Else
@@ -618,7 +618,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(13) <> "" Then
-                        ParameterCode1 = MasterSrv.MasterParaName2Code(ReportFilters(13), 4)
+                        ParameterCode1 = MasterData.MasterParaName2Code(ReportFilters(13), 4)
                         If ParameterCode1 = 0 Then
                             ParaID1 = ParaID1 & " and para4 = '" & Replace(CStr(ReportFilters(13)), "'", "''") & "'"
                         Else
@@ -626,7 +626,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(14) <> "" Then
-                        ParameterCode1 = MasterSrv.MasterParaName2Code(ReportFilters(14), 5)
+                        ParameterCode1 = MasterData.MasterParaName2Code(ReportFilters(14), 5)
                         If ParameterCode1 = 0 Then
                             ParaID1 = ParaID1 & " and para5 = '" & Replace(CStr(ReportFilters(14)), "'", "''") & "'"
                         Else
@@ -634,9 +634,9 @@ Partial Public Class MixReport2
                         End If
                     End If
                 Else
-                    ParaSpecificGrpCode = MasterSrv.MasterCode2ParGrpCode(MasterSrv.MasterName2Code(ReportFilters(2), 6))
+                    ParaSpecificGrpCode = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6))
                     If ReportFilters(10) <> "" Then
-                        ParameterCode1 = MasterSrv.MasterParaName2Code(ReportFilters(10), 1, , ParaSpecificGrpCode)
+                        ParameterCode1 = MasterData.MasterParaName2Code(ReportFilters(10), 1, , ParaSpecificGrpCode)
                         If ParameterCode1 = 0 Then
                             ParaID1 = ParaID1 & " and para1 = '" & Replace(CStr(ReportFilters(10)), "'", "''") & "'"
                         Else
@@ -644,7 +644,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(11) <> "" Then
-                        ParameterCode1 = MasterSrv.MasterParaName2Code(ReportFilters(11), 2, , ParaSpecificGrpCode)
+                        ParameterCode1 = MasterData.MasterParaName2Code(ReportFilters(11), 2, , ParaSpecificGrpCode)
                         If ParameterCode1 = 0 Then
                             ParaID1 = ParaID1 & " and para2 = '" & Replace(CStr(ReportFilters(11)), "'", "''") & "'"
                         Else
@@ -652,7 +652,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(12) <> "" Then
-                        ParameterCode1 = MasterSrv.MasterParaName2Code(ReportFilters(12), 3, , ParaSpecificGrpCode)
+                        ParameterCode1 = MasterData.MasterParaName2Code(ReportFilters(12), 3, , ParaSpecificGrpCode)
                         If ParameterCode1 = 0 Then
                             ParaID1 = ParaID1 & " and para3 = '" & Replace(CStr(ReportFilters(12)), "'", "''") & "'"
                         Else
@@ -660,7 +660,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(13) <> "" Then
-                        ParameterCode1 = MasterSrv.MasterParaName2Code(ReportFilters(13), 4, , ParaSpecificGrpCode)
+                        ParameterCode1 = MasterData.MasterParaName2Code(ReportFilters(13), 4, , ParaSpecificGrpCode)
                         If ParameterCode1 = 0 Then
                             ParaID1 = ParaID1 & " and para4 = '" & Replace(CStr(ReportFilters(13)), "'", "''") & "'"
                         Else
@@ -668,7 +668,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(14) <> "" Then
-                        ParameterCode1 = MasterSrv.MasterParaName2Code(ReportFilters(14), 5, , ParaSpecificGrpCode)
+                        ParameterCode1 = MasterData.MasterParaName2Code(ReportFilters(14), 5, , ParaSpecificGrpCode)
                         If ParameterCode1 = 0 Then
                             ParaID1 = ParaID1 & " and para5 = '" & Replace(CStr(ReportFilters(14)), "'", "''") & "'"
                         Else
@@ -702,7 +702,7 @@ Partial Public Class MixReport2
             AlterFinTotal9 = 0
 
             Dim rs1 As New ADODB.Recordset
-            rs1 = QueryExec.RunSqlQueryReturn(BifurcatedQryStr, 1)
+            rs1 = QueryExecutor.RunSqlQueryReturn(BifurcatedQryStr, 1)
             ' tmprow is not declared in this method, so it is reset here before each load.
             Dim tmprow As Integer
             tmprow = 1
@@ -798,7 +798,7 @@ Partial Public Class MixReport2
                     Colcnt = Colcnt + 1
                     Itemvat(Colcnt) = Trim(rs1.Fields("vchno").Value)
                     Colcnt = Colcnt + 1
-                    Itemvat(Colcnt) = MasterSrv.Vchtype2ShortName(rs1.Fields("vchtype").Value)
+                    Itemvat(Colcnt) = MasterData.Vchtype2ShortName(rs1.Fields("vchtype").Value)
                     Colcnt = Colcnt + 1
                     Itemvat(Colcnt) = rs1.Fields("Iname").Value
 
@@ -939,7 +939,7 @@ Partial Public Class MixReport2
                     Colcnt = Colcnt + 1
                     Itemvat(Colcnt) = Trim(rs1.Fields("vchno").Value)
                     Colcnt = Colcnt + 1
-                    Itemvat(Colcnt) = MasterSrv.Vchtype2ShortName(rs1.Fields("vchtype").Value)
+                    Itemvat(Colcnt) = MasterData.Vchtype2ShortName(rs1.Fields("vchtype").Value)
                     Colcnt = Colcnt + 1
                     Itemvat(Colcnt) = rs1.Fields("Iname").Value
 

@@ -180,8 +180,8 @@ Partial Public Class MixReport2
                 End If
                 ' Item and party names are converted to codes with master types 6 and 2. The item
                 ' type matches the mastertype=6 condition used by the unit-name subqueries.
-                Query = Query & " and mastercode1 = " & Masters.MasterName2Code(ReportFilters.Item(2), 6, 0) & "  "
-                Query = Query & " and mastercode2 = " & Masters.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
+                Query = Query & " and mastercode1 = " & MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0) & "  "
+                Query = Query & " and mastercode2 = " & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
                 ' The job id is the only value placed inside a quoted SQL literal. Doubling its
                 ' single quotes keeps any quote inside that literal. Refcode relies on the
                 ' conversion made above.
@@ -338,8 +338,8 @@ Partial Public Class MixReport2
                     " and dated>=" & DateToSql(CDate(ReportFilters.Item(3)), 0, False) & " " & _
                     " and dated<=" & DateToSql(CDate(ReportFilters.Item(4)), 0, False) & ""
                 End If
-                Query = Query & " and mastercode1 = " & Masters.MasterName2Code(ReportFilters.Item(2), 6, 0) & "  "
-                Query = Query & " and mastercode2 = " & Masters.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
+                Query = Query & " and mastercode1 = " & MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0) & "  "
+                Query = Query & " and mastercode2 = " & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
                 Query = Query & " and jobid = '" & Replace(CStr(ReportFilters.Item(1)), "'", "''") & "' and refcode = " & ReportFilters.Item(8) & "  and rectype in(" & 802 & ")"
                 Query = Query & " group by dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,vchno,vchtype order by dated,jobid,method"
             Else
@@ -422,8 +422,8 @@ Partial Public Class MixReport2
                     " and dated>=" & DateToSql(CDate(ReportFilters.Item(3)), 0, False) & " " & _
                     " and dated<=" & DateToSql(CDate(ReportFilters.Item(4)), 0, False) & ""
                 End If
-                Query = Query & " and itemcode = " & Masters.MasterName2Code(ReportFilters.Item(2), 6, 0) & "  "
-                Query = Query & " and partycode = " & Masters.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
+                Query = Query & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0) & "  "
+                Query = Query & " and partycode = " & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
                 Query = Query & " and refno = '" & Replace(CStr(ReportFilters.Item(1)), "'", "''") & "' and refcode = " & ReportFilters.Item(8) & "  and rectype in(" & 803 & "," & 4 & ")"
                 Query = Query & " and vchcode in(select vchcode from tran1 as t where t.matissrectype in(4) or (t.matissrectype=12 and t.type=11))"
                 Query = Query & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,vchno,vchtype"
@@ -564,8 +564,8 @@ Partial Public Class MixReport2
                     " and dated>=" & DateToSql(CDate(ReportFilters.Item(3)), 0, False) & " " & _
                     " and dated<=" & DateToSql(CDate(ReportFilters.Item(4)), 0, False) & ""
                 End If
-                Query = Query & " and itemcode = " & Masters.MasterName2Code(ReportFilters.Item(2), 6, 0) & "  "
-                Query = Query & " and partycode = " & Masters.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
+                Query = Query & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0) & "  "
+                Query = Query & " and partycode = " & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
                 Query = Query & " and refno = '" & Replace(CStr(ReportFilters.Item(1)), "'", "''") & "' and refcode = " & ReportFilters.Item(8) & "  and rectype in(" & 803 & "," & 4 & ")"
                 Query = Query & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,vchno,vchtype order by dated,refno,method"
 
@@ -583,7 +583,7 @@ Partial Public Class MixReport2
             Dim Msqty1b As Double = 0, MTlqty1b As Double = 0, Msqty2b As Double = 0, MTlqty2b As Double = 0
             Dim RsTemp As New ADODB.Recordset
             Dim rowcolor As Integer
-            RsTemp = QueryRunner.RunSqlQueryReturn(Query, 1) : rowcolor = 1
+            RsTemp = QueryExecutor.RunSqlQueryReturn(Query, 1) : rowcolor = 1
             With RsTemp
                 Do While Not RsTemp.EOF
                     ' The abort flag is checked before each row, so rows already added stay in the
@@ -619,7 +619,7 @@ Partial Public Class MixReport2
                             Throw_Str_Vch(Throw_Cnt) = Format(.Fields("duedated").Value, "dd-MM-yyyy")
                         End If : Throw_Cnt += 1
                         Throw_Str_Vch(Throw_Cnt) = Trim(.Fields("vchno").Value) : Throw_Cnt += 1
-                        Throw_Str_Vch(Throw_Cnt) = Masters.Vchtype2ShortName(.Fields("vchtype").Value) : Throw_Cnt += 1
+                        Throw_Str_Vch(Throw_Cnt) = MasterData.Vchtype2ShortName(.Fields("vchtype").Value) : Throw_Cnt += 1
                         Throw_Str_Vch(Throw_Cnt) = .Fields("Iname").Value : Throw_Cnt += 1
                         If ReportFilters.Item(6) = "All" Then
                             If Not IsDBNull(.Fields("munit").Value) Then Throw_Str_Vch(Throw_Cnt) = .Fields("munit").Value
@@ -689,7 +689,7 @@ Partial Public Class MixReport2
                             Throw_Str_Vch(Throw_Cnt) = Format(.Fields("duedated").Value, "dd-MM-yyyy")
                         End If : Throw_Cnt += 1
                         Throw_Str_Vch(Throw_Cnt) = Trim(.Fields("vchno").Value) : Throw_Cnt += 1
-                        Throw_Str_Vch(Throw_Cnt) = Masters.Vchtype2ShortName(.Fields("vchtype").Value) : Throw_Cnt += 1
+                        Throw_Str_Vch(Throw_Cnt) = MasterData.Vchtype2ShortName(.Fields("vchtype").Value) : Throw_Cnt += 1
                         Throw_Str_Vch(Throw_Cnt) = .Fields("Iname").Value : Throw_Cnt += 1
                         If ReportFilters.Item(6) = "All" Then
                             If Not IsDBNull(.Fields("munit").Value) Then Throw_Str_Vch(Throw_Cnt) = .Fields("munit").Value

@@ -78,7 +78,7 @@ Partial Public Class MixReport2
             ClearReportLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
             '********* SET THE MASTER PARAMETER CONFIGURATION *********
-            Dim Mredr As MasterConfig.udtMasterItemGrp = AppGlobals.MasterSettings.LoadItemGrpMaster(AppGlobals.MasterServices.MasterCode2ParGrpCode(AppGlobals.MasterServices.MasterName2Code(ReportFilters.Item(2), 6, 0)))
+            Dim Mredr As MasterConfig.udtMasterItemGrp = AppGlobals.MasterSettings.LoadItemGrpMaster(AppGlobals.MasterData.MasterCode2ParGrpCode(AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0)))
 
             '********* SET THE COLUMN SETTINGS OF THE LISTVIEW MASTERS *********
             MastList.Columns.Add("Ref. No.", 80, HorizontalAlignment.Left)
@@ -128,11 +128,11 @@ Partial Public Class MixReport2
 
             '** SET THE HEADER NAME **
 
-            Lbl_Header3.Text = "Para 1 : " & AppGlobals.MasterServices.MasterParameterCode2Name(ReportFilters.Item(10)) _
-            & ",Para 2 : " & AppGlobals.MasterServices.MasterParameterCode2Name(ReportFilters.Item(11)) _
-            & ",Para 3 : " & AppGlobals.MasterServices.MasterParameterCode2Name(ReportFilters.Item(12)) _
-            & ",Para 4 : " & AppGlobals.MasterServices.MasterParameterCode2Name(ReportFilters.Item(13)) _
-            & ",Para 5 : " & AppGlobals.MasterServices.MasterParameterCode2Name(ReportFilters.Item(14))
+            Lbl_Header3.Text = "Para 1 : " & AppGlobals.MasterData.MasterParameterCode2Name(ReportFilters.Item(10)) _
+            & ",Para 2 : " & AppGlobals.MasterData.MasterParameterCode2Name(ReportFilters.Item(11)) _
+            & ",Para 3 : " & AppGlobals.MasterData.MasterParameterCode2Name(ReportFilters.Item(12)) _
+            & ",Para 4 : " & AppGlobals.MasterData.MasterParameterCode2Name(ReportFilters.Item(13)) _
+            & ",Para 5 : " & AppGlobals.MasterData.MasterParameterCode2Name(ReportFilters.Item(14))
 
             '**************SETTING HEADER DATE FROM AND TO DATE  *************
             If AppGlobals.Comp_CompanyDateType = ENGDateType Then
@@ -214,8 +214,8 @@ Partial Public Class MixReport2
             End If
             ' The item and party names are turned into codes here. The same lookups are repeated
             ' for the received half, so both halves filter the same item and party.
-            SQLQuery = SQLQuery & " and mastercode1 = " & AppGlobals.MasterServices.MasterName2Code(ReportFilters.Item(2), 6, 0) & "  "
-            SQLQuery = SQLQuery & " and mastercode2 = " & AppGlobals.MasterServices.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
+            SQLQuery = SQLQuery & " and mastercode1 = " & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0) & "  "
+            SQLQuery = SQLQuery & " and mastercode2 = " & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
 
             ' Single quotes in the job id are doubled so the value stays inside the SQL string
             ' literal.
@@ -233,7 +233,7 @@ Partial Public Class MixReport2
             ' code. A blank filter adds no condition, so every value of that parameter is listed.
             If Mredr.ParameterConfigType = 0 Then
                 If ReportFilters.Item(10) <> "" Then
-                    parano = AppGlobals.MasterServices.MasterParaName2Code(ReportFilters.Item(10), 1, 0, -1)
+                    parano = AppGlobals.MasterData.MasterParaName2Code(ReportFilters.Item(10), 1, 0, -1)
                     If parano = 0 Then
                         conditionstring1 = conditionstring1 & " and para1 = '" & Replace(ReportFilters.Item(10), "'", "''") & "'"
                     Else
@@ -242,7 +242,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(11) <> "" Then
-                    parano = AppGlobals.MasterServices.MasterParaName2Code(ReportFilters.Item(11), 2, 0, -1)
+                    parano = AppGlobals.MasterData.MasterParaName2Code(ReportFilters.Item(11), 2, 0, -1)
                     If parano = 0 Then
                         conditionstring1 = conditionstring1 & " and para2 = '" & Replace(ReportFilters.Item(11), "'", "''") & "'"
                     Else
@@ -251,7 +251,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(12) <> "" Then
-                    parano = AppGlobals.MasterServices.MasterParaName2Code(ReportFilters.Item(12), 3, 0, -1)
+                    parano = AppGlobals.MasterData.MasterParaName2Code(ReportFilters.Item(12), 3, 0, -1)
                     If parano = 0 Then
                         conditionstring1 = conditionstring1 & " and para3 = '" & Replace(ReportFilters.Item(12), "'", "''") & "'"
                     Else
@@ -260,7 +260,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(13) <> "" Then
-                    parano = AppGlobals.MasterServices.MasterParaName2Code(ReportFilters.Item(13), 4, 0, -1)
+                    parano = AppGlobals.MasterData.MasterParaName2Code(ReportFilters.Item(13), 4, 0, -1)
                     If parano = 0 Then
                         conditionstring1 = conditionstring1 & " and para4 = '" & Replace(ReportFilters.Item(13), "'", "''") & "'"
                     Else
@@ -269,7 +269,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(14) <> "" Then
-                    parano = AppGlobals.MasterServices.MasterParaName2Code(ReportFilters.Item(14), 5, 0, -1)
+                    parano = AppGlobals.MasterData.MasterParaName2Code(ReportFilters.Item(14), 5, 0, -1)
                     If parano = 0 Then
                         conditionstring1 = conditionstring1 & " and para5 = '" & Replace(ReportFilters.Item(14), "'", "''") & "'"
                     Else
@@ -278,10 +278,10 @@ Partial Public Class MixReport2
                     End If
                 End If
             Else
-                opmst6code = AppGlobals.MasterServices.MasterCode2ParGrpCode(AppGlobals.MasterServices.MasterName2Code(ReportFilters.Item(2), 6, 0))
+                opmst6code = AppGlobals.MasterData.MasterCode2ParGrpCode(AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0))
 
                 If ReportFilters.Item(10) <> "" Then
-                    parano = AppGlobals.MasterServices.MasterParaName2Code(ReportFilters.Item(10), 1, 0, opmst6code)
+                    parano = AppGlobals.MasterData.MasterParaName2Code(ReportFilters.Item(10), 1, 0, opmst6code)
                     If parano = 0 Then
                         conditionstring1 = conditionstring1 & " and para1 = '" & Replace(ReportFilters.Item(10), "'", "''") & "'"
                     Else
@@ -290,7 +290,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(11) <> "" Then
-                    parano = AppGlobals.MasterServices.MasterParaName2Code(ReportFilters.Item(11), 2, 0, opmst6code)
+                    parano = AppGlobals.MasterData.MasterParaName2Code(ReportFilters.Item(11), 2, 0, opmst6code)
                     If parano = 0 Then
                         conditionstring1 = conditionstring1 & " and para2 = '" & Replace(ReportFilters.Item(11), "'", "''") & "'"
                     Else
@@ -299,7 +299,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(12) <> "" Then
-                    parano = AppGlobals.MasterServices.MasterParaName2Code(ReportFilters.Item(12), 3, 0, opmst6code)
+                    parano = AppGlobals.MasterData.MasterParaName2Code(ReportFilters.Item(12), 3, 0, opmst6code)
                     If parano = 0 Then
                         conditionstring1 = conditionstring1 & " and para3 = '" & Replace(ReportFilters.Item(12), "'", "''") & "'"
                     Else
@@ -308,7 +308,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(13) <> "" Then
-                    parano = AppGlobals.MasterServices.MasterParaName2Code(ReportFilters.Item(13), 4, 0, opmst6code)
+                    parano = AppGlobals.MasterData.MasterParaName2Code(ReportFilters.Item(13), 4, 0, opmst6code)
                     If parano = 0 Then
                         conditionstring1 = conditionstring1 & " and para4 = '" & Replace(ReportFilters.Item(13), "'", "''") & "'"
                     Else
@@ -317,7 +317,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(14) <> "" Then
-                    parano = AppGlobals.MasterServices.MasterParaName2Code(ReportFilters.Item(14), 5, 0, opmst6code)
+                    parano = AppGlobals.MasterData.MasterParaName2Code(ReportFilters.Item(14), 5, 0, opmst6code)
                     If parano = 0 Then
                         conditionstring1 = conditionstring1 & " and para5 = '" & Replace(ReportFilters.Item(14), "'", "''") & "'"
                     Else
@@ -397,8 +397,8 @@ Partial Public Class MixReport2
             Else
                 SQLQuery = SQLQuery & "  from vchjobdetails where method=2 and rectype = " & rectypeFilter & " and dated>=" & ENG2INTDate(CDate(ReportFilters.Item(3)), 0, False) & "  and dated<=" & ENG2INTDate(CDate(ReportFilters.Item(4)), 0, False) & ""
             End If
-            SQLQuery = SQLQuery & " and mastercode1 = " & AppGlobals.MasterServices.MasterName2Code(ReportFilters.Item(2), 6, 0) & "  "
-            SQLQuery = SQLQuery & " and mastercode2 = " & AppGlobals.MasterServices.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
+            SQLQuery = SQLQuery & " and mastercode1 = " & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0) & "  "
+            SQLQuery = SQLQuery & " and mastercode2 = " & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
             SQLQuery = SQLQuery & " and jobid = '" & Replace(ReportFilters.Item(1), "'", "''") & "' and refcode = " & refcodeFilter & "  and rectype = " & rectypeFilter & ""
 
 
@@ -407,7 +407,7 @@ Partial Public Class MixReport2
             ' different parameter sets.
             If Mredr.ParameterConfigType = 0 Then
                 If ReportFilters.Item(10) <> "" Then
-                    parano = AppGlobals.MasterServices.MasterParaName2Code(ReportFilters.Item(10), 1, 0, -1)
+                    parano = AppGlobals.MasterData.MasterParaName2Code(ReportFilters.Item(10), 1, 0, -1)
                     If parano = 0 Then
                         SQLQuery = SQLQuery & " and para1 = '" & Replace(ReportFilters.Item(10), "'", "''") & "'"
                     Else
@@ -416,7 +416,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(11) <> "" Then
-                    parano = AppGlobals.MasterServices.MasterParaName2Code(ReportFilters.Item(11), 2, 0, -1)
+                    parano = AppGlobals.MasterData.MasterParaName2Code(ReportFilters.Item(11), 2, 0, -1)
                     If parano = 0 Then
                         SQLQuery = SQLQuery & " and para2 = '" & Replace(ReportFilters.Item(11), "'", "''") & "'"
                     Else
@@ -425,7 +425,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(12) <> "" Then
-                    parano = AppGlobals.MasterServices.MasterParaName2Code(ReportFilters.Item(12), 3, 0, -1)
+                    parano = AppGlobals.MasterData.MasterParaName2Code(ReportFilters.Item(12), 3, 0, -1)
                     If parano = 0 Then
                         SQLQuery = SQLQuery & " and para3 = '" & Replace(ReportFilters.Item(12), "'", "''") & "'"
                     Else
@@ -434,7 +434,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(13) <> "" Then
-                    parano = AppGlobals.MasterServices.MasterParaName2Code(ReportFilters.Item(13), 4, 0, -1)
+                    parano = AppGlobals.MasterData.MasterParaName2Code(ReportFilters.Item(13), 4, 0, -1)
                     If parano = 0 Then
                         SQLQuery = SQLQuery & " and para4 = '" & Replace(ReportFilters.Item(13), "'", "''") & "'"
                     Else
@@ -443,7 +443,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(14) <> "" Then
-                    parano = AppGlobals.MasterServices.MasterParaName2Code(ReportFilters.Item(14), 5, 0, -1)
+                    parano = AppGlobals.MasterData.MasterParaName2Code(ReportFilters.Item(14), 5, 0, -1)
                     If parano = 0 Then
                         SQLQuery = SQLQuery & " and para5 = '" & Replace(ReportFilters.Item(14), "'", "''") & "'"
                     Else
@@ -452,10 +452,10 @@ Partial Public Class MixReport2
                     End If
                 End If
             Else
-                opmst6code = AppGlobals.MasterServices.MasterCode2ParGrpCode(AppGlobals.MasterServices.MasterName2Code(ReportFilters.Item(2), 6, 0))
+                opmst6code = AppGlobals.MasterData.MasterCode2ParGrpCode(AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0))
 
                 If ReportFilters.Item(10) <> "" Then
-                    parano = AppGlobals.MasterServices.MasterParaName2Code(ReportFilters.Item(10), 1, 0, opmst6code)
+                    parano = AppGlobals.MasterData.MasterParaName2Code(ReportFilters.Item(10), 1, 0, opmst6code)
                     If parano = 0 Then
                         SQLQuery = SQLQuery & " and para1 = '" & Replace(ReportFilters.Item(10), "'", "''") & "'"
                     Else
@@ -464,7 +464,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(11) <> "" Then
-                    parano = AppGlobals.MasterServices.MasterParaName2Code(ReportFilters.Item(11), 2, 0, opmst6code)
+                    parano = AppGlobals.MasterData.MasterParaName2Code(ReportFilters.Item(11), 2, 0, opmst6code)
                     If parano = 0 Then
                         SQLQuery = SQLQuery & " and para2 = '" & Replace(ReportFilters.Item(11), "'", "''") & "'"
                     Else
@@ -473,7 +473,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(12) <> "" Then
-                    parano = AppGlobals.MasterServices.MasterParaName2Code(ReportFilters.Item(12), 3, 0, opmst6code)
+                    parano = AppGlobals.MasterData.MasterParaName2Code(ReportFilters.Item(12), 3, 0, opmst6code)
                     If parano = 0 Then
                         SQLQuery = SQLQuery & " and para3 = '" & Replace(ReportFilters.Item(12), "'", "''") & "'"
                     Else
@@ -482,7 +482,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(13) <> "" Then
-                    parano = AppGlobals.MasterServices.MasterParaName2Code(ReportFilters.Item(13), 4, 0, opmst6code)
+                    parano = AppGlobals.MasterData.MasterParaName2Code(ReportFilters.Item(13), 4, 0, opmst6code)
                     If parano = 0 Then
                         SQLQuery = SQLQuery & " and para4 = '" & Replace(ReportFilters.Item(13), "'", "''") & "'"
                     Else
@@ -491,7 +491,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(14) <> "" Then
-                    parano = AppGlobals.MasterServices.MasterParaName2Code(ReportFilters.Item(14), 5, 0, opmst6code)
+                    parano = AppGlobals.MasterData.MasterParaName2Code(ReportFilters.Item(14), 5, 0, opmst6code)
                     If parano = 0 Then
                         SQLQuery = SQLQuery & " and para5 = '" & Replace(ReportFilters.Item(14), "'", "''") & "'"
                     Else
@@ -621,7 +621,7 @@ Partial Public Class MixReport2
                     col = col + 1
                     REPORTHEADERS(col) = Trim(Rs1.Fields("vchno").Value)
                     col = col + 1
-                    REPORTHEADERS(col) = AppGlobals.MasterServices.Vchtype2ShortName(Rs1.Fields("vchtype").Value)
+                    REPORTHEADERS(col) = AppGlobals.MasterData.Vchtype2ShortName(Rs1.Fields("vchtype").Value)
                     col = col + 1
                     REPORTHEADERS(col) = Rs1.Fields("Iname").Value
                     col = col + 1
@@ -752,7 +752,7 @@ Partial Public Class MixReport2
                     col = col + 1
                     REPORTHEADERS(col) = Trim(Rs1.Fields("vchno").Value)
                     col = col + 1
-                    REPORTHEADERS(col) = AppGlobals.MasterServices.Vchtype2ShortName(Rs1.Fields("vchtype").Value)
+                    REPORTHEADERS(col) = AppGlobals.MasterData.Vchtype2ShortName(Rs1.Fields("vchtype").Value)
                     col = col + 1
                     REPORTHEADERS(col) = Rs1.Fields("Iname").Value
 

@@ -185,8 +185,8 @@ Partial Public Class MixReport2
 
             ' Item and party names are turned into codes here. The same lookup repeats for the
             ' second half of the union.
-            SQLstring = SQLstring + " and mastercode1 = " & MasterSvc.MasterName2Code(CStr(ReportFilters(2)), 6, 0) & "  "
-            SQLstring = SQLstring + " and mastercode2 = " & MasterSvc.MasterName2Code(CStr(ReportFilters(0)), 2, 0) & ""
+            SQLstring = SQLstring + " and mastercode1 = " & MasterData.MasterName2Code(CStr(ReportFilters(2)), 6, 0) & "  "
+            SQLstring = SQLstring + " and mastercode2 = " & MasterData.MasterName2Code(CStr(ReportFilters(0)), 2, 0) & ""
 
             ' Single quotes in the job id are doubled so the text literal stays intact. refcode
             ' and rectype are inserted without quotes, so ReportFilters(8) and (9) must hold
@@ -324,8 +324,8 @@ Partial Public Class MixReport2
             End If
 
 
-            SQLstring = SQLstring + " and mastercode1 = " & MasterSvc.MasterName2Code(CStr(ReportFilters(2)), 6, 0) & "  "
-            SQLstring = SQLstring + " and mastercode2 = " & MasterSvc.MasterName2Code(CStr(ReportFilters(0)), 2, 0) & ""
+            SQLstring = SQLstring + " and mastercode1 = " & MasterData.MasterName2Code(CStr(ReportFilters(2)), 6, 0) & "  "
+            SQLstring = SQLstring + " and mastercode2 = " & MasterData.MasterName2Code(CStr(ReportFilters(0)), 2, 0) & ""
 
             SQLstring = SQLstring + " and jobid = '" & Replace(ReportFilters(1) & "", "'", "''") & "' and refcode = " & ReportFilters(8) &
                       "  and rectype = " & ReportFilters(9) & ""
@@ -354,7 +354,7 @@ Partial Public Class MixReport2
             spendingqty = 0
             sTlqty = 0
             Dim rs2 As New ADODB.Recordset
-            rs2 = QueryExec.RunSqlQueryReturn(SQLstring, 1)
+            rs2 = QueryExecutor.RunSqlQueryReturn(SQLstring, 1)
             ReportRowIndex = 1
             While rs2.EOF <> True
                 ' Checked before each row so a stop request ends the load between rows. Rows
@@ -438,7 +438,7 @@ Partial Public Class MixReport2
                     Cnt2 = Cnt2 + 1
                     Master(Cnt2) = Trim(rs2.Fields("vchno").Value)
                     Cnt2 = Cnt2 + 1
-                    Master(Cnt2) = MasterSvc.Vchtype2ShortName(rs2.Fields("vchtype").Value)
+                    Master(Cnt2) = MasterData.Vchtype2ShortName(rs2.Fields("vchtype").Value)
                     Cnt2 = Cnt2 + 1
                     Master(Cnt2) = rs2.Fields("Iname").Value
 
@@ -562,7 +562,7 @@ Partial Public Class MixReport2
                     Cnt2 = Cnt2 + 1
                     Master(Cnt2) = Trim(rs2.Fields("vchno").Value)
                     Cnt2 = Cnt2 + 1
-                    Master(Cnt2) = MasterSvc.Vchtype2ShortName(rs2.Fields("vchtype").Value)
+                    Master(Cnt2) = MasterData.Vchtype2ShortName(rs2.Fields("vchtype").Value)
                     Cnt2 = Cnt2 + 1
                     Master(Cnt2) = rs2.Fields("Iname").Value
 

@@ -54,7 +54,7 @@ Partial Public Class MixReport2
             AccountsListExtFormat(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             ' The item's parent-group configuration decides further down whether parameter names
             ' are resolved globally or within the group.
-            MastConfig = objMasterConfig.LoadItemGrpMaster(objMaster.MasterCode2ParGrpCode(objMaster.MasterName2Code(ReportFilters(2), 6, 0)))
+            MastConfig = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6, 0)))
 
             ' The column order here must match the order in which the loop fills RowData, because
             ' Throw_Total_Footer is indexed by the same position. With "All" and prices on there
@@ -101,7 +101,7 @@ Partial Public Class MixReport2
                 End If
             End If
             ' The header lists the names of all five parameter filters, including blank ones.
-            Lbl_Header3.Text = "Para 1 : " & objMaster.MasterParameterCode2Name(ReportFilters(10)) & ",Para 2 : " & objMaster.MasterParameterCode2Name(ReportFilters(11)) & ",Para 3 : " & objMaster.MasterParameterCode2Name(ReportFilters(12)) & ",Para 4 : " & objMaster.MasterParameterCode2Name(ReportFilters(13)) & ",Para 5 : " & objMaster.MasterParameterCode2Name(ReportFilters(14))
+            Lbl_Header3.Text = "Para 1 : " & MasterData.MasterParameterCode2Name(ReportFilters(10)) & ",Para 2 : " & MasterData.MasterParameterCode2Name(ReportFilters(11)) & ",Para 3 : " & MasterData.MasterParameterCode2Name(ReportFilters(12)) & ",Para 4 : " & MasterData.MasterParameterCode2Name(ReportFilters(13)) & ",Para 5 : " & MasterData.MasterParameterCode2Name(ReportFilters(14))
             ' For the ADbasic date type, dates are shown through AD2BS; otherwise they are shown
             ' as dd-MM-yyyy. The same choice is repeated for every row below.
             If AppGlobals.Comp_CompanyDateType = ADbasic Then
@@ -175,8 +175,8 @@ Partial Public Class MixReport2
                 End If
                 ' The item and party names are turned into codes here and written into the query
                 ' text, with type 6 for the item and type 2 for the party.
-                columnname = columnname & " and mastercode1 = " & objMaster.MasterName2Code(ReportFilters(2), 6, 0) & "  "
-                columnname = columnname & " and mastercode2 = " & objMaster.MasterName2Code(ReportFilters(0), 2, 0) & ""
+                columnname = columnname & " and mastercode1 = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & "  "
+                columnname = columnname & " and mastercode2 = " & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ""
                 ' The job id is placed inside quotes with each single quote doubled, so a name
                 ' containing an apostrophe still forms valid text.
                 columnname = columnname & " and jobid = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode = " & refcodeCond & "  and rectype in(" & 801 & "," & 800 & ")"
@@ -188,7 +188,7 @@ Partial Public Class MixReport2
                 ' can resolve to a different code per group.
                 If MastConfig.ParameterConfigType = 0 Then
                     If ReportFilters(10) <> "" Then
-                        parano = objMaster.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
+                        parano = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
                         ' A result of 0 means the filter text did not resolve to a parameter code,
                         ' so the stored text is compared as typed. Otherwise the stored value is
                         ' compared in its prefixed-code form, built from the fixed prefix and the
@@ -202,7 +202,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(11) <> "" Then
-                        parano = objMaster.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
+                        parano = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
                         If parano = 0 Then
                             paraIncond = paraIncond & " and para2 = '" & Replace(CStr(ReportFilters(11)), "'", "''") & "'"
                         Else
@@ -210,7 +210,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(12) <> "" Then
-                        parano = objMaster.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
+                        parano = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
                         If parano = 0 Then
                             paraIncond = paraIncond & " and para3 = '" & Replace(CStr(ReportFilters(12)), "'", "''") & "'"
                         Else
@@ -218,7 +218,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(13) <> "" Then
-                        parano = objMaster.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
+                        parano = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
                         If parano = 0 Then
                             paraIncond = paraIncond & " and para4 = '" & Replace(CStr(ReportFilters(13)), "'", "''") & "'"
                         Else
@@ -226,7 +226,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(14) <> "" Then
-                        parano = objMaster.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
+                        parano = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
                         If parano = 0 Then
                             paraIncond = paraIncond & " and para5 = '" & Replace(CStr(ReportFilters(14)), "'", "''") & "'"
                         Else
@@ -236,9 +236,9 @@ Partial Public Class MixReport2
                 Else
                     ' This is the same parent group the configuration above was loaded from; it
                     ' scopes the parameter lookups that follow.
-                    grpcode = objMaster.MasterCode2ParGrpCode(objMaster.MasterName2Code(ReportFilters(2), 6, 0))
+                    grpcode = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6, 0))
                     If ReportFilters(10) <> "" Then
-                        parano = objMaster.MasterParaName2Code(ReportFilters(10), 1, 0, grpcode)
+                        parano = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, grpcode)
                         If parano = 0 Then
                             paraIncond = paraIncond & " and para1 = '" & Replace(CStr(ReportFilters(10)), "'", "''") & "'"
                         Else
@@ -246,7 +246,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(11) <> "" Then
-                        parano = objMaster.MasterParaName2Code(ReportFilters(11), 2, 0, grpcode)
+                        parano = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, grpcode)
                         If parano = 0 Then
                             paraIncond = paraIncond & " and para2 = '" & Replace(CStr(ReportFilters(11)), "'", "''") & "'"
                         Else
@@ -254,7 +254,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(12) <> "" Then
-                        parano = objMaster.MasterParaName2Code(ReportFilters(12), 3, 0, grpcode)
+                        parano = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, grpcode)
                         If parano = 0 Then
                             paraIncond = paraIncond & " and para3 = '" & Replace(CStr(ReportFilters(12)), "'", "''") & "'"
                         Else
@@ -262,7 +262,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(13) <> "" Then
-                        parano = objMaster.MasterParaName2Code(ReportFilters(13), 4, 0, grpcode)
+                        parano = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, grpcode)
                         If parano = 0 Then
                             paraIncond = paraIncond & " and para4 = '" & Replace(CStr(ReportFilters(13)), "'", "''") & "'"
                         Else
@@ -270,7 +270,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(14) <> "" Then
-                        parano = objMaster.MasterParaName2Code(ReportFilters(14), 5, 0, grpcode)
+                        parano = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, grpcode)
                         If parano = 0 Then
                             paraIncond = paraIncond & " and para5 = '" & Replace(CStr(ReportFilters(14)), "'", "''") & "'"
                         Else
@@ -334,12 +334,12 @@ Partial Public Class MixReport2
                 Else
                     columnname = columnname & "  from vchjobdetails where method=2 and rectype in(" & 801 & "," & 800 & ") and dated>=" & ADJustDate(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & ADJustDate(CDate(ReportFilters(4)), 0, False) & ""
                 End If
-                columnname = columnname & " and mastercode1 = " & objMaster.MasterName2Code(ReportFilters(2), 6, 0) & "  "
-                columnname = columnname & " and mastercode2 = " & objMaster.MasterName2Code(ReportFilters(0), 2, 0) & ""
+                columnname = columnname & " and mastercode1 = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & "  "
+                columnname = columnname & " and mastercode2 = " & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ""
                 columnname = columnname & " and jobid = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode = " & refcodeCond & "  and rectype in(" & 801 & "," & 800 & ")"
                 If MastConfig.ParameterConfigType = 0 Then
                     If ReportFilters(10) <> "" Then
-                        parano = objMaster.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
+                        parano = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
                         If parano = 0 Then
                             paraIncond = paraIncond & " and para1 = '" & Replace(CStr(ReportFilters(10)), "'", "''") & "'"
                         Else
@@ -347,7 +347,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(11) <> "" Then
-                        parano = objMaster.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
+                        parano = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
                         If parano = 0 Then
                             paraIncond = paraIncond & " and para2 = '" & Replace(CStr(ReportFilters(11)), "'", "''") & "'"
                         Else
@@ -355,7 +355,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(12) <> "" Then
-                        parano = objMaster.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
+                        parano = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
                         If parano = 0 Then
                             paraIncond = paraIncond & " and para3 = '" & Replace(CStr(ReportFilters(12)), "'", "''") & "'"
                         Else
@@ -363,7 +363,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(13) <> "" Then
-                        parano = objMaster.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
+                        parano = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
                         If parano = 0 Then
                             paraIncond = paraIncond & " and para4 = '" & Replace(CStr(ReportFilters(13)), "'", "''") & "'"
                         Else
@@ -371,7 +371,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(14) <> "" Then
-                        parano = objMaster.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
+                        parano = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
                         If parano = 0 Then
                             paraIncond = paraIncond & " and para5 = '" & Replace(CStr(ReportFilters(14)), "'", "''") & "'"
                         Else
@@ -379,9 +379,9 @@ Partial Public Class MixReport2
                         End If
                     End If
                 Else
-                    grpcode = objMaster.MasterCode2ParGrpCode(objMaster.MasterName2Code(ReportFilters(2), 6, 0))
+                    grpcode = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6, 0))
                     If ReportFilters(10) <> "" Then
-                        parano = objMaster.MasterParaName2Code(ReportFilters(10), 1, 0, grpcode)
+                        parano = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, grpcode)
                         If parano = 0 Then
                             paraIncond = paraIncond & " and para1 = '" & Replace(CStr(ReportFilters(10)), "'", "''") & "'"
                         Else
@@ -389,7 +389,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(11) <> "" Then
-                        parano = objMaster.MasterParaName2Code(ReportFilters(11), 2, 0, grpcode)
+                        parano = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, grpcode)
                         If parano = 0 Then
                             paraIncond = paraIncond & " and para2 = '" & Replace(CStr(ReportFilters(11)), "'", "''") & "'"
                         Else
@@ -397,7 +397,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(12) <> "" Then
-                        parano = objMaster.MasterParaName2Code(ReportFilters(12), 3, 0, grpcode)
+                        parano = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, grpcode)
                         If parano = 0 Then
                             paraIncond = paraIncond & " and para3 = '" & Replace(CStr(ReportFilters(12)), "'", "''") & "'"
                         Else
@@ -405,7 +405,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(13) <> "" Then
-                        parano = objMaster.MasterParaName2Code(ReportFilters(13), 4, 0, grpcode)
+                        parano = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, grpcode)
                         If parano = 0 Then
                             paraIncond = paraIncond & " and para4 = '" & Replace(CStr(ReportFilters(13)), "'", "''") & "'"
                         Else
@@ -413,7 +413,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(14) <> "" Then
-                        parano = objMaster.MasterParaName2Code(ReportFilters(14), 5, 0, grpcode)
+                        parano = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, grpcode)
                         If parano = 0 Then
                             paraIncond = paraIncond & " and para5 = '" & Replace(CStr(ReportFilters(14)), "'", "''") & "'"
                         Else
@@ -455,13 +455,13 @@ Partial Public Class MixReport2
                 Else
                     columnname = columnname & "  from vchitemref where  method=1 and rectype in(" & 801 & "," & 20 & ") and vchtype in(" & vchfilter & ")  and dated>=" & ADJustDate(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & ADJustDate(CDate(ReportFilters(4)), 0, False) & ""
                 End If
-                columnname = columnname & " and itemcode = " & objMaster.MasterName2Code(ReportFilters(2), 6, 0) & "  "
-                columnname = columnname & " and partycode = " & objMaster.MasterName2Code(ReportFilters(0), 2, 0) & ""
+                columnname = columnname & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & "  "
+                columnname = columnname & " and partycode = " & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ""
                 columnname = columnname & " and refno = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode = " & refcodeCond & "  and rectype in(" & 801 & "," & 20 & ")"
                 columnname = columnname & " and vchcode in(select vchcode from tran1 as t where t.matissrectype in(4,3) or (t.matissrectype=12 and t.type=11))"
                 If MastConfig.ParameterConfigType = 0 Then
                     If ReportFilters(10) <> "" Then
-                        parano = objMaster.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
+                        parano = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
                         If parano = 0 Then
                             paraIncond = paraIncond & " and para1 = '" & Replace(CStr(ReportFilters(10)), "'", "''") & "'"
                         Else
@@ -469,7 +469,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(11) <> "" Then
-                        parano = objMaster.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
+                        parano = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
                         If parano = 0 Then
                             paraIncond = paraIncond & " and para2 = '" & Replace(CStr(ReportFilters(11)), "'", "''") & "'"
                         Else
@@ -477,7 +477,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(12) <> "" Then
-                        parano = objMaster.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
+                        parano = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
                         If parano = 0 Then
                             paraIncond = paraIncond & " and para3 = '" & Replace(CStr(ReportFilters(12)), "'", "''") & "'"
                         Else
@@ -485,7 +485,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(13) <> "" Then
-                        parano = objMaster.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
+                        parano = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
                         If parano = 0 Then
                             paraIncond = paraIncond & " and para4 = '" & Replace(CStr(ReportFilters(13)), "'", "''") & "'"
                         Else
@@ -493,7 +493,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(14) <> "" Then
-                        parano = objMaster.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
+                        parano = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
                         If parano = 0 Then
                             paraIncond = paraIncond & " and para5 = '" & Replace(CStr(ReportFilters(14)), "'", "''") & "'"
                         Else
@@ -501,9 +501,9 @@ Partial Public Class MixReport2
                         End If
                     End If
                 Else
-                    grpcode = objMaster.MasterCode2ParGrpCode(objMaster.MasterName2Code(ReportFilters(2), 6, 0))
+                    grpcode = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6, 0))
                     If ReportFilters(10) <> "" Then
-                        parano = objMaster.MasterParaName2Code(ReportFilters(10), 1, 0, grpcode)
+                        parano = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, grpcode)
                         If parano = 0 Then
                             paraIncond = paraIncond & " and para1 = '" & Replace(CStr(ReportFilters(10)), "'", "''") & "'"
                         Else
@@ -511,7 +511,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(11) <> "" Then
-                        parano = objMaster.MasterParaName2Code(ReportFilters(11), 2, 0, grpcode)
+                        parano = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, grpcode)
                         If parano = 0 Then
                             paraIncond = paraIncond & " and para2 = '" & Replace(CStr(ReportFilters(11)), "'", "''") & "'"
                         Else
@@ -519,7 +519,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(12) <> "" Then
-                        parano = objMaster.MasterParaName2Code(ReportFilters(12), 3, 0, grpcode)
+                        parano = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, grpcode)
                         If parano = 0 Then
                             paraIncond = paraIncond & " and para3 = '" & Replace(CStr(ReportFilters(12)), "'", "''") & "'"
                         Else
@@ -527,7 +527,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(13) <> "" Then
-                        parano = objMaster.MasterParaName2Code(ReportFilters(13), 4, 0, grpcode)
+                        parano = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, grpcode)
                         If parano = 0 Then
                             paraIncond = paraIncond & " and para4 = '" & Replace(CStr(ReportFilters(13)), "'", "''") & "'"
                         Else
@@ -535,7 +535,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(14) <> "" Then
-                        parano = objMaster.MasterParaName2Code(ReportFilters(14), 5, 0, grpcode)
+                        parano = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, grpcode)
                         If parano = 0 Then
                             paraIncond = paraIncond & " and para5 = '" & Replace(CStr(ReportFilters(14)), "'", "''") & "'"
                         Else
@@ -585,12 +585,12 @@ Partial Public Class MixReport2
                 Else
                     columnname = columnname & "  from vchitemref where method=2 and rectype in(" & 801 & "," & 20 & ") and dated>=" & ADJustDate(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & ADJustDate(CDate(ReportFilters(4)), 0, False) & ""
                 End If
-                columnname = columnname & " and itemcode = " & objMaster.MasterName2Code(ReportFilters(2), 6, 0) & "  "
-                columnname = columnname & " and partycode = " & objMaster.MasterName2Code(ReportFilters(0), 2, 0) & ""
+                columnname = columnname & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & "  "
+                columnname = columnname & " and partycode = " & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ""
                 columnname = columnname & " and refno = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode = " & refcodeCond & "  and rectype in(" & 801 & "," & 20 & ")"
                 If MastConfig.ParameterConfigType = 0 Then
                     If ReportFilters(10) <> "" Then
-                        parano = objMaster.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
+                        parano = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
                         If parano = 0 Then
                             paraIncond = paraIncond & " and para1 = '" & Replace(CStr(ReportFilters(10)), "'", "''") & "'"
                         Else
@@ -598,7 +598,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(11) <> "" Then
-                        parano = objMaster.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
+                        parano = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
                         If parano = 0 Then
                             paraIncond = paraIncond & " and para2 = '" & Replace(CStr(ReportFilters(11)), "'", "''") & "'"
                         Else
@@ -606,7 +606,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(12) <> "" Then
-                        parano = objMaster.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
+                        parano = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
                         If parano = 0 Then
                             paraIncond = paraIncond & " and para3 = '" & Replace(CStr(ReportFilters(12)), "'", "''") & "'"
                         Else
@@ -614,7 +614,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(13) <> "" Then
-                        parano = objMaster.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
+                        parano = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
                         If parano = 0 Then
                             paraIncond = paraIncond & " and para4 = '" & Replace(CStr(ReportFilters(13)), "'", "''") & "'"
                         Else
@@ -622,7 +622,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(14) <> "" Then
-                        parano = objMaster.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
+                        parano = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
                         If parano = 0 Then
                             paraIncond = paraIncond & " and para5 = '" & Replace(CStr(ReportFilters(14)), "'", "''") & "'"
                         Else
@@ -630,9 +630,9 @@ Partial Public Class MixReport2
                         End If
                     End If
                 Else
-                    grpcode = objMaster.MasterCode2ParGrpCode(objMaster.MasterName2Code(ReportFilters(2), 6, 0))
+                    grpcode = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6, 0))
                     If ReportFilters(10) <> "" Then
-                        parano = objMaster.MasterParaName2Code(ReportFilters(10), 1, 0, grpcode)
+                        parano = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, grpcode)
                         If parano = 0 Then
                             paraIncond = paraIncond & " and para1 = '" & Replace(CStr(ReportFilters(10)), "'", "''") & "'"
                         Else
@@ -640,7 +640,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(11) <> "" Then
-                        parano = objMaster.MasterParaName2Code(ReportFilters(11), 2, 0, grpcode)
+                        parano = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, grpcode)
                         If parano = 0 Then
                             paraIncond = paraIncond & " and para2 = '" & Replace(CStr(ReportFilters(11)), "'", "''") & "'"
                         Else
@@ -648,7 +648,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(12) <> "" Then
-                        parano = objMaster.MasterParaName2Code(ReportFilters(12), 3, 0, grpcode)
+                        parano = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, grpcode)
                         If parano = 0 Then
                             paraIncond = paraIncond & " and para3 = '" & Replace(CStr(ReportFilters(12)), "'", "''") & "'"
                         Else
@@ -656,7 +656,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(13) <> "" Then
-                        parano = objMaster.MasterParaName2Code(ReportFilters(13), 4, 0, grpcode)
+                        parano = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, grpcode)
                         If parano = 0 Then
                             paraIncond = paraIncond & " and para4 = '" & Replace(CStr(ReportFilters(13)), "'", "''") & "'"
                         Else
@@ -664,7 +664,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(14) <> "" Then
-                        parano = objMaster.MasterParaName2Code(ReportFilters(14), 5, 0, grpcode)
+                        parano = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, grpcode)
                         If parano = 0 Then
                             paraIncond = paraIncond & " and para5 = '" & Replace(CStr(ReportFilters(14)), "'", "''") & "'"
                         Else
@@ -695,7 +695,7 @@ Partial Public Class MixReport2
             tmpbal2 = 0
             tmpbal3 = 0
             Runsql = New ADODB.Recordset
-            Runsql = objExecuteQuery.RunSqlQueryReturn(columnname, 1)
+            Runsql = QueryExecutor.RunSqlQueryReturn(columnname, 1)
             Dim tmpabsloopcnt As Integer
             tmpabsloopcnt = 1
             Do While (Runsql.EOF = False)
@@ -779,7 +779,7 @@ Partial Public Class MixReport2
                     i = i + 1
                     RowData(i) = Trim(Runsql!vchno)
                     i = i + 1
-                    RowData(i) = objMaster.Vchtype2ShortName(Runsql!vchtype)
+                    RowData(i) = MasterData.Vchtype2ShortName(Runsql!vchtype)
                     i = i + 1
                     RowData(i) = Runsql!pname
                     i = i + 1
@@ -908,7 +908,7 @@ Partial Public Class MixReport2
                     i = i + 1
                     RowData(i) = Trim(Runsql!vchno)
                     i = i + 1
-                    RowData(i) = objMaster.Vchtype2ShortName(Runsql!vchtype)
+                    RowData(i) = MasterData.Vchtype2ShortName(Runsql!vchtype)
                     i = i + 1
                     RowData(i) = Runsql!pname
                     i = i + 1

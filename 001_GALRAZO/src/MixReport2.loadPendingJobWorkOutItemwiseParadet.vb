@@ -54,7 +54,7 @@ Partial Public Class MixReport2
 
             Call HideHeader_Footer(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
-            udt = objMasterConfig.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(objMasterService.MasterName2Code(ReportFilters.Item(2), 6, 0)))
+            udt = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0)))
 
             MastList.Columns.Add("Ref. No.", 80, HorizontalAlignment.Left)
 
@@ -100,10 +100,10 @@ Partial Public Class MixReport2
                 End If
             End If
 
-            Lbl_Header3.Text = "Para 1 : " & objMasterService.MasterParameterCode2Name(ReportFilters(10)) & ",Para 2 : " & objMasterService.MasterParameterCode2Name(ReportFilters(11)) & _
-           ",Para 3 : " & objMasterService.MasterParameterCode2Name(ReportFilters(12)) & _
-           ",Para 4 : " & objMasterService.MasterParameterCode2Name(ReportFilters(13)) & _
-           ",Para 5 : " & objMasterService.MasterParameterCode2Name(ReportFilters(14))
+            Lbl_Header3.Text = "Para 1 : " & MasterData.MasterParameterCode2Name(ReportFilters(10)) & ",Para 2 : " & MasterData.MasterParameterCode2Name(ReportFilters(11)) & _
+           ",Para 3 : " & MasterData.MasterParameterCode2Name(ReportFilters(12)) & _
+           ",Para 4 : " & MasterData.MasterParameterCode2Name(ReportFilters(13)) & _
+           ",Para 5 : " & MasterData.MasterParameterCode2Name(ReportFilters(14))
             If AppGlobals.Comp_CompanyDateType = EngDate Then
                 Lbl_Header2.Text = "From : " & ConvertDate(ReportFilters(3)) & " To : " & ConvertDate(ReportFilters(4))
             Else
@@ -183,14 +183,14 @@ Partial Public Class MixReport2
             Else
                 SELECTQUERY1 = SELECTQUERY1 & "  from vchjobdetails where  method=1 and rectype = " & ReportFilters.Item(9) & "  and vchtype in(" & StrSTRXS & ")  and dated>=" & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(4)), 0, False) & ""
             End If
-            SELECTQUERY1 = SELECTQUERY1 & " and mastercode1 = " & objMasterService.MasterName2Code(ReportFilters(2), 6, 0) & "  "
-            SELECTQUERY1 = SELECTQUERY1 & " and mastercode2 = " & objMasterService.MasterName2Code(ReportFilters(0), 2, 0) & ""
+            SELECTQUERY1 = SELECTQUERY1 & " and mastercode1 = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & "  "
+            SELECTQUERY1 = SELECTQUERY1 & " and mastercode2 = " & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ""
             SELECTQUERY1 = SELECTQUERY1 & " and jobid = '" & Replace(CStr(ReportFilters.Item(1)), "'", "''") & "' and refcode = " & ReportFilters.Item(8) & "  and rectype = " & ReportFilters.Item(9) & ""
             SELECTQUERY1 = SELECTQUERY1 & " and vchcode in(select vchcode from tran1 as t where t.matissrectype in(4,3))"
 
             If udt.ParameterConfigType = 0 Then
                 If ReportFilters.Item(10) <> "" Then
-                    Rsd = CInt(objMasterService.MasterParaName2Code(ReportFilters.Item(10), 1, 0, -1))
+                    Rsd = CInt(MasterData.MasterParaName2Code(ReportFilters.Item(10), 1, 0, -1))
                     If Rsd = 0 Then
                         tmPara1 = tmPara1 & " and para1 = '" & ReportFilters.Item(10) & "'"
                     Else
@@ -198,7 +198,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(11) <> "" Then
-                    Rsd = CInt(objMasterService.MasterParaName2Code(ReportFilters.Item(11), 2, 0, -1))
+                    Rsd = CInt(MasterData.MasterParaName2Code(ReportFilters.Item(11), 2, 0, -1))
                     If Rsd = 0 Then
                         tmPara1 = tmPara1 & " and para2 = '" & ReportFilters.Item(11) & "'"
                     Else
@@ -206,7 +206,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(12) <> "" Then
-                    Rsd = CInt(objMasterService.MasterParaName2Code(ReportFilters.Item(12), 3, 0, -1))
+                    Rsd = CInt(MasterData.MasterParaName2Code(ReportFilters.Item(12), 3, 0, -1))
                     If Rsd = 0 Then
                         tmPara1 = tmPara1 & " and para3 = '" & ReportFilters.Item(12) & "'"
                     Else
@@ -214,7 +214,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(13) <> "" Then
-                    Rsd = CInt(objMasterService.MasterParaName2Code(ReportFilters.Item(13), 4, 0, -1))
+                    Rsd = CInt(MasterData.MasterParaName2Code(ReportFilters.Item(13), 4, 0, -1))
                     If Rsd = 0 Then
                         tmPara1 = tmPara1 & " and para4 = '" & ReportFilters.Item(13) & "'"
                     Else
@@ -222,7 +222,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(14) <> "" Then
-                    Rsd = CInt(objMasterService.MasterParaName2Code(ReportFilters.Item(14), 5, 0, -1))
+                    Rsd = CInt(MasterData.MasterParaName2Code(ReportFilters.Item(14), 5, 0, -1))
                     If Rsd = 0 Then
                         tmPara1 = tmPara1 & " and para5 = '" & ReportFilters.Item(14) & "'"
                     Else
@@ -230,11 +230,11 @@ Partial Public Class MixReport2
                     End If
                 End If
             Else
-                PARA1C = objMasterService.MasterCode2ParGrpCode(objMasterService.MasterName2Code(ReportFilters.Item(2), 6, 0))
+                PARA1C = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0))
 
                 If ReportFilters.Item(10) <> "" Then
 
-                    Rsd = CInt(objMasterService.MasterParaName2Code(ReportFilters.Item(10), 1, 0, PARA1C))
+                    Rsd = CInt(MasterData.MasterParaName2Code(ReportFilters.Item(10), 1, 0, PARA1C))
                     If Rsd = 0 Then
                         tmPara1 = tmPara1 & " and para1 = '" & ReportFilters.Item(10) & "'"
                     Else
@@ -242,7 +242,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(11) <> "" Then
-                    Rsd = CInt(objMasterService.MasterParaName2Code(ReportFilters.Item(11), 2, 0, PARA1C))
+                    Rsd = CInt(MasterData.MasterParaName2Code(ReportFilters.Item(11), 2, 0, PARA1C))
                     If Rsd = 0 Then
                         tmPara1 = tmPara1 & " and para2 = '" & ReportFilters.Item(11) & "'"
                     Else
@@ -250,7 +250,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(12) <> "" Then
-                    Rsd = CInt(objMasterService.MasterParaName2Code(ReportFilters.Item(12), 3, 0, PARA1C))
+                    Rsd = CInt(MasterData.MasterParaName2Code(ReportFilters.Item(12), 3, 0, PARA1C))
                     If Rsd = 0 Then
                         tmPara1 = tmPara1 & " and para3 = '" & ReportFilters.Item(12) & "'"
                     Else
@@ -258,7 +258,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(13) <> "" Then
-                    Rsd = CInt(objMasterService.MasterParaName2Code(ReportFilters.Item(13), 4, 0, PARA1C))
+                    Rsd = CInt(MasterData.MasterParaName2Code(ReportFilters.Item(13), 4, 0, PARA1C))
                     If Rsd = 0 Then
                         tmPara1 = tmPara1 & " and para4 = '" & ReportFilters.Item(13) & "'"
                     Else
@@ -266,7 +266,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(14) <> "" Then
-                    Rsd = CInt(objMasterService.MasterParaName2Code(ReportFilters.Item(14), 5, 0, PARA1C))
+                    Rsd = CInt(MasterData.MasterParaName2Code(ReportFilters.Item(14), 5, 0, PARA1C))
                     If Rsd = 0 Then
                         tmPara1 = tmPara1 & " and para5 = '" & ReportFilters.Item(14) & "'"
                     Else
@@ -362,13 +362,13 @@ Partial Public Class MixReport2
                 SELECTQUERY1 = SELECTQUERY1 & "  from vchjobdetails where method=2 and rectype = " & ReportFilters.Item(9) & " and dated>=" & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(4)), 0, False) & ""
 
             End If
-            SELECTQUERY1 = SELECTQUERY1 & " and mastercode1 = " & objMasterService.MasterName2Code(ReportFilters(2), 6, 0) & "  "
-            SELECTQUERY1 = SELECTQUERY1 & " and mastercode2 = " & objMasterService.MasterName2Code(ReportFilters(0), 2, 0) & ""
+            SELECTQUERY1 = SELECTQUERY1 & " and mastercode1 = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & "  "
+            SELECTQUERY1 = SELECTQUERY1 & " and mastercode2 = " & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ""
             SELECTQUERY1 = SELECTQUERY1 & " and jobid = '" & Replace(CStr(ReportFilters.Item(1)), "'", "''") & "' and refcode = " & ReportFilters.Item(8) & "  and rectype = " & ReportFilters.Item(9) & ""
 
             If udt.ParameterConfigType = 0 Then
                 If ReportFilters.Item(10) <> "" Then
-                    Rsd = CInt(objMasterService.MasterParaName2Code(ReportFilters.Item(10), 1, 0, -1))
+                    Rsd = CInt(MasterData.MasterParaName2Code(ReportFilters.Item(10), 1, 0, -1))
                     If Rsd = 0 Then
                         tmPara1 = tmPara1 & " and para1 = '" & ReportFilters.Item(10) & "'"
                     Else
@@ -376,7 +376,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(11) <> "" Then
-                    Rsd = CInt(objMasterService.MasterParaName2Code(ReportFilters.Item(11), 2, 0, -1))
+                    Rsd = CInt(MasterData.MasterParaName2Code(ReportFilters.Item(11), 2, 0, -1))
                     If Rsd = 0 Then
                         tmPara1 = tmPara1 & " and para2 = '" & ReportFilters.Item(11) & "'"
                     Else
@@ -384,7 +384,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(12) <> "" Then
-                    Rsd = CInt(objMasterService.MasterParaName2Code(ReportFilters.Item(12), 3, 0, -1))
+                    Rsd = CInt(MasterData.MasterParaName2Code(ReportFilters.Item(12), 3, 0, -1))
                     If Rsd = 0 Then
                         tmPara1 = tmPara1 & " and para3 = '" & ReportFilters.Item(12) & "'"
                     Else
@@ -392,7 +392,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(13) <> "" Then
-                    Rsd = CInt(objMasterService.MasterParaName2Code(ReportFilters.Item(13), 4, 0, -1))
+                    Rsd = CInt(MasterData.MasterParaName2Code(ReportFilters.Item(13), 4, 0, -1))
                     If Rsd = 0 Then
                         tmPara1 = tmPara1 & " and para4 = '" & ReportFilters.Item(13) & "'"
                     Else
@@ -400,7 +400,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(14) <> "" Then
-                    Rsd = CInt(objMasterService.MasterParaName2Code(ReportFilters.Item(14), 5, 0, -1))
+                    Rsd = CInt(MasterData.MasterParaName2Code(ReportFilters.Item(14), 5, 0, -1))
                     If Rsd = 0 Then
                         tmPara1 = tmPara1 & " and para5 = '" & ReportFilters.Item(14) & "'"
                     Else
@@ -408,10 +408,10 @@ Partial Public Class MixReport2
                     End If
                 End If
             Else
-                PARA1C = objMasterService.MasterCode2ParGrpCode(objMasterService.MasterName2Code(ReportFilters.Item(2), 6, 0))
+                PARA1C = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0))
 
                 If ReportFilters.Item(10) <> "" Then
-                    Rsd = CInt(objMasterService.MasterParaName2Code(ReportFilters.Item(10), 1, 0, PARA1C))
+                    Rsd = CInt(MasterData.MasterParaName2Code(ReportFilters.Item(10), 1, 0, PARA1C))
                     If Rsd = 0 Then
                         tmPara1 = tmPara1 & " and para1 = '" & ReportFilters.Item(10) & "'"
                     Else
@@ -419,7 +419,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(11) <> "" Then
-                    Rsd = CInt(objMasterService.MasterParaName2Code(ReportFilters.Item(11), 2, 0, PARA1C))
+                    Rsd = CInt(MasterData.MasterParaName2Code(ReportFilters.Item(11), 2, 0, PARA1C))
                     If Rsd = 0 Then
                         tmPara1 = tmPara1 & " and para2 = '" & ReportFilters.Item(11) & "'"
                     Else
@@ -427,7 +427,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(12) <> "" Then
-                    Rsd = CInt(objMasterService.MasterParaName2Code(ReportFilters.Item(12), 3, 0, PARA1C))
+                    Rsd = CInt(MasterData.MasterParaName2Code(ReportFilters.Item(12), 3, 0, PARA1C))
                     If Rsd = 0 Then
                         tmPara1 = tmPara1 & " and para3 = '" & ReportFilters.Item(12) & "'"
                     Else
@@ -435,7 +435,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(13) <> "" Then
-                    Rsd = CInt(objMasterService.MasterParaName2Code(ReportFilters.Item(13), 4, 0, PARA1C))
+                    Rsd = CInt(MasterData.MasterParaName2Code(ReportFilters.Item(13), 4, 0, PARA1C))
                     If Rsd = 0 Then
                         tmPara1 = tmPara1 & " and para4 = '" & ReportFilters.Item(13) & "'"
                     Else
@@ -443,7 +443,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(14) <> "" Then
-                    Rsd = CInt(objMasterService.MasterParaName2Code(ReportFilters.Item(14), 5, 0, PARA1C))
+                    Rsd = CInt(MasterData.MasterParaName2Code(ReportFilters.Item(14), 5, 0, PARA1C))
                     If Rsd = 0 Then
                         tmPara1 = tmPara1 & " and para5 = '" & ReportFilters.Item(14) & "'"
                     Else
@@ -473,7 +473,7 @@ Partial Public Class MixReport2
             tmpsampt = 0
 
             Dim Rs1 As New ADODB.Recordset
-            Rs1 = objExecuteQuery.RunSqlQueryReturn(SELECTQUERY1, 1)
+            Rs1 = QueryExecutor.RunSqlQueryReturn(SELECTQUERY1, 1)
 
             RecCnt = 1
             While Not Rs1.EOF
@@ -551,7 +551,7 @@ Partial Public Class MixReport2
                     Cnt = Cnt + 1
                     str(Cnt) = Trim(Rs1.Fields("vchno").Value)
                     Cnt = Cnt + 1
-                    str(Cnt) = objMasterService.Vchtype2ShortName(Rs1.Fields("vchtype").Value)
+                    str(Cnt) = MasterData.Vchtype2ShortName(Rs1.Fields("vchtype").Value)
                     Cnt = Cnt + 1
                     str(Cnt) = Rs1.Fields("pname").Value
                     Cnt = Cnt + 1
@@ -685,7 +685,7 @@ Partial Public Class MixReport2
                     Cnt = Cnt + 1
                     str(Cnt) = Trim(Rs1.Fields("vchno").Value)
                     Cnt = Cnt + 1
-                    str(Cnt) = objMasterService.Vchtype2ShortName(Rs1.Fields("vchtype").Value)
+                    str(Cnt) = MasterData.Vchtype2ShortName(Rs1.Fields("vchtype").Value)
                     Cnt = Cnt + 1
                     str(Cnt) = Rs1.Fields("pname").Value
                     Cnt = Cnt + 1

@@ -120,8 +120,8 @@ Partial Public Class MixReport2
             End If
             ' The item code is looked up with the same master type 6 that the unit subqueries use
             ' for the item.
-            Sqlstring &= " and mastercode1 = " & objMasterService.MasterName2Code(ReportFilters.Item(2), 6, 0) & "  "
-            Sqlstring &= " and mastercode2 = " & objMasterService.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
+            Sqlstring &= " and mastercode1 = " & MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0) & "  "
+            Sqlstring &= " and mastercode2 = " & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
             ' The job id is the only text value placed in the SQL. Doubling single quotes keeps it
             ' inside the literal, and appending "" turns Nothing into an empty string.
             Sqlstring &= " and jobid = '" & Replace(ReportFilters.Item(1) & "", "'", "''") & "' and refcode = " & refCodeFilter & "  and rectype = " & recTypeFilter & ""
@@ -178,8 +178,8 @@ Partial Public Class MixReport2
             Else
                 Sqlstring &= "  from vchjobdetails where method=2 and rectype = " & recTypeFilter & " and dated>=" & funcjulianstartdate(CDate(ReportFilters.Item(3)), 0, False) & "  and dated<=" & funcjulianstartdate(CDate(ReportFilters.Item(4)), 0, False) & ""
             End If
-            Sqlstring &= " and mastercode1 = " & objMasterService.MasterName2Code(ReportFilters.Item(2), 6, 0) & "  "
-            Sqlstring &= " and mastercode2 = " & objMasterService.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
+            Sqlstring &= " and mastercode1 = " & MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0) & "  "
+            Sqlstring &= " and mastercode2 = " & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
             Sqlstring &= " and jobid = '" & Replace(ReportFilters.Item(1) & "", "'", "''") & "' and refcode = " & refCodeFilter & "  and rectype = " & recTypeFilter & ""
             ' The running pending balance in the loop depends on this order. Within one date and
             ' job id, method 1 rows sort before method 2 rows, so orders are listed before the
@@ -205,7 +205,7 @@ Partial Public Class MixReport2
             Dim SprevQty As Double = 0
             'Query Execution And Header Insertion
             Dim RSet As New ADODB.Recordset
-            RSet = objExecuteQuery.RunSqlQueryReturn(Sqlstring, 1)
+            RSet = QueryExecutor.RunSqlQueryReturn(Sqlstring, 1)
             tmpctr1 = 1
             While RSet.EOF = False
                 ' This method never clears reportAbort, and both exits leave it True. It must
@@ -288,7 +288,7 @@ Partial Public Class MixReport2
                     pp = pp + 1
                     result(pp) = Trim(RSet("vchno").Value)
                     pp = pp + 1
-                    result(pp) = objMasterService.Vchtype2ShortName(RSet("vchtype").Value)
+                    result(pp) = MasterData.Vchtype2ShortName(RSet("vchtype").Value)
                     pp = pp + 1
                     result(pp) = RSet("pname").Value
                     pp = pp + 1
@@ -423,7 +423,7 @@ Partial Public Class MixReport2
                     pp = pp + 1
                     result(pp) = Trim(RSet("vchno").Value)
                     pp = pp + 1
-                    result(pp) = objMasterService.Vchtype2ShortName(RSet("vchtype").Value)
+                    result(pp) = MasterData.Vchtype2ShortName(RSet("vchtype").Value)
                     pp = pp + 1
                     result(pp) = RSet("pname").Value
                     pp = pp + 1

@@ -50,7 +50,7 @@ Partial Public Class MixReport2
             ' The item's parameter group settings decide how parameter names become codes below.
             ' ParameterConfigType 0 looks names up with group -1; any other value looks them up
             ' within the item's own parameter group.
-            BldCls = objMasterConfig.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(objMasterService.MasterName2Code(ReportFilters(2), 6, 0)))
+            BldCls = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6, 0)))
 
             ' The column layout here is the contract for the row loop. Each Columns.Add must match
             ' exactly one tmpsel step when rows are filled, including the Price and Amount columns
@@ -101,11 +101,11 @@ Partial Public Class MixReport2
                 End If
             End If
 
-            Lbl_Header3.Text = "Para 1 : " & objMasterService.MasterParameterCode2Name(ReportFilters(10)) & ",Para 2 : " & _
-                        objMasterService.MasterParameterCode2Name(ReportFilters(11)) & ",Para 3 : " & _
-                        objMasterService.MasterParameterCode2Name(ReportFilters(12)) & ",Para 4 : " & _
-                        objMasterService.MasterParameterCode2Name(ReportFilters(13)) & ",Para 5 : " & _
-                        objMasterService.MasterParameterCode2Name(ReportFilters(14))
+            Lbl_Header3.Text = "Para 1 : " & MasterData.MasterParameterCode2Name(ReportFilters(10)) & ",Para 2 : " & _
+                        MasterData.MasterParameterCode2Name(ReportFilters(11)) & ",Para 3 : " & _
+                        MasterData.MasterParameterCode2Name(ReportFilters(12)) & ",Para 4 : " & _
+                        MasterData.MasterParameterCode2Name(ReportFilters(13)) & ",Para 5 : " & _
+                        MasterData.MasterParameterCode2Name(ReportFilters(14))
 
             ' The company date type picks the display form. The same test is repeated for every
             ' date cell, so headers and rows agree.
@@ -253,8 +253,8 @@ Partial Public Class MixReport2
                 End If
                 ' Party and item names are turned into codes here. The item uses master type 6,
                 ' the same type the unit subqueries require.
-                Sql1 = Sql1 & " and mastercode1 = " & objMasterService.MasterName2Code(ReportFilters(2), 6, 0) & "  "
-                Sql1 = Sql1 & " and mastercode2 = " & objMasterService.MasterName2Code(ReportFilters(0), 2, 0) & ""
+                Sql1 = Sql1 & " and mastercode1 = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & "  "
+                Sql1 = Sql1 & " and mastercode2 = " & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ""
 
                 Sql1 = Sql1 & " and jobid = '" & JobId & "' and refcode = " & RefCode & "  and rectype in(" & 801 & "," & 800 & ")"
 
@@ -267,7 +267,7 @@ Partial Public Class MixReport2
                 ' SQL literal.
                 If BldCls.ParameterConfigType = 0 Then
                     If ReportFilters(10) <> "" Then
-                        PCode = objMasterService.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
+                        PCode = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
                         If PCode = 0 Then
                             ParaSql = ParaSql & " and para1 = '" & Replace(ReportFilters(10), "'", "''") & "'"
                         Else
@@ -275,7 +275,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(11) <> "" Then
-                        PCode = objMasterService.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
+                        PCode = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
                         If PCode = 0 Then
                             ParaSql = ParaSql & " and para2 = '" & Replace(ReportFilters(11), "'", "''") & "'"
                         Else
@@ -284,7 +284,7 @@ Partial Public Class MixReport2
 
                     End If
                     If ReportFilters(12) <> "" Then
-                        PCode = objMasterService.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
+                        PCode = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
 
                         If PCode = 0 Then
                             ParaSql = ParaSql & " and para3 = '" & Replace(ReportFilters(12), "'", "''") & "'"
@@ -293,7 +293,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(13) <> "" Then
-                        PCode = objMasterService.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
+                        PCode = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
 
                         If PCode = 0 Then
                             ParaSql = ParaSql & " and para4 = '" & Replace(ReportFilters(13), "'", "''") & "'"
@@ -303,7 +303,7 @@ Partial Public Class MixReport2
 
                     End If
                     If ReportFilters(14) <> "" Then
-                        PCode = objMasterService.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
+                        PCode = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
                         If PCode = 0 Then
                             ParaSql = ParaSql & " and para5 = '" & Replace(ReportFilters(14), "'", "''") & "'"
                         Else
@@ -313,9 +313,9 @@ Partial Public Class MixReport2
                 Else
                     ' Names are looked up within the item's parameter group, the same group code
                     ' whose settings were loaded into BldCls.
-                    PCodefoot = objMasterService.MasterCode2ParGrpCode(objMasterService.MasterName2Code(ReportFilters(2), 6, 0))
+                    PCodefoot = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6, 0))
                     If ReportFilters(10) <> "" Then
-                        PCode = objMasterService.MasterParaName2Code(ReportFilters(10), 1, 0, PCodefoot)
+                        PCode = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, PCodefoot)
                         If PCode = 0 Then
                             ParaSql = ParaSql & " and para1 = '" & Replace(ReportFilters(10), "'", "''") & "'"
                         Else
@@ -323,7 +323,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(11) <> "" Then
-                        PCode = objMasterService.MasterParaName2Code(ReportFilters(11), 2, 0, PCodefoot)
+                        PCode = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, PCodefoot)
                         If PCode = 0 Then
                             ParaSql = ParaSql & " and para2 = '" & Replace(ReportFilters(11), "'", "''") & "'"
                         Else
@@ -332,7 +332,7 @@ Partial Public Class MixReport2
 
                     End If
                     If ReportFilters(12) <> "" Then
-                        PCode = objMasterService.MasterParaName2Code(ReportFilters(12), 3, 0, PCodefoot)
+                        PCode = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, PCodefoot)
 
                         If PCode = 0 Then
                             ParaSql = ParaSql & " and para3 = '" & Replace(ReportFilters(12), "'", "''") & "'"
@@ -341,7 +341,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(13) <> "" Then
-                        PCode = objMasterService.MasterParaName2Code(ReportFilters(13), 4, 0, PCodefoot)
+                        PCode = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, PCodefoot)
 
                         If PCode = 0 Then
                             ParaSql = ParaSql & " and para4 = '" & Replace(ReportFilters(13), "'", "''") & "'"
@@ -351,7 +351,7 @@ Partial Public Class MixReport2
 
                     End If
                     If ReportFilters(14) <> "" Then
-                        PCode = objMasterService.MasterParaName2Code(ReportFilters(14), 5, 0, PCodefoot)
+                        PCode = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, PCodefoot)
                         If PCode = 0 Then
                             ParaSql = ParaSql & " and para5 = '" & Replace(ReportFilters(14), "'", "''") & "'"
                         Else
@@ -527,14 +527,14 @@ Partial Public Class MixReport2
                     Sql1 = Sql1 & "  and dated<=" & ConvDateMtoC(CDate(ReportFilters(4)), 0, False) & ""
                     Sql1 = Sql1 & ""
                 End If
-                Sql1 = Sql1 & " and mastercode1 = " & objMasterService.MasterName2Code(ReportFilters(2), 6, 0) & "  "
-                Sql1 = Sql1 & " and mastercode2 = " & objMasterService.MasterName2Code(ReportFilters(0), 2, 0) & ""
+                Sql1 = Sql1 & " and mastercode1 = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & "  "
+                Sql1 = Sql1 & " and mastercode2 = " & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ""
 
                 Sql1 = Sql1 & " and jobid = '" & JobId & "' and refcode = " & RefCode & "  and rectype in(" & 801 & "," & 800 & ")"
 
                 If BldCls.ParameterConfigType = 0 Then
                     If ReportFilters(10) <> "" Then
-                        PCode = objMasterService.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
+                        PCode = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
                         If PCode = 0 Then
                             ParaSql = ParaSql & " and para1 = '" & Replace(ReportFilters(10), "'", "''") & "'"
                         Else
@@ -542,7 +542,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(11) <> "" Then
-                        PCode = objMasterService.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
+                        PCode = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
                         If PCode = 0 Then
                             ParaSql = ParaSql & " and para2 = '" & Replace(ReportFilters(11), "'", "''") & "'"
                         Else
@@ -551,7 +551,7 @@ Partial Public Class MixReport2
 
                     End If
                     If ReportFilters(12) <> "" Then
-                        PCode = objMasterService.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
+                        PCode = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
 
                         If PCode = 0 Then
                             ParaSql = ParaSql & " and para3 = '" & Replace(ReportFilters(12), "'", "''") & "'"
@@ -560,7 +560,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(13) <> "" Then
-                        PCode = objMasterService.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
+                        PCode = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
 
                         If PCode = 0 Then
                             ParaSql = ParaSql & " and para4 = '" & Replace(ReportFilters(13), "'", "''") & "'"
@@ -570,7 +570,7 @@ Partial Public Class MixReport2
 
                     End If
                     If ReportFilters(14) <> "" Then
-                        PCode = objMasterService.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
+                        PCode = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
                         If PCode = 0 Then
                             ParaSql = ParaSql & " and para5 = '" & Replace(ReportFilters(14), "'", "''") & "'"
                         Else
@@ -578,9 +578,9 @@ Partial Public Class MixReport2
                         End If
                     End If
                 Else
-                    PCodefoot = objMasterService.MasterCode2ParGrpCode(objMasterService.MasterName2Code(ReportFilters(2), 6, 0))
+                    PCodefoot = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6, 0))
                     If ReportFilters(10) <> "" Then
-                        PCode = objMasterService.MasterParaName2Code(ReportFilters(10), 1, 0, PCodefoot)
+                        PCode = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, PCodefoot)
                         If PCode = 0 Then
                             ParaSql = ParaSql & " and para1 = '" & Replace(ReportFilters(10), "'", "''") & "'"
                         Else
@@ -588,7 +588,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(11) <> "" Then
-                        PCode = objMasterService.MasterParaName2Code(ReportFilters(11), 2, 0, PCodefoot)
+                        PCode = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, PCodefoot)
                         If PCode = 0 Then
                             ParaSql = ParaSql & " and para2 = '" & Replace(ReportFilters(11), "'", "''") & "'"
                         Else
@@ -597,7 +597,7 @@ Partial Public Class MixReport2
 
                     End If
                     If ReportFilters(12) <> "" Then
-                        PCode = objMasterService.MasterParaName2Code(ReportFilters(12), 3, 0, PCodefoot)
+                        PCode = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, PCodefoot)
 
                         If PCode = 0 Then
                             ParaSql = ParaSql & " and para3 = '" & Replace(ReportFilters(12), "'", "''") & "'"
@@ -606,7 +606,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(13) <> "" Then
-                        PCode = objMasterService.MasterParaName2Code(ReportFilters(13), 4, 0, PCodefoot)
+                        PCode = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, PCodefoot)
 
                         If PCode = 0 Then
                             ParaSql = ParaSql & " and para4 = '" & Replace(ReportFilters(13), "'", "''") & "'"
@@ -616,7 +616,7 @@ Partial Public Class MixReport2
 
                     End If
                     If ReportFilters(14) <> "" Then
-                        PCode = objMasterService.MasterParaName2Code(ReportFilters(14), 5, 0, PCodefoot)
+                        PCode = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, PCodefoot)
                         If PCode = 0 Then
                             ParaSql = ParaSql & " and para5 = '" & Replace(ReportFilters(14), "'", "''") & "'"
                         Else
@@ -724,8 +724,8 @@ Partial Public Class MixReport2
                     Sql1 = Sql1 & "  and dated<=" & ConvDateMtoC(CDate(ReportFilters(4)), 0, False) & ""
                     Sql1 = Sql1 & ""
                 End If
-                Sql1 = Sql1 & " and itemcode = " & objMasterService.MasterName2Code(ReportFilters(2), 6, 0) & "  "
-                Sql1 = Sql1 & " and partycode = " & objMasterService.MasterName2Code(ReportFilters(0), 2, 0) & ""
+                Sql1 = Sql1 & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & "  "
+                Sql1 = Sql1 & " and partycode = " & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ""
 
                 Sql1 = Sql1 & " and refno = '" & JobId & "' and refcode = " & RefCode & "  and rectype in(" & 801 & "," & 20 & ")"
                 ' Same tran1 condition as in the raw material branch.
@@ -733,7 +733,7 @@ Partial Public Class MixReport2
 
                 If BldCls.ParameterConfigType = 0 Then
                     If ReportFilters(10) <> "" Then
-                        PCode = objMasterService.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
+                        PCode = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
                         If PCode = 0 Then
                             ParaSql = ParaSql & " and para1 = '" & Replace(ReportFilters(10), "'", "''") & "'"
                         Else
@@ -741,7 +741,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(11) <> "" Then
-                        PCode = objMasterService.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
+                        PCode = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
                         If PCode = 0 Then
                             ParaSql = ParaSql & " and para2 = '" & Replace(ReportFilters(11), "'", "''") & "'"
                         Else
@@ -750,7 +750,7 @@ Partial Public Class MixReport2
 
                     End If
                     If ReportFilters(12) <> "" Then
-                        PCode = objMasterService.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
+                        PCode = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
 
                         If PCode = 0 Then
                             ParaSql = ParaSql & " and para3 = '" & Replace(ReportFilters(12), "'", "''") & "'"
@@ -759,7 +759,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(13) <> "" Then
-                        PCode = objMasterService.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
+                        PCode = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
 
                         If PCode = 0 Then
                             ParaSql = ParaSql & " and para4 = '" & Replace(ReportFilters(13), "'", "''") & "'"
@@ -769,7 +769,7 @@ Partial Public Class MixReport2
 
                     End If
                     If ReportFilters(14) <> "" Then
-                        PCode = objMasterService.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
+                        PCode = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
                         If PCode = 0 Then
                             ParaSql = ParaSql & " and para5 = '" & Replace(ReportFilters(14), "'", "''") & "'"
                         Else
@@ -777,9 +777,9 @@ Partial Public Class MixReport2
                         End If
                     End If
                 Else
-                    PCodefoot = objMasterService.MasterCode2ParGrpCode(objMasterService.MasterName2Code(ReportFilters(2), 6, 0))
+                    PCodefoot = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6, 0))
                     If ReportFilters(10) <> "" Then
-                        PCode = objMasterService.MasterParaName2Code(ReportFilters(10), 1, 0, PCodefoot)
+                        PCode = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, PCodefoot)
                         If PCode = 0 Then
                             ParaSql = ParaSql & " and para1 = '" & Replace(ReportFilters(10), "'", "''") & "'"
                         Else
@@ -787,7 +787,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(11) <> "" Then
-                        PCode = objMasterService.MasterParaName2Code(ReportFilters(11), 2, 0, PCodefoot)
+                        PCode = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, PCodefoot)
                         If PCode = 0 Then
                             ParaSql = ParaSql & " and para2 = '" & Replace(ReportFilters(11), "'", "''") & "'"
                         Else
@@ -796,7 +796,7 @@ Partial Public Class MixReport2
 
                     End If
                     If ReportFilters(12) <> "" Then
-                        PCode = objMasterService.MasterParaName2Code(ReportFilters(12), 3, 0, PCodefoot)
+                        PCode = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, PCodefoot)
 
                         If PCode = 0 Then
                             ParaSql = ParaSql & " and para3 = '" & Replace(ReportFilters(12), "'", "''") & "'"
@@ -805,7 +805,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(13) <> "" Then
-                        PCode = objMasterService.MasterParaName2Code(ReportFilters(13), 4, 0, PCodefoot)
+                        PCode = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, PCodefoot)
 
                         If PCode = 0 Then
                             ParaSql = ParaSql & " and para4 = '" & Replace(ReportFilters(13), "'", "''") & "'"
@@ -815,7 +815,7 @@ Partial Public Class MixReport2
 
                     End If
                     If ReportFilters(14) <> "" Then
-                        PCode = objMasterService.MasterParaName2Code(ReportFilters(14), 5, 0, PCodefoot)
+                        PCode = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, PCodefoot)
                         If PCode = 0 Then
                             ParaSql = ParaSql & " and para5 = '" & Replace(ReportFilters(14), "'", "''") & "'"
                         Else
@@ -979,14 +979,14 @@ Partial Public Class MixReport2
                     Sql1 = Sql1 & "  and dated<=" & ConvDateMtoC(CDate(ReportFilters(4)), 0, False) & ""
                     Sql1 = Sql1 & ""
                 End If
-                Sql1 = Sql1 & " and itemcode = " & objMasterService.MasterName2Code(ReportFilters(2), 6, 0) & "  "
-                Sql1 = Sql1 & " and partycode = " & objMasterService.MasterName2Code(ReportFilters(0), 2, 0) & ""
+                Sql1 = Sql1 & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & "  "
+                Sql1 = Sql1 & " and partycode = " & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ""
 
                 Sql1 = Sql1 & " and refno = '" & JobId & "' and refcode = " & RefCode & "  and rectype in(" & 801 & "," & 20 & ")"
 
                 If BldCls.ParameterConfigType = 0 Then
                     If ReportFilters(10) <> "" Then
-                        PCode = objMasterService.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
+                        PCode = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
                         If PCode = 0 Then
                             ParaSql = ParaSql & " and para1 = '" & Replace(ReportFilters(10), "'", "''") & "'"
                         Else
@@ -994,7 +994,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(11) <> "" Then
-                        PCode = objMasterService.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
+                        PCode = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
                         If PCode = 0 Then
                             ParaSql = ParaSql & " and para2 = '" & Replace(ReportFilters(11), "'", "''") & "'"
                         Else
@@ -1003,7 +1003,7 @@ Partial Public Class MixReport2
 
                     End If
                     If ReportFilters(12) <> "" Then
-                        PCode = objMasterService.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
+                        PCode = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
 
                         If PCode = 0 Then
                             ParaSql = ParaSql & " and para3 = '" & Replace(ReportFilters(12), "'", "''") & "'"
@@ -1012,7 +1012,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(13) <> "" Then
-                        PCode = objMasterService.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
+                        PCode = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
 
                         If PCode = 0 Then
                             ParaSql = ParaSql & " and para4 = '" & Replace(ReportFilters(13), "'", "''") & "'"
@@ -1022,7 +1022,7 @@ Partial Public Class MixReport2
 
                     End If
                     If ReportFilters(14) <> "" Then
-                        PCode = objMasterService.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
+                        PCode = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
                         If PCode = 0 Then
                             ParaSql = ParaSql & " and para5 = '" & Replace(ReportFilters(14), "'", "''") & "'"
                         Else
@@ -1030,9 +1030,9 @@ Partial Public Class MixReport2
                         End If
                     End If
                 Else
-                    PCodefoot = objMasterService.MasterCode2ParGrpCode(objMasterService.MasterName2Code(ReportFilters(2), 6, 0))
+                    PCodefoot = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6, 0))
                     If ReportFilters(10) <> "" Then
-                        PCode = objMasterService.MasterParaName2Code(ReportFilters(10), 1, 0, PCodefoot)
+                        PCode = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, PCodefoot)
                         If PCode = 0 Then
                             ParaSql = ParaSql & " and para1 = '" & Replace(ReportFilters(10), "'", "''") & "'"
                         Else
@@ -1040,7 +1040,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(11) <> "" Then
-                        PCode = objMasterService.MasterParaName2Code(ReportFilters(11), 2, 0, PCodefoot)
+                        PCode = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, PCodefoot)
                         If PCode = 0 Then
                             ParaSql = ParaSql & " and para2 = '" & Replace(ReportFilters(11), "'", "''") & "'"
                         Else
@@ -1049,7 +1049,7 @@ Partial Public Class MixReport2
 
                     End If
                     If ReportFilters(12) <> "" Then
-                        PCode = objMasterService.MasterParaName2Code(ReportFilters(12), 3, 0, PCodefoot)
+                        PCode = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, PCodefoot)
 
                         If PCode = 0 Then
                             ParaSql = ParaSql & " and para3 = '" & Replace(ReportFilters(12), "'", "''") & "'"
@@ -1058,7 +1058,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(13) <> "" Then
-                        PCode = objMasterService.MasterParaName2Code(ReportFilters(13), 4, 0, PCodefoot)
+                        PCode = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, PCodefoot)
 
                         If PCode = 0 Then
                             ParaSql = ParaSql & " and para4 = '" & Replace(ReportFilters(13), "'", "''") & "'"
@@ -1068,7 +1068,7 @@ Partial Public Class MixReport2
 
                     End If
                     If ReportFilters(14) <> "" Then
-                        PCode = objMasterService.MasterParaName2Code(ReportFilters(14), 5, 0, PCodefoot)
+                        PCode = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, PCodefoot)
                         If PCode = 0 Then
                             ParaSql = ParaSql & " and para5 = '" & Replace(ReportFilters(14), "'", "''") & "'"
                         Else
@@ -1100,7 +1100,7 @@ Partial Public Class MixReport2
             tpsqty = 0
             tlsqty = 0
             Dim rsitem As New ADODB.Recordset
-            rsitem = objExecuteQuery.RunSqlQueryReturn(Sql1, 1)
+            rsitem = QueryExecutor.RunSqlQueryReturn(Sql1, 1)
             ' tmpcnt counts from 1, so with the default 0 to 100 range the last record sets the
             ' bar to 100.
             Dim tmpcnt As Integer
@@ -1198,7 +1198,7 @@ Partial Public Class MixReport2
                     tmpsel = tmpsel + 1
                     ThroughtQty(tmpsel) = Trim(rsitem!vchno)
                     tmpsel = tmpsel + 1
-                    ThroughtQty(tmpsel) = objMasterService.Vchtype2ShortName(rsitem!vchtype)
+                    ThroughtQty(tmpsel) = MasterData.Vchtype2ShortName(rsitem!vchtype)
                     tmpsel = tmpsel + 1
                     ThroughtQty(tmpsel) = rsitem!Iname
                     tmpsel = tmpsel + 1
@@ -1340,7 +1340,7 @@ Partial Public Class MixReport2
                     tmpsel = tmpsel + 1
                     ThroughtQty(tmpsel) = Trim(rsitem!vchno)
                     tmpsel = tmpsel + 1
-                    ThroughtQty(tmpsel) = objMasterService.Vchtype2ShortName(rsitem!vchtype)
+                    ThroughtQty(tmpsel) = MasterData.Vchtype2ShortName(rsitem!vchtype)
                     tmpsel = tmpsel + 1
                     ThroughtQty(tmpsel) = rsitem!Iname
                     tmpsel = tmpsel + 1

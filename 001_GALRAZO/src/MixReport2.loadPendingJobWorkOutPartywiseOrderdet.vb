@@ -173,8 +173,8 @@ Partial Public Class MixReport2
                 End If
                 ' Item names resolve with master type 6 and party names with master type 2,
                 ' matching the mastertype used for the unit lookups.
-                WrkString = WrkString & " and mastercode1 = " & gMasterService.MasterName2Code(CStr(ReportFilters(2)), 6, 0) & "  "
-                WrkString = WrkString & " and mastercode2 = " & gMasterService.MasterName2Code(CStr(ReportFilters(0)), 2, 0) & ""
+                WrkString = WrkString & " and mastercode1 = " & MasterData.MasterName2Code(CStr(ReportFilters(2)), 6, 0) & "  "
+                WrkString = WrkString & " and mastercode2 = " & MasterData.MasterName2Code(CStr(ReportFilters(0)), 2, 0) & ""
                 ' Quotes in the job id are doubled to keep the SQL literal intact.
                 ' ReportFilters(8) is appended as it stands, so it must be numeric text.
                 WrkString = WrkString & " and jobid = '" & Replace(ReportFilters(1) & "", "'", "''") & "' and refcode = " & ReportFilters(8) & "  and rectype in(800)"
@@ -280,8 +280,8 @@ Partial Public Class MixReport2
                     WrkString = WrkString & "  from vchjobdetails where method=2 and rectype in(800) and dated>=" & FormatDateField(CDate(ReportFilters(3)), 0, False) &
                     "  and dated<=" & FormatDateField(CDate(ReportFilters(4)), 0, False) & ""
                 End If
-                WrkString = WrkString & " and mastercode1 = " & gMasterService.MasterName2Code(CStr(ReportFilters(2)), 6, 0) & "  "
-                WrkString = WrkString & " and mastercode2 = " & gMasterService.MasterName2Code(CStr(ReportFilters(0)), 2, 0) & ""
+                WrkString = WrkString & " and mastercode1 = " & MasterData.MasterName2Code(CStr(ReportFilters(2)), 6, 0) & "  "
+                WrkString = WrkString & " and mastercode2 = " & MasterData.MasterName2Code(CStr(ReportFilters(0)), 2, 0) & ""
                 WrkString = WrkString & " and jobid = '" & Replace(ReportFilters(1) & "", "'", "''") & "' and refcode = " & ReportFilters(8) & "  and rectype in(800)"
                 WrkString = WrkString & " group by dated,refcode,jobid,duedated,mastercode1,method,mastercode2,vchcode,vchno,vchtype order by dated,jobid,method"
 
@@ -333,8 +333,8 @@ Partial Public Class MixReport2
                     ")  and dated>=" & FormatDateField(CDate(ReportFilters(3)), 0, False) &
                     "  and dated<=" & FormatDateField(CDate(ReportFilters(4)), 0, False) & ""
                 End If
-                WrkString = WrkString & " and itemcode = " & gMasterService.MasterName2Code(CStr(ReportFilters(2)), 6, 0) & "  "
-                WrkString = WrkString & " and partycode = " & gMasterService.MasterName2Code(CStr(ReportFilters(0)), 2, 0) & ""
+                WrkString = WrkString & " and itemcode = " & MasterData.MasterName2Code(CStr(ReportFilters(2)), 6, 0) & "  "
+                WrkString = WrkString & " and partycode = " & MasterData.MasterName2Code(CStr(ReportFilters(0)), 2, 0) & ""
                 WrkString = WrkString & " and refno = '" & Replace(ReportFilters(1) & "", "'", "''") & "' and refcode = " & ReportFilters(8) & "  and rectype in(20)"
                 WrkString = WrkString & " and vchcode in(select vchcode from tran1 as t where t.matissrectype in(4,3) or (t.matissrectype=12 and t.type=11))"
                 ' GROUP BY lists the underlying column names because a select-list alias cannot be
@@ -422,8 +422,8 @@ Partial Public Class MixReport2
                     WrkString = WrkString & "  from vchitemref where method=2 and rectype in(20) and dated>=" & FormatDateField(CDate(ReportFilters(3)), 0, False) &
                     "  and dated<=" & FormatDateField(CDate(ReportFilters(4)), 0, False) & ""
                 End If
-                WrkString = WrkString & " and itemcode = " & gMasterService.MasterName2Code(CStr(ReportFilters(2)), 6, 0) & "  "
-                WrkString = WrkString & " and partycode = " & gMasterService.MasterName2Code(CStr(ReportFilters(0)), 2, 0) & ""
+                WrkString = WrkString & " and itemcode = " & MasterData.MasterName2Code(CStr(ReportFilters(2)), 6, 0) & "  "
+                WrkString = WrkString & " and partycode = " & MasterData.MasterName2Code(CStr(ReportFilters(0)), 2, 0) & ""
                 WrkString = WrkString & " and refno = '" & Replace(ReportFilters(1) & "", "'", "''") & "' and refcode = " & ReportFilters(8) & "  and rectype in(20)"
                 WrkString = WrkString & " group by dated,refcode,refno,duedate,itemcode,method,partycode,vchcode,vchno,vchtype order by dated,refno,method"
             End If
@@ -450,7 +450,7 @@ Partial Public Class MixReport2
             Dim Grand_Total_Alt_Tlsqty1 As Double = 0
 
             Dim rs As New ADODB.Recordset
-            rs = gExecuteQuery.RunSqlQueryReturn(WrkString, 1)
+            rs = QueryExecutor.RunSqlQueryReturn(WrkString, 1)
             Dim ReportRowCounter As Integer
             ReportRowCounter = 1
             Do While rs.EOF = False
@@ -536,7 +536,7 @@ Partial Public Class MixReport2
                     sno = sno + 1
                     ArrStrata(sno) = Trim(rs.Fields("vchno").Value)
                     sno = sno + 1
-                    ArrStrata(sno) = gMasterService.Vchtype2ShortName(rs.Fields("vchtype").Value)
+                    ArrStrata(sno) = MasterData.Vchtype2ShortName(rs.Fields("vchtype").Value)
                     sno = sno + 1
                     ArrStrata(sno) = rs.Fields("Iname").Value
                     sno = sno + 1
@@ -667,7 +667,7 @@ Partial Public Class MixReport2
                     sno = sno + 1
                     ArrStrata(sno) = Trim(rs.Fields("vchno").Value)
                     sno = sno + 1
-                    ArrStrata(sno) = gMasterService.Vchtype2ShortName(rs.Fields("vchtype").Value)
+                    ArrStrata(sno) = MasterData.Vchtype2ShortName(rs.Fields("vchtype").Value)
                     sno = sno + 1
                     ArrStrata(sno) = rs.Fields("Iname").Value
                     sno = sno + 1

@@ -359,7 +359,7 @@ Partial Public Class MixReport2
 
 
             rsmix = New ADODB.Recordset
-            rsmix = cn.RunSqlQueryReturn(rsMain, 1)
+            rsmix = QueryExecutor.RunSqlQueryReturn(rsMain, 1)
             ReportRowNo = 1
             ' The loop ends early once AppGlobals.reportAbort is set, and rows already added stay
             ' in the list.

@@ -44,7 +44,7 @@ Partial Public Class MixReport2
             Dim udtItmGrp As MasterConfig.udtMasterItemGrp
             ' The item's group settings decide below how parameter names are turned into
             ' stored par values.
-            udtItmGrp = objMasterConfig.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(objMasterService.MasterName2Code(ReportFilters(2), 6, 0)))
+            udtItmGrp = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6, 0)))
             MastList.Columns.Add("Ref. No.", 80, HorizontalAlignment.Left)
             MastList.Columns.Add("Date", 100, HorizontalAlignment.Left)
             MastList.Columns.Add("Due Date", 100, HorizontalAlignment.Left)
@@ -76,7 +76,7 @@ Partial Public Class MixReport2
             End If
 
 
-            Lbl_Header3.Text = "Para 1 : " + objMasterService.MasterParameterCode2Name(ReportFilters(8)) + ",Para 2 : " + objMasterService.MasterParameterCode2Name(ReportFilters(9)) + ",Para 3 : " + objMasterService.MasterParameterCode2Name(ReportFilters(10)) + ",Para 4 : " + objMasterService.MasterParameterCode2Name(ReportFilters(11)) + ",Para 5 : " + objMasterService.MasterParameterCode2Name(ReportFilters(12))
+            Lbl_Header3.Text = "Para 1 : " + MasterData.MasterParameterCode2Name(ReportFilters(8)) + ",Para 2 : " + MasterData.MasterParameterCode2Name(ReportFilters(9)) + ",Para 3 : " + MasterData.MasterParameterCode2Name(ReportFilters(10)) + ",Para 4 : " + MasterData.MasterParameterCode2Name(ReportFilters(11)) + ",Para 5 : " + MasterData.MasterParameterCode2Name(ReportFilters(12))
 
             If AppGlobals.Comp_CompanyDateType = FinancialDateType Then
                 ' The financial date type uses the company format. Otherwise dates are shown
@@ -197,8 +197,8 @@ Partial Public Class MixReport2
             End If
 
 
-            Sql = Sql & " and itemcode = " & objMasterService.MasterName2Code(ReportFilters(2), 6, 0) & "  "
-            Sql = Sql & " and partycode = " & objMasterService.MasterName2Code(ReportFilters(0), 2, 0) & ""
+            Sql = Sql & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & "  "
+            Sql = Sql & " and partycode = " & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ""
             ' Single quotes in the job id are doubled so that the value stays inside the SQL
             ' string literal.
             Sql = Sql & " and jobid = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and rectype = " & Val(ReportFilters(7)) & ""
@@ -209,7 +209,7 @@ Partial Public Class MixReport2
 
                 If ReportFilters(8) <> "" Then
 
-                    ParaCode = objMasterService.MasterParaName2Code(ReportFilters(8), 1, 0, -1)
+                    ParaCode = MasterData.MasterParaName2Code(ReportFilters(8), 1, 0, -1)
                     If ParaCode = 0 Then
                         TMPPStockQRY = TMPPStockQRY & " and par1 = '" & Replace(CStr(ReportFilters(8)), "'", "''") & "'"
                     Else
@@ -222,7 +222,7 @@ Partial Public Class MixReport2
 
                 If ReportFilters(9) <> "" Then
 
-                    ParaCode = objMasterService.MasterParaName2Code(ReportFilters(9), 2, 0, -1)
+                    ParaCode = MasterData.MasterParaName2Code(ReportFilters(9), 2, 0, -1)
                     If ParaCode = 0 Then
                         TMPPStockQRY = TMPPStockQRY & " and par2 = '" & Replace(CStr(ReportFilters(9)), "'", "''") & "'"
                     Else
@@ -232,7 +232,7 @@ Partial Public Class MixReport2
 
                 If ReportFilters(10) <> "" Then
 
-                    ParaCode = objMasterService.MasterParaName2Code(ReportFilters(10), 3, 0, -1)
+                    ParaCode = MasterData.MasterParaName2Code(ReportFilters(10), 3, 0, -1)
                     If ParaCode = 0 Then
                         TMPPStockQRY = TMPPStockQRY & " and par3 = '" & Replace(CStr(ReportFilters(10)), "'", "''") & "'"
                     Else
@@ -242,7 +242,7 @@ Partial Public Class MixReport2
 
                 If ReportFilters(11) <> "" Then
 
-                    ParaCode = objMasterService.MasterParaName2Code(ReportFilters(11), 4, 0, -1)
+                    ParaCode = MasterData.MasterParaName2Code(ReportFilters(11), 4, 0, -1)
                     If ParaCode = 0 Then
                         TMPPStockQRY = TMPPStockQRY & " and par4 = '" & Replace(CStr(ReportFilters(11)), "'", "''") & "'"
                     Else
@@ -252,7 +252,7 @@ Partial Public Class MixReport2
 
                 If ReportFilters(12) <> "" Then
 
-                    ParaCode = objMasterService.MasterParaName2Code(ReportFilters(12), 5, 0, -1)
+                    ParaCode = MasterData.MasterParaName2Code(ReportFilters(12), 5, 0, -1)
                     If ParaCode = 0 Then
                         TMPPStockQRY = TMPPStockQRY & " and par5 = '" & Replace(CStr(ReportFilters(12)), "'", "''") & "'"
                     Else
@@ -262,11 +262,11 @@ Partial Public Class MixReport2
 
             Else
 
-                IGCode = objMasterService.MasterCode2ParGrpCode(objMasterService.MasterName2Code(ReportFilters(2), 6, 0))
+                IGCode = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6, 0))
 
                 If ReportFilters(8) <> "" Then
 
-                    ParaCode = objMasterService.MasterParaName2Code(ReportFilters(8), 1, 0, IGCode)
+                    ParaCode = MasterData.MasterParaName2Code(ReportFilters(8), 1, 0, IGCode)
                     If ParaCode = 0 Then
                         TMPPStockQRY = TMPPStockQRY & " and par1 = '" & Replace(CStr(ReportFilters(8)), "'", "''") & "'"
                     Else
@@ -276,7 +276,7 @@ Partial Public Class MixReport2
 
                 If ReportFilters(9) <> "" Then
 
-                    ParaCode = objMasterService.MasterParaName2Code(ReportFilters(9), 2, 0, IGCode)
+                    ParaCode = MasterData.MasterParaName2Code(ReportFilters(9), 2, 0, IGCode)
                     If ParaCode = 0 Then
                         TMPPStockQRY = TMPPStockQRY & " and par2 = '" & Replace(CStr(ReportFilters(9)), "'", "''") & "'"
                     Else
@@ -286,7 +286,7 @@ Partial Public Class MixReport2
 
                 If ReportFilters(10) <> "" Then
 
-                    ParaCode = objMasterService.MasterParaName2Code(ReportFilters(10), 3, 0, IGCode)
+                    ParaCode = MasterData.MasterParaName2Code(ReportFilters(10), 3, 0, IGCode)
                     If ParaCode = 0 Then
                         TMPPStockQRY = TMPPStockQRY & " and par3 = '" & Replace(CStr(ReportFilters(10)), "'", "''") & "'"
                     Else
@@ -296,7 +296,7 @@ Partial Public Class MixReport2
 
                 If ReportFilters(11) <> "" Then
 
-                    ParaCode = objMasterService.MasterParaName2Code(ReportFilters(11), 4, 0, IGCode)
+                    ParaCode = MasterData.MasterParaName2Code(ReportFilters(11), 4, 0, IGCode)
                     If ParaCode = 0 Then
                         TMPPStockQRY = TMPPStockQRY & " and par4 = '" & Replace(CStr(ReportFilters(11)), "'", "''") & "'"
                     Else
@@ -306,7 +306,7 @@ Partial Public Class MixReport2
 
                 If ReportFilters(12) <> "" Then
 
-                    ParaCode = objMasterService.MasterParaName2Code(ReportFilters(12), 5, 0, IGCode)
+                    ParaCode = MasterData.MasterParaName2Code(ReportFilters(12), 5, 0, IGCode)
                     If ParaCode = 0 Then
                         TMPPStockQRY = TMPPStockQRY & " and par5 = '" & Replace(CStr(ReportFilters(12)), "'", "''") & "'"
                     Else
@@ -439,8 +439,8 @@ Partial Public Class MixReport2
             End If
 
 
-            Sql = Sql & " and itemcode = " & objMasterService.MasterName2Code(ReportFilters(2), 6, 0) & "  "
-            Sql = Sql & " and partycode = " & objMasterService.MasterName2Code(ReportFilters(0), 2, 0) & ""
+            Sql = Sql & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & "  "
+            Sql = Sql & " and partycode = " & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ""
             Sql = Sql & " and jobid = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and rectype = " & Val(ReportFilters(7)) & ""
 
 
@@ -448,7 +448,7 @@ Partial Public Class MixReport2
 
                 If ReportFilters(8) <> "" Then
 
-                    ParaCode = objMasterService.MasterParaName2Code(ReportFilters(8), 1, 0, -1)
+                    ParaCode = MasterData.MasterParaName2Code(ReportFilters(8), 1, 0, -1)
                     If ParaCode = 0 Then
                         TMPPStockQRY = TMPPStockQRY & " and par1 = '" & Replace(CStr(ReportFilters(8)), "'", "''") & "'"
                     Else
@@ -458,7 +458,7 @@ Partial Public Class MixReport2
 
                 If ReportFilters(9) <> "" Then
 
-                    ParaCode = objMasterService.MasterParaName2Code(ReportFilters(9), 2, 0, -1)
+                    ParaCode = MasterData.MasterParaName2Code(ReportFilters(9), 2, 0, -1)
                     If ParaCode = 0 Then
                         TMPPStockQRY = TMPPStockQRY & " and par2 = '" & Replace(CStr(ReportFilters(9)), "'", "''") & "'"
                     Else
@@ -468,7 +468,7 @@ Partial Public Class MixReport2
 
                 If ReportFilters(10) <> "" Then
 
-                    ParaCode = objMasterService.MasterParaName2Code(ReportFilters(10), 3, 0, -1)
+                    ParaCode = MasterData.MasterParaName2Code(ReportFilters(10), 3, 0, -1)
                     If ParaCode = 0 Then
                         TMPPStockQRY = TMPPStockQRY & " and par3 = '" & Replace(CStr(ReportFilters(10)), "'", "''") & "'"
                     Else
@@ -478,7 +478,7 @@ Partial Public Class MixReport2
 
                 If ReportFilters(11) <> "" Then
 
-                    ParaCode = objMasterService.MasterParaName2Code(ReportFilters(11), 4, 0, -1)
+                    ParaCode = MasterData.MasterParaName2Code(ReportFilters(11), 4, 0, -1)
                     If ParaCode = 0 Then
                         TMPPStockQRY = TMPPStockQRY & " and par4 = '" & Replace(CStr(ReportFilters(11)), "'", "''") & "'"
                     Else
@@ -488,7 +488,7 @@ Partial Public Class MixReport2
 
                 If ReportFilters(12) <> "" Then
 
-                    ParaCode = objMasterService.MasterParaName2Code(ReportFilters(12), 5, 0, -1)
+                    ParaCode = MasterData.MasterParaName2Code(ReportFilters(12), 5, 0, -1)
                     If ParaCode = 0 Then
                         TMPPStockQRY = TMPPStockQRY & " and par5 = '" & Replace(CStr(ReportFilters(12)), "'", "''") & "'"
                     Else
@@ -498,11 +498,11 @@ Partial Public Class MixReport2
 
             Else
 
-                IGCode = objMasterService.MasterCode2ParGrpCode(objMasterService.MasterName2Code(ReportFilters(2), 6, 0))
+                IGCode = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6, 0))
 
                 If ReportFilters(8) <> "" Then
 
-                    ParaCode = objMasterService.MasterParaName2Code(ReportFilters(8), 1, 0, IGCode)
+                    ParaCode = MasterData.MasterParaName2Code(ReportFilters(8), 1, 0, IGCode)
                     If ParaCode = 0 Then
                         TMPPStockQRY = TMPPStockQRY & " and par1 = '" & Replace(CStr(ReportFilters(8)), "'", "''") & "'"
                     Else
@@ -512,7 +512,7 @@ Partial Public Class MixReport2
 
                 If ReportFilters(9) <> "" Then
 
-                    ParaCode = objMasterService.MasterParaName2Code(ReportFilters(9), 2, 0, IGCode)
+                    ParaCode = MasterData.MasterParaName2Code(ReportFilters(9), 2, 0, IGCode)
                     If ParaCode = 0 Then
                         TMPPStockQRY = TMPPStockQRY & " and par2 = '" & Replace(CStr(ReportFilters(9)), "'", "''") & "'"
                     Else
@@ -522,7 +522,7 @@ Partial Public Class MixReport2
 
                 If ReportFilters(10) <> "" Then
 
-                    ParaCode = objMasterService.MasterParaName2Code(ReportFilters(10), 3, 0, IGCode)
+                    ParaCode = MasterData.MasterParaName2Code(ReportFilters(10), 3, 0, IGCode)
                     If ParaCode = 0 Then
                         TMPPStockQRY = TMPPStockQRY & " and par3 = '" & Replace(CStr(ReportFilters(10)), "'", "''") & "'"
                     Else
@@ -532,7 +532,7 @@ Partial Public Class MixReport2
 
                 If ReportFilters(11) <> "" Then
 
-                    ParaCode = objMasterService.MasterParaName2Code(ReportFilters(11), 4, 0, IGCode)
+                    ParaCode = MasterData.MasterParaName2Code(ReportFilters(11), 4, 0, IGCode)
                     If ParaCode = 0 Then
                         TMPPStockQRY = TMPPStockQRY & " and par4 = '" & Replace(CStr(ReportFilters(11)), "'", "''") & "'"
                     Else
@@ -542,7 +542,7 @@ Partial Public Class MixReport2
 
                 If ReportFilters(12) <> "" Then
 
-                    ParaCode = objMasterService.MasterParaName2Code(ReportFilters(12), 5, 0, IGCode)
+                    ParaCode = MasterData.MasterParaName2Code(ReportFilters(12), 5, 0, IGCode)
                     If ParaCode = 0 Then
                         TMPPStockQRY = TMPPStockQRY & " and par5 = '" & Replace(CStr(ReportFilters(12)), "'", "''") & "'"
                     Else
@@ -558,7 +558,7 @@ Partial Public Class MixReport2
 
             mqty = 0 : mqty1 = 0 : mqty2 = 0 : aqty = 0 : aqty1 = 0 : sqty = 0 : sqty1 = 0
             Dim rsSaleVch As New ADODB.Recordset
-            rsSaleVch = objExecuteQuery.RunSqlQueryReturn(Sql, 1)
+            rsSaleVch = QueryExecutor.RunSqlQueryReturn(Sql, 1)
 
             ReportRowIndex = 1
 
@@ -605,7 +605,7 @@ Partial Public Class MixReport2
                     End If
 
                     i1 = i1 + 1
-                    MList(i1) = objMasterService.Vchtype2ShortName(CLng(rsSaleVch.Fields("vchtype").Value))
+                    MList(i1) = MasterData.Vchtype2ShortName(CLng(rsSaleVch.Fields("vchtype").Value))
 
                     i1 = i1 + 1
                     MList(i1) = rsSaleVch.Fields("pname").Value
@@ -702,7 +702,7 @@ Partial Public Class MixReport2
 
 
                     i1 = i1 + 1
-                    MList(i1) = objMasterService.Vchtype2ShortName(CLng(rsSaleVch.Fields("vchtype").Value))
+                    MList(i1) = MasterData.Vchtype2ShortName(CLng(rsSaleVch.Fields("vchtype").Value))
 
                     i1 = i1 + 1
                     MList(i1) = rsSaleVch.Fields("pname").Value

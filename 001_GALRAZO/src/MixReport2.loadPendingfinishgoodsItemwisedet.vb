@@ -262,7 +262,7 @@ Partial Public Class MixReport2
             Dispatchrs = New ADODB.Recordset
             ' The recordset must expose RecordCount for the progress bar. Its field values are
             ' also written back in the loop.
-            Dispatchrs = SqlExec.RunSqlQueryReturn(str, 1)
+            Dispatchrs = QueryExecutor.RunSqlQueryReturn(str, 1)
             SrNo = 1
             Do Until Dispatchrs.EOF = True
                 ' Both flags are set True at the end of every call. While reportAbort stays True

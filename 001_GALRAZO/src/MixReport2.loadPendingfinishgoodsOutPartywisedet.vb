@@ -121,8 +121,8 @@ Partial Public Class MixReport2
             End If
             ' MasterName2Code turns the displayed names back into codes. The same item, party and
             ' job filters are repeated in the second half of the query.
-            qry1 = qry1 & " and itemcode = " & objMasterService.MasterName2Code(ReportFilters.Item(2), 6, 0) & "  "
-            qry1 = qry1 & " and partycode = " & objMasterService.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
+            qry1 = qry1 & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0) & "  "
+            qry1 = qry1 & " and partycode = " & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
             ' Quotes are doubled so a job ID containing an apostrophe stays inside the SQL string
             ' literal.
             qry1 = qry1 & " and jobid = '" & Replace(ReportFilters.Item(1), "'", "''") & "' and rectype = " & ReportFilters.Item(8) & ""
@@ -175,8 +175,8 @@ Partial Public Class MixReport2
             Else
                 qry1 = qry1 & "  from trackfinishgoods where method=2 and rectype = " & ReportFilters.Item(8) & " and dated>=" & convertdatevariable(ReportFilters.Item(3), 0, 0) & "  and dated<=" & convertdatevariable(ReportFilters.Item(4), 0, 0) & ""
             End If
-            qry1 = qry1 & " and itemcode = " & objMasterService.MasterName2Code(ReportFilters.Item(2), 6, 0) & "  "
-            qry1 = qry1 & " and partycode = " & objMasterService.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
+            qry1 = qry1 & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0) & "  "
+            qry1 = qry1 & " and partycode = " & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
             qry1 = qry1 & " and jobid = '" & Replace(ReportFilters.Item(1), "'", "''") & "' and rectype = " & ReportFilters.Item(8) & ""
 
             ' Ordering by method after date and job puts an issue before a return with the same
@@ -205,7 +205,7 @@ Partial Public Class MixReport2
             Dim psqty1 As Double = 0
             Dim tlsqty1 As Double = 0
             Dim OK1 As New ADODB.Recordset
-            OK1 = objExecuteQuery.RunSqlQueryReturn(qry1, 1)
+            OK1 = QueryExecutor.RunSqlQueryReturn(qry1, 1)
             ReportRowCounter = 1
             Do While OK1.EOF = False
                 ' The loop stops as soon as reportAbort is True. If the flag is already True on
@@ -290,7 +290,7 @@ Partial Public Class MixReport2
                     End If
                     i = i + 1
 
-                    Report_Fields(i) = objMasterService.Vchtype2ShortName(OK1.Fields("vchtype").Value)
+                    Report_Fields(i) = MasterData.Vchtype2ShortName(OK1.Fields("vchtype").Value)
                     i = i + 1
                     Report_Fields(i) = OK1.Fields("Iname").Value
                     i = i + 1
@@ -395,7 +395,7 @@ Partial Public Class MixReport2
                         Report_Fields(i) = Format(OK1.Fields("duedated").Value, "dd-MM-yyyy")
                     End If
                     i = i + 1
-                    Report_Fields(i) = objMasterService.Vchtype2ShortName(OK1.Fields("vchtype").Value)
+                    Report_Fields(i) = MasterData.Vchtype2ShortName(OK1.Fields("vchtype").Value)
                     i = i + 1
                     Report_Fields(i) = OK1.Fields("Iname").Value
                     i = i + 1

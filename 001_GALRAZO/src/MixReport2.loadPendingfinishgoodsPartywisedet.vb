@@ -164,8 +164,8 @@ Partial Public Class MixReport2
 
             ' Master type 6 here is the same one the unit lookups use for items; 2 is the
             ' party master type.
-            sSQL = sSQL & " and itemcode = " & MastService.MasterName2Code(ReportFilters.Item(2), 6, 0) & "  "
-            sSQL = sSQL & " and partycode = " & MastService.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
+            sSQL = sSQL & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0) & "  "
+            sSQL = sSQL & " and partycode = " & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
             ' Single quotes in the job id are doubled so it stays one SQL string literal. A
             ' missing filter becomes an empty string and matches only an empty jobid.
             sSQL = sSQL & " and jobid = '" & Replace(ReportFilters.Item(1) & "", "'", "''") & "' and rectype = " & RecType & ""
@@ -231,8 +231,8 @@ Partial Public Class MixReport2
             End If
 
 
-            sSQL = sSQL & " and itemcode = " & MastService.MasterName2Code(ReportFilters.Item(2), 6, 0) & "  "
-            sSQL = sSQL & " and partycode = " & MastService.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
+            sSQL = sSQL & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0) & "  "
+            sSQL = sSQL & " and partycode = " & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
             sSQL = sSQL & " and jobid = '" & Replace(ReportFilters.Item(1) & "", "'", "''") & "' and rectype = " & RecType & ""
             ' The ordering puts open rows (method 1) before closing rows (method 2) of the
             ' same date and job. The running balances depend on closing rows arriving in date
@@ -261,7 +261,7 @@ Partial Public Class MixReport2
             tlsqty1 = 0
 
             rst = New ADODB.Recordset
-            rst = QueryExec.RunSqlQueryReturn(sSQL, 1)
+            rst = QueryExecutor.RunSqlQueryReturn(sSQL, 1)
             ProgressCounter = 1
 
             Do While Not rst.EOF
@@ -347,7 +347,7 @@ Partial Public Class MixReport2
                         MS(MCnt) = Format(rst("duedated").Value, "dd-MM-yyyy")
                     End If
                     MCnt = MCnt + 1
-                    MS(MCnt) = MastService.Vchtype2ShortName(rst("vchtype").Value)
+                    MS(MCnt) = MasterData.Vchtype2ShortName(rst("vchtype").Value)
                     MCnt = MCnt + 1
                     MS(MCnt) = rst("Iname").Value
                     MCnt = MCnt + 1
@@ -477,7 +477,7 @@ Partial Public Class MixReport2
                         MS(MCnt) = Format(rst("duedated").Value, "dd-MM-yyyy")
                     End If
                     MCnt = MCnt + 1
-                    MS(MCnt) = MastService.Vchtype2ShortName(rst("vchtype").Value)
+                    MS(MCnt) = MasterData.Vchtype2ShortName(rst("vchtype").Value)
                     MCnt = MCnt + 1
                     MS(MCnt) = rst("Iname").Value
                     MCnt = MCnt + 1

@@ -65,7 +65,7 @@ Partial Public Class MixReport2
 
         ' The item's parameter group decides below whether parameter names are looked up with -1
         ' or with the group code.
-        itemgrpd = master1.LoadItemGrpMaster(master2.MasterCode2ParGrpCode(master2.MasterName2Code(ReportFilters.Item(2), 6, 0)))
+        itemgrpd = master1.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0)))
         MastList.Columns.Add("Ref. No.", 80, HorizontalAlignment.Left)
         MastList.Columns.Add("Date", 100, HorizontalAlignment.Left)
         MastList.Columns.Add("Due Date", 100, HorizontalAlignment.Left)
@@ -97,11 +97,11 @@ Partial Public Class MixReport2
             MastList.Columns.Add("Pending Qty", 80, HorizontalAlignment.Right)
         End If
 
-        Lbl_Header3.Text = "Para 1 : " + master2.MasterParameterCode2Name(ReportFilters.Item(8)) + "," +
-                         "Para 2 : " + master2.MasterParameterCode2Name(ReportFilters.Item(9)) + "," +
-                         "Para 3 : " + master2.MasterParameterCode2Name(ReportFilters.Item(10)) + "," +
-                         "Para 4 : " + master2.MasterParameterCode2Name(ReportFilters.Item(11)) + "," +
-                         "Para 5 : " + master2.MasterParameterCode2Name(ReportFilters.Item(12))
+        Lbl_Header3.Text = "Para 1 : " + MasterData.MasterParameterCode2Name(ReportFilters.Item(8)) + "," +
+                         "Para 2 : " + MasterData.MasterParameterCode2Name(ReportFilters.Item(9)) + "," +
+                         "Para 3 : " + MasterData.MasterParameterCode2Name(ReportFilters.Item(10)) + "," +
+                         "Para 4 : " + MasterData.MasterParameterCode2Name(ReportFilters.Item(11)) + "," +
+                         "Para 5 : " + MasterData.MasterParameterCode2Name(ReportFilters.Item(12))
 
         If AppGlobals.Comp_CompanyDateType = ServerDateFormatType Then
             Lbl_Header2.Text = "From : " + ConvServerDateTimeToDisplayDate(ReportFilters.Item(3)) + _
@@ -160,8 +160,8 @@ Partial Public Class MixReport2
         Else
             Sql = Sql + "  from trackfinishgoods where  method=1 and rectype = " & RecType & "  and vchtype in(" & vchtype & ")  and dated>=" & ConvServerDateToBDEDate(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & ConvServerDateToBDEDate(CDate(ReportFilters(4)), 0, False) & ""
         End If
-        Sql = Sql + " and itemcode = " + CStr(master2.MasterName2Code(ReportFilters(2), 6, 0)) + "  "
-        Sql = Sql + " and partycode = " + CStr(master2.MasterName2Code(ReportFilters(0), 2, 0)) + ""
+        Sql = Sql + " and itemcode = " + CStr(MasterData.MasterName2Code(ReportFilters(2), 6, 0)) + "  "
+        Sql = Sql + " and partycode = " + CStr(MasterData.MasterName2Code(ReportFilters(0), 2, 0)) + ""
         ' Single quotes in the job id are doubled so they stay inside the SQL string literal.
         Sql = Sql + " and jobid = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and rectype = " & RecType & ""
 
@@ -172,7 +172,7 @@ Partial Public Class MixReport2
             If ReportFilters(8) <> "" Then
                 ' A lookup result of 0 compares the stored text directly. Any other code is
                 ' matched in the '@#@#@#' + code form the par columns hold for coded parameters.
-                parano = master2.MasterParaName2Code(ReportFilters(8), 1, 0, -1)
+                parano = MasterData.MasterParaName2Code(ReportFilters(8), 1, 0, -1)
                 If parano = 0 Then
                     q = q + " and par1 = '" & Replace(CStr(ReportFilters(8)), "'", "''") & "'"
                 Else
@@ -181,7 +181,7 @@ Partial Public Class MixReport2
             End If
 
             If ReportFilters(9) <> "" Then
-                parano = master2.MasterParaName2Code(ReportFilters(9), 2, 0, -1)
+                parano = MasterData.MasterParaName2Code(ReportFilters(9), 2, 0, -1)
                 If parano = 0 Then
                     q = q + " and par2 = '" & Replace(CStr(ReportFilters(9)), "'", "''") & "'"
                 Else
@@ -190,7 +190,7 @@ Partial Public Class MixReport2
             End If
 
             If ReportFilters(10) <> "" Then
-                parano = master2.MasterParaName2Code(ReportFilters(10), 3, 0, -1)
+                parano = MasterData.MasterParaName2Code(ReportFilters(10), 3, 0, -1)
                 If parano = 0 Then
                     q = q + " and par3 = '" & Replace(CStr(ReportFilters(10)), "'", "''") & "'"
                 Else
@@ -199,7 +199,7 @@ Partial Public Class MixReport2
             End If
 
             If ReportFilters(11) <> "" Then
-                parano = master2.MasterParaName2Code(ReportFilters(11), 4, 0, -1)
+                parano = MasterData.MasterParaName2Code(ReportFilters(11), 4, 0, -1)
                 If parano = 0 Then
                     q = q + " and par4 = '" & Replace(CStr(ReportFilters(11)), "'", "''") & "'"
                 Else
@@ -208,7 +208,7 @@ Partial Public Class MixReport2
             End If
 
             If ReportFilters(12) <> "" Then
-                parano = master2.MasterParaName2Code(ReportFilters(12), 5, 0, -1)
+                parano = MasterData.MasterParaName2Code(ReportFilters(12), 5, 0, -1)
                 If parano = 0 Then
                     q = q + " and par5 = '" & Replace(CStr(ReportFilters(12)), "'", "''") & "'"
                 Else
@@ -216,11 +216,11 @@ Partial Public Class MixReport2
                 End If
             End If
         Else
-            ds = master2.MasterCode2ParGrpCode(master2.MasterName2Code(ReportFilters(2), 6, 0))
+            ds = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6, 0))
 
 
             If ReportFilters(8) <> "" Then
-                parano = master2.MasterParaName2Code(ReportFilters(8), 1, 0, ds)
+                parano = MasterData.MasterParaName2Code(ReportFilters(8), 1, 0, ds)
                 If parano = 0 Then
                     q = q + " and par1 = '" & Replace(CStr(ReportFilters(8)), "'", "''") & "'"
                 Else
@@ -229,7 +229,7 @@ Partial Public Class MixReport2
             End If
 
             If ReportFilters(9) <> "" Then
-                parano = master2.MasterParaName2Code(ReportFilters(9), 2, 0, ds)
+                parano = MasterData.MasterParaName2Code(ReportFilters(9), 2, 0, ds)
                 If parano = 0 Then
                     q = q + " and par2 = '" & Replace(CStr(ReportFilters(9)), "'", "''") & "'"
                 Else
@@ -238,7 +238,7 @@ Partial Public Class MixReport2
             End If
 
             If ReportFilters(10) <> "" Then
-                parano = master2.MasterParaName2Code(ReportFilters(10), 3, 0, ds)
+                parano = MasterData.MasterParaName2Code(ReportFilters(10), 3, 0, ds)
                 If parano = 0 Then
                     q = q + " and par3 = '" & Replace(CStr(ReportFilters(10)), "'", "''") & "'"
                 Else
@@ -247,7 +247,7 @@ Partial Public Class MixReport2
             End If
 
             If ReportFilters(11) <> "" Then
-                parano = master2.MasterParaName2Code(ReportFilters(11), 4, 0, ds)
+                parano = MasterData.MasterParaName2Code(ReportFilters(11), 4, 0, ds)
                 If parano = 0 Then
                     q = q + " and par4 = '" & Replace(CStr(ReportFilters(11)), "'", "''") & "'"
                 Else
@@ -256,7 +256,7 @@ Partial Public Class MixReport2
             End If
 
             If ReportFilters(12) <> "" Then
-                parano = master2.MasterParaName2Code(ReportFilters(12), 5, 0, ds)
+                parano = MasterData.MasterParaName2Code(ReportFilters(12), 5, 0, ds)
                 If parano = 0 Then
                     q = q + " and par5 = '" & Replace(CStr(ReportFilters(12)), "'", "''") & "'"
                 Else
@@ -316,8 +316,8 @@ Partial Public Class MixReport2
         Else
             Sql = Sql + "  from trackfinishgoods where method=2 and rectype = " & RecType & " and dated>=" & ConvServerDateToBDEDate(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & ConvServerDateToBDEDate(CDate(ReportFilters(4)), 0, False) & ""
         End If
-        Sql = Sql + " and itemcode = " + CStr(master2.MasterName2Code(ReportFilters(2), 6, 0)) + "  "
-        Sql = Sql + " and partycode = " + CStr(master2.MasterName2Code(ReportFilters(0), 2, 0)) + ""
+        Sql = Sql + " and itemcode = " + CStr(MasterData.MasterName2Code(ReportFilters(2), 6, 0)) + "  "
+        Sql = Sql + " and partycode = " + CStr(MasterData.MasterName2Code(ReportFilters(0), 2, 0)) + ""
         Sql = Sql + " and jobid = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and rectype = " & RecType & ""
 
         ' q is not cleared before this block, so the second half gets the first half's parameter
@@ -326,7 +326,7 @@ Partial Public Class MixReport2
         If itemgrpd.ParameterConfigType = 0 Then
 
             If ReportFilters(8) <> "" Then
-                parano = master2.MasterParaName2Code(ReportFilters(8), 1, 0, -1)
+                parano = MasterData.MasterParaName2Code(ReportFilters(8), 1, 0, -1)
                 If parano = 0 Then
                     q = q + " and par1 = '" & Replace(CStr(ReportFilters(8)), "'", "''") & "'"
                 Else
@@ -335,7 +335,7 @@ Partial Public Class MixReport2
             End If
 
             If ReportFilters(9) <> "" Then
-                parano = master2.MasterParaName2Code(ReportFilters(9), 2, 0, -1)
+                parano = MasterData.MasterParaName2Code(ReportFilters(9), 2, 0, -1)
                 If parano = 0 Then
                     q = q + " and par2 = '" & Replace(CStr(ReportFilters(9)), "'", "''") & "'"
                 Else
@@ -344,7 +344,7 @@ Partial Public Class MixReport2
             End If
 
             If ReportFilters(10) <> "" Then
-                parano = master2.MasterParaName2Code(ReportFilters(10), 3, 0, -1)
+                parano = MasterData.MasterParaName2Code(ReportFilters(10), 3, 0, -1)
                 If parano = 0 Then
                     q = q + " and par3 = '" & Replace(CStr(ReportFilters(10)), "'", "''") & "'"
                 Else
@@ -353,7 +353,7 @@ Partial Public Class MixReport2
             End If
 
             If ReportFilters(11) <> "" Then
-                parano = master2.MasterParaName2Code(ReportFilters(11), 4, 0, -1)
+                parano = MasterData.MasterParaName2Code(ReportFilters(11), 4, 0, -1)
                 If parano = 0 Then
                     q = q + " and par4 = '" & Replace(CStr(ReportFilters(11)), "'", "''") & "'"
                 Else
@@ -362,7 +362,7 @@ Partial Public Class MixReport2
             End If
 
             If ReportFilters(12) <> "" Then
-                parano = master2.MasterParaName2Code(ReportFilters(12), 5, 0, -1)
+                parano = MasterData.MasterParaName2Code(ReportFilters(12), 5, 0, -1)
                 If parano = 0 Then
                     q = q + " and par5 = '" & Replace(CStr(ReportFilters(12)), "'", "''") & "'"
                 Else
@@ -370,9 +370,9 @@ Partial Public Class MixReport2
                 End If
             End If
         Else
-            ds = master2.MasterCode2ParGrpCode(master2.MasterName2Code(ReportFilters(2), 6, 0))
+            ds = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6, 0))
             If ReportFilters(8) <> "" Then
-                parano = master2.MasterParaName2Code(ReportFilters(8), 1, 0, ds)
+                parano = MasterData.MasterParaName2Code(ReportFilters(8), 1, 0, ds)
                 If parano = 0 Then
                     q = q + " and par1 = '" & Replace(CStr(ReportFilters(8)), "'", "''") & "'"
                 Else
@@ -381,7 +381,7 @@ Partial Public Class MixReport2
             End If
 
             If ReportFilters(9) <> "" Then
-                parano = master2.MasterParaName2Code(ReportFilters(9), 2, 0, ds)
+                parano = MasterData.MasterParaName2Code(ReportFilters(9), 2, 0, ds)
                 If parano = 0 Then
                     q = q + " and par2 = '" & Replace(CStr(ReportFilters(9)), "'", "''") & "'"
                 Else
@@ -390,7 +390,7 @@ Partial Public Class MixReport2
             End If
 
             If ReportFilters(10) <> "" Then
-                parano = master2.MasterParaName2Code(ReportFilters(10), 3, 0, ds)
+                parano = MasterData.MasterParaName2Code(ReportFilters(10), 3, 0, ds)
                 If parano = 0 Then
                     q = q + " and par3 = '" & Replace(CStr(ReportFilters(10)), "'", "''") & "'"
                 Else
@@ -399,7 +399,7 @@ Partial Public Class MixReport2
             End If
 
             If ReportFilters(11) <> "" Then
-                parano = master2.MasterParaName2Code(ReportFilters(11), 4, 0, ds)
+                parano = MasterData.MasterParaName2Code(ReportFilters(11), 4, 0, ds)
                 If parano = 0 Then
                     q = q + " and par4 = '" & Replace(CStr(ReportFilters(11)), "'", "''") & "'"
                 Else
@@ -408,7 +408,7 @@ Partial Public Class MixReport2
             End If
 
             If ReportFilters(12) <> "" Then
-                parano = master2.MasterParaName2Code(ReportFilters(12), 5, 0, ds)
+                parano = MasterData.MasterParaName2Code(ReportFilters(12), 5, 0, ds)
                 If parano = 0 Then
                     q = q + " and par5 = '" & Replace(CStr(ReportFilters(12)), "'", "''") & "'"
                 Else
@@ -446,7 +446,7 @@ Partial Public Class MixReport2
         Dim RS As New ADODB.Recordset
         ' The progress calculation below divides by RS.RecordCount. It needs a cursor that reports
         ' the count; a -1 count gives a negative value, which the progress bar rejects.
-        RS = execQuery.RunSqlQueryReturn(Sql, 1)
+        RS = QueryExecutor.RunSqlQueryReturn(Sql, 1)
         ProgressCounter = 1
         Do While RS.EOF = False
 
@@ -486,7 +486,7 @@ Partial Public Class MixReport2
                     tstring(para) = Format(RS.Fields("duedated").Value, "dd-MM-yyyy") : para = para + 1
                 End If
 
-                tstring(para) = master2.Vchtype2ShortName(RS.Fields("vchtype").Value) : para = para + 1
+                tstring(para) = MasterData.Vchtype2ShortName(RS.Fields("vchtype").Value) : para = para + 1
                 tstring(para) = RS.Fields("Iname").Value : para = para + 1
 
                 If ReportFilters.Item(6) = "All" Then
@@ -558,7 +558,7 @@ Partial Public Class MixReport2
                     tstring(para) = Format(RS.Fields("duedated").Value, "dd-MM-yyyy") : para = para + 1
                 End If
 
-                tstring(para) = master2.Vchtype2ShortName(RS.Fields("vchtype").Value) : para = para + 1
+                tstring(para) = MasterData.Vchtype2ShortName(RS.Fields("vchtype").Value) : para = para + 1
                 tstring(para) = RS.Fields("Iname").Value : para = para + 1
 
                 If ReportFilters.Item(6) = "All" Then

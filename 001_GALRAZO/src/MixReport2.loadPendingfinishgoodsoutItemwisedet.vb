@@ -138,8 +138,8 @@ Partial Public Class MixReport2
             ' Item and party are given by name in the filters and turned into codes here, with
             ' master type 6 for items and 2 for parties. The unit subqueries also use mastertype
             ' 6, reading the item's v1, v4 and v8 as the main, alternate and sub unit codes.
-            sqlqry = sqlqry & " and itemcode = " & ObjMasterService.MasterName2Code(ReportFilters(2), 6) & "  "
-            sqlqry = sqlqry & " and partycode = " & ObjMasterService.MasterName2Code(ReportFilters(0), 2) & ""
+            sqlqry = sqlqry & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6) & "  "
+            sqlqry = sqlqry & " and partycode = " & MasterData.MasterName2Code(ReportFilters(0), 2) & ""
             ' The job id is the only free-text filter, so its quotes are doubled before it is
             ' embedded. ReportFilters(7) (rectype) goes in as a bare numeric literal.
             sqlqry = sqlqry & " and jobid = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and rectype = " & ReportFilters(7) & ""
@@ -187,8 +187,8 @@ Partial Public Class MixReport2
                 sqlqry = sqlqry & "  from trackfinishgoods where method=2 and rectype = " & ReportFilters(7) & " and dated>=" & FormatDateTime(CDate(ReportFilters(3)), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & "  and dated<=" & FormatDateTime(CDate(ReportFilters(4)), Microsoft.VisualBasic.DateFormat.GeneralDate, False) & ""
             End If
 
-            sqlqry = sqlqry & " and itemcode = " & ObjMasterService.MasterName2Code(ReportFilters(2), 6) & "  "
-            sqlqry = sqlqry & " and partycode = " & ObjMasterService.MasterName2Code(ReportFilters(0), 2) & ""
+            sqlqry = sqlqry & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6) & "  "
+            sqlqry = sqlqry & " and partycode = " & MasterData.MasterName2Code(ReportFilters(0), 2) & ""
             sqlqry = sqlqry & " and jobid = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and rectype = " & ReportFilters(7) & ""
 
             ' The GROUP BY belongs to the adjustment SELECT only. The ORDER BY sorts the combined
@@ -201,7 +201,7 @@ Partial Public Class MixReport2
             Opqty1 = 0 : Gpqty1 = 0 : ClosingQty = 0 : Tlqty1 = 0 : totalqty1 = 0 : Pqty1 = 0 : Opmqty1 = 0 : Gpmqty1 = 0 : ClosingMqty = 0 : Tlmqty1 = 0 : Opaqty1 = 0 : Gpaqty1 = 0 : ClosingAqty = 0 : Tlaqty1 = 0 : Opsqty1 = 0 : Gpsqty1 = 0 : ClosingSqty = 0 : Tlsqty1 = 0
 
             rs = New ADODB.Recordset
-            rs = ObjExecuteQuery.RunSqlQueryReturn(sqlqry, 1)
+            rs = QueryExecutor.RunSqlQueryReturn(sqlqry, 1)
             ReportProgressStatus = 1
             Do While rs.EOF = False
                 ' reportAbort is also set True when this method ends, so it has to be False again
@@ -222,7 +222,7 @@ Partial Public Class MixReport2
                     ArrStrData(COLi) = rs.Fields("jobid").Value
                     COLi = COLi + 1 : If AppGlobals.Comp_CompanyDateType = BSDateType Then ArrStrData(COLi) = BSDate(CDate(rs.Fields("dated").Value)) Else ArrStrData(COLi) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
                     COLi = COLi + 1 : If AppGlobals.Comp_CompanyDateType = BSDateType Then ArrStrData(COLi) = BSDate(CDate(rs.Fields("duedated").Value)) Else ArrStrData(COLi) = Format(rs.Fields("duedated").Value, "dd-MM-yyyy")
-                    COLi = COLi + 1 : ArrStrData(COLi) = ObjMasterService.Vchtype2ShortName(CLng(rs.Fields("vchtype").Value))
+                    COLi = COLi + 1 : ArrStrData(COLi) = MasterData.Vchtype2ShortName(CLng(rs.Fields("vchtype").Value))
                     COLi = COLi + 1 : ArrStrData(COLi) = rs.Fields("pname").Value
                     COLi = COLi + 1
                     If ReportFilters(6) = "All" Then
@@ -266,7 +266,7 @@ Partial Public Class MixReport2
                     ArrStrData(COLi) = rs.Fields("jobid").Value
                     COLi = COLi + 1 : If AppGlobals.Comp_CompanyDateType = BSDateType Then ArrStrData(COLi) = BSDate(CDate(rs.Fields("dated").Value)) Else ArrStrData(COLi) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
                     COLi = COLi + 1 : If AppGlobals.Comp_CompanyDateType = BSDateType Then ArrStrData(COLi) = BSDate(CDate(rs.Fields("duedated").Value)) Else ArrStrData(COLi) = Format(rs.Fields("duedated").Value, "dd-MM-yyyy")
-                    COLi = COLi + 1 : ArrStrData(COLi) = ObjMasterService.Vchtype2ShortName(CLng(rs.Fields("vchtype").Value))
+                    COLi = COLi + 1 : ArrStrData(COLi) = MasterData.Vchtype2ShortName(CLng(rs.Fields("vchtype").Value))
                     COLi = COLi + 1 : ArrStrData(COLi) = rs.Fields("pname").Value
                     COLi = COLi + 1
                     If ReportFilters(6) = "All" Then

@@ -115,35 +115,35 @@ Partial Public Class MixReport2
             ' This subquery is not correlated on vchcode. Every order row returns the same figure:
             ' the sum over all method 1, vchtype 4 rows for this item, MC, bin, refcode and
             ' rectype.
-            sql = sql & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1) as mqty1,0 as tlmqty1,0 as pmqty1,"
+            sql = sql & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1) as mqty1,0 as tlmqty1,0 as pmqty1,"
             ' The unit name is read through the item's master row (mastertype 6), column v1. The
             ' alternate and sub groups use v4 and v8.
             sql = sql & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as munit, "
 
-            sql = sql & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1) as aqty1,0 as tlaqty1,0 as paqty1,"
+            sql = sql & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1) as aqty1,0 as tlaqty1,0 as paqty1,"
             sql = sql & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as aunit, "
 
-            sql = sql & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1) as sqty1,0 as tlsqty1,0 as psqty1,"
+            sql = sql & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1) as sqty1,0 as tlsqty1,0 as psqty1,"
             sql = sql & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as sunit, "
 
         ElseIf ReportFilters(6) = "Main" Then
 
-            sql = sql & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+            sql = sql & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
             sql = sql & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
 
         ElseIf ReportFilters(6) = "Alternate" Then
-            sql = sql & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+            sql = sql & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
             sql = sql & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
 
         ElseIf ReportFilters(6) = "Sub" Then
-            sql = sql & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+            sql = sql & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
             sql = sql & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
 
         End If
 
         ' In the first half amt also totals all order rows of the reference, not this voucher
         ' alone. tlamt is fixed at 0 here.
-        sql = sql & " (select sum(amount) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1) as amt,0 as tlamt"
+        sql = sql & " (select sum(amount) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1) as amt,0 as tlamt"
 
         ' Filter 5 = "Due" filters on duedate, and anything else filters on dated. Both halves
         ' must apply the same choice.
@@ -155,8 +155,8 @@ Partial Public Class MixReport2
 
         ' Item, MC, bin and party are resolved from names to codes. The item uses kind 6, the same
         ' mastertype the unit lookups filter on.
-        sql = sql & " and itemcode = " & MasterSrv.MasterName2Code(ReportFilters(2), 6, 0) & " and mccode = " & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & " "
-        sql = sql & " and partycode = " & MasterSrv.MasterName2Code(ReportFilters(0), 2, 0) & ""
+        sql = sql & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & " and mccode = " & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " "
+        sql = sql & " and partycode = " & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ""
 
         ' Single quotes in the reference number are doubled so it stays inside the SQL string
         ' literal. rectype and refcode are inserted unquoted, so they must be numeric text.
@@ -172,39 +172,39 @@ Partial Public Class MixReport2
         If ReportFilters(6) = "ALL" Then
             ' Adjustment quantity is correlated on this row's vchcode and limited to method 2,
             ' then negated. The loop flips it back before it builds the running pending.
-            sql = sql & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=2) as mqty1,"
+            sql = sql & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=2) as mqty1,"
             ' This is the same total ordered figure that the first half shows on order rows. Here
             ' it is the starting point of the running pending.
-            sql = sql & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1) as tlmqty1,"
-            sql = sql & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & ") as pmqty1,"
+            sql = sql & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1) as tlmqty1,"
+            sql = sql & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & ") as pmqty1,"
             sql = sql & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as munit, "
 
-            sql = sql & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=2) as aqty1,"
-            sql = sql & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1) as tlaqty1,"
-            sql = sql & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & ") as paqty1,"
+            sql = sql & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=2) as aqty1,"
+            sql = sql & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1) as tlaqty1,"
+            sql = sql & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & ") as paqty1,"
             sql = sql & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as aunit, "
 
-            sql = sql & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=2) as sqty1,"
-            sql = sql & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1) as tlsqty1,"
-            sql = sql & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & ") as psqty1,"
+            sql = sql & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=2) as sqty1,"
+            sql = sql & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1) as tlsqty1,"
+            sql = sql & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & ") as psqty1,"
             sql = sql & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as sunit, "
 
         ElseIf ReportFilters(6) = "Main" Then
-            sql = sql & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=2) as qty1,"
-            sql = sql & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1) as tlqty1,"
-            sql = sql & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & ") as pqty1,"
+            sql = sql & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=2) as qty1,"
+            sql = sql & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1) as tlqty1,"
+            sql = sql & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & ") as pqty1,"
             sql = sql & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
 
         ElseIf ReportFilters(6) = "Alternate" Then
-            sql = sql & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=2) as qty1,"
-            sql = sql & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1) as tlqty1,"
-            sql = sql & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & ") as pqty1,"
+            sql = sql & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=2) as qty1,"
+            sql = sql & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1) as tlqty1,"
+            sql = sql & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & ") as pqty1,"
             sql = sql & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
 
         ElseIf ReportFilters(6) = "Sub" Then
-            sql = sql & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=2) as qty1,"
-            sql = sql & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1) as tlqty1,"
-            sql = sql & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & ") as pqty1,"
+            sql = sql & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=2) as qty1,"
+            sql = sql & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1) as tlqty1,"
+            sql = sql & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & ") as pqty1,"
             sql = sql & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
 
 
@@ -212,8 +212,8 @@ Partial Public Class MixReport2
 
         ' In the second half amt is the negated adjustment amount for this voucher. tlamt is the
         ' total order amount that feeds the average rate.
-        sql = sql & " (select sum(amount)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=2) as amt,"
-        sql = sql & " (select sum(amount) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1) as tlamt"
+        sql = sql & " (select sum(amount)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=2) as amt,"
+        sql = sql & " (select sum(amount) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & ReportFilters(9) & " " & " and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " " & " and ip.method=1) as tlamt"
 
         If ReportFilters(5) = "Due" Then
             ' The adjustment half does not require vchtype 4, unlike the order half.
@@ -222,8 +222,8 @@ Partial Public Class MixReport2
             sql = sql & "  from vchitemref where method=2 and rectype = " & ReportFilters(9) & " " & " and dated>=" & SqlDate(CType(ReportFilters(3), Date), 0, False) & "  and dated<=" & SqlDate(CType(ReportFilters(4), Date), 0, False) & ""
         End If
 
-        sql = sql & " and itemcode = " & MasterSrv.MasterName2Code(ReportFilters(2), 6, 0) & " and mccode = " & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & " "
-        sql = sql & " and partycode = " & MasterSrv.MasterName2Code(ReportFilters(0), 2, 0) & ""
+        sql = sql & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & " and mccode = " & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " "
+        sql = sql & " and partycode = " & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ""
 
         sql = sql & " and refno = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode =" & ReportFilters(8) & "  and rectype = " & ReportFilters(9) & ""
         sql = sql & " group by dated,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype order by dated,refno,method"
@@ -241,7 +241,7 @@ Partial Public Class MixReport2
 
 
         rs = New Recordset
-        rs = ExecQuery.RunSqlQueryReturn(sql, 1)
+        rs = QueryExecutor.RunSqlQueryReturn(sql, 1)
         Dim i1 As Integer
         i1 = 0
         ReportRowNo = 1
@@ -319,7 +319,7 @@ Partial Public Class MixReport2
                 i1 = i1 + 1
                 str(i1) = VB.Trim(rs.Fields("vchno").Value)
                 i1 = i1 + 1
-                str(i1) = MasterSrv.Vchtype2ShortName(rs.Fields("vchtype").Value)
+                str(i1) = MasterData.Vchtype2ShortName(rs.Fields("vchtype").Value)
                 i1 = i1 + 1
                 str(i1) = rs.Fields("pname").Value
                 i1 = i1 + 1
@@ -467,7 +467,7 @@ Partial Public Class MixReport2
                 i1 = i1 + 1
                 str(i1) = VB.Trim(rs.Fields("vchno").Value)
                 i1 = i1 + 1
-                str(i1) = MasterSrv.Vchtype2ShortName(rs.Fields("vchtype").Value)
+                str(i1) = MasterData.Vchtype2ShortName(rs.Fields("vchtype").Value)
                 i1 = i1 + 1
                 str(i1) = rs.Fields("pname").Value
                 i1 = i1 + 1

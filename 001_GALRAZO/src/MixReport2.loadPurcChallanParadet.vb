@@ -18,7 +18,7 @@ Partial Public Class MixReport2
         MastList.Columns.Clear()
         MastList.Refresh()
         Call Report_Footer_Array_Blank(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
-        Dim ItemMasterGroup As MasterConfig.udtMasterItemGrp = objMasterConfig.LoadItemGrpMaster(objMasterServices.MasterCode2ParGrpCode(objMasterServices.MasterName2Code(ReportFilters.Item(7), 6)))
+        Dim ItemMasterGroup As MasterConfig.udtMasterItemGrp = MasterSettings.LoadItemGrpMaster(objMasterServices.MasterCode2ParGrpCode(objMasterServices.MasterName2Code(ReportFilters.Item(7), 6)))
         Dim StrSql As String
         If ItemMasterGroup.ParameterConfigType = 0 Then
             StrSql = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
@@ -26,7 +26,7 @@ Partial Public Class MixReport2
             StrSql = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & objMasterServices.MasterName2Code(ReportFilters.Item(7), 6) & ")"
         End If
         Dim ParaMstRst As New ADODB.Recordset
-        ParaMstRst = objExecuteQuery.RunSqlQueryReturn(StrSql, 1)
+        ParaMstRst = QueryExecutor.RunSqlQueryReturn(StrSql, 1)
         Do While Not ParaMstRst.EOF
             MastList.Columns.Add("Date", 100, HorizontalAlignment.Center)
             MastList.Columns.Add("Vch No", 80, HorizontalAlignment.Center)
@@ -504,7 +504,7 @@ Partial Public Class MixReport2
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(4)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(5)), "dd-MM-yyyy")
             End If
             Dim StockMst As New ADODB.Recordset
-            StockMst = objExecuteQuery.RunSqlQueryReturn(StrSql, 1)
+            StockMst = QueryExecutor.RunSqlQueryReturn(StrSql, 1)
             tmpEnteredRecordCount = 1
             Do While Not StockMst.EOF
                 If reportAbort = True Then GoTo End_Cmd

@@ -19,15 +19,15 @@ Partial Public Class MixReport2
             MastList.Refresh()
             Call All_Controls_Vouchers(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             Call All_Controls_Vouchers(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
-            Dim bgt As MasterConfig.udtMasterItemGrp = objMasterConfig.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(objMasterService.MasterName2Code(ReportFilters.Item(2), 6)))
+            Dim bgt As MasterConfig.udtMasterItemGrp = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters.Item(2), 6)))
             Dim StrSqlQuery1 As String
             If bgt.ParameterConfigType = 0 Then
                 StrSqlQuery1 = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
             Else
-                StrSqlQuery1 = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & objMasterService.MasterName2Code(ReportFilters.Item(2), 6) & ")"
+                StrSqlQuery1 = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & MasterData.MasterName2Code(ReportFilters.Item(2), 6) & ")"
             End If
             Dim reco1 As ADODB.Recordset = New ADODB.Recordset
-            reco1 = objExecuteQuery.RunSqlQueryReturn(StrSqlQuery1, 1)
+            reco1 = QueryExecutor.RunSqlQueryReturn(StrSqlQuery1, 1)
             Dim I As Long
             Dim rowarr() As String
             Dim lvi As System.Windows.Forms.ListViewItem
@@ -112,23 +112,23 @@ Partial Public Class MixReport2
                 ParaMastName = "select dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,para1,para2,para3,para4,para5,vchcode,vchno,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
                 ParaMastName = ParaMastName & "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
                 If ReportFilters.Item(6) = "ALL" Then
-                    ParaMastName = ParaMastName & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4) " & " and ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode" & "   and ip.mccode=" & objMasterService.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & objMasterService.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as mqty1,0 as tlmqty1,0 as pmqty1,"
+                    ParaMastName = ParaMastName & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4) " & " and ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode" & "   and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as mqty1,0 as tlmqty1,0 as pmqty1,"
                     ParaMastName = ParaMastName & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode " & " and m.mastertype=6))as munit, "
-                    ParaMastName = ParaMastName & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(4) " & " and ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode" & "   and ip.mccode=" & objMasterService.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & objMasterService.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as aqty1,0 as tlaqty1,0 as paqty1,"
+                    ParaMastName = ParaMastName & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(4) " & " and ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode" & "   and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as aqty1,0 as tlaqty1,0 as paqty1,"
                     ParaMastName = ParaMastName & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode " & " and m.mastertype=6))as aunit, "
-                    ParaMastName = ParaMastName & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(4) " & " and ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode" & "   and ip.mccode=" & objMasterService.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & objMasterService.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as sqty1,0 as tlsqty1,0 as psqty1,"
+                    ParaMastName = ParaMastName & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(4) " & " and ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode" & "   and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as sqty1,0 as tlsqty1,0 as psqty1,"
                     ParaMastName = ParaMastName & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode " & " and m.mastertype=6))as sunit, "
                 ElseIf ReportFilters.Item(6) = "Main" Then
-                    ParaMastName = ParaMastName & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4) " & " and ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode" & "   and ip.mccode=" & objMasterService.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & objMasterService.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as qty1,0 as tlqty1,0 as pqty1,"
+                    ParaMastName = ParaMastName & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4) " & " and ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode" & "   and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as qty1,0 as tlqty1,0 as pqty1,"
                     ParaMastName = ParaMastName & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode " & " and m.mastertype=6))as unit, "
                 ElseIf ReportFilters.Item(6) = "Alternate" Then
-                    ParaMastName = ParaMastName & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(4) " & " and ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode" & "   and ip.mccode=" & objMasterService.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & objMasterService.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as qty1,0 as tlqty1,0 as pqty1,"
+                    ParaMastName = ParaMastName & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(4) " & " and ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode" & "   and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as qty1,0 as tlqty1,0 as pqty1,"
                     ParaMastName = ParaMastName & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode " & " and m.mastertype=6))as unit, "
                 ElseIf ReportFilters.Item(6) = "Sub" Then
-                    ParaMastName = ParaMastName & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(4) " & " and ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode" & "   and ip.mccode=" & objMasterService.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & objMasterService.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as qty1,0 as tlqty1,0 as pqty1,"
+                    ParaMastName = ParaMastName & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(4) " & " and ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode" & "   and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as qty1,0 as tlqty1,0 as pqty1,"
                     ParaMastName = ParaMastName & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode " & " and m.mastertype=6))as unit, "
                 End If
-                ParaMastName = ParaMastName & " (select sum(amount) from vchitemref as ip where ip.vchtype in(4) " & " and ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode" & "   and ip.mccode=" & objMasterService.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & objMasterService.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as amt,0 as tlamt"
+                ParaMastName = ParaMastName & " (select sum(amount) from vchitemref as ip where ip.vchtype in(4) " & " and ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode" & "   and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as amt,0 as tlamt"
                 If ReportFilters(5) = "Due" Then
                     ParaMastName = ParaMastName & "  from vchitemref where  method=1 and rectype = " & ReportFilters.Item(9) & " " & " and vchtype in(4) " & " "
                     ParaMastName = ParaMastName & " and duedate>=" & Date2StringInvCommaY(CDate(ReportFilters.Item(3)), 0, False) & "  and duedate<=" & Date2StringInvCommaY(CDate(ReportFilters.Item(4)), 0, False) & ""
@@ -136,10 +136,10 @@ Partial Public Class MixReport2
                     ParaMastName = ParaMastName & "  from vchitemref where  method=1 and rectype = " & ReportFilters.Item(9) & " " & " and vchtype in(4) " & " "
                     ParaMastName = ParaMastName & " and dated>=" & Date2StringInvCommaY(CDate(ReportFilters.Item(3)), 0, False) & "  and dated<=" & Date2StringInvCommaY(CDate(ReportFilters.Item(4)), 0, False) & ""
                 End If
-                ParaMastName = ParaMastName & " and itemcode = " & objMasterService.MasterName2Code(ReportFilters.Item(2), 6) & " and mccode = " & objMasterService.MasterName2Code(ReportFilters.Item(10), 11) & " and bincode=" & objMasterService.MasterName2Code(ReportFilters.Item(11), 130) & " "
+                ParaMastName = ParaMastName & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 6) & " and mccode = " & MasterData.MasterName2Code(ReportFilters.Item(10), 11) & " and bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130) & " "
                 If bgt.ParameterConfigType = 0 Then
                     If ReportFilters.Item(12) <> "" Then
-                        Mastcoderet = objMasterService.MasterParaName2Code(ReportFilters.Item(12), 1, 0, -1)
+                        Mastcoderet = MasterData.MasterParaName2Code(ReportFilters.Item(12), 1, 0, -1)
                         If Mastcoderet = 0 Then
                             parastr1 = parastr1 & " and para1 = '" & ReportFilters.Item(12) & "'"
                         Else
@@ -147,7 +147,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters.Item(13) <> "" Then
-                        Mastcoderet = objMasterService.MasterParaName2Code(ReportFilters.Item(13), 2, 0, -1)
+                        Mastcoderet = MasterData.MasterParaName2Code(ReportFilters.Item(13), 2, 0, -1)
                         If Mastcoderet = 0 Then
                             parastr1 = parastr1 & " and para2 = '" & ReportFilters.Item(13) & "'"
                         Else
@@ -155,7 +155,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters.Item(14) <> "" Then
-                        Mastcoderet = objMasterService.MasterParaName2Code(ReportFilters.Item(14), 3, 0, -1)
+                        Mastcoderet = MasterData.MasterParaName2Code(ReportFilters.Item(14), 3, 0, -1)
                         If Mastcoderet = 0 Then
                             parastr1 = parastr1 & " and para3 = '" & ReportFilters.Item(14) & "'"
                         Else
@@ -163,7 +163,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters.Item(15) <> "" Then
-                        Mastcoderet = objMasterService.MasterParaName2Code(ReportFilters.Item(15), 4, 0, -1)
+                        Mastcoderet = MasterData.MasterParaName2Code(ReportFilters.Item(15), 4, 0, -1)
                         If Mastcoderet = 0 Then
                             parastr1 = parastr1 & " and para4 = '" & ReportFilters.Item(15) & "'"
                         Else
@@ -171,7 +171,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters.Item(16) <> "" Then
-                        Mastcoderet = objMasterService.MasterParaName2Code(ReportFilters.Item(16), 5, 0, -1)
+                        Mastcoderet = MasterData.MasterParaName2Code(ReportFilters.Item(16), 5, 0, -1)
                         If Mastcoderet = 0 Then
                             parastr1 = parastr1 & " and para5 = '" & ReportFilters.Item(16) & "'"
                         Else
@@ -179,9 +179,9 @@ Partial Public Class MixReport2
                         End If
                     End If
                 Else
-                    pntmastgrpcode = objMasterService.MasterCode2ParGrpCode(objMasterService.MasterName2Code(ReportFilters.Item(2), 6))
+                    pntmastgrpcode = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters.Item(2), 6))
                     If ReportFilters.Item(12) <> "" Then
-                        Mastcoderet = objMasterService.MasterParaName2Code(ReportFilters.Item(12), 1, 0, pntmastgrpcode)
+                        Mastcoderet = MasterData.MasterParaName2Code(ReportFilters.Item(12), 1, 0, pntmastgrpcode)
                         If Mastcoderet = 0 Then
                             parastr1 = parastr1 & " and para1 = '" & ReportFilters.Item(12) & "'"
                         Else
@@ -189,7 +189,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters.Item(13) <> "" Then
-                        Mastcoderet = objMasterService.MasterParaName2Code(ReportFilters.Item(13), 2, 0, pntmastgrpcode)
+                        Mastcoderet = MasterData.MasterParaName2Code(ReportFilters.Item(13), 2, 0, pntmastgrpcode)
                         If Mastcoderet = 0 Then
                             parastr1 = parastr1 & " and para2 = '" & ReportFilters.Item(13) & "'"
                         Else
@@ -197,7 +197,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters.Item(14) <> "" Then
-                        Mastcoderet = objMasterService.MasterParaName2Code(ReportFilters.Item(14), 3, 0, pntmastgrpcode)
+                        Mastcoderet = MasterData.MasterParaName2Code(ReportFilters.Item(14), 3, 0, pntmastgrpcode)
                         If Mastcoderet = 0 Then
                             parastr1 = parastr1 & " and para3 = '" & ReportFilters.Item(14) & "'"
                         Else
@@ -205,7 +205,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters.Item(15) <> "" Then
-                        Mastcoderet = objMasterService.MasterParaName2Code(ReportFilters.Item(15), 4, 0, pntmastgrpcode)
+                        Mastcoderet = MasterData.MasterParaName2Code(ReportFilters.Item(15), 4, 0, pntmastgrpcode)
                         If Mastcoderet = 0 Then
                             parastr1 = parastr1 & " and para4 = '" & ReportFilters.Item(15) & "'"
                         Else
@@ -213,7 +213,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters.Item(16) <> "" Then
-                        Mastcoderet = objMasterService.MasterParaName2Code(ReportFilters.Item(16), 5, 0, pntmastgrpcode)
+                        Mastcoderet = MasterData.MasterParaName2Code(ReportFilters.Item(16), 5, 0, pntmastgrpcode)
                         If Mastcoderet = 0 Then
                             parastr1 = parastr1 & " and para5 = '" & ReportFilters.Item(16) & "'"
                         Else
@@ -221,43 +221,43 @@ Partial Public Class MixReport2
                         End If
                     End If
                 End If
-                ParaMastName = ParaMastName & parastr1 & " and partycode = " & objMasterService.MasterName2Code(ReportFilters.Item(0), 2) & ""
+                ParaMastName = ParaMastName & parastr1 & " and partycode = " & MasterData.MasterName2Code(ReportFilters.Item(0), 2) & ""
                 ParaMastName = ParaMastName & " and refno = '" & Replace(ReportFilters.Item(1) & "", "'", "''") & "' and refcode =" & ReportFilters.Item(8) & " " & " and rectype = " & ReportFilters.Item(9) & ""
                 ParaMastName = ParaMastName & " group by dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,para1,para2,para3,para4,para5,vchcode,vchno,vchtype"
                 ParaMastName = ParaMastName & " union all "
                 ParaMastName = ParaMastName & " select dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,para1,para2,para3,para4,para5,vchcode,vchno,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.itemcode)as Iname,"
                 ParaMastName = ParaMastName & "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
                 If ReportFilters.Item(6) = "ALL" Then
-                    ParaMastName = ParaMastName & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & objMasterService.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & objMasterService.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.method=2 " & " and ip.vchcode=vchitemref.vchcode and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as mqty1,"
-                    ParaMastName = ParaMastName & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & objMasterService.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & objMasterService.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as tlmqty1,"
-                    ParaMastName = ParaMastName & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & objMasterService.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & objMasterService.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.vchcode=vchitemref.vchcode and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as pmqty1,"
+                    ParaMastName = ParaMastName & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.method=2 " & " and ip.vchcode=vchitemref.vchcode and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as mqty1,"
+                    ParaMastName = ParaMastName & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as tlmqty1,"
+                    ParaMastName = ParaMastName & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.vchcode=vchitemref.vchcode and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as pmqty1,"
                     ParaMastName = ParaMastName & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode " & " and m.mastertype=6))as munit, "
-                    ParaMastName = ParaMastName & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & objMasterService.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & objMasterService.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.method=2 " & " and ip.vchcode=vchitemref.vchcode and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as aqty1,"
-                    ParaMastName = ParaMastName & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & objMasterService.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & objMasterService.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as tlaqty1,"
-                    ParaMastName = ParaMastName & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & objMasterService.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & objMasterService.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.vchcode=vchitemref.vchcode and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as paqty1,"
+                    ParaMastName = ParaMastName & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.method=2 " & " and ip.vchcode=vchitemref.vchcode and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as aqty1,"
+                    ParaMastName = ParaMastName & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as tlaqty1,"
+                    ParaMastName = ParaMastName & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.vchcode=vchitemref.vchcode and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as paqty1,"
                     ParaMastName = ParaMastName & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode " & " and m.mastertype=6))as aunit, "
-                    ParaMastName = ParaMastName & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & objMasterService.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & objMasterService.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.method=2 " & " and ip.vchcode=vchitemref.vchcode and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as sqty1,"
-                    ParaMastName = ParaMastName & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & objMasterService.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & objMasterService.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as tlsqty1,"
-                    ParaMastName = ParaMastName & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & objMasterService.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & objMasterService.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.vchcode=vchitemref.vchcode and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as psqty1,"
+                    ParaMastName = ParaMastName & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.method=2 " & " and ip.vchcode=vchitemref.vchcode and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as sqty1,"
+                    ParaMastName = ParaMastName & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as tlsqty1,"
+                    ParaMastName = ParaMastName & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.vchcode=vchitemref.vchcode and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as psqty1,"
                     ParaMastName = ParaMastName & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode " & " and m.mastertype=6))as sunit, "
                 ElseIf ReportFilters.Item(6) = "Main" Then
-                    ParaMastName = ParaMastName & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & objMasterService.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & objMasterService.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.method=2 " & " and ip.vchcode=vchitemref.vchcode and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as qty1,"
-                    ParaMastName = ParaMastName & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & objMasterService.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & objMasterService.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as tlqty1,"
-                    ParaMastName = ParaMastName & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & objMasterService.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & objMasterService.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.vchcode=vchitemref.vchcode and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as pqty1,"
+                    ParaMastName = ParaMastName & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.method=2 " & " and ip.vchcode=vchitemref.vchcode and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as qty1,"
+                    ParaMastName = ParaMastName & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as tlqty1,"
+                    ParaMastName = ParaMastName & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.vchcode=vchitemref.vchcode and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as pqty1,"
                     ParaMastName = ParaMastName & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode " & " and m.mastertype=6))as unit, "
                 ElseIf ReportFilters.Item(6) = "Alternate" Then
-                    ParaMastName = ParaMastName & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & objMasterService.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & objMasterService.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.method=2 " & " and ip.vchcode=vchitemref.vchcode and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as qty1,"
-                    ParaMastName = ParaMastName & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & objMasterService.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & objMasterService.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as tlqty1,"
-                    ParaMastName = ParaMastName & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & objMasterService.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & objMasterService.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.vchcode=vchitemref.vchcode and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as pqty1,"
+                    ParaMastName = ParaMastName & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.method=2 " & " and ip.vchcode=vchitemref.vchcode and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as qty1,"
+                    ParaMastName = ParaMastName & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as tlqty1,"
+                    ParaMastName = ParaMastName & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.vchcode=vchitemref.vchcode and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as pqty1,"
                     ParaMastName = ParaMastName & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode " & " and m.mastertype=6))as unit, "
                 ElseIf ReportFilters.Item(6) = "Sub" Then
-                    ParaMastName = ParaMastName & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & objMasterService.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & objMasterService.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.method=2 " & " and ip.vchcode=vchitemref.vchcode and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as qty1,"
-                    ParaMastName = ParaMastName & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & objMasterService.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & objMasterService.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as tlqty1,"
-                    ParaMastName = ParaMastName & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & objMasterService.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & objMasterService.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.vchcode=vchitemref.vchcode and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as pqty1,"
+                    ParaMastName = ParaMastName & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.method=2 " & " and ip.vchcode=vchitemref.vchcode and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as qty1,"
+                    ParaMastName = ParaMastName & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as tlqty1,"
+                    ParaMastName = ParaMastName & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.vchcode=vchitemref.vchcode and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as pqty1,"
                     ParaMastName = ParaMastName & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode " & " and m.mastertype=6))as unit, "
                 End If
-                ParaMastName = ParaMastName & " (select sum(amount)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & objMasterService.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & objMasterService.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.method=2 " & " and ip.vchcode=vchitemref.vchcode and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as amt,"
-                ParaMastName = ParaMastName & " (select sum(amount) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & objMasterService.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & objMasterService.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as tlamt"
+                ParaMastName = ParaMastName & " (select sum(amount)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.method=2 " & " and ip.vchcode=vchitemref.vchcode and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as amt,"
+                ParaMastName = ParaMastName & " (select sum(amount) from vchitemref as ip where ip.rectype = " & ReportFilters.Item(9) & " " & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130) & " " & " and ip.vchtype<>0    " & " and ip.refcode=" & ReportFilters.Item(8) & " " & " and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as tlamt"
                 If ReportFilters(5) = "Due" Then
                     ParaMastName = ParaMastName & "  from vchitemref where method=2 and rectype = " & ReportFilters.Item(9) & "  "
                     ParaMastName = ParaMastName & " and duedate>=" & Date2StringInvCommaY(CDate(ReportFilters.Item(3)), 0, False) & "  and duedate<=" & Date2StringInvCommaY(CDate(ReportFilters.Item(4)), 0, False) & ""
@@ -265,10 +265,10 @@ Partial Public Class MixReport2
                     ParaMastName = ParaMastName & "  from vchitemref where method=2 and rectype = " & ReportFilters.Item(9) & " "
                     ParaMastName = ParaMastName & " and dated>=" & Date2StringInvCommaY(CDate(ReportFilters.Item(3)), 0, False) & "  and dated<=" & Date2StringInvCommaY(CDate(ReportFilters.Item(4)), 0, False) & ""
                 End If
-                ParaMastName = ParaMastName & " and itemcode = " & objMasterService.MasterName2Code(ReportFilters.Item(2), 6) & " and mccode = " & objMasterService.MasterName2Code(ReportFilters.Item(10), 11) & " and bincode=" & objMasterService.MasterName2Code(ReportFilters.Item(11), 130) & " "
+                ParaMastName = ParaMastName & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 6) & " and mccode = " & MasterData.MasterName2Code(ReportFilters.Item(10), 11) & " and bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130) & " "
                 If bgt.ParameterConfigType = 0 Then
                     If ReportFilters.Item(12) <> "" Then
-                        Mastcoderet = objMasterService.MasterParaName2Code(ReportFilters.Item(12), 1, 0, -1)
+                        Mastcoderet = MasterData.MasterParaName2Code(ReportFilters.Item(12), 1, 0, -1)
                         If Mastcoderet = 0 Then
                             parastr1 = parastr1 & " and para1 = '" & ReportFilters.Item(12) & "'"
                         Else
@@ -276,7 +276,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters.Item(13) <> "" Then
-                        Mastcoderet = objMasterService.MasterParaName2Code(ReportFilters.Item(13), 2, 0, -1)
+                        Mastcoderet = MasterData.MasterParaName2Code(ReportFilters.Item(13), 2, 0, -1)
                         If Mastcoderet = 0 Then
                             parastr1 = parastr1 & " and para2 = '" & ReportFilters.Item(13) & "'"
                         Else
@@ -284,7 +284,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters.Item(14) <> "" Then
-                        Mastcoderet = objMasterService.MasterParaName2Code(ReportFilters.Item(14), 3, 0, -1)
+                        Mastcoderet = MasterData.MasterParaName2Code(ReportFilters.Item(14), 3, 0, -1)
                         If Mastcoderet = 0 Then
                             parastr1 = parastr1 & " and para3 = '" & ReportFilters.Item(14) & "'"
                         Else
@@ -292,7 +292,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters.Item(15) <> "" Then
-                        Mastcoderet = objMasterService.MasterParaName2Code(ReportFilters.Item(15), 4, 0, -1)
+                        Mastcoderet = MasterData.MasterParaName2Code(ReportFilters.Item(15), 4, 0, -1)
                         If Mastcoderet = 0 Then
                             parastr1 = parastr1 & " and para4 = '" & ReportFilters.Item(15) & "'"
                         Else
@@ -300,7 +300,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters.Item(16) <> "" Then
-                        Mastcoderet = objMasterService.MasterParaName2Code(ReportFilters.Item(16), 5, 0, -1)
+                        Mastcoderet = MasterData.MasterParaName2Code(ReportFilters.Item(16), 5, 0, -1)
                         If Mastcoderet = 0 Then
                             parastr1 = parastr1 & " and para5 = '" & ReportFilters.Item(16) & "'"
                         Else
@@ -308,9 +308,9 @@ Partial Public Class MixReport2
                         End If
                     End If
                 Else
-                    pntmastgrpcode = objMasterService.MasterCode2ParGrpCode(objMasterService.MasterName2Code(ReportFilters.Item(2), 6))
+                    pntmastgrpcode = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters.Item(2), 6))
                     If ReportFilters.Item(12) <> "" Then
-                        Mastcoderet = objMasterService.MasterParaName2Code(ReportFilters.Item(12), 1, 0, pntmastgrpcode)
+                        Mastcoderet = MasterData.MasterParaName2Code(ReportFilters.Item(12), 1, 0, pntmastgrpcode)
                         If Mastcoderet = 0 Then
                             parastr1 = parastr1 & " and para1 = '" & ReportFilters.Item(12) & "'"
                         Else
@@ -318,7 +318,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters.Item(13) <> "" Then
-                        Mastcoderet = objMasterService.MasterParaName2Code(ReportFilters.Item(13), 2, 0, pntmastgrpcode)
+                        Mastcoderet = MasterData.MasterParaName2Code(ReportFilters.Item(13), 2, 0, pntmastgrpcode)
                         If Mastcoderet = 0 Then
                             parastr1 = parastr1 & " and para2 = '" & ReportFilters.Item(13) & "'"
                         Else
@@ -326,7 +326,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters.Item(14) <> "" Then
-                        Mastcoderet = objMasterService.MasterParaName2Code(ReportFilters.Item(14), 3, 0, pntmastgrpcode)
+                        Mastcoderet = MasterData.MasterParaName2Code(ReportFilters.Item(14), 3, 0, pntmastgrpcode)
                         If Mastcoderet = 0 Then
                             parastr1 = parastr1 & " and para3 = '" & ReportFilters.Item(14) & "'"
                         Else
@@ -334,7 +334,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters.Item(15) <> "" Then
-                        Mastcoderet = objMasterService.MasterParaName2Code(ReportFilters.Item(15), 4, 0, pntmastgrpcode)
+                        Mastcoderet = MasterData.MasterParaName2Code(ReportFilters.Item(15), 4, 0, pntmastgrpcode)
                         If Mastcoderet = 0 Then
                             parastr1 = parastr1 & " and para4 = '" & ReportFilters.Item(15) & "'"
                         Else
@@ -342,7 +342,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters.Item(16) <> "" Then
-                        Mastcoderet = objMasterService.MasterParaName2Code(ReportFilters.Item(16), 5, 0, pntmastgrpcode)
+                        Mastcoderet = MasterData.MasterParaName2Code(ReportFilters.Item(16), 5, 0, pntmastgrpcode)
                         If Mastcoderet = 0 Then
                             parastr1 = parastr1 & " and para5 = '" & ReportFilters.Item(16) & "'"
                         Else
@@ -350,7 +350,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                 End If
-                ParaMastName = ParaMastName & parastr1 & " and partycode = " & objMasterService.MasterName2Code(ReportFilters.Item(0), 2) & ""
+                ParaMastName = ParaMastName & parastr1 & " and partycode = " & MasterData.MasterName2Code(ReportFilters.Item(0), 2) & ""
                 ParaMastName = ParaMastName & " and refno = '" & Replace(ReportFilters.Item(1) & "", "'", "''") & "' and refcode =" & ReportFilters.Item(8) & " " & " and rectype = " & ReportFilters.Item(9) & ""
                 ParaMastName = ParaMastName & " group by dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,para1,para2,para3,para4,para5,vchcode,vchno,vchtype order by dated,vchcode,itemsrno,srno,refcode"
 
@@ -375,7 +375,7 @@ Partial Public Class MixReport2
                 Dim tscnt As Double = 0
 
                 Dim ADS_tranx_Report1 As ADODB.Recordset = New ADODB.Recordset
-                ADS_tranx_Report1 = objExecuteQuery.RunSqlQueryReturn(ParaMastName, 1)
+                ADS_tranx_Report1 = QueryExecutor.RunSqlQueryReturn(ParaMastName, 1)
                 tmpcntr1 = 1
                 While ADS_tranx_Report1.EOF = False
                     If AppGlobals.reportAbort = True Then
@@ -446,7 +446,7 @@ Partial Public Class MixReport2
                             rowarr(para) = Trim(ADS_tranx_Report1.Fields.Item("vchno").Value)
                             para = para + 1
                         End If
-                        rowarr(para) = objMasterService.Vchtype2ShortName(ADS_tranx_Report1.Fields.Item("vchtype").Value)
+                        rowarr(para) = MasterData.Vchtype2ShortName(ADS_tranx_Report1.Fields.Item("vchtype").Value)
                         para = para + 1
                         rowarr(para) = ADS_tranx_Report1.Fields.Item("Iname").Value
                         para = para + 1
@@ -555,7 +555,7 @@ Partial Public Class MixReport2
                             rowarr(para) = Trim(ADS_tranx_Report1.Fields.Item("vchno").Value)
                             para = para + 1
                         End If
-                        rowarr(para) = objMasterService.Vchtype2ShortName(ADS_tranx_Report1.Fields.Item("vchtype").Value)
+                        rowarr(para) = MasterData.Vchtype2ShortName(ADS_tranx_Report1.Fields.Item("vchtype").Value)
                         para = para + 1
                         rowarr(para) = ADS_tranx_Report1.Fields.Item("Iname").Value
                         para = para + 1

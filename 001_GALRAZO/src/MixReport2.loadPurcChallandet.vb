@@ -66,39 +66,39 @@ Partial Public Class MixReport2
                 ' SqlColumnName rather than quoted.
                 QrySelect = "select * from(select dated,refcode,refno,duedate,itemcode,mccode,partycode,vchno,vchcode,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select " & SqlColumnName(ReportFilters.Item(6)) &
                      " from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6)as Iname,(select name from master1 as m where m.code=vchitemref.mccode and m.mastertype=11)as mcname," &
-                     " 0 as opqty,(select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4) and ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0 and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterNo.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.mccode=" & MasterNo.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.itemcode=" & MasterNo.MasterName2Code(ReportFilters(7), 6, 0) & ")as qty1,"
+                     " 0 as opqty,(select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4) and ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0 and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(7), 6, 0) & ")as qty1,"
                 QrySelect = QrySelect & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
                 QrySelect = QrySelect & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(4) and ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0  " &
-                        " and ip.refcode=vchitemref.refcode and ip.method=1  and ip.partycode=" & MasterNo.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.mccode=" & MasterNo.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.itemcode=" & MasterNo.MasterName2Code(ReportFilters(7), 6, 0) & ") as amt "
+                        " and ip.refcode=vchitemref.refcode and ip.method=1  and ip.partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(7), 6, 0) & ") as amt "
                 QrySelect = QrySelect & "  from vchitemref where method=1 and rectype in( " & 25 & ") and refcode = " & CLng(ReportFilters.Item(9)) & " "
                 ' Both ends of the date range are inclusive.
                 QrySelect = QrySelect & "  and dated>=" & SqlDateFormat(CDate(ReportFilters.Item(4)), 0, False) & " and dated<=" & SqlDateFormat(CDate(ReportFilters.Item(5)), 0, False) & ""
                 ' Single quotes are doubled so a name with an apostrophe stays one SQL literal.
-                QrySelect = QrySelect & " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(CStr(ReportFilters.Item(2)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters.Item(2)), "'", "''") & "') ) and mccode=" & MasterNo.MasterName2Code(ReportFilters(2), 11, 0) & ""
+                QrySelect = QrySelect & " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(CStr(ReportFilters.Item(2)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters.Item(2)), "'", "''") & "') ) and mccode=" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ""
                 ' "--All Series--" must match the list entry exactly. It adds no series condition.
                 If (ReportFilters.Item(3) = "--All Series--") Then
                     QrySelect = QrySelect & ""
                 Else
-                    QrySelect = QrySelect & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterNo.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
+                    QrySelect = QrySelect & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
                 End If
                 ' Grouping yields one row per item, reference and voucher.
                 QrySelect = QrySelect & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,mccode,vchtype,partycode) as v "
                 QrySelect = QrySelect & " union all "
                 QrySelect = QrySelect & " select * from(select dated,refcode,refno,duedate,itemcode,mccode,partycode,vchno,vchcode,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select " & SqlColumnName(ReportFilters.Item(6)) &
                      " from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6)as Iname,(select name from master1 as m where m.code=vchitemref.mccode and m.mastertype=11)as mcname," &
-                     " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4) and ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0 and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterNo.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.mccode=" & MasterNo.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.itemcode=" & MasterNo.MasterName2Code(ReportFilters(7), 6, 0) & ")as opqty," &
+                     " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4) and ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0 and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(7), 6, 0) & ")as opqty," &
                      "(select sum(Mainqty) from vchitemref as ip where ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0   " &
-                      " and ip.refcode=vchitemref.refcode and ip.method=2 and ip.partycode=" & MasterNo.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterNo.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.mccode=" & MasterNo.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.vchcode=vchitemref.vchcode) as qty1,"
+                      " and ip.refcode=vchitemref.refcode and ip.method=2 and ip.partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.vchcode=vchitemref.vchcode) as qty1,"
                 QrySelect = QrySelect & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
                 QrySelect = QrySelect & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(4) and ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0  " &
-                        " and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterNo.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterNo.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.mccode=" & MasterNo.MasterName2Code(ReportFilters(2), 11, 0) & ") as amt "
+                        " and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ") as amt "
                 QrySelect = QrySelect & "  from vchitemref where method=2 and rectype in( " & 25 & ") and refcode = " & CLng(ReportFilters.Item(9)) & " "
                 QrySelect = QrySelect & "  and dated>=" & SqlDateFormat(CDate(ReportFilters.Item(4)), 0, False) & " and dated<=" & SqlDateFormat(CDate(ReportFilters.Item(5)), 0, False) & ""
-                QrySelect = QrySelect & " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(CStr(ReportFilters.Item(2)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters.Item(2)), "'", "''") & "') ) and mccode=" & MasterNo.MasterName2Code(ReportFilters(2), 11, 0) & ""
+                QrySelect = QrySelect & " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(CStr(ReportFilters.Item(2)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters.Item(2)), "'", "''") & "') ) and mccode=" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ""
                 If (ReportFilters.Item(3) = "--All Series--") Then
                     QrySelect = QrySelect & ""
                 Else
-                    QrySelect = QrySelect & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterNo.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
+                    QrySelect = QrySelect & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
                 End If
                 QrySelect = QrySelect & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,mccode,vchtype,partycode) as v order by dated,vchno,refcode"
             Else
@@ -106,35 +106,35 @@ Partial Public Class MixReport2
                 ' mcname only when flag 1 is "Y".
                 QrySelect = "select * from(select dated,refcode,refno,duedate,itemcode,partycode,vchno,vchcode,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select " & SqlColumnName(ReportFilters.Item(6)) &
                      " from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6)as Iname," &
-                     " 0 as opqty,(select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4) and ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0 and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterNo.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterNo.MasterName2Code(ReportFilters(7), 6, 0) & ")as qty1,"
+                     " 0 as opqty,(select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4) and ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0 and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(7), 6, 0) & ")as qty1,"
                 QrySelect = QrySelect & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
                 QrySelect = QrySelect & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(4) and ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0  " &
-                        " and ip.refcode=vchitemref.refcode and ip.method=1  and ip.partycode=" & MasterNo.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterNo.MasterName2Code(ReportFilters(7), 6, 0) & ") as amt "
+                        " and ip.refcode=vchitemref.refcode and ip.method=1  and ip.partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(7), 6, 0) & ") as amt "
                 QrySelect = QrySelect & "  from vchitemref where method=1 and rectype in( " & 25 & ") "
                 QrySelect = QrySelect & "  and dated>=" & SqlDateFormat(CDate(ReportFilters.Item(4)), 0, False) & " and dated<=" & SqlDateFormat(CDate(ReportFilters.Item(5)), 0, False) & " and refcode = " & CLng(ReportFilters.Item(9)) & " "
                 QrySelect = QrySelect & " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(CStr(ReportFilters.Item(2)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters.Item(2)), "'", "''") & "') )"
                 If (ReportFilters.Item(3) = "--All Series--") Then
                     QrySelect = QrySelect & ""
                 Else
-                    QrySelect = QrySelect & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterNo.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
+                    QrySelect = QrySelect & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
                 End If
                 QrySelect = QrySelect & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,vchtype,partycode) as v "
                 QrySelect = QrySelect & " union all "
                 QrySelect = QrySelect & " select * from(select dated,refcode,refno,duedate,itemcode,partycode,vchno,vchcode,vchtype,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select " & SqlColumnName(ReportFilters.Item(6)) &
                          " from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6)as Iname," &
-                     " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4) and ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0 and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterNo.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterNo.MasterName2Code(ReportFilters(7), 6, 0) & ")as opqty," &
+                     " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4) and ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0 and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(7), 6, 0) & ")as opqty," &
                      "(select sum(Mainqty) from vchitemref as ip where ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0   " &
-                     " and ip.refcode=vchitemref.refcode and ip.method=2 and ip.partycode=" & MasterNo.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterNo.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.vchcode=vchitemref.vchcode) as qty1,"
+                     " and ip.refcode=vchitemref.refcode and ip.method=2 and ip.partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.vchcode=vchitemref.vchcode) as qty1,"
                 QrySelect = QrySelect & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
                 QrySelect = QrySelect & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(4) and ip.rectype in( " & 25 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0  " &
-                        " and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterNo.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterNo.MasterName2Code(ReportFilters(7), 6, 0) & " ) as amt "
+                        " and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(7), 6, 0) & " ) as amt "
                 QrySelect = QrySelect & "  from vchitemref where method=2 and rectype in( " & 25 & ") and refcode = " & CLng(ReportFilters.Item(9)) & ""
                 QrySelect = QrySelect & "  and dated>=" & SqlDateFormat(CDate(ReportFilters.Item(4)), 0, False) & " and dated<=" & SqlDateFormat(CDate(ReportFilters.Item(5)), 0, False) & ""
                 QrySelect = QrySelect & " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(CStr(ReportFilters.Item(2)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters.Item(2)), "'", "''") & "') )"
                 If (ReportFilters.Item(3) = "--All Series--") Then
                     QrySelect = QrySelect & ""
                 Else
-                    QrySelect = QrySelect & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterNo.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
+                    QrySelect = QrySelect & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
                 End If
                 QrySelect = QrySelect & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,vchtype,partycode) as v order by dated,vchno,refcode"
             End If
@@ -151,7 +151,7 @@ Partial Public Class MixReport2
             Dim RS2 As New ADODB.Recordset
             ' The query reads the filter values as they are at this point, so any filter change
             ' needs another call.
-            RS2 = SqlExec.RunSqlQueryReturn(QrySelect, 1)
+            RS2 = QueryExecutor.RunSqlQueryReturn(QrySelect, 1)
 
             ' The counter starts at 1 so that the last row reaches 100. With 4 records the bar
             ' shows 25, 50, 75 and 100.
@@ -174,7 +174,7 @@ Partial Public Class MixReport2
                 End If
 
                 lvwColHdrText(1) = Trim(RS2.Fields("vchno").Value)
-                lvwColHdrText(2) = MasterNo.Vchtype2ShortName(RS2.Fields("vchtype").Value)
+                lvwColHdrText(2) = MasterData.Vchtype2ShortName(RS2.Fields("vchtype").Value)
                 lvwColHdrText(3) = RS2.Fields("pname").Value
                 ' i tracks the next cell after the four fixed columns. It moves on only when a
                 ' column exists.

@@ -466,7 +466,7 @@ Partial Public Class MixReport2
             Sub1QtyPrev = 0
 
             rs = New ADODB.Recordset
-            rs = QueryExec.RunSqlQueryReturn(SQLQuerry, 1)
+            rs = QueryExecutor.RunSqlQueryReturn(SQLQuerry, 1)
             tmpcntr = 1
             Do While rs.EOF = False
 

@@ -29,7 +29,7 @@ Partial Public Class MixReport2
         Dim paracode As Integer
         Dim itemparagrpcode As Long
         Dim itemparaMast As MasterConfig.udtMasterItemGrp
-        itemparaMast = AppGlobals.MasterCfg.LoadItemGrpMaster(AppGlobals.MasterSvc.MasterCode2ParGrpCode(AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 6)))
+        itemparaMast = AppGlobals.MasterSettings.LoadItemGrpMaster(AppGlobals.MasterData.MasterCode2ParGrpCode(AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 6)))
         MastList.Columns.Add("Date", 100, HorizontalAlignment.Left)
         MastList.Columns.Add("Ref. No.", 100, HorizontalAlignment.Left)
         MastList.Columns.Add("Party Name", 330, HorizontalAlignment.Left)
@@ -51,14 +51,14 @@ Partial Public Class MixReport2
         End If
         If ReportFilters(9) = "Y" Then MastList.Columns.Add("Amount", 100, HorizontalAlignment.Right)
         MastList.Columns.Add("Remarks", 100, HorizontalAlignment.Right)
-        Lbl_Header2.Text = "Unit : " & ReportFilters(8) & ", " & "Para1:" & AppGlobals.MasterSvc.MasterParameterCode2Name(ReportFilters(10)) & ", " & "Para2:" & AppGlobals.MasterSvc.MasterParameterCode2Name(ReportFilters(11)) & ", " & "Para3:" & AppGlobals.MasterSvc.MasterParameterCode2Name(ReportFilters(12)) & ", " & "Para4:" & AppGlobals.MasterSvc.MasterParameterCode2Name(ReportFilters(13)) & ", " & "Para5:" & AppGlobals.MasterSvc.MasterParameterCode2Name(ReportFilters(14)) & ""
+        Lbl_Header2.Text = "Unit : " & ReportFilters(8) & ", " & "Para1:" & AppGlobals.MasterData.MasterParameterCode2Name(ReportFilters(10)) & ", " & "Para2:" & AppGlobals.MasterData.MasterParameterCode2Name(ReportFilters(11)) & ", " & "Para3:" & AppGlobals.MasterData.MasterParameterCode2Name(ReportFilters(12)) & ", " & "Para4:" & AppGlobals.MasterData.MasterParameterCode2Name(ReportFilters(13)) & ", " & "Para5:" & AppGlobals.MasterData.MasterParameterCode2Name(ReportFilters(14)) & ""
         Lbl_Header4.Text = "Item Name : " & ReportFilters(1)
         If AppGlobals.Comp_CompanyDateType = CustomDateType Then
             Lbl_Header5.Text = "Date From : " + FormatCustomDate(ReportFilters(5)) + " To : " + FormatCustomDate(ReportFilters(6))
         Else
             Lbl_Header5.Text = "Date From : " + Format(CType(ReportFilters(5), DateTime), "dd-MM-yyyy") + " To : " + Format(CType(ReportFilters(6), DateTime), "dd-MM-yyyy")
         End If
-        If AppGlobals.Settings.EnableBin Then
+        If AppGlobals.InventorySettings.EnableBin Then
             Lbl_Header3.Text = "MC Name : " & ReportFilters(2) & " , Bin Name : " & ReportFilters(3)
         Else
             Lbl_Header3.Text = "MC Name : " & ReportFilters(2)
@@ -81,10 +81,10 @@ Partial Public Class MixReport2
             Sql = Sql & "sum(SubQty) as tqty1"
         End If
         Sql = Sql & ",sum(amount) as amt"
-        Sql = Sql & "  from vchitemref where rectype=" & ReportFilters(15) & " and method=1 and vchcode=" & ReportFilters(4) & " and dated>=" + rsm(CType(ReportFilters(5), DateTime), 0, False) + "  and dated<=" + rsm(CType(ReportFilters(6), DateTime), 0, False) + " and itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 6) & " and partycode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 2) & " and mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(2), 11) & " and bincode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(3), 130) & ""
+        Sql = Sql & "  from vchitemref where rectype=" & ReportFilters(15) & " and method=1 and vchcode=" & ReportFilters(4) & " and dated>=" + rsm(CType(ReportFilters(5), DateTime), 0, False) + "  and dated<=" + rsm(CType(ReportFilters(6), DateTime), 0, False) + " and itemcode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 6) & " and partycode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 2) & " and mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 11) & " and bincode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(3), 130) & ""
         If itemparaMast.ParameterConfigType = MasterConfig.udtParameterConfigType.Paramaterwise Then
             If ReportFilters(10) <> "" Then
-                paracode = AppGlobals.MasterSvc.MasterParaName2Code(ReportFilters(10), 1)
+                paracode = AppGlobals.MasterData.MasterParaName2Code(ReportFilters(10), 1)
                 If paracode = 0 Then
                     sCode = sCode & " and para1 = '" & ReportFilters(10) & "'"
                 Else
@@ -92,7 +92,7 @@ Partial Public Class MixReport2
                 End If
             End If
             If ReportFilters(11) <> "" Then
-                paracode = AppGlobals.MasterSvc.MasterParaName2Code(ReportFilters(11), 2)
+                paracode = AppGlobals.MasterData.MasterParaName2Code(ReportFilters(11), 2)
                 If paracode = 0 Then
                     sCode = sCode & " and para2 = '" & ReportFilters(11) & "'"
                 Else
@@ -100,7 +100,7 @@ Partial Public Class MixReport2
                 End If
             End If
             If ReportFilters(12) <> "" Then
-                paracode = AppGlobals.MasterSvc.MasterParaName2Code(ReportFilters(12), 3)
+                paracode = AppGlobals.MasterData.MasterParaName2Code(ReportFilters(12), 3)
                 If paracode = 0 Then
                     sCode = sCode & " and para3 = '" & ReportFilters(12) & "'"
                 Else
@@ -108,7 +108,7 @@ Partial Public Class MixReport2
                 End If
             End If
             If ReportFilters(13) <> "" Then
-                paracode = AppGlobals.MasterSvc.MasterParaName2Code(ReportFilters(13), 4)
+                paracode = AppGlobals.MasterData.MasterParaName2Code(ReportFilters(13), 4)
                 If paracode = 0 Then
                     sCode = sCode & " and para4 = '" & ReportFilters(13) & "'"
                 Else
@@ -117,7 +117,7 @@ Partial Public Class MixReport2
             End If
 
             If ReportFilters(14) <> "" Then
-                paracode = AppGlobals.MasterSvc.MasterParaName2Code(ReportFilters(14), 5)
+                paracode = AppGlobals.MasterData.MasterParaName2Code(ReportFilters(14), 5)
                 If paracode = 0 Then
                     sCode = sCode & " and para5 = '" & ReportFilters(14) & "'"
                 Else
@@ -125,9 +125,9 @@ Partial Public Class MixReport2
                 End If
             End If
         Else
-            itemparagrpcode = AppGlobals.MasterSvc.MasterCode2ParGrpCode(AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 6))
+            itemparagrpcode = AppGlobals.MasterData.MasterCode2ParGrpCode(AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 6))
             If ReportFilters(10) <> "" Then
-                paracode = AppGlobals.MasterSvc.MasterParaName2Code(ReportFilters(10), 1, , itemparagrpcode)
+                paracode = AppGlobals.MasterData.MasterParaName2Code(ReportFilters(10), 1, , itemparagrpcode)
                 If paracode = 0 Then
                     sCode = sCode & " and para1 = '" & ReportFilters(10) & "'"
                 Else
@@ -135,7 +135,7 @@ Partial Public Class MixReport2
                 End If
             End If
             If ReportFilters(11) <> "" Then
-                paracode = AppGlobals.MasterSvc.MasterParaName2Code(ReportFilters(11), 2, , itemparagrpcode)
+                paracode = AppGlobals.MasterData.MasterParaName2Code(ReportFilters(11), 2, , itemparagrpcode)
                 If paracode = 0 Then
                     sCode = sCode & " and para2 = '" & ReportFilters(11) & "'"
                 Else
@@ -143,7 +143,7 @@ Partial Public Class MixReport2
                 End If
             End If
             If ReportFilters(12) <> "" Then
-                paracode = AppGlobals.MasterSvc.MasterParaName2Code(ReportFilters(12), 3, , itemparagrpcode)
+                paracode = AppGlobals.MasterData.MasterParaName2Code(ReportFilters(12), 3, , itemparagrpcode)
                 If paracode = 0 Then
                     sCode = sCode & " and para3 = '" & ReportFilters(12) & "'"
                 Else
@@ -151,7 +151,7 @@ Partial Public Class MixReport2
                 End If
             End If
             If ReportFilters(13) <> "" Then
-                paracode = AppGlobals.MasterSvc.MasterParaName2Code(ReportFilters(13), 4, , itemparagrpcode)
+                paracode = AppGlobals.MasterData.MasterParaName2Code(ReportFilters(13), 4, , itemparagrpcode)
                 If paracode = 0 Then
                     sCode = sCode & " and para4 = '" & ReportFilters(13) & "'"
                 Else
@@ -160,7 +160,7 @@ Partial Public Class MixReport2
             End If
 
             If ReportFilters(14) <> "" Then
-                paracode = AppGlobals.MasterSvc.MasterParaName2Code(ReportFilters(14), 5, , itemparagrpcode)
+                paracode = AppGlobals.MasterData.MasterParaName2Code(ReportFilters(14), 5, , itemparagrpcode)
                 If paracode = 0 Then
                     sCode = sCode & " and para5 = '" & ReportFilters(14) & "'"
                 Else
@@ -171,7 +171,7 @@ Partial Public Class MixReport2
         Sql = Sql & sCode & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,method,para1,para2,para3,para4,para5,partycode order by dated,vchcode,vchno,refcode"
 
         Dim rsMain As New ADODB.Recordset
-        rsMain = AppGlobals.QueryExec.RunSqlQueryReturn(Sql, 1)
+        rsMain = AppGlobals.QueryExecutor.RunSqlQueryReturn(Sql, 1)
         Dim DevCount As Integer
         DevCount = 1
         Dim orderqty As Double = 0
@@ -221,7 +221,7 @@ Partial Public Class MixReport2
             y = y + 1
             mylist(y) = rsMain.Fields("pname").Value
             y = y + 1
-            mylist(y) = Trim(rsMain.Fields("vchno").Value) & "/" & AppGlobals.MasterSvc.Vchtype2ShortName(rsMain.Fields("vchtype").Value)
+            mylist(y) = Trim(rsMain.Fields("vchno").Value) & "/" & AppGlobals.MasterData.Vchtype2ShortName(rsMain.Fields("vchtype").Value)
             y = y + 1
             If ReportFilters(8) = "All" Then
                 mylist(y) = Val2((rsMain.Fields("tmqty1").Value), 2)
@@ -302,7 +302,7 @@ Partial Public Class MixReport2
             Sql1 = Sql1 & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,method,partycode order by dated,vchcode,vchno,refcode"
 
             Dim rsMain1 As New ADODB.Recordset
-            rsMain1 = AppGlobals.QueryExec.RunSqlQueryReturn(Sql1, 1)
+            rsMain1 = AppGlobals.QueryExecutor.RunSqlQueryReturn(Sql1, 1)
             While (rsMain1.EOF = False)
                 mylist(0) = ""
                 mylist(1) = ""
@@ -331,7 +331,7 @@ Partial Public Class MixReport2
                 y = y + 1
                 mylist(y) = rsMain1.Fields("pname").Value
                 y = y + 1
-                mylist(y) = Trim(rsMain1.Fields("vchno").Value) & "/" & AppGlobals.MasterSvc.Vchtype2ShortName(rsMain1.Fields("vchtype").Value)
+                mylist(y) = Trim(rsMain1.Fields("vchno").Value) & "/" & AppGlobals.MasterData.Vchtype2ShortName(rsMain1.Fields("vchtype").Value)
                 y = y + 1
                 If ReportFilters(8) = "All" Then
                     mylist(y) = ""

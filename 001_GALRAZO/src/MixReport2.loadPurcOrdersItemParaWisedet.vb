@@ -349,7 +349,7 @@ Partial Public Class MixReport2
         tmpgqty3 = 0
         Tlqty3 = 0
         Dim VAR_Rs As New ADODB.Recordset
-        VAR_Rs = Cn.RunSqlQueryReturn(Sqlstring, 1)
+        VAR_Rs = QueryExecutor.RunSqlQueryReturn(Sqlstring, 1)
 
         Dim tmpenteri As Integer
         tmpenteri = 1

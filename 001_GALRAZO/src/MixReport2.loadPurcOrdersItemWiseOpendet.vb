@@ -108,52 +108,52 @@ Partial Public Class MixReport2
             ' placeholders that keep the column list equal to the receipt half.
             If ReportFilters(6) = "All" Then
                 'Purchase Pending Orders
-                tmp = tmp & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(13)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & _
+                tmp = tmp & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(13)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & _
                   "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.method=1) as mqty1,0 as tlmqty1,0 as pmqty1,"
                 ' Unit names come from the item master (mastertype 6): v1 gives the main unit, v4
                 ' the alternate and v8 the sub unit.
                 tmp = tmp & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as munit, "
 
-                tmp = tmp & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(13)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & _
+                tmp = tmp & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(13)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & _
                   "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.method=1) as aqty1,0 as tlaqty1,0 as paqty1,"
                 tmp = tmp & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as aunit, "
 
-                tmp = tmp & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(13)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & _
+                tmp = tmp & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(13)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & _
                   "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.method=1) as sqty1,0 as tlsqty1,0 as psqty1,"
                 tmp = tmp & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as sunit, "
 
             ElseIf ReportFilters(6) = "Main" Then
-                tmp = tmp & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(13)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & _
+                tmp = tmp & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(13)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & _
                   "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                 tmp = tmp & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
 
             ElseIf ReportFilters(6) = "Alternate" Then
-                tmp = tmp & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(13)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & _
+                tmp = tmp & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(13)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & _
                   "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                 tmp = tmp & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
 
             ElseIf ReportFilters(6) = "Sub" Then
-                tmp = tmp & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(13)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & _
+                tmp = tmp & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(13)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & _
                   "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                 tmp = tmp & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             End If
-            tmp = tmp & " (select sum(amount) from vchitemref as ip where ip.vchtype in(13)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & _
+            tmp = tmp & " (select sum(amount) from vchitemref as ip where ip.vchtype in(13)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & _
                 "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.method=1) as amt,0 as tlamt"
 
             ' "Due" applies the date range to duedate; any other value applies it to the voucher
             ' date. The receipt half makes the same choice.
             If ReportFilters(5) = "Due" Then
                 tmp = tmp & "  from vchitemref where  method=1 and rectype = " & ReportFilters(9) & "  and vchtype in(13)  and duedate>=" & SqlFormatter.ConvDateValue(CType(ReportFilters(3), Date), 0, False) & "  and duedate<=" & SqlFormatter.ConvDateValue(CType(ReportFilters(4), Date), 0, False) & ""
-                tmp = tmp & " and itemcode = " & MasterSvc.MasterName2Code(ReportFilters(2), 6, 0) & " and mccode = " & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & " "
+                tmp = tmp & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & " and mccode = " & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " "
                 ' Only the reference number goes in as a string literal, so its single quotes are
                 ' doubled. Party, item, MC and bin names are turned into codes with master types
                 ' 2, 6, 11 and 130.
-                tmp = tmp & " and partycode = " & MasterSvc.MasterName2Code(ReportFilters(0), 2, 0) & "" & " and refno = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode =" & ReportFilters(8) & "  and rectype = " & ReportFilters(9) & ""
+                tmp = tmp & " and partycode = " & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & "" & " and refno = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode =" & ReportFilters(8) & "  and rectype = " & ReportFilters(9) & ""
 
             Else
                 tmp = tmp & "  from vchitemref where  method=1 and rectype = " & ReportFilters(9) & "  and vchtype in(13)  and dated>=" & SqlFormatter.ConvDateValue(CType(ReportFilters(3), Date), 0, False) & "  and dated<=" & SqlFormatter.ConvDateValue(CType(ReportFilters(4), Date), 0, False) & ""
-                tmp = tmp & " and itemcode = " & MasterSvc.MasterName2Code(ReportFilters(2), 6, 0) & " and mccode = " & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & " "
-                tmp = tmp & " and partycode = " & MasterSvc.MasterName2Code(ReportFilters(0), 2, 0) & "" & " and refno = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode =" & ReportFilters(8) & "  and rectype = " & ReportFilters(9) & ""
+                tmp = tmp & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & " and mccode = " & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " "
+                tmp = tmp & " and partycode = " & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & "" & " and refno = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode =" & ReportFilters(8) & "  and rectype = " & ReportFilters(9) & ""
             End If
             ' Grouping on all these columns gives one row per voucher for the item.
             tmp = tmp & " group by dated,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype"
@@ -168,92 +168,92 @@ Partial Public Class MixReport2
             ' columns sum every method for this voucher.
             If ReportFilters(6) = "All" Then
                 'Purchase Fully Received Orders
-                tmp = tmp & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & _
+                tmp = tmp & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & _
                   "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.method=2) as mqty1,"
 
-                tmp = tmp & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(13)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & _
+                tmp = tmp & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(13)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & _
                   "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.method=1) as tlmqty1,"
 
-                tmp = tmp & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & _
+                tmp = tmp & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & _
                   "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & ") as pmqty1,"
 
                 tmp = tmp & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as munit, "
 
-                tmp = tmp & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & _
+                tmp = tmp & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & _
                   "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.method=2) as aqty1,"
 
-                tmp = tmp & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(13)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & _
+                tmp = tmp & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(13)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & _
                   "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.method=1) as tlaqty1,"
 
-                tmp = tmp & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & _
+                tmp = tmp & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & _
                   "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & ") as paqty1,"
 
                 tmp = tmp & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as aunit, "
 
-                tmp = tmp & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & _
+                tmp = tmp & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & _
                   "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.method=2) as sqty1,"
 
-                tmp = tmp & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(13)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & _
+                tmp = tmp & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(13)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & _
                   "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.method=1) as tlsqty1,"
 
-                tmp = tmp & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & _
+                tmp = tmp & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & _
                   "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & ") as psqty1,"
 
                 tmp = tmp & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as sunit, "
 
             ElseIf ReportFilters(6) = "Main" Then
-                tmp = tmp & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & _
+                tmp = tmp & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & _
                   "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.method=2) as qty1,"
 
-                tmp = tmp & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(13)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & _
+                tmp = tmp & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(13)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & _
                   "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.method=1) as tlqty1,"
 
-                tmp = tmp & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & _
+                tmp = tmp & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & _
                   "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & ") as pqty1,"
 
                 tmp = tmp & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
 
             ElseIf ReportFilters(6) = "Alternate" Then
-                tmp = tmp & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & _
+                tmp = tmp & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & _
                   "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.method=2) as qty1,"
 
-                tmp = tmp & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(13)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & _
+                tmp = tmp & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(13)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & _
                   "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.method=1) as tlqty1,"
 
-                tmp = tmp & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & _
+                tmp = tmp & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & _
                   "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & ") as pqty1,"
 
                 tmp = tmp & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
 
             ElseIf ReportFilters(6) = "Sub" Then
-                tmp = tmp & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & _
+                tmp = tmp & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & _
                   "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.method=2) as qty1,"
 
-                tmp = tmp & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(13)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & _
+                tmp = tmp & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(13)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & _
                   "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.method=1) as tlqty1,"
 
-                tmp = tmp & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & _
+                tmp = tmp & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & _
                   "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & ") as pqty1,"
 
                 tmp = tmp & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
 
             End If
-            tmp = tmp & " (select sum(amount)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & _
+            tmp = tmp & " (select sum(amount)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & _
                 "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.method=2) as amt,"
 
-            tmp = tmp & " (select sum(amount) from vchitemref as ip where ip.vchtype in(13)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & _
+            tmp = tmp & " (select sum(amount) from vchitemref as ip where ip.vchtype in(13)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & _
                 "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.method=1) as tlamt"
 
             If ReportFilters(5) = "Due" Then
                 ' The outer filter has no vchtype condition here, so method 2 rows of every
                 ' voucher type are listed against the reference.
                 tmp = tmp & "  from vchitemref where method=2 and rectype = " & ReportFilters(9) & "  and duedate>=" & SqlFormatter.ConvDateValue(CType(ReportFilters(3), Date), 0, False) & "  and duedate<=" & SqlFormatter.ConvDateValue(CType(ReportFilters(4), Date), 0, False) & ""
-                tmp = tmp & " and itemcode = " & MasterSvc.MasterName2Code(ReportFilters(2), 6, 0) & " and mccode = " & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & " "
-                tmp = tmp & " and partycode = " & MasterSvc.MasterName2Code(ReportFilters(0), 2, 0) & "" & " and refno = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode =" & ReportFilters(8) & "  and rectype = " & ReportFilters(9) & ""
+                tmp = tmp & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & " and mccode = " & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " "
+                tmp = tmp & " and partycode = " & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & "" & " and refno = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode =" & ReportFilters(8) & "  and rectype = " & ReportFilters(9) & ""
             Else
                 tmp = tmp & "  from vchitemref where method=2 and rectype = " & ReportFilters(9) & " and dated>=" & SqlFormatter.ConvDateValue(CType(ReportFilters(3), Date), 0, False) & "  and dated<=" & SqlFormatter.ConvDateValue(CType(ReportFilters(4), Date), 0, False) & ""
-                tmp = tmp & " and itemcode = " & MasterSvc.MasterName2Code(ReportFilters(2), 6, 0) & " and mccode = " & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & " "
-                tmp = tmp & " and partycode = " & MasterSvc.MasterName2Code(ReportFilters(0), 2, 0) & "" & " and refno = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode =" & ReportFilters(8) & "  and rectype = " & ReportFilters(9) & ""
+                tmp = tmp & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & " and mccode = " & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " "
+                tmp = tmp & " and partycode = " & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & "" & " and refno = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode =" & ReportFilters(8) & "  and rectype = " & ReportFilters(9) & ""
             End If
             tmp = tmp & " group by dated,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype order by dated,refno,method"
 
@@ -263,7 +263,7 @@ Partial Public Class MixReport2
             abalaqty1 = 0 : balaqty1 = 0 : aqty1 = 0 : atlqty1 = 0 : sbalsqty1 = 0 : balsqty1 = 0 : sqty1 = 0 : stlqty1 = 0
 
             dt = New ADODB.Recordset
-            dt = QuerySvc.RunSqlQueryReturn(tmp, 1)
+            dt = QueryExecutor.RunSqlQueryReturn(tmp, 1)
 
             ' reccnt is 1-based and is raised only after the bar is set, so row 1 of 4 shows 25
             ' and the last row shows 100.
@@ -305,7 +305,7 @@ Partial Public Class MixReport2
                     colindex += 1
                     Records(colindex) = Trim(dt.Fields("vchno").Value)
                     colindex += 1
-                    Records(colindex) = MasterSvc.Vchtype2ShortName(CType(dt.Fields("vchtype").Value, Long))
+                    Records(colindex) = MasterData.Vchtype2ShortName(CType(dt.Fields("vchtype").Value, Long))
                     colindex += 1
                     Records(colindex) = dt.Fields("pname").Value
                     colindex += 1
@@ -428,7 +428,7 @@ Partial Public Class MixReport2
                     colindex += 1
                     Records(colindex) = Trim(dt.Fields("vchno").Value)
                     colindex += 1
-                    Records(colindex) = MasterSvc.Vchtype2ShortName(CType(dt.Fields("vchtype").Value, Long))
+                    Records(colindex) = MasterData.Vchtype2ShortName(CType(dt.Fields("vchtype").Value, Long))
                     colindex += 1
                     Records(colindex) = dt.Fields("pname").Value
                     colindex += 1

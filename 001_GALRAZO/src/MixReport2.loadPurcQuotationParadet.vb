@@ -23,7 +23,7 @@ Partial Public Class MixReport2
             ResetReportLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
             Dim INR As String = ""
-            udtMasterIG = MasterCfg.LoadItemGrpMaster(MasterSrv.MasterCode2ParGrpCode(MasterSrv.MasterName2Code(ReportFilters.Item(1), 6, 0)))
+            udtMasterIG = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0)))
             MastList.Columns.Add("Date", 100, HorizontalAlignment.Left)
             MastList.Columns.Add("Ref. No.", 100, HorizontalAlignment.Left)
             MastList.Columns.Add("Party Name", 330, HorizontalAlignment.Left)
@@ -46,11 +46,11 @@ Partial Public Class MixReport2
             If ReportFilters.Item(9) = "Y" Then MastList.Columns.Add("Amount", 100, HorizontalAlignment.Right)
             MastList.Columns.Add("Remarks", 100, HorizontalAlignment.Right)
             Lbl_Header2.Text = "Unit : " & ReportFilters.Item(8) & ", Para1:" & _
-                           MasterSrv.MasterParameterCode2Name(ReportFilters.Item(10)) & ", Para2:" & _
-                           MasterSrv.MasterParameterCode2Name(ReportFilters.Item(11)) & ", Para3:" & _
-                           MasterSrv.MasterParameterCode2Name(ReportFilters.Item(12)) & ", Para4:" & _
-                           MasterSrv.MasterParameterCode2Name(ReportFilters.Item(13)) & ", Para5:" & _
-                             MasterSrv.MasterParameterCode2Name(ReportFilters.Item(14)) & ""
+                           MasterData.MasterParameterCode2Name(ReportFilters.Item(10)) & ", Para2:" & _
+                           MasterData.MasterParameterCode2Name(ReportFilters.Item(11)) & ", Para3:" & _
+                           MasterData.MasterParameterCode2Name(ReportFilters.Item(12)) & ", Para4:" & _
+                           MasterData.MasterParameterCode2Name(ReportFilters.Item(13)) & ", Para5:" & _
+                             MasterData.MasterParameterCode2Name(ReportFilters.Item(14)) & ""
             Lbl_Header4.Text = "Item Name : " & ReportFilters.Item(1)
             If AppGlobals.Comp_CompanyDateType = AltDateType Then
                 Lbl_Header5.Text = "From : " & ToAltDate(ReportFilters.Item(5)) & " To : " & ToAltDate(ReportFilters.Item(6))
@@ -80,51 +80,51 @@ Partial Public Class MixReport2
             sqString &= ",sum(amount) as amt"
             sqString &= "  from vchitemref where rectype=" & ReportFilters.Item(15) & " and method=1 and vchcode=" & ReportFilters.Item(4) & " "
             sqString &= "  and dated>=" & SqlDate(CDate(ReportFilters.Item(5)), 0, False) & "  and dated<=" & SqlDate(CDate(ReportFilters.Item(6)), 0, False)
-            sqString &= "   and itemcode=" & MasterSrv.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and partycode=" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & _
-                        " and mccode=" & MasterSrv.MasterName2Code(ReportFilters.Item(2), 11, 0) & " and bincode=" & MasterSrv.MasterName2Code(ReportFilters.Item(3), 130, 0)
+            sqString &= "   and itemcode=" & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and partycode=" & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & _
+                        " and mccode=" & MasterData.MasterName2Code(ReportFilters.Item(2), 11, 0) & " and bincode=" & MasterData.MasterName2Code(ReportFilters.Item(3), 130, 0)
 
             If udtMasterIG.ParameterConfigType = 0 Then
                 If ReportFilters.Item(10) <> "" Then
-                    paracnt = MasterSrv.MasterParaName2Code(ReportFilters.Item(10), 1, 0, -1)
+                    paracnt = MasterData.MasterParaName2Code(ReportFilters.Item(10), 1, 0, -1)
                     If paracnt = 0 Then INR &= " and para1 = '" & ReportFilters.Item(10) & "'" Else INR &= " and para1 = '@#@#@#" & paracnt & "'"
                 End If
                 If ReportFilters.Item(11) <> "" Then
-                    paracnt = MasterSrv.MasterParaName2Code(ReportFilters.Item(11), 2, 0, -1)
+                    paracnt = MasterData.MasterParaName2Code(ReportFilters.Item(11), 2, 0, -1)
                     If paracnt = 0 Then INR &= " and para2 = '" & ReportFilters.Item(11) & "'" Else INR &= " and para2 = '@#@#@#" & paracnt & "'"
                 End If
                 If ReportFilters.Item(12) <> "" Then
-                    paracnt = MasterSrv.MasterParaName2Code(ReportFilters.Item(12), 3, 0, -1)
+                    paracnt = MasterData.MasterParaName2Code(ReportFilters.Item(12), 3, 0, -1)
                     If paracnt = 0 Then INR &= " and para3 = '" & ReportFilters.Item(12) & "'" Else INR &= " and para3 = '@#@#@#" & paracnt & "'"
                 End If
                 If ReportFilters.Item(13) <> "" Then
-                    paracnt = MasterSrv.MasterParaName2Code(ReportFilters.Item(13), 4, 0, -1)
+                    paracnt = MasterData.MasterParaName2Code(ReportFilters.Item(13), 4, 0, -1)
                     If paracnt = 0 Then INR &= " and para4 = '" & ReportFilters.Item(13) & "'" Else INR &= " and para4 = '@#@#@#" & paracnt & "'"
                 End If
                 If ReportFilters.Item(14) <> "" Then
-                    paracnt = MasterSrv.MasterParaName2Code(ReportFilters.Item(14), 5, 0, -1)
+                    paracnt = MasterData.MasterParaName2Code(ReportFilters.Item(14), 5, 0, -1)
                     If paracnt = 0 Then INR &= " and para5 = '" & ReportFilters.Item(14) & "'" Else INR &= " and para5 = '@#@#@#" & paracnt & "'"
                 End If
             Else
 
-                paragrpcode = MasterSrv.MasterCode2ParGrpCode(MasterSrv.MasterName2Code(ReportFilters.Item(1), 6, 0))
+                paragrpcode = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0))
                 If ReportFilters.Item(10) <> "" Then
-                    paracnt = MasterSrv.MasterParaName2Code(ReportFilters.Item(10), 1, 0, paragrpcode)
+                    paracnt = MasterData.MasterParaName2Code(ReportFilters.Item(10), 1, 0, paragrpcode)
                     If paracnt = 0 Then INR &= " and para1 = '" & ReportFilters.Item(10) & "'" Else INR &= " and para1 = '@#@#@#" & paracnt & "'"
                 End If
                 If ReportFilters.Item(11) <> "" Then
-                    paracnt = MasterSrv.MasterParaName2Code(ReportFilters.Item(11), 2, 0, paragrpcode)
+                    paracnt = MasterData.MasterParaName2Code(ReportFilters.Item(11), 2, 0, paragrpcode)
                     If paracnt = 0 Then INR &= " and para2 = '" & ReportFilters.Item(11) & "'" Else INR &= " and para2 = '@#@#@#" & paracnt & "'"
                 End If
                 If ReportFilters.Item(12) <> "" Then
-                    paracnt = MasterSrv.MasterParaName2Code(ReportFilters.Item(12), 3, 0, paragrpcode)
+                    paracnt = MasterData.MasterParaName2Code(ReportFilters.Item(12), 3, 0, paragrpcode)
                     If paracnt = 0 Then INR &= " and para3 = '" & ReportFilters.Item(12) & "'" Else INR &= " and para3 = '@#@#@#" & paracnt & "'"
                 End If
                 If ReportFilters.Item(13) <> "" Then
-                    paracnt = MasterSrv.MasterParaName2Code(ReportFilters.Item(13), 4, 0, paragrpcode)
+                    paracnt = MasterData.MasterParaName2Code(ReportFilters.Item(13), 4, 0, paragrpcode)
                     If paracnt = 0 Then INR &= " and para4 = '" & ReportFilters.Item(13) & "'" Else INR &= " and para4 = '@#@#@#" & paracnt & "'"
                 End If
                 If ReportFilters.Item(14) <> "" Then
-                    paracnt = MasterSrv.MasterParaName2Code(ReportFilters.Item(14), 5, 0, paragrpcode)
+                    paracnt = MasterData.MasterParaName2Code(ReportFilters.Item(14), 5, 0, paragrpcode)
                     If paracnt = 0 Then INR &= " and para5 = '" & ReportFilters.Item(14) & "'" Else INR &= " and para5 = '@#@#@#" & paracnt & "'"
                 End If
 
@@ -134,7 +134,7 @@ Partial Public Class MixReport2
             sqString &= INR
             sqString &= " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,method,para1,para2,para3,para4,para5,partycode order by dated,vchcode,vchno,refcode"
             Dim Reco As New Recordset
-            Reco = QueryExec.RunSqlQueryReturn(sqString, 1)
+            Reco = QueryExecutor.RunSqlQueryReturn(sqString, 1)
             Dim ReportRowNo As Integer
             ReportRowNo = 1
 
@@ -177,7 +177,7 @@ Partial Public Class MixReport2
 
                 Z = Z + 1 : RecArr(Z) = Trim(Reco.Fields("refno").Value)
                 Z = Z + 1 : RecArr(Z) = Reco.Fields("pname").Value
-                Z = Z + 1 : RecArr(Z) = Trim(Reco.Fields("vchno").Value) & "/" & MasterSrv.Vchtype2ShortName(Reco.Fields("vchtype").Value)
+                Z = Z + 1 : RecArr(Z) = Trim(Reco.Fields("vchno").Value) & "/" & MasterData.Vchtype2ShortName(Reco.Fields("vchtype").Value)
 
                 Z = Z + 1
                 If ReportFilters.Item(8) = "All" Then
@@ -265,7 +265,7 @@ Partial Public Class MixReport2
                 sqString1 &= "  and dated>=" & SqlDate(CDate(ReportFilters.Item(5)), 0, False) & "  and dated<=" & SqlDate(CDate(ReportFilters.Item(6)), 0, False)
                 sqString1 &= " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,method,partycode order by dated,vchcode,vchno,refcode"
                 Dim Reco1 As New Recordset
-                Reco1 = QueryExec.RunSqlQueryReturn(sqString1, 1)
+                Reco1 = QueryExecutor.RunSqlQueryReturn(sqString1, 1)
                 While Reco1.EOF = False
                     RecArr(0) = ""
                     RecArr(1) = ""
@@ -293,7 +293,7 @@ Partial Public Class MixReport2
                     End If
                     P = P + 1 : RecArr(P) = Trim(Reco1.Fields("refno").Value)
                     P = P + 1 : RecArr(P) = Reco1.Fields("pname").Value
-                    P = P + 1 : RecArr(P) = Trim(Reco1.Fields("vchno").Value) & "/" & MasterSrv.Vchtype2ShortName(Reco1.Fields("vchtype").Value)
+                    P = P + 1 : RecArr(P) = Trim(Reco1.Fields("vchno").Value) & "/" & MasterData.Vchtype2ShortName(Reco1.Fields("vchtype").Value)
                     P = P + 1
                     If ReportFilters.Item(8) = "All" Then
 

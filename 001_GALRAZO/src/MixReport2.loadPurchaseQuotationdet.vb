@@ -24,11 +24,11 @@ Partial Public Class MixReport2
             ResetHeaderFooter(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             ResetHeaderFooter(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             Dim pargroupcode As Long = -1
-            pargroupcode = MasterSrv.MasterCode2ParGrpCode(MasterSrv.MasterName2Code(ReportFilters(2), 6, 0))
+            pargroupcode = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6, 0))
             Dim masterg As MasterConfig.udtMasterItemGrp = ItemGroupSrv.LoadItemGrpMaster(pargroupcode)
             If masterg.ParameterConfigType = 0 Then pargroupcode = -1
             Dim ParameterConfig As ConfigurationInfo.udtInvParameterSetting
-            ParameterConfig = ConfigSrv.LoadConfigParameter(pargroupcode)
+            ParameterConfig = Configuration.LoadConfigParameter(pargroupcode)
 
             Dim fp1 As Boolean
             Dim fp2 As Boolean
@@ -106,7 +106,7 @@ Partial Public Class MixReport2
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy")
             End If
-            If CompanyConfig.EnableBin = True Then
+            If InventorySettings.EnableBin = True Then
                 Lbl_Header3.Text = "MC Name : " & ReportFilters(2) & " , Bin Name : " & ReportFilters(3)
             Else
                 Lbl_Header3.Text = "MC Name : " & ReportFilters(2)
@@ -140,11 +140,11 @@ Partial Public Class MixReport2
             sql = sql & ",sum(amount) as amt"
             sql = sql & "  from vchitemref where rectype=" & ReportFilters(10) & " and method=1 and vchcode=" & ReportFilters(4) & ""
             sql = sql & "  and dated>=" & DateToSql(CDate(ReportFilters(5)), 0, False) & "  and dated<=" & DateToSql(CDate(ReportFilters(6)), 0, False) & ""
-            sql = sql & "  and itemcode=" & MasterSrv.MasterName2Code(ReportFilters(1), 6, 0) & " and partycode=" & MasterSrv.MasterName2Code(ReportFilters(0), 2, 0) & " and mccode=" & MasterSrv.MasterName2Code(ReportFilters(2), 11, 0) & " and bincode=" & MasterSrv.MasterName2Code(ReportFilters(3), 130, 0) & ""
+            sql = sql & "  and itemcode=" & MasterData.MasterName2Code(ReportFilters(1), 6, 0) & " and partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and mccode=" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & " and bincode=" & MasterData.MasterName2Code(ReportFilters(3), 130, 0) & ""
             sql = sql & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,para1,para2,para3,para4,para5,dated,bincode,mccode,method,partycode order by dated,vchcode,vchno,refcode"
 
             Dim rs As New ADODB.Recordset
-            rs = QueryExec.RunSqlQueryReturn(sql, 1)
+            rs = QueryExecutor.RunSqlQueryReturn(sql, 1)
             Dim tmpcounter As Integer
             tmpcounter = 1
             Dim cgvchqty As Double = 0.0
@@ -201,7 +201,7 @@ Partial Public Class MixReport2
                 selqty = selqty + 1
                 masterrec(selqty) = rs.Fields("pname").Value
                 selqty = selqty + 1
-                masterrec(selqty) = MasterSrv.Vchtype2ShortName(rs.Fields("vchtype").Value)
+                masterrec(selqty) = MasterData.Vchtype2ShortName(rs.Fields("vchtype").Value)
                 selqty = selqty + 1
 
                 If ReportFilters(11) = "Y" Then
@@ -347,7 +347,7 @@ Partial Public Class MixReport2
                 sql = sql & "  and dated>=" & DateToSql(CDate(ReportFilters(5)), 0, False) & "  and dated<=" & DateToSql(CDate(ReportFilters(6)), 0, False) & ""
                 sql = sql & " group by itemcode,refcode,amount,refno,vchcode,vchno,vchtype,duedate,dated,para1,para2,para3,para4,para5,bincode,mccode,method,partycode order by dated,vchcode,vchno,refcode"
                 Dim rs2 As New ADODB.Recordset
-                rs2 = QueryExec.RunSqlQueryReturn(sql, 1)
+                rs2 = QueryExecutor.RunSqlQueryReturn(sql, 1)
 
                 While rs2.EOF = False
                     masterrec(0) = ""
@@ -377,7 +377,7 @@ Partial Public Class MixReport2
                     selqty = selqty + 1
                     masterrec(selqty) = rs2.Fields("pname").Value
                     selqty = selqty + 1
-                    masterrec(selqty) = MasterSrv.Vchtype2ShortName(rs2.Fields("vchtype").Value)
+                    masterrec(selqty) = MasterData.Vchtype2ShortName(rs2.Fields("vchtype").Value)
                     selqty = selqty + 1
                     If ReportFilters(11) = "Y" Then
                         If fp1 Then

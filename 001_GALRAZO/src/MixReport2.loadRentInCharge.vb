@@ -84,23 +84,23 @@ Partial Public Class MixReport2
             ' ONE matches a single party code and GROUP matches the parties whose parent group is
             ' the chosen one. SELECTED uses the prepared code list, and ALL adds no condition.
             If ReportFilters(0) = "ONE" Then
-                Qstring = Qstring & " and vr.partycode = " & MasterSrv.MasterName2Code(ReportFilters(2), 2, 0)
+                Qstring = Qstring & " and vr.partycode = " & MasterData.MasterName2Code(ReportFilters(2), 2, 0)
             ElseIf ReportFilters(0) = "GROUP" Then
-                Qstring = Qstring & " and vr.partycode in ( select code from master1 where parentgrp = " & MasterSrv.MasterName2Code(ReportFilters(1), 1, 0) & ")"
+                Qstring = Qstring & " and vr.partycode in ( select code from master1 where parentgrp = " & MasterData.MasterName2Code(ReportFilters(1), 1, 0) & ")"
             ElseIf ReportFilters(0) = "SELECTED" Then
                 Qstring = Qstring & " and vr.partycode in (" & AppGlobals.TempSelectedAccount & ")"
             End If
             ' The item filter follows the same modes as the party filter, using filter slots 3, 4
             ' and 5.
             If ReportFilters(3) = "ONE" Then
-                Qstring = Qstring & " and vr.itemcode = " & MasterSrv.MasterName2Code(ReportFilters(5), 6, 0)
+                Qstring = Qstring & " and vr.itemcode = " & MasterData.MasterName2Code(ReportFilters(5), 6, 0)
             ElseIf ReportFilters(3) = "GROUP" Then
-                Qstring = Qstring & " and vr.itemcode in ( select code from master1 where parentgrp = " & MasterSrv.MasterName2Code(ReportFilters(4), 5, 0) & ")"
+                Qstring = Qstring & " and vr.itemcode in ( select code from master1 where parentgrp = " & MasterData.MasterName2Code(ReportFilters(4), 5, 0) & ")"
             ElseIf ReportFilters(3) = "SELECTED" Then
                 Qstring = Qstring & " and vr.itemcode in (" & AppGlobals.TempSelectedItem & ")"
             End If
             Qstring = Qstring & " order by vr.RefCode,vr.method "
-            MyRecordSet = QueryRunner.RunSqlQueryReturn(Qstring, 1)
+            MyRecordSet = QueryExecutor.RunSqlQueryReturn(Qstring, 1)
             ' The counter starts at 1, so the first row already moves the bar and the last row
             ' reaches 100. For example, row 50 of 200 gives 25.
             Dim RecordCounter As Integer

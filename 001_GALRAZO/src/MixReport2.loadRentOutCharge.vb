@@ -97,7 +97,7 @@ Partial Public Class MixReport2
             ' that follow.
             SqlStr = SqlStr & " order by vr.RefCode,vr.method "
 
-            PrnRs = DB.RunSqlQueryReturn(SqlStr, 1)
+            PrnRs = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
             ' The counter starts at 1 so that the last row reports 100; for example, row 200 of
             ' 200 gives 100.
             Dim RtCnt As Integer

@@ -47,7 +47,7 @@ Partial Public Class MixReport2
                 str = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & objService.MasterName2Code(ReportFilters(1), AutoEnum.MasterTypeEnum.Item) & ")"
             End If
             cqr2 = New ADODB.Recordset
-            cqr2 = DbQuery.RunSqlQueryReturn(str)
+            cqr2 = QueryExecutor.RunSqlQueryReturn(str)
             ' With no configuration row, this branch adds neither columns nor rows, and the list
             ' stays empty.
             If cqr2.RecordCount > 0 Then
@@ -431,7 +431,7 @@ Partial Public Class MixReport2
                     cqr = cqr & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,para1,para2,para3,para4,para5,bincode,mccode,partycode) as v order by Iname,refcode,dated,vchcode"
 
                     rs = New ADODB.Recordset
-                    rs = DbQuery.RunSqlQueryReturn(cqr)
+                    rs = QueryExecutor.RunSqlQueryReturn(cqr)
                     ' ProgressCounter counts rows for the progress bar. Starting at 1 means the first
                     ' row already counts as done.
                     ProgressCounter = 1
@@ -1054,7 +1054,7 @@ Partial Public Class MixReport2
             cqr = cqr & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,partycode) as v order by Iname,refcode,dated,vchcode"
 
             rs = New ADODB.Recordset
-            rs = DbQuery.RunSqlQueryReturn(cqr)
+            rs = QueryExecutor.RunSqlQueryReturn(cqr)
             ProgressCounter = 1
             While Not rs.EOF
                 If AppGlobals.reportAbort = True Then

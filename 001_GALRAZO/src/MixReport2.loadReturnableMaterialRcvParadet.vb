@@ -52,7 +52,7 @@ Partial Public Class MixReport2
             wpQRY = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & SM.MasterName2Code(ReportFilters(1), 6, 0) & ")"
         End If
         RSet1 = New ADODB.Recordset
-        RSet1 = EQ.RunSqlQueryReturn(wpQRY, 1)
+        RSet1 = QueryExecutor.RunSqlQueryReturn(wpQRY, 1)
         ' With no configuration row, no columns or rows are built and the code falls through to
         ' BlankReport with an empty list.
         If RSet1.RecordCount > 0 Then
@@ -249,7 +249,7 @@ Partial Public Class MixReport2
                 Qry = Qry & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,itemsrno,srno,bincode,mccode,para1,para2,para3,para4,para5,partycode) as v order by dated,vchcode,itemsrno,srno,refcode"
 
                 RSet = New ADODB.Recordset
-                RSet = EQ.RunSqlQueryReturn(Qry, 1)
+                RSet = QueryExecutor.RunSqlQueryReturn(Qry, 1)
 
                 Dim PI As Integer
                 PI = 1

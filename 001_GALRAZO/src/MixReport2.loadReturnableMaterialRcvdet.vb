@@ -60,22 +60,22 @@ Partial Public Class MixReport2
                 ' The "ALL" branch omits the mccode condition. Every subquery and both WHERE
                 ' clauses must follow the same choice, or the sums cover different rows than the
                 ' listed lines.
-                q1 += " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4) and ip.rectype = 23 and ip.itemcode=" & objMaster.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & objMaster.MasterName2Code(ReportFilters.Item(0), 2, 0) & "  and ip.vchtype<>0   and ip.refcode=" & refCodeFilter & " and ip.method=1) as qty1, 0 as opqty,"
+                q1 += " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4) and ip.rectype = 23 and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & "  and ip.vchtype<>0   and ip.refcode=" & refCodeFilter & " and ip.method=1) as qty1, 0 as opqty,"
                 q1 += "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
-                q1 += ",(select sum(amount) from vchitemref as ip where ip.vchtype in(4) and ip.rectype = 23 and ip.itemcode=" & objMaster.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & objMaster.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.vchtype<>0   and ip.refcode=" & refCodeFilter & " and ip.method=1) as amt"
+                q1 += ",(select sum(amount) from vchitemref as ip where ip.vchtype in(4) and ip.rectype = 23 and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.vchtype<>0   and ip.refcode=" & refCodeFilter & " and ip.method=1) as amt"
             Else
                 ' Filter 4 is looked up as master type 11, the same type used for mcname.
-                q1 += " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4) and ip.rectype = 23 and ip.itemcode=" & objMaster.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & objMaster.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.mccode=" & objMaster.MasterName2Code(ReportFilters.Item(4), 11, 0) & "  and ip.vchtype<>0   and ip.refcode=" & refCodeFilter & " and ip.method=1) as qty1, 0 as opqty,"
+                q1 += " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4) and ip.rectype = 23 and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(4), 11, 0) & "  and ip.vchtype<>0   and ip.refcode=" & refCodeFilter & " and ip.method=1) as qty1, 0 as opqty,"
                 q1 += "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
-                q1 += ",(select sum(amount) from vchitemref as ip where ip.vchtype in(4) and ip.rectype = 23 and ip.itemcode=" & objMaster.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & objMaster.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.mccode=" & objMaster.MasterName2Code(ReportFilters.Item(4), 11, 0) & "  and ip.vchtype<>0   and ip.refcode=" & refCodeFilter & " and ip.method=1) as amt"
+                q1 += ",(select sum(amount) from vchitemref as ip where ip.vchtype in(4) and ip.rectype = 23 and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(4), 11, 0) & "  and ip.vchtype<>0   and ip.refcode=" & refCodeFilter & " and ip.method=1) as amt"
             End If
 
-            q1 += "  from vchitemref where vchtype in(4) and method=1 and refcode=" & refCodeFilter & " and itemcode=" & objMaster.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and partycode=" & objMaster.MasterName2Code(ReportFilters.Item(0), 2, 0) & " "
+            q1 += "  from vchitemref where vchtype in(4) and method=1 and refcode=" & refCodeFilter & " and itemcode=" & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and partycode=" & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & " "
             ' Both date bounds are inclusive.
             q1 += "  and dated>=" & DateToSql(CDate(ReportFilters.Item(5)), 0, False) & "  and dated<=" & DateToSql(CDate(ReportFilters.Item(6)), 0, False) & ""
             If ReportFilters.Item(2) = "ALL" Then
             Else
-                q1 += " and mccode =" & objMaster.MasterName2Code(ReportFilters.Item(4), 11, 0) & " "
+                q1 += " and mccode =" & MasterData.MasterName2Code(ReportFilters.Item(4), 11, 0) & " "
             End If
             q1 += " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,itemsrno,srno,bincode,mccode,partycode) as v "
             ' UNION ALL matches columns by position, not name, so both halves must keep the same
@@ -88,21 +88,21 @@ Partial Public Class MixReport2
             If ReportFilters.Item(2) = "ALL" Then
                 ' In this half opqty carries the method=1 receipt quantity. The first half sets it
                 ' to 0.
-                q1 += " (select sum(Mainqty) from vchitemref as ip where ip.rectype = 23 and ip.itemcode=" & objMaster.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & objMaster.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & refCodeFilter & ")as recqty1,(select sum(Mainqty) from vchitemref as ip where ip.rectype = 23 and ip.itemcode=" & objMaster.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & objMaster.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & refCodeFilter & ")as opqty,"
+                q1 += " (select sum(Mainqty) from vchitemref as ip where ip.rectype = 23 and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & refCodeFilter & ")as recqty1,(select sum(Mainqty) from vchitemref as ip where ip.rectype = 23 and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & refCodeFilter & ")as opqty,"
                 q1 += "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
 
-                q1 += ",(select sum(amount) from vchitemref as ip where ip.vchtype in(4) and ip.rectype = 23 and ip.itemcode=" & objMaster.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & objMaster.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.vchtype<>0   and ip.refcode=" & refCodeFilter & " and ip.method=1) as amt"
+                q1 += ",(select sum(amount) from vchitemref as ip where ip.vchtype in(4) and ip.rectype = 23 and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.vchtype<>0   and ip.refcode=" & refCodeFilter & " and ip.method=1) as amt"
             Else
-                q1 += " (select sum(Mainqty) from vchitemref as ip where ip.rectype = 23 and ip.itemcode=" & objMaster.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & objMaster.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.mccode=" & objMaster.MasterName2Code(ReportFilters.Item(4), 11, 0) & "  and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & refCodeFilter & ")as recqty1,(select sum(Mainqty) from vchitemref as ip where ip.rectype = 23 and ip.itemcode=" & objMaster.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & objMaster.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.mccode=" & objMaster.MasterName2Code(ReportFilters.Item(4), 11, 0) & "  and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & refCodeFilter & ")as opqty,"
+                q1 += " (select sum(Mainqty) from vchitemref as ip where ip.rectype = 23 and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(4), 11, 0) & "  and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & refCodeFilter & ")as recqty1,(select sum(Mainqty) from vchitemref as ip where ip.rectype = 23 and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(4), 11, 0) & "  and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & refCodeFilter & ")as opqty,"
                 q1 += "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
-                q1 += ",(select sum(amount) from vchitemref as ip where ip.vchtype in(4) and ip.rectype = 23 and ip.itemcode=" & objMaster.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & objMaster.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.mccode=" & objMaster.MasterName2Code(ReportFilters.Item(4), 11, 0) & "  and ip.vchtype<>0   and ip.refcode=" & refCodeFilter & " and ip.method=1) as amt"
+                q1 += ",(select sum(amount) from vchitemref as ip where ip.vchtype in(4) and ip.rectype = 23 and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and ip.partycode=" & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(4), 11, 0) & "  and ip.vchtype<>0   and ip.refcode=" & refCodeFilter & " and ip.method=1) as amt"
             End If
-            q1 += "  from vchitemref where method=2 and refcode=" & refCodeFilter & " and itemcode=" & objMaster.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and partycode=" & objMaster.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
+            q1 += "  from vchitemref where method=2 and refcode=" & refCodeFilter & " and itemcode=" & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and partycode=" & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
             q1 += "  and dated>=" & DateToSql(CDate(ReportFilters.Item(5)), 0, False) & "  and dated<=" & DateToSql(CDate(ReportFilters.Item(6)), 0, False) & ""
 
             If ReportFilters.Item(2) = "ALL" Then
             Else
-                q1 += " and mccode =" & objMaster.MasterName2Code(ReportFilters.Item(4), 11, 0) & " "
+                q1 += " and mccode =" & MasterData.MasterName2Code(ReportFilters.Item(4), 11, 0) & " "
             End If
             ' This ORDER BY sorts the whole union, so receipts and adjustments interleave by date,
             ' then voucher, then item line.
@@ -110,7 +110,7 @@ Partial Public Class MixReport2
 
 
             rs = New ADODB.Recordset
-            rs = objQuery.RunSqlQueryReturn(q1, 1)
+            rs = QueryExecutor.RunSqlQueryReturn(q1, 1)
             ProgressCounter = 1
             Do While Not rs.EOF
                 ' Leaving here keeps the rows already added.
@@ -168,7 +168,7 @@ Partial Public Class MixReport2
                         md(j) = Trim(rs.Fields("vchno").Value)
                         j = j + 1
                     End If
-                    md(j) = objMaster.Vchtype2ShortName(rs.Fields("vchtype").Value)
+                    md(j) = MasterData.Vchtype2ShortName(rs.Fields("vchtype").Value)
                     j = j + 1
                 Else
                     md(j) = ""

@@ -46,14 +46,14 @@ Partial Public Class MixReport2
 
         ' The item group master decides, through ParameterConfigType, which parameterconfig row
         ' supplies the parameter names.
-        udtMasterItemGrp = MasterSettings.LoadItemGrpMaster(master2.MasterCode2ParGrpCode(master2.MasterName2Code(ReportFilters(2), 6, 0)))
+        udtMasterItemGrp = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6, 0)))
 
         ' When ParameterConfigType is 0, the row stored under itemgrpcode -1 is read. Otherwise
         ' the row for the item's parent group is read.
         If udtMasterItemGrp.ParameterConfigType = 0 Then
             sql = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
         Else
-            sql = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & master2.MasterName2Code(ReportFilters(2), 6, 0) & ")"
+            sql = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & ")"
         End If
 
         SelectedMasterRS = execute.RunSqlQueryReturn(sql, 1)
@@ -166,28 +166,28 @@ Partial Public Class MixReport2
                 ' MC, bin, refcode, rectype and all five para values. It is not limited to this
                 ' row's voucher, refno or party. The tl and p columns are literal 0 here so that
                 ' both halves of the union share one column list.
-                sql1 = sql1 & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and  ip.mccode=" & master2.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & master2.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & "  and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as mqty1,0 as tlmqty1,0 as pmqty1,"
+                sql1 = sql1 & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and  ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & "  and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as mqty1,0 as tlmqty1,0 as pmqty1,"
                 ' The item's v1, v4 and v8 columns give the main, alternate and sub unit names.
                 ' Only rows with mastertype=6 are looked up.
                 sql1 = sql1 & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as munit, "
-                sql1 = sql1 & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and  ip.mccode=" & master2.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & master2.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & "  and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as aqty1,0 as tlaqty1,0 as paqty1,"
+                sql1 = sql1 & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and  ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & "  and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as aqty1,0 as tlaqty1,0 as paqty1,"
                 sql1 = sql1 & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as aunit, "
-                sql1 = sql1 & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and  ip.mccode=" & master2.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & master2.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & "  and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as sqty1,0 as tlsqty1,0 as psqty1,"
+                sql1 = sql1 & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and  ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & "  and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as sqty1,0 as tlsqty1,0 as psqty1,"
                 sql1 = sql1 & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as sunit, "
             ElseIf ReportFilters(6) = "Main" Then
-                sql1 = sql1 & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and  ip.mccode=" & master2.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & master2.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & "  and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as qty1,0 as tlqty1,0 as pqty1,"
+                sql1 = sql1 & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and  ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & "  and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as qty1,0 as tlqty1,0 as pqty1,"
                 sql1 = sql1 & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters(6) = "Alternate" Then
-                sql1 = sql1 & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and  ip.mccode=" & master2.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & master2.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & "  and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as qty1,0 as tlqty1,0 as pqty1,"
+                sql1 = sql1 & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and  ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & "  and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as qty1,0 as tlqty1,0 as pqty1,"
                 sql1 = sql1 & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters(6) = "Sub" Then
-                sql1 = sql1 & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and  ip.mccode=" & master2.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & master2.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & "  and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as qty1,0 as tlqty1,0 as pqty1,"
+                sql1 = sql1 & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and  ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & "  and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as qty1,0 as tlqty1,0 as pqty1,"
                 sql1 = sql1 & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             End If
 
             ' On order rows, amt is the ordered amount over the same set of rows the quantity
             ' subqueries use. tlamt is 0 because order rows never read it.
-            sql1 = sql1 & " (select sum(amount) from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and  ip.mccode=" & master2.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & master2.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & "  and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as amt,0 as tlamt"
+            sql1 = sql1 & " (select sum(amount) from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and  ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & "  and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as amt,0 as tlamt"
 
             ' A filter 5 value of "Due" restricts by due date; any other value restricts by
             ' voucher date. Both ends of the range are inclusive.
@@ -199,7 +199,7 @@ Partial Public Class MixReport2
 
 
             ' Item, MC and bin are resolved from names to codes, and each must match exactly.
-            sql1 = sql1 & " and itemcode = " & master2.MasterName2Code(ReportFilters(2), 6, 0) & " and mccode = " & master2.MasterName2Code(ReportFilters(10), 11, 0) & " and bincode=" & master2.MasterName2Code(ReportFilters(11), 130, 0) & " "
+            sql1 = sql1 & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & " and mccode = " & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " "
 
             ' A para value is matched either as its literal text or, when the name resolves to a
             ' code, as '@#@#@#' followed by that code. The lookup group is -1 when
@@ -208,7 +208,7 @@ Partial Public Class MixReport2
 
 
                 If ReportFilters(12) <> "" Then
-                    para = master2.MasterParaName2Code(ReportFilters(12), 1, 0, -1)
+                    para = MasterData.MasterParaName2Code(ReportFilters(12), 1, 0, -1)
                     ' A code of 0 means the name did not resolve, so the text itself is used.
                     If para = 0 Then
                         ParaFilter = ParaFilter & " and para1 = '" & ReportFilters(12) & "'"
@@ -219,7 +219,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(13) <> "" Then
-                    para = master2.MasterParaName2Code(ReportFilters(13), 2, 0, -1)
+                    para = MasterData.MasterParaName2Code(ReportFilters(13), 2, 0, -1)
                     If para = 0 Then
                         ParaFilter = ParaFilter & " and para2 = '" & ReportFilters(13) & "'"
                     Else
@@ -229,7 +229,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(14) <> "" Then
-                    para = master2.MasterParaName2Code(ReportFilters(14), 3, 0, -1)
+                    para = MasterData.MasterParaName2Code(ReportFilters(14), 3, 0, -1)
                     If para = 0 Then
                         ParaFilter = ParaFilter & " and para3 = '" & ReportFilters(14) & "'"
                     Else
@@ -239,7 +239,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(15) <> "" Then
-                    para = master2.MasterParaName2Code(ReportFilters(15), 4, 0, -1)
+                    para = MasterData.MasterParaName2Code(ReportFilters(15), 4, 0, -1)
                     If para = 0 Then
                         ParaFilter = ParaFilter & " and para4 = '" & ReportFilters(15) & "'"
                     Else
@@ -249,7 +249,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(16) <> "" Then
-                    para = master2.MasterParaName2Code(ReportFilters(16), 5, 0, -1)
+                    para = MasterData.MasterParaName2Code(ReportFilters(16), 5, 0, -1)
                     If para = 0 Then
                         ParaFilter = ParaFilter & " and para5 = '" & ReportFilters(16) & "'"
                     Else
@@ -259,9 +259,9 @@ Partial Public Class MixReport2
                 End If
 
             Else
-                MasterGroup = master2.MasterCode2ParGrpCode(master2.MasterName2Code(ReportFilters(2), 6, 0))
+                MasterGroup = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6, 0))
                 If ReportFilters(12) <> "" Then
-                    para = master2.MasterParaName2Code(ReportFilters(12), 1, 0, MasterGroup)
+                    para = MasterData.MasterParaName2Code(ReportFilters(12), 1, 0, MasterGroup)
                     If para = 0 Then
                         ParaFilter = ParaFilter & " and para1 = '" & ReportFilters(12) & "'"
                     Else
@@ -271,7 +271,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(13) <> "" Then
-                    para = master2.MasterParaName2Code(ReportFilters(13), 2, 0, MasterGroup)
+                    para = MasterData.MasterParaName2Code(ReportFilters(13), 2, 0, MasterGroup)
                     If para = 0 Then
                         ParaFilter = ParaFilter & " and para2 = '" & ReportFilters(13) & "'"
                     Else
@@ -281,7 +281,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(14) <> "" Then
-                    para = master2.MasterParaName2Code(ReportFilters(14), 3, 0, MasterGroup)
+                    para = MasterData.MasterParaName2Code(ReportFilters(14), 3, 0, MasterGroup)
                     If para = 0 Then
                         ParaFilter = ParaFilter & " and para3 = '" & ReportFilters(14) & "'"
                     Else
@@ -291,7 +291,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(15) <> "" Then
-                    para = master2.MasterParaName2Code(ReportFilters(15), 4, 0, MasterGroup)
+                    para = MasterData.MasterParaName2Code(ReportFilters(15), 4, 0, MasterGroup)
                     If para = 0 Then
                         ParaFilter = ParaFilter & " and para4 = '" & ReportFilters(15) & "'"
                     Else
@@ -301,7 +301,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(16) <> "" Then
-                    para = master2.MasterParaName2Code(ReportFilters(16), 5, 0, MasterGroup)
+                    para = MasterData.MasterParaName2Code(ReportFilters(16), 5, 0, MasterGroup)
                     If para = 0 Then
                         ParaFilter = ParaFilter & " and para5 = '" & ReportFilters(16) & "'"
                     Else
@@ -312,7 +312,7 @@ Partial Public Class MixReport2
             End If
 
 
-            sql1 = sql1 & ParaFilter & " and partycode = " & master2.MasterName2Code(ReportFilters(0), 2, 0) & ""
+            sql1 = sql1 & ParaFilter & " and partycode = " & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ""
             ' refno is the only free-text value placed in quotes, and any quotes inside it are
             ' doubled. refcode and rectype go through CLng, which throws on non-numeric text.
             sql1 = sql1 & " and refno = '" & Replace(ReportFilters(1) & "", "'", "''") & "' and refcode =" & CLng(ReportFilters(8)) & "  and rectype = " & CLng(ReportFilters(9)) & ""
@@ -331,39 +331,39 @@ Partial Public Class MixReport2
                 ' On adjustment rows the quantity covers only method=2 rows of this same voucher
                 ' and is negated. tlmqty1 is the same order-wide method=1 total as in the first
                 ' half, and it seeds the running pending balance below.
-                sql1 = sql1 & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and  ip.mccode=" & master2.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & master2.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & "  and ip.method=2 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as mqty1,"
-                sql1 = sql1 & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and  ip.mccode=" & master2.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & master2.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & "  and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as tlmqty1,"
-                sql1 = sql1 & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and  ip.mccode=" & master2.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & master2.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as pmqty1,"
+                sql1 = sql1 & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and  ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & "  and ip.method=2 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as mqty1,"
+                sql1 = sql1 & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and  ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & "  and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as tlmqty1,"
+                sql1 = sql1 & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and  ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as pmqty1,"
                 sql1 = sql1 & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as munit, "
-                sql1 = sql1 & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and  ip.mccode=" & master2.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & master2.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & "  and ip.method=2 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as aqty1,"
-                sql1 = sql1 & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and  ip.mccode=" & master2.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & master2.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & "  and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as tlaqty1,"
-                sql1 = sql1 & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and  ip.mccode=" & master2.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & master2.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as paqty1,"
+                sql1 = sql1 & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and  ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & "  and ip.method=2 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as aqty1,"
+                sql1 = sql1 & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and  ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & "  and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as tlaqty1,"
+                sql1 = sql1 & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and  ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as paqty1,"
                 sql1 = sql1 & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as aunit, "
-                sql1 = sql1 & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and  ip.mccode=" & master2.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & master2.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & "  and ip.method=2 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as sqty1,"
-                sql1 = sql1 & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and  ip.mccode=" & master2.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & master2.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & "  and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as tlsqty1,"
-                sql1 = sql1 & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and  ip.mccode=" & master2.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & master2.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as psqty1,"
+                sql1 = sql1 & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and  ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & "  and ip.method=2 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as sqty1,"
+                sql1 = sql1 & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and  ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & "  and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as tlsqty1,"
+                sql1 = sql1 & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and  ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as psqty1,"
                 sql1 = sql1 & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as sunit, "
             ElseIf ReportFilters(6) = "Main" Then
-                sql1 = sql1 & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and  ip.mccode=" & master2.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & master2.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & "  and ip.method=2 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as qty1,"
-                sql1 = sql1 & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and  ip.mccode=" & master2.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & master2.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & "  and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as tlqty1,"
-                sql1 = sql1 & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and  ip.mccode=" & master2.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & master2.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as pqty1,"
+                sql1 = sql1 & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and  ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & "  and ip.method=2 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as qty1,"
+                sql1 = sql1 & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and  ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & "  and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as tlqty1,"
+                sql1 = sql1 & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and  ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as pqty1,"
                 sql1 = sql1 & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters(6) = "Alternate" Then
-                sql1 = sql1 & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and  ip.mccode=" & master2.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & master2.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & "  and ip.method=2 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as qty1,"
-                sql1 = sql1 & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and  ip.mccode=" & master2.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & master2.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & "  and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as tlqty1,"
-                sql1 = sql1 & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and  ip.mccode=" & master2.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & master2.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as pqty1,"
+                sql1 = sql1 & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and  ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & "  and ip.method=2 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as qty1,"
+                sql1 = sql1 & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and  ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & "  and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as tlqty1,"
+                sql1 = sql1 & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and  ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as pqty1,"
                 sql1 = sql1 & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters(6) = "Sub" Then
-                sql1 = sql1 & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and  ip.mccode=" & master2.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & master2.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & "  and ip.method=2 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as qty1,"
-                sql1 = sql1 & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and  ip.mccode=" & master2.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & master2.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & "  and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as tlqty1,"
-                sql1 = sql1 & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and  ip.mccode=" & master2.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & master2.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as pqty1,"
+                sql1 = sql1 & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and  ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & "  and ip.method=2 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as qty1,"
+                sql1 = sql1 & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and  ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & "  and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as tlqty1,"
+                sql1 = sql1 & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and  ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as pqty1,"
                 sql1 = sql1 & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             End If
 
             ' On adjustment rows, amt is the negated method=2 amount of this voucher. tlamt is the
             ' ordered amount that divides into the average price.
-            sql1 = sql1 & " (select sum(amount)*-1 from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and  ip.mccode=" & master2.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & master2.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & "  and ip.method=2 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as amt,"
-            sql1 = sql1 & " (select sum(amount) from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and  ip.mccode=" & master2.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & master2.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & "  and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as tlamt"
+            sql1 = sql1 & " (select sum(amount)*-1 from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and  ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & "  and ip.method=2 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as amt,"
+            sql1 = sql1 & " (select sum(amount) from vchitemref as ip where ip.rectype = " & CLng(ReportFilters(9)) & "  and ip.itemcode=vchitemref.itemcode and  ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & CLng(ReportFilters(8)) & "  and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as tlamt"
             If ReportFilters(5) = "Due" Then
                 ' Unlike the order half, the adjustment half has no vchtype restriction on its
                 ' outer rows. Its subqueries still exclude vchtype 0.
@@ -373,13 +373,13 @@ Partial Public Class MixReport2
             End If
 
 
-            sql1 = sql1 & " and itemcode = " & master2.MasterName2Code(ReportFilters(2), 6, 0) & " and mccode = " & master2.MasterName2Code(ReportFilters(10), 11, 0) & " and bincode=" & master2.MasterName2Code(ReportFilters(11), 130, 0) & " "
+            sql1 = sql1 & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & " and mccode = " & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " "
 
             If udtMasterItemGrp.ParameterConfigType = 0 Then
 
 
                 If ReportFilters(12) <> "" Then
-                    para = master2.MasterParaName2Code(ReportFilters(12), 1, 0, -1)
+                    para = MasterData.MasterParaName2Code(ReportFilters(12), 1, 0, -1)
                     If para = 0 Then
                         ParaFilter = ParaFilter & " and para1 = '" & ReportFilters(12) & "'"
                     Else
@@ -389,7 +389,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(13) <> "" Then
-                    para = master2.MasterParaName2Code(ReportFilters(13), 2, 0, -1)
+                    para = MasterData.MasterParaName2Code(ReportFilters(13), 2, 0, -1)
                     If para = 0 Then
                         ParaFilter = ParaFilter & " and para2 = '" & ReportFilters(13) & "'"
                     Else
@@ -399,7 +399,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(14) <> "" Then
-                    para = master2.MasterParaName2Code(ReportFilters(14), 3, 0, -1)
+                    para = MasterData.MasterParaName2Code(ReportFilters(14), 3, 0, -1)
                     If para = 0 Then
                         ParaFilter = ParaFilter & " and para3 = '" & ReportFilters(14) & "'"
                     Else
@@ -409,7 +409,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(15) <> "" Then
-                    para = master2.MasterParaName2Code(ReportFilters(15), 4, 0, -1)
+                    para = MasterData.MasterParaName2Code(ReportFilters(15), 4, 0, -1)
                     If para = 0 Then
                         ParaFilter = ParaFilter & " and para4 = '" & ReportFilters(15) & "'"
                     Else
@@ -419,7 +419,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(16) <> "" Then
-                    para = master2.MasterParaName2Code(ReportFilters(16), 5, 0, -1)
+                    para = MasterData.MasterParaName2Code(ReportFilters(16), 5, 0, -1)
                     If para = 0 Then
                         ParaFilter = ParaFilter & " and para5 = '" & ReportFilters(16) & "'"
                     Else
@@ -429,9 +429,9 @@ Partial Public Class MixReport2
                 End If
 
             Else
-                MasterGroup = master2.MasterCode2ParGrpCode(master2.MasterName2Code(ReportFilters(2), 6, 0))
+                MasterGroup = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6, 0))
                 If ReportFilters(12) <> "" Then
-                    para = master2.MasterParaName2Code(ReportFilters(12), 1, 0, MasterGroup)
+                    para = MasterData.MasterParaName2Code(ReportFilters(12), 1, 0, MasterGroup)
                     If para = 0 Then
                         ParaFilter = ParaFilter & " and para1 = '" & ReportFilters(12) & "'"
                     Else
@@ -441,7 +441,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(13) <> "" Then
-                    para = master2.MasterParaName2Code(ReportFilters(13), 2, 0, MasterGroup)
+                    para = MasterData.MasterParaName2Code(ReportFilters(13), 2, 0, MasterGroup)
                     If para = 0 Then
                         ParaFilter = ParaFilter & " and para2 = '" & ReportFilters(13) & "'"
                     Else
@@ -451,7 +451,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(14) <> "" Then
-                    para = master2.MasterParaName2Code(ReportFilters(14), 3, 0, MasterGroup)
+                    para = MasterData.MasterParaName2Code(ReportFilters(14), 3, 0, MasterGroup)
                     If para = 0 Then
                         ParaFilter = ParaFilter & " and para3 = '" & ReportFilters(14) & "'"
                     Else
@@ -461,7 +461,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(15) <> "" Then
-                    para = master2.MasterParaName2Code(ReportFilters(15), 4, 0, MasterGroup)
+                    para = MasterData.MasterParaName2Code(ReportFilters(15), 4, 0, MasterGroup)
                     If para = 0 Then
                         ParaFilter = ParaFilter & " and para4 = '" & ReportFilters(15) & "'"
                     Else
@@ -471,7 +471,7 @@ Partial Public Class MixReport2
                 End If
 
                 If ReportFilters(16) <> "" Then
-                    para = master2.MasterParaName2Code(ReportFilters(16), 5, 0, MasterGroup)
+                    para = MasterData.MasterParaName2Code(ReportFilters(16), 5, 0, MasterGroup)
                     If para = 0 Then
                         ParaFilter = ParaFilter & " and para5 = '" & ReportFilters(16) & "'"
                     Else
@@ -482,7 +482,7 @@ Partial Public Class MixReport2
             End If
 
 
-            sql1 = sql1 & ParaFilter & " and partycode = " & master2.MasterName2Code(ReportFilters(0), 2, 0) & ""
+            sql1 = sql1 & ParaFilter & " and partycode = " & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ""
             sql1 = sql1 & " and refno = '" & Replace(ReportFilters(1) & "", "'", "''") & "' and refcode =" & CLng(ReportFilters(8)) & "  and rectype = " & CLng(ReportFilters(9)) & ""
 
             sql1 = sql1 & " group by dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,para1,para2,para3,para4,para5,vchcode,vchno,vchtype order by dated,vchcode,itemsrno,srno,refcode"
@@ -603,7 +603,7 @@ Partial Public Class MixReport2
                         NoOfColumns = NoOfColumns + 1
                     End If
 
-                    [Throw](NoOfColumns) = master2.Vchtype2ShortName(InvItemRS.Fields("vchtype").Value)
+                    [Throw](NoOfColumns) = MasterData.Vchtype2ShortName(InvItemRS.Fields("vchtype").Value)
                     NoOfColumns = NoOfColumns + 1
                     [Throw](NoOfColumns) = InvItemRS.Fields("pname").Value
                     NoOfColumns = NoOfColumns + 1
@@ -797,7 +797,7 @@ Partial Public Class MixReport2
                         NoOfColumns = NoOfColumns + 1
                     End If
 
-                    [Throw](NoOfColumns) = master2.Vchtype2ShortName(InvItemRS.Fields("vchtype").Value)
+                    [Throw](NoOfColumns) = MasterData.Vchtype2ShortName(InvItemRS.Fields("vchtype").Value)
                     NoOfColumns = NoOfColumns + 1
                     [Throw](NoOfColumns) = InvItemRS.Fields("pname").Value
                     NoOfColumns = NoOfColumns + 1

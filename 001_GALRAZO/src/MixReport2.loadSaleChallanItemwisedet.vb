@@ -19,15 +19,15 @@ Partial Public Class MixReport2
         Dim dd As ADODB.Recordset
         Dim ColIndex As Object
         Dim udtMasterParameter As MasterConfig.udtMasterItemGrp
-        udtMasterParameter = MasterSettings.LoadItemGrpMaster(MasterSrv.MasterCode2ParGrpCode(MasterSrv.MasterName2Code(ReportFilters(7), 6, 0)))
+        udtMasterParameter = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(7), 6, 0)))
         Dim Qry As String
         If udtMasterParameter.ParameterConfigType = 0 Then
             Qry = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
         Else
-            Qry = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & MasterSrv.MasterName2Code(ReportFilters(7), 6, 0) & ")"
+            Qry = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & MasterData.MasterName2Code(ReportFilters(7), 6, 0) & ")"
         End If
         dd = New ADODB.Recordset
-        dd = QueryExec.RunSqlQueryReturn(Qry, 1)
+        dd = QueryExecutor.RunSqlQueryReturn(Qry, 1)
         Do While Not dd.EOF
             MastList.Columns.Add("Date", 100, HorizontalAlignment.Center)
             MastList.Columns.Add("Vch No", 80, HorizontalAlignment.Center)
@@ -80,19 +80,19 @@ Partial Public Class MixReport2
             Tmp_WhereCondition = ""
             If ReportFilters(1) = "Y" Then
                 Tmp_QryCondition = "select * from(select dated,refcode,refno,duedate,itemcode,mccode,partycode,vchno,vchcode,vchtype,para1,para2,para3,para4,para5,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select " & ReportFilters(6) & " from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6)as Iname,(select name from master1 as m where m.code=vchitemref.mccode and m.mastertype=11)as mcname,"
-                Tmp_QryCondition = Tmp_QryCondition & " 0 as opqty,(select sum(Mainqty) from vchitemref as ip where ip.vchtype in(11) and ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0 and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5"
+                Tmp_QryCondition = Tmp_QryCondition & " 0 as opqty,(select sum(Mainqty) from vchitemref as ip where ip.vchtype in(11) and ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0 and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5"
                 Tmp_QryCondition = Tmp_QryCondition & " and ip.dated>=" & SqlDateString(CDate(ReportFilters(4)), 0, False) & " and ip.dated<=" & SqlDateString(CDate(ReportFilters(5)), 0, False)
                 Tmp_QryCondition = Tmp_QryCondition & " )as qty1,"
                 Tmp_QryCondition = Tmp_QryCondition & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
-                Tmp_QryCondition = Tmp_QryCondition & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(11) and ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1  and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
+                Tmp_QryCondition = Tmp_QryCondition & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(11) and ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1  and ip.partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
                 Tmp_QryCondition = Tmp_QryCondition & " and ip.dated>=" & SqlDateString(CDate(ReportFilters(4)), 0, False) & " and ip.dated<=" & SqlDateString(CDate(ReportFilters(5)), 0, False)
                 Tmp_QryCondition = Tmp_QryCondition & " ) as amt "
                 Tmp_QryCondition = Tmp_QryCondition & "  from vchitemref where method=1 and rectype in(" & 8 & ") and refcode = " & CLng(ReportFilters(9)) & " "
                 Tmp_QryCondition = Tmp_QryCondition & " and dated>=" & SqlDateString(CDate(ReportFilters(4)), 0, False) & " and dated<=" & SqlDateString(CDate(ReportFilters(5)), 0, False)
-                Tmp_QryCondition = Tmp_QryCondition & " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(ReportFilters(2), "'", "''") & "' or alias='" & Replace(ReportFilters(2), "'", "''") & "') ) and mccode=" & MasterSrv.MasterName2Code(ReportFilters(2), 11, 0) & ""
+                Tmp_QryCondition = Tmp_QryCondition & " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(ReportFilters(2), "'", "''") & "' or alias='" & Replace(ReportFilters(2), "'", "''") & "') ) and mccode=" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ""
                 If udtMasterParameter.ParameterConfigType = 0 Then
                     If ReportFilters(10) <> "" Then
-                        TmpParaCode = MasterSrv.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
+                        TmpParaCode = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
                         If TmpParaCode = 0 Then
                             Tmp_WhereCondition = Tmp_WhereCondition & " and para1 = '" & ReportFilters(10) & "'"
                         Else
@@ -100,7 +100,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(11) <> "" Then
-                        TmpParaCode = MasterSrv.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
+                        TmpParaCode = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
                         If TmpParaCode = 0 Then
                             Tmp_WhereCondition = Tmp_WhereCondition & " and para2 = '" & ReportFilters(11) & "'"
                         Else
@@ -108,7 +108,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(12) <> "" Then
-                        TmpParaCode = MasterSrv.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
+                        TmpParaCode = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
                         If TmpParaCode = 0 Then
                             Tmp_WhereCondition = Tmp_WhereCondition & " and para3 = '" & ReportFilters(12) & "'"
                         Else
@@ -116,7 +116,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(13) <> "" Then
-                        TmpParaCode = MasterSrv.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
+                        TmpParaCode = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
                         If TmpParaCode = 0 Then
                             Tmp_WhereCondition = Tmp_WhereCondition & " and para4 = '" & ReportFilters(13) & "'"
                         Else
@@ -124,7 +124,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(14) <> "" Then
-                        TmpParaCode = MasterSrv.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
+                        TmpParaCode = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
                         If TmpParaCode = 0 Then
                             Tmp_WhereCondition = Tmp_WhereCondition & " and para5 = '" & ReportFilters(14) & "'"
                         Else
@@ -132,9 +132,9 @@ Partial Public Class MixReport2
                         End If
                     End If
                 Else
-                    TmpParGrpCode = MasterSrv.MasterCode2ParGrpCode(MasterSrv.MasterName2Code(ReportFilters(7), 6, 0))
+                    TmpParGrpCode = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(7), 6, 0))
                     If ReportFilters(10) <> "" Then
-                        TmpParaCode = MasterSrv.MasterParaName2Code(ReportFilters(10), 1, 0, TmpParGrpCode)
+                        TmpParaCode = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, TmpParGrpCode)
                         If TmpParaCode = 0 Then
                             Tmp_WhereCondition = Tmp_WhereCondition & " and para1 = '" & ReportFilters(10) & "'"
                         Else
@@ -142,7 +142,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(11) <> "" Then
-                        TmpParaCode = MasterSrv.MasterParaName2Code(ReportFilters(11), 2, 0, TmpParGrpCode)
+                        TmpParaCode = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, TmpParGrpCode)
                         If TmpParaCode = 0 Then
                             Tmp_WhereCondition = Tmp_WhereCondition & " and para2 = '" & ReportFilters(11) & "'"
                         Else
@@ -150,7 +150,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(12) <> "" Then
-                        TmpParaCode = MasterSrv.MasterParaName2Code(ReportFilters(12), 3, 0, TmpParGrpCode)
+                        TmpParaCode = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, TmpParGrpCode)
                         If TmpParaCode = 0 Then
                             Tmp_WhereCondition = Tmp_WhereCondition & " and para3 = '" & ReportFilters(12) & "'"
                         Else
@@ -158,7 +158,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(13) <> "" Then
-                        TmpParaCode = MasterSrv.MasterParaName2Code(ReportFilters(13), 4, 0, TmpParGrpCode)
+                        TmpParaCode = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, TmpParGrpCode)
                         If TmpParaCode = 0 Then
                             Tmp_WhereCondition = Tmp_WhereCondition & " and para4 = '" & ReportFilters(13) & "'"
                         Else
@@ -166,7 +166,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(14) <> "" Then
-                        TmpParaCode = MasterSrv.MasterParaName2Code(ReportFilters(14), 5, 0, TmpParGrpCode)
+                        TmpParaCode = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, TmpParGrpCode)
                         If TmpParaCode = 0 Then
                             Tmp_WhereCondition = Tmp_WhereCondition & " and para5 = '" & ReportFilters(14) & "'"
                         Else
@@ -175,7 +175,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(3) <> "--All Series--" Then
-                    Tmp_QryCondition = Tmp_QryCondition & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterSrv.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
+                    Tmp_QryCondition = Tmp_QryCondition & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
                 Else
                     Tmp_QryCondition = Tmp_QryCondition
                 End If
@@ -183,23 +183,23 @@ Partial Public Class MixReport2
                 Tmp_QryCondition = Tmp_QryCondition & " union all "
 
                 Tmp_QryCondition = Tmp_QryCondition & " select * from(select dated,refcode,refno,duedate,itemcode,mccode,partycode,vchno,vchcode,vchtype,para1,para2,para3,para4,para5,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select " & ReportFilters(6) & " from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6)as Iname,(select name from master1 as m where m.code=vchitemref.mccode and m.mastertype=11)as mcname,"
-                Tmp_QryCondition = Tmp_QryCondition & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(11) and ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0 and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
+                Tmp_QryCondition = Tmp_QryCondition & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(11) and ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0 and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
                 Tmp_QryCondition = Tmp_QryCondition & " and ip.dated>=" & SqlDateString(CDate(ReportFilters(4)), 0, False) & " and ip.dated<=" & SqlDateString(CDate(ReportFilters(5)), 0, False)
                 Tmp_QryCondition = Tmp_QryCondition & " )as opqty,"
-                Tmp_QryCondition = Tmp_QryCondition & "(select sum(Mainqty) from vchitemref as ip where ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0    and ip.refcode=vchitemref.refcode and ip.method=2 and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.vchcode=vchitemref.vchcode and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
+                Tmp_QryCondition = Tmp_QryCondition & "(select sum(Mainqty) from vchitemref as ip where ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0    and ip.refcode=vchitemref.refcode and ip.method=2 and ip.partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.vchcode=vchitemref.vchcode and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
                 Tmp_QryCondition = Tmp_QryCondition & " and ip.dated>=" & SqlDateString(CDate(ReportFilters(4)), 0, False) & " and ip.dated<=" & SqlDateString(CDate(ReportFilters(5)), 0, False)
                 Tmp_QryCondition = Tmp_QryCondition & " ) as qty1,"
                 Tmp_QryCondition = Tmp_QryCondition & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
-                Tmp_QryCondition = Tmp_QryCondition & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(11) and ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
+                Tmp_QryCondition = Tmp_QryCondition & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(11) and ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
                 Tmp_QryCondition = Tmp_QryCondition & " and ip.dated>=" & SqlDateString(CDate(ReportFilters(4)), 0, False) & " and ip.dated<=" & SqlDateString(CDate(ReportFilters(5)), 0, False)
                 Tmp_QryCondition = Tmp_QryCondition & " ) as amt "
                 Tmp_QryCondition = Tmp_QryCondition & "  from vchitemref where method=2 and rectype in(" & 8 & ") and refcode = " & CLng(ReportFilters(9)) & " "
                 Tmp_QryCondition = Tmp_QryCondition & " and dated>=" & SqlDateString(CDate(ReportFilters(4)), 0, False) & " and dated<=" & SqlDateString(CDate(ReportFilters(5)), 0, False)
-                Tmp_QryCondition = Tmp_QryCondition & " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(ReportFilters(2), "'", "''") & "' or alias='" & Replace(ReportFilters(2), "'", "''") & "') ) and mccode=" & MasterSrv.MasterName2Code(ReportFilters(2), 11, 0) & ""
+                Tmp_QryCondition = Tmp_QryCondition & " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(ReportFilters(2), "'", "''") & "' or alias='" & Replace(ReportFilters(2), "'", "''") & "') ) and mccode=" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ""
 
                 If udtMasterParameter.ParameterConfigType = 0 Then
                     If ReportFilters(10) <> "" Then
-                        TmpParaCode = MasterSrv.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
+                        TmpParaCode = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
                         If TmpParaCode = 0 Then
                             Tmp_WhereCondition = Tmp_WhereCondition & " and para1 = '" & ReportFilters(10) & "'"
                         Else
@@ -207,7 +207,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(11) <> "" Then
-                        TmpParaCode = MasterSrv.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
+                        TmpParaCode = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
                         If TmpParaCode = 0 Then
                             Tmp_WhereCondition = Tmp_WhereCondition & " and para2 = '" & ReportFilters(11) & "'"
                         Else
@@ -215,7 +215,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(12) <> "" Then
-                        TmpParaCode = MasterSrv.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
+                        TmpParaCode = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
                         If TmpParaCode = 0 Then
                             Tmp_WhereCondition = Tmp_WhereCondition & " and para3 = '" & ReportFilters(12) & "'"
                         Else
@@ -223,7 +223,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(13) <> "" Then
-                        TmpParaCode = MasterSrv.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
+                        TmpParaCode = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
                         If TmpParaCode = 0 Then
                             Tmp_WhereCondition = Tmp_WhereCondition & " and para4 = '" & ReportFilters(13) & "'"
                         Else
@@ -231,7 +231,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(14) <> "" Then
-                        TmpParaCode = MasterSrv.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
+                        TmpParaCode = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
                         If TmpParaCode = 0 Then
                             Tmp_WhereCondition = Tmp_WhereCondition & " and para5 = '" & ReportFilters(14) & "'"
                         Else
@@ -239,9 +239,9 @@ Partial Public Class MixReport2
                         End If
                     End If
                 Else
-                    TmpParGrpCode = MasterSrv.MasterCode2ParGrpCode(MasterSrv.MasterName2Code(ReportFilters(7), 6, 0))
+                    TmpParGrpCode = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(7), 6, 0))
                     If ReportFilters(10) <> "" Then
-                        TmpParaCode = MasterSrv.MasterParaName2Code(ReportFilters(10), 1, 0, TmpParGrpCode)
+                        TmpParaCode = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, TmpParGrpCode)
                         If TmpParaCode = 0 Then
                             Tmp_WhereCondition = Tmp_WhereCondition & " and para1 = '" & ReportFilters(10) & "'"
                         Else
@@ -249,7 +249,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(11) <> "" Then
-                        TmpParaCode = MasterSrv.MasterParaName2Code(ReportFilters(11), 2, 0, TmpParGrpCode)
+                        TmpParaCode = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, TmpParGrpCode)
                         If TmpParaCode = 0 Then
                             Tmp_WhereCondition = Tmp_WhereCondition & " and para2 = '" & ReportFilters(11) & "'"
                         Else
@@ -257,7 +257,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(12) <> "" Then
-                        TmpParaCode = MasterSrv.MasterParaName2Code(ReportFilters(12), 3, 0, TmpParGrpCode)
+                        TmpParaCode = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, TmpParGrpCode)
                         If TmpParaCode = 0 Then
                             Tmp_WhereCondition = Tmp_WhereCondition & " and para3 = '" & ReportFilters(12) & "'"
                         Else
@@ -265,7 +265,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(13) <> "" Then
-                        TmpParaCode = MasterSrv.MasterParaName2Code(ReportFilters(13), 4, 0, TmpParGrpCode)
+                        TmpParaCode = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, TmpParGrpCode)
                         If TmpParaCode = 0 Then
                             Tmp_WhereCondition = Tmp_WhereCondition & " and para4 = '" & ReportFilters(13) & "'"
                         Else
@@ -273,7 +273,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(14) <> "" Then
-                        TmpParaCode = MasterSrv.MasterParaName2Code(ReportFilters(14), 5, 0, TmpParGrpCode)
+                        TmpParaCode = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, TmpParGrpCode)
                         If TmpParaCode = 0 Then
                             Tmp_WhereCondition = Tmp_WhereCondition & " and para5 = '" & ReportFilters(14) & "'"
                         Else
@@ -282,7 +282,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(3) <> "--All Series--" Then
-                    Tmp_QryCondition = Tmp_QryCondition & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterSrv.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
+                    Tmp_QryCondition = Tmp_QryCondition & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
                 Else
                     Tmp_QryCondition = Tmp_QryCondition
                 End If
@@ -290,11 +290,11 @@ Partial Public Class MixReport2
 
             Else
                 Tmp_QryCondition = "select * from(select dated,refcode,refno,duedate,itemcode,partycode,vchno,vchcode,vchtype,para1,para2,para3,para4,para5,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select " & ReportFilters(6) & " from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6)as Iname,"
-                Tmp_QryCondition = Tmp_QryCondition & " 0 as opqty,(select sum(Mainqty) from vchitemref as ip where ip.vchtype in(11) and ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0 and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
+                Tmp_QryCondition = Tmp_QryCondition & " 0 as opqty,(select sum(Mainqty) from vchitemref as ip where ip.vchtype in(11) and ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0 and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
                 Tmp_QryCondition = Tmp_QryCondition & " and ip.dated>=" & SqlDateString(CDate(ReportFilters(4)), 0, False) & " and ip.dated<=" & SqlDateString(CDate(ReportFilters(5)), 0, False)
                 Tmp_QryCondition = Tmp_QryCondition & " )as qty1,"
                 Tmp_QryCondition = Tmp_QryCondition & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
-                Tmp_QryCondition = Tmp_QryCondition & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(11) and ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1  and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
+                Tmp_QryCondition = Tmp_QryCondition & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(11) and ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1  and ip.partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
                 Tmp_QryCondition = Tmp_QryCondition & " and ip.dated>=" & SqlDateString(CDate(ReportFilters(4)), 0, False) & " and ip.dated<=" & SqlDateString(CDate(ReportFilters(5)), 0, False)
                 Tmp_QryCondition = Tmp_QryCondition & " ) as amt "
                 Tmp_QryCondition = Tmp_QryCondition & "  from vchitemref where method=1 and rectype in(" & 8 & ") and refcode = " & CLng(ReportFilters(9)) & " "
@@ -302,7 +302,7 @@ Partial Public Class MixReport2
                 Tmp_QryCondition = Tmp_QryCondition & " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(ReportFilters(2), "'", "''") & "' or alias='" & Replace(ReportFilters(2), "'", "''") & "') )"
                 If udtMasterParameter.ParameterConfigType = 0 Then
                     If ReportFilters(10) <> "" Then
-                        TmpParaCode = MasterSrv.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
+                        TmpParaCode = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
                         If TmpParaCode = 0 Then
                             Tmp_WhereCondition = Tmp_WhereCondition & " and para1 = '" & ReportFilters(10) & "'"
                         Else
@@ -310,7 +310,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(11) <> "" Then
-                        TmpParaCode = MasterSrv.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
+                        TmpParaCode = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
                         If TmpParaCode = 0 Then
                             Tmp_WhereCondition = Tmp_WhereCondition & " and para2 = '" & ReportFilters(11) & "'"
                         Else
@@ -318,7 +318,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(12) <> "" Then
-                        TmpParaCode = MasterSrv.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
+                        TmpParaCode = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
                         If TmpParaCode = 0 Then
                             Tmp_WhereCondition = Tmp_WhereCondition & " and para3 = '" & ReportFilters(12) & "'"
                         Else
@@ -326,7 +326,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(13) <> "" Then
-                        TmpParaCode = MasterSrv.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
+                        TmpParaCode = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
                         If TmpParaCode = 0 Then
                             Tmp_WhereCondition = Tmp_WhereCondition & " and para4 = '" & ReportFilters(13) & "'"
                         Else
@@ -334,7 +334,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(14) <> "" Then
-                        TmpParaCode = MasterSrv.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
+                        TmpParaCode = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
                         If TmpParaCode = 0 Then
                             Tmp_WhereCondition = Tmp_WhereCondition & " and para5 = '" & ReportFilters(14) & "'"
                         Else
@@ -342,9 +342,9 @@ Partial Public Class MixReport2
                         End If
                     End If
                 Else
-                    TmpParGrpCode = MasterSrv.MasterCode2ParGrpCode(MasterSrv.MasterName2Code(ReportFilters(7), 6, 0))
+                    TmpParGrpCode = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(7), 6, 0))
                     If ReportFilters(10) <> "" Then
-                        TmpParaCode = MasterSrv.MasterParaName2Code(ReportFilters(10), 1, 0, TmpParGrpCode)
+                        TmpParaCode = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, TmpParGrpCode)
                         If TmpParaCode = 0 Then
                             Tmp_WhereCondition = Tmp_WhereCondition & " and para1 = '" & ReportFilters(10) & "'"
                         Else
@@ -352,7 +352,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(11) <> "" Then
-                        TmpParaCode = MasterSrv.MasterParaName2Code(ReportFilters(11), 2, 0, TmpParGrpCode)
+                        TmpParaCode = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, TmpParGrpCode)
                         If TmpParaCode = 0 Then
                             Tmp_WhereCondition = Tmp_WhereCondition & " and para2 = '" & ReportFilters(11) & "'"
                         Else
@@ -360,7 +360,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(12) <> "" Then
-                        TmpParaCode = MasterSrv.MasterParaName2Code(ReportFilters(12), 3, 0, TmpParGrpCode)
+                        TmpParaCode = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, TmpParGrpCode)
                         If TmpParaCode = 0 Then
                             Tmp_WhereCondition = Tmp_WhereCondition & " and para3 = '" & ReportFilters(12) & "'"
                         Else
@@ -368,7 +368,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(13) <> "" Then
-                        TmpParaCode = MasterSrv.MasterParaName2Code(ReportFilters(13), 4, 0, TmpParGrpCode)
+                        TmpParaCode = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, TmpParGrpCode)
                         If TmpParaCode = 0 Then
                             Tmp_WhereCondition = Tmp_WhereCondition & " and para4 = '" & ReportFilters(13) & "'"
                         Else
@@ -376,7 +376,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(14) <> "" Then
-                        TmpParaCode = MasterSrv.MasterParaName2Code(ReportFilters(14), 5, 0, TmpParGrpCode)
+                        TmpParaCode = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, TmpParGrpCode)
                         If TmpParaCode = 0 Then
                             Tmp_WhereCondition = Tmp_WhereCondition & " and para5 = '" & ReportFilters(14) & "'"
                         Else
@@ -385,7 +385,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(3) <> "--All Series--" Then
-                    Tmp_QryCondition = Tmp_QryCondition & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterSrv.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
+                    Tmp_QryCondition = Tmp_QryCondition & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
                 Else
                     Tmp_QryCondition = Tmp_QryCondition
                 End If
@@ -393,14 +393,14 @@ Partial Public Class MixReport2
                 Tmp_QryCondition = Tmp_QryCondition & " union all "
 
                 Tmp_QryCondition = Tmp_QryCondition & " select * from(select dated,refcode,refno,duedate,itemcode,partycode,vchno,vchcode,vchtype,para1,para2,para3,para4,para5,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select " & ReportFilters(6) & " from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6)as Iname,"
-                Tmp_QryCondition = Tmp_QryCondition & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(11) and ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0 and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
+                Tmp_QryCondition = Tmp_QryCondition & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(11) and ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0 and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
                 Tmp_QryCondition = Tmp_QryCondition & " and ip.dated>=" & SqlDateString(CDate(ReportFilters(4)), 0, False) & " and ip.dated<=" & SqlDateString(CDate(ReportFilters(5)), 0, False)
                 Tmp_QryCondition = Tmp_QryCondition & " )as opqty,"
-                Tmp_QryCondition = Tmp_QryCondition & "(select sum(Mainqty) from vchitemref as ip where ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0    and ip.refcode=vchitemref.refcode and ip.method=2 and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.vchcode=vchitemref.vchcode and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
+                Tmp_QryCondition = Tmp_QryCondition & "(select sum(Mainqty) from vchitemref as ip where ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0    and ip.refcode=vchitemref.refcode and ip.method=2 and ip.partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.vchcode=vchitemref.vchcode and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
                 Tmp_QryCondition = Tmp_QryCondition & " and ip.dated>=" & SqlDateString(CDate(ReportFilters(4)), 0, False) & " and ip.dated<=" & SqlDateString(CDate(ReportFilters(5)), 0, False)
                 Tmp_QryCondition = Tmp_QryCondition & " ) as qty1,"
                 Tmp_QryCondition = Tmp_QryCondition & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
-                Tmp_QryCondition = Tmp_QryCondition & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(11) and ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterSrv.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterSrv.MasterName2Code(ReportFilters(7), 6, 0) & "  and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
+                Tmp_QryCondition = Tmp_QryCondition & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(11) and ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(7), 6, 0) & "  and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
                 Tmp_QryCondition = Tmp_QryCondition & " and ip.dated>=" & SqlDateString(CDate(ReportFilters(4)), 0, False) & " and ip.dated<=" & SqlDateString(CDate(ReportFilters(5)), 0, False)
                 Tmp_QryCondition = Tmp_QryCondition & " ) as amt "
                 Tmp_QryCondition = Tmp_QryCondition & "  from vchitemref where method=2 and rectype in(" & 8 & ") and refcode = " & CLng(ReportFilters(9)) & " "
@@ -408,7 +408,7 @@ Partial Public Class MixReport2
                 Tmp_QryCondition = Tmp_QryCondition & " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(ReportFilters(2), "'", "''") & "' or alias='" & Replace(ReportFilters(2), "'", "''") & "') )"
                 If udtMasterParameter.ParameterConfigType = 0 Then
                     If ReportFilters(10) <> "" Then
-                        TmpParaCode = MasterSrv.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
+                        TmpParaCode = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
                         If TmpParaCode = 0 Then
                             Tmp_WhereCondition = Tmp_WhereCondition & " and para1 = '" & ReportFilters(10) & "'"
                         Else
@@ -416,7 +416,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(11) <> "" Then
-                        TmpParaCode = MasterSrv.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
+                        TmpParaCode = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
                         If TmpParaCode = 0 Then
                             Tmp_WhereCondition = Tmp_WhereCondition & " and para2 = '" & ReportFilters(11) & "'"
                         Else
@@ -424,7 +424,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(12) <> "" Then
-                        TmpParaCode = MasterSrv.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
+                        TmpParaCode = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
                         If TmpParaCode = 0 Then
                             Tmp_WhereCondition = Tmp_WhereCondition & " and para3 = '" & ReportFilters(12) & "'"
                         Else
@@ -432,7 +432,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(13) <> "" Then
-                        TmpParaCode = MasterSrv.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
+                        TmpParaCode = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
                         If TmpParaCode = 0 Then
                             Tmp_WhereCondition = Tmp_WhereCondition & " and para4 = '" & ReportFilters(13) & "'"
                         Else
@@ -440,7 +440,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(14) <> "" Then
-                        TmpParaCode = MasterSrv.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
+                        TmpParaCode = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
                         If TmpParaCode = 0 Then
                             Tmp_WhereCondition = Tmp_WhereCondition & " and para5 = '" & ReportFilters(14) & "'"
                         Else
@@ -448,9 +448,9 @@ Partial Public Class MixReport2
                         End If
                     End If
                 Else
-                    TmpParGrpCode = MasterSrv.MasterCode2ParGrpCode(MasterSrv.MasterName2Code(ReportFilters(7), 6, 0))
+                    TmpParGrpCode = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(7), 6, 0))
                     If ReportFilters(10) <> "" Then
-                        TmpParaCode = MasterSrv.MasterParaName2Code(ReportFilters(10), 1, 0, TmpParGrpCode)
+                        TmpParaCode = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, TmpParGrpCode)
                         If TmpParaCode = 0 Then
                             Tmp_WhereCondition = Tmp_WhereCondition & " and para1 = '" & ReportFilters(10) & "'"
                         Else
@@ -458,7 +458,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(11) <> "" Then
-                        TmpParaCode = MasterSrv.MasterParaName2Code(ReportFilters(11), 2, 0, TmpParGrpCode)
+                        TmpParaCode = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, TmpParGrpCode)
                         If TmpParaCode = 0 Then
                             Tmp_WhereCondition = Tmp_WhereCondition & " and para2 = '" & ReportFilters(11) & "'"
                         Else
@@ -466,7 +466,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(12) <> "" Then
-                        TmpParaCode = MasterSrv.MasterParaName2Code(ReportFilters(12), 3, 0, TmpParGrpCode)
+                        TmpParaCode = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, TmpParGrpCode)
                         If TmpParaCode = 0 Then
                             Tmp_WhereCondition = Tmp_WhereCondition & " and para3 = '" & ReportFilters(12) & "'"
                         Else
@@ -474,7 +474,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(13) <> "" Then
-                        TmpParaCode = MasterSrv.MasterParaName2Code(ReportFilters(13), 4, 0, TmpParGrpCode)
+                        TmpParaCode = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, TmpParGrpCode)
                         If TmpParaCode = 0 Then
                             Tmp_WhereCondition = Tmp_WhereCondition & " and para4 = '" & ReportFilters(13) & "'"
                         Else
@@ -482,7 +482,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     If ReportFilters(14) <> "" Then
-                        TmpParaCode = MasterSrv.MasterParaName2Code(ReportFilters(14), 5, 0, TmpParGrpCode)
+                        TmpParaCode = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, TmpParGrpCode)
                         If TmpParaCode = 0 Then
                             Tmp_WhereCondition = Tmp_WhereCondition & " and para5 = '" & ReportFilters(14) & "'"
                         Else
@@ -491,7 +491,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(3) <> "--All Series--" Then
-                    Tmp_QryCondition = Tmp_QryCondition & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterSrv.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
+                    Tmp_QryCondition = Tmp_QryCondition & " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
                 Else
                     Tmp_QryCondition = Tmp_QryCondition
                 End If
@@ -500,14 +500,14 @@ Partial Public Class MixReport2
             ClearReportLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             Lbl_Header2.Text = "Account Name : " & ReportFilters(0)
             Lbl_Header3.Text = "Item Name : " & ReportFilters(7)
-            Lbl_Header4.Text = "Series Name : " & ReportFilters(3) & ", Para1:" & MasterSrv.MasterParameterCode2Name(ReportFilters(10)) & ", Para2:" & MasterSrv.MasterParameterCode2Name(ReportFilters(11)) & ", Para3:" & MasterSrv.MasterParameterCode2Name(ReportFilters(12)) & ", Para4:" & MasterSrv.MasterParameterCode2Name(ReportFilters(13)) & ", Para5:" & MasterSrv.MasterParameterCode2Name(ReportFilters(14)) & ""
+            Lbl_Header4.Text = "Series Name : " & ReportFilters(3) & ", Para1:" & MasterData.MasterParameterCode2Name(ReportFilters(10)) & ", Para2:" & MasterData.MasterParameterCode2Name(ReportFilters(11)) & ", Para3:" & MasterData.MasterParameterCode2Name(ReportFilters(12)) & ", Para4:" & MasterData.MasterParameterCode2Name(ReportFilters(13)) & ", Para5:" & MasterData.MasterParameterCode2Name(ReportFilters(14)) & ""
             If AppGlobals.Comp_CompanyDateType = CompanyDateType Then
                 Lbl_Header5.Text = "From : " & DisplayDate2(CDate(ReportFilters(4))) & " To : " & DisplayDate2(CDate(ReportFilters(5)))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy")
             End If
             ds = New ADODB.Recordset
-            ds = QueryExec.RunSqlQueryReturn(Tmp_QryCondition, 1)
+            ds = QueryExecutor.RunSqlQueryReturn(Tmp_QryCondition, 1)
             ReportRowNo = 1
             Do While Not ds.EOF
                 If AppGlobals.reportAbort = True Then GoTo exitpoint
@@ -522,7 +522,7 @@ Partial Public Class MixReport2
                     Tmp_List_Item(0) = Format(ds.Fields("dated").Value, "dd-MM-yyyy")
                 End If
                 Tmp_List_Item(1) = Trim(ds.Fields("vchno").Value)
-                Tmp_List_Item(2) = MasterSrv.Vchtype2ShortName(ds.Fields("vchtype").Value)
+                Tmp_List_Item(2) = MasterData.Vchtype2ShortName(ds.Fields("vchtype").Value)
                 Tmp_List_Item(3) = ds.Fields("pname").Value
                 Tmp_List_Item_Cnt = 4
                 Tmp_List_Item(Tmp_List_Item_Cnt) = ds.Fields("Iname").Value

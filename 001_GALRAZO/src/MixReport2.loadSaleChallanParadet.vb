@@ -21,17 +21,17 @@ Partial Public Class MixReport2
             loadLblHeadFootDetail(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
             Dim udtparaitem As MasterConfig.udtMasterItemGrp
-            udtparaitem = MasterCfg.LoadItemGrpMaster(MasterSvc.MasterCode2ParGrpCode(MasterSvc.MasterName2Code(ReportFilters.Item(7), 6, 0)))
+            udtparaitem = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters.Item(7), 6, 0)))
             Dim paramstr As String = Nothing
             If udtparaitem.ParameterConfigType = 0 Then
                 paramstr = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
             Else
-                paramstr = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & MasterSvc.MasterName2Code(ReportFilters.Item(7), 6, 0) & ")"
+                paramstr = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & MasterData.MasterName2Code(ReportFilters.Item(7), 6, 0) & ")"
             End If
 
 
             Dim rsp As New Recordset
-            rsp = QueryExec.RunSqlQueryReturn(paramstr, 1)
+            rsp = QueryExecutor.RunSqlQueryReturn(paramstr, 1)
             Do While rsp.EOF = False
 
                 MastList.Columns.Add("Date", 100, HorizontalAlignment.Center)
@@ -88,21 +88,21 @@ Partial Public Class MixReport2
                 Dim qstr As String
                 If ReportFilters.Item(1) = "Y" Then
                     qstr = "select * from(select dated,refcode,refno,duedate,itemcode,mccode,partycode,vchno,vchcode,vchtype,para1,para2,para3,para4,para5,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select " & QuoteItemNameColumn(ReportFilters.Item(6)) & " from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6)as Iname,(select name from master1 as m where m.code=vchitemref.mccode and m.mastertype=11)as mcname,"
-                    qstr &= " 0 as opqty,(select sum(Mainqty) from vchitemref as ip where ip.vchtype in(11) and ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0 and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterSvc.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5"
+                    qstr &= " 0 as opqty,(select sum(Mainqty) from vchitemref as ip where ip.vchtype in(11) and ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0 and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5"
                     qstr &= " and ip.dated>=" & pub_GetDateConditionString(CDate(ReportFilters.Item(4)), 0, False) & " and ip.dated<=" & pub_GetDateConditionString(CDate(ReportFilters.Item(5)), 0, False)
                     qstr &= " )as qty1,"
                     qstr &= "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
-                    qstr &= ",(select sum(amount) from vchitemref as ip where ip.vchtype in(11) and ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1  and ip.partycode=" & MasterSvc.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
+                    qstr &= ",(select sum(amount) from vchitemref as ip where ip.vchtype in(11) and ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1  and ip.partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
                     qstr &= " and ip.dated>=" & pub_GetDateConditionString(CDate(ReportFilters.Item(4)), 0, False) & " and ip.dated<=" & pub_GetDateConditionString(CDate(ReportFilters.Item(5)), 0, False)
                     qstr &= " ) as amt "
                     qstr &= "  from vchitemref where method=1 and rectype in(" & 8 & ") and refcode = " & CLng(ReportFilters(9)) & " "
                     qstr &= " and dated>=" & pub_GetDateConditionString(CDate(ReportFilters.Item(4)), 0, False) & " and dated<=" & pub_GetDateConditionString(CDate(ReportFilters.Item(5)), 0, False)
-                    qstr &= " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(CStr(ReportFilters(2)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(2)), "'", "''") & "') ) and mccode=" & MasterSvc.MasterName2Code(ReportFilters(2), 11, 0) & ""
+                    qstr &= " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(CStr(ReportFilters(2)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(2)), "'", "''") & "') ) and mccode=" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ""
 
                     '''''''''''''''''''''''''''''''''''''' for maiantaing para where condition ''''''''''''''''''''
                     If udtparaitem.ParameterConfigType = 0 Then
                         If ReportFilters.Item(10) <> "" Then
-                            Dim b As Integer = MasterSvc.MasterParaName2Code(ReportFilters.Item(10), 1, 0, -1)
+                            Dim b As Integer = MasterData.MasterParaName2Code(ReportFilters.Item(10), 1, 0, -1)
                             If b = 0 Then
                                 cqstr &= " and para1 = '" & ReportFilters.Item(10) & "'"
                             Else
@@ -110,7 +110,7 @@ Partial Public Class MixReport2
                             End If
                         End If
                         If ReportFilters.Item(11) <> "" Then
-                            Dim b As Integer = MasterSvc.MasterParaName2Code(ReportFilters.Item(11), 2, 0, -1)
+                            Dim b As Integer = MasterData.MasterParaName2Code(ReportFilters.Item(11), 2, 0, -1)
                             If b = 0 Then
                                 cqstr &= " and para2 = '" & ReportFilters.Item(11) & "'"
                             Else
@@ -118,7 +118,7 @@ Partial Public Class MixReport2
                             End If
                         End If
                         If ReportFilters.Item(12) <> "" Then
-                            Dim b As Integer = MasterSvc.MasterParaName2Code(ReportFilters.Item(12), 3, 0, -1)
+                            Dim b As Integer = MasterData.MasterParaName2Code(ReportFilters.Item(12), 3, 0, -1)
                             If b = 0 Then
                                 cqstr &= " and para3 = '" & ReportFilters.Item(12) & "'"
                             Else
@@ -126,7 +126,7 @@ Partial Public Class MixReport2
                             End If
                         End If
                         If ReportFilters.Item(13) <> "" Then
-                            Dim b As Integer = MasterSvc.MasterParaName2Code(ReportFilters.Item(13), 4, 0, -1)
+                            Dim b As Integer = MasterData.MasterParaName2Code(ReportFilters.Item(13), 4, 0, -1)
                             If b = 0 Then
                                 cqstr &= " and para4 = '" & ReportFilters.Item(13) & "'"
                             Else
@@ -134,7 +134,7 @@ Partial Public Class MixReport2
                             End If
                         End If
                         If ReportFilters.Item(14) <> "" Then
-                            Dim b As Integer = MasterSvc.MasterParaName2Code(ReportFilters.Item(14), 5, 0, -1)
+                            Dim b As Integer = MasterData.MasterParaName2Code(ReportFilters.Item(14), 5, 0, -1)
                             If b = 0 Then
                                 cqstr &= " and para5 = '" & ReportFilters.Item(14) & "'"
                             Else
@@ -142,9 +142,9 @@ Partial Public Class MixReport2
                             End If
                         End If
                     Else
-                        Dim IGrpCode As Long = MasterSvc.MasterCode2ParGrpCode(MasterSvc.MasterName2Code(ReportFilters.Item(7), 6, 0))
+                        Dim IGrpCode As Long = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters.Item(7), 6, 0))
                         If ReportFilters.Item(10) <> "" Then
-                            Dim b As Integer = MasterSvc.MasterParaName2Code(ReportFilters.Item(10), 1, 0, IGrpCode)
+                            Dim b As Integer = MasterData.MasterParaName2Code(ReportFilters.Item(10), 1, 0, IGrpCode)
                             If b = 0 Then
                                 cqstr &= " and para1 = '" & ReportFilters.Item(10) & "'"
                             Else
@@ -152,7 +152,7 @@ Partial Public Class MixReport2
                             End If
                         End If
                         If ReportFilters.Item(11) <> "" Then
-                            Dim b As Integer = MasterSvc.MasterParaName2Code(ReportFilters.Item(11), 2, 0, IGrpCode)
+                            Dim b As Integer = MasterData.MasterParaName2Code(ReportFilters.Item(11), 2, 0, IGrpCode)
                             If b = 0 Then
                                 cqstr &= " and para2 = '" & ReportFilters.Item(11) & "'"
                             Else
@@ -160,7 +160,7 @@ Partial Public Class MixReport2
                             End If
                         End If
                         If ReportFilters.Item(12) <> "" Then
-                            Dim b As Integer = MasterSvc.MasterParaName2Code(ReportFilters.Item(12), 3, 0, IGrpCode)
+                            Dim b As Integer = MasterData.MasterParaName2Code(ReportFilters.Item(12), 3, 0, IGrpCode)
                             If b = 0 Then
                                 cqstr &= " and para3 = '" & ReportFilters.Item(12) & "'"
                             Else
@@ -168,7 +168,7 @@ Partial Public Class MixReport2
                             End If
                         End If
                         If ReportFilters.Item(13) <> "" Then
-                            Dim b As Integer = MasterSvc.MasterParaName2Code(ReportFilters.Item(13), 4, 0, IGrpCode)
+                            Dim b As Integer = MasterData.MasterParaName2Code(ReportFilters.Item(13), 4, 0, IGrpCode)
                             If b = 0 Then
                                 cqstr &= " and para4 = '" & ReportFilters.Item(13) & "'"
                             Else
@@ -176,7 +176,7 @@ Partial Public Class MixReport2
                             End If
                         End If
                         If ReportFilters.Item(14) <> "" Then
-                            Dim b As Integer = MasterSvc.MasterParaName2Code(ReportFilters.Item(14), 5, 0, IGrpCode)
+                            Dim b As Integer = MasterData.MasterParaName2Code(ReportFilters.Item(14), 5, 0, IGrpCode)
                             If b = 0 Then
                                 cqstr &= " and para5 = '" & ReportFilters.Item(14) & "'"
                             Else
@@ -187,7 +187,7 @@ Partial Public Class MixReport2
 
 
                     If ReportFilters(3) <> "--All Series--" Then
-                        qstr &= " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterSvc.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
+                        qstr &= " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
                     Else : qstr &= ""
                     End If
 
@@ -195,24 +195,24 @@ Partial Public Class MixReport2
 
                     qstr &= " union all "
                     qstr &= " select * from(select dated,refcode,refno,duedate,itemcode,mccode,partycode,vchno,vchcode,vchtype,para1,para2,para3,para4,para5,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select " & QuoteItemNameColumn(ReportFilters.Item(6)) & " from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6)as Iname,(select name from master1 as m where m.code=vchitemref.mccode and m.mastertype=11)as mcname,"
-                    qstr &= " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(11) and ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0 and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterSvc.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
+                    qstr &= " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(11) and ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0 and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
                     qstr &= " and ip.dated>=" & pub_GetDateConditionString(CDate(ReportFilters.Item(4)), 0, False) & " and ip.dated<=" & pub_GetDateConditionString(CDate(ReportFilters.Item(5)), 0, False)
-                    qstr &= " )as opqty,(select sum(Mainqty) from vchitemref as ip where ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0    and ip.refcode=vchitemref.refcode and ip.method=2 and ip.partycode=" & MasterSvc.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.vchcode=vchitemref.vchcode and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
+                    qstr &= " )as opqty,(select sum(Mainqty) from vchitemref as ip where ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0    and ip.refcode=vchitemref.refcode and ip.method=2 and ip.partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.vchcode=vchitemref.vchcode and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
                     qstr &= " and ip.dated>=" & pub_GetDateConditionString(CDate(ReportFilters.Item(4)), 0, False) & " and ip.dated<=" & pub_GetDateConditionString(CDate(ReportFilters.Item(5)), 0, False)
                     qstr &= " ) as qty1,"
                     qstr &= "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
-                    qstr &= ",(select sum(amount) from vchitemref as ip where ip.vchtype in(11) and ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterSvc.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
+                    qstr &= ",(select sum(amount) from vchitemref as ip where ip.vchtype in(11) and ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
                     qstr &= " and ip.dated>=" & pub_GetDateConditionString(CDate(ReportFilters.Item(4)), 0, False) & " and ip.dated<=" & pub_GetDateConditionString(CDate(ReportFilters.Item(5)), 0, False)
                     qstr &= " ) as amt "
                     qstr &= "  from vchitemref where method=2 and rectype in(" & 8 & ") and refcode = " & CLng(ReportFilters(9)) & " "
                     qstr &= " and dated>=" & pub_GetDateConditionString(CDate(ReportFilters.Item(4)), 0, False) & " and dated<=" & pub_GetDateConditionString(CDate(ReportFilters.Item(5)), 0, False)
 
-                    qstr &= " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(CStr(ReportFilters(2)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(2)), "'", "''") & "') ) and mccode=" & MasterSvc.MasterName2Code(ReportFilters(2), 11, 0) & ""
+                    qstr &= " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(CStr(ReportFilters(2)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(2)), "'", "''") & "') ) and mccode=" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ""
 
                     '''''''''''''''''''''''''''''''''''''' for maiantaing para where condition ''''''''''''''''''''
                     If udtparaitem.ParameterConfigType = 0 Then
                         If ReportFilters.Item(10) <> "" Then
-                            Dim b As Integer = MasterSvc.MasterParaName2Code(ReportFilters.Item(10), 1, 0, -1)
+                            Dim b As Integer = MasterData.MasterParaName2Code(ReportFilters.Item(10), 1, 0, -1)
                             If b = 0 Then
                                 cqstr &= " and para1 = '" & ReportFilters.Item(10) & "'"
                             Else
@@ -220,7 +220,7 @@ Partial Public Class MixReport2
                             End If
                         End If
                         If ReportFilters.Item(11) <> "" Then
-                            Dim b As Integer = MasterSvc.MasterParaName2Code(ReportFilters.Item(11), 2, 0, -1)
+                            Dim b As Integer = MasterData.MasterParaName2Code(ReportFilters.Item(11), 2, 0, -1)
                             If b = 0 Then
                                 cqstr &= " and para2 = '" & ReportFilters.Item(11) & "'"
                             Else
@@ -228,7 +228,7 @@ Partial Public Class MixReport2
                             End If
                         End If
                         If ReportFilters.Item(12) <> "" Then
-                            Dim b As Integer = MasterSvc.MasterParaName2Code(ReportFilters.Item(12), 3, 0, -1)
+                            Dim b As Integer = MasterData.MasterParaName2Code(ReportFilters.Item(12), 3, 0, -1)
                             If b = 0 Then
                                 cqstr &= " and para3 = '" & ReportFilters.Item(12) & "'"
                             Else
@@ -236,7 +236,7 @@ Partial Public Class MixReport2
                             End If
                         End If
                         If ReportFilters.Item(13) <> "" Then
-                            Dim b As Integer = MasterSvc.MasterParaName2Code(ReportFilters.Item(13), 4, 0, -1)
+                            Dim b As Integer = MasterData.MasterParaName2Code(ReportFilters.Item(13), 4, 0, -1)
                             If b = 0 Then
                                 cqstr &= " and para4 = '" & ReportFilters.Item(13) & "'"
                             Else
@@ -244,7 +244,7 @@ Partial Public Class MixReport2
                             End If
                         End If
                         If ReportFilters.Item(14) <> "" Then
-                            Dim b As Integer = MasterSvc.MasterParaName2Code(ReportFilters.Item(14), 5, 0, -1)
+                            Dim b As Integer = MasterData.MasterParaName2Code(ReportFilters.Item(14), 5, 0, -1)
                             If b = 0 Then
                                 cqstr &= " and para5 = '" & ReportFilters.Item(14) & "'"
                             Else
@@ -252,9 +252,9 @@ Partial Public Class MixReport2
                             End If
                         End If
                     Else
-                        Dim IGrpCode As Long = MasterSvc.MasterCode2ParGrpCode(MasterSvc.MasterName2Code(ReportFilters.Item(7), 6, 0))
+                        Dim IGrpCode As Long = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters.Item(7), 6, 0))
                         If ReportFilters.Item(10) <> "" Then
-                            Dim b As Integer = MasterSvc.MasterParaName2Code(ReportFilters.Item(10), 1, 0, IGrpCode)
+                            Dim b As Integer = MasterData.MasterParaName2Code(ReportFilters.Item(10), 1, 0, IGrpCode)
                             If b = 0 Then
                                 cqstr &= " and para1 = '" & ReportFilters.Item(10) & "'"
                             Else
@@ -262,7 +262,7 @@ Partial Public Class MixReport2
                             End If
                         End If
                         If ReportFilters.Item(11) <> "" Then
-                            Dim b As Integer = MasterSvc.MasterParaName2Code(ReportFilters.Item(11), 2, 0, IGrpCode)
+                            Dim b As Integer = MasterData.MasterParaName2Code(ReportFilters.Item(11), 2, 0, IGrpCode)
                             If b = 0 Then
                                 cqstr &= " and para2 = '" & ReportFilters.Item(11) & "'"
                             Else
@@ -270,7 +270,7 @@ Partial Public Class MixReport2
                             End If
                         End If
                         If ReportFilters.Item(12) <> "" Then
-                            Dim b As Integer = MasterSvc.MasterParaName2Code(ReportFilters.Item(12), 3, 0, IGrpCode)
+                            Dim b As Integer = MasterData.MasterParaName2Code(ReportFilters.Item(12), 3, 0, IGrpCode)
                             If b = 0 Then
                                 cqstr &= " and para3 = '" & ReportFilters.Item(12) & "'"
                             Else
@@ -278,7 +278,7 @@ Partial Public Class MixReport2
                             End If
                         End If
                         If ReportFilters.Item(13) <> "" Then
-                            Dim b As Integer = MasterSvc.MasterParaName2Code(ReportFilters.Item(13), 4, 0, IGrpCode)
+                            Dim b As Integer = MasterData.MasterParaName2Code(ReportFilters.Item(13), 4, 0, IGrpCode)
                             If b = 0 Then
                                 cqstr &= " and para4 = '" & ReportFilters.Item(13) & "'"
                             Else
@@ -286,7 +286,7 @@ Partial Public Class MixReport2
                             End If
                         End If
                         If ReportFilters.Item(14) <> "" Then
-                            Dim b As Integer = MasterSvc.MasterParaName2Code(ReportFilters.Item(14), 5, 0, IGrpCode)
+                            Dim b As Integer = MasterData.MasterParaName2Code(ReportFilters.Item(14), 5, 0, IGrpCode)
                             If b = 0 Then
                                 cqstr &= " and para5 = '" & ReportFilters.Item(14) & "'"
                             Else
@@ -296,7 +296,7 @@ Partial Public Class MixReport2
                     End If
 
                     If ReportFilters(3) <> "--All Series--" Then
-                        qstr &= " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterSvc.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
+                        qstr &= " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
                     Else : qstr &= ""
                     End If
 
@@ -305,11 +305,11 @@ Partial Public Class MixReport2
 
                 Else
                     qstr = "select * from(select dated,refcode,refno,duedate,itemcode,partycode,vchno,vchcode,vchtype,para1,para2,para3,para4,para5,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select " & QuoteItemNameColumn(ReportFilters.Item(6)) & " from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6)as Iname,"
-                    qstr &= " 0 as opqty,(select sum(Mainqty) from vchitemref as ip where ip.vchtype in(11) and ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0 and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterSvc.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
+                    qstr &= " 0 as opqty,(select sum(Mainqty) from vchitemref as ip where ip.vchtype in(11) and ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0 and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
                     qstr &= " and ip.dated>=" & pub_GetDateConditionString(CDate(ReportFilters.Item(4)), 0, False) & " and ip.dated<=" & pub_GetDateConditionString(CDate(ReportFilters.Item(5)), 0, False)
                     qstr &= " )as qty1,"
                     qstr &= "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
-                    qstr &= ",(select sum(amount) from vchitemref as ip where ip.vchtype in(11) and ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1  and ip.partycode=" & MasterSvc.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
+                    qstr &= ",(select sum(amount) from vchitemref as ip where ip.vchtype in(11) and ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1  and ip.partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
                     qstr &= " and ip.dated>=" & pub_GetDateConditionString(CDate(ReportFilters.Item(4)), 0, False) & " and ip.dated<=" & pub_GetDateConditionString(CDate(ReportFilters.Item(5)), 0, False)
                     qstr &= " ) as amt "
                     qstr &= "  from vchitemref where method=1 and rectype in(" & 8 & ") and refcode = " & CLng(ReportFilters(9)) & " "
@@ -321,7 +321,7 @@ Partial Public Class MixReport2
                     '''''''''''''''''''''''''''''''''''''' for maiantaing para where condition ''''''''''''''''''''
                     If udtparaitem.ParameterConfigType = 0 Then
                         If ReportFilters.Item(10) <> "" Then
-                            Dim b As Integer = MasterSvc.MasterParaName2Code(ReportFilters.Item(10), 1, 0, -1)
+                            Dim b As Integer = MasterData.MasterParaName2Code(ReportFilters.Item(10), 1, 0, -1)
                             If b = 0 Then
                                 cqstr &= " and para1 = '" & ReportFilters.Item(10) & "'"
                             Else
@@ -329,7 +329,7 @@ Partial Public Class MixReport2
                             End If
                         End If
                         If ReportFilters.Item(11) <> "" Then
-                            Dim b As Integer = MasterSvc.MasterParaName2Code(ReportFilters.Item(11), 2, 0, -1)
+                            Dim b As Integer = MasterData.MasterParaName2Code(ReportFilters.Item(11), 2, 0, -1)
                             If b = 0 Then
                                 cqstr &= " and para2 = '" & ReportFilters.Item(11) & "'"
                             Else
@@ -337,7 +337,7 @@ Partial Public Class MixReport2
                             End If
                         End If
                         If ReportFilters.Item(12) <> "" Then
-                            Dim b As Integer = MasterSvc.MasterParaName2Code(ReportFilters.Item(12), 3, 0, -1)
+                            Dim b As Integer = MasterData.MasterParaName2Code(ReportFilters.Item(12), 3, 0, -1)
                             If b = 0 Then
                                 cqstr &= " and para3 = '" & ReportFilters.Item(12) & "'"
                             Else
@@ -345,7 +345,7 @@ Partial Public Class MixReport2
                             End If
                         End If
                         If ReportFilters.Item(13) <> "" Then
-                            Dim b As Integer = MasterSvc.MasterParaName2Code(ReportFilters.Item(13), 4, 0, -1)
+                            Dim b As Integer = MasterData.MasterParaName2Code(ReportFilters.Item(13), 4, 0, -1)
                             If b = 0 Then
                                 cqstr &= " and para4 = '" & ReportFilters.Item(13) & "'"
                             Else
@@ -353,7 +353,7 @@ Partial Public Class MixReport2
                             End If
                         End If
                         If ReportFilters.Item(14) <> "" Then
-                            Dim b As Integer = MasterSvc.MasterParaName2Code(ReportFilters.Item(14), 5, 0, -1)
+                            Dim b As Integer = MasterData.MasterParaName2Code(ReportFilters.Item(14), 5, 0, -1)
                             If b = 0 Then
                                 cqstr &= " and para5 = '" & ReportFilters.Item(14) & "'"
                             Else
@@ -361,9 +361,9 @@ Partial Public Class MixReport2
                             End If
                         End If
                     Else
-                        Dim IGrpCode As Long = MasterSvc.MasterCode2ParGrpCode(MasterSvc.MasterName2Code(ReportFilters.Item(7), 6, 0))
+                        Dim IGrpCode As Long = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters.Item(7), 6, 0))
                         If ReportFilters.Item(10) <> "" Then
-                            Dim b As Integer = MasterSvc.MasterParaName2Code(ReportFilters.Item(10), 1, 0, IGrpCode)
+                            Dim b As Integer = MasterData.MasterParaName2Code(ReportFilters.Item(10), 1, 0, IGrpCode)
                             If b = 0 Then
                                 cqstr &= " and para1 = '" & ReportFilters.Item(10) & "'"
                             Else
@@ -371,7 +371,7 @@ Partial Public Class MixReport2
                             End If
                         End If
                         If ReportFilters.Item(11) <> "" Then
-                            Dim b As Integer = MasterSvc.MasterParaName2Code(ReportFilters.Item(11), 2, 0, IGrpCode)
+                            Dim b As Integer = MasterData.MasterParaName2Code(ReportFilters.Item(11), 2, 0, IGrpCode)
                             If b = 0 Then
                                 cqstr &= " and para2 = '" & ReportFilters.Item(11) & "'"
                             Else
@@ -379,7 +379,7 @@ Partial Public Class MixReport2
                             End If
                         End If
                         If ReportFilters.Item(12) <> "" Then
-                            Dim b As Integer = MasterSvc.MasterParaName2Code(ReportFilters.Item(12), 3, 0, IGrpCode)
+                            Dim b As Integer = MasterData.MasterParaName2Code(ReportFilters.Item(12), 3, 0, IGrpCode)
                             If b = 0 Then
                                 cqstr &= " and para3 = '" & ReportFilters.Item(12) & "'"
                             Else
@@ -387,7 +387,7 @@ Partial Public Class MixReport2
                             End If
                         End If
                         If ReportFilters.Item(13) <> "" Then
-                            Dim b As Integer = MasterSvc.MasterParaName2Code(ReportFilters.Item(13), 4, 0, IGrpCode)
+                            Dim b As Integer = MasterData.MasterParaName2Code(ReportFilters.Item(13), 4, 0, IGrpCode)
                             If b = 0 Then
                                 cqstr &= " and para4 = '" & ReportFilters.Item(13) & "'"
                             Else
@@ -395,7 +395,7 @@ Partial Public Class MixReport2
                             End If
                         End If
                         If ReportFilters.Item(14) <> "" Then
-                            Dim b As Integer = MasterSvc.MasterParaName2Code(ReportFilters.Item(14), 5, 0, IGrpCode)
+                            Dim b As Integer = MasterData.MasterParaName2Code(ReportFilters.Item(14), 5, 0, IGrpCode)
                             If b = 0 Then
                                 cqstr &= " and para5 = '" & ReportFilters.Item(14) & "'"
                             Else
@@ -405,7 +405,7 @@ Partial Public Class MixReport2
                     End If
 
                     If ReportFilters(3) <> "--All Series--" Then
-                        qstr &= " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterSvc.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
+                        qstr &= " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
                     Else : qstr &= ""
                     End If
                     qstr &= cqstr & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,vchtype,para1,para2,para3,para4,para5,partycode) as v"
@@ -413,13 +413,13 @@ Partial Public Class MixReport2
 
                     qstr &= " union all "
                     qstr &= " select * from(select dated,refcode,refno,duedate,itemcode,partycode,vchno,vchcode,vchtype,para1,para2,para3,para4,para5,(select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,(select name from master1 as m where m.code=vchitemref.partycode) as pname,(select " & QuoteItemNameColumn(ReportFilters.Item(6)) & " from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6)as Iname,"
-                    qstr &= " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(11) and ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0 and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterSvc.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
+                    qstr &= " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(11) and ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0 and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
                     qstr &= " and ip.dated>=" & pub_GetDateConditionString(CDate(ReportFilters.Item(4)), 0, False) & " and ip.dated<=" & pub_GetDateConditionString(CDate(ReportFilters.Item(5)), 0, False)
-                    qstr &= " )as opqty,(select sum(Mainqty) from vchitemref as ip where ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0    and ip.refcode=vchitemref.refcode and ip.method=2 and ip.partycode=" & MasterSvc.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.vchcode=vchitemref.vchcode and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
+                    qstr &= " )as opqty,(select sum(Mainqty) from vchitemref as ip where ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0    and ip.refcode=vchitemref.refcode and ip.method=2 and ip.partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(7), 6, 0) & " and ip.vchcode=vchitemref.vchcode and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
                     qstr &= " and ip.dated>=" & pub_GetDateConditionString(CDate(ReportFilters.Item(4)), 0, False) & " and ip.dated<=" & pub_GetDateConditionString(CDate(ReportFilters.Item(5)), 0, False)
                     qstr &= " ) as qty1,"
                     qstr &= "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
-                    qstr &= ",(select sum(amount) from vchitemref as ip where ip.vchtype in(11) and ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterSvc.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterSvc.MasterName2Code(ReportFilters(7), 6, 0) & "  and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
+                    qstr &= ",(select sum(amount) from vchitemref as ip where ip.vchtype in(11) and ip.rectype in(" & 8 & ") and ip.itemcode=vchitemref.itemcode and ip.vchtype<>0   and ip.refcode=vchitemref.refcode and ip.method=1 and ip.partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and ip.itemcode=" & MasterData.MasterName2Code(ReportFilters(7), 6, 0) & "  and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5 "
                     qstr &= " and ip.dated>=" & pub_GetDateConditionString(CDate(ReportFilters.Item(4)), 0, False) & " and ip.dated<=" & pub_GetDateConditionString(CDate(ReportFilters.Item(5)), 0, False)
                     qstr &= " ) as amt "
                     qstr &= "  from vchitemref where method=2 and rectype in(" & 8 & ") and refcode = " & CLng(ReportFilters(9)) & " "
@@ -430,7 +430,7 @@ Partial Public Class MixReport2
                     '''''''''''''''''''''''''''''''''''''' for maiantaing para where condition ''''''''''''''''''''
                     If udtparaitem.ParameterConfigType = 0 Then
                         If ReportFilters.Item(10) <> "" Then
-                            Dim b As Integer = MasterSvc.MasterParaName2Code(ReportFilters.Item(10), 1, 0, -1)
+                            Dim b As Integer = MasterData.MasterParaName2Code(ReportFilters.Item(10), 1, 0, -1)
                             If b = 0 Then
                                 cqstr &= " and para1 = '" & ReportFilters.Item(10) & "'"
                             Else
@@ -438,7 +438,7 @@ Partial Public Class MixReport2
                             End If
                         End If
                         If ReportFilters.Item(11) <> "" Then
-                            Dim b As Integer = MasterSvc.MasterParaName2Code(ReportFilters.Item(11), 2, 0, -1)
+                            Dim b As Integer = MasterData.MasterParaName2Code(ReportFilters.Item(11), 2, 0, -1)
                             If b = 0 Then
                                 cqstr &= " and para2 = '" & ReportFilters.Item(11) & "'"
                             Else
@@ -446,7 +446,7 @@ Partial Public Class MixReport2
                             End If
                         End If
                         If ReportFilters.Item(12) <> "" Then
-                            Dim b As Integer = MasterSvc.MasterParaName2Code(ReportFilters.Item(12), 3, 0, -1)
+                            Dim b As Integer = MasterData.MasterParaName2Code(ReportFilters.Item(12), 3, 0, -1)
                             If b = 0 Then
                                 cqstr &= " and para3 = '" & ReportFilters.Item(12) & "'"
                             Else
@@ -454,7 +454,7 @@ Partial Public Class MixReport2
                             End If
                         End If
                         If ReportFilters.Item(13) <> "" Then
-                            Dim b As Integer = MasterSvc.MasterParaName2Code(ReportFilters.Item(13), 4, 0, -1)
+                            Dim b As Integer = MasterData.MasterParaName2Code(ReportFilters.Item(13), 4, 0, -1)
                             If b = 0 Then
                                 cqstr &= " and para4 = '" & ReportFilters.Item(13) & "'"
                             Else
@@ -462,7 +462,7 @@ Partial Public Class MixReport2
                             End If
                         End If
                         If ReportFilters.Item(14) <> "" Then
-                            Dim b As Integer = MasterSvc.MasterParaName2Code(ReportFilters.Item(14), 5, 0, -1)
+                            Dim b As Integer = MasterData.MasterParaName2Code(ReportFilters.Item(14), 5, 0, -1)
                             If b = 0 Then
                                 cqstr &= " and para5 = '" & ReportFilters.Item(14) & "'"
                             Else
@@ -470,9 +470,9 @@ Partial Public Class MixReport2
                             End If
                         End If
                     Else
-                        Dim IGrpCode As Long = MasterSvc.MasterCode2ParGrpCode(MasterSvc.MasterName2Code(ReportFilters.Item(7), 6, 0))
+                        Dim IGrpCode As Long = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters.Item(7), 6, 0))
                         If ReportFilters.Item(10) <> "" Then
-                            Dim b As Integer = MasterSvc.MasterParaName2Code(ReportFilters.Item(10), 1, 0, IGrpCode)
+                            Dim b As Integer = MasterData.MasterParaName2Code(ReportFilters.Item(10), 1, 0, IGrpCode)
                             If b = 0 Then
                                 cqstr &= " and para1 = '" & ReportFilters.Item(10) & "'"
                             Else
@@ -480,7 +480,7 @@ Partial Public Class MixReport2
                             End If
                         End If
                         If ReportFilters.Item(11) <> "" Then
-                            Dim b As Integer = MasterSvc.MasterParaName2Code(ReportFilters.Item(11), 2, 0, IGrpCode)
+                            Dim b As Integer = MasterData.MasterParaName2Code(ReportFilters.Item(11), 2, 0, IGrpCode)
                             If b = 0 Then
                                 cqstr &= " and para2 = '" & ReportFilters.Item(11) & "'"
                             Else
@@ -488,7 +488,7 @@ Partial Public Class MixReport2
                             End If
                         End If
                         If ReportFilters.Item(12) <> "" Then
-                            Dim b As Integer = MasterSvc.MasterParaName2Code(ReportFilters.Item(12), 3, 0, IGrpCode)
+                            Dim b As Integer = MasterData.MasterParaName2Code(ReportFilters.Item(12), 3, 0, IGrpCode)
                             If b = 0 Then
                                 cqstr &= " and para3 = '" & ReportFilters.Item(12) & "'"
                             Else
@@ -496,7 +496,7 @@ Partial Public Class MixReport2
                             End If
                         End If
                         If ReportFilters.Item(13) <> "" Then
-                            Dim b As Integer = MasterSvc.MasterParaName2Code(ReportFilters.Item(13), 4, 0, IGrpCode)
+                            Dim b As Integer = MasterData.MasterParaName2Code(ReportFilters.Item(13), 4, 0, IGrpCode)
                             If b = 0 Then
                                 cqstr &= " and para4 = '" & ReportFilters.Item(13) & "'"
                             Else
@@ -504,7 +504,7 @@ Partial Public Class MixReport2
                             End If
                         End If
                         If ReportFilters.Item(14) <> "" Then
-                            Dim b As Integer = MasterSvc.MasterParaName2Code(ReportFilters.Item(14), 5, 0, IGrpCode)
+                            Dim b As Integer = MasterData.MasterParaName2Code(ReportFilters.Item(14), 5, 0, IGrpCode)
                             If b = 0 Then
                                 cqstr &= " and para5 = '" & ReportFilters.Item(14) & "'"
                             Else
@@ -514,7 +514,7 @@ Partial Public Class MixReport2
                     End If
 
                     If ReportFilters(3) <> "--All Series--" Then
-                        qstr &= " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterSvc.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
+                        qstr &= " and vchcode in(select vchcode from tran1 where tran1.seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(3), 11) & ")  "
                     Else : qstr &= ""
                     End If
                     qstr &= cqstr & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,vchtype,para1,para2,para3,para4,para5,partycode) as v order by dated,vchno,refcode"
@@ -524,7 +524,7 @@ Partial Public Class MixReport2
 
                 Lbl_Header2.Text = "Account Name : " & ReportFilters.Item(0)
                 Lbl_Header3.Text = "Item Name : " & ReportFilters.Item(7)
-                Lbl_Header4.Text = "Series Name : " & ReportFilters.Item(3) & ", Para1:" & MasterSvc.MasterParameterCode2Name(ReportFilters.Item(10)) & ", Para2:" & MasterSvc.MasterParameterCode2Name(ReportFilters.Item(11)) & ", Para3:" & MasterSvc.MasterParameterCode2Name(ReportFilters.Item(12)) & ", Para4:" & MasterSvc.MasterParameterCode2Name(ReportFilters.Item(13)) & ", Para5:" & MasterSvc.MasterParameterCode2Name(ReportFilters.Item(14)) & ""
+                Lbl_Header4.Text = "Series Name : " & ReportFilters.Item(3) & ", Para1:" & MasterData.MasterParameterCode2Name(ReportFilters.Item(10)) & ", Para2:" & MasterData.MasterParameterCode2Name(ReportFilters.Item(11)) & ", Para3:" & MasterData.MasterParameterCode2Name(ReportFilters.Item(12)) & ", Para4:" & MasterData.MasterParameterCode2Name(ReportFilters.Item(13)) & ", Para5:" & MasterData.MasterParameterCode2Name(ReportFilters.Item(14)) & ""
                 If AppGlobals.Comp_CompanyDateType = AltDateType Then
                     Lbl_Header5.Text = "From : " & pub_GetDate(CDate(ReportFilters.Item(4))) & " To : " & pub_GetDate(CDate(ReportFilters.Item(5)))
                 Else
@@ -532,7 +532,7 @@ Partial Public Class MixReport2
                 End If
 
                 Dim MyRecordset As New Recordset
-                MyRecordset = QueryExec.RunSqlQueryReturn(qstr, 1)
+                MyRecordset = QueryExecutor.RunSqlQueryReturn(qstr, 1)
 
                 ReportRowNo = 1
                 Do While MyRecordset.EOF = False
@@ -552,7 +552,7 @@ Partial Public Class MixReport2
                         Drow(0) = Format(MyRecordset.Fields.Item("dated").Value, "dd-MM-yyyy")
                     End If
                     Drow(1) = Trim(MyRecordset.Fields.Item("vchno").Value)
-                    Drow(2) = MasterSvc.Vchtype2ShortName(MyRecordset.Fields.Item("vchtype").Value)
+                    Drow(2) = MasterData.Vchtype2ShortName(MyRecordset.Fields.Item("vchtype").Value)
                     Drow(3) = MyRecordset.Fields.Item("pname").Value
                     i = 4
                     Drow(i) = MyRecordset.Fields.Item("Iname").Value

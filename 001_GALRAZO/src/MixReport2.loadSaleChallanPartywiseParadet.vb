@@ -55,7 +55,7 @@ Partial Public Class MixReport2
             parameter_where = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & ms.MasterName2Code(ReportFilters(2), 6, 0) & ")"
         End If
         NParameter = New ADODB.Recordset
-        NParameter = ExecQuery.RunSqlQueryReturn(parameter_where, 1)
+        NParameter = QueryExecutor.RunSqlQueryReturn(parameter_where, 1)
 
         ' Each configuration row adds a full column set and reruns the detail query. With no row,
         ' the list gets no columns or items, and only the ReportEnd steps run.
@@ -336,7 +336,7 @@ Partial Public Class MixReport2
             Sub_Tot_Item_Challan_Wise = 0
             Sub_Item_challan_wise = 0
             NComponentItem = New ADODB.Recordset
-            NComponentItem = ExecQuery.RunSqlQueryReturn(ComponentItem_where, 1)
+            NComponentItem = QueryExecutor.RunSqlQueryReturn(ComponentItem_where, 1)
             ' ReportRowIndex starts at 1 and is read before it is advanced. Row 3 of 4 sets the
             ' bar to 75, and the last row sets it to 100.
             ReportRowIndex = 1

@@ -104,30 +104,30 @@ Partial Public Class MixReport2
             SSQL = SSQL + "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
             If (UCase(ReportFilters(6)) = "ALL") Then
                 ' This Main Qty
-                SSQL = SSQL + " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode   and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1  and ip.vchcode=vchitemref.vchcode) as mqty1,0 as tlmqty1,0 as pmqty1,"
+                SSQL = SSQL + " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode   and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1  and ip.vchcode=vchitemref.vchcode) as mqty1,0 as tlmqty1,0 as pmqty1,"
                 ' Unit names come from the item's v1, v4 and v8 entries for main, alternate and
                 ' sub units. The adjustment half uses the same mapping, and the two must match.
                 SSQL = SSQL + "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as munit, "
                 ' This Alt Qty
-                SSQL = SSQL + " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode   and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1  and ip.vchcode=vchitemref.vchcode) as aqty1,0 as tlaqty1,0 as paqty1,"
+                SSQL = SSQL + " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode   and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1  and ip.vchcode=vchitemref.vchcode) as aqty1,0 as tlaqty1,0 as paqty1,"
                 SSQL = SSQL + "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as aunit, "
                 ' This Sub Qty
-                SSQL = SSQL + " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode   and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1  and ip.vchcode=vchitemref.vchcode) as sqty1,0 as tlsqty1,0 as psqty1,"
+                SSQL = SSQL + " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode   and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1  and ip.vchcode=vchitemref.vchcode) as sqty1,0 as tlsqty1,0 as psqty1,"
                 SSQL = SSQL + "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as sunit, "
             ElseIf (ReportFilters(6) = "Main") Then
                 ' This Main Qty
-                SSQL = SSQL + " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode   and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1  and ip.vchcode=vchitemref.vchcode) as qty1,0 as tlqty1,0 as pqty1,"
+                SSQL = SSQL + " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode   and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1  and ip.vchcode=vchitemref.vchcode) as qty1,0 as tlqty1,0 as pqty1,"
                 SSQL = SSQL + "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             ElseIf (ReportFilters(6) = "Alternate") Then
                 ' This Alt Qty
-                SSQL = SSQL + " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode   and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1  and ip.vchcode=vchitemref.vchcode) as qty1,0 as tlqty1,0 as pqty1,"
+                SSQL = SSQL + " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode   and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1  and ip.vchcode=vchitemref.vchcode) as qty1,0 as tlqty1,0 as pqty1,"
                 SSQL = SSQL + "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             ElseIf (ReportFilters(6) = "Sub") Then
                 ' This Sub Qty
-                SSQL = SSQL + " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode   and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1  and ip.vchcode=vchitemref.vchcode) as qty1,0 as tlqty1,0 as pqty1,"
+                SSQL = SSQL + " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode   and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1  and ip.vchcode=vchitemref.vchcode) as qty1,0 as tlqty1,0 as pqty1,"
                 SSQL = SSQL + "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             End If
-            SSQL = SSQL + " (select sum(amount) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode   and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1  and ip.vchcode=vchitemref.vchcode) as amt,0 as tlamt"
+            SSQL = SSQL + " (select sum(amount) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode   and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1  and ip.vchcode=vchitemref.vchcode) as amt,0 as tlamt"
 
 
 
@@ -138,8 +138,8 @@ Partial Public Class MixReport2
             End If
             ' Only one item, MC and bin are selected. MasterName2Code turns each name into a code,
             ' using the same type numbers as the subqueries.
-            SSQL = SSQL + " and itemcode = " & MasterSvc.MasterName2Code(ReportFilters(2), 6) & " and mccode = " & MasterSvc.MasterName2Code(ReportFilters(10), 11) & " and bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130) & " "
-            SSQL = SSQL + " and partycode = " & MasterSvc.MasterName2Code(ReportFilters(0), 2) & ""
+            SSQL = SSQL + " and itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6) & " and mccode = " & MasterData.MasterName2Code(ReportFilters(10), 11) & " and bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & " "
+            SSQL = SSQL + " and partycode = " & MasterData.MasterName2Code(ReportFilters(0), 2) & ""
             ' Quotes in the ref number are doubled to keep the SQL string literal intact.
             ' Appending "" turns a Nothing entry into an empty string.
             SSQL = SSQL + " and refno = '" & Replace(ReportFilters(1) & "", "'", "''") & "' and refcode =" & RefCodeSql & "  and rectype = " & RecTypeSql & ""
@@ -156,44 +156,44 @@ Partial Public Class MixReport2
             ' quantities.
             If (UCase(ReportFilters(6)) = "ALL") Then
                 ' This Main Qty
-                SSQL = SSQL + " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=2  and ip.vchcode=vchitemref.vchcode) as mqty1,"
+                SSQL = SSQL + " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=2  and ip.vchcode=vchitemref.vchcode) as mqty1,"
                 ' The tl columns repeat the method 1 total from the order half. The loop uses them
                 ' to seed the pending balance and to work out the average order price. A sum over
                 ' no rows gives NULL, which the loop turns into 0 for the balance.
-                SSQL = SSQL + " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1) as tlmqty1,"
-                SSQL = SSQL + " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.vchcode=vchitemref.vchcode) as pmqty1,"
+                SSQL = SSQL + " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1) as tlmqty1,"
+                SSQL = SSQL + " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.vchcode=vchitemref.vchcode) as pmqty1,"
                 SSQL = SSQL + "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as munit, "
                 ' This Alt Qty
-                SSQL = SSQL + " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=2  and ip.vchcode=vchitemref.vchcode) as aqty1,"
-                SSQL = SSQL + " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1) as tlaqty1,"
-                SSQL = SSQL + " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.vchcode=vchitemref.vchcode) as paqty1,"
+                SSQL = SSQL + " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=2  and ip.vchcode=vchitemref.vchcode) as aqty1,"
+                SSQL = SSQL + " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1) as tlaqty1,"
+                SSQL = SSQL + " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.vchcode=vchitemref.vchcode) as paqty1,"
                 SSQL = SSQL + "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as aunit, "
                 ' This Sub Qty
-                SSQL = SSQL + " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=2  and ip.vchcode=vchitemref.vchcode) as sqty1,"
-                SSQL = SSQL + " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1) as tlsqty1,"
-                SSQL = SSQL + " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.vchcode=vchitemref.vchcode) as psqty1,"
+                SSQL = SSQL + " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=2  and ip.vchcode=vchitemref.vchcode) as sqty1,"
+                SSQL = SSQL + " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1) as tlsqty1,"
+                SSQL = SSQL + " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.vchcode=vchitemref.vchcode) as psqty1,"
                 SSQL = SSQL + "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as sunit, "
             ElseIf (ReportFilters(6) = "Main") Then
                 ' This Main Qty
-                SSQL = SSQL + " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=2  and ip.vchcode=vchitemref.vchcode) as qty1,"
-                SSQL = SSQL + " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1) as tlqty1,"
-                SSQL = SSQL + " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.vchcode=vchitemref.vchcode) as pqty1,"
+                SSQL = SSQL + " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=2  and ip.vchcode=vchitemref.vchcode) as qty1,"
+                SSQL = SSQL + " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1) as tlqty1,"
+                SSQL = SSQL + " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.vchcode=vchitemref.vchcode) as pqty1,"
                 SSQL = SSQL + "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             ElseIf (ReportFilters(6) = "Alternate") Then
                 ' This Alt Qty
-                SSQL = SSQL + " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=2  and ip.vchcode=vchitemref.vchcode) as qty1,"
-                SSQL = SSQL + " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1) as tlqty1,"
-                SSQL = SSQL + " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.vchcode=vchitemref.vchcode) as pqty1,"
+                SSQL = SSQL + " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=2  and ip.vchcode=vchitemref.vchcode) as qty1,"
+                SSQL = SSQL + " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1) as tlqty1,"
+                SSQL = SSQL + " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.vchcode=vchitemref.vchcode) as pqty1,"
                 SSQL = SSQL + "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             ElseIf (ReportFilters(6) = "Sub") Then
                 ' This Sub Qty
-                SSQL = SSQL + " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=2  and ip.vchcode=vchitemref.vchcode) as qty1,"
-                SSQL = SSQL + " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1) as tlqty1,"
-                SSQL = SSQL + " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.vchcode=vchitemref.vchcode) as pqty1,"
+                SSQL = SSQL + " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=2  and ip.vchcode=vchitemref.vchcode) as qty1,"
+                SSQL = SSQL + " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1) as tlqty1,"
+                SSQL = SSQL + " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.vchcode=vchitemref.vchcode) as pqty1,"
                 SSQL = SSQL + "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             End If
-            SSQL = SSQL + " (select sum(amount)*-1 from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=2  and ip.vchcode=vchitemref.vchcode) as amt,"
-            SSQL = SSQL + " (select sum(amount) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1) as tlamt"
+            SSQL = SSQL + " (select sum(amount)*-1 from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=2  and ip.vchcode=vchitemref.vchcode) as amt,"
+            SSQL = SSQL + " (select sum(amount) from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1) as tlamt"
 
 
             If (ReportFilters(5) = "Due") Then
@@ -203,8 +203,8 @@ Partial Public Class MixReport2
             Else
                 SSQL = SSQL + "  from vchitemref where method=2 and rectype = " & RecTypeSql & " " + " and dated>=" & GetSqlDate(CDate(ReportFilters(3))) + "  and dated<=" & GetSqlDate(CDate(ReportFilters(4))) + ""
             End If
-            SSQL = SSQL + " and itemcode = " & MasterSvc.MasterName2Code(ReportFilters(2), 6) & " and mccode = " & MasterSvc.MasterName2Code(ReportFilters(10), 11) & " and bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130) & " "
-            SSQL = SSQL + " and partycode = " & MasterSvc.MasterName2Code(ReportFilters(0), 2) & ""
+            SSQL = SSQL + " and itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6) & " and mccode = " & MasterData.MasterName2Code(ReportFilters(10), 11) & " and bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & " "
+            SSQL = SSQL + " and partycode = " & MasterData.MasterName2Code(ReportFilters(0), 2) & ""
             SSQL = SSQL + " and refno = '" & Replace(ReportFilters(1) & "", "'", "''") & "' and refcode =" & RefCodeSql & "  and rectype = " & RecTypeSql & ""
             SSQL = SSQL + " group by dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype"
             ' This ORDER BY applies to the whole UNION ALL. The running Pending balance in the
@@ -237,7 +237,7 @@ Partial Public Class MixReport2
             pstotqty1 = 0
 
             rsreport = New ADODB.Recordset
-            rsreport = QueryExec.RunSqlQueryReturn(SSQL, 1)
+            rsreport = QueryExecutor.RunSqlQueryReturn(SSQL, 1)
             cnt = 1
             Do While (rsreport.EOF = False)
 
@@ -319,7 +319,7 @@ Partial Public Class MixReport2
                         Total_Footer(Fld_Cnt) = Trim(rsreport.Fields("vchno").Value)
                         Fld_Cnt += 1
                     End If
-                    Total_Footer(Fld_Cnt) = MasterSvc.Vchtype2ShortName(rsreport.Fields("vchtype").Value)
+                    Total_Footer(Fld_Cnt) = MasterData.Vchtype2ShortName(rsreport.Fields("vchtype").Value)
                     Fld_Cnt += 1
                     Total_Footer(Fld_Cnt) = rsreport.Fields("Iname").Value
                     Fld_Cnt += 1
@@ -445,7 +445,7 @@ Partial Public Class MixReport2
                         Total_Footer(Fld_Cnt) = Trim(rsreport.Fields("vchno").Value)
                         Fld_Cnt += 1
                     End If
-                    Total_Footer(Fld_Cnt) = MasterSvc.Vchtype2ShortName(rsreport.Fields("vchtype").Value)
+                    Total_Footer(Fld_Cnt) = MasterData.Vchtype2ShortName(rsreport.Fields("vchtype").Value)
                     Fld_Cnt += 1
                     Total_Footer(Fld_Cnt) = rsreport.Fields("Iname").Value
                     Fld_Cnt += 1

@@ -54,11 +54,11 @@ Partial Public Class MixReport2
             If ReportFilters.Item(9) = 10 Then
                 LableHading.Text = "Pending Indent Details"
                 PIID = 31
-                PartyCode = objMasterService.MasterName2Code(ReportFilters.Item(0), 11, 0)
+                PartyCode = MasterData.MasterName2Code(ReportFilters.Item(0), 11, 0)
             ElseIf (ReportFilters.Item(9) = 3) Or (ReportFilters.Item(9) = 5) Then
                 LableHading.Text = "Pending Open Sale Orders Details"
                 PIID = 12
-                PartyCode = objMasterService.MasterName2Code(ReportFilters.Item(0), 2, 0)
+                PartyCode = MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0)
             End If
 
             MastList.Items.Clear()
@@ -137,7 +137,7 @@ Partial Public Class MixReport2
             vchcode1 = -1
             ' The ParameterConfigType of the item's parent group decides whether parameter names
             ' below are resolved globally (-1) or within that group (prm).
-            temp = objMasterConfig.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(objMasterService.MasterName2Code(ReportFilters.Item(2), 6, 0)))
+            temp = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0)))
             RefCodeNo = CLng(ReportFilters.Item(8))
             RecTypeNo = CLng(ReportFilters.Item(9))
             ' This is the first half of the UNION ALL and returns the method=1 rows. Its
@@ -176,7 +176,7 @@ Partial Public Class MixReport2
             Else
                 sql_fld = sql_fld & "  from vchitemref where  method=1 and rectype = " & RecTypeNo & "  and vchtype in(" & PIID & ")  and dated>=" & CDateSt(CDate(ReportFilters.Item(3)), 0, False) & "  and dated<=" & CDateSt(CDate(ReportFilters.Item(4)), 0, False) & ""
             End If
-            sql_fld = sql_fld & " and itemcode = " & objMasterService.MasterName2Code(ReportFilters.Item(2), 6, 0) & " and mccode = " & objMasterService.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and bincode=" & objMasterService.MasterName2Code(ReportFilters.Item(11), 130, 0) & " "
+            sql_fld = sql_fld & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0) & " and mccode = " & MasterData.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130, 0) & " "
             sql_fld = sql_fld & " and partycode = " & PartyCode & ""
             ' Each non-empty parameter filter adds one condition. A name that MasterParaName2Code
             ' resolves (prno <> 0) is matched as "@#@#@#" followed by its code. An unresolved name
@@ -184,7 +184,7 @@ Partial Public Class MixReport2
             ' string.
             If temp.ParameterConfigType = 0 Then
                 If ReportFilters.Item(12) <> "" Then
-                    prno = objMasterService.MasterParaName2Code(ReportFilters.Item(12), 1, 0, -1)
+                    prno = MasterData.MasterParaName2Code(ReportFilters.Item(12), 1, 0, -1)
                     If prno = 0 Then
                         prmfilter = prmfilter & " and para1 = '" & Replace(ReportFilters.Item(12) & "", "'", "''") & "'"
                     Else
@@ -192,7 +192,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(13) <> "" Then
-                    prno = objMasterService.MasterParaName2Code(ReportFilters.Item(13), 2, 0, -1)
+                    prno = MasterData.MasterParaName2Code(ReportFilters.Item(13), 2, 0, -1)
                     If prno = 0 Then
                         prmfilter = prmfilter & " and para2 = '" & Replace(ReportFilters.Item(13) & "", "'", "''") & "'"
                     Else
@@ -200,7 +200,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(14) <> "" Then
-                    prno = objMasterService.MasterParaName2Code(ReportFilters.Item(14), 3, 0, -1)
+                    prno = MasterData.MasterParaName2Code(ReportFilters.Item(14), 3, 0, -1)
                     If prno = 0 Then
                         prmfilter = prmfilter & " and para3 = '" & Replace(ReportFilters.Item(14) & "", "'", "''") & "'"
                     Else
@@ -208,7 +208,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(15) <> "" Then
-                    prno = objMasterService.MasterParaName2Code(ReportFilters.Item(15), 4, 0, -1)
+                    prno = MasterData.MasterParaName2Code(ReportFilters.Item(15), 4, 0, -1)
                     If prno = 0 Then
                         prmfilter = prmfilter & " and para4 = '" & Replace(ReportFilters.Item(15) & "", "'", "''") & "'"
                     Else
@@ -216,7 +216,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(16) <> "" Then
-                    prno = objMasterService.MasterParaName2Code(ReportFilters.Item(16), 5, 0, -1)
+                    prno = MasterData.MasterParaName2Code(ReportFilters.Item(16), 5, 0, -1)
                     If prno = 0 Then
                         prmfilter = prmfilter & " and para5 = '" & Replace(ReportFilters.Item(16) & "", "'", "''") & "'"
                     Else
@@ -225,10 +225,10 @@ Partial Public Class MixReport2
                 End If
             Else
                 ' Same rules as above, but the name lookup is limited to the item's parent group.
-                prm = objMasterService.MasterCode2ParGrpCode(objMasterService.MasterName2Code(ReportFilters.Item(2), 6, 0))
+                prm = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0))
 
                 If ReportFilters.Item(12) <> "" Then
-                    prno = objMasterService.MasterParaName2Code(ReportFilters.Item(12), 1, 0, prm)
+                    prno = MasterData.MasterParaName2Code(ReportFilters.Item(12), 1, 0, prm)
                     If prno = 0 Then
                         prmfilter = prmfilter & " and para1 = '" & Replace(ReportFilters.Item(12) & "", "'", "''") & "'"
                     Else
@@ -236,7 +236,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(13) <> "" Then
-                    prno = objMasterService.MasterParaName2Code(ReportFilters.Item(13), 2, 0, prm)
+                    prno = MasterData.MasterParaName2Code(ReportFilters.Item(13), 2, 0, prm)
                     If prno = 0 Then
                         prmfilter = prmfilter & " and para2 = '" & Replace(ReportFilters.Item(13) & "", "'", "''") & "'"
                     Else
@@ -244,7 +244,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(14) <> "" Then
-                    prno = objMasterService.MasterParaName2Code(ReportFilters.Item(14), 3, 0, prm)
+                    prno = MasterData.MasterParaName2Code(ReportFilters.Item(14), 3, 0, prm)
                     If prno = 0 Then
                         prmfilter = prmfilter & " and para3 = '" & Replace(ReportFilters.Item(14) & "", "'", "''") & "'"
                     Else
@@ -252,7 +252,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(15) <> "" Then
-                    prno = objMasterService.MasterParaName2Code(ReportFilters.Item(15), 4, 0, prm)
+                    prno = MasterData.MasterParaName2Code(ReportFilters.Item(15), 4, 0, prm)
                     If prno = 0 Then
                         prmfilter = prmfilter & " and para4 = '" & Replace(ReportFilters.Item(15) & "", "'", "''") & "'"
                     Else
@@ -260,7 +260,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters.Item(16) <> "" Then
-                    prno = objMasterService.MasterParaName2Code(ReportFilters.Item(16), 5, 0, prm)
+                    prno = MasterData.MasterParaName2Code(ReportFilters.Item(16), 5, 0, prm)
                     If prno = 0 Then
                         prmfilter = prmfilter & " and para5 = '" & Replace(ReportFilters.Item(16) & "", "'", "''") & "'"
                     Else
@@ -356,7 +356,7 @@ Partial Public Class MixReport2
             SnQty = 0
 
             Dim AdoRs As ADODB.Recordset = New ADODB.Recordset
-            AdoRs = objExecuteQuery.RunSqlQueryReturn(sql_fld, 1)
+            AdoRs = QueryExecutor.RunSqlQueryReturn(sql_fld, 1)
             ' Counting from 1 makes the last row give 100. For example, row 3 of 12 sets (3 / 12)
             ' * 100 = 25.
             tmp_enter_cnt = 1
@@ -425,7 +425,7 @@ Partial Public Class MixReport2
                     colno = colno + 1
                     MST(colno) = Trim(AdoRs.Fields("vchno").Value)
                     colno = colno + 1
-                    MST(colno) = objMasterService.Vchtype2ShortName(AdoRs.Fields("vchtype").Value)
+                    MST(colno) = MasterData.Vchtype2ShortName(AdoRs.Fields("vchtype").Value)
                     colno = colno + 1
                     MST(colno) = AdoRs.Fields("pname").Value
                     colno = colno + 1
@@ -526,7 +526,7 @@ Partial Public Class MixReport2
                     colno = colno + 1
                     MST(colno) = Trim(AdoRs.Fields("vchno").Value)
                     colno = colno + 1
-                    MST(colno) = objMasterService.Vchtype2ShortName(AdoRs.Fields("vchtype").Value)
+                    MST(colno) = MasterData.Vchtype2ShortName(AdoRs.Fields("vchtype").Value)
                     colno = colno + 1
 
                     MST(colno) = AdoRs.Fields("pname").Value

@@ -34,11 +34,11 @@ Partial Public Class MixReport2
             If ReportFilters(9) = 37 Or ReportFilters(9) = 39 Or ReportFilters(9) = 38 Then
                 LableHading.Text = "Pending Indent Details"
                 nvchtype = 31
-                npartycode = AppGlobals.Masters.MasterName2Code(ReportFilters(0), 11, 0)
+                npartycode = AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 11, 0)
             ElseIf ReportFilters(9) = 3 Or ReportFilters(9) = 5 Then
                 LableHading.Text = "Pending Sale Orders Details"
                 nvchtype = 12
-                npartycode = AppGlobals.Masters.MasterName2Code(ReportFilters(0), 2, 0)
+                npartycode = AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 2, 0)
             End If
             MastList.Items.Clear()
             MastList.Columns.Clear()
@@ -95,10 +95,10 @@ Partial Public Class MixReport2
             Else
                 Lbl_Header2.Text = "Date From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
             End If
-            If AppGlobals.Config.EnableBin Then
-                Lbl_Header3.Text = "Bin Name : " & ReportFilters(11) & ", Para1:" & AppGlobals.Masters.MasterParameterCode2Name(ReportFilters(12)) & ", Para2:" & AppGlobals.Masters.MasterParameterCode2Name(ReportFilters(13)) & ", Para3:" & AppGlobals.Masters.MasterParameterCode2Name(ReportFilters(14)) & ", Para4:" & AppGlobals.Masters.MasterParameterCode2Name(ReportFilters(15)) & ", Para5:" & AppGlobals.Masters.MasterParameterCode2Name(ReportFilters(16)) & ""
+            If AppGlobals.InventorySettings.EnableBin Then
+                Lbl_Header3.Text = "Bin Name : " & ReportFilters(11) & ", Para1:" & AppGlobals.MasterData.MasterParameterCode2Name(ReportFilters(12)) & ", Para2:" & AppGlobals.MasterData.MasterParameterCode2Name(ReportFilters(13)) & ", Para3:" & AppGlobals.MasterData.MasterParameterCode2Name(ReportFilters(14)) & ", Para4:" & AppGlobals.MasterData.MasterParameterCode2Name(ReportFilters(15)) & ", Para5:" & AppGlobals.MasterData.MasterParameterCode2Name(ReportFilters(16)) & ""
             Else
-                Lbl_Header3.Text = "Para1:" & AppGlobals.Masters.MasterParameterCode2Name(ReportFilters(12)) & ", Para2:" & AppGlobals.Masters.MasterParameterCode2Name(ReportFilters(13)) & ", Para3:" & AppGlobals.Masters.MasterParameterCode2Name(ReportFilters(14)) & ", Para4:" & AppGlobals.Masters.MasterParameterCode2Name(ReportFilters(15)) & ", Para5:" & AppGlobals.Masters.MasterParameterCode2Name(ReportFilters(16)) & ""
+                Lbl_Header3.Text = "Para1:" & AppGlobals.MasterData.MasterParameterCode2Name(ReportFilters(12)) & ", Para2:" & AppGlobals.MasterData.MasterParameterCode2Name(ReportFilters(13)) & ", Para3:" & AppGlobals.MasterData.MasterParameterCode2Name(ReportFilters(14)) & ", Para4:" & AppGlobals.MasterData.MasterParameterCode2Name(ReportFilters(15)) & ", Para5:" & AppGlobals.MasterData.MasterParameterCode2Name(ReportFilters(16)) & ""
             End If
             Lbl_Header4.Text = "Item Name : " & ReportFilters(2)
             Lbl_Header5.Text = "MC Name : " & ReportFilters(10)
@@ -147,7 +147,7 @@ Partial Public Class MixReport2
             End If
             ' The item is resolved with master type 6, the same type the unit-name subqueries
             ' require. The main, alternate and sub unit names come from that item's v1, v4 and v8.
-            r = r & " and itemcode = " & AppGlobals.Masters.MasterName2Code(ReportFilters(2), 6, 0) & " and mccode = " & AppGlobals.Masters.MasterName2Code(ReportFilters(10), 11, 0) & " and bincode=" & AppGlobals.Masters.MasterName2Code(ReportFilters(11), 130, 0) & " "
+            r = r & " and itemcode = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 6, 0) & " and mccode = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and bincode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " "
             r = r & " and partycode = " & npartycode & ""
             ' Single quotes are doubled so that reference and parameter text can sit inside SQL
             ' string literals. Parameters are matched as stored codes; the header shows their
@@ -225,7 +225,7 @@ Partial Public Class MixReport2
             prevPndSqty = Nothing
             TlySqty = Nothing
             RsTmp = New ADODB.Recordset
-            RsTmp = AppGlobals.Query.RunSqlQueryReturn(r, 1)
+            RsTmp = AppGlobals.QueryExecutor.RunSqlQueryReturn(r, 1)
             AppGlobals.ProgressCounter = 1
             While Not RsTmp.EOF
                 ' The abort flag is checked before each row, so cancelling stops at a row boundary
@@ -308,7 +308,7 @@ Partial Public Class MixReport2
                     Else
                         BlankItem(ic) = Trim(RsTmp.Fields("vchno").Value) : ic = ic + 1
                     End If
-                    BlankItem(ic) = AppGlobals.Masters.Vchtype2ShortName(RsTmp.Fields("vchtype").Value) : ic = ic + 1
+                    BlankItem(ic) = AppGlobals.MasterData.Vchtype2ShortName(RsTmp.Fields("vchtype").Value) : ic = ic + 1
                     BlankItem(ic) = RsTmp.Fields("pname").Value : ic = ic + 1
                     If ReportFilters(6) = "All" Then
                         BlankItem(ic) = RsTmp.Fields("munit").Value : ic = ic + 1
@@ -391,7 +391,7 @@ Partial Public Class MixReport2
                     Else
                         BlankItem(ic) = Trim(RsTmp.Fields("vchno").Value) : ic = ic + 1
                     End If
-                    BlankItem(ic) = AppGlobals.Masters.Vchtype2ShortName(RsTmp.Fields("vchtype").Value) : ic = ic + 1
+                    BlankItem(ic) = AppGlobals.MasterData.Vchtype2ShortName(RsTmp.Fields("vchtype").Value) : ic = ic + 1
                     BlankItem(ic) = RsTmp.Fields("pname").Value : ic = ic + 1
                     If ReportFilters(6) = "All" Then
                         BlankItem(ic) = RsTmp.Fields("munit").Value : ic = ic + 1

@@ -49,11 +49,11 @@ Partial Public Class MixReport2
             If (ReportFilters.Item(9) = 37 Or ReportFilters.Item(9) = 39 Or ReportFilters.Item(9) = 38) Then
                 LableHading.Text = "Pending Indent Details"
                 mtyp = 31
-                mpcode = (MasterSvc.MasterName2Code(ReportFilters.Item(0), 11, 0))
+                mpcode = (MasterData.MasterName2Code(ReportFilters.Item(0), 11, 0))
             ElseIf (ReportFilters.Item(9) = 3 Or ReportFilters.Item(9) = 5) Then
                 LableHading.Text = "Pending Sale Orders - Item Wise Details"
                 mtyp = 12
-                mpcode = (MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0))
+                mpcode = (MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0))
             End If
 
             MastList.Items.Clear()
@@ -154,29 +154,29 @@ Partial Public Class MixReport2
                 ' Order half. tlmqty1 and pmqty1 are constant 0 here only to keep column positions
                 ' in line with the adjustment half. mqty1 sums every matching order line of this
                 ' voucher, not only the current line.
-                qrystring = qrystring & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(" & mtyp & ")  and ip.rectype = " & mrectype & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & mrefcode & "  and ip.method=1" & datefromcase & " and ip.vchcode = vchitemref.vchcode) as  mqty1,0 as tlmqty1,0 as pmqty1,"
+                qrystring = qrystring & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(" & mtyp & ")  and ip.rectype = " & mrectype & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & mrefcode & "  and ip.method=1" & datefromcase & " and ip.vchcode = vchitemref.vchcode) as  mqty1,0 as tlmqty1,0 as pmqty1,"
                 ' Unit name. The item's v1 field holds the code of the master whose name is the
                 ' main unit. v4 and v8 serve the alternate and sub units the same way.
                 qrystring = qrystring & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as munit, "
-                qrystring = qrystring & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & mtyp & ")  and ip.rectype = " & mrectype & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & mrefcode & "  and ip.method=1" & datefromcase & " and ip.vchcode = vchitemref.vchcode) as  aqty1,0 as tlaqty1,0 as paqty1,"
+                qrystring = qrystring & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & mtyp & ")  and ip.rectype = " & mrectype & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & mrefcode & "  and ip.method=1" & datefromcase & " and ip.vchcode = vchitemref.vchcode) as  aqty1,0 as tlaqty1,0 as paqty1,"
                 qrystring = qrystring & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as aunit, "
-                qrystring = qrystring & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & mtyp & ")  and ip.rectype = " & mrectype & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & mrefcode & "  and ip.method=1" & datefromcase & " and ip.vchcode = vchitemref.vchcode) as  sqty1,0 as tlsqty1,0 as psqty1,"
+                qrystring = qrystring & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & mtyp & ")  and ip.rectype = " & mrectype & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & mrefcode & "  and ip.method=1" & datefromcase & " and ip.vchcode = vchitemref.vchcode) as  sqty1,0 as tlsqty1,0 as psqty1,"
                 qrystring = qrystring & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as sunit, "
             ElseIf ReportFilters(6) = "Main" Then
                 ' "Main", "Alternate" and "Sub" all write to the same aliases qty1, tlqty1, pqty1
                 ' and unit, so the loop reads one set of fields whichever single unit is chosen.
-                qrystring = qrystring & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(" & mtyp & ")  and ip.rectype = " & mrectype & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & mrefcode & "  and ip.method=1" & datefromcase & " and ip.vchcode = vchitemref.vchcode) as  qty1,0 as tlqty1,0 as pqty1,"
+                qrystring = qrystring & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(" & mtyp & ")  and ip.rectype = " & mrectype & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & mrefcode & "  and ip.method=1" & datefromcase & " and ip.vchcode = vchitemref.vchcode) as  qty1,0 as tlqty1,0 as pqty1,"
                 qrystring = qrystring & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters(6) = "Alternate" Then
-                qrystring = qrystring & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & mtyp & ")  and ip.rectype = " & mrectype & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & mrefcode & "  and ip.method=1" & datefromcase & " and ip.vchcode = vchitemref.vchcode) as  qty1,0 as tlqty1,0 as pqty1,"
+                qrystring = qrystring & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & mtyp & ")  and ip.rectype = " & mrectype & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & mrefcode & "  and ip.method=1" & datefromcase & " and ip.vchcode = vchitemref.vchcode) as  qty1,0 as tlqty1,0 as pqty1,"
                 qrystring = qrystring & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters(6) = "Sub" Then
-                qrystring = qrystring & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & mtyp & ")  and ip.rectype = " & mrectype & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & mrefcode & "  and ip.method=1" & datefromcase & " and ip.vchcode = vchitemref.vchcode) as  qty1,0 as tlqty1,0 as pqty1,"
+                qrystring = qrystring & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & mtyp & ")  and ip.rectype = " & mrectype & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & mrefcode & "  and ip.method=1" & datefromcase & " and ip.vchcode = vchitemref.vchcode) as  qty1,0 as tlqty1,0 as pqty1,"
                 qrystring = qrystring & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             End If
             ' amt has no vchcode condition, so it is the amount of all matching order lines in the
             ' range, repeated on each order row.
-            qrystring = qrystring & " (select sum(amount) from vchitemref as ip where ip.vchtype in(" & mtyp & ")  and ip.rectype = " & mrectype & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & mrefcode & "  and ip.method=1" & datefromcase & ") as  amt,0 as tlamt"
+            qrystring = qrystring & " (select sum(amount) from vchitemref as ip where ip.vchtype in(" & mtyp & ")  and ip.rectype = " & mrectype & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & mrefcode & "  and ip.method=1" & datefromcase & ") as  amt,0 as tlamt"
 
 
             ' The outer filter picks due date or voucher date the same way as datefromcase, so
@@ -194,7 +194,7 @@ Partial Public Class MixReport2
             End If
 
 
-            qrystring = qrystring & " and itemcode = " & MasterSvc.MasterName2Code(ReportFilters(2), 6, 0) & " and mccode = " & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & " "
+            qrystring = qrystring & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & " and mccode = " & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " "
 
             ' Party, item, bin, cost centre and refno filters apply only to the order half. The
             ' adjustment half below is narrowed only by method, rectype, date and refcode.
@@ -215,38 +215,38 @@ Partial Public Class MixReport2
                 qrystring = qrystring & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & mrectype & " and ip.refcode=" & mrefcode & "  and ip.method=2" & datefromcase & " and ip.vchcode = vchitemref.vchcode ) as mqty1,"
                 ' tlmqty1 is the total ordered main quantity over all matching order lines, the
                 ' same on every adjustment row. It seeds the running pending balance in the loop.
-                qrystring = qrystring & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(" & mtyp & ")  and ip.rectype = " & mrectype & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & mrefcode & "  and ip.method=1" & datefromcase & ") as  tlmqty1,"
+                qrystring = qrystring & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(" & mtyp & ")  and ip.rectype = " & mrectype & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & mrefcode & "  and ip.method=1" & datefromcase & ") as  tlmqty1,"
                 ' pmqty1 sums every row for the refcode in the range, whatever its method.
                 qrystring = qrystring & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & mrectype & " and ip.refcode=" & mrefcode & "" & datefromcase & ") as pmqty1,"
                 qrystring = qrystring & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as munit, "
                 qrystring = qrystring & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & mrectype & " and ip.refcode=" & mrefcode & "  and ip.method=2" & datefromcase & " and ip.vchcode = vchitemref.vchcode) as aqty1,"
-                qrystring = qrystring & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & mtyp & ")  and ip.rectype = " & mrectype & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & mrefcode & "  and ip.method=1" & datefromcase & ") as  tlaqty1,"
+                qrystring = qrystring & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & mtyp & ")  and ip.rectype = " & mrectype & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & mrefcode & "  and ip.method=1" & datefromcase & ") as  tlaqty1,"
                 qrystring = qrystring & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & mrectype & " and ip.refcode=" & mrefcode & "" & datefromcase & ") as paqty1,"
                 qrystring = qrystring & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as aunit, "
                 qrystring = qrystring & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & mrectype & " and ip.refcode=" & mrefcode & "  and ip.method=2" & datefromcase & " and ip.vchcode = vchitemref.vchcode) as sqty1,"
-                qrystring = qrystring & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & mtyp & ")  and ip.rectype = " & mrectype & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & mrefcode & "  and ip.method=1" & datefromcase & ") as  tlsqty1,"
+                qrystring = qrystring & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & mtyp & ")  and ip.rectype = " & mrectype & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & mrefcode & "  and ip.method=1" & datefromcase & ") as  tlsqty1,"
                 qrystring = qrystring & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & mrectype & " and ip.refcode=" & mrefcode & "" & datefromcase & ") as psqty1,"
                 qrystring = qrystring & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as sunit, "
             ElseIf ReportFilters(6) = "Main" Then
                 qrystring = qrystring & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & mrectype & " and ip.refcode=" & mrefcode & "  and ip.method=2" & datefromcase & " and ip.vchcode = vchitemref.vchcode) as qty1,"
-                qrystring = qrystring & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(" & mtyp & ")  and ip.rectype = " & mrectype & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & mrefcode & "  and ip.method=1" & datefromcase & ") as  tlqty1,"
+                qrystring = qrystring & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(" & mtyp & ")  and ip.rectype = " & mrectype & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & mrefcode & "  and ip.method=1" & datefromcase & ") as  tlqty1,"
                 qrystring = qrystring & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & mrectype & " and ip.refcode=" & mrefcode & "" & datefromcase & ") as pqty1,"
                 qrystring = qrystring & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters(6) = "Alternate" Then
                 qrystring = qrystring & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & mrectype & " and ip.refcode=" & mrefcode & "  and ip.method=2" & datefromcase & " and ip.vchcode = vchitemref.vchcode) as qty1,"
-                qrystring = qrystring & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & mtyp & ")  and ip.rectype = " & mrectype & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & mrefcode & "  and ip.method=1" & datefromcase & ") as  tlqty1,"
+                qrystring = qrystring & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & mtyp & ")  and ip.rectype = " & mrectype & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & mrefcode & "  and ip.method=1" & datefromcase & ") as  tlqty1,"
                 qrystring = qrystring & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & mrectype & " and ip.refcode=" & mrefcode & "" & datefromcase & ") as pqty1,"
                 qrystring = qrystring & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters(6) = "Sub" Then
                 qrystring = qrystring & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & mrectype & " and ip.refcode=" & mrefcode & "  and ip.method=2" & datefromcase & " and ip.vchcode = vchitemref.vchcode) as qty1,"
-                qrystring = qrystring & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & mtyp & ")  and ip.rectype = " & mrectype & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & mrefcode & "  and ip.method=1" & datefromcase & ") as  tlqty1,"
+                qrystring = qrystring & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & mtyp & ")  and ip.rectype = " & mrectype & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & mrefcode & "  and ip.method=1" & datefromcase & ") as  tlqty1,"
                 qrystring = qrystring & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & mrectype & " and ip.refcode=" & mrefcode & "" & datefromcase & ") as pqty1,"
                 qrystring = qrystring & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             End If
             ' amt is the negated sum of method 2 amounts. tlamt is the total order amount, which
             ' the loop uses for price and pending amount.
             qrystring = qrystring & " (select sum(amount)*-1 from vchitemref as ip where ip.rectype = " & mrectype & " and ip.refcode=" & mrefcode & "  and ip.method=2" & datefromcase & ") as amt,"
-            qrystring = qrystring & " (select sum(amount) from vchitemref as ip where ip.vchtype in(" & mtyp & ")  and ip.rectype = " & mrectype & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & mrefcode & "  and ip.method=1" & datefromcase & ") as  tlamt"
+            qrystring = qrystring & " (select sum(amount) from vchitemref as ip where ip.vchtype in(" & mtyp & ")  and ip.rectype = " & mrectype & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & mrefcode & "  and ip.method=1" & datefromcase & ") as  tlamt"
             If ReportFilters(5) = "Due" Then
                 qrystring = qrystring & "  from vchitemref where method=2 and rectype = " & mrectype & "" &
                                         "  and duedate >= " & LTF_wide_format(CDate(ReportFilters(3)), 0, False) & "" &
@@ -383,7 +383,7 @@ Partial Public Class MixReport2
                         col = col + 1
                     End If
 
-                    itemArr(col) = MasterSvc.Vchtype2ShortName(RSItem1.Fields("vchtype").Value)
+                    itemArr(col) = MasterData.Vchtype2ShortName(RSItem1.Fields("vchtype").Value)
                     col = col + 1
 
                     itemArr(col) = RSItem1.Fields("pname").Value
@@ -517,7 +517,7 @@ Partial Public Class MixReport2
                         col = col + 1
                     End If
 
-                    itemArr(col) = MasterSvc.Vchtype2ShortName(RSItem1.Fields("vchtype").Value)
+                    itemArr(col) = MasterData.Vchtype2ShortName(RSItem1.Fields("vchtype").Value)
                     col = col + 1
 
                     itemArr(col) = RSItem1.Fields("pname").Value

@@ -129,7 +129,7 @@ Partial Public Class MixReport2
                 sql = sql & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(12) " & _
                 " and ip.rectype = " & ReportFilters(9) & " " & _
                 " and ip.itemcode=vchitemref.itemcode " & _
-                " and ip.mccode=" & Masters.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & Masters.MasterName2Code(ReportFilters(11), 130) & " " & _
+                " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & " " & _
                 " and ip.vchtype<>0 " & _
                 "    and ip.refcode=" & ReportFilters(8) & " " & _
                 " and ip.method=1) as mqty1,0 as tlmqty1,0 as pmqty1,"
@@ -141,7 +141,7 @@ Partial Public Class MixReport2
                 sql = sql & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(12) " & _
                 " and ip.rectype = " & ReportFilters(9) & " " & _
                 " and ip.itemcode=vchitemref.itemcode " & _
-                " and ip.mccode=" & Masters.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & Masters.MasterName2Code(ReportFilters(11), 130) & " " & _
+                " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & " " & _
                 " and ip.vchtype<>0 " & _
                 "    and ip.refcode=" & ReportFilters(8) & " " & _
                 " and ip.method=1) as aqty1,0 as tlaqty1,0 as paqty1,"
@@ -151,7 +151,7 @@ Partial Public Class MixReport2
                 sql = sql & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(12) " & _
                 " and ip.rectype = " & ReportFilters(9) & " " & _
                 " and ip.itemcode=vchitemref.itemcode " & _
-                " and ip.mccode=" & Masters.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & Masters.MasterName2Code(ReportFilters(11), 130) & " " & _
+                " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & " " & _
                 " and ip.vchtype<>0 " & _
                 "    and ip.refcode=" & ReportFilters(8) & " " & _
                 " and ip.method=1) as sqty1,0 as tlsqty1,0 as psqty1,"
@@ -162,7 +162,7 @@ Partial Public Class MixReport2
                 sql = sql & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(12) " & _
                 " and ip.rectype = " & ReportFilters(9) & " " & _
                 " and ip.itemcode=vchitemref.itemcode " & _
-                " and ip.mccode=" & Masters.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & Masters.MasterName2Code(ReportFilters(11), 130) & " " & _
+                " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & " " & _
                 " and ip.vchtype<>0 " & _
                 "    and ip.refcode=" & ReportFilters(8) & " " & _
                 " and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
@@ -172,7 +172,7 @@ Partial Public Class MixReport2
                 sql = sql & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(12) " & _
                 " and ip.rectype = " & ReportFilters(9) & " " & _
                 " and ip.itemcode=vchitemref.itemcode " & _
-                " and ip.mccode=" & Masters.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & Masters.MasterName2Code(ReportFilters(11), 130) & " " & _
+                " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & " " & _
                 " and ip.vchtype<>0 " & _
                 "    and ip.refcode=" & ReportFilters(8) & " " & _
                 " and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
@@ -183,7 +183,7 @@ Partial Public Class MixReport2
                 sql = sql & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(12) " & _
                 " and ip.rectype = " & ReportFilters(9) & " " & _
                 " and ip.itemcode=vchitemref.itemcode " & _
-                " and ip.mccode=" & Masters.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & Masters.MasterName2Code(ReportFilters(11), 130) & " " & _
+                " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & " " & _
                 " and ip.vchtype<>0 " & _
                 "    and ip.refcode=" & ReportFilters(8) & " " & _
                 " and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
@@ -197,7 +197,7 @@ Partial Public Class MixReport2
             sql = sql & " (select sum(amount) from vchitemref as ip where ip.vchtype in(12) " & _
             " and ip.rectype = " & ReportFilters(9) & " " & _
             " and ip.itemcode=vchitemref.itemcode " & _
-            " and ip.mccode=" & Masters.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & Masters.MasterName2Code(ReportFilters(11), 130) & " " & _
+            " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & " " & _
             " and ip.vchtype<>0 " & _
             "    and ip.refcode=" & ReportFilters(8) & " " & _
             " and ip.method=1) as amt,0 as tlamt"
@@ -219,10 +219,10 @@ Partial Public Class MixReport2
 
             ' Item, MC, bin and party names from the filters are turned into codes. The same MC,
             ' bin and reference filters repeat inside every subquery.
-            sql = sql & " and itemcode = " & Masters.MasterName2Code(ReportFilters(2), 6) & _
-                        " and mccode = " & Masters.MasterName2Code(ReportFilters(10), 11) & _
-                        " and bincode=" & Masters.MasterName2Code(ReportFilters(11), 130) & " "
-            sql = sql & " and partycode = " & (Masters.MasterName2Code(ReportFilters(0), 2) & "")
+            sql = sql & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6) & _
+                        " and mccode = " & MasterData.MasterName2Code(ReportFilters(10), 11) & _
+                        " and bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & " "
+            sql = sql & " and partycode = " & (MasterData.MasterName2Code(ReportFilters(0), 2) & "")
 
             ' Single quotes in the reference number are doubled so the text stays inside the SQL
             ' literal.
@@ -247,7 +247,7 @@ Partial Public Class MixReport2
                 ' adding it to the running balance.
                 sql = sql & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & _
                " and ip.itemcode=vchitemref.itemcode" & _
-               " and ip.mccode=" & Masters.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & Masters.MasterName2Code(ReportFilters(11), 130) & " " & _
+               " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & " " & _
                " and ip.vchtype<>0 " & _
                "    and ip.refcode=" & ReportFilters(8) & " " & _
                " and ip.method=2 " & _
@@ -255,13 +255,13 @@ Partial Public Class MixReport2
                 ' Unlike mqty1 in the order half, this total is not limited to voucher type 12.
                 sql = sql & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & _
                                              " and ip.itemcode=vchitemref.itemcode" & _
-                                             " and ip.mccode=" & Masters.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & Masters.MasterName2Code(ReportFilters(11), 130) & " " & _
+                                             " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & " " & _
                                              " and ip.vchtype<>0 " & _
                                              "    and ip.refcode=" & ReportFilters(8) & " " & _
                                              " and ip.method=1) as tlmqty1,"
                 sql = sql & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & _
                 " and ip.itemcode=vchitemref.itemcode" & _
-                " and ip.mccode=" & Masters.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & Masters.MasterName2Code(ReportFilters(11), 130) & " " & _
+                " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & " " & _
                 " and ip.vchtype<>0 " & _
                 "    and ip.refcode=" & ReportFilters(8) & " " & _
                 " and ip.vchcode=vchitemref.vchcode) as pmqty1,"
@@ -270,21 +270,21 @@ Partial Public Class MixReport2
 
                 sql = sql & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & _
                         " and ip.itemcode=vchitemref.itemcode" & _
-                        " and ip.mccode=" & Masters.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & Masters.MasterName2Code(ReportFilters(11), 130) & " " & _
+                        " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & " " & _
                         " and ip.vchtype<>0 " & _
                         "    and ip.refcode=" & ReportFilters(8) & " " & _
                         " and ip.method=2 " & _
                         " and ip.vchcode=vchitemref.vchcode) as aqty1,"
                 sql = sql & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & _
                     " and ip.itemcode=vchitemref.itemcode" & _
-                    " and ip.mccode=" & Masters.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & Masters.MasterName2Code(ReportFilters(11), 130) & " " & _
+                    " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & " " & _
                     " and ip.vchtype<>0 " & _
                     "    and ip.refcode=" & ReportFilters(8) & " " & _
                     " and ip.method=1) as tlaqty1,"
 
                 sql = sql & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & _
                         " and ip.itemcode=vchitemref.itemcode" & _
-                        " and ip.mccode=" & Masters.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & Masters.MasterName2Code(ReportFilters(11), 130) & " " & _
+                        " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & " " & _
                         " and ip.vchtype<>0 " & _
                         "    and ip.refcode=" & ReportFilters(8) & " " & _
                         " and ip.vchcode=vchitemref.vchcode) as paqty1,"
@@ -293,21 +293,21 @@ Partial Public Class MixReport2
 
                 sql = sql & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & _
                                         " and ip.itemcode=vchitemref.itemcode" & _
-                                        " and ip.mccode=" & Masters.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & Masters.MasterName2Code(ReportFilters(11), 130) & " " & _
+                                        " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & " " & _
                                         " and ip.vchtype<>0 " & _
                                         "    and ip.refcode=" & ReportFilters(8) & " " & _
                                         " and ip.method=2 " & _
                                         " and ip.vchcode=vchitemref.vchcode) as sqty1,"
                 sql = sql & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & _
                         " and ip.itemcode=vchitemref.itemcode" & _
-                        " and ip.mccode=" & Masters.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & Masters.MasterName2Code(ReportFilters(11), 130) & " " & _
+                        " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & " " & _
                         " and ip.vchtype<>0 " & _
                         "    and ip.refcode=" & ReportFilters(8) & " " & _
                         " and ip.method=1) as tlsqty1,"
 
                 sql = sql & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & _
                                        " and ip.itemcode=vchitemref.itemcode" & _
-                                       " and ip.mccode=" & Masters.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & Masters.MasterName2Code(ReportFilters(11), 130) & " " & _
+                                       " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & " " & _
                                        " and ip.vchtype<>0 " & _
                                        "    and ip.refcode=" & ReportFilters(8) & " " & _
                                        " and ip.vchcode=vchitemref.vchcode) as psqty1,"
@@ -318,7 +318,7 @@ Partial Public Class MixReport2
             ElseIf ReportFilters(6) = "Main" Then
                 sql = sql & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & _
                " and ip.itemcode=vchitemref.itemcode" & _
-               " and ip.mccode=" & Masters.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & Masters.MasterName2Code(ReportFilters(11), 130) & " " & _
+               " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & " " & _
                " and ip.vchtype<>0 " & _
                "    and ip.refcode=" & ReportFilters(8) & " " & _
                " and ip.method=2 " & _
@@ -326,13 +326,13 @@ Partial Public Class MixReport2
 
                 sql = sql & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & _
                 " and ip.itemcode=vchitemref.itemcode" & _
-                " and ip.mccode=" & Masters.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & Masters.MasterName2Code(ReportFilters(11), 130) & " " & _
+                " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & " " & _
                 " and ip.vchtype<>0 " & _
                 "    and ip.refcode=" & ReportFilters(8) & " " & _
                 " and ip.method=1) as tlqty1,"
                 sql = sql & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & _
               " and ip.itemcode=vchitemref.itemcode" & _
-              " and ip.mccode=" & Masters.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & Masters.MasterName2Code(ReportFilters(11), 130) & " " & _
+              " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & " " & _
               " and ip.vchtype<>0 " & _
               "    and ip.refcode=" & ReportFilters(8) & " " & _
               " and ip.vchcode=vchitemref.vchcode) as pqty1,"
@@ -341,7 +341,7 @@ Partial Public Class MixReport2
             ElseIf ReportFilters(6) = "Alternate" Then
                 sql = sql & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & _
                         " and ip.itemcode=vchitemref.itemcode" & _
-                        " and ip.mccode=" & Masters.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & Masters.MasterName2Code(ReportFilters(11), 130) & " " & _
+                        " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & " " & _
                         " and ip.vchtype<>0 " & _
                         "    and ip.refcode=" & ReportFilters(8) & " " & _
                         " and ip.method=2 " & _
@@ -349,14 +349,14 @@ Partial Public Class MixReport2
 
                 sql = sql & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & _
                     " and ip.itemcode=vchitemref.itemcode" & _
-                    " and ip.mccode=" & Masters.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & Masters.MasterName2Code(ReportFilters(11), 130) & " " & _
+                    " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & " " & _
                     " and ip.vchtype<>0 " & _
                     "    and ip.refcode=" & ReportFilters(8) & " " & _
                     " and ip.method=1) as tlqty1,"
 
                 sql = sql & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & _
               " and ip.itemcode=vchitemref.itemcode" & _
-              " and ip.mccode=" & Masters.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & Masters.MasterName2Code(ReportFilters(11), 130) & " " & _
+              " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & " " & _
               " and ip.vchtype<>0 " & _
               "    and ip.refcode=" & ReportFilters(8) & " " & _
               " and ip.vchcode=vchitemref.vchcode) as pqty1,"
@@ -365,7 +365,7 @@ Partial Public Class MixReport2
             ElseIf ReportFilters(6) = "Sub" Then
                 sql = sql & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & _
                         " and ip.itemcode=vchitemref.itemcode" & _
-                        " and ip.mccode=" & Masters.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & Masters.MasterName2Code(ReportFilters(11), 130) & " " & _
+                        " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & " " & _
                         " and ip.vchtype<>0 " & _
                         "    and ip.refcode=" & ReportFilters(8) & " " & _
                         " and ip.method=2 " & _
@@ -373,14 +373,14 @@ Partial Public Class MixReport2
 
                 sql = sql & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & _
                     " and ip.itemcode=vchitemref.itemcode" & _
-                    " and ip.mccode=" & Masters.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & Masters.MasterName2Code(ReportFilters(11), 130) & " " & _
+                    " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & " " & _
                     " and ip.vchtype<>0 " & _
                     "    and ip.refcode=" & ReportFilters(8) & " " & _
                     " and ip.method=1) as tlqty1,"
 
                 sql = sql & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & _
               " and ip.itemcode=vchitemref.itemcode" & _
-              " and ip.mccode=" & Masters.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & Masters.MasterName2Code(ReportFilters(11), 130) & " " & _
+              " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & " " & _
               " and ip.vchtype<>0 " & _
               "    and ip.refcode=" & ReportFilters(8) & "  and ip.vchcode=vchitemref.vchcode) as pqty1,"
                 sql = sql & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode " & _
@@ -389,14 +389,14 @@ Partial Public Class MixReport2
 
             sql = sql & " (select sum(amount)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & _
             " and ip.itemcode=vchitemref.itemcode" & _
-            " and ip.mccode=" & Masters.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & Masters.MasterName2Code(ReportFilters(11), 130) & " " & _
+            " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & " " & _
             " and ip.vchtype<>0 " & _
             "    and ip.refcode=" & ReportFilters(8) & " " & _
             " and ip.method=2 " & _
             " and ip.vchcode=vchitemref.vchcode) as amt," & _
             " (select sum(amount) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " " & _
             " and ip.itemcode=vchitemref.itemcode" & _
-            " and ip.mccode=" & Masters.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & Masters.MasterName2Code(ReportFilters(11), 130) & " " & _
+            " and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & " " & _
             " and ip.vchtype<>0 " & _
             "    and ip.refcode=" & ReportFilters(8) & " " & _
             " and ip.method=1) as tlamt"
@@ -415,8 +415,8 @@ Partial Public Class MixReport2
             End If
 
 
-            sql = sql & " and itemcode = " & Masters.MasterName2Code(ReportFilters(2), 6) & " and mccode = " & Masters.MasterName2Code(ReportFilters(10), 11) & " and bincode=" & Masters.MasterName2Code(ReportFilters(11), 130) & " "
-            sql = sql & " and partycode = " & (Masters.MasterName2Code(ReportFilters(0), 2) & "")
+            sql = sql & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6) & " and mccode = " & MasterData.MasterName2Code(ReportFilters(10), 11) & " and bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130) & " "
+            sql = sql & " and partycode = " & (MasterData.MasterName2Code(ReportFilters(0), 2) & "")
 
             sql = sql & " and refno = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode =" & ReportFilters(8) & " " & _
                   " and rectype = " & ReportFilters(9) & ""
@@ -440,7 +440,7 @@ Partial Public Class MixReport2
             Dim aada As Double = 0
 
             Dim Q1 As New ADODB.Recordset
-            Q1 = QueryExec.RunSqlQueryReturn(sql, 1)
+            Q1 = QueryExecutor.RunSqlQueryReturn(sql, 1)
             Dim rowNo As Integer
             rowNo = 1
             Do While Not Q1.EOF()
@@ -520,7 +520,7 @@ Partial Public Class MixReport2
                     MyRow(c) = Trim(Q1("vchno").Value)
                     c = c + 1
 
-                    MyRow(c) = Masters.Vchtype2ShortName(Q1("vchtype").Value)
+                    MyRow(c) = MasterData.Vchtype2ShortName(Q1("vchtype").Value)
                     c = c + 1
 
                     MyRow(c) = Q1("Iname").Value
@@ -664,7 +664,7 @@ Partial Public Class MixReport2
                     MyRow(c) = Trim(Q1("vchno").Value)
                     c = c + 1
 
-                    MyRow(c) = Masters.Vchtype2ShortName(Q1("vchtype").Value)
+                    MyRow(c) = MasterData.Vchtype2ShortName(Q1("vchtype").Value)
                     c = c + 1
 
                     MyRow(c) = Q1("Iname").Value

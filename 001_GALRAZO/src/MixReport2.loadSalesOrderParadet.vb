@@ -37,12 +37,12 @@ Partial Public Class MixReport2
             Dim CostCenterCode As Long
             Dim ConfigItemGrp As MasterConfig.udtMasterItemGrp
             Dim m_tmpstr As String = ""
-            ConfigItemGrp = gMasterConfig.LoadItemGrpMaster(gMasterService.MasterCode2ParGrpCode(gMasterService.MasterName2Code(ReportFilters(1), 6)))
+            ConfigItemGrp = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(1), 6)))
 
 
 
             Dim VchQry As String
-            If gConfig.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+            If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
                 VchQry = " vchtype not in(12,13,26,27,30,31,32,36)"
             Else
                 VchQry = " vchtype not in(12,13,26,27,30,31,32,39,36)"
@@ -76,7 +76,7 @@ Partial Public Class MixReport2
             End If
 
             MastList.Columns.Add("Remarks", 100, HorizontalAlignment.Right)
-            Lbl_Header2.Text = "Unit : " & ReportFilters(8) & ", Para1:" & gMasterService.MasterParameterCode2Name(ReportFilters(10)) & ", Para2:" & gMasterService.MasterParameterCode2Name(ReportFilters(11)) & ", Para3:" & gMasterService.MasterParameterCode2Name(ReportFilters(12)) & ", Para4:" & gMasterService.MasterParameterCode2Name(ReportFilters(13)) & ", Para5:" & gMasterService.MasterParameterCode2Name(ReportFilters(14)) & ""
+            Lbl_Header2.Text = "Unit : " & ReportFilters(8) & ", Para1:" & MasterData.MasterParameterCode2Name(ReportFilters(10)) & ", Para2:" & MasterData.MasterParameterCode2Name(ReportFilters(11)) & ", Para3:" & MasterData.MasterParameterCode2Name(ReportFilters(12)) & ", Para4:" & MasterData.MasterParameterCode2Name(ReportFilters(13)) & ", Para5:" & MasterData.MasterParameterCode2Name(ReportFilters(14)) & ""
             Lbl_Header4.Text = "Item Name : " & ReportFilters(1)
 
             If AppGlobals.Comp_CompanyDateType = gCompTypeGregorian Then
@@ -85,7 +85,7 @@ Partial Public Class MixReport2
                 Lbl_Header5.Text = "Date From : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy")
             End If
 
-            If gConfig.EnableBin = True Then
+            If InventorySettings.EnableBin = True Then
                 Lbl_Header3.Text = "MC Name : " & ReportFilters(2) & " , Bin Name : " & ReportFilters(3)
             Else
                 Lbl_Header3.Text = "MC Name : " & ReportFilters(2)
@@ -285,13 +285,13 @@ Partial Public Class MixReport2
             strQuery = strQuery & "  from vchitemref where  " & _
                                                " refcode=" & Val(ReportFilters(15)) & " and method=1 and vchcode=" & Val(ReportFilters(4)) & " "
             strQuery = strQuery & "  and dated >= " & FormatDateTimeForQry(CDate(ReportFilters(5)), 0, False) & "  and dated <= " & FormatDateTimeForQry(CDate(ReportFilters(6)), 0, False) & " "
-            strQuery = strQuery & " and itemcode=" & gMasterService.MasterName2Code(ReportFilters(1), 6) & " and partycode=" & gMasterService.MasterName2Code(ReportFilters(0), 2) & " and mccode=" & gMasterService.MasterName2Code(ReportFilters(2), 11) & " and bincode=" & gMasterService.MasterName2Code(ReportFilters(3), 130) & ""
+            strQuery = strQuery & " and itemcode=" & MasterData.MasterName2Code(ReportFilters(1), 6) & " and partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2) & " and mccode=" & MasterData.MasterName2Code(ReportFilters(2), 11) & " and bincode=" & MasterData.MasterName2Code(ReportFilters(3), 130) & ""
 
             Dim para1 As Integer
 
             If ConfigItemGrp.ParameterConfigType = enumParameterConfigType.ParameterConfig Then
                 If ReportFilters(10) <> "" Then
-                    para1 = gMasterService.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
+                    para1 = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
                     If para1 = 0 Then
                         m_tmpstr = m_tmpstr & " and para1 = '" & ReportFilters(10) & "'"
                     Else
@@ -299,7 +299,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(11) <> "" Then
-                    para1 = gMasterService.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
+                    para1 = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
                     If para1 = 0 Then
                         m_tmpstr = m_tmpstr & " and para2 = '" & ReportFilters(11) & "'"
                     Else
@@ -307,7 +307,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(12) <> "" Then
-                    para1 = gMasterService.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
+                    para1 = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
                     If para1 = 0 Then
                         m_tmpstr = m_tmpstr & " and para3 = '" & ReportFilters(12) & "'"
                     Else
@@ -316,7 +316,7 @@ Partial Public Class MixReport2
                 End If
                 If ReportFilters(13) <> "" Then
 
-                    para1 = gMasterService.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
+                    para1 = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
 
                     If para1 = 0 Then
                         m_tmpstr = m_tmpstr & " and para4 = '" & ReportFilters(13) & "'"
@@ -326,7 +326,7 @@ Partial Public Class MixReport2
                 End If
                 If ReportFilters(14) <> "" Then
 
-                    para1 = gMasterService.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
+                    para1 = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
 
                     If para1 = 0 Then
                         m_tmpstr = m_tmpstr & " and para5 = '" & ReportFilters(14) & "'"
@@ -336,9 +336,9 @@ Partial Public Class MixReport2
                 End If
             Else
                 Dim ItemGrKey As Long
-                ItemGrKey = gMasterService.MasterCode2ParGrpCode(gMasterService.MasterName2Code(ReportFilters(1), 6))
+                ItemGrKey = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(1), 6))
                 If ReportFilters(10) <> "" Then
-                    para1 = gMasterService.MasterParaName2Code(ReportFilters(10), 1, 0, ItemGrKey)
+                    para1 = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, ItemGrKey)
                     If para1 = 0 Then
 
                         m_tmpstr = m_tmpstr & " and para1 = '" & ReportFilters(10) & "'"
@@ -348,7 +348,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(11) <> "" Then
-                    para1 = gMasterService.MasterParaName2Code(ReportFilters(11), 2, 0, ItemGrKey)
+                    para1 = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, ItemGrKey)
                     If para1 = 0 Then
                         m_tmpstr = m_tmpstr & " and para2 = '" & ReportFilters(11) & "'"
                     Else
@@ -356,7 +356,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(12) <> "" Then
-                    para1 = gMasterService.MasterParaName2Code(ReportFilters(12), 3, 0, ItemGrKey)
+                    para1 = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, ItemGrKey)
                     If para1 = 0 Then
                         m_tmpstr = m_tmpstr & " and para3 = '" & ReportFilters(12) & "'"
                     Else
@@ -365,7 +365,7 @@ Partial Public Class MixReport2
                 End If
                 If ReportFilters(13) <> "" Then
 
-                    para1 = gMasterService.MasterParaName2Code(ReportFilters(13), 4, 0, ItemGrKey)
+                    para1 = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, ItemGrKey)
 
                     If para1 = 0 Then
                         m_tmpstr = m_tmpstr & " and para4 = '" & ReportFilters(13) & "'"
@@ -374,7 +374,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(14) <> "" Then
-                    para1 = gMasterService.MasterParaName2Code(ReportFilters(14), 5, 0, ItemGrKey)
+                    para1 = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, ItemGrKey)
                     If para1 = 0 Then
                         m_tmpstr = m_tmpstr & " and para5 = '" & ReportFilters(14) & "'"
                     Else
@@ -445,7 +445,7 @@ Partial Public Class MixReport2
                 ColIndex = ColIndex + 1
                 If IsDBNull(rs.Fields("pname").Value) = False Then tmpstr(ColIndex) = rs.Fields("pname").Value
                 ColIndex = ColIndex + 1
-                tmpstr(ColIndex) = Trim(rs.Fields("vchno").Value) & "/" & gMasterService.Vchtype2ShortName(rs.Fields("vchtype").Value)
+                tmpstr(ColIndex) = Trim(rs.Fields("vchno").Value) & "/" & MasterData.Vchtype2ShortName(rs.Fields("vchtype").Value)
                 ColIndex = ColIndex + 1
 
 
@@ -586,7 +586,7 @@ Partial Public Class MixReport2
                     ColIndex = ColIndex + 1
                     If IsDBNull(recset.Fields("pname").Value) = False Then tmpstr(ColIndex) = recset.Fields("pname").Value
                     ColIndex = ColIndex + 1
-                    tmpstr(ColIndex) = Trim(recset.Fields("vchno").Value) & "/" & gMasterService.Vchtype2ShortName(recset.Fields("vchtype").Value)
+                    tmpstr(ColIndex) = Trim(recset.Fields("vchno").Value) & "/" & MasterData.Vchtype2ShortName(recset.Fields("vchtype").Value)
                     ColIndex = ColIndex + 1
 
                     If ReportFilters(8) = "All" Then

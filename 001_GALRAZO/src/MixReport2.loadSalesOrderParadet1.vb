@@ -57,7 +57,7 @@ Partial Public Class MixReport2
 
 
             catvalue = ""
-            ItemGrp = MasterCfg.LoadItemGrpMaster(MasterSvc.MasterCode2ParGrpCode(MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0)))
+            ItemGrp = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0)))
 
             If CompanyFlags.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
                 sql = " vchtype not in(12,13,26,27,30,31,32,36)"
@@ -137,16 +137,16 @@ Partial Public Class MixReport2
             SQL1 = SQL1 & "  from vchitemref where  method=1 and vchcode=" & ReportFilters.Item(4) & " "
             SQL1 = SQL1 & "  and dated >= " & DateToSql(CDate(ReportFilters.Item(5)), 0, False)
             SQL1 = SQL1 & "  and dated <= " & DateToSql(CDate(ReportFilters.Item(6)), 0, False) & " "
-            SQL1 = SQL1 & "   and itemcode=" & MasterSvc.MasterName2Code(ReportFilters.Item(1), 6, 0)
-            SQL1 = SQL1 & " and partycode=" & MasterSvc.MasterName2Code(ReportFilters.Item(0), 2, 0)
-            SQL1 = SQL1 & " and mccode=" & MasterSvc.MasterName2Code(ReportFilters.Item(2), 11, 0)
-            SQL1 = SQL1 & " and bincode=" & MasterSvc.MasterName2Code(ReportFilters.Item(3), 130, 0) & ""
+            SQL1 = SQL1 & "   and itemcode=" & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0)
+            SQL1 = SQL1 & " and partycode=" & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0)
+            SQL1 = SQL1 & " and mccode=" & MasterData.MasterName2Code(ReportFilters.Item(2), 11, 0)
+            SQL1 = SQL1 & " and bincode=" & MasterData.MasterName2Code(ReportFilters.Item(3), 130, 0) & ""
 
             ' Grouping includes para1 to para5, so one reference yields a separate order row for
             ' each distinct parameter set.
             SQL1 = SQL1 & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,method,para1,para2,para3,para4,para5,partycode order by dated,vchcode,vchno,refcode"
             Rs = New ADODB.Recordset
-            Rs = QueryExec.RunSqlQueryReturn(SQL1, 1)
+            Rs = QueryExecutor.RunSqlQueryReturn(SQL1, 1)
 
             ' Progress starts at 1, so the last record gives 100. For example, with 4 records the
             ' bar shows 25, 50, 75 and 100.
@@ -206,7 +206,7 @@ Partial Public Class MixReport2
                 orderstmt_data(cnt) = Rs.Fields("pname").Value
                 cnt = cnt + 1
 
-                orderstmt_data(cnt) = Trim(Rs.Fields("vchno").Value) & "/" & MasterSvc.Vchtype2ShortName(Rs.Fields("vchtype").Value)
+                orderstmt_data(cnt) = Trim(Rs.Fields("vchno").Value) & "/" & MasterData.Vchtype2ShortName(Rs.Fields("vchtype").Value)
 
                 cnt = cnt + 1
 
@@ -344,7 +344,7 @@ Partial Public Class MixReport2
                 SQL1 = SQL1 & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,method,partycode order by dated,vchcode,vchno,refcode"
                 Dim Rs1 As ADODB.Recordset
                 Rs1 = New ADODB.Recordset
-                Rs1 = QueryExec.RunSqlQueryReturn(SQL1, 1)
+                Rs1 = QueryExecutor.RunSqlQueryReturn(SQL1, 1)
                 While Not Rs1.EOF
                     orderstmt_data(0) = ""
                     orderstmt_data(1) = ""
@@ -377,7 +377,7 @@ Partial Public Class MixReport2
                     cnt = cnt + 1
 
 
-                    orderstmt_data(cnt) = Trim(Rs1.Fields("vchno").Value) & "/" & MasterSvc.Vchtype2ShortName(Rs1.Fields("vchtype").Value)
+                    orderstmt_data(cnt) = Trim(Rs1.Fields("vchno").Value) & "/" & MasterData.Vchtype2ShortName(Rs1.Fields("vchtype").Value)
                     cnt = cnt + 1
 
                     ' Each unit group gets blank Ord., then adjusted quantity, then the balance

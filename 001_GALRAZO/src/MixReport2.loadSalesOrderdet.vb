@@ -94,11 +94,11 @@ Partial Public Class MixReport2
                 IStr = IStr & "sum(SubQty) as tqty1"
             End If
             IStr = IStr & ",sum(amount) as amt"
-            IStr = IStr & "  from vchitemref where  rectype=" & ReportFilters(10) & " and method=1 and vchcode=" & ReportFilters(4) & " and dated>=" & GetSqlValue(CDate(ReportFilters(5)), 0, False) & "  and dated<=" & GetSqlValue(CDate(ReportFilters(6)), 0, False) & " and itemcode=" & MasterSvc.MasterName2Code(CStr(ReportFilters(1)), 6, 0) & " and partycode=" & MasterSvc.MasterName2Code(CStr(ReportFilters(0)), 2, 0) & " and mccode=" & MasterSvc.MasterName2Code(CStr(ReportFilters(2)), 11, 0) & " and bincode=" & MasterSvc.MasterName2Code(CStr(ReportFilters(3)), 130, 0) & ""
+            IStr = IStr & "  from vchitemref where  rectype=" & ReportFilters(10) & " and method=1 and vchcode=" & ReportFilters(4) & " and dated>=" & GetSqlValue(CDate(ReportFilters(5)), 0, False) & "  and dated<=" & GetSqlValue(CDate(ReportFilters(6)), 0, False) & " and itemcode=" & MasterData.MasterName2Code(CStr(ReportFilters(1)), 6, 0) & " and partycode=" & MasterData.MasterName2Code(CStr(ReportFilters(0)), 2, 0) & " and mccode=" & MasterData.MasterName2Code(CStr(ReportFilters(2)), 11, 0) & " and bincode=" & MasterData.MasterName2Code(CStr(ReportFilters(3)), 130, 0) & ""
             IStr = IStr & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,method,partycode order by dated,vchcode,vchno,refcode"
 
             rs = New ADODB.Recordset
-            rs = QueryExec.RunSqlQueryReturn(IStr, 1)
+            rs = QueryExecutor.RunSqlQueryReturn(IStr, 1)
             Dim rno As Integer
             rno = 1
             Dim TotQty As Double = 0, mQty As Double = 0, aQty As Double = 0, sQty As Double = 0, AvgRat As Double = 0, TotQty2 As Double = 0, aQty2 As Double = 0, sQty2 As Double = 0, TotgQty As Double = 0
@@ -141,7 +141,7 @@ Partial Public Class MixReport2
                 i = i + 1
                 item(i) = rs.Fields("pname").Value
                 i = i + 1
-                item(i) = Trim(rs.Fields("vchno").Value) & "/" & MasterSvc.Vchtype2ShortName(CLng(rs.Fields("vchtype").Value))
+                item(i) = Trim(rs.Fields("vchno").Value) & "/" & MasterData.Vchtype2ShortName(CLng(rs.Fields("vchtype").Value))
                 i = i + 1
                 If ReportFilters(8) = "All" Then
                     item(i) = NumFormat(CDbl(rs.Fields("tmqty1").Value), 2)
@@ -221,7 +221,7 @@ Partial Public Class MixReport2
                 IStr = IStr & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,method,partycode order by dated,vchcode,vchno,refcode"
 
                 Dim rsa As New ADODB.Recordset
-                rsa = QueryExec.RunSqlQueryReturn(IStr, 1)
+                rsa = QueryExecutor.RunSqlQueryReturn(IStr, 1)
                 While rsa.EOF = False
                     item(0) = ""
                     item(1) = ""
@@ -251,7 +251,7 @@ Partial Public Class MixReport2
                     i = i + 1
                     item(i) = rsa.Fields("pname").Value
                     i = i + 1
-                    item(i) = Trim(rsa.Fields("vchno").Value) & "/" & MasterSvc.Vchtype2ShortName(CLng(rsa.Fields("vchtype").Value))
+                    item(i) = Trim(rsa.Fields("vchno").Value) & "/" & MasterData.Vchtype2ShortName(CLng(rsa.Fields("vchtype").Value))
                     i = i + 1
                     If ReportFilters(8) = "All" Then
                         item(i) = ""

@@ -52,7 +52,7 @@ Partial Public Class MixReport2
             Call Headingfooter(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             ParaStr = "" ' Initialise Empty Parameter Buffer
 
-            ParaConfig = MasterConfiguration.LoadItemGrpMaster(MasterServices.MasterCode2ParGrpCode(MasterServices.MasterName2Code(ReportFilters(1), 6, 0)))
+            ParaConfig = MasterConfiguration.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(1), 6, 0)))
 
             'Column Headers
             MastList.Columns.Add("Date", 100, HorizontalAlignment.Left)
@@ -83,7 +83,7 @@ Partial Public Class MixReport2
             MastList.Columns.Add("Remarks", 100, HorizontalAlignment.Right)
 
             'Load Filters
-            Lbl_Header2.Text = "Unit : " & ReportFilters(8) & ", Para1:" & MasterServices.MasterParameterCode2Name(ReportFilters(10)) & ", Para2:" & MasterServices.MasterParameterCode2Name(ReportFilters(11)) & ", Para3:" & MasterServices.MasterParameterCode2Name(ReportFilters(12)) & ", Para4:" & MasterServices.MasterParameterCode2Name(ReportFilters(13)) & ", Para5:" & MasterServices.MasterParameterCode2Name(ReportFilters(14)) & ""
+            Lbl_Header2.Text = "Unit : " & ReportFilters(8) & ", Para1:" & MasterData.MasterParameterCode2Name(ReportFilters(10)) & ", Para2:" & MasterData.MasterParameterCode2Name(ReportFilters(11)) & ", Para3:" & MasterData.MasterParameterCode2Name(ReportFilters(12)) & ", Para4:" & MasterData.MasterParameterCode2Name(ReportFilters(13)) & ", Para5:" & MasterData.MasterParameterCode2Name(ReportFilters(14)) & ""
             Lbl_Header4.Text = "Item Name : " & ReportFilters(1)
             If AppGlobals.Comp_CompanyDateType = CompanyDateTypeAD Then
                 Lbl_Header5.Text = "From : " & AD2BS(ReportFilters(5)) & " To : " & AD2BS(ReportFilters(6))
@@ -117,12 +117,12 @@ Partial Public Class MixReport2
 
             ParaCmd = ParaCmd & ",sum(amount) as amt"
 
-            ParaCmd = ParaCmd & "  from vchitemref where rectype=" & ReportFilters(15) & " and method=1 and vchcode=" & ReportFilters(4) & " and dated>=" & DateToSqlString(CDate(ReportFilters(5)), 0, False) & "  and dated<=" & DateToSqlString(CDate(ReportFilters(6)), 0, False) & " and itemcode=" & MasterServices.MasterName2Code(ReportFilters(1), 6, 0) & " and partycode=" & MasterServices.MasterName2Code(ReportFilters(0), 2, 0) & " and mccode=" & MasterServices.MasterName2Code(ReportFilters(2), 11, 0) & " and bincode=" & MasterServices.MasterName2Code(ReportFilters(3), 130, 0) & ""
+            ParaCmd = ParaCmd & "  from vchitemref where rectype=" & ReportFilters(15) & " and method=1 and vchcode=" & ReportFilters(4) & " and dated>=" & DateToSqlString(CDate(ReportFilters(5)), 0, False) & "  and dated<=" & DateToSqlString(CDate(ReportFilters(6)), 0, False) & " and itemcode=" & MasterData.MasterName2Code(ReportFilters(1), 6, 0) & " and partycode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and mccode=" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & " and bincode=" & MasterData.MasterName2Code(ReportFilters(3), 130, 0) & ""
 
             If ParaConfig.ParameterConfigType = MasterConfig.ParameterConfig_Type.Bottom_up Then
 
                 If ReportFilters(10) <> "" Then
-                    p = MasterServices.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
+                    p = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, -1)
                     If p = 0 Then
                         ParaStr = ParaStr & " and para1 = '" & ReportFilters(10) & "'"
                     Else
@@ -130,7 +130,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(11) <> "" Then
-                    p = MasterServices.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
+                    p = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, -1)
                     If p = 0 Then
                         ParaStr = ParaStr & " and para2 = '" & ReportFilters(11) & "'"
                     Else
@@ -138,7 +138,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(12) <> "" Then
-                    p = MasterServices.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
+                    p = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, -1)
                     If p = 0 Then
                         ParaStr = ParaStr & " and para3 = '" & ReportFilters(12) & "'"
                     Else
@@ -146,7 +146,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(13) <> "" Then
-                    p = MasterServices.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
+                    p = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, -1)
                     If p = 0 Then
                         ParaStr = ParaStr & " and para4 = '" & ReportFilters(13) & "'"
                     Else
@@ -154,7 +154,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(14) <> "" Then
-                    p = MasterServices.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
+                    p = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, -1)
                     If p = 0 Then
                         ParaStr = ParaStr & " and para5 = '" & ReportFilters(14) & "'"
                     Else
@@ -164,9 +164,9 @@ Partial Public Class MixReport2
 
             Else
 
-                ParaGrpCod = MasterServices.MasterCode2ParGrpCode(MasterServices.MasterName2Code(ReportFilters(1), 6, 0))
+                ParaGrpCod = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(1), 6, 0))
                 If ReportFilters(10) <> "" Then
-                    p = MasterServices.MasterParaName2Code(ReportFilters(10), 1, 0, ParaGrpCod)
+                    p = MasterData.MasterParaName2Code(ReportFilters(10), 1, 0, ParaGrpCod)
                     If p = 0 Then
                         ParaStr = ParaStr & " and para1 = '" & ReportFilters(10) & "'"
                     Else
@@ -174,7 +174,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(11) <> "" Then
-                    p = MasterServices.MasterParaName2Code(ReportFilters(11), 2, 0, ParaGrpCod)
+                    p = MasterData.MasterParaName2Code(ReportFilters(11), 2, 0, ParaGrpCod)
                     If p = 0 Then
                         ParaStr = ParaStr & " and para2 = '" & ReportFilters(11) & "'"
                     Else
@@ -182,7 +182,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(12) <> "" Then
-                    p = MasterServices.MasterParaName2Code(ReportFilters(12), 3, 0, ParaGrpCod)
+                    p = MasterData.MasterParaName2Code(ReportFilters(12), 3, 0, ParaGrpCod)
                     If p = 0 Then
                         ParaStr = ParaStr & " and para3 = '" & ReportFilters(12) & "'"
                     Else
@@ -190,7 +190,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(13) <> "" Then
-                    p = MasterServices.MasterParaName2Code(ReportFilters(13), 4, 0, ParaGrpCod)
+                    p = MasterData.MasterParaName2Code(ReportFilters(13), 4, 0, ParaGrpCod)
                     If p = 0 Then
                         ParaStr = ParaStr & " and para4 = '" & ReportFilters(13) & "'"
                     Else
@@ -198,7 +198,7 @@ Partial Public Class MixReport2
                     End If
                 End If
                 If ReportFilters(14) <> "" Then
-                    p = MasterServices.MasterParaName2Code(ReportFilters(14), 5, 0, ParaGrpCod)
+                    p = MasterData.MasterParaName2Code(ReportFilters(14), 5, 0, ParaGrpCod)
                     If p = 0 Then
                         ParaStr = ParaStr & " and para5 = '" & ReportFilters(14) & "'"
                     Else
@@ -274,7 +274,7 @@ Partial Public Class MixReport2
                 p = p + 1
 
                 'Document No./vch type
-                FOData(p) = Trim(mastset!vchno.Value) & "/" & MasterServices.Vchtype2ShortName(mastset!vchtype.Value)
+                FOData(p) = Trim(mastset!vchno.Value) & "/" & MasterData.Vchtype2ShortName(mastset!vchtype.Value)
                 p = p + 1
 
                 'Main Qty
@@ -428,7 +428,7 @@ Partial Public Class MixReport2
 
                     'Document No./vch type
 
-                    FOData(p) = Trim(mastset2!vchno.Value) & "/" & MasterServices.Vchtype2ShortName(mastset2!vchtype.Value)
+                    FOData(p) = Trim(mastset2!vchno.Value) & "/" & MasterData.Vchtype2ShortName(mastset2!vchtype.Value)
                     p = p + 1
 
                     'Adjusted Qty

@@ -44,7 +44,7 @@ Partial Public Class MixReport2
             Else
                 Lbl_Header5.Text = "Date From : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy")
             End If
-            If CompSettings.EnableBin = True Then
+            If InventorySettings.EnableBin = True Then
                 Lbl_Header3.Text = "MC Name : " & ReportFilters(2) & " , Bin Name : " & ReportFilters(3)
             Else
                 Lbl_Header3.Text = "MC Name : " & ReportFilters(2)
@@ -73,11 +73,11 @@ Partial Public Class MixReport2
                 sSql &= "sum(SubQty) as tqty1"
             End If
             sSql &= ",sum(amount) as amt"
-            sSql &= "  from vchitemref where rectype=" & ReportFilters(10) & " and method=1 and vchcode=" & ReportFilters(4) & " and dated>=" & Date2Sql(CDate(ReportFilters(5)), 0, False) & "  and dated<=" & Date2Sql(CDate(ReportFilters(6)), 0, False) & " and itemcode=" & MasterSvc.MasterName2Code(CStr(ReportFilters(1)), 6, 0) & " and partycode=" & MasterSvc.MasterName2Code(CStr(ReportFilters(0)), 2, 0) & " and mccode=" & MasterSvc.MasterName2Code(CStr(ReportFilters(2)), 11, 0) & " and bincode=" & MasterSvc.MasterName2Code(CStr(ReportFilters(3)), 130, 0) & ""
+            sSql &= "  from vchitemref where rectype=" & ReportFilters(10) & " and method=1 and vchcode=" & ReportFilters(4) & " and dated>=" & Date2Sql(CDate(ReportFilters(5)), 0, False) & "  and dated<=" & Date2Sql(CDate(ReportFilters(6)), 0, False) & " and itemcode=" & MasterData.MasterName2Code(CStr(ReportFilters(1)), 6, 0) & " and partycode=" & MasterData.MasterName2Code(CStr(ReportFilters(0)), 2, 0) & " and mccode=" & MasterData.MasterName2Code(CStr(ReportFilters(2)), 11, 0) & " and bincode=" & MasterData.MasterName2Code(CStr(ReportFilters(3)), 130, 0) & ""
             sSql &= " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,method,partycode" & _
                     " order by dated,vchcode,vchno,refcode"
             rsFill = New ADODB.Recordset
-            rsFill = QueryExec.RunSqlQueryReturn(sSql, 1)
+            rsFill = QueryExecutor.RunSqlQueryReturn(sSql, 1)
             Dim tmpctr As Integer
             tmpctr = 1
             puresqty = 0.0
@@ -125,7 +125,7 @@ Partial Public Class MixReport2
                 j = j + 1
                 p(j) = rsFill.Fields("pname").Value
                 j = j + 1
-                p(j) = Trim(rsFill.Fields("vchno").Value) & "/" & MasterSvc.Vchtype2ShortName(rsFill.Fields("vchtype").Value)
+                p(j) = Trim(rsFill.Fields("vchno").Value) & "/" & MasterData.Vchtype2ShortName(rsFill.Fields("vchtype").Value)
                 j = j + 1
                 If ReportFilters(8) = "All" Then
                     p(j) = FormatDecimal(rsFill.Fields("tmqty1").Value, 2.0)
@@ -206,7 +206,7 @@ Partial Public Class MixReport2
                 sSql &= " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,method,partycode" & _
                         " order by dated,vchcode,vchno,refcode"
                 Dim rsFillp As New ADODB.Recordset
-                rsFillp = QueryExec.RunSqlQueryReturn(sSql, 1)
+                rsFillp = QueryExecutor.RunSqlQueryReturn(sSql, 1)
                 While rsFillp.EOF = False
                     p(0) = ""
                     p(1) = ""
@@ -235,7 +235,7 @@ Partial Public Class MixReport2
                     j = j + 1
                     p(j) = rsFillp.Fields("pname").Value
                     j = j + 1
-                    p(j) = Trim(rsFillp.Fields("vchno").Value) & "/" & MasterSvc.Vchtype2ShortName(rsFillp.Fields("vchtype").Value)
+                    p(j) = Trim(rsFillp.Fields("vchno").Value) & "/" & MasterData.Vchtype2ShortName(rsFillp.Fields("vchtype").Value)
                     j = j + 1
                     If ReportFilters(8) = "All" Then
                         p(j) = ""

@@ -36,9 +36,9 @@ Partial Public Class MixReport2
             ' other rectype leaves the heading as it was and both Old_VchType and PartyCode at 0,
             ' and the query then filters on those zeros.
             If ReportFilters(9) = 10 Then : LableHading.Text = "Pending Indent Details"
-                Old_VchType = 31 : PartyCode = AppGlobals.Master.MasterName2Code(ReportFilters(0), 11, 0)
+                Old_VchType = 31 : PartyCode = AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 11, 0)
             ElseIf ReportFilters(9) = 3 Then : LableHading.Text = "Pending Sale Open Orders - Item Wise Details"
-                Old_VchType = 12 : PartyCode = AppGlobals.Master.MasterName2Code(ReportFilters(0), 2, 0)
+                Old_VchType = 12 : PartyCode = AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 2, 0)
             End If
             MastList.Items.Clear()
             MastList.Columns.Clear()
@@ -117,8 +117,8 @@ Partial Public Class MixReport2
                 ' therefore shows the reference's full ordered quantity.
                 Qry = Qry & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(" & Old_VchType & ")  and ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode " _
-                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & " " _
                     & " and ip.method=1) as mqty1,0 as tlmqty1,0 as pmqty1,"
@@ -128,8 +128,8 @@ Partial Public Class MixReport2
                     & " and m.mastertype=6))as munit, "
                 Qry = Qry & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & Old_VchType & ")  and ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode " _
-                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & " " _
                     & " and ip.method=1) as aqty1,0 as tlaqty1,0 as paqty1,"
@@ -138,8 +138,8 @@ Partial Public Class MixReport2
                     & " and m.mastertype=6))as aunit, "
                 Qry = Qry & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & Old_VchType & ")  and ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode " _
-                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & " " _
                     & " and ip.method=1) as sqty1,0 as tlsqty1,0 as psqty1,"
@@ -148,8 +148,8 @@ Partial Public Class MixReport2
             ElseIf ReportFilters(6) = "Main" Then
                 Qry = Qry & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(" & Old_VchType & ")  and ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode " _
-                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & " " _
                     & " and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
@@ -159,8 +159,8 @@ Partial Public Class MixReport2
             ElseIf ReportFilters(6) = "Alternate" Then
                 Qry = Qry & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & Old_VchType & ")  and ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode " _
-                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & " " _
                     & " and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
@@ -169,8 +169,8 @@ Partial Public Class MixReport2
             ElseIf ReportFilters(6) = "Sub" Then
                 Qry = Qry & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & Old_VchType & ")  and ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode " _
-                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & " " _
                     & " and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
@@ -181,8 +181,8 @@ Partial Public Class MixReport2
             ' amt / quantity gives the average order rate.
             Qry = Qry & " (select sum(amount) from vchitemref as ip where ip.vchtype in(" & Old_VchType & ")  and ip.rectype = " & ReportFilters(9) & "" _
                 & "  and ip.itemcode=vchitemref.itemcode " _
-                & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                & " and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                & " and ip.bincode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                 & "  and ip.vchtype<>0 " _
                 & "    and ip.refcode=" & ReportFilters(8) & " " _
                 & " and ip.method=1) as amt,0 as tlamt"
@@ -199,9 +199,9 @@ Partial Public Class MixReport2
             End If
             ' Item, MC and bin are resolved from names to codes with the same master types used in
             ' the subqueries, so the outer filter and the sums see the same rows.
-            Qry = Qry & " and itemcode = " & AppGlobals.Master.MasterName2Code(ReportFilters(2), 6, 0) & "" _
-                    & " and mccode = " & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & " " _
+            Qry = Qry & " and itemcode = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 6, 0) & "" _
+                    & " and mccode = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and bincode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " " _
                     & ""
             Qry = Qry & " and partycode = " & PartyCode & ""
             ' A quote in the reference number is doubled so that it stays inside the string
@@ -224,8 +224,8 @@ Partial Public Class MixReport2
                 ' figure.
                 Qry = Qry & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode " _
-                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & " " _
                     & " and ip.method=2) as mqty1,"
@@ -234,37 +234,37 @@ Partial Public Class MixReport2
                 ' order rate.
                 Qry = Qry & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(" & Old_VchType & ")  and ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode " _
-                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & " " _
                     & " and ip.method=1) as tlmqty1,"
                 Qry = Qry & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode " _
-                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & ") as pmqty1,"
                 Qry = Qry & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode " _
                     & " and m.mastertype=6))as munit, "
                 Qry = Qry & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode " _
-                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & " " _
                     & " and ip.method=2) as aqty1,"
                 Qry = Qry & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & Old_VchType & ")  and ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode " _
-                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & " " _
                     & " and ip.method=1) as tlaqty1,"
                 Qry = Qry & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode " _
-                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & ") as paqty1,"
                 Qry = Qry & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" _
@@ -272,22 +272,22 @@ Partial Public Class MixReport2
                     & " and m.mastertype=6))as aunit, "
                 Qry = Qry & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode " _
-                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & " " _
                     & " and ip.method=2) as sqty1,"
                 Qry = Qry & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & Old_VchType & ")  and ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode " _
-                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & " " _
                     & " and ip.method=1) as tlsqty1,"
                 Qry = Qry & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode " _
-                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & ") as psqty1,"
                 Qry = Qry & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=" _
@@ -296,22 +296,22 @@ Partial Public Class MixReport2
             ElseIf ReportFilters(6) = "Main" Then
                 Qry = Qry & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode " _
-                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & " " _
                     & " and ip.method=2) as qty1,"
                 Qry = Qry & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(" & Old_VchType & ")  and ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode " _
-                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & " " _
                     & " and ip.method=1) as tlqty1,"
                 Qry = Qry & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode " _
-                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & ") as pqty1,"
                 Qry = Qry & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=" _
@@ -320,22 +320,22 @@ Partial Public Class MixReport2
             ElseIf ReportFilters(6) = "Alternate" Then
                 Qry = Qry & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode " _
-                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & " " _
                     & " and ip.method=2) as qty1,"
                 Qry = Qry & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & Old_VchType & ")  and ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode " _
-                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & " " _
                     & " and ip.method=1) as tlqty1,"
                 Qry = Qry & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode " _
-                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & ") as pqty1,"
                 Qry = Qry & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" _
@@ -344,22 +344,22 @@ Partial Public Class MixReport2
             ElseIf ReportFilters(6) = "Sub" Then
                 Qry = Qry & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode " _
-                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & " " _
                     & " and ip.method=2) as qty1,"
                 Qry = Qry & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & Old_VchType & ")  and ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode " _
-                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & " " _
                     & " and ip.method=1) as tlqty1,"
                 Qry = Qry & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode " _
-                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & ") as pqty1,"
                 Qry = Qry & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode " _
@@ -367,16 +367,16 @@ Partial Public Class MixReport2
             End If
             Qry = Qry & " (select sum(amount)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "" _
                 & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode " _
-                & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                & " and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                & " and ip.bincode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                 & "  and ip.vchtype<>0 " _
                 & "    and ip.refcode=" & ReportFilters(8) & " " _
                 & " and ip.method=2) as amt,"
             ' tlamt together with tlmqty1 gives the order rate used to value adjustment rows.
             Qry = Qry & " (select sum(amount) from vchitemref as ip where ip.vchtype in(" & Old_VchType & ")  and ip.rectype = " & ReportFilters(9) & "" _
                 & "  and ip.itemcode=vchitemref.itemcode " _
-                & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                & " and ip.mccode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                & " and ip.bincode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                 & "  and ip.vchtype<>0 " _
                 & "    and ip.refcode=" & ReportFilters(8) & " " _
                 & " and ip.method=1) as tlamt"
@@ -390,9 +390,9 @@ Partial Public Class MixReport2
                     & "  and dated>=" & SqlFormatter.DateSeperator(CDate(ReportFilters(3)), 0, False) & "" _
                     & "  and dated<=" & SqlFormatter.DateSeperator(CDate(ReportFilters(4)), 0, False) & ""
             End If
-            Qry = Qry & " and itemcode = " & AppGlobals.Master.MasterName2Code(ReportFilters(2), 6, 0) & "" _
-                    & " and mccode = " & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & " " _
+            Qry = Qry & " and itemcode = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 6, 0) & "" _
+                    & " and mccode = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and bincode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " " _
                     & ""
             Qry = Qry & " and partycode = " & PartyCode & ""
             Qry = Qry & " and refno = '" & Replace(ReportFilters(1), "'", "''") & "' and refcode =" & ReportFilters(8) & " " _
@@ -416,7 +416,7 @@ Partial Public Class MixReport2
             Dim parsubtotals As Double = 0.0
             Dim SubMainOrderQty As Double = 0.0
             Dim rs As New ADODB.Recordset
-            rs = AppGlobals.Query.RunSqlQueryReturn(Qry, 1)
+            rs = AppGlobals.QueryExecutor.RunSqlQueryReturn(Qry, 1)
             rowno = 1
             Do While Not rs.EOF
                 Application.DoEvents()
@@ -444,7 +444,7 @@ Partial Public Class MixReport2
                     If AppGlobals.Session.Comp_CompanyDateType = AppGlobals.RealDateType Then : Str(j) = FormatCompanyDate(rs.Fields("duedate").Value) : Else : Str(j) = Format(rs.Fields("duedate").Value, "dd-MM-yyyy") : End If
                     j = j + 1
                     Str(j) = Trim(rs.Fields("vchno").Value) : j = j + 1
-                    Str(j) = AppGlobals.Master.Vchtype2ShortName(rs.Fields("vchtype").Value) : j = j + 1
+                    Str(j) = AppGlobals.MasterData.Vchtype2ShortName(rs.Fields("vchtype").Value) : j = j + 1
                     Str(j) = rs.Fields("pname").Value : j = j + 1
                     If ReportFilters(6) = "All" Then
                         Str(j) = rs.Fields("munit").Value : j = j + 1
@@ -529,7 +529,7 @@ Partial Public Class MixReport2
                     If AppGlobals.Session.Comp_CompanyDateType = AppGlobals.RealDateType Then : Str(j) = FormatCompanyDate(rs.Fields("duedate").Value) : Else : Str(j) = Format(rs.Fields("duedate").Value, "dd-MM-yyyy") : End If
                     j = j + 1
                     Str(j) = Trim(rs.Fields("vchno").Value) : j = j + 1
-                    Str(j) = AppGlobals.Master.Vchtype2ShortName(rs.Fields("vchtype").Value) : j = j + 1
+                    Str(j) = AppGlobals.MasterData.Vchtype2ShortName(rs.Fields("vchtype").Value) : j = j + 1
                     Str(j) = rs.Fields("pname").Value : j = j + 1
                     If ReportFilters(6) = "All" Then
                         Str(j) = rs.Fields("munit").Value : j = j + 1

@@ -60,7 +60,7 @@ Partial Public Class MixReport3
 
         Dim RsPrint As New ADODB.Recordset
 
-        RsPrint = ExeQuery.RunSqlQueryReturn(Query, 1)
+        RsPrint = QueryExecutor.RunSqlQueryReturn(Query, 1)
 
 
         slno = 1
@@ -194,9 +194,9 @@ Partial Public Class MixReport3
 
         ' The two lists differ only in vchtype 39, which is left in when
         ' EnableJobWorkOut_JobTranfQty is on.
-        If CompSetting.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+        If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
             WhereClause = "   vchtype not in (12,13,26,27,30,31,32,2,9,36)"
-        ElseIf CompSetting.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = False Then
+        ElseIf InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = False Then
             WhereClause = "   vchtype not in (12,13,26,27,30,31,32,39,2,9,36)"
         End If
 
@@ -277,7 +277,7 @@ Partial Public Class MixReport3
 
         Dim RsPrint As New ADODB.Recordset
         Dim ColIndex As Integer = 0
-        RsPrint = ExeQuery.RunSqlQueryReturn(Query, 1)
+        RsPrint = QueryExecutor.RunSqlQueryReturn(Query, 1)
 
 
         slno = 1
@@ -347,11 +347,11 @@ Partial Public Class MixReport3
                 If RsPrint.Fields("pEnable").Value <> 0 Then
                     ' Values are compared as the text Val2Str gives at QtyDecimal places, the same
                     ' text later shown in the quantity columns.
-                    If Val2Str(Itmqty, CompSetting.QtyDecimal) <> Val2Str(Parameterqty, CompSetting.QtyDecimal) Or Val2Str(Itmqty, CompSetting.QtyDecimal) <> Val2Str(Binqty, CompSetting.QtyDecimal) Or Val2Str(Parameterqty, CompSetting.QtyDecimal) <> Val2Str(Binqty, CompSetting.QtyDecimal) Then
+                    If Val2Str(Itmqty, InventorySettings.QtyDecimal) <> Val2Str(Parameterqty, InventorySettings.QtyDecimal) Or Val2Str(Itmqty, InventorySettings.QtyDecimal) <> Val2Str(Binqty, InventorySettings.QtyDecimal) Or Val2Str(Parameterqty, InventorySettings.QtyDecimal) <> Val2Str(Binqty, InventorySettings.QtyDecimal) Then
                         IsCellOpen = True
                     End If
                 Else
-                    If Val2Str(Itmqty, CompSetting.QtyDecimal) <> Val2Str(Binqty, CompSetting.QtyDecimal) Then
+                    If Val2Str(Itmqty, InventorySettings.QtyDecimal) <> Val2Str(Binqty, InventorySettings.QtyDecimal) Then
                         IsCellOpen = True
                     End If
                 End If
@@ -388,13 +388,13 @@ Partial Public Class MixReport3
                     ColIndex = ColIndex + 1
 
 
-                    AryIndex(ColIndex) = Val2Str(Itmqty, CompSetting.QtyDecimal)
+                    AryIndex(ColIndex) = Val2Str(Itmqty, InventorySettings.QtyDecimal)
                     ColIndex = ColIndex + 1
 
-                    AryIndex(ColIndex) = Val2Str(Parameterqty, CompSetting.QtyDecimal)
+                    AryIndex(ColIndex) = Val2Str(Parameterqty, InventorySettings.QtyDecimal)
                     ColIndex = ColIndex + 1
 
-                    AryIndex(ColIndex) = Val2Str(Binqty, CompSetting.QtyDecimal)
+                    AryIndex(ColIndex) = Val2Str(Binqty, InventorySettings.QtyDecimal)
                     ColIndex = ColIndex + 1
 
                     Itm = New ListViewItem(AryIndex)

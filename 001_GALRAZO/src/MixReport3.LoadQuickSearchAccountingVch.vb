@@ -186,7 +186,7 @@ Partial Public Class MixReport3
 
         End If
         Sql = Sql & " order by t1.dated,t1.vchcode "
-        rs = ExecQuery.RunSqlQueryReturn(Sql, 1)
+        rs = QueryExecutor.RunSqlQueryReturn(Sql, 1)
 
         Dim colCnt As Integer
         Dim tmpentercnt As Long

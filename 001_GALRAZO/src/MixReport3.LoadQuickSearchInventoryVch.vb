@@ -29,40 +29,40 @@ Partial Public Class MixReport3
         Lbl_Header4.Text = "Date : " & Format(CDate(ReportFilters.Item(76)), "dd-MM-yyyy") & " To " & Format(CDate(ReportFilters.Item(77)), "dd-MM-yyyy")
         Lbl_Header2.Text = "Search On Account : "
         If ReportFilters.Item(50) = True Then
-            Lbl_Header2.Text = Lbl_Header2.Text & ObjMasterService.Vchtype2ShortName(26) & " ,"
+            Lbl_Header2.Text = Lbl_Header2.Text & MasterData.Vchtype2ShortName(26) & " ,"
         End If
         If ReportFilters.Item(51) = True Then
-            Lbl_Header2.Text = Lbl_Header2.Text & ObjMasterService.Vchtype2ShortName(12) & " ,"
+            Lbl_Header2.Text = Lbl_Header2.Text & MasterData.Vchtype2ShortName(12) & " ,"
         End If
         If ReportFilters.Item(52) = True Then
-            Lbl_Header2.Text = Lbl_Header2.Text & ObjMasterService.Vchtype2ShortName(11) & " ,"
+            Lbl_Header2.Text = Lbl_Header2.Text & MasterData.Vchtype2ShortName(11) & " ,"
         End If
         If ReportFilters.Item(53) = True Then
-            Lbl_Header2.Text = Lbl_Header2.Text & ObjMasterService.Vchtype2ShortName(9) & " ,"
+            Lbl_Header2.Text = Lbl_Header2.Text & MasterData.Vchtype2ShortName(9) & " ,"
         End If
         If ReportFilters.Item(54) = True Then
-            Lbl_Header2.Text = Lbl_Header2.Text & ObjMasterService.Vchtype2ShortName(3) & " ,"
+            Lbl_Header2.Text = Lbl_Header2.Text & MasterData.Vchtype2ShortName(3) & " ,"
         End If
         If ReportFilters.Item(55) = True Then
-            Lbl_Header2.Text = Lbl_Header2.Text & ObjMasterService.Vchtype2ShortName(29) & " ,"
+            Lbl_Header2.Text = Lbl_Header2.Text & MasterData.Vchtype2ShortName(29) & " ,"
         End If
         If ReportFilters.Item(56) = True Then
-            Lbl_Header2.Text = Lbl_Header2.Text & ObjMasterService.Vchtype2ShortName(27) & " ,"
+            Lbl_Header2.Text = Lbl_Header2.Text & MasterData.Vchtype2ShortName(27) & " ,"
         End If
         If ReportFilters.Item(57) = True Then
-            Lbl_Header2.Text = Lbl_Header2.Text & ObjMasterService.Vchtype2ShortName(13) & " ,"
+            Lbl_Header2.Text = Lbl_Header2.Text & MasterData.Vchtype2ShortName(13) & " ,"
         End If
         If ReportFilters.Item(58) = True Then
-            Lbl_Header2.Text = Lbl_Header2.Text & ObjMasterService.Vchtype2ShortName(4) & " ,"
+            Lbl_Header2.Text = Lbl_Header2.Text & MasterData.Vchtype2ShortName(4) & " ,"
         End If
         If ReportFilters.Item(59) = True Then
-            Lbl_Header2.Text = Lbl_Header2.Text & ObjMasterService.Vchtype2ShortName(2) & " ,"
+            Lbl_Header2.Text = Lbl_Header2.Text & MasterData.Vchtype2ShortName(2) & " ,"
         End If
         If ReportFilters.Item(60) = True Then
-            Lbl_Header2.Text = Lbl_Header2.Text & ObjMasterService.Vchtype2ShortName(10) & " ,"
+            Lbl_Header2.Text = Lbl_Header2.Text & MasterData.Vchtype2ShortName(10) & " ,"
         End If
         If ReportFilters.Item(61) = True Then
-            Lbl_Header2.Text = Lbl_Header2.Text & ObjMasterService.Vchtype2ShortName(28) & " ,"
+            Lbl_Header2.Text = Lbl_Header2.Text & MasterData.Vchtype2ShortName(28) & " ,"
         End If
 
 
@@ -168,38 +168,38 @@ Partial Public Class MixReport3
         If ReportFilters.Item(6) = "Y" Then
             ' t2 is only joined when this same flag is set, so this condition must not be used
             ' without it.
-            Sql = Sql + " and t2.Mastercode1 =" & ObjMasterService.MasterName2Code(ReportFilters.Item(26), 9, 0)
+            Sql = Sql + " and t2.Mastercode1 =" & MasterData.MasterName2Code(ReportFilters.Item(26), 9, 0)
         End If
 
         If ReportFilters.Item(0) = "Y" Then
-            Sql = Sql + " and t1.v80 = " & ObjMasterService.MasterName2Code(ReportFilters.Item(20), 2, 0)
+            Sql = Sql + " and t1.v80 = " & MasterData.MasterName2Code(ReportFilters.Item(20), 2, 0)
         End If
         If ReportFilters.Item(4) = "Y" Then
             ' Filters 4 and 5 both test v81 against different master types; with both set, both
             ' conditions must hold.
-            Sql = Sql + " and t1.v81 = " & ObjMasterService.MasterName2Code(ReportFilters.Item(24), 13, 0)
+            Sql = Sql + " and t1.v81 = " & MasterData.MasterName2Code(ReportFilters.Item(24), 13, 0)
         End If
         If ReportFilters.Item(5) = "Y" Then
-            Sql = Sql + " and t1.v81 = " & ObjMasterService.MasterName2Code(ReportFilters.Item(25), 14, 0)
+            Sql = Sql + " and t1.v81 = " & MasterData.MasterName2Code(ReportFilters.Item(25), 14, 0)
         End If
         If ReportFilters.Item(10) = "Y" Then
-            Sql = Sql + " and t1.mastercode1 = " & ObjMasterService.MasterName2Code(ReportFilters.Item(30), 6, 0)
+            Sql = Sql + " and t1.mastercode1 = " & MasterData.MasterName2Code(ReportFilters.Item(30), 6, 0)
         End If
         If ReportFilters.Item(14) = "Y" Then
-            Sql = Sql + " and t1.mastercode2 = " & ObjMasterService.MasterName2Code(ReportFilters.Item(34), 11, 0)
+            Sql = Sql + " and t1.mastercode2 = " & MasterData.MasterName2Code(ReportFilters.Item(34), 11, 0)
         End If
         If ReportFilters.Item(16) = "Y" Then
-            Sql = Sql + " and t1.Mastercode2 in ( SELECT v1 FROM master1 as mc WHERE MasterType = 130 and code = " & ObjMasterService.MasterName2Code(ReportFilters.Item(36), 130, 0) & ") "
+            Sql = Sql + " and t1.Mastercode2 in ( SELECT v1 FROM master1 as mc WHERE MasterType = 130 and code = " & MasterData.MasterName2Code(ReportFilters.Item(36), 130, 0) & ") "
         End If
         If ReportFilters.Item(2) = "Y" Then
             ' A category of "<<---None--->>" adds no condition even when the flag is set.
             If ReportFilters.Item(22) <> "<<---None--->>" Then
-                Sql = Sql + " and t1.v80 in ( SELECT MasterCode FROM MasterCategory as mc WHERE catecode = " & ObjMasterService.MasterName2Code(ReportFilters.Item(22), 101, 0) & ") "
+                Sql = Sql + " and t1.v80 in ( SELECT MasterCode FROM MasterCategory as mc WHERE catecode = " & MasterData.MasterName2Code(ReportFilters.Item(22), 101, 0) & ") "
             End If
         End If
         If ReportFilters.Item(12) = "Y" Then
             If ReportFilters.Item(32) <> "<<---None--->>" Then
-                Sql = Sql + " and t1.mastercode1 in ( SELECT MasterCode FROM MasterCategory as mc WHERE catecode = " & ObjMasterService.MasterName2Code(ReportFilters.Item(32), 121, 0) & ") "
+                Sql = Sql + " and t1.mastercode1 in ( SELECT MasterCode FROM MasterCategory as mc WHERE catecode = " & MasterData.MasterName2Code(ReportFilters.Item(32), 121, 0) & ") "
             End If
         End If
         ' Each selected type is written with a trailing comma, and the closing "-1" ends the list.
@@ -478,7 +478,7 @@ Partial Public Class MixReport3
         records = New ADODB.Recordset
         Dim tmprecordcnt As Integer
         tmprecordcnt = 0
-        records = ObjExecuteQuery.RunSqlQueryReturn(Sql, 1)
+        records = QueryExecutor.RunSqlQueryReturn(Sql, 1)
         Try
         ProgressCounter = 1
 
@@ -514,7 +514,7 @@ Partial Public Class MixReport3
                     tmprecordcnt = tmprecordcnt + 1
                     Item(tmprecordcnt) = Trim(records.Fields("VchNo").Value)
                     tmprecordcnt = tmprecordcnt + 1
-                    Item(tmprecordcnt) = ObjMasterService.Vchtype2ShortName(records.Fields("VchType").Value)
+                    Item(tmprecordcnt) = MasterData.Vchtype2ShortName(records.Fields("VchType").Value)
                     tmprecordcnt = tmprecordcnt + 1
                     If (IsDBNull(records.Fields("partyname").Value) = False) Then
                         Item(tmprecordcnt) = records.Fields("partyname").Value
@@ -523,12 +523,12 @@ Partial Public Class MixReport3
 
                     If ReportFilters.Item(78) = "Y" Then
 
-                        Item(tmprecordcnt) = Rupee(records.Fields("Grandamt").Value, ObjCurrency.CurrencyDecimalPlace)
+                        Item(tmprecordcnt) = Rupee(records.Fields("Grandamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         ' Footer totals are kept as formatted text by column position. A blank
                         ' entry is seeded with 0 before the first addition, and each sum is
                         ' re-rounded to the currency decimals.
                         If Len(Trim(Throw_Total_Footer(tmprecordcnt))) = 0 Then Throw_Total_Footer(tmprecordcnt) = 0
-                        Throw_Total_Footer(tmprecordcnt) = Rupee(CDbl(Throw_Total_Footer(tmprecordcnt)) + CDbl(records.Fields("Grandamt").Value), ObjCurrency.CurrencyDecimalPlace)
+                        Throw_Total_Footer(tmprecordcnt) = Rupee(CDbl(Throw_Total_Footer(tmprecordcnt)) + CDbl(records.Fields("Grandamt").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                         tmprecordcnt = tmprecordcnt + 1
 
                     End If
@@ -546,7 +546,7 @@ Partial Public Class MixReport3
                 tmprecordcnt = tmprecordcnt + 1
                 Item(tmprecordcnt) = Trim(records.Fields("VchNo").Value)
                 tmprecordcnt = tmprecordcnt + 1
-                Item(tmprecordcnt) = ObjMasterService.Vchtype2ShortName(records.Fields("VchType").Value)
+                Item(tmprecordcnt) = MasterData.Vchtype2ShortName(records.Fields("VchType").Value)
                 tmprecordcnt = tmprecordcnt + 1
                 If (IsDBNull(records.Fields("partyname").Value) = False) Then
                     Item(tmprecordcnt) = records.Fields("partyname").Value
@@ -554,10 +554,10 @@ Partial Public Class MixReport3
                 tmprecordcnt = tmprecordcnt + 1
                 If ReportFilters.Item(78) = "Y" Then
 
-                    Item(tmprecordcnt) = Rupee(records.Fields("Grandamt").Value, ObjCurrency.CurrencyDecimalPlace)
+                    Item(tmprecordcnt) = Rupee(records.Fields("Grandamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     If j <> records.Fields("vchcode").Value Then
                         If Len(Trim(Throw_Total_Footer(tmprecordcnt))) = 0 Then Throw_Total_Footer(tmprecordcnt) = 0
-                        Throw_Total_Footer(tmprecordcnt) = Rupee(CDbl(Throw_Total_Footer(tmprecordcnt)) + CDbl(records.Fields("Grandamt").Value), ObjCurrency.CurrencyDecimalPlace)
+                        Throw_Total_Footer(tmprecordcnt) = Rupee(CDbl(Throw_Total_Footer(tmprecordcnt)) + CDbl(records.Fields("Grandamt").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                     End If
                     tmprecordcnt = tmprecordcnt + 1
 
@@ -638,18 +638,18 @@ Partial Public Class MixReport3
                     ' The price is always shown positive. Example: amount 500 with quantity -5
                     ' gives 100.
                     If records.Fields("Amount").Value / records.Fields("qty").Value < 0 Then
-                        Item(tmprecordcnt) = Rupee(((records.Fields("Amount").Value * -1) / records.Fields("qty").Value), ObjCurrency.CurrencyDecimalPlace)
+                        Item(tmprecordcnt) = Rupee(((records.Fields("Amount").Value * -1) / records.Fields("qty").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                         tmprecordcnt = tmprecordcnt + 1
                     Else
-                        Item(tmprecordcnt) = Rupee((records.Fields("Amount").Value / records.Fields("qty").Value), ObjCurrency.CurrencyDecimalPlace)
+                        Item(tmprecordcnt) = Rupee((records.Fields("Amount").Value / records.Fields("qty").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                         tmprecordcnt = tmprecordcnt + 1
                     End If
                 End If
             End If
             If ReportFilters.Item(78) = "Y" Then
-                Item(tmprecordcnt) = Rupee(records.Fields("Amount").Value, ObjCurrency.CurrencyDecimalPlace)
+                Item(tmprecordcnt) = Rupee(records.Fields("Amount").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                 If Len(Trim(Throw_Total_Footer(tmprecordcnt))) = 0 Then Throw_Total_Footer(tmprecordcnt) = 0
-                Throw_Total_Footer(tmprecordcnt) = Rupee(CDbl(Throw_Total_Footer(tmprecordcnt)) + CDbl(records.Fields("Amount").Value), ObjCurrency.CurrencyDecimalPlace)
+                Throw_Total_Footer(tmprecordcnt) = Rupee(CDbl(Throw_Total_Footer(tmprecordcnt)) + CDbl(records.Fields("Amount").Value), DefaultInfoSettings.CurrencyDecimalPlace)
 
                 tmprecordcnt = tmprecordcnt + 1
             End If

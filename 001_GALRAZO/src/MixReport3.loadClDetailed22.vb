@@ -24,7 +24,7 @@ Partial Public Class MixReport3
 
         Header_create(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
-        If gSettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+        If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
             gsqlMatchVchTypeInGodwnOS = "vchtype not in(12,13,26,27,30,31,32,36)"
         Else
             gsqlMatchVchTypeInGodwnOS = "vchtype not in(12,13,26,27,30,31,32,39,36)"
@@ -32,9 +32,9 @@ Partial Public Class MixReport3
         Header_create(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
         If ReportFilters(0) = "ONE" Then
-            udtMaster = gFxMaster.LoadItemGrpMaster(gMaster.MasterCode2ParGrpCode(gMaster.MasterName2Code(CStr(ReportFilters(2)), 6, 0)))
+            udtMaster = gFxMaster.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(CStr(ReportFilters(2)), 6, 0)))
         ElseIf ReportFilters(0) = "GROUP" Then
-            udtMaster = gFxMaster.LoadItemGrpMaster(gMaster.MasterName2Code(CStr(ReportFilters(1)), 5, 0))
+            udtMaster = gFxMaster.LoadItemGrpMaster(MasterData.MasterName2Code(CStr(ReportFilters(1)), 5, 0))
         End If
         Dim CostingValue As Double = 0
         If ReportFilters(0) = "ALL" Or ReportFilters(0) = "SELECTED" Then
@@ -43,43 +43,43 @@ Partial Public Class MixReport3
             If udtMaster.ParameterConfigType = 0 Then
                 Act_File = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(" & -1 & ")"
             Else
-                Act_File = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(" & gMaster.MasterName2Code(CStr(ReportFilters(1)), 5, 0) & ")"
+                Act_File = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(" & MasterData.MasterName2Code(CStr(ReportFilters(1)), 5, 0) & ")"
             End If
         ElseIf ReportFilters(0) = "ONE" Then
             If udtMaster.ParameterConfigType = 0 Then
                 Act_File = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(" & -1 & ")"
             Else
-                Act_File = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & gMaster.MasterName2Code(CStr(ReportFilters(2)), 6, 0) & ")"
+                Act_File = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & MasterData.MasterName2Code(CStr(ReportFilters(2)), 6, 0) & ")"
             End If
         ElseIf ReportFilters(0) = "CATEGORY" Then
             If udtMaster.ParameterConfigType = 0 Then
                 Act_File = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(" & -1 & ")"
             Else
-                Act_File = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code in (select mastercode from mastercategory where catecode = " & gMaster.MasterName2Code(CStr(ReportFilters(2)), 121, 0) & "))"
+                Act_File = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code in (select mastercode from mastercategory where catecode = " & MasterData.MasterName2Code(CStr(ReportFilters(2)), 121, 0) & "))"
             End If
         End If
         Dim RsTemp As New ADODB.Recordset
-        RsTemp = gExecQuery.RunSqlQueryReturn(Act_File, 1)
+        RsTemp = QueryExecutor.RunSqlQueryReturn(Act_File, 1)
         Do While RsTemp.EOF = False
             If ReportFilters(0) = "ALL" Or ReportFilters(0) = "GROUP" Or ReportFilters(0) = "SELECTED" Or ReportFilters(0) = "CATEGORY" Then
                 MastList.Columns.Add("Item Details", 330, System.Windows.Forms.HorizontalAlignment.Left)
             End If
             If ReportFilters(0) = "ALL" Or ReportFilters(0) = "SELECTED" Then
-                If gSettings.udtInvParameterDet.NumberofParameter = 1 Then
+                If InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
                     MastList.Columns.Add("P1" & "(" & RsTemp.Fields("p1").Value & ")", 100, System.Windows.Forms.HorizontalAlignment.Left)
-                ElseIf gSettings.udtInvParameterDet.NumberofParameter = 2 Then
+                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
                     MastList.Columns.Add("P1" & "(" & RsTemp.Fields("p1").Value & ")", 100, System.Windows.Forms.HorizontalAlignment.Left)
                     MastList.Columns.Add("P2" & "(" & RsTemp.Fields("p2").Value & ")", 100, System.Windows.Forms.HorizontalAlignment.Left)
-                ElseIf gSettings.udtInvParameterDet.NumberofParameter = 3 Then
+                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
                     MastList.Columns.Add("P1" & "(" & RsTemp.Fields("p1").Value & ")", 100, System.Windows.Forms.HorizontalAlignment.Left)
                     MastList.Columns.Add("P2" & "(" & RsTemp.Fields("p2").Value & ")", 100, System.Windows.Forms.HorizontalAlignment.Left)
                     MastList.Columns.Add("P3" & "(" & RsTemp.Fields("p3").Value & ")", 100, System.Windows.Forms.HorizontalAlignment.Left)
-                ElseIf gSettings.udtInvParameterDet.NumberofParameter = 4 Then
+                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
                     MastList.Columns.Add("P1" & "(" & RsTemp.Fields("p1").Value & ")", 100, System.Windows.Forms.HorizontalAlignment.Left)
                     MastList.Columns.Add("P2" & "(" & RsTemp.Fields("p2").Value & ")", 100, System.Windows.Forms.HorizontalAlignment.Left)
                     MastList.Columns.Add("P3" & "(" & RsTemp.Fields("p3").Value & ")", 100, System.Windows.Forms.HorizontalAlignment.Left)
                     MastList.Columns.Add("P4" & "(" & RsTemp.Fields("p4").Value & ")", 100, System.Windows.Forms.HorizontalAlignment.Left)
-                ElseIf gSettings.udtInvParameterDet.NumberofParameter = 5 Then
+                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
                     MastList.Columns.Add("P1" & "(" & RsTemp.Fields("p1").Value & ")", 100, System.Windows.Forms.HorizontalAlignment.Left)
                     MastList.Columns.Add("P2" & "(" & RsTemp.Fields("p2").Value & ")", 100, System.Windows.Forms.HorizontalAlignment.Left)
                     MastList.Columns.Add("P3" & "(" & RsTemp.Fields("p3").Value & ")", 100, System.Windows.Forms.HorizontalAlignment.Left)
@@ -207,21 +207,21 @@ Partial Public Class MixReport3
                 End If
             End If
             If ReportFilters(14) = "Y" Then
-                If gSettings.udtInvParameterDet.MaintainMRP = True Then
+                If InventorySettings.udtInvParameterDet.MaintainMRP = True Then
                     MastList.Columns.Add("MRP", 100, System.Windows.Forms.HorizontalAlignment.Right)
                 End If
             End If
             If ReportFilters(15) = "Y" Then
-                If gSettings.udtInvParameterDet.MaintainSalesPrice = True Then
-                    If gSettings.udtInvParameterDet.NumberofPriceFld = 1 Then
-                        MastList.Columns.Add(gSettings.udtInvParameterDet.ParameterSalePriceName1, 100, System.Windows.Forms.HorizontalAlignment.Right)
-                    ElseIf gSettings.udtInvParameterDet.NumberofPriceFld = 2 Then
-                        MastList.Columns.Add(gSettings.udtInvParameterDet.ParameterSalePriceName1, 100, System.Windows.Forms.HorizontalAlignment.Right)
-                        MastList.Columns.Add(gSettings.udtInvParameterDet.ParameterSalePriceName2, 100, System.Windows.Forms.HorizontalAlignment.Right)
+                If InventorySettings.udtInvParameterDet.MaintainSalesPrice = True Then
+                    If InventorySettings.udtInvParameterDet.NumberofPriceFld = 1 Then
+                        MastList.Columns.Add(InventorySettings.udtInvParameterDet.ParameterSalePriceName1, 100, System.Windows.Forms.HorizontalAlignment.Right)
+                    ElseIf InventorySettings.udtInvParameterDet.NumberofPriceFld = 2 Then
+                        MastList.Columns.Add(InventorySettings.udtInvParameterDet.ParameterSalePriceName1, 100, System.Windows.Forms.HorizontalAlignment.Right)
+                        MastList.Columns.Add(InventorySettings.udtInvParameterDet.ParameterSalePriceName2, 100, System.Windows.Forms.HorizontalAlignment.Right)
                     Else
-                        MastList.Columns.Add(gSettings.udtInvParameterDet.ParameterSalePriceName1, 100, System.Windows.Forms.HorizontalAlignment.Right)
-                        MastList.Columns.Add(gSettings.udtInvParameterDet.ParameterSalePriceName2, 100, System.Windows.Forms.HorizontalAlignment.Right)
-                        MastList.Columns.Add(gSettings.udtInvParameterDet.ParameterSalePriceName3, 100, System.Windows.Forms.HorizontalAlignment.Right)
+                        MastList.Columns.Add(InventorySettings.udtInvParameterDet.ParameterSalePriceName1, 100, System.Windows.Forms.HorizontalAlignment.Right)
+                        MastList.Columns.Add(InventorySettings.udtInvParameterDet.ParameterSalePriceName2, 100, System.Windows.Forms.HorizontalAlignment.Right)
+                        MastList.Columns.Add(InventorySettings.udtInvParameterDet.ParameterSalePriceName3, 100, System.Windows.Forms.HorizontalAlignment.Right)
                     End If
                 End If
             End If
@@ -297,7 +297,7 @@ Partial Public Class MixReport3
             Dim TQry As String = "-1"
             Dim RsT As New ADODB.Recordset
             Dim SelectVchTrnfRcptAfterGdnOSDate As String = "select vchcode from tran2 where adjrectype in(" & 25 & "," & 8 & ") and vchtype in(" & 9 & "," & 2 & ") and dated<=" & GetDateFormat(CDate(ReportFilters(10)), 0, False) & " "
-            RsT = gExecQuery.RunSqlQueryReturn(SelectVchTrnfRcptAfterGdnOSDate, 1)
+            RsT = QueryExecutor.RunSqlQueryReturn(SelectVchTrnfRcptAfterGdnOSDate, 1)
             Do While RsT.EOF = False
                 TQry = TQry & "," & RsT.Fields("vchcode").Value
                 RsT.MoveNext()
@@ -326,15 +326,15 @@ Partial Public Class MixReport3
             ElseIf ReportFilters(0) = "GROUP" Then
                 Str = Str & " and code in (select code from master1 where parentgrp in (" & GetSubOfGrp(CStr(ReportFilters(1))) & "-1))"
             ElseIf ReportFilters(0) = "ONE" Then
-                Str = Str & " and code = " & gMaster.MasterName2Code(CStr(ReportFilters(2)), 6, 0) & ""
+                Str = Str & " and code = " & MasterData.MasterName2Code(CStr(ReportFilters(2)), 6, 0) & ""
             ElseIf ReportFilters(0) = "SELECTED" Then
                 Str = Str & " and code in ( " & AppGlobals.TempSelectedItem & ") "
             ElseIf ReportFilters(0) = "CATEGORY" Then
-                Str = Str & " and code in(select mastercode from mastercategory where catecode in (" & gMaster.MasterName2Code(CStr(ReportFilters(2)), 121, 0) & "))"
+                Str = Str & " and code in(select mastercode from mastercategory where catecode in (" & MasterData.MasterName2Code(CStr(ReportFilters(2)), 121, 0) & "))"
             End If
             Dim rsI As New ADODB.Recordset
             Dim CostingDate As Date
-            rsI = gExecQuery.RunSqlQueryReturn(Str, 1)
+            rsI = QueryExecutor.RunSqlQueryReturn(Str, 1)
             If rsI.RecordCount > 0 Then
                 Do While rsI.EOF = False
 
@@ -342,13 +342,13 @@ Partial Public Class MixReport3
                         CostingDate = CDate(GetDateFormat(CDate(ReportFilters(10)), 0, False))
                         Str = "select para1,para2,para3,para4,para5,mrp" & MCQuery & ",first(saleprice1) as saleprice11,first(saleprice2) as saleprice21,first(saleprice3) as saleprice31 from itemparameterdetails where " & gsqlMatchVchTypeInGodwnOS & " and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(" & 25 & "," & 8 & ") and t.vchtype in(" & 9 & "," & 2 & ")) and itemcode=" & rsI.Fields("code").Value & " "
                         Str = Str & " and vchdate>=" & GetDateFormat(CDate(ReportFilters(9)), 0, False) & " and vchdate<=" & GetDateFormat(CDate(ReportFilters(10)), 0, False) & ""
-                        If gSettings.EnableBin = True Then
+                        If InventorySettings.EnableBin = True Then
                             If ReportFilters(6) = "ALL" Then
                                 Str = Str & ""
                             ElseIf ReportFilters(6) = "Under MC" Then
-                                Str = Str & " and mastercode1 = " & gMaster.MasterName2Code(CStr(ReportFilters(7)), 11, 0) & " "
+                                Str = Str & " and mastercode1 = " & MasterData.MasterName2Code(CStr(ReportFilters(7)), 11, 0) & " "
                             ElseIf ReportFilters(6) = "ONE" Then
-                                Str = Str & " and Bincode = " & gMaster.MasterName2Code(CStr(ReportFilters(8)), 130, 0) & " "
+                                Str = Str & " and Bincode = " & MasterData.MasterName2Code(CStr(ReportFilters(8)), 130, 0) & " "
                             End If
                         End If
 
@@ -366,13 +366,13 @@ Partial Public Class MixReport3
                         CostingDate = CDate(ReportFilters(10))
                         Str = "select para1,para2,para3,para4,para5,mrp" & MCQuery & ",saleprice11,saleprice21,saleprice31 from(select para1,para2,para3,para4,para5,mrp" & MCQuery & ",first_value(saleprice1) over (partition by para1,para2,para3,para4,para5,mrp" & MCQuery & " order by para1,para2,para3,para4,para5,mrp) as saleprice11,first_value(saleprice2) over (partition by para1,para2,para3,para4,para5,mrp" & MCQuery & " order by para1,para2,para3,para4,para5,mrp) as saleprice21,first_value(saleprice3) over (partition by para1,para2,para3,para4,para5,mrp" & MCQuery & " order by para1,para2,para3,para4,para5,mrp) as saleprice31 from itemparameterdetails where " & gsqlMatchVchTypeInGodwnOS & " and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(" & 25 & "," & 8 & ") and t.vchtype in(" & 9 & "," & 2 & ")) and itemcode=" & rsI.Fields("code").Value & " "
                         Str = Str & " and vchdate>=" & GetDateFormat(CDate(ReportFilters(9)), 0, False) & " and vchdate<=" & GetDateFormat(CDate(ReportFilters(10)), 0, False) & ""
-                        If gSettings.EnableBin = True Then
+                        If InventorySettings.EnableBin = True Then
                             If ReportFilters(6) = "ALL" Then
                                 Str = Str & ""
                             ElseIf ReportFilters(6) = "Under MC" Then
-                                Str = Str & " and mastercode1 = " & gMaster.MasterName2Code(CStr(ReportFilters(7)), 11, 0) & " "
+                                Str = Str & " and mastercode1 = " & MasterData.MasterName2Code(CStr(ReportFilters(7)), 11, 0) & " "
                             ElseIf ReportFilters(6) = "ONE" Then
-                                Str = Str & " and Bincode = " & gMaster.MasterName2Code(CStr(ReportFilters(8)), 130, 0) & " "
+                                Str = Str & " and Bincode = " & MasterData.MasterName2Code(CStr(ReportFilters(8)), 130, 0) & " "
                             End If
                         End If
 
@@ -390,7 +390,7 @@ Partial Public Class MixReport3
 
 
                     Dim rsP As New ADODB.Recordset
-                    rsP = gExecQuery.RunSqlQueryReturn(Str, 1)
+                    rsP = QueryExecutor.RunSqlQueryReturn(Str, 1)
                     tmpmixercnt = 1
                     Do While rsP.EOF = False
                         If AppGlobals.reportAbort = True Then
@@ -430,17 +430,17 @@ Partial Public Class MixReport3
                             tstr = "select " & Maincol & "sum(v5) as amtin "
                             tstr = tstr & " from itemparameterdetails where vchcode=0 and itemcode=" & rsI.Fields("code").Value & " and para1='" & Replace(rsP.Fields("para1").Value & "", "'", "''") & "' and para2='" & Replace(rsP.Fields("para2").Value & "", "'", "''") & "' and para3='" & Replace(rsP.Fields("para3").Value & "", "'", "''") & "' and para4='" & Replace(rsP.Fields("para4").Value & "", "'", "''") & "' and para5='" & Replace(rsP.Fields("para5").Value & "", "'", "''") & "' and " & gsqlMatchVchTypeInGodwnOS & " and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(" & 25 & "," & 8 & ") and t.vchtype in(" & 9 & "," & 2 & ")) and rectype<>16 "
                             tstr = tstr & " and vchdate>=" & GetDateFormat(CDate(ReportFilters(9)), 0, False) & " and vchdate<=" & GetDateFormat(CDate(ReportFilters(10)), 0, False) & ""
-                            If gSettings.EnableBin = True Then
+                            If InventorySettings.EnableBin = True Then
                                 If ReportFilters(6) = "ALL" Then
                                     tstr = tstr & ""
                                 ElseIf ReportFilters(6) = "Under MC" Then
-                                    tstr = tstr & " and mastercode1 = " & gMaster.MasterName2Code(CStr(ReportFilters(7)), 11, 0) & " "
+                                    tstr = tstr & " and mastercode1 = " & MasterData.MasterName2Code(CStr(ReportFilters(7)), 11, 0) & " "
                                 ElseIf ReportFilters(6) = "ONE" Then
-                                    tstr = tstr & " and Bincode = " & gMaster.MasterName2Code(CStr(ReportFilters(8)), 130, 0) & " "
+                                    tstr = tstr & " and Bincode = " & MasterData.MasterName2Code(CStr(ReportFilters(8)), 130, 0) & " "
                                 End If
                             End If
                             Dim rsT2com As New ADODB.Recordset
-                            rsT2com = gExecQuery.RunSqlQueryReturn(tstr, 1)
+                            rsT2com = QueryExecutor.RunSqlQueryReturn(tstr, 1)
                             If rsT2com.RecordCount > 0 Then
                                 If ReportFilters(12) = "All" Or ReportFilters(12) = "Both" Then
                                     If Not IsDBNull(rsT2com.Fields.Item("mqty1").Value) Then
@@ -461,17 +461,17 @@ Partial Public Class MixReport3
                             tstr = "select " & Maincol & "sum(v5) as amtin "
                             tstr = tstr & " from itemparameterdetails where mainqty>=0 and itemcode=" & rsI.Fields("code").Value & " and para1='" & Replace(rsP.Fields("para1").Value & "", "'", "''") & "' and para2='" & Replace(rsP.Fields("para2").Value & "", "'", "''") & "' and para3='" & Replace(rsP.Fields("para3").Value & "", "'", "''") & "' and para4='" & Replace(rsP.Fields("para4").Value & "", "'", "''") & "' and para5='" & Replace(rsP.Fields("para5").Value & "", "'", "''") & "' and " & gsqlMatchVchTypeInGodwnOS & " and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(" & 25 & "," & 8 & ") and t.vchtype in(" & 9 & "," & 2 & ")) and rectype<>16 "
                             tstr = tstr & " and vchdate>=" & GetDateFormat(CDate(ReportFilters(9)), 0, False) & " and vchdate<=" & GetDateFormat(CDate(ReportFilters(10)), 0, False) & ""
-                            If gSettings.EnableBin = True Then
+                            If InventorySettings.EnableBin = True Then
                                 If ReportFilters(6) = "ALL" Then
                                     tstr = tstr & ""
                                 ElseIf ReportFilters(6) = "Under MC" Then
-                                    tstr = tstr & " and mastercode1 = " & gMaster.MasterName2Code(CStr(ReportFilters(7)), 11, 0) & " "
+                                    tstr = tstr & " and mastercode1 = " & MasterData.MasterName2Code(CStr(ReportFilters(7)), 11, 0) & " "
                                 ElseIf ReportFilters(6) = "ONE" Then
-                                    tstr = tstr & " and Bincode = " & gMaster.MasterName2Code(CStr(ReportFilters(8)), 130, 0) & " "
+                                    tstr = tstr & " and Bincode = " & MasterData.MasterName2Code(CStr(ReportFilters(8)), 130, 0) & " "
                                 End If
                             End If
                             Dim rsT2com1 As New ADODB.Recordset
-                            rsT2com1 = gExecQuery.RunSqlQueryReturn(tstr, 1)
+                            rsT2com1 = QueryExecutor.RunSqlQueryReturn(tstr, 1)
                             If rsT2com1.RecordCount > 0 Then
                                 If ReportFilters(12) = "All" Or ReportFilters(12) = "Both" Then
                                     If Not IsDBNull(rsT2com1.Fields.Item("mqty1").Value) Then
@@ -493,17 +493,17 @@ Partial Public Class MixReport3
                             tstr = "select " & Maincol & "sum(v5) as amtin "
                             tstr = tstr & " from itemparameterdetails where mainqty<0 and itemcode=" & rsI.Fields("code").Value & " and para1='" & Replace(rsP.Fields("para1").Value & "", "'", "''") & "' and para2='" & Replace(rsP.Fields("para2").Value & "", "'", "''") & "' and para3='" & Replace(rsP.Fields("para3").Value & "", "'", "''") & "' and para4='" & Replace(rsP.Fields("para4").Value & "", "'", "''") & "' and para5='" & Replace(rsP.Fields("para5").Value & "", "'", "''") & "' and " & gsqlMatchVchTypeInGodwnOS & " and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(" & 25 & "," & 8 & ") and t.vchtype in(" & 9 & "," & 2 & ")) and rectype<>16 "
                             tstr = tstr & " and vchdate>=" & GetDateFormat(CDate(ReportFilters(9)), 0, False) & " and vchdate<=" & GetDateFormat(CDate(ReportFilters(10)), 0, False) & ""
-                            If gSettings.EnableBin = True Then
+                            If InventorySettings.EnableBin = True Then
                                 If ReportFilters(6) = "ALL" Then
                                     tstr = tstr & ""
                                 ElseIf ReportFilters(6) = "Under MC" Then
-                                    tstr = tstr & " and mastercode1 = " & gMaster.MasterName2Code(CStr(ReportFilters(7)), 11, 0) & " "
+                                    tstr = tstr & " and mastercode1 = " & MasterData.MasterName2Code(CStr(ReportFilters(7)), 11, 0) & " "
                                 ElseIf ReportFilters(6) = "ONE" Then
-                                    tstr = tstr & " and Bincode = " & gMaster.MasterName2Code(CStr(ReportFilters(8)), 130, 0) & " "
+                                    tstr = tstr & " and Bincode = " & MasterData.MasterName2Code(CStr(ReportFilters(8)), 130, 0) & " "
                                 End If
                             End If
                             Dim rsT2com2 As New ADODB.Recordset
-                            rsT2com2 = gExecQuery.RunSqlQueryReturn(tstr, 1)
+                            rsT2com2 = QueryExecutor.RunSqlQueryReturn(tstr, 1)
                             If rsT2com2.RecordCount > 0 Then
                                 If ReportFilters(12) = "All" Or ReportFilters(12) = "Both" Then
                                     If Not IsDBNull(rsT2com2.Fields.Item("mqty1").Value) Then
@@ -531,22 +531,22 @@ Partial Public Class MixReport3
                             S_Cl_Qty = S_Op_Qty + S_Qty_In + S_Qty_Out
                             Cl_Qty = Op_Qty + Qty_In + Qty_Out
 
-                            CostingValue = gMaster.ItemParamCostingValueWithoutMC(CLng(rsI.Fields("code").Value), CostingDate, 0, CStr(rsP.Fields("para1").Value), CStr(rsP.Fields("para2").Value), CStr(rsP.Fields("para3").Value), CStr(rsP.Fields("para4").Value), CStr(rsP.Fields("para5").Value), 0, "", "", "", "", "", "", "", "", "", "")
+                            CostingValue = MasterData.ItemParamCostingValueWithoutMC(CLng(rsI.Fields("code").Value), CostingDate, 0, CStr(rsP.Fields("para1").Value), CStr(rsP.Fields("para2").Value), CStr(rsP.Fields("para3").Value), CStr(rsP.Fields("para4").Value), CStr(rsP.Fields("para5").Value), 0, "", "", "", "", "", "", "", "", "", "")
                         Else
                             tstr = "select " & Maincol & "sum(v5) as amtin "
                             tstr = tstr & " from itemparameterdetails where vchcode=0 and mastercode1=" & rsP.Fields("mastercode1").Value & " and itemcode=" & rsI.Fields("code").Value & " and para1='" & Replace(rsP.Fields("para1").Value & "", "'", "''") & "' and para2='" & Replace(rsP.Fields("para2").Value & "", "'", "''") & "' and para3='" & Replace(rsP.Fields("para3").Value & "", "'", "''") & "' and para4='" & Replace(rsP.Fields("para4").Value & "", "'", "''") & "' and para5='" & Replace(rsP.Fields("para5").Value & "", "'", "''") & "' and " & gsqlMatchVchTypeInGodwnOS & " and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(" & 25 & "," & 8 & ") and t.vchtype in(" & 9 & "," & 2 & ")) and rectype<>16 "
                             tstr = tstr & " and vchdate>=" & GetDateFormat(CDate(ReportFilters(9)), 0, False) & " and vchdate<=" & GetDateFormat(CDate(ReportFilters(10)), 0, False) & ""
-                            If gSettings.EnableBin = True Then
+                            If InventorySettings.EnableBin = True Then
                                 If ReportFilters(6) = "ALL" Then
                                     tstr = tstr & ""
                                 ElseIf ReportFilters(6) = "Under MC" Then
-                                    tstr = tstr & " and mastercode1 = " & gMaster.MasterName2Code(CStr(ReportFilters(7)), 11, 0) & " "
+                                    tstr = tstr & " and mastercode1 = " & MasterData.MasterName2Code(CStr(ReportFilters(7)), 11, 0) & " "
                                 ElseIf ReportFilters(6) = "ONE" Then
-                                    tstr = tstr & " and Bincode = " & gMaster.MasterName2Code(CStr(ReportFilters(8)), 130, 0) & " "
+                                    tstr = tstr & " and Bincode = " & MasterData.MasterName2Code(CStr(ReportFilters(8)), 130, 0) & " "
                                 End If
                             End If
                             Dim rsT2com As New ADODB.Recordset
-                            rsT2com = gExecQuery.RunSqlQueryReturn(tstr, 1)
+                            rsT2com = QueryExecutor.RunSqlQueryReturn(tstr, 1)
                             If rsT2com.RecordCount > 0 Then
                                 Do While rsT2com.EOF = False
                                     If ReportFilters(12) = "All" Or ReportFilters(12) = "Both" Then
@@ -564,24 +564,24 @@ Partial Public Class MixReport3
                                     If Not IsDBNull(rsT2com.Fields.Item("amtin").Value) Then
                                         OpAmt = rsT2com.Fields.Item("amtin").Value
                                     End If
-                                    CostingValue = gMaster.ItemParamCostingValue(CLng(rsI.Fields("code").Value), CLng(rsP.Fields("mastercode1").Value), CostingDate, 0, CStr(rsP.Fields("para1").Value), CStr(rsP.Fields("para2").Value), CStr(rsP.Fields("para3").Value), CStr(rsP.Fields("para4").Value), CStr(rsP.Fields("para5").Value), 0, "", "", "", "", "", "", "", "", "", "")
+                                    CostingValue = MasterData.ItemParamCostingValue(CLng(rsI.Fields("code").Value), CLng(rsP.Fields("mastercode1").Value), CostingDate, 0, CStr(rsP.Fields("para1").Value), CStr(rsP.Fields("para2").Value), CStr(rsP.Fields("para3").Value), CStr(rsP.Fields("para4").Value), CStr(rsP.Fields("para5").Value), 0, "", "", "", "", "", "", "", "", "", "")
                                     rsT2com.MoveNext()
                                 Loop
                             End If
                             tstr = "select " & Maincol & "sum(v5) as amtin "
                             tstr = tstr & " from itemparameterdetails where mainqty>=0 and mastercode1=" & rsP.Fields("mastercode1").Value & " and itemcode=" & rsI.Fields("code").Value & " and para1='" & Replace(rsP.Fields("para1").Value & "", "'", "''") & "' and para2='" & Replace(rsP.Fields("para2").Value & "", "'", "''") & "' and para3='" & Replace(rsP.Fields("para3").Value & "", "'", "''") & "' and para4='" & Replace(rsP.Fields("para4").Value & "", "'", "''") & "' and para5='" & Replace(rsP.Fields("para5").Value & "", "'", "''") & "' and " & gsqlMatchVchTypeInGodwnOS & " and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(" & 25 & "," & 8 & ") and t.vchtype in(" & 9 & "," & 2 & ")) and rectype<>16 "
                             tstr = tstr & " and vchdate>=" & GetDateFormat(CDate(ReportFilters(9)), 0, False) & " and vchdate<=" & GetDateFormat(CDate(ReportFilters(10)), 0, False) & ""
-                            If gSettings.EnableBin = True Then
+                            If InventorySettings.EnableBin = True Then
                                 If ReportFilters(6) = "ALL" Then
                                     tstr = tstr & ""
                                 ElseIf ReportFilters(6) = "Under MC" Then
-                                    tstr = tstr & " and mastercode1 = " & gMaster.MasterName2Code(CStr(ReportFilters(7)), 11, 0) & " "
+                                    tstr = tstr & " and mastercode1 = " & MasterData.MasterName2Code(CStr(ReportFilters(7)), 11, 0) & " "
                                 ElseIf ReportFilters(6) = "ONE" Then
-                                    tstr = tstr & " and Bincode = " & gMaster.MasterName2Code(CStr(ReportFilters(8)), 130, 0) & " "
+                                    tstr = tstr & " and Bincode = " & MasterData.MasterName2Code(CStr(ReportFilters(8)), 130, 0) & " "
                                 End If
                             End If
                             Dim rsT2com1 As New ADODB.Recordset
-                            rsT2com1 = gExecQuery.RunSqlQueryReturn(tstr, 1)
+                            rsT2com1 = QueryExecutor.RunSqlQueryReturn(tstr, 1)
                             If rsT2com1.RecordCount > 0 Then
                                 Do While rsT2com1.EOF = False
                                     If ReportFilters(12) = "All" Or ReportFilters(12) = "Both" Then
@@ -599,24 +599,24 @@ Partial Public Class MixReport3
                                     If Not IsDBNull(rsT2com1.Fields.Item("amtin").Value) Then
                                         InAmt = rsT2com1.Fields.Item("amtin").Value
                                     End If
-                                    CostingValue = gMaster.ItemParamCostingValue(CLng(rsI.Fields("code").Value), CLng(rsP.Fields("mastercode1").Value), CostingDate, 0, CStr(rsP.Fields("para1").Value), CStr(rsP.Fields("para2").Value), CStr(rsP.Fields("para3").Value), CStr(rsP.Fields("para4").Value), CStr(rsP.Fields("para5").Value), 0, "", "", "", "", "", "", "", "", "", "")
+                                    CostingValue = MasterData.ItemParamCostingValue(CLng(rsI.Fields("code").Value), CLng(rsP.Fields("mastercode1").Value), CostingDate, 0, CStr(rsP.Fields("para1").Value), CStr(rsP.Fields("para2").Value), CStr(rsP.Fields("para3").Value), CStr(rsP.Fields("para4").Value), CStr(rsP.Fields("para5").Value), 0, "", "", "", "", "", "", "", "", "", "")
                                     rsT2com1.MoveNext()
                                 Loop
                             End If
                             tstr = "select " & Maincol & "sum(v5) as amtin "
                             tstr = tstr & " from itemparameterdetails where mainqty<0 and mastercode1=" & rsP.Fields("mastercode1").Value & " and itemcode=" & rsI.Fields("code").Value & " and para1='" & Replace(rsP.Fields("para1").Value & "", "'", "''") & "' and para2='" & Replace(rsP.Fields("para2").Value & "", "'", "''") & "' and para3='" & Replace(rsP.Fields("para3").Value & "", "'", "''") & "' and para4='" & Replace(rsP.Fields("para4").Value & "", "'", "''") & "' and para5='" & Replace(rsP.Fields("para5").Value & "", "'", "''") & "' and " & gsqlMatchVchTypeInGodwnOS & " and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(" & 25 & "," & 8 & ") and t.vchtype in(" & 9 & "," & 2 & ")) and rectype<>16 "
                             tstr = tstr & " and vchdate>=" & GetDateFormat(CDate(ReportFilters(9)), 0, False) & " and vchdate<=" & GetDateFormat(CDate(ReportFilters(10)), 0, False) & ""
-                            If gSettings.EnableBin = True Then
+                            If InventorySettings.EnableBin = True Then
                                 If ReportFilters(6) = "ALL" Then
                                     tstr = tstr & ""
                                 ElseIf ReportFilters(6) = "Under MC" Then
-                                    tstr = tstr & " and mastercode1 = " & gMaster.MasterName2Code(CStr(ReportFilters(7)), 11, 0) & " "
+                                    tstr = tstr & " and mastercode1 = " & MasterData.MasterName2Code(CStr(ReportFilters(7)), 11, 0) & " "
                                 ElseIf ReportFilters(6) = "ONE" Then
-                                    tstr = tstr & " and Bincode = " & gMaster.MasterName2Code(CStr(ReportFilters(8)), 130, 0) & " "
+                                    tstr = tstr & " and Bincode = " & MasterData.MasterName2Code(CStr(ReportFilters(8)), 130, 0) & " "
                                 End If
                             End If
                             Dim rsT1com1 As New ADODB.Recordset
-                            rsT1com1 = gExecQuery.RunSqlQueryReturn(tstr, 1)
+                            rsT1com1 = QueryExecutor.RunSqlQueryReturn(tstr, 1)
                             If rsT1com1.RecordCount > 0 Then
                                 Do While rsT1com1.EOF = False
                                     If ReportFilters(12) = "All" Or ReportFilters(12) = "Both" Then
@@ -635,7 +635,7 @@ Partial Public Class MixReport3
                                     If Not IsDBNull(rsT1com1.Fields.Item("amtin").Value) Then
                                         OutAmt = rsT1com1.Fields.Item("amtin").Value
                                     End If
-                                    CostingValue = gMaster.ItemParamCostingValue(CLng(rsI.Fields("code").Value), CLng(rsP.Fields("mastercode1").Value), CostingDate, 0, CStr(rsP.Fields("para1").Value), CStr(rsP.Fields("para2").Value), CStr(rsP.Fields("para3").Value), CStr(rsP.Fields("para4").Value), CStr(rsP.Fields("para5").Value), 0, "", "", "", "", "", "", "", "", "", "")
+                                    CostingValue = MasterData.ItemParamCostingValue(CLng(rsI.Fields("code").Value), CLng(rsP.Fields("mastercode1").Value), CostingDate, 0, CStr(rsP.Fields("para1").Value), CStr(rsP.Fields("para2").Value), CStr(rsP.Fields("para3").Value), CStr(rsP.Fields("para4").Value), CStr(rsP.Fields("para5").Value), 0, "", "", "", "", "", "", "", "", "", "")
                                     rsT1com1.MoveNext()
                                 Loop
                             End If
@@ -684,84 +684,84 @@ Partial Public Class MixReport3
                                 LastItemCode = rsI.Fields("code").Value
                             End If
                             If ReportFilters(0) = "ALL" Or ReportFilters(0) = "SELECTED" Then
-                                If gSettings.udtInvParameterDet.NumberofParameter = 1 Then
-                                    Item_Details(TempMod) = gMaster.MasterParameterCode2Name(rsP.Fields("para1").Value)
+                                If InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
+                                    Item_Details(TempMod) = MasterData.MasterParameterCode2Name(rsP.Fields("para1").Value)
                                     TempMod = TempMod + 1
-                                ElseIf gSettings.udtInvParameterDet.NumberofParameter = 2 Then
-                                    Item_Details(TempMod) = gMaster.MasterParameterCode2Name(rsP.Fields("para1").Value)
+                                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
+                                    Item_Details(TempMod) = MasterData.MasterParameterCode2Name(rsP.Fields("para1").Value)
                                     TempMod = TempMod + 1
-                                    Item_Details(TempMod) = gMaster.MasterParameterCode2Name(rsP.Fields("para2").Value)
+                                    Item_Details(TempMod) = MasterData.MasterParameterCode2Name(rsP.Fields("para2").Value)
                                     TempMod = TempMod + 1
-                                ElseIf gSettings.udtInvParameterDet.NumberofParameter = 3 Then
-                                    Item_Details(TempMod) = gMaster.MasterParameterCode2Name(rsP.Fields("para1").Value)
+                                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
+                                    Item_Details(TempMod) = MasterData.MasterParameterCode2Name(rsP.Fields("para1").Value)
                                     TempMod = TempMod + 1
-                                    Item_Details(TempMod) = gMaster.MasterParameterCode2Name(rsP.Fields("para2").Value)
+                                    Item_Details(TempMod) = MasterData.MasterParameterCode2Name(rsP.Fields("para2").Value)
                                     TempMod = TempMod + 1
-                                    Item_Details(TempMod) = gMaster.MasterParameterCode2Name(rsP.Fields("para3").Value)
+                                    Item_Details(TempMod) = MasterData.MasterParameterCode2Name(rsP.Fields("para3").Value)
                                     TempMod = TempMod + 1
-                                ElseIf gSettings.udtInvParameterDet.NumberofParameter = 4 Then
-                                    Item_Details(TempMod) = gMaster.MasterParameterCode2Name(rsP.Fields("para1").Value)
+                                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
+                                    Item_Details(TempMod) = MasterData.MasterParameterCode2Name(rsP.Fields("para1").Value)
                                     TempMod = TempMod + 1
-                                    Item_Details(TempMod) = gMaster.MasterParameterCode2Name(rsP.Fields("para2").Value)
+                                    Item_Details(TempMod) = MasterData.MasterParameterCode2Name(rsP.Fields("para2").Value)
                                     TempMod = TempMod + 1
-                                    Item_Details(TempMod) = gMaster.MasterParameterCode2Name(rsP.Fields("para3").Value)
+                                    Item_Details(TempMod) = MasterData.MasterParameterCode2Name(rsP.Fields("para3").Value)
                                     TempMod = TempMod + 1
-                                    Item_Details(TempMod) = gMaster.MasterParameterCode2Name(rsP.Fields("para4").Value)
+                                    Item_Details(TempMod) = MasterData.MasterParameterCode2Name(rsP.Fields("para4").Value)
                                     TempMod = TempMod + 1
-                                ElseIf gSettings.udtInvParameterDet.NumberofParameter = 5 Then
-                                    Item_Details(TempMod) = gMaster.MasterParameterCode2Name(rsP.Fields("para1").Value)
+                                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
+                                    Item_Details(TempMod) = MasterData.MasterParameterCode2Name(rsP.Fields("para1").Value)
                                     TempMod = TempMod + 1
-                                    Item_Details(TempMod) = gMaster.MasterParameterCode2Name(rsP.Fields("para2").Value)
+                                    Item_Details(TempMod) = MasterData.MasterParameterCode2Name(rsP.Fields("para2").Value)
                                     TempMod = TempMod + 1
-                                    Item_Details(TempMod) = gMaster.MasterParameterCode2Name(rsP.Fields("para3").Value)
+                                    Item_Details(TempMod) = MasterData.MasterParameterCode2Name(rsP.Fields("para3").Value)
                                     TempMod = TempMod + 1
-                                    Item_Details(TempMod) = gMaster.MasterParameterCode2Name(rsP.Fields("para4").Value)
+                                    Item_Details(TempMod) = MasterData.MasterParameterCode2Name(rsP.Fields("para4").Value)
                                     TempMod = TempMod + 1
-                                    Item_Details(TempMod) = gMaster.MasterParameterCode2Name(rsP.Fields("para5").Value)
+                                    Item_Details(TempMod) = MasterData.MasterParameterCode2Name(rsP.Fields("para5").Value)
                                     TempMod = TempMod + 1
                                 End If
                             Else
                                 If RsTemp.Fields("numberofparameter").Value = 1 Then
-                                    Item_Details(TempMod) = gMaster.MasterParameterCode2Name(rsP.Fields("para1").Value)
+                                    Item_Details(TempMod) = MasterData.MasterParameterCode2Name(rsP.Fields("para1").Value)
                                     TempMod = TempMod + 1
                                 ElseIf RsTemp.Fields("numberofparameter").Value = 2 Then
-                                    Item_Details(TempMod) = gMaster.MasterParameterCode2Name(rsP.Fields("para1").Value)
+                                    Item_Details(TempMod) = MasterData.MasterParameterCode2Name(rsP.Fields("para1").Value)
                                     TempMod = TempMod + 1
-                                    Item_Details(TempMod) = gMaster.MasterParameterCode2Name(rsP.Fields("para2").Value)
+                                    Item_Details(TempMod) = MasterData.MasterParameterCode2Name(rsP.Fields("para2").Value)
                                     TempMod = TempMod + 1
                                 ElseIf RsTemp.Fields("numberofparameter").Value = 3 Then
-                                    Item_Details(TempMod) = gMaster.MasterParameterCode2Name(rsP.Fields("para1").Value)
+                                    Item_Details(TempMod) = MasterData.MasterParameterCode2Name(rsP.Fields("para1").Value)
                                     TempMod = TempMod + 1
-                                    Item_Details(TempMod) = gMaster.MasterParameterCode2Name(rsP.Fields("para2").Value)
+                                    Item_Details(TempMod) = MasterData.MasterParameterCode2Name(rsP.Fields("para2").Value)
                                     TempMod = TempMod + 1
-                                    Item_Details(TempMod) = gMaster.MasterParameterCode2Name(rsP.Fields("para3").Value)
+                                    Item_Details(TempMod) = MasterData.MasterParameterCode2Name(rsP.Fields("para3").Value)
                                     TempMod = TempMod + 1
                                 ElseIf RsTemp.Fields("numberofparameter").Value = 4 Then
-                                    Item_Details(TempMod) = gMaster.MasterParameterCode2Name(rsP.Fields("para1").Value)
+                                    Item_Details(TempMod) = MasterData.MasterParameterCode2Name(rsP.Fields("para1").Value)
                                     TempMod = TempMod + 1
-                                    Item_Details(TempMod) = gMaster.MasterParameterCode2Name(rsP.Fields("para2").Value)
+                                    Item_Details(TempMod) = MasterData.MasterParameterCode2Name(rsP.Fields("para2").Value)
                                     TempMod = TempMod + 1
-                                    Item_Details(TempMod) = gMaster.MasterParameterCode2Name(rsP.Fields("para3").Value)
+                                    Item_Details(TempMod) = MasterData.MasterParameterCode2Name(rsP.Fields("para3").Value)
                                     TempMod = TempMod + 1
-                                    Item_Details(TempMod) = gMaster.MasterParameterCode2Name(rsP.Fields("para4").Value)
+                                    Item_Details(TempMod) = MasterData.MasterParameterCode2Name(rsP.Fields("para4").Value)
                                     TempMod = TempMod + 1
                                 ElseIf RsTemp.Fields("numberofparameter").Value = 5 Then
-                                    Item_Details(TempMod) = gMaster.MasterParameterCode2Name(rsP.Fields("para1").Value)
+                                    Item_Details(TempMod) = MasterData.MasterParameterCode2Name(rsP.Fields("para1").Value)
                                     TempMod = TempMod + 1
-                                    Item_Details(TempMod) = gMaster.MasterParameterCode2Name(rsP.Fields("para2").Value)
+                                    Item_Details(TempMod) = MasterData.MasterParameterCode2Name(rsP.Fields("para2").Value)
                                     TempMod = TempMod + 1
-                                    Item_Details(TempMod) = gMaster.MasterParameterCode2Name(rsP.Fields("para3").Value)
+                                    Item_Details(TempMod) = MasterData.MasterParameterCode2Name(rsP.Fields("para3").Value)
                                     TempMod = TempMod + 1
-                                    Item_Details(TempMod) = gMaster.MasterParameterCode2Name(rsP.Fields("para4").Value)
+                                    Item_Details(TempMod) = MasterData.MasterParameterCode2Name(rsP.Fields("para4").Value)
                                     TempMod = TempMod + 1
-                                    Item_Details(TempMod) = gMaster.MasterParameterCode2Name(rsP.Fields("para5").Value)
+                                    Item_Details(TempMod) = MasterData.MasterParameterCode2Name(rsP.Fields("para5").Value)
                                     TempMod = TempMod + 1
                                 End If
                             End If
 
                             If ReportFilters(12) = "All" Then
                                 '''''''''''''''''''''''''Start of Main Unit'''''''''''''''''''''''
-                                Item_Details(TempMod) = gMaster.MasterCode2Name(CLng(rsI.Fields("munit").Value))
+                                Item_Details(TempMod) = MasterData.MasterCode2Name(CLng(rsI.Fields("munit").Value))
                                 TempMod = TempMod + 1
 
                                 If Not IsDBNull(M_Op_Qty) Then
@@ -894,7 +894,7 @@ Partial Public Class MixReport3
 
 
                                 '''''''''''''''''''''''Start of Alt Unit''''''''''''''''''''''''''''''''''''
-                                Item_Details(TempMod) = gMaster.MasterCode2Name(CLng(rsI.Fields("aunit").Value))
+                                Item_Details(TempMod) = MasterData.MasterCode2Name(CLng(rsI.Fields("aunit").Value))
                                 TempMod = TempMod + 1
 
                                 If Not IsDBNull(A_Op_Qty) Then
@@ -1026,7 +1026,7 @@ Partial Public Class MixReport3
                                 '''''''''''''''''''''''''''End Alt Unit''''''''''''''''''''''''''''
 
                                 '''''''''''''''''''''''''''Start Sub Unit''''''''''''''''''''''''''''
-                                Item_Details(TempMod) = gMaster.MasterCode2Name(CLng(rsI.Fields("sunit").Value))
+                                Item_Details(TempMod) = MasterData.MasterCode2Name(CLng(rsI.Fields("sunit").Value))
                                 TempMod = TempMod + 1
 
                                 If Not IsDBNull(S_Op_Qty) Then
@@ -1157,7 +1157,7 @@ Partial Public Class MixReport3
                                 End If
                                 '''''''''''''''''''''''''''End Sub Unit'''''''''''''''''''''''''''''
                             Else
-                                Item_Details(TempMod) = gMaster.MasterCode2Name(CLng(rsI.Fields("unit").Value))
+                                Item_Details(TempMod) = MasterData.MasterCode2Name(CLng(rsI.Fields("unit").Value))
                                 TempMod = TempMod + 1
 
                                 If Not IsDBNull(Op_Qty) Then
@@ -1289,17 +1289,17 @@ Partial Public Class MixReport3
                             End If
 
                             If ReportFilters(14) = "Y" Then
-                                If gSettings.udtInvParameterDet.MaintainMRP = True Then
+                                If InventorySettings.udtInvParameterDet.MaintainMRP = True Then
                                     Item_Details(TempMod) = FormatDecimal(CDbl(rsP.Fields("mrp").Value), 2)
                                     TempMod = TempMod + 1
                                 End If
                             End If
                             If ReportFilters(15) = "Y" Then
-                                If gSettings.udtInvParameterDet.MaintainSalesPrice = True Then
-                                    If gSettings.udtInvParameterDet.NumberofPriceFld = 1 Then
+                                If InventorySettings.udtInvParameterDet.MaintainSalesPrice = True Then
+                                    If InventorySettings.udtInvParameterDet.NumberofPriceFld = 1 Then
                                         Item_Details(TempMod) = FormatDecimal(CDbl(rsP.Fields("saleprice11").Value), 2)
                                         TempMod = TempMod + 1
-                                    ElseIf gSettings.udtInvParameterDet.NumberofPriceFld = 2 Then
+                                    ElseIf InventorySettings.udtInvParameterDet.NumberofPriceFld = 2 Then
                                         Item_Details(TempMod) = FormatDecimal(CDbl(rsP.Fields("saleprice11").Value), 2)
                                         TempMod = TempMod + 1
 
@@ -1320,7 +1320,7 @@ Partial Public Class MixReport3
 
                             Dim insertlist As ListViewItem = New ListViewItem(Item_Details)
 
-                            If gSettings.SerialNoWiseDetails = True Then
+                            If InventorySettings.SerialNoWiseDetails = True Then
                                 If ReportFilters(12) = "All" Then
                                     insertlist.Tag = "abc" & ";" & rsI.Fields.Item("Iname").Value & ";" & ReportFilters(3) & ";" & ReportFilters(4) & ";" & ReportFilters(5) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "Y" & ";" & "Y" & ";" & "Y" & ";" & ReportFilters(13) & ";" & "N" & ";" & "N" & ";" & rsP.Fields.Item("para1").Value & ";" & rsP.Fields.Item("para2").Value & ";" & rsP.Fields.Item("para3").Value & ";" & rsP.Fields.Item("para4").Value & ";" & rsP.Fields.Item("para5").Value & ";" & ReportFilters(12) & ";" & "Y" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";"
                                 ElseIf ReportFilters(12) = "Main" Then
@@ -1332,7 +1332,7 @@ Partial Public Class MixReport3
                                 End If
                             End If
 
-                            If gSettings.ParameterDetails = True Then
+                            If InventorySettings.ParameterDetails = True Then
                                 If ReportFilters(12) = "All" Then
                                     insertlist.Tag = "abc" & ";" & rsI.Fields.Item("Iname").Value & ";" & ReportFilters(3) & ";" & ReportFilters(4) & ";" & ReportFilters(5) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "Y" & ";" & "Y" & ";" & "Y" & ";" & ReportFilters(13) & ";" & "N" & ";" & "N" & ";" & rsP.Fields.Item("para1").Value & ";" & rsP.Fields.Item("para2").Value & ";" & rsP.Fields.Item("para3").Value & ";" & rsP.Fields.Item("para4").Value & ";" & rsP.Fields.Item("para5").Value & ";" & ReportFilters(12) & ";" & "N" & ";" & "Y" & ";" & "N" & ";" & "N" & ";" & "Y" & ";"
                                 ElseIf ReportFilters(12) = "Main" Then
@@ -1345,7 +1345,7 @@ Partial Public Class MixReport3
                             End If
 
 
-                            If gSettings.EnableBatch = True Then
+                            If InventorySettings.EnableBatch = True Then
                                 If ReportFilters(12) = "All" Then
                                     insertlist.Tag = "abc" & ";" & rsI.Fields.Item("Iname").Value & ";" & ReportFilters(3) & ";" & ReportFilters(4) & ";" & ReportFilters(5) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "Y" & ";" & "Y" & ";" & "Y" & ";" & ReportFilters(13) & ";" & "N" & ";" & "N" & ";" & rsP.Fields.Item("para1").Value & ";" & rsP.Fields.Item("para2").Value & ";" & rsP.Fields.Item("para3").Value & ";" & rsP.Fields.Item("para4").Value & ";" & rsP.Fields.Item("para5").Value & ";" & ReportFilters(12) & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";" & "Y" & ";"
                                 ElseIf ReportFilters(12) = "Main" Then
@@ -1357,7 +1357,7 @@ Partial Public Class MixReport3
                                 End If
                             End If
 
-                            If gSettings.MRPWiseDetails = True Then
+                            If InventorySettings.MRPWiseDetails = True Then
                                 If ReportFilters(12) = "All" Then
                                     insertlist.Tag = "abc" & ";" & rsI.Fields.Item("Iname").Value & ";" & ReportFilters(3) & ";" & ReportFilters(4) & ";" & ReportFilters(5) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "Y" & ";" & "Y" & ";" & "Y" & ";" & ReportFilters(13) & ";" & "N" & ";" & "N" & ";" & rsP.Fields.Item("para1").Value & ";" & rsP.Fields.Item("para2").Value & ";" & rsP.Fields.Item("para3").Value & ";" & rsP.Fields.Item("para4").Value & ";" & rsP.Fields.Item("para5").Value & ";" & ReportFilters(12) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "Y" & ";"
                                 ElseIf ReportFilters(12) = "Main" Then

@@ -74,10 +74,10 @@ Partial Public Class MixReport3
             End If
         ElseIf ReportFilters.Item(7) = "Both" Then
             MastList.Columns.Add("Item Main Qty.", 150, HorizontalAlignment.Right)
-            If CompanyConfig.AltUnit Then
+            If InventorySettings.AltUnit Then
                 MastList.Columns.Add("Item Alt Qty.", 150, HorizontalAlignment.Right)
             End If
-            If CompanyConfig.SubUnit Then
+            If InventorySettings.SubUnit Then
                 MastList.Columns.Add("Item Sub Qty.", 150, HorizontalAlignment.Right)
             End If
             If ReportFilters.Item(9) = "Y" Then
@@ -100,10 +100,10 @@ Partial Public Class MixReport3
             End If
         ElseIf ReportFilters.Item(7) = "Both" Then
             MastList.Columns.Add("Parameter Main Qty.", 150, HorizontalAlignment.Right)
-            If CompanyConfig.AltUnit Then
+            If InventorySettings.AltUnit Then
                 MastList.Columns.Add("Parameter Alt Qty.", 150, HorizontalAlignment.Right)
             End If
-            If CompanyConfig.SubUnit Then
+            If InventorySettings.SubUnit Then
                 MastList.Columns.Add("Parameter Sub Qty.", 150, HorizontalAlignment.Right)
             End If
             If ReportFilters.Item(9) = "Y" Then
@@ -160,10 +160,10 @@ Partial Public Class MixReport3
 
         ' bvchtype3 applies to the item-side tran2 sums and the parameter-side sums. Voucher
         ' type 39 is counted there only when job-work transfer quantity is enabled.
-        If CompanyConfig.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty Then
+        If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty Then
             bvchtype3 = " and vchtype not in (12,13,26,27,30,31,32,2,9,36)"
         End If
-        If CompanyConfig.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = False Then
+        If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = False Then
             bvchtype3 = " and vchtype not in (12,13,26,27,30,31,32,39,2,9,36)"
         End If
 
@@ -469,13 +469,13 @@ Partial Public Class MixReport3
                         If Len(Trim(Throw_Total_Footer(k))) = 0 Then Throw_Total_Footer(k) = 0
                         Throw_Total_Footer(k) = FormatNumber(CDbl(Throw_Total_Footer(k)) + gtotV1, 2)
                         k = k + 1
-                        If CompanyConfig.AltUnit Then
+                        If InventorySettings.AltUnit Then
                             mrow(k) = FormatNumber(gtotV2, 2)
                             If Len(Trim(Throw_Total_Footer(k))) = 0 Then Throw_Total_Footer(k) = 0
                             Throw_Total_Footer(k) = FormatNumber(CDbl(Throw_Total_Footer(k)) + gtotV2, 2)
                             k = k + 1
                         End If
-                        If CompanyConfig.SubUnit Then
+                        If InventorySettings.SubUnit Then
                             mrow(k) = FormatNumber(gtotV3, 2)
                             If Len(Trim(Throw_Total_Footer(k))) = 0 Then Throw_Total_Footer(k) = 0
                             Throw_Total_Footer(k) = FormatNumber(CDbl(Throw_Total_Footer(k)) + gtotV3, 2)
@@ -546,13 +546,13 @@ Partial Public Class MixReport3
                         If Len(Trim(Throw_Total_Footer(k))) = 0 Then Throw_Total_Footer(k) = 0
                         Throw_Total_Footer(k) = FormatNumber(CDbl(Throw_Total_Footer(k)) + gtotV11, 2)
                         k = k + 1
-                        If CompanyConfig.AltUnit Then
+                        If InventorySettings.AltUnit Then
                             mrow(k) = FormatNumber(gtotV12, 2)
                             If Len(Trim(Throw_Total_Footer(k))) = 0 Then Throw_Total_Footer(k) = 0
                             Throw_Total_Footer(k) = FormatNumber(CDbl(Throw_Total_Footer(k)) + gtotV12, 2)
                             k = k + 1
                         End If
-                        If CompanyConfig.SubUnit Then
+                        If InventorySettings.SubUnit Then
                             mrow(k) = FormatNumber(gtotV13, 2)
                             If Len(Trim(Throw_Total_Footer(k))) = 0 Then Throw_Total_Footer(k) = 0
                             Throw_Total_Footer(k) = FormatNumber(CDbl(Throw_Total_Footer(k)) + gtotV13, 2)

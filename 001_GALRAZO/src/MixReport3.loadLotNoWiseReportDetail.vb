@@ -69,16 +69,16 @@ Partial Public Class MixReport3
                 Lbl_Header2.Text = "Report Date As On : " & (Format(CDate(ReportFilters.Item(0)), "dd-MM-yyyy") & " Lot No:") & ReportFilters.Item(1)
             End If
 
-            Lbl_Header3.Text = "Item Name : " & MasterFn.MasterCode2Name(ReportFilters.Item(2))
-            Lbl_Header5.Text = "MC Name : " & MasterFn.MasterCode2Name(ReportFilters.Item(3))
+            Lbl_Header3.Text = "Item Name : " & MasterData.MasterCode2Name(ReportFilters.Item(2))
+            Lbl_Header5.Text = "MC Name : " & MasterData.MasterCode2Name(ReportFilters.Item(3))
             ' "Filter_N" means no parameter filter. The same check controls both this header and
             ' the para1 to para5 conditions in the query.
             If ReportFilters.Item(4) <> "Filter_N" Then
-                Lbl_Header4.Text = "P1:" + MasterFn.MasterParameterCode2Name(ReportFilters.Item(4))
-                Lbl_Header4.Text = Lbl_Header4.Text + ";P2:" + MasterFn.MasterParameterCode2Name(ReportFilters.Item(5))
-                Lbl_Header4.Text = Lbl_Header4.Text + ";P3:" + MasterFn.MasterParameterCode2Name(ReportFilters.Item(6))
-                Lbl_Header4.Text = Lbl_Header4.Text + ";P4:" + MasterFn.MasterParameterCode2Name(ReportFilters.Item(7))
-                Lbl_Header4.Text = Lbl_Header4.Text + ";P5:" + MasterFn.MasterParameterCode2Name(ReportFilters.Item(8))
+                Lbl_Header4.Text = "P1:" + MasterData.MasterParameterCode2Name(ReportFilters.Item(4))
+                Lbl_Header4.Text = Lbl_Header4.Text + ";P2:" + MasterData.MasterParameterCode2Name(ReportFilters.Item(5))
+                Lbl_Header4.Text = Lbl_Header4.Text + ";P3:" + MasterData.MasterParameterCode2Name(ReportFilters.Item(6))
+                Lbl_Header4.Text = Lbl_Header4.Text + ";P4:" + MasterData.MasterParameterCode2Name(ReportFilters.Item(7))
+                Lbl_Header4.Text = Lbl_Header4.Text + ";P5:" + MasterData.MasterParameterCode2Name(ReportFilters.Item(8))
             End If
             Dim tmparr(30) As String
             Dim lvi As ListViewItem
@@ -118,7 +118,7 @@ Partial Public Class MixReport3
             Dtl_Str = Dtl_Str & " ) as v order by vchdate,vchno,vchcode,itemsrno,srno"
 
             Dim MRec As New ADODB.Recordset
-            MRec = ExeQuery.RunSqlQueryReturn(Dtl_Str, 1)
+            MRec = QueryExecutor.RunSqlQueryReturn(Dtl_Str, 1)
             ' Counting starts at 1 and is read before it is incremented, so the last row sets the
             ' bar to 100. With 4 records the bar goes 25, 50, 75, 100.
             cnt = 1
@@ -150,7 +150,7 @@ Partial Public Class MixReport3
                 k = k + 1
                 If Not IsDBNull(MRec.Fields("vchno").Value) Then tmparr(k) = Trim(MRec.Fields("vchno").Value)
                 k = k + 1
-                If Not IsDBNull(MRec.Fields("vchtype").Value) Then tmparr(k) = MasterFn.Vchtype2ShortName(MRec.Fields("vchtype").Value)
+                If Not IsDBNull(MRec.Fields("vchtype").Value) Then tmparr(k) = MasterData.Vchtype2ShortName(MRec.Fields("vchtype").Value)
                 k = k + 1
                 If ReportFilters.Item(9) = "All" Then
                     If Not IsDBNull(MRec.Fields("mainqty").Value) Then

@@ -34,7 +34,7 @@ Partial Public Class MixReport3
         ' conditionstr1 feeds every subquery and the outer where. The only difference between the
         ' two lists is that vchtype 39 rows are counted when job work transfer quantity is
         ' enabled.
-        If CompConfig.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+        If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
             conditionstr1 = "vchtype not in(12,13,26,27,30,31,32,36)"
         Else
             conditionstr1 = "vchtype not in(12,13,26,27,30,31,32,39,36)"
@@ -59,10 +59,10 @@ Partial Public Class MixReport3
         ' With sale prices on, NoofSalePriceFld 1 or 2 enables that many fields. Any other value
         ' enables all three. Each enabled sale price becomes part of the row key, so one MRP can
         ' split into several rows.
-        If CompConfig.udtInvMRPDet.MaintainSalePrice = True And ReportFilters(14) = "Y" Then
-            If CompConfig.udtInvMRPDet.NoofSalePriceFld = 1 Then
+        If InventorySettings.udtInvMRPDet.MaintainSalePrice = True And ReportFilters(14) = "Y" Then
+            If InventorySettings.udtInvMRPDet.NoofSalePriceFld = 1 Then
                 SalePriceFld1 = True
-            ElseIf CompConfig.udtInvMRPDet.NoofSalePriceFld = 2 Then
+            ElseIf InventorySettings.udtInvMRPDet.NoofSalePriceFld = 2 Then
                 SalePriceFld1 = True
                 SalePriceFld2 = True
             Else
@@ -75,10 +75,10 @@ Partial Public Class MixReport3
         ' type sets its flag regardless of that setting.
         If ReportFilters(11) = "All" Then
             MainUnit = True
-            If CompConfig.AltUnit = True Then
+            If InventorySettings.AltUnit = True Then
                 AltUnit = True
             End If
-            If CompConfig.SubUnit = True Then
+            If InventorySettings.SubUnit = True Then
                 SubUnit = True
             End If
         ElseIf ReportFilters(11) = "Main" Then
@@ -319,7 +319,7 @@ Partial Public Class MixReport3
             Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters(9)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(10)), "dd-MM-yyyy")
         End If
         ' The bin header is set only when bins are enabled, matching the bin filter below.
-        If CompConfig.EnableBin = True Then
+        If InventorySettings.EnableBin = True Then
             If ReportFilters(6) = "ONE" Then
                 Lbl_Header5.Text = "Bin Name : " & ReportFilters(8)
             ElseIf ReportFilters(6) = "Under MC" Then
@@ -666,20 +666,20 @@ Partial Public Class MixReport3
             ' The category name is turned into its code with master type 121, then items are taken
             ' from mastercategory.
             Adsql = Adsql & " and itemcode in (select mastercode from mastercategory where " & _
-                               " catecode = " & CStr(MasterSvc.MasterName2Code(CStr(ReportFilters(2)), 121, 0)) & ")"
+                               " catecode = " & CStr(MasterData.MasterName2Code(CStr(ReportFilters(2)), 121, 0)) & ")"
         End If
 
         ' Bin filters apply only when bins are enabled, and they add to the material centre filter
         ' below rather than replacing it.
-        If CompConfig.EnableBin = True Then
+        If InventorySettings.EnableBin = True Then
             If ReportFilters(6) = "ALL" Then
             ElseIf ReportFilters(6) = "Under MC" Then
                 ' "Under MC" restricts by the material centre named in ReportFilters(7), looked up
                 ' with master type 11.
-                Adsql = Adsql & " and mastercode1 = " & CStr(MasterSvc.MasterName2Code(CStr(ReportFilters(7)), 11, 0)) & " "
+                Adsql = Adsql & " and mastercode1 = " & CStr(MasterData.MasterName2Code(CStr(ReportFilters(7)), 11, 0)) & " "
             ElseIf ReportFilters(6) = "ONE" Then
                 ' A single bin is looked up by name with master type 130.
-                Adsql = Adsql & " and Bincode = " & CStr(MasterSvc.MasterName2Code(CStr(ReportFilters(8)), 130, 0)) & " "
+                Adsql = Adsql & " and Bincode = " & CStr(MasterData.MasterName2Code(CStr(ReportFilters(8)), 130, 0)) & " "
             End If
         End If
 
@@ -720,7 +720,7 @@ Partial Public Class MixReport3
         Incr = -1
         rs = New ADODB.Recordset
 
-        rs = QueryExec.RunSqlQueryReturn(Adsql, 1)
+        rs = QueryExecutor.RunSqlQueryReturn(Adsql, 1)
         rptCnt = 1
         Dim clqty, mclqty, aclqty, sclqty As Double
         While Not rs.EOF

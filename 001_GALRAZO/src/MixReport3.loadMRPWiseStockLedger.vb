@@ -41,7 +41,7 @@ Partial Public Class MixReport3
             ' StkLedgerFilter is pasted straight after "imrp." in every subquery, so its text has
             ' to begin with the bare column name vchtype. Turning this setting on drops 39 from
             ' the excluded list, so those vouchers count in the listed rows and in every sum.
-            If InvSettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+            If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
                 StkLedgerFilter = "vchtype not in(12,13,26,27,30,31,32,36)"     '1. For JobOutChallan and JobOutCancel Voucher Type Added inventory tab variable on 15sep2010
             Else
                 StkLedgerFilter = "vchtype not in(12,13,26,27,30,31,32,39,36)"  '1. For JobOutChallan and JobOutCancel Voucher Type Added inventory tab variable on 15sep2010
@@ -213,12 +213,12 @@ Partial Public Class MixReport3
                 ' Only rows of the one item dated from filter 7 to filter 8, both ends inclusive,
                 ' are listed. The vchtype 0 rows stay out of the list and only feed the opening
                 ' sums.
-                Str = Str & " where " & StkLedgerFilter & " and vchtype<>0 " & AddFilter & " and itemcode = " & objMasterService.MasterName2Code(ReportFilters(0), 6, 0) & " "
+                Str = Str & " where " & StkLedgerFilter & " and vchtype<>0 " & AddFilter & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " "
                 ' CDate reads filters 7 and 8 in the current culture, so they must hold date text
                 ' that culture can parse.
                 Str = Str & " and dated>=" & Format2SqlDate(CDate(ReportFilters(7)), 0, False) & " and dated<=" & Format2SqlDate(CDate(ReportFilters(8)), 0, False) & " "
             Else
-                Str = Str & " where " & StkLedgerFilter & " and vchtype<>0 and itemcode = " & objMasterService.MasterName2Code(ReportFilters(0), 6, 0) & " "
+                Str = Str & " where " & StkLedgerFilter & " and vchtype<>0 and itemcode = " & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & " "
                 Str = Str & " and dated>=" & Format2SqlDate(CDate(ReportFilters(7)), 0, False) & " and dated<=" & Format2SqlDate(CDate(ReportFilters(8)), 0, False) & " "
             End If
 
@@ -228,9 +228,9 @@ Partial Public Class MixReport3
             If ReportFilters(4) = "ALL" Then
                 Str = Str & ""
             ElseIf ReportFilters(4) = "Under MC" Then
-                Str = Str & " and mastercode1 = " & objMasterService.MasterName2Code(ReportFilters(5), 11, 0) & " "
+                Str = Str & " and mastercode1 = " & MasterData.MasterName2Code(ReportFilters(5), 11, 0) & " "
             ElseIf ReportFilters(4) = "ONE" Then
-                Str = Str & " and Bincode = " & objMasterService.MasterName2Code(ReportFilters(6), 130, 0) & " "
+                Str = Str & " and Bincode = " & MasterData.MasterName2Code(ReportFilters(6), 130, 0) & " "
             End If
 
             ' Filter 1 picks material centers. ONE takes the name or alias in filter 3. GROUP
@@ -288,7 +288,7 @@ Partial Public Class MixReport3
             '******************************************** MAIN CODE ****************************************************************
             Dim oRs As New ADODB.Recordset
 
-            oRs = objExecuteQuery.RunSqlQueryReturn(Str, 1)
+            oRs = QueryExecutor.RunSqlQueryReturn(Str, 1)
             reccnt = 1
             ' ADO reports -1 for RecordCount when the cursor cannot count its rows, and the loop
             ' runs only when a count is known. When the count is 0 the recordset is already at
@@ -321,7 +321,7 @@ Partial Public Class MixReport3
                         ' rule.
                         If AppGlobals.Comp_CompanyDateType = DatetypeDefault Then ItemList(srno) = VDate(oRs.Fields("dated").Value) Else ItemList(srno) = Format(oRs.Fields("dated").Value, "dd-MM-yyyy")
                         srno = srno + 1
-                        ItemList(srno) = objMasterService.Vchtype2ShortName(oRs.Fields("vchtype").Value)
+                        ItemList(srno) = MasterData.Vchtype2ShortName(oRs.Fields("vchtype").Value)
                         srno = srno + 1
                         ItemList(srno) = Trim(oRs.Fields("vchno").Value)
                         srno = srno + 1
@@ -810,7 +810,7 @@ Partial Public Class MixReport3
                 End If
                 ' With filter 9 at N, StkLedgerFilter restricts only the sums inside, not the
                 ' outer rows. With Y, the outer rows also take StkLedgerFilter and the chosen MRP.
-                bstr = bstr & " from itemmrpwisedetails where itemcode = " & objMasterService.MasterName2Code(ReportFilters(0), 6, 0) & ""
+                bstr = bstr & " from itemmrpwisedetails where itemcode = " & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & ""
 
             Else
                 If ReportFilters(13) = "All" Then
@@ -838,12 +838,12 @@ Partial Public Class MixReport3
                     bstr = bstr & " (select sum(subqty) from itemmrpwisedetails as imrp where imrp.mrp=itemmrpwisedetails.mrp and  imrp." & StkLedgerFilter & " and imrp.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(" & 25 & "," & 8 & ") and t.vchtype in(" & 9 & "," & 2 & ")) and imrp.itemcode=itemmrpwisedetails.itemcode) as clqty,"
                     bstr = bstr & " (select name from master1 as m where m.code in(select v8 from master1 as m where m.code=itemmrpwisedetails.itemcode))as unit"
                 End If
-                bstr = bstr & " from itemmrpwisedetails where " & StkLedgerFilter & " and itemcode = " & objMasterService.MasterName2Code(ReportFilters(0), 6, 0) & "" & AddFilter
+                bstr = bstr & " from itemmrpwisedetails where " & StkLedgerFilter & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(0), 6, 0) & "" & AddFilter
             End If
 
             Dim mrs As New ADODB.Recordset
 
-            mrs = objExecuteQuery.RunSqlQueryReturn(bstr, 1)
+            mrs = QueryExecutor.RunSqlQueryReturn(bstr, 1)
             Do While Not mrs.EOF
                 If ReportFilters(13) = "All" Then
                     If IsDBNull(mrs.Fields("munit").Value) Then XMainUnit = "" Else XMainUnit = mrs.Fields("munit").Value

@@ -36,7 +36,7 @@ Partial Public Class MixReport3
         ResetTotalHeaders(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
         ''10/05/2016 for jobwork out
-        If InvConfig.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+        If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
             ' The two filters differ only in vchtype 39, which is kept when jobwork transfer
             ' quantity is enabled.
             VchTypeFilter = "vchtype not in(12,13,26,27,30,31,32,36)"
@@ -79,22 +79,22 @@ Partial Public Class MixReport3
         ' Otherwise they come from tran2 for that voucher code.
         If ReportFilters.Item(5) = 0 Then
             query = "select dated,(select seriescode from tran1 where tran1.vchcode=batchdetails.vchcode) as series,vchtype,vchno,vchcode,mastercode1,mastercode2,batchno,(select name from master1 where code = " & _
-            "" & objMasterService.MasterName2Code(ReportFilters.Item(2), 6, 0) & ") as Iname,srno,(select name from master1 as m where m.code in(select v1 from tran1 as t where t.vchcode=" & Val(ReportFilters.Item(5)) & "))as party,"
+            "" & MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0) & ") as Iname,srno,(select name from master1 as m where m.code in(select v1 from tran1 as t where t.vchcode=" & Val(ReportFilters.Item(5)) & "))as party,"
             ' ReportFilters.Item(3) must be Main, Alternate or Sub. Only these branches select the
             ' batchqty and itemqty columns that the loop reads.
             If ReportFilters.Item(3) = "Main" Then
                 query = query & " mainqty as batchqty,"
-                query &= " (select v1 from masteropnitem as b where b.mastercode1=" & objMasterService.MasterName2Code(ReportFilters.Item(2), 6, 0) & ") as Itemqty,"
+                query &= " (select v1 from masteropnitem as b where b.mastercode1=" & MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0) & ") as Itemqty,"
             ElseIf ReportFilters.Item(3) = "Alternate" Then
                 query = query & " altqty as batchqty,"
-                query &= " (select v2 from masteropnitem as b where b.mastercode1=" & objMasterService.MasterName2Code(ReportFilters.Item(2), 6, 0) & ") as Itemqty,"
+                query &= " (select v2 from masteropnitem as b where b.mastercode1=" & MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0) & ") as Itemqty,"
             ElseIf ReportFilters.Item(3) = "Sub" Then
                 query = query & " subqty as batchqty,"
-                query &= " (select v3 from masteropnitem as b where b.mastercode1=" & objMasterService.MasterName2Code(ReportFilters.Item(2), 6, 0) & ") as Itemqty,"
+                query &= " (select v3 from masteropnitem as b where b.mastercode1=" & MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0) & ") as Itemqty,"
             End If
 
-            query &= " (select v4 from masteropnitem as b where b.mastercode1=" & objMasterService.MasterName2Code(ReportFilters.Item(2), 6, 0) & ") as itemamt,v3 as batchamt" & _
-            " from batchdetails where  " & VchTypeFilter & " and mastercode2=" & objMasterService.MasterName2Code(ReportFilters.Item(2), 6, 0) & " and vchcode=" & Val(ReportFilters.Item(5)) & " and mastercode1=" & objMasterService.MasterName2Code(ReportFilters.Item(4), 11, 0) & ""
+            query &= " (select v4 from masteropnitem as b where b.mastercode1=" & MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0) & ") as itemamt,v3 as batchamt" & _
+            " from batchdetails where  " & VchTypeFilter & " and mastercode2=" & MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0) & " and vchcode=" & Val(ReportFilters.Item(5)) & " and mastercode1=" & MasterData.MasterName2Code(ReportFilters.Item(4), 11, 0) & ""
             ' Both date bounds are inclusive.
             query &= " and dated >=" + DateToQueryString(CDate(ReportFilters.Item(0)), 0, False) + _
             "  and dated <=" + DateToQueryString(CDate(ReportFilters.Item(1)), 0, False) + ""
@@ -103,20 +103,20 @@ Partial Public Class MixReport3
         Else
 
             query = "select dated,(select seriescode from tran1 where tran1.vchcode=batchdetails.vchcode) as series,vchtype,vchno,vchcode,mastercode1,mastercode2,batchno,(select name from master1 where code = " & _
-            "" & objMasterService.MasterName2Code(ReportFilters.Item(2), 6, 0) & ") as Iname,srno,(select name from master1 as m where m.code in(select v1 from tran1 as t where t.vchcode=" & Val(ReportFilters.Item(5)) & "))as party,"
+            "" & MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0) & ") as Iname,srno,(select name from master1 as m where m.code in(select v1 from tran1 as t where t.vchcode=" & Val(ReportFilters.Item(5)) & "))as party,"
             If ReportFilters.Item(3) = "Main" Then
                 query = query & " mainqty as batchqty,"
-                query = query & " (select v145 from tran2 as b where  b." & VchTypeFilter & " and b.vchcode=" & Val(ReportFilters.Item(5)) & " and b.mastercode1=" & objMasterService.MasterName2Code(ReportFilters.Item(2), 6, 0) & ") as Itemqty,"
+                query = query & " (select v145 from tran2 as b where  b." & VchTypeFilter & " and b.vchcode=" & Val(ReportFilters.Item(5)) & " and b.mastercode1=" & MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0) & ") as Itemqty,"
             ElseIf ReportFilters.Item(3) = "Alternate" Then
                 query = query & " altqty as batchqty,"
-                query = query & " (select v146 from tran2 as b where  b." & VchTypeFilter & " and b.vchcode=" & Val(ReportFilters.Item(5)) & " and b.mastercode1=" & objMasterService.MasterName2Code(ReportFilters.Item(2), 6, 0) & ") as Itemqty,"
+                query = query & " (select v146 from tran2 as b where  b." & VchTypeFilter & " and b.vchcode=" & Val(ReportFilters.Item(5)) & " and b.mastercode1=" & MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0) & ") as Itemqty,"
             ElseIf ReportFilters.Item(3) = "Sub" Then
                 query = query & " subqty as batchqty,"
-                query = query & " (select v146 from tran2 as b where  b." & VchTypeFilter & " and b.vchcode=" & Val(ReportFilters.Item(5)) & " and b.mastercode1=" & objMasterService.MasterName2Code(ReportFilters.Item(2), 6, 0) & ") as Itemqty,"
+                query = query & " (select v146 from tran2 as b where  b." & VchTypeFilter & " and b.vchcode=" & Val(ReportFilters.Item(5)) & " and b.mastercode1=" & MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0) & ") as Itemqty,"
             End If
 
-            query = query & " (select v151 from tran2 as b where  b." & VchTypeFilter & " and b.vchcode=" & Val(ReportFilters.Item(5)) & " and b.mastercode1=" & objMasterService.MasterName2Code(ReportFilters.Item(2), 6, 0) & ") as itemamt,v3 as batchamt" & _
-            " from batchdetails where  " & VchTypeFilter & " and mastercode2=" & objMasterService.MasterName2Code(ReportFilters.Item(2), 6, 0) & " and vchcode=" & Val(ReportFilters.Item(5)) & " and mastercode1=" & objMasterService.MasterName2Code(ReportFilters.Item(4), 11, 0) & ""
+            query = query & " (select v151 from tran2 as b where  b." & VchTypeFilter & " and b.vchcode=" & Val(ReportFilters.Item(5)) & " and b.mastercode1=" & MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0) & ") as itemamt,v3 as batchamt" & _
+            " from batchdetails where  " & VchTypeFilter & " and mastercode2=" & MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0) & " and vchcode=" & Val(ReportFilters.Item(5)) & " and mastercode1=" & MasterData.MasterName2Code(ReportFilters.Item(4), 11, 0) & ""
             query &= " and dated >=" + DateToQueryString(CDate(ReportFilters.Item(0)), 0, False) + _
             "  and dated <=" + DateToQueryString(CDate(ReportFilters.Item(1)), 0, False) + ""
             query &= " group by dated,vchtype,vchno,mastercode1,srno,vchcode,mastercode2," & IIf(ReportFilters.Item(3) = "Alternate", "altqty", IIf(ReportFilters.Item(3) = "Sub", "subqty", "mainqty")) & ",v3,batchno order by dated"
@@ -124,7 +124,7 @@ Partial Public Class MixReport3
 
         RS = New Recordset
 
-        RS = objExecuteQuery.RunSqlQueryReturn(query, 1)
+        RS = QueryExecutor.RunSqlQueryReturn(query, 1)
         ' Counting from 1 makes the bar reach 100 on the last row. With 4 rows it shows 25, 50, 75
         ' and 100.
         RecordCounter = 1
@@ -163,7 +163,7 @@ Partial Public Class MixReport3
                 Else
                     LvItems(0) = Format(CDate(RS.Fields("dated").Value), "dd-MM-yyyy")
                 End If
-                LvItems(1) = objMasterService.Vchtype2ShortName(RS.Fields("VchType").Value)
+                LvItems(1) = MasterData.Vchtype2ShortName(RS.Fields("VchType").Value)
                 LvItems(2) = Trim(RS.Fields("VchNo").Value)
                 LvItems(3) = RS.Fields("party").Value
                 LvItems(4) = RS.Fields("Iname").Value

@@ -30,7 +30,7 @@ Partial Public Class MixReport3
         Call ClearLbl(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
         ' Voucher type 39 is excluded only when EnableJobWorkOut_JobTranfQty is off. The same text
         ' is used in every sum and in the outer query.
-        If CompConfig.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+        If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
             VchTypeFilter = "vchtype not in(12,13,26,27,30,31,32,36)"
         Else
             VchTypeFilter = "vchtype not in(12,13,26,27,30,31,32,39,36)"
@@ -50,7 +50,7 @@ Partial Public Class MixReport3
         End If
         Call ClearLbl(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
-        TmpItmGrp = MastConfig.LoadItemGrpMaster(MastService.MasterCode2ParGrpCode(MastService.MasterName2Code(ReportFilters(0), 6, 0)))
+        TmpItmGrp = MastConfig.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(0), 6, 0)))
         ' The parameter captions p1 to p5 for the headers come from this query. ALL and SELECTED
         ' always read the parameterconfig row with itemgrpcode -1, and so does any group whose
         ' ParameterConfigType is udtMasterItemGrp_ItemGrp. The ONE branch also selects
@@ -61,7 +61,7 @@ Partial Public Class MixReport3
             If TmpItmGrp.ParameterConfigType = MasterConfig.ItemConfigType.udtMasterItemGrp_ItemGrp Then
                 tmpParamConfig = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
             Else
-                tmpParamConfig = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(" & MastService.MasterCode2ParGrpCode(MastService.MasterName2Code(ReportFilters(0), 6, 0)) & ")"
+                tmpParamConfig = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(" & MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(0), 6, 0)) & ")"
             End If
         ElseIf ReportFilters(0) = "ONE" Then
             If TmpItmGrp.ParameterConfigType = MasterConfig.ItemConfigType.udtMasterItemGrp_ItemGrp Then
@@ -69,7 +69,7 @@ Partial Public Class MixReport3
             Else
                 ' For a single item, the configuration of that item's parent group is used. The
                 ' item is found through ReportFilters(2) with lookup type 6.
-                tmpParamConfig = "select itemgrpcode,numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & MastService.MasterName2Code(ReportFilters(2), 6, 0) & ")"
+                tmpParamConfig = "select itemgrpcode,numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & ")"
             End If
         ElseIf ReportFilters(0) = "CATEGORY" Then
             If TmpItmGrp.ParameterConfigType = MasterConfig.ItemConfigType.udtMasterItemGrp_ItemGrp Then
@@ -77,7 +77,7 @@ Partial Public Class MixReport3
             Else
                 ' For a category, the configuration is taken from the parent groups of every item
                 ' in that category. The category is looked up with type 121.
-                tmpParamConfig = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code in (select mastercode from mastercategory where catecode = " & MastService.MasterName2Code(ReportFilters(2), 121, 0) & "))"
+                tmpParamConfig = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code in (select mastercode from mastercategory where catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & "))"
             End If
         End If
 
@@ -106,7 +106,7 @@ Partial Public Class MixReport3
             ' gets one fixed column holding its value name. As an example, NumberofParameter 3
             ' with ReportFilters(7) = 2 gives columns p1 and p3, followed by one "p2(name)" column
             ' per para2 value.
-            If CompConfig.udtInvParameterDet.NumberofParameter = 1 And (ReportFilters(7) = 0 Or ReportFilters(7) = 1 Or ReportFilters(7) = 2 Or ReportFilters(7) = 3 Or ReportFilters(7) = 4 Or ReportFilters(7) = 5) Then
+            If InventorySettings.udtInvParameterDet.NumberofParameter = 1 And (ReportFilters(7) = 0 Or ReportFilters(7) = 1 Or ReportFilters(7) = 2 Or ReportFilters(7) = 3 Or ReportFilters(7) = 4 Or ReportFilters(7) = 5) Then
                 Dim PE1 As String = "select para1,para2,para3,para4,para5 from itemparameterdetails group by para1,para2,para3,para4,para5"
                 Dim PE1R As New Recordset
                 PE1R = AppGlobals.RunSqlQueryReturn(PE1, 1)
@@ -119,12 +119,12 @@ Partial Public Class MixReport3
                     If PE1C <> PE1R.Fields("para1").Value Then
                         ' The header is the parameter caption followed by the name of the value,
                         ' for example "Size(XL)".
-                        MastList.Columns.Add(Rs.Fields("p1").Value & "(" & MastService.MasterParameterCode2Name(PE1R.Fields("para1").Value) & ")", 100, HorizontalAlignment.Left)
+                        MastList.Columns.Add(Rs.Fields("p1").Value & "(" & MasterData.MasterParameterCode2Name(PE1R.Fields("para1").Value) & ")", 100, HorizontalAlignment.Left)
                     End If
                     PE1C = PE1R.Fields("para1").Value
                     PE1R.MoveNext()
                 End While
-            ElseIf CompConfig.udtInvParameterDet.NumberofParameter = 2 And (ReportFilters(7) = 1 Or ReportFilters(7) = 0 Or ReportFilters(7) = 3 Or ReportFilters(7) = 4 Or ReportFilters(7) = 5) Then
+            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 And (ReportFilters(7) = 1 Or ReportFilters(7) = 0 Or ReportFilters(7) = 3 Or ReportFilters(7) = 4 Or ReportFilters(7) = 5) Then
                 ' Fixed parameter columns come before the spread columns. The row code writes
                 ' their names in the same order (see 539).
                 MastList.Columns.Add(Rs.Fields("p2").Value, 100, HorizontalAlignment.Left)
@@ -135,13 +135,13 @@ Partial Public Class MixReport3
                 Dim PE1C As String = "9999999999999999999999"
                 While PE1R.EOF = False
                     If PE1C <> PE1R.Fields("para1").Value Then
-                        MastList.Columns.Add(Rs.Fields("p1").Value & "(" & MastService.MasterParameterCode2Name(PE1R.Fields("para1").Value) & ")", 100, HorizontalAlignment.Left)
+                        MastList.Columns.Add(Rs.Fields("p1").Value & "(" & MasterData.MasterParameterCode2Name(PE1R.Fields("para1").Value) & ")", 100, HorizontalAlignment.Left)
                     End If
                     PE1C = PE1R.Fields("para1").Value
                     PE1R.MoveNext()
                 End While
 
-            ElseIf CompConfig.udtInvParameterDet.NumberofParameter = 2 And ReportFilters(7) = 2 Then
+            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 And ReportFilters(7) = 2 Then
 
                 MastList.Columns.Add(Rs.Fields("p1").Value, 100, HorizontalAlignment.Left)
 
@@ -151,12 +151,12 @@ Partial Public Class MixReport3
                 Dim PE1C As String = "9999999999999999999999"
                 While PE1R.EOF = False
                     If PE1C <> PE1R.Fields("para2").Value Then
-                        MastList.Columns.Add(Rs.Fields("p2").Value & "(" & MastService.MasterParameterCode2Name(PE1R.Fields("para2").Value) & ")", 100, HorizontalAlignment.Left)
+                        MastList.Columns.Add(Rs.Fields("p2").Value & "(" & MasterData.MasterParameterCode2Name(PE1R.Fields("para2").Value) & ")", 100, HorizontalAlignment.Left)
                     End If
                     PE1C = PE1R.Fields("para2").Value
                     PE1R.MoveNext()
                 End While
-            ElseIf CompConfig.udtInvParameterDet.NumberofParameter = 3 And (ReportFilters(7) = 1 Or ReportFilters(7) = 0 Or ReportFilters(7) = 4 Or ReportFilters(7) = 5) Then
+            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 And (ReportFilters(7) = 1 Or ReportFilters(7) = 0 Or ReportFilters(7) = 4 Or ReportFilters(7) = 5) Then
                 MastList.Columns.Add(Rs.Fields("p2").Value, 100, HorizontalAlignment.Left)
                 MastList.Columns.Add(Rs.Fields("p3").Value, 100, HorizontalAlignment.Left)
 
@@ -166,13 +166,13 @@ Partial Public Class MixReport3
                 Dim PE1C As String = "9999999999999999999999"
                 While PE1R.EOF = False
                     If PE1C <> PE1R.Fields("para1").Value Then
-                        MastList.Columns.Add(Rs.Fields("p1").Value & "(" & MastService.MasterParameterCode2Name(PE1R.Fields("para1").Value) & ")", 100, HorizontalAlignment.Left)
+                        MastList.Columns.Add(Rs.Fields("p1").Value & "(" & MasterData.MasterParameterCode2Name(PE1R.Fields("para1").Value) & ")", 100, HorizontalAlignment.Left)
                     End If
                     PE1C = PE1R.Fields("para1").Value
                     PE1R.MoveNext()
                 End While
 
-            ElseIf CompConfig.udtInvParameterDet.NumberofParameter = 3 And ReportFilters(7) = 2 Then
+            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 And ReportFilters(7) = 2 Then
                 MastList.Columns.Add(Rs.Fields("p1").Value, 100, HorizontalAlignment.Left)
                 MastList.Columns.Add(Rs.Fields("p3").Value, 100, HorizontalAlignment.Left)
 
@@ -183,12 +183,12 @@ Partial Public Class MixReport3
                 Dim PE1C As String = "9999999999999999999999"
                 While PE1R.EOF = False
                     If PE1C <> PE1R.Fields("para2").Value Then
-                        MastList.Columns.Add(Rs.Fields("p2").Value & "(" & MastService.MasterParameterCode2Name(PE1R.Fields("para2").Value) & ")", 100, HorizontalAlignment.Left)
+                        MastList.Columns.Add(Rs.Fields("p2").Value & "(" & MasterData.MasterParameterCode2Name(PE1R.Fields("para2").Value) & ")", 100, HorizontalAlignment.Left)
                     End If
                     PE1C = PE1R.Fields("para2").Value
                     PE1R.MoveNext()
                 End While
-            ElseIf CompConfig.udtInvParameterDet.NumberofParameter = 3 And ReportFilters(7) = 3 Then
+            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 And ReportFilters(7) = 3 Then
                 MastList.Columns.Add(Rs.Fields("p1").Value, 100, HorizontalAlignment.Left)
                 MastList.Columns.Add(Rs.Fields("p2").Value, 100, HorizontalAlignment.Left)
 
@@ -198,12 +198,12 @@ Partial Public Class MixReport3
                 Dim PE1C As String = "9999999999999999999999"
                 While PE1R.EOF = False
                     If PE1C <> PE1R.Fields("para3").Value Then
-                        MastList.Columns.Add(Rs.Fields("p3").Value & "(" & MastService.MasterParameterCode2Name(PE1R.Fields("para3").Value) & ")", 100, HorizontalAlignment.Left)
+                        MastList.Columns.Add(Rs.Fields("p3").Value & "(" & MasterData.MasterParameterCode2Name(PE1R.Fields("para3").Value) & ")", 100, HorizontalAlignment.Left)
                     End If
                     PE1C = PE1R.Fields("para3").Value
                     PE1R.MoveNext()
                 End While
-            ElseIf CompConfig.udtInvParameterDet.NumberofParameter = 4 And (ReportFilters(7) = 1 Or ReportFilters(7) = 0 Or ReportFilters(7) = 5) Then
+            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 And (ReportFilters(7) = 1 Or ReportFilters(7) = 0 Or ReportFilters(7) = 5) Then
                 MastList.Columns.Add(Rs.Fields("p2").Value, 100, HorizontalAlignment.Left)
                 MastList.Columns.Add(Rs.Fields("p3").Value, 100, HorizontalAlignment.Left)
                 MastList.Columns.Add(Rs.Fields("p4").Value, 100, HorizontalAlignment.Left)
@@ -214,13 +214,13 @@ Partial Public Class MixReport3
                 Dim PE1C As String = "9999999999999999999999"
                 While PE1R.EOF = False
                     If PE1C <> PE1R.Fields("para1").Value Then
-                        MastList.Columns.Add(Rs.Fields("p1").Value & "(" & MastService.MasterParameterCode2Name(PE1R.Fields("para1").Value) & ")", 100, HorizontalAlignment.Left)
+                        MastList.Columns.Add(Rs.Fields("p1").Value & "(" & MasterData.MasterParameterCode2Name(PE1R.Fields("para1").Value) & ")", 100, HorizontalAlignment.Left)
                     End If
                     PE1C = PE1R.Fields("para1").Value
                     PE1R.MoveNext()
                 End While
 
-            ElseIf CompConfig.udtInvParameterDet.NumberofParameter = 4 And ReportFilters(7) = 2 Then
+            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 And ReportFilters(7) = 2 Then
                 MastList.Columns.Add(Rs.Fields("p1").Value, 100, HorizontalAlignment.Left)
                 MastList.Columns.Add(Rs.Fields("p3").Value, 100, HorizontalAlignment.Left)
                 MastList.Columns.Add(Rs.Fields("p4").Value, 100, HorizontalAlignment.Left)
@@ -231,12 +231,12 @@ Partial Public Class MixReport3
                 Dim PE1C As String = "9999999999999999999999"
                 While PE1R.EOF = False
                     If PE1C <> PE1R.Fields("para2").Value Then
-                        MastList.Columns.Add(Rs.Fields("p2").Value & "(" & MastService.MasterParameterCode2Name(PE1R.Fields("para2").Value) & ")", 100, HorizontalAlignment.Left)
+                        MastList.Columns.Add(Rs.Fields("p2").Value & "(" & MasterData.MasterParameterCode2Name(PE1R.Fields("para2").Value) & ")", 100, HorizontalAlignment.Left)
                     End If
                     PE1C = PE1R.Fields("para2").Value
                     PE1R.MoveNext()
                 End While
-            ElseIf CompConfig.udtInvParameterDet.NumberofParameter = 4 And ReportFilters(7) = 3 Then
+            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 And ReportFilters(7) = 3 Then
                 MastList.Columns.Add(Rs.Fields("p1").Value, 100, HorizontalAlignment.Left)
                 MastList.Columns.Add(Rs.Fields("p2").Value, 100, HorizontalAlignment.Left)
                 MastList.Columns.Add(Rs.Fields("p4").Value, 100, HorizontalAlignment.Left)
@@ -247,12 +247,12 @@ Partial Public Class MixReport3
                 Dim PE1C As String = "9999999999999999999999"
                 While PE1R.EOF = False
                     If PE1C <> PE1R.Fields("para3").Value Then
-                        MastList.Columns.Add(Rs.Fields("p3").Value & "(" & MastService.MasterParameterCode2Name(PE1R.Fields("para3").Value) & ")", 100, HorizontalAlignment.Left)
+                        MastList.Columns.Add(Rs.Fields("p3").Value & "(" & MasterData.MasterParameterCode2Name(PE1R.Fields("para3").Value) & ")", 100, HorizontalAlignment.Left)
                     End If
                     PE1C = PE1R.Fields("para3").Value
                     PE1R.MoveNext()
                 End While
-            ElseIf CompConfig.udtInvParameterDet.NumberofParameter = 4 And ReportFilters(7) = 4 Then
+            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 And ReportFilters(7) = 4 Then
                 MastList.Columns.Add(Rs.Fields("p1").Value, 100, HorizontalAlignment.Left)
                 MastList.Columns.Add(Rs.Fields("p2").Value, 100, HorizontalAlignment.Left)
                 MastList.Columns.Add(Rs.Fields("p3").Value, 100, HorizontalAlignment.Left)
@@ -263,12 +263,12 @@ Partial Public Class MixReport3
                 Dim PE1C As String = "9999999999999999999999"
                 While PE1R.EOF = False
                     If PE1C <> PE1R.Fields("para4").Value Then
-                        MastList.Columns.Add(Rs.Fields("p4").Value & "(" & MastService.MasterParameterCode2Name(PE1R.Fields("para4").Value) & ")", 100, HorizontalAlignment.Left)
+                        MastList.Columns.Add(Rs.Fields("p4").Value & "(" & MasterData.MasterParameterCode2Name(PE1R.Fields("para4").Value) & ")", 100, HorizontalAlignment.Left)
                     End If
                     PE1C = PE1R.Fields("para4").Value
                     PE1R.MoveNext()
                 End While
-            ElseIf (CompConfig.udtInvParameterDet.NumberofParameter = 5 And ReportFilters(7) = 1) Or ReportFilters(7) = 0 Then
+            ElseIf (InventorySettings.udtInvParameterDet.NumberofParameter = 5 And ReportFilters(7) = 1) Or ReportFilters(7) = 0 Then
                 MastList.Columns.Add(Rs.Fields("p2").Value, 100, HorizontalAlignment.Left)
                 MastList.Columns.Add(Rs.Fields("p3").Value, 100, HorizontalAlignment.Left)
                 MastList.Columns.Add(Rs.Fields("p4").Value, 100, HorizontalAlignment.Left)
@@ -280,12 +280,12 @@ Partial Public Class MixReport3
                 Dim PE1C As String = "9999999999999999999999"
                 While PE1R.EOF = False
                     If PE1C <> PE1R.Fields("para1").Value Then
-                        MastList.Columns.Add(Rs.Fields("p1").Value & "(" & MastService.MasterParameterCode2Name(PE1R.Fields("para1").Value) & ")", 100, HorizontalAlignment.Left)
+                        MastList.Columns.Add(Rs.Fields("p1").Value & "(" & MasterData.MasterParameterCode2Name(PE1R.Fields("para1").Value) & ")", 100, HorizontalAlignment.Left)
                     End If
                     PE1C = PE1R.Fields("para1").Value
                     PE1R.MoveNext()
                 End While
-            ElseIf CompConfig.udtInvParameterDet.NumberofParameter = 5 And ReportFilters(7) = 2 Then
+            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 And ReportFilters(7) = 2 Then
                 MastList.Columns.Add(Rs.Fields("p1").Value, 100, HorizontalAlignment.Left)
                 MastList.Columns.Add(Rs.Fields("p3").Value, 100, HorizontalAlignment.Left)
                 MastList.Columns.Add(Rs.Fields("p4").Value, 100, HorizontalAlignment.Left)
@@ -297,12 +297,12 @@ Partial Public Class MixReport3
                 Dim PE1C As String = "9999999999999999999999"
                 While PE1R.EOF = False
                     If PE1C <> PE1R.Fields("para2").Value Then
-                        MastList.Columns.Add(Rs.Fields("p2").Value & "(" & MastService.MasterParameterCode2Name(PE1R.Fields("para2").Value) & ")", 100, HorizontalAlignment.Left)
+                        MastList.Columns.Add(Rs.Fields("p2").Value & "(" & MasterData.MasterParameterCode2Name(PE1R.Fields("para2").Value) & ")", 100, HorizontalAlignment.Left)
                     End If
                     PE1C = PE1R.Fields("para2").Value
                     PE1R.MoveNext()
                 End While
-            ElseIf CompConfig.udtInvParameterDet.NumberofParameter = 5 And ReportFilters(7) = 3 Then
+            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 And ReportFilters(7) = 3 Then
                 MastList.Columns.Add(Rs.Fields("p1").Value, 100, HorizontalAlignment.Left)
                 MastList.Columns.Add(Rs.Fields("p2").Value, 100, HorizontalAlignment.Left)
                 MastList.Columns.Add(Rs.Fields("p4").Value, 100, HorizontalAlignment.Left)
@@ -314,12 +314,12 @@ Partial Public Class MixReport3
                 Dim PE1C As String = "9999999999999999999999"
                 While PE1R.EOF = False
                     If PE1C <> PE1R.Fields("para3").Value Then
-                        MastList.Columns.Add(Rs.Fields("p3").Value & "(" & MastService.MasterParameterCode2Name(PE1R.Fields("para3").Value) & ")", 100, HorizontalAlignment.Left)
+                        MastList.Columns.Add(Rs.Fields("p3").Value & "(" & MasterData.MasterParameterCode2Name(PE1R.Fields("para3").Value) & ")", 100, HorizontalAlignment.Left)
                     End If
                     PE1C = PE1R.Fields("para3").Value
                     PE1R.MoveNext()
                 End While
-            ElseIf CompConfig.udtInvParameterDet.NumberofParameter = 5 And ReportFilters(7) = 4 Then
+            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 And ReportFilters(7) = 4 Then
                 MastList.Columns.Add(Rs.Fields("p1").Value, 100, HorizontalAlignment.Left)
                 MastList.Columns.Add(Rs.Fields("p2").Value, 100, HorizontalAlignment.Left)
                 MastList.Columns.Add(Rs.Fields("p3").Value, 100, HorizontalAlignment.Left)
@@ -331,12 +331,12 @@ Partial Public Class MixReport3
                 Dim PE1C As String = "9999999999999999999999"
                 While PE1R.EOF = False
                     If PE1C <> PE1R.Fields("para4").Value Then
-                        MastList.Columns.Add(Rs.Fields("p4").Value & "(" & MastService.MasterParameterCode2Name(PE1R.Fields("para4").Value) & ")", 100, HorizontalAlignment.Left)
+                        MastList.Columns.Add(Rs.Fields("p4").Value & "(" & MasterData.MasterParameterCode2Name(PE1R.Fields("para4").Value) & ")", 100, HorizontalAlignment.Left)
                     End If
                     PE1C = PE1R.Fields("para4").Value
                     PE1R.MoveNext()
                 End While
-            ElseIf CompConfig.udtInvParameterDet.NumberofParameter = 5 And ReportFilters(7) = 5 Then
+            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 And ReportFilters(7) = 5 Then
                 MastList.Columns.Add(Rs.Fields("p1").Value, 100, HorizontalAlignment.Left)
                 MastList.Columns.Add(Rs.Fields("p2").Value, 100, HorizontalAlignment.Left)
                 MastList.Columns.Add(Rs.Fields("p3").Value, 100, HorizontalAlignment.Left)
@@ -348,7 +348,7 @@ Partial Public Class MixReport3
                 Dim PE1C As String = "9999999999999999999999"
                 While PE1R.EOF = False
                     If PE1C <> PE1R.Fields("para5").Value Then
-                        MastList.Columns.Add(Rs.Fields("p5").Value & "(" & MastService.MasterParameterCode2Name(PE1R.Fields("para5").Value) & ")", 100, HorizontalAlignment.Left)
+                        MastList.Columns.Add(Rs.Fields("p5").Value & "(" & MasterData.MasterParameterCode2Name(PE1R.Fields("para5").Value) & ")", 100, HorizontalAlignment.Left)
                     End If
                     PE1C = PE1R.Fields("para5").Value
                     PE1R.MoveNext()
@@ -440,13 +440,13 @@ Partial Public Class MixReport3
                     ' therefore be either empty, which gives in (-1), or end with a comma.
                     Qry &= " and  itemcode in (select code from master1 where parentgrp in (" & fmStockGrpToSelect(ReportFilters(1)) & "-1))"
                 ElseIf ReportFilters(0) = "ONE" Then
-                    Qry &= " and itemcode = " & MastService.MasterName2Code(ReportFilters(2), 6, 0) & ""
+                    Qry &= " and itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & ""
                 ElseIf ReportFilters(0) = "SELECTED" Then
                     ' AppGlobals.TempSelectedItem goes into the IN list as it stands. It must hold
                     ' at least one code, separated by commas.
                     Qry &= " and itemcode in ( " & AppGlobals.TempSelectedItem & ") "
                 ElseIf ReportFilters(0) = "CATEGORY" Then
-                    Qry &= " and itemcode in(select mastercode from mastercategory where catecode in (" & MastService.MasterName2Code(ReportFilters(2), 121, 0) & "))"
+                    Qry &= " and itemcode in(select mastercode from mastercategory where catecode in (" & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & "))"
                 End If
                 If ReportFilters(3) = "ALL" Then
                     Qry &= ""
@@ -493,11 +493,11 @@ Partial Public Class MixReport3
                 ElseIf ReportFilters(0) = "GROUP" Then
                     Qry &= " and  itemcode in (select code from master1 where parentgrp in (" & fmStockGrpToSelect(ReportFilters(1)) & "-1))"
                 ElseIf ReportFilters(0) = "ONE" Then
-                    Qry &= " and itemcode = " & MastService.MasterName2Code(ReportFilters(2), 6, 0) & ""
+                    Qry &= " and itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & ""
                 ElseIf ReportFilters(0) = "SELECTED" Then
                     Qry &= " and itemcode in ( " & AppGlobals.TempSelectedItem & ") "
                 ElseIf ReportFilters(0) = "CATEGORY" Then
-                    Qry &= " and itemcode in(select mastercode from mastercategory where catecode in (" & MastService.MasterName2Code(ReportFilters(2), 121, 0) & "))"
+                    Qry &= " and itemcode in(select mastercode from mastercategory where catecode in (" & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & "))"
                 End If
                 If ReportFilters(3) = "ALL" Then
                     Qry &= ""
@@ -540,20 +540,20 @@ Partial Public Class MixReport3
                     If ReportFilters(9) = Format(AppGlobals.Comp_FYBegin, "dd-MM-yyyy") Then
                         ' Both calls take the as-on date because ReportFilters(9) matched the
                         ' financial-year start.
-                        tmpItemCostingValue = MastService.ItemCostingValue(Rs1.Fields("itemcode").Value, Rs1.Fields("mastercode1").Value, ReportFilters(6))
-                        TotAmt = MastService.ItemParamCostingValue(Rs1.Fields("itemcode").Value, Rs1.Fields("mastercode1").Value, ReportFilters(6), 0, Rs1.Fields("para1").Value, Rs1.Fields("para2").Value, Rs1.Fields("para3").Value, Rs1.Fields("para4").Value, Rs1.Fields("para5").Value, 0, "", "", "", "", "", "", "", "", "", "")
+                        tmpItemCostingValue = MasterData.ItemCostingValue(Rs1.Fields("itemcode").Value, Rs1.Fields("mastercode1").Value, ReportFilters(6))
+                        TotAmt = MasterData.ItemParamCostingValue(Rs1.Fields("itemcode").Value, Rs1.Fields("mastercode1").Value, ReportFilters(6), 0, Rs1.Fields("para1").Value, Rs1.Fields("para2").Value, Rs1.Fields("para3").Value, Rs1.Fields("para4").Value, Rs1.Fields("para5").Value, 0, "", "", "", "", "", "", "", "", "", "")
                     Else
-                        tmpItemCostingValue = MastService.ItemCostingValue(Rs1.Fields("itemcode").Value, Rs1.Fields("mastercode1").Value, DumItemCostingDate)
-                        TotAmt = MastService.ItemParamCostingValue(Rs1.Fields("itemcode").Value, Rs1.Fields("mastercode1").Value, DumItemCostingDate, 0, Rs1.Fields("para1").Value, Rs1.Fields("para2").Value, Rs1.Fields("para3").Value, Rs1.Fields("para4").Value, Rs1.Fields("para5").Value, 0, "", "", "", "", "", "", "", "", "", "")
+                        tmpItemCostingValue = MasterData.ItemCostingValue(Rs1.Fields("itemcode").Value, Rs1.Fields("mastercode1").Value, DumItemCostingDate)
+                        TotAmt = MasterData.ItemParamCostingValue(Rs1.Fields("itemcode").Value, Rs1.Fields("mastercode1").Value, DumItemCostingDate, 0, Rs1.Fields("para1").Value, Rs1.Fields("para2").Value, Rs1.Fields("para3").Value, Rs1.Fields("para4").Value, Rs1.Fields("para5").Value, 0, "", "", "", "", "", "", "", "", "", "")
                     End If
                 Else
 
                     If ReportFilters(9) = Format(AppGlobals.Comp_FYBegin, "dd-MM-yyyy") Then
-                        tmpItemCostingValue = MastService.ItemCostingValueWithoutMC(Rs1.Fields("itemcode").Value, ReportFilters(6))
-                        TotAmt = MastService.ItemParamCostingValueWithoutMC(Rs1.Fields("itemcode").Value, ReportFilters(6), 0, Rs1.Fields("para1").Value, Rs1.Fields("para2").Value, Rs1.Fields("para3").Value, Rs1.Fields("para4").Value, Rs1.Fields("para5").Value, 0, "", "", "", "", "", "", "", "", "", "")
+                        tmpItemCostingValue = MasterData.ItemCostingValueWithoutMC(Rs1.Fields("itemcode").Value, ReportFilters(6))
+                        TotAmt = MasterData.ItemParamCostingValueWithoutMC(Rs1.Fields("itemcode").Value, ReportFilters(6), 0, Rs1.Fields("para1").Value, Rs1.Fields("para2").Value, Rs1.Fields("para3").Value, Rs1.Fields("para4").Value, Rs1.Fields("para5").Value, 0, "", "", "", "", "", "", "", "", "", "")
                     Else
-                        tmpItemCostingValue = MastService.ItemCostingValueWithoutMC(Rs1.Fields("itemcode").Value, DumItemCostingDate)
-                        TotAmt = MastService.ItemParamCostingValueWithoutMC(Rs1.Fields("itemcode").Value, DumItemCostingDate, 0, Rs1.Fields("para1").Value, Rs1.Fields("para2").Value, Rs1.Fields("para3").Value, Rs1.Fields("para4").Value, Rs1.Fields("para5").Value, 0, "", "", "", "", "", "", "", "", "", "")
+                        tmpItemCostingValue = MasterData.ItemCostingValueWithoutMC(Rs1.Fields("itemcode").Value, DumItemCostingDate)
+                        TotAmt = MasterData.ItemParamCostingValueWithoutMC(Rs1.Fields("itemcode").Value, DumItemCostingDate, 0, Rs1.Fields("para1").Value, Rs1.Fields("para2").Value, Rs1.Fields("para3").Value, Rs1.Fields("para4").Value, Rs1.Fields("para5").Value, 0, "", "", "", "", "", "", "", "", "", "")
                     End If
 
                 End If
@@ -623,7 +623,7 @@ Partial Public Class MixReport3
                 ' para1 = B, the cells are "", qty1, "". The cells line up with the header only
                 ' while this query returns the same values, in the same order, as the header query
                 ' further up.
-                If CompConfig.udtInvParameterDet.NumberofParameter = 1 And (ReportFilters(7) = 1 Or ReportFilters(7) = 0 Or ReportFilters(7) = 2 Or ReportFilters(7) = 3 Or ReportFilters(7) = 4 Or ReportFilters(7) = 5) Then
+                If InventorySettings.udtInvParameterDet.NumberofParameter = 1 And (ReportFilters(7) = 1 Or ReportFilters(7) = 0 Or ReportFilters(7) = 2 Or ReportFilters(7) = 3 Or ReportFilters(7) = 4 Or ReportFilters(7) = 5) Then
                     Dim PE1 As String = "select para1 from itemparameterdetails"
                     PE1 &= " where " & VchTypeFilter & " "
                     PE1 &= "and vchdate<=" & toSelStore(CDate(ReportFilters(6)), 0, False) & ""
@@ -645,11 +645,11 @@ Partial Public Class MixReport3
                         End If
                         PE1R.MoveNext()
                     End While
-                ElseIf CompConfig.udtInvParameterDet.NumberofParameter = 2 And (ReportFilters(7) = 1 Or ReportFilters(7) = 0 Or ReportFilters(7) = 3 Or ReportFilters(7) = 4 Or ReportFilters(7) = 5) Then
+                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 And (ReportFilters(7) = 1 Or ReportFilters(7) = 0 Or ReportFilters(7) = 3 Or ReportFilters(7) = 4 Or ReportFilters(7) = 5) Then
 
                     ' The fixed parameter cells are written in the same order as the header
                     ' columns added for this layout.
-                    row(ItemDetIndex) = MastService.MasterParameterCode2Name(Rs1.Fields("para2").Value)
+                    row(ItemDetIndex) = MasterData.MasterParameterCode2Name(Rs1.Fields("para2").Value)
                     ItemDetIndex = ItemDetIndex + 1
 
                     Dim PE1 As String = "select para1 from itemparameterdetails"
@@ -675,9 +675,9 @@ Partial Public Class MixReport3
                         PE1R.MoveNext()
                     End While
 
-                ElseIf CompConfig.udtInvParameterDet.NumberofParameter = 2 And ReportFilters(7) = 2 Then
+                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 And ReportFilters(7) = 2 Then
 
-                    row(ItemDetIndex) = MastService.MasterParameterCode2Name(Rs1.Fields("para1").Value)
+                    row(ItemDetIndex) = MasterData.MasterParameterCode2Name(Rs1.Fields("para1").Value)
                     ItemDetIndex = ItemDetIndex + 1
 
                     Dim PE1 As String = "select para2 from itemparameterdetails"
@@ -703,11 +703,11 @@ Partial Public Class MixReport3
                         PE1R.MoveNext()
                     End While
 
-                ElseIf CompConfig.udtInvParameterDet.NumberofParameter = 3 And (ReportFilters(7) = 1 Or ReportFilters(7) = 0 Or ReportFilters(7) = 4 Or ReportFilters(7) = 5) Then
+                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 And (ReportFilters(7) = 1 Or ReportFilters(7) = 0 Or ReportFilters(7) = 4 Or ReportFilters(7) = 5) Then
 
-                    row(ItemDetIndex) = MastService.MasterParameterCode2Name(Rs1.Fields("para2").Value)
+                    row(ItemDetIndex) = MasterData.MasterParameterCode2Name(Rs1.Fields("para2").Value)
                     ItemDetIndex = ItemDetIndex + 1
-                    row(ItemDetIndex) = MastService.MasterParameterCode2Name(Rs1.Fields("para3").Value)
+                    row(ItemDetIndex) = MasterData.MasterParameterCode2Name(Rs1.Fields("para3").Value)
                     ItemDetIndex = ItemDetIndex + 1
                     Dim PE1 As String = "select para1 from itemparameterdetails"
                     PE1 &= " where"
@@ -731,11 +731,11 @@ Partial Public Class MixReport3
                         PE1R.MoveNext()
                     End While
 
-                ElseIf CompConfig.udtInvParameterDet.NumberofParameter = 3 And ReportFilters(7) = 2 Then
+                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 And ReportFilters(7) = 2 Then
 
-                    row(ItemDetIndex) = MastService.MasterParameterCode2Name(Rs1.Fields("para1").Value)
+                    row(ItemDetIndex) = MasterData.MasterParameterCode2Name(Rs1.Fields("para1").Value)
                     ItemDetIndex = ItemDetIndex + 1
-                    row(ItemDetIndex) = MastService.MasterParameterCode2Name(Rs1.Fields("para3").Value)
+                    row(ItemDetIndex) = MasterData.MasterParameterCode2Name(Rs1.Fields("para3").Value)
                     ItemDetIndex = ItemDetIndex + 1
                     Dim PE1 As String = "select para2 from itemparameterdetails"
                     PE1 &= " where"
@@ -758,11 +758,11 @@ Partial Public Class MixReport3
                         End If
                         PE1R.MoveNext()
                     End While
-                ElseIf CompConfig.udtInvParameterDet.NumberofParameter = 3 And ReportFilters(7) = 3 Then
+                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 And ReportFilters(7) = 3 Then
 
-                    row(ItemDetIndex) = MastService.MasterParameterCode2Name(Rs1.Fields("para1").Value)
+                    row(ItemDetIndex) = MasterData.MasterParameterCode2Name(Rs1.Fields("para1").Value)
                     ItemDetIndex = ItemDetIndex + 1
-                    row(ItemDetIndex) = MastService.MasterParameterCode2Name(Rs1.Fields("para2").Value)
+                    row(ItemDetIndex) = MasterData.MasterParameterCode2Name(Rs1.Fields("para2").Value)
                     ItemDetIndex = ItemDetIndex + 1
                     Dim PE1 As String = "select para3 from itemparameterdetails"
                     PE1 &= " where"
@@ -785,13 +785,13 @@ Partial Public Class MixReport3
                         End If
                         PE1R.MoveNext()
                     End While
-                ElseIf CompConfig.udtInvParameterDet.NumberofParameter = 4 And (ReportFilters(7) = 1 Or ReportFilters(7) = 0 Or ReportFilters(7) = 5) Then
+                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 And (ReportFilters(7) = 1 Or ReportFilters(7) = 0 Or ReportFilters(7) = 5) Then
 
-                    row(ItemDetIndex) = MastService.MasterParameterCode2Name(Rs1.Fields("para2").Value)
+                    row(ItemDetIndex) = MasterData.MasterParameterCode2Name(Rs1.Fields("para2").Value)
                     ItemDetIndex = ItemDetIndex + 1
-                    row(ItemDetIndex) = MastService.MasterParameterCode2Name(Rs1.Fields("para3").Value)
+                    row(ItemDetIndex) = MasterData.MasterParameterCode2Name(Rs1.Fields("para3").Value)
                     ItemDetIndex = ItemDetIndex + 1
-                    row(ItemDetIndex) = MastService.MasterParameterCode2Name(Rs1.Fields("para4").Value)
+                    row(ItemDetIndex) = MasterData.MasterParameterCode2Name(Rs1.Fields("para4").Value)
                     ItemDetIndex = ItemDetIndex + 1
 
                     Dim PE1 As String = "select para1 from itemparameterdetails"
@@ -816,13 +816,13 @@ Partial Public Class MixReport3
                         End If
                         PE1R.MoveNext()
                     End While
-                ElseIf CompConfig.udtInvParameterDet.NumberofParameter = 4 And ReportFilters(7) = 2 Then
+                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 And ReportFilters(7) = 2 Then
 
-                    row(ItemDetIndex) = MastService.MasterParameterCode2Name(Rs1.Fields("para1").Value)
+                    row(ItemDetIndex) = MasterData.MasterParameterCode2Name(Rs1.Fields("para1").Value)
                     ItemDetIndex = ItemDetIndex + 1
-                    row(ItemDetIndex) = MastService.MasterParameterCode2Name(Rs1.Fields("para3").Value)
+                    row(ItemDetIndex) = MasterData.MasterParameterCode2Name(Rs1.Fields("para3").Value)
                     ItemDetIndex = ItemDetIndex + 1
-                    row(ItemDetIndex) = MastService.MasterParameterCode2Name(Rs1.Fields("para4").Value)
+                    row(ItemDetIndex) = MasterData.MasterParameterCode2Name(Rs1.Fields("para4").Value)
                     ItemDetIndex = ItemDetIndex + 1
 
                     Dim PE1 As String = "select para2 from itemparameterdetails"
@@ -847,13 +847,13 @@ Partial Public Class MixReport3
                         End If
                         PE1R.MoveNext()
                     End While
-                ElseIf CompConfig.udtInvParameterDet.NumberofParameter = 4 And ReportFilters(7) = 3 Then
+                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 And ReportFilters(7) = 3 Then
 
-                    row(ItemDetIndex) = MastService.MasterParameterCode2Name(Rs1.Fields("para1").Value)
+                    row(ItemDetIndex) = MasterData.MasterParameterCode2Name(Rs1.Fields("para1").Value)
                     ItemDetIndex = ItemDetIndex + 1
-                    row(ItemDetIndex) = MastService.MasterParameterCode2Name(Rs1.Fields("para2").Value)
+                    row(ItemDetIndex) = MasterData.MasterParameterCode2Name(Rs1.Fields("para2").Value)
                     ItemDetIndex = ItemDetIndex + 1
-                    row(ItemDetIndex) = MastService.MasterParameterCode2Name(Rs1.Fields("para4").Value)
+                    row(ItemDetIndex) = MasterData.MasterParameterCode2Name(Rs1.Fields("para4").Value)
                     ItemDetIndex = ItemDetIndex + 1
 
                     Dim PE1 As String = "select para3 from itemparameterdetails"
@@ -878,13 +878,13 @@ Partial Public Class MixReport3
                         End If
                         PE1R.MoveNext()
                     End While
-                ElseIf CompConfig.udtInvParameterDet.NumberofParameter = 4 And ReportFilters(7) = 4 Then
+                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 And ReportFilters(7) = 4 Then
 
-                    row(ItemDetIndex) = MastService.MasterParameterCode2Name(Rs1.Fields("para1").Value)
+                    row(ItemDetIndex) = MasterData.MasterParameterCode2Name(Rs1.Fields("para1").Value)
                     ItemDetIndex = ItemDetIndex + 1
-                    row(ItemDetIndex) = MastService.MasterParameterCode2Name(Rs1.Fields("para2").Value)
+                    row(ItemDetIndex) = MasterData.MasterParameterCode2Name(Rs1.Fields("para2").Value)
                     ItemDetIndex = ItemDetIndex + 1
-                    row(ItemDetIndex) = MastService.MasterParameterCode2Name(Rs1.Fields("para3").Value)
+                    row(ItemDetIndex) = MasterData.MasterParameterCode2Name(Rs1.Fields("para3").Value)
                     ItemDetIndex = ItemDetIndex + 1
                     Dim PE1 As String = "select para4 from itemparameterdetails"
                     PE1 &= " where"
@@ -907,15 +907,15 @@ Partial Public Class MixReport3
                         End If
                         PE1R.MoveNext()
                     End While
-                ElseIf CompConfig.udtInvParameterDet.NumberofParameter = 5 And (ReportFilters(7) = 1 Or ReportFilters(7) = 0) Then
+                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 And (ReportFilters(7) = 1 Or ReportFilters(7) = 0) Then
 
-                    row(ItemDetIndex) = MastService.MasterParameterCode2Name(Rs1.Fields("para2").Value)
+                    row(ItemDetIndex) = MasterData.MasterParameterCode2Name(Rs1.Fields("para2").Value)
                     ItemDetIndex = ItemDetIndex + 1
-                    row(ItemDetIndex) = MastService.MasterParameterCode2Name(Rs1.Fields("para3").Value)
+                    row(ItemDetIndex) = MasterData.MasterParameterCode2Name(Rs1.Fields("para3").Value)
                     ItemDetIndex = ItemDetIndex + 1
-                    row(ItemDetIndex) = MastService.MasterParameterCode2Name(Rs1.Fields("para4").Value)
+                    row(ItemDetIndex) = MasterData.MasterParameterCode2Name(Rs1.Fields("para4").Value)
                     ItemDetIndex = ItemDetIndex + 1
-                    row(ItemDetIndex) = MastService.MasterParameterCode2Name(Rs1.Fields("para5").Value)
+                    row(ItemDetIndex) = MasterData.MasterParameterCode2Name(Rs1.Fields("para5").Value)
                     ItemDetIndex = ItemDetIndex + 1
 
                     Dim PE1 As String = "select para1 from itemparameterdetails"
@@ -940,14 +940,14 @@ Partial Public Class MixReport3
                         End If
                         PE1R.MoveNext()
                     End While
-                ElseIf CompConfig.udtInvParameterDet.NumberofParameter = 5 And ReportFilters(7) = 2 Then
-                    row(ItemDetIndex) = MastService.MasterParameterCode2Name(Rs1.Fields("para1").Value)
+                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 And ReportFilters(7) = 2 Then
+                    row(ItemDetIndex) = MasterData.MasterParameterCode2Name(Rs1.Fields("para1").Value)
                     ItemDetIndex = ItemDetIndex + 1
-                    row(ItemDetIndex) = MastService.MasterParameterCode2Name(Rs1.Fields("para3").Value)
+                    row(ItemDetIndex) = MasterData.MasterParameterCode2Name(Rs1.Fields("para3").Value)
                     ItemDetIndex = ItemDetIndex + 1
-                    row(ItemDetIndex) = MastService.MasterParameterCode2Name(Rs1.Fields("para4").Value)
+                    row(ItemDetIndex) = MasterData.MasterParameterCode2Name(Rs1.Fields("para4").Value)
                     ItemDetIndex = ItemDetIndex + 1
-                    row(ItemDetIndex) = MastService.MasterParameterCode2Name(Rs1.Fields("para5").Value)
+                    row(ItemDetIndex) = MasterData.MasterParameterCode2Name(Rs1.Fields("para5").Value)
                     ItemDetIndex = ItemDetIndex + 1
 
                     Dim PE1 As String = "select para2 from itemparameterdetails"
@@ -972,14 +972,14 @@ Partial Public Class MixReport3
                         End If
                         PE1R.MoveNext()
                     End While
-                ElseIf CompConfig.udtInvParameterDet.NumberofParameter = 5 And ReportFilters(7) = 3 Then
-                    row(ItemDetIndex) = MastService.MasterParameterCode2Name(Rs1.Fields("para1").Value)
+                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 And ReportFilters(7) = 3 Then
+                    row(ItemDetIndex) = MasterData.MasterParameterCode2Name(Rs1.Fields("para1").Value)
                     ItemDetIndex = ItemDetIndex + 1
-                    row(ItemDetIndex) = MastService.MasterParameterCode2Name(Rs1.Fields("para2").Value)
+                    row(ItemDetIndex) = MasterData.MasterParameterCode2Name(Rs1.Fields("para2").Value)
                     ItemDetIndex = ItemDetIndex + 1
-                    row(ItemDetIndex) = MastService.MasterParameterCode2Name(Rs1.Fields("para4").Value)
+                    row(ItemDetIndex) = MasterData.MasterParameterCode2Name(Rs1.Fields("para4").Value)
                     ItemDetIndex = ItemDetIndex + 1
-                    row(ItemDetIndex) = MastService.MasterParameterCode2Name(Rs1.Fields("para5").Value)
+                    row(ItemDetIndex) = MasterData.MasterParameterCode2Name(Rs1.Fields("para5").Value)
                     ItemDetIndex = ItemDetIndex + 1
 
                     Dim PE1 As String = "select para3 from itemparameterdetails"
@@ -1004,14 +1004,14 @@ Partial Public Class MixReport3
                         End If
                         PE1R.MoveNext()
                     End While
-                ElseIf CompConfig.udtInvParameterDet.NumberofParameter = 5 And ReportFilters(7) = 4 Then
-                    row(ItemDetIndex) = MastService.MasterParameterCode2Name(Rs1.Fields("para1").Value)
+                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 And ReportFilters(7) = 4 Then
+                    row(ItemDetIndex) = MasterData.MasterParameterCode2Name(Rs1.Fields("para1").Value)
                     ItemDetIndex = ItemDetIndex + 1
-                    row(ItemDetIndex) = MastService.MasterParameterCode2Name(Rs1.Fields("para2").Value)
+                    row(ItemDetIndex) = MasterData.MasterParameterCode2Name(Rs1.Fields("para2").Value)
                     ItemDetIndex = ItemDetIndex + 1
-                    row(ItemDetIndex) = MastService.MasterParameterCode2Name(Rs1.Fields("para3").Value)
+                    row(ItemDetIndex) = MasterData.MasterParameterCode2Name(Rs1.Fields("para3").Value)
                     ItemDetIndex = ItemDetIndex + 1
-                    row(ItemDetIndex) = MastService.MasterParameterCode2Name(Rs1.Fields("para5").Value)
+                    row(ItemDetIndex) = MasterData.MasterParameterCode2Name(Rs1.Fields("para5").Value)
                     ItemDetIndex = ItemDetIndex + 1
 
                     Dim PE1 As String = "select para4 from itemparameterdetails"
@@ -1036,14 +1036,14 @@ Partial Public Class MixReport3
                         End If
                         PE1R.MoveNext()
                     End While
-                ElseIf CompConfig.udtInvParameterDet.NumberofParameter = 5 And ReportFilters(7) = 5 Then
-                    row(ItemDetIndex) = MastService.MasterParameterCode2Name(Rs1.Fields("para1").Value)
+                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 And ReportFilters(7) = 5 Then
+                    row(ItemDetIndex) = MasterData.MasterParameterCode2Name(Rs1.Fields("para1").Value)
                     ItemDetIndex = ItemDetIndex + 1
-                    row(ItemDetIndex) = MastService.MasterParameterCode2Name(Rs1.Fields("para2").Value)
+                    row(ItemDetIndex) = MasterData.MasterParameterCode2Name(Rs1.Fields("para2").Value)
                     ItemDetIndex = ItemDetIndex + 1
-                    row(ItemDetIndex) = MastService.MasterParameterCode2Name(Rs1.Fields("para3").Value)
+                    row(ItemDetIndex) = MasterData.MasterParameterCode2Name(Rs1.Fields("para3").Value)
                     ItemDetIndex = ItemDetIndex + 1
-                    row(ItemDetIndex) = MastService.MasterParameterCode2Name(Rs1.Fields("para4").Value)
+                    row(ItemDetIndex) = MasterData.MasterParameterCode2Name(Rs1.Fields("para4").Value)
                     ItemDetIndex = ItemDetIndex + 1
 
                     Dim PE1 As String = "select para5 from itemparameterdetails"

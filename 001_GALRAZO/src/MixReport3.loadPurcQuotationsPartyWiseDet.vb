@@ -62,7 +62,7 @@ Partial Public Class MixReport3
             End If
 
 
-            If InvSettings.AltQtyDecimal = -1 Then
+            If InventorySettings.AltQtyDecimal = -1 Then
                 MastList.Columns.Add("Alt Unit", 70, HorizontalAlignment.Left)
                 MastList.Columns.Add("Alt Qty", 80, HorizontalAlignment.Right)
                 MastList.Columns.Add("Alt Adj. Qty", 80, HorizontalAlignment.Right)
@@ -73,7 +73,7 @@ Partial Public Class MixReport3
                 End If
             End If
 
-            If InvSettings.SubUnitDecimal = -1 Then
+            If InventorySettings.SubUnitDecimal = -1 Then
                 MastList.Columns.Add("Sub Unit", 70, HorizontalAlignment.Left)
                 MastList.Columns.Add("Sub Qty", 80, HorizontalAlignment.Right)
                 MastList.Columns.Add("Sub Adj. Qty", 80, HorizontalAlignment.Right)
@@ -125,7 +125,7 @@ Partial Public Class MixReport3
         ' reference only.
         OpeningVchCode = 9
         mq = "select *  from vchitemref where   refcode =" & ReportFilters(8) & " and Openvch =0 and Method =1 "
-        RecTmp = QueryRunner.RunSqlQueryReturn(mq, 1)
+        RecTmp = QueryExecutor.RunSqlQueryReturn(mq, 1)
         If RecTmp.RecordCount > 0 Then
             OpeningVchCode = RecTmp.Fields("Openvch").Value
         End If
@@ -155,36 +155,36 @@ Partial Public Class MixReport3
             If ReportFilters(6) = "ALL" Then
                 ' Quoted main quantity: the sum over method-1, vchtype 27 rows with the same item
                 ' and reference as the outer row, limited to the date range and to the codes
-                ' MasterSrv.MasterName2Code returns for ReportFilters(10) and (11). Here tlmqty1
+                ' MasterData.MasterName2Code returns for ReportFilters(10) and (11). Here tlmqty1
                 ' and pmqty1 are 0 only to keep the union's columns aligned.
-                strsql1 = strsql1 & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as mqty1,0 as tlmqty1,0 as pmqty1,"
+                strsql1 = strsql1 & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as mqty1,0 as tlmqty1,0 as pmqty1,"
                 ' Unit names come from the item's master1 row (mastertype 6): v1 holds the main
                 ' unit, v4 the alternate and v8 the sub unit, each turned into a name through
                 ' master1 again.
                 strsql1 = strsql1 & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as munit, "
-                strsql1 = strsql1 & " (select sum(AltQty)from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as aqty1,0 as tlaqty1,0 as paqty1,"
+                strsql1 = strsql1 & " (select sum(AltQty)from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as aqty1,0 as tlaqty1,0 as paqty1,"
                 strsql1 = strsql1 & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as aunit, "
-                strsql1 = strsql1 & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as sqty1,0 as tlsqty1,0 as psqty1,"
+                strsql1 = strsql1 & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as sqty1,0 as tlsqty1,0 as psqty1,"
                 strsql1 = strsql1 & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as sunit, "
             ElseIf ReportFilters(6) = "Main" Then
-                strsql1 = strsql1 & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as qty1,0 as tlqty1,0 as pqty1,"
+                strsql1 = strsql1 & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as qty1,0 as tlqty1,0 as pqty1,"
                 strsql1 = strsql1 & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters(6) = "Alternate" Then
-                strsql1 = strsql1 & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as qty1,0 as tlqty1,0 as pqty1,"
+                strsql1 = strsql1 & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as qty1,0 as tlqty1,0 as pqty1,"
                 strsql1 = strsql1 & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters(6) = "Sub" Then
-                strsql1 = strsql1 & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as qty1,0 as tlqty1,0 as pqty1,"
+                strsql1 = strsql1 & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as qty1,0 as tlqty1,0 as pqty1,"
                 strsql1 = strsql1 & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             End If
             ' tlamt is 0 in this half only to match the second half's column list.
-            strsql1 = strsql1 & " (select sum(amount) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as amt,0 as tlamt"
+            strsql1 = strsql1 & " (select sum(amount) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as amt,0 as tlamt"
             If ReportFilters(5) = "Due" Then
                 strsql1 = strsql1 & "  from vchitemref where  method=1 and rectype = " & ReportFilters(9) & "  and vchtype in(27)  and duedate>=" & DateToSql(CDate(ReportFilters(3)), 0, False) & "  and duedate<=" & DateToSql(CDate(ReportFilters(4)), 0, False) & ""
             Else
                 strsql1 = strsql1 & "  from vchitemref where  method=1 and rectype = " & ReportFilters(9) & "  and vchtype in(27)  and dated>=" & DateToSql(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & DateToSql(CDate(ReportFilters(4)), 0, False) & ""
             End If
-            strsql1 = strsql1 & " and itemcode = " & MasterSrv.MasterName2Code(ReportFilters(2), 6, 0) & " and mccode = " & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & " "
-            strsql1 = strsql1 & " and partycode = " & MasterSrv.MasterName2Code(ReportFilters(0), 2, 0) & ""
+            strsql1 = strsql1 & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & " and mccode = " & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " "
+            strsql1 = strsql1 & " and partycode = " & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ""
             ' Single quotes in the reference number are doubled, so AB'12 goes into the SQL as
             ' 'AB''12'. The reference code and record type go in unquoted and rely on the
             ' whole-number check near the top.
@@ -206,45 +206,45 @@ Partial Public Class MixReport3
                 ' vchcode. tlmqty1 is the quoted total over method-1 rows for the same item and
                 ' reference, and it seeds the running balance in the loop. The alternate and sub
                 ' columns below follow the same pattern.
-                strsql1 = strsql1 & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=2 " & strsql2 & "  and ip.vchcode=vchitemref.vchcode) as mqty1,"
-                strsql1 = strsql1 & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as tlmqty1,"
-                strsql1 = strsql1 & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.vchcode=vchitemref.vchcode" & strsql2 & ") as pmqty1,"
+                strsql1 = strsql1 & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=2 " & strsql2 & "  and ip.vchcode=vchitemref.vchcode) as mqty1,"
+                strsql1 = strsql1 & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as tlmqty1,"
+                strsql1 = strsql1 & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.vchcode=vchitemref.vchcode" & strsql2 & ") as pmqty1,"
                 strsql1 = strsql1 & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as munit, "
-                strsql1 = strsql1 & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=2 " & strsql2 & "  and ip.vchcode=vchitemref.vchcode) as aqty1,"
-                strsql1 = strsql1 & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as tlaqty1,"
-                strsql1 = strsql1 & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "   and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.vchcode=vchitemref.vchcode" & strsql2 & ") as paqty1,"
+                strsql1 = strsql1 & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=2 " & strsql2 & "  and ip.vchcode=vchitemref.vchcode) as aqty1,"
+                strsql1 = strsql1 & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as tlaqty1,"
+                strsql1 = strsql1 & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "   and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.vchcode=vchitemref.vchcode" & strsql2 & ") as paqty1,"
                 strsql1 = strsql1 & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as aunit, "
-                strsql1 = strsql1 & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=2 " & strsql2 & "  and ip.vchcode=vchitemref.vchcode) as sqty1,"
-                strsql1 = strsql1 & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as tlsqty1,"
-                strsql1 = strsql1 & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "   and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.vchcode=vchitemref.vchcode" & strsql2 & ") as psqty1,"
+                strsql1 = strsql1 & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=2 " & strsql2 & "  and ip.vchcode=vchitemref.vchcode) as sqty1,"
+                strsql1 = strsql1 & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as tlsqty1,"
+                strsql1 = strsql1 & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "   and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.vchcode=vchitemref.vchcode" & strsql2 & ") as psqty1,"
                 strsql1 = strsql1 & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as sunit, "
             ElseIf ReportFilters(6) = "Main" Then
-                strsql1 = strsql1 & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=2 " & strsql2 & "  and ip.vchcode=vchitemref.vchcode) as qty1,"
-                strsql1 = strsql1 & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as tlqty1,"
-                strsql1 = strsql1 & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.vchcode=vchitemref.vchcode) as pqty1,"
+                strsql1 = strsql1 & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=2 " & strsql2 & "  and ip.vchcode=vchitemref.vchcode) as qty1,"
+                strsql1 = strsql1 & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as tlqty1,"
+                strsql1 = strsql1 & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.vchcode=vchitemref.vchcode) as pqty1,"
                 strsql1 = strsql1 & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters(6) = "Alternate" Then
-                strsql1 = strsql1 & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=2 " & strsql2 & "  and ip.vchcode=vchitemref.vchcode) as qty1,"
-                strsql1 = strsql1 & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as tlqty1,"
-                strsql1 = strsql1 & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.vchcode=vchitemref.vchcode) as pqty1,"
+                strsql1 = strsql1 & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=2 " & strsql2 & "  and ip.vchcode=vchitemref.vchcode) as qty1,"
+                strsql1 = strsql1 & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as tlqty1,"
+                strsql1 = strsql1 & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.vchcode=vchitemref.vchcode) as pqty1,"
                 strsql1 = strsql1 & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters(6) = "Sub" Then
-                strsql1 = strsql1 & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=2 " & strsql2 & "  and ip.vchcode=vchitemref.vchcode) as qty1,"
-                strsql1 = strsql1 & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as tlqty1,"
-                strsql1 = strsql1 & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.vchcode=vchitemref.vchcode) as pqty1,"
+                strsql1 = strsql1 & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=2 " & strsql2 & "  and ip.vchcode=vchitemref.vchcode) as qty1,"
+                strsql1 = strsql1 & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as tlqty1,"
+                strsql1 = strsql1 & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.vchcode=vchitemref.vchcode) as pqty1,"
                 strsql1 = strsql1 & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             End If
             ' The entry amount is negated here. tlamt, the quoted total for the item and
             ' reference, keeps its stored sign until the loop turns a negative value positive.
-            strsql1 = strsql1 & " (select sum(amount)*-1  from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=2 " & strsql2 & "  and ip.vchcode=vchitemref.vchcode) as amt,"
-            strsql1 = strsql1 & " (select sum(amount) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as tlamt"
+            strsql1 = strsql1 & " (select sum(amount)*-1  from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=2 " & strsql2 & "  and ip.vchcode=vchitemref.vchcode) as amt,"
+            strsql1 = strsql1 & " (select sum(amount) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as tlamt"
             If ReportFilters(5) = "Due" Then
                 strsql1 = strsql1 & "  from vchitemref where method=2 and rectype = " & ReportFilters(9) & "  and duedate>=" & DateToSql(CDate(ReportFilters(3)), 0, False) & "  and duedate<=" & DateToSql(CDate(ReportFilters(4)), 0, False) & ""
             Else
                 strsql1 = strsql1 & "  from vchitemref where method=2 and rectype = " & ReportFilters(9) & " and dated>=" & DateToSql(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & DateToSql(CDate(ReportFilters(4)), 0, False) & ""
             End If
-            strsql1 = strsql1 & " and itemcode = " & MasterSrv.MasterName2Code(ReportFilters(2), 6, 0) & " and mccode = " & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & " "
-            strsql1 = strsql1 & " and partycode = " & MasterSrv.MasterName2Code(ReportFilters(0), 2, 0) & ""
+            strsql1 = strsql1 & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & " and mccode = " & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " "
+            strsql1 = strsql1 & " and partycode = " & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ""
             strsql1 = strsql1 & " and refno = '" & Replace(Convert.ToString(ReportFilters(1)), "'", "''") & "' and refcode =" & ReportFilters(8) & "  and rectype = " & ReportFilters(9) & ""
             strsql1 = strsql1 & " group by dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype ) As Vasi "
 
@@ -307,9 +307,9 @@ Partial Public Class MixReport3
                 strsql1 = strsql1 & " (select sum(AltQty)*-1 from vchitemref as ip where ip.itemcode=vchitemref.itemcode and ip.rectype = " & ReportFilters(9) & " and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.vchcode=vchitemref.vchcode) as pqty1,"
                 strsql1 = strsql1 & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             ElseIf ReportFilters(6) = "Sub" Then
-                strsql1 = strsql1 & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=2 " & strsql2 & "  and ip.vchcode=vchitemref.vchcode) as qty1,"
-                strsql1 = strsql1 & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as tlqty1,"
-                strsql1 = strsql1 & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterSrv.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSrv.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.vchcode=vchitemref.vchcode) as pqty1,"
+                strsql1 = strsql1 & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=2 " & strsql2 & "  and ip.vchcode=vchitemref.vchcode) as qty1,"
+                strsql1 = strsql1 & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.method=1 " & strsql2 & ") as tlqty1,"
+                strsql1 = strsql1 & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=vchitemref.refcode  and ip.vchcode=vchitemref.vchcode) as pqty1,"
                 strsql1 = strsql1 & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
             End If
             strsql1 = strsql1 & " (select sum(amount)*-1  from vchitemref as ip where ip.itemcode=vchitemref.itemcode and  ip.refcode=vchitemref.refcode  and ip.method=2 " & strsql2 & "  and ip.vchcode=vchitemref.vchcode) as amt,"
@@ -338,7 +338,7 @@ Partial Public Class MixReport3
         ItemSQty = 0 : TLItemSQty = 0 : TLTotalSQty = 0 : PItemSQty = 0
         Dim RecItemMove As New ADODB.Recordset
         Dim ds As ListViewItem
-        RecItemMove = QueryRunner.RunSqlQueryReturn(strsql1, 1)
+        RecItemMove = QueryExecutor.RunSqlQueryReturn(strsql1, 1)
         reccnt = 1
         Do While RecItemMove.EOF = False
             ' Rows are read only while CompanyInfo.reportAbort is False. This method itself only
@@ -421,7 +421,7 @@ Partial Public Class MixReport3
                 Else
                     DispLInel(CNCNT) = Trim(RecItemMove.Fields("vchno").Value) : CNCNT = CNCNT + 1
                 End If
-                DispLInel(CNCNT) = MasterSrv.Vchtype2ShortName(RecItemMove.Fields("vchtype").Value) : CNCNT = CNCNT + 1
+                DispLInel(CNCNT) = MasterData.Vchtype2ShortName(RecItemMove.Fields("vchtype").Value) : CNCNT = CNCNT + 1
                 DispLInel(CNCNT) = RecItemMove.Fields("Iname").Value : CNCNT = CNCNT + 1
 
                 If ReportFilters(6) = "ALL" Then
@@ -451,7 +451,7 @@ Partial Public Class MixReport3
 
                     ' This uses the same condition that added the alternate columns, so the two
                     ' must change together.
-                    If InvSettings.AltQtyDecimal = -1 Then
+                    If InventorySettings.AltQtyDecimal = -1 Then
                         DispLInel(CNCNT) = RecItemMove.Fields("aunit").Value : CNCNT = CNCNT + 1
                         DispLInel(CNCNT) = FormatNum(RecItemMove.Fields("aqty1").Value, 2)
                         If Len(Trim(Throw_Total_Footer(CNCNT))) = 0 Then Throw_Total_Footer(CNCNT) = 0
@@ -470,7 +470,7 @@ Partial Public Class MixReport3
                         End If
 
                     End If
-                    If InvSettings.SubUnitDecimal = -1 Then
+                    If InventorySettings.SubUnitDecimal = -1 Then
                         DispLInel(CNCNT) = RecItemMove.Fields("sunit").Value : CNCNT = CNCNT + 1
                         DispLInel(CNCNT) = FormatNum(RecItemMove.Fields("sqty1").Value, 2)
                         If Len(Trim(Throw_Total_Footer(CNCNT))) = 0 Then Throw_Total_Footer(CNCNT) = 0
@@ -527,7 +527,7 @@ Partial Public Class MixReport3
                     DispLInel(CNCNT) = Trim(RecItemMove.Fields("vchno").Value) : CNCNT = CNCNT + 1
                 End If
 
-                DispLInel(CNCNT) = MasterSrv.Vchtype2ShortName(RecItemMove.Fields("vchtype").Value) : CNCNT = CNCNT + 1
+                DispLInel(CNCNT) = MasterData.Vchtype2ShortName(RecItemMove.Fields("vchtype").Value) : CNCNT = CNCNT + 1
                 DispLInel(CNCNT) = RecItemMove.Fields("Iname").Value : CNCNT = CNCNT + 1
 
                 If ReportFilters(6) = "ALL" Then
@@ -589,7 +589,7 @@ Partial Public Class MixReport3
                     End If
 
 
-                    If InvSettings.AltQtyDecimal = -1 Then
+                    If InventorySettings.AltQtyDecimal = -1 Then
                         DispLInel(CNCNT) = RecItemMove.Fields("aunit").Value : CNCNT = CNCNT + 1
                         DispLInel(CNCNT) = "" : CNCNT = CNCNT + 1
                         If RecItemMove.Fields("aqty1").Value < 0 Then
@@ -639,7 +639,7 @@ Partial Public Class MixReport3
 
                     End If
 
-                    If InvSettings.SubUnitDecimal = -1 Then
+                    If InventorySettings.SubUnitDecimal = -1 Then
                         DispLInel(CNCNT) = RecItemMove.Fields("sunit").Value : CNCNT = CNCNT + 1
                         DispLInel(CNCNT) = "" : CNCNT = CNCNT + 1
                         If RecItemMove.Fields("sqty1").Value < 0 Then

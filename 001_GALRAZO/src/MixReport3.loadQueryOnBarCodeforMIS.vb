@@ -40,7 +40,7 @@ Partial Public Class MixReport3
 
             ' The two lists differ only in 39: with job-work transfer quantity enabled, vouchers
             ' of type 39 are listed; otherwise they are excluded along with the others.
-            If CompanyConfig.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+            If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
                 VchTypeFilter = "vchtype not in(12,13,26,27,30,31,32,36)"
             Else
                 VchTypeFilter = "vchtype not in(12,13,26,27,30,31,32,39,36)"
@@ -50,21 +50,21 @@ Partial Public Class MixReport3
 
             Dim Para1_, Para2_, Para3_, Para4_, Para5_ As Boolean
 
-            If CompanyConfig.udtInvParameterDet.NumberofParameter = 1 Then
+            If InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
                 Para1_ = True
-            ElseIf CompanyConfig.udtInvParameterDet.NumberofParameter = 2 Then
+            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
                 Para1_ = True
                 Para2_ = True
-            ElseIf CompanyConfig.udtInvParameterDet.NumberofParameter = 3 Then
+            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
                 Para1_ = True
                 Para2_ = True
                 Para3_ = True
-            ElseIf CompanyConfig.udtInvParameterDet.NumberofParameter = 4 Then
+            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
                 Para1_ = True
                 Para2_ = True
                 Para3_ = True
                 Para4_ = True
-            ElseIf CompanyConfig.udtInvParameterDet.NumberofParameter = 5 Then
+            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
                 Para1_ = True
                 Para2_ = True
                 Para3_ = True
@@ -286,7 +286,7 @@ Partial Public Class MixReport3
                 ssql = ssql & " and  itemcode in (select code from master1 where parentgrp in (" & GetItemGroupCodes(ReportFilters(1)) & "-1))"
 
             ElseIf ReportFilters(0) = "ONE" Then
-                ssql = ssql & " and itemcode = " & MasterServ.MasterName2Code(ReportFilters(2), 6) & ""
+                ssql = ssql & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6) & ""
 
             ElseIf ReportFilters(0) = "SELECTED" Then
                 ' TempSelectedItem is inserted as it stands and must hold a non-empty,
@@ -294,17 +294,17 @@ Partial Public Class MixReport3
                 ssql = ssql & " and itemcode in ( " & AppGlobals.TempSelectedItem & ") "
 
             ElseIf ReportFilters(0) = "CATEGORY" Then
-                ssql = ssql & " and itemcode in(select mastercode from mastercategory where catecode in (" & MasterServ.MasterName2Code(ReportFilters(2), 121) & "))"
+                ssql = ssql & " and itemcode in(select mastercode from mastercategory where catecode in (" & MasterData.MasterName2Code(ReportFilters(2), 121) & "))"
             End If
 
             ' Without bins enabled, ReportFilters(6) to (8) are ignored.
-            If CompanyConfig.EnableBin = True Then
+            If InventorySettings.EnableBin = True Then
                 If ReportFilters(6) = "ALL" Then
                     ssql = ssql & ""
                 ElseIf ReportFilters(6) = "Under MC" Then
-                    ssql = ssql & " and mastercode1 = " & MasterServ.MasterName2Code(ReportFilters(7), 11) & " "
+                    ssql = ssql & " and mastercode1 = " & MasterData.MasterName2Code(ReportFilters(7), 11) & " "
                 ElseIf ReportFilters(6) = "ONE" Then
-                    ssql = ssql & " and Bincode = " & MasterServ.MasterName2Code(ReportFilters(8), 130) & " "
+                    ssql = ssql & " and Bincode = " & MasterData.MasterName2Code(ReportFilters(8), 130) & " "
                 End If
             End If
 
@@ -329,7 +329,7 @@ Partial Public Class MixReport3
 
             Dim pmrs As New ADODB.Recordset
 
-            pmrs = QueryExec.RunSqlQueryReturn(ssql, 1)
+            pmrs = QueryExecutor.RunSqlQueryReturn(ssql, 1)
 
             RowCounter = 1
 
@@ -341,7 +341,7 @@ Partial Public Class MixReport3
                 ' Valued once, for the item on the first (earliest) row, at the end date and for
                 ' this barcode; rows for other items do not change it. It is shown as the closing
                 ' amount in the footer.
-                TotalCLAmt = MasterServ.ItemParamCostingValueWithoutMC(pmrs("itemcode").Value, CDate(ReportFilters(9)), 0, "", "", "", "", "", 0, "", ReportFilters(14), "", "", "", "", "", "", "", "")
+                TotalCLAmt = MasterData.ItemParamCostingValueWithoutMC(pmrs("itemcode").Value, CDate(ReportFilters(9)), 0, "", "", "", "", "", 0, "", ReportFilters(14), "", "", "", "", "", "", "", "")
 
                 While Not pmrs.EOF
 
@@ -437,7 +437,7 @@ Partial Public Class MixReport3
                         SrNo = SrNo + 1
 
                         OldItem_Code = pmrs("itemcode").Value
-                        AllListData(SrNo) = MasterServ.Vchtype2LongName(pmrs("vchtype").Value)
+                        AllListData(SrNo) = MasterData.Vchtype2LongName(pmrs("vchtype").Value)
                         SrNo = SrNo + 1
 
                         AllListData(SrNo) = pmrs("vchno").Value
@@ -807,16 +807,16 @@ Partial Public Class MixReport3
                     ' the last row's parameter values. ParameterConfigType 0 reads the config row
                     ' stored under itemgrpcode -1; any other type reads the row for the parent
                     ' group.
-                    If MasterCfg.LoadItemGrpMaster(MasterServ.MasterCode2ParGrpCode(pmrs("itemcode").Value)).ParameterConfigType = 0 Then
+                    If MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(pmrs("itemcode").Value)).ParameterConfigType = 0 Then
                         ssql = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                     Else
                         ssql = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(" & _
-                                    MasterServ.MasterCode2ParGrpCode(pmrs("itemcode").Value) & ")"
+                                    MasterData.MasterCode2ParGrpCode(pmrs("itemcode").Value) & ")"
                     End If
 
                     Dim rsc As New ADODB.Recordset
 
-                    rsc = QueryExec.RunSqlQueryReturn(ssql, 1)
+                    rsc = QueryExecutor.RunSqlQueryReturn(ssql, 1)
 
                     While Not rsc.EOF
 
@@ -824,33 +824,33 @@ Partial Public Class MixReport3
                         ' otherwise from the config row. A count outside 1 to 5 leaves Lbl_Header3
                         ' unchanged, and when several config rows come back the last one wins.
                         If ReportFilters(0) = "ALL" Or ReportFilters(0) = "SELECTED" Then
-                            If CompanyConfig.udtInvParameterDet.NumberofParameter = 1 Then
+                            If InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
 
-                                Lbl_Header3.Text = rsc("p1").Value & " = " & MasterServ.MasterParameterCode2Name(pmrs("para1").Value)
-                            ElseIf CompanyConfig.udtInvParameterDet.NumberofParameter = 2 Then
+                                Lbl_Header3.Text = rsc("p1").Value & " = " & MasterData.MasterParameterCode2Name(pmrs("para1").Value)
+                            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
 
-                                Lbl_Header3.Text = rsc("p1").Value & " = " & MasterServ.MasterParameterCode2Name(pmrs("para1").Value) & " , " & rsc("p2").Value & "=" & MasterServ.MasterParameterCode2Name(pmrs("para2").Value)
-                            ElseIf CompanyConfig.udtInvParameterDet.NumberofParameter = 3 Then
+                                Lbl_Header3.Text = rsc("p1").Value & " = " & MasterData.MasterParameterCode2Name(pmrs("para1").Value) & " , " & rsc("p2").Value & "=" & MasterData.MasterParameterCode2Name(pmrs("para2").Value)
+                            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
 
-                                Lbl_Header3.Text = rsc("p1").Value & " = " & MasterServ.MasterParameterCode2Name(pmrs("para1").Value) & " , " & rsc("p2").Value & "=" & MasterServ.MasterParameterCode2Name(pmrs("para2").Value) & " , " & rsc("p3").Value & " = " & MasterServ.MasterParameterCode2Name(pmrs("para3").Value)
-                            ElseIf CompanyConfig.udtInvParameterDet.NumberofParameter = 4 Then
+                                Lbl_Header3.Text = rsc("p1").Value & " = " & MasterData.MasterParameterCode2Name(pmrs("para1").Value) & " , " & rsc("p2").Value & "=" & MasterData.MasterParameterCode2Name(pmrs("para2").Value) & " , " & rsc("p3").Value & " = " & MasterData.MasterParameterCode2Name(pmrs("para3").Value)
+                            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
 
-                                Lbl_Header3.Text = rsc("p1").Value & " = " & MasterServ.MasterParameterCode2Name(pmrs("para1").Value) & " , " & rsc("p2").Value & "=" & MasterServ.MasterParameterCode2Name(pmrs("para2").Value) & " , " & rsc("p3").Value & " = " & MasterServ.MasterParameterCode2Name(pmrs("para3").Value) & " , " & rsc("p4").Value & " = " & MasterServ.MasterParameterCode2Name(pmrs("para4").Value)
-                            ElseIf CompanyConfig.udtInvParameterDet.NumberofParameter = 5 Then
+                                Lbl_Header3.Text = rsc("p1").Value & " = " & MasterData.MasterParameterCode2Name(pmrs("para1").Value) & " , " & rsc("p2").Value & "=" & MasterData.MasterParameterCode2Name(pmrs("para2").Value) & " , " & rsc("p3").Value & " = " & MasterData.MasterParameterCode2Name(pmrs("para3").Value) & " , " & rsc("p4").Value & " = " & MasterData.MasterParameterCode2Name(pmrs("para4").Value)
+                            ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
 
-                                Lbl_Header3.Text = rsc("p1").Value & " = " & MasterServ.MasterParameterCode2Name(pmrs("para1").Value) & " , " & rsc("p2").Value & "=" & MasterServ.MasterParameterCode2Name(pmrs("para2").Value) & " , " & rsc("p3").Value & " = " & MasterServ.MasterParameterCode2Name(pmrs("para3").Value) & " , " & rsc("p4").Value & " = " & MasterServ.MasterParameterCode2Name(pmrs("para4").Value) & " , " & rsc("p5").Value & " = " & MasterServ.MasterParameterCode2Name(pmrs("para5").Value)
+                                Lbl_Header3.Text = rsc("p1").Value & " = " & MasterData.MasterParameterCode2Name(pmrs("para1").Value) & " , " & rsc("p2").Value & "=" & MasterData.MasterParameterCode2Name(pmrs("para2").Value) & " , " & rsc("p3").Value & " = " & MasterData.MasterParameterCode2Name(pmrs("para3").Value) & " , " & rsc("p4").Value & " = " & MasterData.MasterParameterCode2Name(pmrs("para4").Value) & " , " & rsc("p5").Value & " = " & MasterData.MasterParameterCode2Name(pmrs("para5").Value)
                             End If
                         Else
                             If rsc("numberofparameter").Value = 1 Then
-                                Lbl_Header3.Text = rsc("p1").Value & " = " & MasterServ.MasterParameterCode2Name(pmrs("para1").Value)
+                                Lbl_Header3.Text = rsc("p1").Value & " = " & MasterData.MasterParameterCode2Name(pmrs("para1").Value)
                             ElseIf rsc("numberofparameter").Value = 2 Then
-                                Lbl_Header3.Text = rsc("p1").Value & " = " & MasterServ.MasterParameterCode2Name(pmrs("para1").Value) & " , " & rsc("p2").Value & "=" & MasterServ.MasterParameterCode2Name(pmrs("para2").Value)
+                                Lbl_Header3.Text = rsc("p1").Value & " = " & MasterData.MasterParameterCode2Name(pmrs("para1").Value) & " , " & rsc("p2").Value & "=" & MasterData.MasterParameterCode2Name(pmrs("para2").Value)
                             ElseIf rsc("numberofparameter").Value = 3 Then
-                                Lbl_Header3.Text = rsc("p1").Value & " = " & MasterServ.MasterParameterCode2Name(pmrs("para1").Value) & " , " & rsc("p2").Value & "=" & MasterServ.MasterParameterCode2Name(pmrs("para2").Value) & " , " & rsc("p3").Value & " = " & MasterServ.MasterParameterCode2Name(pmrs("para3").Value)
+                                Lbl_Header3.Text = rsc("p1").Value & " = " & MasterData.MasterParameterCode2Name(pmrs("para1").Value) & " , " & rsc("p2").Value & "=" & MasterData.MasterParameterCode2Name(pmrs("para2").Value) & " , " & rsc("p3").Value & " = " & MasterData.MasterParameterCode2Name(pmrs("para3").Value)
                             ElseIf rsc("numberofparameter").Value = 4 Then
-                                Lbl_Header3.Text = rsc("p1").Value & " = " & MasterServ.MasterParameterCode2Name(pmrs("para1").Value) & " , " & rsc("p2").Value & "=" & MasterServ.MasterParameterCode2Name(pmrs("para2").Value) & " , " & rsc("p3").Value & " = " & MasterServ.MasterParameterCode2Name(pmrs("para3").Value) & " , " & rsc("p4").Value & " = " & MasterServ.MasterParameterCode2Name(pmrs("para4").Value)
+                                Lbl_Header3.Text = rsc("p1").Value & " = " & MasterData.MasterParameterCode2Name(pmrs("para1").Value) & " , " & rsc("p2").Value & "=" & MasterData.MasterParameterCode2Name(pmrs("para2").Value) & " , " & rsc("p3").Value & " = " & MasterData.MasterParameterCode2Name(pmrs("para3").Value) & " , " & rsc("p4").Value & " = " & MasterData.MasterParameterCode2Name(pmrs("para4").Value)
                             ElseIf rsc("numberofparameter").Value = 5 Then
-                                Lbl_Header3.Text = rsc("p1").Value & " = " & MasterServ.MasterParameterCode2Name(pmrs("para1").Value) & " , " & rsc("p2").Value & "=" & MasterServ.MasterParameterCode2Name(pmrs("para2").Value) & " , " & rsc("p3").Value & " = " & MasterServ.MasterParameterCode2Name(pmrs("para3").Value) & " , " & rsc("p4").Value & " = " & MasterServ.MasterParameterCode2Name(pmrs("para4").Value) & " , " & rsc("p5").Value & " = " & MasterServ.MasterParameterCode2Name(pmrs("para5").Value)
+                                Lbl_Header3.Text = rsc("p1").Value & " = " & MasterData.MasterParameterCode2Name(pmrs("para1").Value) & " , " & rsc("p2").Value & "=" & MasterData.MasterParameterCode2Name(pmrs("para2").Value) & " , " & rsc("p3").Value & " = " & MasterData.MasterParameterCode2Name(pmrs("para3").Value) & " , " & rsc("p4").Value & " = " & MasterData.MasterParameterCode2Name(pmrs("para4").Value) & " , " & rsc("p5").Value & " = " & MasterData.MasterParameterCode2Name(pmrs("para5").Value)
                             End If
                         End If
 

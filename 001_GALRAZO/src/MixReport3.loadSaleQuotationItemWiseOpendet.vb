@@ -40,7 +40,7 @@ Partial Public Class MixReport3
         vchtype = 26
 
         ' Resolved once here and reused in both halves of the query.
-        Dim partycode As Long = MasterSvc.MasterName2Code(ReportFilters(0), 2, 0)
+        Dim partycode As Long = MasterData.MasterName2Code(ReportFilters(0), 2, 0)
         MastList.Items.Clear()
         MastList.Columns.Clear()
         MastList.Refresh()
@@ -119,29 +119,29 @@ Partial Public Class MixReport3
         If ReportFilters(6) = "ALL" Then
             ' This sum covers every method 1 row of the reference for this item, MC and bin, not
             ' just this voucher. Each quotation row therefore shows the reference total.
-            Refsql = Refsql & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & "  and ip.method=1) as mqty1,0 as tlmqty1,0 as pmqty1,"
+            Refsql = Refsql & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & "  and ip.method=1) as mqty1,0 as tlmqty1,0 as pmqty1,"
             ' The item's master row supplies the unit codes: v1 for the main unit, v4 for the
             ' alternate and v8 for the sub unit.
             Refsql = Refsql & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as munit, "
 
-            Refsql = Refsql & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & "  and ip.method=1) as aqty1,0 as tlaqty1,0 as paqty1,"
+            Refsql = Refsql & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & "  and ip.method=1) as aqty1,0 as tlaqty1,0 as paqty1,"
             Refsql = Refsql & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as aunit, "
 
-            Refsql = Refsql & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & "  and ip.method=1) as sqty1,0 as tlsqty1,0 as psqty1,"
+            Refsql = Refsql & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & "  and ip.method=1) as sqty1,0 as tlsqty1,0 as psqty1,"
             Refsql = Refsql & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as sunit, "
         ElseIf ReportFilters(6) = "Main" Then
-            Refsql = Refsql & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+            Refsql = Refsql & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
             Refsql = Refsql & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
         ElseIf ReportFilters(6) = "Alternate" Then
-            Refsql = Refsql & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+            Refsql = Refsql & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
             Refsql = Refsql & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
         ElseIf ReportFilters(6) = "Sub" Then
-            Refsql = Refsql & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+            Refsql = Refsql & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
             Refsql = Refsql & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
         End If
         ' The amount uses the same reference-wide scope as the quantities, so the rate in the loop
         ' is total amount over total quantity.
-        Refsql = Refsql & " (select sum(amount) from vchitemref as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & "  and ip.method=1) as amt,0 as tlamt"
+        Refsql = Refsql & " (select sum(amount) from vchitemref as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & "  and ip.method=1) as amt,0 as tlamt"
 
         ' "Due" filters on the due date; any other value filters on the voucher date.
         If ReportFilters(5) = "Due" Then
@@ -150,7 +150,7 @@ Partial Public Class MixReport3
             Refsql = Refsql & "  from vchitemref where  method=1 and rectype = " & rectypeNo & " " & " and vchtype in(" & vchtype & ")  and dated>=" & FormatDateTime(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & FormatDateTime(CDate(ReportFilters(4)), 0, False) & ""
         End If
 
-        Refsql = Refsql & " and itemcode = " & MasterSvc.MasterName2Code(ReportFilters(2), 6, 0) & " and mccode = " & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and partycode = " & CStr(partycode) & ""
+        Refsql = Refsql & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & " and mccode = " & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and partycode = " & CStr(partycode) & ""
 
         ' Single quotes in the reference number are doubled so the value stays one SQL string
         ' literal. With refno and refcode both fixed, every row belongs to one reference, which
@@ -166,44 +166,44 @@ Partial Public Class MixReport3
             ' In the delivery half, the quantity is the method 2 sum for this voucher only,
             ' negated. tlmqty1 repeats the reference-wide method 1 total, so each row carries the
             ' starting point for the pending balance.
-            Refsql = Refsql & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & "  and ip.method=2) as mqty1,"
+            Refsql = Refsql & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & "  and ip.method=2) as mqty1,"
 
-            Refsql = Refsql & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & "  and ip.method=1) as tlmqty1,"
-            Refsql = Refsql & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & ") as pmqty1,"
+            Refsql = Refsql & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & "  and ip.method=1) as tlmqty1,"
+            Refsql = Refsql & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & ") as pmqty1,"
             Refsql = Refsql & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as munit, "
 
-            Refsql = Refsql & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & "  and ip.method=2) as aqty1,"
-            Refsql = Refsql & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & "  and ip.method=1) as tlaqty1,"
-            Refsql = Refsql & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & ") as paqty1,"
+            Refsql = Refsql & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & "  and ip.method=2) as aqty1,"
+            Refsql = Refsql & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & "  and ip.method=1) as tlaqty1,"
+            Refsql = Refsql & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & ") as paqty1,"
             Refsql = Refsql & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as aunit, "
 
-            Refsql = Refsql & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & "  and ip.method=2) as sqty1,"
-            Refsql = Refsql & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & "  and ip.method=1) as tlsqty1,"
-            Refsql = Refsql & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & ") as psqty1,"
+            Refsql = Refsql & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & "  and ip.method=2) as sqty1,"
+            Refsql = Refsql & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & "  and ip.method=1) as tlsqty1,"
+            Refsql = Refsql & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & ") as psqty1,"
             Refsql = Refsql & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as sunit, "
         ElseIf ReportFilters(6) = "Main" Then
-            Refsql = Refsql & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & "  and ip.method=2) as qty1,"
+            Refsql = Refsql & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & "  and ip.method=2) as qty1,"
 
-            Refsql = Refsql & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & "  and ip.method=1) as tlqty1,"
-            Refsql = Refsql & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & ") as pqty1,"
+            Refsql = Refsql & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & "  and ip.method=1) as tlqty1,"
+            Refsql = Refsql & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & ") as pqty1,"
             Refsql = Refsql & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
         ElseIf ReportFilters(6) = "Alternate" Then
-            Refsql = Refsql & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & "  and ip.method=2) as qty1,"
+            Refsql = Refsql & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & "  and ip.method=2) as qty1,"
 
-            Refsql = Refsql & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & "  and ip.method=1) as tlqty1,"
-            Refsql = Refsql & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & ") as pqty1,"
+            Refsql = Refsql & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & "  and ip.method=1) as tlqty1,"
+            Refsql = Refsql & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & ") as pqty1,"
             Refsql = Refsql & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
         ElseIf ReportFilters(6) = "Sub" Then
-            Refsql = Refsql & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & "  and ip.method=2) as qty1,"
+            Refsql = Refsql & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & "  and ip.method=2) as qty1,"
 
-            Refsql = Refsql & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & "  and ip.method=1) as tlqty1,"
-            Refsql = Refsql & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & ") as pqty1,"
+            Refsql = Refsql & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & "  and ip.method=1) as tlqty1,"
+            Refsql = Refsql & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & ") as pqty1,"
             Refsql = Refsql & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
         End If
         ' The amount is negated like the quantities. tlamt is the reference-wide quotation amount
         ' from which the delivery rate is derived.
-        Refsql = Refsql & " (select sum(amount)*-1 from vchitemref as ip where ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & "  and ip.method=2) as amt,"
-        Refsql = Refsql & " (select sum(amount) from vchitemref as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & "  and ip.method=1) as tlamt"
+        Refsql = Refsql & " (select sum(amount)*-1 from vchitemref as ip where ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & "  and ip.method=2) as amt,"
+        Refsql = Refsql & " (select sum(amount) from vchitemref as ip where ip.vchtype in(" & vchtype & ")  and ip.rectype = " & rectypeNo & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refcodeNo & "  and ip.method=1) as tlamt"
 
         ' The same date-basis rule as the quotation half, so both halves cover the same range.
         If ReportFilters(5) = "Due" Then
@@ -212,7 +212,7 @@ Partial Public Class MixReport3
             Refsql = Refsql & "  from vchitemref where method=2 and rectype = " & rectypeNo & " and dated>=" & FormatDateTime(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & FormatDateTime(CDate(ReportFilters(4)), 0, False) & ""
         End If
 
-        Refsql = Refsql & " and itemcode = " & MasterSvc.MasterName2Code(ReportFilters(2), 6, 0) & " and mccode = " & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and partycode = " & CStr(partycode) & ""
+        Refsql = Refsql & " and itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & " and mccode = " & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and bincode=" & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " " & " and partycode = " & CStr(partycode) & ""
 
         Refsql = Refsql & " and refno = '" & Replace(ReportFilters(1), "'", "''") & "' and refcode =" & refcodeNo & "  and rectype = " & rectypeNo & ""
         Refsql = Refsql & " group by dated,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype order by dated,refno,method"
@@ -225,7 +225,7 @@ Partial Public Class MixReport3
         amount = 0
 
         Refrs = New ADODB.Recordset
-        Refrs = QueryExec.RunSqlQueryReturn(Refsql, 1)
+        Refrs = QueryExecutor.RunSqlQueryReturn(Refsql, 1)
         recCount = 1
 
         While Refrs.EOF = False
@@ -291,7 +291,7 @@ Partial Public Class MixReport3
                 i = i + 1
                 ReferRecord(i) = Trim(Refrs.Fields("vchno").Value)
                 i = i + 1
-                ReferRecord(i) = MasterSvc.Vchtype2ShortName(Refrs.Fields("vchtype").Value)
+                ReferRecord(i) = MasterData.Vchtype2ShortName(Refrs.Fields("vchtype").Value)
                 i = i + 1
                 ReferRecord(i) = Refrs.Fields("pname").Value
                 i = i + 1
@@ -425,7 +425,7 @@ Partial Public Class MixReport3
                 i = i + 1
                 ReferRecord(i) = Trim(Refrs.Fields("vchno").Value)
                 i = i + 1
-                ReferRecord(i) = MasterSvc.Vchtype2ShortName(Refrs.Fields("vchtype").Value)
+                ReferRecord(i) = MasterData.Vchtype2ShortName(Refrs.Fields("vchtype").Value)
                 i = i + 1
                 ReferRecord(i) = Refrs.Fields("pname").Value
                 i = i + 1

@@ -289,7 +289,7 @@ Partial Public Class MixReport3
             SubQty1 = 0 : SubQty2 = 0 : T_SubQty1 = 0 : T_SubQty2 = 0
             Dim RecordGoods As ADODB.Recordset
             RecordGoods = New ADODB.Recordset
-            RecordGoods = Cn.RunSqlQueryReturn(str, 1)
+            RecordGoods = QueryExecutor.RunSqlQueryReturn(str, 1)
             Try
             tmp = 1
             Do While RecordGoods.EOF = False

@@ -135,47 +135,47 @@ Partial Public Class MixReport3
             ' The sum is scoped by item, MC, bin, refcode, rectype and the same date window. Party
             ' and reference number do not enter it, so every quotation row for that item carries
             ' the same total.
-            Selectstr = Selectstr & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(26)  and ip.rectype = " & RecTypeSql & "   and ip.itemcode=vchitemref.itemcode   and ip.mccode=" & MasterServ.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & MasterServ.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1" & pendingFilter & ") as mqty1,0 as tlmqty1,0 as pmqty1,"
+            Selectstr = Selectstr & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(26)  and ip.rectype = " & RecTypeSql & "   and ip.itemcode=vchitemref.itemcode   and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1" & pendingFilter & ") as mqty1,0 as tlmqty1,0 as pmqty1,"
             ' Unit names come from the item's master entry (mastertype 6): v1 for main, v4 for
             ' alternate and v8 for sub.
             Selectstr = Selectstr & "(select name from master1 as m where m.code in(select v1" & _
         " from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as munit, "
 
 
-            Selectstr = Selectstr & " (select sum(AltQty)from vchitemref as ip where ip.vchtype in(26)  and ip.rectype = " & RecTypeSql & "   and ip.itemcode=vchitemref.itemcode   and ip.mccode=" & MasterServ.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & MasterServ.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1" & pendingFilter & ") as aqty1,0 as tlaqty1,0 as paqty1,"
+            Selectstr = Selectstr & " (select sum(AltQty)from vchitemref as ip where ip.vchtype in(26)  and ip.rectype = " & RecTypeSql & "   and ip.itemcode=vchitemref.itemcode   and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1" & pendingFilter & ") as aqty1,0 as tlaqty1,0 as paqty1,"
             Selectstr = Selectstr & "(select name from master1 as m where m.code in(select v4" & _
         " from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as aunit, "
 
-            Selectstr = Selectstr & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(26)  and ip.rectype = " & RecTypeSql & "   and ip.itemcode=vchitemref.itemcode   and ip.mccode=" & MasterServ.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & MasterServ.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1" & pendingFilter & ") as sqty1,0 as tlsqty1,0 as psqty1,"
+            Selectstr = Selectstr & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(26)  and ip.rectype = " & RecTypeSql & "   and ip.itemcode=vchitemref.itemcode   and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1" & pendingFilter & ") as sqty1,0 as tlsqty1,0 as psqty1,"
             Selectstr = Selectstr & "(select name from master1 as m where m.code in(select v8" & _
         " from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as sunit, "
 
         ElseIf ReportFilters.Item(6) = "Main" Then
-            Selectstr = Selectstr & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(26)  and ip.rectype = " & RecTypeSql & "   and ip.itemcode=vchitemref.itemcode   and ip.mccode=" & MasterServ.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & MasterServ.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1" & pendingFilter & ") as qty1,0 as tlqty1,0 as pqty1,"
+            Selectstr = Selectstr & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(26)  and ip.rectype = " & RecTypeSql & "   and ip.itemcode=vchitemref.itemcode   and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1" & pendingFilter & ") as qty1,0 as tlqty1,0 as pqty1,"
             Selectstr = Selectstr & "(select name from master1 as m where m.code in(select v1" & _
         " from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
 
         ElseIf ReportFilters.Item(6) = "Alternate" Then
-            Selectstr = Selectstr & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(26)  and ip.rectype = " & RecTypeSql & "   and ip.itemcode=vchitemref.itemcode   and ip.mccode=" & MasterServ.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & MasterServ.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1" & pendingFilter & ") as qty1,0 as tlqty1,0 as pqty1,"
+            Selectstr = Selectstr & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(26)  and ip.rectype = " & RecTypeSql & "   and ip.itemcode=vchitemref.itemcode   and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1" & pendingFilter & ") as qty1,0 as tlqty1,0 as pqty1,"
             Selectstr = Selectstr & "(select name from master1 as m where m.code in(select v4" & _
         " from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
 
         ElseIf ReportFilters.Item(6) = "Sub" Then
-            Selectstr = Selectstr & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(26)  and ip.rectype = " & RecTypeSql & "   and ip.itemcode=vchitemref.itemcode   and ip.mccode=" & MasterServ.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & MasterServ.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1" & pendingFilter & ") as qty1,0 as tlqty1,0 as pqty1,"
+            Selectstr = Selectstr & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(26)  and ip.rectype = " & RecTypeSql & "   and ip.itemcode=vchitemref.itemcode   and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1" & pendingFilter & ") as qty1,0 as tlqty1,0 as pqty1,"
             Selectstr = Selectstr & "(select name from master1 as m where m.code in(select v8" & _
         " from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
 
         End If
         ' amt totals the quotation amount under the same scope as the quantity sums, and tlamt is
         ' 0 in this half.
-        Selectstr = Selectstr & " (select sum(amount) from vchitemref as ip where ip.vchtype in(26)  and ip.rectype = " & RecTypeSql & "   and ip.itemcode=vchitemref.itemcode   and ip.mccode=" & MasterServ.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & MasterServ.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1" & pendingFilter & ") as amt,0 as tlamt"
+        Selectstr = Selectstr & " (select sum(amount) from vchitemref as ip where ip.vchtype in(26)  and ip.rectype = " & RecTypeSql & "   and ip.itemcode=vchitemref.itemcode   and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1" & pendingFilter & ") as amt,0 as tlamt"
         If ReportFilters.Item(5) = "Due" Then
             Selectstr = Selectstr & "  from vchitemref where  method=1 and rectype = " & RecTypeSql & "  and vchtype in(26)  and duedate>=" & ConvDateForVch(CDate(ReportFilters.Item(3)), 0, False) & "  and duedate<=" & ConvDateForVch(CDate(ReportFilters.Item(4)), 0, False) & ""
         Else
             Selectstr = Selectstr & "  from vchitemref where  method=1 and rectype = " & RecTypeSql & "  and vchtype in(26)  and dated>=" & ConvDateForVch(CDate(ReportFilters.Item(3)), 0, False) & "  and dated<=" & ConvDateForVch(CDate(ReportFilters.Item(4)), 0, False) & ""
         End If
-        Selectstr = Selectstr & " and itemcode = " & MasterServ.MasterName2Code(ReportFilters.Item(2), 6, 0) & " and mccode = " & MasterServ.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and bincode=" & MasterServ.MasterName2Code(ReportFilters.Item(11), 130, 0) & " "
-        Selectstr = Selectstr & " and partycode = " & MasterServ.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
+        Selectstr = Selectstr & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0) & " and mccode = " & MasterData.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130, 0) & " "
+        Selectstr = Selectstr & " and partycode = " & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
 
         ' Single quotes in the reference number are doubled so the value stays one SQL string
         ' literal.
@@ -193,41 +193,41 @@ Partial Public Class MixReport3
         If ReportFilters.Item(6) = "ALL" Then
             ' Sums method 2 quantities for this row's own adjustment line only.
             Selectstr = Selectstr & " sum(Mainqty) as mqty1,"
-            Selectstr = Selectstr & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "   and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterServ.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & MasterServ.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1" & pendingFilter & ") as tlmqty1,"
+            Selectstr = Selectstr & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "   and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1" & pendingFilter & ") as tlmqty1,"
             ' Negated total over every method for this voucher.
             Selectstr = Selectstr & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.refcode=" & RefCodeSql & "" & pendingFilter & " and ip.vchcode=vchitemref.vchcode ) as pmqty1,"
             Selectstr = Selectstr & "(select name from master1 as m where m.code in(select v1" & _
             " from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as munit, "
 
             Selectstr = Selectstr & " sum(AltQty) as aqty1,"
-            Selectstr = Selectstr & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "   and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterServ.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & MasterServ.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1" & pendingFilter & ") as tlaqty1,"
+            Selectstr = Selectstr & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "   and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1" & pendingFilter & ") as tlaqty1,"
             Selectstr = Selectstr & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.refcode=" & RefCodeSql & pendingFilter & "  and ip.vchcode=vchitemref.vchcode) as paqty1,"
             Selectstr = Selectstr & "(select name from master1 as m where m.code in(select v4" & _
             " from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as aunit, "
 
             Selectstr = Selectstr & " sum(SubQty) as sqty1,"
-            Selectstr = Selectstr & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "   and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterServ.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & MasterServ.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1" & pendingFilter & ") as tlsqty1,"
+            Selectstr = Selectstr & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "   and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1" & pendingFilter & ") as tlsqty1,"
             Selectstr = Selectstr & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.refcode=" & RefCodeSql & "" & pendingFilter & "  and ip.vchcode=vchitemref.vchcode) as psqty1,"
             Selectstr = Selectstr & "(select name from master1 as m where m.code in(select v8" & _
         " from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as sunit, "
 
         ElseIf ReportFilters.Item(6) = "Main" Then
             Selectstr = Selectstr & " sum(Mainqty) as qty1,"
-            Selectstr = Selectstr & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "   and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterServ.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & MasterServ.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1" & pendingFilter & ") as tlqty1,"
+            Selectstr = Selectstr & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "   and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1" & pendingFilter & ") as tlqty1,"
             Selectstr = Selectstr & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeSql & " and ip.refcode=" & RefCodeSql & "" & pendingFilter & "  and ip.vchcode=vchitemref.vchcode) as pqty1,"
             Selectstr = Selectstr & "(select name from master1 as m where m.code in(select v1" & _
         " from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
 
         ElseIf ReportFilters.Item(6) = "Alternate" Then
             Selectstr = Selectstr & " sum(AltQty) as qty1,"
-            Selectstr = Selectstr & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "   and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterServ.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & MasterServ.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1" & pendingFilter & ") as tlqty1,"
+            Selectstr = Selectstr & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "   and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1" & pendingFilter & ") as tlqty1,"
             Selectstr = Selectstr & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.refcode=" & RefCodeSql & "" & pendingFilter & "  and ip.vchcode=vchitemref.vchcode) as pqty1,"
             Selectstr = Selectstr & "(select name from master1 as m where m.code in(select v4" & _
         " from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
 
         ElseIf ReportFilters.Item(6) = "Sub" Then
             Selectstr = Selectstr & " sum(SubQty) as qty1,"
-            Selectstr = Selectstr & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "   and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterServ.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & MasterServ.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1" & pendingFilter & ") as tlqty1,"
+            Selectstr = Selectstr & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & RecTypeSql & "   and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1" & pendingFilter & ") as tlqty1,"
             Selectstr = Selectstr & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.refcode=" & RefCodeSql & "" & pendingFilter & "  and ip.vchcode=vchitemref.vchcode) as pqty1,"
             Selectstr = Selectstr & "(select name from master1 as m where m.code in(select v8" & _
         " from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
@@ -235,7 +235,7 @@ Partial Public Class MixReport3
         ' The adjustment amount is negated, and tlamt carries the quotation total amount used to
         ' derive the price on adjustment rows.
         Selectstr = Selectstr & " (select sum(amount)*-1  from vchitemref as ip where ip.rectype = " & RecTypeSql & "  and ip.refcode=" & RefCodeSql & "  and ip.method=2 " & pendingFilter & "  and ip.vchcode=vchitemref.vchcode) as amt,"
-        Selectstr = Selectstr & " (select sum(amount) from vchitemref as ip where ip.rectype = " & RecTypeSql & "   and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterServ.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & MasterServ.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1" & pendingFilter & ") as tlamt"
+        Selectstr = Selectstr & " (select sum(amount) from vchitemref as ip where ip.rectype = " & RecTypeSql & "   and ip.itemcode=vchitemref.itemcode and ip.mccode=" & MasterData.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & MasterData.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & RefCodeSql & "  and ip.method=1" & pendingFilter & ") as tlamt"
         If ReportFilters.Item(5) = "Due" Then
             ' This half is scoped by method, rectype, refcode and the date window, and by item,
             ' party and reference number below.
@@ -245,7 +245,7 @@ Partial Public Class MixReport3
         End If
 
         Selectstr = Selectstr & " and refcode =" & RefCodeSql & "  and rectype = " & RecTypeSql & ""
-        Selectstr = Selectstr & " and itemcode = " & MasterServ.MasterName2Code(ReportFilters.Item(2), 6, 0) & " and partycode = " & MasterServ.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
+        Selectstr = Selectstr & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0) & " and partycode = " & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
         Selectstr = Selectstr & " and refno = '" & Replace(CStr(ReportFilters.Item(1)), "'", "''") & "'"
         Selectstr = Selectstr & " group by dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype order by dated,vchcode,itemsrno,srno,refcode"
 
@@ -272,7 +272,7 @@ Partial Public Class MixReport3
         tmpTLqty = 0
 
         Dim FsRs As ADODB.Recordset = New ADODB.Recordset
-        FsRs = QueryExec.RunSqlQueryReturn(Selectstr, 1)
+        FsRs = QueryExecutor.RunSqlQueryReturn(Selectstr, 1)
         RecCnt = 1
         With FsRs
             Do While Not .EOF
@@ -349,7 +349,7 @@ Partial Public Class MixReport3
                         Details(CntId) = Trim(.Fields("vchno").Value)
                         CntId = CntId + 1
                     End If
-                    Details(CntId) = MasterServ.Vchtype2ShortName(.Fields("vchtype").Value)
+                    Details(CntId) = MasterData.Vchtype2ShortName(.Fields("vchtype").Value)
                     CntId = CntId + 1
                     Details(CntId) = .Fields("Iname").Value
                     CntId = CntId + 1
@@ -451,7 +451,7 @@ Partial Public Class MixReport3
                         Details(CntId) = Trim(.Fields("vchno").Value)
                         CntId = CntId + 1
                     End If
-                    Details(CntId) = MasterServ.Vchtype2ShortName(.Fields("vchtype").Value)
+                    Details(CntId) = MasterData.Vchtype2ShortName(.Fields("vchtype").Value)
                     CntId = CntId + 1
                     Details(CntId) = .Fields("Iname").Value
                     CntId = CntId + 1

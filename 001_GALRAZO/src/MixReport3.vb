@@ -324,15 +324,15 @@ Partial Public Class MixReport3
                 strsql += "  and itemcode in (" & AppGlobals.TempSelectedItem & ") "
             ElseIf ReportFilters(0) = "CATEGORY" Then
                 strsql += " and itemcode in (select mastercode from mastercategory where  catecode = " & _
-                MasterSvc.MasterName2Code(ReportFilters(2), 121, 0) & ")"
+                MasterData.MasterName2Code(ReportFilters(2), 121, 0) & ")"
             End If
             If bcApp.EnableBin = True Then
                 If ReportFilters(6) = "ALL" Then
 
                 ElseIf ReportFilters(6) = "Under MC" Then
-                    strsql += " and mastercode1 = " & MasterSvc.MasterName2Code(ReportFilters(7), 11, 0)
+                    strsql += " and mastercode1 = " & MasterData.MasterName2Code(ReportFilters(7), 11, 0)
                 ElseIf ReportFilters(6) = "ONE" Then
-                    strsql += " and Bincode = " & MasterSvc.MasterName2Code(ReportFilters(8), 130, 0)
+                    strsql += " and Bincode = " & MasterData.MasterName2Code(ReportFilters(8), 130, 0)
                 End If
             End If
             If ReportFilters(3) = "ALL" Then
@@ -427,7 +427,7 @@ Partial Public Class MixReport3
                     strsql += "  and code in (" & AppGlobals.TempSelectedItem & ") "
                 ElseIf ReportFilters(0) = "CATEGORY" Then
                     strsql += " and code in (select mastercode from mastercategory where  catecode = " & _
-                    MasterSvc.MasterName2Code(ReportFilters(2), 121, 0) & ")"
+                    MasterData.MasterName2Code(ReportFilters(2), 121, 0) & ")"
                 End If
                 strsql += "  group by code," & ReportFilters(10) & " "
                 strsql += " ,v1 "
@@ -490,7 +490,7 @@ Partial Public Class MixReport3
 
                 ElseIf ReportFilters(0) = "CATEGORY" Then
                     strsql += " and code in (select mastercode from mastercategory where  catecode = " & _
-                    MasterSvc.MasterName2Code(ReportFilters(2), 121, 0) & ")"
+                    MasterData.MasterName2Code(ReportFilters(2), 121, 0) & ")"
                 End If
 
                 strsql += " group by code," & ReportFilters(10) & " "
@@ -521,7 +521,7 @@ Partial Public Class MixReport3
             Dim newitemcode2 As Long = -1
             Dim rs As New ADODB.Recordset
 
-            rs = QueryExec.RunSqlQueryReturn(strsql, 1)
+            rs = QueryExecutor.RunSqlQueryReturn(strsql, 1)
 
             UFPB = 1
             Do While Not rs.EOF

@@ -271,11 +271,11 @@ Partial Public Class NewMasterService
                         ' Whatever text MasterCode2ParGrpCode returns for the party is spliced
                         ' unquoted into the IN ( ) list. It must therefore be a valid SQL
                         ' value list.
-                        SQLTQ = SQLTQ & " where ItemCode = " & ItemCode & " And PartyGrp in (" & Masters.MasterCode2ParGrpCode(PartyCode) & "  ) And VchType = " & 2 & " And Type = 6"
+                        SQLTQ = SQLTQ & " where ItemCode = " & ItemCode & " And PartyGrp in (" & MasterData.MasterCode2ParGrpCode(PartyCode) & "  ) And VchType = " & 2 & " And Type = 6"
                         SQLTQ = SQLTQ & " order by Dated desc"
                     Else
                         SQLTQ = "SELECT top 1 ApplyOn  FROM PartyPriceStracture "
-                        SQLTQ = SQLTQ & " where Dated <= " & SqlFormatter.FormatDateLiteral(VchDated, 0, False) & " And ItemCode = " & ItemCode & " And PartyGrp in (" & Masters.MasterCode2ParGrpCode(PartyCode) & "  ) "
+                        SQLTQ = SQLTQ & " where Dated <= " & SqlFormatter.FormatDateLiteral(VchDated, 0, False) & " And ItemCode = " & ItemCode & " And PartyGrp in (" & MasterData.MasterCode2ParGrpCode(PartyCode) & "  ) "
                         SQLTQ = SQLTQ & " and VchType = " & 2 & " and Type =6 "
                         SQLTQ = SQLTQ & " order by Dated desc "
                     End If
@@ -293,7 +293,7 @@ Partial Public Class NewMasterService
 
                     If DWP = False Then
                         SQLTQ = "SELECT top 1 *  FROM PartyPriceStracture "
-                        SQLTQ = SQLTQ & " where PartyGrp in (" & Masters.MasterCode2ParGrpCode(PartyCode) & "  )   "
+                        SQLTQ = SQLTQ & " where PartyGrp in (" & MasterData.MasterCode2ParGrpCode(PartyCode) & "  )   "
                         SQLTQ = SQLTQ & " and ItemCode = " & ItemCode & "  and VchType = " & 2 & " and Type =6 "
                         If RcdType = 0 Then
                             If Len(Trim(Param1)) > 0 Then SQLTQ = SQLTQ & " and Parameter1 ='" & Param1 & "' "
@@ -336,7 +336,7 @@ Partial Public Class NewMasterService
                         SQLTQ = SQLTQ & " order by Dated desc"
                     Else
                         SQLTQ = "SELECT top 1 *  FROM PartyPriceStracture "
-                        SQLTQ = SQLTQ & " where Dated <= " & SqlFormatter.FormatDateLiteral(VchDated, 0, False) & " and PartyGrp in (" & Masters.MasterCode2ParGrpCode(PartyCode) & "  )   "
+                        SQLTQ = SQLTQ & " where Dated <= " & SqlFormatter.FormatDateLiteral(VchDated, 0, False) & " and PartyGrp in (" & MasterData.MasterCode2ParGrpCode(PartyCode) & "  )   "
                         SQLTQ = SQLTQ & " and ItemCode = " & ItemCode & "  and VchType = " & 2 & " and Type =6 "
                         If RcdType = 0 Then
                             If Len(Trim(Param1)) > 0 Then SQLTQ = SQLTQ & " and Parameter1 ='" & Param1 & "' "
@@ -399,11 +399,11 @@ Partial Public Class NewMasterService
                         SQLTQ = "SELECT top 1 ApplyOn  FROM PartyPriceStracture "
                         ' Here MasterCode2ParGrpCode(ItemCode) is compared with =, so it has
                         ' to yield a single value for the query to parse.
-                        SQLTQ = SQLTQ & " where ItemGrp = " & Masters.MasterCode2ParGrpCode(ItemCode) & " And PartyCode in (" & PartyCode & "  ) And VchType = " & 2 & " And Type = 7"
+                        SQLTQ = SQLTQ & " where ItemGrp = " & MasterData.MasterCode2ParGrpCode(ItemCode) & " And PartyCode in (" & PartyCode & "  ) And VchType = " & 2 & " And Type = 7"
                         SQLTQ = SQLTQ & " order by Dated desc"
                     Else
                         SQLTQ = "SELECT top 1 ApplyOn  FROM PartyPriceStracture "
-                        SQLTQ = SQLTQ & " where Dated <= " & SqlFormatter.FormatDateLiteral(VchDated, 0, False) & " And ItemGrp = " & Masters.MasterCode2ParGrpCode(ItemCode) & " And PartyCode in (" & PartyCode & "  ) "
+                        SQLTQ = SQLTQ & " where Dated <= " & SqlFormatter.FormatDateLiteral(VchDated, 0, False) & " And ItemGrp = " & MasterData.MasterCode2ParGrpCode(ItemCode) & " And PartyCode in (" & PartyCode & "  ) "
                         SQLTQ = SQLTQ & " and VchType = " & 2 & " and Type =7 "
                         SQLTQ = SQLTQ & " order by Dated desc "
                     End If
@@ -419,7 +419,7 @@ Partial Public Class NewMasterService
                     If DWP = False Then
                         SQLTQ = "SELECT top 1 *  FROM PartyPriceStracture "
                         SQLTQ = SQLTQ & " where PartyCode in (" & PartyCode & "  )  "
-                        SQLTQ = SQLTQ & " and ItemGrp = " & Masters.MasterCode2ParGrpCode(ItemCode) & "  and VchType = " & 2 & " and Type =7 "
+                        SQLTQ = SQLTQ & " and ItemGrp = " & MasterData.MasterCode2ParGrpCode(ItemCode) & "  and VchType = " & 2 & " and Type =7 "
                         If RcdType = 0 Then
                             If Len(Trim(Param1)) > 0 Then SQLTQ = SQLTQ & " and Parameter1 ='" & Param1 & "' "
                             If Len(Trim(Param2)) > 0 Then SQLTQ = SQLTQ & " and Parameter2 ='" & Param2 & "' "
@@ -462,7 +462,7 @@ Partial Public Class NewMasterService
                     Else
                         SQLTQ = "SELECT top 1 *  FROM PartyPriceStracture "
                         SQLTQ = SQLTQ & " where Dated <= " & SqlFormatter.FormatDateLiteral(VchDated, 0, False) & " and PartyCode in (" & PartyCode & "  )  "
-                        SQLTQ = SQLTQ & " and ItemGrp = " & Masters.MasterCode2ParGrpCode(ItemCode) & "  and VchType = " & 2 & " and Type =7 "
+                        SQLTQ = SQLTQ & " and ItemGrp = " & MasterData.MasterCode2ParGrpCode(ItemCode) & "  and VchType = " & 2 & " and Type =7 "
                         If RcdType = 0 Then
                             If Len(Trim(Param1)) > 0 Then SQLTQ = SQLTQ & " and Parameter1 ='" & Param1 & "' "
                             If Len(Trim(Param2)) > 0 Then SQLTQ = SQLTQ & " and Parameter2 ='" & Param2 & "' "
@@ -522,11 +522,11 @@ Partial Public Class NewMasterService
                     If BackupRecordset.State = 1 Then BackupRecordset.Close()
                     If DWP = False Then
                         SQLTQ = "SELECT top 1 ApplyOn  FROM PartyPriceStracture "
-                        SQLTQ = SQLTQ & " where ItemGrp = " & Masters.MasterCode2ParGrpCode(ItemCode) & " And PartyGrp in (" & Masters.MasterCode2ParGrpCode(PartyCode) & "  ) And VchType = " & 2 & " And Type = 8"
+                        SQLTQ = SQLTQ & " where ItemGrp = " & MasterData.MasterCode2ParGrpCode(ItemCode) & " And PartyGrp in (" & MasterData.MasterCode2ParGrpCode(PartyCode) & "  ) And VchType = " & 2 & " And Type = 8"
                         SQLTQ = SQLTQ & " order by Dated desc"
                     Else
                         SQLTQ = "SELECT top 1 ApplyOn  FROM PartyPriceStracture "
-                        SQLTQ = SQLTQ & " where Dated <= " & SqlFormatter.FormatDateLiteral(VchDated, 0, False) & " And ItemGrp = " & Masters.MasterCode2ParGrpCode(ItemCode) & " And PartyGrp in (" & Masters.MasterCode2ParGrpCode(PartyCode) & "  ) "
+                        SQLTQ = SQLTQ & " where Dated <= " & SqlFormatter.FormatDateLiteral(VchDated, 0, False) & " And ItemGrp = " & MasterData.MasterCode2ParGrpCode(ItemCode) & " And PartyGrp in (" & MasterData.MasterCode2ParGrpCode(PartyCode) & "  ) "
                         SQLTQ = SQLTQ & " and VchType = " & 2 & " and Type =8 "
                         SQLTQ = SQLTQ & " order by Dated desc "
                     End If
@@ -541,8 +541,8 @@ Partial Public Class NewMasterService
 
                     If DWP = False Then
                         SQLTQ = "SELECT top 1 *  FROM PartyPriceStracture "
-                        SQLTQ = SQLTQ & " where PartyGrp in (" & Masters.MasterCode2ParGrpCode(PartyCode) & "  )  "
-                        SQLTQ = SQLTQ & " and ItemGrp = " & Masters.MasterCode2ParGrpCode(ItemCode) & "  and VchType = " & 2 & " and Type =8 "
+                        SQLTQ = SQLTQ & " where PartyGrp in (" & MasterData.MasterCode2ParGrpCode(PartyCode) & "  )  "
+                        SQLTQ = SQLTQ & " and ItemGrp = " & MasterData.MasterCode2ParGrpCode(ItemCode) & "  and VchType = " & 2 & " and Type =8 "
                         If RcdType = 0 Then
                             If Len(Trim(Param1)) > 0 Then SQLTQ = SQLTQ & " and Parameter1 ='" & Param1 & "' "
                             If Len(Trim(Param2)) > 0 Then SQLTQ = SQLTQ & " and Parameter2 ='" & Param2 & "' "
@@ -584,8 +584,8 @@ Partial Public Class NewMasterService
                         SQLTQ = SQLTQ & " order by Dated desc"
                     Else
                         SQLTQ = "SELECT top 1 *  FROM PartyPriceStracture "
-                        SQLTQ = SQLTQ & " where Dated <= " & SqlFormatter.FormatDateLiteral(VchDated, 0, False) & " and PartyGrp in (" & Masters.MasterCode2ParGrpCode(PartyCode) & "  )  "
-                        SQLTQ = SQLTQ & " and ItemGrp = " & Masters.MasterCode2ParGrpCode(ItemCode) & "  and VchType = " & 2 & " and Type =8 "
+                        SQLTQ = SQLTQ & " where Dated <= " & SqlFormatter.FormatDateLiteral(VchDated, 0, False) & " and PartyGrp in (" & MasterData.MasterCode2ParGrpCode(PartyCode) & "  )  "
+                        SQLTQ = SQLTQ & " and ItemGrp = " & MasterData.MasterCode2ParGrpCode(ItemCode) & "  and VchType = " & 2 & " and Type =8 "
                         If RcdType = 0 Then
                             If Len(Trim(Param1)) > 0 Then SQLTQ = SQLTQ & " and Parameter1 ='" & Param1 & "' "
                             If Len(Trim(Param2)) > 0 Then SQLTQ = SQLTQ & " and Parameter2 ='" & Param2 & "' "

@@ -113,9 +113,9 @@ Partial Public Class NewMasterService
                     If DateWisePricing = False Then
                         ' The codes from getAccGrpCode are spliced in ahead of -1. If that text is
                         ' empty, the clause becomes IN (-1).
-                        sqlIss = "SELECT top 1 *  FROM PartyPriceStracture where PartyGrp in (" & getAccGrpCode(AppGlobals.Masters.MasterCode2ParGrpCode(LastParty)) & "-1 )  and ItemCode = " & ItemCode & "  and VchType = " & RuleVchType & " and Type =3 order by Dated desc"
+                        sqlIss = "SELECT top 1 *  FROM PartyPriceStracture where PartyGrp in (" & getAccGrpCode(AppGlobals.MasterData.MasterCode2ParGrpCode(LastParty)) & "-1 )  and ItemCode = " & ItemCode & "  and VchType = " & RuleVchType & " and Type =3 order by Dated desc"
                     Else
-                        sqlIss = "SELECT top 1 *  FROM PartyPriceStracture where Dated <= " & SqlFormatter.FormatDateLiteral(VchDated, 0, False) & " and PartyGrp in (" & getAccGrpCode(AppGlobals.Masters.MasterCode2ParGrpCode(LastParty)) & "-1 )  and ItemCode = " & ItemCode & "  and VchType = " & RuleVchType & " and Type =3 order by Dated desc"
+                        sqlIss = "SELECT top 1 *  FROM PartyPriceStracture where Dated <= " & SqlFormatter.FormatDateLiteral(VchDated, 0, False) & " and PartyGrp in (" & getAccGrpCode(AppGlobals.MasterData.MasterCode2ParGrpCode(LastParty)) & "-1 )  and ItemCode = " & ItemCode & "  and VchType = " & RuleVchType & " and Type =3 order by Dated desc"
                     End If
 
                     DatabaseHandles.BackupRecordset.Open(sqlIss, DatabaseHandles.CompanyConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
@@ -182,9 +182,9 @@ Partial Public Class NewMasterService
                 If found = False Then 'Searching for Party Grp Wise Item Group Price
                     If DatabaseHandles.BackupRecordset.State = 1 Then DatabaseHandles.BackupRecordset.Close()
                     If DateWisePricing = False Then
-                        sqlIss = "SELECT top 1 *  FROM PartyPriceStracture where PartyGrp in (" & getAccGrpCode(AppGlobals.Masters.MasterCode2ParGrpCode(LastParty)) & "-1 ) and ItemGrp in (" & getItemGrpCode(ItemGrp) & "-1  )  and VchType = " & RuleVchType & " and Type =4 order by Dated desc"
+                        sqlIss = "SELECT top 1 *  FROM PartyPriceStracture where PartyGrp in (" & getAccGrpCode(AppGlobals.MasterData.MasterCode2ParGrpCode(LastParty)) & "-1 ) and ItemGrp in (" & getItemGrpCode(ItemGrp) & "-1  )  and VchType = " & RuleVchType & " and Type =4 order by Dated desc"
                     Else
-                        sqlIss = "SELECT top 1 *  FROM PartyPriceStracture where Dated <= " & SqlFormatter.FormatDateLiteral(VchDated, 0, False) & "  and PartyGrp in (" & getAccGrpCode(AppGlobals.Masters.MasterCode2ParGrpCode(LastParty)) & "-1 ) and ItemGrp in (" & getItemGrpCode(ItemGrp) & "-1  )  and VchType = " & RuleVchType & " and Type =4 order by Dated desc"
+                        sqlIss = "SELECT top 1 *  FROM PartyPriceStracture where Dated <= " & SqlFormatter.FormatDateLiteral(VchDated, 0, False) & "  and PartyGrp in (" & getAccGrpCode(AppGlobals.MasterData.MasterCode2ParGrpCode(LastParty)) & "-1 ) and ItemGrp in (" & getItemGrpCode(ItemGrp) & "-1  )  and VchType = " & RuleVchType & " and Type =4 order by Dated desc"
                     End If
 
                     DatabaseHandles.BackupRecordset.Open(sqlIss, DatabaseHandles.CompanyConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)
@@ -250,9 +250,9 @@ Partial Public Class NewMasterService
                 If found = False Then 'Searching for Party Grp Wise Price
                     If DatabaseHandles.BackupRecordset.State = 1 Then DatabaseHandles.BackupRecordset.Close()
                     If DateWisePricing = False Then
-                        sqlIss = "SELECT top 1 *  FROM PartyPriceStracture where PartyGrp in (" & getAccGrpCode(AppGlobals.Masters.MasterCode2ParGrpCode(LastParty)) & "-1 ) and VchType = " & RuleVchType & " and Type =10 order by Dated desc"
+                        sqlIss = "SELECT top 1 *  FROM PartyPriceStracture where PartyGrp in (" & getAccGrpCode(AppGlobals.MasterData.MasterCode2ParGrpCode(LastParty)) & "-1 ) and VchType = " & RuleVchType & " and Type =10 order by Dated desc"
                     Else
-                        sqlIss = "SELECT top 1 *  FROM PartyPriceStracture where Dated <= " & SqlFormatter.FormatDateLiteral(VchDated, 0, False) & " and PartyGrp in (" & getAccGrpCode(AppGlobals.Masters.MasterCode2ParGrpCode(LastParty)) & "-1 ) and VchType = " & RuleVchType & " and Type =10 order by Dated desc"
+                        sqlIss = "SELECT top 1 *  FROM PartyPriceStracture where Dated <= " & SqlFormatter.FormatDateLiteral(VchDated, 0, False) & " and PartyGrp in (" & getAccGrpCode(AppGlobals.MasterData.MasterCode2ParGrpCode(LastParty)) & "-1 ) and VchType = " & RuleVchType & " and Type =10 order by Dated desc"
                     End If
 
                     DatabaseHandles.BackupRecordset.Open(sqlIss, DatabaseHandles.CompanyConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic)

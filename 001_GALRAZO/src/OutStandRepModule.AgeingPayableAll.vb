@@ -131,7 +131,7 @@ Partial Public Class OutStandRepModule
         Dim rsMaster As ADODB.Recordset
         Dim FilterListStr As String
         If ReportFilters.Item(0) = "ONE" Then
-            FilterListStr = " = " & AppGlobals.MasterService.MasterName2Code(ReportFilters.Item(2), 2, 0)
+            FilterListStr = " = " & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(2), 2, 0)
         ElseIf ReportFilters.Item(0) = "GROUP" Then
             FilterListStr = " in (select m1.code from master1 as m1 where m1.parentgrp in ( " & MultiUserField(ReportFilters.Item(1), False) & "-1 )) "
         ElseIf ReportFilters.Item(0) = "ALL" Then
@@ -139,7 +139,7 @@ Partial Public Class OutStandRepModule
         ElseIf ReportFilters.Item(0) = "SELECTED" Then
             FilterListStr = " in (" & TempSelectedAccount & ") "
         ElseIf ReportFilters.Item(0) = "CATEGORY" Then
-            FilterListStr = " in (select mastercode from mastercategory where catecode=" & AppGlobals.MasterService.MasterName2Code(ReportFilters.Item(2), 101, 0) & ") "
+            FilterListStr = " in (select mastercode from mastercategory where catecode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(2), 101, 0) & ") "
         End If
         Dim qry As String
         qry = "select " & ReportFilters.Item(7) & " as PartyName ,name,code,t18 from master1 where parentgrp in (" & MultiUserField("116, 117", True) & "-1) and   code " & FilterListStr & " order by " & ReportFilters.Item(7) & " "

@@ -159,7 +159,7 @@ Partial Public Class OutStandRepModule
 
             ' Bills whose pending amount rounds to zero at currency precision are fully settled.
             ' They get no row and add nothing to any total.
-            If RoundDecimal(coaRs.Fields("Pending").Value, CompanySettings.CurrencyDecimalPlace) = 0 Then
+            If RoundDecimal(coaRs.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace) = 0 Then
                 ' nop
             Else
 
@@ -198,14 +198,14 @@ Partial Public Class OutStandRepModule
                 Else
                     Item(3) = Format(coaRs.Fields("duedate").Value, "dd-MM-yyyy")
                 End If
-                Item(4) = RoundDecimal(coaRs.Fields("creditamount").Value, CompanySettings.CurrencyDecimalPlace)
+                Item(4) = RoundDecimal(coaRs.Fields("creditamount").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                 ' A footer cell may be blank on the first row, so it is set to 0 before CDbl.
                 ' Totals are rounded to 2 places whatever CurrencyDecimalPlace is, while the cells
                 ' use CurrencyDecimalPlace.
                 If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                 Throw_Total_Footer(4) = RoundDecimal(CDbl(Throw_Total_Footer(4)) + CDbl(coaRs.Fields("creditamount").Value), 2)
 
-                Item(5) = RoundDecimal(coaRs.Fields("pending").Value, CompanySettings.CurrencyDecimalPlace)
+                Item(5) = RoundDecimal(coaRs.Fields("pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                 If Len(Trim(Throw_Total_Footer(5))) = 0 Then Throw_Total_Footer(5) = 0
                 Throw_Total_Footer(5) = RoundDecimal(CDbl(Throw_Total_Footer(5)) + CDbl(coaRs.Fields("pending").Value), 2)
 
@@ -228,92 +228,92 @@ Partial Public Class OutStandRepModule
                 ' column, Item(8).
                 If AppGlobals.NoOfSlab = 1 Then
                     If DateDiff >= Slab(0) And DateDiff <= Slab(1) Then
-                        Item(6) = RoundDecimal(coaRs.Fields("Pending").Value, CompanySettings.CurrencyDecimalPlace)
+                        Item(6) = RoundDecimal(coaRs.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
                         Throw_Total_Footer(6) = RoundDecimal(CDbl(Throw_Total_Footer(6)) + CDbl(coaRs.Fields("Pending").Value), 2)
                     ElseIf DateDiff >= Slab(1) + 1 Then
-                        Item(7) = RoundDecimal(coaRs.Fields("Pending").Value, CompanySettings.CurrencyDecimalPlace)
+                        Item(7) = RoundDecimal(coaRs.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(7))) = 0 Then Throw_Total_Footer(7) = 0
                         Throw_Total_Footer(7) = RoundDecimal(CDbl(Throw_Total_Footer(7)) + CDbl(coaRs.Fields("Pending").Value), 2)
                     End If
                 ElseIf AppGlobals.NoOfSlab = 2 Then
                     If DateDiff >= Slab(0) And DateDiff <= Slab(1) Then
-                        Item(6) = RoundDecimal(coaRs.Fields("Pending").Value, CompanySettings.CurrencyDecimalPlace)
+                        Item(6) = RoundDecimal(coaRs.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
                         Throw_Total_Footer(6) = RoundDecimal(CDbl(Throw_Total_Footer(6)) + CDbl(coaRs.Fields("Pending").Value), 2)
 
                     ElseIf DateDiff >= Slab(2) And DateDiff <= Slab(3) Then
-                        Item(7) = RoundDecimal(coaRs.Fields("Pending").Value, CompanySettings.CurrencyDecimalPlace)
+                        Item(7) = RoundDecimal(coaRs.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(7))) = 0 Then Throw_Total_Footer(7) = 0
                         Throw_Total_Footer(7) = RoundDecimal(CDbl(Throw_Total_Footer(7)) + CDbl(coaRs.Fields("Pending").Value), 2)
                     ElseIf DateDiff >= Slab(3) + 1 Then
-                        Item(8) = RoundDecimal(coaRs.Fields("Pending").Value, CompanySettings.CurrencyDecimalPlace)
+                        Item(8) = RoundDecimal(coaRs.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(8))) = 0 Then Throw_Total_Footer(8) = 0
                         Throw_Total_Footer(8) = RoundDecimal(CDbl(Throw_Total_Footer(8)) + CDbl(coaRs.Fields("Pending").Value), 2)
                     End If
                 ElseIf AppGlobals.NoOfSlab = 3 Then
                     If DateDiff >= Slab(0) And DateDiff <= Slab(1) Then
-                        Item(6) = RoundDecimal(coaRs.Fields("Pending").Value, CompanySettings.CurrencyDecimalPlace)
+                        Item(6) = RoundDecimal(coaRs.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
                         Throw_Total_Footer(6) = RoundDecimal(CDbl(Throw_Total_Footer(6)) + CDbl(coaRs.Fields("Pending").Value), 2)
                     ElseIf DateDiff >= Slab(2) And DateDiff <= Slab(3) Then
-                        Item(7) = RoundDecimal(coaRs.Fields("Pending").Value, CompanySettings.CurrencyDecimalPlace)
+                        Item(7) = RoundDecimal(coaRs.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(7))) = 0 Then Throw_Total_Footer(7) = 0
                         Throw_Total_Footer(7) = RoundDecimal(CDbl(Throw_Total_Footer(7)) + CDbl(coaRs.Fields("Pending").Value), 2)
                     ElseIf DateDiff >= Slab(4) And DateDiff <= Slab(5) Then
-                        Item(8) = RoundDecimal(coaRs.Fields("Pending").Value, CompanySettings.CurrencyDecimalPlace)
+                        Item(8) = RoundDecimal(coaRs.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(8))) = 0 Then Throw_Total_Footer(8) = 0
                         Throw_Total_Footer(8) = RoundDecimal(CDbl(Throw_Total_Footer(8)) + CDbl(coaRs.Fields("Pending").Value), 2)
                     ElseIf DateDiff >= Slab(5) + 1 Then
-                        Item(9) = RoundDecimal(coaRs.Fields("Pending").Value, CompanySettings.CurrencyDecimalPlace)
+                        Item(9) = RoundDecimal(coaRs.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(9))) = 0 Then Throw_Total_Footer(9) = 0
                         Throw_Total_Footer(9) = RoundDecimal(CDbl(Throw_Total_Footer(9)) + CDbl(coaRs.Fields("Pending").Value), 2)
                     End If
                 ElseIf AppGlobals.NoOfSlab = 4 Then
                     If DateDiff >= Slab(0) And DateDiff <= Slab(1) Then
-                        Item(6) = RoundDecimal(coaRs.Fields("Pending").Value, CompanySettings.CurrencyDecimalPlace)
+                        Item(6) = RoundDecimal(coaRs.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
                         Throw_Total_Footer(6) = RoundDecimal(CDbl(Throw_Total_Footer(6)) + CDbl(coaRs.Fields("Pending").Value), 2)
                     ElseIf DateDiff >= Slab(2) And DateDiff <= Slab(3) Then
-                        Item(7) = RoundDecimal(coaRs.Fields("Pending").Value, CompanySettings.CurrencyDecimalPlace)
+                        Item(7) = RoundDecimal(coaRs.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(7))) = 0 Then Throw_Total_Footer(7) = 0
                         Throw_Total_Footer(7) = RoundDecimal(CDbl(Throw_Total_Footer(7)) + CDbl(coaRs.Fields("Pending").Value), 2)
                     ElseIf DateDiff >= Slab(4) And DateDiff <= Slab(5) Then
-                        Item(8) = RoundDecimal(coaRs.Fields("Pending").Value, CompanySettings.CurrencyDecimalPlace)
+                        Item(8) = RoundDecimal(coaRs.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(8))) = 0 Then Throw_Total_Footer(8) = 0
                         Throw_Total_Footer(8) = RoundDecimal(CDbl(Throw_Total_Footer(8)) + CDbl(coaRs.Fields("Pending").Value), 2)
                     ElseIf DateDiff >= Slab(6) And DateDiff <= Slab(7) Then
-                        Item(9) = RoundDecimal(coaRs.Fields("Pending").Value, CompanySettings.CurrencyDecimalPlace)
+                        Item(9) = RoundDecimal(coaRs.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(9))) = 0 Then Throw_Total_Footer(9) = 0
                         Throw_Total_Footer(9) = RoundDecimal(CDbl(Throw_Total_Footer(9)) + CDbl(coaRs.Fields("Pending").Value), 2)
                     ElseIf DateDiff >= Slab(7) + 1 Then
-                        Item(10) = RoundDecimal(coaRs.Fields("Pending").Value, CompanySettings.CurrencyDecimalPlace)
+                        Item(10) = RoundDecimal(coaRs.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(10))) = 0 Then Throw_Total_Footer(10) = 0
                         Throw_Total_Footer(10) = RoundDecimal(CDbl(Throw_Total_Footer(10)) + CDbl(coaRs.Fields("Pending").Value), 2)
                     End If
                 ElseIf AppGlobals.NoOfSlab = 5 Then
                     If DateDiff >= Slab(0) And DateDiff <= Slab(1) Then
-                        Item(6) = RoundDecimal(coaRs.Fields("Pending").Value, CompanySettings.CurrencyDecimalPlace)
+                        Item(6) = RoundDecimal(coaRs.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
                         Throw_Total_Footer(6) = RoundDecimal(CDbl(Throw_Total_Footer(6)) + CDbl(coaRs.Fields("Pending").Value), 2)
                     ElseIf DateDiff >= Slab(2) And DateDiff <= Slab(3) Then
-                        Item(7) = RoundDecimal(coaRs.Fields("Pending").Value, CompanySettings.CurrencyDecimalPlace)
+                        Item(7) = RoundDecimal(coaRs.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(7))) = 0 Then Throw_Total_Footer(7) = 0
                         Throw_Total_Footer(7) = RoundDecimal(CDbl(Throw_Total_Footer(7)) + CDbl(coaRs.Fields("Pending").Value), 2)
                     ElseIf DateDiff >= Slab(4) And DateDiff <= Slab(5) Then
-                        Item(8) = RoundDecimal(coaRs.Fields("Pending").Value, CompanySettings.CurrencyDecimalPlace)
+                        Item(8) = RoundDecimal(coaRs.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(8))) = 0 Then Throw_Total_Footer(8) = 0
                         Throw_Total_Footer(8) = RoundDecimal(CDbl(Throw_Total_Footer(8)) + CDbl(coaRs.Fields("Pending").Value), 2)
                     ElseIf DateDiff >= Slab(6) And DateDiff <= Slab(7) Then
-                        Item(9) = RoundDecimal(coaRs.Fields("Pending").Value, CompanySettings.CurrencyDecimalPlace)
+                        Item(9) = RoundDecimal(coaRs.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(9))) = 0 Then Throw_Total_Footer(9) = 0
                         Throw_Total_Footer(9) = RoundDecimal(CDbl(Throw_Total_Footer(9)) + CDbl(coaRs.Fields("Pending").Value), 2)
                     ElseIf DateDiff >= Slab(8) And DateDiff <= Slab(9) Then
-                        Item(10) = RoundDecimal(coaRs.Fields("Pending").Value, CompanySettings.CurrencyDecimalPlace)
+                        Item(10) = RoundDecimal(coaRs.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(10))) = 0 Then Throw_Total_Footer(10) = 0
                         Throw_Total_Footer(10) = RoundDecimal(CDbl(Throw_Total_Footer(10)) + CDbl(coaRs.Fields("Pending").Value), 2)
                     ElseIf DateDiff >= Slab(9) + 1 Then
-                        Item(11) = RoundDecimal(coaRs.Fields("Pending").Value, CompanySettings.CurrencyDecimalPlace)
+                        Item(11) = RoundDecimal(coaRs.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(11))) = 0 Then Throw_Total_Footer(11) = 0
                         Throw_Total_Footer(11) = RoundDecimal(CDbl(Throw_Total_Footer(11)) + CDbl(coaRs.Fields("Pending").Value), 2)
                     End If

@@ -108,7 +108,7 @@ Partial Public Class OutStandRepModule
             Lbl_Header2.Text = "Selected"
         End If
         If ReportFilters(0) = "ONE" Then
-            AcGlType = " = " & MasterS.MasterName2Code(ReportFilters(2), 2, 0)
+            AcGlType = " = " & MasterData.MasterName2Code(ReportFilters(2), 2, 0)
         ElseIf ReportFilters(0) = "GROUP" Then
             AcGlType = " in (select m1.code from master1 as m1 where m1.parentgrp in ( " & CoAcList(ReportFilters(1), False) & "-1 )) "
         ElseIf ReportFilters(0) = "ALL" Then
@@ -116,7 +116,7 @@ Partial Public Class OutStandRepModule
         ElseIf ReportFilters(0) = "SELECTED" Then
             AcGlType = " in (" & AppGlobals.TempSelectedAccount & ") "
         ElseIf ReportFilters(0) = "CATEGORY" Then
-            AcGlType = " in (select mastercode from mastercategory where catecode=" & MasterS.MasterName2Code(ReportFilters(2), 101, 0) & ") "
+            AcGlType = " in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters(2), 101, 0) & ") "
         End If
         Dim SqlCmd1 As String = "select " & ReportFilters(7) & " as PartyName ,name,code,t18 from master1 where code " & AcGlType & " order by " & ReportFilters(7) & " "
         MastList.BeginUpdate()

@@ -111,7 +111,7 @@ Partial Public Class OutStandRepModule
         SqlQryStr = SqlQryStr & ",(select sum(m.amount) from masteropening as m where m.refno=mo.refno and m.mastercode=mo.mastercode and m.refcode=mo.refcode) as pending"
         ' Only rows with a positive debit and one of the listed methods are read. The account name
         ' is turned into its code for the filter. The bill date range is inclusive at both ends.
-        SqlQryStr = SqlQryStr + " from masteropening  mo LEFT JOIN tran1 t  ON t.vchcode = mo.vchcode where debitamt>0 and method in('new ref.','Adj. Ref.','Append Ref.','Advance') and mastercode=" & cmp.MasterName2Code(CStr(ReportFilters(2)), 2, 0) & " " & LocationStr
+        SqlQryStr = SqlQryStr + " from masteropening  mo LEFT JOIN tran1 t  ON t.vchcode = mo.vchcode where debitamt>0 and method in('new ref.','Adj. Ref.','Append Ref.','Advance') and mastercode=" & MasterData.MasterName2Code(CStr(ReportFilters(2)), 2, 0) & " " & LocationStr
         SqlQryStr = SqlQryStr + "  and mo.dated >= " & SqlFormatter.DateForDB(CDate(ReportFilters(4)), 0, False) & " and mo.dated <= " & SqlFormatter.DateForDB(CDate(ReportFilters(5)), 0, False) & "" & ""
         ' Under "D" only rows due on or before the as-on date are read, so every age is zero or
         ' more. Under "B" due date does not limit the rows.
@@ -120,7 +120,7 @@ Partial Public Class OutStandRepModule
         Else
             SqlQryStr = SqlQryStr + " "
         End If
-        MastList.BeginUpdate() : Dim MasterRel As New ADODB.Recordset : MasterRel = ExeQry.RunSqlQueryReturn(SqlQryStr, 1) : tmpentercnt = 1 : DayDiff = 0
+        MastList.BeginUpdate() : Dim MasterRel As New ADODB.Recordset : MasterRel = QueryExecutor.RunSqlQueryReturn(SqlQryStr, 1) : tmpentercnt = 1 : DayDiff = 0
         Dim AgeDate As Date
         Do Until MasterRel.EOF = True
             ' The stop flag is checked before each row, so the run ends part way through the list.
@@ -143,7 +143,7 @@ Partial Public Class OutStandRepModule
             If MasterRel.Fields("vchtype").Value = 0 Then
                 GrpStr1(1) = "Opn"
             Else
-                GrpStr1(1) = cmp.Vchtype2ShortName(CLng(MasterRel.Fields("vchtype").Value))
+                GrpStr1(1) = MasterData.Vchtype2ShortName(CLng(MasterRel.Fields("vchtype").Value))
             End If
 
             ' Dates are shown through BS_Date when the company date type is BSDate. Otherwise they

@@ -146,7 +146,7 @@ Partial Public Class OutStandRepModule
             If ReportFilters(8) = "Y" Then
                 ' The salesman filter applies only when the setting is on and filter 8 is "Y". It
                 ' matches a bill on any of the three salesman fields.
-                sqlstr = sqlstr & " and (saleman1=" & objMaster.MasterName2Code(ReportFilters(9), 19, 0) & " or saleman2=" & objMaster.MasterName2Code(ReportFilters(9), 19, 0) & " or saleman3=" & objMaster.MasterName2Code(ReportFilters(9), 19, 0) & ") "
+                sqlstr = sqlstr & " and (saleman1=" & MasterData.MasterName2Code(ReportFilters(9), 19, 0) & " or saleman2=" & MasterData.MasterName2Code(ReportFilters(9), 19, 0) & " or saleman3=" & MasterData.MasterName2Code(ReportFilters(9), 19, 0) & ") "
             End If
         End If
         If ReportFilters(0) = "ALL" Then
@@ -164,7 +164,7 @@ Partial Public Class OutStandRepModule
             ' comma-separated list of codes.
             sqlstr = sqlstr & " and mastercode in (" & AppGlobals.TempSelectedAccount & ")   "
         ElseIf ReportFilters(0) = "CATEGORY" Then
-            sqlstr = sqlstr & " and mastercode in(select mastercode from mastercategory where catecode in (" & objMaster.MasterName2Code(ReportFilters(2), 101, 0) & "))   "
+            sqlstr = sqlstr & " and mastercode in(select mastercode from mastercategory where catecode in (" & MasterData.MasterName2Code(ReportFilters(2), 101, 0) & "))   "
 
         End If
         sqlstr = sqlstr & " and dated >= " & FormatedDate(CDate(ReportFilters(3)), 0, False)
@@ -246,15 +246,15 @@ Partial Public Class OutStandRepModule
 
                 ' clmncnt indexes both the row and the footer, so totals stay under their columns
                 ' whether or not Account Group is shown.
-                arr_tmpSubItem(clmncnt) = GetNewAmount(CDbl(mrs.Fields("refAmt").Value * -1), objCompany.CurrencyDecimalPlace)
+                arr_tmpSubItem(clmncnt) = GetNewAmount(CDbl(mrs.Fields("refAmt").Value * -1), DefaultInfoSettings.CurrencyDecimalPlace)
                 ' An empty footer slot is seeded with 0 so CDbl does not fail on an empty string.
                 If Len(Trim(Throw_Total_Footer(clmncnt))) = 0 Then Throw_Total_Footer(clmncnt) = 0
-                Throw_Total_Footer(clmncnt) = GetNewAmount(CDbl(Throw_Total_Footer(clmncnt)) + CDbl(mrs.Fields("refAmt").Value * -1), objCompany.CurrencyDecimalPlace)
+                Throw_Total_Footer(clmncnt) = GetNewAmount(CDbl(Throw_Total_Footer(clmncnt)) + CDbl(mrs.Fields("refAmt").Value * -1), DefaultInfoSettings.CurrencyDecimalPlace)
                 clmncnt = clmncnt + 1
 
-                arr_tmpSubItem(clmncnt) = GetNewAmount(sumA12 * -1, objCompany.CurrencyDecimalPlace)
+                arr_tmpSubItem(clmncnt) = GetNewAmount(sumA12 * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                 If Len(Trim(Throw_Total_Footer(clmncnt))) = 0 Then Throw_Total_Footer(clmncnt) = 0
-                Throw_Total_Footer(clmncnt) = GetNewAmount(CDbl(Throw_Total_Footer(clmncnt)) + CDbl(sumA12 * -1), objCompany.CurrencyDecimalPlace)
+                Throw_Total_Footer(clmncnt) = GetNewAmount(CDbl(Throw_Total_Footer(clmncnt)) + CDbl(sumA12 * -1), DefaultInfoSettings.CurrencyDecimalPlace)
                 clmncnt = clmncnt + 1
                 ' Overdue is shown as the absolute value of a3 + a4, e.g. -250 becomes 250.
                 If sumA34 < 0 Then
@@ -266,14 +266,14 @@ Partial Public Class OutStandRepModule
 
                 If ReportFilters(7) = "Y" Then
                     If sumA34 < 0 Then
-                        arr_tmpSubItem(clmncnt) = GetNewAmount(sumA34 * -1, objCompany.CurrencyDecimalPlace)
+                        arr_tmpSubItem(clmncnt) = GetNewAmount(sumA34 * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(clmncnt))) = 0 Then Throw_Total_Footer(clmncnt) = 0
-                        Throw_Total_Footer(clmncnt) = GetNewAmount(CDbl(Throw_Total_Footer(clmncnt)) + CDbl(sumA34 * -1), objCompany.CurrencyDecimalPlace)
+                        Throw_Total_Footer(clmncnt) = GetNewAmount(CDbl(Throw_Total_Footer(clmncnt)) + CDbl(sumA34 * -1), DefaultInfoSettings.CurrencyDecimalPlace)
                         clmncnt = clmncnt + 1
                     Else
-                        arr_tmpSubItem(clmncnt) = GetNewAmount(sumA34, objCompany.CurrencyDecimalPlace)
+                        arr_tmpSubItem(clmncnt) = GetNewAmount(sumA34, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(clmncnt))) = 0 Then Throw_Total_Footer(clmncnt) = 0
-                        Throw_Total_Footer(clmncnt) = GetNewAmount(CDbl(Throw_Total_Footer(clmncnt)) + CDbl(sumA34), objCompany.CurrencyDecimalPlace)
+                        Throw_Total_Footer(clmncnt) = GetNewAmount(CDbl(Throw_Total_Footer(clmncnt)) + CDbl(sumA34), DefaultInfoSettings.CurrencyDecimalPlace)
                         clmncnt = clmncnt + 1
                     End If
                 End If
@@ -282,14 +282,14 @@ Partial Public Class OutStandRepModule
                 If ReportFilters(7) = "Y" Then
                     ' A NULL undue sum is shown as 0 and adds nothing to the total.
                     If Not IsDBNull(mrs.Fields("unDueAmt").Value) Then
-                        arr_tmpSubItem(clmncnt) = GetNewAmount(CDbl(mrs.Fields("unDueAmt").Value * -1), objCompany.CurrencyDecimalPlace)
+                        arr_tmpSubItem(clmncnt) = GetNewAmount(CDbl(mrs.Fields("unDueAmt").Value * -1), DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(clmncnt))) = 0 Then Throw_Total_Footer(clmncnt) = 0
-                        Throw_Total_Footer(clmncnt) = GetNewAmount(CDbl(Throw_Total_Footer(clmncnt)) + CDbl(mrs.Fields("unDueAmt").Value * -1), objCompany.CurrencyDecimalPlace)
+                        Throw_Total_Footer(clmncnt) = GetNewAmount(CDbl(Throw_Total_Footer(clmncnt)) + CDbl(mrs.Fields("unDueAmt").Value * -1), DefaultInfoSettings.CurrencyDecimalPlace)
                         clmncnt = clmncnt + 1
                     Else
-                        arr_tmpSubItem(clmncnt) = GetNewAmount(0, objCompany.CurrencyDecimalPlace)
+                        arr_tmpSubItem(clmncnt) = GetNewAmount(0, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(clmncnt))) = 0 Then Throw_Total_Footer(clmncnt) = 0
-                        Throw_Total_Footer(clmncnt) = GetNewAmount(CDbl(Throw_Total_Footer(clmncnt)) + 0, objCompany.CurrencyDecimalPlace)
+                        Throw_Total_Footer(clmncnt) = GetNewAmount(CDbl(Throw_Total_Footer(clmncnt)) + 0, DefaultInfoSettings.CurrencyDecimalPlace)
                         clmncnt = clmncnt + 1
                     End If
                 End If

@@ -71,7 +71,7 @@ Partial Public Class OutStandRepModule
             End If
             strSQL = " select " & ReportFilters(5) & " as PartyName ,name,code,v12 from master1 where b1=-1 and code " & SubWhere & " order by name "
             Dim rst As New ADODB.Recordset
-            rst = XQuery.RunSqlQueryReturn(strSQL, 1)
+            rst = QueryExecutor.RunSqlQueryReturn(strSQL, 1)
             hppp = 1
             Dim rst_id As New ADODB.Recordset
             Dim payablebal, recvablebal As Double
@@ -97,7 +97,7 @@ Partial Public Class OutStandRepModule
                 strSQL = strSQL & " select sum(V8) from tran2 where mastercode1=" & rst.Fields("code").Value & "  " & "  and dated >= " & GetSQLDateMMDDYYYY(CDate(ReportFilters(3)), 0, False) & " and dated <= " & GetSQLDateMMDDYYYY(CDate(ReportFilters(4)), 0, False) & " "
 
                 strSQL = strSQL & " ) as v "
-                rst_id = XQuery.RunSqlQueryReturn(strSQL, 1)
+                rst_id = QueryExecutor.RunSqlQueryReturn(strSQL, 1)
                 While Not rst_id.EOF
                     payablebal = 0
                     recvablebal = 0
@@ -148,7 +148,7 @@ Partial Public Class OutStandRepModule
                 strSQL = strSQL & " and refcode not in (select m1.refcode from MasterOpening as m1 where m1.Method <>'Adj. Ref.' and mastercode=" & rst.Fields("code").Value & " )"
                 strSQL = strSQL & " and mastercode=" & rst.Fields("code").Value & " and amount<>0 "
                 strSQL = strSQL & "  and dated >= " & GetSQLDateMMDDYYYY(CDate(ReportFilters(3)), 0, False) & " and dated <= " & GetSQLDateMMDDYYYY(CDate(ReportFilters(4)), 0, False) & " " & branchcode
-                rst_id = XQuery.RunSqlQueryReturn(strSQL, 1)
+                rst_id = QueryExecutor.RunSqlQueryReturn(strSQL, 1)
                 If rst_id.RecordCount > 0 Then
 
                     items2(0) = ""

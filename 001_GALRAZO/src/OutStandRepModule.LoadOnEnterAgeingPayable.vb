@@ -103,11 +103,11 @@ Partial Public Class OutStandRepModule
         ReportSQLCommand = ReportSQLCommand & ",(select sum(m.amount*-1) from masteropening as m where m.refno=masteropening.refno and m.mastercode=masteropening.mastercode and m.refcode=masteropening.refcode) as pending"
         ' Only rows with a positive creditamount and one of the listed methods are read. The
         ' account name is turned into its code and placed straight into the SQL text.
-        ReportSQLCommand = ReportSQLCommand & " from masteropening where creditamount>0 and method in('new ref.','Adj. Ref.','Append Ref.','Advance') and mastercode=" & objMasterService.MasterName2Code(ReportFilters(0), 2, 0) & " "
+        ReportSQLCommand = ReportSQLCommand & " from masteropening where creditamount>0 and method in('new ref.','Adj. Ref.','Append Ref.','Advance') and mastercode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " "
         ' Both date bounds are inclusive and are checked against the bill date, not the due date.
         ReportSQLCommand = ReportSQLCommand & " and dated >= " & FormatDateForSql(CDate(ReportFilters(2)), 0, False) & " and dated <= " & FormatDateForSql(CDate(ReportFilters(3)), 0, False) & ""
         Dim MastRecordSet1 As New ADODB.Recordset
-        MastRecordSet1 = objExecuteQuery.RunSqlQueryReturn(ReportSQLCommand, 1)
+        MastRecordSet1 = QueryExecutor.RunSqlQueryReturn(ReportSQLCommand, 1)
         ' totalrows starts at 1, so the first row already shows progress. With 4 records the bar
         ' reads 25, 50, 75 and 100.
         totalrows = 1
@@ -141,7 +141,7 @@ Partial Public Class OutStandRepModule
             If MastRecordSet1.Fields("vchtype").Value = 0 Then
                 FldArrayitem(1) = "Opn"
             Else
-                FldArrayitem(1) = objMasterService.Vchtype2ShortName(MastRecordSet1.Fields("vchtype").Value)
+                FldArrayitem(1) = MasterData.Vchtype2ShortName(MastRecordSet1.Fields("vchtype").Value)
             End If
 
             ' Row dates use the same company date-type rule as the header.

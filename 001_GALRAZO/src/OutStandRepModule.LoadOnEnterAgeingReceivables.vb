@@ -110,12 +110,12 @@ Partial Public Class OutStandRepModule
         Sql = Sql & ",(select sum(m.amount) from masteropening as m where m.refno=masteropening.refno and m.mastercode=masteropening.mastercode and m.refcode=masteropening.refcode) as pending"
         ' Only debit entries of the four listed methods are taken, for the one account. The From
         ' and To limits are both inclusive.
-        Sql = Sql & " from masteropening where debitamt>0 and method in('new ref.','Adj. Ref.','Append Ref.','Advance') and mastercode=" & gMaster.MasterName2Code(ReportFilters(0), 2, 0) & " "
+        Sql = Sql & " from masteropening where debitamt>0 and method in('new ref.','Adj. Ref.','Append Ref.','Advance') and mastercode=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " "
         Sql = Sql & " and dated >= " & AdoFormatDate(CDate(ReportFilters(2)), 0, False) & _
             " and dated <= " & AdoFormatDate(CDate(ReportFilters(3)), 0, False) & ""
 
         Dim AgeingRS As New ADODB.Recordset
-        AgeingRS = gQuery.RunSqlQueryReturn(Sql, 1)
+        AgeingRS = QueryExecutor.RunSqlQueryReturn(Sql, 1)
         ' gRecNo is 1 before the first row is shown, so progress reaches 100 on the last row. With
         ' 4 records the bar shows 25, 50, 75 and 100. An empty recordset skips the loop and the
         ' division entirely.
@@ -152,7 +152,7 @@ Partial Public Class OutStandRepModule
             If AgeingRS.Fields("vchtype").Value = 0 Then
                 ListData(1) = "Opn"
             Else
-                ListData(1) = (gMaster.Vchtype2ShortName(AgeingRS.Fields("vchtype").Value))
+                ListData(1) = (MasterData.Vchtype2ShortName(AgeingRS.Fields("vchtype").Value))
             End If
 
             If AppGlobals.Comp_CompanyDateType = gEnglishDate Then
@@ -167,7 +167,7 @@ Partial Public Class OutStandRepModule
                 ListData(3) = Format(AgeingRS.Fields("duedate").Value, "dd-MM-yyyy")
             End If
 
-            ListData(4) = NumberToWords.FormatThePaise(AgeingRS.Fields("debitamt").Value, gCompany.CurrencyDecimalPlace)
+            ListData(4) = NumberToWords.FormatThePaise(AgeingRS.Fields("debitamt").Value, Company.CurrencyDecimalPlace)
             ' A blank total is seeded with 0 so that CDbl does not fail on an empty string. Totals
             ' add onto whatever the array already holds, because this method does not clear them.
             If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
@@ -175,7 +175,7 @@ Partial Public Class OutStandRepModule
             ' places.
             Throw_Total_Footer(4) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(4)) + CDbl(AgeingRS.Fields("debitamt").Value), 2)
 
-            ListData(5) = NumberToWords.FormatThePaise(AgeingRS.Fields("pending").Value, gCompany.CurrencyDecimalPlace)
+            ListData(5) = NumberToWords.FormatThePaise(AgeingRS.Fields("pending").Value, Company.CurrencyDecimalPlace)
             If Len(Trim(Throw_Total_Footer(5))) = 0 Then Throw_Total_Footer(5) = 0
             Throw_Total_Footer(5) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(5)) + CDbl(AgeingRS.Fields("pending").Value), 2)
             Dim ReportAsOnDate As DateTime
@@ -194,91 +194,91 @@ Partial Public Class OutStandRepModule
             ' shows its total and pending amounts.
             If AppGlobals.NoOfSlab = 1 Then
                 If DiffDays >= RepVar(0) And DiffDays <= RepVar(1) Then
-                    ListData(6) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
+                    ListData(6) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, Company.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
                     Throw_Total_Footer(6) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(6)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
                 ElseIf DiffDays >= RepVar(1) + 1 Then
-                    ListData(7) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
+                    ListData(7) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, Company.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(7))) = 0 Then Throw_Total_Footer(7) = 0
                     Throw_Total_Footer(7) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(7)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
                 End If
             ElseIf AppGlobals.NoOfSlab = 2 Then
                 If DiffDays >= RepVar(0) And DiffDays <= RepVar(1) Then
-                    ListData(6) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
+                    ListData(6) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, Company.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
                     Throw_Total_Footer(6) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(6)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
                 ElseIf DiffDays >= RepVar(2) And DiffDays <= RepVar(3) Then
-                    ListData(7) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
+                    ListData(7) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, Company.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(7))) = 0 Then Throw_Total_Footer(7) = 0
                     Throw_Total_Footer(7) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(7)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
                 ElseIf DiffDays >= RepVar(3) + 1 Then
-                    ListData(8) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
+                    ListData(8) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, Company.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(8))) = 0 Then Throw_Total_Footer(8) = 0
                     Throw_Total_Footer(8) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(8)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
                 End If
             ElseIf AppGlobals.NoOfSlab = 3 Then
                 If DiffDays >= RepVar(0) And DiffDays <= RepVar(1) Then
-                    ListData(6) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
+                    ListData(6) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, Company.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
                     Throw_Total_Footer(6) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(6)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
                 ElseIf DiffDays >= RepVar(2) And DiffDays <= RepVar(3) Then
-                    ListData(7) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
+                    ListData(7) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, Company.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(7))) = 0 Then Throw_Total_Footer(7) = 0
                     Throw_Total_Footer(7) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(7)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
                 ElseIf DiffDays >= RepVar(4) And DiffDays <= RepVar(5) Then
-                    ListData(8) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
+                    ListData(8) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, Company.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(8))) = 0 Then Throw_Total_Footer(8) = 0
                     Throw_Total_Footer(8) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(8)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
                 ElseIf DiffDays >= RepVar(5) + 1 Then
-                    ListData(9) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
+                    ListData(9) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, Company.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(9))) = 0 Then Throw_Total_Footer(9) = 0
                     Throw_Total_Footer(9) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(9)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
                 End If
             ElseIf AppGlobals.NoOfSlab = 4 Then
                 If DiffDays >= RepVar(0) And DiffDays <= RepVar(1) Then
-                    ListData(6) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
+                    ListData(6) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, Company.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
                     Throw_Total_Footer(6) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(6)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
                 ElseIf DiffDays >= RepVar(2) And DiffDays <= RepVar(3) Then
-                    ListData(7) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
+                    ListData(7) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, Company.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(7))) = 0 Then Throw_Total_Footer(7) = 0
                     Throw_Total_Footer(7) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(7)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
                 ElseIf DiffDays >= RepVar(4) And DiffDays <= RepVar(5) Then
-                    ListData(8) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
+                    ListData(8) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, Company.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(8))) = 0 Then Throw_Total_Footer(8) = 0
                     Throw_Total_Footer(8) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(8)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
                 ElseIf DiffDays >= RepVar(6) And DiffDays <= RepVar(7) Then
-                    ListData(9) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
+                    ListData(9) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, Company.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(9))) = 0 Then Throw_Total_Footer(9) = 0
                     Throw_Total_Footer(9) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(9)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
                 ElseIf DiffDays >= RepVar(7) + 1 Then
-                    ListData(10) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
+                    ListData(10) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, Company.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(10))) = 0 Then Throw_Total_Footer(10) = 0
                     Throw_Total_Footer(10) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(10)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
                 End If
             ElseIf AppGlobals.NoOfSlab = 5 Then
                 If DiffDays >= RepVar(0) And DiffDays <= RepVar(1) Then
-                    ListData(6) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
+                    ListData(6) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, Company.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
                     Throw_Total_Footer(6) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(6)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
                 ElseIf DiffDays >= RepVar(2) And DiffDays <= RepVar(3) Then
-                    ListData(7) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
+                    ListData(7) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, Company.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(7))) = 0 Then Throw_Total_Footer(7) = 0
                     Throw_Total_Footer(7) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(7)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
                 ElseIf DiffDays >= RepVar(4) And DiffDays <= RepVar(5) Then
-                    ListData(8) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
+                    ListData(8) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, Company.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(8))) = 0 Then Throw_Total_Footer(8) = 0
                     Throw_Total_Footer(8) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(8)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
                 ElseIf DiffDays >= RepVar(6) And DiffDays <= RepVar(7) Then
-                    ListData(9) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
+                    ListData(9) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, Company.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(9))) = 0 Then Throw_Total_Footer(9) = 0
                     Throw_Total_Footer(9) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(9)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
                 ElseIf DiffDays >= RepVar(8) And DiffDays <= RepVar(9) Then
-                    ListData(10) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
+                    ListData(10) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, Company.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(10))) = 0 Then Throw_Total_Footer(10) = 0
                     Throw_Total_Footer(10) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(10)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
                 ElseIf DiffDays >= RepVar(9) + 1 Then
-                    ListData(11) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
+                    ListData(11) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, Company.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(11))) = 0 Then Throw_Total_Footer(11) = 0
                     Throw_Total_Footer(11) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(11)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
                 End If

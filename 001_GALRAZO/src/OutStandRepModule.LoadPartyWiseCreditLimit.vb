@@ -77,7 +77,7 @@ Partial Public Class OutStandRepModule
         sSql = sSql & " and dated <= " & FormatedCurrentStringDate(CDate(ReportFilters(3)), 0, False)
         sSql = sSql & " ) as tamt from master1 "
         If ReportFilters(0) = "ONE" Then
-            sSql = sSql & " where b11=-1 and code= " & ObjMasterService.MasterName2Code(ReportFilters(2), 2, 0)
+            sSql = sSql & " where b11=-1 and code= " & MasterData.MasterName2Code(ReportFilters(2), 2, 0)
         ElseIf ReportFilters(0) = "GROUP" Then
             Dim TmpStr As String
             TmpStr = FormTempleSQLString(ReportFilters(1), False)
@@ -87,7 +87,7 @@ Partial Public Class OutStandRepModule
         ElseIf ReportFilters(0) = "SELECTED" Then
             sSql = sSql & " where b11=-1 and code in (" & AppGlobals.TempSelectedAccount & ")"
         ElseIf ReportFilters(0) = "CATEGORY" Then
-            sSql = sSql & " where b11=-1 and code in (select mastercode from mastercategory where catecode=" & ObjMasterService.MasterName2Code(ReportFilters(2), 101, 0) & ")"
+            sSql = sSql & " where b11=-1 and code in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters(2), 101, 0) & ")"
         Else
             ' Any mode not matched above, including "ALL", lists every account with mastertype 2.
             sSql = sSql & " where b11=-1 and " & "mastertype=2 "
@@ -97,7 +97,7 @@ Partial Public Class OutStandRepModule
 
 
         Dim RSMast As New ADODB.Recordset
-        RSMast = ObjExecuteQuery.RunSqlQueryReturn(sSql, 1)
+        RSMast = QueryExecutor.RunSqlQueryReturn(sSql, 1)
         cnt = 1
 
         ' This guard also keeps the progress division below from dividing by zero.

@@ -45,12 +45,12 @@ Partial Public Class OutStandRepModule
 
 
         Dim strCashFilter As String = ""
-        If objCompanySetting.EnableMultiBranch = True Then
+        If InventorySettings.EnableMultiBranch = True Then
             If AppGlobals.ReportBranchName <> "ALL" Then
                 If AppGlobals.ReportBranchGroup = "ONE" Then
-                    strCashFilter = " and MultiBranch = " & objMasterService.MasterName2Code(AppGlobals.ReportBranchName, 24, 0)
+                    strCashFilter = " and MultiBranch = " & MasterData.MasterName2Code(AppGlobals.ReportBranchName, 24, 0)
                 ElseIf AppGlobals.ReportBranchGroup = "GROUP" Then
-                    strCashFilter = " and MultiBranch = " & objMasterService.MasterName2Code(AppGlobals.ReportBranchName, 23, 0)
+                    strCashFilter = " and MultiBranch = " & MasterData.MasterName2Code(AppGlobals.ReportBranchName, 23, 0)
                 End If
             End If
         End If
@@ -151,14 +151,14 @@ Partial Public Class OutStandRepModule
         ElseIf ReportFilters(0) = "GROUP" Then
             sCondition = sCondition & " and  master1.parentgrp in (" & FindAllSubGroup(ReportFilters(1), False) & " -1 ) "
         ElseIf ReportFilters(0) = "ONE" Then
-            sCondition = sCondition & " and master1.code in  (" & objMasterService.MasterName2Code(ReportFilters(2), 2, 0) & " ) "
+            sCondition = sCondition & " and master1.code in  (" & MasterData.MasterName2Code(ReportFilters(2), 2, 0) & " ) "
         ElseIf ReportFilters(0) = "SELECTED" Then
             sCondition = sCondition & " and master1.code in (" & AppGlobals.TempSelectedAccount & " ) "
         End If
 
         If rsOutStand.State = 1 Then rsOutStand.Close()
         rsOutStand.CursorLocation = CursorLocationEnum.adUseClient
-        rsOutStand = objExecuteQuery.RunSqlQueryReturn(sCondition, 1)
+        rsOutStand = QueryExecutor.RunSqlQueryReturn(sCondition, 1)
 
         Const NoOfCols = 8
         Dim SubItemList(NoOfCols) As String
@@ -211,7 +211,7 @@ Partial Public Class OutStandRepModule
                     sCondition = sCondition & "  from masteropening  where  amount>0  and mastercode  = " & rsOutStand.Fields("code").Value & " and PostApprovalStatus <> 0  order by dated "
 
                     If rsInv.State = 1 Then rsInv.Close()
-                    rsInv = objExecuteQuery.RunSqlQueryReturn(sCondition, 1)
+                    rsInv = QueryExecutor.RunSqlQueryReturn(sCondition, 1)
 
                     If rsInv.RecordCount > 0 Then
                         Do Until rsInv.EOF
@@ -336,7 +336,7 @@ Partial Public Class OutStandRepModule
                     ' Tag holds semicolon-separated fields in a fixed order: name, from date, to
                     ' date, code, bal, overdue, mobile (t18), t8. Anything that splits the Tag
                     ' depends on this order.
-                    tmpItem.Tag = objMasterService.MasterCode2Name(rsOutStand.Fields("code").Value) & ";" & CDate(ReportFilters(3)) & ";" & CDate(ReportFilters(4)) & ";" & rsOutStand.Fields("code").Value & ";" & bal & ";" & Total_OverDueAmount & ";" & PhTName & ";" & L2GName & ";"
+                    tmpItem.Tag = MasterData.MasterCode2Name(rsOutStand.Fields("code").Value) & ";" & CDate(ReportFilters(3)) & ";" & CDate(ReportFilters(4)) & ";" & rsOutStand.Fields("code").Value & ";" & bal & ";" & Total_OverDueAmount & ";" & PhTName & ";" & L2GName & ";"
 
 
                 End If

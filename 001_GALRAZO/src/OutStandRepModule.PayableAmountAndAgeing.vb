@@ -35,13 +35,13 @@ Partial Public Class OutStandRepModule
         Call RevertBackFooterTotal(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
         Dim CostCentreFilter As String = ""
-        If AppGlobals.BranchConfig.EnableMultiBranch = True Then
+        If AppGlobals.InventorySettings.EnableMultiBranch = True Then
             CostCentreFilter = " and branchcode = 0 "
             If AppGlobals.ReportBranchName <> "ALL" Then
                 If AppGlobals.ReportBranchGroup = "ONE" Then
-                    CostCentreFilter = " and branchcode = " & AppGlobals.MasterSvr.MasterName2Code(AppGlobals.ReportBranchName, 24)
+                    CostCentreFilter = " and branchcode = " & AppGlobals.MasterData.MasterName2Code(AppGlobals.ReportBranchName, 24)
                 ElseIf AppGlobals.ReportBranchGroup = "GROUP" Then
-                    CostCentreFilter = " and branchcode = " & AppGlobals.MasterSvr.MasterName2Code(AppGlobals.ReportBranchName, 23)
+                    CostCentreFilter = " and branchcode = " & AppGlobals.MasterData.MasterName2Code(AppGlobals.ReportBranchName, 23)
                 End If
             End If
         End If
@@ -88,13 +88,13 @@ Partial Public Class OutStandRepModule
         TempStr = TempStr & " and Date <= " & DateToSql(CDate(ReportFilters.Item(3)), 0, False) & CostCentreFilter
 
         If ReportFilters.Item(0) = "ONE" Then
-            TempStr = TempStr & " and t.MasterCode1 in (" & AppGlobals.MasterSvr.MasterName2Code(ReportFilters.Item(2), 2) & ")" 'AccCode for Selection
+            TempStr = TempStr & " and t.MasterCode1 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(2), 2) & ")" 'AccCode for Selection
         ElseIf ReportFilters.Item(0) = "GROUP" Then
             TempStr = TempStr & " and t.ParentCode   in (" & Add_Quotes_Coma(ReportFilters.Item(1), False) & "-1)  " 'AccCode for Selection
         ElseIf ReportFilters.Item(0) = "SELECTED" Then
             TempStr = TempStr & " and  t.MasterCode1 in (" & AppGlobals.TempSelectedAccount & ") "
         ElseIf ReportFilters.Item(0) = "CATEGORY" Then
-            TempStr = TempStr & " and t.MasterCode1 in (select mastercode from mastercategory where catecode=" & AppGlobals.MasterSvr.MasterName2Code(ReportFilters.Item(2), 101) & ") " 'AccCode for Selection
+            TempStr = TempStr & " and t.MasterCode1 in (select mastercode from mastercategory where catecode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters.Item(2), 101) & ") " 'AccCode for Selection
         Else
             TempStr = TempStr & " and  t.ParentCode in (" & Add_Quotes_Coma("Sundry Debtors", False) & " " & Add_Quotes_Coma("Sundry Creditors", False) & "  -1)  "
         End If
@@ -107,7 +107,7 @@ Partial Public Class OutStandRepModule
         End If
         TempStr = TempStr & " order by v.accname1 "
         rs = New ADODB.Recordset
-        rs = AppGlobals.QuerySvr.RunSqlQueryReturn(TempStr, 1)
+        rs = AppGlobals.QueryExecutor.RunSqlQueryReturn(TempStr, 1)
         tcnt = 1
         j = 0
         Cur_Grp = ""
@@ -128,9 +128,9 @@ Partial Public Class OutStandRepModule
 
             If ReportFilters.Item(6) = "Y" Then ItemArray(j) = rs.Fields("accgrp").Value : j = j + 1
 
-            ItemArray(j) = DisplayNumber(rs.Fields("bal1").Value, AppGlobals.CurrencyInfo.CurrencyDecimalPlace)
+            ItemArray(j) = DisplayNumber(rs.Fields("bal1").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
             If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
-            Throw_Total_Footer(j) = DisplayNumber(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("bal1").Value), AppGlobals.CurrencyInfo.CurrencyDecimalPlace)
+            Throw_Total_Footer(j) = DisplayNumber(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("bal1").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
             j = j + 1
 
             If ReportFilters.Item(5) = "Y" Then '20150127 TKT-0834

@@ -37,9 +37,9 @@ Partial Public Class OutStandRepModule
             Branch_Query = " and branchcode = 0 "
             If Not AppGlobals.ReportBranchName = "ALL" Then
                 If AppGlobals.ReportBranchGroup = "ONE" Then
-                    Branch_Query = " and branchcode = " & MasterServ.MasterName2Code(AppGlobals.ReportBranchName, 24, 0)
+                    Branch_Query = " and branchcode = " & MasterData.MasterName2Code(AppGlobals.ReportBranchName, 24, 0)
                 ElseIf AppGlobals.ReportBranchGroup = "GROUP" Then
-                    Branch_Query = " and branchcode = " & MasterServ.MasterName2Code(AppGlobals.ReportBranchName, 23, 0)
+                    Branch_Query = " and branchcode = " & MasterData.MasterName2Code(AppGlobals.ReportBranchName, 23, 0)
                 End If
             End If
         End If
@@ -82,13 +82,13 @@ Partial Public Class OutStandRepModule
 
         SqlStr = SqlStr & " where Date <= " & GetDateFormat(CDate(ReportFilters.Item(3)), 0, False) & Branch_Query
         If ReportFilters.Item(0) = "ONE" Then
-            SqlStr = SqlStr & " and t.MasterCode1 in (" & MasterServ.MasterName2Code(CStr(ReportFilters.Item(2)), 2, 0) & ")"
+            SqlStr = SqlStr & " and t.MasterCode1 in (" & MasterData.MasterName2Code(CStr(ReportFilters.Item(2)), 2, 0) & ")"
         ElseIf ReportFilters.Item(0) = "GROUP" Then
             SqlStr = SqlStr & " and t.ParentCode   in (" & PassMasterGroup1(CStr(ReportFilters.Item(1)), False) & "-1)  "
         ElseIf ReportFilters.Item(0) = "SELECTED" Then
             SqlStr = SqlStr & " and  t.MasterCode1 in (" & AppGlobals.TempSelectedAccount & ") "
         ElseIf ReportFilters.Item(0) = "CATEGORY" Then
-            SqlStr = SqlStr & " and t.MasterCode1 in (select mastercode from mastercategory where catecode=" & MasterServ.MasterName2Code(CStr(ReportFilters.Item(2)), 101, 0) & ") "
+            SqlStr = SqlStr & " and t.MasterCode1 in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(CStr(ReportFilters.Item(2)), 101, 0) & ") "
         Else
             SqlStr = SqlStr & " and  t.ParentCode in (" & PassMasterGroup1("Sundry Debtors", False) & " " & PassMasterGroup1("Sundry Creditors", False) & "  -1)  "
         End If
@@ -102,7 +102,7 @@ Partial Public Class OutStandRepModule
         End If
         SqlStr = SqlStr & " order by v.accname1"
 
-        rs = QueryExec.RunSqlQueryReturn(SqlStr, 1)
+        rs = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
         tmpcnt = 1
         Dim lvitm As System.Windows.Forms.ListViewItem
         Dim TotalRow As Integer = 0
@@ -124,12 +124,12 @@ Partial Public Class OutStandRepModule
                 tmpdata(TotalRow) = rs.Fields("accgrp").Value
                 TotalRow = TotalRow + 1
             End If
-            tmpdata(TotalRow) = FormatAmount(CType(rs.Fields("bal1").Value * -1, Double), CompanyCurrency.CurrencyDecimalPlace)
+            tmpdata(TotalRow) = FormatAmount(CType(rs.Fields("bal1").Value * -1, Double), DefaultInfoSettings.CurrencyDecimalPlace)
 
             If Strings.Len(Strings.Trim(Throw_Total_Footer(TotalRow))) = 0 Then
                 Throw_Total_Footer(TotalRow) = 0
             End If
-            Throw_Total_Footer(TotalRow) = FormatAmount(CType(Throw_Total_Footer(TotalRow), Double) + CType(rs.Fields("bal1").Value * -1, Double), CompanyCurrency.CurrencyDecimalPlace)
+            Throw_Total_Footer(TotalRow) = FormatAmount(CType(Throw_Total_Footer(TotalRow), Double) + CType(rs.Fields("bal1").Value * -1, Double), DefaultInfoSettings.CurrencyDecimalPlace)
             TotalRow = TotalRow + 1
 
             If ReportFilters.Item(5) = "Y" Then
@@ -221,19 +221,19 @@ Partial Public Class OutStandRepModule
         End If
         SqlStr = SqlStr & " ) as trnbal from master1 where mastertype=2 "
         If ReportFilters.Item(0) = "ONE" Then
-            SqlStr = SqlStr & " and code in (" & MasterServ.MasterName2Code(CStr(ReportFilters.Item(2)), 2, 0) & ")"
+            SqlStr = SqlStr & " and code in (" & MasterData.MasterName2Code(CStr(ReportFilters.Item(2)), 2, 0) & ")"
         ElseIf ReportFilters.Item(0) = "GROUP" Then
             SqlStr = SqlStr & " and code in (select m.code from master1 as m where m.parentgrp in (" & PassMasterGroup1(CStr(ReportFilters.Item(1)), False) & "-1) ) "
         ElseIf ReportFilters.Item(0) = "SELECTED" Then
             SqlStr = SqlStr & " and code in (" & AppGlobals.TempSelectedAccount & ") "
         ElseIf ReportFilters.Item(0) = "CATEGORY" Then
-            SqlStr = SqlStr & " and code in (select mastercode from mastercategory where catecode=" & MasterServ.MasterName2Code(CStr(ReportFilters.Item(2)), 101, 0) & ") "
+            SqlStr = SqlStr & " and code in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(CStr(ReportFilters.Item(2)), 101, 0) & ") "
         Else
             SqlStr = SqlStr & " and code in (select m.code from master1 as m where m.parentgrp in (" & PassMasterGroup1("Sundry Debtors", False) & " " & PassMasterGroup1("Sundry Creditors", False) & "  -1) ) "
         End If
         SqlStr = SqlStr & " ) as v order by accname1 "
 
-        rs = QueryExec.RunSqlQueryReturn(SqlStr, 1)
+        rs = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
         tmpcnt = 1
         Dim lvitm As System.Windows.Forms.ListViewItem
         Dim TotalRow As Integer = 0

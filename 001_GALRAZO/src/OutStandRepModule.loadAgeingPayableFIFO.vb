@@ -148,7 +148,7 @@ Partial Public Class OutStandRepModule
         If ReportFilters.Item(0) = "ALL" Then
             FromString = FromString & ""
         ElseIf ReportFilters.Item(0) = "ONE" Then
-            FromString = FromString & " and code in(" & MasterSrv.MasterName2Code(ReportFilters.Item(2), 2, 0) & ")"
+            FromString = FromString & " and code in(" & MasterData.MasterName2Code(ReportFilters.Item(2), 2, 0) & ")"
         ElseIf ReportFilters.Item(0) = "GROUP" Then
             FromString = FromString & " and  parentgrp in (" & GroupString(ReportFilters.Item(1), False) & "-1) "
         ElseIf ReportFilters.Item(0) = "SELECTED" Then
@@ -303,54 +303,54 @@ Partial Public Class OutStandRepModule
                                 ' takes everything from the last configured end plus one.
                                 If AppGlobals.NoOfSlab = 1 Then
                                     If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
-                                        Age1 = Age1 + ShowNumericValue(InvAmt, CurrencySettings.CurrencyDecimalPlace)
+                                        Age1 = Age1 + ShowNumericValue(InvAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf DateDiffCalc >= (slabs(1) + 1) Then
-                                        Age2 = Age2 + ShowNumericValue(InvAmt, CurrencySettings.CurrencyDecimalPlace)
+                                        Age2 = Age2 + ShowNumericValue(InvAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                                     End If
 
                                 ElseIf AppGlobals.NoOfSlab = 2 Then
                                     If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
-                                        Age1 = Age1 + ShowNumericValue(InvAmt, CurrencySettings.CurrencyDecimalPlace)
+                                        Age1 = Age1 + ShowNumericValue(InvAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf DateDiffCalc >= slabs(2) And DateDiffCalc <= slabs(3) Then
-                                        Age2 = Age2 + ShowNumericValue(InvAmt, CurrencySettings.CurrencyDecimalPlace)
+                                        Age2 = Age2 + ShowNumericValue(InvAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf DateDiffCalc >= (slabs(3) + 1) Then
-                                        Age3 = Age3 + ShowNumericValue(InvAmt, CurrencySettings.CurrencyDecimalPlace)
+                                        Age3 = Age3 + ShowNumericValue(InvAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                                     End If
                                 ElseIf AppGlobals.NoOfSlab = 3 Then
                                     If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
-                                        Age1 = Age1 + ShowNumericValue(InvAmt, CurrencySettings.CurrencyDecimalPlace)
+                                        Age1 = Age1 + ShowNumericValue(InvAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf DateDiffCalc >= slabs(2) And DateDiffCalc <= slabs(3) Then
-                                        Age2 = Age2 + ShowNumericValue(InvAmt, CurrencySettings.CurrencyDecimalPlace)
+                                        Age2 = Age2 + ShowNumericValue(InvAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf DateDiffCalc >= slabs(4) And DateDiffCalc <= slabs(5) Then
-                                        Age3 = Age3 + ShowNumericValue(InvAmt, CurrencySettings.CurrencyDecimalPlace)
+                                        Age3 = Age3 + ShowNumericValue(InvAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf DateDiffCalc >= (slabs(5) + 1) Then
-                                        Age4 = Age4 + ShowNumericValue(InvAmt, CurrencySettings.CurrencyDecimalPlace)
+                                        Age4 = Age4 + ShowNumericValue(InvAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                                     End If
                                 ElseIf AppGlobals.NoOfSlab = 4 Then
                                     If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
-                                        Age1 = Age1 + ShowNumericValue(InvAmt, CurrencySettings.CurrencyDecimalPlace)
+                                        Age1 = Age1 + ShowNumericValue(InvAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf DateDiffCalc >= slabs(2) And DateDiffCalc <= slabs(3) Then
-                                        Age2 = Age2 + ShowNumericValue(InvAmt, CurrencySettings.CurrencyDecimalPlace)
+                                        Age2 = Age2 + ShowNumericValue(InvAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf DateDiffCalc >= slabs(4) And DateDiffCalc <= slabs(5) Then
-                                        Age3 = Age3 + ShowNumericValue(InvAmt, CurrencySettings.CurrencyDecimalPlace)
+                                        Age3 = Age3 + ShowNumericValue(InvAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf DateDiffCalc >= slabs(6) And DateDiffCalc <= slabs(7) Then
-                                        Age4 = Age4 + ShowNumericValue(InvAmt, CurrencySettings.CurrencyDecimalPlace)
+                                        Age4 = Age4 + ShowNumericValue(InvAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf DateDiffCalc >= (slabs(7) + 1) Then
-                                        Age5 = Age5 + ShowNumericValue(InvAmt, CurrencySettings.CurrencyDecimalPlace)
+                                        Age5 = Age5 + ShowNumericValue(InvAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                                     End If
                                 ElseIf AppGlobals.NoOfSlab = 5 Then
                                     If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
-                                        Age1 = (Age1 + ShowNumericValue(InvAmt, CurrencySettings.CurrencyDecimalPlace))
+                                        Age1 = (Age1 + ShowNumericValue(InvAmt, DefaultInfoSettings.CurrencyDecimalPlace))
                                     ElseIf DateDiffCalc >= slabs(2) And DateDiffCalc <= slabs(3) Then
-                                        Age2 = (Age2 + ShowNumericValue(InvAmt, CurrencySettings.CurrencyDecimalPlace))
+                                        Age2 = (Age2 + ShowNumericValue(InvAmt, DefaultInfoSettings.CurrencyDecimalPlace))
                                     ElseIf DateDiffCalc >= slabs(4) And DateDiffCalc <= slabs(5) Then
-                                        Age3 = (Age3 + ShowNumericValue(InvAmt, CurrencySettings.CurrencyDecimalPlace))
+                                        Age3 = (Age3 + ShowNumericValue(InvAmt, DefaultInfoSettings.CurrencyDecimalPlace))
                                     ElseIf DateDiffCalc >= slabs(6) And DateDiffCalc <= slabs(7) Then
-                                        Age4 = (Age4 + ShowNumericValue(InvAmt, CurrencySettings.CurrencyDecimalPlace))
+                                        Age4 = (Age4 + ShowNumericValue(InvAmt, DefaultInfoSettings.CurrencyDecimalPlace))
                                     ElseIf DateDiffCalc >= slabs(8) And DateDiffCalc <= slabs(9) Then
-                                        Age5 = (Age5 + ShowNumericValue(InvAmt, CurrencySettings.CurrencyDecimalPlace))
+                                        Age5 = (Age5 + ShowNumericValue(InvAmt, DefaultInfoSettings.CurrencyDecimalPlace))
                                     ElseIf DateDiffCalc >= (slabs(9) + 1) Then
-                                        Age6 = (Age6 + ShowNumericValue(InvAmt, CurrencySettings.CurrencyDecimalPlace))
+                                        Age6 = (Age6 + ShowNumericValue(InvAmt, DefaultInfoSettings.CurrencyDecimalPlace))
                                     End If
                                 End If
                             End If
@@ -393,53 +393,53 @@ Partial Public Class OutStandRepModule
                                 If closedInvAmt = 0 Then
                                     If AppGlobals.NoOfSlab = 1 Then
                                         If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
-                                            Age1 = Age1 + ShowNumericValue(Closingbal, CurrencySettings.CurrencyDecimalPlace)
+                                            Age1 = Age1 + ShowNumericValue(Closingbal, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf DateDiffCalc >= (slabs(1) + 1) Then
-                                            Age2 = Age2 + ShowNumericValue(Closingbal, CurrencySettings.CurrencyDecimalPlace)
+                                            Age2 = Age2 + ShowNumericValue(Closingbal, DefaultInfoSettings.CurrencyDecimalPlace)
                                         End If
                                     ElseIf AppGlobals.NoOfSlab = 2 Then
                                         If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
-                                            Age1 = Age1 + ShowNumericValue(Closingbal, CurrencySettings.CurrencyDecimalPlace)
+                                            Age1 = Age1 + ShowNumericValue(Closingbal, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf DateDiffCalc >= slabs(2) And DateDiffCalc <= slabs(3) Then
-                                            Age2 = Age2 + ShowNumericValue(Closingbal, CurrencySettings.CurrencyDecimalPlace)
+                                            Age2 = Age2 + ShowNumericValue(Closingbal, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf DateDiffCalc >= (slabs(3) + 1) Then
-                                            Age3 = Age3 + ShowNumericValue(Closingbal, CurrencySettings.CurrencyDecimalPlace)
+                                            Age3 = Age3 + ShowNumericValue(Closingbal, DefaultInfoSettings.CurrencyDecimalPlace)
                                         End If
                                     ElseIf AppGlobals.NoOfSlab = 3 Then
                                         If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
-                                            Age1 = Age1 + ShowNumericValue(Closingbal, CurrencySettings.CurrencyDecimalPlace)
+                                            Age1 = Age1 + ShowNumericValue(Closingbal, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf DateDiffCalc >= slabs(2) And DateDiffCalc <= slabs(3) Then
-                                            Age2 = Age2 + ShowNumericValue(Closingbal, CurrencySettings.CurrencyDecimalPlace)
+                                            Age2 = Age2 + ShowNumericValue(Closingbal, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf DateDiffCalc >= slabs(4) And DateDiffCalc <= slabs(5) Then
-                                            Age3 = Age3 + ShowNumericValue(Closingbal, CurrencySettings.CurrencyDecimalPlace)
+                                            Age3 = Age3 + ShowNumericValue(Closingbal, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf DateDiffCalc >= (slabs(5) + 1) Then
-                                            Age4 = Age4 + ShowNumericValue(Closingbal, CurrencySettings.CurrencyDecimalPlace)
+                                            Age4 = Age4 + ShowNumericValue(Closingbal, DefaultInfoSettings.CurrencyDecimalPlace)
                                         End If
                                     ElseIf AppGlobals.NoOfSlab = 4 Then
                                         If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
-                                            Age1 = Age1 + ShowNumericValue(Closingbal, CurrencySettings.CurrencyDecimalPlace)
+                                            Age1 = Age1 + ShowNumericValue(Closingbal, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf DateDiffCalc >= slabs(2) And DateDiffCalc <= slabs(3) Then
-                                            Age2 = Age2 + ShowNumericValue(Closingbal, CurrencySettings.CurrencyDecimalPlace)
+                                            Age2 = Age2 + ShowNumericValue(Closingbal, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf DateDiffCalc >= slabs(4) And DateDiffCalc <= slabs(5) Then
-                                            Age3 = Age3 + ShowNumericValue(Closingbal, CurrencySettings.CurrencyDecimalPlace)
+                                            Age3 = Age3 + ShowNumericValue(Closingbal, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf DateDiffCalc >= slabs(6) And DateDiffCalc <= slabs(7) Then
-                                            Age4 = Age4 + ShowNumericValue(Closingbal, CurrencySettings.CurrencyDecimalPlace)
+                                            Age4 = Age4 + ShowNumericValue(Closingbal, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf DateDiffCalc >= (slabs(7) + 1) Then
-                                            Age5 = Age5 + ShowNumericValue(Closingbal, CurrencySettings.CurrencyDecimalPlace)
+                                            Age5 = Age5 + ShowNumericValue(Closingbal, DefaultInfoSettings.CurrencyDecimalPlace)
                                         End If
                                     ElseIf AppGlobals.NoOfSlab = 5 Then
                                         If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
-                                            Age1 = (Age1 + ShowNumericValue(Closingbal, CurrencySettings.CurrencyDecimalPlace))
+                                            Age1 = (Age1 + ShowNumericValue(Closingbal, DefaultInfoSettings.CurrencyDecimalPlace))
                                         ElseIf DateDiffCalc >= slabs(2) And DateDiffCalc <= slabs(3) Then
-                                            Age2 = (Age2 + ShowNumericValue(Closingbal, CurrencySettings.CurrencyDecimalPlace))
+                                            Age2 = (Age2 + ShowNumericValue(Closingbal, DefaultInfoSettings.CurrencyDecimalPlace))
                                         ElseIf DateDiffCalc >= slabs(4) And DateDiffCalc <= slabs(5) Then
-                                            Age3 = (Age3 + ShowNumericValue(Closingbal, CurrencySettings.CurrencyDecimalPlace))
+                                            Age3 = (Age3 + ShowNumericValue(Closingbal, DefaultInfoSettings.CurrencyDecimalPlace))
                                         ElseIf DateDiffCalc >= slabs(6) And DateDiffCalc <= slabs(7) Then
-                                            Age4 = (Age4 + ShowNumericValue(Closingbal, CurrencySettings.CurrencyDecimalPlace))
+                                            Age4 = (Age4 + ShowNumericValue(Closingbal, DefaultInfoSettings.CurrencyDecimalPlace))
                                         ElseIf DateDiffCalc >= slabs(8) And DateDiffCalc <= slabs(9) Then
-                                            Age5 = (Age5 + ShowNumericValue(Closingbal, CurrencySettings.CurrencyDecimalPlace))
+                                            Age5 = (Age5 + ShowNumericValue(Closingbal, DefaultInfoSettings.CurrencyDecimalPlace))
                                         ElseIf DateDiffCalc >= (slabs(9) + 1) Then
-                                            Age6 = (Age6 + ShowNumericValue(Closingbal, CurrencySettings.CurrencyDecimalPlace))
+                                            Age6 = (Age6 + ShowNumericValue(Closingbal, DefaultInfoSettings.CurrencyDecimalPlace))
                                         End If
                                     End If
                                 Else
@@ -449,106 +449,106 @@ Partial Public Class OutStandRepModule
                                     ' across the slabs.
                                     If AppGlobals.NoOfSlab = 1 Then
                                         If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
-                                            Age1 = Age1 + ShowNumericValue(closedInvAmt, CurrencySettings.CurrencyDecimalPlace)
+                                            Age1 = Age1 + ShowNumericValue(closedInvAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf DateDiffCalc >= (slabs(1) + 1) Then
-                                            Age2 = Age2 + ShowNumericValue(closedInvAmt, CurrencySettings.CurrencyDecimalPlace)
+                                            Age2 = Age2 + ShowNumericValue(closedInvAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                                         End If
                                     ElseIf AppGlobals.NoOfSlab = 2 Then
                                         If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
-                                            Age1 = Age1 + ShowNumericValue(closedInvAmt, CurrencySettings.CurrencyDecimalPlace)
+                                            Age1 = Age1 + ShowNumericValue(closedInvAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf DateDiffCalc >= slabs(2) And DateDiffCalc <= slabs(3) Then
-                                            Age2 = Age2 + ShowNumericValue(closedInvAmt, CurrencySettings.CurrencyDecimalPlace)
+                                            Age2 = Age2 + ShowNumericValue(closedInvAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf DateDiffCalc >= (slabs(3) + 1) Then
-                                            Age3 = Age3 + ShowNumericValue(closedInvAmt, CurrencySettings.CurrencyDecimalPlace)
+                                            Age3 = Age3 + ShowNumericValue(closedInvAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                                         End If
                                     ElseIf AppGlobals.NoOfSlab = 3 Then
                                         If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
-                                            Age1 = Age1 + ShowNumericValue(closedInvAmt, CurrencySettings.CurrencyDecimalPlace)
+                                            Age1 = Age1 + ShowNumericValue(closedInvAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf DateDiffCalc >= slabs(2) And DateDiffCalc <= slabs(3) Then
-                                            Age2 = Age2 + ShowNumericValue(closedInvAmt, CurrencySettings.CurrencyDecimalPlace)
+                                            Age2 = Age2 + ShowNumericValue(closedInvAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf DateDiffCalc >= slabs(4) And DateDiffCalc <= slabs(5) Then
-                                            Age3 = Age3 + ShowNumericValue(closedInvAmt, CurrencySettings.CurrencyDecimalPlace)
+                                            Age3 = Age3 + ShowNumericValue(closedInvAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf DateDiffCalc >= (slabs(5) + 1) Then
-                                            Age4 = Age4 + ShowNumericValue(closedInvAmt, CurrencySettings.CurrencyDecimalPlace)
+                                            Age4 = Age4 + ShowNumericValue(closedInvAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                                         End If
                                     ElseIf AppGlobals.NoOfSlab = 4 Then
                                         If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
-                                            Age1 = Age1 + ShowNumericValue(closedInvAmt, CurrencySettings.CurrencyDecimalPlace)
+                                            Age1 = Age1 + ShowNumericValue(closedInvAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf DateDiffCalc >= slabs(2) And DateDiffCalc <= slabs(3) Then
-                                            Age2 = Age2 + ShowNumericValue(closedInvAmt, CurrencySettings.CurrencyDecimalPlace)
+                                            Age2 = Age2 + ShowNumericValue(closedInvAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf DateDiffCalc >= slabs(4) And DateDiffCalc <= slabs(5) Then
-                                            Age3 = Age3 + ShowNumericValue(closedInvAmt, CurrencySettings.CurrencyDecimalPlace)
+                                            Age3 = Age3 + ShowNumericValue(closedInvAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf DateDiffCalc >= slabs(6) And DateDiffCalc <= slabs(7) Then
-                                            Age4 = Age4 + ShowNumericValue(closedInvAmt, CurrencySettings.CurrencyDecimalPlace)
+                                            Age4 = Age4 + ShowNumericValue(closedInvAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf DateDiffCalc >= (slabs(7) + 1) Then
-                                            Age5 = Age5 + ShowNumericValue(closedInvAmt, CurrencySettings.CurrencyDecimalPlace)
+                                            Age5 = Age5 + ShowNumericValue(closedInvAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                                         End If
                                     ElseIf AppGlobals.NoOfSlab = 5 Then
                                         If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
-                                            Age1 = Age1 + ShowNumericValue(closedInvAmt, CurrencySettings.CurrencyDecimalPlace)
+                                            Age1 = Age1 + ShowNumericValue(closedInvAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf DateDiffCalc >= slabs(2) And DateDiffCalc <= slabs(3) Then
-                                            Age2 = Age2 + ShowNumericValue(closedInvAmt, CurrencySettings.CurrencyDecimalPlace)
+                                            Age2 = Age2 + ShowNumericValue(closedInvAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf DateDiffCalc >= slabs(4) And DateDiffCalc <= slabs(5) Then
-                                            Age3 = Age3 + ShowNumericValue(closedInvAmt, CurrencySettings.CurrencyDecimalPlace)
+                                            Age3 = Age3 + ShowNumericValue(closedInvAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf DateDiffCalc >= slabs(6) And DateDiffCalc <= slabs(7) Then
-                                            Age4 = Age4 + ShowNumericValue(closedInvAmt, CurrencySettings.CurrencyDecimalPlace)
+                                            Age4 = Age4 + ShowNumericValue(closedInvAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf DateDiffCalc >= slabs(8) And DateDiffCalc <= slabs(9) Then
-                                            Age5 = Age5 + ShowNumericValue(closedInvAmt, CurrencySettings.CurrencyDecimalPlace)
+                                            Age5 = Age5 + ShowNumericValue(closedInvAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf DateDiffCalc >= (slabs(9) + 1) Then
-                                            Age6 = Age6 + ShowNumericValue(closedInvAmt, CurrencySettings.CurrencyDecimalPlace)
+                                            Age6 = Age6 + ShowNumericValue(closedInvAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                                         End If
                                     End If
                                 End If
                             Else
                                 If AppGlobals.NoOfSlab = 1 Then
                                     If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
-                                        Age1 = Age1 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
+                                        Age1 = Age1 + ShowNumericValue(record6.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf DateDiffCalc >= (slabs(1) + 1) Then
-                                        Age2 = Age2 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
+                                        Age2 = Age2 + ShowNumericValue(record6.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     End If
                                 ElseIf AppGlobals.NoOfSlab = 2 Then
                                     If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
-                                        Age1 = Age1 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
+                                        Age1 = Age1 + ShowNumericValue(record6.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf DateDiffCalc >= slabs(2) And DateDiffCalc <= slabs(3) Then
-                                        Age2 = Age2 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
+                                        Age2 = Age2 + ShowNumericValue(record6.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf DateDiffCalc >= (slabs(3) + 1) Then
-                                        Age3 = Age3 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
+                                        Age3 = Age3 + ShowNumericValue(record6.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     End If
                                 ElseIf AppGlobals.NoOfSlab = 3 Then
                                     If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
-                                        Age1 = Age1 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
+                                        Age1 = Age1 + ShowNumericValue(record6.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf DateDiffCalc >= slabs(2) And DateDiffCalc <= slabs(3) Then
-                                        Age2 = Age2 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
+                                        Age2 = Age2 + ShowNumericValue(record6.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf DateDiffCalc >= slabs(4) And DateDiffCalc <= slabs(5) Then
-                                        Age3 = Age3 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
+                                        Age3 = Age3 + ShowNumericValue(record6.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf DateDiffCalc >= (slabs(5) + 1) Then
-                                        Age4 = Age4 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
+                                        Age4 = Age4 + ShowNumericValue(record6.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     End If
                                 ElseIf AppGlobals.NoOfSlab = 4 Then
                                     If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
-                                        Age1 = Age1 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
+                                        Age1 = Age1 + ShowNumericValue(record6.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf DateDiffCalc >= slabs(2) And DateDiffCalc <= slabs(3) Then
-                                        Age2 = Age2 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
+                                        Age2 = Age2 + ShowNumericValue(record6.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf DateDiffCalc >= slabs(4) And DateDiffCalc <= slabs(5) Then
-                                        Age3 = Age3 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
+                                        Age3 = Age3 + ShowNumericValue(record6.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf DateDiffCalc >= slabs(6) And DateDiffCalc <= slabs(7) Then
-                                        Age4 = Age4 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
+                                        Age4 = Age4 + ShowNumericValue(record6.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf DateDiffCalc >= (slabs(7) + 1) Then
-                                        Age5 = Age5 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
+                                        Age5 = Age5 + ShowNumericValue(record6.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     End If
                                 ElseIf AppGlobals.NoOfSlab = 5 Then
                                     If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
-                                        Age1 = (Age1 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace))
+                                        Age1 = (Age1 + ShowNumericValue(record6.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace))
                                     ElseIf DateDiffCalc >= slabs(2) And DateDiffCalc <= slabs(3) Then
-                                        Age2 = (Age2 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace))
+                                        Age2 = (Age2 + ShowNumericValue(record6.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace))
                                     ElseIf DateDiffCalc >= slabs(4) And DateDiffCalc <= slabs(5) Then
-                                        Age3 = (Age3 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace))
+                                        Age3 = (Age3 + ShowNumericValue(record6.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace))
                                     ElseIf DateDiffCalc >= slabs(6) And DateDiffCalc <= slabs(7) Then
-                                        Age4 = (Age4 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace))
+                                        Age4 = (Age4 + ShowNumericValue(record6.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace))
                                     ElseIf DateDiffCalc >= slabs(8) And DateDiffCalc <= slabs(9) Then
-                                        Age5 = (Age5 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace))
+                                        Age5 = (Age5 + ShowNumericValue(record6.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace))
                                     ElseIf DateDiffCalc >= (slabs(9) + 1) Then
-                                        Age6 = (Age6 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace))
+                                        Age6 = (Age6 + ShowNumericValue(record6.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace))
                                     End If
                                 End If
                             End If
@@ -556,53 +556,53 @@ Partial Public Class OutStandRepModule
                         Else
                             If AppGlobals.NoOfSlab = 1 Then
                                 If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
-                                    Age1 = Age1 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
+                                    Age1 = Age1 + ShowNumericValue(record6.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 ElseIf DateDiffCalc >= (slabs(1) + 1) Then
-                                    Age2 = Age2 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
+                                    Age2 = Age2 + ShowNumericValue(record6.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 End If
                             ElseIf AppGlobals.NoOfSlab = 2 Then
                                 If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
-                                    Age1 = Age1 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
+                                    Age1 = Age1 + ShowNumericValue(record6.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 ElseIf DateDiffCalc >= slabs(2) And DateDiffCalc <= slabs(3) Then
-                                    Age2 = Age2 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
+                                    Age2 = Age2 + ShowNumericValue(record6.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 ElseIf DateDiffCalc >= (slabs(3) + 1) Then
-                                    Age3 = Age3 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
+                                    Age3 = Age3 + ShowNumericValue(record6.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 End If
                             ElseIf AppGlobals.NoOfSlab = 3 Then
                                 If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
-                                    Age1 = Age1 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
+                                    Age1 = Age1 + ShowNumericValue(record6.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 ElseIf DateDiffCalc >= slabs(2) And DateDiffCalc <= slabs(3) Then
-                                    Age2 = Age2 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
+                                    Age2 = Age2 + ShowNumericValue(record6.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 ElseIf DateDiffCalc >= slabs(4) And DateDiffCalc <= slabs(5) Then
-                                    Age3 = Age3 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
+                                    Age3 = Age3 + ShowNumericValue(record6.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 ElseIf DateDiffCalc >= (slabs(5) + 1) Then
-                                    Age4 = Age4 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
+                                    Age4 = Age4 + ShowNumericValue(record6.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 End If
                             ElseIf AppGlobals.NoOfSlab = 4 Then
                                 If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
-                                    Age1 = Age1 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
+                                    Age1 = Age1 + ShowNumericValue(record6.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 ElseIf DateDiffCalc >= slabs(2) And DateDiffCalc <= slabs(3) Then
-                                    Age2 = Age2 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
+                                    Age2 = Age2 + ShowNumericValue(record6.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 ElseIf DateDiffCalc >= slabs(4) And DateDiffCalc <= slabs(5) Then
-                                    Age3 = Age3 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
+                                    Age3 = Age3 + ShowNumericValue(record6.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 ElseIf DateDiffCalc >= slabs(6) And DateDiffCalc <= slabs(7) Then
-                                    Age4 = Age4 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
+                                    Age4 = Age4 + ShowNumericValue(record6.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 ElseIf DateDiffCalc >= (slabs(7) + 1) Then
-                                    Age5 = Age5 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
+                                    Age5 = Age5 + ShowNumericValue(record6.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 End If
                             ElseIf AppGlobals.NoOfSlab = 5 Then
                                 If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
-                                    Age1 = (Age1 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace))
+                                    Age1 = (Age1 + ShowNumericValue(record6.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace))
                                 ElseIf DateDiffCalc >= slabs(2) And DateDiffCalc <= slabs(3) Then
-                                    Age2 = (Age2 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace))
+                                    Age2 = (Age2 + ShowNumericValue(record6.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace))
                                 ElseIf DateDiffCalc >= slabs(4) And DateDiffCalc <= slabs(5) Then
-                                    Age3 = (Age3 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace))
+                                    Age3 = (Age3 + ShowNumericValue(record6.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace))
                                 ElseIf DateDiffCalc >= slabs(6) And DateDiffCalc <= slabs(7) Then
-                                    Age4 = (Age4 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace))
+                                    Age4 = (Age4 + ShowNumericValue(record6.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace))
                                 ElseIf DateDiffCalc >= slabs(8) And DateDiffCalc <= slabs(9) Then
-                                    Age5 = (Age5 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace))
+                                    Age5 = (Age5 + ShowNumericValue(record6.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace))
                                 ElseIf DateDiffCalc >= (slabs(9) + 1) Then
-                                    Age6 = (Age6 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace))
+                                    Age6 = (Age6 + ShowNumericValue(record6.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace))
                                 End If
                             End If
                         End If
@@ -620,7 +620,7 @@ Partial Public Class OutStandRepModule
                     ColArr(6) = ""
                     ColArr(7) = ""
                     ColArr(0) = CStr(rs.Fields("name").Value)
-                    ColArr(1) = ShowNumericValue(Closingbal, CurrencySettings.CurrencyDecimalPlace)
+                    ColArr(1) = ShowNumericValue(Closingbal, DefaultInfoSettings.CurrencyDecimalPlace)
                     ' A blank footer cell is set to 0 first, because CDbl of an empty string
                     ' throws.
                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then
@@ -628,114 +628,114 @@ Partial Public Class OutStandRepModule
                     End If
                     ' Totals accumulate across accounts in Throw_Total_Footer, using the same
                     ' index as the column in ColArr.
-                    Throw_Total_Footer(1) = ShowNumericValue(CDbl(Throw_Total_Footer(1)) + CDbl(Closingbal), CurrencySettings.CurrencyDecimalPlace)
+                    Throw_Total_Footer(1) = ShowNumericValue(CDbl(Throw_Total_Footer(1)) + CDbl(Closingbal), DefaultInfoSettings.CurrencyDecimalPlace)
                     ' The last column adds every Age above the configured slab count. Those are
                     ' always 0 here, so it equals the open-ended bucket.
                     If AppGlobals.NoOfSlab = 1 Then
-                        ColArr(2) = ShowNumericValue(Age1, CurrencySettings.CurrencyDecimalPlace)
+                        ColArr(2) = ShowNumericValue(Age1, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then
                             Throw_Total_Footer(2) = 0
                         End If
-                        Throw_Total_Footer(2) = ShowNumericValue(CDbl(Throw_Total_Footer(2)) + CDbl(Age1), CurrencySettings.CurrencyDecimalPlace)
-                        ColArr(3) = ShowNumericValue(Age2 + Age3 + Age4 + Age5 + Age6, CurrencySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(2) = ShowNumericValue(CDbl(Throw_Total_Footer(2)) + CDbl(Age1), DefaultInfoSettings.CurrencyDecimalPlace)
+                        ColArr(3) = ShowNumericValue(Age2 + Age3 + Age4 + Age5 + Age6, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then
                             Throw_Total_Footer(3) = 0
                         End If
-                        Throw_Total_Footer(3) = ShowNumericValue(CDbl(Throw_Total_Footer(3)) + CDbl(Age2 + Age3 + Age4 + Age5 + Age6), CurrencySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(3) = ShowNumericValue(CDbl(Throw_Total_Footer(3)) + CDbl(Age2 + Age3 + Age4 + Age5 + Age6), DefaultInfoSettings.CurrencyDecimalPlace)
                     ElseIf AppGlobals.NoOfSlab = 2 Then
-                        ColArr(2) = ShowNumericValue(Age1, CurrencySettings.CurrencyDecimalPlace)
+                        ColArr(2) = ShowNumericValue(Age1, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then
                             Throw_Total_Footer(2) = 0
                         End If
-                        Throw_Total_Footer(2) = ShowNumericValue(CDbl(Throw_Total_Footer(2)) + CDbl(Age1), CurrencySettings.CurrencyDecimalPlace)
-                        ColArr(3) = ShowNumericValue(Age2, CurrencySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(2) = ShowNumericValue(CDbl(Throw_Total_Footer(2)) + CDbl(Age1), DefaultInfoSettings.CurrencyDecimalPlace)
+                        ColArr(3) = ShowNumericValue(Age2, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then
                             Throw_Total_Footer(3) = 0
                         End If
-                        Throw_Total_Footer(3) = ShowNumericValue(CDbl(Throw_Total_Footer(3)) + CDbl(Age2), CurrencySettings.CurrencyDecimalPlace)
-                        ColArr(4) = ShowNumericValue(Age3 + Age4 + Age5 + Age6, CurrencySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(3) = ShowNumericValue(CDbl(Throw_Total_Footer(3)) + CDbl(Age2), DefaultInfoSettings.CurrencyDecimalPlace)
+                        ColArr(4) = ShowNumericValue(Age3 + Age4 + Age5 + Age6, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(4))) = 0 Then
                             Throw_Total_Footer(4) = 0
                         End If
-                        Throw_Total_Footer(4) = ShowNumericValue(CDbl(Throw_Total_Footer(4)) + CDbl(Age3 + Age4 + Age5 + Age6), CurrencySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(4) = ShowNumericValue(CDbl(Throw_Total_Footer(4)) + CDbl(Age3 + Age4 + Age5 + Age6), DefaultInfoSettings.CurrencyDecimalPlace)
                     ElseIf AppGlobals.NoOfSlab = 3 Then
-                        ColArr(2) = ShowNumericValue(Age1, CurrencySettings.CurrencyDecimalPlace)
+                        ColArr(2) = ShowNumericValue(Age1, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then
                             Throw_Total_Footer(2) = 0
                         End If
-                        Throw_Total_Footer(2) = ShowNumericValue(CDbl(Throw_Total_Footer(2)) + CDbl(Age1), CurrencySettings.CurrencyDecimalPlace)
-                        ColArr(3) = ShowNumericValue(Age2, CurrencySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(2) = ShowNumericValue(CDbl(Throw_Total_Footer(2)) + CDbl(Age1), DefaultInfoSettings.CurrencyDecimalPlace)
+                        ColArr(3) = ShowNumericValue(Age2, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then
                             Throw_Total_Footer(3) = 0
                         End If
-                        Throw_Total_Footer(3) = ShowNumericValue(CDbl(Throw_Total_Footer(3)) + CDbl(Age2), CurrencySettings.CurrencyDecimalPlace)
-                        ColArr(4) = ShowNumericValue(Age3, CurrencySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(3) = ShowNumericValue(CDbl(Throw_Total_Footer(3)) + CDbl(Age2), DefaultInfoSettings.CurrencyDecimalPlace)
+                        ColArr(4) = ShowNumericValue(Age3, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(4))) = 0 Then
                             Throw_Total_Footer(4) = 0
                         End If
-                        Throw_Total_Footer(4) = ShowNumericValue(CDbl(Throw_Total_Footer(4)) + CDbl(Age3), CurrencySettings.CurrencyDecimalPlace)
-                        ColArr(5) = ShowNumericValue(Age4 + Age5 + Age6, CurrencySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(4) = ShowNumericValue(CDbl(Throw_Total_Footer(4)) + CDbl(Age3), DefaultInfoSettings.CurrencyDecimalPlace)
+                        ColArr(5) = ShowNumericValue(Age4 + Age5 + Age6, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(5))) = 0 Then
                             Throw_Total_Footer(5) = 0
                         End If
-                        Throw_Total_Footer(5) = ShowNumericValue(CDbl(Throw_Total_Footer(5)) + CDbl(Age4 + Age5 + Age6), CurrencySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(5) = ShowNumericValue(CDbl(Throw_Total_Footer(5)) + CDbl(Age4 + Age5 + Age6), DefaultInfoSettings.CurrencyDecimalPlace)
                     ElseIf AppGlobals.NoOfSlab = 4 Then
-                        ColArr(2) = ShowNumericValue(Age1, CurrencySettings.CurrencyDecimalPlace)
+                        ColArr(2) = ShowNumericValue(Age1, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then
                             Throw_Total_Footer(2) = 0
                         End If
-                        Throw_Total_Footer(2) = ShowNumericValue(CDbl(Throw_Total_Footer(2)) + CDbl(Age1), CurrencySettings.CurrencyDecimalPlace)
-                        ColArr(3) = ShowNumericValue(Age2, CurrencySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(2) = ShowNumericValue(CDbl(Throw_Total_Footer(2)) + CDbl(Age1), DefaultInfoSettings.CurrencyDecimalPlace)
+                        ColArr(3) = ShowNumericValue(Age2, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then
                             Throw_Total_Footer(3) = 0
                         End If
-                        Throw_Total_Footer(3) = ShowNumericValue(CDbl(Throw_Total_Footer(3)) + CDbl(Age2), CurrencySettings.CurrencyDecimalPlace)
-                        ColArr(4) = ShowNumericValue(Age3, CurrencySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(3) = ShowNumericValue(CDbl(Throw_Total_Footer(3)) + CDbl(Age2), DefaultInfoSettings.CurrencyDecimalPlace)
+                        ColArr(4) = ShowNumericValue(Age3, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(4))) = 0 Then
                             Throw_Total_Footer(4) = 0
                         End If
-                        Throw_Total_Footer(4) = ShowNumericValue(CDbl(Throw_Total_Footer(4)) + CDbl(Age3), CurrencySettings.CurrencyDecimalPlace)
-                        ColArr(5) = ShowNumericValue(Age4, CurrencySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(4) = ShowNumericValue(CDbl(Throw_Total_Footer(4)) + CDbl(Age3), DefaultInfoSettings.CurrencyDecimalPlace)
+                        ColArr(5) = ShowNumericValue(Age4, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(5))) = 0 Then
                             Throw_Total_Footer(5) = 0
                         End If
-                        Throw_Total_Footer(5) = ShowNumericValue(CDbl(Throw_Total_Footer(5)) + CDbl(Age4), CurrencySettings.CurrencyDecimalPlace)
-                        ColArr(6) = ShowNumericValue(Age5 + Age6, CurrencySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(5) = ShowNumericValue(CDbl(Throw_Total_Footer(5)) + CDbl(Age4), DefaultInfoSettings.CurrencyDecimalPlace)
+                        ColArr(6) = ShowNumericValue(Age5 + Age6, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(6))) = 0 Then
                             Throw_Total_Footer(6) = 0
                         End If
-                        Throw_Total_Footer(6) = ShowNumericValue(CDbl(Throw_Total_Footer(6)) + CDbl(Age5 + Age6), CurrencySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(6) = ShowNumericValue(CDbl(Throw_Total_Footer(6)) + CDbl(Age5 + Age6), DefaultInfoSettings.CurrencyDecimalPlace)
                     ElseIf AppGlobals.NoOfSlab = 5 Then
-                        ColArr(2) = ShowNumericValue(Age1, CurrencySettings.CurrencyDecimalPlace)
+                        ColArr(2) = ShowNumericValue(Age1, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then
                             Throw_Total_Footer(2) = 0
                         End If
-                        Throw_Total_Footer(2) = ShowNumericValue(CDbl(Throw_Total_Footer(2)) + CDbl(Age1), CurrencySettings.CurrencyDecimalPlace)
-                        ColArr(3) = ShowNumericValue(Age2, CurrencySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(2) = ShowNumericValue(CDbl(Throw_Total_Footer(2)) + CDbl(Age1), DefaultInfoSettings.CurrencyDecimalPlace)
+                        ColArr(3) = ShowNumericValue(Age2, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then
                             Throw_Total_Footer(3) = 0
                         End If
-                        Throw_Total_Footer(3) = ShowNumericValue(CDbl(Throw_Total_Footer(3)) + CDbl(Age2), CurrencySettings.CurrencyDecimalPlace)
-                        ColArr(4) = ShowNumericValue(Age3, CurrencySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(3) = ShowNumericValue(CDbl(Throw_Total_Footer(3)) + CDbl(Age2), DefaultInfoSettings.CurrencyDecimalPlace)
+                        ColArr(4) = ShowNumericValue(Age3, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(4))) = 0 Then
                             Throw_Total_Footer(4) = 0
                         End If
-                        Throw_Total_Footer(4) = ShowNumericValue(CDbl(Throw_Total_Footer(4)) + CDbl(Age3), CurrencySettings.CurrencyDecimalPlace)
-                        ColArr(5) = ShowNumericValue(Age4, CurrencySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(4) = ShowNumericValue(CDbl(Throw_Total_Footer(4)) + CDbl(Age3), DefaultInfoSettings.CurrencyDecimalPlace)
+                        ColArr(5) = ShowNumericValue(Age4, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(5))) = 0 Then
                             Throw_Total_Footer(5) = 0
                         End If
-                        Throw_Total_Footer(5) = ShowNumericValue(CDbl(Throw_Total_Footer(5)) + CDbl(Age4), CurrencySettings.CurrencyDecimalPlace)
-                        ColArr(6) = ShowNumericValue(Age5, CurrencySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(5) = ShowNumericValue(CDbl(Throw_Total_Footer(5)) + CDbl(Age4), DefaultInfoSettings.CurrencyDecimalPlace)
+                        ColArr(6) = ShowNumericValue(Age5, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(6))) = 0 Then
                             Throw_Total_Footer(6) = 0
                         End If
-                        Throw_Total_Footer(6) = ShowNumericValue(CDbl(Throw_Total_Footer(6)) + CDbl(Age5), CurrencySettings.CurrencyDecimalPlace)
-                        ColArr(7) = ShowNumericValue(Age6, CurrencySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(6) = ShowNumericValue(CDbl(Throw_Total_Footer(6)) + CDbl(Age5), DefaultInfoSettings.CurrencyDecimalPlace)
+                        ColArr(7) = ShowNumericValue(Age6, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(7))) = 0 Then
                             Throw_Total_Footer(7) = 0
                         End If
-                        Throw_Total_Footer(7) = ShowNumericValue(CDbl(Throw_Total_Footer(7)) + CDbl(Age6), CurrencySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(7) = ShowNumericValue(CDbl(Throw_Total_Footer(7)) + CDbl(Age6), DefaultInfoSettings.CurrencyDecimalPlace)
                     End If
                     lvItem = New ListViewItem(ColArr)
                     ' The tag carries drill-down details as semicolon-separated fields: report

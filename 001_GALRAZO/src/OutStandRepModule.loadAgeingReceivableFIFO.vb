@@ -145,7 +145,7 @@ Partial Public Class OutStandRepModule
         If ReportFilters(0) = "ALL" Then
             QryStr = QryStr & ""
         ElseIf ReportFilters(0) = "ONE" Then
-            QryStr = QryStr & " and code in(" & MasterServiceObj.MasterName2Code(ReportFilters(2), 2, 0) & ")"
+            QryStr = QryStr & " and code in(" & MasterData.MasterName2Code(ReportFilters(2), 2, 0) & ")"
         ElseIf ReportFilters(0) = "GROUP" Then
             QryStr = QryStr & " and  parentgrp in (" & funcCreateAccountGroupString(ReportFilters(1), False) & "-1) "
         ElseIf ReportFilters(0) = "SELECTED" Then
@@ -303,53 +303,53 @@ Partial Public Class OutStandRepModule
                                 ' start, matches no branch and is left out of every column.
                                 If NoOfSlab = 1 Then
                                     If RunLength >= Slab(0) And RunLength <= Slab(1) Then
-                                        Slab1Amt = Slab1Amt + Format_Number(CurBillAmt * -1, CurrencySetting.CurrencyDecimalPlace)
+                                        Slab1Amt = Slab1Amt + Format_Number(CurBillAmt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf RunLength >= Slab(1) + 1 Then
-                                        Slab2Amt = Slab2Amt + Format_Number(CurBillAmt * -1, CurrencySetting.CurrencyDecimalPlace)
+                                        Slab2Amt = Slab2Amt + Format_Number(CurBillAmt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                     End If
                                 ElseIf NoOfSlab = 2 Then
                                     If RunLength >= Slab(0) And RunLength <= Slab(1) Then
-                                        Slab1Amt = Slab1Amt + Format_Number(CurBillAmt * -1, CurrencySetting.CurrencyDecimalPlace)
+                                        Slab1Amt = Slab1Amt + Format_Number(CurBillAmt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf RunLength >= Slab(2) And RunLength <= Slab(3) Then
-                                        Slab2Amt = Slab2Amt + Format_Number(CurBillAmt * -1, CurrencySetting.CurrencyDecimalPlace)
+                                        Slab2Amt = Slab2Amt + Format_Number(CurBillAmt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf RunLength >= Slab(3) + 1 Then
-                                        Slab3Amt = Slab3Amt + Format_Number(CurBillAmt * -1, CurrencySetting.CurrencyDecimalPlace)
+                                        Slab3Amt = Slab3Amt + Format_Number(CurBillAmt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                     End If
                                 ElseIf NoOfSlab = 3 Then
                                     If RunLength >= Slab(0) And RunLength <= Slab(1) Then
-                                        Slab1Amt = Slab1Amt + Format_Number(CurBillAmt * -1, CurrencySetting.CurrencyDecimalPlace)
+                                        Slab1Amt = Slab1Amt + Format_Number(CurBillAmt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf RunLength >= Slab(2) And RunLength <= Slab(3) Then
-                                        Slab2Amt = Slab2Amt + Format_Number(CurBillAmt * -1, CurrencySetting.CurrencyDecimalPlace)
+                                        Slab2Amt = Slab2Amt + Format_Number(CurBillAmt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf RunLength >= Slab(4) And RunLength <= Slab(5) Then
-                                        Slab3Amt = Slab3Amt + Format_Number(CurBillAmt * -1, CurrencySetting.CurrencyDecimalPlace)
+                                        Slab3Amt = Slab3Amt + Format_Number(CurBillAmt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf RunLength >= Slab(5) + 1 Then
-                                        Slab4Amt = Slab4Amt + Format_Number(CurBillAmt * -1, CurrencySetting.CurrencyDecimalPlace)
+                                        Slab4Amt = Slab4Amt + Format_Number(CurBillAmt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                     End If
                                 ElseIf NoOfSlab = 4 Then
                                     If RunLength >= Slab(0) And RunLength <= Slab(1) Then
-                                        Slab1Amt = Slab1Amt + Format_Number(CurBillAmt * -1, CurrencySetting.CurrencyDecimalPlace)
+                                        Slab1Amt = Slab1Amt + Format_Number(CurBillAmt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf RunLength >= Slab(2) And RunLength <= Slab(3) Then
-                                        Slab2Amt = Slab2Amt + Format_Number(CurBillAmt * -1, CurrencySetting.CurrencyDecimalPlace)
+                                        Slab2Amt = Slab2Amt + Format_Number(CurBillAmt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf RunLength >= Slab(4) And RunLength <= Slab(5) Then
-                                        Slab3Amt = Slab3Amt + Format_Number(CurBillAmt * -1, CurrencySetting.CurrencyDecimalPlace)
+                                        Slab3Amt = Slab3Amt + Format_Number(CurBillAmt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf RunLength >= Slab(6) And RunLength <= Slab(7) Then
-                                        Slab4Amt = Slab4Amt + Format_Number(CurBillAmt * -1, CurrencySetting.CurrencyDecimalPlace)
+                                        Slab4Amt = Slab4Amt + Format_Number(CurBillAmt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf RunLength >= Slab(7) + 1 Then
-                                        Slab5Amt = Slab5Amt + Format_Number(CurBillAmt * -1, CurrencySetting.CurrencyDecimalPlace)
+                                        Slab5Amt = Slab5Amt + Format_Number(CurBillAmt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                     End If
                                 ElseIf NoOfSlab = 5 Then
                                     If RunLength >= Slab(0) And RunLength <= Slab(1) Then
-                                        Slab1Amt = Slab1Amt + Format_Number(CurBillAmt * -1, CurrencySetting.CurrencyDecimalPlace)
+                                        Slab1Amt = Slab1Amt + Format_Number(CurBillAmt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf RunLength >= Slab(2) And RunLength <= Slab(3) Then
-                                        Slab2Amt = Slab2Amt + Format_Number(CurBillAmt * -1, CurrencySetting.CurrencyDecimalPlace)
+                                        Slab2Amt = Slab2Amt + Format_Number(CurBillAmt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf RunLength >= Slab(4) And RunLength <= Slab(5) Then
-                                        Slab3Amt = Slab3Amt + Format_Number(CurBillAmt * -1, CurrencySetting.CurrencyDecimalPlace)
+                                        Slab3Amt = Slab3Amt + Format_Number(CurBillAmt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf RunLength >= Slab(6) And RunLength <= Slab(7) Then
-                                        Slab4Amt = Slab4Amt + Format_Number(CurBillAmt * -1, CurrencySetting.CurrencyDecimalPlace)
+                                        Slab4Amt = Slab4Amt + Format_Number(CurBillAmt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf RunLength >= Slab(8) And RunLength <= Slab(9) Then
-                                        Slab5Amt = Slab5Amt + Format_Number(CurBillAmt * -1, CurrencySetting.CurrencyDecimalPlace)
+                                        Slab5Amt = Slab5Amt + Format_Number(CurBillAmt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf RunLength >= Slab(9) + 1 Then
-                                        TotalSlab5 = TotalSlab5 + Format_Number(CurBillAmt * -1, CurrencySetting.CurrencyDecimalPlace)
+                                        TotalSlab5 = TotalSlab5 + Format_Number(CurBillAmt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                     End If
                                 End If
                             End If
@@ -395,53 +395,53 @@ Partial Public Class OutStandRepModule
                                 If PRECurBillAmt = 0 Then
                                     If NoOfSlab = 1 Then
                                         If RunLength >= Slab(0) And RunLength <= Slab(1) Then
-                                            Slab1Amt = Slab1Amt + Format_Number(ClosingBalance * -1.0, CurrencySetting.CurrencyDecimalPlace)
+                                            Slab1Amt = Slab1Amt + Format_Number(ClosingBalance * -1.0, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf RunLength >= Slab(1) + 1 Then
-                                            Slab2Amt = Slab2Amt + Format_Number(ClosingBalance * -1.0, CurrencySetting.CurrencyDecimalPlace)
+                                            Slab2Amt = Slab2Amt + Format_Number(ClosingBalance * -1.0, DefaultInfoSettings.CurrencyDecimalPlace)
                                         End If
                                     ElseIf NoOfSlab = 2 Then
                                         If RunLength >= Slab(0) And RunLength <= Slab(1) Then
-                                            Slab1Amt = Slab1Amt + Format_Number(ClosingBalance * -1.0, CurrencySetting.CurrencyDecimalPlace)
+                                            Slab1Amt = Slab1Amt + Format_Number(ClosingBalance * -1.0, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf RunLength >= Slab(2) And RunLength <= Slab(3) Then
-                                            Slab2Amt = Slab2Amt + Format_Number(ClosingBalance * -1.0, CurrencySetting.CurrencyDecimalPlace)
+                                            Slab2Amt = Slab2Amt + Format_Number(ClosingBalance * -1.0, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf RunLength >= Slab(3) + 1 Then
-                                            Slab3Amt = Slab3Amt + Format_Number(ClosingBalance * -1.0, CurrencySetting.CurrencyDecimalPlace)
+                                            Slab3Amt = Slab3Amt + Format_Number(ClosingBalance * -1.0, DefaultInfoSettings.CurrencyDecimalPlace)
                                         End If
                                     ElseIf NoOfSlab = 3 Then
                                         If RunLength >= Slab(0) And RunLength <= Slab(1) Then
-                                            Slab1Amt = Slab1Amt + Format_Number(ClosingBalance * -1.0, CurrencySetting.CurrencyDecimalPlace)
+                                            Slab1Amt = Slab1Amt + Format_Number(ClosingBalance * -1.0, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf RunLength >= Slab(2) And RunLength <= Slab(3) Then
-                                            Slab2Amt = Slab2Amt + Format_Number(ClosingBalance * -1.0, CurrencySetting.CurrencyDecimalPlace)
+                                            Slab2Amt = Slab2Amt + Format_Number(ClosingBalance * -1.0, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf RunLength >= Slab(4) And RunLength <= Slab(5) Then
-                                            Slab3Amt = Slab3Amt + Format_Number(ClosingBalance * -1.0, CurrencySetting.CurrencyDecimalPlace)
+                                            Slab3Amt = Slab3Amt + Format_Number(ClosingBalance * -1.0, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf RunLength >= Slab(5) + 1 Then
-                                            Slab4Amt = Slab4Amt + Format_Number(ClosingBalance * -1.0, CurrencySetting.CurrencyDecimalPlace)
+                                            Slab4Amt = Slab4Amt + Format_Number(ClosingBalance * -1.0, DefaultInfoSettings.CurrencyDecimalPlace)
                                         End If
                                     ElseIf NoOfSlab = 4 Then
                                         If RunLength >= Slab(0) And RunLength <= Slab(1) Then
-                                            Slab1Amt = Slab1Amt + Format_Number(ClosingBalance * -1.0, CurrencySetting.CurrencyDecimalPlace)
+                                            Slab1Amt = Slab1Amt + Format_Number(ClosingBalance * -1.0, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf RunLength >= Slab(2) And RunLength <= Slab(3) Then
-                                            Slab2Amt = Slab2Amt + Format_Number(ClosingBalance * -1.0, CurrencySetting.CurrencyDecimalPlace)
+                                            Slab2Amt = Slab2Amt + Format_Number(ClosingBalance * -1.0, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf RunLength >= Slab(4) And RunLength <= Slab(5) Then
-                                            Slab3Amt = Slab3Amt + Format_Number(ClosingBalance * -1.0, CurrencySetting.CurrencyDecimalPlace)
+                                            Slab3Amt = Slab3Amt + Format_Number(ClosingBalance * -1.0, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf RunLength >= Slab(6) And RunLength <= Slab(7) Then
-                                            Slab4Amt = Slab4Amt + Format_Number(ClosingBalance * -1.0, CurrencySetting.CurrencyDecimalPlace)
+                                            Slab4Amt = Slab4Amt + Format_Number(ClosingBalance * -1.0, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf RunLength >= Slab(7) + 1 Then
-                                            Slab5Amt = Slab5Amt + Format_Number(ClosingBalance * -1.0, CurrencySetting.CurrencyDecimalPlace)
+                                            Slab5Amt = Slab5Amt + Format_Number(ClosingBalance * -1.0, DefaultInfoSettings.CurrencyDecimalPlace)
                                         End If
                                     ElseIf NoOfSlab = 5 Then
                                         If RunLength >= Slab(0) And RunLength <= Slab(1) Then
-                                            Slab1Amt = Slab1Amt + Format_Number(ClosingBalance * -1.0, CurrencySetting.CurrencyDecimalPlace)
+                                            Slab1Amt = Slab1Amt + Format_Number(ClosingBalance * -1.0, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf RunLength >= Slab(2) And RunLength <= Slab(3) Then
-                                            Slab2Amt = Slab2Amt + Format_Number(ClosingBalance * -1.0, CurrencySetting.CurrencyDecimalPlace)
+                                            Slab2Amt = Slab2Amt + Format_Number(ClosingBalance * -1.0, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf RunLength >= Slab(4) And RunLength <= Slab(5) Then
-                                            Slab3Amt = Slab3Amt + Format_Number(ClosingBalance * -1.0, CurrencySetting.CurrencyDecimalPlace)
+                                            Slab3Amt = Slab3Amt + Format_Number(ClosingBalance * -1.0, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf RunLength >= Slab(6) And RunLength <= Slab(7) Then
-                                            Slab4Amt = Slab4Amt + Format_Number(ClosingBalance * -1.0, CurrencySetting.CurrencyDecimalPlace)
+                                            Slab4Amt = Slab4Amt + Format_Number(ClosingBalance * -1.0, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf RunLength >= Slab(8) And RunLength <= Slab(9) Then
-                                            Slab5Amt = Slab5Amt + Format_Number(ClosingBalance * -1.0, CurrencySetting.CurrencyDecimalPlace)
+                                            Slab5Amt = Slab5Amt + Format_Number(ClosingBalance * -1.0, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf RunLength >= Slab(9) + 1 Then
-                                            TotalSlab5 = TotalSlab5 + Format_Number(ClosingBalance * -1.0, CurrencySetting.CurrencyDecimalPlace)
+                                            TotalSlab5 = TotalSlab5 + Format_Number(ClosingBalance * -1.0, DefaultInfoSettings.CurrencyDecimalPlace)
                                         End If
                                     End If
                                 Else
@@ -450,53 +450,53 @@ Partial Public Class OutStandRepModule
                                     ' was read. In the example above, that is 200.
                                     If NoOfSlab = 1 Then
                                         If RunLength >= Slab(0) And RunLength <= Slab(1) Then
-                                            Slab1Amt = Slab1Amt + Format_Number(PRECurBillAmt * -1.0, CurrencySetting.CurrencyDecimalPlace)
+                                            Slab1Amt = Slab1Amt + Format_Number(PRECurBillAmt * -1.0, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf RunLength >= Slab(1) + 1 Then
-                                            Slab2Amt = Slab2Amt + Format_Number(PRECurBillAmt * -1.0, CurrencySetting.CurrencyDecimalPlace)
+                                            Slab2Amt = Slab2Amt + Format_Number(PRECurBillAmt * -1.0, DefaultInfoSettings.CurrencyDecimalPlace)
                                         End If
                                     ElseIf NoOfSlab = 2 Then
                                         If RunLength >= Slab(0) And RunLength <= Slab(1) Then
-                                            Slab1Amt = Slab1Amt + Format_Number(PRECurBillAmt * -1.0, CurrencySetting.CurrencyDecimalPlace)
+                                            Slab1Amt = Slab1Amt + Format_Number(PRECurBillAmt * -1.0, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf RunLength >= Slab(2) And RunLength <= Slab(3) Then
-                                            Slab2Amt = Slab2Amt + Format_Number(PRECurBillAmt * -1.0, CurrencySetting.CurrencyDecimalPlace)
+                                            Slab2Amt = Slab2Amt + Format_Number(PRECurBillAmt * -1.0, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf RunLength >= Slab(3) + 1 Then
-                                            Slab3Amt = Slab3Amt + Format_Number(PRECurBillAmt * -1.0, CurrencySetting.CurrencyDecimalPlace)
+                                            Slab3Amt = Slab3Amt + Format_Number(PRECurBillAmt * -1.0, DefaultInfoSettings.CurrencyDecimalPlace)
                                         End If
                                     ElseIf NoOfSlab = 3 Then
                                         If RunLength >= Slab(0) And RunLength <= Slab(1) Then
-                                            Slab1Amt = Slab1Amt + Format_Number(PRECurBillAmt * -1.0, CurrencySetting.CurrencyDecimalPlace)
+                                            Slab1Amt = Slab1Amt + Format_Number(PRECurBillAmt * -1.0, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf RunLength >= Slab(2) And RunLength <= Slab(3) Then
-                                            Slab2Amt = Slab2Amt + Format_Number(PRECurBillAmt * -1.0, CurrencySetting.CurrencyDecimalPlace)
+                                            Slab2Amt = Slab2Amt + Format_Number(PRECurBillAmt * -1.0, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf RunLength >= Slab(4) And RunLength <= Slab(5) Then
-                                            Slab3Amt = Slab3Amt + Format_Number(PRECurBillAmt * -1.0, CurrencySetting.CurrencyDecimalPlace)
+                                            Slab3Amt = Slab3Amt + Format_Number(PRECurBillAmt * -1.0, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf RunLength >= Slab(5) + 1 Then
-                                            Slab4Amt = Slab4Amt + Format_Number(PRECurBillAmt * -1.0, CurrencySetting.CurrencyDecimalPlace)
+                                            Slab4Amt = Slab4Amt + Format_Number(PRECurBillAmt * -1.0, DefaultInfoSettings.CurrencyDecimalPlace)
                                         End If
                                     ElseIf NoOfSlab = 4 Then
                                         If RunLength >= Slab(0) And RunLength <= Slab(1) Then
-                                            Slab1Amt = Slab1Amt + Format_Number(PRECurBillAmt * -1.0, CurrencySetting.CurrencyDecimalPlace)
+                                            Slab1Amt = Slab1Amt + Format_Number(PRECurBillAmt * -1.0, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf RunLength >= Slab(2) And RunLength <= Slab(3) Then
-                                            Slab2Amt = Slab2Amt + Format_Number(PRECurBillAmt * -1.0, CurrencySetting.CurrencyDecimalPlace)
+                                            Slab2Amt = Slab2Amt + Format_Number(PRECurBillAmt * -1.0, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf RunLength >= Slab(4) And RunLength <= Slab(5) Then
-                                            Slab3Amt = Slab3Amt + Format_Number(PRECurBillAmt * -1.0, CurrencySetting.CurrencyDecimalPlace)
+                                            Slab3Amt = Slab3Amt + Format_Number(PRECurBillAmt * -1.0, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf RunLength >= Slab(6) And RunLength <= Slab(7) Then
-                                            Slab4Amt = Slab4Amt + Format_Number(PRECurBillAmt * -1.0, CurrencySetting.CurrencyDecimalPlace)
+                                            Slab4Amt = Slab4Amt + Format_Number(PRECurBillAmt * -1.0, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf RunLength >= Slab(7) + 1 Then
-                                            Slab5Amt = Slab5Amt + Format_Number(PRECurBillAmt * -1.0, CurrencySetting.CurrencyDecimalPlace)
+                                            Slab5Amt = Slab5Amt + Format_Number(PRECurBillAmt * -1.0, DefaultInfoSettings.CurrencyDecimalPlace)
                                         End If
                                     ElseIf NoOfSlab = 5 Then
                                         If RunLength >= Slab(0) And RunLength <= Slab(1) Then
-                                            Slab1Amt = Slab1Amt + Format_Number(PRECurBillAmt * -1.0, CurrencySetting.CurrencyDecimalPlace)
+                                            Slab1Amt = Slab1Amt + Format_Number(PRECurBillAmt * -1.0, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf RunLength >= Slab(2) And RunLength <= Slab(3) Then
-                                            Slab2Amt = Slab2Amt + Format_Number(PRECurBillAmt * -1.0, CurrencySetting.CurrencyDecimalPlace)
+                                            Slab2Amt = Slab2Amt + Format_Number(PRECurBillAmt * -1.0, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf RunLength >= Slab(4) And RunLength <= Slab(5) Then
-                                            Slab3Amt = Slab3Amt + Format_Number(PRECurBillAmt * -1.0, CurrencySetting.CurrencyDecimalPlace)
+                                            Slab3Amt = Slab3Amt + Format_Number(PRECurBillAmt * -1.0, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf RunLength >= Slab(6) And RunLength <= Slab(7) Then
-                                            Slab4Amt = Slab4Amt + Format_Number(PRECurBillAmt * -1.0, CurrencySetting.CurrencyDecimalPlace)
+                                            Slab4Amt = Slab4Amt + Format_Number(PRECurBillAmt * -1.0, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf RunLength >= Slab(8) And RunLength <= Slab(9) Then
-                                            Slab5Amt = Slab5Amt + Format_Number(PRECurBillAmt * -1.0, CurrencySetting.CurrencyDecimalPlace)
+                                            Slab5Amt = Slab5Amt + Format_Number(PRECurBillAmt * -1.0, DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf RunLength >= Slab(9) + 1 Then
-                                            TotalSlab5 = TotalSlab5 + Format_Number(PRECurBillAmt * -1.0, CurrencySetting.CurrencyDecimalPlace)
+                                            TotalSlab5 = TotalSlab5 + Format_Number(PRECurBillAmt * -1.0, DefaultInfoSettings.CurrencyDecimalPlace)
                                         End If
                                     End If
                                 End If
@@ -506,53 +506,53 @@ Partial Public Class OutStandRepModule
                                 ' voucher amount, like every other row.
                                 If NoOfSlab = 1 Then
                                     If RunLength >= Slab(0) And RunLength <= Slab(1) Then
-                                        Slab1Amt = Slab1Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, CurrencySetting.CurrencyDecimalPlace)
+                                        Slab1Amt = Slab1Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf RunLength >= Slab(1) + 1 Then
-                                        Slab2Amt = Slab2Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, CurrencySetting.CurrencyDecimalPlace)
+                                        Slab2Amt = Slab2Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     End If
                                 ElseIf NoOfSlab = 2 Then
                                     If RunLength >= Slab(0) And RunLength <= Slab(1) Then
-                                        Slab1Amt = Slab1Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, CurrencySetting.CurrencyDecimalPlace)
+                                        Slab1Amt = Slab1Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf RunLength >= Slab(2) And RunLength <= Slab(3) Then
-                                        Slab2Amt = Slab2Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, CurrencySetting.CurrencyDecimalPlace)
+                                        Slab2Amt = Slab2Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf RunLength >= Slab(3) + 1 Then
-                                        Slab3Amt = Slab3Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, CurrencySetting.CurrencyDecimalPlace)
+                                        Slab3Amt = Slab3Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     End If
                                 ElseIf NoOfSlab = 3 Then
                                     If RunLength >= Slab(0) And RunLength <= Slab(1) Then
-                                        Slab1Amt = Slab1Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, CurrencySetting.CurrencyDecimalPlace)
+                                        Slab1Amt = Slab1Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf RunLength >= Slab(2) And RunLength <= Slab(3) Then
-                                        Slab2Amt = Slab2Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, CurrencySetting.CurrencyDecimalPlace)
+                                        Slab2Amt = Slab2Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf RunLength >= Slab(4) And RunLength <= Slab(5) Then
-                                        Slab3Amt = Slab3Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, CurrencySetting.CurrencyDecimalPlace)
+                                        Slab3Amt = Slab3Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf RunLength >= Slab(5) + 1 Then
-                                        Slab4Amt = Slab4Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, CurrencySetting.CurrencyDecimalPlace)
+                                        Slab4Amt = Slab4Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     End If
                                 ElseIf NoOfSlab = 4 Then
                                     If RunLength >= Slab(0) And RunLength <= Slab(1) Then
-                                        Slab1Amt = Slab1Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, CurrencySetting.CurrencyDecimalPlace)
+                                        Slab1Amt = Slab1Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf RunLength >= Slab(2) And RunLength <= Slab(3) Then
-                                        Slab2Amt = Slab2Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, CurrencySetting.CurrencyDecimalPlace)
+                                        Slab2Amt = Slab2Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf RunLength >= Slab(4) And RunLength <= Slab(5) Then
-                                        Slab3Amt = Slab3Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, CurrencySetting.CurrencyDecimalPlace)
+                                        Slab3Amt = Slab3Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf RunLength >= Slab(6) And RunLength <= Slab(7) Then
-                                        Slab4Amt = Slab4Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, CurrencySetting.CurrencyDecimalPlace)
+                                        Slab4Amt = Slab4Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf RunLength >= Slab(7) + 1 Then
-                                        Slab5Amt = Slab5Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, CurrencySetting.CurrencyDecimalPlace)
+                                        Slab5Amt = Slab5Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     End If
                                 ElseIf NoOfSlab = 5 Then
                                     If RunLength >= Slab(0) And RunLength <= Slab(1) Then
-                                        Slab1Amt = Slab1Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, CurrencySetting.CurrencyDecimalPlace)
+                                        Slab1Amt = Slab1Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf RunLength >= Slab(2) And RunLength <= Slab(3) Then
-                                        Slab2Amt = Slab2Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, CurrencySetting.CurrencyDecimalPlace)
+                                        Slab2Amt = Slab2Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf RunLength >= Slab(4) And RunLength <= Slab(5) Then
-                                        Slab3Amt = Slab3Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, CurrencySetting.CurrencyDecimalPlace)
+                                        Slab3Amt = Slab3Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf RunLength >= Slab(6) And RunLength <= Slab(7) Then
-                                        Slab4Amt = Slab4Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, CurrencySetting.CurrencyDecimalPlace)
+                                        Slab4Amt = Slab4Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf RunLength >= Slab(8) And RunLength <= Slab(9) Then
-                                        Slab5Amt = Slab5Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, CurrencySetting.CurrencyDecimalPlace)
+                                        Slab5Amt = Slab5Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     ElseIf RunLength >= Slab(9) + 1 Then
-                                        TotalSlab5 = TotalSlab5 + Format_Number(MyRecordSet3.Fields("Vchamt").Value, CurrencySetting.CurrencyDecimalPlace)
+                                        TotalSlab5 = TotalSlab5 + Format_Number(MyRecordSet3.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     End If
                                 End If
                             End If
@@ -561,53 +561,53 @@ Partial Public Class OutStandRepModule
                             ' Rows after the first always count at their full voucher amount.
                             If NoOfSlab = 1 Then
                                 If RunLength >= Slab(0) And RunLength <= Slab(1) Then
-                                    Slab1Amt = Slab1Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, CurrencySetting.CurrencyDecimalPlace)
+                                    Slab1Amt = Slab1Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 ElseIf RunLength >= Slab(1) + 1 Then
-                                    Slab2Amt = Slab2Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, CurrencySetting.CurrencyDecimalPlace)
+                                    Slab2Amt = Slab2Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 End If
                             ElseIf NoOfSlab = 2 Then
                                 If RunLength >= Slab(0) And RunLength <= Slab(1) Then
-                                    Slab1Amt = Slab1Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, CurrencySetting.CurrencyDecimalPlace)
+                                    Slab1Amt = Slab1Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 ElseIf RunLength >= Slab(2) And RunLength <= Slab(3) Then
-                                    Slab2Amt = Slab2Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, CurrencySetting.CurrencyDecimalPlace)
+                                    Slab2Amt = Slab2Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 ElseIf RunLength >= Slab(3) + 1 Then
-                                    Slab3Amt = Slab3Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, CurrencySetting.CurrencyDecimalPlace)
+                                    Slab3Amt = Slab3Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 End If
                             ElseIf NoOfSlab = 3 Then
                                 If RunLength >= Slab(0) And RunLength <= Slab(1) Then
-                                    Slab1Amt = Slab1Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, CurrencySetting.CurrencyDecimalPlace)
+                                    Slab1Amt = Slab1Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 ElseIf RunLength >= Slab(2) And RunLength <= Slab(3) Then
-                                    Slab2Amt = Slab2Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, CurrencySetting.CurrencyDecimalPlace)
+                                    Slab2Amt = Slab2Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 ElseIf RunLength >= Slab(4) And RunLength <= Slab(5) Then
-                                    Slab3Amt = Slab3Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, CurrencySetting.CurrencyDecimalPlace)
+                                    Slab3Amt = Slab3Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 ElseIf RunLength >= Slab(5) + 1 Then
-                                    Slab4Amt = Slab4Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, CurrencySetting.CurrencyDecimalPlace)
+                                    Slab4Amt = Slab4Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 End If
                             ElseIf NoOfSlab = 4 Then
                                 If RunLength >= Slab(0) And RunLength <= Slab(1) Then
-                                    Slab1Amt = Slab1Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, CurrencySetting.CurrencyDecimalPlace)
+                                    Slab1Amt = Slab1Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 ElseIf RunLength >= Slab(2) And RunLength <= Slab(3) Then
-                                    Slab2Amt = Slab2Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, CurrencySetting.CurrencyDecimalPlace)
+                                    Slab2Amt = Slab2Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 ElseIf RunLength >= Slab(4) And RunLength <= Slab(5) Then
-                                    Slab3Amt = Slab3Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, CurrencySetting.CurrencyDecimalPlace)
+                                    Slab3Amt = Slab3Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 ElseIf RunLength >= Slab(6) And RunLength <= Slab(7) Then
-                                    Slab4Amt = Slab4Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, CurrencySetting.CurrencyDecimalPlace)
+                                    Slab4Amt = Slab4Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 ElseIf RunLength >= Slab(7) + 1 Then
-                                    Slab5Amt = Slab5Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, CurrencySetting.CurrencyDecimalPlace)
+                                    Slab5Amt = Slab5Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 End If
                             ElseIf NoOfSlab = 5 Then
                                 If RunLength >= Slab(0) And RunLength <= Slab(1) Then
-                                    Slab1Amt = Slab1Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, CurrencySetting.CurrencyDecimalPlace)
+                                    Slab1Amt = Slab1Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 ElseIf RunLength >= Slab(2) And RunLength <= Slab(3) Then
-                                    Slab2Amt = Slab2Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, CurrencySetting.CurrencyDecimalPlace)
+                                    Slab2Amt = Slab2Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 ElseIf RunLength >= Slab(4) And RunLength <= Slab(5) Then
-                                    Slab3Amt = Slab3Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, CurrencySetting.CurrencyDecimalPlace)
+                                    Slab3Amt = Slab3Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 ElseIf RunLength >= Slab(6) And RunLength <= Slab(7) Then
-                                    Slab4Amt = Slab4Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, CurrencySetting.CurrencyDecimalPlace)
+                                    Slab4Amt = Slab4Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 ElseIf RunLength >= Slab(8) And RunLength <= Slab(9) Then
-                                    Slab5Amt = Slab5Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, CurrencySetting.CurrencyDecimalPlace)
+                                    Slab5Amt = Slab5Amt + Format_Number(MyRecordSet3.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 ElseIf RunLength >= Slab(9) + 1 Then
-                                    TotalSlab5 = TotalSlab5 + Format_Number(MyRecordSet3.Fields("Vchamt").Value, CurrencySetting.CurrencyDecimalPlace)
+                                    TotalSlab5 = TotalSlab5 + Format_Number(MyRecordSet3.Fields("Vchamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 End If
                             End If
                         End If
@@ -631,7 +631,7 @@ Partial Public Class OutStandRepModule
                     ItemArr(0) = MyRecordSet1.Fields("name").Value
                     ' Shown with its sign reversed, so an outstanding receivable reads as a
                     ' positive amount.
-                    ItemArr(1) = Format_Number(ClosingBalance * -1.0, CurrencySetting.CurrencyDecimalPlace)
+                    ItemArr(1) = Format_Number(ClosingBalance * -1.0, DefaultInfoSettings.CurrencyDecimalPlace)
 
                     ' The footer holds text, so an empty entry is set to 0 before this row's
                     ' amount is added to it. Totals are rounded to the currency decimals at every
@@ -640,132 +640,132 @@ Partial Public Class OutStandRepModule
                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then
                         Throw_Total_Footer(1) = 0
                     End If
-                    Throw_Total_Footer(1) = Format_Number(Throw_Total_Footer(1) + (ClosingBalance * -1.0), CurrencySetting.CurrencyDecimalPlace)
+                    Throw_Total_Footer(1) = Format_Number(Throw_Total_Footer(1) + (ClosingBalance * -1.0), DefaultInfoSettings.CurrencyDecimalPlace)
 
                     If NoOfSlab = 1 Then
-                        ItemArr(2) = Format_Number(Slab1Amt, CurrencySetting.CurrencyDecimalPlace)
+                        ItemArr(2) = Format_Number(Slab1Amt, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then
                             Throw_Total_Footer(2) = 0
                         End If
-                        Throw_Total_Footer(2) = Format_Number(Throw_Total_Footer(2) + Slab1Amt, CurrencySetting.CurrencyDecimalPlace)
+                        Throw_Total_Footer(2) = Format_Number(Throw_Total_Footer(2) + Slab1Amt, DefaultInfoSettings.CurrencyDecimalPlace)
 
                         ' With one range, only Slab1Amt and Slab2Amt are ever filled. The other
                         ' buckets stay at the 0 set for this account, so adding them in changes
                         ' nothing. The same holds for the open-ended column of each smaller range
                         ' count.
-                        ItemArr(3) = Format_Number(Slab2Amt + Slab3Amt + Slab4Amt + Slab5Amt + TotalSlab5, CurrencySetting.CurrencyDecimalPlace)
+                        ItemArr(3) = Format_Number(Slab2Amt + Slab3Amt + Slab4Amt + Slab5Amt + TotalSlab5, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then
                             Throw_Total_Footer(3) = 0
                         End If
-                        Throw_Total_Footer(3) = Format_Number(Throw_Total_Footer(3) + (Slab2Amt + Slab3Amt + Slab4Amt + Slab5Amt + TotalSlab5), CurrencySetting.CurrencyDecimalPlace)
+                        Throw_Total_Footer(3) = Format_Number(Throw_Total_Footer(3) + (Slab2Amt + Slab3Amt + Slab4Amt + Slab5Amt + TotalSlab5), DefaultInfoSettings.CurrencyDecimalPlace)
                     ElseIf NoOfSlab = 2 Then
-                        ItemArr(2) = Format_Number(Slab1Amt, CurrencySetting.CurrencyDecimalPlace)
+                        ItemArr(2) = Format_Number(Slab1Amt, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then
                             Throw_Total_Footer(2) = 0
                         End If
-                        Throw_Total_Footer(2) = Format_Number(Throw_Total_Footer(2) + Slab1Amt, CurrencySetting.CurrencyDecimalPlace)
+                        Throw_Total_Footer(2) = Format_Number(Throw_Total_Footer(2) + Slab1Amt, DefaultInfoSettings.CurrencyDecimalPlace)
 
-                        ItemArr(3) = Format_Number(Slab2Amt, CurrencySetting.CurrencyDecimalPlace)
+                        ItemArr(3) = Format_Number(Slab2Amt, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then
                             Throw_Total_Footer(3) = 0
                         End If
-                        Throw_Total_Footer(3) = Format_Number(Throw_Total_Footer(3) + Slab2Amt, CurrencySetting.CurrencyDecimalPlace)
+                        Throw_Total_Footer(3) = Format_Number(Throw_Total_Footer(3) + Slab2Amt, DefaultInfoSettings.CurrencyDecimalPlace)
 
-                        ItemArr(4) = Format_Number(Slab3Amt + Slab4Amt + Slab5Amt + TotalSlab5, CurrencySetting.CurrencyDecimalPlace)
+                        ItemArr(4) = Format_Number(Slab3Amt + Slab4Amt + Slab5Amt + TotalSlab5, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(4))) = 0 Then
                             Throw_Total_Footer(4) = 0
                         End If
-                        Throw_Total_Footer(4) = Format_Number(Throw_Total_Footer(4) + (Slab3Amt + Slab4Amt + Slab5Amt + TotalSlab5), CurrencySetting.CurrencyDecimalPlace)
+                        Throw_Total_Footer(4) = Format_Number(Throw_Total_Footer(4) + (Slab3Amt + Slab4Amt + Slab5Amt + TotalSlab5), DefaultInfoSettings.CurrencyDecimalPlace)
                     ElseIf NoOfSlab = 3 Then
-                        ItemArr(2) = Format_Number(Slab1Amt, CurrencySetting.CurrencyDecimalPlace)
+                        ItemArr(2) = Format_Number(Slab1Amt, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then
                             Throw_Total_Footer(2) = 0
                         End If
-                        Throw_Total_Footer(2) = Format_Number(Throw_Total_Footer(2) + Slab1Amt, CurrencySetting.CurrencyDecimalPlace)
+                        Throw_Total_Footer(2) = Format_Number(Throw_Total_Footer(2) + Slab1Amt, DefaultInfoSettings.CurrencyDecimalPlace)
 
-                        ItemArr(3) = Format_Number(Slab2Amt, CurrencySetting.CurrencyDecimalPlace)
+                        ItemArr(3) = Format_Number(Slab2Amt, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then
                             Throw_Total_Footer(3) = 0
                         End If
-                        Throw_Total_Footer(3) = Format_Number(Throw_Total_Footer(3) + Slab2Amt, CurrencySetting.CurrencyDecimalPlace)
+                        Throw_Total_Footer(3) = Format_Number(Throw_Total_Footer(3) + Slab2Amt, DefaultInfoSettings.CurrencyDecimalPlace)
 
-                        ItemArr(4) = Format_Number(Slab3Amt, CurrencySetting.CurrencyDecimalPlace)
+                        ItemArr(4) = Format_Number(Slab3Amt, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(4))) = 0 Then
                             Throw_Total_Footer(4) = 0
                         End If
-                        Throw_Total_Footer(4) = Format_Number(Throw_Total_Footer(4) + Slab3Amt, CurrencySetting.CurrencyDecimalPlace)
+                        Throw_Total_Footer(4) = Format_Number(Throw_Total_Footer(4) + Slab3Amt, DefaultInfoSettings.CurrencyDecimalPlace)
 
-                        ItemArr(5) = Format_Number(Slab4Amt + Slab5Amt + TotalSlab5, CurrencySetting.CurrencyDecimalPlace)
+                        ItemArr(5) = Format_Number(Slab4Amt + Slab5Amt + TotalSlab5, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(5))) = 0 Then
                             Throw_Total_Footer(5) = 0
                         End If
-                        Throw_Total_Footer(5) = Format_Number(Throw_Total_Footer(5) + (Slab4Amt + Slab5Amt + TotalSlab5), CurrencySetting.CurrencyDecimalPlace)
+                        Throw_Total_Footer(5) = Format_Number(Throw_Total_Footer(5) + (Slab4Amt + Slab5Amt + TotalSlab5), DefaultInfoSettings.CurrencyDecimalPlace)
                     ElseIf NoOfSlab = 4 Then
-                        ItemArr(2) = Format_Number(Slab1Amt, CurrencySetting.CurrencyDecimalPlace)
+                        ItemArr(2) = Format_Number(Slab1Amt, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then
                             Throw_Total_Footer(2) = 0
                         End If
-                        Throw_Total_Footer(2) = Format_Number(Throw_Total_Footer(2) + Slab1Amt, CurrencySetting.CurrencyDecimalPlace)
+                        Throw_Total_Footer(2) = Format_Number(Throw_Total_Footer(2) + Slab1Amt, DefaultInfoSettings.CurrencyDecimalPlace)
 
-                        ItemArr(3) = Format_Number(Slab2Amt, CurrencySetting.CurrencyDecimalPlace)
+                        ItemArr(3) = Format_Number(Slab2Amt, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then
                             Throw_Total_Footer(3) = 0
                         End If
-                        Throw_Total_Footer(3) = Format_Number(Throw_Total_Footer(3) + Slab2Amt, CurrencySetting.CurrencyDecimalPlace)
+                        Throw_Total_Footer(3) = Format_Number(Throw_Total_Footer(3) + Slab2Amt, DefaultInfoSettings.CurrencyDecimalPlace)
 
-                        ItemArr(4) = Format_Number(Slab3Amt, CurrencySetting.CurrencyDecimalPlace)
+                        ItemArr(4) = Format_Number(Slab3Amt, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(4))) = 0 Then
                             Throw_Total_Footer(4) = 0
                         End If
-                        Throw_Total_Footer(4) = Format_Number(Throw_Total_Footer(4) + Slab3Amt, CurrencySetting.CurrencyDecimalPlace)
+                        Throw_Total_Footer(4) = Format_Number(Throw_Total_Footer(4) + Slab3Amt, DefaultInfoSettings.CurrencyDecimalPlace)
 
-                        ItemArr(5) = Format_Number(Slab4Amt, CurrencySetting.CurrencyDecimalPlace)
+                        ItemArr(5) = Format_Number(Slab4Amt, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(5))) = 0 Then
                             Throw_Total_Footer(5) = 0
                         End If
-                        Throw_Total_Footer(5) = Format_Number(Throw_Total_Footer(5) + Slab4Amt, CurrencySetting.CurrencyDecimalPlace)
+                        Throw_Total_Footer(5) = Format_Number(Throw_Total_Footer(5) + Slab4Amt, DefaultInfoSettings.CurrencyDecimalPlace)
 
-                        ItemArr(6) = Format_Number(Slab5Amt + TotalSlab5, CurrencySetting.CurrencyDecimalPlace)
+                        ItemArr(6) = Format_Number(Slab5Amt + TotalSlab5, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(6))) = 0 Then
                             Throw_Total_Footer(6) = 0
                         End If
-                        Throw_Total_Footer(6) = Format_Number(Throw_Total_Footer(6) + (Slab5Amt + TotalSlab5), CurrencySetting.CurrencyDecimalPlace)
+                        Throw_Total_Footer(6) = Format_Number(Throw_Total_Footer(6) + (Slab5Amt + TotalSlab5), DefaultInfoSettings.CurrencyDecimalPlace)
                     ElseIf NoOfSlab = 5 Then
-                        ItemArr(2) = Format_Number(Slab1Amt, CurrencySetting.CurrencyDecimalPlace)
+                        ItemArr(2) = Format_Number(Slab1Amt, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then
                             Throw_Total_Footer(2) = 0
                         End If
-                        Throw_Total_Footer(2) = Format_Number(Throw_Total_Footer(2) + Slab1Amt, CurrencySetting.CurrencyDecimalPlace)
+                        Throw_Total_Footer(2) = Format_Number(Throw_Total_Footer(2) + Slab1Amt, DefaultInfoSettings.CurrencyDecimalPlace)
 
-                        ItemArr(3) = Format_Number(Slab2Amt, CurrencySetting.CurrencyDecimalPlace)
+                        ItemArr(3) = Format_Number(Slab2Amt, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then
                             Throw_Total_Footer(3) = 0
                         End If
-                        Throw_Total_Footer(3) = Format_Number(Throw_Total_Footer(3) + Slab2Amt, CurrencySetting.CurrencyDecimalPlace)
+                        Throw_Total_Footer(3) = Format_Number(Throw_Total_Footer(3) + Slab2Amt, DefaultInfoSettings.CurrencyDecimalPlace)
 
-                        ItemArr(4) = Format_Number(Slab3Amt, CurrencySetting.CurrencyDecimalPlace)
+                        ItemArr(4) = Format_Number(Slab3Amt, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(4))) = 0 Then
                             Throw_Total_Footer(4) = 0
                         End If
-                        Throw_Total_Footer(4) = Format_Number(Throw_Total_Footer(4) + Slab3Amt, CurrencySetting.CurrencyDecimalPlace)
+                        Throw_Total_Footer(4) = Format_Number(Throw_Total_Footer(4) + Slab3Amt, DefaultInfoSettings.CurrencyDecimalPlace)
 
-                        ItemArr(5) = Format_Number(Slab4Amt, CurrencySetting.CurrencyDecimalPlace)
+                        ItemArr(5) = Format_Number(Slab4Amt, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(5))) = 0 Then
                             Throw_Total_Footer(5) = 0
                         End If
-                        Throw_Total_Footer(5) = Format_Number(Throw_Total_Footer(5) + Slab4Amt, CurrencySetting.CurrencyDecimalPlace)
+                        Throw_Total_Footer(5) = Format_Number(Throw_Total_Footer(5) + Slab4Amt, DefaultInfoSettings.CurrencyDecimalPlace)
 
-                        ItemArr(6) = Format_Number(Slab5Amt, CurrencySetting.CurrencyDecimalPlace)
+                        ItemArr(6) = Format_Number(Slab5Amt, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(6))) = 0 Then
                             Throw_Total_Footer(6) = 0
                         End If
-                        Throw_Total_Footer(6) = Format_Number(Throw_Total_Footer(6) + Slab5Amt, CurrencySetting.CurrencyDecimalPlace)
+                        Throw_Total_Footer(6) = Format_Number(Throw_Total_Footer(6) + Slab5Amt, DefaultInfoSettings.CurrencyDecimalPlace)
 
-                        ItemArr(7) = Format_Number(TotalSlab5, CurrencySetting.CurrencyDecimalPlace)
+                        ItemArr(7) = Format_Number(TotalSlab5, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(7))) = 0 Then
                             Throw_Total_Footer(7) = 0
                         End If
-                        Throw_Total_Footer(7) = Format_Number(Throw_Total_Footer(7) + TotalSlab5, CurrencySetting.CurrencyDecimalPlace)
+                        Throw_Total_Footer(7) = Format_Number(Throw_Total_Footer(7) + TotalSlab5, DefaultInfoSettings.CurrencyDecimalPlace)
                     End If
 
                     Call GetListItem(MastList, ItemArr, 0, 1, 1, 1, MyRecordSet1.Fields("Code").Value)

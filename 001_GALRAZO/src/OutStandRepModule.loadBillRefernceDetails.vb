@@ -30,12 +30,12 @@ Partial Public Class OutStandRepModule
 
 		Call AppGlobals.ProcessHeadersAndFooters(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 		Dim BranchFilter As String = ""
-		If AppGlobals.BranchSettings.EnableMultiBranch Then
+		If AppGlobals.InventorySettings.EnableMultiBranch Then
 			If ReportState.ReportBranchName <> "ALL" Then
 				If ReportState.ReportBranchGroup = "ONE" Then
-					BranchFilter = " and MultiBranch = " & AppGlobals.MasterSrv.MasterName2Code(ReportState.ReportBranchName, 24)
+					BranchFilter = " and MultiBranch = " & AppGlobals.MasterData.MasterName2Code(ReportState.ReportBranchName, 24)
 				ElseIf ReportState.ReportBranchGroup = "GROUP" Then
-					BranchFilter = " and MultiBranch = " & AppGlobals.MasterSrv.MasterName2Code(ReportState.ReportBranchName, 23)
+					BranchFilter = " and MultiBranch = " & AppGlobals.MasterData.MasterName2Code(ReportState.ReportBranchName, 23)
 				End If
 			End If
 		End If
@@ -80,13 +80,13 @@ Partial Public Class OutStandRepModule
 			FilterString = FilterString & "  where refno = '" & Replace(ReportFilters(2), "'", "''") & "' "
 		ElseIf ReportFilters(0) = "Y" Then
 			' The branch filter is appended only in this single-account mode.
-			FilterString = FilterString & "  where refno = '" & Replace(ReportFilters(2), "'", "''") & "' and mastercode in ( " & AppGlobals.MasterSrv.MasterName2Code(ReportFilters(1), 2) & ") " & BranchFilter
+			FilterString = FilterString & "  where refno = '" & Replace(ReportFilters(2), "'", "''") & "' and mastercode in ( " & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 2) & ") " & BranchFilter
 		End If
 		FilterString = FilterString & " order by dated"
 
 		Dim RSet As ADODB.Recordset
 		RSet = New ADODB.Recordset
-		RSet = AppGlobals.QueryExec.RunSqlQueryReturn(FilterString)
+		RSet = AppGlobals.QueryExecutor.RunSqlQueryReturn(FilterString)
 
 
 		Dim VchNo As String = ""
@@ -145,7 +145,7 @@ Partial Public Class OutStandRepModule
 					DumArr(1) = Trim(RSet.Fields("vchno").Value)
 				End If
 
-				DumArr(2) = AppGlobals.MasterSrv.Vchtype2ShortName(RSet.Fields("vchtype").Value)
+				DumArr(2) = AppGlobals.MasterData.Vchtype2ShortName(RSet.Fields("vchtype").Value)
 
 				If ReportState.Comp_CompanyDateType = Common_CompanyDateType Then
 					DumArr(3) = DateConvert(RSet.Fields("dated").Value)
@@ -238,7 +238,7 @@ Partial Public Class OutStandRepModule
 					DumArr(0) = Trim(RSet.Fields("vchno").Value)
 				End If
 
-				DumArr(1) = AppGlobals.MasterSrv.Vchtype2ShortName(RSet.Fields("vchtype").Value)
+				DumArr(1) = AppGlobals.MasterData.Vchtype2ShortName(RSet.Fields("vchtype").Value)
 
 				If ReportState.Comp_CompanyDateType = Common_CompanyDateType Then
 					DumArr(2) = DateConvert(RSet.Fields("dated").Value)
@@ -316,7 +316,7 @@ Partial Public Class OutStandRepModule
 			' The closing balance is the signed sum of the amounts, unlike the column totals of
 			' absolute values. Entries of +5000 and -3000 give a closing of 2000 while the columns
 			' show 5000 and 3000.
-			RSet2 = AppGlobals.QueryExec.RunSqlQueryReturn("select sum(amount) as closing ,refno from masteropening where refno = '" & Replace(ReportFilters(2), "'", "''") & "' and mastercode in (" & AppGlobals.MasterSrv.MasterName2Code(ReportFilters(1), 2) & ") " & BranchFilter & " group by refno ")
+			RSet2 = AppGlobals.QueryExecutor.RunSqlQueryReturn("select sum(amount) as closing ,refno from masteropening where refno = '" & Replace(ReportFilters(2), "'", "''") & "' and mastercode in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 2) & ") " & BranchFilter & " group by refno ")
 			Do While RSet2.EOF = False
 
 				If IsDBNull(RSet2.Fields("refno").Value) Then

@@ -156,7 +156,7 @@ Partial Public Class OutStandRepModule
         End If
 
         Dim msRs As New ADODB.Recordset
-        msRs = ExecQuery.RunSqlQueryReturn(QryStr, 1)
+        msRs = QueryExecutor.RunSqlQueryReturn(QryStr, 1)
         Dim StrBilldetails As String = ""
 
         ' A single account gets no heading rows, and its on-account and ledger balance figures go
@@ -365,7 +365,7 @@ Partial Public Class OutStandRepModule
                 tmpstr = tmpstr & " and vchtype>0 ) as refamt "
                 tmpstr = tmpstr & " ,(select sum(amount) from masteropening where mastercode=master1.code  and vchtype=0) as refamt1"
                 tmpstr = tmpstr & " from master1 where code in (select code from master1 where mastertype=2 and (name='" & Replace(CStr(ReportFilters(2)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(2)), "'", "''") & "'))"
-                mrstmp = ExecQuery.RunSqlQueryReturn(tmpstr, 1)
+                mrstmp = QueryExecutor.RunSqlQueryReturn(tmpstr, 1)
                 ' More than one master can match by name or alias. The label is overwritten on
                 ' each pass, so it ends up showing the last matching account.
                 Do While Not mrstmp.EOF
@@ -638,7 +638,7 @@ Partial Public Class OutStandRepModule
                         ' CheckCode is the numeric code of the account just finished, so the query
                         ' returns only that master.
                         tmpstr = tmpstr & "  from master1 where code in (" & CheckCode & "  )"
-                        mrstmp = ExecQuery.RunSqlQueryReturn(tmpstr, 1)
+                        mrstmp = QueryExecutor.RunSqlQueryReturn(tmpstr, 1)
 
                         Do While Not mrstmp.EOF
 

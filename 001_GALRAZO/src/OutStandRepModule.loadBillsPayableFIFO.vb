@@ -58,14 +58,14 @@ Partial Public Class OutStandRepModule
         FilterVchtypeStr = " Vchtype not in (" & 12 & "," & 13 & "," & VchType.OP_Bill & "," & VchType.OP_Receipt & "," & VchType.Stock_Journal & ",36 "
         ' Material issue, material receipt and stock transfer vouchers count towards balances only
         ' when pure inventory vouchers are on and that kind is enabled.
-        If InvSetup.AccountingPureInventoryVch = True Then
-            If InvSetup.udtInvPureInventoryDet.EnablePureInvMatIssue = False Then
+        If InventorySettings.AccountingPureInventoryVch = True Then
+            If InventorySettings.udtInvPureInventoryDet.EnablePureInvMatIssue = False Then
                 FilterVchtypeStr = FilterVchtypeStr & "," & VchType.Stock_MatIssue
             End If
-            If InvSetup.udtInvPureInventoryDet.EnablePureInvMatRece = False Then
+            If InventorySettings.udtInvPureInventoryDet.EnablePureInvMatRece = False Then
                 FilterVchtypeStr = FilterVchtypeStr & "," & VchType.Stock_MatReceipt
             End If
-            If InvSetup.udtInvPureInventoryDet.EnablePureInvStkTrans = False Then
+            If InventorySettings.udtInvPureInventoryDet.EnablePureInvStkTrans = False Then
                 FilterVchtypeStr = FilterVchtypeStr & "," & VchType.StockTransfer
             End If
         Else
@@ -79,7 +79,7 @@ Partial Public Class OutStandRepModule
         If ReportFilters.Item(0) = "ALL" Then
             DQry = DQry & ""
         ElseIf ReportFilters.Item(0) = "ONE" Then
-            DQry = DQry & " and code in(" & MasterSrv.MasterName2Code(ReportFilters.Item(2), 2, 0) & ")"
+            DQry = DQry & " and code in(" & MasterData.MasterName2Code(ReportFilters.Item(2), 2, 0) & ")"
         ElseIf ReportFilters.Item(0) = "GROUP" Then 'GROUP
             DQry = DQry & " and  parentgrp in (" & Group2SubGroupCodes(ReportFilters.Item(1), False) & "-1) "
         ElseIf ReportFilters.Item(0) = "SELECTED" Then 'SELECTED
@@ -185,7 +185,7 @@ Partial Public Class OutStandRepModule
                             ' opening amount.
                             If OB > 0 Then
                                 If lastmastercode <> account.Fields.Item("code").Value Then
-                                    SubItems(0) = MasterSrv.MasterCode2Name(account.Fields.Item("code").Value)
+                                    SubItems(0) = MasterData.MasterCode2Name(account.Fields.Item("code").Value)
                                 Else
                                     SubItems(0) = ""
                                 End If
@@ -214,7 +214,7 @@ Partial Public Class OutStandRepModule
                                 lst = New ListViewItem(SubItems)
                                 ' The tag format is account code;0;0; which tells the opening row
                                 ' apart from the voucher rows.
-                                lst.Tag = MasterSrv.MasterName2Code(MasterSrv.MasterCode2Name(account.Fields.Item("code").Value), 2, 0) & ";0;0;"
+                                lst.Tag = MasterData.MasterName2Code(MasterData.MasterCode2Name(account.Fields.Item("code").Value), 2, 0) & ";0;0;"
                                 MastList.Items.Add(lst)
                             End If
                             Obal.MoveNext()
@@ -269,7 +269,7 @@ Partial Public Class OutStandRepModule
                             End If
                             lastmastercode = Pendelbill.Fields.Item("mastercode1").Value
                             SubItems(1) = Trim(Pendelbill.Fields.Item("vchno").Value)
-                            SubItems(2) = MasterSrv.Vchtype2ShortName(Pendelbill.Fields.Item("vchtype").Value)
+                            SubItems(2) = MasterData.Vchtype2ShortName(Pendelbill.Fields.Item("vchtype").Value)
                             SubItems(3) = Date_Str
                             SubItems(4) = ConvDbl2Str(Pendelbill.Fields.Item("Vchamt").Value, CompSetup.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0

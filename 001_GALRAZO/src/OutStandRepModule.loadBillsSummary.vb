@@ -50,13 +50,13 @@ Partial Public Class OutStandRepModule
         ClearHeaderFooter(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
         compcond = ""
-        If BranchConfig.EnableMultiBranch Then
+        If InventorySettings.EnableMultiBranch Then
 
             If Not AppGlobals.ReportBranchName = "ALL" Then
                 If AppGlobals.ReportBranchGroup = "ONE" Then
-                    compcond = " and MultiBranch = " + CStr(MasterLookup.MasterName2Code(AppGlobals.ReportBranchName, 24, 0))
+                    compcond = " and MultiBranch = " + CStr(MasterData.MasterName2Code(AppGlobals.ReportBranchName, 24, 0))
                 ElseIf AppGlobals.ReportBranchGroup = "GROUP" Then
-                    compcond = " and MultiBranch = " + CStr(MasterLookup.MasterName2Code(AppGlobals.ReportBranchName, 23, 0))
+                    compcond = " and MultiBranch = " + CStr(MasterData.MasterName2Code(AppGlobals.ReportBranchName, 23, 0))
                 End If
             End If
 
@@ -104,7 +104,7 @@ Partial Public Class OutStandRepModule
         End If
 
         If ReportFilters(0) = "ONE" Then
-            mastcode = " = " & MasterLookup.MasterName2Code(CStr(ReportFilters(2)), 2, 0)
+            mastcode = " = " & MasterData.MasterName2Code(CStr(ReportFilters(2)), 2, 0)
         ElseIf ReportFilters(0) = "GROUP" Then
             mastcode = " in (select m1.code from master1 as m1 where m1.parentgrp in (" & GetGroupUnder(ReportFilters(1), False) & "-1) ) "
 
@@ -113,13 +113,13 @@ Partial Public Class OutStandRepModule
         ElseIf ReportFilters(0) = "SELECTED" Then
             mastcode = " in (" & AppGlobals.TempSelectedAccount & ") "
         ElseIf ReportFilters(0) = "CATEGORY" Then
-            mastcode = " in (select mastercode from mastercategory where catecode=" & CStr(MasterLookup.MasterName2Code(CStr(ReportFilters(2)), 101, 0)) & ") "
+            mastcode = " in (select mastercode from mastercategory where catecode=" & CStr(MasterData.MasterName2Code(CStr(ReportFilters(2)), 101, 0)) & ") "
         End If
 
         MastList.BeginUpdate()
         sql = "select " & ReportFilters(4) & " as PartyName ,name,code,t18 from master1 where b1=-1 and code " & mastcode & " order by " & ReportFilters(4) & " "
         RstObj0101 = New ADODB.Recordset
-        RstObj0101 = QueryRunner.RunSqlQueryReturn(sql, 1)
+        RstObj0101 = QueryExecutor.RunSqlQueryReturn(sql, 1)
         tmpint = 1
         While Not RstObj0101.EOF
             If AppGlobals.reportAbort = True Then
@@ -147,7 +147,7 @@ Partial Public Class OutStandRepModule
                 " as v"
 
             RstObj00 = New ADODB.Recordset
-            RstObj00 = QueryRunner.RunSqlQueryReturn(sqlstr00, 1)
+            RstObj00 = QueryExecutor.RunSqlQueryReturn(sqlstr00, 1)
 
             Do Until RstObj00.EOF
                 Dim DrBill, DrBillAdj As Double
@@ -172,7 +172,7 @@ Partial Public Class OutStandRepModule
                  " and mastercode=" & RstObj0101.Fields("code").Value & " and creditamount>0 and method in('new ref.','Append Ref.','Advance') and amount<0 group by refcode,mastercode)" & _
                  " as v"
             RstObj0 = New ADODB.Recordset
-            RstObj0 = QueryRunner.RunSqlQueryReturn(sqlstr0, 1)
+            RstObj0 = QueryExecutor.RunSqlQueryReturn(sqlstr0, 1)
 
             Do Until RstObj0.EOF
                 Dim crBill, CrBillAdj As Double
@@ -191,7 +191,7 @@ Partial Public Class OutStandRepModule
             sqlstr1 = "select sum(amount) as netamt from masteropening where mastercode=" & RstObj0101.Fields("code").Value & " "
             sqlstr1 = sqlstr1 & "   and dated <= " & _D(CDate(ReportFilters(3)), 0, False) & " " & compcond
             RstObj1 = New ADODB.Recordset
-            RstObj1 = QueryRunner.RunSqlQueryReturn(sqlstr1, 1)
+            RstObj1 = QueryExecutor.RunSqlQueryReturn(sqlstr1, 1)
             Do Until RstObj1.EOF
                 If Not IsDBNull(RstObj1.Fields("netamt").Value) Then
                     NetAmount = CDbl(RstObj1.Fields("netamt").Value)
@@ -216,7 +216,7 @@ Partial Public Class OutStandRepModule
             sqlstr2 = sqlstr2 & ") as v"
 
             RstObj2 = New ADODB.Recordset
-            RstObj2 = QueryRunner.RunSqlQueryReturn(sqlstr2, 1)
+            RstObj2 = QueryExecutor.RunSqlQueryReturn(sqlstr2, 1)
             Do Until RstObj2.EOF
                 If Not IsDBNull(RstObj2.Fields("onacc").Value) Then
                     onacc = CDbl(RstObj2.Fields("onacc").Value)
@@ -234,7 +234,7 @@ Partial Public Class OutStandRepModule
 
             sqlstr3 = sqlstr3 & ") as v"
             RstObj2 = New ADODB.Recordset
-            RstObj2 = QueryRunner.RunSqlQueryReturn(sqlstr3, 1)
+            RstObj2 = QueryExecutor.RunSqlQueryReturn(sqlstr3, 1)
             Do Until RstObj2.EOF
                 If Not IsDBNull(RstObj2.Fields("ledgerbal").Value) Then
                     Ledgerbal = CDbl(RstObj2.Fields("ledgerbal").Value)
@@ -256,35 +256,35 @@ Partial Public Class OutStandRepModule
                 End If
 
                 If BillRec < 0 Then
-                    ListRowStr(ListRowCnt) = mygridcolnumberformat(BillRec * -1, CurrencyConfig.CurrencyDecimalPlace)
+                    ListRowStr(ListRowCnt) = mygridcolnumberformat(BillRec * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(ListRowCnt))) = 0 Then
                         Throw_Total_Footer(ListRowCnt) = 0
                     End If
-                    Throw_Total_Footer(ListRowCnt) = mygridcolnumberformat(CDbl(Throw_Total_Footer(ListRowCnt)) + CDbl(BillRec * -1), CurrencyConfig.CurrencyDecimalPlace)
+                    Throw_Total_Footer(ListRowCnt) = mygridcolnumberformat(CDbl(Throw_Total_Footer(ListRowCnt)) + CDbl(BillRec * -1), DefaultInfoSettings.CurrencyDecimalPlace)
                 Else
 
-                    ListRowStr(ListRowCnt) = mygridcolnumberformat(BillRec, CurrencyConfig.CurrencyDecimalPlace)
+                    ListRowStr(ListRowCnt) = mygridcolnumberformat(BillRec, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(ListRowCnt))) = 0 Then
                         Throw_Total_Footer(ListRowCnt) = 0
                     End If
-                    Throw_Total_Footer(ListRowCnt) = mygridcolnumberformat(CDbl(Throw_Total_Footer(ListRowCnt)) + CDbl(BillRec), CurrencyConfig.CurrencyDecimalPlace)
+                    Throw_Total_Footer(ListRowCnt) = mygridcolnumberformat(CDbl(Throw_Total_Footer(ListRowCnt)) + CDbl(BillRec), DefaultInfoSettings.CurrencyDecimalPlace)
 
                 End If
 
                 ListRowCnt = ListRowCnt + 1
                 If BillPay < 0 Then
-                    ListRowStr(ListRowCnt) = mygridcolnumberformat(BillPay * -1, CurrencyConfig.CurrencyDecimalPlace)
+                    ListRowStr(ListRowCnt) = mygridcolnumberformat(BillPay * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(ListRowCnt))) = 0 Then
                         Throw_Total_Footer(ListRowCnt) = 0
                     End If
-                    Throw_Total_Footer(ListRowCnt) = mygridcolnumberformat(CDbl(Throw_Total_Footer(ListRowCnt)) + CDbl(BillPay * -1), CurrencyConfig.CurrencyDecimalPlace)
+                    Throw_Total_Footer(ListRowCnt) = mygridcolnumberformat(CDbl(Throw_Total_Footer(ListRowCnt)) + CDbl(BillPay * -1), DefaultInfoSettings.CurrencyDecimalPlace)
                 Else
 
-                    ListRowStr(ListRowCnt) = mygridcolnumberformat(BillPay, CurrencyConfig.CurrencyDecimalPlace)
+                    ListRowStr(ListRowCnt) = mygridcolnumberformat(BillPay, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(ListRowCnt))) = 0 Then
                         Throw_Total_Footer(ListRowCnt) = 0
                     End If
-                    Throw_Total_Footer(ListRowCnt) = mygridcolnumberformat(CDbl(Throw_Total_Footer(ListRowCnt)) + CDbl(BillPay), CurrencyConfig.CurrencyDecimalPlace)
+                    Throw_Total_Footer(ListRowCnt) = mygridcolnumberformat(CDbl(Throw_Total_Footer(ListRowCnt)) + CDbl(BillPay), DefaultInfoSettings.CurrencyDecimalPlace)
 
                 End If
 
@@ -294,7 +294,7 @@ Partial Public Class OutStandRepModule
                 If Len(Trim(Throw_Total_Footer(ListRowCnt))) = 0 Then
                     Throw_Total_Footer(ListRowCnt) = 0
                 End If
-                Throw_Total_Footer(ListRowCnt) = mygridcolnumberformat(CDbl(Throw_Total_Footer(ListRowCnt)) + CDbl(NetAmount * -1), CurrencyConfig.CurrencyDecimalPlace)
+                Throw_Total_Footer(ListRowCnt) = mygridcolnumberformat(CDbl(Throw_Total_Footer(ListRowCnt)) + CDbl(NetAmount * -1), DefaultInfoSettings.CurrencyDecimalPlace)
 
 
                 ListRowCnt = ListRowCnt + 1
@@ -303,7 +303,7 @@ Partial Public Class OutStandRepModule
                 If Len(Trim(Throw_Total_Footer(ListRowCnt))) = 0 Then
                     Throw_Total_Footer(ListRowCnt) = 0
                 End If
-                Throw_Total_Footer(ListRowCnt) = mygridcolnumberformat(CDbl(Throw_Total_Footer(ListRowCnt)) + CDbl(onacc), CurrencyConfig.CurrencyDecimalPlace)
+                Throw_Total_Footer(ListRowCnt) = mygridcolnumberformat(CDbl(Throw_Total_Footer(ListRowCnt)) + CDbl(onacc), DefaultInfoSettings.CurrencyDecimalPlace)
 
 
                 ListRowCnt = ListRowCnt + 1
@@ -312,7 +312,7 @@ Partial Public Class OutStandRepModule
                 If Len(Trim(Throw_Total_Footer(ListRowCnt))) = 0 Then
                     Throw_Total_Footer(ListRowCnt) = 0
                 End If
-                Throw_Total_Footer(ListRowCnt) = mygridcolnumberformat(CDbl(Throw_Total_Footer(ListRowCnt)) + CDbl(Ledgerbal), CurrencyConfig.CurrencyDecimalPlace)
+                Throw_Total_Footer(ListRowCnt) = mygridcolnumberformat(CDbl(Throw_Total_Footer(ListRowCnt)) + CDbl(Ledgerbal), DefaultInfoSettings.CurrencyDecimalPlace)
 
                 ListRowCnt = ListRowCnt + 1
 

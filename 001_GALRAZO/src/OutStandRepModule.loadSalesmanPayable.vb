@@ -274,7 +274,7 @@ Partial Public Class OutStandRepModule
         result2 = 0
         totalLen = 0
         rs = New ADODB.Recordset
-        rs = ExecQuery.RunSqlQueryReturn(sqlstr, 1)
+        rs = QueryExecutor.RunSqlQueryReturn(sqlstr, 1)
         recno = 1
         While rs.EOF = False
 

@@ -348,7 +348,7 @@ Partial Public Class OutStandRepModule
         Dim SpRs_AccEntry As ADODB.Recordset
         SpRs_AccEntry = New ADODB.Recordset
 
-        SpRs_AccEntry = QueryRunner.RunSqlQueryReturn(temp_query, 1)
+        SpRs_AccEntry = QueryExecutor.RunSqlQueryReturn(temp_query, 1)
         RowCnt = 1
         Do While Not SpRs_AccEntry.EOF
             If AppGlobals.reportAbort = True Then

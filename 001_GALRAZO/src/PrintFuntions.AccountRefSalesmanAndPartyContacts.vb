@@ -114,7 +114,7 @@ Partial Public Class PrintFuntions
             Dim TmprsGetDistinctcode1 As New ADODB.Recordset
             ' A separate recordset from QueryExecutor2 holds the ItemCode, so reading it does not
             ' disturb Recordset2, which is closed and reopened below.
-            TmprsGetDistinctcode1 = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(StrGetDistinctcode, 1)
+            TmprsGetDistinctcode1 = AppGlobals.QueryExecutor.RunTmpSqlQueryReturn(StrGetDistinctcode, 1)
             Dim vTmpDistinctcode As Long = 0
             If TmprsGetDistinctcode1.RecordCount > 0 Then
                 If IsDBNull(TmprsGetDistinctcode1.Fields("ItemCode").Value) = False Then
@@ -166,7 +166,7 @@ Partial Public Class PrintFuntions
             ' here.
             StrGetDistinctcode = "select ItemCode from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim TmprsGetDistinctcode1 As New ADODB.Recordset
-            TmprsGetDistinctcode1 = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(StrGetDistinctcode, 1)
+            TmprsGetDistinctcode1 = AppGlobals.QueryExecutor.RunTmpSqlQueryReturn(StrGetDistinctcode, 1)
             Dim vTmpDistinctcode As Long = 0
             If TmprsGetDistinctcode1.RecordCount > 0 Then
                 If IsDBNull(TmprsGetDistinctcode1.Fields("ItemCode").Value) = False Then
@@ -211,7 +211,7 @@ Partial Public Class PrintFuntions
             ' code 0.
             StrGetDistinctcode = "select ItemCode from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim TmprsGetDistinctcode1 As New ADODB.Recordset
-            TmprsGetDistinctcode1 = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(StrGetDistinctcode, 1)
+            TmprsGetDistinctcode1 = AppGlobals.QueryExecutor.RunTmpSqlQueryReturn(StrGetDistinctcode, 1)
             Dim vTmpDistinctcode As Long = 0
             If TmprsGetDistinctcode1.RecordCount > 0 Then
                 If IsDBNull(TmprsGetDistinctcode1.Fields("ItemCode").Value) = False Then
@@ -253,7 +253,7 @@ Partial Public Class PrintFuntions
         Else
             StrGetDistinctcode = "select ItemCode from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim TmprsGetDistinctcode1 As New ADODB.Recordset
-            TmprsGetDistinctcode1 = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(StrGetDistinctcode, 1)
+            TmprsGetDistinctcode1 = AppGlobals.QueryExecutor.RunTmpSqlQueryReturn(StrGetDistinctcode, 1)
             Dim vTmpDistinctcode As Long = 0
             If TmprsGetDistinctcode1.RecordCount > 0 Then
                 If IsDBNull(TmprsGetDistinctcode1.Fields("ItemCode").Value) = False Then
@@ -297,7 +297,7 @@ Partial Public Class PrintFuntions
         Else
             StrGetDistinctcode = "select ItemCode from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim TmprsGetDistinctcode1 As New ADODB.Recordset
-            TmprsGetDistinctcode1 = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(StrGetDistinctcode, 1)
+            TmprsGetDistinctcode1 = AppGlobals.QueryExecutor.RunTmpSqlQueryReturn(StrGetDistinctcode, 1)
             Dim vTmpDistinctcode As Long = 0
             If TmprsGetDistinctcode1.RecordCount > 0 Then
                 If IsDBNull(TmprsGetDistinctcode1.Fields("ItemCode").Value) = False Then
@@ -342,7 +342,7 @@ Partial Public Class PrintFuntions
         Else
             StrGetDistinctcode = "select ItemCode from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim TmprsGetDistinctcode1 As New ADODB.Recordset
-            TmprsGetDistinctcode1 = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(StrGetDistinctcode, 1)
+            TmprsGetDistinctcode1 = AppGlobals.QueryExecutor.RunTmpSqlQueryReturn(StrGetDistinctcode, 1)
             Dim vTmpDistinctcode As Long = 0
             If TmprsGetDistinctcode1.RecordCount > 0 Then
                 If IsDBNull(TmprsGetDistinctcode1.Fields("ItemCode").Value) = False Then
@@ -384,7 +384,7 @@ Partial Public Class PrintFuntions
         Else
             StrGetDistinctcode = "select ItemCode from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim TmprsGetDistinctcode1 As New ADODB.Recordset
-            TmprsGetDistinctcode1 = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(StrGetDistinctcode, 1)
+            TmprsGetDistinctcode1 = AppGlobals.QueryExecutor.RunTmpSqlQueryReturn(StrGetDistinctcode, 1)
             Dim vTmpDistinctcode As Long = 0
             If TmprsGetDistinctcode1.RecordCount > 0 Then
                 If IsDBNull(TmprsGetDistinctcode1.Fields("ItemCode").Value) = False Then
@@ -427,7 +427,7 @@ Partial Public Class PrintFuntions
         Else
             StrGetDistinctcode = "select ItemCode from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim TmprsGetDistinctcode1 As New ADODB.Recordset
-            TmprsGetDistinctcode1 = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(StrGetDistinctcode, 1)
+            TmprsGetDistinctcode1 = AppGlobals.QueryExecutor.RunTmpSqlQueryReturn(StrGetDistinctcode, 1)
             Dim vTmpDistinctcode As Long = 0
             If TmprsGetDistinctcode1.RecordCount > 0 Then
                 If IsDBNull(TmprsGetDistinctcode1.Fields("ItemCode").Value) = False Then
@@ -470,7 +470,7 @@ Partial Public Class PrintFuntions
         Else
             StrGetDistinctcode = "select ItemCode from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim TmprsGetDistinctcode1 As New ADODB.Recordset
-            TmprsGetDistinctcode1 = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(StrGetDistinctcode, 1)
+            TmprsGetDistinctcode1 = AppGlobals.QueryExecutor.RunTmpSqlQueryReturn(StrGetDistinctcode, 1)
             Dim vTmpDistinctcode As Long = 0
             If TmprsGetDistinctcode1.RecordCount > 0 Then
                 If IsDBNull(TmprsGetDistinctcode1.Fields("ItemCode").Value) = False Then

@@ -354,10 +354,10 @@ Partial Public Class PrintFuntions
         End If
         ' These settings are read once per call, so every row in the result uses the same
         ' parameter count and the same lot and barcode choices.
-        NumberofParameter = AppGlobals.AppSettings.udtInvParameterDet.NumberofParameter
-        blnLotNumber = AppGlobals.AppSettings.udtInvParameterDet.MaintainLotNumber
-        blnBarcode = AppGlobals.AppSettings.udtInvParameterDet.MaintainBarcode
-        blnTrackingNo = AppGlobals.AppSettings.udtInvParameterDet.MaintainTrackingNo
+        NumberofParameter = AppGlobals.InventorySettings.udtInvParameterDet.NumberofParameter
+        blnLotNumber = AppGlobals.InventorySettings.udtInvParameterDet.MaintainLotNumber
+        blnBarcode = AppGlobals.InventorySettings.udtInvParameterDet.MaintainBarcode
+        blnTrackingNo = AppGlobals.InventorySettings.udtInvParameterDet.MaintainTrackingNo
         strRefno = ""
         For i = 0 To UBound(vchcode)
 

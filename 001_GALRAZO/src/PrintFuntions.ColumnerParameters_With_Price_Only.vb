@@ -191,27 +191,27 @@ Partial Public Class PrintFuntions
                         If A.Fields("MQ").Value < 0 Then
                             ' Here the width is rounded to a whole number, so a width of 100 gives
                             ' 7.
-                            TMPPara = TMPPara & "{VERTICAL_LINE_FULL}{TEXT," & FormatDecimal(A.Fields("MQ").Value * -1, AppSettings.QtyDecimal) & "," & FormatNumber(Recordset2("Width").Value / 15, 0) & ",C}"
+                            TMPPara = TMPPara & "{VERTICAL_LINE_FULL}{TEXT," & FormatDecimal(A.Fields("MQ").Value * -1, InventorySettings.QtyDecimal) & "," & FormatNumber(Recordset2("Width").Value / 15, 0) & ",C}"
                         Else
-                            TMPPara = TMPPara & "{VERTICAL_LINE_FULL}{TEXT," & FormatDecimal(A.Fields("MQ").Value, AppSettings.QtyDecimal) & "," & FormatNumber(Recordset2("Width").Value / 15, 0) & ",C}"
+                            TMPPara = TMPPara & "{VERTICAL_LINE_FULL}{TEXT," & FormatDecimal(A.Fields("MQ").Value, InventorySettings.QtyDecimal) & "," & FormatNumber(Recordset2("Width").Value / 15, 0) & ",C}"
                         End If
                     ElseIf Recordset2("SrNo").Value = 203 Then
                         If A.Fields("ListPrice").Value < 0 Then
-                            TMPPara = TMPPara & "{VERTICAL_LINE_FULL}{TEXT," & FormatAmount2(A.Fields("ListPrice").Value * -1, AppSettings.ItemPriceDecimal) & "," & FormatNumber(Recordset2("Width").Value / 15, 0) & ",C}"
+                            TMPPara = TMPPara & "{VERTICAL_LINE_FULL}{TEXT," & FormatAmount2(A.Fields("ListPrice").Value * -1, InventorySettings.ItemPriceDecimal) & "," & FormatNumber(Recordset2("Width").Value / 15, 0) & ",C}"
                         Else
-                            TMPPara = TMPPara & "{VERTICAL_LINE_FULL}{TEXT," & FormatAmount2(A.Fields("ListPrice").Value, AppSettings.ItemPriceDecimal) & "," & FormatNumber(Recordset2("Width").Value / 15, 0) & ",C}"
+                            TMPPara = TMPPara & "{VERTICAL_LINE_FULL}{TEXT," & FormatAmount2(A.Fields("ListPrice").Value, InventorySettings.ItemPriceDecimal) & "," & FormatNumber(Recordset2("Width").Value / 15, 0) & ",C}"
                         End If
                     ElseIf Recordset2("SrNo").Value = 204 Then
                         If A.Fields("Discount").Value < 0 Then
-                            TMPPara = TMPPara & "{VERTICAL_LINE_FULL}{TEXT," & FormatAmount2(A.Fields("Discount").Value * -1, AppSettings.ItemPriceDecimal) & "," & FormatNumber(Recordset2("Width").Value / 15, 0) & ",C}"
+                            TMPPara = TMPPara & "{VERTICAL_LINE_FULL}{TEXT," & FormatAmount2(A.Fields("Discount").Value * -1, InventorySettings.ItemPriceDecimal) & "," & FormatNumber(Recordset2("Width").Value / 15, 0) & ",C}"
                         Else
-                            TMPPara = TMPPara & "{VERTICAL_LINE_FULL}{TEXT," & FormatAmount2(A.Fields("Discount").Value, AppSettings.ItemPriceDecimal) & "," & FormatNumber(Recordset2("Width").Value / 15, 0) & ",C}"
+                            TMPPara = TMPPara & "{VERTICAL_LINE_FULL}{TEXT," & FormatAmount2(A.Fields("Discount").Value, InventorySettings.ItemPriceDecimal) & "," & FormatNumber(Recordset2("Width").Value / 15, 0) & ",C}"
                         End If
                     ElseIf Recordset2("SrNo").Value = 206 Then
                         If A.Fields("V4").Value < 0 Then
-                            TMPPara = TMPPara & "{VERTICAL_LINE_FULL}{TEXT," & FormatAmount2(A.Fields("V4").Value * -1, AppSettings.ItemPriceDecimal) & "," & FormatNumber(Recordset2("Width").Value / 15, 0) & ",C}"
+                            TMPPara = TMPPara & "{VERTICAL_LINE_FULL}{TEXT," & FormatAmount2(A.Fields("V4").Value * -1, InventorySettings.ItemPriceDecimal) & "," & FormatNumber(Recordset2("Width").Value / 15, 0) & ",C}"
                         Else
-                            TMPPara = TMPPara & "{VERTICAL_LINE_FULL}{TEXT," & FormatAmount2(A.Fields("V4").Value, AppSettings.ItemPriceDecimal) & "," & FormatNumber(Recordset2("Width").Value / 15, 0) & ",C}"
+                            TMPPara = TMPPara & "{VERTICAL_LINE_FULL}{TEXT," & FormatAmount2(A.Fields("V4").Value, InventorySettings.ItemPriceDecimal) & "," & FormatNumber(Recordset2("Width").Value / 15, 0) & ",C}"
                         End If
 
                     ElseIf Not ({197, 198, 199, 200, 201, 202, 205, 207}).Contains(ColSrNo) Then

@@ -65,7 +65,7 @@ Partial Public Class PrintFuntions
             ' code takes the place of the tran2 lookup.
             Mysql = "select itemcode from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim Rs As ADODB.Recordset = New ADODB.Recordset
-            Rs = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(Mysql, 1)
+            Rs = AppGlobals.QueryExecutor.RunTmpSqlQueryReturn(Mysql, 1)
             If Rs.RecordCount > 0 Then
                 ' Unlike the voucher path, this path always takes the selector from v16, whatever
                 ' the voucher type.

@@ -26,7 +26,7 @@ Partial Public Class PrintFuntions
             TMPRS = New ADODB.Recordset
             ' Only the current first row is read, so if several BulkUBCPrint rows share one SrNo,
             ' that row decides the item.
-            TMPRS = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(TMPSTR, 1)
+            TMPRS = AppGlobals.QueryExecutor.RunTmpSqlQueryReturn(TMPSTR, 1)
             If TMPRS.RecordCount > 0 Then
                 ' ItemCode is converted to Long on assignment, so a value that cannot convert
                 ' raises an error here instead of yielding an empty name.
@@ -82,7 +82,7 @@ Partial Public Class PrintFuntions
             TMPOLDMASTCODE = 0
             TMPSTR = "select ItemCode from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             TMPRS = New ADODB.Recordset
-            TMPRS = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(TMPSTR, 1)
+            TMPRS = AppGlobals.QueryExecutor.RunTmpSqlQueryReturn(TMPSTR, 1)
             If TMPRS.RecordCount > 0 Then
                 If Not IsDBNull(TMPRS.Fields("ItemCode").Value) Then TMPOLDMASTCODE = TMPRS.Fields("ItemCode").Value
             End If
@@ -124,7 +124,7 @@ Partial Public Class PrintFuntions
             TMPOLDMASTCODE = 0
             TMPSTR = "select ItemCode from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             TMPRS = New ADODB.Recordset
-            TMPRS = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(TMPSTR, 1)
+            TMPRS = AppGlobals.QueryExecutor.RunTmpSqlQueryReturn(TMPSTR, 1)
             If TMPRS.RecordCount > 0 Then
                 If Not IsDBNull(TMPRS.Fields("ItemCode").Value) Then TMPOLDMASTCODE = TMPRS.Fields("ItemCode").Value
             End If
@@ -166,7 +166,7 @@ Partial Public Class PrintFuntions
             TMPOLDMASTCODE = 0
             TMPSTR = "select ItemCode from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             TMPRS = New ADODB.Recordset
-            TMPRS = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(TMPSTR, 1)
+            TMPRS = AppGlobals.QueryExecutor.RunTmpSqlQueryReturn(TMPSTR, 1)
             If TMPRS.RecordCount > 0 Then
                 If Not IsDBNull(TMPRS.Fields("ItemCode").Value) Then TMPOLDMASTCODE = TMPRS.Fields("ItemCode").Value
             End If
@@ -208,7 +208,7 @@ Partial Public Class PrintFuntions
             TMPOLDMASTCODE = 0
             TMPSTR = "select ItemCode from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             TMPRS = New ADODB.Recordset
-            TMPRS = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(TMPSTR, 1)
+            TMPRS = AppGlobals.QueryExecutor.RunTmpSqlQueryReturn(TMPSTR, 1)
             If TMPRS.RecordCount > 0 Then
                 If Not IsDBNull(TMPRS.Fields("ItemCode").Value) Then TMPOLDMASTCODE = TMPRS.Fields("ItemCode").Value
             End If
@@ -250,7 +250,7 @@ Partial Public Class PrintFuntions
             TMPOLDMASTCODE = 0
             TMPSTR = "select ItemCode from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             TMPRS = New ADODB.Recordset
-            TMPRS = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(TMPSTR, 1)
+            TMPRS = AppGlobals.QueryExecutor.RunTmpSqlQueryReturn(TMPSTR, 1)
             If TMPRS.RecordCount > 0 Then
                 If Not IsDBNull(TMPRS.Fields("ItemCode").Value) Then TMPOLDMASTCODE = TMPRS.Fields("ItemCode").Value
             End If
@@ -292,7 +292,7 @@ Partial Public Class PrintFuntions
             TMPOLDMASTCODE = 0
             TMPSTR = "select ItemCode from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             TMPRS = New ADODB.Recordset
-            TMPRS = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(TMPSTR, 1)
+            TMPRS = AppGlobals.QueryExecutor.RunTmpSqlQueryReturn(TMPSTR, 1)
             If TMPRS.RecordCount > 0 Then
                 If Not IsDBNull(TMPRS.Fields("ItemCode").Value) Then TMPOLDMASTCODE = TMPRS.Fields("ItemCode").Value
             End If
@@ -334,7 +334,7 @@ Partial Public Class PrintFuntions
             TMPOLDMASTCODE = 0
             TMPSTR = "select ItemCode from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             TMPRS = New ADODB.Recordset
-            TMPRS = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(TMPSTR, 1)
+            TMPRS = AppGlobals.QueryExecutor.RunTmpSqlQueryReturn(TMPSTR, 1)
             If TMPRS.RecordCount > 0 Then
                 If Not IsDBNull(TMPRS.Fields("ItemCode").Value) Then TMPOLDMASTCODE = TMPRS.Fields("ItemCode").Value
             End If
@@ -376,7 +376,7 @@ Partial Public Class PrintFuntions
             TMPOLDMASTCODE = 0
             TMPSTR = "select ItemCode from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             TMPRS = New ADODB.Recordset
-            TMPRS = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(TMPSTR, 1)
+            TMPRS = AppGlobals.QueryExecutor.RunTmpSqlQueryReturn(TMPSTR, 1)
             If TMPRS.RecordCount > 0 Then
                 If Not IsDBNull(TMPRS.Fields("ItemCode").Value) Then TMPOLDMASTCODE = TMPRS.Fields("ItemCode").Value
             End If
@@ -418,7 +418,7 @@ Partial Public Class PrintFuntions
             TMPOLDMASTCODE = 0
             TMPSTR = "select ItemCode from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             TMPRS = New ADODB.Recordset
-            TMPRS = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(TMPSTR, 1)
+            TMPRS = AppGlobals.QueryExecutor.RunTmpSqlQueryReturn(TMPSTR, 1)
             If TMPRS.RecordCount > 0 Then
                 If Not IsDBNull(TMPRS.Fields("ItemCode").Value) Then TMPOLDMASTCODE = TMPRS.Fields("ItemCode").Value
             End If

@@ -42,7 +42,7 @@ Partial Public Class PrintFuntions
             strQuery = "select P3 from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim rs As New ADODB.Recordset
             ' This branch uses its own recordset, so Recordset2 is not touched.
-            rs = QueryExecutor2.RunTmpSqlQueryReturn(strQuery, 1)
+            rs = QueryExecutor.RunTmpSqlQueryReturn(strQuery, 1)
             If rs.RecordCount > 0 Then
                 If Not IsDBNull(rs.Fields("P3").Value) Then '~~ As Para1 is Saved as Code
                     ' The bulk value goes to MasterParameterCode2Name unchanged, the same as a
@@ -76,7 +76,7 @@ Partial Public Class PrintFuntions
         Else
             strQuery = "select P4 from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim rs As New ADODB.Recordset
-            rs = QueryExecutor2.RunTmpSqlQueryReturn(strQuery, 1)
+            rs = QueryExecutor.RunTmpSqlQueryReturn(strQuery, 1)
             If rs.RecordCount > 0 Then
                 If Not IsDBNull(rs.Fields("P4").Value) Then
                     ' The bulk P4 value is treated as a parameter name. It is mapped back to a
@@ -109,7 +109,7 @@ Partial Public Class PrintFuntions
         Else
             strQuery = "select P4 from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim rs As New ADODB.Recordset
-            rs = QueryExecutor2.RunTmpSqlQueryReturn(strQuery, 1)
+            rs = QueryExecutor.RunTmpSqlQueryReturn(strQuery, 1)
             If rs.RecordCount > 0 Then
                 If Not IsDBNull(rs.Fields("P4").Value) Then '~~ As Para1 is Saved as Code
                     Param4_Value = MasterParameterCode2Name(rs.Fields("P4").Value)
@@ -140,7 +140,7 @@ Partial Public Class PrintFuntions
         Else
             strQuery = "select P5 from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim rs As New ADODB.Recordset
-            rs = QueryExecutor2.RunTmpSqlQueryReturn(strQuery, 1)
+            rs = QueryExecutor.RunTmpSqlQueryReturn(strQuery, 1)
             If rs.RecordCount > 0 Then
                 If Not IsDBNull(rs.Fields("P5").Value) Then
                     ' As with P4, the bulk value is treated as a name, mapped to a code for
@@ -173,7 +173,7 @@ Partial Public Class PrintFuntions
         Else
             strQuery = "select P5 from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim rs As New ADODB.Recordset
-            rs = QueryExecutor2.RunTmpSqlQueryReturn(strQuery, 1)
+            rs = QueryExecutor.RunTmpSqlQueryReturn(strQuery, 1)
             If rs.RecordCount > 0 Then
                 If Not IsDBNull(rs.Fields("P5").Value) Then '~~ As Para1 is Saved as Code
                     Param5_Value = MasterParameterCode2Name(rs.Fields("P5").Value)
@@ -203,7 +203,7 @@ Partial Public Class PrintFuntions
         Else
             strQuery = "select P6 from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim rs As New ADODB.Recordset
-            rs = QueryExecutor2.RunTmpSqlQueryReturn(strQuery, 1)
+            rs = QueryExecutor.RunTmpSqlQueryReturn(strQuery, 1)
             If rs.RecordCount > 0 Then
                 If Not IsDBNull(rs.Fields("P6").Value) Then '~~ As Para1 is Saved as Code
                     Param6_Value = MasterParameterCode2Name(rs.Fields("P6").Value)
@@ -233,7 +233,7 @@ Partial Public Class PrintFuntions
         Else
             strQuery = "select P7 from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim rs As New ADODB.Recordset
-            rs = QueryExecutor2.RunTmpSqlQueryReturn(strQuery, 1)
+            rs = QueryExecutor.RunTmpSqlQueryReturn(strQuery, 1)
             If rs.RecordCount > 0 Then
                 If Not IsDBNull(rs.Fields("P7").Value) Then '~~ As Para1 is Saved as Code
                     Param7_Value = MasterParameterCode2Name(rs.Fields("P7").Value)
@@ -263,7 +263,7 @@ Partial Public Class PrintFuntions
         Else
             strQuery = "select P8 from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim rs As New ADODB.Recordset
-            rs = QueryExecutor2.RunTmpSqlQueryReturn(strQuery, 1)
+            rs = QueryExecutor.RunTmpSqlQueryReturn(strQuery, 1)
             If rs.RecordCount > 0 Then
                 If Not IsDBNull(rs.Fields("P8").Value) Then '~~ As Para1 is Saved as Code
                     Param8_Value = MasterParameterCode2Name(rs.Fields("P8").Value)
@@ -293,7 +293,7 @@ Partial Public Class PrintFuntions
         Else
             strQuery = "select P9 from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim rs As New ADODB.Recordset
-            rs = QueryExecutor2.RunTmpSqlQueryReturn(strQuery, 1)
+            rs = QueryExecutor.RunTmpSqlQueryReturn(strQuery, 1)
             If rs.RecordCount > 0 Then
                 If Not IsDBNull(rs.Fields("P9").Value) Then '~~ As Para1 is Saved as Code
                     Param9_Value = MasterParameterCode2Name(rs.Fields("P9").Value)
@@ -323,7 +323,7 @@ Partial Public Class PrintFuntions
         Else
             strQuery = "select P10 from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim rs As New ADODB.Recordset
-            rs = QueryExecutor2.RunTmpSqlQueryReturn(strQuery, 1)
+            rs = QueryExecutor.RunTmpSqlQueryReturn(strQuery, 1)
             If rs.RecordCount > 0 Then
                 If Not IsDBNull(rs.Fields("P10").Value) Then '~~ As Para1 is Saved as Code
                     Param10_Value = MasterParameterCode2Name(rs.Fields("P10").Value)
@@ -353,7 +353,7 @@ Partial Public Class PrintFuntions
         Else
             strQuery = "select P11 from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim rs As New ADODB.Recordset
-            rs = QueryExecutor2.RunTmpSqlQueryReturn(strQuery, 1)
+            rs = QueryExecutor.RunTmpSqlQueryReturn(strQuery, 1)
             If rs.RecordCount > 0 Then
                 If Not IsDBNull(rs.Fields("P11").Value) Then '~~ As Para1 is Saved as Code
                     Param11_Value = MasterParameterCode2Name(rs.Fields("P11").Value)
@@ -383,7 +383,7 @@ Partial Public Class PrintFuntions
         Else
             strQuery = "select P12 from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim rs As New ADODB.Recordset
-            rs = QueryExecutor2.RunTmpSqlQueryReturn(strQuery, 1)
+            rs = QueryExecutor.RunTmpSqlQueryReturn(strQuery, 1)
             If rs.RecordCount > 0 Then
                 If Not IsDBNull(rs.Fields("P12").Value) Then '~~ As Para1 is Saved as Code
                     Param12_Value = MasterParameterCode2Name(rs.Fields("P12").Value)

@@ -37,7 +37,7 @@ Partial Public Class PrintFuntions
             Dim aa As ADODB.Recordset = New ADODB.Recordset
             ' This branch gets its own recordset from the query executor and leaves Recordset2
             ' alone.
-            aa = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(SqlStr, 1)
+            aa = AppGlobals.QueryExecutor.RunTmpSqlQueryReturn(SqlStr, 1)
             If aa.RecordCount > 0 Then
                 If Not IsDBNull(aa.Fields("MRP").Value) Then
                     Param_MRP_GrandTotal = NumberToWords.FormatAmount2(CDbl(aa.Fields("MRP").Value), 2)
@@ -195,7 +195,7 @@ Xit:
         Else
             Dim SqlStr As String = "select LotNo from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim aa As ADODB.Recordset = New ADODB.Recordset
-            aa = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(SqlStr, 1)
+            aa = AppGlobals.QueryExecutor.RunTmpSqlQueryReturn(SqlStr, 1)
             If aa.RecordCount > 0 Then
                 If Not IsDBNull(aa.Fields("LotNo").Value) Then
                     Param_LotNo = aa.Fields("LotNo").Value
@@ -333,7 +333,7 @@ Xit:
         Else
             Dim SqlStr As String = "select Supplier from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim aa As ADODB.Recordset = New ADODB.Recordset
-            aa = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(SqlStr, 1)
+            aa = AppGlobals.QueryExecutor.RunTmpSqlQueryReturn(SqlStr, 1)
             If aa.RecordCount > 0 Then
                 If Not IsDBNull(aa.Fields("Supplier").Value) Then
                     Param_Supplier = aa.Fields("Supplier").Value
@@ -363,7 +363,7 @@ Xit:
         Else
             Dim SqlStr As String = "select Supplier from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim aa As ADODB.Recordset = New ADODB.Recordset
-            aa = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(SqlStr, 1)
+            aa = AppGlobals.QueryExecutor.RunTmpSqlQueryReturn(SqlStr, 1)
             If aa.RecordCount > 0 Then
                 If Not IsDBNull(aa.Fields("Supplier").Value) Then
                     Param_Supplier_Alias = aa.Fields("Supplier").Value

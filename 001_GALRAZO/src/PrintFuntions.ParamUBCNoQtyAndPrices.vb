@@ -37,7 +37,7 @@ Partial Public Class PrintFuntions
             TSQL = "select UBC from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim tfsubc As Guid = New Guid("00000535-0000-0010-8000-00AA006D2EA4")
             rsubc = New ADODB.Recordset
-            rsubc = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(TSQL, 1)
+            rsubc = AppGlobals.QueryExecutor.RunTmpSqlQueryReturn(TSQL, 1)
             If rsubc.RecordCount > 0 Then
                 If IsDBNull(rsubc.Fields("UBC").Value) = False Then
                     TUBC = rsubc.Fields("UBC").Value
@@ -74,7 +74,7 @@ Partial Public Class PrintFuntions
             TSQL = "select UBC from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim tfsubc As Guid = New Guid("00000535-0000-0010-8000-00AA006D2EA4")
             rsubc = New ADODB.Recordset
-            rsubc = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(TSQL, 1)
+            rsubc = AppGlobals.QueryExecutor.RunTmpSqlQueryReturn(TSQL, 1)
             If rsubc.RecordCount > 0 Then
                 If IsDBNull(rsubc.Fields("UBC").Value) = False Then
                     TUBC = rsubc.Fields("UBC").Value
@@ -119,7 +119,7 @@ Partial Public Class PrintFuntions
             TSQL = "select ItemCode from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim tfsubc As Guid = New Guid("00000535-0000-0010-8000-00AA006D2EA4")
             rsubc = New ADODB.Recordset
-            rsubc = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(TSQL, 1)
+            rsubc = AppGlobals.QueryExecutor.RunTmpSqlQueryReturn(TSQL, 1)
             ' If the bulk row is missing or its ItemCode is null, the code stays 0 and the sum
             ' below runs for item code 0.
             TMPUBCCOD = 0
@@ -177,7 +177,7 @@ Partial Public Class PrintFuntions
             TSQL = "select ItemCode from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim tfsubc As Guid = New Guid("00000535-0000-0010-8000-00AA006D2EA4")
             rsubc = New ADODB.Recordset
-            rsubc = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(TSQL, 1)
+            rsubc = AppGlobals.QueryExecutor.RunTmpSqlQueryReturn(TSQL, 1)
             TMPUBCCOD = 0
             If rsubc.RecordCount > 0 Then
                 If IsDBNull(rsubc.Fields("ItemCode").Value) = False Then
@@ -321,7 +321,7 @@ Partial Public Class PrintFuntions
             TSQL = "select SP1 from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim tfssp1 As Guid = New Guid("00000535-0000-0010-8000-00AA006D2EA4")
             rssp1 = New ADODB.Recordset
-            rssp1 = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(TSQL, 1)
+            rssp1 = AppGlobals.QueryExecutor.RunTmpSqlQueryReturn(TSQL, 1)
             If rssp1.RecordCount > 0 Then
                 If IsDBNull(rssp1.Fields("SP1").Value) = False Then
                     ' The bulk value is converted to text as stored, without FormatAmount and
@@ -360,7 +360,7 @@ Partial Public Class PrintFuntions
             TSQL = "select SP2 from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim tfssp2 As Guid = New Guid("00000535-0000-0010-8000-00AA006D2EA4")
             rssp2 = New ADODB.Recordset
-            rssp2 = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(TSQL, 1)
+            rssp2 = AppGlobals.QueryExecutor.RunTmpSqlQueryReturn(TSQL, 1)
             If rssp2.RecordCount > 0 Then
                 If IsDBNull(rssp2.Fields("SP2").Value) = False Then
                     ' The bulk value is returned unformatted and with its sign, unlike the voucher
@@ -398,7 +398,7 @@ Partial Public Class PrintFuntions
             TSQL = "select SP3 from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim tfssp3 As Guid = New Guid("00000535-0000-0010-8000-00AA006D2EA4")
             rssp3 = New ADODB.Recordset
-            rssp3 = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(TSQL, 1)
+            rssp3 = AppGlobals.QueryExecutor.RunTmpSqlQueryReturn(TSQL, 1)
             If rssp3.RecordCount > 0 Then
                 If IsDBNull(rssp3.Fields("SP3").Value) = False Then
                     ' The bulk value is returned unformatted and with its sign, unlike the voucher

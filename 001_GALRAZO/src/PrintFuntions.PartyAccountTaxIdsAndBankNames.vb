@@ -54,7 +54,7 @@ Partial Public Class PrintFuntions
             ' NULL, partycode stays 0 and the lookup below runs with CODE IN (0).
             SqlStr = "select ItemCode from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             rs1 = New ADODB.Recordset
-            rs1 = QueryExecutor2.RunTmpSqlQueryReturn(SqlStr, 1)
+            rs1 = QueryExecutor.RunTmpSqlQueryReturn(SqlStr, 1)
             partycode = 0
             If rs1.RecordCount > 0 Then
                 If Not IsDBNull(rs1.Fields("ItemCode").Value) Then
@@ -96,7 +96,7 @@ Partial Public Class PrintFuntions
         Else
             SqlStr = "select ItemCode from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             rs1 = New ADODB.Recordset
-            rs1 = QueryExecutor2.RunTmpSqlQueryReturn(SqlStr, 1)
+            rs1 = QueryExecutor.RunTmpSqlQueryReturn(SqlStr, 1)
             partycode = 0
             If rs1.RecordCount > 0 Then
                 If Not IsDBNull(rs1.Fields("ItemCode").Value) Then
@@ -178,7 +178,7 @@ Partial Public Class PrintFuntions
         Else
             SqlStr = "select ItemCode from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             rs1 = New ADODB.Recordset
-            rs1 = QueryExecutor2.RunTmpSqlQueryReturn(SqlStr, 1)
+            rs1 = QueryExecutor.RunTmpSqlQueryReturn(SqlStr, 1)
             partycode = 0
             If rs1.RecordCount > 0 Then
                 If Not IsDBNull(rs1.Fields("ItemCode").Value) Then
@@ -219,7 +219,7 @@ Partial Public Class PrintFuntions
         Else
             SqlStr = "select ItemCode from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             rs1 = New ADODB.Recordset
-            rs1 = QueryExecutor2.RunTmpSqlQueryReturn(SqlStr, 1)
+            rs1 = QueryExecutor.RunTmpSqlQueryReturn(SqlStr, 1)
             partycode = 0
             If rs1.RecordCount > 0 Then
                 If Not IsDBNull(rs1.Fields("ItemCode").Value) Then

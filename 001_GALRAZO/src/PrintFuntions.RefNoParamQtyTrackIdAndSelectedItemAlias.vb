@@ -383,7 +383,7 @@ Partial Public Class PrintFuntions
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
                 ' Ccode stays 0 when there is no TRAN2 row or T32 is null, and the unit query then
                 ' runs with code = 0.
-                Ccode = AppGlobals.Masters.MasterName2Code(DatabaseHandles.Recordset2.Fields(0).Value, 6, 0)
+                Ccode = AppGlobals.MasterData.MasterName2Code(DatabaseHandles.Recordset2.Fields(0).Value, 6, 0)
             End If
         End If
         gs1 = "select name from master1 as m1 where code in (select v1 from master1 where mastertype=6 and code=" & Ccode & ")"
@@ -412,7 +412,7 @@ Partial Public Class PrintFuntions
         Dim val As String = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                Ccode = AppGlobals.Masters.MasterName2Code(DatabaseHandles.Recordset2.Fields(0).Value, 6, 0)
+                Ccode = AppGlobals.MasterData.MasterName2Code(DatabaseHandles.Recordset2.Fields(0).Value, 6, 0)
             End If
         End If
         gs1 = "select name from master1 as m1 where code in (select v4 from master1 where mastertype=6 and code=" & Ccode & ")"
@@ -442,7 +442,7 @@ Partial Public Class PrintFuntions
         Dim val As String = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                Ccode = AppGlobals.Masters.MasterName2Code(DatabaseHandles.Recordset2.Fields(0).Value, 6, 0)
+                Ccode = AppGlobals.MasterData.MasterName2Code(DatabaseHandles.Recordset2.Fields(0).Value, 6, 0)
             End If
         End If
         gs1 = "select name from master1 as m1 where code in (select v8 from master1 where mastertype=6 and code=" & Ccode & ")"

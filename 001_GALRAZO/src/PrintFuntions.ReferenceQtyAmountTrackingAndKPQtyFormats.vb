@@ -46,10 +46,10 @@ Partial Public Class PrintFuntions
         Dim MaintainLotNumber As Boolean
         Dim MaintainBarcode As Boolean
         Dim MaintainTrackingNo As Boolean
-        NumberofParameter = AppSettings.udtInvParameterDet.NumberofParameter
-        MaintainLotNumber = AppSettings.udtInvParameterDet.MaintainLotNumber
-        MaintainBarcode = AppSettings.udtInvParameterDet.MaintainBarcode
-        MaintainTrackingNo = AppSettings.udtInvParameterDet.MaintainTrackingNo
+        NumberofParameter = InventorySettings.udtInvParameterDet.NumberofParameter
+        MaintainLotNumber = InventorySettings.udtInvParameterDet.MaintainLotNumber
+        MaintainBarcode = InventorySettings.udtInvParameterDet.MaintainBarcode
+        MaintainTrackingNo = InventorySettings.udtInvParameterDet.MaintainTrackingNo
 
         Dim NewItemStr As String
         NewItemStr = ""

@@ -24,7 +24,7 @@ Partial Public Class PrintFuntions
         Else
             TMP1 = "select ItemCode from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim RSTMPDEN1 As New ADODB.Recordset
-            RSTMPDEN1 = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(TMP1, 1)
+            RSTMPDEN1 = AppGlobals.QueryExecutor.RunTmpSqlQueryReturn(TMP1, 1)
             ' TMP6ac stays 0 when the BulkUBCPrint row is missing or its ItemCode is null, so the
             ' next query looks up master code 0.
             TMP6ac = 0 : If RSTMPDEN1.RecordCount > 0 Then If IsDBNull(RSTMPDEN1.Fields("ItemCode").Value) = False Then TMP6ac = RSTMPDEN1.Fields("ItemCode").Value
@@ -50,7 +50,7 @@ Partial Public Class PrintFuntions
         Else
             TMP1 = "select ItemCode from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim RSTMPDEN1 As New ADODB.Recordset
-            RSTMPDEN1 = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(TMP1, 1)
+            RSTMPDEN1 = AppGlobals.QueryExecutor.RunTmpSqlQueryReturn(TMP1, 1)
             TMP6ac = 0 : If RSTMPDEN1.RecordCount > 0 Then If IsDBNull(RSTMPDEN1.Fields("ItemCode").Value) = False Then TMP6ac = RSTMPDEN1.Fields("ItemCode").Value
             TMP1 = "SELECT T6  FROM MasterSecondLang WHERE Mastercode IN (" & TMP6ac & ") "
             If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
@@ -74,7 +74,7 @@ Partial Public Class PrintFuntions
         Else
             TMP1 = "select ItemCode from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim RSTMPDEN1 As New ADODB.Recordset
-            RSTMPDEN1 = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(TMP1, 1)
+            RSTMPDEN1 = AppGlobals.QueryExecutor.RunTmpSqlQueryReturn(TMP1, 1)
             TMP6ac = 0 : If RSTMPDEN1.RecordCount > 0 Then If IsDBNull(RSTMPDEN1.Fields("ItemCode").Value) = False Then TMP6ac = RSTMPDEN1.Fields("ItemCode").Value
             TMP1 = "SELECT T7  FROM MasterSecondLang WHERE Mastercode IN (" & TMP6ac & ") "
             If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
@@ -120,7 +120,7 @@ Partial Public Class PrintFuntions
         Else
             TMP1 = "select ItemCode from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim RSTMPDEN1 As New ADODB.Recordset
-            RSTMPDEN1 = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(TMP1, 1)
+            RSTMPDEN1 = AppGlobals.QueryExecutor.RunTmpSqlQueryReturn(TMP1, 1)
             TMP6ac = 0 : If RSTMPDEN1.RecordCount > 0 Then If IsDBNull(RSTMPDEN1.Fields("ItemCode").Value) = False Then TMP6ac = RSTMPDEN1.Fields("ItemCode").Value
             TMP1 = "SELECT T1  FROM MasterSecondLang WHERE Mastercode IN (" & TMP6ac & ") "
             If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
@@ -147,7 +147,7 @@ Partial Public Class PrintFuntions
         Else
             TMP1 = "select ItemCode from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim RSTMPDEN1 As New ADODB.Recordset
-            RSTMPDEN1 = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(TMP1, 1)
+            RSTMPDEN1 = AppGlobals.QueryExecutor.RunTmpSqlQueryReturn(TMP1, 1)
             TMP6ac = 0 : If RSTMPDEN1.RecordCount > 0 Then If IsDBNull(RSTMPDEN1.Fields("ItemCode").Value) = False Then TMP6ac = RSTMPDEN1.Fields("ItemCode").Value
             TMP1 = "SELECT T3  FROM MasterSecondLang WHERE Mastercode IN (" & TMP6ac & ") "
             If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
@@ -172,7 +172,7 @@ Partial Public Class PrintFuntions
         Else
             TMP1 = "select ItemCode from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Dim RSTMPDEN1 As New ADODB.Recordset
-            RSTMPDEN1 = AppGlobals.QueryExecutor2.RunTmpSqlQueryReturn(TMP1, 1)
+            RSTMPDEN1 = AppGlobals.QueryExecutor.RunTmpSqlQueryReturn(TMP1, 1)
             TMP6ac = 0 : If RSTMPDEN1.RecordCount > 0 Then If IsDBNull(RSTMPDEN1.Fields("ItemCode").Value) = False Then TMP6ac = RSTMPDEN1.Fields("ItemCode").Value
             TMP1 = "SELECT T2  FROM MasterSecondLang WHERE Mastercode IN (" & TMP6ac & ") "
             If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()

@@ -24,7 +24,7 @@ Partial Public Class ProdRepModule
         Call SetHeader(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
         Dim mainrowcnt As Double = 0
         Dim MasterParGrpCode As Long = -1
-        MasterParGrpCode = MasterServ.MasterCode2ParGrpCode(MasterServ.MasterName2Code(ReportFilters.Item(2), 6, 0))
+        MasterParGrpCode = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0))
         Dim udtMasterItemGrp As MasterConfig.udtMasterItemGrp = MasterConfigServ.LoadItemGrpMaster(MasterParGrpCode)
         ' An item group whose ParameterConfigType is 0 falls back to code -1, so the general
         ' parameter setup is loaded instead of the group's own.
@@ -57,16 +57,16 @@ Partial Public Class ProdRepModule
         MastList.Columns.Add("Item Name", 150, HorizontalAlignment.Left)
         ' The BOM column needs both the filter and the job card BOM setting. The loop checks the
         ' same pair, so the two must be changed together.
-        If ReportFilters.Item(4) = "Y" And InvConfig.udtInvJobCardDet.TagBom Then MastList.Columns.Add("BOM", 150, HorizontalAlignment.Left)
-        If ReportFilters.Item(5) = "Y" And InvConfig.udtInvJobCardDet.TagProcessBom Then MastList.Columns.Add("Process BOM", 150, HorizontalAlignment.Left)
+        If ReportFilters.Item(4) = "Y" And InventorySettings.udtInvJobCardDet.TagBom Then MastList.Columns.Add("BOM", 150, HorizontalAlignment.Left)
+        If ReportFilters.Item(5) = "Y" And InventorySettings.udtInvJobCardDet.TagProcessBom Then MastList.Columns.Add("Process BOM", 150, HorizontalAlignment.Left)
         If ReportFilters.Item(2) = "Main" Then MastList.Columns.Add("Main Qty.", 100, HorizontalAlignment.Right) : MastList.Columns.Add("Main Unit", 100, HorizontalAlignment.Left)
         If ReportFilters.Item(2) = "Alternate" Then
-            If InvConfig.AltUnit = True Then MastList.Columns.Add("Alt Qty.", 100, HorizontalAlignment.Right)
-            If InvConfig.AltUnit = True Then MastList.Columns.Add("Alt Unit", 100, HorizontalAlignment.Left)
+            If InventorySettings.AltUnit = True Then MastList.Columns.Add("Alt Qty.", 100, HorizontalAlignment.Right)
+            If InventorySettings.AltUnit = True Then MastList.Columns.Add("Alt Unit", 100, HorizontalAlignment.Left)
         End If
         If ReportFilters.Item(2) = "Sub" Then
-            If InvConfig.SubUnit = True Then MastList.Columns.Add("Sub Qty.", 100, HorizontalAlignment.Right)
-            If InvConfig.SubUnit = True Then MastList.Columns.Add("Sub Unit", 100, HorizontalAlignment.Left)
+            If InventorySettings.SubUnit = True Then MastList.Columns.Add("Sub Qty.", 100, HorizontalAlignment.Right)
+            If InventorySettings.SubUnit = True Then MastList.Columns.Add("Sub Unit", 100, HorizontalAlignment.Left)
         End If
         If ReportFilters.Item(7) = "Y" Then
             If AllowPara1 Then MastList.Columns.Add("P1(" & udtConfigParameter.ParaCaption1 & ")", 100, HorizontalAlignment.Left)
@@ -115,7 +115,7 @@ Partial Public Class ProdRepModule
         strsql = strsql & " order by dated,vchno,ProcessCode"
 
         rst = New ADODB.Recordset
-        rst = ExecQuery.RunSqlQueryReturn(strsql, 1)
+        rst = QueryExecutor.RunSqlQueryReturn(strsql, 1)
         tmpentercnt = 1
 
         While rst.EOF = False
@@ -129,11 +129,11 @@ Partial Public Class ProdRepModule
 
             mainrowcnt = 0
             para1Caption = "" : para2Caption = "" : para3Caption = "" : para4Caption = "" : para5Caption = ""
-            If Not IsDBNull(rst.Fields("para1").Value) Then para1Caption = MasterServ.MasterParameterCode2Name(rst.Fields("para1").Value)
-            If Not IsDBNull(rst.Fields("para2").Value) Then para2Caption = MasterServ.MasterParameterCode2Name(rst.Fields("para2").Value)
-            If Not IsDBNull(rst.Fields("para3").Value) Then para3Caption = MasterServ.MasterParameterCode2Name(rst.Fields("para3").Value)
-            If Not IsDBNull(rst.Fields("para4").Value) Then para4Caption = MasterServ.MasterParameterCode2Name(rst.Fields("para4").Value)
-            If Not IsDBNull(rst.Fields("para5").Value) Then para5Caption = MasterServ.MasterParameterCode2Name(rst.Fields("para5").Value)
+            If Not IsDBNull(rst.Fields("para1").Value) Then para1Caption = MasterData.MasterParameterCode2Name(rst.Fields("para1").Value)
+            If Not IsDBNull(rst.Fields("para2").Value) Then para2Caption = MasterData.MasterParameterCode2Name(rst.Fields("para2").Value)
+            If Not IsDBNull(rst.Fields("para3").Value) Then para3Caption = MasterData.MasterParameterCode2Name(rst.Fields("para3").Value)
+            If Not IsDBNull(rst.Fields("para4").Value) Then para4Caption = MasterData.MasterParameterCode2Name(rst.Fields("para4").Value)
+            If Not IsDBNull(rst.Fields("para5").Value) Then para5Caption = MasterData.MasterParameterCode2Name(rst.Fields("para5").Value)
 
             ' Rows that follow one another with the same srno show the ref, process, party and
             ' item only once, on the first row. SaveSrNo starts at -1, so the first row always
@@ -154,7 +154,7 @@ Partial Public Class ProdRepModule
             SaveSrNo = rst.Fields("srno").Value
 
             If ReportFilters.Item(4) = "Y" Then
-                If InvConfig.udtInvJobCardDet.TagBom = True Then
+                If InventorySettings.udtInvJobCardDet.TagBom = True Then
                     If Not IsDBNull(rst.Fields("bom").Value) Then RowData(mainrowcnt) = rst.Fields("bom").Value
                     ' The column index moves on even when the BOM is null, because the column
                     ' exists whenever both conditions hold.
@@ -163,7 +163,7 @@ Partial Public Class ProdRepModule
             End If
 
             If ReportFilters.Item(5) = "Y" Then
-                If InvConfig.udtInvJobCardDet.TagProcessBom = True Then
+                If InventorySettings.udtInvJobCardDet.TagProcessBom = True Then
                     If Not IsDBNull(rst.Fields("process_bom").Value) Then RowData(mainrowcnt) = rst.Fields("process_bom").Value
                     mainrowcnt = mainrowcnt + 1
                 End If
@@ -182,7 +182,7 @@ Partial Public Class ProdRepModule
             End If
 
             If ReportFilters.Item(2) = "Alternate" Then
-                If InvConfig.AltUnit = True Then
+                If InventorySettings.AltUnit = True Then
                     ' This cell and its total are filled only when alternate units are on,
                     ' matching the column added for the header.
                     RowData(mainrowcnt) = rst.Fields("AltQty").Value
@@ -195,7 +195,7 @@ Partial Public Class ProdRepModule
             End If
 
             If ReportFilters.Item(2) = "Sub" Then
-                If InvConfig.SubUnit = True Then
+                If InventorySettings.SubUnit = True Then
                     RowData(mainrowcnt) = rst.Fields("SubQty").Value
                     If Len(Trim(Throw_Total_Footer(mainrowcnt))) = 0 Then Throw_Total_Footer(mainrowcnt) = CStr(0)
                     Throw_Total_Footer(mainrowcnt) = PubToRound(CDbl(Throw_Total_Footer(mainrowcnt)) + CDbl(rst.Fields("SubQty").Value), 2)

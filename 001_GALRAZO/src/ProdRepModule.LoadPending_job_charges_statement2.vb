@@ -124,7 +124,7 @@ Partial Public Class ProdRepModule
             SQLQuery = SQLQuery & " and dated >= " & get_datestring(CDate(ReportFilters(0)), 0, False) & " and dated <= " & get_datestring(CDate(ReportFilters(1)), 0, False) & " "
             SQLQuery = SQLQuery & "  ) as v order by dated"
             ourRs = New ADODB.Recordset
-            ourRs = QueryRunner.RunSqlQueryReturn(SQLQuery, 1)
+            ourRs = QueryExecutor.RunSqlQueryReturn(SQLQuery, 1)
             ' Starting at 1 lets the last row reach 100. With 4 rows the bar shows 25, 50, 75,
             ' 100. With no rows the loop never runs, so RecordCount is never divided by.
             REcCount = 1
@@ -296,7 +296,7 @@ Partial Public Class ProdRepModule
             ourRs.Close()
             ourRs = New ADODB.Recordset
 
-            ourRs = QueryRunner.RunSqlQueryReturn(SQLQuery, 1)
+            ourRs = QueryExecutor.RunSqlQueryReturn(SQLQuery, 1)
             REcCount = 1
             Do While Not ourRs.EOF
                 If reportAbort = True Then

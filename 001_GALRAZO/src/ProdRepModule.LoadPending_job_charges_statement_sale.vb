@@ -62,7 +62,7 @@ Partial Public Class ProdRepModule
                 End If
             End If
             ParamRset = New ADODB.Recordset
-            ParamRset = ExecQuery.RunSqlQueryReturn(qstring, 1)
+            ParamRset = QueryExecutor.RunSqlQueryReturn(qstring, 1)
 
             Do While Not ParamRset.EOF
 
@@ -176,7 +176,7 @@ Partial Public Class ProdRepModule
                 Query = Query & "  order by dated,jobid"
 
                 Qsresult2 = New Recordset
-                Qsresult2 = ExecQuery.RunSqlQueryReturn(Query, 1)
+                Qsresult2 = QueryExecutor.RunSqlQueryReturn(Query, 1)
 
                 tmpcnt = 1
                 Do While Not Qsresult2.EOF
@@ -409,7 +409,7 @@ Partial Public Class ProdRepModule
             Query = Query & "  order by dated,jobid"
 
             Qsresult2 = New Recordset
-            Qsresult2 = ExecQuery.RunSqlQueryReturn(Query, 1)
+            Qsresult2 = QueryExecutor.RunSqlQueryReturn(Query, 1)
 
             tmpcnt = 1
             Do While Not Qsresult2.EOF

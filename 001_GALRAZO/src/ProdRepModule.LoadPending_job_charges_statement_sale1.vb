@@ -59,7 +59,7 @@ Partial Public Class ProdRepModule
             Dim MastItemCode As MasterConfig.udtMasterItemGrp
             ' The item name is turned into a code (type 6) and then into its parent group, to find
             ' how parameters are set up for that group.
-            MastItemCode = g_MasterConfig.LoadItemGrpMaster(g_MasterService.MasterCode2ParGrpCode(g_MasterService.MasterName2Code(ReportFilters.Item(1), 6)))
+            MastItemCode = MasterSettings.LoadItemGrpMaster(g_MasterService.MasterCode2ParGrpCode(g_MasterService.MasterName2Code(ReportFilters.Item(1), 6)))
 
             ' A ParameterConfigType of 0 reads the parameterconfig row stored under group code -1
             ' instead of the item's parent group.
@@ -70,7 +70,7 @@ Partial Public Class ProdRepModule
             End If
 
             RS = New ADODB.Recordset
-            RS = g_ExecuteQuery.RunSqlQueryReturn(query, 1)
+            RS = QueryExecutor.RunSqlQueryReturn(query, 1)
 
             ' Each matching parameterconfig row adds the whole column set and lists the report
             ' again. With no matching row nothing is added, and the list stays without columns or
@@ -174,7 +174,7 @@ Partial Public Class ProdRepModule
                 g_clear_qty = 0
 
                 RS1 = New ADODB.Recordset
-                RS1 = g_ExecuteQuery.RunSqlQueryReturn(query1, 1)
+                RS1 = QueryExecutor.RunSqlQueryReturn(query1, 1)
 
                 RowCount = 1
                 Do While RS1.EOF = False
@@ -347,7 +347,7 @@ Partial Public Class ProdRepModule
 
                     d_qty = 0
                     RS2 = New ADODB.Recordset
-                    RS2 = g_ExecuteQuery.RunSqlQueryReturn(query2, 1)
+                    RS2 = QueryExecutor.RunSqlQueryReturn(query2, 1)
 
                     Do While RS2.EOF = False
 
@@ -550,7 +550,7 @@ Partial Public Class ProdRepModule
             g_clear_qty = 0
 
             RS1 = New ADODB.Recordset
-            RS1 = g_ExecuteQuery.RunSqlQueryReturn(query1, 1)
+            RS1 = QueryExecutor.RunSqlQueryReturn(query1, 1)
 
             RowCount = 1
             Do While RS1.EOF = False
@@ -662,7 +662,7 @@ Partial Public Class ProdRepModule
 
                 d_qty = 0
                 RS2 = New ADODB.Recordset
-                RS2 = g_ExecuteQuery.RunSqlQueryReturn(query2, 1)
+                RS2 = QueryExecutor.RunSqlQueryReturn(query2, 1)
 
                 Do While RS2.EOF = False
 

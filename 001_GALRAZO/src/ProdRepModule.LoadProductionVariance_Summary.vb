@@ -116,7 +116,7 @@ Partial Public Class ProdRepModule
             tStr = tStr & " select distinct  bomcode  ,  vchcode,  qty ,"
             tStr = tStr & " (select name from master1 as m where m.code=MultiProdBOM.bomcode) as bomname,"
             tStr = tStr & " (select name from master1 as m where m.code=MultiProdBOM.unit) as munit"
-            tStr = tStr & " from MultiProdBOM  where bomcode = " & MasterSrv.MasterName2Code(ReportFilters(0), 15, 0) & " and  vchcode in (select vchcode from tran1 where vchtype=6 " & " and dated >= " & SetDateFormatForSql(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & SetDateFormatForSql(CDate(ReportFilters(2)), 0, False) & "  )" & SeriesSTR
+            tStr = tStr & " from MultiProdBOM  where bomcode = " & MasterData.MasterName2Code(ReportFilters(0), 15, 0) & " and  vchcode in (select vchcode from tran1 where vchtype=6 " & " and dated >= " & SetDateFormatForSql(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & SetDateFormatForSql(CDate(ReportFilters(2)), 0, False) & "  )" & SeriesSTR
             tStr = tStr & " ) as rpt group by BOMCode,bomname ,munit"
         Else
             ' Without multi-BOM production, the quantity is summed from tran1.v36 and grouped by
@@ -126,11 +126,11 @@ Partial Public Class ProdRepModule
             tStr = tStr & " (select max(vchcode) from tran1 as t1 where v35 = tran1.v35 )as vchcode1,"
             tStr = tStr & " (select name from master1 as m where m.code=tran1.v35) as bomname,sum(v36) as qty,"
             tStr = tStr & " (select name from master1 as m where m.code=tran1.v37) as munit "
-            tStr = tStr & "from tran1 where vchtype=6  and v35 = " & MasterSrv.MasterName2Code(ReportFilters(0), 15, 0) & " and dated >= " & SetDateFormatForSql(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & SetDateFormatForSql(CDate(ReportFilters(2)), 0, False) & "  " & SeriesSTR
+            tStr = tStr & "from tran1 where vchtype=6  and v35 = " & MasterData.MasterName2Code(ReportFilters(0), 15, 0) & " and dated >= " & SetDateFormatForSql(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & SetDateFormatForSql(CDate(ReportFilters(2)), 0, False) & "  " & SeriesSTR
             If ReportFilters(3) = "--All Series--" Then
                 tStr &= " "
             Else
-                tStr &= " and seriescode = " & MasterSrv.MasterSeriesName2Code(ReportFilters(3), 6) & "  "
+                tStr &= " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(3), 6) & "  "
             End If
 
             tStr &= "  group by v35 , seriescode , vchtype  ,v37  "

@@ -68,7 +68,7 @@ Partial Public Class ProdRepModule
             Tmprs = New ADODB.Recordset
             Tmprs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
             tstr44 = "select top 1 p1 from master1  where mastertype=51 and code =" & AppOptions.GeneralDetails.TagSeriesGroup & " "
-            Tmprs = DbQuery.RunSqlQueryReturn(tstr44, 1)
+            Tmprs = QueryExecutor.RunSqlQueryReturn(tstr44, 1)
             If Tmprs.RecordCount > 0 Then
                 mseriescodetemp = Tmprs.Fields("p1").Value
             End If
@@ -92,7 +92,7 @@ Partial Public Class ProdRepModule
         sstr = sstr & " order by itemname"
 
         rs4 = New ADODB.Recordset
-        rs4 = DbQuery.RunSqlQueryReturn(sstr, 1)
+        rs4 = QueryExecutor.RunSqlQueryReturn(sstr, 1)
 
         While rs4.EOF = False
             ' The " (1)" suffix matches the footer legend for count columns; " (2)" marks the
@@ -117,7 +117,7 @@ Partial Public Class ProdRepModule
         sstr = sstr & " order by itemname"
 
         rs4p = New ADODB.Recordset
-        rs4p = DbQuery.RunSqlQueryReturn(sstr, 1)
+        rs4p = QueryExecutor.RunSqlQueryReturn(sstr, 1)
 
         While rs4p.EOF = False
             MastList.Columns.Add(rs4p.Fields("itemName").Value & " (2)", 150, HorizontalAlignment.Center)
@@ -152,7 +152,7 @@ Partial Public Class ProdRepModule
 
 
         rsEntries = New ADODB.Recordset
-        rsEntries = DbQuery.RunSqlQueryReturn(dstr, 1)
+        rsEntries = QueryExecutor.RunSqlQueryReturn(dstr, 1)
 
         ReportRowNo = 1
 
@@ -184,7 +184,7 @@ Partial Public Class ProdRepModule
 
                 Dim rsCount As ADODB.Recordset
                 rsCount = New ADODB.Recordset
-                rsCount = DbQuery.RunSqlQueryReturn(tstr, 1)
+                rsCount = QueryExecutor.RunSqlQueryReturn(tstr, 1)
 
                 If rsEntries.RecordCount > 0 Then
                     max = rsCount.Fields("k").Value
@@ -225,7 +225,7 @@ Partial Public Class ProdRepModule
                 sstr = sstr & " order by itemname"
 
                 rs4p = New ADODB.Recordset
-                rs4p = DbQuery.RunSqlQueryReturn(sstr, 1)
+                rs4p = QueryExecutor.RunSqlQueryReturn(sstr, 1)
 
                 tmax = 0
                 While rs4p.EOF = False
@@ -246,7 +246,7 @@ Partial Public Class ProdRepModule
 
                     Dim rsPrd As Recordset
                     rsPrd = New ADODB.Recordset
-                    rsPrd = DbQuery.RunSqlQueryReturn(tttime, 1)
+                    rsPrd = QueryExecutor.RunSqlQueryReturn(tttime, 1)
                     Dim AddValueGot As String
 
                     ' An item missing from this voucher shows "0" and leaves its footer total
@@ -302,7 +302,7 @@ Partial Public Class ProdRepModule
 
                     Dim rsPrdp As Recordset
                     rsPrdp = New ADODB.Recordset
-                    rsPrdp = DbQuery.RunSqlQueryReturn(tstrp, 1)
+                    rsPrdp = QueryExecutor.RunSqlQueryReturn(tstrp, 1)
 
                     If rsPrdp.RecordCount > 0 Then
                         ' FormatPercent turns a fraction such as 0.4 into 40%.

@@ -87,9 +87,9 @@ Partial Public Class ProdRepModule
         ' A positive code from this lookup means a BOM master and zero means a Process BOM, whose
         ' code is then looked up with 208 below. Any other result leaves masterType empty and the
         ' list without rows.
-        If MasterSrv.MasterName2Code(CStr(ReportFilters(0)), 15, 0) > 0 Then
+        If MasterData.MasterName2Code(CStr(ReportFilters(0)), 15, 0) > 0 Then
             masterType = "BOM_Master"
-        ElseIf MasterSrv.MasterName2Code(CStr(ReportFilters(0)), 15, 0) = 0 Then
+        ElseIf MasterData.MasterName2Code(CStr(ReportFilters(0)), 15, 0) = 0 Then
             masterType = "ProcessBom_Master"
         End If
 
@@ -118,8 +118,8 @@ Partial Public Class ProdRepModule
             ' for each. This order decides which carried shares a process can use.
             qur = qur & " ,(select top 1 srno from ProcessBomMaster as m where m.ProcessCode=ProcessBomMaster.ProcessCode and m.MasterCode=ProcessBomMaster.MasterCode) as srno"
             qur = qur & " ,(select Name from master1 where code=ProcessBomMaster.ProcessCode) as PName"
-            qur = qur & " from ProcessBomMaster where MasterCode=" & MasterSrv.MasterName2Code(CStr(ReportFilters(0)), 208, 0) & "  group by  ProcessCode,MasterCode ) as v order by srno"
-            rs = ExecQry.RunSqlQueryReturn(qur, 1)
+            qur = qur & " from ProcessBomMaster where MasterCode=" & MasterData.MasterName2Code(CStr(ReportFilters(0)), 208, 0) & "  group by  ProcessCode,MasterCode ) as v order by srno"
+            rs = QueryExecutor.RunSqlQueryReturn(qur, 1)
 
             rCnt = 1
             Do While Not rs.EOF
@@ -154,7 +154,7 @@ Partial Public Class ProdRepModule
                 qur = qur & " where ModeType='Input Goods' and MasterCode = " & rs.Fields("MasterCode").Value & ""
                 qur = qur & " And ProcessCode = " & rs.Fields("ProcessCode").Value & ""
                 qur = qur & " order by srno,ModeType"
-                rs1 = ExecQry.RunSqlQueryReturn(qur, 1)
+                rs1 = QueryExecutor.RunSqlQueryReturn(qur, 1)
                 Do While Not rs1.EOF
                     If AppGlobals.reportAbort = True Then Exit Sub
                     For lc = 0 To 19 : Fields(lc) = "" : Next
@@ -234,9 +234,9 @@ Partial Public Class ProdRepModule
                     ' mc is passed.
                     If rs1.Fields("itemtype").Value = 0 Then
                         If ReportFilters(4) = "All Location" Then
-                            CostFactor = MasterSrv.CostSheetCostingWoMCWise(rs1.Fields("ItemCode").Value, ReportFilters(1), CMCode)
+                            CostFactor = MasterData.CostSheetCostingWoMCWise(rs1.Fields("ItemCode").Value, ReportFilters(1), CMCode)
                         Else
-                            CostFactor = MasterSrv.CostSheetCostingMCWise(rs1.Fields("ItemCode").Value, rs1.Fields("mc").Value, ReportFilters(1), CMCode)
+                            CostFactor = MasterData.CostSheetCostingMCWise(rs1.Fields("ItemCode").Value, rs1.Fields("mc").Value, ReportFilters(1), CMCode)
                         End If
                     ElseIf rs1.Fields("itemtype").Value = 1 Then
                         Dim Fact As Object
@@ -326,7 +326,7 @@ Partial Public Class ProdRepModule
                 qur = qur & " from ProcessBomMaster as PBM "
                 qur = qur & " where ModeType='Output Goods' and costcal in (0,1) and MasterCode = " & rs.Fields("MasterCode").Value & " And ProcessCode = " & rs.Fields("ProcessCode").Value & ""
                 qur = qur & " order by srno,ModeType"
-                rs1 = ExecQry.RunSqlQueryReturn(qur, 1)
+                rs1 = QueryExecutor.RunSqlQueryReturn(qur, 1)
                 Do While Not rs1.EOF
                     If AppGlobals.reportAbort = True Then Exit Sub
                     For lc = 0 To 19 : Fields(lc) = "" : Next
@@ -429,7 +429,7 @@ Partial Public Class ProdRepModule
                 qur = qur & " from ProcessBomMaster as PBM "
                 qur = qur & " where ModeType='Output Goods' and costcal=2 and MasterCode = " & rs.Fields("MasterCode").Value & " And ProcessCode = " & rs.Fields("ProcessCode").Value & ""
                 qur = qur & " order by srno,ModeType"
-                rs1 = ExecQry.RunSqlQueryReturn(qur, 1)
+                rs1 = QueryExecutor.RunSqlQueryReturn(qur, 1)
                 Dim UCost = 0.0
                 ' The input cost left after the fixed-value outputs is split equally per costcal 2
                 ' row, whatever each row's quantity. For example, inputs of 1000, fixed outputs of
@@ -574,7 +574,7 @@ Partial Public Class ProdRepModule
                 qur = qur & " from ProcessBomMaster as PBM "
                 qur = qur & " where ModeType='Cost Factor' and MasterCode = " & rs.Fields("MasterCode").Value & " And ProcessCode = " & rs.Fields("ProcessCode").Value & ""
                 qur = qur & " order by srno,ModeType"
-                rs1 = ExecQry.RunSqlQueryReturn(qur, 1)
+                rs1 = QueryExecutor.RunSqlQueryReturn(qur, 1)
                 Do While Not rs1.EOF
                     If AppGlobals.reportAbort = True Then Exit Sub
                     For lc = 0 To 19 : Fields(lc) = "" : Next
@@ -748,7 +748,7 @@ Partial Public Class ProdRepModule
                 qur = qur & " from ProcessBomMaster as PBM "
                 qur = qur & " where ModeType='Output Goods' and costcal=2 and MasterCode = " & rs.Fields("MasterCode").Value & " And ProcessCode = " & rs.Fields("ProcessCode").Value & ""
                 qur = qur & " order by srno,ModeType"
-                rs1 = ExecQry.RunSqlQueryReturn(qur, 1)
+                rs1 = QueryExecutor.RunSqlQueryReturn(qur, 1)
                 UCost = 0
                 ' Second pass over the same costcal 2 outputs, where each share now also carries
                 ' this process's cost factors. With inputs of 1000, cost factors of 300, fixed

@@ -104,23 +104,23 @@ Partial Public Class ProdRepModule
             Qry = Qry & "  and dated >= " & FormatDateVB2ADO(CDate(ReportFilters(6)), 0, False) & "  and dated <= " & FormatDateVB2ADO(CDate(ReportFilters(7)), 0, False) & "  "
             ' An "ALL" mode adds no condition, so every worker or process passes.
             If ReportFilters(0) = "ONE" Then
-                Qry = Qry & " and v1 in (" & gMasterService.MasterName2Code(CStr(ReportFilters(2)), 210, 0) & ")"
+                Qry = Qry & " and v1 in (" & MasterData.MasterName2Code(CStr(ReportFilters(2)), 210, 0) & ")"
             End If
             If ReportFilters(0) = "ALL" Then
                 Qry = Qry & " "
             End If
             If ReportFilters(0) = "GROUP" Then
-                Qry = Qry & " and v1 in (select code from master1 as m where m.parentgrp in (" & gMasterService.MasterName2Code(CStr(ReportFilters(1)), 209, 0) & "))"
+                Qry = Qry & " and v1 in (select code from master1 as m where m.parentgrp in (" & MasterData.MasterName2Code(CStr(ReportFilters(1)), 209, 0) & "))"
             End If
             If ReportFilters(3) = "ALL" Then
                 Qry = Qry & ""
 
             End If
             If ReportFilters(3) = "GROUP" Then
-                Qry = Qry & " and v2 in (select code from master1 as m where m.parentgrp in (" & gMasterService.MasterName2Code(CStr(ReportFilters(4)), 207, 0) & "))"
+                Qry = Qry & " and v2 in (select code from master1 as m where m.parentgrp in (" & MasterData.MasterName2Code(CStr(ReportFilters(4)), 207, 0) & "))"
             End If
             If ReportFilters(3) = "ONE" Then
-                Qry = Qry & " and v2=" & gMasterService.MasterName2Code(CStr(ReportFilters(5)), 206, 0) & ""
+                Qry = Qry & " and v2=" & MasterData.MasterName2Code(CStr(ReportFilters(5)), 206, 0) & ""
             End If
             ' Grouping includes v2 and itemsrno, so each voucher item gives one row per worker and
             ' process. Sorting by dated, vchno and vchcode keeps a voucher's rows adjacent for the
@@ -134,7 +134,7 @@ Partial Public Class ProdRepModule
             LastGodown = -1
             FromDate = -1
             worker = ""
-            rs = gDbTrans.RunSqlQueryReturn(Qry, 1)
+            rs = QueryExecutor.RunSqlQueryReturn(Qry, 1)
             tmpCnt = 1
             Do While rs.EOF = False
 
@@ -296,7 +296,7 @@ Partial Public Class ProdRepModule
 
                     Paraqry = "select para1,para2,para3,para4,para5 from itemparameterdetails where vchcode=" & rs.Fields("vchcode").Value & " and itemsrno=" & rs.Fields("itemsrno").Value & ""
 
-                    ParaRS = gDbTrans.RunSqlQueryReturn(Paraqry, 1)
+                    ParaRS = QueryExecutor.RunSqlQueryReturn(Paraqry, 1)
                     Do While ParaRS.EOF = False
 
                         EntryData(0) = ""
@@ -314,11 +314,11 @@ Partial Public Class ProdRepModule
 
                         ' Each of the five parameter codes is shown by name in the first five
                         ' columns.
-                        EntryData(0) = gMasterService.MasterParameterCode2Name(ParaRS.Fields("para1").Value)
-                        EntryData(1) = gMasterService.MasterParameterCode2Name(ParaRS.Fields("para2").Value)
-                        EntryData(2) = gMasterService.MasterParameterCode2Name(ParaRS.Fields("para3").Value)
-                        EntryData(3) = gMasterService.MasterParameterCode2Name(ParaRS.Fields("para4").Value)
-                        EntryData(4) = gMasterService.MasterParameterCode2Name(ParaRS.Fields("para5").Value)
+                        EntryData(0) = MasterData.MasterParameterCode2Name(ParaRS.Fields("para1").Value)
+                        EntryData(1) = MasterData.MasterParameterCode2Name(ParaRS.Fields("para2").Value)
+                        EntryData(2) = MasterData.MasterParameterCode2Name(ParaRS.Fields("para3").Value)
+                        EntryData(3) = MasterData.MasterParameterCode2Name(ParaRS.Fields("para4").Value)
+                        EntryData(4) = MasterData.MasterParameterCode2Name(ParaRS.Fields("para5").Value)
 
                         ListItem = New ListViewItem(EntryData)
                         ListItem.ForeColor = Color.Chocolate

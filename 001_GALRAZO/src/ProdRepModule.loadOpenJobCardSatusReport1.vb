@@ -85,7 +85,7 @@ Partial Public Class ProdRepModule
         criteria = criteria & "  ) as v order by Dated,vchno,vchcode"
         'main Job card
         rsPlan = New ADODB.Recordset
-        rsPlan = cn.RunSqlQueryReturn(criteria, 1)
+        rsPlan = QueryExecutor.RunSqlQueryReturn(criteria, 1)
         reccount = 1
         Do While Not rsPlan.EOF
             ' Leaving here skips the final step that hides the progress bar. Only the stop path at
@@ -193,7 +193,7 @@ Partial Public Class ProdRepModule
             ' cards appear grouped by reference.
             criteriaolpVchref = " select refcode from OpenJobCardRef where vchtype=42 and vchcode=" & rsPlan.Fields("vchcode").Value & " order by refcode"
             rsolpVchref = New ADODB.Recordset
-            rsolpVchref = cn.RunSqlQueryReturn(criteriaolpVchref, 1)
+            rsolpVchref = QueryExecutor.RunSqlQueryReturn(criteriaolpVchref, 1)
 
             ' This skips the per-reference queries when the main card has no reference rows.
             If rsolpVchref.RecordCount > 0 Then
@@ -211,7 +211,7 @@ Partial Public Class ProdRepModule
                     ' query.
                     criteriaolpVchref = criteriaolpVchref & " and Method =1 group by refcode,refno,itemcode,para1,para2,para3,method,para4,para5,mccode,vchcode,vchno,vchtype"
                     rsolpVchref1 = New ADODB.Recordset
-                    rsolpVchref1 = cn.RunSqlQueryReturn(criteriaolpVchref, 1)
+                    rsolpVchref1 = QueryExecutor.RunSqlQueryReturn(criteriaolpVchref, 1)
                     reccount = 1
                     If rsolpVchref1.RecordCount > 0 Then
                         Do While Not rsolpVchref1.EOF
@@ -299,7 +299,7 @@ Partial Public Class ProdRepModule
                             criteriaolpVchref1 = criteriaolpVchref1 & " where  refcode =" & rsolpVchref1.Fields("refcode").Value & " "
                             criteriaolpVchref1 = criteriaolpVchref1 & " and Method =2 group by refcode,refno,itemcode,para1,method,para2,para3,para4,para5,mccode,vchcode,vchno,vchtype"
                             rsolpVchref2 = New ADODB.Recordset
-                            rsolpVchref2 = cn.RunSqlQueryReturn(criteriaolpVchref1, 1)
+                            rsolpVchref2 = QueryExecutor.RunSqlQueryReturn(criteriaolpVchref1, 1)
                             If rsolpVchref2.RecordCount > 0 Then
                                 Do While Not rsolpVchref2.EOF
                                     If reportAbort = True Then Exit Sub

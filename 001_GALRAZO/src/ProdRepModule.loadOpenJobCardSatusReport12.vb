@@ -86,7 +86,7 @@ Partial Public Class ProdRepModule
         ' vchcode is the last sort key, so vouchers sharing a date and number keep a fixed order.
         sSql = sSql & " ) as v order by Dated,vchno,vchcode"
         Dim rsLst As New ADODB.Recordset
-        rsLst = ExQuery.RunSqlQueryReturn(sSql, 1)
+        rsLst = QueryExecutor.RunSqlQueryReturn(sSql, 1)
         ReportRowCount = 1
         Do While rsLst.EOF = False
             ' Aborting leaves the rows added so far in the list and skips the closing steps at the
@@ -124,7 +124,7 @@ Partial Public Class ProdRepModule
                 sSql = " select refcode,(select vchno from VchItemRef as vr where vr.refcode=VchItemRef.refcode and method=1) as v"
                 sSql = sSql & " from VchItemRef where vchtype=42 and vchcode=" & rsLst.Fields("vchcode").Value & ""
                 Dim rsOrd As New ADODB.Recordset
-                rsOrd = ExQuery.RunSqlQueryReturn(sSql, 1)
+                rsOrd = QueryExecutor.RunSqlQueryReturn(sSql, 1)
                 If rsOrd.RecordCount > 0 Then
                     Do While rsOrd.EOF = False
                         If Not IsDBNull(rsOrd.Fields("v").Value) Then
@@ -135,7 +135,7 @@ Partial Public Class ProdRepModule
                 End If
                 sSql = "select refcode,(select vchno from VchJobDetails as vr where vr.refcode=VchJobDetails.refcode and method=1) as v1"
                 sSql = sSql & " from VchJobDetails where vchtype=42 and vchcode=" & rsLst.Fields("vchcode").Value & ""
-                rsOrd = ExQuery.RunSqlQueryReturn(sSql, 1)
+                rsOrd = QueryExecutor.RunSqlQueryReturn(sSql, 1)
                 If rsOrd.RecordCount > 0 Then
                     Do While rsOrd.EOF = False
                         If Not IsDBNull(rsOrd.Fields("v1").Value) Then
@@ -248,7 +248,7 @@ Partial Public Class ProdRepModule
                 sSql = sSql & " SubQty,(select name from master1 where code in(select v8 from master1 as v where v.code=ItemParameterDetails.ItemCode))  as Su,"
                 sSql = sSql & " Para1, Para2, Para3, Para4, Para5, LotNo, TrackingID as TrackId  from ItemParameterDetails where vchcode=" & rsLst.Fields("vchcode").Value & "  "
                 Dim rsPara As New ADODB.Recordset
-                rsPara = ExQuery.RunSqlQueryReturn(sSql, 1)
+                rsPara = QueryExecutor.RunSqlQueryReturn(sSql, 1)
                 Do While rsPara.EOF = False
                     If AppGlobals.reportAbort = True Then Exit Sub
                     LItems(0) = ""
@@ -257,15 +257,15 @@ Partial Public Class ProdRepModule
                     ' A count of 1 to 4 shows that many parameters. Any other value, including 0,
                     ' shows all five.
                     If gst.udtInvParameterDet.NumberofParameter = 1 Then
-                        LItems(2) = "Parameters : " & MasterFuncs.MasterParameterCode2Name(rsPara.Fields("Para1").Value)
+                        LItems(2) = "Parameters : " & MasterData.MasterParameterCode2Name(rsPara.Fields("Para1").Value)
                     ElseIf gst.udtInvParameterDet.NumberofParameter = 2 Then
-                        LItems(2) = "Parameters : " & MasterFuncs.MasterParameterCode2Name(rsPara.Fields("Para1").Value) & " , " & MasterFuncs.MasterParameterCode2Name(rsPara.Fields("Para2").Value)
+                        LItems(2) = "Parameters : " & MasterData.MasterParameterCode2Name(rsPara.Fields("Para1").Value) & " , " & MasterData.MasterParameterCode2Name(rsPara.Fields("Para2").Value)
                     ElseIf gst.udtInvParameterDet.NumberofParameter = 3 Then
-                        LItems(2) = "Parameters : " & MasterFuncs.MasterParameterCode2Name(rsPara.Fields("Para1").Value) & " , " & MasterFuncs.MasterParameterCode2Name(rsPara.Fields("Para2").Value) & " , " & MasterFuncs.MasterParameterCode2Name(rsPara.Fields("Para3").Value)
+                        LItems(2) = "Parameters : " & MasterData.MasterParameterCode2Name(rsPara.Fields("Para1").Value) & " , " & MasterData.MasterParameterCode2Name(rsPara.Fields("Para2").Value) & " , " & MasterData.MasterParameterCode2Name(rsPara.Fields("Para3").Value)
                     ElseIf gst.udtInvParameterDet.NumberofParameter = 4 Then
-                        LItems(2) = "Parameters : " & MasterFuncs.MasterParameterCode2Name(rsPara.Fields("Para1").Value) & " , " & MasterFuncs.MasterParameterCode2Name(rsPara.Fields("Para2").Value) & " , " & MasterFuncs.MasterParameterCode2Name(rsPara.Fields("Para3").Value) & " , " & MasterFuncs.MasterParameterCode2Name(rsPara.Fields("Para4").Value)
+                        LItems(2) = "Parameters : " & MasterData.MasterParameterCode2Name(rsPara.Fields("Para1").Value) & " , " & MasterData.MasterParameterCode2Name(rsPara.Fields("Para2").Value) & " , " & MasterData.MasterParameterCode2Name(rsPara.Fields("Para3").Value) & " , " & MasterData.MasterParameterCode2Name(rsPara.Fields("Para4").Value)
                     Else
-                        LItems(2) = "Parameters : " & MasterFuncs.MasterParameterCode2Name(rsPara.Fields("Para1").Value) & " , " & MasterFuncs.MasterParameterCode2Name(rsPara.Fields("Para2").Value) & " , " & MasterFuncs.MasterParameterCode2Name(rsPara.Fields("Para3").Value) & " , " & MasterFuncs.MasterParameterCode2Name(rsPara.Fields("Para4").Value) & " , " & MasterFuncs.MasterParameterCode2Name(rsPara.Fields("Para5").Value)
+                        LItems(2) = "Parameters : " & MasterData.MasterParameterCode2Name(rsPara.Fields("Para1").Value) & " , " & MasterData.MasterParameterCode2Name(rsPara.Fields("Para2").Value) & " , " & MasterData.MasterParameterCode2Name(rsPara.Fields("Para3").Value) & " , " & MasterData.MasterParameterCode2Name(rsPara.Fields("Para4").Value) & " , " & MasterData.MasterParameterCode2Name(rsPara.Fields("Para5").Value)
                     End If
                     ' Each qty (unit) pair follows the parameters after a ";", separated only by
                     ' spaces. For example: "Parameters : Red;10 ( Kg ) 2 ( Box ) 0 ( Pcs ) ".
@@ -307,7 +307,7 @@ Partial Public Class ProdRepModule
                 sSql = sSql & " (select top 1 remarks from openjobcardref as o where o.vchcode=tran2.vchcode) as remarks1,"
                 sSql = sSql & "(select name from master1 where code=tran2.mastercode1) as process_name from tran2 where vchcode=" & rsLst.Fields("vchcode").Value & " order by mastercode1"
                 Dim rsPro As New ADODB.Recordset
-                rsPro = ExQuery.RunSqlQueryReturn(sSql, 1)
+                rsPro = QueryExecutor.RunSqlQueryReturn(sSql, 1)
                 Do While rsPro.EOF = False
                     If AppGlobals.reportAbort = True Then Exit Sub
                     If Not IsDBNull(rsPro.Fields("statusdate1").Value) Then

@@ -45,7 +45,7 @@ Partial Public Class ProdRepModule
             ' Predefine1 = 0 means a free-text value, matched with quotes doubled. Otherwise the
             ' value is a name and a group joined by "Æ", and the stored code carries the "@#@#@#"
             ' prefix.
-            If InvSettings.udtInvParameterDet.udtInvParameterSettingDet.Predefine1 = 0 Then
+            If InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.Predefine1 = 0 Then
                 Filterstring = Filterstring & " and para1 = '" & Replace(CStr(ReportFilters(5)), "'", "''") & "' "
                 Lbl_Header3.Text = Lbl_Header3.Text & "P1 : " & ReportFilters(5) & ","
             Else
@@ -65,7 +65,7 @@ Partial Public Class ProdRepModule
 
         ' Same handling as para1, using flag 6 and value 7.
         If ReportFilters(6) = "Y" Then
-            If InvSettings.udtInvParameterDet.udtInvParameterSettingDet.Predefine2 = 0 Then
+            If InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.Predefine2 = 0 Then
                 Filterstring = Filterstring & " and para2 = '" & Replace(CStr(ReportFilters(7)), "'", "''") & "' "
                 Lbl_Header3.Text = Lbl_Header3.Text & "P2 : " & ReportFilters(7) & ","
             Else
@@ -82,7 +82,7 @@ Partial Public Class ProdRepModule
         End If
 
         If ReportFilters(8) = "Y" Then
-            If InvSettings.udtInvParameterDet.udtInvParameterSettingDet.Predefine3 = 0 Then
+            If InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.Predefine3 = 0 Then
                 Filterstring = Filterstring & " and para3 = '" & Replace(CStr(ReportFilters(9)), "'", "''") & "' "
                 Lbl_Header3.Text = Lbl_Header3.Text & "P3 : " & ReportFilters(9) & ","
             Else
@@ -99,7 +99,7 @@ Partial Public Class ProdRepModule
         End If
 
         If ReportFilters(10) = "Y" Then
-            If InvSettings.udtInvParameterDet.udtInvParameterSettingDet.Predefine4 = 0 Then
+            If InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.Predefine4 = 0 Then
                 Filterstring = Filterstring & " and para4 = '" & Replace(CStr(ReportFilters(11)), "'", "''") & "' "
                 Lbl_Header3.Text = Lbl_Header3.Text & "P4 : " & ReportFilters(11) & ","
             Else
@@ -116,7 +116,7 @@ Partial Public Class ProdRepModule
         End If
 
         If ReportFilters(12) = "Y" Then
-            If InvSettings.udtInvParameterDet.udtInvParameterSettingDet.Predefine5 = 0 Then
+            If InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.Predefine5 = 0 Then
                 Filterstring = Filterstring & " and para5 = '" & Replace(CStr(ReportFilters(13)), "'", "''") & "' "
                 Lbl_Header3.Text = Lbl_Header3.Text & "P5 : " & ReportFilters(13) & ","
             Else

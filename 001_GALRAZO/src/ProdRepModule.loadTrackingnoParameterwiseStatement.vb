@@ -47,9 +47,9 @@ Partial Public Class ProdRepModule
             ' here.
             Dim CondiParGrpCode As Long = -1
             If ReportFilters(0) = "ONE" Then
-                CondiParGrpCode = cmp.MasterCode2ParGrpCode(cmp.MasterName2Code(CStr(ReportFilters(2)), 6, 0))
+                CondiParGrpCode = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(CStr(ReportFilters(2)), 6, 0))
             ElseIf ReportFilters(0) = "GROUP" Then
-                CondiParGrpCode = cmp.MasterName2Code(CStr(ReportFilters(1)), 5, 0)
+                CondiParGrpCode = MasterData.MasterName2Code(CStr(ReportFilters(1)), 5, 0)
             End If
             Dim ItemGrpMasterDet As MasterConfig.udtMasterItemGrp = ProdMaster.LoadItemGrpMaster(CondiParGrpCode)
             ' A group with ParameterConfigType 0 has no parameter setup of its own, so the default
@@ -185,11 +185,11 @@ Partial Public Class ProdRepModule
                     If Trim(Sptdata(1)) = "Default" Then
                         ParaGrpCode = -1
                     Else
-                        ParaGrpCode = cmp.MasterName2Code(Trim(Sptdata(1)), 5, 0)
+                        ParaGrpCode = MasterData.MasterName2Code(Trim(Sptdata(1)), 5, 0)
                     End If
                     ' The compared value is this marker followed by the parameter code. Stored
                     ' para values must carry the same prefix to match.
-                    Dim vItemCode As String = "@#@#@#" & cmp.MasterParaName2Code(Trim(Sptdata(0)), 1, 0, ParaGrpCode)
+                    Dim vItemCode As String = "@#@#@#" & MasterData.MasterParaName2Code(Trim(Sptdata(0)), 1, 0, ParaGrpCode)
                     Addstring = Addstring & " and para1 = '" & vItemCode & "' "
                     Lbl_Header3.Text = Lbl_Header3.Text & "P1" & " : " & Trim(Sptdata(0)) & ","
                 End If
@@ -204,9 +204,9 @@ Partial Public Class ProdRepModule
                     If Trim(Sptdata(1)) = "Default" Then
                         ParaGrpCode = -1
                     Else
-                        ParaGrpCode = cmp.MasterName2Code(Trim(Sptdata(1)), 5, 0)
+                        ParaGrpCode = MasterData.MasterName2Code(Trim(Sptdata(1)), 5, 0)
                     End If
-                    Dim vItemCode As String = "@#@#@#" & cmp.MasterParaName2Code(Trim(Sptdata(0)), 2, 0, ParaGrpCode)
+                    Dim vItemCode As String = "@#@#@#" & MasterData.MasterParaName2Code(Trim(Sptdata(0)), 2, 0, ParaGrpCode)
                     Addstring = Addstring & " and para2 = '" & vItemCode & "' "
                     Lbl_Header3.Text = Lbl_Header3.Text & "P2" & " : " & Trim(Sptdata(0)) & ","
                 End If
@@ -221,9 +221,9 @@ Partial Public Class ProdRepModule
                     If Trim(Sptdata(1)) = "Default" Then
                         ParaGrpCode = -1
                     Else
-                        ParaGrpCode = cmp.MasterName2Code(Trim(Sptdata(1)), 5, 0)
+                        ParaGrpCode = MasterData.MasterName2Code(Trim(Sptdata(1)), 5, 0)
                     End If
-                    Dim vItemCode As String = "@#@#@#" & cmp.MasterParaName2Code(Trim(Sptdata(0)), 3, 0, ParaGrpCode)
+                    Dim vItemCode As String = "@#@#@#" & MasterData.MasterParaName2Code(Trim(Sptdata(0)), 3, 0, ParaGrpCode)
                     Addstring = Addstring & " and para3 = '" & vItemCode & "' "
                     Lbl_Header3.Text = Lbl_Header3.Text & "P3" & " : " & Trim(Sptdata(0)) & ","
                 End If
@@ -238,9 +238,9 @@ Partial Public Class ProdRepModule
                     If Trim(Sptdata(1)) = "Default" Then
                         ParaGrpCode = -1
                     Else
-                        ParaGrpCode = cmp.MasterName2Code(Trim(Sptdata(1)), 5, 0)
+                        ParaGrpCode = MasterData.MasterName2Code(Trim(Sptdata(1)), 5, 0)
                     End If
-                    Dim vItemCode As String = "@#@#@#" & cmp.MasterParaName2Code(Trim(Sptdata(0)), 4, 0, ParaGrpCode)
+                    Dim vItemCode As String = "@#@#@#" & MasterData.MasterParaName2Code(Trim(Sptdata(0)), 4, 0, ParaGrpCode)
                     Addstring = Addstring & " and para4 = '" & vItemCode & "' "
                     Lbl_Header3.Text = Lbl_Header3.Text & "P4" & " : " & Trim(Sptdata(0)) & ","
                 End If
@@ -255,9 +255,9 @@ Partial Public Class ProdRepModule
                     If Trim(Sptdata(1)) = "Default" Then
                         ParaGrpCode = -1
                     Else
-                        ParaGrpCode = cmp.MasterName2Code(Trim(Sptdata(1)), 5, 0)
+                        ParaGrpCode = MasterData.MasterName2Code(Trim(Sptdata(1)), 5, 0)
                     End If
-                    Dim vItemCode As String = "@#@#@#" & cmp.MasterParaName2Code(Trim(Sptdata(0)), 5, 0, ParaGrpCode)
+                    Dim vItemCode As String = "@#@#@#" & MasterData.MasterParaName2Code(Trim(Sptdata(0)), 5, 0, ParaGrpCode)
                     Addstring = Addstring & " and para5 = '" & vItemCode & "' "
                     Lbl_Header3.Text = Lbl_Header3.Text & "P5" & " : " & Trim(Sptdata(0)) & ","
                 End If
@@ -363,10 +363,10 @@ Partial Public Class ProdRepModule
             If ReportFilters(3) = "GROUP" Then
                 ' Process filters resolve names through master types 207 (group) and 206 (single),
                 ' then match them against v4.
-                query = query & " and v4 in (select code from master1 as m where m.parentgrp=" & cmp.MasterName2Code(ReportFilters(4), 207, 0) & ")"
+                query = query & " and v4 in (select code from master1 as m where m.parentgrp=" & MasterData.MasterName2Code(ReportFilters(4), 207, 0) & ")"
             End If
             If ReportFilters(3) = "ONE" Then
-                query = query & " and v4 = " & cmp.MasterName2Code(ReportFilters(5), 206, 0) & ""
+                query = query & " and v4 = " & MasterData.MasterName2Code(ReportFilters(5), 206, 0) & ""
             End If
             If ReportFilters(0) = "ALL" Then
                 query = query & ""
@@ -378,7 +378,7 @@ Partial Public Class ProdRepModule
                 query = query & "    and  itemcode in (select code from master1 where parentgrp in (" & MakeGroupCode(ReportFilters(1)) & "-1))"
             End If
             If ReportFilters(0) = "ONE" Then
-                query = query & "      and  itemcode = " & cmp.MasterName2Code(ReportFilters(2), 6, 0) & ""
+                query = query & "      and  itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & ""
             End If
             If ReportFilters(0) = "SELECTED" Then
                 ' TempSelectedItem is inserted as is inside "in ( )". It must be a non-empty
@@ -388,7 +388,7 @@ Partial Public Class ProdRepModule
             If ReportFilters(0) = "CATEGORY" Then
                 ' The category filter reaches items through mastercategory, with the category name
                 ' resolved as master type 121.
-                query = query & " and  itemcode in (select mastercode from mastercategory where catecode in (" & cmp.MasterName2Code(ReportFilters(2), 121, 0) & "))"
+                query = query & " and  itemcode in (select mastercode from mastercategory where catecode in (" & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & "))"
             End If
             ' The group by must list every non-aggregated outer column, including the optional MC
             ' and unit name columns.
@@ -410,7 +410,7 @@ Partial Public Class ProdRepModule
             ' descending puts consumed (2) rows before generated (1) rows.
             query = query & " order by ProcessSrno,v4,v6 desc"
             Dim rsMastList As New ADODB.Recordset
-            rsMastList = ExeQuery.RunSqlQueryReturn(query, 1)
+            rsMastList = QueryExecutor.RunSqlQueryReturn(query, 1)
             tCnt = 1
             Dim rtst As Integer = 0
             While rsMastList.EOF = False
@@ -510,81 +510,81 @@ Partial Public Class ProdRepModule
                     ' need the codes.
                     If ConfigParameter.SrNo = 1 Then
                         If Not IsDBNull(rsMastList("para1").Value) Then
-                            SelectedColumns(rtst) = cmp.MasterParameterCode2Name(rsMastList("para1").Value)
+                            SelectedColumns(rtst) = MasterData.MasterParameterCode2Name(rsMastList("para1").Value)
                             Para1 = rsMastList("para1").Value
                         End If
                         rtst = rtst + 1
                     ElseIf ConfigParameter.SrNo = 2 Then
                         If Not IsDBNull(rsMastList("para1").Value) Then
-                            SelectedColumns(rtst) = cmp.MasterParameterCode2Name(rsMastList("para1").Value)
+                            SelectedColumns(rtst) = MasterData.MasterParameterCode2Name(rsMastList("para1").Value)
                             Para1 = rsMastList("para1").Value
                         End If
                         rtst = rtst + 1
                         If Not IsDBNull(rsMastList("para2").Value) Then
-                            SelectedColumns(rtst) = cmp.MasterParameterCode2Name(rsMastList("para2").Value)
+                            SelectedColumns(rtst) = MasterData.MasterParameterCode2Name(rsMastList("para2").Value)
                             Para2 = rsMastList("para2").Value
                         End If
                         rtst = rtst + 1
                     ElseIf ConfigParameter.SrNo = 3 Then
                         If Not IsDBNull(rsMastList("para1").Value) Then
-                            SelectedColumns(rtst) = cmp.MasterParameterCode2Name(rsMastList("para1").Value)
+                            SelectedColumns(rtst) = MasterData.MasterParameterCode2Name(rsMastList("para1").Value)
                             Para1 = rsMastList("para1").Value
                         End If
                         rtst = rtst + 1
                         If Not IsDBNull(rsMastList("para2").Value) Then
-                            SelectedColumns(rtst) = cmp.MasterParameterCode2Name(rsMastList("para2").Value)
+                            SelectedColumns(rtst) = MasterData.MasterParameterCode2Name(rsMastList("para2").Value)
                             Para2 = rsMastList("para2").Value
                         End If
                         rtst = rtst + 1
                         If Not IsDBNull(rsMastList("para3").Value) Then
-                            SelectedColumns(rtst) = cmp.MasterParameterCode2Name(rsMastList("para3").Value)
+                            SelectedColumns(rtst) = MasterData.MasterParameterCode2Name(rsMastList("para3").Value)
                             Para3 = rsMastList("para3").Value
                         End If
                         rtst = rtst + 1
                     ElseIf ConfigParameter.SrNo = 4 Then
                         If Not IsDBNull(rsMastList("para1").Value) Then
-                            SelectedColumns(rtst) = cmp.MasterParameterCode2Name(rsMastList("para1").Value)
+                            SelectedColumns(rtst) = MasterData.MasterParameterCode2Name(rsMastList("para1").Value)
                             Para1 = rsMastList("para1").Value
                         End If
                         rtst = rtst + 1
                         If Not IsDBNull(rsMastList("para2").Value) Then
-                            SelectedColumns(rtst) = cmp.MasterParameterCode2Name(rsMastList("para2").Value)
+                            SelectedColumns(rtst) = MasterData.MasterParameterCode2Name(rsMastList("para2").Value)
                             Para2 = rsMastList("para2").Value
                         End If
                         rtst = rtst + 1
                         If Not IsDBNull(rsMastList("para3").Value) Then
-                            SelectedColumns(rtst) = cmp.MasterParameterCode2Name(rsMastList("para3").Value)
+                            SelectedColumns(rtst) = MasterData.MasterParameterCode2Name(rsMastList("para3").Value)
                             Para3 = rsMastList("para3").Value
                         End If
                         rtst = rtst + 1
                         If Not IsDBNull(rsMastList("para4").Value) Then
-                            SelectedColumns(rtst) = cmp.MasterParameterCode2Name(rsMastList("para4").Value)
+                            SelectedColumns(rtst) = MasterData.MasterParameterCode2Name(rsMastList("para4").Value)
                             Para4 = rsMastList("para4").Value
                         End If
                         rtst = rtst + 1
                     ElseIf ConfigParameter.SrNo = 5 Then
                         If Not IsDBNull(rsMastList("para1").Value) Then
-                            SelectedColumns(rtst) = cmp.MasterParameterCode2Name(rsMastList("para1").Value)
+                            SelectedColumns(rtst) = MasterData.MasterParameterCode2Name(rsMastList("para1").Value)
                             Para1 = rsMastList("para1").Value
                         End If
                         rtst = rtst + 1
                         If Not IsDBNull(rsMastList("para2").Value) Then
-                            SelectedColumns(rtst) = cmp.MasterParameterCode2Name(rsMastList("para2").Value)
+                            SelectedColumns(rtst) = MasterData.MasterParameterCode2Name(rsMastList("para2").Value)
                             Para2 = rsMastList("para2").Value
                         End If
                         rtst = rtst + 1
                         If Not IsDBNull(rsMastList("para3").Value) Then
-                            SelectedColumns(rtst) = cmp.MasterParameterCode2Name(rsMastList("para3").Value)
+                            SelectedColumns(rtst) = MasterData.MasterParameterCode2Name(rsMastList("para3").Value)
                             Para3 = rsMastList("para3").Value
                         End If
                         rtst = rtst + 1
                         If Not IsDBNull(rsMastList("para4").Value) Then
-                            SelectedColumns(rtst) = cmp.MasterParameterCode2Name(rsMastList("para4").Value)
+                            SelectedColumns(rtst) = MasterData.MasterParameterCode2Name(rsMastList("para4").Value)
                             Para4 = rsMastList("para4").Value
                         End If
                         rtst = rtst + 1
                         If Not IsDBNull(rsMastList("para5").Value) Then
-                            SelectedColumns(rtst) = cmp.MasterParameterCode2Name(rsMastList("para5").Value)
+                            SelectedColumns(rtst) = MasterData.MasterParameterCode2Name(rsMastList("para5").Value)
                             Para5 = rsMastList("para5").Value
                         End If
                         rtst = rtst + 1
@@ -762,7 +762,7 @@ Partial Public Class ProdRepModule
                             query = query & ",sunit"
                         End If
                         Dim rsMastList1 As New ADODB.Recordset
-                        rsMastList1 = ExeQuery.RunSqlQueryReturn(query, 1)
+                        rsMastList1 = QueryExecutor.RunSqlQueryReturn(query, 1)
                         While rsMastList1.EOF = False
                             Dim Sl1 As Integer = 0
                             Do
@@ -794,67 +794,67 @@ Partial Public Class ProdRepModule
                             ' job-work record.
                             If ConfigParameter.SrNo = 1 Then
                                 If Not IsDBNull(Para1) Then
-                                    SelectedColumns(rtst) = cmp.MasterParameterCode2Name(Para1)
+                                    SelectedColumns(rtst) = MasterData.MasterParameterCode2Name(Para1)
                                 End If
                                 rtst = rtst + 1
                             ElseIf ConfigParameter.SrNo = 2 Then
                                 If Not IsDBNull(Para1) Then
-                                    SelectedColumns(rtst) = cmp.MasterParameterCode2Name(Para1)
+                                    SelectedColumns(rtst) = MasterData.MasterParameterCode2Name(Para1)
                                 End If
                                 rtst = rtst + 1
                                 If Not IsDBNull(Para2) Then
-                                    SelectedColumns(rtst) = cmp.MasterParameterCode2Name(Para2)
+                                    SelectedColumns(rtst) = MasterData.MasterParameterCode2Name(Para2)
                                 End If
                                 rtst = rtst + 1
                             ElseIf ConfigParameter.SrNo = 3 Then
                                 If Not IsDBNull(Para1) Then
-                                    SelectedColumns(rtst) = cmp.MasterParameterCode2Name(Para1)
+                                    SelectedColumns(rtst) = MasterData.MasterParameterCode2Name(Para1)
                                 End If
                                 rtst = rtst + 1
                                 If Not IsDBNull(Para2) Then
-                                    SelectedColumns(rtst) = cmp.MasterParameterCode2Name(Para2)
+                                    SelectedColumns(rtst) = MasterData.MasterParameterCode2Name(Para2)
                                 End If
                                 rtst = rtst + 1
                                 If Not IsDBNull(Para3) Then
-                                    SelectedColumns(rtst) = cmp.MasterParameterCode2Name(Para3)
+                                    SelectedColumns(rtst) = MasterData.MasterParameterCode2Name(Para3)
                                 End If
                                 rtst = rtst + 1
                             ElseIf ConfigParameter.SrNo = 4 Then
                                 If Not IsDBNull(Para1) Then
-                                    SelectedColumns(rtst) = cmp.MasterParameterCode2Name(Para1)
+                                    SelectedColumns(rtst) = MasterData.MasterParameterCode2Name(Para1)
                                 End If
                                 rtst = rtst + 1
                                 If Not IsDBNull(Para2) Then
-                                    SelectedColumns(rtst) = cmp.MasterParameterCode2Name(Para2)
+                                    SelectedColumns(rtst) = MasterData.MasterParameterCode2Name(Para2)
                                 End If
                                 rtst = rtst + 1
                                 If Not IsDBNull(Para3) Then
-                                    SelectedColumns(rtst) = cmp.MasterParameterCode2Name(Para3)
+                                    SelectedColumns(rtst) = MasterData.MasterParameterCode2Name(Para3)
                                 End If
                                 rtst = rtst + 1
                                 If Not IsDBNull(Para4) Then
-                                    SelectedColumns(rtst) = cmp.MasterParameterCode2Name(Para4)
+                                    SelectedColumns(rtst) = MasterData.MasterParameterCode2Name(Para4)
                                 End If
                                 rtst = rtst + 1
                             ElseIf ConfigParameter.SrNo = 5 Then
                                 If Not IsDBNull(Para1) Then
-                                    SelectedColumns(rtst) = cmp.MasterParameterCode2Name(Para1)
+                                    SelectedColumns(rtst) = MasterData.MasterParameterCode2Name(Para1)
                                 End If
                                 rtst = rtst + 1
                                 If Not IsDBNull(Para2) Then
-                                    SelectedColumns(rtst) = cmp.MasterParameterCode2Name(Para2)
+                                    SelectedColumns(rtst) = MasterData.MasterParameterCode2Name(Para2)
                                 End If
                                 rtst = rtst + 1
                                 If Not IsDBNull(Para3) Then
-                                    SelectedColumns(rtst) = cmp.MasterParameterCode2Name(Para3)
+                                    SelectedColumns(rtst) = MasterData.MasterParameterCode2Name(Para3)
                                 End If
                                 rtst = rtst + 1
                                 If Not IsDBNull(Para4) Then
-                                    SelectedColumns(rtst) = cmp.MasterParameterCode2Name(Para4)
+                                    SelectedColumns(rtst) = MasterData.MasterParameterCode2Name(Para4)
                                 End If
                                 rtst = rtst + 1
                                 If Not IsDBNull(Para5) Then
-                                    SelectedColumns(rtst) = cmp.MasterParameterCode2Name(Para5)
+                                    SelectedColumns(rtst) = MasterData.MasterParameterCode2Name(Para5)
                                 End If
                                 rtst = rtst + 1
                             End If
@@ -959,9 +959,9 @@ Partial Public Class ProdRepModule
                     If Trim(Sptdata(1)) = "Default" Then
                         ParaGrpCode = -1
                     Else
-                        ParaGrpCode = cmp.MasterName2Code(Trim(Sptdata(1)), 5, 0)
+                        ParaGrpCode = MasterData.MasterName2Code(Trim(Sptdata(1)), 5, 0)
                     End If
-                    Dim vItemCode As String = "@#@#@#" & cmp.MasterParaName2Code(Trim(Sptdata(0)), 1, 0, ParaGrpCode)
+                    Dim vItemCode As String = "@#@#@#" & MasterData.MasterParaName2Code(Trim(Sptdata(0)), 1, 0, ParaGrpCode)
                     Addstring = Addstring & " and para1 = '" & vItemCode & "' "
                     Lbl_Header3.Text = Lbl_Header3.Text & "P1" & " : " & Trim(Sptdata(0)) & ","
                 End If
@@ -976,9 +976,9 @@ Partial Public Class ProdRepModule
                     If Trim(Sptdata(1)) = "Default" Then
                         ParaGrpCode = -1
                     Else
-                        ParaGrpCode = cmp.MasterName2Code(Trim(Sptdata(1)), 5, 0)
+                        ParaGrpCode = MasterData.MasterName2Code(Trim(Sptdata(1)), 5, 0)
                     End If
-                    Dim vItemCode As String = "@#@#@#" & cmp.MasterParaName2Code(Trim(Sptdata(0)), 2, 0, ParaGrpCode)
+                    Dim vItemCode As String = "@#@#@#" & MasterData.MasterParaName2Code(Trim(Sptdata(0)), 2, 0, ParaGrpCode)
                     Addstring = Addstring & " and para2 = '" & vItemCode & "' "
                     Lbl_Header3.Text = Lbl_Header3.Text & "P2" & " : " & Trim(Sptdata(0)) & ","
                 End If
@@ -993,9 +993,9 @@ Partial Public Class ProdRepModule
                     If Trim(Sptdata(1)) = "Default" Then
                         ParaGrpCode = -1
                     Else
-                        ParaGrpCode = cmp.MasterName2Code(Trim(Sptdata(1)), 5, 0)
+                        ParaGrpCode = MasterData.MasterName2Code(Trim(Sptdata(1)), 5, 0)
                     End If
-                    Dim vItemCode As String = "@#@#@#" & cmp.MasterParaName2Code(Trim(Sptdata(0)), 3, 0, ParaGrpCode)
+                    Dim vItemCode As String = "@#@#@#" & MasterData.MasterParaName2Code(Trim(Sptdata(0)), 3, 0, ParaGrpCode)
                     Addstring = Addstring & " and para3 = '" & vItemCode & "' "
                     Lbl_Header3.Text = Lbl_Header3.Text & "P3" & " : " & Trim(Sptdata(0)) & ","
                 End If
@@ -1010,9 +1010,9 @@ Partial Public Class ProdRepModule
                     If Trim(Sptdata(1)) = "Default" Then
                         ParaGrpCode = -1
                     Else
-                        ParaGrpCode = cmp.MasterName2Code(Trim(Sptdata(1)), 5, 0)
+                        ParaGrpCode = MasterData.MasterName2Code(Trim(Sptdata(1)), 5, 0)
                     End If
-                    Dim vItemCode As String = "@#@#@#" & cmp.MasterParaName2Code(Trim(Sptdata(0)), 4, 0, ParaGrpCode)
+                    Dim vItemCode As String = "@#@#@#" & MasterData.MasterParaName2Code(Trim(Sptdata(0)), 4, 0, ParaGrpCode)
                     Addstring = Addstring & " and para4 = '" & vItemCode & "' "
                     Lbl_Header3.Text = Lbl_Header3.Text & "P4" & " : " & Trim(Sptdata(0)) & ","
                 End If
@@ -1027,9 +1027,9 @@ Partial Public Class ProdRepModule
                     If Trim(Sptdata(1)) = "Default" Then
                         ParaGrpCode = -1
                     Else
-                        ParaGrpCode = cmp.MasterName2Code(Trim(Sptdata(1)), 5, 0)
+                        ParaGrpCode = MasterData.MasterName2Code(Trim(Sptdata(1)), 5, 0)
                     End If
-                    Dim vItemCode As String = "@#@#@#" & cmp.MasterParaName2Code(Trim(Sptdata(0)), 5, 0, ParaGrpCode)
+                    Dim vItemCode As String = "@#@#@#" & MasterData.MasterParaName2Code(Trim(Sptdata(0)), 5, 0, ParaGrpCode)
                     Addstring = Addstring & " and para5 = '" & vItemCode & "' "
                     Lbl_Header3.Text = Lbl_Header3.Text & "P5" & " : " & Trim(Sptdata(0)) & ","
                 End If
@@ -1082,10 +1082,10 @@ Partial Public Class ProdRepModule
                 query = query & ""
             End If
             If ReportFilters(3) = "GROUP" Then
-                query = query & " and v4 in (select code from master1 as m where m.parentgrp=" & cmp.MasterName2Code(ReportFilters(4), 207, 0) & ")"
+                query = query & " and v4 in (select code from master1 as m where m.parentgrp=" & MasterData.MasterName2Code(ReportFilters(4), 207, 0) & ")"
             End If
             If ReportFilters(3) = "ONE" Then
-                query = query & " and v4 = " & cmp.MasterName2Code(ReportFilters(5), 206, 0) & ""
+                query = query & " and v4 = " & MasterData.MasterName2Code(ReportFilters(5), 206, 0) & ""
             End If
             If ReportFilters(0) = "ALL" Then
                 query = query & ""
@@ -1094,18 +1094,18 @@ Partial Public Class ProdRepModule
                 query = query & "    and  itemcode in (select code from master1 where parentgrp in (" & MakeGroupCode(ReportFilters(1)) & "-1))"
             End If
             If ReportFilters(0) = "ONE" Then
-                query = query & "      and  itemcode = " & cmp.MasterName2Code(ReportFilters(2), 6, 0) & ""
+                query = query & "      and  itemcode = " & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & ""
             End If
             If ReportFilters(0) = "SELECTED" Then
                 query = query & " and  itemcode in ( " & AppGlobals.TempSelectedItem & ") "
             End If
             If ReportFilters(0) = "CATEGORY" Then
-                query = query & " and  itemcode in (select mastercode from mastercategory where catecode in (" & cmp.MasterName2Code(ReportFilters(2), 121, 0) & "))"
+                query = query & " and  itemcode in (select mastercode from mastercategory where catecode in (" & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & "))"
             End If
             ' Listed by date, then voucher number, with the voucher code breaking ties.
             query = query & " order by dated,vchno,vchcode"
             Dim rsMastList As New ADODB.Recordset
-            rsMastList = ExeQuery.RunSqlQueryReturn(query, 1)
+            rsMastList = QueryExecutor.RunSqlQueryReturn(query, 1)
             tCnt = 1
             While rsMastList.EOF = False
                 If AppGlobals.reportAbort = True Then

@@ -76,11 +76,11 @@ Partial Public Class ProdRepModule
         ' Any worker mode other than ONE, ALL or GROUP adds no filter and leaves the worker header
         ' blank.
         If ReportFilters.Item(0) = "ONE" Then
-            TmpSql = TmpSql & " and v1 in (" & MasterServiceObj.MasterName2Code(CStr(ReportFilters.Item(2)), 210, 0) & ")"
+            TmpSql = TmpSql & " and v1 in (" & MasterData.MasterName2Code(CStr(ReportFilters.Item(2)), 210, 0) & ")"
         ElseIf ReportFilters.Item(0) = "ALL" Then
             TmpSql = TmpSql & " "
         ElseIf ReportFilters.Item(0) = "GROUP" Then
-            TmpSql = TmpSql & " and v1 in (select code from master1 as m where m.parentgrp in (" & MasterServiceObj.MasterName2Code(CStr(ReportFilters.Item(1)), 209, 0) & "))"
+            TmpSql = TmpSql & " and v1 in (select code from master1 as m where m.parentgrp in (" & MasterData.MasterName2Code(CStr(ReportFilters.Item(1)), 209, 0) & "))"
         End If
 
 
@@ -88,9 +88,9 @@ Partial Public Class ProdRepModule
         If ReportFilters.Item(3) = "ALL" Then
             TmpSql = TmpSql & ""
         ElseIf ReportFilters.Item(3) = "GROUP" Then
-            TmpSql = TmpSql & " and v2 in (select code from master1 as m where m.parentgrp in (" & MasterServiceObj.MasterName2Code(CStr(ReportFilters.Item(4)), 207, 0) & "))"
+            TmpSql = TmpSql & " and v2 in (select code from master1 as m where m.parentgrp in (" & MasterData.MasterName2Code(CStr(ReportFilters.Item(4)), 207, 0) & "))"
         Else
-            TmpSql = TmpSql & " and v2=" & MasterServiceObj.MasterName2Code(CStr(ReportFilters.Item(5)), 206, 0) & ""
+            TmpSql = TmpSql & " and v2=" & MasterData.MasterName2Code(CStr(ReportFilters.Item(5)), 206, 0) & ""
         End If
 
 

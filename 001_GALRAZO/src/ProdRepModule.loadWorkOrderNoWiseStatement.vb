@@ -84,22 +84,22 @@ Partial Public Class ProdRepModule
         If ReportFilters(0) = "--All Series--" Then
             Stquery = Stquery & ""
         Else
-            Stquery = Stquery & " and seriescode = " & MasterSrv.MasterSeriesName2Code(ReportFilters(0), 30) & "  "
+            Stquery = Stquery & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(0), 30) & "  "
         End If
 
         If ReportFilters(2) = "ALL" Then
             Stquery = Stquery & ""
         ElseIf ReportFilters(2) = "GROUP" Then
             ' The group choice matches every process whose parent group is the selected group.
-            Stquery = Stquery & " and v12 in ( select code from master1 where parentgrp = " & MasterSrv.MasterName2Code(ReportFilters(3), 207, 0) & ")"
+            Stquery = Stquery & " and v12 in ( select code from master1 where parentgrp = " & MasterData.MasterName2Code(ReportFilters(3), 207, 0) & ")"
         ElseIf ReportFilters(2) = "ONE" Then
-            Stquery = Stquery & " and v12=" & MasterSrv.MasterName2Code(ReportFilters(4), 206, 0) & ""
+            Stquery = Stquery & " and v12=" & MasterData.MasterName2Code(ReportFilters(4), 206, 0) & ""
         End If
 
         Stquery = Stquery & " order by srno"
         Dim MyRsIT_IB As New ADODB.Recordset
 
-        MyRsIT_IB = ExecQuery.RunSqlQueryReturn(Stquery, 1)
+        MyRsIT_IB = QueryExecutor.RunSqlQueryReturn(Stquery, 1)
         tmpcounter = 1
         Dim ColCounter As Integer = 0
 
@@ -189,9 +189,9 @@ Partial Public Class ProdRepModule
 
             ColCounter = ColCounter + 1
             ' The adjusted sum is shown with its sign flipped, e.g. -30 is displayed as 30.
-            If Not IsDBNull(MyRsIT_IB("AdjQty").Value) Then DetailList(ColCounter) = curformat(MyRsIT_IB("AdjQty").Value * -1, CompanyConfig.QtyDecimal)
+            If Not IsDBNull(MyRsIT_IB("AdjQty").Value) Then DetailList(ColCounter) = curformat(MyRsIT_IB("AdjQty").Value * -1, InventorySettings.QtyDecimal)
             ColCounter = ColCounter + 1
-            If Not IsDBNull(MyRsIT_IB("PendingQty").Value) Then DetailList(ColCounter) = curformat(MyRsIT_IB("PendingQty").Value, CompanyConfig.QtyDecimal)
+            If Not IsDBNull(MyRsIT_IB("PendingQty").Value) Then DetailList(ColCounter) = curformat(MyRsIT_IB("PendingQty").Value, InventorySettings.QtyDecimal)
             ColCounter = ColCounter + 1
             lv_item = New ListViewItem(DetailList)
             ' Rows with nothing pending (zero or less) show in red. A null pending sum keeps the

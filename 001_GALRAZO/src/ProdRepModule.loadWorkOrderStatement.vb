@@ -119,7 +119,7 @@ Partial Public Class ProdRepModule
                 End If
             End If
 
-            ' All adds the main, alt and sub blocks whatever CompSetting.AltUnit and SubUnit say;
+            ' All adds the main, alt and sub blocks whatever InventorySettings.AltUnit and SubUnit say;
             ' Both adds alt and sub only when those settings are on. Main, Alternate and Sub fall
             ' to Else and get one Unit block. Slot 9 must be one of these five values, the only
             ' ones the row builder handles.
@@ -160,7 +160,7 @@ Partial Public Class ProdRepModule
                 MastList.Columns.Add("Cleared Qty", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Pending Qty", 100, HorizontalAlignment.Right)
 
-                If CompSetting.AltUnit = True Then
+                If InventorySettings.AltUnit = True Then
                     MastList.Columns.Add("Alt Unit", 80, HorizontalAlignment.Left)
                     If ReportFilters.Item(16) = "Y" Then
                         MastList.Columns.Add("MC Stock", 100, HorizontalAlignment.Right)
@@ -170,7 +170,7 @@ Partial Public Class ProdRepModule
                     MastList.Columns.Add("Cleared Qty", 100, HorizontalAlignment.Right)
                     MastList.Columns.Add("Pending Qty", 100, HorizontalAlignment.Right)
                 End If
-                If CompSetting.SubUnit = True Then
+                If InventorySettings.SubUnit = True Then
                     MastList.Columns.Add("Sub Unit", 80, HorizontalAlignment.Left)
                     If ReportFilters.Item(16) = "Y" Then
                         MastList.Columns.Add("MC Stock", 100, HorizontalAlignment.Right)
@@ -202,10 +202,10 @@ Partial Public Class ProdRepModule
                     MastList.Columns.Add("Sub. Adj. Qty", 100, HorizontalAlignment.Right)
                 ElseIf ReportFilters.Item(9) = "Both" Then
                     MastList.Columns.Add("Main Adj. Qty", 100, HorizontalAlignment.Right)
-                    If CompSetting.AltUnit = True Then
+                    If InventorySettings.AltUnit = True Then
                         MastList.Columns.Add("Alt. Adj. Qty", 100, HorizontalAlignment.Right)
                     End If
-                    If CompSetting.SubUnit = True Then
+                    If InventorySettings.SubUnit = True Then
                         MastList.Columns.Add("Sub. Adj. Qty", 100, HorizontalAlignment.Right)
                     End If
                 Else
@@ -263,7 +263,7 @@ Partial Public Class ProdRepModule
             ' parameter filter is on.
             Dim lvstr As String = " "
             If ReportFilters.Item(18) = "Y" Then
-                If CompSetting.udtInvParameterDet.udtInvParameterSettingDet.Predefine1 = Predefined.NA Then
+                If InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.Predefine1 = Predefined.NA Then
                     ' Free-text parameter: single quotes are doubled inside the SQL literal, e.g.
                     ' O'Ring becomes O''Ring.
                     lvstr = lvstr & " and para1 = '" & Replace(CStr(ReportFilters.Item(19)), "'", "''") & "' "
@@ -288,7 +288,7 @@ Partial Public Class ProdRepModule
                 End If
             End If
             If ReportFilters.Item(20) = "Y" Then
-                If CompSetting.udtInvParameterDet.udtInvParameterSettingDet.Predefine2 = Predefined.NA Then
+                If InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.Predefine2 = Predefined.NA Then
                     lvstr = lvstr & " and para2 = '" & Replace(CStr(ReportFilters.Item(21)), "'", "''") & "' "
                 Else
                     Dim strArr() As String
@@ -304,7 +304,7 @@ Partial Public Class ProdRepModule
                 End If
             End If
             If ReportFilters.Item(22) = "Y" Then
-                If CompSetting.udtInvParameterDet.udtInvParameterSettingDet.Predefine3 = Predefined.NA Then
+                If InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.Predefine3 = Predefined.NA Then
                     lvstr = lvstr & " and para3 = '" & Replace(CStr(ReportFilters.Item(23)), "'", "''") & "' "
                 Else
                     Dim strArr() As String
@@ -320,7 +320,7 @@ Partial Public Class ProdRepModule
                 End If
             End If
             If ReportFilters.Item(24) = "Y" Then
-                If CompSetting.udtInvParameterDet.udtInvParameterSettingDet.Predefine4 = Predefined.NA Then
+                If InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.Predefine4 = Predefined.NA Then
                     lvstr = lvstr & " and para4 = '" & Replace(CStr(ReportFilters.Item(25)), "'", "''") & "' "
                 Else
                     Dim strArr() As String
@@ -336,7 +336,7 @@ Partial Public Class ProdRepModule
                 End If
             End If
             If ReportFilters.Item(26) = "Y" Then
-                If CompSetting.udtInvParameterDet.udtInvParameterSettingDet.Predefine5 = Predefined.NA Then
+                If InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.Predefine5 = Predefined.NA Then
                     lvstr = lvstr & " and para5 = '" & Replace(CStr(ReportFilters.Item(27)), "'", "''") & "' "
                 Else
                     Dim strArr() As String
@@ -448,7 +448,7 @@ Partial Public Class ProdRepModule
             Main_Querry = Main_Querry & " order by dated,vchno,vchcode,itemsrno"
 
             Dim MainTempRs As New ADODB.Recordset
-            MainTempRs = ExecQuery.RunSqlQueryReturn(Main_Querry, 1)
+            MainTempRs = QueryExecutor.RunSqlQueryReturn(Main_Querry, 1)
             ' tmprowcnt counts records read, including those the Pending filter skips, so the bar
             ' tracks the recordset rather than the listed rows.
             tmprowcnt = 1
@@ -664,7 +664,7 @@ Partial Public Class ProdRepModule
                             ' totals. The Both, Main, Alternate and Sub blocks show MC stock but
                             ' leave it out of the totals.
                             If IsDBNull(.Fields("Mmcstock").Value) = False Then
-                                BuildValue(k) = GTSTQ(CStr(.Fields("Mmcstock").Value), CompSetting.QtyDecimal)
+                                BuildValue(k) = GTSTQ(CStr(.Fields("Mmcstock").Value), InventorySettings.QtyDecimal)
                                 ' A blank footer slot counts as 0 before the first add. Every add
                                 ' goes through RoundValue with 2, whatever QtyDecimal,
                                 ' AltQtyDecimal or SubUnitDecimal say, so totals do not follow the
@@ -674,7 +674,7 @@ Partial Public Class ProdRepModule
                                 End If
                                 Throw_Total_Footer(k) = RoundValue(CDbl(Throw_Total_Footer(k)) + CDbl(.Fields("Mmcstock").Value), 2)
                             Else
-                                BuildValue(k) = GTSTQ(CStr("0"), CompSetting.QtyDecimal)
+                                BuildValue(k) = GTSTQ(CStr("0"), InventorySettings.QtyDecimal)
                             End If
                             k = k + 1
                         End If
@@ -685,7 +685,7 @@ Partial Public Class ProdRepModule
                         ' for Output and v6 2 for Input.
                         If .Fields("v6").Value = 1 Then
                             If IsDBNull(.Fields("mainqty").Value) = False Then
-                                BuildValue(k) = GTSTQ(CStr(.Fields("mainqty").Value), CompSetting.QtyDecimal)
+                                BuildValue(k) = GTSTQ(CStr(.Fields("mainqty").Value), InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                     Throw_Total_Footer(k) = 0
                                 End If
@@ -702,7 +702,7 @@ Partial Public Class ProdRepModule
                             k = k + 1
 
                             If IsDBNull(.Fields("mainqty").Value) = False Then
-                                BuildValue(k) = GTSTQ(CStr(.Fields("mainqty").Value), CompSetting.QtyDecimal)
+                                BuildValue(k) = GTSTQ(CStr(.Fields("mainqty").Value), InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                     Throw_Total_Footer(k) = 0
                                 End If
@@ -714,7 +714,7 @@ Partial Public Class ProdRepModule
                             ' The cleared sum is negated for both display and total, so method=2
                             ' rows summing to -10 show 10 under Cleared and add 10 to that footer
                             ' slot.
-                            BuildValue(k) = GTSTQ(CStr(.Fields("MAdjQty").Value * -1), CompSetting.QtyDecimal)
+                            BuildValue(k) = GTSTQ(CStr(.Fields("MAdjQty").Value * -1), InventorySettings.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                 Throw_Total_Footer(k) = 0
                             End If
@@ -722,7 +722,7 @@ Partial Public Class ProdRepModule
                         End If
                         k = k + 1
                         If IsDBNull(.Fields("MPendingQty").Value) = False Then
-                            BuildValue(k) = GTSTQ(CStr(.Fields("MPendingQty").Value), CompSetting.QtyDecimal)
+                            BuildValue(k) = GTSTQ(CStr(.Fields("MPendingQty").Value), InventorySettings.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                 Throw_Total_Footer(k) = 0
                             End If
@@ -739,20 +739,20 @@ Partial Public Class ProdRepModule
                             If IsDBNull(.Fields("Amcstock").Value) = False Then
                                 ' Alt figures use AltQtyDecimal and sub figures use SubUnitDecimal
                                 ' for display. The main figures above use QtyDecimal.
-                                BuildValue(k) = GTSTQ(CStr(.Fields("Amcstock").Value), CompSetting.AltQtyDecimal)
+                                BuildValue(k) = GTSTQ(CStr(.Fields("Amcstock").Value), InventorySettings.AltQtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                     Throw_Total_Footer(k) = 0
                                 End If
                                 Throw_Total_Footer(k) = RoundValue(CDbl(Throw_Total_Footer(k)) + CDbl(.Fields("Amcstock").Value), 2)
                             Else
-                                BuildValue(k) = GTSTQ(CStr("0"), CompSetting.AltQtyDecimal)
+                                BuildValue(k) = GTSTQ(CStr("0"), InventorySettings.AltQtyDecimal)
                             End If
                             k = k + 1
                         End If
 
                         If .Fields("v6").Value = 1 Then
                             If IsDBNull(.Fields("altqty").Value) = False Then
-                                BuildValue(k) = GTSTQ(CStr(.Fields("altqty").Value), CompSetting.AltQtyDecimal)
+                                BuildValue(k) = GTSTQ(CStr(.Fields("altqty").Value), InventorySettings.AltQtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                     Throw_Total_Footer(k) = 0
                                 End If
@@ -769,7 +769,7 @@ Partial Public Class ProdRepModule
                             k = k + 1
 
                             If IsDBNull(.Fields("altqty").Value) = False Then
-                                BuildValue(k) = GTSTQ(CStr(.Fields("altqty").Value), CompSetting.AltQtyDecimal)
+                                BuildValue(k) = GTSTQ(CStr(.Fields("altqty").Value), InventorySettings.AltQtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                     Throw_Total_Footer(k) = 0
                                 End If
@@ -779,7 +779,7 @@ Partial Public Class ProdRepModule
                         End If
 
                         If IsDBNull(.Fields("AAdjQty").Value) = False Then
-                            BuildValue(k) = GTSTQ(CStr(.Fields("AAdjQty").Value * -1), CompSetting.AltQtyDecimal)
+                            BuildValue(k) = GTSTQ(CStr(.Fields("AAdjQty").Value * -1), InventorySettings.AltQtyDecimal)
                             If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                 Throw_Total_Footer(k) = 0
                             End If
@@ -787,7 +787,7 @@ Partial Public Class ProdRepModule
                         End If
                         k = k + 1
                         If IsDBNull(.Fields("APendingQty").Value) = False Then
-                            BuildValue(k) = GTSTQ(CStr(.Fields("APendingQty").Value), CompSetting.AltQtyDecimal)
+                            BuildValue(k) = GTSTQ(CStr(.Fields("APendingQty").Value), InventorySettings.AltQtyDecimal)
                             If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                 Throw_Total_Footer(k) = 0
                             End If
@@ -802,13 +802,13 @@ Partial Public Class ProdRepModule
 
                         If ReportFilters.Item(16) = "Y" Then
                             If IsDBNull(.Fields("Smcstock").Value) = False Then
-                                BuildValue(k) = GTSTQ(CStr(.Fields("Smcstock").Value), CompSetting.SubUnitDecimal)
+                                BuildValue(k) = GTSTQ(CStr(.Fields("Smcstock").Value), InventorySettings.SubUnitDecimal)
                                 If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                     Throw_Total_Footer(k) = 0
                                 End If
                                 Throw_Total_Footer(k) = RoundValue(CDbl(Throw_Total_Footer(k)) + CDbl(.Fields("Smcstock").Value), 2)
                             Else
-                                BuildValue(k) = GTSTQ(CStr("0"), CompSetting.SubUnitDecimal)
+                                BuildValue(k) = GTSTQ(CStr("0"), InventorySettings.SubUnitDecimal)
                             End If
                             k = k + 1
                         End If
@@ -816,7 +816,7 @@ Partial Public Class ProdRepModule
 
                         If .Fields("v6").Value = 1 Then
                             If IsDBNull(.Fields("subqty").Value) = False Then
-                                BuildValue(k) = GTSTQ(CStr(.Fields("subqty").Value), CompSetting.SubUnitDecimal)
+                                BuildValue(k) = GTSTQ(CStr(.Fields("subqty").Value), InventorySettings.SubUnitDecimal)
                                 If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                     Throw_Total_Footer(k) = 0
                                 End If
@@ -833,7 +833,7 @@ Partial Public Class ProdRepModule
                             k = k + 1
 
                             If IsDBNull(.Fields("subqty").Value) = False Then
-                                BuildValue(k) = GTSTQ(CStr(.Fields("subqty").Value), CompSetting.SubUnitDecimal)
+                                BuildValue(k) = GTSTQ(CStr(.Fields("subqty").Value), InventorySettings.SubUnitDecimal)
                                 If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                     Throw_Total_Footer(k) = 0
                                 End If
@@ -843,7 +843,7 @@ Partial Public Class ProdRepModule
                         End If
 
                         If IsDBNull(.Fields("SAdjQty").Value) = False Then
-                            BuildValue(k) = GTSTQ(CStr(.Fields("SAdjQty").Value * -1), CompSetting.SubUnitDecimal)
+                            BuildValue(k) = GTSTQ(CStr(.Fields("SAdjQty").Value * -1), InventorySettings.SubUnitDecimal)
                             If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                 Throw_Total_Footer(k) = 0
                             End If
@@ -852,7 +852,7 @@ Partial Public Class ProdRepModule
                         k = k + 1
 
                         If IsDBNull(.Fields("SPendingQty").Value) = False Then
-                            BuildValue(k) = GTSTQ(CStr(.Fields("SPendingQty").Value), CompSetting.SubUnitDecimal)
+                            BuildValue(k) = GTSTQ(CStr(.Fields("SPendingQty").Value), InventorySettings.SubUnitDecimal)
                             If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                 Throw_Total_Footer(k) = 0
                             End If
@@ -870,16 +870,16 @@ Partial Public Class ProdRepModule
 
                         If ReportFilters.Item(16) = "Y" Then
                             If IsDBNull(.Fields("Mmcstock").Value) = False Then
-                                BuildValue(k) = GTSTQ(CStr(.Fields("Mmcstock").Value), CompSetting.QtyDecimal)
+                                BuildValue(k) = GTSTQ(CStr(.Fields("Mmcstock").Value), InventorySettings.QtyDecimal)
                             Else
-                                BuildValue(k) = GTSTQ(CStr("0"), CompSetting.QtyDecimal)
+                                BuildValue(k) = GTSTQ(CStr("0"), InventorySettings.QtyDecimal)
                             End If
                             k = k + 1
                         End If
 
                         If .Fields("v6").Value = 1 Then
                             If IsDBNull(.Fields("mainqty").Value) = False Then
-                                BuildValue(k) = GTSTQ(CStr(.Fields("mainqty").Value), CompSetting.QtyDecimal)
+                                BuildValue(k) = GTSTQ(CStr(.Fields("mainqty").Value), InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                     Throw_Total_Footer(k) = 0
                                 End If
@@ -892,7 +892,7 @@ Partial Public Class ProdRepModule
                             BuildValue(k) = ""
                             k = k + 1
                             If IsDBNull(.Fields("mainqty").Value) = False Then
-                                BuildValue(k) = GTSTQ(CStr(.Fields("mainqty").Value), CompSetting.QtyDecimal)
+                                BuildValue(k) = GTSTQ(CStr(.Fields("mainqty").Value), InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                     Throw_Total_Footer(k) = 0
                                 End If
@@ -901,7 +901,7 @@ Partial Public Class ProdRepModule
                             k = k + 1
                         End If
                         If IsDBNull(.Fields("MAdjQty").Value) = False Then
-                            BuildValue(k) = GTSTQ(CStr(.Fields("MAdjQty").Value * -1), CompSetting.QtyDecimal)
+                            BuildValue(k) = GTSTQ(CStr(.Fields("MAdjQty").Value * -1), InventorySettings.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                 Throw_Total_Footer(k) = 0
                             End If
@@ -909,7 +909,7 @@ Partial Public Class ProdRepModule
                         End If
                         k = k + 1
                         If IsDBNull(.Fields("MPendingQty").Value) = False Then
-                            BuildValue(k) = GTSTQ(CStr(.Fields("MPendingQty").Value), CompSetting.QtyDecimal)
+                            BuildValue(k) = GTSTQ(CStr(.Fields("MPendingQty").Value), InventorySettings.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                 Throw_Total_Footer(k) = 0
                             End If
@@ -918,7 +918,7 @@ Partial Public Class ProdRepModule
                         k = k + 1
                         ' The alt and sub blocks appear in Both mode only when the company setting
                         ' enables them, matching the header built under Both.
-                        If CompSetting.AltUnit = True Then
+                        If InventorySettings.AltUnit = True Then
 
 
                             If IsDBNull(.Fields("AUnit").Value) = False Then
@@ -928,16 +928,16 @@ Partial Public Class ProdRepModule
 
                             If ReportFilters.Item(16) = "Y" Then
                                 If IsDBNull(.Fields("Amcstock").Value) = False Then
-                                    BuildValue(k) = GTSTQ(CStr(.Fields("Amcstock").Value), CompSetting.AltQtyDecimal)
+                                    BuildValue(k) = GTSTQ(CStr(.Fields("Amcstock").Value), InventorySettings.AltQtyDecimal)
                                 Else
-                                    BuildValue(k) = GTSTQ(CStr("0"), CompSetting.AltQtyDecimal)
+                                    BuildValue(k) = GTSTQ(CStr("0"), InventorySettings.AltQtyDecimal)
                                 End If
                                 k = k + 1
                             End If
 
                             If .Fields("v6").Value = 1 Then
                                 If IsDBNull(.Fields("altqty").Value) = False Then
-                                    BuildValue(k) = GTSTQ(CStr(.Fields("altqty").Value), CompSetting.AltQtyDecimal)
+                                    BuildValue(k) = GTSTQ(CStr(.Fields("altqty").Value), InventorySettings.AltQtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                         Throw_Total_Footer(k) = 0
                                     End If
@@ -950,7 +950,7 @@ Partial Public Class ProdRepModule
                                 BuildValue(k) = ""
                                 k = k + 1
                                 If IsDBNull(.Fields("altqty").Value) = False Then
-                                    BuildValue(k) = GTSTQ(CStr(.Fields("altqty").Value), CompSetting.AltQtyDecimal)
+                                    BuildValue(k) = GTSTQ(CStr(.Fields("altqty").Value), InventorySettings.AltQtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                         Throw_Total_Footer(k) = 0
                                     End If
@@ -959,7 +959,7 @@ Partial Public Class ProdRepModule
                                 k = k + 1
                             End If
                             If IsDBNull(.Fields("AAdjQty").Value) = False Then
-                                BuildValue(k) = GTSTQ(CStr(.Fields("AAdjQty").Value * -1), CompSetting.AltQtyDecimal)
+                                BuildValue(k) = GTSTQ(CStr(.Fields("AAdjQty").Value * -1), InventorySettings.AltQtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                     Throw_Total_Footer(k) = 0
                                 End If
@@ -967,7 +967,7 @@ Partial Public Class ProdRepModule
                             End If
                             k = k + 1
                             If IsDBNull(.Fields("APendingQty").Value) = False Then
-                                BuildValue(k) = GTSTQ(CStr(.Fields("APendingQty").Value), CompSetting.AltQtyDecimal)
+                                BuildValue(k) = GTSTQ(CStr(.Fields("APendingQty").Value), InventorySettings.AltQtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                     Throw_Total_Footer(k) = 0
                                 End If
@@ -977,7 +977,7 @@ Partial Public Class ProdRepModule
 
 
                         End If
-                        If CompSetting.SubUnit = True Then
+                        If InventorySettings.SubUnit = True Then
 
                             If IsDBNull(.Fields("SUnit").Value) = False Then
                                 BuildValue(k) = .Fields("SUnit").Value
@@ -986,16 +986,16 @@ Partial Public Class ProdRepModule
 
                             If ReportFilters.Item(16) = "Y" Then
                                 If IsDBNull(.Fields("Smcstock").Value) = False Then
-                                    BuildValue(k) = GTSTQ(CStr(.Fields("Smcstock").Value), CompSetting.SubUnitDecimal)
+                                    BuildValue(k) = GTSTQ(CStr(.Fields("Smcstock").Value), InventorySettings.SubUnitDecimal)
                                 Else
-                                    BuildValue(k) = GTSTQ(CStr("0"), CompSetting.SubUnitDecimal)
+                                    BuildValue(k) = GTSTQ(CStr("0"), InventorySettings.SubUnitDecimal)
                                 End If
                                 k = k + 1
                             End If
 
                             If .Fields("v6").Value = 1 Then
                                 If IsDBNull(.Fields("subqty").Value) = False Then
-                                    BuildValue(k) = GTSTQ(CStr(.Fields("subqty").Value), CompSetting.SubUnitDecimal)
+                                    BuildValue(k) = GTSTQ(CStr(.Fields("subqty").Value), InventorySettings.SubUnitDecimal)
                                     If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                         Throw_Total_Footer(k) = 0
                                     End If
@@ -1008,7 +1008,7 @@ Partial Public Class ProdRepModule
                                 BuildValue(k) = ""
                                 k = k + 1
                                 If IsDBNull(.Fields("subqty").Value) = False Then
-                                    BuildValue(k) = GTSTQ(CStr(.Fields("subqty").Value), CompSetting.SubUnitDecimal)
+                                    BuildValue(k) = GTSTQ(CStr(.Fields("subqty").Value), InventorySettings.SubUnitDecimal)
                                     If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                         Throw_Total_Footer(k) = 0
                                     End If
@@ -1017,7 +1017,7 @@ Partial Public Class ProdRepModule
                                 k = k + 1
                             End If
                             If IsDBNull(.Fields("SAdjQty").Value) = False Then
-                                BuildValue(k) = GTSTQ(CStr(.Fields("SAdjQty").Value * -1), CompSetting.SubUnitDecimal)
+                                BuildValue(k) = GTSTQ(CStr(.Fields("SAdjQty").Value * -1), InventorySettings.SubUnitDecimal)
                                 If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                     Throw_Total_Footer(k) = 0
                                 End If
@@ -1025,7 +1025,7 @@ Partial Public Class ProdRepModule
                             End If
                             k = k + 1
                             If IsDBNull(.Fields("SPendingQty").Value) = False Then
-                                BuildValue(k) = GTSTQ(CStr(.Fields("SPendingQty").Value), CompSetting.SubUnitDecimal)
+                                BuildValue(k) = GTSTQ(CStr(.Fields("SPendingQty").Value), InventorySettings.SubUnitDecimal)
                                 If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                     Throw_Total_Footer(k) = 0
                                 End If
@@ -1042,9 +1042,9 @@ Partial Public Class ProdRepModule
                         k = k + 1
                         If ReportFilters.Item(16) = "Y" Then
                             If IsDBNull(.Fields("Mmcstock").Value) = False Then
-                                BuildValue(k) = GTSTQ(CStr(.Fields("Mmcstock").Value), CompSetting.QtyDecimal)
+                                BuildValue(k) = GTSTQ(CStr(.Fields("Mmcstock").Value), InventorySettings.QtyDecimal)
                             Else
-                                BuildValue(k) = GTSTQ(CStr("0"), CompSetting.QtyDecimal)
+                                BuildValue(k) = GTSTQ(CStr("0"), InventorySettings.QtyDecimal)
                             End If
                             k = k + 1
                         End If
@@ -1053,7 +1053,7 @@ Partial Public Class ProdRepModule
 
                         If .Fields("v6").Value = 1 Then
                             If IsDBNull(.Fields("mainqty").Value) = False Then
-                                BuildValue(k) = GTSTQ(CStr(.Fields("mainqty").Value), CompSetting.QtyDecimal)
+                                BuildValue(k) = GTSTQ(CStr(.Fields("mainqty").Value), InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                     Throw_Total_Footer(k) = 0
                                 End If
@@ -1066,7 +1066,7 @@ Partial Public Class ProdRepModule
                             BuildValue(k) = ""
                             k = k + 1
                             If IsDBNull(.Fields("mainqty").Value) = False Then
-                                BuildValue(k) = GTSTQ(CStr(.Fields("mainqty").Value), CompSetting.QtyDecimal)
+                                BuildValue(k) = GTSTQ(CStr(.Fields("mainqty").Value), InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                     Throw_Total_Footer(k) = 0
                                 End If
@@ -1076,7 +1076,7 @@ Partial Public Class ProdRepModule
                         End If
 
                         If IsDBNull(.Fields("MAdjQty").Value) = False Then
-                            BuildValue(k) = GTSTQ(CStr(.Fields("MAdjQty").Value * -1), CompSetting.QtyDecimal)
+                            BuildValue(k) = GTSTQ(CStr(.Fields("MAdjQty").Value * -1), InventorySettings.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                 Throw_Total_Footer(k) = 0
                             End If
@@ -1084,7 +1084,7 @@ Partial Public Class ProdRepModule
                         End If
                         k = k + 1
                         If IsDBNull(.Fields("MPendingQty").Value) = False Then
-                            BuildValue(k) = GTSTQ(CStr(.Fields("MPendingQty").Value), CompSetting.QtyDecimal)
+                            BuildValue(k) = GTSTQ(CStr(.Fields("MPendingQty").Value), InventorySettings.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                 Throw_Total_Footer(k) = 0
                             End If
@@ -1101,16 +1101,16 @@ Partial Public Class ProdRepModule
                         k = k + 1
                         If ReportFilters.Item(16) = "Y" Then
                             If IsDBNull(.Fields("Amcstock").Value) = False Then
-                                BuildValue(k) = GTSTQ(CStr(.Fields("Amcstock").Value), CompSetting.AltQtyDecimal)
+                                BuildValue(k) = GTSTQ(CStr(.Fields("Amcstock").Value), InventorySettings.AltQtyDecimal)
                             Else
-                                BuildValue(k) = GTSTQ(CStr("0"), CompSetting.AltQtyDecimal)
+                                BuildValue(k) = GTSTQ(CStr("0"), InventorySettings.AltQtyDecimal)
                             End If
                             k = k + 1
                         End If
 
                         If .Fields("v6").Value = 1 Then
                             If IsDBNull(.Fields("altqty").Value) = False Then
-                                BuildValue(k) = GTSTQ(CStr(.Fields("altqty").Value), CompSetting.AltQtyDecimal)
+                                BuildValue(k) = GTSTQ(CStr(.Fields("altqty").Value), InventorySettings.AltQtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                     Throw_Total_Footer(k) = 0
                                 End If
@@ -1123,7 +1123,7 @@ Partial Public Class ProdRepModule
                             BuildValue(k) = ""
                             k = k + 1
                             If IsDBNull(.Fields("altqty").Value) = False Then
-                                BuildValue(k) = GTSTQ(CStr(.Fields("altqty").Value), CompSetting.AltQtyDecimal)
+                                BuildValue(k) = GTSTQ(CStr(.Fields("altqty").Value), InventorySettings.AltQtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                     Throw_Total_Footer(k) = 0
                                 End If
@@ -1133,7 +1133,7 @@ Partial Public Class ProdRepModule
                         End If
 
                         If IsDBNull(.Fields("AAdjQty").Value) = False Then
-                            BuildValue(k) = GTSTQ(CStr(.Fields("AAdjQty").Value * -1), CompSetting.AltQtyDecimal)
+                            BuildValue(k) = GTSTQ(CStr(.Fields("AAdjQty").Value * -1), InventorySettings.AltQtyDecimal)
                             If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                 Throw_Total_Footer(k) = 0
                             End If
@@ -1141,7 +1141,7 @@ Partial Public Class ProdRepModule
                         End If
                         k = k + 1
                         If IsDBNull(.Fields("APendingQty").Value) = False Then
-                            BuildValue(k) = GTSTQ(CStr(.Fields("APendingQty").Value), CompSetting.AltQtyDecimal)
+                            BuildValue(k) = GTSTQ(CStr(.Fields("APendingQty").Value), InventorySettings.AltQtyDecimal)
                             If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                 Throw_Total_Footer(k) = 0
                             End If
@@ -1157,9 +1157,9 @@ Partial Public Class ProdRepModule
                         k = k + 1
                         If ReportFilters.Item(16) = "Y" Then
                             If IsDBNull(.Fields("Smcstock").Value) = False Then
-                                BuildValue(k) = GTSTQ(CStr(.Fields("Smcstock").Value), CompSetting.SubUnitDecimal)
+                                BuildValue(k) = GTSTQ(CStr(.Fields("Smcstock").Value), InventorySettings.SubUnitDecimal)
                             Else
-                                BuildValue(k) = GTSTQ(CStr("0"), CompSetting.SubUnitDecimal)
+                                BuildValue(k) = GTSTQ(CStr("0"), InventorySettings.SubUnitDecimal)
                             End If
                             k = k + 1
                         End If
@@ -1167,7 +1167,7 @@ Partial Public Class ProdRepModule
 
                         If .Fields("v6").Value = 1 Then
                             If IsDBNull(.Fields("subqty").Value) = False Then
-                                BuildValue(k) = GTSTQ(CStr(.Fields("subqty").Value), CompSetting.SubUnitDecimal)
+                                BuildValue(k) = GTSTQ(CStr(.Fields("subqty").Value), InventorySettings.SubUnitDecimal)
                                 If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                     Throw_Total_Footer(k) = 0
                                 End If
@@ -1180,7 +1180,7 @@ Partial Public Class ProdRepModule
                             BuildValue(k) = ""
                             k = k + 1
                             If IsDBNull(.Fields("subqty").Value) = False Then
-                                BuildValue(k) = GTSTQ(CStr(.Fields("subqty").Value), CompSetting.SubUnitDecimal)
+                                BuildValue(k) = GTSTQ(CStr(.Fields("subqty").Value), InventorySettings.SubUnitDecimal)
                                 If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                     Throw_Total_Footer(k) = 0
                                 End If
@@ -1190,7 +1190,7 @@ Partial Public Class ProdRepModule
                         End If
 
                         If IsDBNull(.Fields("SAdjQty").Value) = False Then
-                            BuildValue(k) = GTSTQ(CStr(.Fields("SAdjQty").Value * -1), CompSetting.SubUnitDecimal)
+                            BuildValue(k) = GTSTQ(CStr(.Fields("SAdjQty").Value * -1), InventorySettings.SubUnitDecimal)
                             If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                 Throw_Total_Footer(k) = 0
                             End If
@@ -1198,7 +1198,7 @@ Partial Public Class ProdRepModule
                         End If
                         k = k + 1
                         If IsDBNull(.Fields("SPendingQty").Value) = False Then
-                            BuildValue(k) = GTSTQ(CStr(.Fields("SPendingQty").Value), CompSetting.SubUnitDecimal)
+                            BuildValue(k) = GTSTQ(CStr(.Fields("SPendingQty").Value), InventorySettings.SubUnitDecimal)
                             If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                 Throw_Total_Footer(k) = 0
                             End If
@@ -1216,7 +1216,7 @@ Partial Public Class ProdRepModule
                     ' returns one row holding Null, so the Null test is what catches "no short
                     ' close". A sum of -5 is negated to 5.
                     StrChile = "select sum(MainQty) as A1 from vchitemref where refcode = " & .Fields("refcode").Value & " and method=2  and Narration = 'Manual Clear'"
-                    ChildTempRs1 = ExecQuery.RunSqlQueryReturn(StrChile, 1)
+                    ChildTempRs1 = QueryExecutor.RunSqlQueryReturn(StrChile, 1)
                     ' An empty recordset leaves tmpbaladjqty at 0, the same as a Null sum.
                     If ChildTempRs1.RecordCount > 0 Then
                         If IsDBNull(ChildTempRs1.Fields("A1").Value) = False Then
@@ -1229,11 +1229,11 @@ Partial Public Class ProdRepModule
                     ' MainQty.
                     k = MastList.Columns.Count - 1
                     If tmpbaladjqty <> 0 Then
-                        BuildValue(k) = GTSTQ(CStr(tmpbaladjqty), CompSetting.QtyDecimal)
+                        BuildValue(k) = GTSTQ(CStr(tmpbaladjqty), InventorySettings.QtyDecimal)
                         k = k + 1
                     Else
 
-                        BuildValue(k) = GTSTQ(CStr(0), CompSetting.QtyDecimal)
+                        BuildValue(k) = GTSTQ(CStr(0), InventorySettings.QtyDecimal)
                         k = k + 1
                     End If
 
@@ -1258,7 +1258,7 @@ Partial Public Class ProdRepModule
                         ' date and voucher order.
                         StrChile = StrChile & " from vchitemref where refcode=" & .Fields("refcode").Value & " and t3='' and method=2   order by dated,vchno,vchcode "
 
-                        ChildTempRs = ExecQuery.RunSqlQueryReturn(StrChile, 1)
+                        ChildTempRs = QueryExecutor.RunSqlQueryReturn(StrChile, 1)
 
                         ' From here to End With, every .Fields and .MoveNext refers to
                         ' ChildTempRs. Only the explicit MainTempRs references reach the outer
@@ -1440,7 +1440,7 @@ Partial Public Class ProdRepModule
                                     BuildValue(k) = ""
                                     k = k + 1
 
-                                    If CompSetting.AltUnit = True Then
+                                    If InventorySettings.AltUnit = True Then
 
                                         BuildValue(k) = ""
                                         k = k + 1
@@ -1463,7 +1463,7 @@ Partial Public Class ProdRepModule
                                         k = k + 1
 
                                     End If
-                                    If CompSetting.SubUnit = True Then
+                                    If InventorySettings.SubUnit = True Then
 
 
                                         BuildValue(k) = ""
@@ -1579,7 +1579,7 @@ Partial Public Class ProdRepModule
                                         ' Cleared column. They are summed into the footer at the
                                         ' clearing columns' own indexes, which the parent rows
                                         ' never touch.
-                                        BuildValue(k) = GTSTQ(CStr(ChildTempRs.Fields("MAdjQty").Value * -1), CompSetting.QtyDecimal)
+                                        BuildValue(k) = GTSTQ(CStr(ChildTempRs.Fields("MAdjQty").Value * -1), InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                             Throw_Total_Footer(k) = 0
                                         End If
@@ -1588,7 +1588,7 @@ Partial Public Class ProdRepModule
                                     k = k + 1
 
                                     If IsDBNull(ChildTempRs.Fields("AAdjQty").Value) = False Then
-                                        BuildValue(k) = GTSTQ(CStr(ChildTempRs.Fields("AAdjQty").Value * -1), CompSetting.AltQtyDecimal)
+                                        BuildValue(k) = GTSTQ(CStr(ChildTempRs.Fields("AAdjQty").Value * -1), InventorySettings.AltQtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                             Throw_Total_Footer(k) = 0
                                         End If
@@ -1597,7 +1597,7 @@ Partial Public Class ProdRepModule
                                     k = k + 1
 
                                     If IsDBNull(ChildTempRs.Fields("SAdjQty").Value) = False Then
-                                        BuildValue(k) = GTSTQ(CStr(ChildTempRs.Fields("SAdjQty").Value * -1), CompSetting.SubUnitDecimal)
+                                        BuildValue(k) = GTSTQ(CStr(ChildTempRs.Fields("SAdjQty").Value * -1), InventorySettings.SubUnitDecimal)
                                         If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                             Throw_Total_Footer(k) = 0
                                         End If
@@ -1609,17 +1609,17 @@ Partial Public Class ProdRepModule
 
 
                                     If IsDBNull(ChildTempRs.Fields("MAdjQty").Value) = False Then
-                                        BuildValue(k) = GTSTQ(CStr(ChildTempRs.Fields("MAdjQty").Value * -1), CompSetting.QtyDecimal)
+                                        BuildValue(k) = GTSTQ(CStr(ChildTempRs.Fields("MAdjQty").Value * -1), InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                             Throw_Total_Footer(k) = 0
                                         End If
                                         Throw_Total_Footer(k) = RoundValue(CDbl(Throw_Total_Footer(k)) + CDbl(ChildTempRs.Fields("MAdjQty").Value * -1), 2)
                                     End If
                                     k = k + 1
-                                    If CompSetting.AltUnit = True Then
+                                    If InventorySettings.AltUnit = True Then
 
                                         If IsDBNull(ChildTempRs.Fields("AAdjQty").Value) = False Then
-                                            BuildValue(k) = GTSTQ(CStr(ChildTempRs.Fields("AAdjQty").Value * -1), CompSetting.AltQtyDecimal)
+                                            BuildValue(k) = GTSTQ(CStr(ChildTempRs.Fields("AAdjQty").Value * -1), InventorySettings.AltQtyDecimal)
                                             If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                                 Throw_Total_Footer(k) = 0
                                             End If
@@ -1629,9 +1629,9 @@ Partial Public Class ProdRepModule
 
 
                                     End If
-                                    If CompSetting.SubUnit = True Then
+                                    If InventorySettings.SubUnit = True Then
                                         If IsDBNull(ChildTempRs.Fields("SAdjQty").Value) = False Then
-                                            BuildValue(k) = GTSTQ(CStr(ChildTempRs.Fields("SAdjQty").Value * -1), CompSetting.SubUnitDecimal)
+                                            BuildValue(k) = GTSTQ(CStr(ChildTempRs.Fields("SAdjQty").Value * -1), InventorySettings.SubUnitDecimal)
                                             If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                                 Throw_Total_Footer(k) = 0
                                             End If
@@ -1643,7 +1643,7 @@ Partial Public Class ProdRepModule
                                 ElseIf ReportFilters.Item(9) = "Main" Then
 
                                     If IsDBNull(ChildTempRs.Fields("MAdjQty").Value) = False Then
-                                        BuildValue(k) = GTSTQ(CStr(ChildTempRs.Fields("MAdjQty").Value * -1), CompSetting.QtyDecimal)
+                                        BuildValue(k) = GTSTQ(CStr(ChildTempRs.Fields("MAdjQty").Value * -1), InventorySettings.QtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                             Throw_Total_Footer(k) = 0
                                         End If
@@ -1655,7 +1655,7 @@ Partial Public Class ProdRepModule
                                 ElseIf ReportFilters.Item(9) = "Alternate" Then
 
                                     If IsDBNull(ChildTempRs.Fields("AAdjQty").Value) = False Then
-                                        BuildValue(k) = GTSTQ(CStr(ChildTempRs.Fields("AAdjQty").Value * -1), CompSetting.AltQtyDecimal)
+                                        BuildValue(k) = GTSTQ(CStr(ChildTempRs.Fields("AAdjQty").Value * -1), InventorySettings.AltQtyDecimal)
                                         If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                             Throw_Total_Footer(k) = 0
                                         End If
@@ -1667,7 +1667,7 @@ Partial Public Class ProdRepModule
                                 ElseIf ReportFilters.Item(9) = "Sub" Then
 
                                     If IsDBNull(ChildTempRs.Fields("SAdjQty").Value) = False Then
-                                        BuildValue(k) = GTSTQ(CStr(ChildTempRs.Fields("SAdjQty").Value * -1), CompSetting.SubUnitDecimal)
+                                        BuildValue(k) = GTSTQ(CStr(ChildTempRs.Fields("SAdjQty").Value * -1), InventorySettings.SubUnitDecimal)
                                         If Len(Trim(Throw_Total_Footer(k))) = 0 Then
                                             Throw_Total_Footer(k) = 0
                                         End If

@@ -39,29 +39,29 @@ Partial Public Class ProdRepModule
             ' Only the first NumberofParameter parameter columns are shown. A value outside 1 to
             ' 12 leaves every p flag False, so no parameter column appears.
             If ReportFilters(6) = "Y" Then
-                If InvSetting.udtInvParameterDet.NumberofParameter = 1 Then
+                If InventorySettings.udtInvParameterDet.NumberofParameter = 1 Then
                     p1 = True
-                ElseIf InvSetting.udtInvParameterDet.NumberofParameter = 2 Then
+                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 2 Then
                     p1 = True : p2 = True
-                ElseIf InvSetting.udtInvParameterDet.NumberofParameter = 3 Then
+                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 3 Then
                     p1 = True : p2 = True : p3 = True
-                ElseIf InvSetting.udtInvParameterDet.NumberofParameter = 4 Then
+                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 4 Then
                     p1 = True : p2 = True : p3 = True : p4 = True
-                ElseIf InvSetting.udtInvParameterDet.NumberofParameter = 5 Then
+                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 5 Then
                     p1 = True : p2 = True : p3 = True : p4 = True : p5 = True
-                ElseIf InvSetting.udtInvParameterDet.NumberofParameter = 6 Then
+                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 6 Then
                     p1 = True : p2 = True : p3 = True : p4 = True : p5 = True : p6 = True
-                ElseIf InvSetting.udtInvParameterDet.NumberofParameter = 7 Then
+                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 7 Then
                     p1 = True : p2 = True : p3 = True : p4 = True : p5 = True : p6 = True : p7 = True
-                ElseIf InvSetting.udtInvParameterDet.NumberofParameter = 8 Then
+                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 8 Then
                     p1 = True : p2 = True : p3 = True : p4 = True : p5 = True : p6 = True : p7 = True : p8 = True
-                ElseIf InvSetting.udtInvParameterDet.NumberofParameter = 9 Then
+                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 9 Then
                     p1 = True : p2 = True : p3 = True : p4 = True : p5 = True : p6 = True : p7 = True : p8 = True : p9 = True
-                ElseIf InvSetting.udtInvParameterDet.NumberofParameter = 10 Then
+                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 10 Then
                     p1 = True : p2 = True : p3 = True : p4 = True : p5 = True : p6 = True : p7 = True : p8 = True : p9 = True : p10 = True
-                ElseIf InvSetting.udtInvParameterDet.NumberofParameter = 11 Then
+                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 11 Then
                     p1 = True : p2 = True : p3 = True : p4 = True : p5 = True : p6 = True : p7 = True : p8 = True : p9 = True : p10 = True : p11 = True
-                ElseIf InvSetting.udtInvParameterDet.NumberofParameter = 12 Then
+                ElseIf InventorySettings.udtInvParameterDet.NumberofParameter = 12 Then
                     p1 = True : p2 = True : p3 = True : p4 = True : p5 = True : p6 = True : p7 = True : p8 = True : p9 = True : p10 = True : p11 = True : p12 = True
                 End If
             End If
@@ -90,18 +90,18 @@ Partial Public Class ProdRepModule
             MastList.Columns.Add("Unit", 80, HorizontalAlignment.Left)
 
             If ReportFilters(6) = "Y" Then
-                If p1 = True Then MastList.Columns.Add(InvSetting.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 80, HorizontalAlignment.Left)
-                If p2 = True Then MastList.Columns.Add(InvSetting.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 80, HorizontalAlignment.Left)
-                If p3 = True Then MastList.Columns.Add(InvSetting.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 80, HorizontalAlignment.Left)
-                If p4 = True Then MastList.Columns.Add(InvSetting.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption4, 80, HorizontalAlignment.Left)
-                If p5 = True Then MastList.Columns.Add(InvSetting.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption5, 80, HorizontalAlignment.Left)
-                If p6 = True Then MastList.Columns.Add(InvSetting.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption6, 80, HorizontalAlignment.Left)
-                If p7 = True Then MastList.Columns.Add(InvSetting.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption7, 80, HorizontalAlignment.Left)
-                If p8 = True Then MastList.Columns.Add(InvSetting.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption8, 80, HorizontalAlignment.Left)
-                If p9 = True Then MastList.Columns.Add(InvSetting.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption9, 80, HorizontalAlignment.Left)
-                If p10 = True Then MastList.Columns.Add(InvSetting.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption10, 80, HorizontalAlignment.Left)
-                If p11 = True Then MastList.Columns.Add(InvSetting.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption11, 80, HorizontalAlignment.Left)
-                If p12 = True Then MastList.Columns.Add(InvSetting.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption12, 80, HorizontalAlignment.Left)
+                If p1 = True Then MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption1, 80, HorizontalAlignment.Left)
+                If p2 = True Then MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption2, 80, HorizontalAlignment.Left)
+                If p3 = True Then MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption3, 80, HorizontalAlignment.Left)
+                If p4 = True Then MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption4, 80, HorizontalAlignment.Left)
+                If p5 = True Then MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption5, 80, HorizontalAlignment.Left)
+                If p6 = True Then MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption6, 80, HorizontalAlignment.Left)
+                If p7 = True Then MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption7, 80, HorizontalAlignment.Left)
+                If p8 = True Then MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption8, 80, HorizontalAlignment.Left)
+                If p9 = True Then MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption9, 80, HorizontalAlignment.Left)
+                If p10 = True Then MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption10, 80, HorizontalAlignment.Left)
+                If p11 = True Then MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption11, 80, HorizontalAlignment.Left)
+                If p12 = True Then MastList.Columns.Add(InventorySettings.udtInvParameterDet.udtInvParameterSettingDet.ParaCaption12, 80, HorizontalAlignment.Left)
             End If
 
             MastList.Columns.Add("Cost", 100, HorizontalAlignment.Right)
@@ -110,9 +110,9 @@ Partial Public Class ProdRepModule
             PageNameStr = ""
             ' A positive code picks BOM_Master and zero picks ProcessBom_Master. A negative result
             ' leaves PageNameStr empty, and no rows are built.
-            If objMaster.MasterName2Code(ReportFilters(0), 15, 0) > 0 Then
+            If MasterData.MasterName2Code(ReportFilters(0), 15, 0) > 0 Then
                 PageNameStr = "BOM_Master"
-            ElseIf objMaster.MasterName2Code(ReportFilters(0), 15, 0) = 0 Then
+            ElseIf MasterData.MasterName2Code(ReportFilters(0), 15, 0) = 0 Then
                 PageNameStr = "ProcessBom_Master"
             End If
 
@@ -155,9 +155,9 @@ Partial Public Class ProdRepModule
 
                 itms2 = " select name , code , V5 ,  ( select name from master1 as m where code = master1.v2) as unit "
                 ' Only the single BOM whose code matches the selected name is fetched.
-                itms2 &= " from master1 where mastertype = " & 15 & " and code= " & objMaster.MasterName2Code(ReportFilters(0), 15, 0) & " "
+                itms2 &= " from master1 where mastertype = " & 15 & " and code= " & MasterData.MasterName2Code(ReportFilters(0), 15, 0) & " "
 
-                rsreg = objQuery.RunSqlQueryReturn(itms2, 1)
+                rsreg = QueryExecutor.RunSqlQueryReturn(itms2, 1)
 
                 progressCount = 1
                 If rsreg.RecordCount > 0 Then
@@ -205,7 +205,7 @@ Partial Public Class ProdRepModule
                         ' read below as cost factors.
                         itms2 &= "   where Type = 1 and  bomcode = " & rsreg.Fields("code").Value & ""
                         itms2 &= "   order by srno,Type "
-                        rsreg2 = objQuery.RunSqlQueryReturn(itms2, 1)
+                        rsreg2 = QueryExecutor.RunSqlQueryReturn(itms2, 1)
 
                         If rsreg2.RecordCount > 0 Then
 
@@ -237,7 +237,7 @@ Partial Public Class ProdRepModule
                                 If Not ReportFilters(4) = "All Location" Then
                                     ' The location comes from the BOM's own v3 column (mc). The
                                     ' same mc value picks the location-wise cost below.
-                                    If Not IsDBNull(rsreg2.Fields("mc").Value) Then itms(srno) = objMaster.MasterCode2Name(rsreg2.Fields("mc").Value)
+                                    If Not IsDBNull(rsreg2.Fields("mc").Value) Then itms(srno) = MasterData.MasterCode2Name(rsreg2.Fields("mc").Value)
                                     srno = srno + 1
                                 End If
 
@@ -263,62 +263,62 @@ Partial Public Class ProdRepModule
 
                                 If ReportFilters(6) = "Y" Then
                                     If p1 = True Then
-                                        If Not IsDBNull(rsreg2.Fields("param1").Value) Then itms(srno) = objMaster.MasterParameterCode2Name(rsreg2.Fields("param1").Value)
+                                        If Not IsDBNull(rsreg2.Fields("param1").Value) Then itms(srno) = MasterData.MasterParameterCode2Name(rsreg2.Fields("param1").Value)
                                         srno = srno + 1
                                     End If
 
                                     If p2 = True Then
-                                        If Not IsDBNull(rsreg2.Fields("param2").Value) Then itms(srno) = objMaster.MasterParameterCode2Name(rsreg2.Fields("param2").Value)
+                                        If Not IsDBNull(rsreg2.Fields("param2").Value) Then itms(srno) = MasterData.MasterParameterCode2Name(rsreg2.Fields("param2").Value)
                                         srno = srno + 1
                                     End If
 
                                     If p3 = True Then
-                                        If Not IsDBNull(rsreg2.Fields("param3").Value) Then itms(srno) = objMaster.MasterParameterCode2Name(rsreg2.Fields("param3").Value)
+                                        If Not IsDBNull(rsreg2.Fields("param3").Value) Then itms(srno) = MasterData.MasterParameterCode2Name(rsreg2.Fields("param3").Value)
                                         srno = srno + 1
                                     End If
 
                                     If p4 = True Then
-                                        If Not IsDBNull(rsreg2.Fields("param4").Value) Then itms(srno) = objMaster.MasterParameterCode2Name(rsreg2.Fields("param4").Value)
+                                        If Not IsDBNull(rsreg2.Fields("param4").Value) Then itms(srno) = MasterData.MasterParameterCode2Name(rsreg2.Fields("param4").Value)
                                         srno = srno + 1
                                     End If
 
                                     If p5 = True Then
-                                        If Not IsDBNull(rsreg2.Fields("param5").Value) Then itms(srno) = objMaster.MasterParameterCode2Name(rsreg2.Fields("param5").Value)
+                                        If Not IsDBNull(rsreg2.Fields("param5").Value) Then itms(srno) = MasterData.MasterParameterCode2Name(rsreg2.Fields("param5").Value)
                                         srno = srno + 1
                                     End If
 
                                     If p6 = True Then
-                                        If Not IsDBNull(rsreg2.Fields("param6").Value) Then itms(srno) = objMaster.MasterParameterCode2Name(rsreg2.Fields("param6").Value)
+                                        If Not IsDBNull(rsreg2.Fields("param6").Value) Then itms(srno) = MasterData.MasterParameterCode2Name(rsreg2.Fields("param6").Value)
                                         srno = srno + 1
                                     End If
 
                                     If p7 = True Then
-                                        If Not IsDBNull(rsreg2.Fields("param7").Value) Then itms(srno) = objMaster.MasterParameterCode2Name(rsreg2.Fields("param7").Value)
+                                        If Not IsDBNull(rsreg2.Fields("param7").Value) Then itms(srno) = MasterData.MasterParameterCode2Name(rsreg2.Fields("param7").Value)
                                         srno = srno + 1
                                     End If
 
                                     If p8 = True Then
-                                        If Not IsDBNull(rsreg2.Fields("param8").Value) Then itms(srno) = objMaster.MasterParameterCode2Name(rsreg2.Fields("param8").Value)
+                                        If Not IsDBNull(rsreg2.Fields("param8").Value) Then itms(srno) = MasterData.MasterParameterCode2Name(rsreg2.Fields("param8").Value)
                                         srno = srno + 1
                                     End If
 
                                     If p9 = True Then
-                                        If Not IsDBNull(rsreg2.Fields("param9").Value) Then itms(srno) = objMaster.MasterParameterCode2Name(rsreg2.Fields("param9").Value)
+                                        If Not IsDBNull(rsreg2.Fields("param9").Value) Then itms(srno) = MasterData.MasterParameterCode2Name(rsreg2.Fields("param9").Value)
                                         srno = srno + 1
                                     End If
 
                                     If p10 = True Then
-                                        If Not IsDBNull(rsreg2.Fields("param10").Value) Then itms(srno) = objMaster.MasterParameterCode2Name(rsreg2.Fields("param10").Value)
+                                        If Not IsDBNull(rsreg2.Fields("param10").Value) Then itms(srno) = MasterData.MasterParameterCode2Name(rsreg2.Fields("param10").Value)
                                         srno = srno + 1
                                     End If
 
                                     If p11 = True Then
-                                        If Not IsDBNull(rsreg2.Fields("param11").Value) Then itms(srno) = objMaster.MasterParameterCode2Name(rsreg2.Fields("param11").Value)
+                                        If Not IsDBNull(rsreg2.Fields("param11").Value) Then itms(srno) = MasterData.MasterParameterCode2Name(rsreg2.Fields("param11").Value)
                                         srno = srno + 1
                                     End If
 
                                     If p12 = True Then
-                                        If Not IsDBNull(rsreg2.Fields("param12").Value) Then itms(srno) = objMaster.MasterParameterCode2Name(rsreg2.Fields("param12").Value)
+                                        If Not IsDBNull(rsreg2.Fields("param12").Value) Then itms(srno) = MasterData.MasterParameterCode2Name(rsreg2.Fields("param12").Value)
                                         srno = srno + 1
                                     End If
                                 End If
@@ -329,9 +329,9 @@ Partial Public Class ProdRepModule
                                 ' date. It is taken across all locations, or for the BOM's
                                 ' location when one is selected.
                                 If ReportFilters(4) = "All Location" Then
-                                    ce = objMaster.CostSheetCostingWoMCWise(rsreg2.Fields("MasterCode").Value, ReportFilters(1), pari)
+                                    ce = MasterData.CostSheetCostingWoMCWise(rsreg2.Fields("MasterCode").Value, ReportFilters(1), pari)
                                 Else
-                                    ce = objMaster.CostSheetCostingMCWise(rsreg2.Fields("MasterCode").Value, rsreg2.Fields("mc").Value, ReportFilters(1), pari)
+                                    ce = MasterData.CostSheetCostingMCWise(rsreg2.Fields("MasterCode").Value, rsreg2.Fields("mc").Value, ReportFilters(1), pari)
                                 End If
                                 itms(srno) = FormatNum(ce, 2)
                                 srno = srno + 1
@@ -411,7 +411,7 @@ Partial Public Class ProdRepModule
                         itms2 &= "  from BomMaster as BM  "
                         itms2 &= "  where Type = 3 and  bomcode = " & rsreg.Fields("code").Value & ""
                         itms2 &= "  order by srno,Type "
-                        rsreg2 = objQuery.RunSqlQueryReturn(itms2, 1)
+                        rsreg2 = QueryExecutor.RunSqlQueryReturn(itms2, 1)
 
                         If rsreg2.RecordCount > 0 Then
 

@@ -57,7 +57,7 @@ Partial Public Class ProdRepModule
         Dim Lvt As ListViewItem
         Dim tip As New ToolTip
         Dim dbRec As New ADODB.Recordset
-        With AppGlobals.QueryRunner
+        With AppGlobals.QueryExecutor
             ' Grouping on all three columns drops duplicate rows, and rows come back sorted by
             ' name.
             dbRec = .RunSqlQueryReturn(" select code,Name,alias from blendMaster group by code,Name,alias order by name ", 1)

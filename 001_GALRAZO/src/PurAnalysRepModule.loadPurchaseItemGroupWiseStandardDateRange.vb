@@ -323,22 +323,22 @@ Partial Public Class PurAnalysRepModule
                 Rowdata(fldcnt) = "" & ItemFld.Fields("unit").Value
                 fldcnt = fldcnt + 1
                 If ReportFilters(9) = "Nett Purchase" Then
-                    Rowdata(fldcnt) = ConvDecimal(NetPurchqty, CompCurrency.CurrencyDecimalPlace)
+                    Rowdata(fldcnt) = ConvDecimal(NetPurchqty, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(fldcnt))) = 0 Then Throw_Total_Footer(fldcnt) = 0
-                    Throw_Total_Footer(fldcnt) = ConvDecimal(CDbl(Throw_Total_Footer(fldcnt)) + NetPurchqty, CompCurrency.CurrencyDecimalPlace)
+                    Throw_Total_Footer(fldcnt) = ConvDecimal(CDbl(Throw_Total_Footer(fldcnt)) + NetPurchqty, DefaultInfoSettings.CurrencyDecimalPlace)
                     fldcnt = fldcnt + 1
                 ElseIf ReportFilters(9) = "Purchase And Purchase Return" Then
-                    Rowdata(fldcnt) = ConvDecimal(totpurch, CompCurrency.CurrencyDecimalPlace)
+                    Rowdata(fldcnt) = ConvDecimal(totpurch, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(fldcnt))) = 0 Then Throw_Total_Footer(fldcnt) = 0
-                    Throw_Total_Footer(fldcnt) = ConvDecimal(CDbl(Throw_Total_Footer(fldcnt)) + totpurch, CompCurrency.CurrencyDecimalPlace)
+                    Throw_Total_Footer(fldcnt) = ConvDecimal(CDbl(Throw_Total_Footer(fldcnt)) + totpurch, DefaultInfoSettings.CurrencyDecimalPlace)
                     fldcnt = fldcnt + 1
-                    Rowdata(fldcnt) = ConvDecimal(totReturn, CompCurrency.CurrencyDecimalPlace)
+                    Rowdata(fldcnt) = ConvDecimal(totReturn, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(fldcnt))) = 0 Then Throw_Total_Footer(fldcnt) = 0
-                    Throw_Total_Footer(fldcnt) = ConvDecimal(CDbl(Throw_Total_Footer(fldcnt)) + totReturn, CompCurrency.CurrencyDecimalPlace)
+                    Throw_Total_Footer(fldcnt) = ConvDecimal(CDbl(Throw_Total_Footer(fldcnt)) + totReturn, DefaultInfoSettings.CurrencyDecimalPlace)
                     fldcnt = fldcnt + 1
-                    Rowdata(fldcnt) = ConvDecimal(NetPurchqty, CompCurrency.CurrencyDecimalPlace)
+                    Rowdata(fldcnt) = ConvDecimal(NetPurchqty, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(fldcnt))) = 0 Then Throw_Total_Footer(fldcnt) = 0
-                    Throw_Total_Footer(fldcnt) = ConvDecimal(CDbl(Throw_Total_Footer(fldcnt)) + NetPurchqty, CompCurrency.CurrencyDecimalPlace)
+                    Throw_Total_Footer(fldcnt) = ConvDecimal(CDbl(Throw_Total_Footer(fldcnt)) + NetPurchqty, DefaultInfoSettings.CurrencyDecimalPlace)
                     fldcnt = fldcnt + 1
                 ElseIf ReportFilters(9) = "Purchase Only" Then
                     Rowdata(fldcnt) = ConvDecimal(totpurch, 2)

@@ -105,11 +105,11 @@ Partial Public Class PurAnalysRepModule
         If ReportFilters(2) = "ALL" Then
             mSql = "select code , name from master1 where mastertype=5 order by name"
         ElseIf ReportFilters(2) = "GROUP" Then
-            mSql = "select code , name from master1 where mastertype=5 and code = " & Master.MasterName2Code(ReportFilters(3), 5, 0) & " order by name"
+            mSql = "select code , name from master1 where mastertype=5 and code = " & MasterData.MasterName2Code(ReportFilters(3), 5, 0) & " order by name"
         End If
 
         Dim mPrimaryRs As New ADODB.Recordset
-        mPrimaryRs = ExecQuery.RunSqlQueryReturn(mSql, 1)
+        mPrimaryRs = QueryExecutor.RunSqlQueryReturn(mSql, 1)
         tmpI = 1
 
         Dim masterchk As Integer = 0
@@ -141,7 +141,7 @@ Partial Public Class PurAnalysRepModule
 
             ' ReportFilters(1) is looked up as a master of type 11. Its code limits the rows to
             ' that mastercode2.
-            If ReportFilters(0) = "Y" Then mSql1 = mSql1 & " and mastercode2 in (" & Master.MasterName2Code(ReportFilters(1), 11, 0) & ")"
+            If ReportFilters(0) = "Y" Then mSql1 = mSql1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & ")"
 
             If Model = "Acc_Model" Then
                 ' Grouping also by v4 can return several rows for the same month. Each branch
@@ -157,7 +157,7 @@ Partial Public Class PurAnalysRepModule
             mSql1 = mSql1 & " ) as v where v.qty <> 0 "
 
             Dim mSecondaryRS As New ADODB.Recordset
-            mSecondaryRS = ExecQuery.RunSqlQueryReturn(mSql1, 1)
+            mSecondaryRS = QueryExecutor.RunSqlQueryReturn(mSql1, 1)
 
             Dim tM11 As Double = 0
             Dim tM12 As Double = 0
@@ -529,7 +529,7 @@ Partial Public Class PurAnalysRepModule
                 ' The Tag is a semicolon-separated drill-down key. It follows the ReportFilters
                 ' layout, except that the mode is forced to "GROUP" and the group name fills
                 ' position 3, so opening the row reports on this group alone.
-                mastSelected.Tag = "PurchaseItemGroupWiseStandardMonthly2" & ";" & ReportFilters(0) & ";" & ReportFilters(1) & ";" & "GROUP" & ";" & Master.MasterCode2Name(mPrimaryRs.Fields("code").Value) & ";" & ReportFilters(4) & ";" & ReportFilters(5) & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";"
+                mastSelected.Tag = "PurchaseItemGroupWiseStandardMonthly2" & ";" & ReportFilters(0) & ";" & ReportFilters(1) & ";" & "GROUP" & ";" & MasterData.MasterCode2Name(mPrimaryRs.Fields("code").Value) & ";" & ReportFilters(4) & ";" & ReportFilters(5) & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";"
                 MastList.Items.Add(mastSelected)
 
             End If

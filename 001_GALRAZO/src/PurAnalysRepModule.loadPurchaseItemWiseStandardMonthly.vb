@@ -312,7 +312,7 @@ Partial Public Class PurAnalysRepModule
             MyStr = MyStr & " ) as v where v.subqty <> 0  order by itemname "
         End If
 
-        rsFilt = gDBW.RunSqlQueryReturn(MyStr, 1)
+        rsFilt = QueryExecutor.RunSqlQueryReturn(MyStr, 1)
 
         Dim itemname As String
         itemname = ""
@@ -444,9 +444,9 @@ Partial Public Class PurAnalysRepModule
                     Itemtotal(0) += rsFilt.Fields("amt").Value
                     If ReportFilters(12) = "Main" Then
                         Itemqty(0) += rsFilt.Fields("qty").Value
-                        items(index) = FormatDecimal(Itemqty(0), gInvSetting.QtyDecimal)
+                        items(index) = FormatDecimal(Itemqty(0), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("qty").Value), gInvSetting.QtyDecimal)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("qty").Value), InventorySettings.QtyDecimal)
                         index += 1
                         Totalqty += rsFilt.Fields("qty").Value
                         If Not Itemqty(0) = 0 Then
@@ -456,9 +456,9 @@ Partial Public Class PurAnalysRepModule
                         End If
                     ElseIf ReportFilters(12) = "Alternate" Then
                         itemaltqty(0) += rsFilt.Fields("altqty").Value
-                        items(index) = FormatDecimal(itemaltqty(0), gInvSetting.QtyDecimal)
+                        items(index) = FormatDecimal(itemaltqty(0), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("altqty").Value), gInvSetting.QtyDecimal)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("altqty").Value), InventorySettings.QtyDecimal)
                         index += 1
                         Totalqty += rsFilt.Fields("altqty").Value
                         If Not itemaltqty(0) = 0 Then
@@ -468,9 +468,9 @@ Partial Public Class PurAnalysRepModule
                         End If
                     ElseIf ReportFilters(12) = "Sub" Then
                         itemSubqty(0) += rsFilt.Fields("subqty").Value
-                        items(index) = FormatDecimal(itemSubqty(0), gInvSetting.QtyDecimal)
+                        items(index) = FormatDecimal(itemSubqty(0), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("subqty").Value), gInvSetting.QtyDecimal)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("subqty").Value), InventorySettings.QtyDecimal)
                         index += 1
                         Totalqty += rsFilt.Fields("subqty").Value
                         If Not itemSubqty(0) = 0 Then
@@ -482,9 +482,9 @@ Partial Public Class PurAnalysRepModule
 
                     If ReportFilters(13) = "Y" Then
                         If ReportFilters(14) = "Y" Then
-                            items(index) = FormatDecimal(CDbl(Price), gInvSetting.QtyDecimal)
+                            items(index) = FormatDecimal(CDbl(Price), InventorySettings.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                            Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Price), gInvSetting.QtyDecimal)
+                            Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Price), InventorySettings.QtyDecimal)
                             index += 1
                         End If
 
@@ -509,9 +509,9 @@ Partial Public Class PurAnalysRepModule
                     Itemtotal(1) += rsFilt.Fields("amt").Value
                     If ReportFilters(12) = "Main" Then
                         Itemqty(1) += rsFilt.Fields("qty").Value
-                        items(index) = FormatDecimal(Itemqty(1), gInvSetting.QtyDecimal)
+                        items(index) = FormatDecimal(Itemqty(1), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("qty").Value), gInvSetting.QtyDecimal)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("qty").Value), InventorySettings.QtyDecimal)
                         index += 1
                         Totalqty += rsFilt.Fields("qty").Value
                         If Not Itemqty(1) = 0 Then
@@ -521,9 +521,9 @@ Partial Public Class PurAnalysRepModule
                         End If
                     ElseIf ReportFilters(12) = "Alternate" Then
                         itemaltqty(1) += rsFilt.Fields("altqty").Value
-                        items(index) = FormatDecimal(itemaltqty(1), gInvSetting.QtyDecimal)
+                        items(index) = FormatDecimal(itemaltqty(1), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("altqty").Value), gInvSetting.QtyDecimal)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("altqty").Value), InventorySettings.QtyDecimal)
                         index += 1
                         Totalqty += rsFilt.Fields("altqty").Value
                         If Not itemaltqty(1) = 0 Then
@@ -533,9 +533,9 @@ Partial Public Class PurAnalysRepModule
                         End If
                     ElseIf ReportFilters(12) = "Sub" Then
                         itemSubqty(1) += rsFilt.Fields("subqty").Value
-                        items(index) = FormatDecimal(itemSubqty(1), gInvSetting.QtyDecimal)
+                        items(index) = FormatDecimal(itemSubqty(1), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("subqty").Value), gInvSetting.QtyDecimal)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("subqty").Value), InventorySettings.QtyDecimal)
                         index += 1
                         Totalqty += rsFilt.Fields("subqty").Value
                         If Not itemSubqty(1) = 0 Then
@@ -547,9 +547,9 @@ Partial Public Class PurAnalysRepModule
 
                     If ReportFilters(13) = "Y" Then
                         If ReportFilters(14) = "Y" Then
-                            items(index) = FormatDecimal(CDbl(Price), gInvSetting.QtyDecimal)
+                            items(index) = FormatDecimal(CDbl(Price), InventorySettings.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                            Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Price), gInvSetting.QtyDecimal)
+                            Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Price), InventorySettings.QtyDecimal)
                             index += 1
                         End If
                         items(index) = FormatDecimal(Itemtotal(1), gAccSetting.CurrencyDecimalPlace)
@@ -572,9 +572,9 @@ Partial Public Class PurAnalysRepModule
                     Itemtotal(2) += rsFilt.Fields("amt").Value
                     If ReportFilters(12) = "Main" Then
                         Itemqty(2) += rsFilt.Fields("qty").Value
-                        items(index) = FormatDecimal(Itemqty(2), gInvSetting.QtyDecimal)
+                        items(index) = FormatDecimal(Itemqty(2), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("qty").Value), gInvSetting.QtyDecimal)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("qty").Value), InventorySettings.QtyDecimal)
                         index += 1
                         Totalqty += rsFilt.Fields("qty").Value
                         If Not Itemqty(2) = 0 Then
@@ -584,9 +584,9 @@ Partial Public Class PurAnalysRepModule
                         End If
                     ElseIf ReportFilters(12) = "Alternate" Then
                         itemaltqty(2) += rsFilt.Fields("altqty").Value
-                        items(index) = FormatDecimal(itemaltqty(2), gInvSetting.QtyDecimal)
+                        items(index) = FormatDecimal(itemaltqty(2), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("altqty").Value), gInvSetting.QtyDecimal)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("altqty").Value), InventorySettings.QtyDecimal)
                         index += 1
                         Totalqty += rsFilt.Fields("altqty").Value
                         If Not itemaltqty(2) = 0 Then
@@ -596,9 +596,9 @@ Partial Public Class PurAnalysRepModule
                         End If
                     ElseIf ReportFilters(12) = "Sub" Then
                         itemSubqty(2) += rsFilt.Fields("subqty").Value
-                        items(index) = FormatDecimal(itemSubqty(2), gInvSetting.QtyDecimal)
+                        items(index) = FormatDecimal(itemSubqty(2), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("subqty").Value), gInvSetting.QtyDecimal)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("subqty").Value), InventorySettings.QtyDecimal)
                         index += 1
                         Totalqty += rsFilt.Fields("subqty").Value
                         If Not itemSubqty(2) = 0 Then
@@ -609,9 +609,9 @@ Partial Public Class PurAnalysRepModule
                     End If
                     If ReportFilters(13) = "Y" Then
                         If ReportFilters(14) = "Y" Then
-                            items(index) = FormatDecimal(CDbl(Price), gInvSetting.QtyDecimal)
+                            items(index) = FormatDecimal(CDbl(Price), InventorySettings.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                            Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Price), gInvSetting.QtyDecimal)
+                            Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Price), InventorySettings.QtyDecimal)
                             index += 1
                         End If
                         items(index) = FormatDecimal(Itemtotal(2), gAccSetting.CurrencyDecimalPlace)
@@ -634,9 +634,9 @@ Partial Public Class PurAnalysRepModule
                     Itemtotal(3) += rsFilt.Fields("amt").Value
                     If ReportFilters(12) = "Main" Then
                         Itemqty(3) += rsFilt.Fields("qty").Value
-                        items(index) = FormatDecimal(Itemqty(3), gInvSetting.QtyDecimal)
+                        items(index) = FormatDecimal(Itemqty(3), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("qty").Value), gInvSetting.QtyDecimal)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("qty").Value), InventorySettings.QtyDecimal)
                         index += 1
                         Totalqty += rsFilt.Fields("qty").Value
                         If Not Itemqty(3) = 0 Then
@@ -646,9 +646,9 @@ Partial Public Class PurAnalysRepModule
                         End If
                     ElseIf ReportFilters(12) = "Alternate" Then
                         itemaltqty(3) += rsFilt.Fields("altqty").Value
-                        items(index) = FormatDecimal(itemaltqty(3), gInvSetting.QtyDecimal)
+                        items(index) = FormatDecimal(itemaltqty(3), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("altqty").Value), gInvSetting.QtyDecimal)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("altqty").Value), InventorySettings.QtyDecimal)
                         index += 1
                         Totalqty += rsFilt.Fields("altqty").Value
                         If Not itemaltqty(3) = 0 Then
@@ -658,9 +658,9 @@ Partial Public Class PurAnalysRepModule
                         End If
                     ElseIf ReportFilters(12) = "Sub" Then
                         itemSubqty(3) += rsFilt.Fields("subqty").Value
-                        items(index) = FormatDecimal(itemSubqty(3), gInvSetting.QtyDecimal)
+                        items(index) = FormatDecimal(itemSubqty(3), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("subqty").Value), gInvSetting.QtyDecimal)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("subqty").Value), InventorySettings.QtyDecimal)
                         index += 1
                         Totalqty += rsFilt.Fields("subqty").Value
                         If Not itemSubqty(3) = 0 Then
@@ -671,9 +671,9 @@ Partial Public Class PurAnalysRepModule
                     End If
                     If ReportFilters(13) = "Y" Then
                         If ReportFilters(14) = "Y" Then
-                            items(index) = FormatDecimal(CDbl(Price), gInvSetting.QtyDecimal)
+                            items(index) = FormatDecimal(CDbl(Price), InventorySettings.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                            Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Price), gInvSetting.QtyDecimal)
+                            Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Price), InventorySettings.QtyDecimal)
                             index += 1
                         End If
                         items(index) = FormatDecimal(Itemtotal(3), gAccSetting.CurrencyDecimalPlace)
@@ -696,9 +696,9 @@ Partial Public Class PurAnalysRepModule
                     Itemtotal(4) += rsFilt.Fields("amt").Value
                     If ReportFilters(12) = "Main" Then
                         Itemqty(4) += rsFilt.Fields("qty").Value
-                        items(index) = FormatDecimal(Itemqty(4), gInvSetting.QtyDecimal)
+                        items(index) = FormatDecimal(Itemqty(4), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("qty").Value), gInvSetting.QtyDecimal)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("qty").Value), InventorySettings.QtyDecimal)
                         index += 1
                         Totalqty += rsFilt.Fields("qty").Value
                         If Not Itemqty(4) = 0 Then
@@ -708,9 +708,9 @@ Partial Public Class PurAnalysRepModule
                         End If
                     ElseIf ReportFilters(12) = "Alternate" Then
                         itemaltqty(4) += rsFilt.Fields("altqty").Value
-                        items(index) = FormatDecimal(itemaltqty(4), gInvSetting.QtyDecimal)
+                        items(index) = FormatDecimal(itemaltqty(4), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("altqty").Value), gInvSetting.QtyDecimal)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("altqty").Value), InventorySettings.QtyDecimal)
                         index += 1
                         Totalqty += rsFilt.Fields("altqty").Value
                         If Not itemaltqty(4) = 0 Then
@@ -720,9 +720,9 @@ Partial Public Class PurAnalysRepModule
                         End If
                     ElseIf ReportFilters(12) = "Sub" Then
                         itemSubqty(4) += rsFilt.Fields("subqty").Value
-                        items(index) = FormatDecimal(itemSubqty(4), gInvSetting.QtyDecimal)
+                        items(index) = FormatDecimal(itemSubqty(4), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("subqty").Value), gInvSetting.QtyDecimal)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("subqty").Value), InventorySettings.QtyDecimal)
                         index += 1
                         Totalqty += rsFilt.Fields("subqty").Value
                         If Not itemSubqty(4) = 0 Then
@@ -733,9 +733,9 @@ Partial Public Class PurAnalysRepModule
                     End If
                     If ReportFilters(13) = "Y" Then
                         If ReportFilters(14) = "Y" Then
-                            items(index) = FormatDecimal(CDbl(Price), gInvSetting.QtyDecimal)
+                            items(index) = FormatDecimal(CDbl(Price), InventorySettings.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                            Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Price), gInvSetting.QtyDecimal)
+                            Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Price), InventorySettings.QtyDecimal)
                             index += 1
                         End If
                         items(index) = FormatDecimal(Itemtotal(4), gAccSetting.CurrencyDecimalPlace)
@@ -758,9 +758,9 @@ Partial Public Class PurAnalysRepModule
                     Itemtotal(5) += rsFilt.Fields("amt").Value
                     If ReportFilters(12) = "Main" Then
                         Itemqty(5) += rsFilt.Fields("qty").Value
-                        items(index) = FormatDecimal(Itemqty(5), gInvSetting.QtyDecimal)
+                        items(index) = FormatDecimal(Itemqty(5), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("qty").Value), gInvSetting.QtyDecimal)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("qty").Value), InventorySettings.QtyDecimal)
                         index += 1
                         Totalqty += rsFilt.Fields("qty").Value
                         If Not Itemqty(5) = 0 Then
@@ -770,9 +770,9 @@ Partial Public Class PurAnalysRepModule
                         End If
                     ElseIf ReportFilters(12) = "Alternate" Then
                         itemaltqty(5) += rsFilt.Fields("altqty").Value
-                        items(index) = FormatDecimal(itemaltqty(5), gInvSetting.QtyDecimal)
+                        items(index) = FormatDecimal(itemaltqty(5), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("altqty").Value), gInvSetting.QtyDecimal)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("altqty").Value), InventorySettings.QtyDecimal)
                         index += 1
                         Totalqty += rsFilt.Fields("altqty").Value
                         If Not itemaltqty(5) = 0 Then
@@ -782,9 +782,9 @@ Partial Public Class PurAnalysRepModule
                         End If
                     ElseIf ReportFilters(12) = "Sub" Then
                         itemSubqty(5) += rsFilt.Fields("subqty").Value
-                        items(index) = FormatDecimal(itemSubqty(5), gInvSetting.QtyDecimal)
+                        items(index) = FormatDecimal(itemSubqty(5), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("subqty").Value), gInvSetting.QtyDecimal)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("subqty").Value), InventorySettings.QtyDecimal)
                         index += 1
                         Totalqty += rsFilt.Fields("subqty").Value
                         If Not itemSubqty(5) = 0 Then
@@ -795,9 +795,9 @@ Partial Public Class PurAnalysRepModule
                     End If
                     If ReportFilters(13) = "Y" Then
                         If ReportFilters(14) = "Y" Then
-                            items(index) = FormatDecimal(CDbl(Price), gInvSetting.QtyDecimal)
+                            items(index) = FormatDecimal(CDbl(Price), InventorySettings.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                            Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Price), gInvSetting.QtyDecimal)
+                            Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Price), InventorySettings.QtyDecimal)
                             index += 1
                         End If
                         items(index) = FormatDecimal(Itemtotal(5), gAccSetting.CurrencyDecimalPlace)
@@ -820,9 +820,9 @@ Partial Public Class PurAnalysRepModule
                     Itemtotal(6) += rsFilt.Fields("amt").Value
                     If ReportFilters(12) = "Main" Then
                         Itemqty(6) += rsFilt.Fields("qty").Value
-                        items(index) = FormatDecimal(Itemqty(6), gInvSetting.QtyDecimal)
+                        items(index) = FormatDecimal(Itemqty(6), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("qty").Value), gInvSetting.QtyDecimal)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("qty").Value), InventorySettings.QtyDecimal)
                         index += 1
                         Totalqty += rsFilt.Fields("qty").Value
                         If Not Itemqty(6) = 0 Then
@@ -832,9 +832,9 @@ Partial Public Class PurAnalysRepModule
                         End If
                     ElseIf ReportFilters(12) = "Alternate" Then
                         itemaltqty(6) += rsFilt.Fields("altqty").Value
-                        items(index) = FormatDecimal(itemaltqty(6), gInvSetting.QtyDecimal)
+                        items(index) = FormatDecimal(itemaltqty(6), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("altqty").Value), gInvSetting.QtyDecimal)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("altqty").Value), InventorySettings.QtyDecimal)
                         index += 1
                         Totalqty += rsFilt.Fields("altqty").Value
                         If Not itemaltqty(6) = 0 Then
@@ -844,9 +844,9 @@ Partial Public Class PurAnalysRepModule
                         End If
                     ElseIf ReportFilters(12) = "Sub" Then
                         itemSubqty(6) += rsFilt.Fields("subqty").Value
-                        items(index) = FormatDecimal(itemSubqty(6), gInvSetting.QtyDecimal)
+                        items(index) = FormatDecimal(itemSubqty(6), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("subqty").Value), gInvSetting.QtyDecimal)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("subqty").Value), InventorySettings.QtyDecimal)
                         index += 1
                         Totalqty += rsFilt.Fields("subqty").Value
                         If Not itemSubqty(6) = 0 Then
@@ -857,9 +857,9 @@ Partial Public Class PurAnalysRepModule
                     End If
                     If ReportFilters(13) = "Y" Then
                         If ReportFilters(14) = "Y" Then
-                            items(index) = FormatDecimal(CDbl(Price), gInvSetting.QtyDecimal)
+                            items(index) = FormatDecimal(CDbl(Price), InventorySettings.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                            Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Price), gInvSetting.QtyDecimal)
+                            Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Price), InventorySettings.QtyDecimal)
                             index += 1
                         End If
                         items(index) = FormatDecimal(Itemtotal(6), gAccSetting.CurrencyDecimalPlace)
@@ -882,9 +882,9 @@ Partial Public Class PurAnalysRepModule
                     Itemtotal(7) += rsFilt.Fields("amt").Value
                     If ReportFilters(12) = "Main" Then
                         Itemqty(7) += rsFilt.Fields("qty").Value
-                        items(index) = FormatDecimal(Itemqty(7), gInvSetting.QtyDecimal)
+                        items(index) = FormatDecimal(Itemqty(7), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("qty").Value), gInvSetting.QtyDecimal)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("qty").Value), InventorySettings.QtyDecimal)
                         index += 1
                         Totalqty += rsFilt.Fields("qty").Value
                         If Not Itemqty(7) = 0 Then
@@ -894,9 +894,9 @@ Partial Public Class PurAnalysRepModule
                         End If
                     ElseIf ReportFilters(12) = "Alternate" Then
                         itemaltqty(7) += rsFilt.Fields("altqty").Value
-                        items(index) = FormatDecimal(itemaltqty(7), gInvSetting.QtyDecimal)
+                        items(index) = FormatDecimal(itemaltqty(7), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("altqty").Value), gInvSetting.QtyDecimal)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("altqty").Value), InventorySettings.QtyDecimal)
                         index += 1
                         Totalqty += rsFilt.Fields("altqty").Value
                         If Not itemaltqty(7) = 0 Then
@@ -906,9 +906,9 @@ Partial Public Class PurAnalysRepModule
                         End If
                     ElseIf ReportFilters(12) = "Sub" Then
                         itemSubqty(7) += rsFilt.Fields("subqty").Value
-                        items(index) = FormatDecimal(itemSubqty(7), gInvSetting.QtyDecimal)
+                        items(index) = FormatDecimal(itemSubqty(7), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("subqty").Value), gInvSetting.QtyDecimal)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("subqty").Value), InventorySettings.QtyDecimal)
                         index += 1
                         Totalqty += rsFilt.Fields("subqty").Value
                         If Not itemSubqty(7) = 0 Then
@@ -919,9 +919,9 @@ Partial Public Class PurAnalysRepModule
                     End If
                     If ReportFilters(13) = "Y" Then
                         If ReportFilters(14) = "Y" Then
-                            items(index) = FormatDecimal(CDbl(Price), gInvSetting.QtyDecimal)
+                            items(index) = FormatDecimal(CDbl(Price), InventorySettings.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                            Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Price), gInvSetting.QtyDecimal)
+                            Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Price), InventorySettings.QtyDecimal)
                             index += 1
                         End If
                         items(index) = FormatDecimal(Itemtotal(7), gAccSetting.CurrencyDecimalPlace)
@@ -944,9 +944,9 @@ Partial Public Class PurAnalysRepModule
                     Itemtotal(8) += rsFilt.Fields("amt").Value
                     If ReportFilters(12) = "Main" Then
                         Itemqty(8) += rsFilt.Fields("qty").Value
-                        items(index) = FormatDecimal(Itemqty(8), gInvSetting.QtyDecimal)
+                        items(index) = FormatDecimal(Itemqty(8), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("qty").Value), gInvSetting.QtyDecimal)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("qty").Value), InventorySettings.QtyDecimal)
                         index += 1
                         Totalqty += rsFilt.Fields("qty").Value
                         If Not Itemqty(8) = 0 Then
@@ -956,9 +956,9 @@ Partial Public Class PurAnalysRepModule
                         End If
                     ElseIf ReportFilters(12) = "Alternate" Then
                         itemaltqty(8) += rsFilt.Fields("altqty").Value
-                        items(index) = FormatDecimal(itemaltqty(8), gInvSetting.QtyDecimal)
+                        items(index) = FormatDecimal(itemaltqty(8), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("altqty").Value), gInvSetting.QtyDecimal)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("altqty").Value), InventorySettings.QtyDecimal)
                         index += 1
                         Totalqty += rsFilt.Fields("altqty").Value
                         If Not itemaltqty(8) = 0 Then
@@ -968,9 +968,9 @@ Partial Public Class PurAnalysRepModule
                         End If
                     ElseIf ReportFilters(12) = "Sub" Then
                         itemSubqty(8) += rsFilt.Fields("subqty").Value
-                        items(index) = FormatDecimal(itemSubqty(8), gInvSetting.QtyDecimal)
+                        items(index) = FormatDecimal(itemSubqty(8), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("subqty").Value), gInvSetting.QtyDecimal)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("subqty").Value), InventorySettings.QtyDecimal)
                         index += 1
                         Totalqty += rsFilt.Fields("subqty").Value
                         If Not itemSubqty(8) = 0 Then
@@ -981,9 +981,9 @@ Partial Public Class PurAnalysRepModule
                     End If
                     If ReportFilters(13) = "Y" Then
                         If ReportFilters(14) = "Y" Then
-                            items(index) = FormatDecimal(CDbl(Price), gInvSetting.QtyDecimal)
+                            items(index) = FormatDecimal(CDbl(Price), InventorySettings.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                            Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Price), gInvSetting.QtyDecimal)
+                            Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Price), InventorySettings.QtyDecimal)
                             index += 1
                         End If
                         items(index) = FormatDecimal(Itemtotal(8), gAccSetting.CurrencyDecimalPlace)
@@ -1006,9 +1006,9 @@ Partial Public Class PurAnalysRepModule
                     Itemtotal(9) += rsFilt.Fields("amt").Value
                     If ReportFilters(12) = "Main" Then
                         Itemqty(9) += rsFilt.Fields("qty").Value
-                        items(index) = FormatDecimal(Itemqty(9), gInvSetting.QtyDecimal)
+                        items(index) = FormatDecimal(Itemqty(9), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("qty").Value), gInvSetting.QtyDecimal)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("qty").Value), InventorySettings.QtyDecimal)
                         index += 1
                         Totalqty += rsFilt.Fields("qty").Value
                         If Not Itemqty(9) = 0 Then
@@ -1018,9 +1018,9 @@ Partial Public Class PurAnalysRepModule
                         End If
                     ElseIf ReportFilters(12) = "Alternate" Then
                         itemaltqty(9) += rsFilt.Fields("altqty").Value
-                        items(index) = FormatDecimal(itemaltqty(9), gInvSetting.QtyDecimal)
+                        items(index) = FormatDecimal(itemaltqty(9), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("altqty").Value), gInvSetting.QtyDecimal)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("altqty").Value), InventorySettings.QtyDecimal)
                         index += 1
                         Totalqty += rsFilt.Fields("altqty").Value
                         If Not itemaltqty(9) = 0 Then
@@ -1030,9 +1030,9 @@ Partial Public Class PurAnalysRepModule
                         End If
                     ElseIf ReportFilters(12) = "Sub" Then
                         itemSubqty(9) += rsFilt.Fields("subqty").Value
-                        items(index) = FormatDecimal(itemSubqty(9), gInvSetting.QtyDecimal)
+                        items(index) = FormatDecimal(itemSubqty(9), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("subqty").Value), gInvSetting.QtyDecimal)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("subqty").Value), InventorySettings.QtyDecimal)
                         index += 1
                         Totalqty += rsFilt.Fields("subqty").Value
                         If Not itemSubqty(9) = 0 Then
@@ -1043,9 +1043,9 @@ Partial Public Class PurAnalysRepModule
                     End If
                     If ReportFilters(13) = "Y" Then
                         If ReportFilters(14) = "Y" Then
-                            items(index) = FormatDecimal(CDbl(Price), gInvSetting.QtyDecimal)
+                            items(index) = FormatDecimal(CDbl(Price), InventorySettings.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                            Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Price), gInvSetting.QtyDecimal)
+                            Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Price), InventorySettings.QtyDecimal)
                             index += 1
                         End If
                         items(index) = FormatDecimal(Itemtotal(9), gAccSetting.CurrencyDecimalPlace)
@@ -1068,9 +1068,9 @@ Partial Public Class PurAnalysRepModule
                     Itemtotal(10) += rsFilt.Fields("amt").Value
                     If ReportFilters(12) = "Main" Then
                         Itemqty(10) += rsFilt.Fields("qty").Value
-                        items(index) = FormatDecimal(Itemqty(10), gInvSetting.QtyDecimal)
+                        items(index) = FormatDecimal(Itemqty(10), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("qty").Value), gInvSetting.QtyDecimal)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("qty").Value), InventorySettings.QtyDecimal)
                         index += 1
                         Totalqty += rsFilt.Fields("qty").Value
                         If Not Itemqty(10) = 0 Then
@@ -1080,9 +1080,9 @@ Partial Public Class PurAnalysRepModule
                         End If
                     ElseIf ReportFilters(12) = "Alternate" Then
                         itemaltqty(10) += rsFilt.Fields("altqty").Value
-                        items(index) = FormatDecimal(itemaltqty(10), gInvSetting.QtyDecimal)
+                        items(index) = FormatDecimal(itemaltqty(10), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("altqty").Value), gInvSetting.QtyDecimal)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("altqty").Value), InventorySettings.QtyDecimal)
                         index += 1
                         Totalqty += rsFilt.Fields("altqty").Value
                         If Not itemaltqty(10) = 0 Then
@@ -1092,9 +1092,9 @@ Partial Public Class PurAnalysRepModule
                         End If
                     ElseIf ReportFilters(12) = "Sub" Then
                         itemSubqty(10) += rsFilt.Fields("subqty").Value
-                        items(index) = FormatDecimal(itemSubqty(10), gInvSetting.QtyDecimal)
+                        items(index) = FormatDecimal(itemSubqty(10), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("subqty").Value), gInvSetting.QtyDecimal)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("subqty").Value), InventorySettings.QtyDecimal)
                         index += 1
                         Totalqty += rsFilt.Fields("subqty").Value
                         If Not itemSubqty(10) = 0 Then
@@ -1105,9 +1105,9 @@ Partial Public Class PurAnalysRepModule
                     End If
                     If ReportFilters(13) = "Y" Then
                         If ReportFilters(14) = "Y" Then
-                            items(index) = FormatDecimal(CDbl(Price), gInvSetting.QtyDecimal)
+                            items(index) = FormatDecimal(CDbl(Price), InventorySettings.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                            Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Price), gInvSetting.QtyDecimal)
+                            Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Price), InventorySettings.QtyDecimal)
                             index += 1
                         End If
                         items(index) = FormatDecimal(Itemtotal(10), gAccSetting.CurrencyDecimalPlace)
@@ -1130,9 +1130,9 @@ Partial Public Class PurAnalysRepModule
                     Itemtotal(11) += rsFilt.Fields("amt").Value
                     If ReportFilters(12) = "Main" Then
                         Itemqty(11) += rsFilt.Fields("qty").Value
-                        items(index) = FormatDecimal(Itemqty(11), gInvSetting.QtyDecimal)
+                        items(index) = FormatDecimal(Itemqty(11), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("qty").Value), gInvSetting.QtyDecimal)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("qty").Value), InventorySettings.QtyDecimal)
                         index += 1
                         Totalqty += rsFilt.Fields("qty").Value
                         If Not Itemqty(11) = 0 Then
@@ -1142,9 +1142,9 @@ Partial Public Class PurAnalysRepModule
                         End If
                     ElseIf ReportFilters(12) = "Alternate" Then
                         itemaltqty(11) += rsFilt.Fields("altqty").Value
-                        items(index) = FormatDecimal(itemaltqty(11), gInvSetting.QtyDecimal)
+                        items(index) = FormatDecimal(itemaltqty(11), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("altqty").Value), gInvSetting.QtyDecimal)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("altqty").Value), InventorySettings.QtyDecimal)
                         index += 1
                         Totalqty += rsFilt.Fields("altqty").Value
                         If Not itemaltqty(11) = 0 Then
@@ -1154,9 +1154,9 @@ Partial Public Class PurAnalysRepModule
                         End If
                     ElseIf ReportFilters(12) = "Sub" Then
                         itemSubqty(11) += rsFilt.Fields("subqty").Value
-                        items(index) = FormatDecimal(itemSubqty(11), gInvSetting.QtyDecimal)
+                        items(index) = FormatDecimal(itemSubqty(11), InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("subqty").Value), gInvSetting.QtyDecimal)
+                        Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(rsFilt.Fields("subqty").Value), InventorySettings.QtyDecimal)
                         index += 1
                         Totalqty += rsFilt.Fields("subqty").Value
                         If Not itemSubqty(11) = 0 Then
@@ -1167,9 +1167,9 @@ Partial Public Class PurAnalysRepModule
                     End If
                     If ReportFilters(13) = "Y" Then
                         If ReportFilters(14) = "Y" Then
-                            items(index) = FormatDecimal(CDbl(Price), gInvSetting.QtyDecimal)
+                            items(index) = FormatDecimal(CDbl(Price), InventorySettings.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                            Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Price), gInvSetting.QtyDecimal)
+                            Throw_Total_Footer(index) = FormatDecimal(CDbl(Throw_Total_Footer(index)) + CDbl(Price), InventorySettings.QtyDecimal)
                             index += 1
                         End If
                         items(index) = FormatDecimal(Itemtotal(11), gAccSetting.CurrencyDecimalPlace)
@@ -1192,7 +1192,7 @@ Partial Public Class PurAnalysRepModule
                     valAdded += 1
                 End If
 
-                items(TotalColIndex) = FormatDecimal(Totalqty, gInvSetting.QtyDecimal)
+                items(TotalColIndex) = FormatDecimal(Totalqty, InventorySettings.QtyDecimal)
                 If ReportFilters(13) = "Y" Then
                     items(TotalColIndex + 1) = FormatDecimal(Totalamt, gAccSetting.CurrencyDecimalPlace)
                 End If
@@ -1220,7 +1220,7 @@ Partial Public Class PurAnalysRepModule
             End If
 
             If Len(Trim(Throw_Total_Footer(TotalColIndex))) = 0 Then Throw_Total_Footer(TotalColIndex) = 0
-            Throw_Total_Footer(TotalColIndex) = FormatDecimal(CDbl(GrandTotalQty), gInvSetting.QtyDecimal)
+            Throw_Total_Footer(TotalColIndex) = FormatDecimal(CDbl(GrandTotalQty), InventorySettings.QtyDecimal)
             If Len(Trim(Throw_Total_Footer(TotalColIndex + 1))) = 0 Then Throw_Total_Footer(TotalColIndex + 1) = 0
             Throw_Total_Footer(TotalColIndex + 1) = FormatDecimal(CDbl(GrandTotalAmt), gAccSetting.CurrencyDecimalPlace)
 

@@ -150,7 +150,7 @@ Partial Public Class PurAnalysRepModule
         ElseIf ReportFilters(0) = "SELECTED" Then
             sqlQry &= " and mastercode1 in (" & AppGlobals.TempSelectedItem & ") "
         ElseIf ReportFilters(0) = "CATEGORY" Then
-            sqlQry &= " and mastercode1 in (select mastercode from mastercategory where  catecode = " & MasterServ.MasterName2Code(ReportFilters(2), 121, 0) & ")"
+            sqlQry &= " and mastercode1 in (select mastercode from mastercategory where  catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & ")"
         End If
 
         If ReportFilters(3) = "ONE" Then
@@ -186,7 +186,7 @@ Partial Public Class PurAnalysRepModule
         ElseIf ReportFilters(12) = "Sub" Then
             sqlQry &= " ) as v where v.subqty <> 0  order by itemname "
         End If
-        dtMaster = ExecQuery.RunSqlQueryReturn(sqlQry, 1)
+        dtMaster = QueryExecutor.RunSqlQueryReturn(sqlQry, 1)
         Dim TmpSupGroup As String = String.Empty
         Dim Tmpama As Double = 0.0
         Dim Tmpnrm As Double = 0.0
@@ -1307,7 +1307,7 @@ Partial Public Class PurAnalysRepModule
 
 
                 ItemListView = New ListViewItem(MyRow)
-                ItemListView.Tag = "ItemPurchaseTrans;" & MasterServ.MasterCode2Name(dtMaster.Fields("mastercode1").Value) & ";"
+                ItemListView.Tag = "ItemPurchaseTrans;" & MasterData.MasterCode2Name(dtMaster.Fields("mastercode1").Value) & ";"
 
                 For j As Integer = 3 To ReportFilters.Count - 1
                     ItemListView.Tag = ItemListView.Tag & ReportFilters(j) & ";"

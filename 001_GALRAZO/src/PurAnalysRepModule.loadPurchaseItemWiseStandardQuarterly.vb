@@ -202,7 +202,7 @@ Partial Public Class PurAnalysRepModule
 				' codes. An empty list gives "in ()", which the SQL will not accept.
 				ReportName = ReportName & " and mastercode1 in (" & AppGlobals.TempSelectedItem & ") "
 			ElseIf ReportFilters(0) = "CATEGORY" Then 
-				ReportName = ReportName & " and mastercode1 in (select mastercode from mastercategory where  catecode = " & gMasterService.MasterName2Code(ReportFilters(2), 121, 0) & ")"
+				ReportName = ReportName & " and mastercode1 in (select mastercode from mastercategory where  catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & ")"
 			End If
 			
 			' The account filter keeps only tran2 lines whose voucher, in tran1, belongs to a
@@ -244,7 +244,7 @@ Partial Public Class PurAnalysRepModule
 			End If
 			
 			
-			MyRecordSet = gDbTrans.RunSqlQueryReturn(ReportName, 1)
+			MyRecordSet = QueryExecutor.RunSqlQueryReturn(ReportName, 1)
 			BillNo = ""
 			' The sentinel never equals a real code, so the first record always starts a new item.
 			' SecoundFlg = 0 means there is no earlier item to close yet.
@@ -474,7 +474,7 @@ Partial Public Class PurAnalysRepModule
 				CurrNo = 0
 				' The shown name comes from MasterCode2Name, not from the itemname column used for
 				' ordering.
-				Header1(CurrNo) = gMasterService.MasterCode2Name(MyRecordSet.Fields("mastercode1").Value)
+				Header1(CurrNo) = MasterData.MasterCode2Name(MyRecordSet.Fields("mastercode1").Value)
 				CurrNo = CurrNo + 1
 				
 				
@@ -557,7 +557,7 @@ Partial Public Class PurAnalysRepModule
 					' A zero quarter is shown blank, but the total quantity and total amount are
 					' always written.
 					If Not CDbl(tqty11) = 0 Then
-						Header1(CurrNo) = ARFormat(CDbl(tqty11), gConfig.QtyDecimal)
+						Header1(CurrNo) = ARFormat(CDbl(tqty11), InventorySettings.QtyDecimal)
 					Else
 						Header1(CurrNo) = ""
 					End If
@@ -570,7 +570,7 @@ Partial Public Class PurAnalysRepModule
 					CurrNo = CurrNo + 1
 					
 					If Not CDbl(tqty1) = 0 Then
-						Header1(CurrNo) = ARFormat(CDbl(tqty1), gConfig.QtyDecimal)
+						Header1(CurrNo) = ARFormat(CDbl(tqty1), InventorySettings.QtyDecimal)
 					Else
 						Header1(CurrNo) = ""
 					End If
@@ -584,7 +584,7 @@ Partial Public Class PurAnalysRepModule
 					
 					
 					If Not CDbl(tqty2) = 0 Then
-						Header1(CurrNo) = ARFormat(CDbl(tqty2), gConfig.QtyDecimal)
+						Header1(CurrNo) = ARFormat(CDbl(tqty2), InventorySettings.QtyDecimal)
 					Else
 						Header1(CurrNo) = ""
 					End If
@@ -597,7 +597,7 @@ Partial Public Class PurAnalysRepModule
 					CurrNo = CurrNo + 1
 					
 					If Not CDbl(tqty3) = 0 Then
-						Header1(CurrNo) = ARFormat(CDbl(tqty3), gConfig.QtyDecimal)
+						Header1(CurrNo) = ARFormat(CDbl(tqty3), InventorySettings.QtyDecimal)
 					Else
 						Header1(CurrNo) = ""
 					End If
@@ -608,14 +608,14 @@ Partial Public Class PurAnalysRepModule
 						Header1(CurrNo) = ""
 					End If
 					CurrNo = CurrNo + 1
-					Header1(CurrNo) = ARFormat(CDbl(Total_Qty), gConfig.QtyDecimal)
+					Header1(CurrNo) = ARFormat(CDbl(Total_Qty), InventorySettings.QtyDecimal)
 					CurrNo = CurrNo + 1
 					Header1(CurrNo) = NumberFormat(CDbl(Total_Amt), 2)
 					CurrNo = CurrNo + 1
 				ElseIf ReportFilters(11) = "N" Then 
 					
 					If Not CDbl(tqty11) = 0 Then
-						Header1(CurrNo) = ARFormat(CDbl(tqty11), gConfig.QtyDecimal)
+						Header1(CurrNo) = ARFormat(CDbl(tqty11), InventorySettings.QtyDecimal)
 					Else
 						Header1(CurrNo) = ""
 					End If
@@ -623,26 +623,26 @@ Partial Public Class PurAnalysRepModule
 					
 					
 					If Not CDbl(tqty1) = 0 Then
-						Header1(CurrNo) = ARFormat(CDbl(tqty1), gConfig.QtyDecimal)
+						Header1(CurrNo) = ARFormat(CDbl(tqty1), InventorySettings.QtyDecimal)
 					Else
 						Header1(CurrNo) = ""
 					End If
 					CurrNo = CurrNo + 1
 					
 					If Not CDbl(tqty2) = 0 Then
-						Header1(CurrNo) = ARFormat(CDbl(tqty2), gConfig.QtyDecimal)
+						Header1(CurrNo) = ARFormat(CDbl(tqty2), InventorySettings.QtyDecimal)
 					Else
 						Header1(CurrNo) = ""
 					End If
 					CurrNo = CurrNo + 1
 					
 					If Not CDbl(tqty3) = 0 Then
-						Header1(CurrNo) = ARFormat(CDbl(tqty3), gConfig.QtyDecimal)
+						Header1(CurrNo) = ARFormat(CDbl(tqty3), InventorySettings.QtyDecimal)
 					Else
 						Header1(CurrNo) = ""
 					End If
 					CurrNo = CurrNo + 1
-					Header1(CurrNo) = ARFormat(CDbl(Total_Qty), gConfig.QtyDecimal)
+					Header1(CurrNo) = ARFormat(CDbl(Total_Qty), InventorySettings.QtyDecimal)
 					CurrNo = CurrNo + 1
 					
 				End If
@@ -653,7 +653,7 @@ Partial Public Class PurAnalysRepModule
 				lvitem = New System.Windows.Forms.ListViewItem(Header1)
 				' The Tag reads "ItemPurchaseTrans;<item name>;" followed by ReportFilters(3)
 				' onward, each ending with ";". For example: "ItemPurchaseTrans;name;ONE;...;".
-				lvitem.Tag = "ItemPurchaseTrans" & ";" & gMasterService.MasterCode2Name(MyRecordSet.Fields("mastercode1").Value) & ";"
+				lvitem.Tag = "ItemPurchaseTrans" & ";" & MasterData.MasterCode2Name(MyRecordSet.Fields("mastercode1").Value) & ";"
 				For i = 3 To ReportFilters.Count - 1
 					lvitem.Tag = lvitem.Tag & ReportFilters(i) & ";"
 				Next 

@@ -161,7 +161,7 @@ Partial Public Class PurAnalysRepModule
 
         Dim RS As ADODB.Recordset = New ADODB.Recordset
 
-        RS = gconn.RunSqlQueryReturn(SqlStr, 1)
+        RS = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
 
         Dim ItemSalevch As Double = 0
         Dim ItemSrtnvch As Double = 0
@@ -331,7 +331,7 @@ Partial Public Class PurAnalysRepModule
 
             Dim RS1 As ADODB.Recordset = New ADODB.Recordset
 
-            RS1 = gconn.RunSqlQueryReturn(SqlStr, 1)
+            RS1 = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
             ' If several rows come back they all hold identical figures, so the last non-null
             ' value read is the one kept.
             While RS1.EOF = False
@@ -406,91 +406,91 @@ Partial Public Class PurAnalysRepModule
                 End If
 
                 If ReportFilters(5) = "Nett Purchase" Then
-                    ' In this branch quantities use InvSetting.QtyDecimal. Amounts and averages
+                    ' In this branch quantities use InventorySettings.QtyDecimal. Amounts and averages
                     ' use QtyDecimal in the two net modes and CurrSetting.CurrencyDecimalPlace in
                     ' the two single-direction modes. Tax and voucher counts use 2 decimals. The
                     ' other branch uses 2 decimals throughout.
-                    RowString(RSCnt) = GetStringValue(ItemNettSaleQty, InvSetting.QtyDecimal)
+                    RowString(RSCnt) = GetStringValue(ItemNettSaleQty, InventorySettings.QtyDecimal)
                     ' Each footer slot is a formatted string at the same index as its column. An
                     ' empty slot is first seeded with 0. The text is then parsed back with CDbl,
                     ' the row value is added and the sum is reformatted, so whatever
                     ' GetStringValue returns must parse back with CDbl.
                     If Len(Trim(Throw_Total_Footer(RSCnt))) = 0 Then Throw_Total_Footer(RSCnt) = 0
-                    Throw_Total_Footer(RSCnt) = GetStringValue(CDbl(Throw_Total_Footer(RSCnt)) + ItemNettSaleQty, InvSetting.QtyDecimal)
+                    Throw_Total_Footer(RSCnt) = GetStringValue(CDbl(Throw_Total_Footer(RSCnt)) + ItemNettSaleQty, InventorySettings.QtyDecimal)
                     RSCnt = RSCnt + 1
                 ElseIf ReportFilters(5) = "Purchase And Purchase Return" Then
-                    RowString(RSCnt) = GetStringValue(ItemSaleQty, InvSetting.QtyDecimal)
+                    RowString(RSCnt) = GetStringValue(ItemSaleQty, InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(RSCnt))) = 0 Then Throw_Total_Footer(RSCnt) = 0
-                    Throw_Total_Footer(RSCnt) = GetStringValue(CDbl(Throw_Total_Footer(RSCnt)) + ItemSaleQty, InvSetting.QtyDecimal)
+                    Throw_Total_Footer(RSCnt) = GetStringValue(CDbl(Throw_Total_Footer(RSCnt)) + ItemSaleQty, InventorySettings.QtyDecimal)
                     RSCnt = RSCnt + 1
 
-                    RowString(RSCnt) = GetStringValue(ItemSrtnQty, InvSetting.QtyDecimal)
+                    RowString(RSCnt) = GetStringValue(ItemSrtnQty, InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(RSCnt))) = 0 Then Throw_Total_Footer(RSCnt) = 0
-                    Throw_Total_Footer(RSCnt) = GetStringValue(CDbl(Throw_Total_Footer(RSCnt)) + ItemSrtnQty, InvSetting.QtyDecimal)
+                    Throw_Total_Footer(RSCnt) = GetStringValue(CDbl(Throw_Total_Footer(RSCnt)) + ItemSrtnQty, InventorySettings.QtyDecimal)
                     RSCnt = RSCnt + 1
 
-                    RowString(RSCnt) = GetStringValue(ItemNettSaleQty, InvSetting.QtyDecimal)
+                    RowString(RSCnt) = GetStringValue(ItemNettSaleQty, InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(RSCnt))) = 0 Then Throw_Total_Footer(RSCnt) = 0
-                    Throw_Total_Footer(RSCnt) = GetStringValue(CDbl(Throw_Total_Footer(RSCnt)) + ItemNettSaleQty, InvSetting.QtyDecimal)
+                    Throw_Total_Footer(RSCnt) = GetStringValue(CDbl(Throw_Total_Footer(RSCnt)) + ItemNettSaleQty, InventorySettings.QtyDecimal)
                     RSCnt = RSCnt + 1
                 ElseIf ReportFilters(5) = "Purchase Only" Then
-                    RowString(RSCnt) = GetStringValue(ItemSaleQty, InvSetting.QtyDecimal)
+                    RowString(RSCnt) = GetStringValue(ItemSaleQty, InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(RSCnt))) = 0 Then Throw_Total_Footer(RSCnt) = 0
-                    Throw_Total_Footer(RSCnt) = GetStringValue(CDbl(Throw_Total_Footer(RSCnt)) + ItemSaleQty, InvSetting.QtyDecimal)
+                    Throw_Total_Footer(RSCnt) = GetStringValue(CDbl(Throw_Total_Footer(RSCnt)) + ItemSaleQty, InventorySettings.QtyDecimal)
                     RSCnt = RSCnt + 1
                 ElseIf ReportFilters(5) = "Purchase Return Only" Then
-                    RowString(RSCnt) = GetStringValue(ItemSrtnQty, InvSetting.QtyDecimal)
+                    RowString(RSCnt) = GetStringValue(ItemSrtnQty, InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(RSCnt))) = 0 Then Throw_Total_Footer(RSCnt) = 0
-                    Throw_Total_Footer(RSCnt) = GetStringValue(CDbl(Throw_Total_Footer(RSCnt)) + ItemSrtnQty, InvSetting.QtyDecimal)
+                    Throw_Total_Footer(RSCnt) = GetStringValue(CDbl(Throw_Total_Footer(RSCnt)) + ItemSrtnQty, InventorySettings.QtyDecimal)
                     RSCnt = RSCnt + 1
                 End If
 
                 If ReportFilters(14) = "Y" Then
                     If ReportFilters(5) = "Nett Purchase" Then
-                        RowString(RSCnt) = GetStringValue(ItemNettSaleAmt, InvSetting.QtyDecimal)
+                        RowString(RSCnt) = GetStringValue(ItemNettSaleAmt, InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(RSCnt))) = 0 Then Throw_Total_Footer(RSCnt) = 0
-                        Throw_Total_Footer(RSCnt) = GetStringValue(CDbl(Throw_Total_Footer(RSCnt)) + ItemNettSaleAmt, InvSetting.QtyDecimal)
+                        Throw_Total_Footer(RSCnt) = GetStringValue(CDbl(Throw_Total_Footer(RSCnt)) + ItemNettSaleAmt, InventorySettings.QtyDecimal)
                         RSCnt = RSCnt + 1
                         ' Average price is amount over quantity, e.g. 1500 / 12 = 125. It shows 0
                         ' when the quantity is 0, so the cell never holds Infinity or NaN. Its
                         ' footer adds up the per-party averages, so parties at 100 and 200 give a
                         ' total of 300.
                         If ItemNettSaleQty <> 0 Then
-                            RowString(RSCnt) = GetStringValue(ItemNettSaleAmt / ItemNettSaleQty, InvSetting.QtyDecimal)
+                            RowString(RSCnt) = GetStringValue(ItemNettSaleAmt / ItemNettSaleQty, InventorySettings.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(RSCnt))) = 0 Then Throw_Total_Footer(RSCnt) = 0
-                            Throw_Total_Footer(RSCnt) = GetStringValue(CDbl(Throw_Total_Footer(RSCnt)) + (ItemNettSaleAmt / ItemNettSaleQty), InvSetting.QtyDecimal)
+                            Throw_Total_Footer(RSCnt) = GetStringValue(CDbl(Throw_Total_Footer(RSCnt)) + (ItemNettSaleAmt / ItemNettSaleQty), InventorySettings.QtyDecimal)
                             RSCnt = RSCnt + 1
                         Else
-                            RowString(RSCnt) = GetStringValue(0, InvSetting.QtyDecimal)
+                            RowString(RSCnt) = GetStringValue(0, InventorySettings.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(RSCnt))) = 0 Then Throw_Total_Footer(RSCnt) = 0
-                            Throw_Total_Footer(RSCnt) = GetStringValue(CDbl(Throw_Total_Footer(RSCnt)) + 0, InvSetting.QtyDecimal)
+                            Throw_Total_Footer(RSCnt) = GetStringValue(CDbl(Throw_Total_Footer(RSCnt)) + 0, InventorySettings.QtyDecimal)
                             RSCnt = RSCnt + 1
                         End If
                     ElseIf ReportFilters(5) = "Purchase And Purchase Return" Then
-                        RowString(RSCnt) = GetStringValue(ItemSaleAmt, InvSetting.QtyDecimal)
+                        RowString(RSCnt) = GetStringValue(ItemSaleAmt, InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(RSCnt))) = 0 Then Throw_Total_Footer(RSCnt) = 0
-                        Throw_Total_Footer(RSCnt) = GetStringValue(CDbl(Throw_Total_Footer(RSCnt)) + ItemSaleAmt, InvSetting.QtyDecimal)
+                        Throw_Total_Footer(RSCnt) = GetStringValue(CDbl(Throw_Total_Footer(RSCnt)) + ItemSaleAmt, InventorySettings.QtyDecimal)
                         RSCnt = RSCnt + 1
 
-                        RowString(RSCnt) = GetStringValue(ItemSrtnAmt, InvSetting.QtyDecimal)
+                        RowString(RSCnt) = GetStringValue(ItemSrtnAmt, InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(RSCnt))) = 0 Then Throw_Total_Footer(RSCnt) = 0
-                        Throw_Total_Footer(RSCnt) = GetStringValue(CDbl(Throw_Total_Footer(RSCnt)) + ItemSrtnAmt, InvSetting.QtyDecimal)
+                        Throw_Total_Footer(RSCnt) = GetStringValue(CDbl(Throw_Total_Footer(RSCnt)) + ItemSrtnAmt, InventorySettings.QtyDecimal)
                         RSCnt = RSCnt + 1
 
-                        RowString(RSCnt) = GetStringValue(ItemNettSaleAmt, InvSetting.QtyDecimal)
+                        RowString(RSCnt) = GetStringValue(ItemNettSaleAmt, InventorySettings.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(RSCnt))) = 0 Then Throw_Total_Footer(RSCnt) = 0
-                        Throw_Total_Footer(RSCnt) = GetStringValue(CDbl(Throw_Total_Footer(RSCnt)) + ItemNettSaleAmt, InvSetting.QtyDecimal)
+                        Throw_Total_Footer(RSCnt) = GetStringValue(CDbl(Throw_Total_Footer(RSCnt)) + ItemNettSaleAmt, InventorySettings.QtyDecimal)
                         RSCnt = RSCnt + 1
 
                         If ItemNettSaleQty <> 0 Then
-                            RowString(RSCnt) = GetStringValue(ItemNettSaleAmt / ItemNettSaleQty, InvSetting.QtyDecimal)
+                            RowString(RSCnt) = GetStringValue(ItemNettSaleAmt / ItemNettSaleQty, InventorySettings.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(RSCnt))) = 0 Then Throw_Total_Footer(RSCnt) = 0
-                            Throw_Total_Footer(RSCnt) = GetStringValue(CDbl(Throw_Total_Footer(RSCnt)) + (ItemNettSaleAmt / ItemNettSaleQty), InvSetting.QtyDecimal)
+                            Throw_Total_Footer(RSCnt) = GetStringValue(CDbl(Throw_Total_Footer(RSCnt)) + (ItemNettSaleAmt / ItemNettSaleQty), InventorySettings.QtyDecimal)
                             RSCnt = RSCnt + 1
                         Else
-                            RowString(RSCnt) = GetStringValue(0, InvSetting.QtyDecimal)
+                            RowString(RSCnt) = GetStringValue(0, InventorySettings.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(RSCnt))) = 0 Then Throw_Total_Footer(RSCnt) = 0
-                            Throw_Total_Footer(RSCnt) = GetStringValue(CDbl(Throw_Total_Footer(RSCnt)) + 0, InvSetting.QtyDecimal)
+                            Throw_Total_Footer(RSCnt) = GetStringValue(CDbl(Throw_Total_Footer(RSCnt)) + 0, InventorySettings.QtyDecimal)
                             RSCnt = RSCnt + 1
                         End If
                     ElseIf ReportFilters(5) = "Purchase Only" Then

@@ -133,7 +133,7 @@ Partial Public Class PurAnalysRepModule
         Dim srtngstamt As Double
         Dim no_of_column As Integer
         Dim EntryCheck As String
-        SelectedMasterRecordset = QueryRunner.RunSqlQueryReturn(OpenQuery, 1)
+        SelectedMasterRecordset = QueryExecutor.RunSqlQueryReturn(OpenQuery, 1)
         RecordCounter = 1
         While SelectedMasterRecordset.EOF = False
             If AppGlobals.reportAbort = True Then
@@ -258,7 +258,7 @@ Partial Public Class PurAnalysRepModule
                 AppendQryWithAnd = AppendQryWithAnd & " and t.mastercode2 in (" & MasterData.MasterName2Code(CStr(ReportFilters(2)), 11, 0) & ")"
             End If
             Dim SelectedMasterRecordset1 As New ADODB.Recordset
-            SelectedMasterRecordset1 = QueryRunner.RunSqlQueryReturn(AppendQryWithAnd, 1)
+            SelectedMasterRecordset1 = QueryExecutor.RunSqlQueryReturn(AppendQryWithAnd, 1)
             While SelectedMasterRecordset1.EOF = False
                 If Not IsDBNull(SelectedMasterRecordset1.Fields("salevch").Value) Then
                     noofvchsale = CDbl(SelectedMasterRecordset1.Fields("salevch").Value)

@@ -159,9 +159,9 @@ Partial Public Class PurAnalysRepModule
         ' This party list has no date filter: it holds every account under the group that has ever
         ' had a voucher of type 2 or 10. The date range only applies in the per-party query below,
         ' which is why parties with nothing in range are hidden unless ReportFilters(10) is "Y".
-        mastQuery = mastQuery & " from tran1 where vchtype in (2,10) and v1 in (select code from master1 where mastertype=2 and  parentgrp in (" & objMasterService.MasterName2Code(ReportFilters(0), 1, 0) & "))  group by v1) as v order by pname"
+        mastQuery = mastQuery & " from tran1 where vchtype in (2,10) and v1 in (select code from master1 where mastertype=2 and  parentgrp in (" & MasterData.MasterName2Code(ReportFilters(0), 1, 0) & "))  group by v1) as v order by pname"
 
-        Dim rs As New ADODB.Recordset: rs = objExecuteQuery.RunSqlQueryReturn(mastQuery, 1)
+        Dim rs As New ADODB.Recordset: rs = QueryExecutor.RunSqlQueryReturn(mastQuery, 1)
         tran_count = 1
         While Not rs.EOF  ''till the number of master is finish
             ' reportAbort must be False when the loop starts, or the report stops at the first
@@ -197,24 +197,24 @@ Partial Public Class PurAnalysRepModule
             ConStr = "select DISTINCT mastercode1 "
 
             '''''''''''''''''''''''''''''''''''' if same voucher has multiple item then we need to use the tran2 and that day the material segment wise is also worng
-            ConStr = ConStr & ",(select count(vchcode) FROM (SELECT DISTINCT vchcode  FROM tran2  WHERE mastercode1 in (" & objMasterService.MasterName2Code(ReportFilters(1), 6, 0) & ") and vchtype=2 and vchcode in (select vchcode from tran1 where v1 in (" & rs.Fields("v1").Value & ") and  vchtype in (2) "
+            ConStr = ConStr & ",(select count(vchcode) FROM (SELECT DISTINCT vchcode  FROM tran2  WHERE mastercode1 in (" & MasterData.MasterName2Code(ReportFilters(1), 6, 0) & ") and vchtype=2 and vchcode in (select vchcode from tran1 where v1 in (" & rs.Fields("v1").Value & ") and  vchtype in (2) "
             ConStr = ConStr & " and dated >= " & getDateForDB(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & getDateForDB(CDate(ReportFilters(5)), 0, False)
             ConStr = ConStr & " ) "
             If ReportFilters(2) = "Y" Then
                 ' ReportFilters(2) must be exactly "Y" or "N". Any other value adds neither
                 ' branch, and this subquery and its alias are left unclosed. The same holds for
                 ' every column built below.
-                ConStr = ConStr & " and mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters(3), 11, 0) & ")) as m ) as salevch"
+                ConStr = ConStr & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")) as m ) as salevch"
             ElseIf ReportFilters(2) = "N" Then
                 ConStr = ConStr & ") as m ) as salevch"
             End If
 
 
-            ConStr = ConStr & ",(select count(vchcode) FROM (SELECT DISTINCT vchcode  FROM tran2  WHERE mastercode1 in (" & objMasterService.MasterName2Code(ReportFilters(1), 6, 0) & ") and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (" & rs.Fields("v1").Value & ") and  vchtype in (10)  "
+            ConStr = ConStr & ",(select count(vchcode) FROM (SELECT DISTINCT vchcode  FROM tran2  WHERE mastercode1 in (" & MasterData.MasterName2Code(ReportFilters(1), 6, 0) & ") and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (" & rs.Fields("v1").Value & ") and  vchtype in (10)  "
             ConStr = ConStr & " and dated >= " & getDateForDB(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & getDateForDB(CDate(ReportFilters(5)), 0, False)
             ConStr = ConStr & " ) "
             If ReportFilters(2) = "Y" Then
-                ConStr = ConStr & " and mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters(3), 11, 0) & ")) as v ) as srtnvch"
+                ConStr = ConStr & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")) as v ) as srtnvch"
             ElseIf ReportFilters(2) = "N" Then
                 ConStr = ConStr & ") as v ) as srtnvch"
             End If
@@ -222,76 +222,76 @@ Partial Public Class PurAnalysRepModule
 
             ' The quantity and amount sums take only tran2 lines with trantype=1. The voucher
             ' counts and the tax sums do not filter on trantype.
-            ConStr = ConStr & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & objMasterService.MasterName2Code(ReportFilters(1), 6, 0) & ") and trantype=1 and vchtype=2  and vchcode in (select vchcode from tran1 where v1 in (" & rs.Fields("v1").Value & ") and  vchtype in (2)  "
+            ConStr = ConStr & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & MasterData.MasterName2Code(ReportFilters(1), 6, 0) & ") and trantype=1 and vchtype=2  and vchcode in (select vchcode from tran1 where v1 in (" & rs.Fields("v1").Value & ") and  vchtype in (2)  "
             ConStr = ConStr & " and dated >= " & getDateForDB(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & getDateForDB(CDate(ReportFilters(5)), 0, False)
             ConStr = ConStr & " )"
             If ReportFilters(2) = "Y" Then
-                ConStr = ConStr & " and mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters(3), 11, 0) & ")) as saleqty"
+                ConStr = ConStr & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")) as saleqty"
             ElseIf ReportFilters(2) = "N" Then
                 ConStr = ConStr & ") as saleqty"
             End If
 
-            ConStr = ConStr & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & objMasterService.MasterName2Code(ReportFilters(1), 6, 0) & ") and trantype=1 and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (" & rs.Fields("v1").Value & ") "
+            ConStr = ConStr & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & MasterData.MasterName2Code(ReportFilters(1), 6, 0) & ") and trantype=1 and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (" & rs.Fields("v1").Value & ") "
             ConStr = ConStr & " and dated >= " & getDateForDB(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & getDateForDB(CDate(ReportFilters(5)), 0, False)
             ConStr = ConStr & " ) "
             If ReportFilters(2) = "Y" Then
-                ConStr = ConStr & " and mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters(3), 11, 0) & ")) as srtnqty"
+                ConStr = ConStr & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")) as srtnqty"
             ElseIf ReportFilters(2) = "N" Then
                 ConStr = ConStr & ") as srtnqty"
             End If
 
-            ConStr = ConStr & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & objMasterService.MasterName2Code(ReportFilters(1), 6, 0) & ") and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (" & rs.Fields("v1").Value & ") and  vchtype in (2,10) "
+            ConStr = ConStr & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & MasterData.MasterName2Code(ReportFilters(1), 6, 0) & ") and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (" & rs.Fields("v1").Value & ") and  vchtype in (2,10) "
             ConStr = ConStr & " and dated >= " & getDateForDB(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & getDateForDB(CDate(ReportFilters(5)), 0, False)
             ConStr = ConStr & " )"
             If ReportFilters(2) = "Y" Then
-                ConStr = ConStr & " and mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters(3), 11, 0) & ")) as nettsaleqty"
+                ConStr = ConStr & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")) as nettsaleqty"
             ElseIf ReportFilters(2) = "N" Then
                 ConStr = ConStr & ") as nettsaleqty"
             End If
 
-            ConStr = ConStr & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & objMasterService.MasterName2Code(ReportFilters(1), 6, 0) & ") and trantype=1 and vchtype=2 and vchcode in (select vchcode from tran1 where v1 in (" & rs.Fields("v1").Value & ") and  vchtype in (2) "
+            ConStr = ConStr & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & MasterData.MasterName2Code(ReportFilters(1), 6, 0) & ") and trantype=1 and vchtype=2 and vchcode in (select vchcode from tran1 where v1 in (" & rs.Fields("v1").Value & ") and  vchtype in (2) "
             ConStr = ConStr & " and dated >= " & getDateForDB(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & getDateForDB(CDate(ReportFilters(5)), 0, False)
             ConStr = ConStr & " )"
             If ReportFilters(2) = "Y" Then
-                ConStr = ConStr & " and mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters(3), 11, 0) & ")) as saleamt"
+                ConStr = ConStr & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")) as saleamt"
             ElseIf ReportFilters(2) = "N" Then
                 ConStr = ConStr & ") as saleamt"
             End If
 
-            ConStr = ConStr & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & objMasterService.MasterName2Code(ReportFilters(1), 6, 0) & ") and trantype=1 and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (" & rs.Fields("v1").Value & ") and  vchtype in (10) "
+            ConStr = ConStr & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & MasterData.MasterName2Code(ReportFilters(1), 6, 0) & ") and trantype=1 and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (" & rs.Fields("v1").Value & ") and  vchtype in (10) "
             ConStr = ConStr & " and dated >= " & getDateForDB(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & getDateForDB(CDate(ReportFilters(5)), 0, False)
             ConStr = ConStr & " )"
             If ReportFilters(2) = "Y" Then
-                ConStr = ConStr & " and mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters(3), 11, 0) & ")) as srtnamt"
+                ConStr = ConStr & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")) as srtnamt"
             ElseIf ReportFilters(2) = "N" Then
                 ConStr = ConStr & ") as srtnamt"
             End If
 
-            ConStr = ConStr & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & objMasterService.MasterName2Code(ReportFilters(1), 6, 0) & ") and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (" & rs.Fields("v1").Value & ") and  vchtype in (2,10) "
+            ConStr = ConStr & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & MasterData.MasterName2Code(ReportFilters(1), 6, 0) & ") and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (" & rs.Fields("v1").Value & ") and  vchtype in (2,10) "
             ConStr = ConStr & " and dated >= " & getDateForDB(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & getDateForDB(CDate(ReportFilters(5)), 0, False)
             ConStr = ConStr & " )"
             If ReportFilters(2) = "Y" Then
-                ConStr = ConStr & " and mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters(3), 11, 0) & ")) as nettsaleamt"
+                ConStr = ConStr & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")) as nettsaleamt"
             ElseIf ReportFilters(2) = "N" Then
                 ConStr = ConStr & ") as nettsaleamt"
             End If
 
             ' Tax is igst + cgst + sgst from gstsummary, matched on itemcode. Under SQL
             ' arithmetic, a row where any of the three is NULL adds nothing to the sum.
-            ConStr = ConStr & ",(select sum(igstamt + cgstamt + sgstamt) FROM gstsummary  WHERE itemcode in (" & objMasterService.MasterName2Code(ReportFilters(1), 6, 0) & ") and vchtype=2 and vchcode in (select vchcode from tran1 where v1 in (" & rs.Fields("v1").Value & ") and  vchtype in (2) "
+            ConStr = ConStr & ",(select sum(igstamt + cgstamt + sgstamt) FROM gstsummary  WHERE itemcode in (" & MasterData.MasterName2Code(ReportFilters(1), 6, 0) & ") and vchtype=2 and vchcode in (select vchcode from tran1 where v1 in (" & rs.Fields("v1").Value & ") and  vchtype in (2) "
             ConStr = ConStr & " and dated >= " & getDateForDB(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & getDateForDB(CDate(ReportFilters(5)), 0, False)
             ConStr = ConStr & " )"
             If ReportFilters(2) = "Y" Then
-                ConStr = ConStr & " and mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters(3), 11, 0) & ")) as salegstamt"
+                ConStr = ConStr & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")) as salegstamt"
             ElseIf ReportFilters(2) = "N" Then
                 ConStr = ConStr & ") as salegstamt"
             End If
 
-            ConStr = ConStr & ",(select sum(igstamt + cgstamt + sgstamt) FROM gstsummary  WHERE itemcode in (" & objMasterService.MasterName2Code(ReportFilters(1), 6, 0) & ") and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (" & rs.Fields("v1").Value & ") and  vchtype in (10)"
+            ConStr = ConStr & ",(select sum(igstamt + cgstamt + sgstamt) FROM gstsummary  WHERE itemcode in (" & MasterData.MasterName2Code(ReportFilters(1), 6, 0) & ") and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (" & rs.Fields("v1").Value & ") and  vchtype in (10)"
             ConStr = ConStr & " and dated >= " & getDateForDB(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & getDateForDB(CDate(ReportFilters(5)), 0, False)
             ConStr = ConStr & " )"
             If ReportFilters(2) = "Y" Then
-                ConStr = ConStr & " and mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters(3), 11, 0) & ")) as srtngstamt"
+                ConStr = ConStr & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")) as srtngstamt"
             ElseIf ReportFilters(2) = "N" Then
                 ConStr = ConStr & ") as srtngstamt"
             End If
@@ -302,15 +302,15 @@ Partial Public Class PurAnalysRepModule
             ' item in range. The scalar subqueries above carry the party filter and give the same
             ' values on every such row. If nobody has a matching line, no row comes back and every
             ' figure for this party stays 0.
-            ConStr = ConStr & " FROM tran2 as t  WHERE t.mastercode1 in (" & objMasterService.MasterName2Code(ReportFilters(1), 6, 0) & ") and t.trantype=1 and t.vchtype in (2,10)  "
+            ConStr = ConStr & " FROM tran2 as t  WHERE t.mastercode1 in (" & MasterData.MasterName2Code(ReportFilters(1), 6, 0) & ") and t.trantype=1 and t.vchtype in (2,10)  "
             ConStr = ConStr & " and t.dated >= " & getDateForDB(CDate(ReportFilters(4)), 0, False) & "  and t.dated <= " & getDateForDB(CDate(ReportFilters(5)), 0, False)
 
             If ReportFilters(2) = "Y" Then
-                ConStr = ConStr & " and t.mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters(3), 11, 0) & ")"
+                ConStr = ConStr & " and t.mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")"
             End If
 
             Dim rsMaster As New ADODB.Recordset
-            rsMaster = objExecuteQuery.RunSqlQueryReturn(ConStr, 1)
+            rsMaster = QueryExecutor.RunSqlQueryReturn(ConStr, 1)
             ' Every row holds the same subquery values, so looping and overwriting leaves the same
             ' result whether the item name maps to one code or several.
             While Not rsMaster.EOF
@@ -844,7 +844,7 @@ Partial Public Class PurAnalysRepModule
     ''' </summary>
     Private Function MasterColumnName(ByVal columnName As String) As String
         ' The condition 1=0 returns no rows but still gives the full list of master1 fields.
-        Dim rsCols As ADODB.Recordset = objExecuteQuery.RunSqlQueryReturn("select * from master1 where 1=0", 1)
+        Dim rsCols As ADODB.Recordset = QueryExecutor.RunSqlQueryReturn("select * from master1 where 1=0", 1)
         For Each fld As ADODB.Field In rsCols.Fields
             If String.Equals(fld.Name, Trim(columnName), StringComparison.OrdinalIgnoreCase) Then
                 Return fld.Name

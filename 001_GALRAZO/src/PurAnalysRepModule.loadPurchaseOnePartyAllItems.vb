@@ -146,122 +146,122 @@ Partial Public Class PurAnalysRepModule
             sql1 = "select DISTINCT mastercode1 "
             sql1 = sql1 & ",(select count(vchcode) FROM (SELECT DISTINCT vchcode "
             sql1 = sql1 & " FROM tran2 "
-            sql1 = sql1 & " WHERE mastercode1 in (" & MasterRs.Fields("code").Value & ") and vchtype=2 and vchcode in (select vchcode from tran1 where v1 in (" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & ") and "
+            sql1 = sql1 & " WHERE mastercode1 in (" & MasterRs.Fields("code").Value & ") and vchtype=2 and vchcode in (select vchcode from tran1 where v1 in (" & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & ") and "
             sql1 = sql1 & " vchtype in (2) "
             sql1 = sql1 & " and dated >= " & StringToSqlDate(CDate(ReportFilters.Item(3)), 0, False)
             sql1 = sql1 & "  and dated <= " & StringToSqlDate(CDate(ReportFilters.Item(4)), 0, False) & ""
             sql1 = sql1 & " ) "
             If ReportFilters.Item(1) = "Y" Then
-                sql1 = sql1 & " and mastercode2 in (" & MasterSrv.MasterName2Code(ReportFilters.Item(2), 11, 0) & ")) as m ) as salevch"
+                sql1 = sql1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters.Item(2), 11, 0) & ")) as m ) as salevch"
             ElseIf ReportFilters.Item(1) = "N" Then
                 sql1 = sql1 & ") as m ) as salevch"
             End If
             sql1 = sql1 & ",(select count(vchcode) FROM (SELECT DISTINCT vchcode "
             sql1 = sql1 & " FROM tran2 "
-            sql1 = sql1 & " WHERE mastercode1 in (" & MasterRs.Fields("code").Value & ") and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & ") and "
+            sql1 = sql1 & " WHERE mastercode1 in (" & MasterRs.Fields("code").Value & ") and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (" & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & ") and "
             sql1 = sql1 & " vchtype in (10)  "
             sql1 = sql1 & " and dated >= " & StringToSqlDate(CDate(ReportFilters.Item(3)), 0, False)
             sql1 = sql1 & "  and dated <= " & StringToSqlDate(CDate(ReportFilters.Item(4)), 0, False) & ""
             sql1 = sql1 & " ) "
             If ReportFilters.Item(1) = "Y" Then
-                sql1 = sql1 & " and mastercode2 in (" & MasterSrv.MasterName2Code(ReportFilters.Item(2), 11, 0) & ")) as v ) as srtnvch"
+                sql1 = sql1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters.Item(2), 11, 0) & ")) as v ) as srtnvch"
             ElseIf ReportFilters.Item(1) = "N" Then
                 sql1 = sql1 & ") as v ) as srtnvch"
             End If
             sql1 = sql1 & ",(select sum(v145) FROM tran2 "
             sql1 = sql1 & " WHERE mastercode1 in (" & MasterRs.Fields("code").Value & ") and trantype=1 and vchtype=2 " _
-                & " and vchcode in (select vchcode from tran1 where v1 in (" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & ") and "
+                & " and vchcode in (select vchcode from tran1 where v1 in (" & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & ") and "
             sql1 = sql1 & " vchtype in (2)  "
             sql1 = sql1 & " and dated >= " & StringToSqlDate(CDate(ReportFilters.Item(3)), 0, False)
             sql1 = sql1 & "  and dated <= " & StringToSqlDate(CDate(ReportFilters.Item(4)), 0, False) & ""
             sql1 = sql1 & " )"
             If ReportFilters.Item(1) = "Y" Then
-                sql1 = sql1 & " and mastercode2 in (" & MasterSrv.MasterName2Code(ReportFilters.Item(2), 11, 0) & ")) as saleqty"
+                sql1 = sql1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters.Item(2), 11, 0) & ")) as saleqty"
             ElseIf ReportFilters.Item(1) = "N" Then
                 sql1 = sql1 & ") as saleqty"
             End If
             sql1 = sql1 & ",(select sum(v145) FROM tran2 "
             sql1 = sql1 & " WHERE mastercode1 in (" & MasterRs.Fields("code").Value & ") and trantype=1 and vchtype=10" _
-                & " and vchcode in (select vchcode from tran1 where v1 in (" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & ") and "
+                & " and vchcode in (select vchcode from tran1 where v1 in (" & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & ") and "
             sql1 = sql1 & " vchtype in (10) "
             sql1 = sql1 & " and dated >= " & StringToSqlDate(CDate(ReportFilters.Item(3)), 0, False)
             sql1 = sql1 & "  and dated <= " & StringToSqlDate(CDate(ReportFilters.Item(4)), 0, False) & ""
             sql1 = sql1 & " ) "
             If ReportFilters.Item(1) = "Y" Then
-                sql1 = sql1 & " and mastercode2 in (" & MasterSrv.MasterName2Code(ReportFilters.Item(2), 11, 0) & ")) as srtnqty"
+                sql1 = sql1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters.Item(2), 11, 0) & ")) as srtnqty"
             ElseIf ReportFilters.Item(1) = "N" Then
                 sql1 = sql1 & ") as srtnqty"
             End If
             sql1 = sql1 & ",(select sum(v145) FROM tran2 "
             sql1 = sql1 & " WHERE mastercode1 in (" & MasterRs.Fields("code").Value & ") and trantype=1" _
-                & " and vchcode in (select vchcode from tran1 where v1 in (" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & ") and "
+                & " and vchcode in (select vchcode from tran1 where v1 in (" & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & ") and "
             sql1 = sql1 & " vchtype in (2,10) "
             sql1 = sql1 & " and dated >= " & StringToSqlDate(CDate(ReportFilters.Item(3)), 0, False)
             sql1 = sql1 & "  and dated <= " & StringToSqlDate(CDate(ReportFilters.Item(4)), 0, False) & ""
             sql1 = sql1 & " )"
             If ReportFilters.Item(1) = "Y" Then
-                sql1 = sql1 & " and mastercode2 in (" & MasterSrv.MasterName2Code(ReportFilters.Item(2), 11, 0) & ")) as nettsaleqty"
+                sql1 = sql1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters.Item(2), 11, 0) & ")) as nettsaleqty"
             ElseIf ReportFilters.Item(1) = "N" Then
                 sql1 = sql1 & ") as nettsaleqty"
             End If
 
             sql1 = sql1 & ",(select sum(v3) FROM tran2 "
             sql1 = sql1 & " WHERE mastercode1 in (" & MasterRs.Fields("code").Value & ") and trantype=1 and vchtype=2" _
-                & " and vchcode in (select vchcode from tran1 where v1 in (" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & ") and "
+                & " and vchcode in (select vchcode from tran1 where v1 in (" & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & ") and "
             sql1 = sql1 & " vchtype in (2) "
             sql1 = sql1 & " and dated >= " & StringToSqlDate(CDate(ReportFilters.Item(3)), 0, False)
             sql1 = sql1 & "  and dated <= " & StringToSqlDate(CDate(ReportFilters.Item(4)), 0, False) & ""
             sql1 = sql1 & " )"
             If ReportFilters.Item(1) = "Y" Then
-                sql1 = sql1 & " and mastercode2 in (" & MasterSrv.MasterName2Code(ReportFilters.Item(2), 11, 0) & ")) as saleamt"
+                sql1 = sql1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters.Item(2), 11, 0) & ")) as saleamt"
             ElseIf ReportFilters.Item(1) = "N" Then
                 sql1 = sql1 & ") as saleamt"
             End If
             sql1 = sql1 & ",(select sum(v3) FROM tran2 "
             sql1 = sql1 & " WHERE mastercode1 in (" & MasterRs.Fields("code").Value & ") and trantype=1 and vchtype=10" _
-                & " and vchcode in (select vchcode from tran1 where v1 in (" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & ") and "
+                & " and vchcode in (select vchcode from tran1 where v1 in (" & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & ") and "
             sql1 = sql1 & " vchtype in (10)"
             sql1 = sql1 & " and dated >= " & StringToSqlDate(CDate(ReportFilters.Item(3)), 0, False)
             sql1 = sql1 & "  and dated <= " & StringToSqlDate(CDate(ReportFilters.Item(4)), 0, False) & ""
             sql1 = sql1 & " )"
             If ReportFilters.Item(1) = "Y" Then
-                sql1 = sql1 & " and mastercode2 in (" & MasterSrv.MasterName2Code(ReportFilters.Item(2), 11, 0) & ")) as srtnamt"
+                sql1 = sql1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters.Item(2), 11, 0) & ")) as srtnamt"
             ElseIf ReportFilters.Item(1) = "N" Then
                 sql1 = sql1 & ") as srtnamt"
             End If
             sql1 = sql1 & ",(select sum(v3) FROM tran2 "
             sql1 = sql1 & " WHERE mastercode1 in (" & MasterRs.Fields("code").Value & ") and trantype=1" _
-                & " and vchcode in (select vchcode from tran1 where v1 in (" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & ") and "
+                & " and vchcode in (select vchcode from tran1 where v1 in (" & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & ") and "
             sql1 = sql1 & " vchtype in (2,10) "
             sql1 = sql1 & " and dated >= " & StringToSqlDate(CDate(ReportFilters.Item(3)), 0, False)
             sql1 = sql1 & "  and dated <= " & StringToSqlDate(CDate(ReportFilters.Item(4)), 0, False) & ""
             sql1 = sql1 & " )"
             If ReportFilters.Item(1) = "Y" Then
-                sql1 = sql1 & " and mastercode2 in (" & MasterSrv.MasterName2Code(ReportFilters.Item(2), 11, 0) & ")) as nettsaleamt"
+                sql1 = sql1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters.Item(2), 11, 0) & ")) as nettsaleamt"
             ElseIf ReportFilters.Item(1) = "N" Then
                 sql1 = sql1 & ") as nettsaleamt"
             End If
             sql1 = sql1 & ",(select sum(igstamt + cgstamt + sgstamt) FROM gstsummary "
             sql1 = sql1 & " WHERE itemcode in (" & MasterRs.Fields("code").Value & ") " _
-                & " and vchtype=2 and vchcode in (select vchcode from tran1 where v1 in (" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & ") and "
+                & " and vchtype=2 and vchcode in (select vchcode from tran1 where v1 in (" & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & ") and "
             sql1 = sql1 & " vchtype in (2)"
             sql1 = sql1 & " and dated >= " & StringToSqlDate(CDate(ReportFilters.Item(3)), 0, False)
             sql1 = sql1 & "  and dated <= " & StringToSqlDate(CDate(ReportFilters.Item(4)), 0, False) & ""
             sql1 = sql1 & " )"
             If ReportFilters.Item(1) = "Y" Then
-                sql1 = sql1 & " and mastercode2 in (" & MasterSrv.MasterName2Code(ReportFilters.Item(2), 11, 0) & ")) as salegstamt"
+                sql1 = sql1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters.Item(2), 11, 0) & ")) as salegstamt"
             ElseIf ReportFilters.Item(1) = "N" Then
                 sql1 = sql1 & ") as salegstamt"
             End If
             sql1 = sql1 & ",(select sum(igstamt + cgstamt + sgstamt) FROM gstsummary "
             sql1 = sql1 & " WHERE itemcode in (" & MasterRs.Fields("code").Value & ") " _
-                & " and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (" & MasterSrv.MasterName2Code(ReportFilters.Item(0), 2, 0) & ") and "
+                & " and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (" & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & ") and "
             sql1 = sql1 & " vchtype in (10) "
             sql1 = sql1 & " and dated >= " & StringToSqlDate(CDate(ReportFilters.Item(3)), 0, False)
             sql1 = sql1 & "  and dated <= " & StringToSqlDate(CDate(ReportFilters.Item(4)), 0, False) & ""
             sql1 = sql1 & " )"
             If ReportFilters.Item(1) = "Y" Then
-                sql1 = sql1 & " and mastercode2 in (" & MasterSrv.MasterName2Code(ReportFilters.Item(2), 11, 0) & ")) as srtngstamt"
+                sql1 = sql1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters.Item(2), 11, 0) & ")) as srtngstamt"
             ElseIf ReportFilters.Item(1) = "N" Then
                 sql1 = sql1 & ") as srtngstamt"
             End If
@@ -271,7 +271,7 @@ Partial Public Class PurAnalysRepModule
             sql1 = sql1 & "  and t.dated <= " & StringToSqlDate(CDate(ReportFilters.Item(4)), 0, False) & ""
 
             If ReportFilters.Item(1) = "Y" Then
-                sql1 = sql1 & " and t.mastercode2 in (" & MasterSrv.MasterName2Code(ReportFilters.Item(2), 11, 0) & ")"
+                sql1 = sql1 & " and t.mastercode2 in (" & MasterData.MasterName2Code(ReportFilters.Item(2), 11, 0) & ")"
             End If
 
             Dim PurRs As New ADODB.Recordset
@@ -323,106 +323,106 @@ Partial Public Class PurAnalysRepModule
                 End If
                 'PURCHASE QTY
                 If ReportFilters.Item(5) = "Nett Purchase" Then
-                    Footer(tmpColIndex) = FormatDecimalValue(mNettPurQty, ItemSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                    Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mNettPurQty), ItemSettings.QtyDecimal) : tmpColIndex = tmpColIndex + 1
+                    Footer(tmpColIndex) = FormatDecimalValue(mNettPurQty, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                    Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mNettPurQty), InventorySettings.QtyDecimal) : tmpColIndex = tmpColIndex + 1
                 ElseIf ReportFilters.Item(5) = "Purchase And Purchase Return" Then
-                    Footer(tmpColIndex) = FormatDecimalValue(mPurchaseQty, ItemSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                    Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseQty), ItemSettings.QtyDecimal) : tmpColIndex = tmpColIndex + 1
-                    Footer(tmpColIndex) = FormatDecimalValue(mPurchaseRetQty, ItemSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                    Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseRetQty), ItemSettings.QtyDecimal) : tmpColIndex = tmpColIndex + 1
-                    Footer(tmpColIndex) = FormatDecimalValue(mNettPurQty, ItemSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                    Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mNettPurQty), ItemSettings.QtyDecimal) : tmpColIndex = tmpColIndex + 1
+                    Footer(tmpColIndex) = FormatDecimalValue(mPurchaseQty, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                    Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseQty), InventorySettings.QtyDecimal) : tmpColIndex = tmpColIndex + 1
+                    Footer(tmpColIndex) = FormatDecimalValue(mPurchaseRetQty, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                    Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseRetQty), InventorySettings.QtyDecimal) : tmpColIndex = tmpColIndex + 1
+                    Footer(tmpColIndex) = FormatDecimalValue(mNettPurQty, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                    Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mNettPurQty), InventorySettings.QtyDecimal) : tmpColIndex = tmpColIndex + 1
                 ElseIf ReportFilters.Item(5) = "Purchase Only" Then
-                    Footer(tmpColIndex) = FormatDecimalValue(mPurchaseQty, ItemSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                    Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseQty), ItemSettings.QtyDecimal) : tmpColIndex = tmpColIndex + 1
+                    Footer(tmpColIndex) = FormatDecimalValue(mPurchaseQty, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                    Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseQty), InventorySettings.QtyDecimal) : tmpColIndex = tmpColIndex + 1
                 ElseIf ReportFilters.Item(5) = "Purchase Return Only" Then
-                    Footer(tmpColIndex) = FormatDecimalValue(mPurchaseRetQty, ItemSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                    Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseRetQty), ItemSettings.QtyDecimal) : tmpColIndex = tmpColIndex + 1
+                    Footer(tmpColIndex) = FormatDecimalValue(mPurchaseRetQty, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                    Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseRetQty), InventorySettings.QtyDecimal) : tmpColIndex = tmpColIndex + 1
                 End If
 
                 If ReportFilters.Item(8) = "Y" Then
                     If ReportFilters.Item(5) = "Nett Purchase" Then
-                        Footer(tmpColIndex) = FormatDecimalValue(mNettPurAmt, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mNettPurAmt), CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                        Footer(tmpColIndex) = FormatDecimalValue(mNettPurAmt, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mNettPurAmt), DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
                         If mNettPurQty <> 0 Then
-                            Footer(tmpColIndex) = FormatDecimalValue((mNettPurAmt / mNettPurQty), CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mNettPurAmt / mNettPurQty), CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                            Footer(tmpColIndex) = FormatDecimalValue((mNettPurAmt / mNettPurQty), DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mNettPurAmt / mNettPurQty), DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
                         Else
-                            Footer(tmpColIndex) = FormatDecimalValue(0, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + 0, CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                            Footer(tmpColIndex) = FormatDecimalValue(0, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + 0, DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
                         End If
                     ElseIf ReportFilters.Item(5) = "Purchase And Purchase Return" Then
-                        Footer(tmpColIndex) = FormatDecimalValue(mPurchaseAmt, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseAmt), CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
-                        Footer(tmpColIndex) = FormatDecimalValue(mPurchaseRetAmt, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseRetAmt), CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
-                        Footer(tmpColIndex) = FormatDecimalValue(mNettPurAmt, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mNettPurAmt), CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                        Footer(tmpColIndex) = FormatDecimalValue(mPurchaseAmt, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseAmt), DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                        Footer(tmpColIndex) = FormatDecimalValue(mPurchaseRetAmt, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseRetAmt), DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                        Footer(tmpColIndex) = FormatDecimalValue(mNettPurAmt, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mNettPurAmt), DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
                         If mNettPurQty <> 0 Then
-                            Footer(tmpColIndex) = FormatDecimalValue((mNettPurAmt / mNettPurQty), CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mNettPurAmt / mNettPurQty), CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                            Footer(tmpColIndex) = FormatDecimalValue((mNettPurAmt / mNettPurQty), DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mNettPurAmt / mNettPurQty), DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
                         Else
-                            Footer(tmpColIndex) = FormatDecimalValue(0, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + 0, CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                            Footer(tmpColIndex) = FormatDecimalValue(0, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + 0, DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
                         End If
                     ElseIf ReportFilters.Item(5) = "Purchase Only" Then
-                        Footer(tmpColIndex) = FormatDecimalValue(mPurchaseAmt, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseAmt), CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                        Footer(tmpColIndex) = FormatDecimalValue(mPurchaseAmt, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseAmt), DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
                         If mPurchaseQty <> 0 Then
-                            Footer(tmpColIndex) = FormatDecimalValue(mPurchaseAmt / mPurchaseQty, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseAmt / mPurchaseQty), CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                            Footer(tmpColIndex) = FormatDecimalValue(mPurchaseAmt / mPurchaseQty, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseAmt / mPurchaseQty), DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
                         Else
-                            Footer(tmpColIndex) = FormatDecimalValue(0, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + 0, CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                            Footer(tmpColIndex) = FormatDecimalValue(0, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + 0, DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
                         End If
                     ElseIf ReportFilters.Item(5) = "Purchase Return Only" Then
-                        Footer(tmpColIndex) = FormatDecimalValue(mPurchaseRetAmt, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseRetAmt), CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                        Footer(tmpColIndex) = FormatDecimalValue(mPurchaseRetAmt, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseRetAmt), DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
                         If mPurchaseRetQty <> 0 Then
-                            Footer(tmpColIndex) = FormatDecimalValue(mPurchaseRetAmt / mPurchaseRetQty, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseRetAmt / mPurchaseRetQty), CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                            Footer(tmpColIndex) = FormatDecimalValue(mPurchaseRetAmt / mPurchaseRetQty, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseRetAmt / mPurchaseRetQty), DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
                         Else
-                            Footer(tmpColIndex) = FormatDecimalValue(0, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + 0, CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                            Footer(tmpColIndex) = FormatDecimalValue(0, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + 0, DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
                         End If
                     End If
                 End If
                 If ReportFilters.Item(9) = "Y" Then
                     If ReportFilters.Item(5) = "Nett Purchase" Then
-                        Footer(tmpColIndex) = FormatDecimalValue(mGSTAmt, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mGSTAmt), CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
-                        Footer(tmpColIndex) = FormatDecimalValue(mGSTretAmt, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mGSTretAmt), CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                        Footer(tmpColIndex) = FormatDecimalValue(mGSTAmt, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mGSTAmt), DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                        Footer(tmpColIndex) = FormatDecimalValue(mGSTretAmt, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mGSTretAmt), DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
                     ElseIf ReportFilters.Item(5) = "Purchase And Purchase Return" Then
-                        Footer(tmpColIndex) = FormatDecimalValue(mGSTAmt, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mGSTAmt), CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
-                        Footer(tmpColIndex) = FormatDecimalValue(mGSTretAmt, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mGSTretAmt), CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                        Footer(tmpColIndex) = FormatDecimalValue(mGSTAmt, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mGSTAmt), DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                        Footer(tmpColIndex) = FormatDecimalValue(mGSTretAmt, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mGSTretAmt), DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
                     ElseIf ReportFilters.Item(5) = "Purchase Only" Then
-                        Footer(tmpColIndex) = FormatDecimalValue(mGSTAmt, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mGSTAmt), CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                        Footer(tmpColIndex) = FormatDecimalValue(mGSTAmt, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mGSTAmt), DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
                     ElseIf ReportFilters.Item(5) = "Purchase Return Only" Then
-                        Footer(tmpColIndex) = FormatDecimalValue(mGSTretAmt, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mGSTretAmt), CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                        Footer(tmpColIndex) = FormatDecimalValue(mGSTretAmt, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mGSTretAmt), DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
                     End If
                 End If
                 If ReportFilters.Item(10) = "Y" Then
                     If ReportFilters.Item(5) = "Nett Purchase" Then
-                        Footer(tmpColIndex) = FormatDecimalValue(mPurchase, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchase), CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
-                        Footer(tmpColIndex) = FormatDecimalValue(mPurchaseReturn, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseReturn), CompanySettings.CurrencyDecimalPlace)
+                        Footer(tmpColIndex) = FormatDecimalValue(mPurchase, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchase), DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                        Footer(tmpColIndex) = FormatDecimalValue(mPurchaseReturn, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseReturn), DefaultInfoSettings.CurrencyDecimalPlace)
                     ElseIf ReportFilters.Item(5) = "Purchase And Purchase Return" Then
-                        Footer(tmpColIndex) = FormatDecimalValue(mPurchase, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchase), CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
-                        Footer(tmpColIndex) = FormatDecimalValue(mPurchaseReturn, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseReturn), CompanySettings.CurrencyDecimalPlace)
+                        Footer(tmpColIndex) = FormatDecimalValue(mPurchase, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchase), DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                        Footer(tmpColIndex) = FormatDecimalValue(mPurchaseReturn, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseReturn), DefaultInfoSettings.CurrencyDecimalPlace)
                     ElseIf ReportFilters.Item(5) = "Purchase Only" Then
-                        Footer(tmpColIndex) = FormatDecimalValue(mPurchase, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchase), CompanySettings.CurrencyDecimalPlace)
+                        Footer(tmpColIndex) = FormatDecimalValue(mPurchase, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchase), DefaultInfoSettings.CurrencyDecimalPlace)
                     ElseIf ReportFilters.Item(5) = "Purchase Return Only" Then
-                        Footer(tmpColIndex) = FormatDecimalValue(mPurchaseReturn, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseReturn), CompanySettings.CurrencyDecimalPlace)
+                        Footer(tmpColIndex) = FormatDecimalValue(mPurchaseReturn, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseReturn), DefaultInfoSettings.CurrencyDecimalPlace)
                     End If
                 End If
                 FillListViewRow(MastList, Footer, 0, 1, 1, 1, CLng(MasterRs.Fields("code").Value))
@@ -445,105 +445,105 @@ Partial Public Class PurAnalysRepModule
                     End If
                     'PURCHASE QTY
                     If ReportFilters.Item(5) = "Nett Purchase" Then
-                        Footer(tmpColIndex) = FormatDecimalValue(mNettPurQty, ItemSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mNettPurQty), ItemSettings.QtyDecimal) : tmpColIndex = tmpColIndex + 1
+                        Footer(tmpColIndex) = FormatDecimalValue(mNettPurQty, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mNettPurQty), InventorySettings.QtyDecimal) : tmpColIndex = tmpColIndex + 1
                     ElseIf ReportFilters.Item(5) = "Purchase And Purchase Return" Then
-                        Footer(tmpColIndex) = FormatDecimalValue(mPurchaseQty, ItemSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseQty), ItemSettings.QtyDecimal) : tmpColIndex = tmpColIndex + 1
-                        Footer(tmpColIndex) = FormatDecimalValue(mPurchaseRetQty, ItemSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseRetQty), ItemSettings.QtyDecimal) : tmpColIndex = tmpColIndex + 1
-                        Footer(tmpColIndex) = FormatDecimalValue(mNettPurQty, ItemSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mNettPurQty), ItemSettings.QtyDecimal) : tmpColIndex = tmpColIndex + 1
+                        Footer(tmpColIndex) = FormatDecimalValue(mPurchaseQty, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseQty), InventorySettings.QtyDecimal) : tmpColIndex = tmpColIndex + 1
+                        Footer(tmpColIndex) = FormatDecimalValue(mPurchaseRetQty, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseRetQty), InventorySettings.QtyDecimal) : tmpColIndex = tmpColIndex + 1
+                        Footer(tmpColIndex) = FormatDecimalValue(mNettPurQty, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mNettPurQty), InventorySettings.QtyDecimal) : tmpColIndex = tmpColIndex + 1
                     ElseIf ReportFilters.Item(5) = "Purchase Only" Then
-                        Footer(tmpColIndex) = FormatDecimalValue(mPurchaseQty, ItemSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseQty), ItemSettings.QtyDecimal) : tmpColIndex = tmpColIndex + 1
+                        Footer(tmpColIndex) = FormatDecimalValue(mPurchaseQty, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseQty), InventorySettings.QtyDecimal) : tmpColIndex = tmpColIndex + 1
                     ElseIf ReportFilters.Item(5) = "Purchase Return Only" Then
-                        Footer(tmpColIndex) = FormatDecimalValue(mPurchaseRetQty, ItemSettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseRetQty), ItemSettings.QtyDecimal) : tmpColIndex = tmpColIndex + 1
+                        Footer(tmpColIndex) = FormatDecimalValue(mPurchaseRetQty, InventorySettings.QtyDecimal) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                        Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseRetQty), InventorySettings.QtyDecimal) : tmpColIndex = tmpColIndex + 1
                     End If
                     If ReportFilters.Item(8) = "Y" Then
                         If ReportFilters.Item(5) = "Nett Purchase" Then
-                            Footer(tmpColIndex) = FormatDecimalValue(mNettPurAmt, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mNettPurAmt), CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                            Footer(tmpColIndex) = FormatDecimalValue(mNettPurAmt, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mNettPurAmt), DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
                             If mNettPurQty <> 0 Then
-                                Footer(tmpColIndex) = FormatDecimalValue((mNettPurAmt / mNettPurQty), CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                                Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mNettPurAmt / mNettPurQty), CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                                Footer(tmpColIndex) = FormatDecimalValue((mNettPurAmt / mNettPurQty), DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                                Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mNettPurAmt / mNettPurQty), DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
                             Else
-                                Footer(tmpColIndex) = FormatDecimalValue(0, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                                Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + 0, CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                                Footer(tmpColIndex) = FormatDecimalValue(0, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                                Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + 0, DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
                             End If
                         ElseIf ReportFilters.Item(5) = "Purchase And Purchase Return" Then
-                            Footer(tmpColIndex) = FormatDecimalValue(mPurchaseAmt, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseAmt), CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
-                            Footer(tmpColIndex) = FormatDecimalValue(mPurchaseRetAmt, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseRetAmt), CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
-                            Footer(tmpColIndex) = FormatDecimalValue(mNettPurAmt, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mNettPurAmt), CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                            Footer(tmpColIndex) = FormatDecimalValue(mPurchaseAmt, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseAmt), DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                            Footer(tmpColIndex) = FormatDecimalValue(mPurchaseRetAmt, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseRetAmt), DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                            Footer(tmpColIndex) = FormatDecimalValue(mNettPurAmt, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mNettPurAmt), DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
                             If mNettPurQty <> 0 Then
-                                Footer(tmpColIndex) = FormatDecimalValue((mNettPurAmt / mNettPurQty), CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                                Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mNettPurAmt / mNettPurQty), CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                                Footer(tmpColIndex) = FormatDecimalValue((mNettPurAmt / mNettPurQty), DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                                Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mNettPurAmt / mNettPurQty), DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
                             Else
-                                Footer(tmpColIndex) = FormatDecimalValue(0, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                                Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + 0, CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                                Footer(tmpColIndex) = FormatDecimalValue(0, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                                Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + 0, DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
                             End If
                         ElseIf ReportFilters.Item(5) = "Purchase Only" Then
-                            Footer(tmpColIndex) = FormatDecimalValue(mPurchaseAmt, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseAmt), CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                            Footer(tmpColIndex) = FormatDecimalValue(mPurchaseAmt, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseAmt), DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
                             If mPurchaseQty <> 0 Then
-                                Footer(tmpColIndex) = FormatDecimalValue(mPurchaseAmt / mPurchaseQty, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                                Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseAmt / mPurchaseQty), CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                                Footer(tmpColIndex) = FormatDecimalValue(mPurchaseAmt / mPurchaseQty, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                                Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseAmt / mPurchaseQty), DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
                             Else
-                                Footer(tmpColIndex) = FormatDecimalValue(0, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                                Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + 0, CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                                Footer(tmpColIndex) = FormatDecimalValue(0, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                                Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + 0, DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
                             End If
                         ElseIf ReportFilters.Item(5) = "Purchase Return Only" Then
-                            Footer(tmpColIndex) = FormatDecimalValue(mPurchaseRetAmt, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseRetAmt), CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                            Footer(tmpColIndex) = FormatDecimalValue(mPurchaseRetAmt, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseRetAmt), DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
                             If mPurchaseRetQty <> 0 Then
-                                Footer(tmpColIndex) = FormatDecimalValue(mPurchaseRetAmt / mPurchaseRetQty, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                                Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseRetAmt / mPurchaseRetQty), CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                                Footer(tmpColIndex) = FormatDecimalValue(mPurchaseRetAmt / mPurchaseRetQty, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                                Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseRetAmt / mPurchaseRetQty), DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
                             Else
-                                Footer(tmpColIndex) = FormatDecimalValue(0, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                                Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + 0, CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                                Footer(tmpColIndex) = FormatDecimalValue(0, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                                Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + 0, DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
                             End If
                         End If
                     End If
                     If ReportFilters.Item(9) = "Y" Then
                         If ReportFilters.Item(5) = "Nett Purchase" Then
-                            Footer(tmpColIndex) = FormatDecimalValue(mGSTAmt, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mGSTAmt), CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
-                            Footer(tmpColIndex) = FormatDecimalValue(mGSTretAmt, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mGSTretAmt), CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                            Footer(tmpColIndex) = FormatDecimalValue(mGSTAmt, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mGSTAmt), DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                            Footer(tmpColIndex) = FormatDecimalValue(mGSTretAmt, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mGSTretAmt), DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
                         ElseIf ReportFilters.Item(5) = "Purchase And Purchase Return" Then
-                            Footer(tmpColIndex) = FormatDecimalValue(mGSTAmt, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mGSTAmt), CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
-                            Footer(tmpColIndex) = FormatDecimalValue(mGSTretAmt, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mGSTretAmt), CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                            Footer(tmpColIndex) = FormatDecimalValue(mGSTAmt, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mGSTAmt), DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                            Footer(tmpColIndex) = FormatDecimalValue(mGSTretAmt, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mGSTretAmt), DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
                         ElseIf ReportFilters.Item(5) = "Purchase Only" Then
-                            Footer(tmpColIndex) = FormatDecimalValue(mGSTAmt, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mGSTAmt), CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                            Footer(tmpColIndex) = FormatDecimalValue(mGSTAmt, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mGSTAmt), DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
                         ElseIf ReportFilters.Item(5) = "Purchase Return Only" Then
-                            Footer(tmpColIndex) = FormatDecimalValue(mGSTretAmt, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mGSTretAmt), CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                            Footer(tmpColIndex) = FormatDecimalValue(mGSTretAmt, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mGSTretAmt), DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
                         End If
                     End If
                     If ReportFilters.Item(10) = "Y" Then
                         If ReportFilters.Item(5) = "Nett Purchase" Then
-                            Footer(tmpColIndex) = FormatDecimalValue(mPurchase, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchase), CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
-                            Footer(tmpColIndex) = FormatDecimalValue(mPurchaseReturn, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseReturn), CompanySettings.CurrencyDecimalPlace)
+                            Footer(tmpColIndex) = FormatDecimalValue(mPurchase, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchase), DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                            Footer(tmpColIndex) = FormatDecimalValue(mPurchaseReturn, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseReturn), DefaultInfoSettings.CurrencyDecimalPlace)
                         ElseIf ReportFilters.Item(5) = "Purchase And Purchase Return" Then
-                            Footer(tmpColIndex) = FormatDecimalValue(mPurchase, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchase), CompanySettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
-                            Footer(tmpColIndex) = FormatDecimalValue(mPurchaseReturn, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseReturn), CompanySettings.CurrencyDecimalPlace)
+                            Footer(tmpColIndex) = FormatDecimalValue(mPurchase, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchase), DefaultInfoSettings.CurrencyDecimalPlace) : tmpColIndex = tmpColIndex + 1
+                            Footer(tmpColIndex) = FormatDecimalValue(mPurchaseReturn, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseReturn), DefaultInfoSettings.CurrencyDecimalPlace)
                         ElseIf ReportFilters.Item(5) = "Purchase Only" Then
-                            Footer(tmpColIndex) = FormatDecimalValue(mPurchase, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchase), CompanySettings.CurrencyDecimalPlace)
+                            Footer(tmpColIndex) = FormatDecimalValue(mPurchase, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchase), DefaultInfoSettings.CurrencyDecimalPlace)
                         ElseIf ReportFilters.Item(5) = "Purchase Return Only" Then
-                            Footer(tmpColIndex) = FormatDecimalValue(mPurchaseReturn, CompanySettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
-                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseReturn), CompanySettings.CurrencyDecimalPlace)
+                            Footer(tmpColIndex) = FormatDecimalValue(mPurchaseReturn, DefaultInfoSettings.CurrencyDecimalPlace) : If Len(Trim(Throw_Total_Footer(tmpColIndex))) = 0 Then Throw_Total_Footer(tmpColIndex) = 0
+                            Throw_Total_Footer(tmpColIndex) = FormatDecimalValue(CDbl(Throw_Total_Footer(tmpColIndex)) + CDbl(mPurchaseReturn), DefaultInfoSettings.CurrencyDecimalPlace)
                         End If
                     End If
                     FillListViewRow(MastList, Footer, 0, 1, 1, 1, CLng(MasterRs.Fields("code").Value))

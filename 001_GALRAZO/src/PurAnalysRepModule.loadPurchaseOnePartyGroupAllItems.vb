@@ -170,7 +170,7 @@ Partial Public Class PurAnalysRepModule
         Str = Str & "   from master1 where mastertype=6 order by " & ReportFilters(6) & ""
 
         Dim RS As New ADODB.Recordset
-        RS = QueryExec.RunSqlQueryReturn(Str, 1)
+        RS = QueryExecutor.RunSqlQueryReturn(Str, 1)
 
         ' TmpSp2 and TmpSp3 hold purchase and return voucher counts. TmpSp4 to TmpSp6 hold
         ' purchase, return and nett quantity, and TmpSp7 to TmpSp9 the matching amounts. TmpSp10
@@ -228,43 +228,43 @@ Partial Public Class PurAnalysRepModule
             ' inside the range. The closing brackets are split: the " ) " line closes the tran1 IN
             ' list, and the Y or N branch below closes the rest. ReportFilters(1) must be exactly
             ' "Y" or "N"; any other value leaves the subquery unclosed and the query fails.
-            str1 = str1 & ",(select count(vchcode) FROM (SELECT DISTINCT vchcode  FROM tran2  WHERE mastercode1 in (" & RS.Fields("code").Value & ") and vchtype=2 and vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & MasterLookup.MasterName2Code(ReportFilters(0), 1, 0) & ")) and  vchtype in (2) "
+            str1 = str1 & ",(select count(vchcode) FROM (SELECT DISTINCT vchcode  FROM tran2  WHERE mastercode1 in (" & RS.Fields("code").Value & ") and vchtype=2 and vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & MasterData.MasterName2Code(ReportFilters(0), 1, 0) & ")) and  vchtype in (2) "
             str1 = str1 & " and dated >= " & spdb(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & spdb(CDate(ReportFilters(4)), 0, False)
             str1 = str1 & " ) "
             If ReportFilters(1) = "Y" Then
                 ' The material-centre test is applied to tran2.mastercode2 of the inner SELECT,
                 ' outside the tran1 subquery. It filters item lines, not voucher headers.
-                str1 = str1 & " and mastercode2 in (" & MasterLookup.MasterName2Code(ReportFilters(2), 11, 0) & ")) as m ) as salevch"
+                str1 = str1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as m ) as salevch"
 
             ElseIf ReportFilters(1) = "N" Then ' Without Material Center
                 str1 = str1 & ") as m ) as salevch"
             End If
 
-            str1 = str1 & ",(select count(vchcode) FROM (SELECT DISTINCT vchcode  FROM tran2  WHERE mastercode1 in (" & RS.Fields("code").Value & ") and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in ( select code from master1 where mastertype=2 and parentgrp in (" & MasterLookup.MasterName2Code(ReportFilters(0), 1, 0) & ")) and  vchtype in (10)  "
+            str1 = str1 & ",(select count(vchcode) FROM (SELECT DISTINCT vchcode  FROM tran2  WHERE mastercode1 in (" & RS.Fields("code").Value & ") and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in ( select code from master1 where mastertype=2 and parentgrp in (" & MasterData.MasterName2Code(ReportFilters(0), 1, 0) & ")) and  vchtype in (10)  "
             str1 = str1 & " and dated >= " & spdb(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & spdb(CDate(ReportFilters(4)), 0, False)
             str1 = str1 & " ) "
 
             If ReportFilters(1) = "Y" Then
-                str1 = str1 & " and mastercode2 in (" & MasterLookup.MasterName2Code(ReportFilters(2), 11, 0) & ")) as v ) as srtnvch"
+                str1 = str1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as v ) as srtnvch"
             ElseIf ReportFilters(1) = "N" Then ' Without Material Center
                 str1 = str1 & ") as v ) as srtnvch"
             End If
 
-            str1 = str1 & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & RS.Fields("code").Value & ") and trantype=1 and vchtype=2  and vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & MasterLookup.MasterName2Code(ReportFilters(0), 1, 0) & ")) and  vchtype in (2)  "
+            str1 = str1 & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & RS.Fields("code").Value & ") and trantype=1 and vchtype=2  and vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & MasterData.MasterName2Code(ReportFilters(0), 1, 0) & ")) and  vchtype in (2)  "
             str1 = str1 & " and dated >= " & spdb(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & spdb(CDate(ReportFilters(4)), 0, False)
             str1 = str1 & " )"
             If ReportFilters(1) = "Y" Then
-                str1 = str1 & " and mastercode2 in (" & MasterLookup.MasterName2Code(ReportFilters(2), 11, 0) & ")) as saleqty"
+                str1 = str1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as saleqty"
 
             ElseIf ReportFilters(1) = "N" Then ' Without Material Center
                 str1 = str1 & ") as saleqty"
             End If
 
-            str1 = str1 & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & RS.Fields("code").Value & ") and trantype=1 and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & MasterLookup.MasterName2Code(ReportFilters(0), 1, 0) & ")) and  vchtype in (10) "
+            str1 = str1 & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & RS.Fields("code").Value & ") and trantype=1 and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & MasterData.MasterName2Code(ReportFilters(0), 1, 0) & ")) and  vchtype in (10) "
             str1 = str1 & " and dated >= " & spdb(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & spdb(CDate(ReportFilters(4)), 0, False)
             str1 = str1 & " ) "
             If ReportFilters(1) = "Y" Then
-                str1 = str1 & " and mastercode2 in (" & MasterLookup.MasterName2Code(ReportFilters(2), 11, 0) & ")) as srtnqty"
+                str1 = str1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as srtnqty"
             ElseIf ReportFilters(1) = "N" Then ' Without Material Center
                 str1 = str1 & ") as srtnqty"
             End If
@@ -272,60 +272,60 @@ Partial Public Class PurAnalysRepModule
             ' Nett quantity sums v145 over vouchers of both types 2 and 10 as one figure. The
             ' return quantity is not subtracted separately, so the result follows the signs stored
             ' in tran2, and its sign is dropped further down.
-            str1 = str1 & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & RS.Fields("code").Value & ") and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & MasterLookup.MasterName2Code(ReportFilters(0), 1, 0) & ")) and  vchtype in (2,10) "
+            str1 = str1 & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & RS.Fields("code").Value & ") and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & MasterData.MasterName2Code(ReportFilters(0), 1, 0) & ")) and  vchtype in (2,10) "
             str1 = str1 & " and dated >= " & spdb(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & spdb(CDate(ReportFilters(4)), 0, False)
             str1 = str1 & " )"
             If ReportFilters(1) = "Y" Then
-                str1 = str1 & " and mastercode2 in (" & MasterLookup.MasterName2Code(ReportFilters(2), 11, 0) & ")) as nettsaleqty"
+                str1 = str1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as nettsaleqty"
             ElseIf ReportFilters(1) = "N" Then ' Without Material Center
                 str1 = str1 & ") as nettsaleqty"
             End If
 
-            str1 = str1 & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & RS.Fields("code").Value & ") and trantype=1 and vchtype=2 and vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & MasterLookup.MasterName2Code(ReportFilters(0), 1, 0) & ")) and  vchtype in (2)"
+            str1 = str1 & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & RS.Fields("code").Value & ") and trantype=1 and vchtype=2 and vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & MasterData.MasterName2Code(ReportFilters(0), 1, 0) & ")) and  vchtype in (2)"
             str1 = str1 & " and dated >= " & spdb(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & spdb(CDate(ReportFilters(4)), 0, False)
             str1 = str1 & " )"
             If ReportFilters(1) = "Y" Then
-                str1 = str1 & " and mastercode2 in (" & MasterLookup.MasterName2Code(ReportFilters(2), 11, 0) & ")) as saleamt"
+                str1 = str1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as saleamt"
             ElseIf ReportFilters(1) = "N" Then ' Without Material Center
                 str1 = str1 & ") as saleamt"
             End If
 
-            str1 = str1 & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & RS.Fields("code").Value & ") and trantype=1 and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & MasterLookup.MasterName2Code(ReportFilters(0), 1, 0) & ")) and  vchtype in (10) "
+            str1 = str1 & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & RS.Fields("code").Value & ") and trantype=1 and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & MasterData.MasterName2Code(ReportFilters(0), 1, 0) & ")) and  vchtype in (10) "
             str1 = str1 & " and dated >= " & spdb(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & spdb(CDate(ReportFilters(4)), 0, False)
             str1 = str1 & " )"
             If ReportFilters(1) = "Y" Then
-                str1 = str1 & " and mastercode2 in (" & MasterLookup.MasterName2Code(ReportFilters(2), 11, 0) & ")) as srtnamt"
+                str1 = str1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as srtnamt"
             ElseIf ReportFilters(1) = "N" Then ' Without Material Center
                 str1 = str1 & ") as srtnamt"
             End If
 
             ' Nett amount is the same combined sum over types 2 and 10, taken on v3. Unlike the
             ' quantity, its sign is kept.
-            str1 = str1 & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & RS.Fields("code").Value & ") and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & MasterLookup.MasterName2Code(ReportFilters(0), 1, 0) & ")) and  vchtype in (2,10) "
+            str1 = str1 & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & RS.Fields("code").Value & ") and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & MasterData.MasterName2Code(ReportFilters(0), 1, 0) & ")) and  vchtype in (2,10) "
             str1 = str1 & " and dated >= " & spdb(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & spdb(CDate(ReportFilters(4)), 0, False)
             str1 = str1 & " )"
             If ReportFilters(1) = "Y" Then
-                str1 = str1 & " and mastercode2 in (" & MasterLookup.MasterName2Code(ReportFilters(2), 11, 0) & ")) as nettsaleamt"
+                str1 = str1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as nettsaleamt"
             ElseIf ReportFilters(1) = "N" Then ' Without Material Center
                 str1 = str1 & ") as nettsaleamt"
             End If
 
             ' Tax is taken from gstsummary as igstamt + cgstamt + sgstamt. The same query runs
             ' when the company type is VAT, so the VAT columns show this same sum.
-            str1 = str1 & ",(select sum(igstamt + cgstamt + sgstamt) FROM gstsummary  WHERE itemcode in (" & RS.Fields("code").Value & ") and vchtype=2 and vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & MasterLookup.MasterName2Code(ReportFilters(0), 1, 0) & ")) and  vchtype in (2)"
+            str1 = str1 & ",(select sum(igstamt + cgstamt + sgstamt) FROM gstsummary  WHERE itemcode in (" & RS.Fields("code").Value & ") and vchtype=2 and vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & MasterData.MasterName2Code(ReportFilters(0), 1, 0) & ")) and  vchtype in (2)"
             str1 = str1 & " and dated >= " & spdb(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & spdb(CDate(ReportFilters(4)), 0, False)
             str1 = str1 & " )"
             If ReportFilters(1) = "Y" Then
-                str1 = str1 & " and mastercode2 in (" & MasterLookup.MasterName2Code(ReportFilters(2), 11, 0) & ")) as salegstamt"
+                str1 = str1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as salegstamt"
             ElseIf ReportFilters(1) = "N" Then ' Without Material Center
                 str1 = str1 & ") as salegstamt"
             End If
 
-            str1 = str1 & ",(select sum(igstamt + cgstamt + sgstamt) FROM gstsummary  WHERE itemcode in (" & RS.Fields("code").Value & ") and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & MasterLookup.MasterName2Code(ReportFilters(0), 1, 0) & ")) and  vchtype in (10) "
+            str1 = str1 & ",(select sum(igstamt + cgstamt + sgstamt) FROM gstsummary  WHERE itemcode in (" & RS.Fields("code").Value & ") and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & MasterData.MasterName2Code(ReportFilters(0), 1, 0) & ")) and  vchtype in (10) "
             str1 = str1 & " and dated >= " & spdb(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & spdb(CDate(ReportFilters(4)), 0, False)
             str1 = str1 & " )"
             If ReportFilters(1) = "Y" Then
-                str1 = str1 & " and mastercode2 in (" & MasterLookup.MasterName2Code(ReportFilters(2), 11, 0) & ")) as srtngstamt"
+                str1 = str1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")) as srtngstamt"
             ElseIf ReportFilters(1) = "N" Then ' Without Material Center
                 str1 = str1 & ") as srtngstamt"
             End If
@@ -341,11 +341,11 @@ Partial Public Class PurAnalysRepModule
             str1 = str1 & " and t.dated >= " & spdb(CDate(ReportFilters(3)), 0, False) & "  and t.dated <= " & spdb(CDate(ReportFilters(4)), 0, False)
 
             If ReportFilters(1) = "Y" Then
-                str1 = str1 & " and t.mastercode2 in (" & MasterLookup.MasterName2Code(ReportFilters(2), 11, 0) & ")"
+                str1 = str1 & " and t.mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ")"
             End If
 
             Dim rs1 As New ADODB.Recordset
-            rs1 = QueryExec.RunSqlQueryReturn(str1, 1)
+            rs1 = QueryExecutor.RunSqlQueryReturn(str1, 1)
 
             ' rs1 holds at most one row. A Null aggregate means no lines matched, and it leaves
             ' the variable at the 0 set at the start of the item. An empty rs1 leaves every value

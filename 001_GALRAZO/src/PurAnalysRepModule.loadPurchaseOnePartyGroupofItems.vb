@@ -125,9 +125,9 @@ Partial Public Class PurAnalysRepModule
         Dim strsql As String = "select (" & ReportFilters(7) & ") as Itemname,code,(select m.name from master1 as m where m.code=master1.v1) as unit,"
         strsql = strsql & "  v4 as altqty, (select m.name from master1 as m where m.code=master1.v4) as altunit, "
         strsql = strsql & "  v8 as subqty, (select m.name from master1 as m where m.code=master1.v8) as subunit "
-        strsql = strsql & "   from master1 where mastertype=6 and parentgrp in (" & MasterServiceObj.MasterName2Code(ReportFilters(0), 5, 0) & ") order by " & ReportFilters(7) & ""
+        strsql = strsql & "   from master1 where mastertype=6 and parentgrp in (" & MasterData.MasterName2Code(ReportFilters(0), 5, 0) & ") order by " & ReportFilters(7) & ""
         Dim rs1 As New ADODB.Recordset
-        rs1 = QueryRunner.RunSqlQueryReturn(strsql, 1)
+        rs1 = QueryExecutor.RunSqlQueryReturn(strsql, 1)
         ReportRowIndex = 1
         Dim PurchaseVchCnt As Double, PurchaseReturnVchCnt As Double, Purchaseqty As Double, PurchaseReturnqty As Double, Purchaseamt As Double, PurchaseReturnamt As Double, NettPurchaseAmt As Double
         Dim GSTAmt As Double, ReturnGSTAmt As Double, NettPurchaseqty As Double
@@ -153,78 +153,78 @@ Partial Public Class PurAnalysRepModule
             Dim initialiseindex As Integer = 0
             Dim strsql1 As String = ""
             strsql1 = "select DISTINCT mastercode1 "
-            strsql1 = strsql1 & ",(select count(vchcode) FROM (SELECT DISTINCT vchcode  FROM tran2  WHERE mastercode1 in (" & rs1.Fields("code").Value & ") and vchtype=2 and vchcode in (select vchcode from tran1 where v1 in (" & MasterServiceObj.MasterName2Code(ReportFilters(1), 2, 0) & ") and  vchtype in (2) "
+            strsql1 = strsql1 & ",(select count(vchcode) FROM (SELECT DISTINCT vchcode  FROM tran2  WHERE mastercode1 in (" & rs1.Fields("code").Value & ") and vchtype=2 and vchcode in (select vchcode from tran1 where v1 in (" & MasterData.MasterName2Code(ReportFilters(1), 2, 0) & ") and  vchtype in (2) "
             strsql1 = strsql1 & " and dated >= " & FixDate(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & FixDate(CDate(ReportFilters(5)), 0, False) & " ) "
             If ReportFilters(2) = "Y" Then
-                strsql1 = strsql1 & " and mastercode2 in (" & MasterServiceObj.MasterName2Code(ReportFilters(3), 11, 0) & ")) as m ) as salevch"
+                strsql1 = strsql1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")) as m ) as salevch"
             ElseIf ReportFilters(2) = "N" Then
                 strsql1 = strsql1 & ") as m ) as salevch"
             End If
-            strsql1 = strsql1 & ",(select count(vchcode) FROM (SELECT DISTINCT vchcode  FROM tran2  WHERE mastercode1 in (" & rs1.Fields("code").Value & ") and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (" & MasterServiceObj.MasterName2Code(ReportFilters(1), 2, 0) & ") and  vchtype in (10)  "
+            strsql1 = strsql1 & ",(select count(vchcode) FROM (SELECT DISTINCT vchcode  FROM tran2  WHERE mastercode1 in (" & rs1.Fields("code").Value & ") and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (" & MasterData.MasterName2Code(ReportFilters(1), 2, 0) & ") and  vchtype in (10)  "
             strsql1 = strsql1 & " and dated >= " & FixDate(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & FixDate(CDate(ReportFilters(5)), 0, False) & " ) "
             If ReportFilters(2) = "Y" Then
-                strsql1 = strsql1 & " and mastercode2 in (" & MasterServiceObj.MasterName2Code(ReportFilters(3), 11, 0) & ")) as v ) as srtnvch"
+                strsql1 = strsql1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")) as v ) as srtnvch"
             ElseIf ReportFilters(2) = "N" Then
                 strsql1 = strsql1 & ") as v ) as srtnvch"
             End If
-            strsql1 = strsql1 & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & rs1.Fields("code").Value & ") and trantype=1 and vchtype=2  and vchcode in (select vchcode from tran1 where v1 in (" & MasterServiceObj.MasterName2Code(ReportFilters(1), 2, 0) & ") and  vchtype in (2)  "
+            strsql1 = strsql1 & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & rs1.Fields("code").Value & ") and trantype=1 and vchtype=2  and vchcode in (select vchcode from tran1 where v1 in (" & MasterData.MasterName2Code(ReportFilters(1), 2, 0) & ") and  vchtype in (2)  "
             strsql1 = strsql1 & " and dated >= " & FixDate(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & FixDate(CDate(ReportFilters(5)), 0, False) & " )"
             If ReportFilters(2) = "Y" Then
-                strsql1 = strsql1 & " and mastercode2 in (" & MasterServiceObj.MasterName2Code(ReportFilters(3), 11, 0) & ")) as saleqty"
+                strsql1 = strsql1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")) as saleqty"
             ElseIf ReportFilters(2) = "N" Then
                 strsql1 = strsql1 & ") as saleqty"
             End If
 
-            strsql1 = strsql1 & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & rs1.Fields("code").Value & ") and trantype=1 and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (" & MasterServiceObj.MasterName2Code(ReportFilters(1), 2, 0) & ") and  vchtype in (10)"
+            strsql1 = strsql1 & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & rs1.Fields("code").Value & ") and trantype=1 and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (" & MasterData.MasterName2Code(ReportFilters(1), 2, 0) & ") and  vchtype in (10)"
             strsql1 = strsql1 & " and dated >= " & FixDate(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & FixDate(CDate(ReportFilters(5)), 0, False) & " ) "
             If ReportFilters(2) = "Y" Then
-                strsql1 = strsql1 & " and mastercode2 in (" & MasterServiceObj.MasterName2Code(ReportFilters(3), 11, 0) & ")) as srtnqty"
+                strsql1 = strsql1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")) as srtnqty"
             ElseIf ReportFilters(2) = "N" Then
                 strsql1 = strsql1 & ") as srtnqty"
             End If
 
-            strsql1 = strsql1 & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & rs1.Fields("code").Value & ") and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (" & MasterServiceObj.MasterName2Code(ReportFilters(1), 2, 0) & ") and  vchtype in (2,10) "
+            strsql1 = strsql1 & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & rs1.Fields("code").Value & ") and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (" & MasterData.MasterName2Code(ReportFilters(1), 2, 0) & ") and  vchtype in (2,10) "
             strsql1 = strsql1 & " and dated >= " & FixDate(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & FixDate(CDate(ReportFilters(5)), 0, False) & " )"
             If ReportFilters(2) = "Y" Then
-                strsql1 = strsql1 & " and mastercode2 in (" & MasterServiceObj.MasterName2Code(ReportFilters(3), 11, 0) & ")) as nettsaleqty"
+                strsql1 = strsql1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")) as nettsaleqty"
             ElseIf ReportFilters(2) = "N" Then
                 strsql1 = strsql1 & ") as nettsaleqty"
             End If
 
-            strsql1 = strsql1 & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & rs1.Fields("code").Value & ") and trantype=1 and vchtype=2 and vchcode in (select vchcode from tran1 where v1 in (" & MasterServiceObj.MasterName2Code(ReportFilters(1), 2, 0) & ") and  vchtype in (2) "
+            strsql1 = strsql1 & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & rs1.Fields("code").Value & ") and trantype=1 and vchtype=2 and vchcode in (select vchcode from tran1 where v1 in (" & MasterData.MasterName2Code(ReportFilters(1), 2, 0) & ") and  vchtype in (2) "
             strsql1 = strsql1 & " and dated >= " & FixDate(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & FixDate(CDate(ReportFilters(5)), 0, False) & " )"
             If ReportFilters(2) = "Y" Then
-                strsql1 = strsql1 & " and mastercode2 in (" & MasterServiceObj.MasterName2Code(ReportFilters(3), 11, 0) & ")) as saleamt"
+                strsql1 = strsql1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")) as saleamt"
             ElseIf ReportFilters(2) = "N" Then
                 strsql1 = strsql1 & ") as saleamt"
             End If
-            strsql1 = strsql1 & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & rs1.Fields("code").Value & ") and trantype=1 and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (" & MasterServiceObj.MasterName2Code(ReportFilters(1), 2, 0) & ") and  vchtype in (10)"
+            strsql1 = strsql1 & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & rs1.Fields("code").Value & ") and trantype=1 and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (" & MasterData.MasterName2Code(ReportFilters(1), 2, 0) & ") and  vchtype in (10)"
             strsql1 = strsql1 & " and dated >= " & FixDate(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & FixDate(CDate(ReportFilters(5)), 0, False) & " )"
             If ReportFilters(2) = "Y" Then
-                strsql1 = strsql1 & " and mastercode2 in (" & MasterServiceObj.MasterName2Code(ReportFilters(3), 11, 0) & ")) as srtnamt"
+                strsql1 = strsql1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")) as srtnamt"
             ElseIf ReportFilters(2) = "N" Then
                 strsql1 = strsql1 & ") as srtnamt"
             End If
-            strsql1 = strsql1 & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & rs1.Fields("code").Value & ") and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (" & MasterServiceObj.MasterName2Code(ReportFilters(1), 2, 0) & ") and  vchtype in (2,10) "
+            strsql1 = strsql1 & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & rs1.Fields("code").Value & ") and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (" & MasterData.MasterName2Code(ReportFilters(1), 2, 0) & ") and  vchtype in (2,10) "
             strsql1 = strsql1 & " and dated >= " & FixDate(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & FixDate(CDate(ReportFilters(5)), 0, False) & " )"
             If ReportFilters(2) = "Y" Then
-                strsql1 = strsql1 & " and mastercode2 in (" & MasterServiceObj.MasterName2Code(ReportFilters(3), 11, 0) & ")) as nettsaleamt"
+                strsql1 = strsql1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")) as nettsaleamt"
             ElseIf ReportFilters(2) = "N" Then
                 strsql1 = strsql1 & ") as nettsaleamt"
             End If
 
 
-            strsql1 = strsql1 & ",(select sum(igstamt + cgstamt + sgstamt) FROM gstsummary  WHERE itemcode in (" & rs1.Fields("code").Value & ") and vchtype=2 and vchcode in (select vchcode from tran1 where v1 in (" & MasterServiceObj.MasterName2Code(ReportFilters(1), 2, 0) & ") and  vchtype in (2) "
+            strsql1 = strsql1 & ",(select sum(igstamt + cgstamt + sgstamt) FROM gstsummary  WHERE itemcode in (" & rs1.Fields("code").Value & ") and vchtype=2 and vchcode in (select vchcode from tran1 where v1 in (" & MasterData.MasterName2Code(ReportFilters(1), 2, 0) & ") and  vchtype in (2) "
             strsql1 = strsql1 & " and dated >= " & FixDate(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & FixDate(CDate(ReportFilters(5)), 0, False) & " )"
             If ReportFilters(2) = "Y" Then
-                strsql1 = strsql1 & " and mastercode2 in (" & MasterServiceObj.MasterName2Code(ReportFilters(3), 11, 0) & ")) as salegstamt"
+                strsql1 = strsql1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")) as salegstamt"
             ElseIf ReportFilters(2) = "N" Then
                 strsql1 = strsql1 & ") as salegstamt"
             End If
-            strsql1 = strsql1 & ",(select sum(igstamt + cgstamt + sgstamt) FROM gstsummary  WHERE itemcode in (" & rs1.Fields("code").Value & ") and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (" & MasterServiceObj.MasterName2Code(ReportFilters(1), 2, 0) & ") and  vchtype in (10) "
+            strsql1 = strsql1 & ",(select sum(igstamt + cgstamt + sgstamt) FROM gstsummary  WHERE itemcode in (" & rs1.Fields("code").Value & ") and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (" & MasterData.MasterName2Code(ReportFilters(1), 2, 0) & ") and  vchtype in (10) "
             strsql1 = strsql1 & " and dated >= " & FixDate(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & FixDate(CDate(ReportFilters(5)), 0, False) & " )"
             If ReportFilters(2) = "Y" Then
-                strsql1 = strsql1 & " and mastercode2 in (" & MasterServiceObj.MasterName2Code(ReportFilters(3), 11, 0) & ")) as srtngstamt"
+                strsql1 = strsql1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")) as srtngstamt"
             ElseIf ReportFilters(2) = "N" Then
                 strsql1 = strsql1 & ") as srtngstamt"
             End If
@@ -232,10 +232,10 @@ Partial Public Class PurAnalysRepModule
             strsql1 = strsql1 & " FROM tran2 as t  WHERE t.mastercode1 in (" & rs1.Fields("code").Value & ") and t.trantype=1 and t.vchtype in (2,10)  "
             strsql1 = strsql1 & " and t.dated >= " & FixDate(CDate(ReportFilters(4)), 0, False) & "  and t.dated <= " & FixDate(CDate(ReportFilters(5)), 0, False) & ""
             If ReportFilters(2) = "Y" Then
-                strsql1 = strsql1 & " and t.mastercode2 in (" & MasterServiceObj.MasterName2Code(ReportFilters(3), 11, 0) & ")"
+                strsql1 = strsql1 & " and t.mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")"
             End If
             Dim rs2 As New ADODB.Recordset
-            rs2 = QueryRunner.RunSqlQueryReturn(strsql1, 1)
+            rs2 = QueryExecutor.RunSqlQueryReturn(strsql1, 1)
             While rs2.EOF = False
                 If IsDBNull(rs2.Fields("salevch").Value) = False Then
                     PurchaseVchCnt = rs2.Fields("salevch").Value
@@ -316,7 +316,7 @@ Partial Public Class PurAnalysRepModule
                     initialiseindex = initialiseindex + 1
                 End If
                 If ReportFilters(6) = "Nett Purchase" Then
-                    MasterValueArr(initialiseindex) = FormatDecimals(NettPurchaseqty, QtySettings.QtyDecimal)
+                    MasterValueArr(initialiseindex) = FormatDecimals(NettPurchaseqty, InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(initialiseindex))) = 0 Then
                         Throw_Total_Footer(initialiseindex) = 0
                     End If
@@ -359,45 +359,45 @@ Partial Public Class PurAnalysRepModule
 
                 If ReportFilters(9) = "Y" Then
                     If ReportFilters(6) = "Nett Purchase" Then
-                        MasterValueArr(initialiseindex) = FormatDecimals(NettPurchaseAmt, CurrencySettings.CurrencyDecimalPlace)
+                        MasterValueArr(initialiseindex) = FormatDecimals(NettPurchaseAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(initialiseindex))) = 0 Then
                             Throw_Total_Footer(initialiseindex) = 0
                         End If
-                        Throw_Total_Footer(initialiseindex) = FormatDecimals(CDbl(Throw_Total_Footer(initialiseindex)) + CDbl(NettPurchaseAmt), CurrencySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(initialiseindex) = FormatDecimals(CDbl(Throw_Total_Footer(initialiseindex)) + CDbl(NettPurchaseAmt), DefaultInfoSettings.CurrencyDecimalPlace)
                         initialiseindex = initialiseindex + 1
                         If NettPurchaseqty <> 0 Then
-                            MasterValueArr(initialiseindex) = FormatDecimals(NettPurchaseAmt / NettPurchaseqty, CurrencySettings.CurrencyDecimalPlace)
+                            MasterValueArr(initialiseindex) = FormatDecimals(NettPurchaseAmt / NettPurchaseqty, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(initialiseindex))) = 0 Then
                                 Throw_Total_Footer(initialiseindex) = 0
                             End If
-                            Throw_Total_Footer(initialiseindex) = FormatDecimals(CDbl(Throw_Total_Footer(initialiseindex)) + CDbl(NettPurchaseAmt / NettPurchaseqty), CurrencySettings.CurrencyDecimalPlace)
+                            Throw_Total_Footer(initialiseindex) = FormatDecimals(CDbl(Throw_Total_Footer(initialiseindex)) + CDbl(NettPurchaseAmt / NettPurchaseqty), DefaultInfoSettings.CurrencyDecimalPlace)
                             initialiseindex = initialiseindex + 1
                         Else
-                            MasterValueArr(initialiseindex) = FormatDecimals(0, CurrencySettings.CurrencyDecimalPlace)
+                            MasterValueArr(initialiseindex) = FormatDecimals(0, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(initialiseindex))) = 0 Then
                                 Throw_Total_Footer(initialiseindex) = 0
                             End If
-                            Throw_Total_Footer(initialiseindex) = FormatDecimals(CDbl(Throw_Total_Footer(initialiseindex)) + 0, CurrencySettings.CurrencyDecimalPlace)
+                            Throw_Total_Footer(initialiseindex) = FormatDecimals(CDbl(Throw_Total_Footer(initialiseindex)) + 0, DefaultInfoSettings.CurrencyDecimalPlace)
                             initialiseindex = initialiseindex + 1
                         End If
                     ElseIf ReportFilters(6) = "Purchase And Purchase Return" Then
-                        MasterValueArr(initialiseindex) = FormatDecimals(Purchaseamt, CurrencySettings.CurrencyDecimalPlace)
+                        MasterValueArr(initialiseindex) = FormatDecimals(Purchaseamt, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(initialiseindex))) = 0 Then
                             Throw_Total_Footer(initialiseindex) = 0
                         End If
-                        Throw_Total_Footer(initialiseindex) = FormatDecimals(CDbl(Throw_Total_Footer(initialiseindex)) + CDbl(Purchaseamt), CurrencySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(initialiseindex) = FormatDecimals(CDbl(Throw_Total_Footer(initialiseindex)) + CDbl(Purchaseamt), DefaultInfoSettings.CurrencyDecimalPlace)
                         initialiseindex = initialiseindex + 1
-                        MasterValueArr(initialiseindex) = FormatDecimals(PurchaseReturnamt, CurrencySettings.CurrencyDecimalPlace)
+                        MasterValueArr(initialiseindex) = FormatDecimals(PurchaseReturnamt, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(initialiseindex))) = 0 Then
                             Throw_Total_Footer(initialiseindex) = 0
                         End If
-                        Throw_Total_Footer(initialiseindex) = FormatDecimals(CDbl(Throw_Total_Footer(initialiseindex)) + CDbl(PurchaseReturnamt), CurrencySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(initialiseindex) = FormatDecimals(CDbl(Throw_Total_Footer(initialiseindex)) + CDbl(PurchaseReturnamt), DefaultInfoSettings.CurrencyDecimalPlace)
                         initialiseindex = initialiseindex + 1
-                        MasterValueArr(initialiseindex) = FormatDecimals(NettPurchaseAmt, CurrencySettings.CurrencyDecimalPlace)
+                        MasterValueArr(initialiseindex) = FormatDecimals(NettPurchaseAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(initialiseindex))) = 0 Then
                             Throw_Total_Footer(initialiseindex) = 0
                         End If
-                        Throw_Total_Footer(initialiseindex) = FormatDecimals(CDbl(Throw_Total_Footer(initialiseindex)) + CDbl(NettPurchaseAmt), CurrencySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(initialiseindex) = FormatDecimals(CDbl(Throw_Total_Footer(initialiseindex)) + CDbl(NettPurchaseAmt), DefaultInfoSettings.CurrencyDecimalPlace)
                         initialiseindex = initialiseindex + 1
                         If NettPurchaseqty <> 0 Then
                             MasterValueArr(initialiseindex) = FormatDecimals(NettPurchaseAmt / NettPurchaseqty, 2)
@@ -415,7 +415,7 @@ Partial Public Class PurAnalysRepModule
                             initialiseindex = initialiseindex + 1
                         End If
                     ElseIf ReportFilters(6) = "Purchase Only" Then
-                        MasterValueArr(initialiseindex) = FormatDecimals(Purchaseamt, CurrencySettings.CurrencyDecimalPlace)
+                        MasterValueArr(initialiseindex) = FormatDecimals(Purchaseamt, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(initialiseindex))) = 0 Then
                             Throw_Total_Footer(initialiseindex) = 0
                         End If
@@ -670,7 +670,7 @@ Partial Public Class PurAnalysRepModule
                                 initialiseindex = initialiseindex + 1
                             End If
                         ElseIf ReportFilters(6) = "Purchase Only" Then
-                            MasterValueArr(initialiseindex) = FormatDecimals(Purchaseamt, CurrencySettings.CurrencyDecimalPlace)
+                            MasterValueArr(initialiseindex) = FormatDecimals(Purchaseamt, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(initialiseindex))) = 0 Then
                                 Throw_Total_Footer(initialiseindex) = 0
                             End If
@@ -692,25 +692,25 @@ Partial Public Class PurAnalysRepModule
                                 initialiseindex = initialiseindex + 1
                             End If
                         ElseIf ReportFilters(6) = "Purchase Return Only" Then
-                            MasterValueArr(initialiseindex) = FormatDecimals(PurchaseReturnamt, CurrencySettings.CurrencyDecimalPlace)
+                            MasterValueArr(initialiseindex) = FormatDecimals(PurchaseReturnamt, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(initialiseindex))) = 0 Then
                                 Throw_Total_Footer(initialiseindex) = 0
                             End If
-                            Throw_Total_Footer(initialiseindex) = FormatDecimals(CDbl(Throw_Total_Footer(initialiseindex)) + CDbl(PurchaseReturnamt), CurrencySettings.CurrencyDecimalPlace)
+                            Throw_Total_Footer(initialiseindex) = FormatDecimals(CDbl(Throw_Total_Footer(initialiseindex)) + CDbl(PurchaseReturnamt), DefaultInfoSettings.CurrencyDecimalPlace)
                             initialiseindex = initialiseindex + 1
                             If PurchaseReturnqty <> 0 Then
-                                MasterValueArr(initialiseindex) = FormatDecimals(PurchaseReturnamt / PurchaseReturnqty, CurrencySettings.CurrencyDecimalPlace)
+                                MasterValueArr(initialiseindex) = FormatDecimals(PurchaseReturnamt / PurchaseReturnqty, DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(initialiseindex))) = 0 Then
                                     Throw_Total_Footer(initialiseindex) = 0
                                 End If
-                                Throw_Total_Footer(initialiseindex) = FormatDecimals(CDbl(Throw_Total_Footer(initialiseindex)) + CDbl(PurchaseReturnamt / PurchaseReturnqty), CurrencySettings.CurrencyDecimalPlace)
+                                Throw_Total_Footer(initialiseindex) = FormatDecimals(CDbl(Throw_Total_Footer(initialiseindex)) + CDbl(PurchaseReturnamt / PurchaseReturnqty), DefaultInfoSettings.CurrencyDecimalPlace)
                                 initialiseindex = initialiseindex + 1
                             Else
-                                MasterValueArr(initialiseindex) = FormatDecimals(0, CurrencySettings.CurrencyDecimalPlace)
+                                MasterValueArr(initialiseindex) = FormatDecimals(0, DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(initialiseindex))) = 0 Then
                                     Throw_Total_Footer(initialiseindex) = 0
                                 End If
-                                Throw_Total_Footer(initialiseindex) = FormatDecimals(CDbl(Throw_Total_Footer(initialiseindex)) + 0, CurrencySettings.CurrencyDecimalPlace)
+                                Throw_Total_Footer(initialiseindex) = FormatDecimals(CDbl(Throw_Total_Footer(initialiseindex)) + 0, DefaultInfoSettings.CurrencyDecimalPlace)
                                 initialiseindex = initialiseindex + 1
                             End If
                         End If
@@ -718,44 +718,44 @@ Partial Public Class PurAnalysRepModule
 
                     If ReportFilters(10) = "Y" Then
                         If ReportFilters(6) = "Nett Purchase" Then
-                            MasterValueArr(initialiseindex) = FormatDecimals(GSTAmt, CurrencySettings.CurrencyDecimalPlace)
+                            MasterValueArr(initialiseindex) = FormatDecimals(GSTAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(initialiseindex))) = 0 Then
                                 Throw_Total_Footer(initialiseindex) = 0
                             End If
-                            Throw_Total_Footer(initialiseindex) = FormatDecimals(CDbl(Throw_Total_Footer(initialiseindex)) + CDbl(GSTAmt), CurrencySettings.CurrencyDecimalPlace)
+                            Throw_Total_Footer(initialiseindex) = FormatDecimals(CDbl(Throw_Total_Footer(initialiseindex)) + CDbl(GSTAmt), DefaultInfoSettings.CurrencyDecimalPlace)
                             initialiseindex = initialiseindex + 1
-                            MasterValueArr(initialiseindex) = FormatDecimals(ReturnGSTAmt, CurrencySettings.CurrencyDecimalPlace)
+                            MasterValueArr(initialiseindex) = FormatDecimals(ReturnGSTAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(initialiseindex))) = 0 Then
                                 Throw_Total_Footer(initialiseindex) = 0
                             End If
-                            Throw_Total_Footer(initialiseindex) = FormatDecimals(CDbl(Throw_Total_Footer(initialiseindex)) + CDbl(ReturnGSTAmt), CurrencySettings.CurrencyDecimalPlace)
+                            Throw_Total_Footer(initialiseindex) = FormatDecimals(CDbl(Throw_Total_Footer(initialiseindex)) + CDbl(ReturnGSTAmt), DefaultInfoSettings.CurrencyDecimalPlace)
                             initialiseindex = initialiseindex + 1
                         ElseIf ReportFilters(6) = "Purchase And Purchase Return" Then
-                            MasterValueArr(initialiseindex) = FormatDecimals(GSTAmt, CurrencySettings.CurrencyDecimalPlace)
+                            MasterValueArr(initialiseindex) = FormatDecimals(GSTAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(initialiseindex))) = 0 Then
                                 Throw_Total_Footer(initialiseindex) = 0
                             End If
-                            Throw_Total_Footer(initialiseindex) = FormatDecimals(CDbl(Throw_Total_Footer(initialiseindex)) + CDbl(GSTAmt), CurrencySettings.CurrencyDecimalPlace)
+                            Throw_Total_Footer(initialiseindex) = FormatDecimals(CDbl(Throw_Total_Footer(initialiseindex)) + CDbl(GSTAmt), DefaultInfoSettings.CurrencyDecimalPlace)
                             initialiseindex = initialiseindex + 1
-                            MasterValueArr(initialiseindex) = FormatDecimals(ReturnGSTAmt, CurrencySettings.CurrencyDecimalPlace)
+                            MasterValueArr(initialiseindex) = FormatDecimals(ReturnGSTAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(initialiseindex))) = 0 Then
                                 Throw_Total_Footer(initialiseindex) = 0
                             End If
-                            Throw_Total_Footer(initialiseindex) = FormatDecimals(CDbl(Throw_Total_Footer(initialiseindex)) + CDbl(ReturnGSTAmt), CurrencySettings.CurrencyDecimalPlace)
+                            Throw_Total_Footer(initialiseindex) = FormatDecimals(CDbl(Throw_Total_Footer(initialiseindex)) + CDbl(ReturnGSTAmt), DefaultInfoSettings.CurrencyDecimalPlace)
                             initialiseindex = initialiseindex + 1
                         ElseIf ReportFilters(6) = "Purchase Only" Then
-                            MasterValueArr(initialiseindex) = FormatDecimals(GSTAmt, CurrencySettings.CurrencyDecimalPlace)
+                            MasterValueArr(initialiseindex) = FormatDecimals(GSTAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(initialiseindex))) = 0 Then
                                 Throw_Total_Footer(initialiseindex) = 0
                             End If
-                            Throw_Total_Footer(initialiseindex) = FormatDecimals(CDbl(Throw_Total_Footer(initialiseindex)) + CDbl(GSTAmt), CurrencySettings.CurrencyDecimalPlace)
+                            Throw_Total_Footer(initialiseindex) = FormatDecimals(CDbl(Throw_Total_Footer(initialiseindex)) + CDbl(GSTAmt), DefaultInfoSettings.CurrencyDecimalPlace)
                             initialiseindex = initialiseindex + 1
                         ElseIf ReportFilters(6) = "Purchase Return Only" Then
-                            MasterValueArr(initialiseindex) = FormatDecimals(ReturnGSTAmt, CurrencySettings.CurrencyDecimalPlace)
+                            MasterValueArr(initialiseindex) = FormatDecimals(ReturnGSTAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(initialiseindex))) = 0 Then
                                 Throw_Total_Footer(initialiseindex) = 0
                             End If
-                            Throw_Total_Footer(initialiseindex) = FormatDecimals(CDbl(Throw_Total_Footer(initialiseindex)) + CDbl(ReturnGSTAmt), CurrencySettings.CurrencyDecimalPlace)
+                            Throw_Total_Footer(initialiseindex) = FormatDecimals(CDbl(Throw_Total_Footer(initialiseindex)) + CDbl(ReturnGSTAmt), DefaultInfoSettings.CurrencyDecimalPlace)
                             initialiseindex = initialiseindex + 1
                         End If
                     End If

@@ -146,7 +146,7 @@ Partial Public Class PurAnalysRepModule
                         ' the tran2 rows, after the tran1 date subquery has been closed, so only
                         ' lines for the parties named in item 1 are counted.
                         If ReportFilters.Item(0) = "Y" Then
-                            query_p = query_p & " and mastercode2 in (" & MasterServ.MasterName2Code(ReportFilters.Item(1), 11, 0) & ")) as m ) as salevch"
+                            query_p = query_p & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters.Item(1), 11, 0) & ")) as m ) as salevch"
                         ElseIf ReportFilters.Item(0) = "N" Then
                             query_p = query_p & ") as m ) as salevch"
                         End If
@@ -156,7 +156,7 @@ Partial Public Class PurAnalysRepModule
                             "and vchtype=10 and vchcode in (select vchcode from tran1 where vchtype in (10) "
                         query_p = query_p & " and dated >= " & Date2StringG(CDate(ReportFilters.Item(2)), 0, False) & "  and dated <= " & Date2StringG(CDate(ReportFilters.Item(3)), 0, False) & " ) "
                         If ReportFilters.Item(0) = "Y" Then
-                            query_p = query_p & " and mastercode2 in (" & MasterServ.MasterName2Code(ReportFilters.Item(1), 11, 0) & ")) as v ) as srtnvch"
+                            query_p = query_p & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters.Item(1), 11, 0) & ")) as v ) as srtnvch"
                         ElseIf ReportFilters.Item(0) = "N" Then
                             query_p = query_p & ") as v ) as srtnvch"
                         End If
@@ -168,7 +168,7 @@ Partial Public Class PurAnalysRepModule
 
 
                         If ReportFilters.Item(0) = "Y" Then
-                            query_p = query_p & " and mastercode2 in (" & MasterServ.MasterName2Code(ReportFilters.Item(1), 11, 0) & ")) as saleqty"
+                            query_p = query_p & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters.Item(1), 11, 0) & ")) as saleqty"
                         ElseIf ReportFilters.Item(0) = "N" Then
                             query_p = query_p & ") as saleqty"
                         End If
@@ -177,7 +177,7 @@ Partial Public Class PurAnalysRepModule
                             "and vchcode in (select vchcode from tran1 where vchtype in (10)"
                         query_p = query_p & " and dated >= " & Date2StringG(CDate(ReportFilters.Item(2)), 0, False) & "  and dated <= " & Date2StringG(CDate(ReportFilters.Item(3)), 0, False) & " ) "
                         If ReportFilters.Item(0) = "Y" Then
-                            query_p = query_p & " and mastercode2 in (" & MasterServ.MasterName2Code(ReportFilters.Item(1), 11, 0) & ")) as srtnqty"
+                            query_p = query_p & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters.Item(1), 11, 0) & ")) as srtnqty"
                         ElseIf ReportFilters.Item(0) = "N" Then
                             query_p = query_p & ") as srtnqty"
                         End If
@@ -190,7 +190,7 @@ Partial Public Class PurAnalysRepModule
                             "and vchcode in (select vchcode from tran1 where vchtype in (2,10)"
                         query_p = query_p & " and dated >= " & Date2StringG(CDate(ReportFilters.Item(2)), 0, False) & "  and dated <= " & Date2StringG(CDate(ReportFilters.Item(3)), 0, False) & " )"
                         If ReportFilters.Item(0) = "Y" Then
-                            query_p = query_p & " and mastercode2 in (" & MasterServ.MasterName2Code(ReportFilters.Item(1), 11, 0) & ")) as nettsaleqty"
+                            query_p = query_p & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters.Item(1), 11, 0) & ")) as nettsaleqty"
                         ElseIf ReportFilters.Item(0) = "N" Then
                             query_p = query_p & ") as nettsaleqty"
                         End If
@@ -201,7 +201,7 @@ Partial Public Class PurAnalysRepModule
 
 
                         If ReportFilters.Item(0) = "Y" Then
-                            query_p = query_p & " and mastercode2 in (" & MasterServ.MasterName2Code(ReportFilters.Item(1), 11, 0) & ")) as saleamt"
+                            query_p = query_p & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters.Item(1), 11, 0) & ")) as saleamt"
                         ElseIf ReportFilters.Item(0) = "N" Then
                             query_p = query_p & ") as saleamt"
                         End If
@@ -212,7 +212,7 @@ Partial Public Class PurAnalysRepModule
 
 
                         If ReportFilters.Item(0) = "Y" Then
-                            query_p = query_p & " and mastercode2 in (" & MasterServ.MasterName2Code(ReportFilters.Item(1), 11, 0) & ")) as srtnamt"
+                            query_p = query_p & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters.Item(1), 11, 0) & ")) as srtnamt"
                         ElseIf ReportFilters.Item(0) = "N" Then
                             query_p = query_p & ") as srtnamt"
                         End If
@@ -221,7 +221,7 @@ Partial Public Class PurAnalysRepModule
                             "and vchcode in (select vchcode from tran1 where vchtype in (2,10) "
                         query_p = query_p & " and dated >= " & Date2StringG(CDate(ReportFilters.Item(2)), 0, False) & "  and dated <= " & Date2StringG(CDate(ReportFilters.Item(3)), 0, False) & " )"
                         If ReportFilters.Item(0) = "Y" Then
-                            query_p = query_p & " and mastercode2 in (" & MasterServ.MasterName2Code(ReportFilters.Item(1), 11, 0) & ")) as nettsaleamt"
+                            query_p = query_p & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters.Item(1), 11, 0) & ")) as nettsaleamt"
                         ElseIf ReportFilters.Item(0) = "N" Then
                             query_p = query_p & ") as nettsaleamt"
                         End If
@@ -233,7 +233,7 @@ Partial Public Class PurAnalysRepModule
                         query_p = query_p & " FROM tran2 as t  WHERE t.v150 in (" & Rs_IG.Fields("code").Value & ") and t.trantype=1 and t.vchtype in (2,10)  "
                         query_p = query_p & " and t.dated >= " & Date2StringG(CDate(ReportFilters.Item(2)), 0, False) & "  and t.dated <= " & Date2StringG(CDate(ReportFilters.Item(3)), 0, False)
                         If ReportFilters.Item(0) = "Y" Then
-                            query_p = query_p & " and t.mastercode2 in (" & MasterServ.MasterName2Code(ReportFilters.Item(1), 11, 0) & ")"
+                            query_p = query_p & " and t.mastercode2 in (" & MasterData.MasterName2Code(ReportFilters.Item(1), 11, 0) & ")"
                         End If
                         Dim Rs_E As New ADODB.Recordset
                         Rs_E = AppGlobals.RunSqlQueryReturn(query_p, 1)

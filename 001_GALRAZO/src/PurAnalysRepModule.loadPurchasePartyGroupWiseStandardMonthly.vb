@@ -129,11 +129,11 @@ Partial Public Class PurAnalysRepModule
         If ReportFilters(4) = "ALL" Then
             sqlquery = "select code, name from master1 where mastertype=1 and parentgrp<>0"
         Else
-            sqlquery = "select code, name from master1 where mastertype=1 and parentgrp<>0 and code=" & objMasterService.MasterName2Code(ReportFilters(5), 1, 0) & ""
+            sqlquery = "select code, name from master1 where mastertype=1 and parentgrp<>0 and code=" & MasterData.MasterName2Code(ReportFilters(5), 1, 0) & ""
         End If
 
         Dim rssales As New ADODB.Recordset
-        rssales = objExecuteQuery.RunSqlQueryReturn(sqlquery, 1)
+        rssales = QueryExecutor.RunSqlQueryReturn(sqlquery, 1)
         ' qty_amt is the running quantity total for the current row and another_qty_amt its
         ' running amount total.
         Dim qty_amt, another_qty_amt As Double
@@ -155,7 +155,7 @@ Partial Public Class PurAnalysRepModule
             ' trantype 1 and vchtype 2 or 10.
             Dim allitems As String = "select code from master1 where mastertype=2 and code in(select v150 from tran2 as t where t.trantype=1 and t.vchtype in (2,10)) and parentgrp in (" & rssales.Fields("code").Value & ")"
             Dim rs_ledgers As New ADODB.Recordset
-            rs_ledgers = objExecuteQuery.RunSqlQueryReturn(allitems, 1)
+            rs_ledgers = QueryExecutor.RunSqlQueryReturn(allitems, 1)
             ' A group with none of those ledgers adds no row at all.
             If rs_ledgers.RecordCount > 0 Then
                     Dim query As String = "select * from(select "
@@ -174,13 +174,13 @@ Partial Public Class PurAnalysRepModule
                     ' The material centre name is turned into its code with type 11 and matched
                     ' against mastercode2.
                     If ReportFilters(0) = "Y" Then
-                        query = query & "  and mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters(1), 11, 0) & ")"
+                        query = query & "  and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & ")"
                     End If
                     ' The outer filter drops any month whose summed quantity is zero. A month with
                     ' an amount but zero quantity therefore never reaches the grid or the totals.
                     query = query & "group by month(tran2.dated)) as v where v.qty<>0"
                     Dim recSet As New ADODB.Recordset
-                    recSet = objExecuteQuery.RunSqlQueryReturn(query, 1)
+                    recSet = QueryExecutor.RunSqlQueryReturn(query, 1)
                     Dim oldacc As String = ""
                     ' 999999999999999999 fits in a Long and serves as the marker for "no row
                     ' started yet".
@@ -490,7 +490,7 @@ Partial Public Class PurAnalysRepModule
                     ' The Tag is a ";"-separated list in a fixed order: report id, filters 0 to 3,
                     ' the group name and "Y". A group name containing ";" would shift every field
                     ' after it.
-                    lvitem.Tag = "PurchasePartyGroupWiseStandardMonthly2" & ";" & ReportFilters(0) & ";" & ReportFilters(1) & ";" & ReportFilters(2) & ";" & ReportFilters(3) & ";" & objMasterService.MasterCode2Name(rssales.Fields("code").Value) & ";" & "Y" & ";"
+                    lvitem.Tag = "PurchasePartyGroupWiseStandardMonthly2" & ";" & ReportFilters(0) & ";" & ReportFilters(1) & ";" & ReportFilters(2) & ";" & ReportFilters(3) & ";" & MasterData.MasterCode2Name(rssales.Fields("code").Value) & ";" & "Y" & ";"
                     oldaccnum = rssales.Fields("code").Value
                     If oldaccnum = 999999999999999999 Or oldaccnum <> rssales.Fields("code").Value Then
                         MastList.Items.Add(lvitem)

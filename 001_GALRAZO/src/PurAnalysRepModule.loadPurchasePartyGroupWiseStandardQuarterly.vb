@@ -118,11 +118,11 @@ Partial Public Class PurAnalysRepModule
             Else
                 ' The group name is turned into its code here, so the query matches on code and
                 ' not on name.
-                AccountGroup = "select code, name from master1 where mastertype=1 and parentgrp<>0 and code=" & MasterServ.MasterName2Code(ReportFilters(5), 1, 0) & ""
+                AccountGroup = "select code, name from master1 where mastertype=1 and parentgrp<>0 and code=" & MasterData.MasterName2Code(ReportFilters(5), 1, 0) & ""
             End If
 
             Dim rs_pgrp As New Recordset
-            rs_pgrp = QueryExec.RunSqlQueryReturn(AccountGroup, 1)
+            rs_pgrp = QueryExecutor.RunSqlQueryReturn(AccountGroup, 1)
             tmpReportRowCounter = 1
 
             Dim LedgerCode As Long
@@ -186,7 +186,7 @@ Partial Public Class PurAnalysRepModule
                                     "(select v150 from tran2 as t where t.trantype=1 and t.vchtype in (2,10)) and parentgrp in (" & rs_pgrp.Fields("code").Value & ")"
 
                 Dim rs_vouchercode As New Recordset
-                rs_vouchercode = QueryExec.RunSqlQueryReturn(vouchercode, 1)
+                rs_vouchercode = QueryExecutor.RunSqlQueryReturn(vouchercode, 1)
                 Dim sqlstr As String
                 ' Groups with no ledger accounts holding such purchase entries add no row at all,
                 ' because the row is built only inside this branch.
@@ -209,12 +209,12 @@ Partial Public Class PurAnalysRepModule
                         If ReportFilters(0) = "Y" Then
                             'groups=On, mc = on
                             sqlstr = sqlstr & "  and mastercode2 in (" & _
-                                 MasterServ.MasterName2Code(ReportFilters(1), 11, 0) & ") "
+                                 MasterData.MasterName2Code(ReportFilters(1), 11, 0) & ") "
                         End If
                         ' The outer filter drops months whose summed quantity is zero. Their
                         ' amounts are dropped with them, even in the amount-only layout.
                         sqlstr = sqlstr & " group by month(tran2.dated)) as v where v.qty<>0"
-                        rs = QueryExec.RunSqlQueryReturn(sqlstr, 1)
+                        rs = QueryExecutor.RunSqlQueryReturn(sqlstr, 1)
                         ' The sentinel marks that an account query has run, so the reset test at
                         ' the top of the group loop treats the next group as new.
                         LedgerCode = 999999999999999999

@@ -295,7 +295,7 @@ Partial Public Class PurAnalysRepModule
         ElseIf ReportFilters(3) = "SELECTED" Then
             SqlStr = SqlStr & " and tran2.mastercode1 in (" & AppGlobals.TempSelectedItem & ")  "
         ElseIf ReportFilters(3) = "CATEGORY" Then
-            SqlStr = SqlStr & " and tran2.mastercode1 in (select mastercode from mastercategory where  catecode = " & MasterServiceObj.MasterName2Code(ReportFilters(5), 121, 0) & ")"
+            SqlStr = SqlStr & " and tran2.mastercode1 in (select mastercode from mastercategory where  catecode = " & MasterData.MasterName2Code(ReportFilters(5), 121, 0) & ")"
         End If
 
         If ReportFilters(6) = "ONE" Then
@@ -313,7 +313,7 @@ Partial Public Class PurAnalysRepModule
         ' months from the books start, so each month number appears only once.
         SqlStr = SqlStr & " GROUP BY tran1.v1, month(tran2.dated) "
         SqlStr = SqlStr & "   ) as v where qty<>0 ORDER BY party, partycode "
-        mrsReport = ExecuteQueryObj.RunSqlQueryReturn(SqlStr, 1)
+        mrsReport = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
 
         Dim oldcode As String = ""
         ' Sentinel meaning "no party read yet". It fits in a Long, whose maximum is about 9.22E18,
@@ -875,7 +875,7 @@ Partial Public Class PurAnalysRepModule
                 ' Tag layout: "PartyPurchaseTrans;<party name>;" followed by ReportFilters(3)
                 ' through the last filter, each ending in ";". The account filters 0-2 are left
                 ' out because the party name takes their place.
-                lvitm.Tag = "PartyPurchaseTrans;" & MasterServiceObj.MasterCode2Name(CLng(mrsReport.Fields("partycode").Value)) & ";"
+                lvitm.Tag = "PartyPurchaseTrans;" & MasterData.MasterCode2Name(CLng(mrsReport.Fields("partycode").Value)) & ";"
                 For i = 3 To ReportFilters.Count - 1
                     lvitm.Tag = lvitm.Tag & ReportFilters(i) & ";"
                 Next

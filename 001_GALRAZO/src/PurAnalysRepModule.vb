@@ -679,7 +679,7 @@ Partial Public Class PurAnalysRepModule
         ElseIf ReportFilters(0) = "SELECTED" Then
             SqlQuery = SqlQuery & " and mastercode1 in (" & AppGlobals.TempSelectedItem & ") "
         ElseIf ReportFilters(0) = "CATEGORY" Then
-            SqlQuery = SqlQuery & " and mastercode1 in (select mastercode from mastercategory where  catecode = " & MasterNo.MasterName2Code(ReportFilters(2), 121, 0) & ")"
+            SqlQuery = SqlQuery & " and mastercode1 in (select mastercode from mastercategory where  catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & ")"
         End If
 
 
@@ -711,7 +711,7 @@ Partial Public Class PurAnalysRepModule
         Dim IgstAmt As Double
         Dim CgstAmt As Double
 
-        Dsr = ExecQuery.RunSqlQueryReturn(SqlQuery, 1)
+        Dsr = QueryExecutor.RunSqlQueryReturn(SqlQuery, 1)
 
         Dim SGT As String
         Dim VIT As String
@@ -880,7 +880,7 @@ Partial Public Class PurAnalysRepModule
             Item = New ListViewItem(ArrVal)
             ' Tag format: "DateVchItemTransPurc;<item name>;" followed by filters 3 through
             ' Count-2, each ending in ";". The last filter is not included.
-            Item.Tag = "DateVchItemTransPurc" & ";" & MasterNo.MasterCode2Name(Dsr.Fields("mastercode1").Value) & ";"
+            Item.Tag = "DateVchItemTransPurc" & ";" & MasterData.MasterCode2Name(Dsr.Fields("mastercode1").Value) & ";"
             For I = 3 To ReportFilters.Count - 2
                 Item.Tag = Item.Tag & ReportFilters(I) & ";"
             Next

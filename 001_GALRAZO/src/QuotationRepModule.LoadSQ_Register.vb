@@ -95,7 +95,7 @@ Partial Public Class QuotationRepModule
         mtmpSQl = mtmpSQl & " and dated >= " & FormatedDate(CDate(ReportFilters.Item(6)), 0, False) & "  and dated <= " & FormatedDate(CDate(ReportFilters.Item(7)), 0, False) & "  " & tmpBranchStr
         mtmpSQl = mtmpSQl & " group by mastercode1,srno ) as v order by srno,pname"
         TmprsMast = New ADODB.Recordset
-        TmprsMast = cExecuteQuery.RunSqlQueryReturn(mtmpSQl, 1)
+        TmprsMast = QueryExecutor.RunSqlQueryReturn(mtmpSQl, 1)
         ReDim tmpPname(TmprsMast.RecordCount)
         Dim tmper As Integer = 0
         If TmprsMast.RecordCount > 0 Then
@@ -546,7 +546,7 @@ Partial Public Class QuotationRepModule
 
         Dim rsCompany As ADODB.Recordset
         rsCompany = New ADODB.Recordset
-        rsCompany = cExecuteQuery.RunSqlQueryReturn(tmpSqlstr, 1)
+        rsCompany = QueryExecutor.RunSqlQueryReturn(tmpSqlstr, 1)
         tmpProgressCnt = 1
 
         Do While Not rsCompany.EOF
@@ -760,7 +760,7 @@ Partial Public Class QuotationRepModule
                 Dim rsTran1A As ADODB.Recordset
 
                 rsTran1A = New ADODB.Recordset
-                rsTran1A = cExecuteQuery.RunSqlQueryReturn(tempFilterstr, 1)
+                rsTran1A = QueryExecutor.RunSqlQueryReturn(tempFilterstr, 1)
                 Dim iL1 As Integer
 
                 If rsTran1A.RecordCount > 0 Then
@@ -841,7 +841,7 @@ Partial Public Class QuotationRepModule
                 Dim rsTran1A As ADODB.Recordset
 
                 rsTran1A = New ADODB.Recordset
-                rsTran1A = cExecuteQuery.RunSqlQueryReturn(tempFilterstr, 1)
+                rsTran1A = QueryExecutor.RunSqlQueryReturn(tempFilterstr, 1)
                 Dim iL1 As Integer
 
                 If rsTran1A.RecordCount > 0 Then
@@ -920,7 +920,7 @@ Partial Public Class QuotationRepModule
 
                 Dim SrsMastItems As ADODB.Recordset
                 SrsMastItems = New ADODB.Recordset
-                SrsMastItems = cExecuteQuery.RunSqlQueryReturn(mtmpSQl, 1)
+                SrsMastItems = QueryExecutor.RunSqlQueryReturn(mtmpSQl, 1)
                 While Not SrsMastItems.EOF
 
                     For Cnt = 0 To 7
@@ -939,7 +939,7 @@ Partial Public Class QuotationRepModule
                     Dim srsparameterdata As ADODB.Recordset
                     srsparameterdata = New ADODB.Recordset
 
-                    srsparameterdata = cExecuteQuery.RunSqlQueryReturn(tempStr, 1)
+                    srsparameterdata = QueryExecutor.RunSqlQueryReturn(tempStr, 1)
                     If srsparameterdata.RecordCount > 0 Then
                         tmpMastItems(0) = ""
                         tmpMastItems(1) = ""
@@ -1032,7 +1032,7 @@ Partial Public Class QuotationRepModule
                 Dim rsTran1A As ADODB.Recordset
 
                 rsTran1A = New ADODB.Recordset
-                rsTran1A = cExecuteQuery.RunSqlQueryReturn(tempFilterstr, 1)
+                rsTran1A = QueryExecutor.RunSqlQueryReturn(tempFilterstr, 1)
                 Dim iL1 As Integer
 
 

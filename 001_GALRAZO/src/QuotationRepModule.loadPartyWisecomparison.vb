@@ -88,17 +88,17 @@ Partial Public Class QuotationRepModule
             SQuery1 = SQuery1 & ""
 
         ElseIf ReportFilters(0) = "GROUP" Then 'for group
-            SQuery1 = SQuery1 & " and  partycode in (select code from master1 where parentgrp in (" & ObjMasterService.MasterName2Code(ReportFilters(1), 1, 0) & "))"
+            SQuery1 = SQuery1 & " and  partycode in (select code from master1 where parentgrp in (" & MasterData.MasterName2Code(ReportFilters(1), 1, 0) & "))"
 
         ElseIf ReportFilters(0) = "ONE" Then 'for one account
-            SQuery1 = SQuery1 & " and partycode = " & ObjMasterService.MasterName2Code(ReportFilters(2), 2, 0) & ""
+            SQuery1 = SQuery1 & " and partycode = " & MasterData.MasterName2Code(ReportFilters(2), 2, 0) & ""
 
         ElseIf ReportFilters(0) = "SELECTED" Then
             SQuery1 = SQuery1 & " and partycode in (" & AppGlobals.TempSelectedAccount & ")"
 
         ElseIf ReportFilters(0) = "CATEGORY" Then 'for account category
 
-            SQuery1 = SQuery1 & " and partycode in(select mastercode from mastercategory where catecode in (" & ObjMasterService.MasterName2Code(ReportFilters(2), 101, 0) & "))"
+            SQuery1 = SQuery1 & " and partycode in(select mastercode from mastercategory where catecode in (" & MasterData.MasterName2Code(ReportFilters(2), 101, 0) & "))"
 
         End If
 
@@ -109,7 +109,7 @@ Partial Public Class QuotationRepModule
 
         Dim RsType As New Recordset
 
-        RsType = ObjExecuteQuery.RunSqlQueryReturn(SQuery1, 1)
+        RsType = QueryExecutor.RunSqlQueryReturn(SQuery1, 1)
 
 
         ' The counter is 1-based so the bar reaches 100 on the last party. With 4 parties it shows
@@ -132,7 +132,7 @@ Partial Public Class QuotationRepModule
 
             Dim rstype2 As New Recordset
 
-            rstype2 = ObjExecuteQuery.RunSqlQueryReturn(Squery, 1)
+            rstype2 = QueryExecutor.RunSqlQueryReturn(Squery, 1)
 
 
             While Not rstype2.EOF
@@ -163,7 +163,7 @@ Partial Public Class QuotationRepModule
                     Squery1 = Squery1 & " group by dated,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype  ) as v order by partycode,price asc"
                     Dim RsType1 As New Recordset
 
-                    RsType1 = ObjExecuteQuery.RunSqlQueryReturn(Squery1, 1)
+                    RsType1 = QueryExecutor.RunSqlQueryReturn(Squery1, 1)
 
                     While Not RsType1.EOF
                         BItems(0) = ""

@@ -52,9 +52,9 @@ Partial Public Class QuotationRepModule
         ' For "ONE", the parameter group comes from the named master. For "GROUP", the group code
         ' is used directly.
         If ReportFilters(0) = "ONE" Then
-            ParGrpCode = EN.MasterCode2ParGrpCode(EN.MasterName2Code(ReportFilters(2), 6, 0))
+            ParGrpCode = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6, 0))
         ElseIf ReportFilters(0) = "GROUP" Then
-            ParGrpCode = EN.MasterName2Code(ReportFilters(1), 5, 0)
+            ParGrpCode = MasterData.MasterName2Code(ReportFilters(1), 5, 0)
         End If
         udtConfigMaster = MCFG.LoadItemGrpMaster(ParGrpCode)
         ' A configuration kept per group drops the group code, so LoadConfigParameter receives -1.
@@ -64,7 +64,7 @@ Partial Public Class QuotationRepModule
         ' Filters covering several accounts use -1, since no single group applies.
         If ReportFilters(0) = "ALL" Or ReportFilters(0) = "SELECTED" Or ReportFilters(0) = "CATEGORY" Then ParGrpCode = -1
         ' GrpPara.SrNo decides how many parameter columns (P1 to P5) the header and every row use.
-        GrpPara = ParaConfig.LoadConfigParameter(ParGrpCode)
+        GrpPara = Configuration.LoadConfigParameter(ParGrpCode)
         MastList.Columns.Add("Date", 80, HorizontalAlignment.Left)
         MastList.Columns.Add("Vch. No.", 80, HorizontalAlignment.Center)
         MastList.Columns.Add("Party", 80, HorizontalAlignment.Left)
@@ -118,14 +118,14 @@ Partial Public Class QuotationRepModule
             MastList.Columns.Add("Cleared Qty", 100, HorizontalAlignment.Right)
             MastList.Columns.Add("Pending Qty", 100, HorizontalAlignment.Right)
             If ReportFilters(17) = "Y" Then MastList.Columns.Add("Main Price", 100, HorizontalAlignment.Right)
-            If BCFG.AltUnit Then
+            If InventorySettings.AltUnit Then
                 MastList.Columns.Add("Alt. Unit", 80, HorizontalAlignment.Left)
                 MastList.Columns.Add("Qty.", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Cleared Qty", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Pending Qty", 100, HorizontalAlignment.Right)
                 If ReportFilters(17) = "Y" Then MastList.Columns.Add("Alt. Price", 100, HorizontalAlignment.Right)
             End If
-            If BCFG.SubUnit Then
+            If InventorySettings.SubUnit Then
                 MastList.Columns.Add("Sub. Unit", 80, HorizontalAlignment.Left)
                 MastList.Columns.Add("Qty.", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Cleared Qty", 100, HorizontalAlignment.Right)
@@ -150,8 +150,8 @@ Partial Public Class QuotationRepModule
             MastList.Columns.Add("Adj. By", 100, HorizontalAlignment.Center)
             If ReportFilters(16) = "All" Then
                 MastList.Columns.Add("Main Adj. Qty", 100, HorizontalAlignment.Right)
-                If BCFG.AltUnit Then MastList.Columns.Add("Alt. Adj. Qty", 100, HorizontalAlignment.Right)
-                If BCFG.SubUnit Then MastList.Columns.Add("Sub. Adj. Qty", 100, HorizontalAlignment.Right)
+                If InventorySettings.AltUnit Then MastList.Columns.Add("Alt. Adj. Qty", 100, HorizontalAlignment.Right)
+                If InventorySettings.SubUnit Then MastList.Columns.Add("Sub. Adj. Qty", 100, HorizontalAlignment.Right)
             Else
                 MastList.Columns.Add("Adj. Qty", 100, HorizontalAlignment.Right)
             End If
@@ -228,7 +228,7 @@ Partial Public Class QuotationRepModule
         ' The series filter compares against the literal "--All Series--" text, which must match
         ' the selector exactly.
         If ReportFilters(12) <> "--All Series--" Then
-            tString = tString & " vchcode in (select vchcode from tran1 where seriescode = " & EN.MasterSeriesName2Code(ReportFilters(12), 26) & ") and "
+            tString = tString & " vchcode in (select vchcode from tran1 where seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(12), 26) & ") and "
         End If
         If ReportFilters(3) = "ALL" Then
             tString = tString & ""
@@ -237,11 +237,11 @@ Partial Public Class QuotationRepModule
             ' comma. The trailing -1 keeps the IN list from being empty.
             tString = tString & " itemcode in (select code from master1 where parentgrp in (" & SelectedGroupList(ReportFilters(4)) & "-1)) and  "
         ElseIf ReportFilters(3) = "ONE" Then
-            tString = tString & " itemcode = " & EN.MasterName2Code(ReportFilters(5), 6, 0) & " and "
+            tString = tString & " itemcode = " & MasterData.MasterName2Code(ReportFilters(5), 6, 0) & " and "
         ElseIf ReportFilters(3) = "SELECTED" Then
             tString = tString & " itemcode in ( " & AppGlobals.TempSelectedItem & ") and  "
         ElseIf ReportFilters(3) = "CATEGORY" Then
-            tString = tString & " itemcode in(select mastercode from mastercategory where catecode in (" & EN.MasterName2Code(ReportFilters(5), 121, 0) & ")) and "
+            tString = tString & " itemcode in(select mastercode from mastercategory where catecode in (" & MasterData.MasterName2Code(ReportFilters(5), 121, 0) & ")) and "
         End If
         If ReportFilters(0) = "ALL" Then
             tString = tString & ""
@@ -254,14 +254,14 @@ Partial Public Class QuotationRepModule
         ElseIf ReportFilters(0) = "SELECTED" Then
             tString = tString & " partycode in (" & AppGlobals.TempSelectedAccount & ") and "
         ElseIf ReportFilters(0) = "CATEGORY" Then
-            tString = tString & " partycode in(select mastercode from mastercategory where catecode in (" & EN.MasterName2Code(ReportFilters(2), 101, 0) & ")) and "
+            tString = tString & " partycode in(select mastercode from mastercategory where catecode in (" & MasterData.MasterName2Code(ReportFilters(2), 101, 0) & ")) and "
         End If
         ' The bin or machine filter applies only when bins are enabled. The header still shows the
         ' chosen value when they are not.
-        If BCFG.EnableBin Then
+        If InventorySettings.EnableBin Then
             If ReportFilters(9) = "ALL" Then tString = tString & "" _
-                Else If ReportFilters(9) = "Under MC" Then tString = tString & " mccode = " & EN.MasterName2Code(ReportFilters(10), 11, 0) & " and  " _
-                Else If ReportFilters(9) = "ONE" Then tString = tString & " Bincode = " & EN.MasterName2Code(ReportFilters(11), 130, 0) & " and  "
+                Else If ReportFilters(9) = "Under MC" Then tString = tString & " mccode = " & MasterData.MasterName2Code(ReportFilters(10), 11, 0) & " and  " _
+                Else If ReportFilters(9) = "ONE" Then tString = tString & " Bincode = " & MasterData.MasterName2Code(ReportFilters(11), 130, 0) & " and  "
         End If
         If ReportFilters(6) = "ALL" Then
             tString = tString & ""
@@ -281,7 +281,7 @@ Partial Public Class QuotationRepModule
         ' voucher and party depends on that.
         tString = tString & " order by vchno,itemcode "
         rsTemp = New Recordset
-        rsTemp = QueryExec.RunSqlQueryReturn(tString, 1)
+        rsTemp = QueryExecutor.RunSqlQueryReturn(tString, 1)
         i = 1
         Do While rsTemp.EOF = False
             If AppGlobals.reportAbort = True Then
@@ -395,39 +395,39 @@ Partial Public Class QuotationRepModule
 
                 If ReportFilters(20) = "Y" Then
                     If GrpPara.SrNo = 1 Then
-                        EleString(ReportRowcount) = EN.MasterParameterCode2Name(rsTemp.Fields("para1").Value)
+                        EleString(ReportRowcount) = MasterData.MasterParameterCode2Name(rsTemp.Fields("para1").Value)
                         ReportRowcount = ReportRowcount + 1
                     ElseIf GrpPara.SrNo = 2 Then
-                        EleString(ReportRowcount) = EN.MasterParameterCode2Name(rsTemp.Fields("para1").Value)
+                        EleString(ReportRowcount) = MasterData.MasterParameterCode2Name(rsTemp.Fields("para1").Value)
                         ReportRowcount = ReportRowcount + 1
-                        EleString(ReportRowcount) = EN.MasterParameterCode2Name(rsTemp.Fields("para2").Value)
+                        EleString(ReportRowcount) = MasterData.MasterParameterCode2Name(rsTemp.Fields("para2").Value)
                         ReportRowcount = ReportRowcount + 1
                     ElseIf GrpPara.SrNo = 3 Then
-                        EleString(ReportRowcount) = EN.MasterParameterCode2Name(rsTemp.Fields("para1").Value)
+                        EleString(ReportRowcount) = MasterData.MasterParameterCode2Name(rsTemp.Fields("para1").Value)
                         ReportRowcount = ReportRowcount + 1
-                        EleString(ReportRowcount) = EN.MasterParameterCode2Name(rsTemp.Fields("para2").Value)
+                        EleString(ReportRowcount) = MasterData.MasterParameterCode2Name(rsTemp.Fields("para2").Value)
                         ReportRowcount = ReportRowcount + 1
-                        EleString(ReportRowcount) = EN.MasterParameterCode2Name(rsTemp.Fields("para3").Value)
+                        EleString(ReportRowcount) = MasterData.MasterParameterCode2Name(rsTemp.Fields("para3").Value)
                         ReportRowcount = ReportRowcount + 1
                     ElseIf GrpPara.SrNo = 4 Then
-                        EleString(ReportRowcount) = EN.MasterParameterCode2Name(rsTemp.Fields("para1").Value)
+                        EleString(ReportRowcount) = MasterData.MasterParameterCode2Name(rsTemp.Fields("para1").Value)
                         ReportRowcount = ReportRowcount + 1
-                        EleString(ReportRowcount) = EN.MasterParameterCode2Name(rsTemp.Fields("para2").Value)
+                        EleString(ReportRowcount) = MasterData.MasterParameterCode2Name(rsTemp.Fields("para2").Value)
                         ReportRowcount = ReportRowcount + 1
-                        EleString(ReportRowcount) = EN.MasterParameterCode2Name(rsTemp.Fields("para3").Value)
+                        EleString(ReportRowcount) = MasterData.MasterParameterCode2Name(rsTemp.Fields("para3").Value)
                         ReportRowcount = ReportRowcount + 1
-                        EleString(ReportRowcount) = EN.MasterParameterCode2Name(rsTemp.Fields("para4").Value)
+                        EleString(ReportRowcount) = MasterData.MasterParameterCode2Name(rsTemp.Fields("para4").Value)
                         ReportRowcount = ReportRowcount + 1
                     ElseIf GrpPara.SrNo = 5 Then
-                        EleString(ReportRowcount) = EN.MasterParameterCode2Name(rsTemp.Fields("para1").Value)
+                        EleString(ReportRowcount) = MasterData.MasterParameterCode2Name(rsTemp.Fields("para1").Value)
                         ReportRowcount = ReportRowcount + 1
-                        EleString(ReportRowcount) = EN.MasterParameterCode2Name(rsTemp.Fields("para2").Value)
+                        EleString(ReportRowcount) = MasterData.MasterParameterCode2Name(rsTemp.Fields("para2").Value)
                         ReportRowcount = ReportRowcount + 1
-                        EleString(ReportRowcount) = EN.MasterParameterCode2Name(rsTemp.Fields("para3").Value)
+                        EleString(ReportRowcount) = MasterData.MasterParameterCode2Name(rsTemp.Fields("para3").Value)
                         ReportRowcount = ReportRowcount + 1
-                        EleString(ReportRowcount) = EN.MasterParameterCode2Name(rsTemp.Fields("para4").Value)
+                        EleString(ReportRowcount) = MasterData.MasterParameterCode2Name(rsTemp.Fields("para4").Value)
                         ReportRowcount = ReportRowcount + 1
-                        EleString(ReportRowcount) = EN.MasterParameterCode2Name(rsTemp.Fields("para5").Value)
+                        EleString(ReportRowcount) = MasterData.MasterParameterCode2Name(rsTemp.Fields("para5").Value)
                         ReportRowcount = ReportRowcount + 1
                     End If
                 End If
@@ -460,7 +460,7 @@ Partial Public Class QuotationRepModule
                         EleString(ReportRowcount) = TwoDecimalPlaces(rsTemp.Fields("amount").Value / rsTemp.Fields("mainqty").Value, 2)
                         ReportRowcount = ReportRowcount + 1
                     End If
-                    If BCFG.AltUnit Then
+                    If InventorySettings.AltUnit Then
                         EleString(ReportRowcount) = rsTemp.Fields("aUnit").Value
                         ReportRowcount = ReportRowcount + 1
                         EleString(ReportRowcount) = TwoDecimalPlaces(rsTemp.Fields("altqty").Value, 2)
@@ -486,7 +486,7 @@ Partial Public Class QuotationRepModule
                             ReportRowcount = ReportRowcount + 1
                         End If
                     End If
-                    If BCFG.SubUnit Then
+                    If InventorySettings.SubUnit Then
                         EleString(ReportRowcount) = rsTemp.Fields("sUnit").Value
                         ReportRowcount = ReportRowcount + 1
                         EleString(ReportRowcount) = TwoDecimalPlaces(rsTemp.Fields("subqty").Value, 2)
@@ -555,7 +555,7 @@ Partial Public Class QuotationRepModule
                 Else
                     ' Tag fields are positional and separated by ';'. A party, item, machine or
                     ' bin name containing ';' shifts every later field.
-                    Item.Tag = "PurchaseQuotationdet;" & rsTemp.Fields("partyName").Value & ";" & rsTemp.Fields("itemName").Value & ";" & EN.MasterCode2Name(rsTemp.Fields("mccode").Value) & ";" & EN.MasterCode2Name(rsTemp.Fields("bincode").Value) & ";" & rsTemp.Fields("vchcode").Value & ";" & ReportFilters(13) & ";" & ReportFilters(14) & ";" & ReportFilters(15) & ";" & ReportFilters(16) & ";" & ReportFilters(17) & ";" & rsTemp.Fields("rectype").Value & ";" & ReportFilters(20) & ";"
+                    Item.Tag = "PurchaseQuotationdet;" & rsTemp.Fields("partyName").Value & ";" & rsTemp.Fields("itemName").Value & ";" & MasterData.MasterCode2Name(rsTemp.Fields("mccode").Value) & ";" & MasterData.MasterCode2Name(rsTemp.Fields("bincode").Value) & ";" & rsTemp.Fields("vchcode").Value & ";" & ReportFilters(13) & ";" & ReportFilters(14) & ";" & ReportFilters(15) & ";" & ReportFilters(16) & ";" & ReportFilters(17) & ";" & rsTemp.Fields("rectype").Value & ";" & ReportFilters(20) & ";"
                 End If
                 MastList.Items.Add(Item)
                 If ReportFilters(18) = "Y" Then
@@ -567,7 +567,7 @@ Partial Public Class QuotationRepModule
                     tString = tString & " amount,narration  from VchItemRef where RefCode =" & rsTemp.Fields("refcode").Value & " and method =2 "
                     tString = tString & "  and dated>=" & CDate(ReportFilters(13)).ToSqlDateString(0, False) & "  and dated<=" & CDate(ReportFilters(14)).ToSqlDateString(0, False) & ""
                     Dim rsTemp1 As Recordset = New Recordset
-                    rsTemp1 = QueryExec.RunSqlQueryReturn(tString, 1)
+                    rsTemp1 = QueryExecutor.RunSqlQueryReturn(tString, 1)
                     Do While rsTemp1.EOF = False
                         If AppGlobals.reportAbort = True Then
                             rsTemp1.Close()
@@ -662,7 +662,7 @@ Partial Public Class QuotationRepModule
                                 EleString(ReportRowcount) = ""
                                 ReportRowcount = ReportRowcount + 1
                             End If
-                            If BCFG.AltUnit Then
+                            If InventorySettings.AltUnit Then
                                 EleString(ReportRowcount) = ""
                                 ReportRowcount = ReportRowcount + 1
                                 EleString(ReportRowcount) = ""
@@ -676,7 +676,7 @@ Partial Public Class QuotationRepModule
                                     ReportRowcount = ReportRowcount + 1
                                 End If
                             End If
-                            If BCFG.SubUnit Then
+                            If InventorySettings.SubUnit Then
                                 EleString(ReportRowcount) = ""
                                 ReportRowcount = ReportRowcount + 1
                                 EleString(ReportRowcount) = ""
@@ -716,7 +716,7 @@ Partial Public Class QuotationRepModule
                         ReportRowcount = ReportRowcount + 1
                         ' Adj. By shows the short name of the voucher type that made the
                         ' adjustment.
-                        EleString(ReportRowcount) = EN.Vchtype2ShortName(rsTemp1.Fields("vchtype").Value)
+                        EleString(ReportRowcount) = MasterData.Vchtype2ShortName(rsTemp1.Fields("vchtype").Value)
                         ReportRowcount = ReportRowcount + 1
                         If ReportFilters(16) = "All" Then
                             If IsDBNull(rsTemp1.Fields("mainqty").Value) = False Then
@@ -727,7 +727,7 @@ Partial Public Class QuotationRepModule
                                 Throw_Total_Footer(ReportRowcount) = TwoDecimalPlaces(CDbl(Throw_Total_Footer(ReportRowcount)) + CDbl(rsTemp1.Fields("mainqty").Value * -1), 2)
                             End If
                             ReportRowcount = ReportRowcount + 1
-                            If BCFG.AltUnit Then
+                            If InventorySettings.AltUnit Then
                                 If IsDBNull(rsTemp1.Fields("altqty").Value) = False Then
                                     EleString(ReportRowcount) = TwoDecimalPlaces(rsTemp1.Fields("altqty").Value * -1, 2)
                                     If Len(Trim(Throw_Total_Footer(ReportRowcount))) = 0 Then Throw_Total_Footer(ReportRowcount) = 0
@@ -735,7 +735,7 @@ Partial Public Class QuotationRepModule
                                 End If
                                 ReportRowcount = ReportRowcount + 1
                             End If
-                            If BCFG.SubUnit Then
+                            If InventorySettings.SubUnit Then
                                 If IsDBNull(rsTemp1.Fields("subqty").Value) = False Then
                                     EleString(ReportRowcount) = TwoDecimalPlaces(rsTemp1.Fields("subqty").Value * -1, 2)
                                     If Len(Trim(Throw_Total_Footer(ReportRowcount))) = 0 Then Throw_Total_Footer(ReportRowcount) = 0

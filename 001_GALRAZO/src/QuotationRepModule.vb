@@ -44,8 +44,8 @@ Partial Public Class QuotationRepModule
             Dim AccPCG As Double = -1
             Dim tmpMatserItemGrp As MasterConfig.udtMasterItemGrp
             Dim tmpparcode As Long = -1
-            If ReportFilters(0) = "ONE" Then tmpparcode = gMasterService.MasterCode2ParGrpCode(gMasterService.MasterName2Code(ReportFilters(2), 6))
-            If ReportFilters(0) = "GROUP" Then tmpparcode = gMasterService.MasterName2Code(ReportFilters(1), 5)
+            If ReportFilters(0) = "ONE" Then tmpparcode = MasterData.MasterCode2ParGrpCode(MasterData.MasterName2Code(ReportFilters(2), 6))
+            If ReportFilters(0) = "GROUP" Then tmpparcode = MasterData.MasterName2Code(ReportFilters(1), 5)
             tmpMatserItemGrp = gItemGrpService.LoadItemGrpMaster(tmpparcode)
             ' Item group configuration applies only to ONE or GROUP party filters whose group has
             ' a nonzero ParameterConfigType. Otherwise -1 is passed to LoadConfigParameter.
@@ -179,21 +179,21 @@ Partial Public Class QuotationRepModule
 
             ' "--All Series--" means no series filter; any other text is resolved to a series
             ' code.
-            If ReportFilters(12) = "--All Series--" Then SqlStr = SqlStr & "" Else SqlStr = SqlStr & " vchcode in (select vchcode from tran1 where seriescode = " & gMasterService.MasterSeriesName2Code(ReportFilters(12), 26) & ") and "
-            If ReportFilters(3) = "ALL" Then SqlStr = SqlStr & "" Else If ReportFilters(3) = "GROUP" Then SqlStr = SqlStr & " itemcode in (select code from master1 where parentgrp in (" & GetAccPcgString(ReportFilters(4)) & "-1)) and  " Else If ReportFilters(3) = "ONE" Then SqlStr = SqlStr & " itemcode = " & gMasterService.MasterName2Code(ReportFilters(5), 6) & " and "
+            If ReportFilters(12) = "--All Series--" Then SqlStr = SqlStr & "" Else SqlStr = SqlStr & " vchcode in (select vchcode from tran1 where seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(12), 26) & ") and "
+            If ReportFilters(3) = "ALL" Then SqlStr = SqlStr & "" Else If ReportFilters(3) = "GROUP" Then SqlStr = SqlStr & " itemcode in (select code from master1 where parentgrp in (" & GetAccPcgString(ReportFilters(4)) & "-1)) and  " Else If ReportFilters(3) = "ONE" Then SqlStr = SqlStr & " itemcode = " & MasterData.MasterName2Code(ReportFilters(5), 6) & " and "
             ' TempSelectedItem is pasted into the IN list as it stands, so it must hold a
             ' comma-separated list of codes. The same holds for TempSelectedAccount and
             ' TempSelectedMC.
             If ReportFilters(3) = "SELECTED" Then SqlStr = SqlStr & " itemcode in ( " & AppGlobals.TempSelectedItem & ") and  "
-            If ReportFilters(3) = "CATEGORY" Then SqlStr = SqlStr & " itemcode in(select mastercode from mastercategory where catecode in (" & gMasterService.MasterName2Code(ReportFilters(5), 121) & ")) and "
+            If ReportFilters(3) = "CATEGORY" Then SqlStr = SqlStr & " itemcode in(select mastercode from mastercategory where catecode in (" & MasterData.MasterName2Code(ReportFilters(5), 121) & ")) and "
             ' A single party or MC name matches either name or alias, with single quotes doubled
             ' for the SQL literal.
             If ReportFilters(0) = "ALL" Then SqlStr = SqlStr & "" Else If ReportFilters(0) = "GROUP" Then SqlStr = SqlStr & " partycode in (select code from master1 where mastertype=2 and parentgrp in (" & GetLPGString(ReportFilters(1), False) & "-1)) and " Else If ReportFilters(0) = "ONE" Then SqlStr = SqlStr & " partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(ReportFilters(2), "'", "''") & "' or alias='" & Replace(ReportFilters(2), "'", "''") & "') ) and "
             If ReportFilters(0) = "SELECTED" Then SqlStr = SqlStr & " partycode in (" & AppGlobals.TempSelectedAccount & ") and "
-            If ReportFilters(0) = "CATEGORY" Then SqlStr = SqlStr & " partycode in(select mastercode from mastercategory where catecode in (" & gMasterService.MasterName2Code(ReportFilters(2), 101) & ")) and "
+            If ReportFilters(0) = "CATEGORY" Then SqlStr = SqlStr & " partycode in(select mastercode from mastercategory where catecode in (" & MasterData.MasterName2Code(ReportFilters(2), 101) & ")) and "
             ' The whole bin chain runs only when bins are enabled. "Under MC" filters by mccode
             ' here, independently of the MC filter on the next line.
-            If gItemConfig.EnableBin Then If ReportFilters(9) = "ALL" Then SqlStr = SqlStr & "" Else If ReportFilters(9) = "Under MC" Then SqlStr = SqlStr & " mccode = " & gMasterService.MasterName2Code(ReportFilters(10), 11) & " and  " Else If ReportFilters(9) = "ONE" Then SqlStr = SqlStr & " Bincode = " & gMasterService.MasterName2Code(ReportFilters(11), 130) & " and  "
+            If gItemConfig.EnableBin Then If ReportFilters(9) = "ALL" Then SqlStr = SqlStr & "" Else If ReportFilters(9) = "Under MC" Then SqlStr = SqlStr & " mccode = " & MasterData.MasterName2Code(ReportFilters(10), 11) & " and  " Else If ReportFilters(9) = "ONE" Then SqlStr = SqlStr & " Bincode = " & MasterData.MasterName2Code(ReportFilters(11), 130) & " and  "
             If ReportFilters(6) = "ALL" Then SqlStr = SqlStr & "" Else If ReportFilters(6) = "GROUP" Then SqlStr = SqlStr & " mccode in (select code from master1 where mastertype=11 and parentgrp in (" & getMCString(ReportFilters(7)) & "-1)) and " Else If ReportFilters(6) = "ONE" Then SqlStr = SqlStr & " mccode in (select code from master1 where  mastertype=11  and (name='" & Replace(ReportFilters(8), "'", "''") & "' or alias= '" & Replace(ReportFilters(8), "'", "''") & "') ) and " Else If ReportFilters(6) = "SELECTED" Then SqlStr = SqlStr & " mccode in (" & AppGlobals.TempSelectedMC & ") and "
             ' Method 1 rows are the quotation lines themselves; the adjustment sums above pick up
             ' method 2 rows through RefCode.
@@ -208,7 +208,7 @@ Partial Public Class QuotationRepModule
             ' repeat or split those headers.
             SqlStr = SqlStr & "  group by dated,duedate,vchno,partyName,partycode,itemName,itemcode,saleman1, saleman2, saleman3,mUnit,aUnit,sUnit,vchcode,vchtype,series,bincode,mccode,rectype,PostApprovalStatus  order by vchno,itemcode"
             RsReport = New ADODB.Recordset
-            RsReport = gDbTransaction.RunSqlQueryReturn(SqlStr, 1)
+            RsReport = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
             cnt = 1
             While RsReport.EOF = False
                 If AppGlobals.reportAbort = True Then MastList.EndUpdate() : Exit Sub
@@ -307,76 +307,76 @@ Partial Public Class QuotationRepModule
                     If ReportFilters(16) = "All" Then
                         PrnLine(PLine) = RsReport("mUnit").Value
                         PLine = PLine + 1
-                        PrnLine(PLine) = RoundToString(RsReport("mainqty1").Value, gCurrency.CurrencyDecimalPlace)
+                        PrnLine(PLine) = RoundToString(RsReport("mainqty1").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         ' Throw_Total_Footer holds one running total per column index as a string.
                         ' A blank slot is seeded with 0 so the addition starts from a number.
                         If VB.Len(VB.Trim(Throw_Total_Footer(PLine))) = 0 Then Throw_Total_Footer(PLine) = 0
-                        Throw_Total_Footer(PLine) = RoundToString(Throw_Total_Footer(PLine) + RsReport("mainqty1").Value, gCurrency.CurrencyDecimalPlace)
+                        Throw_Total_Footer(PLine) = RoundToString(Throw_Total_Footer(PLine) + RsReport("mainqty1").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         PLine = PLine + 1
                         If IsDBNull(RsReport("mainAdj1").Value) = False Then
-                            PrnLine(PLine) = RoundToString(RsReport("mainAdj1").Value * -1, gcurrency.CurrencyDecimalPlace)
+                            PrnLine(PLine) = RoundToString(RsReport("mainAdj1").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                             If VB.Len(VB.Trim(Throw_Total_Footer(PLine))) = 0 Then Throw_Total_Footer(PLine) = 0
-                            Throw_Total_Footer(PLine) = RoundToString(Throw_Total_Footer(PLine) + RsReport("mainAdj1").Value * -1, gcurrency.CurrencyDecimalPlace)
+                            Throw_Total_Footer(PLine) = RoundToString(Throw_Total_Footer(PLine) + RsReport("mainAdj1").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                         End If
                         PLine = PLine + 1
                         If IsDBNull(RsReport("mainPend1").Value) = False Then
-                            PrnLine(PLine) = RoundToString(RsReport("mainPend1").Value, gcurrency.CurrencyDecimalPlace)
+                            PrnLine(PLine) = RoundToString(RsReport("mainPend1").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                             If VB.Len(VB.Trim(Throw_Total_Footer(PLine))) = 0 Then Throw_Total_Footer(PLine) = 0
-                            Throw_Total_Footer(PLine) = RoundToString(Throw_Total_Footer(PLine) + RsReport("mainPend1").Value, gcurrency.CurrencyDecimalPlace)
+                            Throw_Total_Footer(PLine) = RoundToString(Throw_Total_Footer(PLine) + RsReport("mainPend1").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         End If
                         PLine = PLine + 1
                         If ReportFilters(17) = "Y" Then
                             ' Price is amount over quantity, e.g. amount 500 over 20 main units
                             ' gives 25. The alt and sub prices divide the same amount by their own
                             ' quantity. Price columns are not totalled.
-                            PrnLine(PLine) = RoundToString(RsReport("amount1").Value / RsReport("mainqty1").Value, gcurrency.CurrencyDecimalPlace)
+                            PrnLine(PLine) = RoundToString(RsReport("amount1").Value / RsReport("mainqty1").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                             PLine = PLine + 1
                         End If
                         If gItemConfig.AltUnit Then
                             PrnLine(PLine) = RsReport("aUnit").Value
                             PLine = PLine + 1
-                            PrnLine(PLine) = RoundToString(RsReport("altqty1").Value, gcurrency.CurrencyDecimalPlace)
+                            PrnLine(PLine) = RoundToString(RsReport("altqty1").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                             If VB.Len(VB.Trim(Throw_Total_Footer(PLine))) = 0 Then Throw_Total_Footer(PLine) = 0
-                            Throw_Total_Footer(PLine) = RoundToString(Throw_Total_Footer(PLine) + RsReport("altqty1").Value, gcurrency.CurrencyDecimalPlace)
+                            Throw_Total_Footer(PLine) = RoundToString(Throw_Total_Footer(PLine) + RsReport("altqty1").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                             PLine = PLine + 1
                             If IsDBNull(RsReport("altAdj1").Value) = False Then
-                                PrnLine(PLine) = RoundToString(RsReport("altAdj1").Value * -1, gcurrency.CurrencyDecimalPlace)
+                                PrnLine(PLine) = RoundToString(RsReport("altAdj1").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                 If VB.Len(VB.Trim(Throw_Total_Footer(PLine))) = 0 Then Throw_Total_Footer(PLine) = 0
-                                Throw_Total_Footer(PLine) = RoundToString(Throw_Total_Footer(PLine) + RsReport("altAdj1").Value * -1, gcurrency.CurrencyDecimalPlace)
+                                Throw_Total_Footer(PLine) = RoundToString(Throw_Total_Footer(PLine) + RsReport("altAdj1").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
                             PLine = PLine + 1
                             If IsDBNull(RsReport("altPend1").Value) = False Then
-                                PrnLine(PLine) = RoundToString(RsReport("altPend1").Value, gcurrency.CurrencyDecimalPlace)
+                                PrnLine(PLine) = RoundToString(RsReport("altPend1").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 If VB.Len(VB.Trim(Throw_Total_Footer(PLine))) = 0 Then Throw_Total_Footer(PLine) = 0
-                                Throw_Total_Footer(PLine) = RoundToString(Throw_Total_Footer(PLine) + RsReport("altPend1").Value, gcurrency.CurrencyDecimalPlace)
+                                Throw_Total_Footer(PLine) = RoundToString(Throw_Total_Footer(PLine) + RsReport("altPend1").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
                             PLine = PLine + 1
                             If ReportFilters(17) = "Y" Then
-                                PrnLine(PLine) = RoundToString(RsReport("amount1").Value / RsReport("altqty1").Value, gcurrency.CurrencyDecimalPlace)
+                                PrnLine(PLine) = RoundToString(RsReport("amount1").Value / RsReport("altqty1").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 PLine = PLine + 1
                             End If
                         End If
                         If gItemConfig.SubUnit Then
                             PrnLine(PLine) = RsReport("sUnit").Value
                             PLine = PLine + 1
-                            PrnLine(PLine) = RoundToString(RsReport("subqty1").Value, gcurrency.CurrencyDecimalPlace)
+                            PrnLine(PLine) = RoundToString(RsReport("subqty1").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                             If VB.Len(VB.Trim(Throw_Total_Footer(PLine))) = 0 Then Throw_Total_Footer(PLine) = 0
-                            Throw_Total_Footer(PLine) = RoundToString(Throw_Total_Footer(PLine) + RsReport("subqty1").Value, gcurrency.CurrencyDecimalPlace)
+                            Throw_Total_Footer(PLine) = RoundToString(Throw_Total_Footer(PLine) + RsReport("subqty1").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                             PLine = PLine + 1
                             If IsDBNull(RsReport("subAdj1").Value) = False Then
-                                PrnLine(PLine) = RoundToString(RsReport("subAdj1").Value * -1, gcurrency.CurrencyDecimalPlace)
+                                PrnLine(PLine) = RoundToString(RsReport("subAdj1").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                 If VB.Len(VB.Trim(Throw_Total_Footer(PLine))) = 0 Then Throw_Total_Footer(PLine) = 0
-                                Throw_Total_Footer(PLine) = RoundToString(Throw_Total_Footer(PLine) + RsReport("subAdj1").Value * -1, gcurrency.CurrencyDecimalPlace)
+                                Throw_Total_Footer(PLine) = RoundToString(Throw_Total_Footer(PLine) + RsReport("subAdj1").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
                             PLine = PLine + 1
                             If IsDBNull(RsReport("subPend1").Value) = False Then
-                                PrnLine(PLine) = RoundToString(RsReport("subPend1").Value, gcurrency.CurrencyDecimalPlace)
+                                PrnLine(PLine) = RoundToString(RsReport("subPend1").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 If VB.Len(VB.Trim(Throw_Total_Footer(PLine))) = 0 Then Throw_Total_Footer(PLine) = 0
-                                Throw_Total_Footer(PLine) = RoundToString(Throw_Total_Footer(PLine) + RsReport("subPend1").Value, gcurrency.CurrencyDecimalPlace)
+                                Throw_Total_Footer(PLine) = RoundToString(Throw_Total_Footer(PLine) + RsReport("subPend1").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
                             PLine = PLine + 1
                             If ReportFilters(17) = "Y" Then
-                                PrnLine(PLine) = RoundToString(RsReport("amount1").Value / RsReport("subqty1").Value, gcurrency.CurrencyDecimalPlace)
+                                PrnLine(PLine) = RoundToString(RsReport("amount1").Value / RsReport("subqty1").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 PLine = PLine + 1
                             End If
                         End If
@@ -384,34 +384,34 @@ Partial Public Class QuotationRepModule
                         ' column. In single-unit mode it appears only with prices.
                         PrnLine(PLine) = RsReport("amount1").Value
                         If VB.Len(VB.Trim(Throw_Total_Footer(PLine))) = 0 Then Throw_Total_Footer(PLine) = 0
-                        Throw_Total_Footer(PLine) = RoundToString(Throw_Total_Footer(PLine) + RsReport("amount1").Value, gcurrency.CurrencyDecimalPlace)
+                        Throw_Total_Footer(PLine) = RoundToString(Throw_Total_Footer(PLine) + RsReport("amount1").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         PLine = PLine + 1
                     Else
 
                         PrnLine(PLine) = RsReport("mUnit").Value
                         PLine = PLine + 1
-                        PrnLine(PLine) = RoundToString(RsReport("mainqty1").Value, gcurrency.CurrencyDecimalPlace)
+                        PrnLine(PLine) = RoundToString(RsReport("mainqty1").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         If VB.Len(VB.Trim(Throw_Total_Footer(PLine))) = 0 Then Throw_Total_Footer(PLine) = 0
-                        Throw_Total_Footer(PLine) = RoundToString(Throw_Total_Footer(PLine) + RsReport("mainqty1").Value, gcurrency.CurrencyDecimalPlace)
+                        Throw_Total_Footer(PLine) = RoundToString(Throw_Total_Footer(PLine) + RsReport("mainqty1").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         PLine = PLine + 1
                         If IsDBNull(RsReport("mainAdj1").Value) = False Then
-                            PrnLine(PLine) = RoundToString(RsReport("mainAdj1").Value * -1, gcurrency.CurrencyDecimalPlace)
+                            PrnLine(PLine) = RoundToString(RsReport("mainAdj1").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                             If VB.Len(VB.Trim(Throw_Total_Footer(PLine))) = 0 Then Throw_Total_Footer(PLine) = 0
-                            Throw_Total_Footer(PLine) = RoundToString(Throw_Total_Footer(PLine) + RsReport("mainAdj1").Value * -1, gcurrency.CurrencyDecimalPlace)
+                            Throw_Total_Footer(PLine) = RoundToString(Throw_Total_Footer(PLine) + RsReport("mainAdj1").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                         End If
                         PLine = PLine + 1
                         If IsDBNull(RsReport("mainPend1").Value) = False Then
-                            PrnLine(PLine) = RoundToString(RsReport("mainPend1").Value, gcurrency.CurrencyDecimalPlace)
+                            PrnLine(PLine) = RoundToString(RsReport("mainPend1").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                             If VB.Len(VB.Trim(Throw_Total_Footer(PLine))) = 0 Then Throw_Total_Footer(PLine) = 0
-                            Throw_Total_Footer(PLine) = RoundToString(Throw_Total_Footer(PLine) + RsReport("mainPend1").Value, gcurrency.CurrencyDecimalPlace)
+                            Throw_Total_Footer(PLine) = RoundToString(Throw_Total_Footer(PLine) + RsReport("mainPend1").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         End If
                         PLine = PLine + 1
                         If ReportFilters(17) = "Y" Then
-                            PrnLine(PLine) = RoundToString(RsReport("amount1").Value / RsReport("mainqty1").Value, gcurrency.CurrencyDecimalPlace)
+                            PrnLine(PLine) = RoundToString(RsReport("amount1").Value / RsReport("mainqty1").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                             PLine = PLine + 1
-                            PrnLine(PLine) = RoundToString(RsReport("amount1").Value, gcurrency.CurrencyDecimalPlace)
+                            PrnLine(PLine) = RoundToString(RsReport("amount1").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                             If VB.Len(VB.Trim(Throw_Total_Footer(PLine))) = 0 Then Throw_Total_Footer(PLine) = 0
-                            Throw_Total_Footer(PLine) = RoundToString(Throw_Total_Footer(PLine) + RsReport("amount1").Value, gcurrency.CurrencyDecimalPlace)
+                            Throw_Total_Footer(PLine) = RoundToString(Throw_Total_Footer(PLine) + RsReport("amount1").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                             PLine = PLine + 1
                         End If
                     End If
@@ -421,7 +421,7 @@ Partial Public Class QuotationRepModule
                     ' carrying names, codes, filters 13 to 17 and filter 20. Other lines carry
                     ' vchcode;series;vchtype. Both formats are semicolon-separated with a trailing
                     ' semicolon, and readers of Tag depend on the field order.
-                    If mainAdjqty <> 0 Then itmx.Tag = "PurchaseQuotationdet;" & RsReport("partyName").Value & ";" & RsReport("itemName").Value & ";" & gMasterService.MasterCode2Name(RsReport("mccode").Value) & ";" & gMasterService.MasterCode2Name(RsReport("bincode").Value) & ";" & RsReport("vchcode").Value & ";" & ReportFilters(13) & ";" & ReportFilters(14) & ";" & ReportFilters(15) & ";" & ReportFilters(16) & ";" & ReportFilters(17) & ";" & RsReport("rectype").Value & ";" & ReportFilters(20) & ";" Else : itmx.Tag = RsReport("vchcode").Value & ";" & RsReport("series").Value & ";" & RsReport("vchtype").Value & ";"
+                    If mainAdjqty <> 0 Then itmx.Tag = "PurchaseQuotationdet;" & RsReport("partyName").Value & ";" & RsReport("itemName").Value & ";" & MasterData.MasterCode2Name(RsReport("mccode").Value) & ";" & MasterData.MasterCode2Name(RsReport("bincode").Value) & ";" & RsReport("vchcode").Value & ";" & ReportFilters(13) & ";" & ReportFilters(14) & ";" & ReportFilters(15) & ";" & ReportFilters(16) & ";" & ReportFilters(17) & ";" & RsReport("rectype").Value & ";" & ReportFilters(20) & ";" Else : itmx.Tag = RsReport("vchcode").Value & ";" & RsReport("series").Value & ";" & RsReport("vchtype").Value & ";"
                     If ReportFilters(23) = "Y" And RsReport("PostApprovalStatus").Value = 0 Then itmx.ForeColor = Color.Maroon
                     MastList.Items.Add(itmx)
                     If ReportFilters(18) = "Y" Then
@@ -431,7 +431,7 @@ Partial Public Class QuotationRepModule
                         SqlStr = "    Select RefCode,vchcode,itemcode from VchItemRef where vchcode=" & RsReport("vchcode").Value & " and itemcode =" & RsReport("itemcode").Value & " and method=1"
                         Dim RsLineRef3 As ADODB.Recordset
                         RsLineRef3 = New ADODB.Recordset
-                        RsLineRef3 = gDbTransaction.RunSqlQueryReturn(SqlStr, 1)
+                        RsLineRef3 = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
                         While RsLineRef3.EOF = False
                             If AppGlobals.reportAbort = True Then MastList.EndUpdate() : Exit Sub
                             SqlStr = "   select dated,vchtype,vchcode, mainqty,itemcode,"
@@ -446,7 +446,7 @@ Partial Public Class QuotationRepModule
 
                             Dim RsReport1 As ADODB.Recordset
                             RsReport1 = New ADODB.Recordset
-                            RsReport1 = gDbTransaction.RunSqlQueryReturn(SqlStr, 1)
+                            RsReport1 = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
                             While RsReport1.EOF = False
                                 If AppGlobals.reportAbort = True Then MastList.EndUpdate() : Exit Sub
                                 PrnLine(0) = ""
@@ -538,7 +538,7 @@ Partial Public Class QuotationRepModule
                                 End If
                                 If AppGlobals.Comp_CompanyDateType = conFinYearRev Then PrnLine(PLine) = ConvertDate(RsReport1("dated").Value) Else PrnLine(PLine) = VB.Format(RsReport1("dated").Value, "dd-MM-yyyy")
                                 PLine = PLine + 1
-                                PrnLine(PLine) = gMasterService.Vchtype2ShortName(RsReport1("vchtype").Value)
+                                PrnLine(PLine) = MasterData.Vchtype2ShortName(RsReport1("vchtype").Value)
                                 PLine = PLine + 1
 
                                 If ReportFilters(16) = "All" Then
@@ -547,40 +547,40 @@ Partial Public Class QuotationRepModule
                                         ' the summary cleared columns are. They add into the
                                         ' footer totals of the adjustment columns, which are
                                         ' separate from the main quantity columns.
-                                        PrnLine(PLine) = RoundToString(RsReport1("mainqty").Value * -1, gcurrency.CurrencyDecimalPlace)
+                                        PrnLine(PLine) = RoundToString(RsReport1("mainqty").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                         If VB.Len(VB.Trim(Throw_Total_Footer(PLine))) = 0 Then Throw_Total_Footer(PLine) = 0
-                                        Throw_Total_Footer(PLine) = RoundToString(Throw_Total_Footer(PLine) + RsReport1("mainqty").Value * -1, gcurrency.CurrencyDecimalPlace)
+                                        Throw_Total_Footer(PLine) = RoundToString(Throw_Total_Footer(PLine) + RsReport1("mainqty").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                     End If
                                     PLine = PLine + 1
                                     If gItemConfig.AltUnit Then
                                         If IsDBNull(RsReport1("altqty").Value) = False Then
-                                            PrnLine(PLine) = RoundToString(RsReport1("altqty").Value * -1, gcurrency.CurrencyDecimalPlace)
+                                            PrnLine(PLine) = RoundToString(RsReport1("altqty").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                             If VB.Len(VB.Trim(Throw_Total_Footer(PLine))) = 0 Then Throw_Total_Footer(PLine) = 0
-                                            Throw_Total_Footer(PLine) = RoundToString(Throw_Total_Footer(PLine) + RsReport1("altqty").Value * -1, gcurrency.CurrencyDecimalPlace)
+                                            Throw_Total_Footer(PLine) = RoundToString(Throw_Total_Footer(PLine) + RsReport1("altqty").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                         End If
                                         PLine = PLine + 1
                                     End If
                                     If gItemConfig.SubUnit Then
                                         If IsDBNull(RsReport1("subqty").Value) = False Then
-                                            PrnLine(PLine) = RoundToString(RsReport1("subqty").Value * -1, gcurrency.CurrencyDecimalPlace)
+                                            PrnLine(PLine) = RoundToString(RsReport1("subqty").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                             If VB.Len(VB.Trim(Throw_Total_Footer(PLine))) = 0 Then Throw_Total_Footer(PLine) = 0
-                                            Throw_Total_Footer(PLine) = RoundToString(Throw_Total_Footer(PLine) + RsReport1("subqty").Value * -1, gcurrency.CurrencyDecimalPlace)
+                                            Throw_Total_Footer(PLine) = RoundToString(Throw_Total_Footer(PLine) + RsReport1("subqty").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                         End If
                                         PLine = PLine + 1
                                     End If
                                 Else
                                     If IsDBNull(RsReport1("mainqty").Value) = False Then
-                                        PrnLine(PLine) = RoundToString(RsReport1("mainqty").Value * -1, gcurrency.CurrencyDecimalPlace)
+                                        PrnLine(PLine) = RoundToString(RsReport1("mainqty").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                         If VB.Len(VB.Trim(Throw_Total_Footer(PLine))) = 0 Then Throw_Total_Footer(PLine) = 0
-                                        Throw_Total_Footer(PLine) = RoundToString(Throw_Total_Footer(PLine) + RsReport1("mainqty").Value * -1, gcurrency.CurrencyDecimalPlace)
+                                        Throw_Total_Footer(PLine) = RoundToString(Throw_Total_Footer(PLine) + RsReport1("mainqty").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                     End If
                                     PLine = PLine + 1
                                 End If
 
                                 If ReportFilters(17) = "Y" Then
-                                    PrnLine(PLine) = RoundToString(RsReport1("amount").Value * -1, gcurrency.CurrencyDecimalPlace)
+                                    PrnLine(PLine) = RoundToString(RsReport1("amount").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If VB.Len(VB.Trim(Throw_Total_Footer(PLine))) = 0 Then Throw_Total_Footer(PLine) = 0
-                                    Throw_Total_Footer(PLine) = RoundToString(Throw_Total_Footer(PLine) + RsReport1("amount").Value * -1, gcurrency.CurrencyDecimalPlace)
+                                    Throw_Total_Footer(PLine) = RoundToString(Throw_Total_Footer(PLine) + RsReport1("amount").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                     PLine = PLine + 1
                                 End If
 

@@ -11,7 +11,7 @@ Public Class RecalculateBalance
         ' month cannot be swapped.
         Dim sql As String = "select NepaliDate from Nepalidate where Romandate = #" & Format(dated, "dd-MMM-yyyy") & "#"
 
-        Dim rs As ADODB.Recordset = AppGlobals.QueryExecutor2.RunNepaliSqlQueryReturn(sql)
+        Dim rs As ADODB.Recordset = AppGlobals.QueryExecutor.RunNepaliSqlQueryReturn(sql)
         If rs.RecordCount > 0 Then
             date1 = rs.Fields("NepaliDate").Value
         End If
@@ -76,7 +76,7 @@ ErrorSub:
         ' past the month's end resolves to the last day stored for that month. For example, day 32
         ' in a month stored up to day 30 gives day 30's date.
         Dim sstr As String = "SELECT top 1 RomanDate FROM Nepalidate where NepaliDay <= " & nepd & " and NepaliMonth = " & nepm & " and NepaliYear = " & nepy & "  order by Romandate desc  "
-        rs = AppGlobals.QueryExecutor2.RunNepaliSqlQueryReturn(sstr)
+        rs = AppGlobals.QueryExecutor.RunNepaliSqlQueryReturn(sstr)
         If rs.RecordCount > 0 Then
             ' The stored date becomes text through the current culture's date format.
             romrtn = rs.Fields("RomanDate").Value

@@ -17,7 +17,7 @@ Partial Public Class ReportTransactionList
             VRS.CursorLocation = ADODB.CursorLocationEnum.adUseClient
             Dim sql As String = "select top 1 p1 from master1 " & _
                                 " where mastertype=51 and code =" & CStr(CompanySettings.GeneralDetails.TagSeriesGroup) & " "
-            VRS = QueryRunner.RunSqlQueryReturn(sql, 1)
+            VRS = QueryExecutor.RunSqlQueryReturn(sql, 1)
             If VRS.RecordCount > 0 Then
                 GateType = VRS.Fields("p1").Value
             End If
@@ -75,7 +75,7 @@ Partial Public Class ReportTransactionList
         sql1 += "  group by vchcode ) as v  "
         Dim RS As ADODB.Recordset
         RS = New ADODB.Recordset
-        RS = QueryRunner.RunSqlQueryReturn(sql1, 1)
+        RS = QueryExecutor.RunSqlQueryReturn(sql1, 1)
         If RS.RecordCount > 0 Then
             entrycnt = RS.Fields("entryno").Value
         End If
@@ -111,7 +111,7 @@ Partial Public Class ReportTransactionList
 
         Dim RSL As ADODB.Recordset
         RSL = New ADODB.Recordset
-        RSL = QueryRunner.RunSqlQueryReturn(sql2, 1)
+        RSL = QueryExecutor.RunSqlQueryReturn(sql2, 1)
         Dim tmp1 As String = ""
 
         ai_TotalColumnCount_Set(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
@@ -166,7 +166,7 @@ Partial Public Class ReportTransactionList
                         BlankRow(_sum) = ""
                         _sum = _sum + 1
                     Else
-                        BlankRow(_sum) = MasterLookup.MasterCode2Name(RSL.Fields("MC").Value)
+                        BlankRow(_sum) = MasterData.MasterCode2Name(RSL.Fields("MC").Value)
                         _sum = _sum + 1
                     End If
                 End If
@@ -196,7 +196,7 @@ Partial Public Class ReportTransactionList
             BlankRow(_sum) = If(IsDBNull(RSL.Fields("unit").Value), "", RSL.Fields("unit").Value)
             _sum = _sum + 1
             If ReportFilters(4) = "Y" Then
-                BlankRow(_sum) = FormatDecimal(RSL.Fields("amount").Value, CurrencySettings.CurrencyDecimalPlace)
+                BlankRow(_sum) = FormatDecimal(RSL.Fields("amount").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                 If Len(Trim(Throw_Total_Footer(_sum))) = 0 Then
                     Throw_Total_Footer(_sum) = 0
                 End If

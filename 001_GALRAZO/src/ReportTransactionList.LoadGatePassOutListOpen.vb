@@ -35,7 +35,7 @@ Partial Public Class ReportTransactionList
             RsTemp = New ADODB.Recordset
             RsTemp.CursorLocation = ADODB.CursorLocationEnum.adUseClient
             tmpsrt = "select top 1 p1 from master1  where mastertype=51 and code =" & AppSettings.GeneralDetails.TagSeriesGroup & " "
-            RsTemp = QueryRunner.RunSqlQueryReturn(tmpsrt, 1)
+            RsTemp = QueryExecutor.RunSqlQueryReturn(tmpsrt, 1)
             If RsTemp.RecordCount > 0 Then
                 classificiation = RsTemp.Fields("p1").Value
             End If
@@ -99,7 +99,7 @@ Partial Public Class ReportTransactionList
         strsql = strsql & " and dated >= " & funcPutdate(CDate(ReportFilters.Item(0)), 0, False) & "  and dated <= " & funcPutdate(CDate(ReportFilters.Item(1)), 0, False) & " "
         strsql = strsql & "  group by vchcode ) as v  "
         rsEntry = New ADODB.Recordset
-        rsEntry = QueryRunner.RunSqlQueryReturn(strsql, 1)
+        rsEntry = QueryExecutor.RunSqlQueryReturn(strsql, 1)
         If rsEntry.RecordCount > 0 Then
             I = rsEntry.Fields("entryno").Value
         End If
@@ -134,7 +134,7 @@ Partial Public Class ReportTransactionList
         ' grouping in the loop depends on this.
         strsql1 = strsql1 & "  ) as v order by dated,vchno,vchcode,srno "
         rssales1 = New ADODB.Recordset
-        rssales1 = QueryRunner.RunSqlQueryReturn(strsql1, 1)
+        rssales1 = QueryExecutor.RunSqlQueryReturn(strsql1, 1)
 
         tmpstr = ""
 
@@ -205,7 +205,7 @@ Partial Public Class ReportTransactionList
                 If ReportFilters.Item(3) = "Y" Then
                     If IsDBNull(rssales1.Fields("MC").Value) = False Then
                         ' MC holds a master code that is resolved to a name here.
-                        Datas(J) = MasterLookup.MasterCode2Name(rssales1.Fields("MC").Value)
+                        Datas(J) = MasterData.MasterCode2Name(rssales1.Fields("MC").Value)
                         J = J + 1
                     Else
                         Datas(J) = ""
@@ -232,7 +232,7 @@ Partial Public Class ReportTransactionList
             Datas(J) = rssales1.Fields("itemName").Value
             J = J + 1
 
-            Datas(J) = FormatDecimal(rssales1.Fields("qty").Value, ItemSettings.QtyDecimal)
+            Datas(J) = FormatDecimal(rssales1.Fields("qty").Value, InventorySettings.QtyDecimal)
             ' Footer totals are indexed by the same column index as the cell, so each total
             ' sits under its column. An empty slot is seeded with 0 so that CDbl does not fail
             ' on a blank string.
@@ -246,13 +246,13 @@ Partial Public Class ReportTransactionList
             If ReportFilters.Item(4) = "Y" Then
                 ' Price is derived as amount / qty, e.g. 250 / 4 = 62.5 before rounding.
                 If CDbl(rssales1.Fields("qty").Value) <> 0 Then
-                    Datas(J) = funcrndoff(CDbl(rssales1.Fields("amount").Value / rssales1.Fields("qty").Value), ItemSettings.ItemPriceDecimal)
+                    Datas(J) = funcrndoff(CDbl(rssales1.Fields("amount").Value / rssales1.Fields("qty").Value), InventorySettings.ItemPriceDecimal)
                 Else
                     Datas(J) = ""
                 End If
                 J = J + 1
 
-                Datas(J) = funcrndoff(rssales1.Fields("amount").Value, CurrencySettings.CurrencyDecimalPlace)
+                Datas(J) = funcrndoff(rssales1.Fields("amount").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                 If VB.Len(VB.Trim(Throw_Total_Footer(J))) = 0 Then Throw_Total_Footer(J) = 0
                 Throw_Total_Footer(J) = funcrndoff(CDbl(Throw_Total_Footer(J)) + CDbl(rssales1.Fields("amount").Value), 2)
                 J = J + 1

@@ -37,7 +37,7 @@ Partial Public Class ReportTransactionList
             Dim rs9 As New ADODB.Recordset
             rs9.CursorLocation = ADODB.CursorLocationEnum.adUseClient
             Dim sqlstr As String = "select top 1 p1 from master1  where mastertype=51 and code =" & CompanySetup.GeneralDetails.TagSeriesGroup & " "
-            rs9 = ExecQuery.RunSqlQueryReturn(sqlstr, 1)
+            rs9 = QueryExecutor.RunSqlQueryReturn(sqlstr, 1)
             If rs9.RecordCount > 0 Then
                 strtmpseries = rs9.Fields("p1").Value
             End If
@@ -80,7 +80,7 @@ Partial Public Class ReportTransactionList
         ' shown; for example, OptFld = 3 shows the first three. Any value outside 1 to 20 leaves
         ' all twenty hidden.
         If ReportFilters(0) <> "--All Series--" Then
-            tmpOptionalName = modVoucherConfig.LoadVoucherSeriesConfig(MasterHelper.MasterSeriesName2Code(ReportFilters(0), AccountType), "OptionalWindow", 0)
+            tmpOptionalName = modVoucherConfig.LoadVoucherSeriesConfig(MasterData.MasterSeriesName2Code(ReportFilters(0), AccountType), "OptionalWindow", 0)
             If tmpOptionalName.OptFld = 1 Then
                 show1 = True
             ElseIf tmpOptionalName.OptFld = 2 Then
@@ -494,7 +494,7 @@ Partial Public Class ReportTransactionList
                 aSql45 = aSql45 & " and seriescode in (" & strtmpseries & ") "
             End If
         Else
-            aSql45 = aSql45 & " and seriescode = " & MasterHelper.MasterSeriesName2Code(ReportFilters(0), AccountType) & "  "
+            aSql45 = aSql45 & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(0), AccountType) & "  "
         End If
 
         ' Both ends of the date range are included.
@@ -507,7 +507,7 @@ Partial Public Class ReportTransactionList
         If ReportFilters(5) <> "All" Then
             rsEntryCount = AccountingVoucherUDT.RunParamQuery(aSql45, New Object() {CStr(ReportFilters(5))})
         Else
-            rsEntryCount = ExecQuery.RunSqlQueryReturn(aSql45, 1)
+            rsEntryCount = QueryExecutor.RunSqlQueryReturn(aSql45, 1)
         End If
         If rsEntryCount.RecordCount > 0 Then
             tmpentrycnt = rsEntryCount.Fields("entryno").Value
@@ -528,7 +528,7 @@ Partial Public Class ReportTransactionList
                 & " and vchtype=" & AccountType & ")  "
         End If
         If ReportFilters(0) <> "--All Series--" Then
-            sSql = sSql & "   and seriescode = " & MasterHelper.MasterSeriesName2Code(ReportFilters(0), AccountType) & " "
+            sSql = sSql & "   and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(0), AccountType) & " "
         Else
             If CompanySetup.GeneralDetails.EnableTagSeriesGroup = True Then
                 sSql = sSql & " and seriescode in (" & strtmpseries & ") "
@@ -573,7 +573,7 @@ Partial Public Class ReportTransactionList
         Dim tmpVchCode As Double = "99999999999.99"
         Dim rsListReport As ADODB.Recordset
         rsListReport = New ADODB.Recordset
-        rsListReport = ExecQuery.RunSqlQueryReturn(sSql, 1)
+        rsListReport = QueryExecutor.RunSqlQueryReturn(sSql, 1)
 
         Lbl_Header4.Text = "Series Name : " & ReportFilters(0)
 
@@ -630,7 +630,7 @@ Partial Public Class ReportTransactionList
                     Dim sSql7 As String
                     sSql7 = "select narration1 from tran1 "
                     sSql7 = sSql7 & " where  vchcode=" & tmpFirstPrev_Vchcode
-                    rs7 = ExecQuery.RunSqlQueryReturn(sSql7, 1)
+                    rs7 = QueryExecutor.RunSqlQueryReturn(sSql7, 1)
                     Dim locali As Long = 0
                     Do While Not rs7.EOF
                         For clr As Integer = 0 To UBound(tmpItemArr)
@@ -668,7 +668,7 @@ Partial Public Class ReportTransactionList
                     sSql9 = sSql9 & " where  vchcode=" & tmpFirstPrev_Vchcode
                     Dim localj As Long = 0
                     Dim rs9 As New ADODB.Recordset
-                    rs9 = ExecQuery.RunSqlQueryReturn(sSql9, 1)
+                    rs9 = QueryExecutor.RunSqlQueryReturn(sSql9, 1)
                     Do While Not rs9.EOF
                         For clr As Integer = 0 To UBound(tmpItemArr)
                             tmpItemArr(clr) = ""
@@ -762,34 +762,34 @@ Partial Public Class ReportTransactionList
             ' shows 250 under Debit with Credit blank, and 100 shows Debit blank and 100 under
             ' Credit.
             If AccountType = 17 Then
-                tmpItemArr(Opcnt) = FRound(rsListReport.Fields("Amount").Value * (-1), CurrencySetup.CurrencyDecimalPlace)
+                tmpItemArr(Opcnt) = FRound(rsListReport.Fields("Amount").Value * (-1), DefaultInfoSettings.CurrencyDecimalPlace)
                 ' Footer totals are kept by column position, so they line up with the list columns
                 ' only while the cells here are filled in column order. A blank footer cell is set
                 ' to 0 before adding, and the sum is rounded to the currency decimals after each
                 ' row.
                 If Len(Trim(Throw_Total_Footer(Opcnt))) = 0 Then Throw_Total_Footer(Opcnt) = 0
-                Throw_Total_Footer(Opcnt) = FRound(CDbl(Throw_Total_Footer(Opcnt)) + CDbl(rsListReport.Fields("Amount").Value * (-1)), CurrencySetup.CurrencyDecimalPlace)
+                Throw_Total_Footer(Opcnt) = FRound(CDbl(Throw_Total_Footer(Opcnt)) + CDbl(rsListReport.Fields("Amount").Value * (-1)), DefaultInfoSettings.CurrencyDecimalPlace)
                 Opcnt = Opcnt + 1
             ElseIf AccountType = 18 Then
-                tmpItemArr(Opcnt) = FRound(rsListReport.Fields("Amount").Value, CurrencySetup.CurrencyDecimalPlace)
+                tmpItemArr(Opcnt) = FRound(rsListReport.Fields("Amount").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                 If Len(Trim(Throw_Total_Footer(Opcnt))) = 0 Then Throw_Total_Footer(Opcnt) = 0
-                Throw_Total_Footer(Opcnt) = FRound(CDbl(Throw_Total_Footer(Opcnt)) + CDbl(rsListReport.Fields("Amount").Value), CurrencySetup.CurrencyDecimalPlace)
+                Throw_Total_Footer(Opcnt) = FRound(CDbl(Throw_Total_Footer(Opcnt)) + CDbl(rsListReport.Fields("Amount").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                 Opcnt = Opcnt + 1
             Else
                 If rsListReport.Fields("Amount").Value >= 0 Then
                     tmpItemArr(Opcnt) = ""
                     Opcnt = Opcnt + 1
 
-                    tmpItemArr(Opcnt) = FRound(rsListReport.Fields("Amount").Value, CurrencySetup.CurrencyDecimalPlace)
+                    tmpItemArr(Opcnt) = FRound(rsListReport.Fields("Amount").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(Opcnt))) = 0 Then Throw_Total_Footer(Opcnt) = 0
-                    Throw_Total_Footer(Opcnt) = FRound(CDbl(Throw_Total_Footer(Opcnt)) + CDbl(rsListReport.Fields("Amount").Value), CurrencySetup.CurrencyDecimalPlace)
+                    Throw_Total_Footer(Opcnt) = FRound(CDbl(Throw_Total_Footer(Opcnt)) + CDbl(rsListReport.Fields("Amount").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                     Opcnt = Opcnt + 1
 
                 ElseIf rsListReport.Fields("Amount").Value < 0 Then
 
-                    tmpItemArr(Opcnt) = FRound(rsListReport.Fields("Amount").Value * (-1), CurrencySetup.CurrencyDecimalPlace)
+                    tmpItemArr(Opcnt) = FRound(rsListReport.Fields("Amount").Value * (-1), DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(Opcnt))) = 0 Then Throw_Total_Footer(Opcnt) = 0
-                    Throw_Total_Footer(Opcnt) = FRound(CDbl(Throw_Total_Footer(Opcnt)) + CDbl(rsListReport.Fields("Amount").Value * (-1)), CurrencySetup.CurrencyDecimalPlace)
+                    Throw_Total_Footer(Opcnt) = FRound(CDbl(Throw_Total_Footer(Opcnt)) + CDbl(rsListReport.Fields("Amount").Value * (-1)), DefaultInfoSettings.CurrencyDecimalPlace)
                     Opcnt = Opcnt + 1
 
                     tmpItemArr(Opcnt) = ""
@@ -808,7 +808,7 @@ Partial Public Class ReportTransactionList
                 Dim aSql1 As String = "select * from vchotherinfo where vchcode=" & rsListReport.Fields("vchcode").Value & ""
 
                 Dim rs1 As New ADODB.Recordset
-                rs1 = ExecQuery.RunSqlQueryReturn(aSql1, 1)
+                rs1 = QueryExecutor.RunSqlQueryReturn(aSql1, 1)
 
                 If rs1.RecordCount > 0 Then
 
@@ -902,7 +902,7 @@ Partial Public Class ReportTransactionList
             sSql6 = sSql6 & " where  vchcode=" & tmpFirstPrev_Vchcode
             Dim localk As Long = 0
             Dim rs6 As New ADODB.Recordset
-            rs6 = ExecQuery.RunSqlQueryReturn(sSql6, 1)
+            rs6 = QueryExecutor.RunSqlQueryReturn(sSql6, 1)
 
             Do While Not rs6.EOF
 
@@ -935,7 +935,7 @@ Partial Public Class ReportTransactionList
             sSql8 = sSql8 & " where  vchcode=" & tmpFirstPrev_Vchcode
             Dim localq As Long = 0
             Dim rs8 As New ADODB.Recordset
-            rs8 = ExecQuery.RunSqlQueryReturn(sSql8, 1)
+            rs8 = QueryExecutor.RunSqlQueryReturn(sSql8, 1)
             Do While Not rs8.EOF
                 For clr As Integer = 0 To UBound(tmpItemArr)
                     tmpItemArr(clr) = ""

@@ -77,7 +77,7 @@ Partial Public Class ReportTransactionList
             tmp_rs = New ADODB.Recordset
             tmp_rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
             Sql = "select top 1 p1 from master1  where mastertype=51 and code =" & Comp_Master_Details.GeneralDetails.TagSeriesGroup & " "
-            tmp_rs = ObjExecuteQuery.RunSqlQueryReturn(Sql, 1)
+            tmp_rs = QueryExecutor.RunSqlQueryReturn(Sql, 1)
             If tmp_rs.RecordCount > 0 Then
                 ' p1 is pasted as-is inside "seriescode in (...)", so it must hold a
                 ' comma-separated list of numeric series codes, for example "12,15,20".
@@ -340,13 +340,13 @@ Partial Public Class ReportTransactionList
         MastList.Columns.Add("Job Card No.", 80, HorizontalAlignment.Left)
         ' Party, BOM and process BOM each need both the report filter and the job-card tag
         ' setting. The loop moves AddRow past these cells only when both are true.
-        If ReportFilters(4) = "Y" And InvConfig.udtInvJobCardDet.TagParty = True Then
+        If ReportFilters(4) = "Y" And InventorySettings.udtInvJobCardDet.TagParty = True Then
             MastList.Columns.Add("Party Name", 250, HorizontalAlignment.Left)
         End If
-        If ReportFilters(5) = "Y" And InvConfig.udtInvJobCardDet.TagBom = True Then
+        If ReportFilters(5) = "Y" And InventorySettings.udtInvJobCardDet.TagBom = True Then
             MastList.Columns.Add("Bom Name", 250, HorizontalAlignment.Left)
         End If
-        If ReportFilters(6) = "Y" And InvConfig.udtInvJobCardDet.TagProcessBom = True Then
+        If ReportFilters(6) = "Y" And InventorySettings.udtInvJobCardDet.TagProcessBom = True Then
             MastList.Columns.Add("Process Bom Name", 250, HorizontalAlignment.Left)
         End If
         MastList.Columns.Add("Item To Be Produced", 250, HorizontalAlignment.Left)
@@ -364,11 +364,11 @@ Partial Public Class ReportTransactionList
         ElseIf ReportFilters(3) = "Both" Then
             MastList.Columns.Add("Qty.", 100, HorizontalAlignment.Right)
             MastList.Columns.Add("Main Unit", 100, HorizontalAlignment.Left)
-            If InvConfig.AltUnit = True Then
+            If InventorySettings.AltUnit = True Then
                 MastList.Columns.Add("Qty.", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Alt Unit", 100, HorizontalAlignment.Left)
             End If
-            If InvConfig.SubUnit = True Then
+            If InventorySettings.SubUnit = True Then
                 MastList.Columns.Add("Qty.", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Sub Unit", 100, HorizontalAlignment.Left)
             End If
@@ -528,7 +528,7 @@ Partial Public Class ReportTransactionList
         ' when cards share a date and number.
         SQLQuery = SQLQuery + " order by dated,vchno,vchcode"
 
-        rsHeader = ObjExecuteQuery.RunSqlQueryReturn(SQLQuery, 1)
+        rsHeader = QueryExecutor.RunSqlQueryReturn(SQLQuery, 1)
 
         CNT = 1
         AddRow = 0
@@ -591,7 +591,7 @@ Partial Public Class ReportTransactionList
                 If ReportFilters(4) = "Y" Then
                     ' Both conditions must match the ones used when the Party Name column was
                     ' added. Otherwise every later cell lands one column off.
-                    If InvConfig.udtInvJobCardDet.TagParty = True Then
+                    If InventorySettings.udtInvJobCardDet.TagParty = True Then
                         If Not IsDBNull(rsHeader.Fields("PartyName").Value) Then
                             Col_List(AddRow) = rsHeader.Fields("PartyName").Value
                         End If
@@ -599,7 +599,7 @@ Partial Public Class ReportTransactionList
                     End If
                 End If
                 If ReportFilters(5) = "Y" Then
-                    If InvConfig.udtInvJobCardDet.TagBom = True Then
+                    If InventorySettings.udtInvJobCardDet.TagBom = True Then
                         If Not IsDBNull(rsHeader.Fields("BomName").Value) Then
                             Col_List(AddRow) = rsHeader.Fields("BomName").Value
                         End If
@@ -607,7 +607,7 @@ Partial Public Class ReportTransactionList
                     End If
                 End If
                 If ReportFilters(6) = "Y" Then
-                    If InvConfig.udtInvJobCardDet.TagProcessBom = True Then
+                    If InventorySettings.udtInvJobCardDet.TagProcessBom = True Then
                         If Not IsDBNull(rsHeader.Fields("ProcessBomName").Value) Then
                             Col_List(AddRow) = rsHeader.Fields("ProcessBomName").Value
                         End If
@@ -620,7 +620,7 @@ Partial Public Class ReportTransactionList
                 AddRow = AddRow + 1
                 If ReportFilters(3) = "All" Then
                     If Not IsDBNull(rsHeader.Fields("v10").Value) Then
-                        Col_List(AddRow) = Format_Decimal(rsHeader.Fields("v10").Value, InvConfig.QtyDecimal)
+                        Col_List(AddRow) = Format_Decimal(rsHeader.Fields("v10").Value, InventorySettings.QtyDecimal)
                     End If
                     ' Footer slots use the same index as the grid column, so each total sits under
                     ' its own Qty column. A blank slot is seeded with 0 so CDbl does not fail on
@@ -639,7 +639,7 @@ Partial Public Class ReportTransactionList
                     If Not IsDBNull(rsHeader.Fields("v17").Value) Then
                         ' Alternate quantities use AltQtyDecimal and sub-unit quantities use
                         ' SubUnitDecimal, not QtyDecimal.
-                        Col_List(AddRow) = Format_Decimal(rsHeader.Fields("v17").Value, InvConfig.AltQtyDecimal)
+                        Col_List(AddRow) = Format_Decimal(rsHeader.Fields("v17").Value, InventorySettings.AltQtyDecimal)
                     End If
                     If Len(Trim(Throw_Total_Footer(AddRow))) = 0 Then
                         Throw_Total_Footer(AddRow) = 0
@@ -651,7 +651,7 @@ Partial Public Class ReportTransactionList
                     End If
                     AddRow = AddRow + 1
                     If Not IsDBNull(rsHeader.Fields("v22").Value) Then
-                        Col_List(AddRow) = Format_Decimal(rsHeader.Fields("v22").Value, InvConfig.SubUnitDecimal)
+                        Col_List(AddRow) = Format_Decimal(rsHeader.Fields("v22").Value, InventorySettings.SubUnitDecimal)
                     End If
                     If Len(Trim(Throw_Total_Footer(AddRow))) = 0 Then
                         Throw_Total_Footer(AddRow) = 0
@@ -664,7 +664,7 @@ Partial Public Class ReportTransactionList
                     AddRow = AddRow + 1
                 ElseIf ReportFilters(3) = "Both" Then
                     If Not IsDBNull(rsHeader.Fields("v10").Value) Then
-                        Col_List(AddRow) = Format_Decimal(rsHeader.Fields("v10").Value, InvConfig.QtyDecimal)
+                        Col_List(AddRow) = Format_Decimal(rsHeader.Fields("v10").Value, InventorySettings.QtyDecimal)
                     End If
                     If Len(Trim(Throw_Total_Footer(AddRow))) = 0 Then
                         Throw_Total_Footer(AddRow) = 0
@@ -675,11 +675,11 @@ Partial Public Class ReportTransactionList
                         Col_List(AddRow) = rsHeader.Fields("MUnit").Value
                     End If
                     AddRow = AddRow + 1
-                    ' These checks must match the InvConfig.AltUnit and InvConfig.SubUnit checks
+                    ' These checks must match the InventorySettings.AltUnit and InventorySettings.SubUnit checks
                     ' used when the "Both" headers were built.
-                    If InvConfig.AltUnit = True Then
+                    If InventorySettings.AltUnit = True Then
                         If Not IsDBNull(rsHeader.Fields("v17").Value) Then
-                            Col_List(AddRow) = Format_Decimal(rsHeader.Fields("v17").Value, InvConfig.AltQtyDecimal)
+                            Col_List(AddRow) = Format_Decimal(rsHeader.Fields("v17").Value, InventorySettings.AltQtyDecimal)
                         End If
                         If Len(Trim(Throw_Total_Footer(AddRow))) = 0 Then
                             Throw_Total_Footer(AddRow) = 0
@@ -691,9 +691,9 @@ Partial Public Class ReportTransactionList
                         End If
                         AddRow = AddRow + 1
                     End If
-                    If InvConfig.SubUnit = True Then
+                    If InventorySettings.SubUnit = True Then
                         If Not IsDBNull(rsHeader.Fields("v22").Value) Then
-                            Col_List(AddRow) = Format_Decimal(rsHeader.Fields("v22").Value, InvConfig.SubUnitDecimal)
+                            Col_List(AddRow) = Format_Decimal(rsHeader.Fields("v22").Value, InventorySettings.SubUnitDecimal)
                         End If
                         If Len(Trim(Throw_Total_Footer(AddRow))) = 0 Then
                             Throw_Total_Footer(AddRow) = 0
@@ -707,7 +707,7 @@ Partial Public Class ReportTransactionList
                     End If
                 ElseIf ReportFilters(3) = "Main" Then
                     If Not IsDBNull(rsHeader.Fields("v10").Value) Then
-                        Col_List(AddRow) = Format_Decimal(rsHeader.Fields("v10").Value, InvConfig.QtyDecimal)
+                        Col_List(AddRow) = Format_Decimal(rsHeader.Fields("v10").Value, InventorySettings.QtyDecimal)
                     End If
                     If Len(Trim(Throw_Total_Footer(AddRow))) = 0 Then
                         Throw_Total_Footer(AddRow) = 0
@@ -720,7 +720,7 @@ Partial Public Class ReportTransactionList
                     AddRow = AddRow + 1
                 ElseIf ReportFilters(3) = "Alternate" Then
                     If Not IsDBNull(rsHeader.Fields("v17").Value) Then
-                        Col_List(AddRow) = Format_Decimal(rsHeader.Fields("v17").Value, InvConfig.AltQtyDecimal)
+                        Col_List(AddRow) = Format_Decimal(rsHeader.Fields("v17").Value, InventorySettings.AltQtyDecimal)
                     End If
                     If Len(Trim(Throw_Total_Footer(AddRow))) = 0 Then
                         Throw_Total_Footer(AddRow) = 0
@@ -733,7 +733,7 @@ Partial Public Class ReportTransactionList
                     AddRow = AddRow + 1
                 ElseIf ReportFilters(3) = "Sub" Then
                     If Not IsDBNull(rsHeader.Fields("v22").Value) Then
-                        Col_List(AddRow) = Format_Decimal(rsHeader.Fields("v22").Value, InvConfig.SubUnitDecimal)
+                        Col_List(AddRow) = Format_Decimal(rsHeader.Fields("v22").Value, InventorySettings.SubUnitDecimal)
                     End If
                     If Len(Trim(Throw_Total_Footer(AddRow))) = 0 Then
                         Throw_Total_Footer(AddRow) = 0
@@ -757,7 +757,7 @@ Partial Public Class ReportTransactionList
                     ' not move and the optional cells stay blank.
                     Sql = "select * from vchotherinfo where vchcode=" & rsHeader.Fields("vchcode").Value & ""
                     rs1 = New ADODB.Recordset
-                    rs1 = ObjExecuteQuery.RunSqlQueryReturn(Sql, 1)
+                    rs1 = QueryExecutor.RunSqlQueryReturn(Sql, 1)
                     If rs1.RecordCount > 0 Then
                         ' op1..op20 are copied in order, one per column, right after the narration
                         ' column when it is shown.
@@ -840,7 +840,7 @@ Partial Public Class ReportTransactionList
                     ' Steps are listed in srno order. Process names are looked up in master1 by
                     ' mastercode1.
                     Chk_Process_Option = "select vchcode,mastercode1,(select name from master1 where code=tran2.mastercode1) as process from tran2 where vchcode=" & rsHeader.Fields("vchcode").Value & " order by srno"
-                    rs4 = ObjExecuteQuery.RunSqlQueryReturn(Chk_Process_Option, 1)
+                    rs4 = QueryExecutor.RunSqlQueryReturn(Chk_Process_Option, 1)
                     While rs4.EOF = False
                         Col_List(0) = ""
                         Col_List(1) = ""
@@ -875,7 +875,7 @@ Partial Public Class ReportTransactionList
                         SqlItm = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & rsHeader.Fields("v5").Value & ")"
                     End If
                     rsItm = New ADODB.Recordset
-                    rsItm = ObjExecuteQuery.RunSqlQueryReturn(SqlItm, 1)
+                    rsItm = QueryExecutor.RunSqlQueryReturn(SqlItm, 1)
                     ParaNO = 0
                     ' If more than one configuration row matches, the last one read decides the
                     ' number of parameters and their captions. With no row, ParaNO stays 0 and no
@@ -988,35 +988,35 @@ Partial Public Class ReportTransactionList
                     ' are limited to this card's vchcode and voucher type 42.
                     SqlODI = "Select para1,para2,para3,para4,para5, mainqty,LotNo,(select name from master1 as ms where ms.code in(select v1 from master1 as m where m.code=" & rsHeader.Fields("v5").Value & ")) as munit from itemparameterdetails where vchcode=" & rsHeader.Fields("Vchcode").Value & " and vchtype=" & 42 & " "
                     KODI = New ADODB.Recordset
-                    KODI = ObjExecuteQuery.RunSqlQueryReturn(SqlODI, 1)
+                    KODI = QueryExecutor.RunSqlQueryReturn(SqlODI, 1)
                     If KODI.RecordCount > 0 Then
                         While KODI.EOF = False
                             ' Each branch must fill the same columns as the caption row above with
                             ' the same ParaNO, or values fall under the wrong captions.
                             If ParaNO = 1 Then
                                 Col_List(1) = ObjMasterFunctions.MasterParameterCode2Name(KODI.Fields("para1").Value) & ";" & KODI.Fields("LotNo").Value
-                                Col_List(2) = Format_Decimal(KODI.Fields("mainqty").Value, InvConfig.QtyDecimal)
+                                Col_List(2) = Format_Decimal(KODI.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                                 ' Negative quantities are shown as positive values. For example,
                                 ' -4.5 is displayed as 4.50 when QtyDecimal is 2.
                                 If KODI.Fields("mainqty").Value < 0 Then
-                                    Col_List(2) = Format_Decimal(KODI.Fields("mainqty").Value * -1, InvConfig.QtyDecimal)
+                                    Col_List(2) = Format_Decimal(KODI.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal)
                                 End If
                                 Col_List(3) = KODI.Fields("munit").Value
                             ElseIf ParaNO = 2 Then
                                 Col_List(1) = ObjMasterFunctions.MasterParameterCode2Name(KODI.Fields("para1").Value) & ";" & KODI.Fields("LotNo").Value
                                 Col_List(2) = ObjMasterFunctions.MasterParameterCode2Name(KODI.Fields("para2").Value)
-                                Col_List(3) = Format_Decimal(KODI.Fields("mainqty").Value, InvConfig.QtyDecimal)
+                                Col_List(3) = Format_Decimal(KODI.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                                 If KODI.Fields("mainqty").Value < 0 Then
-                                    Col_List(3) = Format_Decimal(KODI.Fields("mainqty").Value * -1, InvConfig.QtyDecimal)
+                                    Col_List(3) = Format_Decimal(KODI.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal)
                                 End If
                                 Col_List(4) = KODI.Fields("munit").Value
                             ElseIf ParaNO = 3 Then
                                 Col_List(1) = ObjMasterFunctions.MasterParameterCode2Name(KODI.Fields("para1").Value) & ";" & KODI.Fields("LotNo").Value
                                 Col_List(2) = ObjMasterFunctions.MasterParameterCode2Name(KODI.Fields("para2").Value)
                                 Col_List(3) = ObjMasterFunctions.MasterParameterCode2Name(KODI.Fields("para3").Value)
-                                Col_List(4) = Format_Decimal(KODI.Fields("mainqty").Value, InvConfig.QtyDecimal)
+                                Col_List(4) = Format_Decimal(KODI.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                                 If KODI.Fields("mainqty").Value < 0 Then
-                                    Col_List(4) = Format_Decimal(KODI.Fields("mainqty").Value * -1, InvConfig.QtyDecimal)
+                                    Col_List(4) = Format_Decimal(KODI.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal)
                                 End If
                                 Col_List(5) = KODI.Fields("munit").Value
                             ElseIf ParaNO = 4 Then
@@ -1024,9 +1024,9 @@ Partial Public Class ReportTransactionList
                                 Col_List(2) = ObjMasterFunctions.MasterParameterCode2Name(KODI.Fields("para2").Value)
                                 Col_List(3) = ObjMasterFunctions.MasterParameterCode2Name(KODI.Fields("para3").Value)
                                 Col_List(4) = ObjMasterFunctions.MasterParameterCode2Name(KODI.Fields("para4").Value)
-                                Col_List(5) = Format_Decimal(KODI.Fields("mainqty").Value, InvConfig.QtyDecimal)
+                                Col_List(5) = Format_Decimal(KODI.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                                 If KODI.Fields("mainqty").Value < 0 Then
-                                    Col_List(5) = Format_Decimal(KODI.Fields("mainqty").Value * -1, InvConfig.QtyDecimal)
+                                    Col_List(5) = Format_Decimal(KODI.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal)
                                 End If
                                 Col_List(6) = KODI.Fields("munit").Value
                             ElseIf ParaNO = 5 Then
@@ -1035,9 +1035,9 @@ Partial Public Class ReportTransactionList
                                 Col_List(2) = ObjMasterFunctions.MasterParameterCode2Name(KODI.Fields("para3").Value)
                                 Col_List(3) = ObjMasterFunctions.MasterParameterCode2Name(KODI.Fields("para4").Value)
                                 Col_List(4) = ObjMasterFunctions.MasterParameterCode2Name(KODI.Fields("para5").Value)
-                                Col_List(5) = Format_Decimal(KODI.Fields("mainqty").Value, InvConfig.QtyDecimal)
+                                Col_List(5) = Format_Decimal(KODI.Fields("mainqty").Value, InventorySettings.QtyDecimal)
                                 If KODI.Fields("mainqty").Value < 0 Then
-                                    Col_List(5) = Format_Decimal(KODI.Fields("mainqty").Value * -1, InvConfig.QtyDecimal)
+                                    Col_List(5) = Format_Decimal(KODI.Fields("mainqty").Value * -1, InventorySettings.QtyDecimal)
                                 End If
                                 Col_List(6) = KODI.Fields("munit").Value
                             End If

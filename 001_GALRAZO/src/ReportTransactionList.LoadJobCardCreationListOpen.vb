@@ -30,7 +30,7 @@ Partial Public Class ReportTransactionList
                 rsSetting.CursorLocation = CursorLocationEnum.adUseClient
                 Dim strsql1 As String
                 strsql1 = "select top 1 p1 from master1  where mastertype=51 and code =" & gobjSoftwareSettings.GeneralDetails.TagSeriesGroup & " "
-                rsSetting = gDbTrans.RunSqlQueryReturn(strsql1, 1)
+                rsSetting = QueryExecutor.RunSqlQueryReturn(strsql1, 1)
                 If rsSetting.RecordCount > 0 Then GroupSeries = rsSetting.Fields.Item("p1").Value
             End If
 
@@ -114,7 +114,7 @@ Partial Public Class ReportTransactionList
             ' process rows for a card follow right after its main row.
             Query = Query & " order by dated,vchno,vchcode"
 
-            rs1 = gDbTrans.RunSqlQueryReturn(Query, 1)
+            rs1 = QueryExecutor.RunSqlQueryReturn(Query, 1)
             MainLoop = 1
             SubLoop = 0
             LastVchCode = 999999999999
@@ -275,7 +275,7 @@ Partial Public Class ReportTransactionList
                         End If
 
                         rsTemp = New Recordset
-                        rsTemp = gDbTrans.RunSqlQueryReturn(MachineTypeStr, 1)
+                        rsTemp = QueryExecutor.RunSqlQueryReturn(MachineTypeStr, 1)
                         Dim TotalParameter As Integer = 0
                         Dim Para1Str As String
                         Dim Para2Str As String
@@ -386,7 +386,7 @@ Partial Public Class ReportTransactionList
                         ' limited to this voucher's code and type 42.
                         StrSql = "Select para1,para2,para3,para4,para5, mainqty,(select name from master1 as ms where ms.code in(select v1 from master1 as m where m.code=" & rs1.Fields.Item("v5").Value & ")) as munit from itemparameterdetails where vchcode=" & rs1.Fields.Item("Vchcode").Value & " and vchtype=" & 42 & " "
                         rsPara = New Recordset
-                        rsPara = gDbTrans.RunSqlQueryReturn(StrSql, 1)
+                        rsPara = QueryExecutor.RunSqlQueryReturn(StrSql, 1)
                         ' TotalParameter does not change inside this loop, so each detail row
                         ' overwrites the same cells as the row before. No value from an earlier
                         ' detail row can remain.
@@ -510,7 +510,7 @@ Partial Public Class ReportTransactionList
                     ' Process steps come from tran2 for this voucher code in srno order. Each step
                     ' name is placed in cell 5, under the banner.
                     ProcessQuery = "select vchcode,mastercode1,(select name from master1 where code=tran2.mastercode1) as process from tran2 where vchcode=" & rs1.Fields.Item("vchcode").Value & " order by srno"
-                    rs2 = gDbTrans.RunSqlQueryReturn(ProcessQuery, 1)
+                    rs2 = QueryExecutor.RunSqlQueryReturn(ProcessQuery, 1)
                     While rs2.EOF = False
                         RowValues(0) = ""
                         RowValues(1) = ""

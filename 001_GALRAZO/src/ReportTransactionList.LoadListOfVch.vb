@@ -34,7 +34,7 @@ Partial Public Class ReportTransactionList
             Dim tagRs As New ADODB.Recordset
             tagRs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
             Dim tagSql As String = "select top 1 p1 from master1  where mastertype=51 and code =" & GeneralDetails.TagSeriesGroup & " "
-            tagRs = ExecQuery.RunSqlQueryReturn(tagSql, 1)
+            tagRs = QueryExecutor.RunSqlQueryReturn(tagSql, 1)
             If tagRs.RecordCount > 0 Then
                 SerGrp = tagRs.Fields("p1").Value
             End If
@@ -48,7 +48,7 @@ Partial Public Class ReportTransactionList
             ' udtmasterOptionalDesc is loaded only when a single series is chosen. Under --All
             ' Series-- it keeps whatever it held before, and the generic Op1 to Op20 captions are
             ' used instead.
-            udtmasterOptionalDesc = VoucherCnfg.LoadVoucherSeriesConfig(masterSrv.MasterSeriesName2Code(ReportFilters.Item(0), If(ReportFilters.Item(5) = "Sale Quotation", SALE_QUOTATION, If(ReportFilters.Item(5) = "Purchase Quotation", PURCHASE_QUOTATION, GetVoucherTypeCode(ReportFilters.Item(5))))), "OptionalWindow", 0)
+            udtmasterOptionalDesc = VoucherCnfg.LoadVoucherSeriesConfig(MasterData.MasterSeriesName2Code(ReportFilters.Item(0), If(ReportFilters.Item(5) = "Sale Quotation", SALE_QUOTATION, If(ReportFilters.Item(5) = "Purchase Quotation", PURCHASE_QUOTATION, GetVoucherTypeCode(ReportFilters.Item(5))))), "OptionalWindow", 0)
             If udtmasterOptionalDesc.OptFld = 1 Then
                 Dis1 = True
             ElseIf udtmasterOptionalDesc.OptFld = 2 Then
@@ -302,7 +302,7 @@ Partial Public Class ReportTransactionList
                 sql = sql & " and seriescode in (" & SerGrp & ") "
             End If
         Else
-            sql = sql & " and seriescode = " & masterSrv.MasterSeriesName2Code(ReportFilters.Item(0), eMasterType.SaleSeries) & "  "
+            sql = sql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(0), eMasterType.SaleSeries) & "  "
         End If
         ' Both ends of the date range are inclusive. DateInPageFormat's output is pasted into the
         ' SQL as it stands, so it has to yield a literal that the database can compare against
@@ -337,13 +337,13 @@ Partial Public Class ReportTransactionList
                 sql = sql & " and seriescode in (" & SerGrp & ") "
             End If
         Else
-            sql = sql & " and seriescode = " & masterSrv.MasterSeriesName2Code(ReportFilters.Item(0), eMasterType.SaleSeries) & "  "
+            sql = sql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(0), eMasterType.SaleSeries) & "  "
         End If
         sql = sql & " and dated >= " & DateInPageFormat(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & DateInPageFormat(CDate(ReportFilters.Item(2)), 0, False) & " "
         sql = sql & "  group by vchcode) as v  "
 
         Dim rstInvoice As New ADODB.Recordset
-        rstInvoice = ExecQuery.RunSqlQueryReturn(sql, 1)
+        rstInvoice = QueryExecutor.RunSqlQueryReturn(sql, 1)
         If rstInvoice.RecordCount > 0 Then entryno = rstInvoice.Fields("entryno").Value
 
         ' Main query, one row per item line (trantype=1) of tran2. cancel comes from the voucher's
@@ -384,7 +384,7 @@ Partial Public Class ReportTransactionList
                 Sql1 = Sql1 & " and seriescode in (" & SerGrp & ") "
             End If
         Else
-            Sql1 = Sql1 + " and seriescode = " & masterSrv.MasterSeriesName2Code(ReportFilters.Item(0), eMasterType.SaleSeries) & "  "
+            Sql1 = Sql1 + " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(0), eMasterType.SaleSeries) & "  "
         End If
         Sql1 = Sql1 + " and dated >= " & DateInPageFormat(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & DateInPageFormat(CDate(ReportFilters.Item(2)), 0, False) & " "
         ' Cancelled vouchers are appended from tran1 with the same sixteen columns in the same
@@ -429,7 +429,7 @@ Partial Public Class ReportTransactionList
                     Sql1 = Sql1 & " and seriescode in (" & SerGrp & ") "
                 End If
             Else
-                Sql1 = Sql1 + " and seriescode = " & masterSrv.MasterSeriesName2Code(ReportFilters.Item(0), eMasterType.SaleSeries) & "  "
+                Sql1 = Sql1 + " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(0), eMasterType.SaleSeries) & "  "
             End If
             Sql1 = Sql1 + " and dated >= " & DateInPageFormat(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & DateInPageFormat(CDate(ReportFilters.Item(2)), 0, False) & " "
         End If
@@ -440,7 +440,7 @@ Partial Public Class ReportTransactionList
         Sql1 = Sql1 + " ) as v order by dated,vchno,vchcode,srno "
 
         Dim rstInvoice1 As New ADODB.Recordset
-        rstInvoice1 = ExecQuery.RunSqlQueryReturn(Sql1, 1)
+        rstInvoice1 = QueryExecutor.RunSqlQueryReturn(Sql1, 1)
         ' Despite the name, this holds the row's cancel value, not a voucher type, and zero means
         ' a live line. It is declared outside the loop, so a row whose cancel is null keeps the
         ' previous row's value.
@@ -577,7 +577,7 @@ Partial Public Class ReportTransactionList
                     ' blank.
                     Dim sql2 As String = "select * from vchotherinfo where vchcode=" & rstInvoice1.Fields("vchcode").Value & ""
                     Dim rstInvoice2 As New ADODB.Recordset
-                    rstInvoice2 = ExecQuery.RunSqlQueryReturn(sql2, 1)
+                    rstInvoice2 = QueryExecutor.RunSqlQueryReturn(sql2, 1)
                     If rstInvoice2.RecordCount > 0 Then
                         ReportFields(ctrPA) = rstInvoice2.Fields("op1").Value
                         ctrPA = ctrPA + 1
@@ -656,7 +656,7 @@ Partial Public Class ReportTransactionList
                     ' outside it are left out even for a voucher inside it.
                     SubSql = SubSql & " and dated>= " & DateInPageFormat(CDate(ReportFilters.Item(1)), 0, False) & " and dated<=" & DateInPageFormat(CDate(ReportFilters.Item(2)), 0, False) & "" & ""
                     Dim rst As New ADODB.Recordset
-                    rst = ExecQuery.RunSqlQueryReturn(SubSql, 1)
+                    rst = QueryExecutor.RunSqlQueryReturn(SubSql, 1)
                     ' Green marks a section heading and Chocolate the detail rows beneath it. The
                     ' heading is added only when the lookup returns at least one row.
                     If rst.RecordCount > 0 Then
@@ -779,7 +779,7 @@ Partial Public Class ReportTransactionList
                     SubSql = SubSql & " and vchcode=" & rstInvoice1.Fields("vchcode").Value & ""
                     SubSql = SubSql & " and dated>= " & DateInPageFormat(CDate(ReportFilters.Item(1)), 0, False) & " and dated<=" & DateInPageFormat(CDate(ReportFilters.Item(2)), 0, False) & "" & ""
                     Dim rst As New ADODB.Recordset
-                    rst = ExecQuery.RunSqlQueryReturn(SubSql, 1)
+                    rst = QueryExecutor.RunSqlQueryReturn(SubSql, 1)
                     If rst.RecordCount > 0 Then
                         ReportFields(0) = ""
                         ReportFields(1) = ""
@@ -863,14 +863,14 @@ Partial Public Class ReportTransactionList
                     Dim ParConfig As MasterConfig.udtMasterItemGrp
                     ' ParameterConfigType 0 reads the parameter layout stored under itemgrpcode
                     ' -1. Any other value reads the layout of the item's parent group.
-                    ParConfig = MasterCnfg.LoadItemGrpMaster(masterSrv.MasterCode2ParGrpCode(rstInvoice1.Fields("mastercode1").Value))
+                    ParConfig = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(rstInvoice1.Fields("mastercode1").Value))
                     If ParConfig.ParameterConfigType = 0 Then
                         SubSql = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                     Else
                         SubSql = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & rstInvoice1.Fields("mastercode1").Value & ")"
                     End If
                     Dim rst1 As New ADODB.Recordset
-                    rst1 = ExecQuery.RunSqlQueryReturn(SubSql, 1)
+                    rst1 = QueryExecutor.RunSqlQueryReturn(SubSql, 1)
                     ' One block per parameterconfig row returned. p1 to p5 of that row supply the
                     ' labels shown in brackets.
                     Do Until rst1.EOF = True
@@ -916,7 +916,7 @@ Partial Public Class ReportTransactionList
                         End If
                         sql2 = sql2 & " and dated >= " & DateInPageFormat(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & DateInPageFormat(CDate(ReportFilters.Item(2)), 0, False) & " "
                         Dim rst As New ADODB.Recordset
-                        rst = ExecQuery.RunSqlQueryReturn(sql2, 1)
+                        rst = QueryExecutor.RunSqlQueryReturn(sql2, 1)
                         ' The Parameters heading is printed once per config row, and only when
                         ' this item has detail rows in this voucher within the date range.
                         If rst.RecordCount > 0 Then
@@ -963,36 +963,36 @@ Partial Public Class ReportTransactionList
                                 ' As with serial rows, a negative mainqty is shown positive.
                                 If rst.Fields("mainqty").Value >= 0 Then
                                     If TotNoParameters = 1 Then
-                                        ReportFields(ctrPA) = "P1(" & rst1.Fields("p1").Value & ")" & " : " & masterSrv.MasterParameterCode2Name(CStr(rst.Fields("para1").Value)) & " , Qty : " & FormatDecimal(rst.Fields("mainqty").Value, 2) & "(" & rst.Fields("munit").Value & ")"
+                                        ReportFields(ctrPA) = "P1(" & rst1.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rst.Fields("para1").Value)) & " , Qty : " & FormatDecimal(rst.Fields("mainqty").Value, 2) & "(" & rst.Fields("munit").Value & ")"
                                         ctrPA = ctrPA + 1
                                     ElseIf TotNoParameters = 2 Then
-                                        ReportFields(ctrPA) = "P1(" & rst1.Fields("p1").Value & ")" & " : " & masterSrv.MasterParameterCode2Name(CStr(rst.Fields("para1").Value)) & " , P2(" & rst1.Fields("p2").Value & ")" & " : " & masterSrv.MasterParameterCode2Name(CStr(rst.Fields("para2").Value)) & " , Qty : " & FormatDecimal(rst.Fields("mainqty").Value, 2) & "(" & rst.Fields("munit").Value & ")"
+                                        ReportFields(ctrPA) = "P1(" & rst1.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rst.Fields("para1").Value)) & " , P2(" & rst1.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rst.Fields("para2").Value)) & " , Qty : " & FormatDecimal(rst.Fields("mainqty").Value, 2) & "(" & rst.Fields("munit").Value & ")"
                                         ctrPA = ctrPA + 1
                                     ElseIf TotNoParameters = 3 Then
-                                        ReportFields(ctrPA) = "P1(" & rst1.Fields("p1").Value & ")" & " : " & masterSrv.MasterParameterCode2Name(CStr(rst.Fields("para1").Value)) & " , P2(" & rst1.Fields("p2").Value & ")" & " : " & masterSrv.MasterParameterCode2Name(CStr(rst.Fields("para2").Value)) & " , P3(" & rst1.Fields("p3").Value & ")" & " : " & masterSrv.MasterParameterCode2Name(CStr(rst.Fields("para3").Value)) & " , Qty : " & FormatDecimal(rst.Fields("mainqty").Value, 2) & "(" & rst.Fields("munit").Value & ")"
+                                        ReportFields(ctrPA) = "P1(" & rst1.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rst.Fields("para1").Value)) & " , P2(" & rst1.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rst.Fields("para2").Value)) & " , P3(" & rst1.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rst.Fields("para3").Value)) & " , Qty : " & FormatDecimal(rst.Fields("mainqty").Value, 2) & "(" & rst.Fields("munit").Value & ")"
                                         ctrPA = ctrPA + 1
                                     ElseIf TotNoParameters = 4 Then
-                                        ReportFields(ctrPA) = "P1(" & rst1.Fields("p1").Value & ")" & " : " & masterSrv.MasterParameterCode2Name(CStr(rst.Fields("para1").Value)) & " , P2(" & rst1.Fields("p2").Value & ")" & " : " & masterSrv.MasterParameterCode2Name(CStr(rst.Fields("para2").Value)) & " , P3(" & rst1.Fields("p3").Value & ")" & " : " & masterSrv.MasterParameterCode2Name(CStr(rst.Fields("para3").Value)) & " , P4(" & rst1.Fields("p4").Value & ")" & " : " & masterSrv.MasterParameterCode2Name(CStr(rst.Fields("para4").Value)) & " , Qty : " & FormatDecimal(rst.Fields("mainqty").Value, 2) & "(" & rst.Fields("munit").Value & ")"
+                                        ReportFields(ctrPA) = "P1(" & rst1.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rst.Fields("para1").Value)) & " , P2(" & rst1.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rst.Fields("para2").Value)) & " , P3(" & rst1.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rst.Fields("para3").Value)) & " , P4(" & rst1.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rst.Fields("para4").Value)) & " , Qty : " & FormatDecimal(rst.Fields("mainqty").Value, 2) & "(" & rst.Fields("munit").Value & ")"
                                         ctrPA = ctrPA + 1
                                     ElseIf TotNoParameters = 5 Then
-                                        ReportFields(ctrPA) = "P1(" & rst1.Fields("p1").Value & ")" & " : " & masterSrv.MasterParameterCode2Name(CStr(rst.Fields("para1").Value)) & " , P2(" & rst1.Fields("p2").Value & ")" & " : " & masterSrv.MasterParameterCode2Name(CStr(rst.Fields("para2").Value)) & " , P3(" & rst1.Fields("p3").Value & ")" & " : " & masterSrv.MasterParameterCode2Name(CStr(rst.Fields("para3").Value)) & " , P4(" & rst1.Fields("p4").Value & ")" & " : " & masterSrv.MasterParameterCode2Name(CStr(rst.Fields("para4").Value)) & " , P5(" & rst1.Fields("p5").Value & ")" & " : " & masterSrv.MasterParameterCode2Name(CStr(rst.Fields("para5").Value)) & " , Qty : " & FormatDecimal(rst.Fields("mainqty").Value, 2) & "(" & rst.Fields("munit").Value & ")"
+                                        ReportFields(ctrPA) = "P1(" & rst1.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rst.Fields("para1").Value)) & " , P2(" & rst1.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rst.Fields("para2").Value)) & " , P3(" & rst1.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rst.Fields("para3").Value)) & " , P4(" & rst1.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rst.Fields("para4").Value)) & " , P5(" & rst1.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rst.Fields("para5").Value)) & " , Qty : " & FormatDecimal(rst.Fields("mainqty").Value, 2) & "(" & rst.Fields("munit").Value & ")"
                                         ctrPA = ctrPA + 1
                                     End If
                                 Else
                                     If TotNoParameters = 1 Then
-                                        ReportFields(ctrPA) = "P1(" & rst1.Fields("p1").Value & ")" & " : " & masterSrv.MasterParameterCode2Name(CStr(rst.Fields("para1").Value)) & " , Qty : " & FormatDecimal(rst.Fields("mainqty").Value * -1, 2) & "(" & rst.Fields("munit").Value & ")"
+                                        ReportFields(ctrPA) = "P1(" & rst1.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rst.Fields("para1").Value)) & " , Qty : " & FormatDecimal(rst.Fields("mainqty").Value * -1, 2) & "(" & rst.Fields("munit").Value & ")"
                                         ctrPA = ctrPA + 1
                                     ElseIf TotNoParameters = 2 Then
-                                        ReportFields(ctrPA) = "P1(" & rst1.Fields("p1").Value & ")" & " : " & masterSrv.MasterParameterCode2Name(CStr(rst.Fields("para1").Value)) & " , P2(" & rst1.Fields("p2").Value & ")" & " : " & masterSrv.MasterParameterCode2Name(CStr(rst.Fields("para2").Value)) & " , Qty : " & FormatDecimal(rst.Fields("mainqty").Value * -1, 2) & "(" & rst.Fields("munit").Value & ")"
+                                        ReportFields(ctrPA) = "P1(" & rst1.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rst.Fields("para1").Value)) & " , P2(" & rst1.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rst.Fields("para2").Value)) & " , Qty : " & FormatDecimal(rst.Fields("mainqty").Value * -1, 2) & "(" & rst.Fields("munit").Value & ")"
                                         ctrPA = ctrPA + 1
                                     ElseIf TotNoParameters = 3 Then
-                                        ReportFields(ctrPA) = "P1(" & rst1.Fields("p1").Value & ")" & " : " & masterSrv.MasterParameterCode2Name(CStr(rst.Fields("para1").Value)) & " , P2(" & rst1.Fields("p2").Value & ")" & " : " & masterSrv.MasterParameterCode2Name(CStr(rst.Fields("para2").Value)) & " , P3(" & rst1.Fields("p3").Value & ")" & " : " & masterSrv.MasterParameterCode2Name(CStr(rst.Fields("para3").Value)) & " , Qty : " & FormatDecimal(rst.Fields("mainqty").Value * -1, 2) & "(" & rst.Fields("munit").Value & ")"
+                                        ReportFields(ctrPA) = "P1(" & rst1.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rst.Fields("para1").Value)) & " , P2(" & rst1.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rst.Fields("para2").Value)) & " , P3(" & rst1.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rst.Fields("para3").Value)) & " , Qty : " & FormatDecimal(rst.Fields("mainqty").Value * -1, 2) & "(" & rst.Fields("munit").Value & ")"
                                         ctrPA = ctrPA + 1
                                     ElseIf TotNoParameters = 4 Then
-                                        ReportFields(ctrPA) = "P1(" & rst1.Fields("p1").Value & ")" & " : " & masterSrv.MasterParameterCode2Name(CStr(rst.Fields("para1").Value)) & " , P2(" & rst1.Fields("p2").Value & ")" & " : " & masterSrv.MasterParameterCode2Name(CStr(rst.Fields("para2").Value)) & " , P3(" & rst1.Fields("p3").Value & ")" & " : " & masterSrv.MasterParameterCode2Name(CStr(rst.Fields("para3").Value)) & " , P4(" & rst1.Fields("p4").Value & ")" & " : " & masterSrv.MasterParameterCode2Name(CStr(rst.Fields("para4").Value)) & " , Qty : " & FormatDecimal(rst.Fields("mainqty").Value * -1, 2) & "(" & rst.Fields("munit").Value & ")"
+                                        ReportFields(ctrPA) = "P1(" & rst1.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rst.Fields("para1").Value)) & " , P2(" & rst1.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rst.Fields("para2").Value)) & " , P3(" & rst1.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rst.Fields("para3").Value)) & " , P4(" & rst1.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rst.Fields("para4").Value)) & " , Qty : " & FormatDecimal(rst.Fields("mainqty").Value * -1, 2) & "(" & rst.Fields("munit").Value & ")"
                                         ctrPA = ctrPA + 1
                                     ElseIf TotNoParameters = 5 Then
-                                        ReportFields(ctrPA) = "P1(" & rst1.Fields("p1").Value & ")" & " : " & masterSrv.MasterParameterCode2Name(CStr(rst.Fields("para1").Value)) & " , P2(" & rst1.Fields("p2").Value & ")" & " : " & masterSrv.MasterParameterCode2Name(CStr(rst.Fields("para2").Value)) & " , P3(" & rst1.Fields("p3").Value & ")" & " : " & masterSrv.MasterParameterCode2Name(CStr(rst.Fields("para3").Value)) & " , P4(" & rst1.Fields("p4").Value & ")" & " : " & masterSrv.MasterParameterCode2Name(CStr(rst.Fields("para4").Value)) & " , P5(" & rst1.Fields("p5").Value & ")" & " : " & masterSrv.MasterParameterCode2Name(CStr(rst.Fields("para5").Value)) & " , Qty : " & FormatDecimal(rst.Fields("mainqty").Value * -1, 2) & "(" & rst.Fields("munit").Value & ")"
+                                        ReportFields(ctrPA) = "P1(" & rst1.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rst.Fields("para1").Value)) & " , P2(" & rst1.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rst.Fields("para2").Value)) & " , P3(" & rst1.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rst.Fields("para3").Value)) & " , P4(" & rst1.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rst.Fields("para4").Value)) & " , P5(" & rst1.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rst.Fields("para5").Value)) & " , Qty : " & FormatDecimal(rst.Fields("mainqty").Value * -1, 2) & "(" & rst.Fields("munit").Value & ")"
                                         ctrPA = ctrPA + 1
                                     End If
                                 End If
@@ -1046,7 +1046,7 @@ Partial Public Class ReportTransactionList
                     SubSql = SubSql & " and vchcode=" & rstInvoice1.Fields("vchcode").Value & " "
                     SubSql = SubSql & " and dated >= " & DateInPageFormat(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & DateInPageFormat(CDate(ReportFilters.Item(2)), 0, False) & " "
                     Dim rst As New ADODB.Recordset
-                    rst = ExecQuery.RunSqlQueryReturn(SubSql, 1)
+                    rst = QueryExecutor.RunSqlQueryReturn(SubSql, 1)
                     If rst.RecordCount > 0 Then
                         ReportFields(0) = ""
                         ReportFields(1) = ""
@@ -1187,7 +1187,7 @@ Partial Public Class ReportTransactionList
                     SubSql = SubSql & " and vchtype=4 "
                 End If
                 Dim rst1 As New ADODB.Recordset
-                rst1 = ExecQuery.RunSqlQueryReturn(SubSql, 1)
+                rst1 = QueryExecutor.RunSqlQueryReturn(SubSql, 1)
                 Do Until rst1.EOF = True
                     ReportFields(0) = ""
                     ReportFields(1) = ""

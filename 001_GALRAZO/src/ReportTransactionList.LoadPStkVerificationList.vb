@@ -49,7 +49,7 @@ Partial Public Class ReportTransactionList
             Dim MasterData1 As New ADODB.Recordset
             MasterData1.CursorLocation = CursorLocationEnum.adUseClient
             SqlText = " select top 1 p1 from master1  where mastertype=51 and code =" & COMPANY.GeneralDetails.TagSeriesGroup & " "
-            MasterData1 = ExecQuery.RunSqlQueryReturn(SqlText, 1)
+            MasterData1 = QueryExecutor.RunSqlQueryReturn(SqlText, 1)
             If MasterData1.RecordCount > 0 Then
                 ' p1 is pasted unchanged inside "seriescode in (...)", so it has to be a
                 ' comma-separated list of series codes.
@@ -59,7 +59,7 @@ Partial Public Class ReportTransactionList
 
 
         If ReportFilters.Item(0) <> "--All Series--" Then
-            RFDET = GetMasterSeries.LoadVoucherSeriesConfig(MasterServ.MasterSeriesName2Code(ReportFilters.Item(0), 36), "OptionalWindow", 0)
+            RFDET = GetMasterSeries.LoadVoucherSeriesConfig(AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters.Item(0), 36), "OptionalWindow", 0)
             ' OptFld gives how many optional field captions the series uses. Flags 1 to OptFld are
             ' set. Any value outside 1 to 20 leaves every flag False, so no optional columns are
             ' added for that series.
@@ -406,7 +406,7 @@ Partial Public Class ReportTransactionList
                 SqlText = SqlText & " and vchcode in (select vchcode from tran1 where (v40 <> 0 or approvalstatus=0) and vchtype=" & 36 & " )  "
             End If
             If ReportFilters.Item(0) <> "--All Series--" Then
-                SqlText = SqlText & " and seriescode = " & MasterServ.MasterSeriesName2Code(ReportFilters.Item(0), 36) & "  "
+                SqlText = SqlText & " and seriescode = " & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters.Item(0), 36) & "  "
             Else
                 If COMPANY.GeneralDetails.EnableTagSeriesGroup Then
                     SqlText = SqlText & " and seriescode in (" & TagSeriesGroup & ") "
@@ -421,7 +421,7 @@ Partial Public Class ReportTransactionList
             ' first row always gets its date, number, location and type filled in.
             Dim PrevVchcode As Long = 9999999
 
-            MasterData = ExecQuery.RunSqlQueryReturn(SqlText, 1)
+            MasterData = QueryExecutor.RunSqlQueryReturn(SqlText, 1)
             While MasterData.EOF = False
                 ' The loop runs while reportAbort is False. Callers must clear it before calling,
                 ' because this method sets it to True on every exit path. Leaving through this
@@ -518,7 +518,7 @@ Partial Public Class ReportTransactionList
                     ' vchotherinfo row is read, and CountNo moves on only when such a row exists.
                     SqlText = "select * from vchotherinfo where vchcode=" & MasterData.Fields("vchcode").Value & ""
                     ObjectData = New ADODB.Recordset
-                    ObjectData = ExecQuery.RunSqlQueryReturn(SqlText, 1)
+                    ObjectData = QueryExecutor.RunSqlQueryReturn(SqlText, 1)
                     If ObjectData.RecordCount > 0 Then
                         ColArrayData(CountNo) = ObjectData.Fields("op1").Value : CountNo = CountNo + 1
                         ColArrayData(CountNo) = ObjectData.Fields("op2").Value : CountNo = CountNo + 1
@@ -563,7 +563,7 @@ Partial Public Class ReportTransactionList
 
                     Dim paramsno As Integer
                     Dim ItemGrp As MasterConfig.udtMasterItemGrp
-                    ItemGrp = MasterCfg.LoadItemGrpMaster(MasterServ.MasterCode2ParGrpCode(MasterData.Fields("mastercode1").Value))
+                    ItemGrp = MasterSettings.LoadItemGrpMaster(AppGlobals.MasterData.MasterCode2ParGrpCode(MasterData.Fields("mastercode1").Value))
                     Dim dr As String
                     ' With ParameterConfigType 0, the parameterconfig row stored under itemgrpcode
                     ' -1 is used. Otherwise the row for the item's parent group is used.
@@ -574,7 +574,7 @@ Partial Public Class ReportTransactionList
                            "select parentgrp from master1 as m where m.code=" & MasterData.Fields("mastercode1").Value & ")"
                     End If
                     Dim dt As ADODB.Recordset = New ADODB.Recordset
-                    dt = ExecQuery.RunSqlQueryReturn(dr, 1)
+                    dt = QueryExecutor.RunSqlQueryReturn(dr, 1)
                     paramsno = 0
                     Dim v1, v2, v3, v4, v5 As String
                     ' If several config rows come back, the last one wins. If none come back,
@@ -686,7 +686,7 @@ Partial Public Class ReportTransactionList
                     SqlText1 = "Select bcn,para1,para2,para3,para4,para5, mainqty,(select name from master1 as ms where ms.code in(select v1 from master1 as m where m.code=" & MasterData.Fields("mastercode1").Value & ")) as munit from itemparameterdetails where itemcode=" & MasterData.Fields("mastercode1").Value & ""
                     SqlText1 = SqlText1 & " and itemsrno=" & MasterData.Fields("srno").Value & " and vchcode=" & MasterData.Fields("Vchcode").Value & " and vchtype=" & 36 & " "
                     Dim MasterData1 As New ADODB.Recordset
-                    MasterData1 = ExecQuery.RunSqlQueryReturn(SqlText1, 1)
+                    MasterData1 = QueryExecutor.RunSqlQueryReturn(SqlText1, 1)
 
                     If MasterData1.RecordCount > 0 Then
 
@@ -697,7 +697,7 @@ Partial Public Class ReportTransactionList
                                 If Inv.udtInvParameterDet.MaintainBarcode = True Then
                                     ColArrayData(0) = MasterData1.Fields("bcn").Value
                                 End If
-                                ColArrayData(1) = MasterServ.MasterParameterCode2Name(CStr(MasterData1.Fields("para1").Value))
+                                ColArrayData(1) = AppGlobals.MasterData.MasterParameterCode2Name(CStr(MasterData1.Fields("para1").Value))
                                 ColArrayData(2) = Fn_DecimalPlace_KeepRoundFigure(CStr(MasterData1.Fields("mainqty").Value), Inv.QtyDecimal)
                                 ' Quantities are shown without sign. For example, a mainqty of
                                 ' -2.5 is shown as 2.5, formatted to Inv.QtyDecimal places.
@@ -709,8 +709,8 @@ Partial Public Class ReportTransactionList
                                 If Inv.udtInvParameterDet.MaintainBarcode = True Then
                                     ColArrayData(0) = MasterData1.Fields("bcn").Value
                                 End If
-                                ColArrayData(1) = MasterServ.MasterParameterCode2Name(CStr(MasterData1.Fields("para1").Value))
-                                ColArrayData(2) = MasterServ.MasterParameterCode2Name(CStr(MasterData1.Fields("para2").Value))
+                                ColArrayData(1) = AppGlobals.MasterData.MasterParameterCode2Name(CStr(MasterData1.Fields("para1").Value))
+                                ColArrayData(2) = AppGlobals.MasterData.MasterParameterCode2Name(CStr(MasterData1.Fields("para2").Value))
                                 ColArrayData(3) = Fn_DecimalPlace_KeepRoundFigure(CStr(MasterData1.Fields("mainqty").Value), Inv.QtyDecimal)
                                 If MasterData1.Fields("mainqty").Value < 0 Then
                                     ColArrayData(3) = Fn_DecimalPlace_KeepRoundFigure(CStr(MasterData1.Fields("mainqty").Value * -1), Inv.QtyDecimal)
@@ -720,9 +720,9 @@ Partial Public Class ReportTransactionList
                                 If Inv.udtInvParameterDet.MaintainBarcode = True Then
                                     ColArrayData(0) = MasterData1.Fields("bcn").Value
                                 End If
-                                ColArrayData(1) = MasterServ.MasterParameterCode2Name(CStr(MasterData1.Fields("para1").Value))
-                                ColArrayData(2) = MasterServ.MasterParameterCode2Name(CStr(MasterData1.Fields("para2").Value))
-                                ColArrayData(3) = MasterServ.MasterParameterCode2Name(CStr(MasterData1.Fields("para3").Value))
+                                ColArrayData(1) = AppGlobals.MasterData.MasterParameterCode2Name(CStr(MasterData1.Fields("para1").Value))
+                                ColArrayData(2) = AppGlobals.MasterData.MasterParameterCode2Name(CStr(MasterData1.Fields("para2").Value))
+                                ColArrayData(3) = AppGlobals.MasterData.MasterParameterCode2Name(CStr(MasterData1.Fields("para3").Value))
                                 ColArrayData(4) = Fn_DecimalPlace_KeepRoundFigure(CStr(MasterData1.Fields("mainqty").Value), Inv.QtyDecimal)
                                 If MasterData1.Fields("mainqty").Value < 0 Then
                                     ColArrayData(4) = Fn_DecimalPlace_KeepRoundFigure(CStr(MasterData1.Fields("mainqty").Value * -1), Inv.QtyDecimal)
@@ -732,10 +732,10 @@ Partial Public Class ReportTransactionList
                                 If Inv.udtInvParameterDet.MaintainBarcode = True Then
                                     ColArrayData(0) = MasterData1.Fields("bcn").Value
                                 End If
-                                ColArrayData(1) = MasterServ.MasterParameterCode2Name(CStr(MasterData1.Fields("para1").Value))
-                                ColArrayData(2) = MasterServ.MasterParameterCode2Name(CStr(MasterData1.Fields("para2").Value))
-                                ColArrayData(3) = MasterServ.MasterParameterCode2Name(CStr(MasterData1.Fields("para3").Value))
-                                ColArrayData(4) = MasterServ.MasterParameterCode2Name(CStr(MasterData1.Fields("para4").Value))
+                                ColArrayData(1) = AppGlobals.MasterData.MasterParameterCode2Name(CStr(MasterData1.Fields("para1").Value))
+                                ColArrayData(2) = AppGlobals.MasterData.MasterParameterCode2Name(CStr(MasterData1.Fields("para2").Value))
+                                ColArrayData(3) = AppGlobals.MasterData.MasterParameterCode2Name(CStr(MasterData1.Fields("para3").Value))
+                                ColArrayData(4) = AppGlobals.MasterData.MasterParameterCode2Name(CStr(MasterData1.Fields("para4").Value))
                                 ColArrayData(5) = Fn_DecimalPlace_KeepRoundFigure(CStr(MasterData1.Fields("mainqty").Value), Inv.QtyDecimal)
                                 If MasterData1.Fields("mainqty").Value < 0 Then
                                     ColArrayData(5) = Fn_DecimalPlace_KeepRoundFigure(CStr(MasterData1.Fields("mainqty").Value * -1), Inv.QtyDecimal)
@@ -745,11 +745,11 @@ Partial Public Class ReportTransactionList
                                 If Inv.udtInvParameterDet.MaintainBarcode = True Then
                                     ColArrayData(0) = MasterData1.Fields("bcn").Value
                                 End If
-                                ColArrayData(1) = MasterServ.MasterParameterCode2Name(CStr(MasterData1.Fields("para1").Value))
-                                ColArrayData(2) = MasterServ.MasterParameterCode2Name(CStr(MasterData1.Fields("para2").Value))
-                                ColArrayData(3) = MasterServ.MasterParameterCode2Name(CStr(MasterData1.Fields("para3").Value))
-                                ColArrayData(4) = MasterServ.MasterParameterCode2Name(CStr(MasterData1.Fields("para4").Value))
-                                ColArrayData(5) = MasterServ.MasterParameterCode2Name(CStr(MasterData1.Fields("para5").Value))
+                                ColArrayData(1) = AppGlobals.MasterData.MasterParameterCode2Name(CStr(MasterData1.Fields("para1").Value))
+                                ColArrayData(2) = AppGlobals.MasterData.MasterParameterCode2Name(CStr(MasterData1.Fields("para2").Value))
+                                ColArrayData(3) = AppGlobals.MasterData.MasterParameterCode2Name(CStr(MasterData1.Fields("para3").Value))
+                                ColArrayData(4) = AppGlobals.MasterData.MasterParameterCode2Name(CStr(MasterData1.Fields("para4").Value))
+                                ColArrayData(5) = AppGlobals.MasterData.MasterParameterCode2Name(CStr(MasterData1.Fields("para5").Value))
                                 ColArrayData(6) = Fn_DecimalPlace_KeepRoundFigure(CStr(MasterData1.Fields("mainqty").Value), Inv.QtyDecimal)
                                 If MasterData1.Fields("mainqty").Value < 0 Then
                                     ColArrayData(6) = Fn_DecimalPlace_KeepRoundFigure(CStr(MasterData1.Fields("mainqty").Value * -1), Inv.QtyDecimal)
@@ -779,7 +779,7 @@ Partial Public Class ReportTransactionList
                 SqlText = SqlText & " and (v40 <> 0 or approvalstatus=0) "
             End If
             If ReportFilters.Item(0) <> "--All Series--" Then
-                SqlText = SqlText & " and seriescode = " & MasterServ.MasterSeriesName2Code(ReportFilters.Item(0), 36) & "  "
+                SqlText = SqlText & " and seriescode = " & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters.Item(0), 36) & "  "
             Else
                 If COMPANY.GeneralDetails.EnableTagSeriesGroup Then
                     SqlText = SqlText & " and seriescode in (" & TagSeriesGroup & ") "
@@ -788,7 +788,7 @@ Partial Public Class ReportTransactionList
             ' Both ends of the date range are inclusive, the same as in item mode.
             SqlText = SqlText & " and dated >= " & DateToSqlString(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & DateToSqlString(CDate(ReportFilters.Item(2)), 0, False) & " "
             SqlText = SqlText & " order by dated,vchno,vchcode"
-            MasterData = ExecQuery.RunSqlQueryReturn(SqlText, 1)
+            MasterData = QueryExecutor.RunSqlQueryReturn(SqlText, 1)
             While MasterData.EOF = False
                 If AppGlobals.reportAbort = True Then
                     Exit Sub
@@ -835,7 +835,7 @@ Partial Public Class ReportTransactionList
                     If ReportFilters.Item(5) = "Y" Then CountNo = 6
                     SqlText = "select * from vchotherinfo where vchcode=" & MasterData.Fields("vchcode").Value & ""
                     ObjectData = New ADODB.Recordset
-                    ObjectData = ExecQuery.RunSqlQueryReturn(SqlText, 1)
+                    ObjectData = QueryExecutor.RunSqlQueryReturn(SqlText, 1)
                     If ObjectData.RecordCount > 0 Then
                         For OpNo As Integer = 1 To 20
                             ColArrayData(CountNo) = ObjectData.Fields("op" & OpNo).Value : CountNo = CountNo + 1

@@ -24,7 +24,7 @@ Partial Public Class ReportTransactionList
             Dim trs As New ADODB.Recordset : trs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
             Dim sqltag As String
             sqltag = "select top 1 p1 from master1  where mastertype=51 and code =" & CompanyConfig.GeneralDetails.TagSeriesGroup & " "
-            trs = ExecQuery.RunSqlQueryReturn(sqltag, 1)
+            trs = QueryExecutor.RunSqlQueryReturn(sqltag, 1)
             If trs.RecordCount > 0 Then
                 tagseriesgrplst = trs.Fields("p1").Value
             End If
@@ -149,7 +149,7 @@ Partial Public Class ReportTransactionList
                 op20 = "Op20"
 
             Else
-                tmpvchseries = VoucherConfig.LoadVoucherSeriesConfig(MasterSvc.MasterSeriesName2Code(ReportFilters(0), 6), "OptionalWindow", 0)
+                tmpvchseries = Configuration.LoadVoucherSeriesConfig(MasterData.MasterSeriesName2Code(ReportFilters(0), 6), "OptionalWindow", 0)
 
                 If tmpvchseries.OptFld = 1 Then
 
@@ -490,7 +490,7 @@ Partial Public Class ReportTransactionList
                 sql1 = sql1 & " and seriescode in (" & tagseriesgrplst & ") "
             End If
         Else
-            sql1 = sql1 & " and seriescode = " & MasterSvc.MasterSeriesName2Code(ReportFilters(0), 6) & "  "
+            sql1 = sql1 & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(0), 6) & "  "
         End If
         sql1 = sql1 & " and dated >= " & FormatDateTime(ReportFilters(1), 0, False) & "  and dated <= " & FormatDateTime(ReportFilters(2), 0, False) & " "
         sql1 = sql1 & "  group by vchcode "
@@ -502,13 +502,13 @@ Partial Public Class ReportTransactionList
                 sql1 = sql1 & " and seriescode in (" & tagseriesgrplst & ") "
             End If
         Else
-            sql1 = sql1 & " and seriescode = " & MasterSvc.MasterSeriesName2Code(ReportFilters(0), 6) & "  "
+            sql1 = sql1 & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(0), 6) & "  "
         End If
         sql1 = sql1 & " and dated >= " & FormatDateTime(ReportFilters(1), 0, False) & "  and dated <= " & FormatDateTime(ReportFilters(2), 0, False) & " "
         sql1 = sql1 & "  group by vchcode ) as v  "
 
         Dim rs1 As New ADODB.Recordset
-        rs1 = ExecQuery.RunSqlQueryReturn(sql1, 1)
+        rs1 = QueryExecutor.RunSqlQueryReturn(sql1, 1)
         If rs1.RecordCount > 0 Then
             entryno = rs1.Fields("entryno").Value
         End If
@@ -528,7 +528,7 @@ Partial Public Class ReportTransactionList
                 sql = sql & " and seriescode in (" & tagseriesgrplst & ") "
             End If
         Else
-            sql = sql & " and seriescode = " & MasterSvc.MasterSeriesName2Code(ReportFilters(0), 6) & "  "
+            sql = sql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(0), 6) & "  "
         End If
         sql = sql & " and dated >= " & FormatDateTime(ReportFilters(1), 0, False) & "  and dated <= " & FormatDateTime(ReportFilters(2), 0, False) & " "
         sql = sql & " "
@@ -547,13 +547,13 @@ Partial Public Class ReportTransactionList
                 sql = sql & " and seriescode in (" & tagseriesgrplst & ") "
             End If
         Else
-            sql = sql & " and seriescode = " & MasterSvc.MasterSeriesName2Code(ReportFilters(0), 6) & "  "
+            sql = sql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(0), 6) & "  "
         End If
         sql = sql & " and dated >= " & FormatDateTime(ReportFilters(1), 0, False) & "  and dated <= " & FormatDateTime(ReportFilters(2), 0, False) & " "
         sql = sql & "  order by dated,vchno,vchcode,srno "
 
         Dim rs As New ADODB.Recordset
-        rs = ExecQuery.RunSqlQueryReturn(sql, 1)
+        rs = QueryExecutor.RunSqlQueryReturn(sql, 1)
         Dim vch As String = ""
 
         Call GenerateReportHeader(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
@@ -693,49 +693,49 @@ Partial Public Class ReportTransactionList
                         sqlup = "select * from vchotherinfo where vchcode=" & rs.Fields("vchcode").Value & ""
 
                         Dim rsop As New ADODB.Recordset
-                        rsop = ExecQuery.RunSqlQueryReturn(sqlup, 1)
+                        rsop = QueryExecutor.RunSqlQueryReturn(sqlup, 1)
 
                         If rsop.RecordCount > 0 Then
 
-                            LvItmLst(LvItmIndx) = MasterSvc.MasterOptFldCode2Name(rsop.Fields("op1").Value)
+                            LvItmLst(LvItmIndx) = MasterData.MasterOptFldCode2Name(rsop.Fields("op1").Value)
                             LvItmIndx = LvItmIndx + 1
-                            LvItmLst(LvItmIndx) = MasterSvc.MasterOptFldCode2Name(rsop.Fields("op2").Value)
+                            LvItmLst(LvItmIndx) = MasterData.MasterOptFldCode2Name(rsop.Fields("op2").Value)
                             LvItmIndx = LvItmIndx + 1
-                            LvItmLst(LvItmIndx) = MasterSvc.MasterOptFldCode2Name(rsop.Fields("op3").Value)
+                            LvItmLst(LvItmIndx) = MasterData.MasterOptFldCode2Name(rsop.Fields("op3").Value)
                             LvItmIndx = LvItmIndx + 1
-                            LvItmLst(LvItmIndx) = MasterSvc.MasterOptFldCode2Name(rsop.Fields("op4").Value)
+                            LvItmLst(LvItmIndx) = MasterData.MasterOptFldCode2Name(rsop.Fields("op4").Value)
                             LvItmIndx = LvItmIndx + 1
-                            LvItmLst(LvItmIndx) = MasterSvc.MasterOptFldCode2Name(rsop.Fields("op5").Value)
+                            LvItmLst(LvItmIndx) = MasterData.MasterOptFldCode2Name(rsop.Fields("op5").Value)
                             LvItmIndx = LvItmIndx + 1
-                            LvItmLst(LvItmIndx) = MasterSvc.MasterOptFldCode2Name(rsop.Fields("op6").Value)
+                            LvItmLst(LvItmIndx) = MasterData.MasterOptFldCode2Name(rsop.Fields("op6").Value)
                             LvItmIndx = LvItmIndx + 1
-                            LvItmLst(LvItmIndx) = MasterSvc.MasterOptFldCode2Name(rsop.Fields("op7").Value)
+                            LvItmLst(LvItmIndx) = MasterData.MasterOptFldCode2Name(rsop.Fields("op7").Value)
                             LvItmIndx = LvItmIndx + 1
-                            LvItmLst(LvItmIndx) = MasterSvc.MasterOptFldCode2Name(rsop.Fields("op8").Value)
+                            LvItmLst(LvItmIndx) = MasterData.MasterOptFldCode2Name(rsop.Fields("op8").Value)
                             LvItmIndx = LvItmIndx + 1
-                            LvItmLst(LvItmIndx) = MasterSvc.MasterOptFldCode2Name(rsop.Fields("op9").Value)
+                            LvItmLst(LvItmIndx) = MasterData.MasterOptFldCode2Name(rsop.Fields("op9").Value)
                             LvItmIndx = LvItmIndx + 1
-                            LvItmLst(LvItmIndx) = MasterSvc.MasterOptFldCode2Name(rsop.Fields("op10").Value)
+                            LvItmLst(LvItmIndx) = MasterData.MasterOptFldCode2Name(rsop.Fields("op10").Value)
                             LvItmIndx = LvItmIndx + 1
-                            LvItmLst(LvItmIndx) = MasterSvc.MasterOptFldCode2Name(rsop.Fields("op11").Value)
+                            LvItmLst(LvItmIndx) = MasterData.MasterOptFldCode2Name(rsop.Fields("op11").Value)
                             LvItmIndx = LvItmIndx + 1
-                            LvItmLst(LvItmIndx) = MasterSvc.MasterOptFldCode2Name(rsop.Fields("op12").Value)
+                            LvItmLst(LvItmIndx) = MasterData.MasterOptFldCode2Name(rsop.Fields("op12").Value)
                             LvItmIndx = LvItmIndx + 1
-                            LvItmLst(LvItmIndx) = MasterSvc.MasterOptFldCode2Name(rsop.Fields("op13").Value)
+                            LvItmLst(LvItmIndx) = MasterData.MasterOptFldCode2Name(rsop.Fields("op13").Value)
                             LvItmIndx = LvItmIndx + 1
-                            LvItmLst(LvItmIndx) = MasterSvc.MasterOptFldCode2Name(rsop.Fields("op14").Value)
+                            LvItmLst(LvItmIndx) = MasterData.MasterOptFldCode2Name(rsop.Fields("op14").Value)
                             LvItmIndx = LvItmIndx + 1
-                            LvItmLst(LvItmIndx) = MasterSvc.MasterOptFldCode2Name(rsop.Fields("op15").Value)
+                            LvItmLst(LvItmIndx) = MasterData.MasterOptFldCode2Name(rsop.Fields("op15").Value)
                             LvItmIndx = LvItmIndx + 1
-                            LvItmLst(LvItmIndx) = MasterSvc.MasterOptFldCode2Name(rsop.Fields("op16").Value)
+                            LvItmLst(LvItmIndx) = MasterData.MasterOptFldCode2Name(rsop.Fields("op16").Value)
                             LvItmIndx = LvItmIndx + 1
-                            LvItmLst(LvItmIndx) = MasterSvc.MasterOptFldCode2Name(rsop.Fields("op17").Value)
+                            LvItmLst(LvItmIndx) = MasterData.MasterOptFldCode2Name(rsop.Fields("op17").Value)
                             LvItmIndx = LvItmIndx + 1
-                            LvItmLst(LvItmIndx) = MasterSvc.MasterOptFldCode2Name(rsop.Fields("op18").Value)
+                            LvItmLst(LvItmIndx) = MasterData.MasterOptFldCode2Name(rsop.Fields("op18").Value)
                             LvItmIndx = LvItmIndx + 1
-                            LvItmLst(LvItmIndx) = MasterSvc.MasterOptFldCode2Name(rsop.Fields("op19").Value)
+                            LvItmLst(LvItmIndx) = MasterData.MasterOptFldCode2Name(rsop.Fields("op19").Value)
                             LvItmIndx = LvItmIndx + 1
-                            LvItmLst(LvItmIndx) = MasterSvc.MasterOptFldCode2Name(rsop.Fields("op20").Value)
+                            LvItmLst(LvItmIndx) = MasterData.MasterOptFldCode2Name(rsop.Fields("op20").Value)
                             LvItmIndx = LvItmIndx + 1
 
                         End If
@@ -818,49 +818,49 @@ Partial Public Class ReportTransactionList
                         sqlup = "select * from vchotherinfo where vchcode=" & rs.Fields("vchcode").Value & ""
 
                         Dim rsop As New ADODB.Recordset
-                        rsop = ExecQuery.RunSqlQueryReturn(sqlup, 1)
+                        rsop = QueryExecutor.RunSqlQueryReturn(sqlup, 1)
 
                         If rsop.RecordCount > 0 Then
 
-                            LvItmLst(LvItmIndx) = MasterSvc.MasterOptFldCode2Name(rsop.Fields("op1").Value)
+                            LvItmLst(LvItmIndx) = MasterData.MasterOptFldCode2Name(rsop.Fields("op1").Value)
                             LvItmIndx = LvItmIndx + 1
-                            LvItmLst(LvItmIndx) = MasterSvc.MasterOptFldCode2Name(rsop.Fields("op2").Value)
+                            LvItmLst(LvItmIndx) = MasterData.MasterOptFldCode2Name(rsop.Fields("op2").Value)
                             LvItmIndx = LvItmIndx + 1
-                            LvItmLst(LvItmIndx) = MasterSvc.MasterOptFldCode2Name(rsop.Fields("op3").Value)
+                            LvItmLst(LvItmIndx) = MasterData.MasterOptFldCode2Name(rsop.Fields("op3").Value)
                             LvItmIndx = LvItmIndx + 1
-                            LvItmLst(LvItmIndx) = MasterSvc.MasterOptFldCode2Name(rsop.Fields("op4").Value)
+                            LvItmLst(LvItmIndx) = MasterData.MasterOptFldCode2Name(rsop.Fields("op4").Value)
                             LvItmIndx = LvItmIndx + 1
-                            LvItmLst(LvItmIndx) = MasterSvc.MasterOptFldCode2Name(rsop.Fields("op5").Value)
+                            LvItmLst(LvItmIndx) = MasterData.MasterOptFldCode2Name(rsop.Fields("op5").Value)
                             LvItmIndx = LvItmIndx + 1
-                            LvItmLst(LvItmIndx) = MasterSvc.MasterOptFldCode2Name(rsop.Fields("op6").Value)
+                            LvItmLst(LvItmIndx) = MasterData.MasterOptFldCode2Name(rsop.Fields("op6").Value)
                             LvItmIndx = LvItmIndx + 1
-                            LvItmLst(LvItmIndx) = MasterSvc.MasterOptFldCode2Name(rsop.Fields("op7").Value)
+                            LvItmLst(LvItmIndx) = MasterData.MasterOptFldCode2Name(rsop.Fields("op7").Value)
                             LvItmIndx = LvItmIndx + 1
-                            LvItmLst(LvItmIndx) = MasterSvc.MasterOptFldCode2Name(rsop.Fields("op8").Value)
+                            LvItmLst(LvItmIndx) = MasterData.MasterOptFldCode2Name(rsop.Fields("op8").Value)
                             LvItmIndx = LvItmIndx + 1
-                            LvItmLst(LvItmIndx) = MasterSvc.MasterOptFldCode2Name(rsop.Fields("op9").Value)
+                            LvItmLst(LvItmIndx) = MasterData.MasterOptFldCode2Name(rsop.Fields("op9").Value)
                             LvItmIndx = LvItmIndx + 1
-                            LvItmLst(LvItmIndx) = MasterSvc.MasterOptFldCode2Name(rsop.Fields("op10").Value)
+                            LvItmLst(LvItmIndx) = MasterData.MasterOptFldCode2Name(rsop.Fields("op10").Value)
                             LvItmIndx = LvItmIndx + 1
-                            LvItmLst(LvItmIndx) = MasterSvc.MasterOptFldCode2Name(rsop.Fields("op11").Value)
+                            LvItmLst(LvItmIndx) = MasterData.MasterOptFldCode2Name(rsop.Fields("op11").Value)
                             LvItmIndx = LvItmIndx + 1
-                            LvItmLst(LvItmIndx) = MasterSvc.MasterOptFldCode2Name(rsop.Fields("op12").Value)
+                            LvItmLst(LvItmIndx) = MasterData.MasterOptFldCode2Name(rsop.Fields("op12").Value)
                             LvItmIndx = LvItmIndx + 1
-                            LvItmLst(LvItmIndx) = MasterSvc.MasterOptFldCode2Name(rsop.Fields("op13").Value)
+                            LvItmLst(LvItmIndx) = MasterData.MasterOptFldCode2Name(rsop.Fields("op13").Value)
                             LvItmIndx = LvItmIndx + 1
-                            LvItmLst(LvItmIndx) = MasterSvc.MasterOptFldCode2Name(rsop.Fields("op14").Value)
+                            LvItmLst(LvItmIndx) = MasterData.MasterOptFldCode2Name(rsop.Fields("op14").Value)
                             LvItmIndx = LvItmIndx + 1
-                            LvItmLst(LvItmIndx) = MasterSvc.MasterOptFldCode2Name(rsop.Fields("op15").Value)
+                            LvItmLst(LvItmIndx) = MasterData.MasterOptFldCode2Name(rsop.Fields("op15").Value)
                             LvItmIndx = LvItmIndx + 1
-                            LvItmLst(LvItmIndx) = MasterSvc.MasterOptFldCode2Name(rsop.Fields("op16").Value)
+                            LvItmLst(LvItmIndx) = MasterData.MasterOptFldCode2Name(rsop.Fields("op16").Value)
                             LvItmIndx = LvItmIndx + 1
-                            LvItmLst(LvItmIndx) = MasterSvc.MasterOptFldCode2Name(rsop.Fields("op17").Value)
+                            LvItmLst(LvItmIndx) = MasterData.MasterOptFldCode2Name(rsop.Fields("op17").Value)
                             LvItmIndx = LvItmIndx + 1
-                            LvItmLst(LvItmIndx) = MasterSvc.MasterOptFldCode2Name(rsop.Fields("op18").Value)
+                            LvItmLst(LvItmIndx) = MasterData.MasterOptFldCode2Name(rsop.Fields("op18").Value)
                             LvItmIndx = LvItmIndx + 1
-                            LvItmLst(LvItmIndx) = MasterSvc.MasterOptFldCode2Name(rsop.Fields("op19").Value)
+                            LvItmLst(LvItmIndx) = MasterData.MasterOptFldCode2Name(rsop.Fields("op19").Value)
                             LvItmIndx = LvItmIndx + 1
-                            LvItmLst(LvItmIndx) = MasterSvc.MasterOptFldCode2Name(rsop.Fields("op20").Value)
+                            LvItmLst(LvItmIndx) = MasterData.MasterOptFldCode2Name(rsop.Fields("op20").Value)
                             LvItmIndx = LvItmIndx + 1
 
                         End If
@@ -884,7 +884,7 @@ Partial Public Class ReportTransactionList
                     sqlbt = sqlbt & " and dated >= " & FormatDateTime(ReportFilters(1), 0, False) & "  and dated <= " & FormatDateTime(ReportFilters(2), 0, False) & " "
 
                     Dim rsbt As New ADODB.Recordset
-                    rsbt = ExecQuery.RunSqlQueryReturn(sqlbt, 1)
+                    rsbt = QueryExecutor.RunSqlQueryReturn(sqlbt, 1)
 
                     LvItmLst(0) = ""
                     LvItmLst(1) = ""
@@ -981,7 +981,7 @@ Partial Public Class ReportTransactionList
                     sqlbt = sqlbt & " and dated >= " & FormatDateTime(ReportFilters(1), 0, False) & "  and dated <= " & FormatDateTime(ReportFilters(2), 0, False) & " "
 
                     Dim rsbt As New ADODB.Recordset
-                    rsbt = ExecQuery.RunSqlQueryReturn(sqlbt, 1)
+                    rsbt = QueryExecutor.RunSqlQueryReturn(sqlbt, 1)
 
                     LvItmLst(0) = ""
                     LvItmLst(1) = ""
@@ -1061,7 +1061,7 @@ Partial Public Class ReportTransactionList
                     Dim parano As Object
 
                     Dim tmpitemgrp As MasterConfig.udtMasterItemGrp
-                    tmpitemgrp = MasterCfg.LoadItemGrpMaster(MasterSvc.MasterCode2ParGrpCode(rs.Fields("mastercode1").Value))
+                    tmpitemgrp = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(rs.Fields("mastercode1").Value))
                     If tmpitemgrp.ParameterConfigType = 0 Then
                         sqlparanos = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                     Else
@@ -1069,7 +1069,7 @@ Partial Public Class ReportTransactionList
                     End If
 
                     Dim rsparanos As New ADODB.Recordset
-                    rsparanos = ExecQuery.RunSqlQueryReturn(sqlparanos, 1)
+                    rsparanos = QueryExecutor.RunSqlQueryReturn(sqlparanos, 1)
 
                     Do Until rsparanos.EOF
 
@@ -1090,7 +1090,7 @@ Partial Public Class ReportTransactionList
                         sqlparam = sqlparam & " and dated >= " & FormatDateTime(ReportFilters(1), 0, False) & "  and dated <= " & FormatDateTime(ReportFilters(2), 0, False) & " "
 
                         Dim rsparam As New ADODB.Recordset
-                        rsparam = ExecQuery.RunSqlQueryReturn(sqlparam, 1)
+                        rsparam = QueryExecutor.RunSqlQueryReturn(sqlparam, 1)
 
                         If rsparam.RecordCount > 0 Then
 
@@ -1125,29 +1125,29 @@ Partial Public Class ReportTransactionList
                                 If rsparam.Fields("mainqty").Value >= 0 Then
 
                                     If parano = 1 Then
-                                        LvItmLst(4) = "P1(" & rsparanos.Fields("p1").Value & ")" & " : " & MasterSvc.MasterParameterCode2Name(rsparam.Fields("para1").Value) & " , Qty : " & Format_Precision(rsparam.Fields("mainqty").Value, 2) & "(" & rsparam.Fields("munit").Value & ")"
+                                        LvItmLst(4) = "P1(" & rsparanos.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsparam.Fields("para1").Value) & " , Qty : " & Format_Precision(rsparam.Fields("mainqty").Value, 2) & "(" & rsparam.Fields("munit").Value & ")"
                                     ElseIf parano = 2 Then
-                                        LvItmLst(4) = "P1(" & rsparanos.Fields("p1").Value & ")" & " : " & MasterSvc.MasterParameterCode2Name(rsparam.Fields("para1").Value) & " , P2(" & rsparanos.Fields("p2").Value & ")" & " : " & MasterSvc.MasterParameterCode2Name(rsparam.Fields("para2").Value) & " , Qty : " & Format_Precision(rsparam.Fields("mainqty").Value, 2) & "(" & rsparam.Fields("munit").Value & ")"
+                                        LvItmLst(4) = "P1(" & rsparanos.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsparam.Fields("para1").Value) & " , P2(" & rsparanos.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsparam.Fields("para2").Value) & " , Qty : " & Format_Precision(rsparam.Fields("mainqty").Value, 2) & "(" & rsparam.Fields("munit").Value & ")"
                                     ElseIf parano = 3 Then
-                                        LvItmLst(4) = "P1(" & rsparanos.Fields("p1").Value & ")" & " : " & MasterSvc.MasterParameterCode2Name(rsparam.Fields("para1").Value) & " , P2(" & rsparanos.Fields("p2").Value & ")" & " : " & MasterSvc.MasterParameterCode2Name(rsparam.Fields("para2").Value) & " , P3(" & rsparanos.Fields("p3").Value & ")" & " : " & MasterSvc.MasterParameterCode2Name(rsparam.Fields("para3").Value) & " , Qty : " & Format_Precision(rsparam.Fields("mainqty").Value, 2) & "(" & rsparam.Fields("munit").Value & ")"
+                                        LvItmLst(4) = "P1(" & rsparanos.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsparam.Fields("para1").Value) & " , P2(" & rsparanos.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsparam.Fields("para2").Value) & " , P3(" & rsparanos.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsparam.Fields("para3").Value) & " , Qty : " & Format_Precision(rsparam.Fields("mainqty").Value, 2) & "(" & rsparam.Fields("munit").Value & ")"
                                     ElseIf parano = 4 Then
-                                        LvItmLst(4) = "P1(" & rsparanos.Fields("p1").Value & ")" & " : " & MasterSvc.MasterParameterCode2Name(rsparam.Fields("para1").Value) & " , P2(" & rsparanos.Fields("p2").Value & ")" & " : " & MasterSvc.MasterParameterCode2Name(rsparam.Fields("para2").Value) & " , P3(" & rsparanos.Fields("p3").Value & ")" & " : " & MasterSvc.MasterParameterCode2Name(rsparam.Fields("para3").Value) & " , P4(" & rsparanos.Fields("p4").Value & ")" & " : " & MasterSvc.MasterParameterCode2Name(rsparam.Fields("para4").Value) & " , Qty : " & Format_Precision(rsparam.Fields("mainqty").Value, 2) & "(" & rsparam.Fields("munit").Value & ")"
+                                        LvItmLst(4) = "P1(" & rsparanos.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsparam.Fields("para1").Value) & " , P2(" & rsparanos.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsparam.Fields("para2").Value) & " , P3(" & rsparanos.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsparam.Fields("para3").Value) & " , P4(" & rsparanos.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsparam.Fields("para4").Value) & " , Qty : " & Format_Precision(rsparam.Fields("mainqty").Value, 2) & "(" & rsparam.Fields("munit").Value & ")"
                                     ElseIf parano = 5 Then
-                                        LvItmLst(4) = "P1(" & rsparanos.Fields("p1").Value & ")" & " : " & MasterSvc.MasterParameterCode2Name(rsparam.Fields("para1").Value) & " , P2(" & rsparanos.Fields("p2").Value & ")" & " : " & MasterSvc.MasterParameterCode2Name(rsparam.Fields("para2").Value) & " , P3(" & rsparanos.Fields("p3").Value & ")" & " : " & MasterSvc.MasterParameterCode2Name(rsparam.Fields("para3").Value) & " , P4(" & rsparanos.Fields("p4").Value & ")" & " : " & MasterSvc.MasterParameterCode2Name(rsparam.Fields("para4").Value) & " , P5(" & rsparanos.Fields("p5").Value & ")" & " : " & MasterSvc.MasterParameterCode2Name(rsparam.Fields("para5").Value) & " , Qty : " & Format_Precision(rsparam.Fields("mainqty").Value, 2) & "(" & rsparam.Fields("munit").Value & ")"
+                                        LvItmLst(4) = "P1(" & rsparanos.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsparam.Fields("para1").Value) & " , P2(" & rsparanos.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsparam.Fields("para2").Value) & " , P3(" & rsparanos.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsparam.Fields("para3").Value) & " , P4(" & rsparanos.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsparam.Fields("para4").Value) & " , P5(" & rsparanos.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsparam.Fields("para5").Value) & " , Qty : " & Format_Precision(rsparam.Fields("mainqty").Value, 2) & "(" & rsparam.Fields("munit").Value & ")"
                                     End If
 
                                 Else
 
                                     If parano = 1 Then
-                                        LvItmLst(4) = "P1(" & rsparanos.Fields("p1").Value & ")" & " : " & MasterSvc.MasterParameterCode2Name(rsparam.Fields("para1").Value) & " , Qty : " & Format_Precision(rsparam.Fields("mainqty").Value * -1, 2) & "(" & rsparam.Fields("munit").Value & ")"
+                                        LvItmLst(4) = "P1(" & rsparanos.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsparam.Fields("para1").Value) & " , Qty : " & Format_Precision(rsparam.Fields("mainqty").Value * -1, 2) & "(" & rsparam.Fields("munit").Value & ")"
                                     ElseIf parano = 2 Then
-                                        LvItmLst(4) = "P1(" & rsparanos.Fields("p1").Value & ")" & " : " & MasterSvc.MasterParameterCode2Name(rsparam.Fields("para1").Value) & " , P2(" & rsparanos.Fields("p2").Value & ")" & " : " & MasterSvc.MasterParameterCode2Name(rsparam.Fields("para2").Value) & " , Qty : " & Format_Precision(rsparam.Fields("mainqty").Value * -1, 2) & "(" & rsparam.Fields("munit").Value & ")"
+                                        LvItmLst(4) = "P1(" & rsparanos.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsparam.Fields("para1").Value) & " , P2(" & rsparanos.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsparam.Fields("para2").Value) & " , Qty : " & Format_Precision(rsparam.Fields("mainqty").Value * -1, 2) & "(" & rsparam.Fields("munit").Value & ")"
                                     ElseIf parano = 3 Then
-                                        LvItmLst(4) = "P1(" & rsparanos.Fields("p1").Value & ")" & " : " & MasterSvc.MasterParameterCode2Name(rsparam.Fields("para1").Value) & " , P2(" & rsparanos.Fields("p2").Value & ")" & " : " & MasterSvc.MasterParameterCode2Name(rsparam.Fields("para2").Value) & " , P3(" & rsparanos.Fields("p3").Value & ")" & " : " & MasterSvc.MasterParameterCode2Name(rsparam.Fields("para3").Value) & " , Qty : " & Format_Precision(rsparam.Fields("mainqty").Value * -1, 2) & "(" & rsparam.Fields("munit").Value & ")"
+                                        LvItmLst(4) = "P1(" & rsparanos.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsparam.Fields("para1").Value) & " , P2(" & rsparanos.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsparam.Fields("para2").Value) & " , P3(" & rsparanos.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsparam.Fields("para3").Value) & " , Qty : " & Format_Precision(rsparam.Fields("mainqty").Value * -1, 2) & "(" & rsparam.Fields("munit").Value & ")"
                                     ElseIf parano = 4 Then
-                                        LvItmLst(4) = "P1(" & rsparanos.Fields("p1").Value & ")" & " : " & MasterSvc.MasterParameterCode2Name(rsparam.Fields("para1").Value) & " , P2(" & rsparanos.Fields("p2").Value & ")" & " : " & MasterSvc.MasterParameterCode2Name(rsparam.Fields("para2").Value) & " , P3(" & rsparanos.Fields("p3").Value & ")" & " : " & MasterSvc.MasterParameterCode2Name(rsparam.Fields("para3").Value) & " , P4(" & rsparanos.Fields("p4").Value & ")" & " : " & MasterSvc.MasterParameterCode2Name(rsparam.Fields("para4").Value) & " , Qty : " & Format_Precision(rsparam.Fields("mainqty").Value * -1, 2) & "(" & rsparam.Fields("munit").Value & ")"
+                                        LvItmLst(4) = "P1(" & rsparanos.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsparam.Fields("para1").Value) & " , P2(" & rsparanos.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsparam.Fields("para2").Value) & " , P3(" & rsparanos.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsparam.Fields("para3").Value) & " , P4(" & rsparanos.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsparam.Fields("para4").Value) & " , Qty : " & Format_Precision(rsparam.Fields("mainqty").Value * -1, 2) & "(" & rsparam.Fields("munit").Value & ")"
                                     ElseIf parano = 5 Then
-                                        LvItmLst(4) = "P1(" & rsparanos.Fields("p1").Value & ")" & " : " & MasterSvc.MasterParameterCode2Name(rsparam.Fields("para1").Value) & " , P2(" & rsparanos.Fields("p2").Value & ")" & " : " & MasterSvc.MasterParameterCode2Name(rsparam.Fields("para2").Value) & " , P3(" & rsparanos.Fields("p3").Value & ")" & " : " & MasterSvc.MasterParameterCode2Name(rsparam.Fields("para3").Value) & " , P4(" & rsparanos.Fields("p4").Value & ")" & " : " & MasterSvc.MasterParameterCode2Name(rsparam.Fields("para4").Value) & " , P5(" & rsparanos.Fields("p5").Value & ")" & " : " & MasterSvc.MasterParameterCode2Name(rsparam.Fields("para5").Value) & " , Qty : " & Format_Precision(rsparam.Fields("mainqty").Value * -1, 2) & "(" & rsparam.Fields("munit").Value & ")"
+                                        LvItmLst(4) = "P1(" & rsparanos.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsparam.Fields("para1").Value) & " , P2(" & rsparanos.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsparam.Fields("para2").Value) & " , P3(" & rsparanos.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsparam.Fields("para3").Value) & " , P4(" & rsparanos.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsparam.Fields("para4").Value) & " , P5(" & rsparanos.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsparam.Fields("para5").Value) & " , Qty : " & Format_Precision(rsparam.Fields("mainqty").Value * -1, 2) & "(" & rsparam.Fields("munit").Value & ")"
                                     End If
 
                                 End If
@@ -1188,7 +1188,7 @@ Partial Public Class ReportTransactionList
                     sqlmrp = sqlmrp & " and dated >= " & FormatDateTime(ReportFilters(1), 0, False) & "  and dated <= " & FormatDateTime(ReportFilters(2), 0, False) & " "
 
                     Dim rsmrp As New ADODB.Recordset
-                    rsmrp = ExecQuery.RunSqlQueryReturn(sqlmrp, 1)
+                    rsmrp = QueryExecutor.RunSqlQueryReturn(sqlmrp, 1)
 
                     LvItmLst(0) = ""
                     LvItmLst(1) = ""

@@ -628,7 +628,7 @@ Partial Public Class ReportTransactionList
                     ListArr(indx) = rsList.Fields("itemName").Value
                     ChkIndx1 = indx
                     indx = indx + 1
-                    ListArr(indx) = NumDecPoint(rsList.Fields("qty").Value * -1, InventoryConfig.QtyDecimal)
+                    ListArr(indx) = NumDecPoint(rsList.Fields("qty").Value * -1, InventorySettings.QtyDecimal)
                     ' A footer slot that is still blank is set to 0 before CDbl reads it, because
                     ' CDbl on an empty string throws. The total is held as a string in the array
                     ' and parsed again on every addition.
@@ -645,9 +645,9 @@ Partial Public Class ReportTransactionList
                     ListArr(indx) = Master1.MasterCode2Name(rsList.Fields("unit").Value)
                     indx = indx + 1
                     If ReportFilters.Item(5) = "Y" Then
-                        ListArr(indx) = ModNumber(rsList.Fields("price").Value, InventoryConfig.ItemPriceDecimal)
+                        ListArr(indx) = ModNumber(rsList.Fields("price").Value, InventorySettings.ItemPriceDecimal)
                         indx = indx + 1
-                        ListArr(indx) = ModNumber(rsList.Fields("amount").Value, CurrencyConfig.CurrencyDecimalPlace)
+                        ListArr(indx) = ModNumber(rsList.Fields("amount").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(indx))) = 0 Then Throw_Total_Footer(indx) = 0
                         ' The amount is added exactly as stored, with no sign flip. Only the
                         ' quantity is negated for consumed lines.
@@ -763,16 +763,16 @@ Partial Public Class ReportTransactionList
                     indx = indx + 1
                     ' Generated quantities are stored positive and are shown and totalled without
                     ' a sign change.
-                    ListArr(indx) = NumDecPoint(rsList.Fields("qty").Value, InventoryConfig.QtyDecimal)
+                    ListArr(indx) = NumDecPoint(rsList.Fields("qty").Value, InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(indx))) = 0 Then Throw_Total_Footer(indx) = 0
                     Throw_Total_Footer(indx) = ModNumber(CDbl(Throw_Total_Footer(indx)) + CDbl(rsList.Fields("qty").Value), 2)
                     indx = indx + 1
                     ListArr(indx) = Master1.MasterCode2Name(rsList.Fields("unit").Value)
                     indx = indx + 1
                     If ReportFilters.Item(5) = "Y" Then
-                        ListArr(indx) = ModNumber(rsList.Fields("price").Value, InventoryConfig.ItemPriceDecimal)
+                        ListArr(indx) = ModNumber(rsList.Fields("price").Value, InventorySettings.ItemPriceDecimal)
                         indx = indx + 1
-                        ListArr(indx) = ModNumber(rsList.Fields("amount").Value, CurrencyConfig.CurrencyDecimalPlace)
+                        ListArr(indx) = ModNumber(rsList.Fields("amount").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(indx))) = 0 Then Throw_Total_Footer(indx) = 0
                         Throw_Total_Footer(indx) = ModNumber(CDbl(Throw_Total_Footer(indx)) + CDbl(rsList.Fields("amount").Value), 2)
                         indx = indx + 1
@@ -1034,7 +1034,7 @@ Partial Public Class ReportTransactionList
                     Dim ParaT As String
                     Dim RsSQL As String
                     Dim NoofPara As Object
-                    ItemGrp = MasterConfigObj.LoadItemGrpMaster(Master1.MasterCode2ParGrpCode(rsList.Fields("mastercode1").Value))
+                    ItemGrp = MasterSettings.LoadItemGrpMaster(Master1.MasterCode2ParGrpCode(rsList.Fields("mastercode1").Value))
                     ' With ParameterConfigType 0, the config rows filed under itemgrpcode -1 are
                     ' used. Otherwise the rows for the item's parent group are used.
                     If ItemGrp.ParameterConfigType = 0 Then

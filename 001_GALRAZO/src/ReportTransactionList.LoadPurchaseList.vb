@@ -69,7 +69,7 @@ Partial Public Class ReportTransactionList
             ' For a single series, OptFld gives the number of optional fields. The chain below
             ' turns on Opt1 up to OptN, so OptFld = 3 sets Opt1, Opt2 and Opt3. Values outside 1
             ' to 20 leave every flag False, so no caption columns are added.
-            MasterOptionalFieldTermDispatchChargeTerm = objVchSeriesConfig.LoadVoucherSeriesConfig(objMasterService.MasterSeriesName2Code(ReportFilters.Item(0), 2), "OptionalWindow", 0)
+            MasterOptionalFieldTermDispatchChargeTerm = Configuration.LoadVoucherSeriesConfig(MasterData.MasterSeriesName2Code(ReportFilters.Item(0), 2), "OptionalWindow", 0)
             If MasterOptionalFieldTermDispatchChargeTerm.OptFld = 1 Then
                 Opt1 = True
             ElseIf MasterOptionalFieldTermDispatchChargeTerm.OptFld = 2 Then
@@ -249,7 +249,7 @@ Partial Public Class ReportTransactionList
                 SQry = SQry & " and seriescode in (" & strBatch & ") "
             End If
         Else
-            SQry = SQry & " and seriescode = " & objMasterService.MasterSeriesName2Code(ReportFilters.Item(0), 2) & "  "
+            SQry = SQry & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(0), 2) & "  "
         End If
 
         ' Both date bounds are inclusive. The same range is applied to every query in this method,
@@ -263,7 +263,7 @@ Partial Public Class ReportTransactionList
                 SQry = SQry & " and seriescode in (" & strBatch & ") "
             End If
         Else
-            SQry = SQry & " and seriescode = " & objMasterService.MasterSeriesName2Code(ReportFilters.Item(0), 2) & "  "
+            SQry = SQry & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(0), 2) & "  "
         End If
 
         SQry = SQry & " and dated >= " & FormatedDate(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & FormatedDate(CDate(ReportFilters(2)), 0, False) & " "
@@ -297,7 +297,7 @@ Partial Public Class ReportTransactionList
                 SQryRegister = SQryRegister & " and seriescode in (" & strBatch & ") "
             End If
         Else
-            SQryRegister = SQryRegister & " and seriescode = " & objMasterService.MasterSeriesName2Code(ReportFilters.Item(0), 2) & "  "
+            SQryRegister = SQryRegister & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(0), 2) & "  "
         End If
 
         SQryRegister = SQryRegister & " and dated >= " & FormatedDate(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & FormatedDate(CDate(ReportFilters(2)), 0, False) & " "
@@ -322,7 +322,7 @@ Partial Public Class ReportTransactionList
                     SQryRegister = SQryRegister & " and seriescode in (" & strBatch & ") "
                 End If
             Else
-                SQryRegister = SQryRegister & " and seriescode = " & objMasterService.MasterSeriesName2Code(ReportFilters.Item(0), 2) & "  "
+                SQryRegister = SQryRegister & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(0), 2) & "  "
             End If
 
             SQryRegister = SQryRegister & " and dated >= " & FormatedDate(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & FormatedDate(CDate(ReportFilters(2)), 0, False) & " "
@@ -437,7 +437,7 @@ Partial Public Class ReportTransactionList
                 Throw_Total_Footer(i) = ToRoundVal(CDbl(Throw_Total_Footer(i)) + CDbl(RsFilter.Fields("qty").Value), 2)
                 i = i + 1
                 If Not IsDBNull(RsFilter.Fields("unit").Value) Then
-                    t1(i) = objMasterService.MasterCode2Name(RsFilter.Fields("unit").Value)
+                    t1(i) = MasterData.MasterCode2Name(RsFilter.Fields("unit").Value)
                 Else : t1(i) = ""
                 End If
                 i = i + 1
@@ -446,7 +446,7 @@ Partial Public Class ReportTransactionList
                     ' display. The amount total below is always rounded to 2 places.
                     t1(i) = ToRoundVal(RsFilter.Fields("price").Value, DecimalSettings.ItemPriceDecimal)
                     i = i + 1
-                    t1(i) = ToRoundVal(RsFilter.Fields("amount").Value, CurrencySettings.CurrencyDecimalPlace)
+                    t1(i) = ToRoundVal(RsFilter.Fields("amount").Value, DefaultInfoSettings.CurrencyDecimalPlace)
 
                     If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
                     Throw_Total_Footer(i) = ToRoundVal(CDbl(Throw_Total_Footer(i)) + CDbl(RsFilter.Fields("amount").Value), 2)
@@ -704,7 +704,7 @@ Partial Public Class ReportTransactionList
                     Dim tmpName As String
                     Dim strTmp12
                     Dim ItemGrp As MasterConfig.udtMasterItemGrp
-                    ItemGrp = objMasterConfig.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(RsFilter.Fields("mastercode1").Value))
+                    ItemGrp = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(RsFilter.Fields("mastercode1").Value))
                     If ItemGrp.ParameterConfigType = 0 Then
                         tmpName = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                     Else
@@ -770,36 +770,36 @@ Partial Public Class ReportTransactionList
                                 End If
                                 If RsPdet.Fields("mainqty").Value >= 0 Then
                                     If strTmp12 = 1 Then
-                                        t1(i) = "P1(" & Rsdet1.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(RsPdet.Fields("para1").Value) & " , Qty : " & ToRoundVal(RsPdet.Fields("mainqty").Value, 2) & "(" & RsPdet.Fields("munit").Value & ")"
+                                        t1(i) = "P1(" & Rsdet1.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsPdet.Fields("para1").Value) & " , Qty : " & ToRoundVal(RsPdet.Fields("mainqty").Value, 2) & "(" & RsPdet.Fields("munit").Value & ")"
                                         i = i + 1
                                     ElseIf strTmp12 = 2 Then
-                                        t1(i) = "P1(" & Rsdet1.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(RsPdet.Fields("para1").Value) & " , P2(" & Rsdet1.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(RsPdet.Fields("para2").Value) & " , Qty : " & ToRoundVal(RsPdet.Fields("mainqty").Value, 2) & "(" & RsPdet.Fields("munit").Value & ")"
+                                        t1(i) = "P1(" & Rsdet1.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsPdet.Fields("para1").Value) & " , P2(" & Rsdet1.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsPdet.Fields("para2").Value) & " , Qty : " & ToRoundVal(RsPdet.Fields("mainqty").Value, 2) & "(" & RsPdet.Fields("munit").Value & ")"
                                         i = i + 1
                                     ElseIf strTmp12 = 3 Then
-                                        t1(i) = "P1(" & Rsdet1.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(RsPdet.Fields("para1").Value) & " , P2(" & Rsdet1.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(RsPdet.Fields("para2").Value) & " , P3(" & Rsdet1.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(RsPdet.Fields("para3").Value) & " , Qty : " & ToRoundVal(RsPdet.Fields("mainqty").Value, 2) & "(" & RsPdet.Fields("munit").Value & ")"
+                                        t1(i) = "P1(" & Rsdet1.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsPdet.Fields("para1").Value) & " , P2(" & Rsdet1.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsPdet.Fields("para2").Value) & " , P3(" & Rsdet1.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsPdet.Fields("para3").Value) & " , Qty : " & ToRoundVal(RsPdet.Fields("mainqty").Value, 2) & "(" & RsPdet.Fields("munit").Value & ")"
                                         i = i + 1
                                     ElseIf strTmp12 = 4 Then
-                                        t1(i) = "P1(" & Rsdet1.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(RsPdet.Fields("para1").Value) & " , P2(" & Rsdet1.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(RsPdet.Fields("para2").Value) & " , P3(" & Rsdet1.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(RsPdet.Fields("para3").Value) & " , P4(" & Rsdet1.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(RsPdet.Fields("para4").Value) & " , Qty : " & ToRoundVal(RsPdet.Fields("mainqty").Value, 2) & "(" & RsPdet.Fields("munit").Value & ")"
+                                        t1(i) = "P1(" & Rsdet1.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsPdet.Fields("para1").Value) & " , P2(" & Rsdet1.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsPdet.Fields("para2").Value) & " , P3(" & Rsdet1.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsPdet.Fields("para3").Value) & " , P4(" & Rsdet1.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsPdet.Fields("para4").Value) & " , Qty : " & ToRoundVal(RsPdet.Fields("mainqty").Value, 2) & "(" & RsPdet.Fields("munit").Value & ")"
                                         i = i + 1
                                     ElseIf strTmp12 = 5 Then
-                                        t1(i) = "P1(" & Rsdet1.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(RsPdet.Fields("para1").Value) & " , P2(" & Rsdet1.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(RsPdet.Fields("para2").Value) & " , P3(" & Rsdet1.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(RsPdet.Fields("para3").Value) & " , P4(" & Rsdet1.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(RsPdet.Fields("para4").Value) & " , P5(" & Rsdet1.Fields("p5").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(RsPdet.Fields("para5").Value) & " , Qty : " & ToRoundVal(RsPdet.Fields("mainqty").Value, 2) & "(" & RsPdet.Fields("munit").Value & ")"
+                                        t1(i) = "P1(" & Rsdet1.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsPdet.Fields("para1").Value) & " , P2(" & Rsdet1.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsPdet.Fields("para2").Value) & " , P3(" & Rsdet1.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsPdet.Fields("para3").Value) & " , P4(" & Rsdet1.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsPdet.Fields("para4").Value) & " , P5(" & Rsdet1.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsPdet.Fields("para5").Value) & " , Qty : " & ToRoundVal(RsPdet.Fields("mainqty").Value, 2) & "(" & RsPdet.Fields("munit").Value & ")"
                                         i = i + 1
                                     End If
                                 Else
                                     If strTmp12 = 1 Then
-                                        t1(i) = "P1(" & Rsdet1.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(RsPdet.Fields("para1").Value) & " , Qty : " & ToRoundVal(RsPdet.Fields("mainqty").Value * -1, 2) & "(" & RsPdet.Fields("munit").Value & ")"
+                                        t1(i) = "P1(" & Rsdet1.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsPdet.Fields("para1").Value) & " , Qty : " & ToRoundVal(RsPdet.Fields("mainqty").Value * -1, 2) & "(" & RsPdet.Fields("munit").Value & ")"
                                         i = i + 1
                                     ElseIf strTmp12 = 2 Then
-                                        t1(i) = "P1(" & Rsdet1.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(RsPdet.Fields("para1").Value) & " , P2(" & Rsdet1.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(RsPdet.Fields("para2").Value) & " , Qty : " & ToRoundVal(RsPdet.Fields("mainqty").Value * -1, 2) & "(" & RsPdet.Fields("munit").Value & ")"
+                                        t1(i) = "P1(" & Rsdet1.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsPdet.Fields("para1").Value) & " , P2(" & Rsdet1.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsPdet.Fields("para2").Value) & " , Qty : " & ToRoundVal(RsPdet.Fields("mainqty").Value * -1, 2) & "(" & RsPdet.Fields("munit").Value & ")"
                                         i = i + 1
                                     ElseIf strTmp12 = 3 Then
-                                        t1(i) = "P1(" & Rsdet1.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(RsPdet.Fields("para1").Value) & " , P2(" & Rsdet1.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(RsPdet.Fields("para2").Value) & " , P3(" & Rsdet1.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(RsPdet.Fields("para3").Value) & " , Qty : " & ToRoundVal(RsPdet.Fields("mainqty").Value * -1, 2) & "(" & RsPdet.Fields("munit").Value & ")"
+                                        t1(i) = "P1(" & Rsdet1.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsPdet.Fields("para1").Value) & " , P2(" & Rsdet1.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsPdet.Fields("para2").Value) & " , P3(" & Rsdet1.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsPdet.Fields("para3").Value) & " , Qty : " & ToRoundVal(RsPdet.Fields("mainqty").Value * -1, 2) & "(" & RsPdet.Fields("munit").Value & ")"
                                         i = i + 1
                                     ElseIf strTmp12 = 4 Then
-                                        t1(i) = "P1(" & Rsdet1.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(RsPdet.Fields("para1").Value) & " , P2(" & Rsdet1.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(RsPdet.Fields("para2").Value) & " , P3(" & Rsdet1.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(RsPdet.Fields("para3").Value) & " , P4(" & Rsdet1.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(RsPdet.Fields("para4").Value) & " , Qty : " & ToRoundVal(RsPdet.Fields("mainqty").Value * -1, 2) & "(" & RsPdet.Fields("munit").Value & ")"
+                                        t1(i) = "P1(" & Rsdet1.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsPdet.Fields("para1").Value) & " , P2(" & Rsdet1.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsPdet.Fields("para2").Value) & " , P3(" & Rsdet1.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsPdet.Fields("para3").Value) & " , P4(" & Rsdet1.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsPdet.Fields("para4").Value) & " , Qty : " & ToRoundVal(RsPdet.Fields("mainqty").Value * -1, 2) & "(" & RsPdet.Fields("munit").Value & ")"
                                         i = i + 1
                                     ElseIf strTmp12 = 5 Then
-                                        t1(i) = "P1(" & Rsdet1.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(RsPdet.Fields("para1").Value) & " , P2(" & Rsdet1.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(RsPdet.Fields("para2").Value) & " , P3(" & Rsdet1.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(RsPdet.Fields("para3").Value) & " , P4(" & Rsdet1.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(RsPdet.Fields("para4").Value) & " , P5(" & Rsdet1.Fields("p5").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(RsPdet.Fields("para5").Value) & " , Qty : " & ToRoundVal(RsPdet.Fields("mainqty").Value * -1, 2) & "(" & RsPdet.Fields("munit").Value & ")"
+                                        t1(i) = "P1(" & Rsdet1.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsPdet.Fields("para1").Value) & " , P2(" & Rsdet1.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsPdet.Fields("para2").Value) & " , P3(" & Rsdet1.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsPdet.Fields("para3").Value) & " , P4(" & Rsdet1.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsPdet.Fields("para4").Value) & " , P5(" & Rsdet1.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(RsPdet.Fields("para5").Value) & " , Qty : " & ToRoundVal(RsPdet.Fields("mainqty").Value * -1, 2) & "(" & RsPdet.Fields("munit").Value & ")"
                                         i = i + 1
                                     End If
                                 End If

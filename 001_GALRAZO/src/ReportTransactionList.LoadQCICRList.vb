@@ -34,7 +34,7 @@ Partial Public Class ReportTransactionList
             " where mastertype=51 and code =" & gcompdbid.GeneralDetails.TagSeriesGroup & " "
             ' The p1 column is pasted unchanged inside "in (...)", so it must hold a
             ' comma-separated list of series codes.
-            p1 = gExecQuery.RunSqlQueryReturn(exequery, 1)
+            p1 = QueryExecutor.RunSqlQueryReturn(exequery, 1)
             If p1.RecordCount > 0 Then tmpSeries = p1.Fields("p1").Value
             p1.Close()
         End If
@@ -108,7 +108,7 @@ Partial Public Class ReportTransactionList
         End If
 
         icr1 = New ADODB.Recordset
-        icr1 = gExecQuery.RunSqlQueryReturn(SQLstring, 1)
+        icr1 = QueryExecutor.RunSqlQueryReturn(SQLstring, 1)
 
         LableFooter(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 

@@ -34,7 +34,7 @@ Partial Public Class ReportTransactionList
             Dim tmpReportRecordset As New ADODB.Recordset
             tmpReportRecordset.CursorLocation = ADODB.CursorLocationEnum.adUseClient
             tmpQuery = "select top 1 p1 from master1  where mastertype=51 and code =" & CompanyData.GeneralDetails.TagSeriesGroup & " "
-            tmpReportRecordset = SqlExecutor.RunSqlQueryReturn(tmpQuery, 1)
+            tmpReportRecordset = QueryExecutor.RunSqlQueryReturn(tmpQuery, 1)
             If tmpReportRecordset.RecordCount > 0 Then TagSeriesGroup = tmpReportRecordset.Fields("p1").Value
 
         End If
@@ -95,7 +95,7 @@ Partial Public Class ReportTransactionList
             If ReportFilters.Item(0) = "--All Series--" Then
                 If CompanyData.GeneralDetails.EnableTagSeriesGroup Then ItemDetailQuery = ItemDetailQuery & " and seriescode in (" & TagSeriesGroup & ") "
             Else
-                ItemDetailQuery = ItemDetailQuery & " and seriescode = " & MasterHelper.MasterSeriesName2Code(ReportFilters.Item(0), 2) & "  "
+                ItemDetailQuery = ItemDetailQuery & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(0), 2) & "  "
             End If
             ' Both date bounds are inclusive.
             ItemDetailQuery = ItemDetailQuery & " and dated >= " & DateSetting(CDate(ReportFilters.Item(1)), 0, False) & _
@@ -115,7 +115,7 @@ Partial Public Class ReportTransactionList
             If ReportFilters.Item(0) = "--All Series--" Then
                 If CompanyData.GeneralDetails.EnableTagSeriesGroup Then ItemDetailQuery = ItemDetailQuery & " and seriescode in (" & TagSeriesGroup & ") "
             Else
-                ItemDetailQuery = ItemDetailQuery & " and seriescode = " & MasterHelper.MasterSeriesName2Code(ReportFilters.Item(0), 2) & "  "
+                ItemDetailQuery = ItemDetailQuery & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(0), 2) & "  "
             End If
             ItemDetailQuery = ItemDetailQuery & " and dated >= " & DateSetting(CDate(ReportFilters.Item(1)), 0, False) & _
                                                 "  and dated <= " & DateSetting(CDate(ReportFilters.Item(2)), 0, False) & " "
@@ -125,7 +125,7 @@ Partial Public Class ReportTransactionList
 
 
         ItemDetailRecordset = New ADODB.Recordset
-        ItemDetailRecordset = SqlExecutor.RunSqlQueryReturn(ItemDetailQuery, 1)
+        ItemDetailRecordset = QueryExecutor.RunSqlQueryReturn(ItemDetailQuery, 1)
         Call PrintReportHeader(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
         Lbl_Header4.Text = "Series Name : " & ReportFilters.Item(0)
@@ -164,7 +164,7 @@ Partial Public Class ReportTransactionList
                 End If
 
                 TmpMaxColCnt = TmpMaxColCnt + 1
-                TmpString(TmpMaxColCnt) = MasterHelper.MasterCode2Name(ItemDetailRecordset.Fields("SeriesCode").Value)
+                TmpString(TmpMaxColCnt) = MasterData.MasterCode2Name(ItemDetailRecordset.Fields("SeriesCode").Value)
                 TmpMaxColCnt = TmpMaxColCnt + 1
                 TmpString(TmpMaxColCnt) = Trim(ItemDetailRecordset.Fields("vchno").Value)
                 TmpMaxColCnt = TmpMaxColCnt + 1

@@ -74,7 +74,7 @@ Partial Public Class ReportTransactionList
             ' Batch, mfg and Expiry, which then add the captions of udtMasterOptionalFld(0) to
             ' (2). Any value outside 1 to 20 leaves every flag off and adds no caption columns.
             If ReportFilters.Item(0) <> "--All Series--" Then
-                SeriesConfig = VoucherSettings.LoadVoucherSeriesConfig(MasterLookup.MasterSeriesName2Code(CStr(ReportFilters.Item(0)), 9), "OptionalWindow", 0)
+                SeriesConfig = VoucherSettings.LoadVoucherSeriesConfig(MasterData.MasterSeriesName2Code(CStr(ReportFilters.Item(0)), 9), "OptionalWindow", 0)
                 If SeriesConfig.OptFld = 1 Then
                     Batch = True
                 ElseIf SeriesConfig.OptFld = 2 Then
@@ -263,7 +263,7 @@ Partial Public Class ReportTransactionList
                     s12 = s12 + " and seriescode in (" & ItemStr & ") "
                 End If
             Else
-                s12 = s12 + " and seriescode = " & MasterLookup.MasterSeriesName2Code(CStr(ReportFilters(0)), 9) & "  "
+                s12 = s12 + " and seriescode = " & MasterData.MasterSeriesName2Code(CStr(ReportFilters(0)), 9) & "  "
             End If
             ' Both ends of the date range are inclusive.
             s12 = s12 + " and dated >= " & SqlDate(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & SqlDate(CDate(ReportFilters(2)), 0, False) & " "
@@ -276,7 +276,7 @@ Partial Public Class ReportTransactionList
                     s12 = s12 + " and seriescode in (" & ItemStr & ") "
                 End If
             Else
-                s12 = s12 + " and seriescode = " & MasterLookup.MasterSeriesName2Code(CStr(ReportFilters(0)), 9) & "  "
+                s12 = s12 + " and seriescode = " & MasterData.MasterSeriesName2Code(CStr(ReportFilters(0)), 9) & "  "
             End If
             s12 = s12 + " and dated >= " & SqlDate(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & SqlDate(CDate(ReportFilters(2)), 0, False) & " "
             ' The derived table needs an alias for the outer count to be accepted.
@@ -312,7 +312,7 @@ Partial Public Class ReportTransactionList
                     s = s + " and seriescode in (" & ItemStr & ") "
                 End If
             Else
-                s = s + " and seriescode = " & MasterLookup.MasterSeriesName2Code(CStr(ReportFilters(0)), 9) & "  "
+                s = s + " and seriescode = " & MasterData.MasterSeriesName2Code(CStr(ReportFilters(0)), 9) & "  "
             End If
             s = s + " and dated >= " & SqlDate(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & SqlDate(CDate(ReportFilters(2)), 0, False) & " "
             ' These rows are one per cancelled voucher, with srno 0, cancel 1 and empty item,
@@ -333,7 +333,7 @@ Partial Public Class ReportTransactionList
                         s = s + " and seriescode in (" & ItemStr & ") "
                     End If
                 Else
-                    s = s + " and seriescode = " & MasterLookup.MasterSeriesName2Code(CStr(ReportFilters.Item(0)), 9) & "  "
+                    s = s + " and seriescode = " & MasterData.MasterSeriesName2Code(CStr(ReportFilters.Item(0)), 9) & "  "
                 End If
                 s = s + " and dated >= " & SqlDate(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & SqlDate(CDate(ReportFilters.Item(2)), 0, False) & " "
             End If
@@ -460,7 +460,7 @@ Partial Public Class ReportTransactionList
                     End If
                     ArrIndex = ArrIndex + 1
 
-                    ArrFieldValues(ArrIndex) = FormatQty(CStr(rs.Fields("qty").Value), ItemSettings.QtyDecimal)
+                    ArrFieldValues(ArrIndex) = FormatQty(CStr(rs.Fields("qty").Value), InventorySettings.QtyDecimal)
 
 
                     ' The footer slot has the same index as the Qty column. An empty slot is
@@ -469,7 +469,7 @@ Partial Public Class ReportTransactionList
                         Throw_Total_Footer(ArrIndex) = 0
                     End If
                     ' The running total is re-rounded to 2 decimals after each addition, whatever
-                    ' ItemSettings.QtyDecimal is. For example, "10.50" plus 2.25 is stored as
+                    ' InventorySettings.QtyDecimal is. For example, "10.50" plus 2.25 is stored as
                     ' "12.75".
                     Throw_Total_Footer(ArrIndex) = FormatDecimal(CDbl(Throw_Total_Footer(ArrIndex)) + CDbl(rs.Fields("qty").Value), 2)
                     ArrIndex = ArrIndex + 1
@@ -481,9 +481,9 @@ Partial Public Class ReportTransactionList
                     ArrIndex = ArrIndex + 1
 
                     If (ReportFilters.Item(6) = "Y") Then
-                        ArrFieldValues(ArrIndex) = FormatDecimal(CDbl(rs.Fields("price").Value), ItemSettings.ItemPriceDecimal)
+                        ArrFieldValues(ArrIndex) = FormatDecimal(CDbl(rs.Fields("price").Value), InventorySettings.ItemPriceDecimal)
                         ArrIndex = ArrIndex + 1
-                        ArrFieldValues(ArrIndex) = FormatDecimal(CDbl(rs.Fields("amount").Value), CurrencySettings.CurrencyDecimalPlace)
+                        ArrFieldValues(ArrIndex) = FormatDecimal(CDbl(rs.Fields("amount").Value), DefaultInfoSettings.CurrencyDecimalPlace)
 
                         If Len(Trim(Throw_Total_Footer(ArrIndex))) = 0 Then
                             Throw_Total_Footer(ArrIndex) = 0
@@ -772,7 +772,7 @@ Partial Public Class ReportTransactionList
                         Dim rs6 As ADODB.Recordset
                         Dim mgrp As MasterConfig.udtMasterItemGrp
 
-                        mgrp = MasterSettings.LoadItemGrpMaster(MasterLookup.MasterCode2ParGrpCode(rs.Fields("mastercode1").Value))
+                        mgrp = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(rs.Fields("mastercode1").Value))
                         ' A ParameterConfigType of 0 reads the parameterconfig rows stored under
                         ' itemgrpcode -1. Any other value reads the rows for the item's parent
                         ' group.
@@ -864,38 +864,38 @@ Partial Public Class ReportTransactionList
                                     ' shows a magnitude.
                                     If rs8.Fields("mainqty").Value >= 0 Then
                                         If paratype = 1 Then
-                                            ArrFieldValues(ArrIndex) = "P1(" & rs6.Fields("p1").Value & ")" & " : " & MasterLookup.MasterParameterCode2Name(CStr(rs8.Fields("para1").Value)) & " , Qty : " & FormatDecimal(CDbl(rs8.Fields("mainqty").Value), 2) & "(" & rs8.Fields("munit").Value & ")"
+                                            ArrFieldValues(ArrIndex) = "P1(" & rs6.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rs8.Fields("para1").Value)) & " , Qty : " & FormatDecimal(CDbl(rs8.Fields("mainqty").Value), 2) & "(" & rs8.Fields("munit").Value & ")"
                                             ArrIndex = ArrIndex + 1
                                         ElseIf paratype = 2 Then
-                                            ArrFieldValues(ArrIndex) = "P1(" & rs6.Fields("p1").Value & ")" & " : " & MasterLookup.MasterParameterCode2Name(CStr(rs8.Fields("para1").Value)) & " , P2(" & rs6.Fields("p2").Value & ")" & " : " & MasterLookup.MasterParameterCode2Name(CStr(rs8.Fields("para2").Value)) & " , Qty : " & FormatDecimal(CDbl(rs8.Fields("mainqty").Value), 2) & "(" & rs8.Fields("munit").Value & ")"
+                                            ArrFieldValues(ArrIndex) = "P1(" & rs6.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rs8.Fields("para1").Value)) & " , P2(" & rs6.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rs8.Fields("para2").Value)) & " , Qty : " & FormatDecimal(CDbl(rs8.Fields("mainqty").Value), 2) & "(" & rs8.Fields("munit").Value & ")"
                                             ArrIndex = ArrIndex + 1
                                         ElseIf paratype = 3 Then
-                                            ArrFieldValues(ArrIndex) = "P1(" & rs6.Fields("p1").Value & ")" & " : " & MasterLookup.MasterParameterCode2Name(CStr(rs8.Fields("para1").Value)) & " , P2(" & rs6.Fields("p2").Value & ")" & " : " & MasterLookup.MasterParameterCode2Name(CStr(rs8.Fields("para2").Value)) & " , P3(" & rs6.Fields("p3").Value & ")" & " : " & MasterLookup.MasterParameterCode2Name(CStr(rs8.Fields("para3").Value)) & " , Qty : " & FormatDecimal(CDbl(rs8.Fields("mainqty").Value), 2) & "(" & rs8.Fields("munit").Value & ")"
+                                            ArrFieldValues(ArrIndex) = "P1(" & rs6.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rs8.Fields("para1").Value)) & " , P2(" & rs6.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rs8.Fields("para2").Value)) & " , P3(" & rs6.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rs8.Fields("para3").Value)) & " , Qty : " & FormatDecimal(CDbl(rs8.Fields("mainqty").Value), 2) & "(" & rs8.Fields("munit").Value & ")"
                                             ArrIndex = ArrIndex + 1
                                         ElseIf paratype = 4 Then
-                                            ArrFieldValues(ArrIndex) = "P1(" & rs6.Fields("p1").Value & ")" & " : " & MasterLookup.MasterParameterCode2Name(CStr(rs8.Fields("para1").Value)) & " , P2(" & rs6.Fields("p2").Value & ")" & " : " & MasterLookup.MasterParameterCode2Name(CStr(rs8.Fields("para2").Value)) & " , P3(" & rs6.Fields("p3").Value & ")" & " : " & MasterLookup.MasterParameterCode2Name(CStr(rs8.Fields("para3").Value)) & " , P4(" & rs6.Fields("p4").Value & ")" & " : " & MasterLookup.MasterParameterCode2Name(CStr(rs8.Fields("para4").Value)) & " , Qty : " & FormatDecimal(CDbl(rs8.Fields("mainqty").Value), 2) & "(" & rs8.Fields("munit").Value & ")"
+                                            ArrFieldValues(ArrIndex) = "P1(" & rs6.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rs8.Fields("para1").Value)) & " , P2(" & rs6.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rs8.Fields("para2").Value)) & " , P3(" & rs6.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rs8.Fields("para3").Value)) & " , P4(" & rs6.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rs8.Fields("para4").Value)) & " , Qty : " & FormatDecimal(CDbl(rs8.Fields("mainqty").Value), 2) & "(" & rs8.Fields("munit").Value & ")"
                                             ArrIndex = ArrIndex + 1
                                         ElseIf paratype = 5 Then
-                                            ArrFieldValues(ArrIndex) = "P1(" & rs6.Fields("p1").Value & ")" & " : " & MasterLookup.MasterParameterCode2Name(CStr(rs8.Fields("para1").Value)) & " , P2(" & rs6.Fields("p2").Value & ")" & " : " & MasterLookup.MasterParameterCode2Name(CStr(rs8.Fields("para2").Value)) & " , P3(" & rs6.Fields("p3").Value & ")" & " : " & MasterLookup.MasterParameterCode2Name(CStr(rs8.Fields("para3").Value)) & " , P4(" & rs6.Fields("p4").Value & ")" & " : " & MasterLookup.MasterParameterCode2Name(CStr(rs8.Fields("para4").Value)) & " , P5(" & rs6.Fields("p5").Value & ")" & " : " & MasterLookup.MasterParameterCode2Name(CStr(rs8.Fields("para5").Value)) & " , Qty : " & FormatDecimal(CDbl(rs8.Fields("mainqty").Value), 2) & "(" & rs8.Fields("munit").Value & ")"
+                                            ArrFieldValues(ArrIndex) = "P1(" & rs6.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rs8.Fields("para1").Value)) & " , P2(" & rs6.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rs8.Fields("para2").Value)) & " , P3(" & rs6.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rs8.Fields("para3").Value)) & " , P4(" & rs6.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rs8.Fields("para4").Value)) & " , P5(" & rs6.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rs8.Fields("para5").Value)) & " , Qty : " & FormatDecimal(CDbl(rs8.Fields("mainqty").Value), 2) & "(" & rs8.Fields("munit").Value & ")"
                                             ArrIndex = ArrIndex + 1
                                         End If
 
                                     Else
 
                                         If paratype = 1 Then
-                                            ArrFieldValues(ArrIndex) = "P1(" & rs6.Fields("p1").Value & ")" & " : " & MasterLookup.MasterParameterCode2Name(CStr(rs8.Fields("para1").Value)) & " , Qty : " & FormatDecimal(CDbl(rs8.Fields("mainqty").Value * -1), 2) & "(" & rs8.Fields("munit").Value & ")"
+                                            ArrFieldValues(ArrIndex) = "P1(" & rs6.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rs8.Fields("para1").Value)) & " , Qty : " & FormatDecimal(CDbl(rs8.Fields("mainqty").Value * -1), 2) & "(" & rs8.Fields("munit").Value & ")"
                                             ArrIndex = ArrIndex + 1
                                         ElseIf paratype = 2 Then
-                                            ArrFieldValues(ArrIndex) = "P1(" & rs6.Fields("p1").Value & ")" & " : " & MasterLookup.MasterParameterCode2Name(CStr(rs8.Fields("para1").Value)) & " , P2(" & rs6.Fields("p2").Value & ")" & " : " & MasterLookup.MasterParameterCode2Name(CStr(rs8.Fields("para2").Value)) & " , Qty : " & FormatDecimal(CDbl(rs8.Fields("mainqty").Value * -1), 2) & "(" & rs8.Fields("munit").Value & ")"
+                                            ArrFieldValues(ArrIndex) = "P1(" & rs6.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rs8.Fields("para1").Value)) & " , P2(" & rs6.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rs8.Fields("para2").Value)) & " , Qty : " & FormatDecimal(CDbl(rs8.Fields("mainqty").Value * -1), 2) & "(" & rs8.Fields("munit").Value & ")"
                                             ArrIndex = ArrIndex + 1
                                         ElseIf paratype = 3 Then
-                                            ArrFieldValues(ArrIndex) = "P1(" & rs6.Fields("p1").Value & ")" & " : " & MasterLookup.MasterParameterCode2Name(CStr(rs8.Fields("para1").Value)) & " , P2(" & rs6.Fields("p2").Value & ")" & " : " & MasterLookup.MasterParameterCode2Name(CStr(rs8.Fields("para2").Value)) & " , P3(" & rs6.Fields("p3").Value & ")" & " : " & MasterLookup.MasterParameterCode2Name(CStr(rs8.Fields("para3").Value)) & " , Qty : " & FormatDecimal(CDbl(rs8.Fields("mainqty").Value * -1), 2) & "(" & rs8.Fields("munit").Value & ")"
+                                            ArrFieldValues(ArrIndex) = "P1(" & rs6.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rs8.Fields("para1").Value)) & " , P2(" & rs6.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rs8.Fields("para2").Value)) & " , P3(" & rs6.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rs8.Fields("para3").Value)) & " , Qty : " & FormatDecimal(CDbl(rs8.Fields("mainqty").Value * -1), 2) & "(" & rs8.Fields("munit").Value & ")"
                                             ArrIndex = ArrIndex + 1
                                         ElseIf paratype = 4 Then
-                                            ArrFieldValues(ArrIndex) = "P1(" & rs6.Fields("p1").Value & ")" & " : " & MasterLookup.MasterParameterCode2Name(CStr(rs8.Fields("para1").Value)) & " , P2(" & rs6.Fields("p2").Value & ")" & " : " & MasterLookup.MasterParameterCode2Name(CStr(rs8.Fields("para2").Value)) & " , P3(" & rs6.Fields("p3").Value & ")" & " : " & MasterLookup.MasterParameterCode2Name(CStr(rs8.Fields("para3").Value)) & " , P4(" & rs6.Fields("p4").Value & ")" & " : " & MasterLookup.MasterParameterCode2Name(CStr(rs8.Fields("para4").Value)) & " , Qty : " & FormatDecimal(CDbl(rs8.Fields("mainqty").Value * -1), 2) & "(" & rs8.Fields("munit").Value & ")"
+                                            ArrFieldValues(ArrIndex) = "P1(" & rs6.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rs8.Fields("para1").Value)) & " , P2(" & rs6.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rs8.Fields("para2").Value)) & " , P3(" & rs6.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rs8.Fields("para3").Value)) & " , P4(" & rs6.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rs8.Fields("para4").Value)) & " , Qty : " & FormatDecimal(CDbl(rs8.Fields("mainqty").Value * -1), 2) & "(" & rs8.Fields("munit").Value & ")"
                                             ArrIndex = ArrIndex + 1
                                         ElseIf paratype = 5 Then
-                                            ArrFieldValues(ArrIndex) = "P1(" & rs6.Fields("p1").Value & ")" & " : " & MasterLookup.MasterParameterCode2Name(CStr(rs8.Fields("para1").Value)) & " , P2(" & rs6.Fields("p2").Value & ")" & " : " & MasterLookup.MasterParameterCode2Name(CStr(rs8.Fields("para2").Value)) & " , P3(" & rs6.Fields("p3").Value & ")" & " : " & MasterLookup.MasterParameterCode2Name(CStr(rs8.Fields("para3").Value)) & " , P4(" & rs6.Fields("p4").Value & ")" & " : " & MasterLookup.MasterParameterCode2Name(CStr(rs8.Fields("para4").Value)) & " , P5(" & rs6.Fields("p5").Value & ")" & " : " & MasterLookup.MasterParameterCode2Name(CStr(rs8.Fields("para5").Value)) & " , Qty : " & FormatDecimal(CDbl(rs8.Fields("mainqty").Value * -1), 2) & "(" & rs8.Fields("munit").Value & ")"
+                                            ArrFieldValues(ArrIndex) = "P1(" & rs6.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rs8.Fields("para1").Value)) & " , P2(" & rs6.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rs8.Fields("para2").Value)) & " , P3(" & rs6.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rs8.Fields("para3").Value)) & " , P4(" & rs6.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rs8.Fields("para4").Value)) & " , P5(" & rs6.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(CStr(rs8.Fields("para5").Value)) & " , Qty : " & FormatDecimal(CDbl(rs8.Fields("mainqty").Value * -1), 2) & "(" & rs8.Fields("munit").Value & ")"
                                             ArrIndex = ArrIndex + 1
                                         End If
 

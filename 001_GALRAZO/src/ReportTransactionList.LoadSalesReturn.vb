@@ -61,7 +61,7 @@ Partial Public Class ReportTransactionList
                 Dim rsTagSeriesGroup1 As New Recordset
                 rsTagSeriesGroup1.CursorLocation = CursorLocationEnum.adUseClient
                 Dim Str As String = "select top 1 p1 from master1  where mastertype=51 and code =" & bo.GeneralDetails.TagSeriesGroup & " "
-                rsTagSeriesGroup1 = bq.RunSqlQueryReturn(Str, 1)
+                rsTagSeriesGroup1 = QueryExecutor.RunSqlQueryReturn(Str, 1)
                 If rsTagSeriesGroup1.RecordCount > 0 Then
                     filterseriesgroup = rsTagSeriesGroup1.Fields("p1").Value
                 End If
@@ -439,7 +439,7 @@ Partial Public Class ReportTransactionList
             Dim rsEntry As New Recordset
             ' If the count query returns no row, tmpCntr stays 0 and every Tag carries 0 as the
             ' total.
-            rsEntry = bq.RunSqlQueryReturn(tmpQry, 1)
+            rsEntry = QueryExecutor.RunSqlQueryReturn(tmpQry, 1)
             If rsEntry.RecordCount > 0 Then
                 tmpCntr = rsEntry.Fields("entryno").Value
             End If
@@ -492,7 +492,7 @@ Partial Public Class ReportTransactionList
             ' carry srno 0, so they come first within their voucher.
             tmpSql = tmpSql & "  ) as v order by dated,vchno,vchcode,srno "
             Dim rsList As New Recordset
-            rsList = bq.RunSqlQueryReturn(tmpSql, 1)
+            rsList = QueryExecutor.RunSqlQueryReturn(tmpSql, 1)
             Dim tmpstring As String = ""
             ' The totals are added into Throw_Total_Footer after this call, so it has to run
             ' before the loop.
@@ -630,7 +630,7 @@ Partial Public Class ReportTransactionList
                             ' columns here.
                             Dim tmpstr As String = "select * from vchotherinfo where vchcode=" & rsList.Fields("vchcode").Value & ""
                             Dim rs1 As New Recordset
-                            rs1 = bq.RunSqlQueryReturn(tmpstr, 1)
+                            rs1 = QueryExecutor.RunSqlQueryReturn(tmpstr, 1)
                             If rs1.RecordCount > 0 Then
                                 arrData(c1) = rs1.Fields("op1").Value
                                 c1 = c1 + 1
@@ -696,7 +696,7 @@ Partial Public Class ReportTransactionList
                             Dim tmpQuery As String = "select serialno,vchtype,mainqty,v3 from itemserialnumer where itemcode=" & rsList.Fields("mastercode1").Value & " and vchtype=" & 3 & " and vchcode=" & rsList.Fields("vchcode").Value & " "
                             tmpQuery = tmpQuery & " and dated >= " & d(CDate(ReportFilters.Item(1))) & "  and dated <= " & d(CDate(ReportFilters.Item(2))) & " "
                             Dim rsTemp1 As New Recordset
-                            rsTemp1 = bq.RunSqlQueryReturn(tmpQuery, 1)
+                            rsTemp1 = QueryExecutor.RunSqlQueryReturn(tmpQuery, 1)
                             ' The heading is added whenever any serial rows exist, even if all of
                             ' them have vchtype 0 and are skipped below.
                             If rsTemp1.RecordCount > 0 Then
@@ -787,7 +787,7 @@ Partial Public Class ReportTransactionList
                             Dim tmpQuery As String = "select batchno,vchtype,mainqty,v3 from batchdetails where mastercode2=" & rsList.Fields("mastercode1").Value & " and vchtype=" & 3 & " and vchcode=" & rsList.Fields("vchcode").Value & " "
                             tmpQuery = tmpQuery & " and dated >= " & d(CDate(ReportFilters.Item(1))) & "  and dated <= " & d(CDate(ReportFilters.Item(2))) & " "
                             Dim rsTemp1 As New Recordset
-                            rsTemp1 = bq.RunSqlQueryReturn(tmpQuery, 1)
+                            rsTemp1 = QueryExecutor.RunSqlQueryReturn(tmpQuery, 1)
                             If rsTemp1.RecordCount > 0 Then
                                 arrData(0) = ""
                                 arrData(1) = ""
@@ -879,7 +879,7 @@ Partial Public Class ReportTransactionList
                                 tmpQuery = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & rsList.Fields("mastercode1").Value & ")"
                             End If
                             Dim rsParCfg As New Recordset
-                            rsParCfg = bq.RunSqlQueryReturn(tmpQuery, 1)
+                            rsParCfg = QueryExecutor.RunSqlQueryReturn(tmpQuery, 1)
                             ' Each parameterconfig row found runs the detail query for this item
                             ' and voucher, and adds its own heading and rows when details exist.
                             While rsParCfg.EOF = False
@@ -902,7 +902,7 @@ Partial Public Class ReportTransactionList
                                 tmpQuery = tmpQuery & " and vchcode=" & rsList.Fields("Vchcode").Value & " and vchtype=" & 3 & ""
                                 tmpQuery = tmpQuery & " and dated >= " & d(CDate(ReportFilters.Item(1))) & "  and dated <= " & d(CDate(ReportFilters.Item(2))) & " "
                                 Dim rs1 As New Recordset
-                                rs1 = bq.RunSqlQueryReturn(tmpQuery, 1)
+                                rs1 = QueryExecutor.RunSqlQueryReturn(tmpQuery, 1)
                                 If rs1.RecordCount > 0 Then
                                     arrData(0) = ""
                                     arrData(1) = ""
@@ -1007,7 +1007,7 @@ Partial Public Class ReportTransactionList
                             Dim tmpQuery As String = "select mrp,vchtype,mainqty,v3 from itemmrpwisedetails where itemcode=" & rsList.Fields("mastercode1").Value & " and vchtype=" & 3 & " and vchcode=" & rsList.Fields("vchcode").Value & ""
                             tmpQuery = tmpQuery & " and dated >= " & d(CDate(ReportFilters.Item(1))) & "  and dated <= " & d(CDate(ReportFilters.Item(2))) & " "
                             Dim rsTemp1 As New Recordset
-                            rsTemp1 = bq.RunSqlQueryReturn(tmpQuery, 1)
+                            rsTemp1 = QueryExecutor.RunSqlQueryReturn(tmpQuery, 1)
                             If rsTemp1.RecordCount > 0 Then
                                 arrData(0) = ""
                                 arrData(1) = ""

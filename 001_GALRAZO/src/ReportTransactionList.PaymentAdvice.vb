@@ -34,7 +34,7 @@ Partial Public Class ReportTransactionList
             ' p1 is spliced unquoted into "seriescode in (...)" below, so it must read as a valid
             ' SQL list of codes.
             Dim xstring As String = "select top 1 p1 from master1  where mastertype=51 and code =" & CompanySetup.GeneralDetails.TagSeriesGroup & " "
-            mrs = DbQuery.RunSqlQueryReturn(xstring, 1)
+            mrs = QueryExecutor.RunSqlQueryReturn(xstring, 1)
             If mrs.RecordCount > 0 Then
                 tmpSeriesGroupcode = mrs.Fields("p1").Value
             End If
@@ -46,7 +46,7 @@ Partial Public Class ReportTransactionList
         If ReportFilters.Item(0) <> "--All Series--" Then
 
             ' The series name is turned into a code before the series setup is loaded.
-            VoucherSeriesSetup = SeriesConfigLoader.LoadVoucherSeriesConfig(MasterLookup.MasterSeriesName2Code(ReportFilters.Item(0), 19), "OptionalWindow", 0)
+            VoucherSeriesSetup = SeriesConfigLoader.LoadVoucherSeriesConfig(MasterData.MasterSeriesName2Code(ReportFilters.Item(0), 19), "OptionalWindow", 0)
 
             ' OptFld = N turns on the first N optional fields. Field k maps to
             ' udtMasterOptionalFld(k - 1). A value outside 1 to 20 turns none on.
@@ -452,7 +452,7 @@ Partial Public Class ReportTransactionList
                 enterQuery = enterQuery & " and seriescode in (" & tmpSeriesGroupcode & ") "
             End If
         Else
-            enterQuery = enterQuery & " and seriescode = " & MasterLookup.MasterSeriesName2Code(ReportFilters.Item(0), VchTypeFil) & "  "
+            enterQuery = enterQuery & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(0), VchTypeFil) & "  "
         End If
         enterQuery = enterQuery + " and dated >= " & SqlDateValue(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & SqlDateValue(CDate(ReportFilters.Item(2)), 0, False) & " "
         Dim GstNature As Object() = {}
@@ -481,7 +481,7 @@ Partial Public Class ReportTransactionList
             SqlQuery = SqlQuery & " and vchcode in (select vchcode from tran1 where (v40 <> 0 or approvalstatus=0) and vchtype=" & VchTypeFil & " )  "
         End If
         If ReportFilters.Item(0) <> "--All Series--" Then
-            SqlQuery = SqlQuery & "   and seriescode = " & MasterLookup.MasterSeriesName2Code(ReportFilters.Item(0), VchTypeFil) & " "
+            SqlQuery = SqlQuery & "   and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(0), VchTypeFil) & " "
         Else
             If CompanySetup.GeneralDetails.EnableTagSeriesGroup = True Then
                 SqlQuery = SqlQuery & " and seriescode in (" & tmpSeriesGroupcode & ") "
@@ -503,7 +503,7 @@ Partial Public Class ReportTransactionList
         Dim Seriescode As Long
         Dim ts As Double
         Dim masterrsv As Recordset = New Recordset
-        masterrsv = DbQuery.RunSqlQueryReturn(SqlQuery, 1)
+        masterrsv = QueryExecutor.RunSqlQueryReturn(SqlQuery, 1)
 
         Lbl_Header4.Text = "Series Name : " & ReportFilters.Item(0)
         If AppGlobals.Comp_CompanyDateType = DateType_International Then
@@ -565,7 +565,7 @@ Partial Public Class ReportTransactionList
                     Dim narirs As Recordset = New Recordset
                     Dim tmpQuery As String = "select narration1 from tran1 "
                     tmpQuery = tmpQuery & " where  vchcode=" & tmpcode
-                    narirs = DbQuery.RunSqlQueryReturn(tmpQuery, 1)
+                    narirs = QueryExecutor.RunSqlQueryReturn(tmpQuery, 1)
                     Dim tmpnewstart As Long = 0
                     While narirs.EOF <> True
                         lvarray(0) = ""
@@ -608,7 +608,7 @@ Partial Public Class ReportTransactionList
 
                     tmpQuery = "select narration2 from tran1 "
                     tmpQuery = tmpQuery & " where  vchcode=" & tmpcode
-                    narirs = DbQuery.RunSqlQueryReturn(tmpQuery, 1)
+                    narirs = QueryExecutor.RunSqlQueryReturn(tmpQuery, 1)
                     Dim tmpnewstart1 As Long = 0
                     While narirs.EOF <> True
                         lvarray(0) = ""
@@ -758,7 +758,7 @@ Partial Public Class ReportTransactionList
                 ' exists, ts is not advanced and no optional cells are written.
                 Dim vchookinfosql As String = "select * from vchotherinfo where vchcode=" & masterrsv.Fields("vchcode").Value & ""
                 Dim vchotherinfo As Recordset = New Recordset
-                vchotherinfo = DbQuery.RunSqlQueryReturn(vchookinfosql, 1)
+                vchotherinfo = QueryExecutor.RunSqlQueryReturn(vchookinfosql, 1)
                 If vchotherinfo.RecordCount > 0 Then
                     lvarray(ts) = vchotherinfo.Fields("op1").Value
                     ts = ts + 1
@@ -828,7 +828,7 @@ Partial Public Class ReportTransactionList
             Dim narirs As Recordset = New Recordset
             Dim tmpQuery As String = "select narration1 from tran1 "
             tmpQuery = tmpQuery & " where  vchcode=" & tmpcode
-            narirs = DbQuery.RunSqlQueryReturn(tmpQuery, 1)
+            narirs = QueryExecutor.RunSqlQueryReturn(tmpQuery, 1)
             Dim tmpnewstart As Long = 0
             While narirs.EOF <> True
                 lvarray(0) = ""
@@ -865,7 +865,7 @@ Partial Public Class ReportTransactionList
 
             tmpQuery = "select narration2 from tran1 "
             tmpQuery = tmpQuery & " where  vchcode=" & tmpcode
-            narirs = DbQuery.RunSqlQueryReturn(tmpQuery, 1)
+            narirs = QueryExecutor.RunSqlQueryReturn(tmpQuery, 1)
             Dim tmpnewstart1 As Long = 0
             While narirs.EOF <> True
                 lvarray(0) = ""

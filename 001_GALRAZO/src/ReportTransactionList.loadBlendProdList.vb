@@ -24,7 +24,7 @@ Partial Public Class ReportTransactionList
             Dim rsTemp As New ADODB.Recordset
             rsTemp.CursorLocation = ADODB.CursorLocationEnum.adUseClient
             Dim tsqlText As String = "select top 1 p1 from master1  where mastertype=51 and code =" & gCompProfile.GeneralDetails.TagSeriesGroup & " "
-            rsTemp = gDbTrans.RunSqlQueryReturn(tsqlText, 1)
+            rsTemp = QueryExecutor.RunSqlQueryReturn(tsqlText, 1)
 
             If rsTemp.RecordCount > 0 Then
                 tSearchGroup = rsTemp.Fields("p1").Value
@@ -113,7 +113,7 @@ Partial Public Class ReportTransactionList
         tEntrySql = tEntrySql & "  ) as v "
 
         Dim rsEntryno As New ADODB.Recordset
-        rsEntryno = gDbTrans.RunSqlQueryReturn(tEntrySql, 1)
+        rsEntryno = QueryExecutor.RunSqlQueryReturn(tEntrySql, 1)
         ' entryCnt stays 0 if the count query returns no row.
         If rsEntryno.RecordCount > 0 Then entryCnt = rsEntryno.Fields("entryno").Value
 
@@ -148,7 +148,7 @@ Partial Public Class ReportTransactionList
 
         Dim rsvoh As New ADODB.Recordset
         Dim rs_ref As New ADODB.Recordset
-        rsvoh = gDbTrans.RunSqlQueryReturn(RunSqlString, 1)
+        rsvoh = QueryExecutor.RunSqlQueryReturn(RunSqlString, 1)
         Dim tjcrdno As String = ""
         ' The two labels below are set after LebelDisplayHeading, so any text it puts in
         ' Lbl_Header4 or Lbl_Header5 is replaced.
@@ -183,7 +183,7 @@ Partial Public Class ReportTransactionList
             jcno = ""
             ' One lookup per listed line. It finds method 1 references that share a refcode with
             ' this voucher's method 2 references, and only the first match is used.
-            rs_ref = gDbTrans.RunSqlQueryReturn("select vchno,(select parentgrp from master1 as m where m.mastertype=206 and m.code= v.v4) as processgrp from vchitemref as v where v.method=1 and v.refcode in(Select refcode from vchitemref where method=2 and vchcode=" & rsvoh.Fields("vchcode").Value & ")", 1)
+            rs_ref = QueryExecutor.RunSqlQueryReturn("select vchno,(select parentgrp from master1 as m where m.mastertype=206 and m.code= v.v4) as processgrp from vchitemref as v where v.method=1 and v.refcode in(Select refcode from vchitemref where method=2 and vchcode=" & rsvoh.Fields("vchcode").Value & ")", 1)
             If rs_ref.RecordCount > 0 Then
                 jcno = Trim(rs_ref.Fields("vchno").Value)
                 processGrp = gCurrConAcName.MasterCode2Name(rs_ref.Fields("processgrp").Value)
@@ -300,7 +300,7 @@ Partial Public Class ReportTransactionList
                                 array_cont(COLONEAMOUNT) = gFormatNumber(rsvoh.Fields("amt").Value / rsvoh.Fields("qty").Value, gCompConfig.ItemPriceDecimal)
                                 COLONEAMOUNT = COLONEAMOUNT + 1
 
-                                array_cont(COLONEAMOUNT) = gFormatNumber(rsvoh.Fields("amt").Value, gCurrency.CurrencyDecimalPlace)
+                                array_cont(COLONEAMOUNT) = gFormatNumber(rsvoh.Fields("amt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 If (Len(Trim(Throw_Total_Footer(COLONEAMOUNT))) = 0) Then
                                     Throw_Total_Footer(COLONEAMOUNT) = 0
                                 End If
@@ -360,7 +360,7 @@ Partial Public Class ReportTransactionList
                                 If ReportFilters.Item(4) = "Y" Then
                                     array_cont(COLONEAMOUNT) = gFormatNumber(rsvoh.Fields("amt").Value / (rsvoh.Fields("qty").Value * (-1)), gCompConfig.ItemPriceDecimal)
                                     COLONEAMOUNT = COLONEAMOUNT + 1
-                                    array_cont(COLONEAMOUNT) = gFormatNumber(rsvoh.Fields("amt").Value, gCurrency.CurrencyDecimalPlace)
+                                    array_cont(COLONEAMOUNT) = gFormatNumber(rsvoh.Fields("amt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If (Len(Trim(Throw_Total_Footer(COLONEAMOUNT))) = 0) Then
                                         Throw_Total_Footer(COLONEAMOUNT) = 0
                                     End If
@@ -377,7 +377,7 @@ Partial Public Class ReportTransactionList
                                 If ReportFilters.Item(4) = "Y" Then
                                     array_cont(COLONEAMOUNT) = gFormatNumber(rsvoh.Fields("amt").Value / rsvoh.Fields("qty").Value, gCompConfig.ItemPriceDecimal)
                                     COLONEAMOUNT = COLONEAMOUNT + 1
-                                    array_cont(COLONEAMOUNT) = gFormatNumber(rsvoh.Fields("amt").Value, gCurrency.CurrencyDecimalPlace)
+                                    array_cont(COLONEAMOUNT) = gFormatNumber(rsvoh.Fields("amt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If (Len(Trim(Throw_Total_Footer(COLONEAMOUNT))) = 0) Then
                                         Throw_Total_Footer(COLONEAMOUNT) = 0
                                     End If
@@ -451,7 +451,7 @@ Partial Public Class ReportTransactionList
                             If ReportFilters.Item(4) = "Y" Then
                                 array_cont(COLONEAMOUNT) = gFormatNumber(rsvoh.Fields("amt").Value / rsvoh.Fields("qty").Value, gCompConfig.ItemPriceDecimal)
                                 COLONEAMOUNT = COLONEAMOUNT + 1
-                                array_cont(COLONEAMOUNT) = gFormatNumber(rsvoh.Fields("amt").Value, gCurrency.CurrencyDecimalPlace)
+                                array_cont(COLONEAMOUNT) = gFormatNumber(rsvoh.Fields("amt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                 If (Len(Trim(Throw_Total_Footer(COLONEAMOUNT))) = 0) Then
                                     Throw_Total_Footer(COLONEAMOUNT) = 0
                                 End If
@@ -507,7 +507,7 @@ Partial Public Class ReportTransactionList
                                 If ReportFilters.Item(4) = "Y" Then
                                     array_cont(COLONEAMOUNT) = gFormatNumber(rsvoh.Fields("amt").Value / (rsvoh.Fields("qty").Value * (-1)), gCompConfig.ItemPriceDecimal)
                                     COLONEAMOUNT = COLONEAMOUNT + 1
-                                    array_cont(COLONEAMOUNT) = gFormatNumber(rsvoh.Fields("amt").Value, gCurrency.CurrencyDecimalPlace)
+                                    array_cont(COLONEAMOUNT) = gFormatNumber(rsvoh.Fields("amt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If (Len(Trim(Throw_Total_Footer(COLONEAMOUNT))) = 0) Then
                                         Throw_Total_Footer(COLONEAMOUNT) = 0
                                     End If
@@ -524,7 +524,7 @@ Partial Public Class ReportTransactionList
                                 If ReportFilters.Item(4) = "Y" Then
                                     array_cont(COLONEAMOUNT) = gFormatNumber(rsvoh.Fields("amt").Value / rsvoh.Fields("qty").Value, gCompConfig.ItemPriceDecimal)
                                     COLONEAMOUNT = COLONEAMOUNT + 1
-                                    array_cont(COLONEAMOUNT) = gFormatNumber(rsvoh.Fields("amt").Value, gCurrency.CurrencyDecimalPlace)
+                                    array_cont(COLONEAMOUNT) = gFormatNumber(rsvoh.Fields("amt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If (Len(Trim(Throw_Total_Footer(COLONEAMOUNT))) = 0) Then
                                         Throw_Total_Footer(COLONEAMOUNT) = 0
                                     End If
@@ -574,7 +574,7 @@ Partial Public Class ReportTransactionList
                     TstockjvSrno = "select serialno,vchtype,mainqty,v3 from itemserialnumer where itemcode=" & rsvoh.Fields("mastercode1").Value & " and mccode=" & rsvoh.Fields("mastercode2").Value & " and vchtype=" & 8 & " and vchcode=" & rsvoh.Fields("vchcode").Value & " "
                     TstockjvSrno = TstockjvSrno & " and dated >= " & FormatSqlDate(CDate(ReportFilters.Item(0)), 0, False) & "  and dated <= " & FormatSqlDate(CDate(ReportFilters.Item(1)), 0, False) & " "
                     Dim rsMrp As New ADODB.Recordset
-                    rsMrp = gDbTrans.RunSqlQueryReturn(TstockjvSrno, 1)
+                    rsMrp = QueryExecutor.RunSqlQueryReturn(TstockjvSrno, 1)
                     ' The green heading row is added only when there are serial rows. The loop
                     ' below then adds one chocolate row per record and adds nothing for an empty
                     ' set.
@@ -699,7 +699,7 @@ Partial Public Class ReportTransactionList
                     tbatchSrno = "select batchno,vchtype,mainqty,v3 from batchdetails where mastercode2=" & rsvoh.Fields("mastercode1").Value & " and mastercode1=" & rsvoh.Fields("mastercode2").Value & " and vchtype=" & 8 & " and vchcode=" & rsvoh.Fields("vchcode").Value & " "
                     tbatchSrno = tbatchSrno & " and dated >= " & FormatSqlDate(CDate(ReportFilters.Item(0)), 0, False) & "  and dated <= " & FormatSqlDate(CDate(ReportFilters.Item(1)), 0, False) & " "
                     Dim rsbatch As New ADODB.Recordset
-                    rsbatch = gDbTrans.RunSqlQueryReturn(tbatchSrno, 1)
+                    rsbatch = QueryExecutor.RunSqlQueryReturn(tbatchSrno, 1)
                     ' The green heading row is added only when batch rows exist. Each batch row
                     ' then gets one chocolate line whose text sits in the Item Name column.
                     If rsbatch.RecordCount > 0 Then
@@ -816,7 +816,7 @@ Partial Public Class ReportTransactionList
                     Dim Tstr As String
                     Dim ParaNocode1 As Object
                     Dim ItemGrpMaster As MasterConfig.udtMasterItemGrp
-                    ItemGrpMaster = gMasterConfig.LoadItemGrpMaster(gCurrConAcName.MasterCode2ParGrpCode(rsvoh.Fields("mastercode1").Value))
+                    ItemGrpMaster = MasterSettings.LoadItemGrpMaster(gCurrConAcName.MasterCode2ParGrpCode(rsvoh.Fields("mastercode1").Value))
                     If ItemGrpMaster.ParameterConfigType = 0 Then
                         ' With ParameterConfigType 0 the parameter labels come from the
                         ' parameterconfig row stored under item group -1. Otherwise they come from
@@ -827,7 +827,7 @@ Partial Public Class ReportTransactionList
                     End If
 
                     Dim RSParameterconfig As New ADODB.Recordset
-                    RSParameterconfig = gDbTrans.RunSqlQueryReturn(Tstr, 1)
+                    RSParameterconfig = QueryExecutor.RunSqlQueryReturn(Tstr, 1)
                     Do While RSParameterconfig.EOF = False
 
                         array_cont(0) = ""
@@ -853,7 +853,7 @@ Partial Public Class ReportTransactionList
                         TparaSrno = TparaSrno & " and dated >= " & FormatSqlDate(CDate(ReportFilters.Item(0)), 0, False) & "  and dated <= " & FormatSqlDate(CDate(ReportFilters.Item(1)), 0, False) & " "
 
                         Dim rsitmpara As New ADODB.Recordset
-                        rsitmpara = gDbTrans.RunSqlQueryReturn(TparaSrno, 1)
+                        rsitmpara = QueryExecutor.RunSqlQueryReturn(TparaSrno, 1)
                         COLONEAMOUNT = 0
 
                         If rsitmpara.RecordCount > 0 Then
@@ -994,7 +994,7 @@ Partial Public Class ReportTransactionList
                     TMRPSrno = "select mrp,vchtype,mainqty,v3 from itemmrpwisedetails where itemcode=" & rsvoh.Fields("mastercode1").Value & " and mastercode1=" & rsvoh.Fields("mastercode2").Value & " and vchtype=" & 8 & " and vchcode=" & rsvoh.Fields("vchcode").Value & ""
                     TMRPSrno = TMRPSrno & " and dated >= " & FormatSqlDate(CDate(ReportFilters.Item(0)), 0, False) & "  and dated <= " & FormatSqlDate(CDate(ReportFilters.Item(1)), 0, False) & " "
                     Dim rsMrp As New ADODB.Recordset
-                    rsMrp = gDbTrans.RunSqlQueryReturn(TMRPSrno, 1)
+                    rsMrp = QueryExecutor.RunSqlQueryReturn(TMRPSrno, 1)
                     ' The green heading row is added only when MRP rows exist for this line, item
                     ' and material centre.
                     If rsMrp.RecordCount > 0 Then

@@ -95,7 +95,7 @@ Partial Public Class ReportTransactionList
 
             ' OptFld = n turns on F1..Fn, for example 3 gives F1, F2 and F3. Any value outside
             ' 1..20 leaves every flag False, so no captioned optional columns are added.
-            OptionalFields = VoucherConfig.LoadVoucherSeriesConfig(SeriesDetails.MasterSeriesName2Code(ReportFilters(0), 15), "OptionalWindow", 0)
+            OptionalFields = Configuration.LoadVoucherSeriesConfig(SeriesDetails.MasterSeriesName2Code(ReportFilters(0), 15), "OptionalWindow", 0)
 
             'Optional Field Visible
             If OptionalFields.OptFld = 1 Then
@@ -652,7 +652,7 @@ Partial Public Class ReportTransactionList
             If rsreportcrtr2.Fields("Amount").Value >= 0 Then
                 trow(coulmcount) = " "
                 coulmcount = coulmcount + 1
-                trow(coulmcount) = Math_Round(rsreportcrtr2.Fields("Amount").Value, CurrencySettings.CurrencyDecimalPlace)
+                trow(coulmcount) = Math_Round(rsreportcrtr2.Fields("Amount").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                 ' The footer slot index equals the column index, so each total lines up with its
                 ' column. An empty slot starts at 0. Totals are rounded to 2 places, while cells
                 ' use CurrencyDecimalPlace.
@@ -660,7 +660,7 @@ Partial Public Class ReportTransactionList
                 Throw_Total_Footer(coulmcount) = Math_Round(CDbl(Throw_Total_Footer(coulmcount)) + CDbl(rsreportcrtr2.Fields("Amount").Value), 2)
                 coulmcount = coulmcount + 1
             ElseIf rsreportcrtr2.Fields("Amount").Value < 0 Then
-                trow(coulmcount) = Math_Round(rsreportcrtr2.Fields("Amount").Value * (-1), CurrencySettings.CurrencyDecimalPlace)
+                trow(coulmcount) = Math_Round(rsreportcrtr2.Fields("Amount").Value * (-1), DefaultInfoSettings.CurrencyDecimalPlace)
                 If Len(Trim(Throw_Total_Footer(coulmcount))) = 0 Then Throw_Total_Footer(coulmcount) = 0
                 Throw_Total_Footer(coulmcount) = Math_Round(CDbl(Throw_Total_Footer(coulmcount)) + CDbl(rsreportcrtr2.Fields("Amount").Value * (-1)), 2)
                 coulmcount = coulmcount + 1

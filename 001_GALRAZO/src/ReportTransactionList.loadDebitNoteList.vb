@@ -67,7 +67,7 @@ Partial Public Class ReportTransactionList
             ' The p1 value is pasted inside "seriescode in (...)" in every query below, so it must
             ' be a comma-separated list of series codes.
             Dim query As String = "select top 1 p1 from master1  where mastertype=51 and code =" & UserRights.GeneralDetails.TagSeriesGroup & " "
-            rs = db.RunSqlQueryReturn(query, 1)
+            rs = QueryExecutor.RunSqlQueryReturn(query, 1)
             If rs.RecordCount > 0 Then
                 TagSeries = rs.Fields("p1").Value
             End If
@@ -216,7 +216,7 @@ Partial Public Class ReportTransactionList
         If ReportFilters.Item(5) <> "All" Then
             rsTotalentry = AccountingVoucherUDT.RunParamQuery(strTotalentry, New Object() {CStr(ReportFilters.Item(5)), CStr(ReportFilters.Item(5))})
         Else
-            rsTotalentry = db.RunSqlQueryReturn(strTotalentry, 1)
+            rsTotalentry = QueryExecutor.RunSqlQueryReturn(strTotalentry, 1)
         End If
         If rsTotalentry.RecordCount > 0 Then
             Totalentry = rsTotalentry.Fields("entryno").Value
@@ -291,7 +291,7 @@ Partial Public Class ReportTransactionList
 
         Dim rsReportQuery As ADODB.Recordset
         rsReportQuery = New ADODB.Recordset
-        rsReportQuery = db.RunSqlQueryReturn(strsqlquery, 1)
+        rsReportQuery = QueryExecutor.RunSqlQueryReturn(strsqlquery, 1)
         tmpCnt = 1
         Do While rsReportQuery.EOF = False
             ' Lets another handler stop the fill between rows. This exit skips the end-of-fill
@@ -327,7 +327,7 @@ Partial Public Class ReportTransactionList
                         narrCnt = 0
                         Dim rsNarration As ADODB.Recordset
                         rsNarration = New ADODB.Recordset
-                        rsNarration = db.RunSqlQueryReturn(ColName, 1)
+                        rsNarration = QueryExecutor.RunSqlQueryReturn(ColName, 1)
                         Do While rsNarration.EOF = False
                             tmpArr(0) = "" & vbNullString
                             tmpArr(1) = "" & vbNullString
@@ -367,7 +367,7 @@ Partial Public Class ReportTransactionList
                         narrCnt = 0
                         Dim rsNarration1 As ADODB.Recordset
                         rsNarration1 = New ADODB.Recordset
-                        rsNarration1 = db.RunSqlQueryReturn(ColName, 1)
+                        rsNarration1 = QueryExecutor.RunSqlQueryReturn(ColName, 1)
                         Do While rsNarration1.EOF = False
                             tmpArr(0) = "" & vbNullString
                             tmpArr(1) = "" & vbNullString
@@ -465,7 +465,7 @@ Partial Public Class ReportTransactionList
                     cond = "select * from vchotherinfo where vchcode=" & rsReportQuery.Fields("vchcode").Value & ""
                     Dim rsvchoptional As ADODB.Recordset
                     rsvchoptional = New ADODB.Recordset
-                    rsvchoptional = db.RunSqlQueryReturn(cond, 1)
+                    rsvchoptional = QueryExecutor.RunSqlQueryReturn(cond, 1)
                     If rsvchoptional.RecordCount > 0 Then
                         tmpArr(cntrw) = rsvchoptional.Fields("op1").Value
                         cntrw = cntrw + 1
@@ -536,7 +536,7 @@ Partial Public Class ReportTransactionList
                     narrCnt = 0
                     Dim rsNarration As ADODB.Recordset
                     rsNarration = New ADODB.Recordset
-                    rsNarration = db.RunSqlQueryReturn(ColName, 1)
+                    rsNarration = QueryExecutor.RunSqlQueryReturn(ColName, 1)
                     Do While rsNarration.EOF = False
                         tmpArr(0) = "" & vbNullString
                         tmpArr(1) = "" & vbNullString
@@ -572,7 +572,7 @@ Partial Public Class ReportTransactionList
                     narrCnt = 0
                     Dim rsNarration1 As ADODB.Recordset
                     rsNarration1 = New ADODB.Recordset
-                    rsNarration1 = db.RunSqlQueryReturn(ColName, 1)
+                    rsNarration1 = QueryExecutor.RunSqlQueryReturn(ColName, 1)
                     Do While rsNarration1.EOF = False
                         tmpArr(0) = "" & vbNullString
                         tmpArr(1) = "" & vbNullString

@@ -59,7 +59,7 @@ Partial Public Class ReportTransactionList
 
         'Fetching Header Details for fetching Header Information
         If ReportFilters.Item(0) <> "--All Series--" Then
-            tmpbackend = VoucherConfig.LoadVoucherSeriesConfig(MasterService.MasterSeriesName2Code(ReportFilters.Item(0), 31), "OptionalWindow", 0)
+            tmpbackend = Configuration.LoadVoucherSeriesConfig(MasterService.MasterSeriesName2Code(ReportFilters.Item(0), 31), "OptionalWindow", 0)
             If tmpbackend.OptFld = 1 Then
                 bln_MasterOptionalChecked1 = True
             ElseIf tmpbackend.OptFld = 2 Then
@@ -598,14 +598,14 @@ Partial Public Class ReportTransactionList
                 If IsDBNull(rs1.Fields("gqty").Value) Then
                     tmpcnt = tmpcnt + 1
                 ElseIf rs1.Fields("gqty").Value >= 0 Then
-                    MyArray(tmpcnt) = FormatNUmber(rs1.Fields("gqty").Value, InventoryConfig.QtyDecimal)
+                    MyArray(tmpcnt) = FormatNUmber(rs1.Fields("gqty").Value, InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(tmpcnt))) = 0 Then
                         Throw_Total_Footer(tmpcnt) = 0
                     End If
                     Throw_Total_Footer(tmpcnt) = FV(CDbl(Throw_Total_Footer(tmpcnt)) + CDbl(rs1.Fields("gqty").Value), 2)
                     tmpcnt = tmpcnt + 1
                 Else
-                    MyArray(tmpcnt) = FormatNUmber(rs1.Fields("gqty").Value * -1, InventoryConfig.QtyDecimal)
+                    MyArray(tmpcnt) = FormatNUmber(rs1.Fields("gqty").Value * -1, InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(tmpcnt))) = 0 Then
                         Throw_Total_Footer(tmpcnt) = 0
                     End If
@@ -617,14 +617,14 @@ Partial Public Class ReportTransactionList
                     If IsDBNull(rs1.Fields("gamt").Value) Then
                         tmpcnt = tmpcnt + 1
                     ElseIf rs1.Fields("gamt").Value >= 0 Then
-                        MyArray(tmpcnt) = FV(rs1.Fields("gamt").Value, CurrencyConfig.CurrencyDecimalPlace)
+                        MyArray(tmpcnt) = FV(rs1.Fields("gamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(tmpcnt))) = 0 Then
                             Throw_Total_Footer(tmpcnt) = 0
                         End If
                         Throw_Total_Footer(tmpcnt) = FV(CDbl(Throw_Total_Footer(tmpcnt)) + CDbl(rs1.Fields("gamt").Value), 2)
                         tmpcnt = tmpcnt + 1
                     Else
-                        MyArray(tmpcnt) = FV((rs1.Fields("gamt").Value) * -1, CurrencyConfig.CurrencyDecimalPlace)
+                        MyArray(tmpcnt) = FV((rs1.Fields("gamt").Value) * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(tmpcnt))) = 0 Then
                             Throw_Total_Footer(tmpcnt) = 0
                         End If

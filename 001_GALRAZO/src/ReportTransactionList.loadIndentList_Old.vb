@@ -957,7 +957,7 @@ Partial Public Class ReportTransactionList
 
                     Dim tpara, tstr As String
                     Dim udtGrpinfo As MasterConfig.udtMasterItemGrp
-                    udtGrpinfo = g_MasterConfig.LoadItemGrpMaster(g_Master.MasterCode2ParGrpCode(rd_serial.Fields("mastercode1").Value))
+                    udtGrpinfo = MasterSettings.LoadItemGrpMaster(g_Master.MasterCode2ParGrpCode(rd_serial.Fields("mastercode1").Value))
 
                     ' ParameterConfigType 0 reads the config stored under itemgrpcode -1. Any
                     ' other value reads the config of the item's parent group.

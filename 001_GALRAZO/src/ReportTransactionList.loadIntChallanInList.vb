@@ -50,7 +50,7 @@ Partial Public Class ReportTransactionList
                 gen = New Recordset
                 gen.CursorLocation = CursorLocationEnum.adUseClient
                 SearchFlds = "select top 1 p1 from master1  where mastertype=" & 51 & " and code =" & gConfig.GeneralDetails.TagSeriesGroup & " "
-                gen = gQuery.RunSqlQueryReturn(SearchFlds, 1)
+                gen = QueryExecutor.RunSqlQueryReturn(SearchFlds, 1)
                 If gen.RecordCount > 0 Then
                     k = gen.Fields("p1").Value
                 End If
@@ -59,7 +59,7 @@ Partial Public Class ReportTransactionList
             If ReportFilters.Item(0) <> "--All Series--" Then
                 ' VchSeriesCfg is set only for a single series, and its captions are read later
                 ' only under the same test.
-                VchSeriesCfg = gVoucherConfig.LoadVoucherSeriesConfig(gMasterService.MasterSeriesName2Code(ReportFilters.Item(0), 41), "OptionalWindow", 0)
+                VchSeriesCfg = gVoucherConfig.LoadVoucherSeriesConfig(MasterData.MasterSeriesName2Code(ReportFilters.Item(0), 41), "OptionalWindow", 0)
                 ' OptFld n turns on caption slots 0 to n-1; for example, OptFld 3 shows captions
                 ' 0, 1 and 2. Values outside 1 to 20, and the all-series case, leave every flag
                 ' False.
@@ -452,7 +452,7 @@ Partial Public Class ReportTransactionList
             grptransql = grptransql & " and dated >= " & FormatDateField(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & FormatDateField(CDate(ReportFilters.Item(2)), 0, False) & " "
             grptransql = grptransql & " group by dated,vchcode,vchno,seriescode,cancelled,v1,v2) as v"
             rst = New ADODB.Recordset
-            rst = gQuery.RunSqlQueryReturn(grptransql, 1)
+            rst = QueryExecutor.RunSqlQueryReturn(grptransql, 1)
             If rst.RecordCount > 0 Then
                 totalentries = CLng(rst.Fields("entryno").Value)
             End If
@@ -473,7 +473,7 @@ Partial Public Class ReportTransactionList
             itmtransql = itmtransql & " and dated >= " & FormatDateField(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & FormatDateField(CDate(ReportFilters.Item(2)), 0, False) & " "
             itmtransql = itmtransql & " group by dated,vchcode,vchno,seriescode,cancelled,v1,v2 ,v40  "
             itmtrans = New ADODB.Recordset
-            itmtrans = gQuery.RunSqlQueryReturn(itmtransql, 1)
+            itmtrans = QueryExecutor.RunSqlQueryReturn(itmtransql, 1)
             cnt = 1
             Do While itmtrans.EOF = False
                 ' Leaving here keeps the rows already added and skips the closing block, so
@@ -501,7 +501,7 @@ Partial Public Class ReportTransactionList
                     ' rows here and adds nothing to the list, but it still moves the progress bar
                     ' and is counted in totalentries.
                     If ReportFilters.Item(0) <> "--All Series--" Then
-                        gssql = gssql & " and seriescode = " & gMasterService.MasterSeriesName2Code(ReportFilters.Item(0), 41) & "  "
+                        gssql = gssql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(0), 41) & "  "
                     Else
                         If gConfig.GeneralDetails.EnableTagSeriesGroup Then
                             ' k is spliced into an IN list, so p1 of the series group row must
@@ -514,7 +514,7 @@ Partial Public Class ReportTransactionList
                     gssql = gssql & "  and dated <= " & FormatDateField(CDate(ReportFilters.Item(2)), 0, False) & " "
                     gssql = gssql & "  group by vchcode ,SeriesCode ,dated ,vchcode ,rectype, vchno,mastercode1 order by dated,vchno,vchcode "
                     gen = New Recordset
-                    gen = gQuery.RunSqlQueryReturn(gssql, 1)
+                    gen = QueryExecutor.RunSqlQueryReturn(gssql, 1)
                     ' Header labels are rewritten with the same values for every non-cancelled
                     ' voucher.
                     Lbl_Header4.Text = "Series Name : " & ReportFilters.Item(0)
@@ -604,14 +604,14 @@ Partial Public Class ReportTransactionList
                             End If
                             If ReportFilters.Item(4) = "Y" Then
                                 If gen.Fields("gamt").Value >= 0 Then
-                                    tempstr(gtcnt) = Mainformat(gen.Fields("gamt").Value, gCurrencySettings.CurrencyDecimalPlace)
+                                    tempstr(gtcnt) = Mainformat(gen.Fields("gamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(gtcnt))) = 0 Then
                                         Throw_Total_Footer(gtcnt) = 0
                                     End If
                                     Throw_Total_Footer(gtcnt) = Mainformat(CDbl(Throw_Total_Footer(gtcnt)) + CDbl(gen.Fields("gamt").Value), 2)
                                     gtcnt = gtcnt + 1
                                 Else
-                                    tempstr(gtcnt) = Mainformat((gen.Fields("gamt").Value * -1), gCurrencySettings.CurrencyDecimalPlace)
+                                    tempstr(gtcnt) = Mainformat((gen.Fields("gamt").Value * -1), DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(gtcnt))) = 0 Then
                                         Throw_Total_Footer(gtcnt) = 0
                                     End If
@@ -653,14 +653,14 @@ Partial Public Class ReportTransactionList
                             End If
                             If ReportFilters.Item(4) = "Y" Then
                                 If gen.Fields("gamt").Value >= 0 Then
-                                    tempstr(gtcnt) = Mainformat(gen.Fields("gamt").Value, gCurrencySettings.CurrencyDecimalPlace)
+                                    tempstr(gtcnt) = Mainformat(gen.Fields("gamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(gtcnt))) = 0 Then
                                         Throw_Total_Footer(gtcnt) = 0
                                     End If
                                     Throw_Total_Footer(gtcnt) = Mainformat(CDbl(Throw_Total_Footer(gtcnt)) + CDbl(gen.Fields("gamt").Value), 2)
                                     gtcnt = gtcnt + 1
                                 Else
-                                    tempstr(gtcnt) = Mainformat((gen.Fields("gamt").Value * -1), gCurrencySettings.CurrencyDecimalPlace)
+                                    tempstr(gtcnt) = Mainformat((gen.Fields("gamt").Value * -1), DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(gtcnt))) = 0 Then
                                         Throw_Total_Footer(gtcnt) = 0
                                     End If
@@ -682,7 +682,7 @@ Partial Public Class ReportTransactionList
                         If ReportFilters.Item(10) = "Y" Then
                             othersql = "select * from vchotherinfo where vchcode=" & gen.Fields("vchcode").Value & ""
                             tst1 = New ADODB.Recordset
-                            tst1 = gQuery.RunSqlQueryReturn(othersql, 1)
+                            tst1 = QueryExecutor.RunSqlQueryReturn(othersql, 1)
                             If tst1.RecordCount > 0 Then
                                 tempstr(gtcnt) = tst1.Fields("op1").Value
                                 gtcnt = gtcnt + 1
@@ -740,7 +740,7 @@ Partial Public Class ReportTransactionList
                             qrystr = qrystr & " and dated >= " & FormatDateField(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & FormatDateField(CDate(ReportFilters.Item(2)), 0, False) & " "
                             Dim serrst As Recordset
                             serrst = New Recordset
-                            serrst = gQuery.RunSqlQueryReturn(qrystr, 1)
+                            serrst = QueryExecutor.RunSqlQueryReturn(qrystr, 1)
                             If serrst.RecordCount > 0 Then
                                 tempstr(0) = ""
                                 tempstr(1) = ""
@@ -800,7 +800,7 @@ Partial Public Class ReportTransactionList
                             qrystr = qrystr & " and dated >= " & FormatDateField(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & FormatDateField(CDate(ReportFilters.Item(2)), 0, False) & " "
                             Dim batchrst As Recordset
                             batchrst = New Recordset
-                            batchrst = gQuery.RunSqlQueryReturn(qrystr, 1)
+                            batchrst = QueryExecutor.RunSqlQueryReturn(qrystr, 1)
                             If batchrst.RecordCount > 0 Then
                                 tempstr(0) = ""
                                 tempstr(1) = ""
@@ -849,7 +849,7 @@ Partial Public Class ReportTransactionList
                             Dim parRST As Recordset
                             Dim itemgrp As String
                             Dim ic As MasterConfig.udtMasterItemGrp
-                            ic = gMasterConfig.LoadItemGrpMaster(gMasterService.MasterCode2ParGrpCode(gen.Fields("mastercode1").Value))
+                            ic = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(gen.Fields("mastercode1").Value))
                             If ic.ParameterConfigType = 0 Then
                                 ' With ParameterConfigType 0, the parameterconfig rows keyed -1
                                 ' are used instead of those for the item's parent group.
@@ -858,7 +858,7 @@ Partial Public Class ReportTransactionList
                                 itemgrp = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & gen.Fields("mastercode1").Value & ")"
                             End If
                             parRST = New Recordset
-                            parRST = gQuery.RunSqlQueryReturn(itemgrp, 1)
+                            parRST = QueryExecutor.RunSqlQueryReturn(itemgrp, 1)
                             Dim Param As Object
                             Dim paramsql As String
                             Dim paramrst As ADODB.Recordset
@@ -883,7 +883,7 @@ Partial Public Class ReportTransactionList
                                 paramsql = paramsql & " and vchcode=" & gen.Fields("Vchcode").Value & " and vchtype=" & 41 & ""
                                 paramsql = paramsql & " and dated >= " & FormatDateField(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & FormatDateField(CDate(ReportFilters.Item(2)), 0, False) & " "
                                 paramrst = New ADODB.Recordset
-                                paramrst = gQuery.RunSqlQueryReturn(paramsql, 1)
+                                paramrst = QueryExecutor.RunSqlQueryReturn(paramsql, 1)
                                 If paramrst.RecordCount > 0 Then
                                     tempstr(0) = ""
                                     tempstr(1) = ""
@@ -908,37 +908,37 @@ Partial Public Class ReportTransactionList
                                         gtcnt = gtcnt + 1
                                         If paramrst.Fields("mainqty").Value >= 0 Then
                                             If Param = 1 Then
-                                                tempstr(gtcnt) = "P1(" & parRST.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(paramrst.Fields("para1").Value) & " , Qty : " & Mainformat(paramrst.Fields("mainqty").Value, 2) & "(" & paramrst.Fields("munit").Value & ")"
+                                                tempstr(gtcnt) = "P1(" & parRST.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(paramrst.Fields("para1").Value) & " , Qty : " & Mainformat(paramrst.Fields("mainqty").Value, 2) & "(" & paramrst.Fields("munit").Value & ")"
                                                 gtcnt = gtcnt + 1
                                             ElseIf Param = 2 Then
-                                                tempstr(gtcnt) = "P1(" & parRST.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(paramrst.Fields("para1").Value) & " , P2(" & parRST.Fields("p2").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(paramrst.Fields("para2").Value) & " , Qty : " & Mainformat(paramrst.Fields("mainqty").Value, 2) & "(" & paramrst.Fields("munit").Value & ")"
+                                                tempstr(gtcnt) = "P1(" & parRST.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(paramrst.Fields("para1").Value) & " , P2(" & parRST.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(paramrst.Fields("para2").Value) & " , Qty : " & Mainformat(paramrst.Fields("mainqty").Value, 2) & "(" & paramrst.Fields("munit").Value & ")"
                                                 gtcnt = gtcnt + 1
                                             ElseIf Param = 3 Then
-                                                tempstr(gtcnt) = "P1(" & parRST.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(paramrst.Fields("para1").Value) & " , P2(" & parRST.Fields("p2").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(paramrst.Fields("para2").Value) & " , P3(" & parRST.Fields("p3").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(paramrst.Fields("para3").Value) & " , Qty : " & Mainformat(paramrst.Fields("mainqty").Value, 2) & "(" & paramrst.Fields("munit").Value & ")"
+                                                tempstr(gtcnt) = "P1(" & parRST.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(paramrst.Fields("para1").Value) & " , P2(" & parRST.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(paramrst.Fields("para2").Value) & " , P3(" & parRST.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(paramrst.Fields("para3").Value) & " , Qty : " & Mainformat(paramrst.Fields("mainqty").Value, 2) & "(" & paramrst.Fields("munit").Value & ")"
                                                 gtcnt = gtcnt + 1
                                             ElseIf Param = 4 Then
-                                                tempstr(gtcnt) = "P1(" & parRST.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(paramrst.Fields("para1").Value) & " , P2(" & parRST.Fields("p2").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(paramrst.Fields("para2").Value) & " , P3(" & parRST.Fields("p3").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(paramrst.Fields("para3").Value) & " , P4(" & parRST.Fields("p4").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(paramrst.Fields("para4").Value) & " , Qty : " & Mainformat(paramrst.Fields("mainqty").Value, 2) & "(" & paramrst.Fields("munit").Value & ")"
+                                                tempstr(gtcnt) = "P1(" & parRST.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(paramrst.Fields("para1").Value) & " , P2(" & parRST.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(paramrst.Fields("para2").Value) & " , P3(" & parRST.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(paramrst.Fields("para3").Value) & " , P4(" & parRST.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(paramrst.Fields("para4").Value) & " , Qty : " & Mainformat(paramrst.Fields("mainqty").Value, 2) & "(" & paramrst.Fields("munit").Value & ")"
                                                 gtcnt = gtcnt + 1
                                             ElseIf Param = 5 Then
-                                                tempstr(gtcnt) = "P1(" & parRST.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(paramrst.Fields("para1").Value) & " , P2(" & parRST.Fields("p2").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(paramrst.Fields("para2").Value) & " , P3(" & parRST.Fields("p3").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(paramrst.Fields("para3").Value) & " , P4(" & parRST.Fields("p4").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(paramrst.Fields("para4").Value) & " , P5(" & parRST.Fields("p5").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(paramrst.Fields("para5").Value) & " , Qty : " & Mainformat(paramrst.Fields("mainqty").Value, 2) & "(" & paramrst.Fields("munit").Value & ")"
+                                                tempstr(gtcnt) = "P1(" & parRST.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(paramrst.Fields("para1").Value) & " , P2(" & parRST.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(paramrst.Fields("para2").Value) & " , P3(" & parRST.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(paramrst.Fields("para3").Value) & " , P4(" & parRST.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(paramrst.Fields("para4").Value) & " , P5(" & parRST.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(paramrst.Fields("para5").Value) & " , Qty : " & Mainformat(paramrst.Fields("mainqty").Value, 2) & "(" & paramrst.Fields("munit").Value & ")"
                                                 gtcnt = gtcnt + 1
                                             End If
 
                                         Else
                                             If Param = 1 Then
-                                                tempstr(gtcnt) = "P1(" & parRST.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(paramrst.Fields("para1").Value) & " , Qty : " & Mainformat((paramrst.Fields("mainqty").Value * -1), 2) & "(" & paramrst.Fields("munit").Value & ")"
+                                                tempstr(gtcnt) = "P1(" & parRST.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(paramrst.Fields("para1").Value) & " , Qty : " & Mainformat((paramrst.Fields("mainqty").Value * -1), 2) & "(" & paramrst.Fields("munit").Value & ")"
                                                 gtcnt = gtcnt + 1
                                             ElseIf Param = 2 Then
-                                                tempstr(gtcnt) = "P1(" & parRST.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(paramrst.Fields("para1").Value) & " , P2(" & parRST.Fields("p2").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(paramrst.Fields("para2").Value) & " , Qty : " & Mainformat((paramrst.Fields("mainqty").Value * -1), 2) & "(" & paramrst.Fields("munit").Value & ")"
+                                                tempstr(gtcnt) = "P1(" & parRST.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(paramrst.Fields("para1").Value) & " , P2(" & parRST.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(paramrst.Fields("para2").Value) & " , Qty : " & Mainformat((paramrst.Fields("mainqty").Value * -1), 2) & "(" & paramrst.Fields("munit").Value & ")"
                                                 gtcnt = gtcnt + 1
                                             ElseIf Param = 3 Then
-                                                tempstr(gtcnt) = "P1(" & parRST.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(paramrst.Fields("para1").Value) & " , P2(" & parRST.Fields("p2").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(paramrst.Fields("para2").Value) & " , P3(" & parRST.Fields("p3").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(paramrst.Fields("para3").Value) & " , Qty : " & Mainformat((paramrst.Fields("mainqty").Value * -1), 2) & "(" & paramrst.Fields("munit").Value & ")"
+                                                tempstr(gtcnt) = "P1(" & parRST.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(paramrst.Fields("para1").Value) & " , P2(" & parRST.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(paramrst.Fields("para2").Value) & " , P3(" & parRST.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(paramrst.Fields("para3").Value) & " , Qty : " & Mainformat((paramrst.Fields("mainqty").Value * -1), 2) & "(" & paramrst.Fields("munit").Value & ")"
                                                 gtcnt = gtcnt + 1
                                             ElseIf Param = 4 Then
-                                                tempstr(gtcnt) = "P1(" & parRST.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(paramrst.Fields("para1").Value) & " , P2(" & parRST.Fields("p2").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(paramrst.Fields("para2").Value) & " , P3(" & parRST.Fields("p3").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(paramrst.Fields("para3").Value) & " , P4(" & parRST.Fields("p4").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(paramrst.Fields("para4").Value) & " , Qty : " & Mainformat((paramrst.Fields("mainqty").Value * -1), 2) & "(" & paramrst.Fields("munit").Value & ")"
+                                                tempstr(gtcnt) = "P1(" & parRST.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(paramrst.Fields("para1").Value) & " , P2(" & parRST.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(paramrst.Fields("para2").Value) & " , P3(" & parRST.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(paramrst.Fields("para3").Value) & " , P4(" & parRST.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(paramrst.Fields("para4").Value) & " , Qty : " & Mainformat((paramrst.Fields("mainqty").Value * -1), 2) & "(" & paramrst.Fields("munit").Value & ")"
                                                 gtcnt = gtcnt + 1
                                             ElseIf Param = 5 Then
-                                                tempstr(gtcnt) = "P1(" & parRST.Fields("p1").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(paramrst.Fields("para1").Value) & " , P2(" & parRST.Fields("p2").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(paramrst.Fields("para2").Value) & " , P3(" & parRST.Fields("p3").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(paramrst.Fields("para3").Value) & " , P4(" & parRST.Fields("p4").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(paramrst.Fields("para4").Value) & " , P5(" & parRST.Fields("p5").Value & ")" & " : " & gMasterService.MasterParameterCode2Name(paramrst.Fields("para5").Value) & " , Qty : " & Mainformat((paramrst.Fields("mainqty").Value * -1), 2) & "(" & paramrst.Fields("munit").Value & ")"
+                                                tempstr(gtcnt) = "P1(" & parRST.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(paramrst.Fields("para1").Value) & " , P2(" & parRST.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(paramrst.Fields("para2").Value) & " , P3(" & parRST.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(paramrst.Fields("para3").Value) & " , P4(" & parRST.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(paramrst.Fields("para4").Value) & " , P5(" & parRST.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(paramrst.Fields("para5").Value) & " , Qty : " & Mainformat((paramrst.Fields("mainqty").Value * -1), 2) & "(" & paramrst.Fields("munit").Value & ")"
                                                 gtcnt = gtcnt + 1
                                             End If
                                         End If
@@ -965,7 +965,7 @@ Partial Public Class ReportTransactionList
                             qrystr = qrystr & " and dated >= " & FormatDateField(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & FormatDateField(CDate(ReportFilters.Item(2)), 0, False) & " "
                             Dim mrprst As Recordset
                             mrprst = New Recordset
-                            mrprst = gQuery.RunSqlQueryReturn(qrystr, 1)
+                            mrprst = QueryExecutor.RunSqlQueryReturn(qrystr, 1)
                             If mrprst.RecordCount > 0 Then
                                 tempstr(0) = ""
                                 tempstr(1) = ""

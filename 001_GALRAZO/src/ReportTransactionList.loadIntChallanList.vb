@@ -332,12 +332,12 @@ Partial Public Class ReportTransactionList
                             ' long as the column count. A blank entry starts at 0. For example, a
                             ' footer of "10.5" with gqty -2.25 becomes 12.75.
                             If Rs2.Fields("gqty").Value >= 0 Then
-                                RowData(tmpcolumn) = GetQtyDecimalFormated_WithoutComma(Rs2.Fields("gqty").Value, ItemSettings.QtyDecimal)
+                                RowData(tmpcolumn) = GetQtyDecimalFormated_WithoutComma(Rs2.Fields("gqty").Value, InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(tmpcolumn))) = 0 Then Throw_Total_Footer(tmpcolumn) = 0
                                 Throw_Total_Footer(tmpcolumn) = CalculateAmount(CDbl(Throw_Total_Footer(tmpcolumn)) + CDbl(Rs2.Fields("gqty").Value), 2)
                                 tmpcolumn = tmpcolumn + 1
                             Else
-                                RowData(tmpcolumn) = GetQtyDecimalFormated_WithoutComma(Rs2.Fields("gqty").Value * -1, ItemSettings.QtyDecimal)
+                                RowData(tmpcolumn) = GetQtyDecimalFormated_WithoutComma(Rs2.Fields("gqty").Value * -1, InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(tmpcolumn))) = 0 Then Throw_Total_Footer(tmpcolumn) = 0
                                 Throw_Total_Footer(tmpcolumn) = CalculateAmount(CDbl(Throw_Total_Footer(tmpcolumn)) + CDbl(Rs2.Fields("gqty").Value * -1), 2)
                                 tmpcolumn = tmpcolumn + 1
@@ -345,15 +345,15 @@ Partial Public Class ReportTransactionList
                             If ReportFilters(4) = "Y" Then
                                 'Amount
                                 If Rs2.Fields("gamt").Value >= 0 Then
-                                    ' The cell uses CurrencySettings.CurrencyDecimalPlace, but the
+                                    ' The cell uses DefaultInfoSettings.CurrencyDecimalPlace, but the
                                     ' running total is passed to CalculateAmount with 2. The
                                     ' footer and the cells can therefore show different decimal
                                     ' counts.
-                                    RowData(tmpcolumn) = CalculateAmount(Rs2.Fields("gamt").Value, CurrencySettings.CurrencyDecimalPlace)
+                                    RowData(tmpcolumn) = CalculateAmount(Rs2.Fields("gamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(tmpcolumn))) = 0 Then Throw_Total_Footer(tmpcolumn) = 0
                                     Throw_Total_Footer(tmpcolumn) = CalculateAmount(CDbl(Throw_Total_Footer(tmpcolumn)) + CDbl(Rs2.Fields("gamt").Value), 2)
                                     tmpcolumn = tmpcolumn + 1
-                                Else : RowData(tmpcolumn) = CalculateAmount(Rs2.Fields("gamt").Value * -1, CurrencySettings.CurrencyDecimalPlace)
+                                Else : RowData(tmpcolumn) = CalculateAmount(Rs2.Fields("gamt").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(tmpcolumn))) = 0 Then Throw_Total_Footer(tmpcolumn) = 0
                                     Throw_Total_Footer(tmpcolumn) = CalculateAmount(CDbl(Throw_Total_Footer(tmpcolumn)) + CDbl(Rs2.Fields("gamt").Value * -1), 2)
                                     tmpcolumn = tmpcolumn + 1
@@ -377,12 +377,12 @@ Partial Public Class ReportTransactionList
                             RowData(tmpcolumn) = Rs2.Fields("itemName").Value : tmpcolumn = tmpcolumn + 1
                             'Quantity
                             If Rs2.Fields("gqty").Value >= 0 Then
-                                RowData(tmpcolumn) = GetQtyDecimalFormated_WithoutComma(Rs2.Fields("gqty").Value, ItemSettings.QtyDecimal)
+                                RowData(tmpcolumn) = GetQtyDecimalFormated_WithoutComma(Rs2.Fields("gqty").Value, InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(tmpcolumn))) = 0 Then Throw_Total_Footer(tmpcolumn) = 0
                                 Throw_Total_Footer(tmpcolumn) = CalculateAmount(CDbl(Throw_Total_Footer(tmpcolumn)) + CDbl(Rs2.Fields("gqty").Value), 2)
                                 tmpcolumn = tmpcolumn + 1
                             Else
-                                RowData(tmpcolumn) = GetQtyDecimalFormated_WithoutComma(Rs2.Fields("gqty").Value * -1, ItemSettings.QtyDecimal)
+                                RowData(tmpcolumn) = GetQtyDecimalFormated_WithoutComma(Rs2.Fields("gqty").Value * -1, InventorySettings.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(tmpcolumn))) = 0 Then Throw_Total_Footer(tmpcolumn) = 0
                                 Throw_Total_Footer(tmpcolumn) = CalculateAmount(CDbl(Throw_Total_Footer(tmpcolumn)) + CDbl(Rs2.Fields("gqty").Value * -1), 2)
                                 tmpcolumn = tmpcolumn + 1
@@ -390,11 +390,11 @@ Partial Public Class ReportTransactionList
                             If ReportFilters(4) = "Y" Then
                                 'Amount
                                 If Rs2.Fields("gamt").Value >= 0 Then
-                                    RowData(tmpcolumn) = CalculateAmount(Rs2.Fields("gamt").Value, CurrencySettings.CurrencyDecimalPlace)
+                                    RowData(tmpcolumn) = CalculateAmount(Rs2.Fields("gamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(tmpcolumn))) = 0 Then Throw_Total_Footer(tmpcolumn) = 0
                                     Throw_Total_Footer(tmpcolumn) = CalculateAmount(CDbl(Throw_Total_Footer(tmpcolumn)) + CDbl(Rs2.Fields("gamt").Value), 2)
                                     tmpcolumn = tmpcolumn + 1
-                                Else : RowData(tmpcolumn) = CalculateAmount(Rs2.Fields("gamt").Value * -1, CurrencySettings.CurrencyDecimalPlace)
+                                Else : RowData(tmpcolumn) = CalculateAmount(Rs2.Fields("gamt").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(tmpcolumn))) = 0 Then Throw_Total_Footer(tmpcolumn) = 0
                                     Throw_Total_Footer(tmpcolumn) = CalculateAmount(CDbl(Throw_Total_Footer(tmpcolumn)) + CDbl(Rs2.Fields("gamt").Value * -1), 2)
                                     tmpcolumn = tmpcolumn + 1

@@ -469,7 +469,7 @@ Partial Public Class ReportTransactionList
                         Dim itemGrp As MasterConfig.udtMasterItemGrp
                         ' A ParameterConfigType of 0 reads the parameterconfig rows stored under
                         ' group -1. Any other value reads the rows for the item's parent group.
-                        itemGrp = objMasterConfig.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(rs1.Fields("mastercode1").Value))
+                        itemGrp = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(rs1.Fields("mastercode1").Value))
                         If itemGrp.ParameterConfigType = 0 Then
                             cmdPara = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                         Else
@@ -535,65 +535,65 @@ Partial Public Class ReportTransactionList
                                     tmpval = tmpval + 1
                                     If rsQty.Fields("mainqty").Value >= 0 Then
                                         If tmpPara = 1 Then
-                                            tmpstring(tmpval) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsQty.Fields("para1").Value) & _
+                                            tmpstring(tmpval) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsQty.Fields("para1").Value) & _
                                             " , Qty : " & toFixed(rsQty.Fields("mainqty").Value, 2) & "(" & rsQty.Fields("munit").Value & ")"
                                             tmpval = tmpval + 1
                                         ElseIf tmpPara = 2 Then
-                                            tmpstring(tmpval) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsQty.Fields("para1").Value) & _
-                                            " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsQty.Fields("para2").Value) & _
+                                            tmpstring(tmpval) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsQty.Fields("para1").Value) & _
+                                            " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsQty.Fields("para2").Value) & _
                                             " , Qty : " & toFixed(rsQty.Fields("mainqty").Value, 2) & "(" & rsQty.Fields("munit").Value & ")"
                                             tmpval = tmpval + 1
                                         ElseIf tmpPara = 3 Then
-                                            tmpstring(tmpval) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsQty.Fields("para1").Value) & _
-                                            " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsQty.Fields("para2").Value) & _
-                                            " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsQty.Fields("para3").Value) & _
+                                            tmpstring(tmpval) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsQty.Fields("para1").Value) & _
+                                            " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsQty.Fields("para2").Value) & _
+                                            " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsQty.Fields("para3").Value) & _
                                             " , Qty : " & toFixed(rsQty.Fields("mainqty").Value, 2) & "(" & rsQty.Fields("munit").Value & ")"
                                             tmpval = tmpval + 1
                                         ElseIf tmpPara = 4 Then
-                                            tmpstring(tmpval) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsQty.Fields("para1").Value) & _
-                                            " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsQty.Fields("para2").Value) & _
-                                            " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsQty.Fields("para3").Value) & _
-                                            " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsQty.Fields("para4").Value) & _
+                                            tmpstring(tmpval) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsQty.Fields("para1").Value) & _
+                                            " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsQty.Fields("para2").Value) & _
+                                            " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsQty.Fields("para3").Value) & _
+                                            " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsQty.Fields("para4").Value) & _
                                             " , Qty : " & toFixed(rsQty.Fields("mainqty").Value, 2) & "(" & rsQty.Fields("munit").Value & ")"
                                             tmpval = tmpval + 1
                                         ElseIf tmpPara = 5 Then
-                                            tmpstring(tmpval) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsQty.Fields("para1").Value) & _
-                                            " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsQty.Fields("para2").Value) & _
-                                            " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsQty.Fields("para3").Value) & _
-                                            " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsQty.Fields("para4").Value) & _
-                                            " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsQty.Fields("para5").Value) & _
+                                            tmpstring(tmpval) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsQty.Fields("para1").Value) & _
+                                            " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsQty.Fields("para2").Value) & _
+                                            " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsQty.Fields("para3").Value) & _
+                                            " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsQty.Fields("para4").Value) & _
+                                            " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsQty.Fields("para5").Value) & _
                                             " , Qty : " & toFixed(rsQty.Fields("mainqty").Value, 2) & "(" & rsQty.Fields("munit").Value & ")"
                                             tmpval = tmpval + 1
                                         End If
                                     Else
                                         If tmpPara = 1 Then
-                                            tmpstring(tmpval) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsQty.Fields("para1").Value) & _
+                                            tmpstring(tmpval) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsQty.Fields("para1").Value) & _
                                             " , Qty : " & toFixed(rsQty.Fields("mainqty").Value * -1, 2) & "(" & rsQty.Fields("munit").Value & ")"
                                             tmpval = tmpval + 1
                                         ElseIf tmpPara = 2 Then
-                                            tmpstring(tmpval) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsQty.Fields("para1").Value) & _
-                                            " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsQty.Fields("para2").Value) & _
+                                            tmpstring(tmpval) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsQty.Fields("para1").Value) & _
+                                            " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsQty.Fields("para2").Value) & _
                                             " , Qty : " & toFixed(rsQty.Fields("mainqty").Value * -1, 2) & "(" & rsQty.Fields("munit").Value & ")"
                                             tmpval = tmpval + 1
                                         ElseIf tmpPara = 3 Then
-                                            tmpstring(tmpval) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsQty.Fields("para1").Value) & _
-                                            " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsQty.Fields("para2").Value) & _
-                                            " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsQty.Fields("para3").Value) & _
+                                            tmpstring(tmpval) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsQty.Fields("para1").Value) & _
+                                            " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsQty.Fields("para2").Value) & _
+                                            " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsQty.Fields("para3").Value) & _
                                             " , Qty : " & toFixed(rsQty.Fields("mainqty").Value * -1, 2) & "(" & rsQty.Fields("munit").Value & ")"
                                             tmpval = tmpval + 1
                                         ElseIf tmpPara = 4 Then
-                                            tmpstring(tmpval) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsQty.Fields("para1").Value) & _
-                                            " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsQty.Fields("para2").Value) & _
-                                            " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsQty.Fields("para3").Value) & _
-                                            " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsQty.Fields("para4").Value) & _
+                                            tmpstring(tmpval) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsQty.Fields("para1").Value) & _
+                                            " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsQty.Fields("para2").Value) & _
+                                            " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsQty.Fields("para3").Value) & _
+                                            " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsQty.Fields("para4").Value) & _
                                             " , Qty : " & toFixed(rsQty.Fields("mainqty").Value * -1, 2) & "(" & rsQty.Fields("munit").Value & ")"
                                             tmpval = tmpval + 1
                                         ElseIf tmpPara = 5 Then
-                                            tmpstring(tmpval) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsQty.Fields("para1").Value) & _
-                                            " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsQty.Fields("para2").Value) & _
-                                            " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsQty.Fields("para3").Value) & _
-                                            " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsQty.Fields("para4").Value) & _
-                                            " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsQty.Fields("para5").Value) & _
+                                            tmpstring(tmpval) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsQty.Fields("para1").Value) & _
+                                            " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsQty.Fields("para2").Value) & _
+                                            " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsQty.Fields("para3").Value) & _
+                                            " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsQty.Fields("para4").Value) & _
+                                            " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsQty.Fields("para5").Value) & _
                                             " , Qty : " & toFixed(rsQty.Fields("mainqty").Value * -1, 2) & "(" & rsQty.Fields("munit").Value & ")"
                                             tmpval = tmpval + 1
                                         End If

@@ -67,7 +67,7 @@ Partial Public Class ReportTransactionList
             ' The p1 value of the mastertype 51 record for the configured tag series group is used
             ' as the series code list whenever "--All Series--" is chosen.
             tmpSql = "select top 1 p1 from master1  where mastertype=51 and code =" & Master1.GeneralDetails.TagSeriesGroup & " "
-            tmpSeriesName = ObjExecuteQuery.RunSqlQueryReturn(tmpSql, 1)
+            tmpSeriesName = QueryExecutor.RunSqlQueryReturn(tmpSql, 1)
             If tmpSeriesName.RecordCount > 0 Then
                 SeriesList = tmpSeriesName.Fields("p1").Value
             End If
@@ -553,7 +553,7 @@ Partial Public Class ReportTransactionList
         sSQL = sSQL & "  group by vchcode) as v  "
 
         UdtRecordSet2 = New ADODB.Recordset
-        UdtRecordSet2 = ObjExecuteQuery.RunSqlQueryReturn(sSQL, 1)
+        UdtRecordSet2 = QueryExecutor.RunSqlQueryReturn(sSQL, 1)
         If UdtRecordSet2.RecordCount > 0 Then
             RecordCount = UdtRecordSet2.Fields("entryno").Value
         End If
@@ -756,12 +756,12 @@ Partial Public Class ReportTransactionList
         ' this order.
         sSQL = sSQL & " ) as v order by dated,SeriesCode,vchno,vchcode,srno "
         udtRecordset = New ADODB.Recordset
-        udtRecordset = ObjExecuteQuery.RunSqlQueryReturn(sSQL, 1)
+        udtRecordset = QueryExecutor.RunSqlQueryReturn(sSQL, 1)
 
 
         sSQL2 = "select t1.vchcode from tran1 as t1 left join tran2 as  t2 on t2.vchcode = t1.vchcode where t2.vchcode is null"
         Dim rstTest As New Recordset
-        rstTest = ObjExecuteQuery.RunSqlQueryReturn(sSQL2, 1)
+        rstTest = QueryExecutor.RunSqlQueryReturn(sSQL2, 1)
 
         Dim tmpcancel As Double = 0
 
@@ -1051,7 +1051,7 @@ Partial Public Class ReportTransactionList
                 If ReportFilters(13) = "Y" Then
                     sSQL = "select * from vchotherinfo where vchcode=" & udtRecordset.Fields("vchcode").Value & ""
                     Dim udtOtherInfo As Recordset = New ADODB.Recordset
-                    udtOtherInfo = ObjExecuteQuery.RunSqlQueryReturn(sSQL, 1)
+                    udtOtherInfo = QueryExecutor.RunSqlQueryReturn(sSQL, 1)
                     If udtOtherInfo.RecordCount > 0 Then
                         DisplayValue(Count) = MasterService.MasterOptFldCode2Name(udtOtherInfo.Fields("op1").Value)
                         Count = Count + 1
@@ -1263,7 +1263,7 @@ Partial Public Class ReportTransactionList
 
                     Dim tmpsSQl As String = "select serialno,vchtype,mainqty,altqty,subqty,v3 from itemserialnumer where itemcode=" & udtRecordset.Fields("mastercode1").Value & " and vchtype=" & vchtype & " and vchcode=" & udtRecordset.Fields("vchcode").Value & ""
                     Dim tmpSeriesRec As Recordset = New ADODB.Recordset
-                    tmpSeriesRec = ObjExecuteQuery.RunSqlQueryReturn(tmpsSQl, 1)
+                    tmpSeriesRec = QueryExecutor.RunSqlQueryReturn(tmpsSQl, 1)
                     If tmpSeriesRec.RecordCount > 0 Then
                         DisplayValue(0) = ""
                         DisplayValue(1) = ""
@@ -1382,7 +1382,7 @@ Partial Public Class ReportTransactionList
                     tmpsSQl = tmpsSQl & " and dated>= " & UFN_GetFyear(CDate(ReportFilters(1)), 0, False) & _
                                        " and dated<=" & UFN_GetFyear(CDate(ReportFilters(2)), 0, False) & ""
                     Dim tmpSeriesRec As Recordset = New ADODB.Recordset
-                    tmpSeriesRec = ObjExecuteQuery.RunSqlQueryReturn(tmpsSQl, 1)
+                    tmpSeriesRec = QueryExecutor.RunSqlQueryReturn(tmpsSQl, 1)
                     If tmpSeriesRec.RecordCount > 0 Then
                         DisplayValue(0) = ""
                         DisplayValue(1) = ""
@@ -1476,7 +1476,7 @@ Partial Public Class ReportTransactionList
                 ' item's parent group. A heading and detail rows are added for each
                 ' parameterconfig row returned.
                 If ReportFilters(10) = "Y" Then
-                    Dim UdtParentCodeDetails As MasterConfig.udtMasterItemGrp = ObjMasterConfig.LoadItemGrpMaster(MasterService.MasterCode2ParGrpCode(udtRecordset.Fields("mastercode1").Value))
+                    Dim UdtParentCodeDetails As MasterConfig.udtMasterItemGrp = MasterSettings.LoadItemGrpMaster(MasterService.MasterCode2ParGrpCode(udtRecordset.Fields("mastercode1").Value))
                     Dim strsqlpar As String
                     Dim parvalue As Recordset
                     If UdtParentCodeDetails.ParameterConfigType = 0 Then
@@ -1485,7 +1485,7 @@ Partial Public Class ReportTransactionList
                         strsqlpar = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & udtRecordset.Fields("mastercode1").Value & ")"
                     End If
                     parvalue = New ADODB.Recordset
-                    parvalue = ObjExecuteQuery.RunSqlQueryReturn(strsqlpar, 1)
+                    parvalue = QueryExecutor.RunSqlQueryReturn(strsqlpar, 1)
                     Dim numofparam
                     Do While parvalue.EOF = False
 
@@ -1518,7 +1518,7 @@ Partial Public Class ReportTransactionList
                                                          "  and dated <= " & UFN_GetFyear(CDate(ReportFilters(2)), 0, False) & " "
                         Dim paramData As Recordset
                         paramData = New ADODB.Recordset
-                        paramData = ObjExecuteQuery.RunSqlQueryReturn(parameters, 1)
+                        paramData = QueryExecutor.RunSqlQueryReturn(parameters, 1)
 
                         If paramData.RecordCount > 0 Then
                             DisplayValue(0) = ""
@@ -1993,7 +1993,7 @@ Partial Public Class ReportTransactionList
                      "  and dated <= " & UFN_GetFyear(CDate(ReportFilters(2)), 0, False) & " "
 
                     Dim tmpSeriesRec As Recordset = New ADODB.Recordset
-                    tmpSeriesRec = ObjExecuteQuery.RunSqlQueryReturn(tmpsSQl, 1)
+                    tmpSeriesRec = QueryExecutor.RunSqlQueryReturn(tmpsSQl, 1)
                     If tmpSeriesRec.RecordCount > 0 Then
                         DisplayValue(0) = ""
                         DisplayValue(1) = ""

@@ -252,7 +252,7 @@ Partial Public Class ReportTransactionList
                         ' Quantities are shown and totalled as absolute values. For example, a
                         ' gqty of -5 shows as 5 and adds 5 to the footer slot for this column.
                         If TrnItemRS.Fields("gqty").Value >= 0 Then
-                            arrList(ColCntr) = LocalFormat(TrnItemRS.Fields("gqty").Value, Curr_Company.QtyDecimal)
+                            arrList(ColCntr) = LocalFormat(TrnItemRS.Fields("gqty").Value, InventorySettings.QtyDecimal)
                             ' An empty footer slot is set to 0 first, because CDbl of an empty
                             ' string raises InvalidCastException.
                             If VB.Len(Trim(Throw_Total_Footer(ColCntr))) = 0 Then
@@ -263,7 +263,7 @@ Partial Public Class ReportTransactionList
                             Throw_Total_Footer(ColCntr) = RoundCurr(CDbl(Throw_Total_Footer(ColCntr)) + CDbl(TrnItemRS.Fields("gqty").Value), 2)
                             ColCntr = ColCntr + 1
                         Else
-                            arrList(ColCntr) = LocalFormat(TrnItemRS.Fields("gqty").Value * -1, Curr_Company.QtyDecimal)
+                            arrList(ColCntr) = LocalFormat(TrnItemRS.Fields("gqty").Value * -1, InventorySettings.QtyDecimal)
                             If VB.Len(Trim(Throw_Total_Footer(ColCntr))) = 0 Then
                                 Throw_Total_Footer(ColCntr) = 0
                             End If

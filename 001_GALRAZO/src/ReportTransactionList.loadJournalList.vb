@@ -25,7 +25,7 @@ Partial Public Class ReportTransactionList
             ' p1 goes straight into an SQL IN list below, so it must hold comma-separated numeric
             ' series codes.
             Dim sSql As String = "select top 1 p1 from master1  where mastertype=51 and code =" & CompanyConfig.GeneralDetails.TagSeriesGroup & " "
-            RsSeries = SqlExec.RunSqlQueryReturn(sSql, 1)
+            RsSeries = QueryExecutor.RunSqlQueryReturn(sSql, 1)
             If RsSeries.RecordCount > 0 Then
                 seriesCodeList = RsSeries.Fields("p1").Value
             End If
@@ -55,7 +55,7 @@ Partial Public Class ReportTransactionList
         ' Optional field settings are loaded only for a single series. With "--All Series--" the
         ' flags stay False and generic Op columns are used instead.
         If Not ReportFilters(0) = "--All Series--" Then
-            SeriesConfig = VoucherConfig.LoadVoucherSeriesConfig(SeriesMaster.MasterSeriesName2Code(ReportFilters(0), 16), "OptionalWindow", 0)
+            SeriesConfig = Configuration.LoadVoucherSeriesConfig(SeriesMaster.MasterSeriesName2Code(ReportFilters(0), 16), "OptionalWindow", 0)
             ' OptFld N turns on the first N flags. For example, 3 enables fields 1 to 3. A value
             ' of 0 or above 20 enables none, so no caption columns are added.
             If SeriesConfig.OptFld = 1 Then
@@ -455,7 +455,7 @@ Partial Public Class ReportTransactionList
             RsTemp1 = AccountingVoucherUDT.RunParamQuery(Str, New Object() {Convert.ToString(ReportFilters(5))})
         Else
             Str = Str & "  group by vchcode ) as v  "
-            RsTemp1 = SqlExec.RunSqlQueryReturn(Str, 1)
+            RsTemp1 = QueryExecutor.RunSqlQueryReturn(Str, 1)
         End If
         If RsTemp1.RecordCount > 0 Then
             tmpEntryCount = RsTemp1.Fields("entryno").Value
@@ -502,7 +502,7 @@ Partial Public Class ReportTransactionList
 
         Dim RsTemp As ADODB.Recordset
         RsTemp = New ADODB.Recordset
-        RsTemp = SqlExec.RunSqlQueryReturn(SqlSearch, 1)
+        RsTemp = QueryExecutor.RunSqlQueryReturn(SqlSearch, 1)
         Lbl_Header4.Text = "Series Name : " & ReportFilters(0)
 
         If ReportState.Comp_CompanyDateType = CompanyDateType_AD Then
@@ -567,7 +567,7 @@ Partial Public Class ReportTransactionList
                     Dim opcnt1 As Long = 0
                     Dim tempRs As ADODB.Recordset
                     tempRs = New ADODB.Recordset
-                    tempRs = SqlExec.RunSqlQueryReturn(SqlSearch1, 1)
+                    tempRs = QueryExecutor.RunSqlQueryReturn(SqlSearch1, 1)
                     While Not tempRs.EOF
                         ItemArray(0) = ""
                         ItemArray(1) = ""
@@ -603,7 +603,7 @@ Partial Public Class ReportTransactionList
                     Dim opcnt2 As Long = 0
                     Dim tempRs1 As ADODB.Recordset
                     tempRs1 = New ADODB.Recordset
-                    tempRs1 = SqlExec.RunSqlQueryReturn(SqlSearch1, 1)
+                    tempRs1 = QueryExecutor.RunSqlQueryReturn(SqlSearch1, 1)
                     While Not tempRs1.EOF
                         ItemArray(0) = ""
                         ItemArray(1) = ""
@@ -693,7 +693,7 @@ Partial Public Class ReportTransactionList
 
                 ItemArray(voucheffect) = " "
                 voucheffect = voucheffect + 1
-                ItemArray(voucheffect) = FormatAmount(RsTemp.Fields("Amount").Value, CurrencyConfig.CurrencyDecimalPlace)
+                ItemArray(voucheffect) = FormatAmount(RsTemp.Fields("Amount").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                 ' Throw_Total_Footer is indexed by column position, so its entry for the Debit or
                 ' Credit column holds that column's running total. A blank entry is seeded with 0
                 ' so CDbl can parse it. The array must reach index 6 when both GST and mobile
@@ -708,7 +708,7 @@ Partial Public Class ReportTransactionList
                 Throw_Total_Footer(voucheffect) = FormatAmount(CDbl(Throw_Total_Footer(voucheffect)) + CDbl(RsTemp.Fields("Amount").Value), 2)
                 voucheffect = voucheffect + 1
             ElseIf RsTemp.Fields("Amount").Value < 0 Then
-                ItemArray(voucheffect) = FormatAmount(RsTemp.Fields("Amount").Value * -1, CurrencyConfig.CurrencyDecimalPlace)
+                ItemArray(voucheffect) = FormatAmount(RsTemp.Fields("Amount").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                 If Len(Trim(Throw_Total_Footer(voucheffect))) = 0 Then
                     Throw_Total_Footer(voucheffect) = 0
                 End If
@@ -732,7 +732,7 @@ Partial Public Class ReportTransactionList
             If ReportFilters(8) = "Y" Then
                 Str = "select * from vchotherinfo where vchcode=" & RsTemp.Fields("vchcode").Value & ""
                 Dim temprs As New ADODB.Recordset
-                temprs = SqlExec.RunSqlQueryReturn(Str, 1)
+                temprs = QueryExecutor.RunSqlQueryReturn(Str, 1)
                 If temprs.RecordCount > 0 Then
 
 
@@ -812,7 +812,7 @@ Partial Public Class ReportTransactionList
             Dim opcnt1 As Long = 0
             Dim tempRs As ADODB.Recordset
             tempRs = New ADODB.Recordset
-            tempRs = SqlExec.RunSqlQueryReturn(SqlSearch1, 1)
+            tempRs = QueryExecutor.RunSqlQueryReturn(SqlSearch1, 1)
             While Not tempRs.EOF
                 ItemArray(0) = ""
                 ItemArray(1) = ""
@@ -843,7 +843,7 @@ Partial Public Class ReportTransactionList
             Dim opcnt2 As Long = 0
             Dim tempRs1 As ADODB.Recordset
             tempRs1 = New ADODB.Recordset
-            tempRs1 = SqlExec.RunSqlQueryReturn(SqlSearch1, 1)
+            tempRs1 = QueryExecutor.RunSqlQueryReturn(SqlSearch1, 1)
             While Not tempRs1.EOF
                 ItemArray(0) = ""
                 ItemArray(1) = ""

@@ -74,7 +74,7 @@ Partial Public Class ReportTransactionList
             ' no captioned optional columns are added. For "--All Series--" no series config is
             ' loaded, and the fixed Op1 to Op20 headings are used instead.
             If ReportFilters(0) <> "--All Series--" Then
-                tmpSIDetailReport = VoucherConfig.LoadVoucherSeriesConfig(MasterService.MasterSeriesName2Code(ReportFilters(0), 11), "OptionalWindow", 0)
+                tmpSIDetailReport = Configuration.LoadVoucherSeriesConfig(MasterService.MasterSeriesName2Code(ReportFilters(0), 11), "OptionalWindow", 0)
                 '------- Master Optional Fields --------------
                 If tmpSIDetailReport.OptFld = 1 Then
                     OptFldCode1 = True

@@ -48,7 +48,7 @@ Partial Public Class ReportTransactionList
             Dim ItemClosingGodownGroupRS As New ADODB.Recordset
             ItemClosingGodownGroupRS.CursorLocation = ADODB.CursorLocationEnum.adUseClient
             Dim GroupSql As String = "select top 1 p1 from master1  where mastertype=51 and code =" & bo.GeneralDetails.TagSeriesGroup & " "
-            ItemClosingGodownGroupRS = bq.RunSqlQueryReturn(GroupSql, 1)
+            ItemClosingGodownGroupRS = QueryExecutor.RunSqlQueryReturn(GroupSql, 1)
             If ItemClosingGodownGroupRS.RecordCount > 0 Then
                 ItemClosingGodownGroup = ItemClosingGodownGroupRS.Fields("p1").Value
 
@@ -151,7 +151,7 @@ Partial Public Class ReportTransactionList
 
 
         Dim tmprs As New ADODB.Recordset
-        tmprs = bq.RunSqlQueryReturn(SqlTotalRecords, 1)
+        tmprs = QueryExecutor.RunSqlQueryReturn(SqlTotalRecords, 1)
         If tmprs.RecordCount > 0 Then
             ' If the count query returns no row, TotalRecords stays 0 and that 0 goes into every
             ' Tag.
@@ -200,7 +200,7 @@ Partial Public Class ReportTransactionList
 
         Dim rs As New ADODB.Recordset
         Dim rsTmp As New ADODB.Recordset
-        rs = bq.RunSqlQueryReturn(Sql, 1)
+        rs = QueryExecutor.RunSqlQueryReturn(Sql, 1)
         Dim Processgroup As String = ""
 
         ' Runs before any row adds into Throw_Total_Footer, so the totals start from whatever this
@@ -243,12 +243,12 @@ Partial Public Class ReportTransactionList
             ' this voucher's method=2 rows. The lookup runs for every line, but its text is used
             ' only on a voucher's first line.
             If ReportFilters(11) = "Y" Then
-                rsTmp = bq.RunSqlQueryReturn("select  distinct  vchno,(select parentgrp from master1 as m where m.mastertype=206 and m.code= v.v4) as processgrp from vchitemref as v where v.method=1 and v.refcode in(Select refcode from vchitemref where method=2 and vchtype=" & 11 & " and vchcode=" & rs.Fields("vchcode").Value & ")", 1)
+                rsTmp = QueryExecutor.RunSqlQueryReturn("select  distinct  vchno,(select parentgrp from master1 as m where m.mastertype=206 and m.code= v.v4) as processgrp from vchitemref as v where v.method=1 and v.refcode in(Select refcode from vchitemref where method=2 and vchtype=" & 11 & " and vchcode=" & rs.Fields("vchcode").Value & ")", 1)
                 If rsTmp.RecordCount > 0 Then
                     While Not rsTmp.EOF
                         ' Each entry ends in " ; ", so WO1 and WO2 give "WO1 ;  WO2 ;" after Trim.
                         ProcessGRParty = ProcessGRParty & " " & Trim(rsTmp.Fields("vchno").Value) & " ; "
-                        ProcessGRItemGrp = ProcessGRItemGrp & " " & objMasterService.MasterCode2Name(rsTmp.Fields("processgrp").Value) & " ; "
+                        ProcessGRItemGrp = ProcessGRItemGrp & " " & MasterData.MasterCode2Name(rsTmp.Fields("processgrp").Value) & " ; "
                         rsTmp.MoveNext()
                     End While
                 End If
@@ -397,7 +397,7 @@ Partial Public Class ReportTransactionList
             End If
 
             ' Cancelled-voucher rows pass unit 0 here.
-            ListItem(TmpCnt) = objMasterService.MasterCode2Name(rs.Fields("unit").Value)
+            ListItem(TmpCnt) = MasterData.MasterCode2Name(rs.Fields("unit").Value)
             TmpCnt = TmpCnt + 1
 
             If ReportFilters(5) = "Y" Then
@@ -407,7 +407,7 @@ Partial Public Class ReportTransactionList
                 ' give 22.5.
                 Throw_Total_Footer(TmpCnt) = Val(Throw_Total_Footer(TmpCnt)) + CDbl(rs.Fields("price").Value)
                 TmpCnt = TmpCnt + 1
-                ListItem(TmpCnt) = RoundNumBer(rs.Fields("amount").Value, CurrencyConfig.CurrencyDecimalPlace)
+                ListItem(TmpCnt) = RoundNumBer(rs.Fields("amount").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                 If Len(Trim(Throw_Total_Footer(TmpCnt))) = 0 Then
                     Throw_Total_Footer(TmpCnt) = 0
                 End If
@@ -440,7 +440,7 @@ Partial Public Class ReportTransactionList
                 SqlRs &= " and dated>= " & FormatDateTime(CDate(ReportFilters(0)), 0, False) & " and dated<=" & FormatDateTime(CDate(ReportFilters(1)), 0, False) & ""
 
                 Dim Snrs As New ADODB.Recordset
-                Snrs = bq.RunSqlQueryReturn(SqlRs, 1)
+                Snrs = QueryExecutor.RunSqlQueryReturn(SqlRs, 1)
                 TmpCnt = 0
                 ' A green heading row is added only when the query returned rows. Each detail row
                 ' after it is coloured chocolate.
@@ -564,7 +564,7 @@ Partial Public Class ReportTransactionList
                 Strs &= "and dated>= " & FormatDateTime(CDate(ReportFilters(0)), 0, False) & " and dated<=" & FormatDateTime(CDate(ReportFilters(1)), 0, False) & ""
 
                 Dim Strns As New ADODB.Recordset
-                Strns = bq.RunSqlQueryReturn(Strs, 1)
+                Strns = QueryExecutor.RunSqlQueryReturn(Strs, 1)
                 If Strns.RecordCount > 0 Then
                     TmpCnt = 0
                     ListItem(TmpCnt) = ""
@@ -681,7 +681,7 @@ Partial Public Class ReportTransactionList
                 ' ParameterConfigType 0 reads the config stored under itemgrpcode -1; any other
                 ' type reads the config of the item's parent group. Each config row adds its own
                 ' heading and detail rows.
-                ParameterConfig = ConfigMaster.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(rs.Fields("mastercode1").Value))
+                ParameterConfig = ConfigMaster.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(rs.Fields("mastercode1").Value))
                 If ParameterConfig.ParameterConfigType = 0 Then
                     Sql1 = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                 Else
@@ -689,7 +689,7 @@ Partial Public Class ReportTransactionList
                 End If
 
 
-                RsParameter = bq.RunSqlQueryReturn(Sql1, 1)
+                RsParameter = QueryExecutor.RunSqlQueryReturn(Sql1, 1)
 
                 While Not RsParameter.EOF
                     ListItem(0) = ""
@@ -713,7 +713,7 @@ Partial Public Class ReportTransactionList
                     Sql1 &= " and dated >= " & FormatDateTime(CDate(ReportFilters(0)), 0, False) & "  and dated <= " & FormatDateTime(CDate(ReportFilters(1)), 0, False) & " "
 
                     Dim rsPara As New ADODB.Recordset
-                    rsPara = bq.RunSqlQueryReturn(Sql1, 1)
+                    rsPara = QueryExecutor.RunSqlQueryReturn(Sql1, 1)
                     If rsPara.RecordCount > 0 Then
                         TmpCnt = 0
                         ListItem(TmpCnt) = ""
@@ -781,38 +781,38 @@ Partial Public Class ReportTransactionList
 
                             If rsPara.Fields("mainqty").Value >= 0 Then
                                 If NumberOfParameter = 1 Then
-                                    ListItem(TmpCnt) = ("P1(" & RsParameter.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsPara.Fields("para1").Value) & " , Qty : " & RoundNumBer(rsPara.Fields("mainqty").Value, 2) & "(" & rsPara.Fields("munit").Value & ")")
+                                    ListItem(TmpCnt) = ("P1(" & RsParameter.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsPara.Fields("para1").Value) & " , Qty : " & RoundNumBer(rsPara.Fields("mainqty").Value, 2) & "(" & rsPara.Fields("munit").Value & ")")
                                     TmpCnt = TmpCnt + 1
                                 ElseIf NumberOfParameter = 2 Then
-                                    ListItem(TmpCnt) = ("P1(" & RsParameter.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsPara.Fields("para1").Value) & " , P2(" & RsParameter.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsPara.Fields("para2").Value) & " , Qty : " & RoundNumBer(rsPara.Fields("mainqty").Value, 2) & "(" & rsPara.Fields("munit").Value & ")")
+                                    ListItem(TmpCnt) = ("P1(" & RsParameter.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsPara.Fields("para1").Value) & " , P2(" & RsParameter.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsPara.Fields("para2").Value) & " , Qty : " & RoundNumBer(rsPara.Fields("mainqty").Value, 2) & "(" & rsPara.Fields("munit").Value & ")")
                                     TmpCnt = TmpCnt + 1
                                 ElseIf NumberOfParameter = 3 Then
-                                    ListItem(TmpCnt) = ("P1(" & RsParameter.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsPara.Fields("para1").Value) & " , P2(" & RsParameter.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsPara.Fields("para2").Value) & " , P3(" & RsParameter.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsPara.Fields("para3").Value) & " , Qty : " & RoundNumBer(rsPara.Fields("mainqty").Value, 2) & "(" & rsPara.Fields("munit").Value & ")")
+                                    ListItem(TmpCnt) = ("P1(" & RsParameter.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsPara.Fields("para1").Value) & " , P2(" & RsParameter.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsPara.Fields("para2").Value) & " , P3(" & RsParameter.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsPara.Fields("para3").Value) & " , Qty : " & RoundNumBer(rsPara.Fields("mainqty").Value, 2) & "(" & rsPara.Fields("munit").Value & ")")
                                     TmpCnt = TmpCnt + 1
                                 ElseIf NumberOfParameter = 4 Then
-                                    ListItem(TmpCnt) = ("P1(" & RsParameter.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsPara.Fields("para1").Value) & " , P2(" & RsParameter.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsPara.Fields("para2").Value) & " , P3(" & RsParameter.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsPara.Fields("para3").Value) & " , P4(" & RsParameter.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsPara.Fields("para4").Value) & " , Qty : " & RoundNumBer(rsPara.Fields("mainqty").Value, 2) & "(" & rsPara.Fields("munit").Value & ")")
+                                    ListItem(TmpCnt) = ("P1(" & RsParameter.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsPara.Fields("para1").Value) & " , P2(" & RsParameter.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsPara.Fields("para2").Value) & " , P3(" & RsParameter.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsPara.Fields("para3").Value) & " , P4(" & RsParameter.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsPara.Fields("para4").Value) & " , Qty : " & RoundNumBer(rsPara.Fields("mainqty").Value, 2) & "(" & rsPara.Fields("munit").Value & ")")
                                     TmpCnt = TmpCnt + 1
                                 ElseIf NumberOfParameter = 5 Then
-                                    ListItem(TmpCnt) = ("P1(" & RsParameter.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsPara.Fields("para1").Value) & " , P2(" & RsParameter.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsPara.Fields("para2").Value) & " , P3(" & RsParameter.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsPara.Fields("para3").Value) & " , P4(" & RsParameter.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsPara.Fields("para4").Value) & " , P5(" & RsParameter.Fields("p5").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsPara.Fields("para5").Value) & " , Qty : " & RoundNumBer(rsPara.Fields("mainqty").Value, 2) & "(" & rsPara.Fields("munit").Value & ")")
+                                    ListItem(TmpCnt) = ("P1(" & RsParameter.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsPara.Fields("para1").Value) & " , P2(" & RsParameter.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsPara.Fields("para2").Value) & " , P3(" & RsParameter.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsPara.Fields("para3").Value) & " , P4(" & RsParameter.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsPara.Fields("para4").Value) & " , P5(" & RsParameter.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsPara.Fields("para5").Value) & " , Qty : " & RoundNumBer(rsPara.Fields("mainqty").Value, 2) & "(" & rsPara.Fields("munit").Value & ")")
                                     TmpCnt = TmpCnt + 1
                                 End If
 
                             Else
 
                                 If NumberOfParameter = 1 Then
-                                    ListItem(TmpCnt) = ("P1(" & RsParameter.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsPara.Fields("para1").Value) & " , Qty : " & RoundNumBer(rsPara.Fields("mainqty").Value * -1, 2) & "(" & rsPara.Fields("munit").Value & ")")
+                                    ListItem(TmpCnt) = ("P1(" & RsParameter.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsPara.Fields("para1").Value) & " , Qty : " & RoundNumBer(rsPara.Fields("mainqty").Value * -1, 2) & "(" & rsPara.Fields("munit").Value & ")")
                                     TmpCnt = TmpCnt + 1
                                 ElseIf NumberOfParameter = 2 Then
-                                    ListItem(TmpCnt) = ("P1(" & RsParameter.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsPara.Fields("para1").Value) & " , P2(" & RsParameter.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsPara.Fields("para2").Value) & " , Qty : " & RoundNumBer(rsPara.Fields("mainqty").Value * -1, 2) & "(" & rsPara.Fields("munit").Value & ")")
+                                    ListItem(TmpCnt) = ("P1(" & RsParameter.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsPara.Fields("para1").Value) & " , P2(" & RsParameter.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsPara.Fields("para2").Value) & " , Qty : " & RoundNumBer(rsPara.Fields("mainqty").Value * -1, 2) & "(" & rsPara.Fields("munit").Value & ")")
                                     TmpCnt = TmpCnt + 1
                                 ElseIf NumberOfParameter = 3 Then
-                                    ListItem(TmpCnt) = ("P1(" & RsParameter.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsPara.Fields("para1").Value) & " , P2(" & RsParameter.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsPara.Fields("para2").Value) & " , P3(" & RsParameter.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsPara.Fields("para3").Value) & " , Qty : " & RoundNumBer(rsPara.Fields("mainqty").Value * -1, 2) & "(" & rsPara.Fields("munit").Value & ")")
+                                    ListItem(TmpCnt) = ("P1(" & RsParameter.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsPara.Fields("para1").Value) & " , P2(" & RsParameter.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsPara.Fields("para2").Value) & " , P3(" & RsParameter.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsPara.Fields("para3").Value) & " , Qty : " & RoundNumBer(rsPara.Fields("mainqty").Value * -1, 2) & "(" & rsPara.Fields("munit").Value & ")")
                                     TmpCnt = TmpCnt + 1
                                 ElseIf NumberOfParameter = 4 Then
-                                    ListItem(TmpCnt) = ("P1(" & RsParameter.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsPara.Fields("para1").Value) & " , P2(" & RsParameter.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsPara.Fields("para2").Value) & " , P3(" & RsParameter.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsPara.Fields("para3").Value) & " , P4(" & RsParameter.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsPara.Fields("para4").Value) & " , Qty : " & RoundNumBer(rsPara.Fields("mainqty").Value * -1, 2) & "(" & rsPara.Fields("munit").Value & ")")
+                                    ListItem(TmpCnt) = ("P1(" & RsParameter.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsPara.Fields("para1").Value) & " , P2(" & RsParameter.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsPara.Fields("para2").Value) & " , P3(" & RsParameter.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsPara.Fields("para3").Value) & " , P4(" & RsParameter.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsPara.Fields("para4").Value) & " , Qty : " & RoundNumBer(rsPara.Fields("mainqty").Value * -1, 2) & "(" & rsPara.Fields("munit").Value & ")")
                                     TmpCnt = TmpCnt + 1
                                 ElseIf NumberOfParameter = 5 Then
-                                    ListItem(TmpCnt) = ("P1(" & RsParameter.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsPara.Fields("para1").Value) & " , P2(" & RsParameter.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsPara.Fields("para2").Value) & " , P3(" & RsParameter.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsPara.Fields("para3").Value) & " , P4(" & RsParameter.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsPara.Fields("para4").Value) & " , P5(" & RsParameter.Fields("p5").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsPara.Fields("para5").Value) & " , Qty : " & RoundNumBer(rsPara.Fields("mainqty").Value * -1, 2) & "(" & rsPara.Fields("munit").Value & ")")
+                                    ListItem(TmpCnt) = ("P1(" & RsParameter.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsPara.Fields("para1").Value) & " , P2(" & RsParameter.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsPara.Fields("para2").Value) & " , P3(" & RsParameter.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsPara.Fields("para3").Value) & " , P4(" & RsParameter.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsPara.Fields("para4").Value) & " , P5(" & RsParameter.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsPara.Fields("para5").Value) & " , Qty : " & RoundNumBer(rsPara.Fields("mainqty").Value * -1, 2) & "(" & rsPara.Fields("munit").Value & ")")
                                     TmpCnt = TmpCnt + 1
                                 End If
 
@@ -857,7 +857,7 @@ Partial Public Class ReportTransactionList
 
 
                 Dim Strns3 As New ADODB.Recordset
-                Strns3 = bq.RunSqlQueryReturn(Sql3, 1)
+                Strns3 = QueryExecutor.RunSqlQueryReturn(Sql3, 1)
                 If Strns3.RecordCount > 0 Then
                     TmpCnt = 0
                     ListItem(TmpCnt) = ""

@@ -51,7 +51,7 @@ Partial Public Class ReportTransactionList
                    " and code =" & objgeneral.GeneralDetails.TagSeriesGroup & " "
 
             lmode = 1
-            rsGrpSeries = objexecutequery.RunSqlQueryReturn(strGrpSql, lmode)
+            rsGrpSeries = QueryExecutor.RunSqlQueryReturn(strGrpSql, lmode)
 
             If rsGrpSeries.RecordCount > 0 Then
 
@@ -89,7 +89,7 @@ Partial Public Class ReportTransactionList
         If ReportFilters.Item(0) <> "--All Series--" Then
             ' tmpvoucherseriesconfig is not a local. The caption columns added below read from it,
             ' so it has to stay loaded until the column loop is done.
-            tmpvoucherseriesconfig = objothers.LoadVoucherSeriesConfig(objmaster.MasterSeriesName2Code(ReportFilters.Item(0), 4), "OptionalWindow", 0)
+            tmpvoucherseriesconfig = objothers.LoadVoucherSeriesConfig(MasterData.MasterSeriesName2Code(ReportFilters.Item(0), 4), "OptionalWindow", 0)
 
             If tmpvoucherseriesconfig.OptFld = 1 Then
                 Op1 = True
@@ -541,7 +541,7 @@ Partial Public Class ReportTransactionList
                 ssql = ssql & " and seriescode <> 1374 "
             End If
         Else
-            ssql = ssql & " and seriescode = " & objmaster.MasterSeriesName2Code(ReportFilters.Item(0), 4) & "  "
+            ssql = ssql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(0), 4) & "  "
         End If
         ' Both date bounds are inclusive and go through FinDateFmt, the same as in the three other
         ' date filters.
@@ -558,7 +558,7 @@ Partial Public Class ReportTransactionList
                 ssql = ssql & " and seriescode <> 1374 "
             End If
         Else
-            ssql = ssql & " and seriescode = " & objmaster.MasterSeriesName2Code(ReportFilters.Item(0), 4) & "  "
+            ssql = ssql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(0), 4) & "  "
         End If
         ssql = ssql & " and dated >= " & FinDateFmt(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & FinDateFmt(CDate(ReportFilters.Item(2)), 0, False) & " "
         ssql = ssql & "  group by vchcode) as v  "
@@ -566,7 +566,7 @@ Partial Public Class ReportTransactionList
         rsentry = New Recordset
 
         lmode = 1
-        rsentry = objexecutequery.RunSqlQueryReturn(ssql, lmode)
+        rsentry = QueryExecutor.RunSqlQueryReturn(ssql, lmode)
 
         If rsentry.RecordCount > 0 Then
             lvwlastentryno = rsentry("entryno").Value
@@ -598,7 +598,7 @@ Partial Public Class ReportTransactionList
                 strQuery = strQuery & " and seriescode <> 1374 "
             End If
         Else
-            strQuery = strQuery & " and seriescode = " & objmaster.MasterSeriesName2Code(ReportFilters.Item(0), 4) & "  "
+            strQuery = strQuery & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(0), 4) & "  "
         End If
         strQuery = strQuery & " and dated >= " & FinDateFmt(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & FinDateFmt(CDate(ReportFilters.Item(2)), 0, False) & " "
 
@@ -626,7 +626,7 @@ Partial Public Class ReportTransactionList
                     strQuery = strQuery & " and seriescode <> 1374 "
                 End If
             Else
-                strQuery = strQuery & " and seriescode = " & objmaster.MasterSeriesName2Code(ReportFilters.Item(0), 4) & "  "
+                strQuery = strQuery & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(0), 4) & "  "
             End If
             strQuery = strQuery & " and dated >= " & FinDateFmt(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & FinDateFmt(CDate(ReportFilters.Item(2)), 0, False) & " "
 
@@ -636,7 +636,7 @@ Partial Public Class ReportTransactionList
 
         rstmpreceipt = New Recordset
         lmode = 1
-        rstmpreceipt = objexecutequery.RunSqlQueryReturn(strQuery, lmode)
+        rstmpreceipt = QueryExecutor.RunSqlQueryReturn(strQuery, lmode)
 
         tmpbilldate = ""
 
@@ -673,7 +673,7 @@ Partial Public Class ReportTransactionList
                 ' Refcodes from this voucher's method-2 vchitemref rows are matched to method-1
                 ' rows, which give the work-order vchno and, through master type 206, the process
                 ' group.
-                rsprocessgrp = objexecutequery.RunSqlQueryReturn("select distinct vchno,(select parentgrp from master1 as m where m.mastertype=206 and m.code= v.v4) as processgrp from vchitemref as v where v.method=1 and v.refcode in(Select refcode from vchitemref where method=2 and vchtype=" & 4 & " and vchcode=" & rstmpreceipt("vchcode").Value & ")", lmode)
+                rsprocessgrp = QueryExecutor.RunSqlQueryReturn("select distinct vchno,(select parentgrp from master1 as m where m.mastertype=206 and m.code= v.v4) as processgrp from vchitemref as v where v.method=1 and v.refcode in(Select refcode from vchitemref where method=2 and vchtype=" & 4 & " and vchcode=" & rstmpreceipt("vchcode").Value & ")", lmode)
 
                 If rsprocessgrp.RecordCount > 0 Then
                     Do While rsprocessgrp.EOF = False
@@ -685,7 +685,7 @@ Partial Public Class ReportTransactionList
                         ' A null process group is skipped while its vchno is still added, so the
                         ' two lists can differ in length.
                         If IsDBNull(rsprocessgrp("processgrp").Value) <> True Then
-                            mastername2 = mastername2 & " " & objmaster.MasterCode2Name(rsprocessgrp("processgrp").Value) & " ; "
+                            mastername2 = mastername2 & " " & MasterData.MasterCode2Name(rsprocessgrp("processgrp").Value) & " ; "
 
                         End If
                         rsprocessgrp.MoveNext()
@@ -810,7 +810,7 @@ Partial Public Class ReportTransactionList
 
             'Qty
             If rstmpreceipt.Fields("qty").Value > 0 Then
-                ThrowFieldsValue(ThrowFields) = FormatDecimalValue(CStr(rstmpreceipt.Fields("qty").Value), objitemconfig.QtyDecimal)
+                ThrowFieldsValue(ThrowFields) = FormatDecimalValue(CStr(rstmpreceipt.Fields("qty").Value), InventorySettings.QtyDecimal)
                 ' Throw_Total_Footer is ByRef and is not cleared here. A blank or empty slot
                 ' starts at 0; any number already in it is added to.
                 If Len(Trim(Throw_Total_Footer(ThrowFields))) = 0 Then Throw_Total_Footer(ThrowFields) = CStr(0)
@@ -821,7 +821,7 @@ Partial Public Class ReportTransactionList
                 Throw_Total_Footer(ThrowFields) = General_Round_New(CDbl(Throw_Total_Footer(ThrowFields)) + CDbl(rstmpreceipt.Fields("qty").Value), 2)
                 ThrowFields = ThrowFields + 1
             Else
-                ThrowFieldsValue(ThrowFields) = FormatDecimalValue(CStr(rstmpreceipt.Fields("qty").Value * -1), objitemconfig.QtyDecimal)
+                ThrowFieldsValue(ThrowFields) = FormatDecimalValue(CStr(rstmpreceipt.Fields("qty").Value * -1), InventorySettings.QtyDecimal)
                 If Len(Trim(Throw_Total_Footer(ThrowFields))) = 0 Then Throw_Total_Footer(ThrowFields) = CStr(0)
                 Throw_Total_Footer(ThrowFields) = General_Round_New(CDbl(Throw_Total_Footer(ThrowFields)) + CDbl(rstmpreceipt.Fields("qty").Value * -1), 2)
                 ThrowFields = ThrowFields + 1
@@ -829,14 +829,14 @@ Partial Public Class ReportTransactionList
 
 
             ' unit holds a master code and is turned into a name here; cancelled rows pass 0.
-            ThrowFieldsValue(ThrowFields) = objmaster.MasterCode2Name(rstmpreceipt.Fields("unit").Value)
+            ThrowFieldsValue(ThrowFields) = MasterData.MasterCode2Name(rstmpreceipt.Fields("unit").Value)
             ThrowFields = ThrowFields + 1
 
             If ReportFilters.Item(6) = "Y" Then
 
                 ' Price is amount over the signed qty, rounded to ItemPriceDecimal. For example,
                 ' amount 250 and qty 4 give 62.5, and amount -250 with qty -4 gives the same 62.5.
-                ThrowFieldsValue(ThrowFields) = General_Round_New(CDbl(rstmpreceipt.Fields("amount").Value / rstmpreceipt.Fields("qty").Value), objitemconfig.ItemPriceDecimal)
+                ThrowFieldsValue(ThrowFields) = General_Round_New(CDbl(rstmpreceipt.Fields("amount").Value / rstmpreceipt.Fields("qty").Value), InventorySettings.ItemPriceDecimal)
                 ThrowFields = ThrowFields + 1
 
                 ThrowFieldsValue(ThrowFields) = General_Round_New(CDbl(rstmpreceipt.Fields("amount").Value), objcurrencyconfig.CurrencyDecimalPlace)
@@ -863,7 +863,7 @@ Partial Public Class ReportTransactionList
                 Sstr1 = "select * from vchotherinfo where vchcode=" & rstmpreceipt.Fields("vchcode").Value & ""
                 opfldrs1 = New Recordset
                 lmode = 1
-                opfldrs1 = objexecutequery.RunSqlQueryReturn(Sstr1, lmode)
+                opfldrs1 = QueryExecutor.RunSqlQueryReturn(Sstr1, lmode)
 
                 ' When vchotherinfo has no row for the voucher, no optional cells are written for
                 ' this row.
@@ -933,7 +933,7 @@ Partial Public Class ReportTransactionList
 
                 rsbatchserial = New Recordset
                 lmode = 1
-                rsbatchserial = objexecutequery.RunSqlQueryReturn(strSql, lmode)
+                rsbatchserial = QueryExecutor.RunSqlQueryReturn(strSql, lmode)
 
                 If rsbatchserial.RecordCount > 0 Then
 
@@ -1048,7 +1048,7 @@ Partial Public Class ReportTransactionList
 
                 rsbatchlno = New Recordset
                 lmode = 1
-                rsbatchlno = objexecutequery.RunSqlQueryReturn(strSqlbatchno, lmode)
+                rsbatchlno = QueryExecutor.RunSqlQueryReturn(strSqlbatchno, lmode)
 
                 If rsbatchlno.RecordCount > 0 Then
 
@@ -1160,7 +1160,7 @@ Partial Public Class ReportTransactionList
 
                 ' The config is loaded for each main row before its parameterconfig query, so a
                 ' different item on the next line picks up its own group's settings.
-                itemgrpconfig = objmasterconfig.LoadItemGrpMaster(objmaster.MasterCode2ParGrpCode(rstmpreceipt.Fields("mastercode1").Value))
+                itemgrpconfig = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(rstmpreceipt.Fields("mastercode1").Value))
 
                 ' ParameterConfigType 0 reads the parameterconfig rows stored under itemgrpcode
                 ' -1. Any other value reads the rows for the item's parent group.
@@ -1173,7 +1173,7 @@ Partial Public Class ReportTransactionList
 
                 rsparacnt = New Recordset
                 lmode = 1
-                rsparacnt = objexecutequery.RunSqlQueryReturn(strSqlitemproc, lmode)
+                rsparacnt = QueryExecutor.RunSqlQueryReturn(strSqlitemproc, lmode)
 
                 ' Each parameterconfig row gets its own caption row and its own
                 ' itemparameterdetails query, so two config rows for one group list the same
@@ -1212,7 +1212,7 @@ Partial Public Class ReportTransactionList
                     rspara = New Recordset
 
                     lmode = 1
-                    rspara = objexecutequery.RunSqlQueryReturn(strSqlitemproc, lmode)
+                    rspara = QueryExecutor.RunSqlQueryReturn(strSqlitemproc, lmode)
 
                     If rspara.RecordCount > 0 Then
 
@@ -1279,36 +1279,36 @@ Partial Public Class ReportTransactionList
                                 ' P2(Colour) : Red , Qty : 3(Pcs)". Any other count adds no
                                 ' parameter text to the row.
                                 If paracnt = 1 Then
-                                    ThrowFieldsValue(ThrowFields) = CStr("P1(" & rsparacnt.Fields("p1").Value & ")" & " : " & objmaster.MasterParameterCode2Name(rspara.Fields("para1").Value) & " , Qty : " & General_Round_New(CDbl(rspara.Fields("mainqty").Value), 2) & "(" & rspara.Fields("munit").Value & ")")
+                                    ThrowFieldsValue(ThrowFields) = CStr("P1(" & rsparacnt.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara.Fields("para1").Value) & " , Qty : " & General_Round_New(CDbl(rspara.Fields("mainqty").Value), 2) & "(" & rspara.Fields("munit").Value & ")")
                                     ThrowFields = ThrowFields + 1
                                 ElseIf paracnt = 2 Then
-                                    ThrowFieldsValue(ThrowFields) = CStr("P1(" & rsparacnt.Fields("p1").Value & ")" & " : " & objmaster.MasterParameterCode2Name(rspara.Fields("para1").Value) & " , P2(" & rsparacnt.Fields("p2").Value & ")" & " : " & objmaster.MasterParameterCode2Name(rspara.Fields("para2").Value) & " , Qty : " & General_Round_New(CDbl(rspara.Fields("mainqty").Value), 2) & "(" & rspara.Fields("munit").Value & ")")
+                                    ThrowFieldsValue(ThrowFields) = CStr("P1(" & rsparacnt.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara.Fields("para1").Value) & " , P2(" & rsparacnt.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara.Fields("para2").Value) & " , Qty : " & General_Round_New(CDbl(rspara.Fields("mainqty").Value), 2) & "(" & rspara.Fields("munit").Value & ")")
                                     ThrowFields = ThrowFields + 1
                                 ElseIf paracnt = 3 Then
-                                    ThrowFieldsValue(ThrowFields) = CStr("P1(" & rsparacnt.Fields("p1").Value & ")" & " : " & objmaster.MasterParameterCode2Name(rspara.Fields("para1").Value) & " , P2(" & rsparacnt.Fields("p2").Value & ")" & " : " & objmaster.MasterParameterCode2Name(rspara.Fields("para2").Value) & " , P3(" & rsparacnt.Fields("p3").Value & ")" & " : " & objmaster.MasterParameterCode2Name(rspara.Fields("para3").Value) & " , Qty : " & General_Round_New(CDbl(rspara.Fields("mainqty").Value), 2) & "(" & rspara.Fields("munit").Value & ")")
+                                    ThrowFieldsValue(ThrowFields) = CStr("P1(" & rsparacnt.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara.Fields("para1").Value) & " , P2(" & rsparacnt.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara.Fields("para2").Value) & " , P3(" & rsparacnt.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara.Fields("para3").Value) & " , Qty : " & General_Round_New(CDbl(rspara.Fields("mainqty").Value), 2) & "(" & rspara.Fields("munit").Value & ")")
                                     ThrowFields = ThrowFields + 1
                                 ElseIf paracnt = 4 Then
-                                    ThrowFieldsValue(ThrowFields) = CStr("P1(" & rsparacnt.Fields("p1").Value & ")" & " : " & objmaster.MasterParameterCode2Name(rspara.Fields("para1").Value) & " , P2(" & rsparacnt.Fields("p2").Value & ")" & " : " & objmaster.MasterParameterCode2Name(rspara.Fields("para2").Value) & " , P3(" & rsparacnt.Fields("p3").Value & ")" & " : " & objmaster.MasterParameterCode2Name(rspara.Fields("para3").Value) & " , P4(" & rsparacnt.Fields("p4").Value & ")" & " : " & objmaster.MasterParameterCode2Name(rspara.Fields("para4").Value) & " , Qty : " & General_Round_New(CDbl(rspara.Fields("mainqty").Value), 2) & "(" & rspara.Fields("munit").Value & ")")
+                                    ThrowFieldsValue(ThrowFields) = CStr("P1(" & rsparacnt.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara.Fields("para1").Value) & " , P2(" & rsparacnt.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara.Fields("para2").Value) & " , P3(" & rsparacnt.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara.Fields("para3").Value) & " , P4(" & rsparacnt.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara.Fields("para4").Value) & " , Qty : " & General_Round_New(CDbl(rspara.Fields("mainqty").Value), 2) & "(" & rspara.Fields("munit").Value & ")")
                                     ThrowFields = ThrowFields + 1
                                 ElseIf paracnt = 5 Then
-                                    ThrowFieldsValue(ThrowFields) = CStr("P1(" & rsparacnt.Fields("p1").Value & ")" & " : " & objmaster.MasterParameterCode2Name(rspara.Fields("para1").Value) & " , P2(" & rsparacnt.Fields("p2").Value & ")" & " : " & objmaster.MasterParameterCode2Name(rspara.Fields("para2").Value) & " , P3(" & rsparacnt.Fields("p3").Value & ")" & " : " & objmaster.MasterParameterCode2Name(rspara.Fields("para3").Value) & " , P4(" & rsparacnt.Fields("p4").Value & ")" & " : " & objmaster.MasterParameterCode2Name(rspara.Fields("para4").Value) & " , P5(" & rsparacnt.Fields("p5").Value & ")" & " : " & objmaster.MasterParameterCode2Name(rspara.Fields("para5").Value) & " , Qty : " & General_Round_New(CDbl(rspara.Fields("mainqty").Value), 2) & "(" & rspara.Fields("munit").Value & ")")
+                                    ThrowFieldsValue(ThrowFields) = CStr("P1(" & rsparacnt.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara.Fields("para1").Value) & " , P2(" & rsparacnt.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara.Fields("para2").Value) & " , P3(" & rsparacnt.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara.Fields("para3").Value) & " , P4(" & rsparacnt.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara.Fields("para4").Value) & " , P5(" & rsparacnt.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara.Fields("para5").Value) & " , Qty : " & General_Round_New(CDbl(rspara.Fields("mainqty").Value), 2) & "(" & rspara.Fields("munit").Value & ")")
                                     ThrowFields = ThrowFields + 1
                                 End If
                             Else
                                 If paracnt = 1 Then
-                                    ThrowFieldsValue(ThrowFields) = CStr("P1(" & rsparacnt.Fields("p1").Value & ")" & " : " & objmaster.MasterParameterCode2Name(rspara.Fields("para1").Value) & " , Qty : " & General_Round_New(CDbl(rspara.Fields("mainqty").Value * -1), 2) & "(" & rspara.Fields("munit").Value & ")")
+                                    ThrowFieldsValue(ThrowFields) = CStr("P1(" & rsparacnt.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara.Fields("para1").Value) & " , Qty : " & General_Round_New(CDbl(rspara.Fields("mainqty").Value * -1), 2) & "(" & rspara.Fields("munit").Value & ")")
                                     ThrowFields = ThrowFields + 1
                                 ElseIf paracnt = 2 Then
-                                    ThrowFieldsValue(ThrowFields) = CStr("P1(" & rsparacnt.Fields("p1").Value & ")" & " : " & objmaster.MasterParameterCode2Name(rspara.Fields("para1").Value) & " , P2(" & rsparacnt.Fields("p2").Value & ")" & " : " & objmaster.MasterParameterCode2Name(rspara.Fields("para2").Value) & " , Qty : " & General_Round_New(CDbl(rspara.Fields("mainqty").Value * -1), 2) & "(" & rspara.Fields("munit").Value & ")")
+                                    ThrowFieldsValue(ThrowFields) = CStr("P1(" & rsparacnt.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara.Fields("para1").Value) & " , P2(" & rsparacnt.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara.Fields("para2").Value) & " , Qty : " & General_Round_New(CDbl(rspara.Fields("mainqty").Value * -1), 2) & "(" & rspara.Fields("munit").Value & ")")
                                     ThrowFields = ThrowFields + 1
                                 ElseIf paracnt = 3 Then
-                                    ThrowFieldsValue(ThrowFields) = CStr("P1(" & rsparacnt.Fields("p1").Value & ")" & " : " & objmaster.MasterParameterCode2Name(rspara.Fields("para1").Value) & " , P2(" & rsparacnt.Fields("p2").Value & ")" & " : " & objmaster.MasterParameterCode2Name(rspara.Fields("para2").Value) & " , P3(" & rsparacnt.Fields("p3").Value & ")" & " : " & objmaster.MasterParameterCode2Name(rspara.Fields("para3").Value) & " , Qty : " & General_Round_New(CDbl(rspara.Fields("mainqty").Value * -1), 2) & "(" & rspara.Fields("munit").Value & ")")
+                                    ThrowFieldsValue(ThrowFields) = CStr("P1(" & rsparacnt.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara.Fields("para1").Value) & " , P2(" & rsparacnt.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara.Fields("para2").Value) & " , P3(" & rsparacnt.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara.Fields("para3").Value) & " , Qty : " & General_Round_New(CDbl(rspara.Fields("mainqty").Value * -1), 2) & "(" & rspara.Fields("munit").Value & ")")
                                     ThrowFields = ThrowFields + 1
                                 ElseIf paracnt = 4 Then
-                                    ThrowFieldsValue(ThrowFields) = CStr("P1(" & rsparacnt.Fields("p1").Value & ")" & " : " & objmaster.MasterParameterCode2Name(rspara.Fields("para1").Value) & " , P2(" & rsparacnt.Fields("p2").Value & ")" & " : " & objmaster.MasterParameterCode2Name(rspara.Fields("para2").Value) & " , P3(" & rsparacnt.Fields("p3").Value & ")" & " : " & objmaster.MasterParameterCode2Name(rspara.Fields("para3").Value) & " , P4(" & rsparacnt.Fields("p4").Value & ")" & " : " & objmaster.MasterParameterCode2Name(rspara.Fields("para4").Value) & " , Qty : " & General_Round_New(CDbl(rspara.Fields("mainqty").Value * -1), 2) & "(" & rspara.Fields("munit").Value & ")")
+                                    ThrowFieldsValue(ThrowFields) = CStr("P1(" & rsparacnt.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara.Fields("para1").Value) & " , P2(" & rsparacnt.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara.Fields("para2").Value) & " , P3(" & rsparacnt.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara.Fields("para3").Value) & " , P4(" & rsparacnt.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara.Fields("para4").Value) & " , Qty : " & General_Round_New(CDbl(rspara.Fields("mainqty").Value * -1), 2) & "(" & rspara.Fields("munit").Value & ")")
                                     ThrowFields = ThrowFields + 1
                                 ElseIf paracnt = 5 Then
-                                    ThrowFieldsValue(ThrowFields) = CStr("P1(" & rsparacnt.Fields("p1").Value & ")" & " : " & objmaster.MasterParameterCode2Name(rspara.Fields("para1").Value) & " , P2(" & rsparacnt.Fields("p2").Value & ")" & " : " & objmaster.MasterParameterCode2Name(rspara.Fields("para2").Value) & " , P3(" & rsparacnt.Fields("p3").Value & ")" & " : " & objmaster.MasterParameterCode2Name(rspara.Fields("para3").Value) & " , P4(" & rsparacnt.Fields("p4").Value & ")" & " : " & objmaster.MasterParameterCode2Name(rspara.Fields("para4").Value) & " , P5(" & rsparacnt.Fields("p5").Value & ")" & " : " & objmaster.MasterParameterCode2Name(rspara.Fields("para5").Value) & " , Qty : " & General_Round_New(CDbl(rspara.Fields("mainqty").Value * -1), 2) & "(" & rspara.Fields("munit").Value & ")")
+                                    ThrowFieldsValue(ThrowFields) = CStr("P1(" & rsparacnt.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara.Fields("para1").Value) & " , P2(" & rsparacnt.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara.Fields("para2").Value) & " , P3(" & rsparacnt.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara.Fields("para3").Value) & " , P4(" & rsparacnt.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara.Fields("para4").Value) & " , P5(" & rsparacnt.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rspara.Fields("para5").Value) & " , Qty : " & General_Round_New(CDbl(rspara.Fields("mainqty").Value * -1), 2) & "(" & rspara.Fields("munit").Value & ")")
                                     ThrowFields = ThrowFields + 1
 
                                 End If
@@ -1350,7 +1350,7 @@ Partial Public Class ReportTransactionList
 
                 rsmrpwise = New Recordset
                 lmode = 1
-                rsmrpwise = objexecutequery.RunSqlQueryReturn(Strmrpwise, lmode)
+                rsmrpwise = QueryExecutor.RunSqlQueryReturn(Strmrpwise, lmode)
 
                 If rsmrpwise.RecordCount > 0 Then
 

@@ -28,7 +28,7 @@ Partial Public Class ReportTransactionList
                 rtsinlist = New ADODB.Recordset
                 rtsinlist.CursorLocation = ADODB.CursorLocationEnum.adUseClient
                 sqlstrgGrp = "select top 1 p1 from master1  where mastertype=51 and code =" & SysCompanyObj.GeneralDetails.TagSeriesGroup & " "
-                rtsinlist = QueryObj.RunSqlQueryReturn(sqlstrgGrp, 1)
+                rtsinlist = QueryExecutor.RunSqlQueryReturn(sqlstrgGrp, 1)
                 If rtsinlist.RecordCount > 0 Then Sgrp = rtsinlist.Fields("p1").Value
             End If
             ' Marks that a load has happened. This is what makes the next call with RefreshReport
@@ -105,7 +105,7 @@ Partial Public Class ReportTransactionList
             sqlstrg = sqlstrg & " and dated >= " & StringConvertDateConcatenated(CDate(ReportFilters.Item(0)), 0, False) & "  and dated <= " & StringConvertDateConcatenated(CDate(ReportFilters.Item(1)), 0, False) & " "
             sqlstrg = sqlstrg & "  group by vchcode) as v  "
             Dim rscount As New ADODB.Recordset
-            rscount = QueryObj.RunSqlQueryReturn(sqlstrg, 1)
+            rscount = QueryExecutor.RunSqlQueryReturn(sqlstrg, 1)
             If rscount.RecordCount > 0 Then entryno = rscount.Fields("entryno").Value
             ' Item lines come from tran2, one row per srno. partyName and itemName use whatever
             ' master1 column ReportFilters(2) and (3) name. That text is placed straight into the
@@ -141,7 +141,7 @@ Partial Public Class ReportTransactionList
             ' lines with the same vchcode.
             qrytext = qrytext & "  ) as v order by dated,vchno,vchcode,srno "
             Dim rsEntry As New ADODB.Recordset
-            rsEntry = QueryObj.RunSqlQueryReturn(qrytext, 1)
+            rsEntry = QueryExecutor.RunSqlQueryReturn(qrytext, 1)
             Dim rsPname As ADODB.Recordset
             Dim vchno As String
             Dim procgrp As String
@@ -165,13 +165,13 @@ Partial Public Class ReportTransactionList
                     ' This runs for every item line, not only the first of each voucher, although
                     ' only the first line shows the result. Each referenced work order is added as
                     ' " <vchno> ; ", so two orders give " A ;  B ; ".
-                    rsPname = QueryObj.RunSqlQueryReturn("select distinct vchno,(select parentgrp from master1 as m where m.mastertype=206 and m.code= v.v4) as processgrp from vchitemref as v where v.method=1 and v.refcode in(Select refcode from vchitemref where method=2 and vchtype=" & 4 & " and vchcode=" & rsEntry.Fields("vchcode").Value & ")", 1)
+                    rsPname = QueryExecutor.RunSqlQueryReturn("select distinct vchno,(select parentgrp from master1 as m where m.mastertype=206 and m.code= v.v4) as processgrp from vchitemref as v where v.method=1 and v.refcode in(Select refcode from vchitemref where method=2 and vchtype=" & 4 & " and vchcode=" & rsEntry.Fields("vchcode").Value & ")", 1)
                     If rsPname.RecordCount > 0 Then
                         While rsPname.EOF = False
                             vchno = vchno & " " & Trim(rsPname.Fields("vchno").Value) & " ; "
                             ' A null process group adds nothing, so the two lists can hold
                             ' different numbers of entries.
-                            If Not IsDBNull(rsPname.Fields("processgrp").Value) Then procgrp = procgrp & " " & MasterServiceObj.MasterCode2Name(rsPname.Fields("processgrp").Value) & " ; "
+                            If Not IsDBNull(rsPname.Fields("processgrp").Value) Then procgrp = procgrp & " " & MasterData.MasterCode2Name(rsPname.Fields("processgrp").Value) & " ; "
                             rsPname.MoveNext()
                         End While
                     End If
@@ -287,7 +287,7 @@ Partial Public Class ReportTransactionList
                     Throw_Total_Footer(i) = DblVal(CDbl(Throw_Total_Footer(i)) + CDbl(rsEntry.Fields("qty").Value * -1), 2)
                     i = i + 1
                 End If
-                rowItemsAdd(i) = MasterServiceObj.MasterCode2Name(rsEntry.Fields("unit").Value)
+                rowItemsAdd(i) = MasterData.MasterCode2Name(rsEntry.Fields("unit").Value)
                 i = i + 1
                 If ReportFilters.Item(5) = "Y" Then
                     rowItemsAdd(i) = DblVal(rsEntry.Fields("price").Value, SysItemObj.ItemPriceDecimal)
@@ -314,7 +314,7 @@ Partial Public Class ReportTransactionList
                     Dim rsBatchNo As ADODB.Recordset
                     Dim qrytext1 As String = "select serialno,vchtype,mainqty,v3 from itemserialnumer where itemcode=" & rsEntry.Fields("mastercode1").Value & "  and VchItemSN=" & rsEntry.Fields("srno").Value & " and vchtype=" & 4 & " and vchcode=" & rsEntry.Fields("vchcode").Value & " "
                     rsBatchNo = New ADODB.Recordset
-                    rsBatchNo = QueryObj.RunSqlQueryReturn(qrytext1, 1)
+                    rsBatchNo = QueryExecutor.RunSqlQueryReturn(qrytext1, 1)
                     If rsBatchNo.RecordCount > 0 Then
                         rowItemsAdd(0) = ""
                         rowItemsAdd(1) = ""
@@ -403,7 +403,7 @@ Partial Public Class ReportTransactionList
                     Dim rsBatchNo As ADODB.Recordset
                     Dim qrytext1 As String = "select batchno,vchtype,mainqty,v3 from batchdetails where mastercode2=" & rsEntry.Fields("mastercode1").Value & " and itemsrno=" & rsEntry.Fields("srno").Value & " and vchtype=" & 4 & " and vchcode=" & rsEntry.Fields("vchcode").Value & " "
                     rsBatchNo = New ADODB.Recordset
-                    rsBatchNo = QueryObj.RunSqlQueryReturn(qrytext1, 1)
+                    rsBatchNo = QueryExecutor.RunSqlQueryReturn(qrytext1, 1)
                     If rsBatchNo.RecordCount > 0 Then
                         rowItemsAdd(0) = ""
                         rowItemsAdd(1) = ""
@@ -488,7 +488,7 @@ Partial Public Class ReportTransactionList
                     Dim qrytext1 As String
                     Dim rsPara As ADODB.Recordset
                     Dim ItemGroup As MasterConfig.udtMasterItemGrp
-                    ItemGroup = MasterConfigObj.LoadItemGrpMaster(MasterServiceObj.MasterCode2ParGrpCode(rsEntry.Fields("mastercode1").Value))
+                    ItemGroup = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(rsEntry.Fields("mastercode1").Value))
                     ' Type 0 reads the configuration stored under item group code -1 instead of
                     ' the item's parent group.
                     If ItemGroup.ParameterConfigType = 0 Then
@@ -497,7 +497,7 @@ Partial Public Class ReportTransactionList
                         qrytext1 = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & rsEntry.Fields("mastercode1").Value & ")"
                     End If
                     rsPara = New ADODB.Recordset
-                    rsPara = QueryObj.RunSqlQueryReturn(qrytext1, 1)
+                    rsPara = QueryExecutor.RunSqlQueryReturn(qrytext1, 1)
                     ' Each configuration row found gets its own heading and block. The whole array
                     ' is blanked first so nothing from the item line above shows in these rows.
                     While rsPara.EOF = False
@@ -525,7 +525,7 @@ Partial Public Class ReportTransactionList
                         Dim qrystrg1 As String = "Select para1,para2,para3,para4,para5, mainqty,(select name from master1 as ms where ms.code in(select v1 from master1 as m where m.code=" & rsEntry.Fields("mastercode1").Value & ")) as munit from itemparameterdetails where itemcode=" & rsEntry.Fields("mastercode1").Value & ""
                         qrystrg1 = qrystrg1 & " and itemsrno=" & rsEntry.Fields("srno").Value & " and vchcode=" & rsEntry.Fields("Vchcode").Value & " and vchtype=" & 4 & "   "
                         Dim rsitemp As New ADODB.Recordset
-                        rsitemp = QueryObj.RunSqlQueryReturn(qrystrg1, 1)
+                        rsitemp = QueryExecutor.RunSqlQueryReturn(qrystrg1, 1)
                         ' The heading is added only when this item line has parameter details, so
                         ' a configured group with no details adds no rows.
                         If rsitemp.RecordCount > 0 Then
@@ -573,38 +573,38 @@ Partial Public Class ReportTransactionList
                                 End If
                                 If rsitemp.Fields("mainqty").Value >= 0 Then
                                     If ParaConfig = 1 Then
-                                        rowItemsAdd(i) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(rsitemp.Fields("para1").Value) & " , Qty : " & DblVal(rsitemp.Fields("mainqty").Value, 2) & "(" & rsitemp.Fields("munit").Value & ")"
+                                        rowItemsAdd(i) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsitemp.Fields("para1").Value) & " , Qty : " & DblVal(rsitemp.Fields("mainqty").Value, 2) & "(" & rsitemp.Fields("munit").Value & ")"
                                         i = i + 1
                                     ElseIf ParaConfig = 2 Then
-                                        rowItemsAdd(i) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(rsitemp.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(rsitemp.Fields("para2").Value) & " , Qty : " & DblVal(rsitemp.Fields("mainqty").Value, 2) & "(" & rsitemp.Fields("munit").Value & ")"
+                                        rowItemsAdd(i) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsitemp.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsitemp.Fields("para2").Value) & " , Qty : " & DblVal(rsitemp.Fields("mainqty").Value, 2) & "(" & rsitemp.Fields("munit").Value & ")"
                                         i = i + 1
                                     ElseIf ParaConfig = 3 Then
-                                        rowItemsAdd(i) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(rsitemp.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(rsitemp.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(rsitemp.Fields("para3").Value) & " , Qty : " & DblVal(rsitemp.Fields("mainqty").Value, 2) & "(" & rsitemp.Fields("munit").Value & ")"
+                                        rowItemsAdd(i) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsitemp.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsitemp.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsitemp.Fields("para3").Value) & " , Qty : " & DblVal(rsitemp.Fields("mainqty").Value, 2) & "(" & rsitemp.Fields("munit").Value & ")"
                                         i = i + 1
                                     ElseIf ParaConfig = 4 Then
-                                        rowItemsAdd(i) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(rsitemp.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(rsitemp.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(rsitemp.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(rsitemp.Fields("para4").Value) & " , Qty : " & DblVal(rsitemp.Fields("mainqty").Value, 2) & "(" & rsitemp.Fields("munit").Value & ")"
+                                        rowItemsAdd(i) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsitemp.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsitemp.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsitemp.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsitemp.Fields("para4").Value) & " , Qty : " & DblVal(rsitemp.Fields("mainqty").Value, 2) & "(" & rsitemp.Fields("munit").Value & ")"
                                         i = i + 1
                                     ElseIf ParaConfig = 5 Then
-                                        rowItemsAdd(i) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(rsitemp.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(rsitemp.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(rsitemp.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(rsitemp.Fields("para4").Value) & " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(rsitemp.Fields("para5").Value) & " , Qty : " & DblVal(rsitemp.Fields("mainqty").Value, 2) & "(" & rsitemp.Fields("munit").Value & ")"
+                                        rowItemsAdd(i) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsitemp.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsitemp.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsitemp.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsitemp.Fields("para4").Value) & " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsitemp.Fields("para5").Value) & " , Qty : " & DblVal(rsitemp.Fields("mainqty").Value, 2) & "(" & rsitemp.Fields("munit").Value & ")"
                                         i = i + 1
                                     End If
                                 Else
                                     ' Negative quantities are negated for display, the same as in
                                     ' the other detail sections.
                                     If ParaConfig = 1 Then
-                                        rowItemsAdd(i) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(rsitemp.Fields("para1").Value) & " , Qty : " & DblVal(rsitemp.Fields("mainqty").Value * -1, 2) & "(" & rsitemp.Fields("munit").Value & ")"
+                                        rowItemsAdd(i) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsitemp.Fields("para1").Value) & " , Qty : " & DblVal(rsitemp.Fields("mainqty").Value * -1, 2) & "(" & rsitemp.Fields("munit").Value & ")"
                                         i = i + 1
                                     ElseIf ParaConfig = 2 Then
-                                        rowItemsAdd(i) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(rsitemp.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(rsitemp.Fields("para2").Value) & " , Qty : " & DblVal(rsitemp.Fields("mainqty").Value * -1, 2) & "(" & rsitemp.Fields("munit").Value & ")"
+                                        rowItemsAdd(i) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsitemp.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsitemp.Fields("para2").Value) & " , Qty : " & DblVal(rsitemp.Fields("mainqty").Value * -1, 2) & "(" & rsitemp.Fields("munit").Value & ")"
                                         i = i + 1
                                     ElseIf ParaConfig = 3 Then
-                                        rowItemsAdd(i) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(rsitemp.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(rsitemp.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(rsitemp.Fields("para3").Value) & " , Qty : " & DblVal(rsitemp.Fields("mainqty").Value * -1, 2) & "(" & rsitemp.Fields("munit").Value & ")"
+                                        rowItemsAdd(i) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsitemp.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsitemp.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsitemp.Fields("para3").Value) & " , Qty : " & DblVal(rsitemp.Fields("mainqty").Value * -1, 2) & "(" & rsitemp.Fields("munit").Value & ")"
                                         i = i + 1
                                     ElseIf ParaConfig = 4 Then
-                                        rowItemsAdd(i) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(rsitemp.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(rsitemp.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(rsitemp.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(rsitemp.Fields("para4").Value) & " , Qty : " & DblVal(rsitemp.Fields("mainqty").Value * -1, 2) & "(" & rsitemp.Fields("munit").Value & ")"
+                                        rowItemsAdd(i) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsitemp.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsitemp.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsitemp.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsitemp.Fields("para4").Value) & " , Qty : " & DblVal(rsitemp.Fields("mainqty").Value * -1, 2) & "(" & rsitemp.Fields("munit").Value & ")"
                                         i = i + 1
                                     ElseIf ParaConfig = 5 Then
-                                        rowItemsAdd(i) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(rsitemp.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(rsitemp.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(rsitemp.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(rsitemp.Fields("para4").Value) & " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & MasterServiceObj.MasterParameterCode2Name(rsitemp.Fields("para5").Value) & " , Qty : " & DblVal(rsitemp.Fields("mainqty").Value * -1, 2) & "(" & rsitemp.Fields("munit").Value & ")"
+                                        rowItemsAdd(i) = "P1(" & rsPara.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsitemp.Fields("para1").Value) & " , P2(" & rsPara.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsitemp.Fields("para2").Value) & " , P3(" & rsPara.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsitemp.Fields("para3").Value) & " , P4(" & rsPara.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsitemp.Fields("para4").Value) & " , P5(" & rsPara.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsitemp.Fields("para5").Value) & " , Qty : " & DblVal(rsitemp.Fields("mainqty").Value * -1, 2) & "(" & rsitemp.Fields("munit").Value & ")"
                                         i = i + 1
                                     End If
                                 End If
@@ -633,7 +633,7 @@ Partial Public Class ReportTransactionList
                     Dim rsBatchNo As ADODB.Recordset
                     Dim qrytext1 As String = "select mrp,vchtype,mainqty,v3 from itemmrpwisedetails where itemcode=" & rsEntry.Fields("mastercode1").Value & " and itemsrno=" & rsEntry.Fields("srno").Value & " and vchtype=" & 4 & " and vchcode=" & rsEntry.Fields("vchcode").Value & " "
                     rsBatchNo = New ADODB.Recordset
-                    rsBatchNo = QueryObj.RunSqlQueryReturn(qrytext1, 1)
+                    rsBatchNo = QueryExecutor.RunSqlQueryReturn(qrytext1, 1)
                     If rsBatchNo.RecordCount > 0 Then
                         rowItemsAdd(0) = ""
                         rowItemsAdd(1) = ""

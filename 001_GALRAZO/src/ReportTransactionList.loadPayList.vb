@@ -33,7 +33,7 @@ Partial Public Class ReportTransactionList
             Dim RecR As New ADODB.Recordset
             RecR.CursorLocation = ADODB.CursorLocationEnum.adUseClient
             Dim SqlStr As String = "select top 1 p1 from master1  where mastertype=51 and code =" & CompanyConfig.GeneralDetails.TagSeriesGroup & " "
-            RecR = QueryExec.RunSqlQueryReturn(SqlStr, 1)
+            RecR = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
             If RecR.RecordCount > 0 Then
                 TagSeriesCode = RecR.Fields("p1").Value
             End If
@@ -440,7 +440,7 @@ Partial Public Class ReportTransactionList
             Rec9 = AccountingVoucherUDT.RunParamQuery(SqlStr9, New Object() {CStr(ReportFilters(5))})
         Else
             SqlStr9 = SqlStr9 & "  group by vchcode ) as v  "
-            Rec9 = QueryExec.RunSqlQueryReturn(SqlStr9, 1)
+            Rec9 = QueryExecutor.RunSqlQueryReturn(SqlStr9, 1)
         End If
         If Rec9.RecordCount > 0 Then
             CntEnt = Rec9.Fields("entryno").Value
@@ -482,7 +482,7 @@ Partial Public Class ReportTransactionList
         ' code is expected to equal, so the first row always opens a new voucher.
         Dim AmountTotal As Double = "99999999999.99"
         Dim Rec3 As New ADODB.Recordset
-        Rec3 = QueryExec.RunSqlQueryReturn(SqlStr3, 1)
+        Rec3 = QueryExecutor.RunSqlQueryReturn(SqlStr3, 1)
         Dim AccName As String = ""
         Lbl_Header4.Text = "Series Name : " & ReportFilters(0)
         If AppGlobals.Comp_CompanyDateType = DisplayDate Then
@@ -538,7 +538,7 @@ Partial Public Class ReportTransactionList
                     SqlNarr1 = SqlNarr1 & " where  vchcode=" & LastVchCode
                     Dim ColNarr1 As Long = 0
                     Dim RecNarr1 As New ADODB.Recordset
-                    RecNarr1 = QueryExec.RunSqlQueryReturn(SqlNarr1, 1)
+                    RecNarr1 = QueryExecutor.RunSqlQueryReturn(SqlNarr1, 1)
                     Do While RecNarr1.EOF = False
                         ColHd(0) = ""
                         ColHd(1) = ""
@@ -573,7 +573,7 @@ Partial Public Class ReportTransactionList
                     SqlNarr2 = SqlNarr2 & " where  vchcode=" & LastVchCode
                     Dim ColNarr2 As Long = 0
                     Dim RecNarr2 As New ADODB.Recordset
-                    RecNarr2 = QueryExec.RunSqlQueryReturn(SqlNarr2, 1)
+                    RecNarr2 = QueryExecutor.RunSqlQueryReturn(SqlNarr2, 1)
                     Do While RecNarr2.EOF = False
                         ColHd(0) = ""
                         ColHd(1) = ""
@@ -661,7 +661,7 @@ Partial Public Class ReportTransactionList
             ' to slot 5 in both cases.
             If Rec3.Fields("Amount").Value >= 0 Then
                 ColCnt = ColCnt + 1
-                ColHd(ColCnt) = GetRoundDoff(Rec3.Fields("Amount").Value, CurrencySettings.CurrencyDecimalPlace)
+                ColHd(ColCnt) = GetRoundDoff(Rec3.Fields("Amount").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                 ' Footer totals are kept per column index. A blank entry is seeded with 0 first,
                 ' because CDbl on an empty string throws.
                 If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then
@@ -672,7 +672,7 @@ Partial Public Class ReportTransactionList
                 Throw_Total_Footer(ColCnt) = GetRoundDoff(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(Rec3.Fields("Amount").Value), 2)
 
             ElseIf Rec3.Fields("Amount").Value < 0 Then
-                ColHd(ColCnt) = GetRoundDoff(Rec3.Fields("Amount").Value * (-1), CurrencySettings.CurrencyDecimalPlace)
+                ColHd(ColCnt) = GetRoundDoff(Rec3.Fields("Amount").Value * (-1), DefaultInfoSettings.CurrencyDecimalPlace)
                 If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then
                     Throw_Total_Footer(ColCnt) = 0
                 End If
@@ -688,7 +688,7 @@ Partial Public Class ReportTransactionList
                 ' same optional values.
                 Dim SqlStrOpt As String = "select * from vchotherinfo where vchcode=" & Rec3.Fields("vchcode").Value & ""
                 Dim RecOpt As New ADODB.Recordset
-                RecOpt = QueryExec.RunSqlQueryReturn(SqlStrOpt, 1)
+                RecOpt = QueryExecutor.RunSqlQueryReturn(SqlStrOpt, 1)
                 ' All twenty values are written even when the series added fewer optional columns.
                 ' Subitems past the last column are not shown.
                 If RecOpt.RecordCount > 0 Then
@@ -759,7 +759,7 @@ Partial Public Class ReportTransactionList
             SqlNarr1 = SqlNarr1 & " where  vchcode=" & LastVchCode
             Dim ColNarr1 As Long = 0
             Dim RecNarr1 As New ADODB.Recordset
-            RecNarr1 = QueryExec.RunSqlQueryReturn(SqlNarr1, 1)
+            RecNarr1 = QueryExecutor.RunSqlQueryReturn(SqlNarr1, 1)
             Do While RecNarr1.EOF = False
                 ColHd(0) = ""
                 ColHd(1) = ""
@@ -789,7 +789,7 @@ Partial Public Class ReportTransactionList
             SqlNarr2 = SqlNarr2 & " where  vchcode=" & LastVchCode
             Dim ColNarr2 As Long = 0
             Dim RecNarr2 As New ADODB.Recordset
-            RecNarr2 = QueryExec.RunSqlQueryReturn(SqlNarr2, 1)
+            RecNarr2 = QueryExecutor.RunSqlQueryReturn(SqlNarr2, 1)
             Do While RecNarr2.EOF = False
                 ColHd(0) = ""
                 ColHd(1) = ""

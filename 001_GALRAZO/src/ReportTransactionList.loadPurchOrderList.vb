@@ -54,7 +54,7 @@ Partial Public Class ReportTransactionList
         Dim OP19Enbl As Boolean
         Dim OP20Enbl As Boolean
         If ReportFilters.Item(0) <> "--All Series--" Then
-            OptionalFields = VchConfig.LoadVoucherSeriesConfig(MasterServ.MasterSeriesName2Code(ReportFilters.Item(0), 13), "OptionalWindow", 0)
+            OptionalFields = VchConfig.LoadVoucherSeriesConfig(MasterData.MasterSeriesName2Code(ReportFilters.Item(0), 13), "OptionalWindow", 0)
             If OptionalFields.OptFld = 1 Then
                 CrdOPEnbl = True
             ElseIf OptionalFields.OptFld = 2 Then
@@ -421,7 +421,7 @@ Partial Public Class ReportTransactionList
                 strQuery1 = strQuery1 & " and seriescode <> 1290 "
             End If
         Else
-            strQuery1 = strQuery1 & " and seriescode = " & MasterServ.MasterSeriesName2Code(ReportFilters.Item(0), 13) & "  "
+            strQuery1 = strQuery1 & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(0), 13) & "  "
         End If
         strQuery1 = strQuery1 & " and dated >= " & VariantDate(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & VariantDate(CDate(ReportFilters.Item(2)), 0, False) & " "
         strQuery1 = strQuery1 & "  group by vchcode "
@@ -435,7 +435,7 @@ Partial Public Class ReportTransactionList
                 strQuery1 = strQuery1 & " and seriescode <> 1290 "
             End If
         Else
-            strQuery1 = strQuery1 & " and seriescode = " & MasterServ.MasterSeriesName2Code(ReportFilters.Item(0), 13) & "  "
+            strQuery1 = strQuery1 & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(0), 13) & "  "
         End If
         strQuery1 = strQuery1 & " and dated >= " & VariantDate(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & VariantDate(CDate(ReportFilters.Item(2)), 0, False) & " "
         strQuery1 = strQuery1 & "  group by vchcode ) as v  "
@@ -461,7 +461,7 @@ Partial Public Class ReportTransactionList
                 strQuery2 = strQuery2 & " and seriescode <> 1290 "
             End If
         Else
-            strQuery2 = strQuery2 & " and seriescode = " & MasterServ.MasterSeriesName2Code(ReportFilters.Item(0), 13) & "  "
+            strQuery2 = strQuery2 & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(0), 13) & "  "
         End If
         strQuery2 = strQuery2 & " and dated >= " & VariantDate(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & VariantDate(CDate(ReportFilters.Item(2)), 0, False) & " "
 
@@ -483,7 +483,7 @@ Partial Public Class ReportTransactionList
                     strQuery2 = strQuery2 & " and seriescode <> 1290 "
                 End If
             Else
-                strQuery2 = strQuery2 & " and seriescode = " & MasterServ.MasterSeriesName2Code(ReportFilters.Item(0), 13) & "  "
+                strQuery2 = strQuery2 & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(0), 13) & "  "
             End If
             strQuery2 = strQuery2 & " and dated >= " & VariantDate(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & VariantDate(CDate(ReportFilters.Item(2)), 0, False) & " "
         End If
@@ -588,7 +588,7 @@ Partial Public Class ReportTransactionList
                     Throw_Total_Footer(colcnt) = FormatDecimal(CDbl(Throw_Total_Footer(colcnt)) + CDbl(RepRecSet.Fields("qty").Value * (-1)), 2)
                     colcnt = colcnt + 1
                 End If
-                MstArr(colcnt) = MasterServ.MasterCode2Name(RepRecSet.Fields("unit").Value)
+                MstArr(colcnt) = MasterData.MasterCode2Name(RepRecSet.Fields("unit").Value)
                 colcnt = colcnt + 1
                 If ReportFilters.Item(6) = "Y" Then
                     MstArr(colcnt) = FormatDecimal(CDbl(RepRecSet.Fields("price").Value), Comp_Decimal.ItemPriceDecimal)
@@ -661,7 +661,7 @@ Partial Public Class ReportTransactionList
                     Dim ItemGrp As MasterConfig.udtMasterItemGrp
                     Dim REPCODES5 As ADODB.Recordset
 
-                    ItemGrp = MasterCfg.LoadItemGrpMaster(MasterServ.MasterCode2ParGrpCode(RepRecSet.Fields("mastercode1").Value))
+                    ItemGrp = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(RepRecSet.Fields("mastercode1").Value))
                     If ItemGrp.ParameterConfigType = 0 Then
                         strQuery111 = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                     Else
@@ -733,36 +733,36 @@ Partial Public Class ReportTransactionList
                                 End If
                                 If REPCODES4.Fields("mainqty").Value >= 0 Then
                                     If tmpcheck = 1 Then
-                                        MstArr(colcnt) = "P1(" & REPCODES5!p1.Value & ")" & " : " & MasterServ.MasterParameterCode2Name(REPCODES4.Fields("para1").Value) & " , Qty : " & FormatDecimal(CDbl(REPCODES4.Fields("mainqty").Value), 2) & "(" & REPCODES4.Fields("munit").Value & ")"
+                                        MstArr(colcnt) = "P1(" & REPCODES5!p1.Value & ")" & " : " & MasterData.MasterParameterCode2Name(REPCODES4.Fields("para1").Value) & " , Qty : " & FormatDecimal(CDbl(REPCODES4.Fields("mainqty").Value), 2) & "(" & REPCODES4.Fields("munit").Value & ")"
                                         colcnt = colcnt + 1
                                     ElseIf tmpcheck = 2 Then
-                                        MstArr(colcnt) = "P1(" & REPCODES5!p1.Value & ")" & " : " & MasterServ.MasterParameterCode2Name(REPCODES4.Fields("para1").Value) & " , P2(" & REPCODES5!p2.Value & ")" & " : " & MasterServ.MasterParameterCode2Name(REPCODES4.Fields("para2").Value) & " , Qty : " & FormatDecimal(CDbl(REPCODES4.Fields("mainqty").Value), 2) & "(" & REPCODES4.Fields("munit").Value & ")"
+                                        MstArr(colcnt) = "P1(" & REPCODES5!p1.Value & ")" & " : " & MasterData.MasterParameterCode2Name(REPCODES4.Fields("para1").Value) & " , P2(" & REPCODES5!p2.Value & ")" & " : " & MasterData.MasterParameterCode2Name(REPCODES4.Fields("para2").Value) & " , Qty : " & FormatDecimal(CDbl(REPCODES4.Fields("mainqty").Value), 2) & "(" & REPCODES4.Fields("munit").Value & ")"
                                         colcnt = colcnt + 1
                                     ElseIf tmpcheck = 3 Then
-                                        MstArr(colcnt) = "P1(" & REPCODES5!p1.Value & ")" & " : " & MasterServ.MasterParameterCode2Name(REPCODES4.Fields("para1").Value) & " , P2(" & REPCODES5!p2.Value & ")" & " : " & MasterServ.MasterParameterCode2Name(REPCODES4.Fields("para2").Value) & " , P3(" & REPCODES5!p3.Value & ")" & " : " & MasterServ.MasterParameterCode2Name(REPCODES4.Fields("para3").Value) & " , Qty : " & FormatDecimal(CDbl(REPCODES4.Fields("mainqty").Value), 2) & "(" & REPCODES4.Fields("munit").Value & ")"
+                                        MstArr(colcnt) = "P1(" & REPCODES5!p1.Value & ")" & " : " & MasterData.MasterParameterCode2Name(REPCODES4.Fields("para1").Value) & " , P2(" & REPCODES5!p2.Value & ")" & " : " & MasterData.MasterParameterCode2Name(REPCODES4.Fields("para2").Value) & " , P3(" & REPCODES5!p3.Value & ")" & " : " & MasterData.MasterParameterCode2Name(REPCODES4.Fields("para3").Value) & " , Qty : " & FormatDecimal(CDbl(REPCODES4.Fields("mainqty").Value), 2) & "(" & REPCODES4.Fields("munit").Value & ")"
                                         colcnt = colcnt + 1
                                     ElseIf tmpcheck = 4 Then
-                                        MstArr(colcnt) = "P1(" & REPCODES5!p1.Value & ")" & " : " & MasterServ.MasterParameterCode2Name(REPCODES4.Fields("para1").Value) & " , P2(" & REPCODES5!p2.Value & ")" & " : " & MasterServ.MasterParameterCode2Name(REPCODES4.Fields("para2").Value) & " , P3(" & REPCODES5!p3.Value & ")" & " : " & MasterServ.MasterParameterCode2Name(REPCODES4.Fields("para3").Value) & " , P4(" & REPCODES5!p4.Value & ")" & " : " & MasterServ.MasterParameterCode2Name(REPCODES4.Fields("para4").Value) & " , Qty : " & FormatDecimal(CDbl(REPCODES4.Fields("mainqty").Value), 2) & "(" & REPCODES4.Fields("munit").Value & ")"
+                                        MstArr(colcnt) = "P1(" & REPCODES5!p1.Value & ")" & " : " & MasterData.MasterParameterCode2Name(REPCODES4.Fields("para1").Value) & " , P2(" & REPCODES5!p2.Value & ")" & " : " & MasterData.MasterParameterCode2Name(REPCODES4.Fields("para2").Value) & " , P3(" & REPCODES5!p3.Value & ")" & " : " & MasterData.MasterParameterCode2Name(REPCODES4.Fields("para3").Value) & " , P4(" & REPCODES5!p4.Value & ")" & " : " & MasterData.MasterParameterCode2Name(REPCODES4.Fields("para4").Value) & " , Qty : " & FormatDecimal(CDbl(REPCODES4.Fields("mainqty").Value), 2) & "(" & REPCODES4.Fields("munit").Value & ")"
                                         colcnt = colcnt + 1
                                     ElseIf tmpcheck = 5 Then
-                                        MstArr(colcnt) = "P1(" & REPCODES5!p1.Value & ")" & " : " & MasterServ.MasterParameterCode2Name(REPCODES4.Fields("para1").Value) & " , P2(" & REPCODES5!p2.Value & ")" & " : " & MasterServ.MasterParameterCode2Name(REPCODES4.Fields("para2").Value) & " , P3(" & REPCODES5!p3.Value & ")" & " : " & MasterServ.MasterParameterCode2Name(REPCODES4.Fields("para3").Value) & " , P4(" & REPCODES5!p4.Value & ")" & " : " & MasterServ.MasterParameterCode2Name(REPCODES4.Fields("para4").Value) & " , P5(" & REPCODES5!p5.Value & ")" & " : " & MasterServ.MasterParameterCode2Name(REPCODES4.Fields("para5").Value) & " , Qty : " & FormatDecimal(CDbl(REPCODES4.Fields("mainqty").Value), 2) & "(" & REPCODES4.Fields("munit").Value & ")"
+                                        MstArr(colcnt) = "P1(" & REPCODES5!p1.Value & ")" & " : " & MasterData.MasterParameterCode2Name(REPCODES4.Fields("para1").Value) & " , P2(" & REPCODES5!p2.Value & ")" & " : " & MasterData.MasterParameterCode2Name(REPCODES4.Fields("para2").Value) & " , P3(" & REPCODES5!p3.Value & ")" & " : " & MasterData.MasterParameterCode2Name(REPCODES4.Fields("para3").Value) & " , P4(" & REPCODES5!p4.Value & ")" & " : " & MasterData.MasterParameterCode2Name(REPCODES4.Fields("para4").Value) & " , P5(" & REPCODES5!p5.Value & ")" & " : " & MasterData.MasterParameterCode2Name(REPCODES4.Fields("para5").Value) & " , Qty : " & FormatDecimal(CDbl(REPCODES4.Fields("mainqty").Value), 2) & "(" & REPCODES4.Fields("munit").Value & ")"
                                         colcnt = colcnt + 1
                                     End If
                                 Else
                                     If tmpcheck = 1 Then
-                                        MstArr(colcnt) = "P1(" & REPCODES5!p1.Value & ")" & " : " & MasterServ.MasterParameterCode2Name(REPCODES4.Fields("para1").Value) & " , Qty : " & FormatDecimal(CDbl(REPCODES4.Fields("mainqty").Value * (-1)), 2) & "(" & REPCODES4.Fields("munit").Value & ")"
+                                        MstArr(colcnt) = "P1(" & REPCODES5!p1.Value & ")" & " : " & MasterData.MasterParameterCode2Name(REPCODES4.Fields("para1").Value) & " , Qty : " & FormatDecimal(CDbl(REPCODES4.Fields("mainqty").Value * (-1)), 2) & "(" & REPCODES4.Fields("munit").Value & ")"
                                         colcnt = colcnt + 1
                                     ElseIf tmpcheck = 2 Then
-                                        MstArr(colcnt) = "P1(" & REPCODES5!p1.Value & ")" & " : " & MasterServ.MasterParameterCode2Name(REPCODES4.Fields("para1").Value) & " , P2(" & REPCODES5!p2.Value & ")" & " : " & MasterServ.MasterParameterCode2Name(REPCODES4.Fields("para2").Value) & " , Qty : " & FormatDecimal(CDbl(REPCODES4.Fields("mainqty").Value * (-1)), 2) & "(" & REPCODES4.Fields("munit").Value & ")"
+                                        MstArr(colcnt) = "P1(" & REPCODES5!p1.Value & ")" & " : " & MasterData.MasterParameterCode2Name(REPCODES4.Fields("para1").Value) & " , P2(" & REPCODES5!p2.Value & ")" & " : " & MasterData.MasterParameterCode2Name(REPCODES4.Fields("para2").Value) & " , Qty : " & FormatDecimal(CDbl(REPCODES4.Fields("mainqty").Value * (-1)), 2) & "(" & REPCODES4.Fields("munit").Value & ")"
                                         colcnt = colcnt + 1
                                     ElseIf tmpcheck = 3 Then
-                                        MstArr(colcnt) = "P1(" & REPCODES5!p1.Value & ")" & " : " & MasterServ.MasterParameterCode2Name(REPCODES4.Fields("para1").Value) & " , P2(" & REPCODES5!p2.Value & ")" & " : " & MasterServ.MasterParameterCode2Name(REPCODES4.Fields("para2").Value) & " , P3(" & REPCODES5!p3.Value & ")" & " : " & MasterServ.MasterParameterCode2Name(REPCODES4.Fields("para3").Value) & " , Qty : " & FormatDecimal(CDbl(REPCODES4.Fields("mainqty").Value * (-1)), 2) & "(" & REPCODES4.Fields("munit").Value & ")"
+                                        MstArr(colcnt) = "P1(" & REPCODES5!p1.Value & ")" & " : " & MasterData.MasterParameterCode2Name(REPCODES4.Fields("para1").Value) & " , P2(" & REPCODES5!p2.Value & ")" & " : " & MasterData.MasterParameterCode2Name(REPCODES4.Fields("para2").Value) & " , P3(" & REPCODES5!p3.Value & ")" & " : " & MasterData.MasterParameterCode2Name(REPCODES4.Fields("para3").Value) & " , Qty : " & FormatDecimal(CDbl(REPCODES4.Fields("mainqty").Value * (-1)), 2) & "(" & REPCODES4.Fields("munit").Value & ")"
                                         colcnt = colcnt + 1
                                     ElseIf tmpcheck = 4 Then
-                                        MstArr(colcnt) = "P1(" & REPCODES5!p1.Value & ")" & " : " & MasterServ.MasterParameterCode2Name(REPCODES4.Fields("para1").Value) & " , P2(" & REPCODES5!p2.Value & ")" & " : " & MasterServ.MasterParameterCode2Name(REPCODES4.Fields("para2").Value) & " , P3(" & REPCODES5!p3.Value & ")" & " : " & MasterServ.MasterParameterCode2Name(REPCODES4.Fields("para3").Value) & " , P4(" & REPCODES5!p4.Value & ")" & " : " & MasterServ.MasterParameterCode2Name(REPCODES4.Fields("para4").Value) & " , Qty : " & FormatDecimal(CDbl(REPCODES4.Fields("mainqty").Value * (-1)), 2) & "(" & REPCODES4.Fields("munit").Value & ")"
+                                        MstArr(colcnt) = "P1(" & REPCODES5!p1.Value & ")" & " : " & MasterData.MasterParameterCode2Name(REPCODES4.Fields("para1").Value) & " , P2(" & REPCODES5!p2.Value & ")" & " : " & MasterData.MasterParameterCode2Name(REPCODES4.Fields("para2").Value) & " , P3(" & REPCODES5!p3.Value & ")" & " : " & MasterData.MasterParameterCode2Name(REPCODES4.Fields("para3").Value) & " , P4(" & REPCODES5!p4.Value & ")" & " : " & MasterData.MasterParameterCode2Name(REPCODES4.Fields("para4").Value) & " , Qty : " & FormatDecimal(CDbl(REPCODES4.Fields("mainqty").Value * (-1)), 2) & "(" & REPCODES4.Fields("munit").Value & ")"
                                         colcnt = colcnt + 1
                                     ElseIf tmpcheck = 5 Then
-                                        MstArr(colcnt) = "P1(" & REPCODES5!p1.Value & ")" & " : " & MasterServ.MasterParameterCode2Name(REPCODES4.Fields("para1").Value) & " , P2(" & REPCODES5!p2.Value & ")" & " : " & MasterServ.MasterParameterCode2Name(REPCODES4.Fields("para2").Value) & " , P3(" & REPCODES5!p3.Value & ")" & " : " & MasterServ.MasterParameterCode2Name(REPCODES4.Fields("para3").Value) & " , P4(" & REPCODES5!p4.Value & ")" & " : " & MasterServ.MasterParameterCode2Name(REPCODES4.Fields("para4").Value) & " , P5(" & REPCODES5!p5.Value & ")" & " : " & MasterServ.MasterParameterCode2Name(REPCODES4.Fields("para5").Value) & " , Qty : " & FormatDecimal(CDbl(REPCODES4.Fields("mainqty").Value * (-1)), 2) & "(" & REPCODES4.Fields("munit").Value & ")"
+                                        MstArr(colcnt) = "P1(" & REPCODES5!p1.Value & ")" & " : " & MasterData.MasterParameterCode2Name(REPCODES4.Fields("para1").Value) & " , P2(" & REPCODES5!p2.Value & ")" & " : " & MasterData.MasterParameterCode2Name(REPCODES4.Fields("para2").Value) & " , P3(" & REPCODES5!p3.Value & ")" & " : " & MasterData.MasterParameterCode2Name(REPCODES4.Fields("para3").Value) & " , P4(" & REPCODES5!p4.Value & ")" & " : " & MasterData.MasterParameterCode2Name(REPCODES4.Fields("para4").Value) & " , P5(" & REPCODES5!p5.Value & ")" & " : " & MasterData.MasterParameterCode2Name(REPCODES4.Fields("para5").Value) & " , Qty : " & FormatDecimal(CDbl(REPCODES4.Fields("mainqty").Value * (-1)), 2) & "(" & REPCODES4.Fields("munit").Value & ")"
                                         colcnt = colcnt + 1
                                     End If
                                 End If

@@ -263,7 +263,7 @@ Partial Public Class ReportTransactionList
                     Dim mParameterDT As MasterConfig.udtMasterItemGrp
                     Dim mQStr1 As String
                     Dim DTtypeParameter As Object
-                    mParameterDT = objMasterConfig.LoadItemGrpMaster(MasterService1.MasterCode2ParGrpCode(mClsMaster4.Fields("mastercode1").Value))
+                    mParameterDT = MasterSettings.LoadItemGrpMaster(MasterService1.MasterCode2ParGrpCode(mClsMaster4.Fields("mastercode1").Value))
                     If mParameterDT.ParameterConfigType = 0 Then
                         mQStr1 = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                     Else

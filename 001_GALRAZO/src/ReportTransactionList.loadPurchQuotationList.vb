@@ -49,7 +49,7 @@ Partial Public Class ReportTransactionList
 			RsCheck.CursorLocation = CursorLocationEnum.adUseClient
 			Dim CheckSql As String
 			CheckSql = "select top 1 p1 from master1  where mastertype=51 and code =" & ConfigSettings.GeneralDetails.TagSeriesGroup & " "
-			RsCheck = ExecQry.RunSqlQueryReturn(CheckSql, 1)
+			RsCheck = QueryExecutor.RunSqlQueryReturn(CheckSql, 1)
 			If RsCheck.RecordCount > 0 Then
 				TagSeriesGroupCode = RsCheck.Fields("p1").Value
 			End If
@@ -471,7 +471,7 @@ Partial Public Class ReportTransactionList
 		SqlStr = SqlStr & "  group by vchcode ) as v  "
 
 		Dim Rs As New Recordset
-		Rs = ExecQry.RunSqlQueryReturn(SqlStr, 1)
+		Rs = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
 
 		If Rs.RecordCount > 0 Then
 			TmpCode = Rs.Fields("entryno").Value
@@ -523,7 +523,7 @@ Partial Public Class ReportTransactionList
 		SqlStr = SqlStr & "  order by dated,vchno,vchcode "
 
 		Dim RsVch As New Recordset
-		RsVch = ExecQry.RunSqlQueryReturn(SqlStr, 1)
+		RsVch = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
 
 		Dim VchBreakCode As String
 		VchBreakCode = "" '.........Voucher break based on code
@@ -635,12 +635,12 @@ Partial Public Class ReportTransactionList
 				' to the footer. A blank footer cell is seeded with 0 so CDbl does not fail on an
 				' empty string.
 				If RsVch.Fields("qty").Value > 0 Then
-					Myitems(Vchrow) = RoundQty(RsVch.Fields("qty").Value, ItemConfig.QtyDecimal)
+					Myitems(Vchrow) = RoundQty(RsVch.Fields("qty").Value, InventorySettings.QtyDecimal)
 					If Len(Trim(Throw_Total_Footer(Vchrow))) = 0 Then Throw_Total_Footer(Vchrow) = 0
 					Throw_Total_Footer(Vchrow) = Currencyformat(CDbl(Throw_Total_Footer(Vchrow)) + CDbl(RsVch.Fields("qty").Value), 2)
 					Vchrow = Vchrow + 1
 				Else
-					Myitems(Vchrow) = RoundQty(RsVch.Fields("qty").Value * (-1), ItemConfig.QtyDecimal)
+					Myitems(Vchrow) = RoundQty(RsVch.Fields("qty").Value * (-1), InventorySettings.QtyDecimal)
 					If Len(Trim(Throw_Total_Footer(Vchrow))) = 0 Then Throw_Total_Footer(Vchrow) = 0
 					Throw_Total_Footer(Vchrow) = Currencyformat(CDbl(Throw_Total_Footer(Vchrow)) + CDbl(RsVch.Fields("qty").Value * (-1)), 2)
 					Vchrow = Vchrow + 1
@@ -650,12 +650,12 @@ Partial Public Class ReportTransactionList
 				Myitems(Vchrow) = MasterService.MasterCode2Name(RsVch.Fields("unit").Value)
 				Vchrow = Vchrow + 1
 				If ReportFilters(6) = "Y" Then
-					Myitems(Vchrow) = Currencyformat(RsVch.Fields("price").Value, ItemConfig.ItemPriceDecimal)
+					Myitems(Vchrow) = Currencyformat(RsVch.Fields("price").Value, InventorySettings.ItemPriceDecimal)
 					Vchrow = Vchrow + 1
 
 					' Amount is totalled with its sign, unlike quantity. The footer is formatted
 					' to 2 places, while the cell uses the currency decimal setting.
-					Myitems(Vchrow) = Currencyformat(RsVch.Fields("amount").Value, CurrencyConfig.CurrencyDecimalPlace)
+					Myitems(Vchrow) = Currencyformat(RsVch.Fields("amount").Value, DefaultInfoSettings.CurrencyDecimalPlace)
 					If Len(Trim(Throw_Total_Footer(Vchrow))) = 0 Then Throw_Total_Footer(Vchrow) = 0
 					Throw_Total_Footer(Vchrow) = Currencyformat(CDbl(Throw_Total_Footer(Vchrow)) + CDbl(RsVch.Fields("amount").Value), 2)
 					Vchrow = Vchrow + 1
@@ -665,7 +665,7 @@ Partial Public Class ReportTransactionList
 				' next 20 cells, whatever flags the series set.
 				If ReportFilters(10) = "Y" Then
 					' Rs is reused here after serving the voucher count.
-					Rs = ExecQry.RunSqlQueryReturn("select * from vchotherinfo where vchcode=" & RsVch.Fields("vchcode").Value & "", 1)
+					Rs = QueryExecutor.RunSqlQueryReturn("select * from vchotherinfo where vchcode=" & RsVch.Fields("vchcode").Value & "", 1)
 					If Rs.RecordCount > 0 Then
 						Myitems(Vchrow) = Rs.Fields("op1").Value
 						Vchrow = Vchrow + 1
@@ -734,7 +734,7 @@ Partial Public Class ReportTransactionList
 						SqlStr = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & RsVch.Fields("mastercode1").Value & ")"
 					End If
 					RsPara = New Recordset
-					RsPara = ExecQry.RunSqlQueryReturn(SqlStr, 1)
+					RsPara = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
 					' Each config row gets its own green heading row, but only when that item has
 					' detail rows for this voucher in the date range.
 					While Not (RsPara.EOF)
@@ -754,7 +754,7 @@ Partial Public Class ReportTransactionList
 						SqlStr = SqlStr & " and vchcode=" & RsVch.Fields("Vchcode").Value & " and vchtype=" & 27 & ""
 						SqlStr = SqlStr & " and dated >= " & DateToSqlValue(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & DateToSqlValue(CDate(ReportFilters(2)), 0, False) & " "
 						Dim Rsparadetail As New Recordset
-						Rsparadetail = ExecQry.RunSqlQueryReturn(SqlStr, 1)
+						Rsparadetail = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
 						If Rsparadetail.RecordCount > 0 Then
 							Myitems(0) = ""
 							Myitems(1) = ""

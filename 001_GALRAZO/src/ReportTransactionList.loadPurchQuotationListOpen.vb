@@ -30,7 +30,7 @@ Partial Public Class ReportTransactionList
             rsCheck = New ADODB.Recordset
             rsCheck.CursorLocation = ADODB.CursorLocationEnum.adUseClient
             Dim TagSeriesQuery As String = "select top 1 p1 from master1  where mastertype=51 and code =" & objGeneralConfig.GeneralDetails.TagSeriesGroup & " "
-            rsCheck = objExecuteQuery.RunSqlQueryReturn(TagSeriesQuery, 1)
+            rsCheck = QueryExecutor.RunSqlQueryReturn(TagSeriesQuery, 1)
             If rsCheck.RecordCount > 0 Then
                 VchSeries = rsCheck.Fields("p1").Value
             End If
@@ -101,7 +101,7 @@ Partial Public Class ReportTransactionList
                               "  and dated <= " & Date2StrQuery(CDate(ReportFilters(1)), 0, False) & " "
         SqlQuery = SqlQuery & "  group by vchcode ) as v  "
         rs = New ADODB.Recordset
-        rs = objExecuteQuery.RunSqlQueryReturn(SqlQuery, 1)
+        rs = QueryExecutor.RunSqlQueryReturn(SqlQuery, 1)
         If rs.RecordCount > 0 Then
             VchCount = rs.Fields("entryno").Value
         End If
@@ -140,7 +140,7 @@ Partial Public Class ReportTransactionList
         ' that.
         SqlQuery = SqlQuery & "  order by dated,vchno,vchcode "
         Dim rsList As New ADODB.Recordset
-        rsList = objExecuteQuery.RunSqlQueryReturn(SqlQuery, 1)
+        rsList = QueryExecutor.RunSqlQueryReturn(SqlQuery, 1)
         Dim MyLvw As ListViewItem
         Dim QuerySelect As String
         Dim myRS As ADODB.Recordset
@@ -264,7 +264,7 @@ Partial Public Class ReportTransactionList
                 End If
 
                 ' unit holds a master code, which is turned into its name here.
-                Filter(m) = objMasterService.MasterCode2Name(rsList.Fields("unit").Value)
+                Filter(m) = MasterData.MasterCode2Name(rsList.Fields("unit").Value)
                 m = m + 1
                 If ReportFilters(5) = "Y" Then
 
@@ -273,7 +273,7 @@ Partial Public Class ReportTransactionList
 
                     ' Amount uses the currency decimals and price uses the item price decimals.
                     ' Only the amount is totalled.
-                    Filter(m) = N2Str(rsList.Fields("amount").Value, objCompanyConfig.CurrencyDecimalPlace)
+                    Filter(m) = N2Str(rsList.Fields("amount").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(m))) = 0 Then
                         Throw_Total_Footer(m) = CType(0, String)
                     End If
@@ -294,7 +294,7 @@ Partial Public Class ReportTransactionList
                     ' The parameter layout comes from the item's group. ParameterConfigType 0 uses
                     ' the parameterconfig row with itemgrpcode -1. Any other value uses the row
                     ' for the item's parent group.
-                    ItemGrp = objMasterConfig.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(rsList.Fields("mastercode1").Value))
+                    ItemGrp = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(rsList.Fields("mastercode1").Value))
 
                     If ItemGrp.ParameterConfigType = 0 Then
                         QuerySelect = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
@@ -303,7 +303,7 @@ Partial Public Class ReportTransactionList
                     End If
 
                     ParaRS = New ADODB.Recordset
-                    ParaRS = objExecuteQuery.RunSqlQueryReturn(QuerySelect, 1)
+                    ParaRS = QueryExecutor.RunSqlQueryReturn(QuerySelect, 1)
 
                     ' For each config row, the parameter lines of this item in this voucher within
                     ' the date range are read. A green heading row comes first, then one chocolate
@@ -326,7 +326,7 @@ Partial Public Class ReportTransactionList
                         ParaQuery = ParaQuery & " and dated >= " & Date2StrQuery(CDate(ReportFilters(0)), 0, False) & _
                                     "  and dated <= " & Date2StrQuery(CDate(ReportFilters(1)), 0, False) & " "
                         myRS = New ADODB.Recordset
-                        myRS = objExecuteQuery.RunSqlQueryReturn(ParaQuery, 1)
+                        myRS = QueryExecutor.RunSqlQueryReturn(ParaQuery, 1)
                         ' Nothing is added when the item has no parameter lines for this voucher.
                         If myRS.RecordCount > 0 Then
                             Filter(0) = ""
@@ -375,65 +375,65 @@ Partial Public Class ReportTransactionList
                                 ' 5.00". The unit name munit comes from the item's v1 master.
                                 If myRS.Fields("mainqty").Value >= 0 Then
                                     If ParaType = 1 Then
-                                        Filter(m) = "P1(" & ParaRS.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(myRS.Fields("para1").Value) _
+                                        Filter(m) = "P1(" & ParaRS.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(myRS.Fields("para1").Value) _
                                                     & " , Qty : " & N2Str(myRS.Fields("mainqty").Value, 2) & "(" & myRS.Fields("munit").Value & ")"
                                         m = m + 1
                                     ElseIf ParaType = 2 Then
-                                        Filter(m) = "P1(" & ParaRS.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(myRS.Fields("para1").Value) _
-                                                    & " , P2(" & ParaRS.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(myRS.Fields("para2").Value) _
+                                        Filter(m) = "P1(" & ParaRS.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(myRS.Fields("para1").Value) _
+                                                    & " , P2(" & ParaRS.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(myRS.Fields("para2").Value) _
                                                     & " , Qty : " & N2Str(myRS.Fields("mainqty").Value, 2) & "(" & myRS.Fields("munit").Value & ")"
                                         m = m + 1
                                     ElseIf ParaType = 3 Then
-                                        Filter(m) = "P1(" & ParaRS.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(myRS.Fields("para1").Value) _
-                                                    & " , P2(" & ParaRS.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(myRS.Fields("para2").Value) _
-                                                    & " , P3(" & ParaRS.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(myRS.Fields("para3").Value) _
+                                        Filter(m) = "P1(" & ParaRS.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(myRS.Fields("para1").Value) _
+                                                    & " , P2(" & ParaRS.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(myRS.Fields("para2").Value) _
+                                                    & " , P3(" & ParaRS.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(myRS.Fields("para3").Value) _
                                                     & " , Qty : " & N2Str(myRS.Fields("mainqty").Value, 2) & "(" & myRS.Fields("munit").Value & ")"
                                         m = m + 1
                                     ElseIf ParaType = 4 Then
-                                        Filter(m) = "P1(" & ParaRS.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(myRS.Fields("para1").Value) _
-                                                    & " , P2(" & ParaRS.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(myRS.Fields("para2").Value) _
-                                                    & " , P3(" & ParaRS.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(myRS.Fields("para3").Value) _
-                                                    & " , P4(" & ParaRS.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(myRS.Fields("para4").Value) _
+                                        Filter(m) = "P1(" & ParaRS.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(myRS.Fields("para1").Value) _
+                                                    & " , P2(" & ParaRS.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(myRS.Fields("para2").Value) _
+                                                    & " , P3(" & ParaRS.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(myRS.Fields("para3").Value) _
+                                                    & " , P4(" & ParaRS.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(myRS.Fields("para4").Value) _
                                                     & " , Qty : " & N2Str(myRS.Fields("mainqty").Value, 2) & "(" & myRS.Fields("munit").Value & ")"
                                         m = m + 1
                                     ElseIf ParaType = 5 Then
-                                        Filter(m) = "P1(" & ParaRS.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(myRS.Fields("para1").Value) _
-                                                    & " , P2(" & ParaRS.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(myRS.Fields("para2").Value) _
-                                                    & " , P3(" & ParaRS.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(myRS.Fields("para3").Value) _
-                                                    & " , P4(" & ParaRS.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(myRS.Fields("para4").Value) _
-                                                    & " , P5(" & ParaRS.Fields("p5").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(myRS.Fields("para5").Value) _
+                                        Filter(m) = "P1(" & ParaRS.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(myRS.Fields("para1").Value) _
+                                                    & " , P2(" & ParaRS.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(myRS.Fields("para2").Value) _
+                                                    & " , P3(" & ParaRS.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(myRS.Fields("para3").Value) _
+                                                    & " , P4(" & ParaRS.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(myRS.Fields("para4").Value) _
+                                                    & " , P5(" & ParaRS.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(myRS.Fields("para5").Value) _
                                                     & " , Qty : " & N2Str(myRS.Fields("mainqty").Value, 2) & "(" & myRS.Fields("munit").Value & ")"
                                         m = m + 1
                                     End If
                                 Else
                                     If ParaType = 1 Then
-                                        Filter(m) = "P1(" & ParaRS.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(myRS.Fields("para1").Value) _
+                                        Filter(m) = "P1(" & ParaRS.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(myRS.Fields("para1").Value) _
                                                     & " , Qty : " & N2Str(myRS.Fields("mainqty").Value * -1, 2) & "(" & myRS.Fields("munit").Value & ")"
                                         m = m + 1
                                     ElseIf ParaType = 2 Then
-                                        Filter(m) = "P1(" & ParaRS.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(myRS.Fields("para1").Value) _
-                                                    & " , P2(" & ParaRS.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(myRS.Fields("para2").Value) _
+                                        Filter(m) = "P1(" & ParaRS.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(myRS.Fields("para1").Value) _
+                                                    & " , P2(" & ParaRS.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(myRS.Fields("para2").Value) _
                                                     & " , Qty : " & N2Str(myRS.Fields("mainqty").Value * -1, 2) & "(" & myRS.Fields("munit").Value & ")"
                                         m = m + 1
                                     ElseIf ParaType = 3 Then
-                                        Filter(m) = "P1(" & ParaRS.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(myRS.Fields("para1").Value) _
-                                                    & " , P2(" & ParaRS.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(myRS.Fields("para2").Value) _
-                                                    & " , P3(" & ParaRS.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(myRS.Fields("para3").Value) _
+                                        Filter(m) = "P1(" & ParaRS.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(myRS.Fields("para1").Value) _
+                                                    & " , P2(" & ParaRS.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(myRS.Fields("para2").Value) _
+                                                    & " , P3(" & ParaRS.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(myRS.Fields("para3").Value) _
                                                     & " , Qty : " & N2Str(myRS.Fields("mainqty").Value * -1, 2) & "(" & myRS.Fields("munit").Value & ")"
                                         m = m + 1
                                     ElseIf ParaType = 4 Then
-                                        Filter(m) = "P1(" & ParaRS.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(myRS.Fields("para1").Value) _
-                                                    & " , P2(" & ParaRS.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(myRS.Fields("para2").Value) _
-                                                    & " , P3(" & ParaRS.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(myRS.Fields("para3").Value) _
-                                                    & " , P4(" & ParaRS.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(myRS.Fields("para4").Value) _
+                                        Filter(m) = "P1(" & ParaRS.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(myRS.Fields("para1").Value) _
+                                                    & " , P2(" & ParaRS.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(myRS.Fields("para2").Value) _
+                                                    & " , P3(" & ParaRS.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(myRS.Fields("para3").Value) _
+                                                    & " , P4(" & ParaRS.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(myRS.Fields("para4").Value) _
                                                     & " , Qty : " & N2Str(myRS.Fields("mainqty").Value * -1, 2) & "(" & myRS.Fields("munit").Value & ")"
                                         m = m + 1
                                     ElseIf ParaType = 5 Then
-                                        Filter(m) = "P1(" & ParaRS.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(myRS.Fields("para1").Value) _
-                                                    & " , P2(" & ParaRS.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(myRS.Fields("para2").Value) _
-                                                    & " , P3(" & ParaRS.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(myRS.Fields("para3").Value) _
-                                                    & " , P4(" & ParaRS.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(myRS.Fields("para4").Value) _
-                                                    & " , P5(" & ParaRS.Fields("p5").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(myRS.Fields("para5").Value) _
+                                        Filter(m) = "P1(" & ParaRS.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(myRS.Fields("para1").Value) _
+                                                    & " , P2(" & ParaRS.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(myRS.Fields("para2").Value) _
+                                                    & " , P3(" & ParaRS.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(myRS.Fields("para3").Value) _
+                                                    & " , P4(" & ParaRS.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(myRS.Fields("para4").Value) _
+                                                    & " , P5(" & ParaRS.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(myRS.Fields("para5").Value) _
                                                     & " , Qty : " & N2Str(myRS.Fields("mainqty").Value * -1, 2) & "(" & myRS.Fields("munit").Value & ")"
                                         m = m + 1
                                     End If

@@ -69,7 +69,7 @@ Partial Public Class ReportTransactionList
             ' p1 is spliced as SQL text into IN (...), so it has to hold one code or a
             ' comma-separated list of codes.
             strSql = "select top 1 p1 from master1  where mastertype=51 and code =" & objGeneralSetting.GeneralDetails.TagSeriesGroup & " "
-            rsg = objExecuteQuery.RunSqlQueryReturn(strSql, 1)
+            rsg = QueryExecutor.RunSqlQueryReturn(strSql, 1)
             If rsg.RecordCount > 0 Then
                 strTagSeriesGrpCode = CStr(rsg("p1").Value)
             End If
@@ -79,7 +79,7 @@ Partial Public Class ReportTransactionList
         ' 1 to 20 leaves all flags False. This runs only for a single series, so under "--All
         ' Series--" every flag stays False.
         If ReportFilters(0) <> "--All Series--" Then
-            udtVchSeriesConfig = objVoucherSeriesConfig.LoadVoucherSeriesConfig(objMasterService.MasterSeriesName2Code(CStr(ReportFilters(0)), 10), "OptionalWindow", 0)
+            udtVchSeriesConfig = objVoucherSeriesConfig.LoadVoucherSeriesConfig(MasterData.MasterSeriesName2Code(CStr(ReportFilters(0)), 10), "OptionalWindow", 0)
             If udtVchSeriesConfig.OptFld = 1 Then
                 bln1 = True
             ElseIf udtVchSeriesConfig.OptFld = 2 Then
@@ -493,7 +493,7 @@ Partial Public Class ReportTransactionList
                 tmpsql1 = tmpsql1 & " and seriescode in (" & strTagSeriesGrpCode & ") "
             End If
         Else
-            tmpsql1 = tmpsql1 & " and seriescode = " & objMasterService.MasterSeriesName2Code(CStr(ReportFilters(0)), 10) & "  "
+            tmpsql1 = tmpsql1 & " and seriescode = " & MasterData.MasterSeriesName2Code(CStr(ReportFilters(0)), 10) & "  "
         End If
         ' Both dates are inclusive. The same date range is repeated in the count, the list and
         ' every detail query.
@@ -509,14 +509,14 @@ Partial Public Class ReportTransactionList
                 tmpsql1 = tmpsql1 & " and seriescode in (" & strTagSeriesGrpCode & ") "
             End If
         Else
-            tmpsql1 = tmpsql1 & " and seriescode = " & objMasterService.MasterSeriesName2Code(CStr(ReportFilters(0)), 10) & "  "
+            tmpsql1 = tmpsql1 & " and seriescode = " & MasterData.MasterSeriesName2Code(CStr(ReportFilters(0)), 10) & "  "
         End If
         tmpsql1 = tmpsql1 & _
                     " and dated >= " & FormatDate(CDate(ReportFilters(1)), 0, False) & _
                     "  and dated <= " & FormatDate(CDate(ReportFilters(2)), 0, False) & " "
         tmpsql1 = tmpsql1 & "  group by vchcode ) as v  "
         rsEntry = New ADODB.Recordset
-        rsEntry = objExecuteQuery.RunSqlQueryReturn(tmpsql1, 1)
+        rsEntry = QueryExecutor.RunSqlQueryReturn(tmpsql1, 1)
         If rsEntry.RecordCount > 0 Then
             ' The outer count returns a single row, so only its first value is read.
             tmpentrycnt = CLng(rsEntry("entryno").Value)
@@ -540,7 +540,7 @@ Partial Public Class ReportTransactionList
                 tmpsql2 = tmpsql2 & " and seriescode in (" & strTagSeriesGrpCode & ") "
             End If
         Else
-            tmpsql2 = tmpsql2 & " and seriescode = " & objMasterService.MasterSeriesName2Code(CStr(ReportFilters(0)), 10) & "  "
+            tmpsql2 = tmpsql2 & " and seriescode = " & MasterData.MasterSeriesName2Code(CStr(ReportFilters(0)), 10) & "  "
         End If
         tmpsql2 = tmpsql2 & _
                 " and dated >= " & FormatDate(CDate(ReportFilters(1)), 0, False) & _
@@ -565,7 +565,7 @@ Partial Public Class ReportTransactionList
                     tmpsql2 = tmpsql2 & " and seriescode in (" & strTagSeriesGrpCode & ") "
                 End If
             Else
-                tmpsql2 = tmpsql2 & " and seriescode = " & objMasterService.MasterSeriesName2Code(CStr(ReportFilters(0)), 10) & "  "
+                tmpsql2 = tmpsql2 & " and seriescode = " & MasterData.MasterSeriesName2Code(CStr(ReportFilters(0)), 10) & "  "
             End If
             tmpsql2 = tmpsql2 & _
                 " and dated >= " & FormatDate(CDate(ReportFilters(1)), 0, False) & _
@@ -576,7 +576,7 @@ Partial Public Class ReportTransactionList
         ' on a voucher's first line.
         tmpsql2 = tmpsql2 & " ) as v order by dated,vchno,vchcode,srno "
         rsPRList = New ADODB.Recordset
-        rsPRList = objExecuteQuery.RunSqlQueryReturn(tmpsql2, 1)
+        rsPRList = QueryExecutor.RunSqlQueryReturn(tmpsql2, 1)
         tmpCrAcc = ""
 
         ' Header4 and Header5 are assigned after this call, so the series and date-range texts
@@ -672,7 +672,7 @@ Partial Public Class ReportTransactionList
 
                 'qty
                 If rsPRList("qty").Value > 0 Then
-                    strArrInf(CInt(dblVch)) = FormatDoubleValue(rsPRList("qty").Value, objItemSetting.QtyDecimal)
+                    strArrInf(CInt(dblVch)) = FormatDoubleValue(rsPRList("qty").Value, InventorySettings.QtyDecimal)
                     ' An empty or blank footer slot is treated as 0 before adding. Any other
                     ' non-numeric text in it makes CDbl throw.
                     If Len(Trim(Throw_Total_Footer(CInt(dblVch)))) = 0 Then
@@ -681,7 +681,7 @@ Partial Public Class ReportTransactionList
                     Throw_Total_Footer(CInt(dblVch)) = RoundNumber(CDbl(Throw_Total_Footer(CInt(dblVch))) + CDbl(rsPRList("qty").Value), 2)
                     dblVch = dblVch + 1
                 Else
-                    strArrInf(CInt(dblVch)) = FormatDoubleValue(rsPRList("qty").Value * -1, objItemSetting.QtyDecimal)
+                    strArrInf(CInt(dblVch)) = FormatDoubleValue(rsPRList("qty").Value * -1, InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(CInt(dblVch)))) = 0 Then
                         Throw_Total_Footer(CInt(dblVch)) = CStr(0)
                     End If
@@ -690,16 +690,16 @@ Partial Public Class ReportTransactionList
                 End If
                 ' unit holds the item's unit code from master1.v1, and MasterCode2Name turns it
                 ' into the name shown.
-                strArrInf(CInt(dblVch)) = objMasterService.MasterCode2Name(CLng(rsPRList("unit").Value))
+                strArrInf(CInt(dblVch)) = MasterData.MasterCode2Name(CLng(rsPRList("unit").Value))
                 dblVch = dblVch + 1
                 If ReportFilters(6) = "Y" Then
                     ' Price and amount cells use the item-price and currency decimals, while the
                     ' footer total keeps 2 places.
-                    strArrInf(CInt(dblVch)) = RoundNumber(CDbl(rsPRList("price").Value), objItemSetting.ItemPriceDecimal)
+                    strArrInf(CInt(dblVch)) = RoundNumber(CDbl(rsPRList("price").Value), InventorySettings.ItemPriceDecimal)
                     dblVch = dblVch + 1
                     ' Amount is added to the footer with its own sign, unlike quantity; price has
                     ' no footer total.
-                    strArrInf(CInt(dblVch)) = RoundNumber(CDbl(rsPRList("amount").Value), objCurrencySetting.CurrencyDecimalPlace)
+                    strArrInf(CInt(dblVch)) = RoundNumber(CDbl(rsPRList("amount").Value), DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(CInt(dblVch)))) = 0 Then
                         Throw_Total_Footer(CInt(dblVch)) = CStr(0)
                     End If
@@ -713,7 +713,7 @@ Partial Public Class ReportTransactionList
                     ' columns were added above. With no row, those slots stay empty.
                     TmpString = "select * from vchotherinfo where vchcode=" & rsPRList("vchcode").Value & ""
                     Dim rsu As New ADODB.Recordset
-                    rsu = objExecuteQuery.RunSqlQueryReturn(TmpString, 1)
+                    rsu = QueryExecutor.RunSqlQueryReturn(TmpString, 1)
                     If rsu.RecordCount > 0 Then
                         strArrInf(dblVch) = rsu("op1").Value
                         dblVch = dblVch + 1
@@ -774,7 +774,7 @@ Partial Public Class ReportTransactionList
                         " and dated >= " & FormatDate(CDate(ReportFilters(1)), 0, False) & _
                         "  and dated <= " & FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                     Dim rssr As New ADODB.Recordset
-                    rssr = objExecuteQuery.RunSqlQueryReturn(tmpsql1, 1)
+                    rssr = QueryExecutor.RunSqlQueryReturn(tmpsql1, 1)
                     ' The heading row is added only when the detail query returns rows. Its text
                     ' goes in the Item column, with blanks for Qty, Unit and, when shown, Price
                     ' and Amount.
@@ -867,7 +867,7 @@ Partial Public Class ReportTransactionList
                         " and dated >= " & FormatDate(CDate(ReportFilters(1)), 0, False) & _
                         "  and dated <= " & FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                     Dim rssr As New ADODB.Recordset
-                    rssr = objExecuteQuery.RunSqlQueryReturn(tmpsql1, 1)
+                    rssr = QueryExecutor.RunSqlQueryReturn(tmpsql1, 1)
                     If rssr.RecordCount > 0 Then
                         strArrInf(0) = ""
                         strArrInf(1) = ""
@@ -952,14 +952,14 @@ Partial Public Class ReportTransactionList
                     ' The item group's ParameterConfigType picks the config row. 0 reads the row
                     ' stored under itemgrpcode -1, and any other value reads the row for the
                     ' item's parent group.
-                    Dim udtga As MasterConfig.udtMasterItemGrp = objMasterConfig.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(CLng(rsPRList("mastercode1").Value)))
+                    Dim udtga As MasterConfig.udtMasterItemGrp = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(CLng(rsPRList("mastercode1").Value)))
                     If udtga.ParameterConfigType = 0 Then
                         tmptblgrp = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                     Else
                         tmptblgrp = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & CLng(rsPRList("mastercode1").Value) & ")"
                     End If
                     Dim prsRS As ADODB.Recordset = New ADODB.Recordset
-                    prsRS = objExecuteQuery.RunSqlQueryReturn(tmptblgrp, 1)
+                    prsRS = QueryExecutor.RunSqlQueryReturn(tmptblgrp, 1)
                     ' Each parameterconfig row found gives its own heading and detail rows. With
                     ' no config row, no parameter rows appear.
                     Do While prsRS.EOF = False
@@ -983,7 +983,7 @@ Partial Public Class ReportTransactionList
                             " and dated >= " & FormatDate(CDate(ReportFilters(1)), 0, False) & _
                             "  and dated <= " & FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                         Dim rsst As New ADODB.Recordset
-                        rsst = objExecuteQuery.RunSqlQueryReturn(tmpsql1, 1)
+                        rsst = QueryExecutor.RunSqlQueryReturn(tmpsql1, 1)
                         If rsst.RecordCount > 0 Then
                             strArrInf(0) = ""
                             strArrInf(1) = ""
@@ -1033,36 +1033,36 @@ Partial Public Class ReportTransactionList
                                         ' Format: "P1(<p1 caption>) : <para1 name> , Qty : 2(<unit
                                         ' name>)". Each further parameter adds " , Pn(<caption>) :
                                         ' <name>" before Qty.
-                                        strArrInf(CInt(dblVch)) = "P1(" & prsRS("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsst("para1").Value) & " , Qty : " & RoundNumber(CDbl(rsst("mainqty").Value), 2) & "(" & rsst("munit").Value & ")"
+                                        strArrInf(CInt(dblVch)) = "P1(" & prsRS("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsst("para1").Value) & " , Qty : " & RoundNumber(CDbl(rsst("mainqty").Value), 2) & "(" & rsst("munit").Value & ")"
                                         dblVch = dblVch + 1
                                     ElseIf tmpparameterstype = 2 Then
-                                        strArrInf(CInt(dblVch)) = "P1(" & prsRS("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsst("para1").Value) & " , P2(" & prsRS("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsst("para2").Value) & " , Qty : " & RoundNumber(CDbl(rsst("mainqty").Value), 2) & "(" & rsst("munit").Value & ")"
+                                        strArrInf(CInt(dblVch)) = "P1(" & prsRS("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsst("para1").Value) & " , P2(" & prsRS("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsst("para2").Value) & " , Qty : " & RoundNumber(CDbl(rsst("mainqty").Value), 2) & "(" & rsst("munit").Value & ")"
                                         dblVch = dblVch + 1
                                     ElseIf tmpparameterstype = 3 Then
-                                        strArrInf(CInt(dblVch)) = "P1(" & prsRS("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsst("para1").Value) & " , P2(" & prsRS("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsst("para2").Value) & " , P3(" & prsRS("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsst("para3").Value) & " , Qty : " & RoundNumber(CDbl(rsst("mainqty").Value), 2) & "(" & rsst("munit").Value & ")"
+                                        strArrInf(CInt(dblVch)) = "P1(" & prsRS("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsst("para1").Value) & " , P2(" & prsRS("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsst("para2").Value) & " , P3(" & prsRS("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsst("para3").Value) & " , Qty : " & RoundNumber(CDbl(rsst("mainqty").Value), 2) & "(" & rsst("munit").Value & ")"
                                         dblVch = dblVch + 1
                                     ElseIf tmpparameterstype = 4 Then
-                                        strArrInf(CInt(dblVch)) = "P1(" & prsRS("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsst("para1").Value) & " , P2(" & prsRS("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsst("para2").Value) & " , P3(" & prsRS("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsst("para3").Value) & " , P4(" & prsRS("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsst("para4").Value) & " , Qty : " & RoundNumber(CDbl(rsst("mainqty").Value), 2) & "(" & rsst("munit").Value & ")"
+                                        strArrInf(CInt(dblVch)) = "P1(" & prsRS("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsst("para1").Value) & " , P2(" & prsRS("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsst("para2").Value) & " , P3(" & prsRS("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsst("para3").Value) & " , P4(" & prsRS("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsst("para4").Value) & " , Qty : " & RoundNumber(CDbl(rsst("mainqty").Value), 2) & "(" & rsst("munit").Value & ")"
                                         dblVch = dblVch + 1
                                     ElseIf tmpparameterstype = 5 Then
-                                        strArrInf(CInt(dblVch)) = "P1(" & prsRS("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsst("para1").Value) & " , P2(" & prsRS("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsst("para2").Value) & " , P3(" & prsRS("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsst("para3").Value) & " , P4(" & prsRS("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsst("para4").Value) & " , P5(" & prsRS("p5").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsst("para5").Value) & " , Qty : " & RoundNumber(CDbl(rsst("mainqty").Value), 2) & "(" & rsst("munit").Value & ")"
+                                        strArrInf(CInt(dblVch)) = "P1(" & prsRS("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsst("para1").Value) & " , P2(" & prsRS("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsst("para2").Value) & " , P3(" & prsRS("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsst("para3").Value) & " , P4(" & prsRS("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsst("para4").Value) & " , P5(" & prsRS("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsst("para5").Value) & " , Qty : " & RoundNumber(CDbl(rsst("mainqty").Value), 2) & "(" & rsst("munit").Value & ")"
                                         dblVch = dblVch + 1
                                     End If
                                 Else
                                     If tmpparameterstype = 1 Then
-                                        strArrInf(CInt(dblVch)) = "P1(" & prsRS("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsst("para1").Value) & " , Qty : " & RoundNumber(CDbl(rsst("mainqty").Value * -1), 2) & "(" & rsst("munit").Value & ")"
+                                        strArrInf(CInt(dblVch)) = "P1(" & prsRS("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsst("para1").Value) & " , Qty : " & RoundNumber(CDbl(rsst("mainqty").Value * -1), 2) & "(" & rsst("munit").Value & ")"
                                         dblVch = dblVch + 1
                                     ElseIf tmpparameterstype = 2 Then
-                                        strArrInf(CInt(dblVch)) = "P1(" & prsRS("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsst("para1").Value) & " , P2(" & prsRS("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsst("para2").Value) & " , Qty : " & RoundNumber(CDbl(rsst("mainqty").Value * -1), 2) & "(" & rsst("munit").Value & ")"
+                                        strArrInf(CInt(dblVch)) = "P1(" & prsRS("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsst("para1").Value) & " , P2(" & prsRS("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsst("para2").Value) & " , Qty : " & RoundNumber(CDbl(rsst("mainqty").Value * -1), 2) & "(" & rsst("munit").Value & ")"
                                         dblVch = dblVch + 1
                                     ElseIf tmpparameterstype = 3 Then
-                                        strArrInf(CInt(dblVch)) = "P1(" & prsRS("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsst("para1").Value) & " , P2(" & prsRS("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsst("para2").Value) & " , P3(" & prsRS("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsst("para3").Value) & " , Qty : " & RoundNumber(CDbl(rsst("mainqty").Value * -1), 2) & "(" & rsst("munit").Value & ")"
+                                        strArrInf(CInt(dblVch)) = "P1(" & prsRS("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsst("para1").Value) & " , P2(" & prsRS("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsst("para2").Value) & " , P3(" & prsRS("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsst("para3").Value) & " , Qty : " & RoundNumber(CDbl(rsst("mainqty").Value * -1), 2) & "(" & rsst("munit").Value & ")"
                                         dblVch = dblVch + 1
                                     ElseIf tmpparameterstype = 4 Then
-                                        strArrInf(CInt(dblVch)) = "P1(" & prsRS("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsst("para1").Value) & " , P2(" & prsRS("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsst("para2").Value) & " , P3(" & prsRS("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsst("para3").Value) & " , P4(" & prsRS("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsst("para4").Value) & " , Qty : " & RoundNumber(CDbl(rsst("mainqty").Value * -1), 2) & "(" & rsst("munit").Value & ")"
+                                        strArrInf(CInt(dblVch)) = "P1(" & prsRS("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsst("para1").Value) & " , P2(" & prsRS("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsst("para2").Value) & " , P3(" & prsRS("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsst("para3").Value) & " , P4(" & prsRS("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsst("para4").Value) & " , Qty : " & RoundNumber(CDbl(rsst("mainqty").Value * -1), 2) & "(" & rsst("munit").Value & ")"
                                         dblVch = dblVch + 1
                                     ElseIf tmpparameterstype = 5 Then
-                                        strArrInf(CInt(dblVch)) = "P1(" & prsRS("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsst("para1").Value) & " , P2(" & prsRS("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsst("para2").Value) & " , P3(" & prsRS("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsst("para3").Value) & " , P4(" & prsRS("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsst("para4").Value) & " , P5(" & prsRS("p5").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsst("para5").Value) & " , Qty : " & RoundNumber(CDbl(rsst("mainqty").Value * -1), 2) & "(" & rsst("munit").Value & ")"
+                                        strArrInf(CInt(dblVch)) = "P1(" & prsRS("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsst("para1").Value) & " , P2(" & prsRS("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsst("para2").Value) & " , P3(" & prsRS("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsst("para3").Value) & " , P4(" & prsRS("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsst("para4").Value) & " , P5(" & prsRS("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsst("para5").Value) & " , Qty : " & RoundNumber(CDbl(rsst("mainqty").Value * -1), 2) & "(" & rsst("munit").Value & ")"
                                         dblVch = dblVch + 1
                                     End If
                                 End If
@@ -1094,7 +1094,7 @@ Partial Public Class ReportTransactionList
                         " and dated >= " & FormatDate(CDate(ReportFilters(1)), 0, False) & _
                         "  and dated <= " & FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                     Dim rssr As New ADODB.Recordset
-                    rssr = objExecuteQuery.RunSqlQueryReturn(tmpsql1, 1)
+                    rssr = QueryExecutor.RunSqlQueryReturn(tmpsql1, 1)
                     If rssr.RecordCount > 0 Then
                         strArrInf(0) = ""
                         strArrInf(1) = ""

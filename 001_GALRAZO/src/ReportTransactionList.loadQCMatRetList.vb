@@ -28,7 +28,7 @@ Partial Public Class ReportTransactionList
             tmprst.CursorLocation = CursorLocationEnum.adUseClient
             sSQL = "select top 1 p1 from master1 " & _
                 " where mastertype=51 and code =" & CompanyConfig.GeneralDetails.TagSeriesGroup & " "
-            tmprst = ExecQuery.RunSqlQueryReturn(sSQL, 1)
+            tmprst = QueryExecutor.RunSqlQueryReturn(sSQL, 1)
             If tmprst.RecordCount > 0 Then
                 ' p1 is pasted straight into "seriescode in (...)", so it must hold a
                 ' comma-separated list of series codes.
@@ -136,7 +136,7 @@ Partial Public Class ReportTransactionList
         End If
 
         rst = New Recordset
-        rst = ExecQuery.RunSqlQueryReturn(sSQL, 1)
+        rst = QueryExecutor.RunSqlQueryReturn(sSQL, 1)
         PopulateReportFiltersTitle(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
         Lbl_Header4.Text = "Series Name : " & ReportFilters.Item(0)

@@ -32,7 +32,7 @@ Partial Public Class ReportTransactionList
             ' comma-separated list of series codes.
             Dim Str As String = "select top 1 p1 from master1  where mastertype=51 and code =" & CompanySettings.GeneralDetails.TagSeriesGroup & " "
 
-            tmpRs = QueryExec.RunSqlQueryReturn(Str, 1)
+            tmpRs = QueryExecutor.RunSqlQueryReturn(Str, 1)
             If tmpRs.RecordCount > 0 Then
                 tmpSeriesCode = tmpRs.Fields("p1").Value
             End If
@@ -191,7 +191,7 @@ Partial Public Class ReportTransactionList
         End If
 
         Reader = New ADODB.Recordset
-        Reader = QueryExec.RunSqlQueryReturn(SqlStr, 1)
+        Reader = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
         i = 0
 
         '\\Update REcored
@@ -345,7 +345,7 @@ Partial Public Class ReportTransactionList
                 End If
                 Dim tmpRs As New ADODB.Recordset
 
-                tmpRs = QueryExec.RunSqlQueryReturn(tmpParaCmnd, 1)
+                tmpRs = QueryExecutor.RunSqlQueryReturn(tmpParaCmnd, 1)
                 Dim tmpname As Object
                 Dim tmpin As Object
 
@@ -375,7 +375,7 @@ Partial Public Class ReportTransactionList
                     ParaSqlStr = ParaSqlStr & " and dated >= " & (StrDtIPDBFormat(CDate(ReportFilters(1)), 0, False)) & "  and dated <= " & (StrDtIPDBFormat(CDate(ReportFilters(2)), 0, False)) & " "
 
                     Dim tmpParaRs As New ADODB.Recordset
-                    tmpParaRs = QueryExec.RunSqlQueryReturn(ParaSqlStr, 1)
+                    tmpParaRs = QueryExecutor.RunSqlQueryReturn(ParaSqlStr, 1)
 
                     ' The green caption row is added only when details exist, so items without
                     ' parameters add no extra rows.

@@ -33,7 +33,7 @@ Partial Public Class ReportTransactionList
             Dim rs2 As New ADODB.Recordset
             rs2.CursorLocation = ADODB.CursorLocationEnum.adUseClient
             Dim strSQLQuery As String = "select top 1 p1 from master1  where mastertype=51 and code =" & CompanySettings.GeneralDetails.TagSeriesGroup & " "
-            rs2 = DbQuery.RunSqlQueryReturn(strSQLQuery, 1)
+            rs2 = QueryExecutor.RunSqlQueryReturn(strSQLQuery, 1)
             If rs2.RecordCount > 0 Then
                 ' p1 is placed unchanged inside an IN (...) list, so it must read as a SQL value
                 ' list.
@@ -105,7 +105,7 @@ Partial Public Class ReportTransactionList
                     strsql = strsql & " and seriescode in (" & mseries & ") "
                 End If
             Else
-                strsql = strsql & " and seriescode = " & MasterNames.MasterSeriesName2Code(CStr(ReportFilters(0)), 5) & "  "
+                strsql = strsql & " and seriescode = " & MasterData.MasterSeriesName2Code(CStr(ReportFilters(0)), 5) & "  "
             End If
 
             strsql = strsql & " and dated >= " & SqlDate(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & SqlDate(CDate(ReportFilters(2)), 0, False) & " "
@@ -128,7 +128,7 @@ Partial Public Class ReportTransactionList
                     strsql = strsql & " and seriescode in (" & mseries & ") "
                 End If
             Else
-                strsql = strsql & " and seriescode = " & MasterNames.MasterSeriesName2Code(CStr(ReportFilters(0)), 5) & "  "
+                strsql = strsql & " and seriescode = " & MasterData.MasterSeriesName2Code(CStr(ReportFilters(0)), 5) & "  "
             End If
 
             strsql = strsql & " and dated >= " & SqlDate(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & SqlDate(CDate(ReportFilters(2)), 0, False) & " "
@@ -137,7 +137,7 @@ Partial Public Class ReportTransactionList
         End If
         Dim PRS As New ADODB.Recordset
 
-        PRS = DbQuery.RunSqlQueryReturn(strsql, 1)
+        PRS = QueryExecutor.RunSqlQueryReturn(strsql, 1)
 
         ReportFooterSettings(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
@@ -187,7 +187,7 @@ Partial Public Class ReportTransactionList
 
                 mrow = mrow + 1
 
-                istr(mrow) = MasterNames.MasterCode2Name(PRS.Fields("SeriesCode").Value)
+                istr(mrow) = MasterData.MasterCode2Name(PRS.Fields("SeriesCode").Value)
                 mrow = mrow + 1
 
                 istr(mrow) = Trim(PRS.Fields("vchno").Value)

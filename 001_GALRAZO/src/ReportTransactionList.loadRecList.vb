@@ -31,7 +31,7 @@ Partial Public Class ReportTransactionList
             Rs1.CursorLocation = ADODB.CursorLocationEnum.adUseClient
             Dim Act As String
             Act = "select top 1 p1 from master1  where mastertype=51 and code =" & CompanyConfig.GeneralDetails.TagSeriesGroup & " "
-            Rs1 = QueryExec.RunSqlQueryReturn(Act, 1)
+            Rs1 = QueryExecutor.RunSqlQueryReturn(Act, 1)
             If Rs1.RecordCount > 0 Then
                 TagSeriesGroup = Rs1.Fields("p1").Value
             End If
@@ -442,7 +442,7 @@ Partial Public Class ReportTransactionList
             rsTmp4 = AccountingVoucherUDT.RunParamQuery(q4, New Object() {CStr(ReportFilters(5))})
         Else
             q4 = q4 & "  group by vchcode ) as v  "
-            rsTmp4 = QueryExec.RunSqlQueryReturn(q4, 1)
+            rsTmp4 = QueryExecutor.RunSqlQueryReturn(q4, 1)
         End If
         If rsTmp4.RecordCount > 0 Then
             tTotalEntry = rsTmp4.Fields("entryno").Value
@@ -479,7 +479,7 @@ Partial Public Class ReportTransactionList
         ' new voucher.
         OldRecord = "99999999999.99"
         rsTmp3 = New ADODB.Recordset
-        rsTmp3 = QueryExec.RunSqlQueryReturn(q6, 1)
+        rsTmp3 = QueryExecutor.RunSqlQueryReturn(q6, 1)
         Lbl_Header4.Text = "Series Name : " & ReportFilters(0)
         If AppGlobals.Comp_CompanyDateType = CompanyDateType_AD Then
             Lbl_Header5.Text = "From : " & Date2StrAD(CDate(ReportFilters(1))) & " To : " & Date2StrAD(CDate(ReportFilters(2)))
@@ -511,7 +511,7 @@ Partial Public Class ReportTransactionList
                     Dim rsTmpNR As New ADODB.Recordset, Nq As String
                     Nq = "select narration1 from tran1 "
                     Nq = Nq & " where  vchcode=" & prevvchselected
-                    rsTmpNR = QueryExec.RunSqlQueryReturn(Nq, 1)
+                    rsTmpNR = QueryExecutor.RunSqlQueryReturn(Nq, 1)
                     Dim tmpsort1 As Long
                     tmpsort1 = 0
                     Do While Not rsTmpNR.EOF
@@ -543,7 +543,7 @@ Partial Public Class ReportTransactionList
                     Dim tmpsort2 As Long
                     tmpsort2 = 0
                     rsTmpNR = New ADODB.Recordset
-                    rsTmpNR = QueryExec.RunSqlQueryReturn(Nq, 1)
+                    rsTmpNR = QueryExecutor.RunSqlQueryReturn(Nq, 1)
                     Do While Not rsTmpNR.EOF
                         DataLst(0) = ""
                         DataLst(1) = ""
@@ -624,7 +624,7 @@ Partial Public Class ReportTransactionList
             If rsTmp3.Fields("Amount").Value >= 0 Then
                 DataLst(Tmpamt) = ""
                 Tmpamt = Tmpamt + 1
-                DataLst(Tmpamt) = CurrFormat(rsTmp3.Fields("Amount").Value, CurrencyConfig.CurrencyDecimalPlace)
+                DataLst(Tmpamt) = CurrFormat(rsTmp3.Fields("Amount").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                 ' Footer totals share the column index of the cell. Only a blank slot is seeded
                 ' with 0; a value already there is added to. The running total is kept as a string
                 ' rounded to 2 decimals and parsed back on every row, whatever
@@ -636,7 +636,7 @@ Partial Public Class ReportTransactionList
 
                 Tmpamt = Tmpamt + 1
             ElseIf rsTmp3.Fields("Amount").Value < 0 Then
-                DataLst(Tmpamt) = CurrFormat(rsTmp3.Fields("Amount").Value * -1, CurrencyConfig.CurrencyDecimalPlace)
+                DataLst(Tmpamt) = CurrFormat(rsTmp3.Fields("Amount").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                 If Len(Trim(Throw_Total_Footer(Tmpamt))) = 0 Then
                     Throw_Total_Footer(Tmpamt) = 0
                 End If
@@ -654,7 +654,7 @@ Partial Public Class ReportTransactionList
                 ' once for each row.
                 qy = "select * from vchotherinfo where vchcode=" & rsTmp3.Fields("vchcode").Value & ""
                 Dim rsOptInfo As New ADODB.Recordset
-                rsOptInfo = QueryExec.RunSqlQueryReturn(qy, 1)
+                rsOptInfo = QueryExecutor.RunSqlQueryReturn(qy, 1)
                 If rsOptInfo.RecordCount > 0 Then
                     DataLst(Tmpamt) = rsOptInfo.Fields("op1").Value
                     Tmpamt = Tmpamt + 1
@@ -722,7 +722,7 @@ Partial Public Class ReportTransactionList
             Dim tmpsort1 As Long
             tmpsort1 = 0
             rsTmpNR = New ADODB.Recordset
-            rsTmpNR = QueryExec.RunSqlQueryReturn(Nq, 1)
+            rsTmpNR = QueryExecutor.RunSqlQueryReturn(Nq, 1)
             Do While Not rsTmpNR.EOF
                 DataLst(0) = ""
                 DataLst(1) = ""
@@ -749,7 +749,7 @@ Partial Public Class ReportTransactionList
             Dim tmpsort2 As Long
             tmpsort2 = 0
             rsTmpNR = New ADODB.Recordset
-            rsTmpNR = QueryExec.RunSqlQueryReturn(Nq, 1)
+            rsTmpNR = QueryExecutor.RunSqlQueryReturn(Nq, 1)
             Do While Not rsTmpNR.EOF
                 DataLst(0) = ""
                 DataLst(1) = ""

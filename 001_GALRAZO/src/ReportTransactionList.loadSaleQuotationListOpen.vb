@@ -89,7 +89,7 @@ Partial Public Class ReportTransactionList
             sql += "  group by vchcode  ) as v  "
 
             Dim n1 As New ADODB.Recordset
-            n1 = gconn.RunSqlQueryReturn(sql, 1)
+            n1 = QueryExecutor.RunSqlQueryReturn(sql, 1)
             ' With no rows, reccnt stays 0.
             If n1.RecordCount > 0 Then
                 reccnt = n1.Fields("entryno").Value
@@ -126,7 +126,7 @@ Partial Public Class ReportTransactionList
             sql += "  order by dated,vchno,vchcode "
 
             Dim n As New ADODB.Recordset
-            n = gconn.RunSqlQueryReturn(sql, 1)
+            n = QueryExecutor.RunSqlQueryReturn(sql, 1)
 
 
             Dim oldvchcode As String
@@ -258,7 +258,7 @@ Partial Public Class ReportTransactionList
                         Throw_Total_Footer(Total) = roundNumer(CDbl(Throw_Total_Footer(Total)) + CDbl(n.Fields.Item("qty").Value * -1), 2)
                         Total = Total + 1
                     End If
-                    Readings(Total) = gmaster.MasterCode2Name(n.Fields.Item("unit").Value)
+                    Readings(Total) = MasterData.MasterCode2Name(n.Fields.Item("unit").Value)
                     Total = Total + 1
 
                     If ReportFilters(5) = "Y" Then
@@ -267,7 +267,7 @@ Partial Public Class ReportTransactionList
                         ' quantity.
                         Readings(Total) = roundNumer(n.Fields.Item("price").Value, gCompany.ItemPriceDecimal)
                         Total = Total + 1
-                        Readings(Total) = roundNumer(n.Fields.Item("amount").Value, gcurrency.CurrencyDecimalPlace)
+                        Readings(Total) = roundNumer(n.Fields.Item("amount").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(Total))) = 0 Then Throw_Total_Footer(Total) = 0
                         Throw_Total_Footer(Total) = roundNumer(CDbl(Throw_Total_Footer(Total)) + CDbl(n.Fields.Item("amount").Value), 2)
                         Total = Total + 1
@@ -291,14 +291,14 @@ Partial Public Class ReportTransactionList
                         ' When the group's ParameterConfigType is 0, the config stored under item
                         ' group -1 is read. Otherwise the config of the item's parent group is
                         ' read.
-                        ipc = gMasterConfig.LoadItemGrpMaster(gmaster.MasterCode2ParGrpCode(n.Fields("mastercode1").Value))
+                        ipc = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(n.Fields("mastercode1").Value))
                         If ipc.ParameterConfigType = 0 Then
                             sqlit = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
                         Else
                             sqlit = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & n.Fields("mastercode1").Value & ")"
                         End If
                         Dim pm1 As New ADODB.Recordset
-                        pm1 = gconn.RunSqlQueryReturn(sqlit, 1)
+                        pm1 = QueryExecutor.RunSqlQueryReturn(sqlit, 1)
                         ' Each parameterconfig row produces its own heading and detail block for
                         ' this item line.
                         While (pm1.EOF = False)
@@ -321,7 +321,7 @@ Partial Public Class ReportTransactionList
                             sqlQuery = sqlQuery & " and dated >= " & funcFormatDateQueryWise(CDate(ReportFilters(0)), 0, False) & "  and dated <= " & funcFormatDateQueryWise(CDate(ReportFilters(1)), 0, False) & " "
 
                             Dim n11 As New ADODB.Recordset
-                            n11 = gconn.RunSqlQueryReturn(sqlQuery, 1)
+                            n11 = QueryExecutor.RunSqlQueryReturn(sqlQuery, 1)
                             ' The green heading row is added only when detail rows exist, so items
                             ' without details add nothing.
                             If (n11.RecordCount > 0) Then
@@ -371,66 +371,66 @@ Partial Public Class ReportTransactionList
                                     If n11.Fields("mainqty").Value >= 0 Then
                                         'fetch label of parameters
                                         If NumberofParam = 1 Then
-                                            Readings(Total) = "P1(" & pm1.Fields("p1").Value & ")" + " : " + gmaster.MasterParameterCode2Name(n11.Fields.Item("para1").Value) _
+                                            Readings(Total) = "P1(" & pm1.Fields("p1").Value & ")" + " : " + MasterData.MasterParameterCode2Name(n11.Fields.Item("para1").Value) _
                               & " , Qty : " & roundNumer(n11.Fields.Item("mainqty").Value, 2) & "(" & n11.Fields("munit").Value & ")"
                                             Total = Total + 1
                                         ElseIf NumberofParam = 2 Then
-                                            Readings(Total) = "P1(" & pm1.Fields("p1").Value & ")" + " : " + gmaster.MasterParameterCode2Name(n11.Fields.Item("para1").Value) _
-                              & " , P2(" & pm1.Fields("p2").Value & ")" + " : " + gmaster.MasterParameterCode2Name(n11.Fields.Item("para2").Value) _
+                                            Readings(Total) = "P1(" & pm1.Fields("p1").Value & ")" + " : " + MasterData.MasterParameterCode2Name(n11.Fields.Item("para1").Value) _
+                              & " , P2(" & pm1.Fields("p2").Value & ")" + " : " + MasterData.MasterParameterCode2Name(n11.Fields.Item("para2").Value) _
                               & " , Qty : " & roundNumer(n11.Fields.Item("mainqty").Value, 2) & "(" & n11.Fields("munit").Value & ")"
                                             Total = Total + 1
                                         ElseIf NumberofParam = 3 Then
-                                            Readings(Total) = "P1(" & pm1.Fields("p1").Value & ")" + " : " + gmaster.MasterParameterCode2Name(n11.Fields.Item("para1").Value) _
-                              & " , P2(" & pm1.Fields("p2").Value & ")" + " : " + gmaster.MasterParameterCode2Name(n11.Fields.Item("para2").Value) _
-                              & " , P3(" & pm1.Fields("p3").Value & ")" + " : " + gmaster.MasterParameterCode2Name(n11.Fields.Item("para3").Value) _
+                                            Readings(Total) = "P1(" & pm1.Fields("p1").Value & ")" + " : " + MasterData.MasterParameterCode2Name(n11.Fields.Item("para1").Value) _
+                              & " , P2(" & pm1.Fields("p2").Value & ")" + " : " + MasterData.MasterParameterCode2Name(n11.Fields.Item("para2").Value) _
+                              & " , P3(" & pm1.Fields("p3").Value & ")" + " : " + MasterData.MasterParameterCode2Name(n11.Fields.Item("para3").Value) _
                               & " , Qty : " & roundNumer(n11.Fields.Item("mainqty").Value, 2) & "(" & n11.Fields("munit").Value & ")"
                                             Total = Total + 1
                                         ElseIf NumberofParam = 4 Then
-                                            Readings(Total) = "P1(" & pm1.Fields("p1").Value & ")" + " : " + gmaster.MasterParameterCode2Name(n11.Fields.Item("para1").Value) _
-                              & " , P2(" & pm1.Fields("p2").Value & ")" + " : " + gmaster.MasterParameterCode2Name(n11.Fields.Item("para2").Value) _
-                              & " , P3(" & pm1.Fields("p3").Value & ")" + " : " + gmaster.MasterParameterCode2Name(n11.Fields.Item("para3").Value) _
-                              & " , P4(" & pm1.Fields("p4").Value & ")" + " : " + gmaster.MasterParameterCode2Name(n11.Fields.Item("para4").Value) _
+                                            Readings(Total) = "P1(" & pm1.Fields("p1").Value & ")" + " : " + MasterData.MasterParameterCode2Name(n11.Fields.Item("para1").Value) _
+                              & " , P2(" & pm1.Fields("p2").Value & ")" + " : " + MasterData.MasterParameterCode2Name(n11.Fields.Item("para2").Value) _
+                              & " , P3(" & pm1.Fields("p3").Value & ")" + " : " + MasterData.MasterParameterCode2Name(n11.Fields.Item("para3").Value) _
+                              & " , P4(" & pm1.Fields("p4").Value & ")" + " : " + MasterData.MasterParameterCode2Name(n11.Fields.Item("para4").Value) _
                               & " , Qty : " & roundNumer(n11.Fields.Item("mainqty").Value, 2) & "(" & n11.Fields("munit").Value & ")"
                                             Total = Total + 1
                                         ElseIf NumberofParam = 5 Then
-                                            Readings(Total) = "P1(" & pm1.Fields("p1").Value & ")" + " : " + gmaster.MasterParameterCode2Name(n11.Fields.Item("para1").Value) _
-                              & " , P2(" & pm1.Fields("p2").Value & ")" + " : " + gmaster.MasterParameterCode2Name(n11.Fields.Item("para2").Value) _
-                              & " , P3(" & pm1.Fields("p3").Value & ")" + " : " + gmaster.MasterParameterCode2Name(n11.Fields.Item("para3").Value) _
-                              & " , P4(" & pm1.Fields("p4").Value & ")" + " : " + gmaster.MasterParameterCode2Name(n11.Fields.Item("para4").Value) _
-                              & " , P5(" & pm1.Fields("p5").Value & ")" + " : " + gmaster.MasterParameterCode2Name(n11.Fields.Item("para5").Value) _
+                                            Readings(Total) = "P1(" & pm1.Fields("p1").Value & ")" + " : " + MasterData.MasterParameterCode2Name(n11.Fields.Item("para1").Value) _
+                              & " , P2(" & pm1.Fields("p2").Value & ")" + " : " + MasterData.MasterParameterCode2Name(n11.Fields.Item("para2").Value) _
+                              & " , P3(" & pm1.Fields("p3").Value & ")" + " : " + MasterData.MasterParameterCode2Name(n11.Fields.Item("para3").Value) _
+                              & " , P4(" & pm1.Fields("p4").Value & ")" + " : " + MasterData.MasterParameterCode2Name(n11.Fields.Item("para4").Value) _
+                              & " , P5(" & pm1.Fields("p5").Value & ")" + " : " + MasterData.MasterParameterCode2Name(n11.Fields.Item("para5").Value) _
                               & " , Qty : " & roundNumer(n11.Fields.Item("mainqty").Value, 2) & "(" & n11.Fields("munit").Value & ")"
                                             Total = Total + 1
                                         End If
                                     Else
                                         'fetch label of parameters
                                         If NumberofParam = 1 Then
-                                            Readings(Total) = "P1(" & pm1.Fields("p1").Value & ")" + " : " + gmaster.MasterParameterCode2Name(n11.Fields.Item("para1").Value) _
+                                            Readings(Total) = "P1(" & pm1.Fields("p1").Value & ")" + " : " + MasterData.MasterParameterCode2Name(n11.Fields.Item("para1").Value) _
                               & " , Qty : " & roundNumer(n11.Fields.Item("mainqty").Value * -1, 2) & "(" & n11.Fields("munit").Value & ")"
                                             Total = Total + 1
                                         ElseIf NumberofParam = 2 Then
-                                            Readings(Total) = "P1(" & pm1.Fields("p1").Value & ")" + " : " + gmaster.MasterParameterCode2Name(n11.Fields.Item("para1").Value) _
-                              & " , P2(" & pm1.Fields("p2").Value & ")" + " : " + gmaster.MasterParameterCode2Name(n11.Fields.Item("para2").Value) _
+                                            Readings(Total) = "P1(" & pm1.Fields("p1").Value & ")" + " : " + MasterData.MasterParameterCode2Name(n11.Fields.Item("para1").Value) _
+                              & " , P2(" & pm1.Fields("p2").Value & ")" + " : " + MasterData.MasterParameterCode2Name(n11.Fields.Item("para2").Value) _
                               & " , Qty : " & roundNumer(n11.Fields.Item("mainqty").Value * -1, 2) & "(" & n11.Fields("munit").Value & ")"
                                             Total = Total + 1
                                         ElseIf NumberofParam = 3 Then
-                                            Readings(Total) = "P1(" & pm1.Fields("p1").Value & ")" + " : " + gmaster.MasterParameterCode2Name(n11.Fields.Item("para1").Value) _
-                              & " , P2(" & pm1.Fields("p2").Value & ")" + " : " + gmaster.MasterParameterCode2Name(n11.Fields.Item("para2").Value) _
-                              & " , P3(" & pm1.Fields("p3").Value & ")" + " : " + gmaster.MasterParameterCode2Name(n11.Fields.Item("para3").Value) _
+                                            Readings(Total) = "P1(" & pm1.Fields("p1").Value & ")" + " : " + MasterData.MasterParameterCode2Name(n11.Fields.Item("para1").Value) _
+                              & " , P2(" & pm1.Fields("p2").Value & ")" + " : " + MasterData.MasterParameterCode2Name(n11.Fields.Item("para2").Value) _
+                              & " , P3(" & pm1.Fields("p3").Value & ")" + " : " + MasterData.MasterParameterCode2Name(n11.Fields.Item("para3").Value) _
                               & " , Qty : " & roundNumer(n11.Fields.Item("mainqty").Value * -1, 2) & "(" & n11.Fields("munit").Value & ")"
                                             Total = Total + 1
                                         ElseIf NumberofParam = 4 Then
-                                            Readings(Total) = "P1(" & pm1.Fields("p1").Value & ")" + " : " + gmaster.MasterParameterCode2Name(n11.Fields.Item("para1").Value) _
-                              & " , P2(" & pm1.Fields("p2").Value & ")" + " : " + gmaster.MasterParameterCode2Name(n11.Fields.Item("para2").Value) _
-                              & " , P3(" & pm1.Fields("p3").Value & ")" + " : " + gmaster.MasterParameterCode2Name(n11.Fields.Item("para3").Value) _
-                              & " , P4(" & pm1.Fields("p4").Value & ")" + " : " + gmaster.MasterParameterCode2Name(n11.Fields.Item("para4").Value) _
+                                            Readings(Total) = "P1(" & pm1.Fields("p1").Value & ")" + " : " + MasterData.MasterParameterCode2Name(n11.Fields.Item("para1").Value) _
+                              & " , P2(" & pm1.Fields("p2").Value & ")" + " : " + MasterData.MasterParameterCode2Name(n11.Fields.Item("para2").Value) _
+                              & " , P3(" & pm1.Fields("p3").Value & ")" + " : " + MasterData.MasterParameterCode2Name(n11.Fields.Item("para3").Value) _
+                              & " , P4(" & pm1.Fields("p4").Value & ")" + " : " + MasterData.MasterParameterCode2Name(n11.Fields.Item("para4").Value) _
                               & " , Qty : " & roundNumer(n11.Fields.Item("mainqty").Value * -1, 2) & "(" & n11.Fields("munit").Value & ")"
                                             Total = Total + 1
                                         ElseIf NumberofParam = 5 Then
-                                            Readings(Total) = "P1(" & pm1.Fields("p1").Value & ")" + " : " + gmaster.MasterParameterCode2Name(n11.Fields.Item("para1").Value) _
-                              & " , P2(" & pm1.Fields("p2").Value & ")" + " : " + gmaster.MasterParameterCode2Name(n11.Fields.Item("para2").Value) _
-                              & " , P3(" & pm1.Fields("p3").Value & ")" + " : " + gmaster.MasterParameterCode2Name(n11.Fields.Item("para3").Value) _
-                              & " , P4(" & pm1.Fields("p4").Value & ")" + " : " + gmaster.MasterParameterCode2Name(n11.Fields.Item("para4").Value) _
-                              & " , P5(" & pm1.Fields("p5").Value & ")" + " : " + gmaster.MasterParameterCode2Name(n11.Fields.Item("para5").Value) _
+                                            Readings(Total) = "P1(" & pm1.Fields("p1").Value & ")" + " : " + MasterData.MasterParameterCode2Name(n11.Fields.Item("para1").Value) _
+                              & " , P2(" & pm1.Fields("p2").Value & ")" + " : " + MasterData.MasterParameterCode2Name(n11.Fields.Item("para2").Value) _
+                              & " , P3(" & pm1.Fields("p3").Value & ")" + " : " + MasterData.MasterParameterCode2Name(n11.Fields.Item("para3").Value) _
+                              & " , P4(" & pm1.Fields("p4").Value & ")" + " : " + MasterData.MasterParameterCode2Name(n11.Fields.Item("para4").Value) _
+                              & " , P5(" & pm1.Fields("p5").Value & ")" + " : " + MasterData.MasterParameterCode2Name(n11.Fields.Item("para5").Value) _
                               & " , Qty : " & roundNumer(n11.Fields.Item("mainqty").Value * -1, 2) & "(" & n11.Fields("munit").Value & ")"
                                             Total = Total + 1
                                         End If

@@ -30,7 +30,7 @@ Partial Public Class ReportTransactionList
             oRs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
             ' The query returns at most one row. RecordCount is checked so an empty result keeps
             ' "-1".
-            oRs = objExecuteQuery.RunSqlQueryReturn("select top 1 p1 from master1  where mastertype=51 and code =" & objCompany.GeneralDetails.TagSeriesGroup & " ", 1)
+            oRs = QueryExecutor.RunSqlQueryReturn("select top 1 p1 from master1  where mastertype=51 and code =" & objCompany.GeneralDetails.TagSeriesGroup & " ", 1)
             If oRs.RecordCount > 0 Then
                 ComGstNo = oRs.Fields("p1").Value
             End If
@@ -64,7 +64,7 @@ Partial Public Class ReportTransactionList
             ' tmpvchseriesoptionalfld is a class field, so the caption step below can read it. It
             ' is loaded only for a single series. With "--All Series--" the columns use the fixed
             ' headings Op1 to Op20 instead.
-            tmpvchseriesoptionalfld = objVoucherConfig.LoadVoucherSeriesConfig(objMasterService.MasterSeriesName2Code(ReportFilters(0), 5), "OptionalWindow", 0)
+            tmpvchseriesoptionalfld = Configuration.LoadVoucherSeriesConfig(MasterData.MasterSeriesName2Code(ReportFilters(0), 5), "OptionalWindow", 0)
             If tmpvchseriesoptionalfld.OptFld = 1 Then
                 opfld1 = True
             ElseIf tmpvchseriesoptionalfld.OptFld = 2 Then
@@ -448,7 +448,7 @@ Partial Public Class ReportTransactionList
         tmpsql = tmpsql & " and dated >= " & GetSysFormatDate(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & GetSysFormatDate(CDate(ReportFilters(2)), 0, False) & " "
         tmpsql = tmpsql & " group by dated,vchcode,vchno,seriescode,cancelled) as v"
         Dim rptRs As New Recordset
-        rptRs = objExecuteQuery.RunSqlQueryReturn(tmpsql, 1)
+        rptRs = QueryExecutor.RunSqlQueryReturn(tmpsql, 1)
         If rptRs.RecordCount > 0 Then tmpentryno = rptRs.Fields("entryno").Value
 
         ' This builds one row per voucher. MAX over IIF(...) picks the mastercode2 of lines below
@@ -483,7 +483,7 @@ Partial Public Class ReportTransactionList
 
         Dim rsEntry As New ADODB.Recordset
         Dim rsentry1 As New ADODB.Recordset
-        rsEntry = objExecuteQuery.RunSqlQueryReturn(sqlstringnew, 1)
+        rsEntry = QueryExecutor.RunSqlQueryReturn(sqlstringnew, 1)
         tmpcounter = 1
         MastList.BeginUpdate()
 
@@ -527,7 +527,7 @@ Partial Public Class ReportTransactionList
                         sqlString = sqlString & " and seriescode in (" & ComGstNo & ") "
                     End If
                 Else
-                    sqlString = sqlString & " and seriescode = " & objMasterService.MasterSeriesName2Code(ReportFilters(0), 5) & "  "
+                    sqlString = sqlString & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(0), 5) & "  "
                 End If
                 ' srno up to 1000 selects the item lines. Lines at 1001 and above only supply gmc.
                 sqlString = sqlString & " and dated >= " & GetSysFormatDate(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & GetSysFormatDate(CDate(ReportFilters(2)), 0, False) & " and srno<=1000 "
@@ -536,7 +536,7 @@ Partial Public Class ReportTransactionList
                 sqlString = sqlString & "  group by vchcode ,SeriesCode ,dated ,vchcode,srno , vchno,mastercode1 order by dated,vchno,vchcode,srno "
 
                 Dim rsItem As New Recordset
-                rsItem = objExecuteQuery.RunSqlQueryReturn(sqlString, 1)
+                rsItem = QueryExecutor.RunSqlQueryReturn(sqlString, 1)
                 Dim number As String = ""
 
                 Dim Invnumber As String = ""
@@ -549,11 +549,11 @@ Partial Public Class ReportTransactionList
                     ' process group through mastertype 206. Only the first matching row is used.
                     ' The lookup depends only on vchcode, so every line of a voucher gets the same
                     ' value.
-                    rsConsPurc = objExecuteQuery.RunSqlQueryReturn("select vchno,(select parentgrp from master1 as m where m.mastertype=206 and m.code= v.v4) as processgrp from vchitemref as v where v.method=1 and v.refcode in(Select refcode from vchitemref where method=2 and vchtype=" & 5 & " and vchcode=" & rsItem.Fields("vchcode").Value & ")", 1)
+                    rsConsPurc = QueryExecutor.RunSqlQueryReturn("select vchno,(select parentgrp from master1 as m where m.mastertype=206 and m.code= v.v4) as processgrp from vchitemref as v where v.method=1 and v.refcode in(Select refcode from vchitemref where method=2 and vchtype=" & 5 & " and vchcode=" & rsItem.Fields("vchcode").Value & ")", 1)
                     If rsConsPurc.RecordCount > 0 Then
                         Invnumber = Trim(rsConsPurc.Fields("vchno").Value)
                         If IsDBNull(rsConsPurc.Fields("processgrp").Value) = False Then
-                            procgr = objMasterService.MasterCode2Name(rsConsPurc.Fields("processgrp").Value)
+                            procgr = MasterData.MasterCode2Name(rsConsPurc.Fields("processgrp").Value)
                         End If
                     End If
 
@@ -694,12 +694,12 @@ Partial Public Class ReportTransactionList
                         If ReportFilters(4) = "Y" Then
                             If IsDBNull(rsItem.Fields("gamt").Value) = False Then
                                 If rsItem.Fields("gamt").Value >= 0 Then
-                                    Vchdata(tmpinc) = RoundAmount(rsItem.Fields("gamt").Value, objCurrencySettings.CurrencyDecimalPlace)
+                                    Vchdata(tmpinc) = RoundAmount(rsItem.Fields("gamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(tmpinc))) = 0 Then Throw_Total_Footer(tmpinc) = 0
                                     Throw_Total_Footer(tmpinc) = RoundAmount(CDbl(Throw_Total_Footer(tmpinc)) + CDbl(rsItem.Fields("gamt").Value), 2)
                                     tmpinc += 1
                                 Else
-                                    Vchdata(tmpinc) = RoundAmount(rsItem.Fields("gamt").Value * -1, objCurrencySettings.CurrencyDecimalPlace)
+                                    Vchdata(tmpinc) = RoundAmount(rsItem.Fields("gamt").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(tmpinc))) = 0 Then Throw_Total_Footer(tmpinc) = 0
                                     Throw_Total_Footer(tmpinc) = RoundAmount(CDbl(Throw_Total_Footer(tmpinc)) + CDbl(rsItem.Fields("gamt").Value * -1), 2)
                                     tmpinc += 1
@@ -721,47 +721,47 @@ Partial Public Class ReportTransactionList
                         If ReportFilters(11) = "Y" Then
                             Sql = "select * from vchotherinfo where vchcode=" & rsItem.Fields("vchcode").Value & ""
                             Dim rsOpFld As New ADODB.Recordset
-                            rsOpFld = objExecuteQuery.RunSqlQueryReturn(Sql, 1)
+                            rsOpFld = QueryExecutor.RunSqlQueryReturn(Sql, 1)
                             If rsOpFld.RecordCount > 0 Then
-                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op1").Value)
+                                Vchdata(tmpinc) = MasterData.MasterOptFldCode2Name(rsOpFld.Fields("op1").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op2").Value)
+                                Vchdata(tmpinc) = MasterData.MasterOptFldCode2Name(rsOpFld.Fields("op2").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op3").Value)
+                                Vchdata(tmpinc) = MasterData.MasterOptFldCode2Name(rsOpFld.Fields("op3").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op4").Value)
+                                Vchdata(tmpinc) = MasterData.MasterOptFldCode2Name(rsOpFld.Fields("op4").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op5").Value)
+                                Vchdata(tmpinc) = MasterData.MasterOptFldCode2Name(rsOpFld.Fields("op5").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op6").Value)
+                                Vchdata(tmpinc) = MasterData.MasterOptFldCode2Name(rsOpFld.Fields("op6").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op7").Value)
+                                Vchdata(tmpinc) = MasterData.MasterOptFldCode2Name(rsOpFld.Fields("op7").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op8").Value)
+                                Vchdata(tmpinc) = MasterData.MasterOptFldCode2Name(rsOpFld.Fields("op8").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op9").Value)
+                                Vchdata(tmpinc) = MasterData.MasterOptFldCode2Name(rsOpFld.Fields("op9").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op10").Value)
+                                Vchdata(tmpinc) = MasterData.MasterOptFldCode2Name(rsOpFld.Fields("op10").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op11").Value)
+                                Vchdata(tmpinc) = MasterData.MasterOptFldCode2Name(rsOpFld.Fields("op11").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op12").Value)
+                                Vchdata(tmpinc) = MasterData.MasterOptFldCode2Name(rsOpFld.Fields("op12").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op13").Value)
+                                Vchdata(tmpinc) = MasterData.MasterOptFldCode2Name(rsOpFld.Fields("op13").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op14").Value)
+                                Vchdata(tmpinc) = MasterData.MasterOptFldCode2Name(rsOpFld.Fields("op14").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op15").Value)
+                                Vchdata(tmpinc) = MasterData.MasterOptFldCode2Name(rsOpFld.Fields("op15").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op16").Value)
+                                Vchdata(tmpinc) = MasterData.MasterOptFldCode2Name(rsOpFld.Fields("op16").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op17").Value)
+                                Vchdata(tmpinc) = MasterData.MasterOptFldCode2Name(rsOpFld.Fields("op17").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op18").Value)
+                                Vchdata(tmpinc) = MasterData.MasterOptFldCode2Name(rsOpFld.Fields("op18").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op19").Value)
+                                Vchdata(tmpinc) = MasterData.MasterOptFldCode2Name(rsOpFld.Fields("op19").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op20").Value)
+                                Vchdata(tmpinc) = MasterData.MasterOptFldCode2Name(rsOpFld.Fields("op20").Value)
                                 tmpinc = tmpinc + 1
                             End If
                         End If
@@ -822,12 +822,12 @@ Partial Public Class ReportTransactionList
                         If ReportFilters(4) = "Y" Then
                             If IsDBNull(rsItem.Fields("gamt").Value) = False Then
                                 If rsItem.Fields("gamt").Value >= 0 Then
-                                    Vchdata(tmpinc) = RoundAmount(rsItem.Fields("gamt").Value, objCurrencySettings.CurrencyDecimalPlace)
+                                    Vchdata(tmpinc) = RoundAmount(rsItem.Fields("gamt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(tmpinc))) = 0 Then Throw_Total_Footer(tmpinc) = 0
                                     Throw_Total_Footer(tmpinc) = RoundAmount(CDbl(Throw_Total_Footer(tmpinc)) + CDbl(rsItem.Fields("gamt").Value), 2)
                                     tmpinc += 1
                                 Else
-                                    Vchdata(tmpinc) = RoundAmount(rsItem.Fields("gamt").Value * -1, objCurrencySettings.CurrencyDecimalPlace)
+                                    Vchdata(tmpinc) = RoundAmount(rsItem.Fields("gamt").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(tmpinc))) = 0 Then Throw_Total_Footer(tmpinc) = 0
                                     Throw_Total_Footer(tmpinc) = RoundAmount(CDbl(Throw_Total_Footer(tmpinc)) + CDbl(rsItem.Fields("gamt").Value * -1), 2)
                                     tmpinc += 1
@@ -845,47 +845,47 @@ Partial Public Class ReportTransactionList
                         If ReportFilters(11) = "Y" Then
                             Sql = "select * from vchotherinfo where vchcode=" & rsItem.Fields("vchcode").Value & ""
                             Dim rsOpFld As New ADODB.Recordset
-                            rsOpFld = objExecuteQuery.RunSqlQueryReturn(Sql, 1)
+                            rsOpFld = QueryExecutor.RunSqlQueryReturn(Sql, 1)
                             If rsOpFld.RecordCount > 0 Then
-                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op1").Value)
+                                Vchdata(tmpinc) = MasterData.MasterOptFldCode2Name(rsOpFld.Fields("op1").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op2").Value)
+                                Vchdata(tmpinc) = MasterData.MasterOptFldCode2Name(rsOpFld.Fields("op2").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op3").Value)
+                                Vchdata(tmpinc) = MasterData.MasterOptFldCode2Name(rsOpFld.Fields("op3").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op4").Value)
+                                Vchdata(tmpinc) = MasterData.MasterOptFldCode2Name(rsOpFld.Fields("op4").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op5").Value)
+                                Vchdata(tmpinc) = MasterData.MasterOptFldCode2Name(rsOpFld.Fields("op5").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op6").Value)
+                                Vchdata(tmpinc) = MasterData.MasterOptFldCode2Name(rsOpFld.Fields("op6").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op7").Value)
+                                Vchdata(tmpinc) = MasterData.MasterOptFldCode2Name(rsOpFld.Fields("op7").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op8").Value)
+                                Vchdata(tmpinc) = MasterData.MasterOptFldCode2Name(rsOpFld.Fields("op8").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op9").Value)
+                                Vchdata(tmpinc) = MasterData.MasterOptFldCode2Name(rsOpFld.Fields("op9").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op10").Value)
+                                Vchdata(tmpinc) = MasterData.MasterOptFldCode2Name(rsOpFld.Fields("op10").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op11").Value)
+                                Vchdata(tmpinc) = MasterData.MasterOptFldCode2Name(rsOpFld.Fields("op11").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op12").Value)
+                                Vchdata(tmpinc) = MasterData.MasterOptFldCode2Name(rsOpFld.Fields("op12").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op13").Value)
+                                Vchdata(tmpinc) = MasterData.MasterOptFldCode2Name(rsOpFld.Fields("op13").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op14").Value)
+                                Vchdata(tmpinc) = MasterData.MasterOptFldCode2Name(rsOpFld.Fields("op14").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op15").Value)
+                                Vchdata(tmpinc) = MasterData.MasterOptFldCode2Name(rsOpFld.Fields("op15").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op16").Value)
+                                Vchdata(tmpinc) = MasterData.MasterOptFldCode2Name(rsOpFld.Fields("op16").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op17").Value)
+                                Vchdata(tmpinc) = MasterData.MasterOptFldCode2Name(rsOpFld.Fields("op17").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op18").Value)
+                                Vchdata(tmpinc) = MasterData.MasterOptFldCode2Name(rsOpFld.Fields("op18").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op19").Value)
+                                Vchdata(tmpinc) = MasterData.MasterOptFldCode2Name(rsOpFld.Fields("op19").Value)
                                 tmpinc = tmpinc + 1
-                                Vchdata(tmpinc) = objMasterService.MasterOptFldCode2Name(rsOpFld.Fields("op20").Value)
+                                Vchdata(tmpinc) = MasterData.MasterOptFldCode2Name(rsOpFld.Fields("op20").Value)
                                 tmpinc = tmpinc + 1
                             End If
                         End If
@@ -925,7 +925,7 @@ Partial Public Class ReportTransactionList
                         Sql1 = "select serialno,vchtype,mainqty,v3 from itemserialnumer where itemcode=" & rsItem.Fields("mastercode1").Value & " and vchtype=" & 5 & " and vchcode=" & rsItem.Fields("vchcode").Value & " "
                         Sql1 = Sql1 & " and dated >= " & GetSysFormatDate(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & GetSysFormatDate(CDate(ReportFilters(2)), 0, False) & " "
                         Dim rsSrialNumber As New ADODB.Recordset
-                        rsSrialNumber = objExecuteQuery.RunSqlQueryReturn(Sql1, 1)
+                        rsSrialNumber = QueryExecutor.RunSqlQueryReturn(Sql1, 1)
 
                         If rsSrialNumber.RecordCount > 0 Then
                             tmpinc = 0
@@ -1017,7 +1017,7 @@ Partial Public Class ReportTransactionList
                         Sql1 = "select batchno,vchtype,mainqty,v3 from batchdetails where mastercode2=" & rsItem.Fields("mastercode1").Value & " and vchtype=" & 5 & " and vchcode=" & rsItem.Fields("vchcode").Value & " "
                         Sql1 = Sql1 & " and dated >= " & GetSysFormatDate(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & GetSysFormatDate(CDate(ReportFilters(2)), 0, False) & " "
                         Dim rsBatchNumber As New ADODB.Recordset
-                        rsBatchNumber = objExecuteQuery.RunSqlQueryReturn(Sql1, 1)
+                        rsBatchNumber = QueryExecutor.RunSqlQueryReturn(Sql1, 1)
                         If rsBatchNumber.RecordCount > 0 Then
                             tmpinc = 0
                             Vchdata(tmpinc) = ""
@@ -1111,7 +1111,7 @@ Partial Public Class ReportTransactionList
                         ' The parameter config comes from the item's group. With
                         ' ParameterConfigType 0 the row stored under itemgrpcode -1 is used;
                         ' otherwise the row of the item's parent group is used.
-                        Dim vchgr As MasterConfig.udtMasterItemGrp = objMasterConfig.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(rsItem.Fields("mastercode1").Value))
+                        Dim vchgr As MasterConfig.udtMasterItemGrp = MasterSettings.LoadItemGrpMaster(MasterData.MasterCode2ParGrpCode(rsItem.Fields("mastercode1").Value))
 
                         If vchgr.ParameterConfigType = 0 Then
                             sqlstring2 = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(-1)"
@@ -1119,7 +1119,7 @@ Partial Public Class ReportTransactionList
                             sqlstring2 = "select numberofparameter,p1,p2,p3,p4,p5 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & rsItem.Fields("mastercode1").Value & ")"
                         End If
                         Dim rsParaItem As New Recordset
-                        rsParaItem = objExecuteQuery.RunSqlQueryReturn(sqlstring2, 1)
+                        rsParaItem = QueryExecutor.RunSqlQueryReturn(sqlstring2, 1)
                         Do While rsParaItem.EOF = False
 
                             Dim tmpinc1 As Object
@@ -1146,7 +1146,7 @@ Partial Public Class ReportTransactionList
                             Sql3 = Sql3 & " and vchcode=" & rsItem.Fields("Vchcode").Value & " and itemsrno=" & rsItem.Fields("srno").Value & " and vchtype=" & 5 & " "
                             Sql3 = Sql3 & " and dated >= " & GetSysFormatDate(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & GetSysFormatDate(CDate(ReportFilters(2)), 0, False) & " "
                             Dim rsParaDet As New Recordset
-                            rsParaDet = objExecuteQuery.RunSqlQueryReturn(Sql3, 1)
+                            rsParaDet = QueryExecutor.RunSqlQueryReturn(Sql3, 1)
                             If rsParaDet.RecordCount > 0 Then
                                 tmpinc = 0
                                 Vchdata(tmpinc) = ""
@@ -1198,36 +1198,36 @@ Partial Public Class ReportTransactionList
 
                                     If rsParaDet.Fields("mainqty").Value >= 0 Then
                                         If tmpinc1 = 1 Then
-                                            Vchdata(tmpinc) = "P1(" & rsParaItem.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsParaDet.Fields("para1").Value) & " , Qty : " & RoundAmount(rsParaDet.Fields("mainqty").Value, 2) & "(" & rsParaDet.Fields("munit").Value & ")"
+                                            Vchdata(tmpinc) = "P1(" & rsParaItem.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsParaDet.Fields("para1").Value) & " , Qty : " & RoundAmount(rsParaDet.Fields("mainqty").Value, 2) & "(" & rsParaDet.Fields("munit").Value & ")"
                                             tmpinc += 1
                                         ElseIf tmpinc1 = 2 Then
-                                            Vchdata(tmpinc) = "P1(" & rsParaItem.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsParaDet.Fields("para1").Value) & " , " & "P2(" & rsParaItem.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsParaDet.Fields("para2").Value) & " , Qty : " & RoundAmount(rsParaDet.Fields("mainqty").Value, 2) & "(" & rsParaDet.Fields("munit").Value & ")"
+                                            Vchdata(tmpinc) = "P1(" & rsParaItem.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsParaDet.Fields("para1").Value) & " , " & "P2(" & rsParaItem.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsParaDet.Fields("para2").Value) & " , Qty : " & RoundAmount(rsParaDet.Fields("mainqty").Value, 2) & "(" & rsParaDet.Fields("munit").Value & ")"
                                             tmpinc += 1
                                         ElseIf tmpinc1 = 3 Then
-                                            Vchdata(tmpinc) = "P1(" & rsParaItem.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsParaDet.Fields("para1").Value) & " , " & "P2(" & rsParaItem.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsParaDet.Fields("para2").Value) & " , " & "P3(" & rsParaItem.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsParaDet.Fields("para3").Value) & " , Qty : " & RoundAmount(rsParaDet.Fields("mainqty").Value, 2) & "(" & rsParaDet.Fields("munit").Value & ")"
+                                            Vchdata(tmpinc) = "P1(" & rsParaItem.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsParaDet.Fields("para1").Value) & " , " & "P2(" & rsParaItem.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsParaDet.Fields("para2").Value) & " , " & "P3(" & rsParaItem.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsParaDet.Fields("para3").Value) & " , Qty : " & RoundAmount(rsParaDet.Fields("mainqty").Value, 2) & "(" & rsParaDet.Fields("munit").Value & ")"
                                             tmpinc += 1
                                         ElseIf tmpinc1 = 4 Then
-                                            Vchdata(tmpinc) = "P1(" & rsParaItem.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsParaDet.Fields("para1").Value) & " , " & "P2(" & rsParaItem.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsParaDet.Fields("para2").Value) & " , " & "P3(" & rsParaItem.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsParaDet.Fields("para3").Value) & " , " & "P4(" & rsParaItem.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsParaDet.Fields("para4").Value) & " , Qty : " & RoundAmount(rsParaDet.Fields("mainqty").Value, 2) & "(" & rsParaDet.Fields("munit").Value & ")"
+                                            Vchdata(tmpinc) = "P1(" & rsParaItem.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsParaDet.Fields("para1").Value) & " , " & "P2(" & rsParaItem.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsParaDet.Fields("para2").Value) & " , " & "P3(" & rsParaItem.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsParaDet.Fields("para3").Value) & " , " & "P4(" & rsParaItem.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsParaDet.Fields("para4").Value) & " , Qty : " & RoundAmount(rsParaDet.Fields("mainqty").Value, 2) & "(" & rsParaDet.Fields("munit").Value & ")"
                                             tmpinc += 1
                                         ElseIf tmpinc1 = 5 Then
-                                            Vchdata(tmpinc) = "P1(" & rsParaItem.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsParaDet.Fields("para1").Value) & " , " & "P2(" & rsParaItem.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsParaDet.Fields("para2").Value) & " , " & "P3(" & rsParaItem.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsParaDet.Fields("para3").Value) & " , " & "P4(" & rsParaItem.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsParaDet.Fields("para4").Value) & " , " & "P5(" & rsParaItem.Fields("p5").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsParaDet.Fields("para5").Value) & " , Qty : " & RoundAmount(rsParaDet.Fields("mainqty").Value, 2) & "(" & rsParaDet.Fields("munit").Value & ")"
+                                            Vchdata(tmpinc) = "P1(" & rsParaItem.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsParaDet.Fields("para1").Value) & " , " & "P2(" & rsParaItem.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsParaDet.Fields("para2").Value) & " , " & "P3(" & rsParaItem.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsParaDet.Fields("para3").Value) & " , " & "P4(" & rsParaItem.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsParaDet.Fields("para4").Value) & " , " & "P5(" & rsParaItem.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsParaDet.Fields("para5").Value) & " , Qty : " & RoundAmount(rsParaDet.Fields("mainqty").Value, 2) & "(" & rsParaDet.Fields("munit").Value & ")"
                                             tmpinc += 1
                                         End If
                                     Else
                                         If tmpinc1 = 1 Then
-                                            Vchdata(tmpinc) = "P1(" & rsParaItem.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsParaDet.Fields("para1").Value) & " , Qty : " & RoundAmount(rsParaDet.Fields("mainqty").Value * -1, 2) & "(" & rsParaDet.Fields("munit").Value & ")"
+                                            Vchdata(tmpinc) = "P1(" & rsParaItem.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsParaDet.Fields("para1").Value) & " , Qty : " & RoundAmount(rsParaDet.Fields("mainqty").Value * -1, 2) & "(" & rsParaDet.Fields("munit").Value & ")"
                                             tmpinc += 1
                                         ElseIf tmpinc1 = 2 Then
-                                            Vchdata(tmpinc) = "P1(" & rsParaItem.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsParaDet.Fields("para1").Value) & " , " & "P2(" & rsParaItem.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsParaDet.Fields("para2").Value) & " , Qty : " & RoundAmount(rsParaDet.Fields("mainqty").Value * -1, 2) & "(" & rsParaDet.Fields("munit").Value & ")"
+                                            Vchdata(tmpinc) = "P1(" & rsParaItem.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsParaDet.Fields("para1").Value) & " , " & "P2(" & rsParaItem.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsParaDet.Fields("para2").Value) & " , Qty : " & RoundAmount(rsParaDet.Fields("mainqty").Value * -1, 2) & "(" & rsParaDet.Fields("munit").Value & ")"
                                             tmpinc += 1
                                         ElseIf tmpinc1 = 3 Then
-                                            Vchdata(tmpinc) = "P1(" & rsParaItem.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsParaDet.Fields("para1").Value) & " , " & "P2(" & rsParaItem.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsParaDet.Fields("para2").Value) & " , " & "P3(" & rsParaItem.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsParaDet.Fields("para3").Value) & " , Qty : " & RoundAmount(rsParaDet.Fields("mainqty").Value * -1, 2) & "(" & rsParaDet.Fields("munit").Value & ")"
+                                            Vchdata(tmpinc) = "P1(" & rsParaItem.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsParaDet.Fields("para1").Value) & " , " & "P2(" & rsParaItem.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsParaDet.Fields("para2").Value) & " , " & "P3(" & rsParaItem.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsParaDet.Fields("para3").Value) & " , Qty : " & RoundAmount(rsParaDet.Fields("mainqty").Value * -1, 2) & "(" & rsParaDet.Fields("munit").Value & ")"
                                             tmpinc += 1
                                         ElseIf tmpinc1 = 4 Then
-                                            Vchdata(tmpinc) = "P1(" & rsParaItem.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsParaDet.Fields("para1").Value) & " , " & "P2(" & rsParaItem.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsParaDet.Fields("para2").Value) & " , " & "P3(" & rsParaItem.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsParaDet.Fields("para3").Value) & " , " & "P4(" & rsParaItem.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsParaDet.Fields("para4").Value) & " , Qty : " & RoundAmount(rsParaDet.Fields("mainqty").Value * -1, 2) & "(" & rsParaDet.Fields("munit").Value & ")"
+                                            Vchdata(tmpinc) = "P1(" & rsParaItem.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsParaDet.Fields("para1").Value) & " , " & "P2(" & rsParaItem.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsParaDet.Fields("para2").Value) & " , " & "P3(" & rsParaItem.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsParaDet.Fields("para3").Value) & " , " & "P4(" & rsParaItem.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsParaDet.Fields("para4").Value) & " , Qty : " & RoundAmount(rsParaDet.Fields("mainqty").Value * -1, 2) & "(" & rsParaDet.Fields("munit").Value & ")"
                                             tmpinc += 1
                                         ElseIf tmpinc1 = 5 Then
-                                            Vchdata(tmpinc) = "P1(" & rsParaItem.Fields("p1").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsParaDet.Fields("para1").Value) & " , " & "P2(" & rsParaItem.Fields("p2").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsParaDet.Fields("para2").Value) & " , " & "P3(" & rsParaItem.Fields("p3").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsParaDet.Fields("para3").Value) & " , " & "P4(" & rsParaItem.Fields("p4").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsParaDet.Fields("para4").Value) & " , " & "P5(" & rsParaItem.Fields("p5").Value & ")" & " : " & objMasterService.MasterParameterCode2Name(rsParaDet.Fields("para5").Value) & " , Qty : " & RoundAmount(rsParaDet.Fields("mainqty").Value * -1, 2) & "(" & rsParaDet.Fields("munit").Value & ")"
+                                            Vchdata(tmpinc) = "P1(" & rsParaItem.Fields("p1").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsParaDet.Fields("para1").Value) & " , " & "P2(" & rsParaItem.Fields("p2").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsParaDet.Fields("para2").Value) & " , " & "P3(" & rsParaItem.Fields("p3").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsParaDet.Fields("para3").Value) & " , " & "P4(" & rsParaItem.Fields("p4").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsParaDet.Fields("para4").Value) & " , " & "P5(" & rsParaItem.Fields("p5").Value & ")" & " : " & MasterData.MasterParameterCode2Name(rsParaDet.Fields("para5").Value) & " , Qty : " & RoundAmount(rsParaDet.Fields("mainqty").Value * -1, 2) & "(" & rsParaDet.Fields("munit").Value & ")"
                                             tmpinc += 1
                                         End If
                                     End If
@@ -1256,7 +1256,7 @@ Partial Public Class ReportTransactionList
                         Sql1 = "select mrp,vchtype,mainqty,v3 from itemmrpwisedetails where itemcode=" & rsItem.Fields("mastercode1").Value & " and vchtype=" & 5 & " and vchcode=" & rsItem.Fields("vchcode").Value & " "
                         Sql1 = Sql1 & " and dated >= " & GetSysFormatDate(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & GetSysFormatDate(CDate(ReportFilters(2)), 0, False) & " "
                         Dim rsmrp As New ADODB.Recordset
-                        rsmrp = objExecuteQuery.RunSqlQueryReturn(Sql1, 1)
+                        rsmrp = QueryExecutor.RunSqlQueryReturn(Sql1, 1)
                         If rsmrp.RecordCount > 0 Then
                             tmpinc = 0
                             Vchdata(tmpinc) = ""

@@ -41,7 +41,7 @@ Partial Public Class ReportTransactionList
             ' p1 is placed inside "seriescode in (...)" below, so it must hold a comma-separated
             ' list of series codes.
             strQuery = "select top 1 p1 from master1  where mastertype=51 and code =" & gCompany.GeneralDetails.TagSeriesGroup & " "
-            rsSeries = objExecuteQuery.RunSqlQueryReturn(strQuery, 1)
+            rsSeries = QueryExecutor.RunSqlQueryReturn(strQuery, 1)
             If rsSeries.RecordCount > 0 Then
                 VouchersString = rsSeries.Fields("p1").Value
             End If
@@ -70,7 +70,7 @@ Partial Public Class ReportTransactionList
 
         If ReportFilters.Item(0) <> "--All Series--" Then
 
-            rsVSC = objVSC.LoadVoucherSeriesConfig(objMasterConfig.MasterSeriesName2Code(ReportFilters.Item(0), 30), "OptionalWindow", 0)
+            rsVSC = objVSC.LoadVoucherSeriesConfig(MasterSettings.MasterSeriesName2Code(ReportFilters.Item(0), 30), "OptionalWindow", 0)
             ' OptFld = N turns on flags 1 to N, so 3 shows the first three optional fields. Any
             ' value outside 1 to 20 leaves every flag False.
             If rsVSC.OptFld = 1 Then
@@ -492,7 +492,7 @@ Partial Public Class ReportTransactionList
                 TmpQuery = TmpQuery & " and t.seriescode <> 1490  "
             End If
         Else
-            TmpQuery = TmpQuery & " and seriescode = " & objMasterConfig.MasterSeriesName2Code(ReportFilters.Item(0), 30) & "  "
+            TmpQuery = TmpQuery & " and seriescode = " & MasterSettings.MasterSeriesName2Code(ReportFilters.Item(0), 30) & "  "
         End If
 
         ' Rows whose PBM.ModeType is not 'Output Goods' drop out here. This includes vouchers with
@@ -504,7 +504,7 @@ Partial Public Class ReportTransactionList
         TmpQuery = TmpQuery & " ORDER BY  dated,VCHCODE, vchno ,  srno1"
 
         Dim rsTmpMast As New ADODB.Recordset
-        rsTmpMast = objExecuteQuery.RunSqlQueryReturn(TmpQuery, 1)
+        rsTmpMast = QueryExecutor.RunSqlQueryReturn(TmpQuery, 1)
 
 
         Dim rsTmp01 As New ADODB.Recordset
@@ -626,7 +626,7 @@ Partial Public Class ReportTransactionList
                     ' read. With no row, no optional values are written for this voucher.
                     OptQuery = "select * from vchotherinfo where vchcode=" & rsTmpMast.Fields("vchcode").Value & ""
                     Dim rsOptInfo As New ADODB.Recordset
-                    rsOptInfo = objExecuteQuery.RunSqlQueryReturn(OptQuery, 1)
+                    rsOptInfo = QueryExecutor.RunSqlQueryReturn(OptQuery, 1)
                     If rsOptInfo.RecordCount > 0 Then
                         ' Unlike the fields above, op1 to op20 are assigned without a DBNull
                         ' check, so they must hold values whenever a row exists.

@@ -24,7 +24,7 @@ Partial Public Class ReportTransactionList
             RecTagGroup.CursorLocation = CursorLocationEnum.adUseClient
             Dim StTagGroup As String = "select top 1 p1 from master1 " & _
                 " where mastertype=51 and code =" & CompanyConfig.GeneralDetails.TagSeriesGroup & " "
-            RecTagGroup = QueryRunner.RunSqlQueryReturn(StTagGroup, 1)
+            RecTagGroup = QueryExecutor.RunSqlQueryReturn(StTagGroup, 1)
             If RecTagGroup.RecordCount > 0 Then
                 tagseriesgroupCode = RecTagGroup.Fields("p1").Value
             End If
@@ -85,7 +85,7 @@ Partial Public Class ReportTransactionList
         Dim InvParameterSetting As ConfigurationInfo.udtInvParameterSetting
 
         RsWork = New Recordset
-        RsWork = QueryRunner.RunSqlQueryReturn(stQuery, 1)
+        RsWork = QueryExecutor.RunSqlQueryReturn(stQuery, 1)
 
 
         Call ClearLabelsField(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)

@@ -78,7 +78,7 @@ Partial Public Class ReportTransactionList
                     FltrStr = FltrStr & " and seriescode in (" & tmpTagSeriesGrptuple & ") "
                 End If
             Else
-                FltrStr = FltrStr & " and seriescode = " & objMaster.MasterSeriesName2Code(CStr(ReportFilters.Item(0)), 43) & "  "
+                FltrStr = FltrStr & " and seriescode = " & MasterData.MasterSeriesName2Code(CStr(ReportFilters.Item(0)), 43) & "  "
             End If
             FltrStr = FltrStr & " and dated >= " & CnvDate(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & CnvDate(CDate(ReportFilters.Item(2)), 0, False) & " "
 
@@ -100,7 +100,7 @@ Partial Public Class ReportTransactionList
                         FltrStr = FltrStr & " and seriescode in (" & tmpTagSeriesGrptuple & ") "
                     End If
                 Else
-                    FltrStr = FltrStr & " and seriescode = " & objMaster.MasterSeriesName2Code(CStr(ReportFilters.Item(0)), 43) & "  "
+                    FltrStr = FltrStr & " and seriescode = " & MasterData.MasterSeriesName2Code(CStr(ReportFilters.Item(0)), 43) & "  "
                 End If
                 FltrStr = FltrStr & " and dated >= " & CnvDate(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & CnvDate(CDate(ReportFilters.Item(2)), 0, False) & " "
             End If
@@ -231,7 +231,7 @@ Partial Public Class ReportTransactionList
             End If
             If ReportFilters.Item(0) = "--All Series--" Then
             Else
-                FltrStr = FltrStr & " and seriescode = " & objMaster.MasterSeriesName2Code(CStr(ReportFilters.Item(0)), 7) & "  "
+                FltrStr = FltrStr & " and seriescode = " & MasterData.MasterSeriesName2Code(CStr(ReportFilters.Item(0)), 7) & "  "
             End If
             FltrStr = FltrStr & " order by dated,vchno,vchcode,srno"
 

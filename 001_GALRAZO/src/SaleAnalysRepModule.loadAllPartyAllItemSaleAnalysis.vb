@@ -105,7 +105,7 @@ Partial Public Class SaleAnalysRepModule
             ' appears twice.
             Sql_Filters = Sql_Filters & "  group by mastercode1 ,v4"
             RsTemp1 = New ADODB.Recordset
-            RsTemp1 = ExeQry.RunSqlQueryReturn(Sql_Filters, 1)
+            RsTemp1 = QueryExecutor.RunSqlQueryReturn(Sql_Filters, 1)
 
             MC_HEADER = ""
             i = 1
@@ -222,7 +222,7 @@ Partial Public Class SaleAnalysRepModule
             Sql_Filters = " select v1,(select name from master1 where code = tran1.v1) as name from tran1 where vchtype=9 group by v1 "
 
             RsTemp1 = New ADODB.Recordset
-            RsTemp1 = ExeQry.RunSqlQueryReturn(Sql_Filters, 1)
+            RsTemp1 = QueryExecutor.RunSqlQueryReturn(Sql_Filters, 1)
 
             Dim temp1 As Long
 
@@ -277,7 +277,7 @@ Partial Public Class SaleAnalysRepModule
                 Sql_Filters = Sql_Filters & "  vchtype in (9,3) and trantype=1 "
                 Sql_Filters = Sql_Filters & " and dated >= " & _CDT(CDate(ReportFilters.Item(3)), 0, False) & "  and dated <= " & _CDT(CDate(ReportFilters.Item(4)), 0, False) & "  "
                 Sql_Filters = Sql_Filters & "  group by mastercode1 ,v4"
-                RsTemp3 = ExeQry.RunSqlQueryReturn(Sql_Filters, 1)
+                RsTemp3 = QueryExecutor.RunSqlQueryReturn(Sql_Filters, 1)
 
                 Do While Not RsTemp3.EOF
                     Totalfr_Temp(0) = RsTemp3.Fields("itemname").Value
@@ -339,7 +339,7 @@ Partial Public Class SaleAnalysRepModule
                     Lvi = New ListViewItem(Totalfr_Temp)
                     ' Detailed rows store account and item names, converted from codes, in the tag
                     ' instead of the item name alone.
-                    Lvi.Tag = "OnePartyOneItem;" & MasterFunc.MasterCode2Name(RsTemp1.Fields("v1").Value) & ";" & MasterFunc.MasterCode2Name(RsTemp3.Fields("mastercode1").Value) & ";"
+                    Lvi.Tag = "OnePartyOneItem;" & MasterData.MasterCode2Name(RsTemp1.Fields("v1").Value) & ";" & MasterData.MasterCode2Name(RsTemp3.Fields("mastercode1").Value) & ";"
 
                     For FilterIdx As Integer = 0 To ReportFilters.Count - 1
                         Lvi.Tag = Lvi.Tag & ReportFilters.Item(FilterIdx) & ";"

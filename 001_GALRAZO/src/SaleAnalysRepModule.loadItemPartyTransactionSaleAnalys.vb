@@ -95,11 +95,11 @@ Partial Public Class SaleAnalysRepModule
         SelectQuery = SelectQuery & " and dated >= " & DateToSqlValue(CDate(ReportFilters(5)), 0, False)
         SelectQuery = SelectQuery & "  and dated <= " & DateToSqlValue(CDate(ReportFilters(6)), 0, False)
         SelectQuery = SelectQuery & " "
-        SelectQuery = SelectQuery & " and vchcode in (select vchcode from tran1 where v1=" & objMaster.MasterName2Code(ReportFilters.Item(0), 2, 0) & ") "
-        SelectQuery = SelectQuery & " and mastercode1 in (" & objMaster.MasterName2Code(ReportFilters.Item(1), 6, 0) & ")   "
+        SelectQuery = SelectQuery & " and vchcode in (select vchcode from tran1 where v1=" & MasterData.MasterName2Code(ReportFilters.Item(0), 2, 0) & ") "
+        SelectQuery = SelectQuery & " and mastercode1 in (" & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0) & ")   "
         ' "ALL" adds no cost-centre condition, so every mastercode2 matches.
         If ReportFilters(2) = "ONE" Then
-            SelectQuery = SelectQuery & " and mastercode2 in (" & objMaster.MasterName2Code(ReportFilters(4), 11, 0) & ")   "
+            SelectQuery = SelectQuery & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(4), 11, 0) & ")   "
         ElseIf ReportFilters(2) = "GROUP" Then
             SelectQuery = SelectQuery & " and mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & getMasterGroup1(ReportFilters(3)) & "-1))    "
         ElseIf ReportFilters(2) = "SELECTED" Then
@@ -110,7 +110,7 @@ Partial Public Class SaleAnalysRepModule
         SelectQuery = SelectQuery & " order by dated,vchno,vchcode,srno"
 
         rsTemp = New ADODB.Recordset
-        rsTemp = objExecuteQuery.RunSqlQueryReturn(SelectQuery, 1)
+        rsTemp = QueryExecutor.RunSqlQueryReturn(SelectQuery, 1)
         tmpRecordCnt = 1
         BillAmt = 0
         tmpPrice = 0
@@ -161,7 +161,7 @@ Partial Public Class SaleAnalysRepModule
             Descr(i) = Trim(rsTemp.Fields("vchno").Value)
             i = i + 1
 
-            Descr(i) = objMaster.Vchtype2ShortName(rsTemp.Fields("vchtype").Value)
+            Descr(i) = MasterData.Vchtype2ShortName(rsTemp.Fields("vchtype").Value)
             i = i + 1
 
 

@@ -154,7 +154,7 @@ Partial Public Class SaleAnalysRepModule
                 sql0 = sql0 & "  "
 
                 Dim rs0 As New ADODB.Recordset
-                rs0 = objExecuteQuery.RunSqlQueryReturn(sql0, 1)
+                rs0 = QueryExecutor.RunSqlQueryReturn(sql0, 1)
                 Dim Partystr As String = ""
                 Dim rowcnt As Integer = 0
                 Dim ListViewfield As ListViewItem
@@ -294,13 +294,13 @@ Partial Public Class SaleAnalysRepModule
                     sql0 = " select mastercode1 , (select name from master1 where code= tran2.mastercode1) as item"
                     sql0 = sql0 & " from tran2 "
                     sql0 = sql0 & "  where vchtype in (9,3) and trantype=1  "
-                    sql0 = sql0 & "  and mastercode1 in (select mastercode from mastercategory where  catecode = " & objMasterService.MasterName2Code(ReportFilters(2), 121, 0) & ""
+                    sql0 = sql0 & "  and mastercode1 in (select mastercode from mastercategory where  catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & ""
                     sql0 = sql0 & " group by mastercode1  "
                 End If
 
 
                 Dim rs0 As New ADODB.Recordset
-                rs0 = objExecuteQuery.RunSqlQueryReturn(sql0, 1)
+                rs0 = QueryExecutor.RunSqlQueryReturn(sql0, 1)
                 Dim Partystr As String = ""
                 Dim rowcnt As Integer = 0
                 ' The start value only has to differ from the first item's code, so the first row
@@ -363,7 +363,7 @@ Partial Public Class SaleAnalysRepModule
                     sql1 = sql1 & "  "
                     sql1 = sql1 & "  "
                     sql1 = sql1 & "  "
-                    rs1 = objExecuteQuery.RunSqlQueryReturn(sql1, 1)
+                    rs1 = QueryExecutor.RunSqlQueryReturn(sql1, 1)
                     Dim Partyvar As Object
                     ' reportAbort and the progress bar are checked only between items. Once an
                     ' item's detail query returns, all of its party rows are added.
@@ -489,7 +489,7 @@ Partial Public Class SaleAnalysRepModule
             sql0 = sql0 & "  and dated >= " & xDate(CDate(ReportFilters(9)), 0, False) & "  and dated <= " & xDate(CDate(ReportFilters(10)), 0, False) & "  "
             sql0 = sql0 & "  group by mastercode1 ,v4"
             Dim rs0 As New ADODB.Recordset
-            rs0 = objExecuteQuery.RunSqlQueryReturn(sql0, 1)
+            rs0 = QueryExecutor.RunSqlQueryReturn(sql0, 1)
             Dim Partystr As String = ""
             Dim rowcnt As Integer = 0
             Dim ListViewfield As ListViewItem

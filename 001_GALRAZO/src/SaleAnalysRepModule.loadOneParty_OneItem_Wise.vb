@@ -105,7 +105,7 @@ Partial Public Class SaleAnalysRepModule
         ' Grouping includes v4, so a voucher that uses two main units gives two rows.
         Target_Query += "  group by vchcode ,vchno,v4,mastercode1,dated, seriescode,vchtype"
         Dim MyTableS As New ADODB.Recordset
-        MyTableS = ExeQuery.RunSqlQueryReturn(Target_Query, 1)
+        MyTableS = QueryExecutor.RunSqlQueryReturn(Target_Query, 1)
         Dim DnCnNo As String = ""
         ProgressCount = 1
         Do While Not MyTableS.EOF

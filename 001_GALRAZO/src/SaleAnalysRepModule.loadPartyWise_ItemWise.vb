@@ -230,7 +230,7 @@ Partial Public Class SaleAnalysRepModule
 
         Dim tmprs As ADODB.Recordset
         tmprs = New ADODB.Recordset
-        tmprs = eq.RunSqlQueryReturn(tmpqrystring, 1)
+        tmprs = QueryExecutor.RunSqlQueryReturn(tmpqrystring, 1)
 
         Dim BaseAmt As Double
 

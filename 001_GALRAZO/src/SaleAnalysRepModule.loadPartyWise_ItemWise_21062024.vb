@@ -123,7 +123,7 @@ Partial Public Class SaleAnalysRepModule
             ElseIf ReportFilters(3) = "SELECTED" Then
                 tmpsql = tmpsql & " and mastercode1 in (" & AppGlobals.TempSelectedItem & ")  "
             ElseIf ReportFilters(3) = "CATEGORY" Then
-                tmpsql = tmpsql & " and mastercode1 in (select mastercode from mastercategory where  catecode = " & MasterSrv.MasterName2Code(ReportFilters(5), 121, 0) & "" & ")  "
+                tmpsql = tmpsql & " and mastercode1 in (select mastercode from mastercategory where  catecode = " & MasterData.MasterName2Code(ReportFilters(5), 121, 0) & "" & ")  "
             End If
             If ReportFilters(6) = "ONE" Then
                 tmpsql = tmpsql & " and  mastercode2 in (select code from master1 where  mastertype=11  and (name='" & Replace(CStr(ReportFilters(8)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(8)), "'", "''") & "') )   "
@@ -138,7 +138,7 @@ Partial Public Class SaleAnalysRepModule
                 pub_CDateFromat(CDate(ReportFilters(10)), 0, False) & " "
             tmpsql = tmpsql & "  group by mastercode1 ,v4"
             Dim rsetsub As New ADODB.Recordset
-            rsetsub = ExecQuery.RunSqlQueryReturn(tmpsql, 1)
+            rsetsub = QueryExecutor.RunSqlQueryReturn(tmpsql, 1)
             Dim TMPcode1 As String = ""
             srno = 1
             ' Returning on abort skips the closing steps at the end, so the progress bar keeps its
@@ -306,7 +306,7 @@ Partial Public Class SaleAnalysRepModule
                 groupfiltr = groupfiltr & " group by v1 "
             End If
             Dim rset As New ADODB.Recordset
-            rset = ExecQuery.RunSqlQueryReturn(groupfiltr, 1)
+            rset = QueryExecutor.RunSqlQueryReturn(groupfiltr, 1)
             ' The starting tmpSNO only serves to differ from the first party's v1, so that party
             ' gets a heading. The list is grouped by v1, so every party after it gets one too.
             Dim TMPcode As String = "" : tmpSNO = 1000000000000000
@@ -346,7 +346,7 @@ Partial Public Class SaleAnalysRepModule
                 ElseIf ReportFilters(3) = "SELECTED" Then
                     tmpsql = tmpsql & " and mastercode1 in (" & AppGlobals.TempSelectedItem & ")  "
                 ElseIf ReportFilters(3) = "CATEGORY" Then
-                    tmpsql = tmpsql & " and mastercode1 in (select mastercode from mastercategory where  catecode = " & MasterSrv.MasterName2Code(ReportFilters(5), 121, 0) & "" & ")  "
+                    tmpsql = tmpsql & " and mastercode1 in (select mastercode from mastercategory where  catecode = " & MasterData.MasterName2Code(ReportFilters(5), 121, 0) & "" & ")  "
                 End If
                 If ReportFilters(6) = "ONE" Then
                     tmpsql = tmpsql & "  and mastercode2 in (select code from master1 where  mastertype=11  and (name='" & Replace(CStr(ReportFilters(8)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(8)), "'", "''") & "') )  "
@@ -359,7 +359,7 @@ Partial Public Class SaleAnalysRepModule
                pub_CDateFromat(CDate(ReportFilters(9)), 0, False) & "  and dated <= " & _
                pub_CDateFromat(CDate(ReportFilters(10)), 0, False) & " "
                 tmpsql = tmpsql & "  group by mastercode1 ,v4"
-                rset5 = ExecQuery.RunSqlQueryReturn(tmpsql, 1)
+                rset5 = QueryExecutor.RunSqlQueryReturn(tmpsql, 1)
                 Do While rset5.EOF = False
                     Amt = 0
                     If ReportFilters(15) = "Item Basic Amount" Then
@@ -443,9 +443,9 @@ Partial Public Class SaleAnalysRepModule
                     lvt.Tag = "OnePartyOneItem" & ";"
                     For j As Integer = 0 To ReportFilters.Count - 1
                         If j = 0 Then
-                            lvt.Tag = lvt.Tag & MasterSrv.MasterCode2Name(rset.Fields("v1").Value) & ";"
+                            lvt.Tag = lvt.Tag & MasterData.MasterCode2Name(rset.Fields("v1").Value) & ";"
                         ElseIf j = 3 Then
-                            lvt.Tag = lvt.Tag & MasterSrv.MasterCode2Name(rset5.Fields("mastercode1").Value) & ";"
+                            lvt.Tag = lvt.Tag & MasterData.MasterCode2Name(rset5.Fields("mastercode1").Value) & ";"
                         ElseIf j > 5 Then
                             lvt.Tag = lvt.Tag & ReportFilters(j) & ";"
                         End If

@@ -149,7 +149,7 @@ Partial Public Class SaleAnalysRepModule
             ElseIf ReportFilters(0) = "SELECTED" Then
                 mq1 = mq1 + " and mastercode1 in (" + AppGlobals.TempSelectedItem + ") "
             ElseIf ReportFilters(0) = "CATEGORY" Then
-                mq1 = mq1 + " and mastercode1 in (select mastercode from mastercategory where  catecode = " & MasterSvc.MasterName2Code(ReportFilters(2), 121, 0) & ")"
+                mq1 = mq1 + " and mastercode1 in (select mastercode from mastercategory where  catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & ")"
             End If
             If ReportFilters(3) = "ONE" Then
                 mq1 = mq1 + " and  vchcode in (select vchcode  from tran1 where v1 in (select code from master1 where mastertype=2 and  (name='" & Replace(ReportFilters(5), "'", "''") & "' or alias='" & Replace(ReportFilters(5), "'", "''") & "')) and vchtype in(9,3))  "
@@ -158,7 +158,7 @@ Partial Public Class SaleAnalysRepModule
             ElseIf ReportFilters(3) = "SELECTED" Then
                 mq1 = mq1 + " and  vchcode in (select vchcode  from tran1 where v1 in (" & AppGlobals.TempSelectedAccount & " )) "
             ElseIf ReportFilters(3) = "CATEGORY" Then
-                mq1 = mq1 + " and  vchcode in (select vchcode  from tran1 where v1 in (select mastercode from mastercategory where catecode=" & MasterSvc.MasterName2Code(ReportFilters(5), 101, 0) & ")) "
+                mq1 = mq1 + " and  vchcode in (select vchcode  from tran1 where v1 in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters(5), 101, 0) & ")) "
             End If
             If ReportFilters(6) = "ONE" Then
                 mq1 = mq1 + " and  mastercode2 in (select code from master1 where  mastertype=11  and (name='" & Replace(ReportFilters(8), "'", "''") & "' or alias='" & Replace(ReportFilters(8), "'", "''") & "') ) "
@@ -185,7 +185,7 @@ Partial Public Class SaleAnalysRepModule
                 mq1 = mq1 + " ) as v where v.subqty <> 0 " & " order by itemname asc"
             End If
 
-            Rs = QueryExec.RunSqlQueryReturn(mq1, 1)
+            Rs = QueryExecutor.RunSqlQueryReturn(mq1, 1)
 
             TmpL1 = ""
             TMp2 = 999999999999999999
@@ -209,55 +209,55 @@ Partial Public Class SaleAnalysRepModule
                             MastList.Items.Add(ReportDocument)
                             If Not ReportDocRow(2) = "" Then
                                 If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                Throw_Total_Footer(2) = FormatValue(CDbl(Throw_Total_Footer(2)) + CDbl(ReportDocRow(2)), CurrencySetup.CurrencyDecimalPlace)
+                                Throw_Total_Footer(2) = FormatValue(CDbl(Throw_Total_Footer(2)) + CDbl(ReportDocRow(2)), DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
                             If Not ReportDocRow(3) = "" Then
                                 If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                Throw_Total_Footer(3) = FormatValue(CDbl(Throw_Total_Footer(3)) + CDbl(ReportDocRow(3)), CurrencySetup.CurrencyDecimalPlace)
+                                Throw_Total_Footer(3) = FormatValue(CDbl(Throw_Total_Footer(3)) + CDbl(ReportDocRow(3)), DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
                             If Not ReportDocRow(4) = "" Then
                                 If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
-                                Throw_Total_Footer(4) = FormatValue(CDbl(Throw_Total_Footer(4)) + CDbl(ReportDocRow(4)), CurrencySetup.CurrencyDecimalPlace)
+                                Throw_Total_Footer(4) = FormatValue(CDbl(Throw_Total_Footer(4)) + CDbl(ReportDocRow(4)), DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
                             If Not ReportDocRow(5) = "" Then
                                 If Len(Trim(Throw_Total_Footer(5))) = 0 Then Throw_Total_Footer(5) = 0
-                                Throw_Total_Footer(5) = FormatValue(CDbl(Throw_Total_Footer(5)) + CDbl(ReportDocRow(5)), CurrencySetup.CurrencyDecimalPlace)
+                                Throw_Total_Footer(5) = FormatValue(CDbl(Throw_Total_Footer(5)) + CDbl(ReportDocRow(5)), DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
                             If Not ReportDocRow(6) = "" Then
                                 If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
-                                Throw_Total_Footer(6) = FormatValue(CDbl(Throw_Total_Footer(6)) + CDbl(ReportDocRow(6)), CurrencySetup.CurrencyDecimalPlace)
+                                Throw_Total_Footer(6) = FormatValue(CDbl(Throw_Total_Footer(6)) + CDbl(ReportDocRow(6)), DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
                             If Not ReportDocRow(7) = "" Then
                                 If Len(Trim(Throw_Total_Footer(7))) = 0 Then Throw_Total_Footer(7) = 0
-                                Throw_Total_Footer(7) = FormatValue(CDbl(Throw_Total_Footer(7)) + CDbl(ReportDocRow(7)), CurrencySetup.CurrencyDecimalPlace)
+                                Throw_Total_Footer(7) = FormatValue(CDbl(Throw_Total_Footer(7)) + CDbl(ReportDocRow(7)), DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
                             If Not ReportDocRow(8) = "" Then
                                 If Len(Trim(Throw_Total_Footer(8))) = 0 Then Throw_Total_Footer(8) = 0
-                                Throw_Total_Footer(8) = FormatValue(CDbl(Throw_Total_Footer(8)) + CDbl(ReportDocRow(8)), CurrencySetup.CurrencyDecimalPlace)
+                                Throw_Total_Footer(8) = FormatValue(CDbl(Throw_Total_Footer(8)) + CDbl(ReportDocRow(8)), DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
                             If Not ReportDocRow(9) = "" Then
                                 If Len(Trim(Throw_Total_Footer(9))) = 0 Then Throw_Total_Footer(9) = 0
-                                Throw_Total_Footer(9) = FormatValue(CDbl(Throw_Total_Footer(9)) + CDbl(ReportDocRow(9)), CurrencySetup.CurrencyDecimalPlace)
+                                Throw_Total_Footer(9) = FormatValue(CDbl(Throw_Total_Footer(9)) + CDbl(ReportDocRow(9)), DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
                             If Not ReportDocRow(10) = "" Then
                                 If Len(Trim(Throw_Total_Footer(10))) = 0 Then Throw_Total_Footer(10) = 0
-                                Throw_Total_Footer(10) = FormatValue(CDbl(Throw_Total_Footer(10)) + CDbl(ReportDocRow(10)), CurrencySetup.CurrencyDecimalPlace)
+                                Throw_Total_Footer(10) = FormatValue(CDbl(Throw_Total_Footer(10)) + CDbl(ReportDocRow(10)), DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
                             If Not ReportDocRow(11) = "" Then
                                 If Len(Trim(Throw_Total_Footer(11))) = 0 Then Throw_Total_Footer(11) = 0
-                                Throw_Total_Footer(11) = FormatValue(CDbl(Throw_Total_Footer(11)) + CDbl(ReportDocRow(11)), CurrencySetup.CurrencyDecimalPlace)
+                                Throw_Total_Footer(11) = FormatValue(CDbl(Throw_Total_Footer(11)) + CDbl(ReportDocRow(11)), DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
                             If Not ReportDocRow(12) = "" Then
                                 If Len(Trim(Throw_Total_Footer(12))) = 0 Then Throw_Total_Footer(12) = 0
-                                Throw_Total_Footer(12) = FormatValue(CDbl(Throw_Total_Footer(12)) + CDbl(ReportDocRow(12)), CurrencySetup.CurrencyDecimalPlace)
+                                Throw_Total_Footer(12) = FormatValue(CDbl(Throw_Total_Footer(12)) + CDbl(ReportDocRow(12)), DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
                             If Not ReportDocRow(13) = "" Then
                                 If Len(Trim(Throw_Total_Footer(13))) = 0 Then Throw_Total_Footer(13) = 0
-                                Throw_Total_Footer(13) = FormatValue(CDbl(Throw_Total_Footer(13)) + CDbl(ReportDocRow(13)), CurrencySetup.CurrencyDecimalPlace)
+                                Throw_Total_Footer(13) = FormatValue(CDbl(Throw_Total_Footer(13)) + CDbl(ReportDocRow(13)), DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
                             If Not ReportDocRow(14) = "" Then
                                 If Len(Trim(Throw_Total_Footer(14))) = 0 Then Throw_Total_Footer(14) = 0
-                                Throw_Total_Footer(14) = FormatValue(CDbl(Throw_Total_Footer(14)) + CDbl(ReportDocRow(14)), CurrencySetup.CurrencyDecimalPlace)
+                                Throw_Total_Footer(14) = FormatValue(CDbl(Throw_Total_Footer(14)) + CDbl(ReportDocRow(14)), DefaultInfoSettings.CurrencyDecimalPlace)
                             End If
                         End If
                         For i = 0 To 34
@@ -586,84 +586,84 @@ Partial Public Class SaleAnalysRepModule
                     If ReportFilters(11) = "Y" Then
                         DocumentRowIndex = 2
                         If Not (TmpQ1Qty = 0.0) Then
-                            ReportDocRow(DocumentRowIndex) = FormatValue(TmpQ1Qty, QtySetup.QtyDecimal)
+                            ReportDocRow(DocumentRowIndex) = FormatValue(TmpQ1Qty, InventorySettings.QtyDecimal)
                         Else
                             ReportDocRow(DocumentRowIndex) = "0"
                         End If
                         DocumentRowIndex = DocumentRowIndex + 1
                         If Not TmpQ1Amt = 0.0 Then
-                            ReportDocRow(DocumentRowIndex) = FormatValue(TmpQ1Amt, CurrencySetup.CurrencyDecimalPlace)
+                            ReportDocRow(DocumentRowIndex) = FormatValue(TmpQ1Amt, DefaultInfoSettings.CurrencyDecimalPlace)
                         Else
                             ReportDocRow(DocumentRowIndex) = "0"
                         End If
                         DocumentRowIndex = DocumentRowIndex + 1
                         If Not TmpQ2Qty = 0.0 Then
-                            ReportDocRow(DocumentRowIndex) = FormatValue(TmpQ2Qty, QtySetup.QtyDecimal)
+                            ReportDocRow(DocumentRowIndex) = FormatValue(TmpQ2Qty, InventorySettings.QtyDecimal)
                         Else
                             ReportDocRow(DocumentRowIndex) = "0"
                         End If
                         DocumentRowIndex = DocumentRowIndex + 1
                         If Not TmpQ2Amt = 0.0 Then
-                            ReportDocRow(DocumentRowIndex) = FormatValue(TmpQ2Amt, CurrencySetup.CurrencyDecimalPlace)
+                            ReportDocRow(DocumentRowIndex) = FormatValue(TmpQ2Amt, DefaultInfoSettings.CurrencyDecimalPlace)
                         Else
                             ReportDocRow(DocumentRowIndex) = "0"
                         End If
                         DocumentRowIndex = DocumentRowIndex + 1
                         If Not TmpQ3Qty = 0.0 Then
-                            ReportDocRow(DocumentRowIndex) = FormatValue(TmpQ3Qty, QtySetup.QtyDecimal)
+                            ReportDocRow(DocumentRowIndex) = FormatValue(TmpQ3Qty, InventorySettings.QtyDecimal)
                         Else
                             ReportDocRow(DocumentRowIndex) = "0"
                         End If
                         DocumentRowIndex = DocumentRowIndex + 1
                         If Not TmpQ3Amt = 0.0 Then
-                            ReportDocRow(DocumentRowIndex) = FormatValue(TmpQ3Amt, CurrencySetup.CurrencyDecimalPlace)
+                            ReportDocRow(DocumentRowIndex) = FormatValue(TmpQ3Amt, DefaultInfoSettings.CurrencyDecimalPlace)
                         Else
                             ReportDocRow(DocumentRowIndex) = "0"
                         End If
                         DocumentRowIndex = DocumentRowIndex + 1
                         If Not TmpQ4Qty = 0.0 Then
-                            ReportDocRow(DocumentRowIndex) = FormatValue(TmpQ4Qty, QtySetup.QtyDecimal)
+                            ReportDocRow(DocumentRowIndex) = FormatValue(TmpQ4Qty, InventorySettings.QtyDecimal)
                         Else
                             ReportDocRow(DocumentRowIndex) = "0"
                         End If
                         DocumentRowIndex = DocumentRowIndex + 1
                         If Not TmpQ4Amt = 0.0 Then
-                            ReportDocRow(DocumentRowIndex) = FormatValue(TmpQ4Amt, CurrencySetup.CurrencyDecimalPlace)
+                            ReportDocRow(DocumentRowIndex) = FormatValue(TmpQ4Amt, DefaultInfoSettings.CurrencyDecimalPlace)
                         Else
                             ReportDocRow(DocumentRowIndex) = "0"
                         End If
                         DocumentRowIndex = DocumentRowIndex + 1
-                        ReportDocRow(DocumentRowIndex) = FormatValue(TotalQty, QtySetup.QtyDecimal)
+                        ReportDocRow(DocumentRowIndex) = FormatValue(TotalQty, InventorySettings.QtyDecimal)
                         DocumentRowIndex = DocumentRowIndex + 1
-                        ReportDocRow(DocumentRowIndex) = FormatValue(TotalAmt, CurrencySetup.CurrencyDecimalPlace)
+                        ReportDocRow(DocumentRowIndex) = FormatValue(TotalAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                         DocumentRowIndex = DocumentRowIndex + 1
                     ElseIf ReportFilters(11) = "N" Then
                         DocumentRowIndex = 2
                         If Not TmpQ1Qty = 0.0 Then
-                            ReportDocRow(DocumentRowIndex) = FormatValue(TmpQ1Qty, QtySetup.QtyDecimal)
+                            ReportDocRow(DocumentRowIndex) = FormatValue(TmpQ1Qty, InventorySettings.QtyDecimal)
                         Else
                             ReportDocRow(DocumentRowIndex) = "0"
                         End If
                         DocumentRowIndex = DocumentRowIndex + 1
                         If Not TmpQ2Qty = 0.0 Then
-                            ReportDocRow(DocumentRowIndex) = FormatValue(TmpQ2Qty, QtySetup.QtyDecimal)
+                            ReportDocRow(DocumentRowIndex) = FormatValue(TmpQ2Qty, InventorySettings.QtyDecimal)
                         Else
                             ReportDocRow(DocumentRowIndex) = "0"
                         End If
                         DocumentRowIndex = DocumentRowIndex + 1
                         If Not TmpQ3Qty = 0.0 Then
-                            ReportDocRow(DocumentRowIndex) = FormatValue(TmpQ3Qty, QtySetup.QtyDecimal)
+                            ReportDocRow(DocumentRowIndex) = FormatValue(TmpQ3Qty, InventorySettings.QtyDecimal)
                         Else
                             ReportDocRow(DocumentRowIndex) = "0"
                         End If
                         DocumentRowIndex = DocumentRowIndex + 1
                         If Not TmpQ4Qty = 0.0 Then
-                            ReportDocRow(DocumentRowIndex) = FormatValue(TmpQ4Qty, QtySetup.QtyDecimal)
+                            ReportDocRow(DocumentRowIndex) = FormatValue(TmpQ4Qty, InventorySettings.QtyDecimal)
                         Else
                             ReportDocRow(DocumentRowIndex) = "0"
                         End If
                         DocumentRowIndex = DocumentRowIndex + 1
-                        ReportDocRow(DocumentRowIndex) = FormatValue(TotalQty, QtySetup.QtyDecimal)
+                        ReportDocRow(DocumentRowIndex) = FormatValue(TotalQty, InventorySettings.QtyDecimal)
                         DocumentRowIndex = DocumentRowIndex + 1
                     End If
 
@@ -671,7 +671,7 @@ Partial Public Class SaleAnalysRepModule
                     ReportDocument = New ListViewItem(ReportDocRow)
 
 
-                    ReportDocument.Tag = "itemSaleTrans;" & MasterSvc.MasterCode2Name(CLng(Rs.Fields("mastercode1").Value)) & ";"
+                    ReportDocument.Tag = "itemSaleTrans;" & MasterData.MasterCode2Name(CLng(Rs.Fields("mastercode1").Value)) & ";"
                     For i = 3 To ReportFilters.Count - 1
                         ReportDocument.Tag = ReportDocument.Tag & ReportFilters(i) & ";"
                     Next
@@ -685,55 +685,55 @@ Partial Public Class SaleAnalysRepModule
                 MastList.Items.Add(ReportDocument)
                 If Not ReportDocRow(2) = "" Then
                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                    Throw_Total_Footer(2) = FormatValue(CDbl(Throw_Total_Footer(2)) + CDbl(ReportDocRow(2)), CurrencySetup.CurrencyDecimalPlace)
+                    Throw_Total_Footer(2) = FormatValue(CDbl(Throw_Total_Footer(2)) + CDbl(ReportDocRow(2)), DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
                 If Not ReportDocRow(3) = "" Then
                     If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                    Throw_Total_Footer(3) = FormatValue(CDbl(Throw_Total_Footer(3)) + CDbl(ReportDocRow(3)), CurrencySetup.CurrencyDecimalPlace)
+                    Throw_Total_Footer(3) = FormatValue(CDbl(Throw_Total_Footer(3)) + CDbl(ReportDocRow(3)), DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
                 If Not ReportDocRow(4) = "" Then
                     If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
-                    Throw_Total_Footer(4) = FormatValue(CDbl(Throw_Total_Footer(4)) + CDbl(ReportDocRow(4)), CurrencySetup.CurrencyDecimalPlace)
+                    Throw_Total_Footer(4) = FormatValue(CDbl(Throw_Total_Footer(4)) + CDbl(ReportDocRow(4)), DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
                 If Not ReportDocRow(5) = "" Then
                     If Len(Trim(Throw_Total_Footer(5))) = 0 Then Throw_Total_Footer(5) = 0
-                    Throw_Total_Footer(5) = FormatValue(CDbl(Throw_Total_Footer(5)) + CDbl(ReportDocRow(5)), CurrencySetup.CurrencyDecimalPlace)
+                    Throw_Total_Footer(5) = FormatValue(CDbl(Throw_Total_Footer(5)) + CDbl(ReportDocRow(5)), DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
                 If Not ReportDocRow(6) = "" Then
                     If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
-                    Throw_Total_Footer(6) = FormatValue(CDbl(Throw_Total_Footer(6)) + CDbl(ReportDocRow(6)), CurrencySetup.CurrencyDecimalPlace)
+                    Throw_Total_Footer(6) = FormatValue(CDbl(Throw_Total_Footer(6)) + CDbl(ReportDocRow(6)), DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
                 If Not ReportDocRow(7) = "" Then
                     If Len(Trim(Throw_Total_Footer(7))) = 0 Then Throw_Total_Footer(7) = 0
-                    Throw_Total_Footer(7) = FormatValue(CDbl(Throw_Total_Footer(7)) + CDbl(ReportDocRow(7)), CurrencySetup.CurrencyDecimalPlace)
+                    Throw_Total_Footer(7) = FormatValue(CDbl(Throw_Total_Footer(7)) + CDbl(ReportDocRow(7)), DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
                 If Not ReportDocRow(8) = "" Then
                     If Len(Trim(Throw_Total_Footer(8))) = 0 Then Throw_Total_Footer(8) = 0
-                    Throw_Total_Footer(8) = FormatValue(CDbl(Throw_Total_Footer(8)) + CDbl(ReportDocRow(8)), CurrencySetup.CurrencyDecimalPlace)
+                    Throw_Total_Footer(8) = FormatValue(CDbl(Throw_Total_Footer(8)) + CDbl(ReportDocRow(8)), DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
                 If Not ReportDocRow(9) = "" Then
                     If Len(Trim(Throw_Total_Footer(9))) = 0 Then Throw_Total_Footer(9) = 0
-                    Throw_Total_Footer(9) = FormatValue(CDbl(Throw_Total_Footer(9)) + CDbl(ReportDocRow(9)), CurrencySetup.CurrencyDecimalPlace)
+                    Throw_Total_Footer(9) = FormatValue(CDbl(Throw_Total_Footer(9)) + CDbl(ReportDocRow(9)), DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
                 If Not ReportDocRow(10) = "" Then
                     If Len(Trim(Throw_Total_Footer(10))) = 0 Then Throw_Total_Footer(10) = 0
-                    Throw_Total_Footer(10) = FormatValue(CDbl(Throw_Total_Footer(10)) + CDbl(ReportDocRow(10)), CurrencySetup.CurrencyDecimalPlace)
+                    Throw_Total_Footer(10) = FormatValue(CDbl(Throw_Total_Footer(10)) + CDbl(ReportDocRow(10)), DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
                 If Not ReportDocRow(11) = "" Then
                     If Len(Trim(Throw_Total_Footer(11))) = 0 Then Throw_Total_Footer(11) = 0
-                    Throw_Total_Footer(11) = FormatValue(CDbl(Throw_Total_Footer(11)) + CDbl(ReportDocRow(11)), CurrencySetup.CurrencyDecimalPlace)
+                    Throw_Total_Footer(11) = FormatValue(CDbl(Throw_Total_Footer(11)) + CDbl(ReportDocRow(11)), DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
                 If Not ReportDocRow(12) = "" Then
                     If Len(Trim(Throw_Total_Footer(12))) = 0 Then Throw_Total_Footer(12) = 0
-                    Throw_Total_Footer(12) = FormatValue(CDbl(Throw_Total_Footer(12)) + CDbl(ReportDocRow(12)), CurrencySetup.CurrencyDecimalPlace)
+                    Throw_Total_Footer(12) = FormatValue(CDbl(Throw_Total_Footer(12)) + CDbl(ReportDocRow(12)), DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
                 If Not ReportDocRow(13) = "" Then
                     If Len(Trim(Throw_Total_Footer(13))) = 0 Then Throw_Total_Footer(13) = 0
-                    Throw_Total_Footer(13) = FormatValue(CDbl(Throw_Total_Footer(13)) + CDbl(ReportDocRow(13)), CurrencySetup.CurrencyDecimalPlace)
+                    Throw_Total_Footer(13) = FormatValue(CDbl(Throw_Total_Footer(13)) + CDbl(ReportDocRow(13)), DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
                 If Not ReportDocRow(14) = "" Then
                     If Len(Trim(Throw_Total_Footer(14))) = 0 Then Throw_Total_Footer(14) = 0
-                    Throw_Total_Footer(14) = FormatValue(CDbl(Throw_Total_Footer(14)) + CDbl(ReportDocRow(14)), CurrencySetup.CurrencyDecimalPlace)
+                    Throw_Total_Footer(14) = FormatValue(CDbl(Throw_Total_Footer(14)) + CDbl(ReportDocRow(14)), DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
             End If
 

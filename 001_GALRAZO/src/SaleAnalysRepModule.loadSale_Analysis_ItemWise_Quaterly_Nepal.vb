@@ -96,7 +96,7 @@ Partial Public Class SaleAnalysRepModule
         tmpstr1 = tmpstr1 & " and vchtype in (9,3) and trantype = 1 "
 
         If ReportFilters(0) = "ONE" Then
-            tmpstr1 = tmpstr1 & " and mastercode1 =" & MasterServ.MasterName2Code(ReportFilters(2), 6, 0) & " "
+            tmpstr1 = tmpstr1 & " and mastercode1 =" & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & " "
         ElseIf ReportFilters(0) = "GROUP" Then
             tmpstr1 = tmpstr1 & " and mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & ShowItemGroupCode(ReportFilters(1)) & "-1)) "
         ElseIf ReportFilters(0) = "ALL" Then
@@ -104,11 +104,11 @@ Partial Public Class SaleAnalysRepModule
         ElseIf ReportFilters(0) = "SELECTED" Then
             tmpstr1 = tmpstr1 & " and mastercode1 in (" & AppGlobals.TempSelectedItem & ") "
         ElseIf ReportFilters(0) = "CATEGORY" Then
-            tmpstr1 = tmpstr1 & " and mastercode1 in (select mastercode from mastercategory where  catecode = " & MasterServ.MasterName2Code(ReportFilters(2), 121, 0) & ")"
+            tmpstr1 = tmpstr1 & " and mastercode1 in (select mastercode from mastercategory where  catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & ")"
         End If
 
         If ReportFilters(6) = "ONE" Then
-            tmpstr1 = tmpstr1 & " and mastercode2 =" & MasterServ.MasterName2Code(ReportFilters(8), 11, 0) & " "
+            tmpstr1 = tmpstr1 & " and mastercode2 =" & MasterData.MasterName2Code(ReportFilters(8), 11, 0) & " "
         ElseIf ReportFilters(6) = "GROUP" Then
             tmpstr1 = tmpstr1 & "  and mastercode2 in (select code from master1 where mastertype=" & 11 & " and parentgrp in (" & MCGroupCode(ReportFilters(7)) & "-1)) "
         ElseIf ReportFilters(6) = "ALL" Then
@@ -118,13 +118,13 @@ Partial Public Class SaleAnalysRepModule
         End If
 
         If ReportFilters(3) = "ONE" Then
-            tmpstr1 = tmpstr1 & " and V80 =" & MasterServ.MasterName2Code(ReportFilters(5), 2, 0) & " "
+            tmpstr1 = tmpstr1 & " and V80 =" & MasterData.MasterName2Code(ReportFilters(5), 2, 0) & " "
         ElseIf ReportFilters(3) = "GROUP" Then
             tmpstr1 = tmpstr1 & " and   V80 in (select code from master1 where mastertype=2 and parentgrp in (" & ACGroupCode(ReportFilters(4), False) & " -1 )) "
         ElseIf ReportFilters(3) = "SELECTED" Then
             tmpstr1 = tmpstr1 & " and    V80 in (" & AppGlobals.TempSelectedAccount & ") "
         ElseIf ReportFilters(3) = "CATEGORY" Then
-            tmpstr1 = tmpstr1 & " and    V80 in (select mastercode from mastercategory where catecode=" & MasterServ.MasterName2Code(ReportFilters(5), 101, 0) & ") "
+            tmpstr1 = tmpstr1 & " and    V80 in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters(5), 101, 0) & ") "
         End If
         tmpstr1 = tmpstr1 & " group by mastercode1"
         If ReportFilters(10) = "Main" Then tmpstr1 = tmpstr1 & ",v4"
@@ -132,7 +132,7 @@ Partial Public Class SaleAnalysRepModule
         If ReportFilters(10) = "Sub" Then tmpstr1 = tmpstr1 & ",v10 "
         tmpstr1 = tmpstr1 & " ) as v order by Iname"
 
-        Rs = ExecQuery.RunSqlQueryReturn(tmpstr1, 1)
+        Rs = QueryExecutor.RunSqlQueryReturn(tmpstr1, 1)
 
         reportSrNo = 1
 
@@ -167,7 +167,7 @@ Partial Public Class SaleAnalysRepModule
                     If ReportFilters(10) = "Sub" Then tmpstr1 = tmpstr1 & " and v10 = " & Rs("MUCode").Value & ""
 
                     If ReportFilters(6) = "ONE" Then
-                        tmpstr1 = tmpstr1 & " and mastercode2 =" & MasterServ.MasterName2Code(ReportFilters(8), 11, 0) & " "
+                        tmpstr1 = tmpstr1 & " and mastercode2 =" & MasterData.MasterName2Code(ReportFilters(8), 11, 0) & " "
                     ElseIf ReportFilters(6) = "GROUP" Then
                         tmpstr1 = tmpstr1 & "  and mastercode2 in (select code from master1 where mastertype=" & 11 & " and parentgrp in (" & MCGroupCode(ReportFilters(7)) & "-1)) "
                     ElseIf ReportFilters(6) = "ALL" Then
@@ -177,19 +177,19 @@ Partial Public Class SaleAnalysRepModule
                     End If
 
                     If ReportFilters(3) = "ONE" Then
-                        tmpstr1 = tmpstr1 & " and V80 =" & MasterServ.MasterName2Code(ReportFilters(5), 2, 0) & " "
+                        tmpstr1 = tmpstr1 & " and V80 =" & MasterData.MasterName2Code(ReportFilters(5), 2, 0) & " "
                     ElseIf ReportFilters(3) = "GROUP" Then
                         tmpstr1 = tmpstr1 & " and   V80 in (select code from master1 where mastertype=2 and parentgrp in (" & ACGroupCode(ReportFilters(4), False) & " -1 )) "
                     ElseIf ReportFilters(3) = "SELECTED" Then
                         tmpstr1 = tmpstr1 & " and    V80 in (" & AppGlobals.TempSelectedAccount & ") "
                     ElseIf ReportFilters(3) = "CATEGORY" Then
-                        tmpstr1 = tmpstr1 & " and    V80 in (select mastercode from mastercategory where catecode=" & MasterServ.MasterName2Code(ReportFilters(5), 101, 0) & ") "
+                        tmpstr1 = tmpstr1 & " and    V80 in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters(5), 101, 0) & ") "
                     End If
 
                     tmpstr1 = tmpstr1 & " And vchtype in (9,3) and trantype = 1"
                     tmpstr1 = tmpstr1 & " group by  mastercode1, vchtype"
 
-                    Rsu = ExecQuery.RunSqlQueryReturn(tmpstr1, 1)
+                    Rsu = QueryExecutor.RunSqlQueryReturn(tmpstr1, 1)
                     CSaleRtnQty = 0 : CSaleQty = 0 : CSaleRtnAmt = 0 : CSaleAmt = 0
 
                     If Rsu.RecordCount > 0 Then
@@ -286,7 +286,7 @@ Partial Public Class SaleAnalysRepModule
                 ManualAddItemsToListNewMod(MastList, Searchkey, 0, 1, 1, 1, Rs("mastercode1").Value)
                 Itm = New ListViewItem(Searchkey)
 
-                Itm.Tag = "itemSaleTrans" & ";" & MasterServ.MasterCode2Name(Rs("mastercode1").Value) & ";"
+                Itm.Tag = "itemSaleTrans" & ";" & MasterData.MasterCode2Name(Rs("mastercode1").Value) & ";"
                 For Tagindex As Integer = 3 To ReportFilters.Count - 1 : Itm.Tag = Itm.Tag & ReportFilters(Tagindex) & ";" : Next
                 MastList.Items.Add(Itm)
 

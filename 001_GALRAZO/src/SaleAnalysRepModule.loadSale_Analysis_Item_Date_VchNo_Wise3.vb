@@ -186,7 +186,7 @@ Partial Public Class SaleAnalysRepModule
         ElseIf ReportFilters(0) = "SELECTED" Then
             Qrystr = Qrystr + " and mastercode1 in (" + TempSelectedItem + ") "
         ElseIf ReportFilters(0) = "CATEGORY" Then
-            Qrystr = Qrystr + " and mastercode1 in (select mastercode from mastercategory where catecode = " + CStr(MasterServiceObj.MasterName2Code(ReportFilters(2), 121, 0)) + ")"
+            Qrystr = Qrystr + " and mastercode1 in (select mastercode from mastercategory where catecode = " + CStr(MasterData.MasterName2Code(ReportFilters(2), 121, 0)) + ")"
         End If
 
         If ReportFilters(3) = "ONE" Then
@@ -196,7 +196,7 @@ Partial Public Class SaleAnalysRepModule
         ElseIf ReportFilters(3) = "SELECTED" Then
             Qrystr = Qrystr + " and  vchcode in (select vchcode  from tran1 where v1 in (" + TempSelectedAccount + ")) "
         ElseIf ReportFilters(3) = "CATEGORY" Then
-            Qrystr = Qrystr + " and  vchcode in (select vchcode  from tran1 where v1 in (select mastercode from mastercategory where catecode=" + CStr(MasterServiceObj.MasterName2Code(ReportFilters(5), 101, 0)) + ")) "
+            Qrystr = Qrystr + " and  vchcode in (select vchcode  from tran1 where v1 in (select mastercode from mastercategory where catecode=" + CStr(MasterData.MasterName2Code(ReportFilters(5), 101, 0)) + ")) "
         End If
 
         If ReportFilters(6) = "ONE" Then    'select item from mastertype 11
@@ -219,7 +219,7 @@ Partial Public Class SaleAnalysRepModule
         Qrystr = Qrystr + "  "
 
 
-        Mrs = cn.RunSqlQueryReturn(Qrystr, 1)
+        Mrs = QueryExecutor.RunSqlQueryReturn(Qrystr, 1)
         Dim NetGstPer As String = ""
         cRecCont = 1
         While Mrs.EOF = False
@@ -685,7 +685,7 @@ Partial Public Class SaleAnalysRepModule
                 End If
 
                 lvt1 = New ListViewItem(tmpArr)
-                lvt1.Tag = "DateVchItemTrans;" & MasterServiceObj.MasterCode2Name(CLng(CurItemCode)) & ";" & "All" & ";" & ";" & ";" & "All" & ";" & ";" & ";"
+                lvt1.Tag = "DateVchItemTrans;" & MasterData.MasterCode2Name(CLng(CurItemCode)) & ";" & "All" & ";" & ";" & ";" & "All" & ";" & ";" & ";"
                 lvt1.Tag = lvt1.Tag & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(12) & ";" & ReportFilters(11) & ";" & ReportFilters(13) & ";" & ReportFilters(14) & ";" & ReportFilters(15) & ";" & ReportFilters(16) & ";" & ReportFilters(17) & ";" & ReportFilters(20) & ";" & ReportFilters(19) & ";"
                 For tmpi As Integer = 3 To ReportFilters.Count - 2
                     lvt1.Tag = lvt1.Tag & ReportFilters(tmpi) & ";"

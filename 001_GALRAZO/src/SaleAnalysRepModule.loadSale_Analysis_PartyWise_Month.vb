@@ -263,7 +263,7 @@ Partial Public Class SaleAnalysRepModule
         SelectQuery = SelectQuery & " ) as mm order by iname"
         rssalemain = New ADODB.Recordset
         ' The recordset created on the line above is replaced by the one this call returns.
-        rssalemain = cn.RunSqlQueryReturn(SelectQuery, 1)
+        rssalemain = QueryExecutor.RunSqlQueryReturn(SelectQuery, 1)
 
         irow = 1
 
@@ -617,7 +617,7 @@ Partial Public Class SaleAnalysRepModule
             queryrec = queryrec & "   group by v80"
 
             rssaledetail = New ADODB.Recordset
-            rssaledetail = cn.RunSqlQueryReturn(queryrec, 1)
+            rssaledetail = QueryExecutor.RunSqlQueryReturn(queryrec, 1)
 
             ' The detail query groups by v80 under a fixed v80, so this loop runs at most once.
             While rssaledetail.EOF <> True

@@ -58,7 +58,7 @@ Partial Public Class SaleAnalysRepModule
         ToDate = ""
         For tmpCntr = 0 To 11
             If fromDate = MonthName(Month(DateAdd(DateInterval.Month, tmpCntr, TmpDate))) Then
-                If AppGlobals.servername = "Acc_Model" Then
+                If DatabaseHandles.ActiveModel = "Acc_Model" Then
                     ToDate = "(dated >= #" & DateAdd(DateInterval.Month, tmpCntr, TmpDate) & "# "
                 Else
                     ToDate = "(dated >= '" & DateAdd(DateInterval.Month, tmpCntr, TmpDate) & "' "
@@ -68,7 +68,7 @@ Partial Public Class SaleAnalysRepModule
         Next
         For tmpCntr = 0 To 11
             If fromDateMonth = MonthName(Month(DateAdd(DateInterval.Month, tmpCntr, TmpDate))) Then
-                If AppGlobals.servername = "Acc_Model" Then
+                If DatabaseHandles.ActiveModel = "Acc_Model" Then
                     ToDate = ToDate & " and dated" & " < #" & DateAdd(DateInterval.Month, tmpCntr + 1, TmpDate) & "# )"
                 Else
                     ToDate = ToDate & " and dated" & " < '" & DateAdd(DateInterval.Month, tmpCntr + 1, TmpDate) & "' )"
@@ -183,7 +183,7 @@ Partial Public Class SaleAnalysRepModule
 
         End If
         TmpQuery = "    select "
-        If AppGlobals.servername = "Acc_Model" Then
+        If DatabaseHandles.ActiveModel = "Acc_Model" Then
             ' The month column is aliased only on the non-Acc_Model path, so the loop reads it as
             ' Fields(0) rather than by name; it must stay the first item in the select list.
             TmpQuery = TmpQuery & "  month(dated), "
@@ -222,7 +222,7 @@ Partial Public Class SaleAnalysRepModule
             ' for TempSelectedItem and TempSelectedMC below.
             TmpQuery = TmpQuery & " and v1 in (" & AppGlobals.TempSelectedAccount & ") "
         ElseIf ReportFilters.Item(0) = "CATEGORY" Then
-            TmpQuery = TmpQuery & " and v1 in (select mastercode from mastercategory where catecode=" & MasterSvc.MasterName2Code(ReportFilters.Item(2), 101, 0) & ") "
+            TmpQuery = TmpQuery & " and v1 in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters.Item(2), 101, 0) & ") "
         End If
         If ReportFilters.Item(3) = "ONE" Then 'on item
             TmpQuery = TmpQuery & "  and v1 in (select code from master1 where  mastertype=6  and (name='" & Replace(CStr(ReportFilters.Item(5)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters.Item(5)), "'", "''") & "') ) "
@@ -233,7 +233,7 @@ Partial Public Class SaleAnalysRepModule
         ElseIf ReportFilters.Item(3) = "SELECTED" Then
             TmpQuery = TmpQuery & " and v1 in (" & AppGlobals.TempSelectedItem & ")  "
         ElseIf ReportFilters.Item(3) = "CATEGORY" Then
-            TmpQuery = TmpQuery & " and v1 in (select mastercode from mastercategory where catecode = " & MasterSvc.MasterName2Code(ReportFilters.Item(5), 121, 0) & ")"
+            TmpQuery = TmpQuery & " and v1 in (select mastercode from mastercategory where catecode = " & MasterData.MasterName2Code(ReportFilters.Item(5), 121, 0) & ")"
         End If
         If ReportFilters.Item(6) = "ONE" Then
             TmpQuery = TmpQuery & " and  v2 in (select code from master1 where  mastertype=11  and (name='" & Replace(CStr(ReportFilters.Item(8)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters.Item(8)), "'", "''") & "') ) "
@@ -254,7 +254,7 @@ Partial Public Class SaleAnalysRepModule
         ' month order, which is fine because the slot is chosen by month value.
         TmpQuery = TmpQuery & " group by dated,v1,vchcode,month(dated) order by v1 "
         'For qty
-        RSet = QueryExec.RunSqlQueryReturn(TmpQuery, 1)
+        RSet = QueryExecutor.RunSqlQueryReturn(TmpQuery, 1)
         Dim blankText As String = ""
         Dim LastPartyCode As Long
         ' 999999999999999999 means "no party read yet". It fits in a Long (maximum
@@ -645,7 +645,7 @@ Partial Public Class SaleAnalysRepModule
                 ' Tag fields are separated by ";": the literal "partySaleTrans", then the party
                 ' name, then ReportFilters items 3 to the end, each followed by ";". A ";" inside
                 ' the party name or a filter value would shift every later field.
-                tmpList.Tag = "partySaleTrans;" & MasterSvc.MasterCode2Name(CLng(RSet.Fields("partycode").Value)) & ";"
+                tmpList.Tag = "partySaleTrans;" & MasterData.MasterCode2Name(CLng(RSet.Fields("partycode").Value)) & ";"
                 For cnt As Integer = 3 To ReportFilters.Count - 1
                     tmpList.Tag = tmpList.Tag & ReportFilters.Item(cnt) & ";"
                 Next

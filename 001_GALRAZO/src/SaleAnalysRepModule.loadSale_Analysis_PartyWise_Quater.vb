@@ -179,7 +179,7 @@ Partial Public Class SaleAnalysRepModule
         ElseIf ReportFilters(0) = "SELECTED" Then
             Query = Query & " and v1 in (" & AppGlobals.TempSelectedAccount & ") "
         ElseIf ReportFilters(0) = "CATEGORY" Then
-            Query = Query + " and v1 in (select mastercode from mastercategory where catecode=" & MasterSvc.MasterName2Code(ReportFilters(2), 101, 0) & ") "
+            Query = Query + " and v1 in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters(2), 101, 0) & ") "
         End If
 
         If ReportFilters(6) = "ONE" Then
@@ -598,7 +598,7 @@ Partial Public Class SaleAnalysRepModule
                 addRowValues(MastList, ReportArray, 0, 1, 1, 1, Rs1.Fields("partycode").Value)
 
                 Lst = New System.Windows.Forms.ListViewItem(ReportArray)
-                Lst.Tag = "partySaleTrans;" & MasterSvc.MasterCode2Name(Rs1.Fields("partycode").Value) & ";"
+                Lst.Tag = "partySaleTrans;" & MasterData.MasterCode2Name(Rs1.Fields("partycode").Value) & ";"
 
                 For i As Integer = 3 To ReportFilters.Count - 1
                     Lst.Tag = Lst.Tag & ReportFilters(i) & ";"

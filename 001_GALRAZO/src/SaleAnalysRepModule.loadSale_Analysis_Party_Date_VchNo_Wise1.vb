@@ -160,7 +160,7 @@ Partial Public Class SaleAnalysRepModule
         Dim RstPartyWise As New Recordset
         Dim QryPartyWise As String
         QryPartyWise = "select code, name from master1 where mastertype=1 and parentgrp<>0 order by name"
-        RstPartyWise = QueryExec.RunSqlQueryReturn(QryPartyWise, 1)
+        RstPartyWise = QueryExecutor.RunSqlQueryReturn(QryPartyWise, 1)
         TotalCnt = 1
         Dim SaleQty, SrtnQty, SaleAmt, SrtnAmt, SaleVch, SrtnVch, NettSaleQty, NettSaleAmt, PartyCode As Double
         Dim Party, PrevPartyName As String
@@ -204,7 +204,7 @@ Partial Public Class SaleAnalysRepModule
             ' never queried below.
             Qry = "select code from master1 where mastertype=2 and code in(select v150 from tran2 as t where t.trantype=1 and t.vchtype in(9)) and parentgrp in (" & RstPartyWise.Fields("code").Value & ")"
             Dim PartyRst As New Recordset
-            PartyRst = QueryExec.RunSqlQueryReturn(Qry, 1)
+            PartyRst = QueryExecutor.RunSqlQueryReturn(Qry, 1)
             ' A group with no matching account skips the query, but a row is still added below
             ' with zero totals and a blank party name.
             If PartyRst.RecordCount > 0 Then
@@ -304,7 +304,7 @@ Partial Public Class SaleAnalysRepModule
                     ElseIf ReportFilters(0) = "CATEGORY" Then
                         ' The category name is resolved to a code with master type 101. It is
                         ' concatenated as a number, so it needs no quoting.
-                        Qry = Qry + " and v80 in (select mastercode from mastercategory where catecode = " + CStr(MasterSrv.MasterName2Code(ReportFilters(2), 101, 0)) + ")"
+                        Qry = Qry + " and v80 in (select mastercode from mastercategory where catecode = " + CStr(MasterData.MasterName2Code(ReportFilters(2), 101, 0)) + ")"
                     End If
 
                     If ReportFilters(3) = "ONE" Then
@@ -320,7 +320,7 @@ Partial Public Class SaleAnalysRepModule
                         Qry = Qry + " and mastercode1 in (" + AppGlobals.TempSelectedItem + ")  "
                     ElseIf ReportFilters(3) = "CATEGORY" Then
                         ' Item categories are resolved with master type 121.
-                        Qry = Qry + " and mastercode1 in (select mastercode from mastercategory where catecode = " + CStr(MasterSrv.MasterName2Code(ReportFilters(5), 121, 0)) + ")"
+                        Qry = Qry + " and mastercode1 in (select mastercode from mastercategory where catecode = " + CStr(MasterData.MasterName2Code(ReportFilters(5), 121, 0)) + ")"
                     End If
 
                     If ReportFilters(6) = "ONE" Then
@@ -337,7 +337,7 @@ Partial Public Class SaleAnalysRepModule
                         Qry = Qry + " and tran2.mastercode2 in (" + AppGlobals.TempSelectedMC + ")"
                     End If
                     Qry = Qry + " group by v80 "
-                    Rst = QueryExec.RunSqlQueryReturn(Qry, 1)
+                    Rst = QueryExecutor.RunSqlQueryReturn(Qry, 1)
                     PrevPartyName = ""
                     TotalCnt = 1
                     While Rst.EOF <> True
@@ -555,7 +555,7 @@ Partial Public Class SaleAnalysRepModule
             ' The tag is "DateVchPartyTrans;<party name>;" followed by every filter from index 3
             ' on, each ending in ";". The fields can be split back at fixed positions only if the
             ' party name contains no ";".
-            itm.Tag = "DateVchPartyTrans;" & MasterSrv.MasterCode2Name(PartyCode) & ";"
+            itm.Tag = "DateVchPartyTrans;" & MasterData.MasterCode2Name(PartyCode) & ";"
             For j As Integer = 3 To ReportFilters.Count - 1
 
                 itm.Tag = itm.Tag & ReportFilters(j) & ";"

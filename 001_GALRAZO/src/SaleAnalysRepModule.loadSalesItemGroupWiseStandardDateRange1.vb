@@ -131,7 +131,7 @@ Partial Public Class SaleAnalysRepModule
             ' the value shown in column 0 and appended to the row tag.
             Dim GroupSqlStr As String = "select code,(" & ReportFilters(5) & ") as Groupname from master1 where mastertype=5 order by Name"
             Dim MasterId As New ADODB.Recordset
-            MasterId = ExecQuery.RunSqlQueryReturn(GroupSqlStr, 1)
+            MasterId = QueryExecutor.RunSqlQueryReturn(GroupSqlStr, 1)
             Dim RNett As Double, VNett As Double
             Dim Vqty As Double, Rqty As Double, Vamt As Double, Ramt As Double
             Dim vcount As Double, rcount As Double
@@ -161,7 +161,7 @@ Partial Public Class SaleAnalysRepModule
                 ' funcddmmyyyy in the same way as the outer filter.
                 Sqlstr += "  and m.dated <= " & funcddmmyyyy(CDate(ReportFilters(3)), 0, False)
                 If ReportFilters(0) = "Y" Then
-                    Sqlstr += " and m.mastercode2 in (" & MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & ") "
+                    Sqlstr += " and m.mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & ") "
                 End If
                 Sqlstr += ") as saleqty, "
                 Sqlstr += "  (select sum(v151) FROM tran2 as m " & _
@@ -169,7 +169,7 @@ Partial Public Class SaleAnalysRepModule
                                       " and m.dated >= " & funcddmmyyyy(CDate(ReportFilters(2)), 0, False)
                 Sqlstr += "  and m.dated <= " & funcddmmyyyy(CDate(ReportFilters(3)), 0, False)
                 If ReportFilters(0) = "Y" Then
-                    Sqlstr += " and m.mastercode2 in (" & MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & ") "
+                    Sqlstr += " and m.mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & ") "
                 End If
                 Sqlstr += ") as saleamt, "
 
@@ -178,7 +178,7 @@ Partial Public Class SaleAnalysRepModule
                                       " and m.dated >= " & funcddmmyyyy(CDate(ReportFilters(2)), 0, False)
                 Sqlstr += "  and m.dated <= " & funcddmmyyyy(CDate(ReportFilters(3)), 0, False)
                 If ReportFilters(0) = "Y" Then
-                    Sqlstr += " and m.mastercode2 in (" & MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & ") "
+                    Sqlstr += " and m.mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & ") "
                 End If
                 Sqlstr += ") as saleamt1, "
 
@@ -193,7 +193,7 @@ Partial Public Class SaleAnalysRepModule
                 Sqlstr += "  and dated <= " & funcddmmyyyy(CDate(ReportFilters(3)), 0, False)
 
                 If ReportFilters(0) = "Y" Then
-                    Sqlstr += " and mastercode2 in (" & MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & ") "
+                    Sqlstr += " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & ") "
                 End If
 
                 ' Grouping the derived table by vchtype gives at most one row per type for this
@@ -201,7 +201,7 @@ Partial Public Class SaleAnalysRepModule
                 Sqlstr += " ) as v group by vchtype"
 
                 Dim masterdb As New ADODB.Recordset
-                masterdb = ExecQuery.RunSqlQueryReturn(Sqlstr, 1)
+                masterdb = QueryExecutor.RunSqlQueryReturn(Sqlstr, 1)
 
                 ' Reset per group. A group with no vouchers of one type, or with a NULL sum, shows
                 ' 0 instead of the previous group's figures.

@@ -153,11 +153,11 @@ Partial Public Class SaleAnalysRepModule
         ElseIf ReportFilters(2) = "GROUP" Then
             ' The group name in ReportFilters(3) is turned into its type-5 code, so only that one
             ' group is listed.
-            Code = "select code , name from master1 where mastertype=5 and code = " & MasterServ.MasterName2Code(ReportFilters(3), 5, 0) & ""
+            Code = "select code , name from master1 where mastertype=5 and code = " & MasterData.MasterName2Code(ReportFilters(3), 5, 0) & ""
         End If
 
         Dim TmpRs As New ADODB.Recordset
-        TmpRs = ExecQuery.RunSqlQueryReturn(Code, 1)
+        TmpRs = QueryExecutor.RunSqlQueryReturn(Code, 1)
 
         tmpcntr = 1
         Dim TmpCnt As Integer = 0
@@ -197,7 +197,7 @@ Partial Public Class SaleAnalysRepModule
             If ReportFilters(0) = "Y" Then
                 ' When ReportFilters(0) is "Y", rows are limited to the mastercode2 whose code
                 ' matches the type-11 name in ReportFilters(1).
-                SqlStr = SqlStr & " and mastercode2 in (" & MasterServ.MasterName2Code(ReportFilters(1), 11, 0) & ")"
+                SqlStr = SqlStr & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & ")"
             End If
             If Company_Model = "Acc_Model" Then
                 SqlStr = SqlStr + " group by DatePart('m',dated) ,v4,vchtype,vchcode,mastercode1  "
@@ -209,7 +209,7 @@ Partial Public Class SaleAnalysRepModule
             ' summed.
             SqlStr = SqlStr & ") as v where v.qty <> 0 "
             Dim TmpRs1 As New ADODB.Recordset
-            TmpRs1 = ExecQuery.RunSqlQueryReturn(SqlStr, 1)
+            TmpRs1 = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
             Dim ITtlQty1 As Double = 0
             Dim ITtlQty2 As Double = 0
             Dim ITtlQty3 As Double = 0
@@ -253,87 +253,87 @@ Partial Public Class SaleAnalysRepModule
                             ' but ITtlQty and ITtlVal add the raw values and are negated only when
                             ' the totals are written. Any change of sign or format has to be made
                             ' in both places.
-                            ITtlQty1 = ITtlQty1 + MaxDWNumFormat(TmpRs1.Fields("qty").Value * -1, QtySetup.QtyDecimal)
+                            ITtlQty1 = ITtlQty1 + MaxDWNumFormat(TmpRs1.Fields("qty").Value * -1, InventorySettings.QtyDecimal)
                             ITtlQty = ITtlQty + TmpRs1.Fields("qty").Value
                             If ReportFilters(5) = "Y" Then
-                                ITtlVal1 = ITtlVal1 + MaxDWNumFormat(TmpRs1.Fields("amt").Value * -1, CurrencySetup.CurrencyDecimalPlace)
+                                ITtlVal1 = ITtlVal1 + MaxDWNumFormat(TmpRs1.Fields("amt").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                 ITtlVal = ITtlVal + TmpRs1.Fields("amt").Value
                             End If
                         Case M2(1)
-                            ITtlQty2 = ITtlQty2 + MaxDWNumFormat(TmpRs1.Fields("qty").Value * -1, QtySetup.QtyDecimal)
+                            ITtlQty2 = ITtlQty2 + MaxDWNumFormat(TmpRs1.Fields("qty").Value * -1, InventorySettings.QtyDecimal)
                             ITtlQty = ITtlQty + TmpRs1.Fields("qty").Value
                             If ReportFilters(5) = "Y" Then
-                                ITtlVal2 = ITtlVal2 + MaxDWNumFormat(TmpRs1.Fields("amt").Value * -1, CurrencySetup.CurrencyDecimalPlace)
+                                ITtlVal2 = ITtlVal2 + MaxDWNumFormat(TmpRs1.Fields("amt").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                 ITtlVal = ITtlVal + TmpRs1.Fields("amt").Value
                             End If
                         Case M2(2)
-                            ITtlQty3 = ITtlQty3 + MaxDWNumFormat(TmpRs1.Fields("qty").Value * -1, QtySetup.QtyDecimal)
+                            ITtlQty3 = ITtlQty3 + MaxDWNumFormat(TmpRs1.Fields("qty").Value * -1, InventorySettings.QtyDecimal)
                             ITtlQty = ITtlQty + TmpRs1.Fields("qty").Value
                             If ReportFilters(5) = "Y" Then
-                                ITtlVal3 = ITtlVal3 + MaxDWNumFormat(TmpRs1.Fields("amt").Value * -1, CurrencySetup.CurrencyDecimalPlace)
+                                ITtlVal3 = ITtlVal3 + MaxDWNumFormat(TmpRs1.Fields("amt").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                 ITtlVal = ITtlVal + TmpRs1.Fields("amt").Value
                             End If
                         Case M2(3)
-                            ITtlQty4 = ITtlQty4 + MaxDWNumFormat(TmpRs1.Fields("qty").Value * -1, QtySetup.QtyDecimal)
+                            ITtlQty4 = ITtlQty4 + MaxDWNumFormat(TmpRs1.Fields("qty").Value * -1, InventorySettings.QtyDecimal)
                             ITtlQty = ITtlQty + TmpRs1.Fields("qty").Value
                             If ReportFilters(5) = "Y" Then
-                                ITtlVal4 = ITtlVal4 + MaxDWNumFormat(TmpRs1.Fields("amt").Value * -1, CurrencySetup.CurrencyDecimalPlace)
+                                ITtlVal4 = ITtlVal4 + MaxDWNumFormat(TmpRs1.Fields("amt").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                 ITtlVal = ITtlVal + TmpRs1.Fields("amt").Value
                             End If
                         Case M2(4)
-                            ITtlQty5 = ITtlQty5 + MaxDWNumFormat(TmpRs1.Fields("qty").Value * -1, QtySetup.QtyDecimal)
+                            ITtlQty5 = ITtlQty5 + MaxDWNumFormat(TmpRs1.Fields("qty").Value * -1, InventorySettings.QtyDecimal)
                             ITtlQty = ITtlQty + TmpRs1.Fields("qty").Value
                             If ReportFilters(5) = "Y" Then
-                                ITtlVal5 = ITtlVal5 + MaxDWNumFormat(TmpRs1.Fields("amt").Value * -1, CurrencySetup.CurrencyDecimalPlace)
+                                ITtlVal5 = ITtlVal5 + MaxDWNumFormat(TmpRs1.Fields("amt").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                 ITtlVal = ITtlVal + TmpRs1.Fields("amt").Value
                             End If
                         Case M2(5)
-                            ITtlQty6 = ITtlQty6 + MaxDWNumFormat(TmpRs1.Fields("qty").Value * -1, QtySetup.QtyDecimal)
+                            ITtlQty6 = ITtlQty6 + MaxDWNumFormat(TmpRs1.Fields("qty").Value * -1, InventorySettings.QtyDecimal)
                             ITtlQty = ITtlQty + TmpRs1.Fields("qty").Value
                             If ReportFilters(5) = "Y" Then
-                                ITtlVal6 = ITtlVal6 + MaxDWNumFormat(TmpRs1.Fields("amt").Value * -1, CurrencySetup.CurrencyDecimalPlace)
+                                ITtlVal6 = ITtlVal6 + MaxDWNumFormat(TmpRs1.Fields("amt").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                 ITtlVal = ITtlVal + TmpRs1.Fields("amt").Value
                             End If
                         Case M2(6)
-                            ITtlQty7 = ITtlQty7 + MaxDWNumFormat(TmpRs1.Fields("qty").Value * -1, QtySetup.QtyDecimal)
+                            ITtlQty7 = ITtlQty7 + MaxDWNumFormat(TmpRs1.Fields("qty").Value * -1, InventorySettings.QtyDecimal)
                             ITtlQty = ITtlQty + TmpRs1.Fields("qty").Value
                             If ReportFilters(5) = "Y" Then
-                                ITtlVal7 = ITtlVal7 + MaxDWNumFormat(TmpRs1.Fields("amt").Value * -1, CurrencySetup.CurrencyDecimalPlace)
+                                ITtlVal7 = ITtlVal7 + MaxDWNumFormat(TmpRs1.Fields("amt").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                 ITtlVal = ITtlVal + TmpRs1.Fields("amt").Value
                             End If
                         Case M2(7)
-                            ITtlQty8 = ITtlQty8 + MaxDWNumFormat(TmpRs1.Fields("qty").Value * -1, QtySetup.QtyDecimal)
+                            ITtlQty8 = ITtlQty8 + MaxDWNumFormat(TmpRs1.Fields("qty").Value * -1, InventorySettings.QtyDecimal)
                             ITtlQty = ITtlQty + TmpRs1.Fields("qty").Value
                             If ReportFilters(5) = "Y" Then
-                                ITtlVal8 = ITtlVal8 + MaxDWNumFormat(TmpRs1.Fields("amt").Value * -1, CurrencySetup.CurrencyDecimalPlace)
+                                ITtlVal8 = ITtlVal8 + MaxDWNumFormat(TmpRs1.Fields("amt").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                 ITtlVal = ITtlVal + TmpRs1.Fields("amt").Value
                             End If
                         Case M2(8)
-                            ITtlQty9 = ITtlQty9 + MaxDWNumFormat(TmpRs1.Fields("qty").Value * -1, QtySetup.QtyDecimal)
+                            ITtlQty9 = ITtlQty9 + MaxDWNumFormat(TmpRs1.Fields("qty").Value * -1, InventorySettings.QtyDecimal)
                             ITtlQty = ITtlQty + TmpRs1.Fields("qty").Value
                             If ReportFilters(5) = "Y" Then
-                                ITtlVal9 = ITtlVal9 + MaxDWNumFormat(TmpRs1.Fields("amt").Value * -1, CurrencySetup.CurrencyDecimalPlace)
+                                ITtlVal9 = ITtlVal9 + MaxDWNumFormat(TmpRs1.Fields("amt").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                 ITtlVal = ITtlVal + TmpRs1.Fields("amt").Value
                             End If
                         Case M2(9)
-                            ITtlQty10 = ITtlQty10 + MaxDWNumFormat(TmpRs1.Fields("qty").Value * -1, QtySetup.QtyDecimal)
+                            ITtlQty10 = ITtlQty10 + MaxDWNumFormat(TmpRs1.Fields("qty").Value * -1, InventorySettings.QtyDecimal)
                             ITtlQty = ITtlQty + TmpRs1.Fields("qty").Value
                             If ReportFilters(5) = "Y" Then
-                                ITtlVal10 = ITtlVal10 + MaxDWNumFormat(TmpRs1.Fields("amt").Value * -1, CurrencySetup.CurrencyDecimalPlace)
+                                ITtlVal10 = ITtlVal10 + MaxDWNumFormat(TmpRs1.Fields("amt").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                 ITtlVal = ITtlVal + TmpRs1.Fields("amt").Value
                             End If
                         Case M2(10)
-                            ITtlQty11 = ITtlQty11 + MaxDWNumFormat(TmpRs1.Fields("qty").Value * -1, QtySetup.QtyDecimal)
+                            ITtlQty11 = ITtlQty11 + MaxDWNumFormat(TmpRs1.Fields("qty").Value * -1, InventorySettings.QtyDecimal)
                             ITtlQty = ITtlQty + TmpRs1.Fields("qty").Value
                             If ReportFilters(5) = "Y" Then
-                                ITtlVal11 = ITtlVal11 + MaxDWNumFormat(TmpRs1.Fields("amt").Value * -1, CurrencySetup.CurrencyDecimalPlace)
+                                ITtlVal11 = ITtlVal11 + MaxDWNumFormat(TmpRs1.Fields("amt").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                 ITtlVal = ITtlVal + TmpRs1.Fields("amt").Value
                             End If
                         Case M2(11)
-                            ITtlQty12 = ITtlQty12 + MaxDWNumFormat(TmpRs1.Fields("qty").Value * -1, QtySetup.QtyDecimal)
+                            ITtlQty12 = ITtlQty12 + MaxDWNumFormat(TmpRs1.Fields("qty").Value * -1, InventorySettings.QtyDecimal)
                             ITtlQty = ITtlQty + TmpRs1.Fields("qty").Value
                             If ReportFilters(5) = "Y" Then
-                                ITtlVal12 = ITtlVal12 + MaxDWNumFormat(TmpRs1.Fields("amt").Value * -1, CurrencySetup.CurrencyDecimalPlace)
+                                ITtlVal12 = ITtlVal12 + MaxDWNumFormat(TmpRs1.Fields("amt").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                                 ITtlVal = ITtlVal + TmpRs1.Fields("amt").Value
                             End If
                     End Select
@@ -410,7 +410,7 @@ Partial Public Class SaleAnalysRepModule
                 Back_Details(TmpCnt) = TmpRs.Fields("name").Value
                 TmpCnt = TmpCnt + 1
                 If ITtlQty1 <> 0 Then
-                    Back_Details(TmpCnt) = MaxDWNumFormat(ITtlQty1, QtySetup.QtyDecimal)
+                    Back_Details(TmpCnt) = MaxDWNumFormat(ITtlQty1, InventorySettings.QtyDecimal)
                 Else
                     Back_Details(TmpCnt) = ""
                 End If
@@ -422,7 +422,7 @@ Partial Public Class SaleAnalysRepModule
                 End If
                 ' Footer indexes are the same as column indexes, so each footer cell carries the
                 ' running sum of its column over all groups shown so far.
-                Throw_Total_Footer(TmpCnt) = MaxDWNumFormat(Throw_Total_Footer(TmpCnt) + ITtlQty1, QtySetup.QtyDecimal)
+                Throw_Total_Footer(TmpCnt) = MaxDWNumFormat(Throw_Total_Footer(TmpCnt) + ITtlQty1, InventorySettings.QtyDecimal)
 
                 TmpCnt = TmpCnt + 1
                 If ReportFilters(5) = "Y" Then
@@ -693,18 +693,18 @@ Partial Public Class SaleAnalysRepModule
 
                 ' Unlike the month cells, which stay blank at zero, the row total is always
                 ' written, so a row kept by ReportFilters(4) shows 0 here.
-                Back_Details(TmpCnt) = MaxDWNumFormat(ITtlQty * -1, QtySetup.QtyDecimal)
+                Back_Details(TmpCnt) = MaxDWNumFormat(ITtlQty * -1, InventorySettings.QtyDecimal)
                 If Len(Trim(Throw_Total_Footer(TmpCnt))) = 0 Then
                     Throw_Total_Footer(TmpCnt) = 0
                 End If
-                Throw_Total_Footer(TmpCnt) = MaxDWNumFormat(Throw_Total_Footer(TmpCnt) + (ITtlQty * -1), QtySetup.QtyDecimal)
+                Throw_Total_Footer(TmpCnt) = MaxDWNumFormat(Throw_Total_Footer(TmpCnt) + (ITtlQty * -1), InventorySettings.QtyDecimal)
                 TmpCnt = TmpCnt + 1
                 If ReportFilters(5) = "Y" Then
-                    Back_Details(TmpCnt) = MaxDWNumFormat(ITtlVal * -1, CurrencySetup.CurrencyDecimalPlace)
+                    Back_Details(TmpCnt) = MaxDWNumFormat(ITtlVal * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(TmpCnt))) = 0 Then
                         Throw_Total_Footer(TmpCnt) = 0
                     End If
-                    Throw_Total_Footer(TmpCnt) = MaxDWNumFormat(Throw_Total_Footer(TmpCnt) + (ITtlVal * -1), CurrencySetup.CurrencyDecimalPlace)
+                    Throw_Total_Footer(TmpCnt) = MaxDWNumFormat(Throw_Total_Footer(TmpCnt) + (ITtlVal * -1), DefaultInfoSettings.CurrencyDecimalPlace)
                     TmpCnt = TmpCnt + 1
                 End If
 
@@ -713,7 +713,7 @@ Partial Public Class SaleAnalysRepModule
                 ' The tag fields follow ReportFilters 0 to 7 in order, except that positions 2 and
                 ' 3 become "GROUP" and this group's name. This lets the row reopen the report for
                 ' that single group.
-                OneData.Tag = "SalesItemGroupWiseStandardMonthly2" & ";" & ReportFilters(0) & ";" & ReportFilters(1) & ";" & "GROUP" & ";" & MasterServ.MasterCode2Name(TmpRs.Fields("code").Value) & ";" & ReportFilters(4) & ";" & ReportFilters(5) & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";"
+                OneData.Tag = "SalesItemGroupWiseStandardMonthly2" & ";" & ReportFilters(0) & ";" & ReportFilters(1) & ";" & "GROUP" & ";" & MasterData.MasterCode2Name(TmpRs.Fields("code").Value) & ";" & ReportFilters(4) & ";" & ReportFilters(5) & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";"
                 MastList.Items.Add(OneData)
             End If
             TmpRs.MoveNext()

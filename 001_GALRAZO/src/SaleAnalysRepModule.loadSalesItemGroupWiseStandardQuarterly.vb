@@ -91,11 +91,11 @@ Partial Public Class SaleAnalysRepModule
         ' Top-level item groups are mastertype 5 with parentgrp 0. A filter 6 other than "ALL"
         ' narrows the list to the single group named in filter 7.
         sSQL = "select code, name from master1 where mastertype=5 and  parentgrp= 0"
-        If ReportFilters.Item(6) <> "ALL" Then sSQL = sSQL & " and code = " & objMasterService.MasterName2Code(ReportFilters.Item(7), 5, 0)
+        If ReportFilters.Item(6) <> "ALL" Then sSQL = sSQL & " and code = " & MasterData.MasterName2Code(ReportFilters.Item(7), 5, 0)
         sSQL = sSQL & " order by name"
 
         Dim RS1 As New ADODB.Recordset
-        RS1 = objExecuteQuery.RunSqlQueryReturn(sSQL, 1)
+        RS1 = QueryExecutor.RunSqlQueryReturn(sSQL, 1)
         rsCnt = 1
 
         Dim RS2 As New Recordset
@@ -142,7 +142,7 @@ Partial Public Class SaleAnalysRepModule
             PrgressBar.Value = (rsCnt / RS1.RecordCount) * 100
             rsCnt = rsCnt + 1
             sSQL = "select code, name from master1 where mastertype=5 and  parentgrp = " & RS1.Fields("code").Value & "  order by name"
-            RS2 = objExecuteQuery.RunSqlQueryReturn(sSQL, 1)
+            RS2 = QueryExecutor.RunSqlQueryReturn(sSQL, 1)
             GroupTotalQty1 = 0.0
             GroupTotalAmt1 = 0.0
             GroupTotalQty2 = 0.0
@@ -175,7 +175,7 @@ Partial Public Class SaleAnalysRepModule
                     ' The voucher filter here must match the parent query and the second pass, so
                     ' that the parent row, subgroup rows and footer agree.
                     sSQL1 = sSQL1 & " where vchtype in(9,3)  and trantype=1 and mastercode1 in (select code from master1 where parentgrp = " & RS2.Fields("code").Value & ") "
-                    If ReportFilters.Item(0) = "Y" Then sSQL1 = sSQL1 & " and mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters.Item(1), 11, 0) & ")"
+                    If ReportFilters.Item(0) = "Y" Then sSQL1 = sSQL1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters.Item(1), 11, 0) & ")"
                     If Acc_Model = "Acc_Model" Then
                         ' Grouping by month, v4, vchtype and vchcode can return several rows per
                         ' month; the loop below sums them into quarters itself.
@@ -185,7 +185,7 @@ Partial Public Class SaleAnalysRepModule
                     End If
                     sSQL1 = sSQL1 & " ) as v "
 
-                    RS4 = objExecuteQuery.RunSqlQueryReturn(sSQL1, 1)
+                    RS4 = QueryExecutor.RunSqlQueryReturn(sSQL1, 1)
                     TotalQty1 = 0.0
                     TotalAmt1 = 0.0
                     TotalQty2 = 0.0
@@ -344,14 +344,14 @@ Partial Public Class SaleAnalysRepModule
             sSQL1 = sSQL1 & "  vchtype from tran2"
 
             sSQL1 = sSQL1 & " where vchtype in(9,3)  and trantype=1 and mastercode1 in (select code from master1 where parentgrp = " & RS1.Fields("code").Value & ") "
-            If ReportFilters.Item(0) = "Y" Then sSQL1 = sSQL1 & " and mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters.Item(1), 11, 0) & ")"
+            If ReportFilters.Item(0) = "Y" Then sSQL1 = sSQL1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters.Item(1), 11, 0) & ")"
             If Acc_Model = "Acc_Model" Then
                 sSQL1 = sSQL1 & " group by DatePart('m',dated)  ,v4,vchtype,vchcode "
             Else
                 sSQL1 = sSQL1 & " group by DatePart(M,dated)   ,v4,vchtype,vchcode "
             End If
             sSQL1 = sSQL1 & " ) as v "
-            RS3 = objExecuteQuery.RunSqlQueryReturn(sSQL1, 1)
+            RS3 = QueryExecutor.RunSqlQueryReturn(sSQL1, 1)
             Dim tmptotalqty1 As Double = 0.0
             Dim tmptotalamt1 As Double = 0.0
             Dim tmptotalqty2 As Double = 0.0
@@ -622,7 +622,7 @@ Partial Public Class SaleAnalysRepModule
             ' Second pass over the subgroups, made after the parent row so each subgroup row
             ' appears beneath it.
             sSQL = "select code, name from master1 where mastertype=5 and  parentgrp = " & RS1.Fields("code").Value & "  order by name"
-            RS2 = objExecuteQuery.RunSqlQueryReturn(sSQL, 1)
+            RS2 = QueryExecutor.RunSqlQueryReturn(sSQL, 1)
             Do While RS2.EOF = False
 
                 sSQL1 = "select * from ( select "
@@ -634,7 +634,7 @@ Partial Public Class SaleAnalysRepModule
                 sSQL1 = sSQL1 & " ,sum(v145) as qty,sum(v146) as altqty ,sum(v147) as subqty,sum(v151) as amt,sum(v3) as taxableamt,"
                 sSQL1 = sSQL1 & "  vchtype from tran2"
                 sSQL1 = sSQL1 & " where vchtype in(9,3)  and trantype=1 and mastercode1 in (select code from master1 where parentgrp = " & RS2.Fields("code").Value & ") "
-                If ReportFilters.Item(0) = "Y" Then sSQL1 = sSQL1 & " and mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters.Item(1), 11, 0) & ")"
+                If ReportFilters.Item(0) = "Y" Then sSQL1 = sSQL1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters.Item(1), 11, 0) & ")"
                 If Acc_Model = "Acc_Model" Then
                     sSQL1 = sSQL1 & " group by DatePart('m',dated)  ,v4,vchtype,vchcode "
                 Else
@@ -642,7 +642,7 @@ Partial Public Class SaleAnalysRepModule
                 End If
                 sSQL1 = sSQL1 & " ) as v "
 
-                RS4 = objExecuteQuery.RunSqlQueryReturn(sSQL1, 1)
+                RS4 = QueryExecutor.RunSqlQueryReturn(sSQL1, 1)
                 ' Here the totals are reset once per subgroup and accumulate across all of its
                 ' rows, unlike the first pass.
                 TotalQty1 = 0.0

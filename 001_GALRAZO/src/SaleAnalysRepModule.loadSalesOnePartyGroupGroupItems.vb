@@ -574,28 +574,28 @@ Partial Public Class SaleAnalysRepModule
                     If ReportFilters(6) = "Net Sale" Then
                         ' Tax here is rounded to the company's currency decimal places rather than
                         ' a fixed 2.
-                        ItemsArr(ColCount) = FormatDecimal(SaleGstAmt - SrtnGSTAmt, CompanySettings.CurrencyDecimalPlace)
+                        ItemsArr(ColCount) = FormatDecimal(SaleGstAmt - SrtnGSTAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
-                        Throw_Total_Footer(ColCount) = FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(SaleGstAmt - SrtnGSTAmt), CompanySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(ColCount) = FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(SaleGstAmt - SrtnGSTAmt), DefaultInfoSettings.CurrencyDecimalPlace)
                         ColCount = ColCount + 1
                     ElseIf ReportFilters(6) = "Sales And Sales Return" Then
-                        ItemsArr(ColCount) = FormatDecimal(SaleGstAmt, CompanySettings.CurrencyDecimalPlace)
+                        ItemsArr(ColCount) = FormatDecimal(SaleGstAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
-                        Throw_Total_Footer(ColCount) = FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + SaleGstAmt, CompanySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(ColCount) = FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + SaleGstAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                         ColCount = ColCount + 1
                         ItemsArr(ColCount) = FormatDecimal(SrtnGSTAmt, 2)
                         If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
                         Throw_Total_Footer(ColCount) = FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + SrtnGSTAmt, 2)
                         ColCount = ColCount + 1
                     ElseIf ReportFilters(6) = "Sales Only" Then
-                        ItemsArr(ColCount) = FormatDecimal(SaleGstAmt, CompanySettings.CurrencyDecimalPlace)
+                        ItemsArr(ColCount) = FormatDecimal(SaleGstAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
-                        Throw_Total_Footer(ColCount) = FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + SaleGstAmt, CompanySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(ColCount) = FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + SaleGstAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                         ColCount = ColCount + 1
                     ElseIf ReportFilters(6) = "Sales Return Only" Then
-                        ItemsArr(ColCount) = FormatDecimal(SrtnGSTAmt, CompanySettings.CurrencyDecimalPlace)
+                        ItemsArr(ColCount) = FormatDecimal(SrtnGSTAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
-                        Throw_Total_Footer(ColCount) = FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + SrtnGSTAmt, CompanySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(ColCount) = FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + SrtnGSTAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                         ColCount = ColCount + 1
                     End If
 

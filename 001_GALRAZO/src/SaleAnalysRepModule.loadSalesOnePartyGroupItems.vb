@@ -131,9 +131,9 @@ Partial Public Class SaleAnalysRepModule
         SqlStr = "select (" & ReportFilters(7) & ") as Itemname,code,(select m.name from master1 as m where m.code=master1.v1) as unit,"
         SqlStr = SqlStr & "  v4 as altqty, (select m.name from master1 as m where m.code=master1.v4) as altunit, "
         SqlStr = SqlStr & "  v8 as subqty, (select m.name from master1 as m where m.code=master1.v8) as subunit "
-        SqlStr = SqlStr & "  from master1 where mastertype=6 and parentgrp in (" & objMasterService.MasterName2Code(ReportFilters(0), 5, 0) & ") order by " & ReportFilters(7) & ""
+        SqlStr = SqlStr & "  from master1 where mastertype=6 and parentgrp in (" & MasterData.MasterName2Code(ReportFilters(0), 5, 0) & ") order by " & ReportFilters(7) & ""
         rs = New Recordset
-        rs = objExecuteQuery.RunSqlQueryReturn(SqlStr, 1)
+        rs = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
         Dim SaleVch As Double, SrtnVch As Double, SaleQty As Double, SrtnQty As Double, NettQty As Double, SaleAmt As Double, SrtnAmt As Double, NettAmt As Double, SaleGSTAmt As Double, SrtnGSTAmt As Double
         Dim c As Integer
         reportCounter = 1
@@ -148,102 +148,102 @@ Partial Public Class SaleAnalysRepModule
             SqlStr1 = "select DISTINCT mastercode1 "
             SqlStr1 = SqlStr1 & ",(select count(vchcode) FROM (SELECT DISTINCT vchcode "
             SqlStr1 = SqlStr1 & " FROM tran2 "
-            SqlStr1 = SqlStr1 & " WHERE mastercode1 in (" & rs.Fields("code").Value & ") and vchtype=9 and vchcode in (select vchcode from tran1 where v1 in (" & objMasterService.MasterName2Code(ReportFilters(1), 2, 0) & ") and  vchtype in (9) "
+            SqlStr1 = SqlStr1 & " WHERE mastercode1 in (" & rs.Fields("code").Value & ") and vchtype=9 and vchcode in (select vchcode from tran1 where v1 in (" & MasterData.MasterName2Code(ReportFilters(1), 2, 0) & ") and  vchtype in (9) "
             SqlStr1 = SqlStr1 & " and dated >= " & getDateForDB(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & getDateForDB(CDate(ReportFilters(5)), 0, False) & " "
             SqlStr1 = SqlStr1 & " ) "
             If ReportFilters(2) = "Y" Then
-                SqlStr1 = SqlStr1 & " and mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters(3), 11, 0) & ")) as m ) as salevch"
+                SqlStr1 = SqlStr1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")) as m ) as salevch"
             ElseIf ReportFilters(2) = "N" Then
                 SqlStr1 = SqlStr1 & ") as m ) as salevch"
             End If
             SqlStr1 = SqlStr1 & ",(select count(vchcode) FROM (SELECT DISTINCT vchcode "
             SqlStr1 = SqlStr1 & " FROM tran2 "
-            SqlStr1 = SqlStr1 & " WHERE mastercode1 in (" & rs.Fields("code").Value & ") and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & objMasterService.MasterName2Code(ReportFilters(1), 2, 0) & ") and  vchtype in (3) "
+            SqlStr1 = SqlStr1 & " WHERE mastercode1 in (" & rs.Fields("code").Value & ") and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & MasterData.MasterName2Code(ReportFilters(1), 2, 0) & ") and  vchtype in (3) "
             SqlStr1 = SqlStr1 & " and dated >= " & getDateForDB(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & getDateForDB(CDate(ReportFilters(5)), 0, False) & " "
             SqlStr1 = SqlStr1 & " ) "
             If ReportFilters(2) = "Y" Then
-                SqlStr1 = SqlStr1 & " and mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters(3), 11, 0) & ")) as v ) as srtnvch"
+                SqlStr1 = SqlStr1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")) as v ) as srtnvch"
             ElseIf ReportFilters(2) = "N" Then
                 SqlStr1 = SqlStr1 & ") as v) as srtnvch"
             End If
             '-- No. of vch (Sales / SR) end
             '--sale qty
             SqlStr1 = SqlStr1 & ",(select sum(v145) FROM tran2 "
-            SqlStr1 = SqlStr1 & " WHERE mastercode1 in (" & rs.Fields("code").Value & ") and trantype=1 and vchtype=9 " & " and vchcode in (select vchcode from tran1 where v1 in (" & objMasterService.MasterName2Code(ReportFilters(1), 2, 0) & ") and  vchtype in (9)  "
+            SqlStr1 = SqlStr1 & " WHERE mastercode1 in (" & rs.Fields("code").Value & ") and trantype=1 and vchtype=9 " & " and vchcode in (select vchcode from tran1 where v1 in (" & MasterData.MasterName2Code(ReportFilters(1), 2, 0) & ") and  vchtype in (9)  "
             SqlStr1 = SqlStr1 & " and dated >= " & getDateForDB(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & getDateForDB(CDate(ReportFilters(5)), 0, False) & " "
             SqlStr1 = SqlStr1 & " )"
             If ReportFilters(2) = "Y" Then
-                SqlStr1 = SqlStr1 & " and mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters(3), 11, 0) & ")) as saleqty"
+                SqlStr1 = SqlStr1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")) as saleqty"
             ElseIf ReportFilters(2) = "N" Then
                 SqlStr1 = SqlStr1 & ") as saleqty"
             End If
             '--Sales Return qty
             SqlStr1 = SqlStr1 & ",(select sum(v145) FROM tran2 "
-            SqlStr1 = SqlStr1 & " WHERE mastercode1 in (" & rs.Fields("code").Value & ") and trantype=1 and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & objMasterService.MasterName2Code(ReportFilters(1), 2, 0) & ") and  vchtype in (3)"
+            SqlStr1 = SqlStr1 & " WHERE mastercode1 in (" & rs.Fields("code").Value & ") and trantype=1 and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & MasterData.MasterName2Code(ReportFilters(1), 2, 0) & ") and  vchtype in (3)"
             SqlStr1 = SqlStr1 & " and dated >= " & getDateForDB(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & getDateForDB(CDate(ReportFilters(5)), 0, False) & " "
             SqlStr1 = SqlStr1 & " ) "
             If ReportFilters(2) = "Y" Then
-                SqlStr1 = SqlStr1 & " and mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters(3), 11, 0) & ")) as srtnqty"
+                SqlStr1 = SqlStr1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")) as srtnqty"
             ElseIf ReportFilters(2) = "N" Then
                 SqlStr1 = SqlStr1 & ") as srtnqty"
             End If
             '--Sales with sales return nett qty
             SqlStr1 = SqlStr1 & ",(select sum(v145) FROM tran2 "
-            SqlStr1 = SqlStr1 & " WHERE mastercode1 in (" & rs.Fields("code").Value & ") and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (" & objMasterService.MasterName2Code(ReportFilters(1), 2, 0) & ") and  vchtype in (9,3) "
+            SqlStr1 = SqlStr1 & " WHERE mastercode1 in (" & rs.Fields("code").Value & ") and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (" & MasterData.MasterName2Code(ReportFilters(1), 2, 0) & ") and  vchtype in (9,3) "
             SqlStr1 = SqlStr1 & " and dated >= " & getDateForDB(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & getDateForDB(CDate(ReportFilters(5)), 0, False) & " "
             SqlStr1 = SqlStr1 & " )"
             If ReportFilters(2) = "Y" Then
-                SqlStr1 = SqlStr1 & " and mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters(3), 11, 0) & ")) as nettsaleqty"
+                SqlStr1 = SqlStr1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")) as nettsaleqty"
             ElseIf ReportFilters(2) = "N" Then
                 SqlStr1 = SqlStr1 & ") as nettsaleqty"
             End If
             '--sale amt
             SqlStr1 = SqlStr1 & ",(select sum(v3) FROM tran2 "
-            SqlStr1 = SqlStr1 & " WHERE mastercode1 in (" & rs.Fields("code").Value & ") and trantype=1 and vchtype=9 and vchcode in (select vchcode from tran1 where v1 in (" & objMasterService.MasterName2Code(ReportFilters(1), 2, 0) & ") and  vchtype in (9) "
+            SqlStr1 = SqlStr1 & " WHERE mastercode1 in (" & rs.Fields("code").Value & ") and trantype=1 and vchtype=9 and vchcode in (select vchcode from tran1 where v1 in (" & MasterData.MasterName2Code(ReportFilters(1), 2, 0) & ") and  vchtype in (9) "
             SqlStr1 = SqlStr1 & " and dated >= " & getDateForDB(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & getDateForDB(CDate(ReportFilters(5)), 0, False) & " "
             SqlStr1 = SqlStr1 & " )"
             If ReportFilters(2) = "Y" Then
-                SqlStr1 = SqlStr1 & " and mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters(3), 11, 0) & ")) as saleamt"
+                SqlStr1 = SqlStr1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")) as saleamt"
             ElseIf ReportFilters(2) = "N" Then
                 SqlStr1 = SqlStr1 & ") as saleamt"
             End If
             '--Sales Return Amt
             SqlStr1 = SqlStr1 & ",(select sum(v3) FROM tran2 "
-            SqlStr1 = SqlStr1 & " WHERE mastercode1 in (" & rs.Fields("code").Value & ") and trantype=1 and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & objMasterService.MasterName2Code(ReportFilters(1), 2, 0) & ") and  vchtype in (3) "
+            SqlStr1 = SqlStr1 & " WHERE mastercode1 in (" & rs.Fields("code").Value & ") and trantype=1 and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & MasterData.MasterName2Code(ReportFilters(1), 2, 0) & ") and  vchtype in (3) "
             SqlStr1 = SqlStr1 & " and dated >= " & getDateForDB(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & getDateForDB(CDate(ReportFilters(5)), 0, False) & " "
             SqlStr1 = SqlStr1 & " )"
             If ReportFilters(2) = "Y" Then
-                SqlStr1 = SqlStr1 & " and mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters(3), 11, 0) & ")) as srtnamt"
+                SqlStr1 = SqlStr1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")) as srtnamt"
             ElseIf ReportFilters(2) = "N" Then
                 SqlStr1 = SqlStr1 & ") as srtnamt"
             End If
             '--Sales with sales return nett amt
             SqlStr1 = SqlStr1 & ",(select sum(v3) FROM tran2 "
-            SqlStr1 = SqlStr1 & " WHERE mastercode1 in (" & rs.Fields("code").Value & ") and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (" & objMasterService.MasterName2Code(ReportFilters(1), 2, 0) & ") and  vchtype in (9,3) "
+            SqlStr1 = SqlStr1 & " WHERE mastercode1 in (" & rs.Fields("code").Value & ") and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (" & MasterData.MasterName2Code(ReportFilters(1), 2, 0) & ") and  vchtype in (9,3) "
             SqlStr1 = SqlStr1 & " and dated >= " & getDateForDB(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & getDateForDB(CDate(ReportFilters(5)), 0, False) & " "
             SqlStr1 = SqlStr1 & " )"
             If ReportFilters(2) = "Y" Then
-                SqlStr1 = SqlStr1 & " and mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters(3), 11, 0) & ")) as nettsaleamt"
+                SqlStr1 = SqlStr1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")) as nettsaleamt"
             ElseIf ReportFilters(2) = "N" Then
                 SqlStr1 = SqlStr1 & ") as nettsaleamt"
             End If
             '--sale GSTamt
             SqlStr1 = SqlStr1 & ",(select sum(igstamt + cgstamt + sgstamt) FROM gstsummary "
-            SqlStr1 = SqlStr1 & " WHERE itemcode  in (" & rs.Fields("code").Value & ") and vchtype=9 and vchcode in (select vchcode from tran1 where v1 in (" & objMasterService.MasterName2Code(ReportFilters(1), 2, 0) & ") and  vchtype in (9) "
+            SqlStr1 = SqlStr1 & " WHERE itemcode  in (" & rs.Fields("code").Value & ") and vchtype=9 and vchcode in (select vchcode from tran1 where v1 in (" & MasterData.MasterName2Code(ReportFilters(1), 2, 0) & ") and  vchtype in (9) "
             SqlStr1 = SqlStr1 & " and dated >= " & getDateForDB(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & getDateForDB(CDate(ReportFilters(5)), 0, False) & " "
             SqlStr1 = SqlStr1 & " )"
             If ReportFilters(2) = "Y" Then
-                SqlStr1 = SqlStr1 & " and mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters(3), 11, 0) & ")) as salegstamt"
+                SqlStr1 = SqlStr1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")) as salegstamt"
             ElseIf ReportFilters(2) = "N" Then
                 SqlStr1 = SqlStr1 & ") as salegstamt"
             End If
             '--Sales Return GSTAmt
             SqlStr1 = SqlStr1 & ",(select sum(igstamt + cgstamt + sgstamt) FROM gstsummary "
-            SqlStr1 = SqlStr1 & " WHERE itemcode   in (" & rs.Fields("code").Value & ") and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & objMasterService.MasterName2Code(ReportFilters(1), 2, 0) & ") and  vchtype in (3) "
+            SqlStr1 = SqlStr1 & " WHERE itemcode   in (" & rs.Fields("code").Value & ") and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & MasterData.MasterName2Code(ReportFilters(1), 2, 0) & ") and  vchtype in (3) "
             SqlStr1 = SqlStr1 & " and dated >= " & getDateForDB(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & getDateForDB(CDate(ReportFilters(5)), 0, False) & " "
             SqlStr1 = SqlStr1 & " )"
             If ReportFilters(2) = "Y" Then
-                SqlStr1 = SqlStr1 & " and mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters(3), 11, 0) & ")) as srtngstamt"
+                SqlStr1 = SqlStr1 & " and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")) as srtngstamt"
             ElseIf ReportFilters(2) = "N" Then
                 SqlStr1 = SqlStr1 & ") as srtngstamt"
             End If
@@ -251,10 +251,10 @@ Partial Public Class SaleAnalysRepModule
             SqlStr1 = SqlStr1 & " WHERE t.mastercode1  in (" & rs.Fields("code").Value & ") and t.trantype=1 and t.vchtype in (9,3)  "
             SqlStr1 = SqlStr1 & " and t.dated >= " & getDateForDB(CDate(ReportFilters(4)), 0, False) & "  and t.dated <= " & getDateForDB(CDate(ReportFilters(5)), 0, False) & " "
             If ReportFilters(2) = "Y" Then
-                SqlStr1 = SqlStr1 & " and t.mastercode2 in (" & objMasterService.MasterName2Code(ReportFilters(3), 11, 0) & ")"
+                SqlStr1 = SqlStr1 & " and t.mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(3), 11, 0) & ")"
             End If
             Dim Rs1 As New ADODB.Recordset
-            Rs1 = objExecuteQuery.RunSqlQueryReturn(SqlStr1, 1)
+            Rs1 = QueryExecutor.RunSqlQueryReturn(SqlStr1, 1)
             Do While Not Rs1.EOF
                 If IsDBNull(Rs1.Fields("salevch").Value) = False Then SaleVch = Rs1.Fields("salevch").Value
                 If IsDBNull(Rs1.Fields("srtnvch").Value) = False Then SrtnVch = Rs1.Fields("srtnvch").Value

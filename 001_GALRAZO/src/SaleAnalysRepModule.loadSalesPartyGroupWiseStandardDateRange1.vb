@@ -90,7 +90,7 @@ Partial Public Class SaleAnalysRepModule
         ' Groups are read in name order, so rows come out alphabetical. Groups with parentgrp 0
         ' are left out.
         SqlStr = "select code, name from master1 where mastertype=1 and parentgrp<>0 order by name" : Rs_Grp = New ADODB.Recordset
-        Rs_Grp = AppGlobals.QueryRunner.RunSqlQueryReturn(SqlStr, 1) : ProgressCounter = 1
+        Rs_Grp = AppGlobals.QueryExecutor.RunSqlQueryReturn(SqlStr, 1) : ProgressCounter = 1
 
         While Rs_Grp.EOF = False
             ' An abort leaves the rows already added in the list and skips the closing state reset
@@ -102,7 +102,7 @@ Partial Public Class SaleAnalysRepModule
             ' Only accounts whose parentgrp is this group directly, and which have at least one
             ' trantype 1 entry of vchtype 9 or 3 on any date, are fetched.
             SqlStr = "select code from master1 where mastertype=2 and code in(select v150 from tran2 as t where t.trantype=1 and t.vchtype in(9,3)) and parentgrp in (" & Rs_Grp.Fields("code").Value & ")"
-            ac2rs = New ADODB.Recordset : ac2rs = AppGlobals.QueryRunner.RunSqlQueryReturn(SqlStr, 1)
+            ac2rs = New ADODB.Recordset : ac2rs = AppGlobals.QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
 
             ' A group with no such accounts gets no row and adds nothing to the footer totals.
             If ac2rs.RecordCount > 0 Then
@@ -122,14 +122,14 @@ Partial Public Class SaleAnalysRepModule
                     ' appended only in these two branches. The mastercode2 condition applies to
                     ' tran2 rows, not to tran1.
                     If ReportFilters(0) = "Y" Then
-                        SqlStr = SqlStr & " and mastercode2 in (" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & ")) as m ) as salevch"
+                        SqlStr = SqlStr & " and mastercode2 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & ")) as m ) as salevch"
                     ElseIf ReportFilters(0) = "N" Then
                         SqlStr = SqlStr & ") as m ) as salevch"
                     End If
                     SqlStr = SqlStr & ",(select count(vchcode) FROM (SELECT DISTINCT vchcode  FROM tran2  WHERE v150 in (" & ac2rs.Fields("code").Value & ") and vchtype=3 and vchcode in (select vchcode from tran1 where vchtype in (3)  " & _
                     " and dated >= " & SQuote(CDate(ReportFilters(2)), 0, False) & "  and dated <= " & SQuote(CDate(ReportFilters(3)), 0, False) & " ) "
                     If ReportFilters(0) = "Y" Then
-                        SqlStr = SqlStr & " and mastercode2 in (" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & ")) as v ) as srtnvch"
+                        SqlStr = SqlStr & " and mastercode2 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & ")) as v ) as srtnvch"
                     ElseIf ReportFilters(0) = "N" Then
                         SqlStr = SqlStr & ") as v ) as srtnvch"
                     End If
@@ -137,14 +137,14 @@ Partial Public Class SaleAnalysRepModule
                     SqlStr = SqlStr & ",(select sum(v145) FROM tran2  WHERE v150 in (" & ac2rs.Fields("code").Value & ") and trantype=1 and vchtype=9  and vchcode in (select vchcode from tran1 where vchtype in (9) " & _
                     " and dated >= " & SQuote(CDate(ReportFilters(2)), 0, False) & "  and dated <= " & SQuote(CDate(ReportFilters(3)), 0, False) & " )"
                     If ReportFilters(0) = "Y" Then
-                        SqlStr = SqlStr & " and mastercode2 in (" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & ")) as saleqty"
+                        SqlStr = SqlStr & " and mastercode2 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & ")) as saleqty"
                     ElseIf ReportFilters(0) = "N" Then
                         SqlStr = SqlStr & ") as saleqty"
                     End If
                     SqlStr = SqlStr & ",(select sum(v145) FROM tran2  WHERE v150 in (" & ac2rs.Fields("code").Value & ") and trantype=1 and vchtype=3 and vchcode in (select vchcode from tran1 where vchtype in (3) " & _
                     " and dated >= " & SQuote(CDate(ReportFilters(2)), 0, False) & "  and dated <= " & SQuote(CDate(ReportFilters(3)), 0, False) & " ) "
                     If ReportFilters(0) = "Y" Then
-                        SqlStr = SqlStr & " and mastercode2 in (" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & ")) as srtnqty"
+                        SqlStr = SqlStr & " and mastercode2 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & ")) as srtnqty"
                     ElseIf ReportFilters(0) = "N" Then
                         SqlStr = SqlStr & ") as srtnqty"
                     End If
@@ -152,21 +152,21 @@ Partial Public Class SaleAnalysRepModule
                     SqlStr = SqlStr & ",(select sum(v145) FROM tran2  WHERE v150 in (" & ac2rs.Fields("code").Value & ") and trantype=1 and vchcode in (select vchcode from tran1 where vchtype in (9,3) " & _
                     " and dated >= " & SQuote(CDate(ReportFilters(2)), 0, False) & "  and dated <= " & SQuote(CDate(ReportFilters(3)), 0, False) & " )"
                     If ReportFilters(0) = "Y" Then
-                        SqlStr = SqlStr & " and mastercode2 in (" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & ")) as nettsaleqty"
+                        SqlStr = SqlStr & " and mastercode2 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & ")) as nettsaleqty"
                     ElseIf ReportFilters(0) = "N" Then
                         SqlStr = SqlStr & ") as nettsaleqty"
                     End If
                     SqlStr = SqlStr & ",(select sum(v151) FROM tran2  WHERE v150 in (" & ac2rs.Fields("code").Value & ") and trantype=1 and vchtype=9 and vchcode in (select vchcode from tran1 where vchtype in (9) " & _
                     " and dated >= " & SQuote(CDate(ReportFilters(2)), 0, False) & "  and dated <= " & SQuote(CDate(ReportFilters(3)), 0, False) & " )"
                     If ReportFilters(0) = "Y" Then
-                        SqlStr = SqlStr & " and mastercode2 in (" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & ")) as saleamt"
+                        SqlStr = SqlStr & " and mastercode2 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & ")) as saleamt"
                     ElseIf ReportFilters(0) = "N" Then
                         SqlStr = SqlStr & ") as saleamt"
                     End If
                     SqlStr = SqlStr & ",(select sum(v151) FROM tran2  WHERE v150 in (" & ac2rs.Fields("code").Value & ") and trantype=1 and vchtype=3 and vchcode in (select vchcode from tran1 where vchtype in (3) " & _
                     " and dated >= " & SQuote(CDate(ReportFilters(2)), 0, False) & "  and dated <= " & SQuote(CDate(ReportFilters(3)), 0, False) & " )"
                     If ReportFilters(0) = "Y" Then
-                        SqlStr = SqlStr & " and mastercode2 in (" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & ")) as srtnamt"
+                        SqlStr = SqlStr & " and mastercode2 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & ")) as srtnamt"
                     ElseIf ReportFilters(0) = "N" Then
                         SqlStr = SqlStr & ") as srtnamt"
                     End If
@@ -174,7 +174,7 @@ Partial Public Class SaleAnalysRepModule
                     SqlStr = SqlStr & ",(select sum(v151) FROM tran2  WHERE v150 in (" & ac2rs.Fields("code").Value & ") and trantype=1 and vchcode in (select vchcode from tran1 where vchtype in (9,3) " & _
                     " and dated >= " & SQuote(CDate(ReportFilters(2)), 0, False) & "  and dated <= " & SQuote(CDate(ReportFilters(3)), 0, False) & " )"
                     If ReportFilters(0) = "Y" Then
-                        SqlStr = SqlStr & " and mastercode2 in (" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & ")) as nettsaleamt"
+                        SqlStr = SqlStr & " and mastercode2 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & ")) as nettsaleamt"
                     ElseIf ReportFilters(0) = "N" Then
                         SqlStr = SqlStr & ") as nettsaleamt"
                     End If
@@ -183,9 +183,9 @@ Partial Public Class SaleAnalysRepModule
                     SqlStr = SqlStr & " FROM tran2 as t  WHERE t.v150 in (" & ac2rs.Fields("code").Value & ") and t.trantype=1 and t.vchtype in (9,3) " & _
                     " and t.dated >= " & SQuote(CDate(ReportFilters(2)), 0, False) & "  and t.dated <= " & SQuote(CDate(ReportFilters(3)), 0, False)
                     If ReportFilters(0) = "Y" Then
-                        SqlStr = SqlStr & " and t.mastercode2 in (" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & ")"
+                        SqlStr = SqlStr & " and t.mastercode2 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & ")"
                     End If
-                    Rs_Acc = New ADODB.Recordset : Rs_Acc = AppGlobals.QueryRunner.RunSqlQueryReturn(SqlStr, 1)
+                    Rs_Acc = New ADODB.Recordset : Rs_Acc = AppGlobals.QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
                     While Rs_Acc.EOF = False
                         If Not IsDBNull(Rs_Acc.Fields("salevch").Value) Then SaleVchCnt = SaleVchCnt + Rs_Acc.Fields("salevch").Value
                         If Not IsDBNull(Rs_Acc.Fields("srtnvch").Value) Then SrtnVchCnt = SrtnVchCnt + Rs_Acc.Fields("srtnvch").Value

@@ -170,10 +170,10 @@ Partial Public Class SaleAnalysRepModule
         Else
             ' ReportFilters(5) must hold a group name that MasterName2Code resolves for master
             ' type 1.
-            ACGroupQuery = "select code, name from master1 where mastertype=1 and parentgrp<>0 and code=" & AppGlobals.Masters.MasterName2Code(ReportFilters(5), 1, 0) & " order by name"
+            ACGroupQuery = "select code, name from master1 where mastertype=1 and parentgrp<>0 and code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(5), 1, 0) & " order by name"
         End If
         ACGroupRecordSet = New ADODB.Recordset
-        ACGroupRecordSet = AppGlobals.Query.RunSqlQueryReturn(ACGroupQuery, 1)
+        ACGroupRecordSet = AppGlobals.QueryExecutor.RunSqlQueryReturn(ACGroupQuery, 1)
         ProgressStep = 1
         Do Until ACGroupRecordSet.EOF
             ' The stop path at the top has already hidden the bar and set the flags, so leaving
@@ -188,7 +188,7 @@ Partial Public Class SaleAnalysRepModule
             ACQuery = "select code from master1 where mastertype=2 and code in(select v150 from tran2 as t where t.trantype=1 and t.vchtype in (9,3)) and parentgrp in (" & ACGroupRecordSet("code").Value & ") order by code"
             Dim ACRecordSet As ADODB.Recordset
             ACRecordSet = New ADODB.Recordset
-            ACRecordSet = AppGlobals.Query.RunSqlQueryReturn(ACQuery, 1)
+            ACRecordSet = AppGlobals.QueryExecutor.RunSqlQueryReturn(ACQuery, 1)
             ' A group with no matching accounts adds no row.
             If ACRecordSet.RecordCount > 0 Then
                     Dim sstr As String
@@ -215,14 +215,14 @@ Partial Public Class SaleAnalysRepModule
                     ' With group-wise filtering on, only vouchers whose v1 is the MC named in
                     ' ReportFilters(1), resolved as master type 11, are kept.
                     If ReportFilters(0) = "Y" Then 'Groupwise
-                        sstr = sstr & "  and v1 in (" & AppGlobals.Masters.MasterName2Code(ReportFilters(1), 11, 0) & ")"
+                        sstr = sstr & "  and v1 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & ")"
                     End If
                     ' Grouping by vchcode yields one row per voucher. month(dated) and vchtype are
                     ' in the key so they can be selected alongside the correlated sums.
                     sstr = sstr & "  group by month(dated),vchcode,vchtype"
                     Dim rsrcs As ADODB.Recordset
                     rsrcs = New ADODB.Recordset
-                    rsrcs = AppGlobals.Query.RunSqlQueryReturn(sstr, 1)
+                    rsrcs = AppGlobals.QueryExecutor.RunSqlQueryReturn(sstr, 1)
 
                     Dim Stitle_Str As String = ""
                     ' The sentinel marks that no row has been started for this group yet. It
@@ -645,7 +645,7 @@ Partial Public Class SaleAnalysRepModule
                             ' The Tag is one semicolon-separated string: report key, filters 0 to
                             ' 3, group name, then Y. A semicolon inside any of these values would
                             ' add a field and shift every field after it.
-                            mItem.Tag = "SalesPartyGroupWiseStandardMonthly2;" & ReportFilters(0) & ";" & ReportFilters(1) & ";" & ReportFilters(2) & ";" & ReportFilters(3) & ";" & AppGlobals.Masters.MasterCode2Name(ACGroupRecordSet("code").Value) & ";" & "Y" & ";"
+                            mItem.Tag = "SalesPartyGroupWiseStandardMonthly2;" & ReportFilters(0) & ";" & ReportFilters(1) & ";" & ReportFilters(2) & ";" & ReportFilters(3) & ";" & AppGlobals.MasterData.MasterCode2Name(ACGroupRecordSet("code").Value) & ";" & "Y" & ";"
                             ' Stored after the item is built, so the next voucher with the same
                             ' group code continues this row instead of starting a new one.
                             Sitem_Code = ACGroupRecordSet("code").Value

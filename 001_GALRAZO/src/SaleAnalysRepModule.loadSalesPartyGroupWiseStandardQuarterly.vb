@@ -132,12 +132,12 @@ Partial Public Class SaleAnalysRepModule
         Else
             ' A single group is looked up by its name in ReportFilters(5), resolved to a code with
             ' master type 1.
-            Sql = "select code, name from master1 where mastertype=1 and parentgrp<>0 and code=" & MasterSvc.MasterName2Code(ReportFilters(5), 1, 0) & " order by name"
+            Sql = "select code, name from master1 where mastertype=1 and parentgrp<>0 and code=" & MasterData.MasterName2Code(ReportFilters(5), 1, 0) & " order by name"
         End If
 
         adoMasters = New ADODB.Recordset
 
-        adoMasters = QueryExec.RunSqlQueryReturn(Sql, 1)
+        adoMasters = QueryExecutor.RunSqlQueryReturn(Sql, 1)
 
         count = 1
 
@@ -158,7 +158,7 @@ Partial Public Class SaleAnalysRepModule
             ' 9 or 3.
             TmpSql = "select code from master1 where mastertype=2 and code in(select v150 from tran2 as t where t.trantype=1 and t.vchtype in (9,3)) and parentgrp in (" & adoMasters.Fields("code").Value & ")"
             adorstwo = New ADODB.Recordset
-            adorstwo = QueryExec.RunSqlQueryReturn(TmpSql, 1)
+            adorstwo = QueryExecutor.RunSqlQueryReturn(TmpSql, 1)
             ' A group with no such party gets no row in the list.
             If adorstwo.RecordCount > 0 Then
 
@@ -183,14 +183,14 @@ Partial Public Class SaleAnalysRepModule
                     If ReportFilters(0) = "Y" Then
                         ' Restricts the voucher rows to the chosen MC, whose code is resolved from
                         ' its name with master type 11.
-                        Sql += "  and mastercode2 in (" & MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & ")"
+                        Sql += "  and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & ")"
                     End If
 
                     ' Rows are grouped by month number only, so the same month from different
                     ' years falls into one row and one quarter.
                     Sql += "   group by month(dated),v80"
 
-                    adorst = QueryExec.RunSqlQueryReturn(Sql, 1)
+                    adorst = QueryExecutor.RunSqlQueryReturn(Sql, 1)
 
                     GroupName = ""
 

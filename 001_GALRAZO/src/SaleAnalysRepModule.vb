@@ -713,7 +713,7 @@ Partial Public Class SaleAnalysRepModule
         strsql = strsql & "  "
 
 
-        ReportRec = QueryObj.RunSqlQueryReturn(strsql, 1)
+        ReportRec = QueryExecutor.RunSqlQueryReturn(strsql, 1)
 
         Dim TempDesp As String
         TempDesp = ""

@@ -389,7 +389,7 @@ Partial Public Class SalePurchaseModule
 
         End If
         If ReportFilters(0) = "ONE" Then
-            sSql = sSql & " and m1.code  =  " & MasterSvc.MasterName2Code(ReportFilters(2), 6, 0)
+            sSql = sSql & " and m1.code  =  " & MasterData.MasterName2Code(ReportFilters(2), 6, 0)
         ElseIf ReportFilters(0) = "GROUP" Then
             sSql = sSql & " and t2.mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & GetItemGroupCodes(ReportFilters(1)) & "-1)) "
         ElseIf ReportFilters(0) = "ALL" Then
@@ -397,7 +397,7 @@ Partial Public Class SalePurchaseModule
         ElseIf ReportFilters(0) = "SELECTED" Then
             sSql = sSql & " and t2.mastercode1 in (" & AppGlobals.TempSelectedItem & ") "
         ElseIf ReportFilters(0) = "CATEGORY" Then
-            sSql = sSql & " and t2.mastercode1 in (select mastercode from mastercategory where catecode = " & MasterSvc.MasterName2Code(ReportFilters(2), 121, 0) & ")"
+            sSql = sSql & " and t2.mastercode1 in (select mastercode from mastercategory where catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & ")"
         End If
         If ReportFilters(3) = "ONE" Then
             ' For a single account, the voucher header must also have vchtype 9 or 3, so both sale
@@ -412,7 +412,7 @@ Partial Public Class SalePurchaseModule
         ElseIf ReportFilters(3) = "SELECTED" Then
             sSql = sSql & " and  t2.vchcode in (select vchcode  from tran1 where v1 in (" & AppGlobals.TempSelectedAccount & ")) "
         ElseIf ReportFilters(3) = "CATEGORY" Then
-            sSql = sSql & " and  t2.vchcode in (select vchcode  from tran1 where v1 in (select mastercode from mastercategory where catecode=" & MasterSvc.MasterName2Code(ReportFilters(5), 101, 0) & ")) "
+            sSql = sSql & " and  t2.vchcode in (select vchcode  from tran1 where v1 in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters(5), 101, 0) & ")) "
         End If
         If ReportFilters(6) = "ONE" Then
             sSql = sSql & " and  t2.mastercode2 in (select code from master1 where  mastertype=11  and (name='" & SqlQuote(ReportFilters(8)) & "' or alias='" & SqlQuote(ReportFilters(8)) & "') ) "
@@ -452,7 +452,7 @@ Partial Public Class SalePurchaseModule
         ElseIf ReportFilters(0) = "SELECTED" Then
             sSql = sSql & " and t2.mastercode1 in (" & AppGlobals.TempSelectedItem & ") "
         ElseIf ReportFilters(0) = "CATEGORY" Then
-            sSql = sSql & " and t2.mastercode1 in (select mastercode from mastercategory where catecode = " & MasterSvc.MasterName2Code(ReportFilters(2), 121, 0) & ")"
+            sSql = sSql & " and t2.mastercode1 in (select mastercode from mastercategory where catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & ")"
         End If
         If ReportFilters(3) = "ONE" Then
             sSql = sSql & " and  t2.vchcode in (select vchcode  from tran1 where v1 in (select code from master1 where mastertype=2 and  (name='" & SqlQuote(ReportFilters(5)) & "' or alias='" & SqlQuote(ReportFilters(5)) & "')) and vchtype=9  )  "
@@ -461,7 +461,7 @@ Partial Public Class SalePurchaseModule
         ElseIf ReportFilters(3) = "SELECTED" Then
             sSql = sSql & " and  t2.vchcode in (select vchcode  from tran1 where v1 in (" & AppGlobals.TempSelectedAccount & ")) "
         ElseIf ReportFilters(3) = "CATEGORY" Then
-            sSql = sSql & " and  t2.vchcode in (select vchcode  from tran1 where v1 in (select mastercode from mastercategory where catecode=" & MasterSvc.MasterName2Code(ReportFilters(5), 101, 0) & ")) "
+            sSql = sSql & " and  t2.vchcode in (select vchcode  from tran1 where v1 in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters(5), 101, 0) & ")) "
         End If
         If ReportFilters(6) = "ONE" Then
             sSql = sSql & " and  t2.mastercode2 in (select code from master1 where  mastertype=11  and (name='" & SqlQuote(ReportFilters(8)) & "' or alias='" & SqlQuote(ReportFilters(8)) & "') ) "
@@ -495,7 +495,7 @@ Partial Public Class SalePurchaseModule
         ElseIf ReportFilters(0) = "SELECTED" Then
             sSql = sSql & " and t2.mastercode1 in (" & AppGlobals.TempSelectedItem & ") "
         ElseIf ReportFilters(0) = "CATEGORY" Then
-            sSql = sSql & " and t2.mastercode1 in (select mastercode from mastercategory where catecode = " & MasterSvc.MasterName2Code(ReportFilters(2), 121, 0) & ")"
+            sSql = sSql & " and t2.mastercode1 in (select mastercode from mastercategory where catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & ")"
         End If
         If ReportFilters(3) = "ONE" Then
             sSql = sSql & " and  t2.vchcode in (select vchcode  from tran1 where v1 in (select code from master1 where mastertype=2 and  (name='" & SqlQuote(ReportFilters(5)) & "' or alias='" & SqlQuote(ReportFilters(5)) & "')) and vchtype=3  )  "
@@ -504,7 +504,7 @@ Partial Public Class SalePurchaseModule
         ElseIf ReportFilters(3) = "SELECTED" Then
             sSql = sSql & " and  t2.vchcode in (select vchcode  from tran1 where v1 in (" & AppGlobals.TempSelectedAccount & ")) "
         ElseIf ReportFilters(3) = "CATEGORY" Then
-            sSql = sSql & " and  t2.vchcode in (select vchcode  from tran1 where v1 in (select mastercode from mastercategory where catecode=" & MasterSvc.MasterName2Code(ReportFilters(5), 101, 0) & ")) "
+            sSql = sSql & " and  t2.vchcode in (select vchcode  from tran1 where v1 in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters(5), 101, 0) & ")) "
         End If
         If ReportFilters(6) = "ONE" Then
             sSql = sSql & " and  t2.mastercode2 in (select code from master1 where  mastertype=11  and (name='" & SqlQuote(ReportFilters(8)) & "' or alias='" & SqlQuote(ReportFilters(8)) & "') ) "
@@ -719,33 +719,33 @@ Partial Public Class SalePurchaseModule
 
             If ReportFilters(19) = "Sales Return Only" Then
                 If itmsalereturnqty <> 0 And itmsalereturnamt <> 0 Then
-                    vArray(result) = FormatDecimal(itmsalereturnqty, ItemSettings.QtyDecimal)
+                    vArray(result) = FormatDecimal(itmsalereturnqty, InventorySettings.QtyDecimal)
                     ' A blank footer slot is seeded with 0 before adding. Totals are kept as
                     ' formatted strings and re-read on each row, so they are rounded to the given
                     ' decimals after every addition.
                     If Len(Trim(Throw_Total_Footer(result))) = 0 Then
                         Throw_Total_Footer(result) = 0
                     End If
-                    Throw_Total_Footer(result) = FormatDecimal(Throw_Total_Footer(result) + itmsalereturnqty, ItemSettings.QtyDecimal)
+                    Throw_Total_Footer(result) = FormatDecimal(Throw_Total_Footer(result) + itmsalereturnqty, InventorySettings.QtyDecimal)
                     result = result + 1
                     If ReportFilters(16) = "Y" Then
-                        vArray(result) = FormatDecimal(itmsalereturnamt, CurrencySettings.CurrencyDecimalPlace)
+                        vArray(result) = FormatDecimal(itmsalereturnamt, DefaultInfoSettings.CurrencyDecimalPlace)
 
                         If Len(Trim(Throw_Total_Footer(result))) = 0 Then
                             Throw_Total_Footer(result) = 0
                         End If
-                        Throw_Total_Footer(result) = FormatDecimal(Throw_Total_Footer(result) + itmsalereturnamt, CurrencySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(result) = FormatDecimal(Throw_Total_Footer(result) + itmsalereturnamt, DefaultInfoSettings.CurrencyDecimalPlace)
                         result = result + 1
                         ' Average price is not totalled, so its footer slot is left as it was.
-                        vArray(result) = FormatDecimal(itmsalereturnavgrt, CurrencySettings.CurrencyDecimalPlace)
+                        vArray(result) = FormatDecimal(itmsalereturnavgrt, DefaultInfoSettings.CurrencyDecimalPlace)
                         result = result + 1
                     End If
                     If ReportFilters(17) = "Y" Then
-                        vArray(result) = FormatDecimal(ItmSalereturngst, CurrencySettings.CurrencyDecimalPlace)
+                        vArray(result) = FormatDecimal(ItmSalereturngst, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(result))) = 0 Then
                             Throw_Total_Footer(result) = 0
                         End If
-                        Throw_Total_Footer(result) = FormatDecimal(Throw_Total_Footer(result) + ItmSalereturngst, CurrencySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(result) = FormatDecimal(Throw_Total_Footer(result) + ItmSalereturngst, DefaultInfoSettings.CurrencyDecimalPlace)
                         result = result + 1
                     End If
                     If ReportFilters(18) = "Y" Then
@@ -760,29 +760,29 @@ Partial Public Class SalePurchaseModule
                 If Itmsaleqty <> 0 Then
                     ' Sale quantity, sale average and sale GST are shown with the sign flipped,
                     ' while sale amount is shown as stored.
-                    vArray(result) = FormatDecimal(Itmsaleqty * -1, ItemSettings.QtyDecimal)
+                    vArray(result) = FormatDecimal(Itmsaleqty * -1, InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(result))) = 0 Then
                         Throw_Total_Footer(result) = 0
                     End If
-                    Throw_Total_Footer(result) = FormatDecimal(Throw_Total_Footer(result) + (Itmsaleqty * -1), ItemSettings.QtyDecimal)
+                    Throw_Total_Footer(result) = FormatDecimal(Throw_Total_Footer(result) + (Itmsaleqty * -1), InventorySettings.QtyDecimal)
                     result = result + 1
                     If ReportFilters(16) = "Y" Then
-                        vArray(result) = FormatDecimal(Itmsaleamt, CurrencySettings.CurrencyDecimalPlace)
+                        vArray(result) = FormatDecimal(Itmsaleamt, DefaultInfoSettings.CurrencyDecimalPlace)
 
                         If Len(Trim(Throw_Total_Footer(result))) = 0 Then
                             Throw_Total_Footer(result) = 0
                         End If
-                        Throw_Total_Footer(result) = FormatDecimal(Throw_Total_Footer(result) + Itmsaleamt, CurrencySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(result) = FormatDecimal(Throw_Total_Footer(result) + Itmsaleamt, DefaultInfoSettings.CurrencyDecimalPlace)
                         result = result + 1
-                        vArray(result) = FormatDecimal(Itmsaleavgrt * -1, CurrencySettings.CurrencyDecimalPlace)
+                        vArray(result) = FormatDecimal(Itmsaleavgrt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                         result = result + 1
                     End If
                     If ReportFilters(17) = "Y" Then
-                        vArray(result) = FormatDecimal(Itmsalegst * -1, CurrencySettings.CurrencyDecimalPlace)
+                        vArray(result) = FormatDecimal(Itmsalegst * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(result))) = 0 Then
                             Throw_Total_Footer(result) = 0
                         End If
-                        Throw_Total_Footer(result) = FormatDecimal(Throw_Total_Footer(result) + (Itmsalegst * -1), CurrencySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(result) = FormatDecimal(Throw_Total_Footer(result) + (Itmsalegst * -1), DefaultInfoSettings.CurrencyDecimalPlace)
                         result = result + 1
                     End If
                     If ReportFilters(18) = "Y" Then
@@ -795,11 +795,11 @@ Partial Public Class SalePurchaseModule
 
             ElseIf ReportFilters(19) = "Net Sale" Then
                 If Itmsalesqty <> 0 Then
-                    vArray(result) = FormatDecimal(Itmsalesqty * -1, ItemSettings.QtyDecimal)
+                    vArray(result) = FormatDecimal(Itmsalesqty * -1, InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(result))) = 0 Then
                         Throw_Total_Footer(result) = 0
                     End If
-                    Throw_Total_Footer(result) = FormatDecimal(Throw_Total_Footer(result) + (Itmsalesqty * -1), ItemSettings.QtyDecimal)
+                    Throw_Total_Footer(result) = FormatDecimal(Throw_Total_Footer(result) + (Itmsalesqty * -1), InventorySettings.QtyDecimal)
                     result = result + 1
                     If ReportFilters(16) = "Y" Then
                         vArray(result) = FormatDecimal(ItmNetamt, 2)
@@ -807,7 +807,7 @@ Partial Public Class SalePurchaseModule
                         If Len(Trim(Throw_Total_Footer(result))) = 0 Then
                             Throw_Total_Footer(result) = 0
                         End If
-                        Throw_Total_Footer(result) = FormatDecimal(Throw_Total_Footer(result) + ItmNetamt, CurrencySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(result) = FormatDecimal(Throw_Total_Footer(result) + ItmNetamt, DefaultInfoSettings.CurrencyDecimalPlace)
                         result = result + 1
                         vArray(result) = FormatDecimal(ItmAvgrate * -1, 2)
                         result = result + 1
@@ -831,54 +831,54 @@ Partial Public Class SalePurchaseModule
             ElseIf ReportFilters(19) = "Sales And Sales Return" Then
                 If Itmsalesqty <> 0 Then
 
-                    vArray(result) = FormatDecimal(Itmsaleqty * -1, ItemSettings.QtyDecimal)
+                    vArray(result) = FormatDecimal(Itmsaleqty * -1, InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(result))) = 0 Then
                         Throw_Total_Footer(result) = 0
                     End If
-                    Throw_Total_Footer(result) = FormatDecimal(Throw_Total_Footer(result) + (Itmsaleqty * -1), ItemSettings.QtyDecimal)
+                    Throw_Total_Footer(result) = FormatDecimal(Throw_Total_Footer(result) + (Itmsaleqty * -1), InventorySettings.QtyDecimal)
                     result = result + 1
                     vArray(result) = FormatDecimal(itmsalereturnqty, 2)
                     If Len(Trim(Throw_Total_Footer(result))) = 0 Then
                         Throw_Total_Footer(result) = 0
                     End If
-                    Throw_Total_Footer(result) = FormatDecimal(Throw_Total_Footer(result) + itmsalereturnqty, ItemSettings.QtyDecimal)
+                    Throw_Total_Footer(result) = FormatDecimal(Throw_Total_Footer(result) + itmsalereturnqty, InventorySettings.QtyDecimal)
                     result = result + 1
-                    vArray(result) = FormatDecimal(Itmsalesqty * -1, ItemSettings.QtyDecimal)
+                    vArray(result) = FormatDecimal(Itmsalesqty * -1, InventorySettings.QtyDecimal)
 
                     If Len(Trim(Throw_Total_Footer(result))) = 0 Then
                         Throw_Total_Footer(result) = 0
                     End If
-                    Throw_Total_Footer(result) = FormatDecimal(Throw_Total_Footer(result) + (Itmsalesqty * -1), ItemSettings.QtyDecimal)
+                    Throw_Total_Footer(result) = FormatDecimal(Throw_Total_Footer(result) + (Itmsalesqty * -1), InventorySettings.QtyDecimal)
                     result = result + 1
                     If ReportFilters(16) = "Y" Then
-                        vArray(result) = FormatDecimal(Itmsaleamt, CurrencySettings.CurrencyDecimalPlace)
+                        vArray(result) = FormatDecimal(Itmsaleamt, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(result))) = 0 Then
                             Throw_Total_Footer(result) = 0
                         End If
-                        Throw_Total_Footer(result) = FormatDecimal(Throw_Total_Footer(result) + Itmsaleamt, CurrencySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(result) = FormatDecimal(Throw_Total_Footer(result) + Itmsaleamt, DefaultInfoSettings.CurrencyDecimalPlace)
                         result = result + 1
 
-                        vArray(result) = FormatDecimal(itmsalereturnamt, CurrencySettings.CurrencyDecimalPlace)
+                        vArray(result) = FormatDecimal(itmsalereturnamt, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(result))) = 0 Then
                             Throw_Total_Footer(result) = 0
                         End If
-                        Throw_Total_Footer(result) = FormatDecimal(Throw_Total_Footer(result) + itmsalereturnamt, CurrencySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(result) = FormatDecimal(Throw_Total_Footer(result) + itmsalereturnamt, DefaultInfoSettings.CurrencyDecimalPlace)
                         result = result + 1
-                        vArray(result) = FormatDecimal(ItmNetamt, CurrencySettings.CurrencyDecimalPlace)
+                        vArray(result) = FormatDecimal(ItmNetamt, DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(result))) = 0 Then
                             Throw_Total_Footer(result) = 0
                         End If
-                        Throw_Total_Footer(result) = FormatDecimal(Throw_Total_Footer(result) + ItmNetamt, CurrencySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(result) = FormatDecimal(Throw_Total_Footer(result) + ItmNetamt, DefaultInfoSettings.CurrencyDecimalPlace)
                         result = result + 1
                         vArray(result) = FormatDecimal((ItmAvgrate * -1), 2)
                         result = result + 1
                     End If
                     If ReportFilters(17) = "Y" Then
-                        vArray(result) = FormatDecimal((ItmNetgst * -1), CurrencySettings.CurrencyDecimalPlace)
+                        vArray(result) = FormatDecimal((ItmNetgst * -1), DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(result))) = 0 Then
                             Throw_Total_Footer(result) = 0
                         End If
-                        Throw_Total_Footer(result) = FormatDecimal(Throw_Total_Footer(result) + (ItmNetgst * -1), CurrencySettings.CurrencyDecimalPlace)
+                        Throw_Total_Footer(result) = FormatDecimal(Throw_Total_Footer(result) + (ItmNetgst * -1), DefaultInfoSettings.CurrencyDecimalPlace)
                         result = result + 1
                     End If
                     If ReportFilters(18) = "Y" Then

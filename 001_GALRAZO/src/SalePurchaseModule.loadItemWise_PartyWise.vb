@@ -206,7 +206,7 @@ Partial Public Class SalePurchaseModule
                     ' comma-separated list of codes.
                     temp1 = temp1 & " and mastercode1 in (" & AppGlobals.TempSelectedItem & ") "
                 ElseIf ReportFilters(0) = "CATEGORY" Then
-                    temp1 = temp1 & " and mastercode1 in (select mastercode from mastercategory where catecode = " & MasterServiceObj.MasterName2Code(ReportFilters(2), 121, 0) & ")"
+                    temp1 = temp1 & " and mastercode1 in (select mastercode from mastercategory where catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & ")"
                 End If
                 If ReportFilters(6) = "ONE" Then
                     temp1 = temp1 & " and mastercode2 in (select code from master1 where  mastertype=11  and (name='" & Replace(CStr(ReportFilters(8)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(8)), "'", "''") & "') ) "
@@ -284,7 +284,7 @@ Partial Public Class SalePurchaseModule
                     ElseIf ReportFilters(0) = "SELECTED" Then
                         iname = iname & " and mastercode1 in (" & AppGlobals.TempSelectedItem & ") "
                     ElseIf ReportFilters(0) = "CATEGORY" Then
-                        iname = iname & " and mastercode1 in (select mastercode from mastercategory where catecode = " & MasterServiceObj.MasterName2Code(ReportFilters(2), 121, 0) & ")"
+                        iname = iname & " and mastercode1 in (select mastercode from mastercategory where catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & ")"
                     End If
                     If ReportFilters(3) = "ONE" Then
                         iname = iname & " and v80 in  (select code from master1 where mastertype=2 and  (name='" & Replace(CStr(ReportFilters(5)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(5)), "'", "''") & "'))  "
@@ -828,7 +828,7 @@ Partial Public Class SalePurchaseModule
                 ElseIf ReportFilters(0) = "SELECTED" Then
                     temp1 = temp1 & " and mastercode1 in (" & AppGlobals.TempSelectedItem & ") "
                 ElseIf ReportFilters(0) = "CATEGORY" Then
-                    temp1 = temp1 & " and mastercode1 in (select mastercode from mastercategory where catecode = " & MasterServiceObj.MasterName2Code(ReportFilters(2), 121, 0) & ")"
+                    temp1 = temp1 & " and mastercode1 in (select mastercode from mastercategory where catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & ")"
                 End If
                 If ReportFilters(3) = "ONE" Then
                     ' Party filters go through tran1. A voucher line qualifies when its voucher's
@@ -839,7 +839,7 @@ Partial Public Class SalePurchaseModule
                 ElseIf ReportFilters(3) = "SELECTED" Then
                     temp1 = temp1 & " and  vchcode in (select vchcode  from tran1 where v1 in (" & AppGlobals.TempSelectedAccount & ")) "
                 ElseIf ReportFilters(3) = "CATEGORY" Then
-                    temp1 = temp1 & " and  vchcode in (select vchcode  from tran1 where v1 in (select mastercode from mastercategory where catecode=" & MasterServiceObj.MasterName2Code(ReportFilters(5), 101, 0) & ")) "
+                    temp1 = temp1 & " and  vchcode in (select vchcode  from tran1 where v1 in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters(5), 101, 0) & ")) "
                 End If
                 If ReportFilters(6) = "ONE" Then
                     temp1 = temp1 & " and  mastercode2 in (select code from master1 where  mastertype=11  and (name='" & Replace(CStr(ReportFilters(8)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(8)), "'", "''") & "') ) "

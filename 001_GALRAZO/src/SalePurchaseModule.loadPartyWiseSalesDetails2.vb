@@ -79,7 +79,7 @@ Partial Public Class SalePurchaseModule
             SqlStr = SqlStr & " and v80=" & Val(ReportFilters(3)) & " group by dated,vchno,vchcode,seriescode,v80,v4,vchtype ) as v order by dated,vchno"
 
             Dim rs As New ADODB.Recordset
-            rs = cn.RunSqlQueryReturn(SqlStr, 1)
+            rs = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
             sno = 1
             While rs.EOF = False
                 ' Rows added so far stay in the list, and the progress bar stays visible.
@@ -199,7 +199,7 @@ Partial Public Class SalePurchaseModule
             SqlStr = SqlStr & " where partyname='" & Replace(ReportFilters(3) & "", "'", "''") & "' "
 
             Dim rs As New ADODB.Recordset
-            rs = cn.RunSqlQueryReturn(SqlStr, 1)
+            rs = QueryExecutor.RunSqlQueryReturn(SqlStr, 1)
             sno = 1
             While rs.EOF = False
                 If AppGlobals.reportAbort = True Then

@@ -149,7 +149,7 @@ Partial Public Class SalePurchaseModule
         ElseIf ReportFilters(3) = "SELECTED" Then
             item_str = "   mastercode1 in (" & AppGlobals.TempSelectedItem & ")  "
         ElseIf ReportFilters(3) = "CATEGORY" Then
-            item_str = "    mastercode1 in (select mastercode from mastercategory where catecode = " & MasterSvc.MasterName2Code(ReportFilters(5), 121, 0) & ")"
+            item_str = "    mastercode1 in (select mastercode from mastercategory where catecode = " & MasterData.MasterName2Code(ReportFilters(5), 121, 0) & ")"
 
         ElseIf ReportFilters(3) = "ALL" Then
             item_str = "  mastercode1 in (select code from master1 where mastertype=6)"
@@ -190,7 +190,7 @@ Partial Public Class SalePurchaseModule
         ' The report has at most one row per account group, in name order.
         SqlQuery = "select code, name from master1 where mastertype=1 and parentgrp<>0 order by name"
         rsQuery = New ADODB.Recordset
-        rsQuery = cmd.RunSqlQueryReturn(SqlQuery, 1)
+        rsQuery = QueryExecutor.RunSqlQueryReturn(SqlQuery, 1)
         tmpcounter = 1
         Dim tmpMasterCode As String = ""
         Do While rsQuery.EOF = False
@@ -234,7 +234,7 @@ Partial Public Class SalePurchaseModule
             ' some tran2 row of vchtype 9 or 3. Only these are queried.
             Dim tmpSqlQuery As String = "select code from master1 where mastertype=2 and code in(select v150 from tran2 as t where t.trantype=1 and t.vchtype in(9,3)) and parentgrp in (" & rsQuery.Fields("code").Value & ")"
             Dim rsTmp As New ADODB.Recordset
-            rsTmp = cmd.RunSqlQueryReturn(tmpSqlQuery, 1)
+            rsTmp = QueryExecutor.RunSqlQueryReturn(tmpSqlQuery, 1)
             ' A group with no matching parties adds nothing, and its zero totals keep it out of
             ' the list.
             If rsTmp.RecordCount > 0 Then
@@ -321,7 +321,7 @@ Partial Public Class SalePurchaseModule
                     ElseIf ReportFilters(0) = "SELECTED" Then
                         tmpQuery = tmpQuery & " and v80 in (" & AppGlobals.TempSelectedAccount & ") "
                     ElseIf ReportFilters(0) = "CATEGORY" Then
-                        tmpQuery = tmpQuery & " and v80 in (select mastercode from mastercategory where catecode = " & MasterSvc.MasterName2Code(ReportFilters(2), 101, 0) & ")"
+                        tmpQuery = tmpQuery & " and v80 in (select mastercode from mastercategory where catecode = " & MasterData.MasterName2Code(ReportFilters(2), 101, 0) & ")"
 
                     End If
 
@@ -333,7 +333,7 @@ Partial Public Class SalePurchaseModule
                     ElseIf ReportFilters(3) = "SELECTED" Then
                         tmpQuery = tmpQuery & " and mastercode1 in (" & AppGlobals.TempSelectedItem & ")  "
                     ElseIf ReportFilters(3) = "CATEGORY" Then
-                        tmpQuery = tmpQuery & " and mastercode1 in (select mastercode from mastercategory where catecode = " & MasterSvc.MasterName2Code(ReportFilters(5), 121, 0) & ")"
+                        tmpQuery = tmpQuery & " and mastercode1 in (select mastercode from mastercategory where catecode = " & MasterData.MasterName2Code(ReportFilters(5), 121, 0) & ")"
 
                     ElseIf ReportFilters(3) = "ALL" Then
                         tmpQuery = tmpQuery & " and mastercode1 in (select code from master1 where mastertype=6 )  "
@@ -356,7 +356,7 @@ Partial Public Class SalePurchaseModule
                     ' sums, so only the first is read.
                     tmpQuery = tmpQuery & " group by v80,v4 "
                     Dim rsTmp1 As New ADODB.Recordset
-                    rsTmp1 = cmd.RunSqlQueryReturn(tmpQuery, 1)
+                    rsTmp1 = QueryExecutor.RunSqlQueryReturn(tmpQuery, 1)
                     If rsTmp1.EOF = False Then
                         ' Only slots 0 to 15 are cleared. A row fills at most 10 columns from slot
                         ' 0 upward, so every slot it shows is overwritten for each group.

@@ -199,7 +199,7 @@ Partial Public Class SalePurchaseModule
                 ' becomes "in ()".
                 ItemStr = "  mastercode1 in (" & AppGlobals.TempSelectedItem & ")  "
             ElseIf ReportFilters(1) = "CATEGORY" Then
-                ItemStr = "  mastercode1 in (select mastercode from mastercategory where catecode = " & objMasterService.MasterName2Code(CStr(ReportFilters(3)), 121, 0) & ")"
+                ItemStr = "  mastercode1 in (select mastercode from mastercategory where catecode = " & MasterData.MasterName2Code(CStr(ReportFilters(3)), 121, 0) & ")"
             ElseIf ReportFilters(1) = "ALL" Then
                 ItemStr = "  mastercode1 in (select code from master1 where mastertype=6 )  "
             End If
@@ -286,7 +286,7 @@ Partial Public Class SalePurchaseModule
             ElseIf ReportFilters(1) = "SELECTED" Then
                 sql1 = sql1 & " and mastercode1 in (" & AppGlobals.TempSelectedItem & ")  "
             ElseIf ReportFilters(1) = "CATEGORY" Then
-                sql1 = sql1 & " and mastercode1 in (select mastercode from mastercategory where catecode = " & objMasterService.MasterName2Code(CStr(ReportFilters(3)), 121, 0) & ")"
+                sql1 = sql1 & " and mastercode1 in (select mastercode from mastercategory where catecode = " & MasterData.MasterName2Code(CStr(ReportFilters(3)), 121, 0) & ")"
             ElseIf ReportFilters(1) = "ALL" Then
                 sql1 = sql1 & " and mastercode1 in (select code from master1 where mastertype=6 )  "
             End If
@@ -310,7 +310,7 @@ Partial Public Class SalePurchaseModule
             ' twice.
             sql1 = sql1 & " group by v80,v4 "
             rsc = New ADODB.Recordset
-            rsc = objExecuteQuery.RunSqlQueryReturn(sql1, 1)
+            rsc = QueryExecutor.RunSqlQueryReturn(sql1, 1)
 
 
             ReportRowCounter = 1

@@ -229,13 +229,13 @@ Partial Public Class SalePurchaseModule
             sql1 = sql1 & " and dated >= " & GetSQLDate(CDate(ReportFilters(2)), 0, False) & "  and dated <= " & GetSQLDate(CDate(ReportFilters(3)), 0, False) & " " & bnm1
             sql1 = sql1 & " group by vchcode,mastercode1,mastercode2,vchtype,v4,v65) as v  left join master1 as mm1 on mm1.code = v.pgroupcode where v.VchType in (9,3)"
             If ReportFilters(0) = "Y" Then
-                sql1 = sql1 & " and  v.mc1 in (" & objMasterService.MasterName2Code(CStr(ReportFilters(1)), 11, 0) & ")"
+                sql1 = sql1 & " and  v.mc1 in (" & MasterData.MasterName2Code(CStr(ReportFilters(1)), 11, 0) & ")"
             End If
 
             sql1 = sql1 & " group by pgroup,munit,mc1,pgroupcode,mm1.t1"
 
             RsReg = New ADODB.Recordset
-            RsReg = objExecuteQuery.RunSqlQueryReturn(sql1, 1)
+            RsReg = QueryExecutor.RunSqlQueryReturn(sql1, 1)
             Dim hsncode2 As String
             hsncode2 = ""
             ii = 1
@@ -358,30 +358,30 @@ Partial Public Class SalePurchaseModule
                         Throw_Total_Footer(cnt) = FormatDecimal(CDbl(Throw_Total_Footer(cnt)) + (qty1 * (-1)), objInventorySetting.QtyDecimal)
                         cnt = cnt + 1
                         If ReportFilters(5) = "Y" Then
-                            BnkRcp(cnt) = FormatDecimal(amt1 * (-1), objCurrencySetting.CurrencyDecimalPlace)
+                            BnkRcp(cnt) = FormatDecimal(amt1 * (-1), DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
-                            Throw_Total_Footer(cnt) = FormatDecimal(CDbl(Throw_Total_Footer(cnt)) + (amt1 * (-1)), objCurrencySetting.CurrencyDecimalPlace)
+                            Throw_Total_Footer(cnt) = FormatDecimal(CDbl(Throw_Total_Footer(cnt)) + (amt1 * (-1)), DefaultInfoSettings.CurrencyDecimalPlace)
                             cnt = cnt + 1
                         End If
                         If ReportFilters(8) = "Y" Then
 
-                            BnkRcp(cnt) = FormatDecimal(sgst1 * (-1), objCurrencySetting.CurrencyDecimalPlace)
+                            BnkRcp(cnt) = FormatDecimal(sgst1 * (-1), DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
-                            Throw_Total_Footer(cnt) = FormatDecimal(CDbl(Throw_Total_Footer(cnt)) + (sgst1 * (-1)), objCurrencySetting.CurrencyDecimalPlace)
+                            Throw_Total_Footer(cnt) = FormatDecimal(CDbl(Throw_Total_Footer(cnt)) + (sgst1 * (-1)), DefaultInfoSettings.CurrencyDecimalPlace)
                             cnt = cnt + 1
-                            BnkRcp(cnt) = FormatDecimal((amt1 + sgst1) * (-1), objCurrencySetting.CurrencyDecimalPlace)
+                            BnkRcp(cnt) = FormatDecimal((amt1 + sgst1) * (-1), DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
-                            Throw_Total_Footer(cnt) = FormatDecimal(CDbl(Throw_Total_Footer(cnt)) + ((amt1 + sgst1) * (-1)), objCurrencySetting.CurrencyDecimalPlace)
+                            Throw_Total_Footer(cnt) = FormatDecimal(CDbl(Throw_Total_Footer(cnt)) + ((amt1 + sgst1) * (-1)), DefaultInfoSettings.CurrencyDecimalPlace)
                             cnt = cnt + 1
                         End If
                         If ReportFilters(5) = "Y" Then
-                            BnkRcp(cnt) = FormatDecimal(avg1, objCurrencySetting.CurrencyDecimalPlace)
+                            BnkRcp(cnt) = FormatDecimal(avg1, DefaultInfoSettings.CurrencyDecimalPlace)
                             cnt = cnt + 1
                         End If
                         If ReportFilters(12) = "Y" Then
-                            BnkRcp(cnt) = FormatDecimal(mrp1, objCurrencySetting.CurrencyDecimalPlace)
+                            BnkRcp(cnt) = FormatDecimal(mrp1, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
-                            Throw_Total_Footer(cnt) = FormatDecimal(CDbl(Throw_Total_Footer(cnt)) + (mrp1), objCurrencySetting.CurrencyDecimalPlace)
+                            Throw_Total_Footer(cnt) = FormatDecimal(CDbl(Throw_Total_Footer(cnt)) + (mrp1), DefaultInfoSettings.CurrencyDecimalPlace)
                             cnt = cnt + 1
 
                         End If
@@ -419,19 +419,19 @@ Partial Public Class SalePurchaseModule
                         Throw_Total_Footer(cnt) = FormatDecimal(CDbl(Throw_Total_Footer(cnt)) + (qty2), objInventorySetting.QtyDecimal)
                         cnt = cnt + 1
                         If ReportFilters(5) = "Y" Then
-                            BnkRcp(cnt) = FormatDecimal(amt2, objCurrencySetting.CurrencyDecimalPlace)
+                            BnkRcp(cnt) = FormatDecimal(amt2, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
-                            Throw_Total_Footer(cnt) = FormatDecimal(CDbl(Throw_Total_Footer(cnt)) + (amt2), objCurrencySetting.CurrencyDecimalPlace)
+                            Throw_Total_Footer(cnt) = FormatDecimal(CDbl(Throw_Total_Footer(cnt)) + (amt2), DefaultInfoSettings.CurrencyDecimalPlace)
                             cnt = cnt + 1
                         End If
                         If ReportFilters(8) = "Y" Then
-                            BnkRcp(cnt) = FormatDecimal(sgst2, objCurrencySetting.CurrencyDecimalPlace)
+                            BnkRcp(cnt) = FormatDecimal(sgst2, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
-                            Throw_Total_Footer(cnt) = FormatDecimal(CDbl(Throw_Total_Footer(cnt)) + (sgst2), objCurrencySetting.CurrencyDecimalPlace)
+                            Throw_Total_Footer(cnt) = FormatDecimal(CDbl(Throw_Total_Footer(cnt)) + (sgst2), DefaultInfoSettings.CurrencyDecimalPlace)
                             cnt = cnt + 1
-                            BnkRcp(cnt) = FormatDecimal(amt2 + sgst2, objCurrencySetting.CurrencyDecimalPlace)
+                            BnkRcp(cnt) = FormatDecimal(amt2 + sgst2, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
-                            Throw_Total_Footer(cnt) = FormatDecimal(CDbl(Throw_Total_Footer(cnt)) + (amt2 + sgst2), objCurrencySetting.CurrencyDecimalPlace)
+                            Throw_Total_Footer(cnt) = FormatDecimal(CDbl(Throw_Total_Footer(cnt)) + (amt2 + sgst2), DefaultInfoSettings.CurrencyDecimalPlace)
                             cnt = cnt + 1
                         End If
                         If ReportFilters(5) = "Y" Then
@@ -552,17 +552,17 @@ Partial Public Class SalePurchaseModule
                         cnt = cnt + 1
 
                         If ReportFilters(5) = "Y" Then
-                            BnkRcp(cnt) = FormatDecimal(amt1 * (-1), objCurrencySetting.CurrencyDecimalPlace)
+                            BnkRcp(cnt) = FormatDecimal(amt1 * (-1), DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
-                            Throw_Total_Footer(cnt) = FormatDecimal(CDbl(Throw_Total_Footer(cnt)) + (amt1 * (-1)), objCurrencySetting.CurrencyDecimalPlace)
+                            Throw_Total_Footer(cnt) = FormatDecimal(CDbl(Throw_Total_Footer(cnt)) + (amt1 * (-1)), DefaultInfoSettings.CurrencyDecimalPlace)
                             cnt = cnt + 1
-                            BnkRcp(cnt) = FormatDecimal(amt2, objCurrencySetting.CurrencyDecimalPlace)
+                            BnkRcp(cnt) = FormatDecimal(amt2, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
-                            Throw_Total_Footer(cnt) = FormatDecimal(CDbl(Throw_Total_Footer(cnt)) + (amt2), objCurrencySetting.CurrencyDecimalPlace)
+                            Throw_Total_Footer(cnt) = FormatDecimal(CDbl(Throw_Total_Footer(cnt)) + (amt2), DefaultInfoSettings.CurrencyDecimalPlace)
                             cnt = cnt + 1
-                            BnkRcp(cnt) = FormatDecimal(amt4 * (-1), objCurrencySetting.CurrencyDecimalPlace)
+                            BnkRcp(cnt) = FormatDecimal(amt4 * (-1), DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
-                            Throw_Total_Footer(cnt) = FormatDecimal(CDbl(Throw_Total_Footer(cnt)) + (amt4 * (-1)), objCurrencySetting.CurrencyDecimalPlace)
+                            Throw_Total_Footer(cnt) = FormatDecimal(CDbl(Throw_Total_Footer(cnt)) + (amt4 * (-1)), DefaultInfoSettings.CurrencyDecimalPlace)
                             cnt = cnt + 1
 
                         End If
@@ -586,9 +586,9 @@ Partial Public Class SalePurchaseModule
                         End If
 
                         If ReportFilters(12) = "Y" Then
-                            BnkRcp(cnt) = FormatDecimal(mrp, objCurrencySetting.CurrencyDecimalPlace)
+                            BnkRcp(cnt) = FormatDecimal(mrp, DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then Throw_Total_Footer(cnt) = 0
-                            Throw_Total_Footer(cnt) = FormatDecimal(CDbl(Throw_Total_Footer(cnt)) + (mrp), objCurrencySetting.CurrencyDecimalPlace)
+                            Throw_Total_Footer(cnt) = FormatDecimal(CDbl(Throw_Total_Footer(cnt)) + (mrp), DefaultInfoSettings.CurrencyDecimalPlace)
                             cnt = cnt + 1
                         End If
                         If ReportFilters(10) = "Y" Then

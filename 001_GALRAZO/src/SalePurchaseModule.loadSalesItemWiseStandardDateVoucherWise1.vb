@@ -140,7 +140,7 @@ Partial Public Class SalePurchaseModule
             ' voucher by vchcode with lsno at or above the start. The end is the last voucher by
             ' vchcode with lsno at or below the end.
             Str1 = "select top 1 vchno from tran1 where lsno >= " & CLng(ReportFilters(8)) & " order by   vchcode"
-            TempRS = ObjExecuteQuery.RunSqlQueryReturn(Str1, 1)
+            TempRS = QueryExecutor.RunSqlQueryReturn(Str1, 1)
             ' If no voucher matches, the bound stays empty and the filter below compares vchno
             ' against ''.
             If TempRS.RecordCount > 0 Then
@@ -151,7 +151,7 @@ Partial Public Class SalePurchaseModule
             End If
             TempRS = New ADODB.Recordset
             Str1 = "select top 1 vchno from tran1 where lsno <= " & CLng(ReportFilters(9)) & " order by   vchcode desc"
-            TempRS = ObjExecuteQuery.RunSqlQueryReturn(Str1, 1)
+            TempRS = QueryExecutor.RunSqlQueryReturn(Str1, 1)
             If TempRS.RecordCount > 0 Then
                 While TempRS.EOF = False
                     ToVchNo = Trim(TempRS("vchno").Value)
@@ -206,7 +206,7 @@ Partial Public Class SalePurchaseModule
             ' value leaves in () and the query fails.
             Str1 = Str1 & " and  vchcode in (select vchcode  from tran1 where v1 in (" & AppGlobals.TempSelectedAccount & ")) "
         ElseIf ReportFilters(1) = "CATEGORY" Then
-            Str1 = Str1 & " and  vchcode in (select vchcode  from tran1 where v1 in (select mastercode from mastercategory where catecode=" & ObjMasterService.MasterName2Code(CStr(ReportFilters(3)), 101, 0) & ")) "
+            Str1 = Str1 & " and  vchcode in (select vchcode  from tran1 where v1 in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(CStr(ReportFilters(3)), 101, 0) & ")) "
         End If
 
         If ReportFilters(4) = "ONE" Then
@@ -222,7 +222,7 @@ Partial Public Class SalePurchaseModule
         ' several rows when its lines for this item use different units.
         Str1 = Str1 & " group by  dated,vchno,vchcode,vchtype,seriescode ,mastercode1,mastercode2,v4,v7,v10 order by dated,vchno"
 
-        RS = ObjExecuteQuery.RunSqlQueryReturn(Str1, 1)
+        RS = QueryExecutor.RunSqlQueryReturn(Str1, 1)
         Report_Count = 1
         ' Redraw is suspended during the fill and resumed by EndUpdate after the loop.
         MastList.BeginUpdate()

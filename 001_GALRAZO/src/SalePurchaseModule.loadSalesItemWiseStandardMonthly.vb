@@ -438,7 +438,7 @@ Partial Public Class SalePurchaseModule
                 ElseIf ReportFilters(0) = "SELECTED" Then
                     strTRAN2 = strTRAN2 & " and mastercode1 in (" & AppGlobals.TempSelectedItem & ") "
                 ElseIf ReportFilters(0) = "CATEGORY" Then
-                    strTRAN2 = strTRAN2 & " and mastercode1 in (select mastercode from mastercategory where  catecode = " & MasterServiceObj.MasterName2Code(ReportFilters(2), 121, 0) & ")"
+                    strTRAN2 = strTRAN2 & " and mastercode1 in (select mastercode from mastercategory where  catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & ")"
 
                 End If
 
@@ -461,7 +461,7 @@ Partial Public Class SalePurchaseModule
                             "v1 in (" & AppGlobals.TempSelectedAccount & ")) "
                 ElseIf ReportFilters(3) = "CATEGORY" Then
                     strTRAN2 = strTRAN2 & " and  vchcode in (select vchcode  from tran1 where " & _
-                                                  "v1 in (select mastercode from mastercategory where catecode=" & MasterServiceObj.MasterName2Code(ReportFilters(5), 101, 0) & ")) "
+                                                  "v1 in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters(5), 101, 0) & ")) "
 
                 End If
 
@@ -496,7 +496,7 @@ Partial Public Class SalePurchaseModule
 
                 Dim ReportstockRS As New ADODB.Recordset
 
-                ReportstockRS = ExecuteQueryObj.RunSqlQueryReturn(strTRAN2, 1)
+                ReportstockRS = QueryExecutor.RunSqlQueryReturn(strTRAN2, 1)
 
                 reccnt = 1
 

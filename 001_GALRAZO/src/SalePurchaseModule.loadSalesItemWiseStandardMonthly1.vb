@@ -109,7 +109,7 @@ Partial Public Class SalePurchaseModule
             Lbl_Header4.Text = "Account Category : " & ReportFilters(5)
         End If
 
-        Lbl_Header2.Text = "Item Name : " & AppGlobals.Masters.MasterCode2Name(CLng(ReportFilters(16)))
+        Lbl_Header2.Text = "Item Name : " & AppGlobals.MasterData.MasterCode2Name(CLng(ReportFilters(16)))
         If ReportFilters(6) = "ONE" Then
             Lbl_Header3.Text = "MC Name : " & ReportFilters(8)
         ElseIf ReportFilters(6) = "GROUP" Then
@@ -147,7 +147,7 @@ Partial Public Class SalePurchaseModule
         ElseIf ReportFilters(0) = "SELECTED" Then
             SqlQry = SqlQry & " and mastercode1 in (" & AppGlobals.TempSelectedItem & ") "
         ElseIf ReportFilters(0) = "CATEGORY" Then
-            SqlQry = SqlQry & " and mastercode1 in (select mastercode from mastercategory where  catecode = " & AppGlobals.Masters.MasterName2Code(ReportFilters(2), 121, 0) & ")"
+            SqlQry = SqlQry & " and mastercode1 in (select mastercode from mastercategory where  catecode = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 121, 0) & ")"
         End If
 
         If ReportFilters(3) = "ONE" Then
@@ -157,7 +157,7 @@ Partial Public Class SalePurchaseModule
         ElseIf ReportFilters(3) = "SELECTED" Then
             SqlQry = SqlQry & " and  vchcode in (select vchcode  from tran1 where v1 in (" & AppGlobals.TempSelectedAccount & ")) "
         ElseIf ReportFilters(3) = "CATEGORY" Then
-            SqlQry = SqlQry & " and  vchcode in (select vchcode  from tran1 where v1 in (select mastercode from mastercategory where catecode=" & AppGlobals.Masters.MasterName2Code(ReportFilters(5), 101, 0) & ")) "
+            SqlQry = SqlQry & " and  vchcode in (select vchcode  from tran1 where v1 in (select mastercode from mastercategory where catecode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(5), 101, 0) & ")) "
         End If
         If ReportFilters(6) = "ONE" Then
             SqlQry = SqlQry & " and  mastercode2 in (select code from master1 where  mastertype=11  and (name='" & Replace(CStr(ReportFilters(8)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(8)), "'", "''") & "') ) "
@@ -170,7 +170,7 @@ Partial Public Class SalePurchaseModule
         End If
         SqlQry = SqlQry & " group by  dated,vchno,vchcode,vchtype,seriescode ,v80,mastercode1,mastercode2,v4,v7,v10 order by dated,vchno"
 
-        ItemRs = AppGlobals.QueryExec.RunSqlQueryReturn(SqlQry, 1)
+        ItemRs = AppGlobals.QueryExecutor.RunSqlQueryReturn(SqlQry, 1)
         ' Counting starts at 1, so the bar reaches 100 on the last row. With 4 rows it shows 25,
         ' 50, 75, 100.
         ReportRowCounter = 1

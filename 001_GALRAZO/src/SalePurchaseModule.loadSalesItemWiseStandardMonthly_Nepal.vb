@@ -180,7 +180,7 @@ Partial Public Class SalePurchaseModule
             SSQL = SSQL & " and vchtype in (9,3) and trantype = 1 "
 
             If ReportFilters(0) = "ONE" Then
-                SSQL = SSQL & " and mastercode1 =" & objMasterService.MasterName2Code(ReportFilters(2), 6, 0) & " "
+                SSQL = SSQL & " and mastercode1 =" & MasterData.MasterName2Code(ReportFilters(2), 6, 0) & " "
             ElseIf ReportFilters(0) = "GROUP" Then
                 SSQL = SSQL & " and mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & XchangeMasterGroup(ReportFilters(1)) & "-1)) "
             ElseIf ReportFilters(0) = "ALL" Then
@@ -188,11 +188,11 @@ Partial Public Class SalePurchaseModule
             ElseIf ReportFilters(0) = "SELECTED" Then
                 SSQL = SSQL & " and mastercode1 in (" & AppGlobals.TempSelectedItem & ") "
             ElseIf ReportFilters(0) = "CATEGORY" Then
-                SSQL = SSQL & " and mastercode1 in (select mastercode from mastercategory where  catecode = " & objMasterService.MasterName2Code(ReportFilters(2), 121, 0) & ")"
+                SSQL = SSQL & " and mastercode1 in (select mastercode from mastercategory where  catecode = " & MasterData.MasterName2Code(ReportFilters(2), 121, 0) & ")"
             End If
 
             If ReportFilters(6) = "ONE" Then
-                SSQL = SSQL & " and mastercode2 =" & objMasterService.MasterName2Code(ReportFilters(8), 11, 0) & " "
+                SSQL = SSQL & " and mastercode2 =" & MasterData.MasterName2Code(ReportFilters(8), 11, 0) & " "
             ElseIf ReportFilters(6) = "GROUP" Then
                 SSQL = SSQL & "  and mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & XchangeMCGroup(ReportFilters(7)) & "-1)) "
             ElseIf ReportFilters(6) = "ALL" Then
@@ -201,13 +201,13 @@ Partial Public Class SalePurchaseModule
                 SSQL = SSQL & "  and mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
             End If
             If ReportFilters(3) = "ONE" Then
-                SSQL = SSQL & " and V80 =" & objMasterService.MasterName2Code(ReportFilters(5), 2, 0) & " "
+                SSQL = SSQL & " and V80 =" & MasterData.MasterName2Code(ReportFilters(5), 2, 0) & " "
             ElseIf ReportFilters(3) = "GROUP" Then
                 SSQL = SSQL & " and   V80 in (select code from master1 where mastertype=2 and parentgrp in (" & XchangeGroup(ReportFilters(4), False) & " -1 )) "
             ElseIf ReportFilters(3) = "SELECTED" Then
                 SSQL = SSQL & " and    V80 in (" & AppGlobals.TempSelectedAccount & ") "
             ElseIf ReportFilters(3) = "CATEGORY" Then
-                SSQL = SSQL & " and    V80 in (select mastercode from mastercategory where catecode=" & objMasterService.MasterName2Code(ReportFilters(5), 101, 0) & ") "
+                SSQL = SSQL & " and    V80 in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters(5), 101, 0) & ") "
             End If
 
             SSQL = SSQL & " group by mastercode1"
@@ -221,7 +221,7 @@ Partial Public Class SalePurchaseModule
                 SSQL = SSQL & ",v10 "
             End If
             SSQL = SSQL & " ) as v order by Iname"
-            RS = objExecuteQuery.RunSqlQueryReturn(SSQL, 1)
+            RS = QueryExecutor.RunSqlQueryReturn(SSQL, 1)
             icnt = 1
             PrgressBar.Visible = True
             If RS.RecordCount > 0 Then
@@ -286,7 +286,7 @@ Partial Public Class SalePurchaseModule
                                 SSQL = SSQL + " and v10 = " & RS.Fields("MUCode").Value & ""
                             End If
                             If ReportFilters(6) = "ONE" Then
-                                SSQL = SSQL & " and mastercode2 =" & objMasterService.MasterName2Code(ReportFilters(8), 11, 0) & " "
+                                SSQL = SSQL & " and mastercode2 =" & MasterData.MasterName2Code(ReportFilters(8), 11, 0) & " "
                             ElseIf ReportFilters(6) = "GROUP" Then
                                 SSQL = SSQL & "  and mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & XchangeMCGroup(ReportFilters(7)) & "-1)) "
                             ElseIf ReportFilters(6) = "ALL" Then
@@ -295,18 +295,18 @@ Partial Public Class SalePurchaseModule
                                 SSQL = SSQL & "  and mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
                             End If
                             If ReportFilters(3) = "ONE" Then
-                                SSQL = SSQL & " and V80 =" & objMasterService.MasterName2Code(ReportFilters(5), 2, 0) & " "
+                                SSQL = SSQL & " and V80 =" & MasterData.MasterName2Code(ReportFilters(5), 2, 0) & " "
                             ElseIf ReportFilters(3) = "GROUP" Then
                                 SSQL = SSQL & " and   V80 in (select code from master1 where mastertype=2 and parentgrp in (" & XchangeGroup(ReportFilters(4), False) & " -1 )) "
                             ElseIf ReportFilters(3) = "SELECTED" Then
                                 SSQL = SSQL & " and    V80 in (" & AppGlobals.TempSelectedAccount & ") "
                             ElseIf ReportFilters(3) = "CATEGORY" Then
-                                SSQL = SSQL & " and    V80 in (select mastercode from mastercategory where catecode=" & objMasterService.MasterName2Code(ReportFilters(5), 101, 0) & ") "
+                                SSQL = SSQL & " and    V80 in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters(5), 101, 0) & ") "
                             End If
                             SSQL = SSQL & " And vchtype in (9,3) and trantype = 1"
                             SSQL = SSQL + " group by  mastercode1, vchtype"
 
-                            RS1 = objExecuteQuery.RunSqlQueryReturn(SSQL, 1)
+                            RS1 = QueryExecutor.RunSqlQueryReturn(SSQL, 1)
                             TotalSaleQty = 0.0
                             TotalAQty = 0.0
                             TotalSaleAmt = 0.0

@@ -197,7 +197,7 @@ Partial Public Class SalePurchaseModule
         If ReportFilters(0) = "Y" Then
             ' Filter 1 is a name that is turned into a code before it enters the query. When
             ' filter 0 is not "Y", no such restriction is applied.
-            RetrieveQuery1 = RetrieveQuery1 + " and t2.mastercode2 = " & MasterServiceObj.MasterName2Code(ReportFilters(1), 11, 0)
+            RetrieveQuery1 = RetrieveQuery1 + " and t2.mastercode2 = " & MasterData.MasterName2Code(ReportFilters(1), 11, 0)
         End If
         ' Both date bounds are inclusive.
         RetrieveQuery1 = RetrieveQuery1 + " and t2.dated >=  " & ConvertYearMonthDateToString(CDate(ReportFilters(2)), 0, False) & "   and t2.dated <=   " & ConvertYearMonthDateToString(CDate(ReportFilters(3)), 0, False) & ""
@@ -210,7 +210,7 @@ Partial Public Class SalePurchaseModule
         ReportRowNo = 1
         Dim recsetss As ADODB.Recordset
         recsetss = New ADODB.Recordset
-        recsetss = QueryRunner.RunSqlQueryReturn(RetrieveQuery1, 1)
+        recsetss = QueryExecutor.RunSqlQueryReturn(RetrieveQuery1, 1)
         MastList.BeginUpdate()
 
         While (Not recsetss.EOF)

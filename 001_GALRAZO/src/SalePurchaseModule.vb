@@ -147,7 +147,7 @@ Partial Public Class SalePurchaseModule
         End If
 
         If ReportFilters(0) = "ONE" Then
-            strsql = strsql & " and t2.mastercode1  =  " & AppGlobals.MasterSrv.MasterName2Code(ReportFilters(2), 6, 0)
+            strsql = strsql & " and t2.mastercode1  =  " & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 6, 0)
         ElseIf ReportFilters(0) = "GROUP" Then
             ' The returned code list is followed directly by "-1", so it must end in a comma.
             ' "5,7," becomes "in (5,7,-1)", and an empty list becomes "in (-1)".
@@ -157,19 +157,19 @@ Partial Public Class SalePurchaseModule
         ElseIf ReportFilters(0) = "SELECTED" Then
             strsql = strsql & " and t2.mastercode1 in (" & BL.Variables.TempSelectedItem & ") "
         ElseIf ReportFilters(0) = "CATEGORY" Then
-            strsql = strsql & " and t2.mastercode1 in (select mastercode from mastercategory where catecode = " & AppGlobals.MasterSrv.MasterName2Code(ReportFilters(2), 121, 0) & ")"
+            strsql = strsql & " and t2.mastercode1 in (select mastercode from mastercategory where catecode = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 121, 0) & ")"
         End If
         If ReportFilters(3) = "ONE" Then
-            strsql = strsql & "  and t2.v80  =  " & AppGlobals.MasterSrv.MasterName2Code(ReportFilters(5), 2, 0)
+            strsql = strsql & "  and t2.v80  =  " & AppGlobals.MasterData.MasterName2Code(ReportFilters(5), 2, 0)
         ElseIf ReportFilters(3) = "GROUP" Then
             strsql = strsql & " and t2.v80 in (select code from master1 where mastertype=2 and parentgrp in (" & GetMasterCodeForReports(ReportFilters(4)) & "-1)) "
         ElseIf ReportFilters(3) = "SELECTED" Then
             strsql = strsql & " and t2.v80 in (" & BL.Variables.TempSelectedAccount & ") "
         ElseIf ReportFilters(3) = "CATEGORY" Then
-            strsql = strsql & " and t2.v80 in (select mastercode from mastercategory where catecode = " & AppGlobals.MasterSrv.MasterName2Code(ReportFilters(5), 101, 0) & ")"
+            strsql = strsql & " and t2.v80 in (select mastercode from mastercategory where catecode = " & AppGlobals.MasterData.MasterName2Code(ReportFilters(5), 101, 0) & ")"
         End If
         If ReportFilters(6) = "ONE" Then
-            strsql = strsql & " and t2.mastercode2  =  " & AppGlobals.MasterSrv.MasterName2Code(ReportFilters(8), 11, 0)
+            strsql = strsql & " and t2.mastercode2  =  " & AppGlobals.MasterData.MasterName2Code(ReportFilters(8), 11, 0)
         ElseIf ReportFilters(6) = "GROUP" Then
             strsql = strsql & "  and t2.mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & GetPKCCGroupCodes(ReportFilters(7)) & "-1)) "
         ElseIf ReportFilters(6) = "ALL" Then
@@ -198,7 +198,7 @@ Partial Public Class SalePurchaseModule
         strsql = strsql & " GROUP BY  m." & ReportFilters(14) & ",t2.Mastercode1, m.t5, m.ParentGrp, P.NAME, T2.V4, u.name, u1.name, u2.name,t2.vchtype "
         strsql = strsql & " )as v group by  v.ItemName,v.Mastercode1,v.HSNCode,v.prgname,v.unit,v.unitAlt,v.unitSub  ORDER BY  V.ItemName"
 
-        rsTemp = AppGlobals.QueryRunner.RunSqlQueryReturn(strsql, 1)
+        rsTemp = AppGlobals.QueryExecutor.RunSqlQueryReturn(strsql, 1)
 
         ' The counter starts at 1 so the bar reaches 100 on the last row. With 200 rows it goes
         ' 0.5, 1, and so on up to 100.
@@ -373,71 +373,71 @@ Partial Public Class SalePurchaseModule
                 k = k + 1
 
                 If ReportFilters(19) = "Sales And Sales Return" Then
-                    curRowData(k) = FormatDecimalString(tmpSqty, AppGlobals.QtySetup.QtyDecimal)
+                    curRowData(k) = FormatDecimalString(tmpSqty, AppGlobals.InventorySettings.QtyDecimal)
                     ' The running total is kept as a string and read back on every row, so it is
                     ' rounded at each step, to QtyDecimal for quantity columns and to
                     ' CurrencyDecimalPlace for amount columns.
                     ' With 2 places, adding 0.333 three times gives 0.33, then 0.66, then 0.99,
                     ' not 1.00.
                     If Len(Trim(Throw_Total_Footer(k))) = 0 Then Throw_Total_Footer(k) = 0
-                    Throw_Total_Footer(k) = NumberToWords.ConvDBLtoSTR(Throw_Total_Footer(k) + tmpSqty, AppGlobals.QtySetup.QtyDecimal)
+                    Throw_Total_Footer(k) = NumberToWords.ConvDBLtoSTR(Throw_Total_Footer(k) + tmpSqty, AppGlobals.InventorySettings.QtyDecimal)
                     k = k + 1
-                    curRowData(k) = FormatDecimalString(tmpRqty, AppGlobals.QtySetup.QtyDecimal)
+                    curRowData(k) = FormatDecimalString(tmpRqty, AppGlobals.InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(k))) = 0 Then Throw_Total_Footer(k) = 0
-                    Throw_Total_Footer(k) = NumberToWords.ConvDBLtoSTR(Throw_Total_Footer(k) + tmpRqty, AppGlobals.QtySetup.QtyDecimal)
+                    Throw_Total_Footer(k) = NumberToWords.ConvDBLtoSTR(Throw_Total_Footer(k) + tmpRqty, AppGlobals.InventorySettings.QtyDecimal)
                     k = k + 1
-                    curRowData(k) = FormatDecimalString(tmpSqty - tmpRqty, AppGlobals.QtySetup.QtyDecimal)
+                    curRowData(k) = FormatDecimalString(tmpSqty - tmpRqty, AppGlobals.InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(k))) = 0 Then Throw_Total_Footer(k) = 0
-                    Throw_Total_Footer(k) = NumberToWords.ConvDBLtoSTR(Throw_Total_Footer(k) + (tmpSqty - tmpRqty), AppGlobals.QtySetup.QtyDecimal)
+                    Throw_Total_Footer(k) = NumberToWords.ConvDBLtoSTR(Throw_Total_Footer(k) + (tmpSqty - tmpRqty), AppGlobals.InventorySettings.QtyDecimal)
                     k = k + 1
                 Else
-                    curRowData(k) = FormatDecimalString(tmpSqty, AppGlobals.QtySetup.QtyDecimal)
+                    curRowData(k) = FormatDecimalString(tmpSqty, AppGlobals.InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(k))) = 0 Then Throw_Total_Footer(k) = 0
-                    Throw_Total_Footer(k) = NumberToWords.ConvDBLtoSTR(Throw_Total_Footer(k) + tmpSqty, AppGlobals.QtySetup.QtyDecimal)
+                    Throw_Total_Footer(k) = NumberToWords.ConvDBLtoSTR(Throw_Total_Footer(k) + tmpSqty, AppGlobals.InventorySettings.QtyDecimal)
                     k = k + 1
                 End If
 
                 If ReportFilters(16) = "Y" Then
                     If ReportFilters(19) = "Sales And Sales Return" Then
-                        curRowData(k) = FormatDecimalString(tmpRAmt, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                        curRowData(k) = FormatDecimalString(tmpRAmt, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(k))) = 0 Then Throw_Total_Footer(k) = 0
-                        Throw_Total_Footer(k) = NumberToWords.ConvDBLtoSTR(Throw_Total_Footer(k) + tmpRAmt, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                        Throw_Total_Footer(k) = NumberToWords.ConvDBLtoSTR(Throw_Total_Footer(k) + tmpRAmt, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         k = k + 1
-                        curRowData(k) = FormatDecimalString(tmpRetAmt, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                        curRowData(k) = FormatDecimalString(tmpRetAmt, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(k))) = 0 Then Throw_Total_Footer(k) = 0
-                        Throw_Total_Footer(k) = NumberToWords.ConvDBLtoSTR(Throw_Total_Footer(k) + tmpRetAmt, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                        Throw_Total_Footer(k) = NumberToWords.ConvDBLtoSTR(Throw_Total_Footer(k) + tmpRetAmt, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         k = k + 1
-                        curRowData(k) = FormatDecimalString(tmpRAmt - tmpRetAmt, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                        curRowData(k) = FormatDecimalString(tmpRAmt - tmpRetAmt, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(k))) = 0 Then Throw_Total_Footer(k) = 0
-                        Throw_Total_Footer(k) = NumberToWords.ConvDBLtoSTR(Throw_Total_Footer(k) + (tmpRAmt - tmpRetAmt), AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                        Throw_Total_Footer(k) = NumberToWords.ConvDBLtoSTR(Throw_Total_Footer(k) + (tmpRAmt - tmpRetAmt), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         k = k + 1
                         ' Average price is the sale amount over the shown sale quantity, not over
                         ' the net figures, so 1500 over 12 gives 125. A zero amount or zero
                         ' quantity shows 0 instead of dividing. This column gets no footer total.
                         If tmpRAmt = 0 Or tmpSqty = 0 Then
-                            curRowData(k) = FormatDecimalString(0, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                            curRowData(k) = FormatDecimalString(0, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         Else
-                            curRowData(k) = FormatDecimalString(tmpRAmt / tmpSqty, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                            curRowData(k) = FormatDecimalString(tmpRAmt / tmpSqty, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         End If
                         k = k + 1
                     Else
-                        curRowData(k) = FormatDecimalString(tmpRAmt, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                        curRowData(k) = FormatDecimalString(tmpRAmt, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(k))) = 0 Then Throw_Total_Footer(k) = 0
-                        Throw_Total_Footer(k) = NumberToWords.ConvDBLtoSTR(Throw_Total_Footer(k) + tmpRAmt, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                        Throw_Total_Footer(k) = NumberToWords.ConvDBLtoSTR(Throw_Total_Footer(k) + tmpRAmt, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         k = k + 1
                         If tmpRAmt = 0 Or tmpSqty = 0 Then
-                            curRowData(k) = FormatDecimalString(0, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                            curRowData(k) = FormatDecimalString(0, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         Else
-                            curRowData(k) = FormatDecimalString(tmpRAmt / tmpSqty, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                            curRowData(k) = FormatDecimalString(tmpRAmt / tmpSqty, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         End If
                         k = k + 1
                     End If
                 End If
 
                 If ReportFilters(17) = "Y" Then
-                    curRowData(k) = FormatDecimalString(tmptaxAMt, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                    curRowData(k) = FormatDecimalString(tmptaxAMt, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(k))) = 0 Then Throw_Total_Footer(k) = 0
-                    Throw_Total_Footer(k) = NumberToWords.ConvDBLtoSTR(Throw_Total_Footer(k) + tmptaxAMt, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                    Throw_Total_Footer(k) = NumberToWords.ConvDBLtoSTR(Throw_Total_Footer(k) + tmptaxAMt, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     k = k + 1
                 End If
 

@@ -135,11 +135,11 @@ Partial Public Class SerialNoRepModule
             ' the IN list to parse.
             tmpSql = tmpSql & " and  ItemCode in (select code from master1 where parentgrp in (" & GroupCodeWithUnderGroup(ReportFilters.Item(1)) & "-1))"
         ElseIf ReportFilters.Item(0) = "ONE" Then
-            tmpSql = tmpSql & " and ItemCode = " & MasterSvc.MasterName2Code(ReportFilters.Item(2), 6, 0) & " "
+            tmpSql = tmpSql & " and ItemCode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0) & " "
         ElseIf ReportFilters.Item(0) = "SELECTED" Then
             tmpSql = tmpSql & " and ItemCode in ( " & AppGlobals.TempSelectedItem & ") "
         ElseIf ReportFilters.Item(0) = "CATEGORY" Then
-            tmpSql = tmpSql & " and ItemCode in (select mastercode from mastercategory where catecode = " & MasterSvc.MasterName2Code(ReportFilters.Item(2), 121, 0) & ")"
+            tmpSql = tmpSql & " and ItemCode in (select mastercode from mastercategory where catecode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 121, 0) & ")"
         End If
         ''MC
         If ReportFilters.Item(3) = "ALL" Then
@@ -147,7 +147,7 @@ Partial Public Class SerialNoRepModule
         ElseIf ReportFilters.Item(3) = "GROUP" Then
             tmpSql = tmpSql & " and  MCCode in (select code from master1 where parentgrp in (" & GroupCodeWithUnderGroupMC(ReportFilters.Item(4)) & "-1))"
         ElseIf ReportFilters.Item(3) = "ONE" Then
-            tmpSql = tmpSql & " and MCCode = " & MasterSvc.MasterName2Code(ReportFilters.Item(5), 11, 0) & " "
+            tmpSql = tmpSql & " and MCCode = " & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & " "
         ElseIf ReportFilters.Item(3) = "SELECTED" Then
             tmpSql = tmpSql & " and MCCode in ( " & AppGlobals.TempSelectedMC & ") "
         End If
@@ -229,7 +229,7 @@ Partial Public Class SerialNoRepModule
 
                     ' Cost is taken as at the report end date (filter 7), while ages use the "as
                     ' on" date.
-                    amt = MasterSvc.ItemSerialNoCosting(rsTemp.Fields("itemcode").Value, rsTemp.Fields("mccode").Value, CDate(ReportFilters.Item(7)), 0, rsTemp.Fields("serialno").Value, 0)
+                    amt = MasterData.ItemSerialNoCosting(rsTemp.Fields("itemcode").Value, rsTemp.Fields("mccode").Value, CDate(ReportFilters.Item(7)), 0, rsTemp.Fields("serialno").Value, 0)
                     ItemCode = rsTemp.Fields("ItemCode").Value
                     RowValue(ColCount) = rsTemp.Fields("SerialNo").Value : ColCount = ColCount + 1
                     If AppGlobals.Comp_CompanyDateType = GREGORIAN_DATE Then
@@ -264,8 +264,8 @@ Partial Public Class SerialNoRepModule
                     ' The tag carries drill-down parameters separated by semicolons. A name
                     ' containing ';' would shift every later field.
                     MasterItem.Tag = "ItemSerialNoHis;" & ReportFilters.Item(6) & ";" & ReportFilters.Item(7) & _
-                     ";Y;" & MasterSvc.MasterCode2Name(rsTemp.Fields("itemcode").Value) & ";" & "ONE" & ";;" & _
-                     MasterSvc.MasterCode2Name(rsTemp.Fields("mccode").Value) & ";" & rsTemp1.Fields("SerialNo").Value & ";" & _
+                     ";Y;" & MasterData.MasterCode2Name(rsTemp.Fields("itemcode").Value) & ";" & "ONE" & ";;" & _
+                     MasterData.MasterCode2Name(rsTemp.Fields("mccode").Value) & ";" & rsTemp1.Fields("SerialNo").Value & ";" & _
                      "Y" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "Y" & ";" & "Y" & ";"
                     MastList.Items.Add(MasterItem)
                 End If

@@ -493,15 +493,15 @@ Partial Public Class SerialNoRepModule
             ' a return of "5,7," gives in (5,7,-1).
             sql = sql & " and  its1.itemcode in (select code from master1 where parentgrp in (" & getNewGroup(ReportFilters(1)) & "-1))"
         ElseIf ReportFilters(0) = "ONE" Then
-            ' The item and category names are turned into codes by MasterServ.MasterName2Code, and
+            ' The item and category names are turned into codes by MasterData.MasterName2Code, and
             ' the code is inserted as text into the query.
-            sql = sql & " and its1.itemcode = " & MasterServ.MasterName2Code(ReportFilters(2), eMasterType.Item, 0) & " "
+            sql = sql & " and its1.itemcode = " & MasterData.MasterName2Code(ReportFilters(2), eMasterType.Item, 0) & " "
         ElseIf ReportFilters(0) = "SELECTED" Then
             ' TempSelectedItem is inserted between the parentheses as it is, so it must hold a
             ' comma-separated list of item codes.
             sql = sql & " and its1.itemcode in ( " & AppGlobals.TempSelectedItem & ") "
         ElseIf ReportFilters(0) = "CATEGORY" Then
-            sql = sql & " and its1.itemcode in (select mastercode from mastercategory where  catecode = " & MasterServ.MasterName2Code(ReportFilters(2), eMasterType.ItemCategory, 0) & ")"
+            sql = sql & " and its1.itemcode in (select mastercode from mastercategory where  catecode = " & MasterData.MasterName2Code(ReportFilters(2), eMasterType.ItemCategory, 0) & ")"
 
         End If
 
@@ -542,7 +542,7 @@ Partial Public Class SerialNoRepModule
 
 
         Dim rsserialno As New Recordset
-        rsserialno = ExecQuery.RunSqlQueryReturn(sql, 1)
+        rsserialno = QueryExecutor.RunSqlQueryReturn(sql, 1)
         ' GetSlNo is not declared in this method. It is reset here so the progress ratio starts at
         ' row 1 on every load.
         GetSlNo = 1

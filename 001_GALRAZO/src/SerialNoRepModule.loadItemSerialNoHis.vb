@@ -33,7 +33,7 @@ Partial Public Class SerialNoRepModule
         CLearLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
         ' Sets the shared VchCondition. Vchtype 39 is kept only when job work transfer quantity is
         ' enabled; the other listed types are excluded in both cases.
-        If InventoryConfig.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+        If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
             VchCondition = "vchtype not in(12,13,26,27,30,31,32,36)"
         Else
             VchCondition = "vchtype not in(12,13,26,27,30,31,32,39,36)"
@@ -57,7 +57,7 @@ Partial Public Class SerialNoRepModule
         If ReportFilters(11) = "Y" Then MastList.Columns.Add("MRP", 100, HorizontalAlignment.Right)
         ' The warranty column depends on the warranty setting, not on a report filter. The loop
         ' fills it under the same setting.
-        If InventoryConfig.udtInvSerialNoDet.MaintainItemSerialWarranty = True Then MastList.Columns.Add("Warranty date", 100, HorizontalAlignment.Left)
+        If InventorySettings.udtInvSerialNoDet.MaintainItemSerialWarranty = True Then MastList.Columns.Add("Warranty date", 100, HorizontalAlignment.Left)
         If ReportFilters(12) = "Y" Then
             MastList.Columns.Add("SalePrice1", 100, HorizontalAlignment.Right)
             MastList.Columns.Add("SalePrice2", 100, HorizontalAlignment.Right)
@@ -70,34 +70,34 @@ Partial Public Class SerialNoRepModule
         ' The number of description columns equals DescriptionNumber, from 1 to 20. Any other
         ' value adds none, and the loop then fills none.
         If ReportFilters(13) = "Y" Then
-            If InventoryConfig.udtInvSerialNoDet.DescriptionNumber = 1 Then
+            If InventorySettings.udtInvSerialNoDet.DescriptionNumber = 1 Then
                 MastList.Columns.Add("Desc 1", 200, HorizontalAlignment.Left)
-            ElseIf InventoryConfig.udtInvSerialNoDet.DescriptionNumber = 2 Then
+            ElseIf InventorySettings.udtInvSerialNoDet.DescriptionNumber = 2 Then
                 MastList.Columns.Add("Desc 1", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 2", 200, HorizontalAlignment.Left)
-            ElseIf InventoryConfig.udtInvSerialNoDet.DescriptionNumber = 3 Then
+            ElseIf InventorySettings.udtInvSerialNoDet.DescriptionNumber = 3 Then
                 MastList.Columns.Add("Desc 1", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 2", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 3", 200, HorizontalAlignment.Left)
-            ElseIf InventoryConfig.udtInvSerialNoDet.DescriptionNumber = 4 Then
+            ElseIf InventorySettings.udtInvSerialNoDet.DescriptionNumber = 4 Then
                 MastList.Columns.Add("Desc 1", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 2", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 3", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 4", 200, HorizontalAlignment.Left)
-            ElseIf InventoryConfig.udtInvSerialNoDet.DescriptionNumber = 5 Then
+            ElseIf InventorySettings.udtInvSerialNoDet.DescriptionNumber = 5 Then
                 MastList.Columns.Add("Desc 1", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 2", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 3", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 4", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 5", 200, HorizontalAlignment.Left)
-            ElseIf InventoryConfig.udtInvSerialNoDet.DescriptionNumber = 6 Then
+            ElseIf InventorySettings.udtInvSerialNoDet.DescriptionNumber = 6 Then
                 MastList.Columns.Add("Desc 1", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 2", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 3", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 4", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 5", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 6", 200, HorizontalAlignment.Left)
-            ElseIf InventoryConfig.udtInvSerialNoDet.DescriptionNumber = 7 Then
+            ElseIf InventorySettings.udtInvSerialNoDet.DescriptionNumber = 7 Then
                 MastList.Columns.Add("Desc 1", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 2", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 3", 200, HorizontalAlignment.Left)
@@ -105,7 +105,7 @@ Partial Public Class SerialNoRepModule
                 MastList.Columns.Add("Desc 5", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 6", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 7", 200, HorizontalAlignment.Left)
-            ElseIf InventoryConfig.udtInvSerialNoDet.DescriptionNumber = 8 Then
+            ElseIf InventorySettings.udtInvSerialNoDet.DescriptionNumber = 8 Then
                 MastList.Columns.Add("Desc 1", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 2", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 3", 200, HorizontalAlignment.Left)
@@ -114,7 +114,7 @@ Partial Public Class SerialNoRepModule
                 MastList.Columns.Add("Desc 6", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 7", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 8", 200, HorizontalAlignment.Left)
-            ElseIf InventoryConfig.udtInvSerialNoDet.DescriptionNumber = 9 Then
+            ElseIf InventorySettings.udtInvSerialNoDet.DescriptionNumber = 9 Then
                 MastList.Columns.Add("Desc 1", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 2", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 3", 200, HorizontalAlignment.Left)
@@ -124,7 +124,7 @@ Partial Public Class SerialNoRepModule
                 MastList.Columns.Add("Desc 7", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 8", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 9", 200, HorizontalAlignment.Left)
-            ElseIf InventoryConfig.udtInvSerialNoDet.DescriptionNumber = 10 Then
+            ElseIf InventorySettings.udtInvSerialNoDet.DescriptionNumber = 10 Then
                 MastList.Columns.Add("Desc 1", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 2", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 3", 200, HorizontalAlignment.Left)
@@ -135,7 +135,7 @@ Partial Public Class SerialNoRepModule
                 MastList.Columns.Add("Desc 8", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 9", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 10", 200, HorizontalAlignment.Left)
-            ElseIf InventoryConfig.udtInvSerialNoDet.DescriptionNumber = 11 Then
+            ElseIf InventorySettings.udtInvSerialNoDet.DescriptionNumber = 11 Then
                 MastList.Columns.Add("Desc 1", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 2", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 3", 200, HorizontalAlignment.Left)
@@ -147,7 +147,7 @@ Partial Public Class SerialNoRepModule
                 MastList.Columns.Add("Desc 9", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 10", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 11", 200, HorizontalAlignment.Left)
-            ElseIf InventoryConfig.udtInvSerialNoDet.DescriptionNumber = 12 Then
+            ElseIf InventorySettings.udtInvSerialNoDet.DescriptionNumber = 12 Then
                 MastList.Columns.Add("Desc 1", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 2", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 3", 200, HorizontalAlignment.Left)
@@ -160,7 +160,7 @@ Partial Public Class SerialNoRepModule
                 MastList.Columns.Add("Desc 10", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 11", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 12", 200, HorizontalAlignment.Left)
-            ElseIf InventoryConfig.udtInvSerialNoDet.DescriptionNumber = 13 Then
+            ElseIf InventorySettings.udtInvSerialNoDet.DescriptionNumber = 13 Then
                 MastList.Columns.Add("Desc 1", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 2", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 3", 200, HorizontalAlignment.Left)
@@ -174,7 +174,7 @@ Partial Public Class SerialNoRepModule
                 MastList.Columns.Add("Desc 11", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 12", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 13", 200, HorizontalAlignment.Left)
-            ElseIf InventoryConfig.udtInvSerialNoDet.DescriptionNumber = 14 Then
+            ElseIf InventorySettings.udtInvSerialNoDet.DescriptionNumber = 14 Then
                 MastList.Columns.Add("Desc 1", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 2", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 3", 200, HorizontalAlignment.Left)
@@ -189,7 +189,7 @@ Partial Public Class SerialNoRepModule
                 MastList.Columns.Add("Desc 12", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 13", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 14", 200, HorizontalAlignment.Left)
-            ElseIf InventoryConfig.udtInvSerialNoDet.DescriptionNumber = 15 Then
+            ElseIf InventorySettings.udtInvSerialNoDet.DescriptionNumber = 15 Then
                 MastList.Columns.Add("Desc 1", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 2", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 3", 200, HorizontalAlignment.Left)
@@ -205,7 +205,7 @@ Partial Public Class SerialNoRepModule
                 MastList.Columns.Add("Desc 13", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 14", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 15", 200, HorizontalAlignment.Left)
-            ElseIf InventoryConfig.udtInvSerialNoDet.DescriptionNumber = 16 Then
+            ElseIf InventorySettings.udtInvSerialNoDet.DescriptionNumber = 16 Then
                 MastList.Columns.Add("Desc 1", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 2", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 3", 200, HorizontalAlignment.Left)
@@ -222,7 +222,7 @@ Partial Public Class SerialNoRepModule
                 MastList.Columns.Add("Desc 14", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 15", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 16", 200, HorizontalAlignment.Left)
-            ElseIf InventoryConfig.udtInvSerialNoDet.DescriptionNumber = 17 Then
+            ElseIf InventorySettings.udtInvSerialNoDet.DescriptionNumber = 17 Then
                 MastList.Columns.Add("Desc 1", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 2", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 3", 200, HorizontalAlignment.Left)
@@ -240,7 +240,7 @@ Partial Public Class SerialNoRepModule
                 MastList.Columns.Add("Desc 15", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 16", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 17", 200, HorizontalAlignment.Left)
-            ElseIf InventoryConfig.udtInvSerialNoDet.DescriptionNumber = 18 Then
+            ElseIf InventorySettings.udtInvSerialNoDet.DescriptionNumber = 18 Then
                 MastList.Columns.Add("Desc 1", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 2", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 3", 200, HorizontalAlignment.Left)
@@ -259,7 +259,7 @@ Partial Public Class SerialNoRepModule
                 MastList.Columns.Add("Desc 16", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 17", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 18", 200, HorizontalAlignment.Left)
-            ElseIf InventoryConfig.udtInvSerialNoDet.DescriptionNumber = 19 Then
+            ElseIf InventorySettings.udtInvSerialNoDet.DescriptionNumber = 19 Then
                 MastList.Columns.Add("Desc 1", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 2", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 3", 200, HorizontalAlignment.Left)
@@ -279,7 +279,7 @@ Partial Public Class SerialNoRepModule
                 MastList.Columns.Add("Desc 17", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 18", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 19", 200, HorizontalAlignment.Left)
-            ElseIf InventoryConfig.udtInvSerialNoDet.DescriptionNumber = 20 Then
+            ElseIf InventorySettings.udtInvSerialNoDet.DescriptionNumber = 20 Then
                 MastList.Columns.Add("Desc 1", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 2", 200, HorizontalAlignment.Left)
                 MastList.Columns.Add("Desc 3", 200, HorizontalAlignment.Left)
@@ -381,10 +381,10 @@ Partial Public Class SerialNoRepModule
                     If IsDBNull(rs.Fields("opmain").Value) = False Then OPJobMainIn = rs.Fields("opmain").Value
                     ' Each amount is appended right after its quantity with no separator. A ";" is
                     ' added only when the next unit is also shown.
-                    Lbl_Header3.Text = Lbl_Header3.Text & " Main :" & GetFormat(CStr(OPJobMainIn), InventoryConfig.QtyDecimal)
+                    Lbl_Header3.Text = Lbl_Header3.Text & " Main :" & GetFormat(CStr(OPJobMainIn), InventorySettings.QtyDecimal)
                     If ReportFilters(14) = "Y" Then
                         If IsDBNull(rs.Fields("MAmt").Value) = False Then OPJobMainInAMT = rs.Fields("MAmt").Value
-                        Lbl_Header3.Text = Lbl_Header3.Text & FormatDouble(OPJobMainInAMT, CurrencyConfig.CurrencyDecimalPlace)
+                        Lbl_Header3.Text = Lbl_Header3.Text & FormatDouble(OPJobMainInAMT, DefaultInfoSettings.CurrencyDecimalPlace)
                     End If
                     If ReportFilters(9) = "Y" Then
                         Lbl_Header3.Text = Lbl_Header3.Text & ";"
@@ -393,10 +393,10 @@ Partial Public Class SerialNoRepModule
 
                 If ReportFilters(9) = "Y" Then
                     If IsDBNull(rs.Fields("opAlt").Value) = False Then OPJobAltIn = rs.Fields("opAlt").Value
-                    Lbl_Header3.Text = Lbl_Header3.Text & " Alt :" & GetFormat(CStr(OPJobAltIn), InventoryConfig.AltQtyDecimal)
+                    Lbl_Header3.Text = Lbl_Header3.Text & " Alt :" & GetFormat(CStr(OPJobAltIn), InventorySettings.AltQtyDecimal)
                     If ReportFilters(14) = "Y" Then
                         If IsDBNull(rs.Fields("AAmt").Value) = False Then OPJobAltInAMT = rs.Fields("AAmt").Value
-                        Lbl_Header3.Text = Lbl_Header3.Text & FormatDouble(OPJobAltInAMT, CurrencyConfig.CurrencyDecimalPlace)
+                        Lbl_Header3.Text = Lbl_Header3.Text & FormatDouble(OPJobAltInAMT, DefaultInfoSettings.CurrencyDecimalPlace)
                     End If
                     If ReportFilters(10) = "Y" Then
                         Lbl_Header3.Text = Lbl_Header3.Text & ";"
@@ -406,11 +406,11 @@ Partial Public Class SerialNoRepModule
                 If ReportFilters(10) = "Y" Then
 
                     If IsDBNull(rs.Fields("opSub").Value) = False Then OPJobSubIn = rs.Fields("opSub").Value
-                    Lbl_Header3.Text = Lbl_Header3.Text & " Sub :" & GetFormat(CStr(OPJobSubIn), InventoryConfig.SubUnitDecimal)
+                    Lbl_Header3.Text = Lbl_Header3.Text & " Sub :" & GetFormat(CStr(OPJobSubIn), InventorySettings.SubUnitDecimal)
                     Lbl_Header3.Text = Lbl_Header3.Text
                     If ReportFilters(14) = "Y" Then
                         If IsDBNull(rs.Fields("SAmt").Value) = False Then OPJobSubInAMT = rs.Fields("SAmt").Value
-                        Lbl_Header3.Text = Lbl_Header3.Text & FormatDouble(OPJobSubInAMT, CurrencyConfig.CurrencyDecimalPlace)
+                        Lbl_Header3.Text = Lbl_Header3.Text & FormatDouble(OPJobSubInAMT, DefaultInfoSettings.CurrencyDecimalPlace)
                     End If
                 End If
             End If
@@ -434,7 +434,7 @@ Partial Public Class SerialNoRepModule
         ' The date shown comes from tran1 for the voucher, not from the serial row's own dated
         ' column. The filters below use the serial row's dated.
         SQLString = "select (select dated from tran1 where vchcode = ItemSerialNumer.VchCode ) as Dat, dated,VchCode,VchType, VchNo, ItemCode,"
-        If InventoryConfig.udtInvSerialNoDet.MaintainItemSerialWarranty = True Then
+        If InventorySettings.udtInvSerialNoDet.MaintainItemSerialWarranty = True Then
             ' The warranty date is the latest wardated among rows with a positive main quantity
             ' for the same item and mccode. It is not limited to this serial number or voucher.
             SQLString = SQLString & "(select max(wardated)   from ItemSerialNumer as isn where isn.ItemCode = ItemSerialNumer.itemcode and isn.mccode=ItemSerialNumer.mccode and MainQty >0 )as warrantydate ,"
@@ -677,7 +677,7 @@ Partial Public Class SerialNoRepModule
                     i += 1
                 End If
 
-                If InventoryConfig.udtInvSerialNoDet.MaintainItemSerialWarranty = True Then
+                If InventorySettings.udtInvSerialNoDet.MaintainItemSerialWarranty = True Then
 
                     ' The warranty date is formatted without a NULL check.
                     tmpLine(i) = Format((rs.Fields("Warrantydate").Value), "dd-MM-yyyy")
@@ -736,22 +736,22 @@ Partial Public Class SerialNoRepModule
                 ' Description cells are taken straight from des1 onward, and their count must
                 ' equal the description columns added above.
                 If ReportFilters(13) = "Y" Then
-                    If InventoryConfig.udtInvSerialNoDet.DescriptionNumber = 1 Then
+                    If InventorySettings.udtInvSerialNoDet.DescriptionNumber = 1 Then
                         tmpLine(i) = rs.Fields("des1").Value
                         i += 1
-                    ElseIf InventoryConfig.udtInvSerialNoDet.DescriptionNumber = 2 Then
+                    ElseIf InventorySettings.udtInvSerialNoDet.DescriptionNumber = 2 Then
                         tmpLine(i) = rs.Fields("des1").Value
                         i += 1
                         tmpLine(i) = rs.Fields("des2").Value
                         i += 1
-                    ElseIf InventoryConfig.udtInvSerialNoDet.DescriptionNumber = 3 Then
+                    ElseIf InventorySettings.udtInvSerialNoDet.DescriptionNumber = 3 Then
                         tmpLine(i) = rs.Fields("des1").Value
                         i += 1
                         tmpLine(i) = rs.Fields("des2").Value
                         i += 1
                         tmpLine(i) = rs.Fields("des3").Value
                         i += 1
-                    ElseIf InventoryConfig.udtInvSerialNoDet.DescriptionNumber = 4 Then
+                    ElseIf InventorySettings.udtInvSerialNoDet.DescriptionNumber = 4 Then
                         tmpLine(i) = rs.Fields("des1").Value
                         i += 1
                         tmpLine(i) = rs.Fields("des2").Value
@@ -760,7 +760,7 @@ Partial Public Class SerialNoRepModule
                         i += 1
                         tmpLine(i) = rs.Fields("des4").Value
                         i += 1
-                    ElseIf InventoryConfig.udtInvSerialNoDet.DescriptionNumber = 5 Then
+                    ElseIf InventorySettings.udtInvSerialNoDet.DescriptionNumber = 5 Then
                         tmpLine(i) = rs.Fields("des1").Value
                         i += 1
                         tmpLine(i) = rs.Fields("des2").Value
@@ -771,7 +771,7 @@ Partial Public Class SerialNoRepModule
                         i += 1
                         tmpLine(i) = rs.Fields("des5").Value
                         i += 1
-                    ElseIf InventoryConfig.udtInvSerialNoDet.DescriptionNumber = 6 Then
+                    ElseIf InventorySettings.udtInvSerialNoDet.DescriptionNumber = 6 Then
                         tmpLine(i) = rs.Fields("des1").Value
                         i += 1
                         tmpLine(i) = rs.Fields("des2").Value
@@ -784,7 +784,7 @@ Partial Public Class SerialNoRepModule
                         i += 1
                         tmpLine(i) = rs.Fields("des6").Value
                         i += 1
-                    ElseIf InventoryConfig.udtInvSerialNoDet.DescriptionNumber = 7 Then
+                    ElseIf InventorySettings.udtInvSerialNoDet.DescriptionNumber = 7 Then
                         tmpLine(i) = rs.Fields("des1").Value
                         i += 1
                         tmpLine(i) = rs.Fields("des2").Value
@@ -799,7 +799,7 @@ Partial Public Class SerialNoRepModule
                         i += 1
                         tmpLine(i) = rs.Fields("des7").Value
                         i += 1
-                    ElseIf InventoryConfig.udtInvSerialNoDet.DescriptionNumber = 8 Then
+                    ElseIf InventorySettings.udtInvSerialNoDet.DescriptionNumber = 8 Then
                         tmpLine(i) = rs.Fields("des1").Value
                         i += 1
                         tmpLine(i) = rs.Fields("des2").Value
@@ -816,7 +816,7 @@ Partial Public Class SerialNoRepModule
                         i += 1
                         tmpLine(i) = rs.Fields("des8").Value
                         i += 1
-                    ElseIf InventoryConfig.udtInvSerialNoDet.DescriptionNumber = 9 Then
+                    ElseIf InventorySettings.udtInvSerialNoDet.DescriptionNumber = 9 Then
                         tmpLine(i) = rs.Fields("des1").Value
                         i += 1
                         tmpLine(i) = rs.Fields("des2").Value
@@ -835,7 +835,7 @@ Partial Public Class SerialNoRepModule
                         i += 1
                         tmpLine(i) = rs.Fields("des9").Value
                         i += 1
-                    ElseIf InventoryConfig.udtInvSerialNoDet.DescriptionNumber = 10 Then
+                    ElseIf InventorySettings.udtInvSerialNoDet.DescriptionNumber = 10 Then
                         tmpLine(i) = rs.Fields("des1").Value
                         i += 1
                         tmpLine(i) = rs.Fields("des2").Value
@@ -856,7 +856,7 @@ Partial Public Class SerialNoRepModule
                         i += 1
                         tmpLine(i) = rs.Fields("des10").Value
                         i += 1
-                    ElseIf InventoryConfig.udtInvSerialNoDet.DescriptionNumber = 11 Then
+                    ElseIf InventorySettings.udtInvSerialNoDet.DescriptionNumber = 11 Then
                         tmpLine(i) = rs.Fields("des1").Value
                         i += 1
                         tmpLine(i) = rs.Fields("des2").Value
@@ -879,7 +879,7 @@ Partial Public Class SerialNoRepModule
                         i += 1
                         tmpLine(i) = rs.Fields("des11").Value
                         i += 1
-                    ElseIf InventoryConfig.udtInvSerialNoDet.DescriptionNumber = 12 Then
+                    ElseIf InventorySettings.udtInvSerialNoDet.DescriptionNumber = 12 Then
                         tmpLine(i) = rs.Fields("des1").Value
                         i += 1
                         tmpLine(i) = rs.Fields("des2").Value
@@ -904,7 +904,7 @@ Partial Public Class SerialNoRepModule
                         i += 1
                         tmpLine(i) = rs.Fields("des12").Value
                         i += 1
-                    ElseIf InventoryConfig.udtInvSerialNoDet.DescriptionNumber = 13 Then
+                    ElseIf InventorySettings.udtInvSerialNoDet.DescriptionNumber = 13 Then
                         tmpLine(i) = rs.Fields("des1").Value
                         i += 1
                         tmpLine(i) = rs.Fields("des2").Value
@@ -931,7 +931,7 @@ Partial Public Class SerialNoRepModule
                         i += 1
                         tmpLine(i) = rs.Fields("des13").Value
                         i += 1
-                    ElseIf InventoryConfig.udtInvSerialNoDet.DescriptionNumber = 14 Then
+                    ElseIf InventorySettings.udtInvSerialNoDet.DescriptionNumber = 14 Then
                         tmpLine(i) = rs.Fields("des1").Value
                         i += 1
                         tmpLine(i) = rs.Fields("des2").Value
@@ -960,7 +960,7 @@ Partial Public Class SerialNoRepModule
                         i += 1
                         tmpLine(i) = rs.Fields("des14").Value
                         i += 1
-                    ElseIf InventoryConfig.udtInvSerialNoDet.DescriptionNumber = 15 Then
+                    ElseIf InventorySettings.udtInvSerialNoDet.DescriptionNumber = 15 Then
                         tmpLine(i) = rs.Fields("des1").Value
                         i += 1
                         tmpLine(i) = rs.Fields("des2").Value
@@ -991,7 +991,7 @@ Partial Public Class SerialNoRepModule
                         i += 1
                         tmpLine(i) = rs.Fields("des15").Value
                         i += 1
-                    ElseIf InventoryConfig.udtInvSerialNoDet.DescriptionNumber = 16 Then
+                    ElseIf InventorySettings.udtInvSerialNoDet.DescriptionNumber = 16 Then
                         tmpLine(i) = rs.Fields("des1").Value
                         i += 1
                         tmpLine(i) = rs.Fields("des2").Value
@@ -1024,7 +1024,7 @@ Partial Public Class SerialNoRepModule
                         i += 1
                         tmpLine(i) = rs.Fields("des16").Value
                         i += 1
-                    ElseIf InventoryConfig.udtInvSerialNoDet.DescriptionNumber = 17 Then
+                    ElseIf InventorySettings.udtInvSerialNoDet.DescriptionNumber = 17 Then
                         tmpLine(i) = rs.Fields("des1").Value
                         i += 1
                         tmpLine(i) = rs.Fields("des2").Value
@@ -1059,7 +1059,7 @@ Partial Public Class SerialNoRepModule
                         i += 1
                         tmpLine(i) = rs.Fields("des17").Value
                         i += 1
-                    ElseIf InventoryConfig.udtInvSerialNoDet.DescriptionNumber = 18 Then
+                    ElseIf InventorySettings.udtInvSerialNoDet.DescriptionNumber = 18 Then
                         tmpLine(i) = rs.Fields("des1").Value
                         i += 1
                         tmpLine(i) = rs.Fields("des2").Value
@@ -1096,7 +1096,7 @@ Partial Public Class SerialNoRepModule
                         i += 1
                         tmpLine(i) = rs.Fields("des18").Value
                         i += 1
-                    ElseIf InventoryConfig.udtInvSerialNoDet.DescriptionNumber = 19 Then
+                    ElseIf InventorySettings.udtInvSerialNoDet.DescriptionNumber = 19 Then
                         tmpLine(i) = rs.Fields("des1").Value
                         i += 1
                         tmpLine(i) = rs.Fields("des2").Value
@@ -1135,7 +1135,7 @@ Partial Public Class SerialNoRepModule
                         i += 1
                         tmpLine(i) = rs.Fields("des19").Value
                         i += 1
-                    ElseIf InventoryConfig.udtInvSerialNoDet.DescriptionNumber = 20 Then
+                    ElseIf InventorySettings.udtInvSerialNoDet.DescriptionNumber = 20 Then
                         tmpLine(i) = rs.Fields("des1").Value
                         i += 1
                         tmpLine(i) = rs.Fields("des2").Value
@@ -1200,28 +1200,28 @@ Partial Public Class SerialNoRepModule
             ' the footer stays blank even if an opening exists.
             If ReportFilters(8) = "Y" Then
                 Lbl_Footer2.Text = "Closing .: "
-                Lbl_Footer2.Text = Lbl_Footer2.Text & " Main :" & GetFormat(CStr(OPJobMainAmt), InventoryConfig.QtyDecimal)
+                Lbl_Footer2.Text = Lbl_Footer2.Text & " Main :" & GetFormat(CStr(OPJobMainAmt), InventorySettings.QtyDecimal)
                 If ReportFilters(14) = "Y" Then
-                    Lbl_Footer2.Text = Lbl_Footer2.Text & FormatDouble(ClosingMainInAMT, CurrencyConfig.CurrencyDecimalPlace)
+                    Lbl_Footer2.Text = Lbl_Footer2.Text & FormatDouble(ClosingMainInAMT, DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
                 If ReportFilters(9) = "Y" Then
                     Lbl_Footer2.Text = Lbl_Footer2.Text & ";"
                 End If
             End If
             If ReportFilters(9) = "Y" Then
-                Lbl_Footer2.Text = Lbl_Footer2.Text & " Alt :" & GetFormat(CStr(OPJobAltAmt), InventoryConfig.AltQtyDecimal)
+                Lbl_Footer2.Text = Lbl_Footer2.Text & " Alt :" & GetFormat(CStr(OPJobAltAmt), InventorySettings.AltQtyDecimal)
                 If ReportFilters(14) = "Y" Then
-                    Lbl_Footer2.Text = Lbl_Footer2.Text & FormatDouble(ClosingAltInAMT, CurrencyConfig.CurrencyDecimalPlace)
+                    Lbl_Footer2.Text = Lbl_Footer2.Text & FormatDouble(ClosingAltInAMT, DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
                 If ReportFilters(10) = "Y" Then
                     Lbl_Footer2.Text = Lbl_Footer2.Text & ";"
                 End If
             End If
             If ReportFilters(10) = "Y" Then
-                Lbl_Footer2.Text = Lbl_Footer2.Text & " Sub :" & GetFormat(CStr(OPJobSubAmt), InventoryConfig.SubUnitDecimal)
+                Lbl_Footer2.Text = Lbl_Footer2.Text & " Sub :" & GetFormat(CStr(OPJobSubAmt), InventorySettings.SubUnitDecimal)
                 Lbl_Footer2.Text = Lbl_Footer2.Text
                 If ReportFilters(14) = "Y" Then
-                    Lbl_Footer2.Text = Lbl_Footer2.Text & FormatDouble(ClosingSubInAMT, CurrencyConfig.CurrencyDecimalPlace)
+                    Lbl_Footer2.Text = Lbl_Footer2.Text & FormatDouble(ClosingSubInAMT, DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
             End If
 

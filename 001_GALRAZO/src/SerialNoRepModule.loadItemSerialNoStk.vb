@@ -664,11 +664,11 @@ Partial Public Class SerialNoRepModule
         ElseIf ReportFilters.Item(0) = "ONE" Then
             ' Master type 6 matches the type used for the item name lookup. Type 11 below matches
             ' mccode, and type 121 matches the category lookup.
-            sq = sq & " and itemcode = " & MasterSvc.MasterName2Code(ReportFilters.Item(2), 6, 0) & " "
+            sq = sq & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0) & " "
         ElseIf ReportFilters.Item(0) = "SELECTED" Then
             sq = sq & " and itemcode in ( " & AppGlobals.TempSelectedItem & ") "
         ElseIf ReportFilters.Item(0) = "CATEGORY" Then
-            sq = sq & " and itemcode in (select mastercode from mastercategory where  catecode = " & MasterSvc.MasterName2Code(ReportFilters.Item(2), 121, 0) & ")"
+            sq = sq & " and itemcode in (select mastercode from mastercategory where  catecode = " & MasterData.MasterName2Code(ReportFilters.Item(2), 121, 0) & ")"
         End If
 
         '*** MC
@@ -677,7 +677,7 @@ Partial Public Class SerialNoRepModule
         ElseIf ReportFilters.Item(4) = "GROUP" Then
             sq = sq & " and  MCCode in (select code from master1 where parentgrp in (" & GetMCGroupCodes(ReportFilters.Item(5)) & "-1))"
         ElseIf ReportFilters.Item(4) = "ONE" Then
-            sq = sq & " and MCCode = " & MasterSvc.MasterName2Code(ReportFilters.Item(6), 11, 0) & " "
+            sq = sq & " and MCCode = " & MasterData.MasterName2Code(ReportFilters.Item(6), 11, 0) & " "
         ElseIf ReportFilters.Item(4) = "SELECTED" Then
             sq = sq & " and MCCode in ( " & AppGlobals.TempSelectedMC & ") "
         End If
@@ -806,7 +806,7 @@ Partial Public Class SerialNoRepModule
             ' Costing is worked out per serial, item and mccode as of the report date. It runs for
             ' every fetched row, including rows that the filter below hides.
             If MaintainSupplierwise Then
-                BillWise = MasterSvc.ItemSerialNoCosting(RS.Fields("itemcode").Value, RS.Fields("mccode").Value, CDate(ReportFilters.Item(3)), 0, RS.Fields("serialno").Value, 0)
+                BillWise = MasterData.ItemSerialNoCosting(RS.Fields("itemcode").Value, RS.Fields("mccode").Value, CDate(ReportFilters.Item(3)), 0, RS.Fields("serialno").Value, 0)
             End If
 
             ' With filter 16 set to "N", rows are hidden based on the quantities. Any other value

@@ -23,7 +23,7 @@ Partial Public Class SerialNoRepModule
         Dim FistCol As Integer = -1, LastCol_Rate As Integer = -1 : Dim LastSupp As String = ""
         ' vchtypecon is shared by every subquery and the outer filter. Voucher type 39 counts
         ' towards stock only when job-work transfer quantity is enabled.
-        If InvConfig.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty Then
+        If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty Then
             vchtypecon = "vchtype not in(12,13,26,27,30,31,32,36)"
         Else
             vchtypecon = "vchtype not in(12,13,26,27,30,31,32,39,36)"
@@ -44,15 +44,15 @@ Partial Public Class SerialNoRepModule
         If ReportFilters(10) = "Y" Then MastList.Columns.Add("Sub Qty", 100, HorizontalAlignment.Right)
         If ReportFilters(11) = "Y" Then MastList.Columns.Add("MRP", 100, HorizontalAlignment.Right)
         If ReportFilters(12) = "Y" Then
-            If InvConfig.udtInvSerialNoDet.NumberofPriceFld = 1 Then
-                MastList.Columns.Add(InvConfig.udtInvSerialNoDet.SerialNoSalePriceName1, 100, HorizontalAlignment.Right)
-            ElseIf InvConfig.udtInvSerialNoDet.NumberofPriceFld = 2 Then
-                MastList.Columns.Add(InvConfig.udtInvSerialNoDet.SerialNoSalePriceName1, 100, HorizontalAlignment.Right)
-                MastList.Columns.Add(InvConfig.udtInvSerialNoDet.SerialNoSalePriceName2, 100, HorizontalAlignment.Right)
+            If InventorySettings.udtInvSerialNoDet.NumberofPriceFld = 1 Then
+                MastList.Columns.Add(InventorySettings.udtInvSerialNoDet.SerialNoSalePriceName1, 100, HorizontalAlignment.Right)
+            ElseIf InventorySettings.udtInvSerialNoDet.NumberofPriceFld = 2 Then
+                MastList.Columns.Add(InventorySettings.udtInvSerialNoDet.SerialNoSalePriceName1, 100, HorizontalAlignment.Right)
+                MastList.Columns.Add(InventorySettings.udtInvSerialNoDet.SerialNoSalePriceName2, 100, HorizontalAlignment.Right)
             Else
-                MastList.Columns.Add(InvConfig.udtInvSerialNoDet.SerialNoSalePriceName1, 100, HorizontalAlignment.Right)
-                MastList.Columns.Add(InvConfig.udtInvSerialNoDet.SerialNoSalePriceName2, 100, HorizontalAlignment.Right)
-                MastList.Columns.Add(InvConfig.udtInvSerialNoDet.SerialNoSalePriceName3, 100, HorizontalAlignment.Right)
+                MastList.Columns.Add(InventorySettings.udtInvSerialNoDet.SerialNoSalePriceName1, 100, HorizontalAlignment.Right)
+                MastList.Columns.Add(InventorySettings.udtInvSerialNoDet.SerialNoSalePriceName2, 100, HorizontalAlignment.Right)
+                MastList.Columns.Add(InventorySettings.udtInvSerialNoDet.SerialNoSalePriceName3, 100, HorizontalAlignment.Right)
             End If
         End If
         MastList.View = View.Details : MastList.GridLines = True : MastList.FullRowSelect = True
@@ -136,27 +136,27 @@ Partial Public Class SerialNoRepModule
         ElseIf ReportFilters(3) = "GROUP" Then
             Qry += " and  itemcode in (select code from master1 where parentgrp in (" & GroupAllGrpCode(ReportFilters(4)) & "-1))"
         ElseIf ReportFilters(3) = "ONE" Then
-            Qry += " and itemcode = " & objMaster.MasterName2Code(ReportFilters(5), 6, 0) & " "
+            Qry += " and itemcode = " & MasterData.MasterName2Code(ReportFilters(5), 6, 0) & " "
         ElseIf ReportFilters(3) = "SELECTED" Then
             Qry += " and itemcode in ( " & AppGlobals.TempSelectedItem & ") "
         ElseIf ReportFilters(3) = "CATEGORY" Then
-            Qry += " and itemcode in (select mastercode from mastercategory where  catecode = " & objMaster.MasterName2Code(ReportFilters(5), 121, 0) & ")"
+            Qry += " and itemcode in (select mastercode from mastercategory where  catecode = " & MasterData.MasterName2Code(ReportFilters(5), 121, 0) & ")"
         End If
         If ReportFilters(0) = "ONE" Then
-            Qry += " and supplier = " & objMaster.MasterName2Code(ReportFilters(2), 2, 0) & ""
+            Qry += " and supplier = " & MasterData.MasterName2Code(ReportFilters(2), 2, 0) & ""
         ElseIf ReportFilters(0) = "GROUP" Then
             Qry += " and  supplier in (select code from master1 where parentgrp in (" & GroupAllGrpCode(ReportFilters(1), False) & " -1) )"
         ElseIf ReportFilters(0) = "SELECTED" Then
             Qry += " and supplier in (" & AppGlobals.TempSelectedAccount & ") "
         ElseIf ReportFilters(0) = "CATEGORY" Then
-            Qry += " and supplier in (select mastercode from mastercategory where  catecode = " & objMaster.MasterName2Code(ReportFilters(2), 101, 0) & ")"
+            Qry += " and supplier in (select mastercode from mastercategory where  catecode = " & MasterData.MasterName2Code(ReportFilters(2), 101, 0) & ")"
         End If
 
         ' Rows are wrapped in the derived table v so the computed names can be used in the sort.
         ' The blanking of repeated supplier and item cells depends on this order.
         Qry += "  ) as v order by SupplierName,MCName,BinName,serialno"
         Dim ReportRecordSet As Recordset = New Recordset
-        ReportRecordSet = objQuery.RunSqlQueryReturn(Qry, 1)
+        ReportRecordSet = QueryExecutor.RunSqlQueryReturn(Qry, 1)
         tmpInvCheck = 1
 
         While Not ReportRecordSet.EOF
@@ -317,10 +317,10 @@ Partial Public Class SerialNoRepModule
             If ReportFilters(12) = "Y" Then
                 ' The counts here must match the header logic, where any NumberofPriceFld other
                 ' than 1 or 2 shows all three prices.
-                If InvConfig.udtInvSerialNoDet.NumberofPriceFld = 1 Then
+                If InventorySettings.udtInvSerialNoDet.NumberofPriceFld = 1 Then
                     RowData(ind) = ConvertNumberToAmountFormated(lsp1, 2)
                     ind = ind + 1
-                ElseIf InvConfig.udtInvSerialNoDet.NumberofPriceFld = 2 Then
+                ElseIf InventorySettings.udtInvSerialNoDet.NumberofPriceFld = 2 Then
                     RowData(ind) = ConvertNumberToAmountFormated(lsp1, 2)
                     ind = ind + 1
                     RowData(ind) = ConvertNumberToAmountFormated(lsp2, 2)

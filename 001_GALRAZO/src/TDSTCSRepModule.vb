@@ -114,7 +114,7 @@ Public Class TDSTCSRepModule
         ' then refcode, and that order fixes the serial numbers.
         strsql = strsql & " and quater in(" & convertreportFilterToCheck(ReportFilters(0)) & ") group by dateofcr,tdsamt,tdsrate,mastercode2,tdsamt,refcode,interest,otheramt,chalanno,quater order by dateofcr,refcode"
         Dim Rs = New ADODB.Recordset
-        Rs = ExecQuery.RunSqlQueryReturn(strsql, 1)
+        Rs = QueryExecutor.RunSqlQueryReturn(strsql, 1)
         tmpcntr = 1
         ' This loop does not check AppGlobals.reportAbort, so it runs to the last record.
         While (Rs.EOF = False)
@@ -276,13 +276,13 @@ Public Class TDSTCSRepModule
         ' refno. The scalar subqueries on method=2 need at most one such record per refno, or the
         ' query fails.
         Dim strsql = "select dateofcr,refcode, refno,vchtype as journalvchtype,(select vchtype from tds as t where t.refno=tds.refno and method=2) as paymentvchtype,vchcode as journalvchcode,(select vchcode from tds as t where t.refno=tds.refno and method=2) as paymentvchcode,mastercode1,mastercode2,(select seriescode from tran1 as t where t.vchcode=tds.vchcode) as journalseriescode,(select seriescode from tran1 as t where t.vchcode in(select vchcode from tds as t where t.refno=tds.refno and method=2)) as paymentseriescode,(select name from master1 as m where m.code=tds.mastercode1 and m.mastertype=2) as deducteename,(select t12 from master1 as m where m.code=tds.mastercode1 and m.mastertype=2) as panno,"
-        strsql = strsql & "(select t1 from master1 as m where m.code=tds.mastercode2 and m.mastertype=201) as sectioncode,vchamt,tdsamt as taxdeducted,(select tdsamt from tds as t where t.refno=tds.refno and method=2) as deposited,tdsrate from tds where method=1 and refno in(select refno from tds where tds.vchcode in (select vchcode from tds as t where t.refno=tds.refno and method=2)) and mastercode2 in(select code from master1 as m where m.code in(" & MasterSvc.MasterName2Code(ReportFilters(0), 201, 0) & "))"
+        strsql = strsql & "(select t1 from master1 as m where m.code=tds.mastercode2 and m.mastertype=201) as sectioncode,vchamt,tdsamt as taxdeducted,(select tdsamt from tds as t where t.refno=tds.refno and method=2) as deposited,tdsrate from tds where method=1 and refno in(select refno from tds where tds.vchcode in (select vchcode from tds as t where t.refno=tds.refno and method=2)) and mastercode2 in(select code from master1 as m where m.code in(" & MasterData.MasterName2Code(ReportFilters(0), 201, 0) & "))"
         ' Only references whose method=2 record falls in the chosen quarters are kept. A method=1
         ' record with no such partner is left out.
         strsql = strsql & " and refno in(select refno from tds as t where  t.refno=tds.refno and t.method=2 and t.quater in (" & convertreportFilterToCheck(ReportFilters(1)) & "))  group by refno, dateofcr,vchtype,vchcode,vchamt,tdsrate,mastercode1,mastercode2,tdsamt,refcode order by dateofcr,refcode"
 
         Dim Rs = New ADODB.Recordset
-        Rs = ExecQuery.RunSqlQueryReturn(strsql, 1)
+        Rs = QueryExecutor.RunSqlQueryReturn(strsql, 1)
         tmpcntr = 1
         While (Rs.EOF = False)
             ' The loop stops as soon as AppGlobals.reportAbort is True. Every loader sets it True on its
@@ -473,13 +473,13 @@ Public Class TDSTCSRepModule
         If ReportFilters(0) = "ALL" Then
             strsql = strsql & ""
         ElseIf ReportFilters(0) = "ONE" Then
-            strsql = strsql & " and mastercode2 in(select code from master1 as m where m.code in(" & MasterSvc.MasterName2Code(ReportFilters(1), 201, 0) & "))"
+            strsql = strsql & " and mastercode2 in(select code from master1 as m where m.code in(" & MasterData.MasterName2Code(ReportFilters(1), 201, 0) & "))"
         End If
         ' Both ends of the date range are inclusive.
         strsql = strsql & " and dateofcr >= " & formatDate(CDate(ReportFilters(3)), 0, False) & " and dateofcr <= " & formatDate(CDate(ReportFilters(4)), 0, False) & ""
         strsql = strsql & "  group by refno, dateofcr,vchtype,vchcode,vchamt,tdsrate,mastercode1,mastercode2,tdsamt,refcode order by dateofcr,refcode"
         Dim Rs = New ADODB.Recordset
-        Rs = ExecQuery.RunSqlQueryReturn(strsql, 1)
+        Rs = QueryExecutor.RunSqlQueryReturn(strsql, 1)
         tmpcntr = 1
         While (Rs.EOF = False)
             If AppGlobals.reportAbort Then
@@ -709,7 +709,7 @@ Public Class TDSTCSRepModule
             If ReportFilters(6) = "Y" Then
                 Dim strsql2 = "select top 1 mastercode1,(select t12 from master1 as m where m.code=tds.mastercode1 and m.mastertype=2) as panno from tds where tds.mastercode1 = " & Rs.Fields("mastercode1").Value & ""
                 Dim Rs2 = New ADODB.Recordset
-                Rs2 = ExecQuery.RunSqlQueryReturn(strsql2, 1)
+                Rs2 = QueryExecutor.RunSqlQueryReturn(strsql2, 1)
 
                 While (Rs2.EOF = False)
 
@@ -807,7 +807,7 @@ Public Class TDSTCSRepModule
         strsql = strsql & " group by dateofcr,tdsamt,tdsrate,mastercode1,mastercode2,vchtype,vchamt,refno,refcode,interest,otheramt,chalanno,quater,vchcode order by dateofcr,refcode"
 
         Dim Rs = New ADODB.Recordset
-        Rs = ExecQuery.RunSqlQueryReturn(strsql, 1)
+        Rs = QueryExecutor.RunSqlQueryReturn(strsql, 1)
         tmpcntr = 1
         While (Rs.EOF = False)
             If AppGlobals.reportAbort Then Exit Sub
@@ -1088,13 +1088,13 @@ Public Class TDSTCSRepModule
         If ReportFilters(0) = "ALL" Then
             strsql = strsql & ""
         ElseIf ReportFilters(0) = "ONE" Then
-            strsql = strsql & " and mastercode2 in(select code from master1 as m where m.code in(" & MasterSvc.MasterName2Code(ReportFilters(1), 201, 0) & "))"
+            strsql = strsql & " and mastercode2 in(select code from master1 as m where m.code in(" & MasterData.MasterName2Code(ReportFilters(1), 201, 0) & "))"
         End If
 
         ' Rows come out by refno only.
         strsql = strsql & " order by refno"
         Dim Rs = New ADODB.Recordset
-        Rs = ExecQuery.RunSqlQueryReturn(strsql, 1)
+        Rs = QueryExecutor.RunSqlQueryReturn(strsql, 1)
         tmpcntr = 1
         While (Rs.EOF = False)
             If AppGlobals.reportAbort Then Exit Sub
@@ -1225,7 +1225,7 @@ Public Class TDSTCSRepModule
         strsql = strsql & " from tcs where vchtype=14 and dateofcredit >= " & formatDate(CDate(ReportFilters(0)), 0, False) & " and  dateofcredit <= " & formatDate(CDate(ReportFilters(1)), 0, False) & ""
         strsql = strsql & "  group by tcsrate,mastercode2,mastercode1"
         Dim Rs = New ADODB.Recordset
-        Rs = ExecQuery.RunSqlQueryReturn(strsql, 1)
+        Rs = QueryExecutor.RunSqlQueryReturn(strsql, 1)
         tmpcntr = 1
         While (Rs.EOF = False)
             If AppGlobals.reportAbort Then Exit Sub
@@ -1350,7 +1350,7 @@ Public Class TDSTCSRepModule
 
         Dim strsql = ""
         Dim Rs = New ADODB.Recordset
-        Rs = ExecQuery.RunSqlQueryReturn(strsql, 1)
+        Rs = QueryExecutor.RunSqlQueryReturn(strsql, 1)
         tmpcntr = 1
         While (Rs.EOF = False)
             If AppGlobals.reportAbort Then Exit Sub
@@ -1433,11 +1433,11 @@ Public Class TDSTCSRepModule
         Dim strsql = "select vchtype,vchcode,(select seriescode from tran1 as t where t.vchcode=tcs.vchcode) as seriescode,(select name from master1 as m where m.code=tcs.mastercode2) as pname"
         ' Rows are vchtype 14 receipts of the party named in ReportFilters(2), with otheramt
         ' summed per voucher and date.
-        strsql = strsql & ", (select vchno from tran1 as t where t.vchcode=tcs.vchcode) as tvchno,sum(otheramt) as tlamt,dateofcredit as pymtdate from tcs where vchtype=14 and mastercode2 in(" & MasterSvc.MasterName2Code(ReportFilters(2), 2, 0) & ")"
+        strsql = strsql & ", (select vchno from tran1 as t where t.vchcode=tcs.vchcode) as tvchno,sum(otheramt) as tlamt,dateofcredit as pymtdate from tcs where vchtype=14 and mastercode2 in(" & MasterData.MasterName2Code(ReportFilters(2), 2, 0) & ")"
         strsql = strsql & " and dateofcredit >= " & formatDate(CDate(ReportFilters(0)), 0, False) & " and  dateofcredit <= " & formatDate(CDate(ReportFilters(1)), 0, False) & ""
         strsql = strsql & "  group by vchtype,vchcode,dateofcredit,mastercode2 order by dateofcredit"
         Dim Rs = New ADODB.Recordset
-        Rs = ExecQuery.RunSqlQueryReturn(strsql, 1)
+        Rs = QueryExecutor.RunSqlQueryReturn(strsql, 1)
         tmpcntr = 1
         While (Rs.EOF = False)
             If AppGlobals.reportAbort Then Exit Sub
@@ -1533,7 +1533,7 @@ Public Class TDSTCSRepModule
         ' Only the newest dated value is needed, and top 1 with descending order returns it.
         StrSQLQuery = " select top 1 dated from tran2 order by dated desc "
         Dim tmprs As New ADODB.Recordset
-        tmprs = ExecQuery.RunSqlQueryReturn(StrSQLQuery, 1)
+        tmprs = QueryExecutor.RunSqlQueryReturn(StrSQLQuery, 1)
         Dim Bookto As Date
         While tmprs.EOF = False
             Bookto = tmprs.Fields("dated").Value
@@ -1583,14 +1583,14 @@ Public Class TDSTCSRepModule
         ElseIf ReportFilters(0) = "CATEGORY" Then
             ' Category codes come from MasterName2Code with type 101 for the name in
             ' ReportFilters(2).
-            strsql = strsql & " and mastercode1 in(select mastercode from mastercategory where catecode in (" & MasterSvc.MasterName2Code(ReportFilters(2), 101, 0) & "))   "
+            strsql = strsql & " and mastercode1 in(select mastercode from mastercategory where catecode in (" & MasterData.MasterName2Code(ReportFilters(2), 101, 0) & "))   "
         End If
 
         strsql = strsql & " and entrydate >= " & formatDate(CDate(ReportFilters(3)), 0, False) & "  and entrydate <= " & formatDate(CDate(ReportFilters(4)), 0, False)
 
         strsql = strsql & " group by mastercode1,tdsrate,mastercode2 ) as v order by pname"
         Dim Rs = New ADODB.Recordset
-        Rs = ExecQuery.RunSqlQueryReturn(strsql, 1)
+        Rs = QueryExecutor.RunSqlQueryReturn(strsql, 1)
         tmpcntr = 1
         While (Rs.EOF = False)
             If AppGlobals.reportAbort Then Exit Sub
@@ -1763,14 +1763,14 @@ Public Class TDSTCSRepModule
         ElseIf ReportFilters(0) = "SELECTED" Then
             strsql = strsql & " and mastercode1 in (" & AppGlobals.TempSelectedAccount & ")   "
         ElseIf ReportFilters(0) = "CATEGORY" Then
-            strsql = strsql & " and mastercode1 in(select mastercode from mastercategory where catecode in (" & MasterSvc.MasterName2Code(ReportFilters(2), 101, 0) & "))   "
+            strsql = strsql & " and mastercode1 in(select mastercode from mastercategory where catecode in (" & MasterData.MasterName2Code(ReportFilters(2), 101, 0) & "))   "
         End If
 
         strsql = strsql & " and entrydate >= " & formatDate(CDate(ReportFilters(3)), 0, False) & "  and entrydate <= " & formatDate(CDate(ReportFilters(4)), 0, False)
 
         strsql = strsql & " order by pname"
         Dim Rs = New ADODB.Recordset
-        Rs = ExecQuery.RunSqlQueryReturn(strsql, 1)
+        Rs = QueryExecutor.RunSqlQueryReturn(strsql, 1)
         tmpcntr = 1
         While (Rs.EOF = False)
             If AppGlobals.reportAbort Then Exit Sub

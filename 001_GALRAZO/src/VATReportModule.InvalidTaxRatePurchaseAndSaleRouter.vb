@@ -74,7 +74,7 @@ Partial Public Class VATReportModule
             qry = qry & " and dated >= " & DateField(CType(ReportFilters.Item(0), Date), 0, False) & "  and dated <= " & DateField(CType(ReportFilters.Item(1), Date), 0, False) & ""
             qry = qry & " order  by dated"
             Rs_Bil = New ADODB.Recordset
-            Rs_Bil = ExecQuery.RunSqlQueryReturn(qry, 1)
+            Rs_Bil = QueryExecutor.RunSqlQueryReturn(qry, 1)
 
             advcnt = 1
 
@@ -154,7 +154,7 @@ Partial Public Class VATReportModule
             qry = qry & " and dated >= " & DateField(CType(ReportFilters.Item(0), Date), 0, False) & "  and dated <= " & DateField(CType(ReportFilters.Item(1), Date), 0, False) & ""
             qry = qry & " order  by dated"
             Rs_Bil = New ADODB.Recordset
-            Rs_Bil = ExecQuery.RunSqlQueryReturn(qry, 1)
+            Rs_Bil = QueryExecutor.RunSqlQueryReturn(qry, 1)
 
             advcnt = 1
 
@@ -221,7 +221,7 @@ Partial Public Class VATReportModule
             qry = qry & " )  as v  order  by dated "
 
             Rs_Bil = New ADODB.Recordset
-            Rs_Bil = ExecQuery.RunSqlQueryReturn(qry, 1)
+            Rs_Bil = QueryExecutor.RunSqlQueryReturn(qry, 1)
 
             advcnt = 1
             Dim locttaxrt As Double

@@ -105,7 +105,7 @@ Partial Public Class VATReportModule
                 If AppGlobals.Comp_CompanyDateType = calenderformate And AppGlobals.DateSettingRomanout = False Then SubItem(rptcols) = M_Date(CDate(CitReader.Fields("dated").Value)) Else SubItem(rptcols) = Format(CDate(CitReader.Fields("dated").Value), "dd-MM-yyyy")
                 rptcols = rptcols + 1
 
-                SubItem(rptcols) = VchFunctions.Vchtype2LongName(CitReader.Fields("vchtype").Value)
+                SubItem(rptcols) = MasterData.Vchtype2LongName(CitReader.Fields("vchtype").Value)
                 rptcols = rptcols + 1
                 SubItem(rptcols) = Trim(CitReader.Fields("vchno").Value)
                 rptcols = rptcols + 1

@@ -72,7 +72,7 @@ Partial Public Class VATReportModule
         SSQL = SSQL & " and dated >= " & SQLConvertDate(CDate(ReportFilters(0)), 0, False) & "  and dated <= " & SQLConvertDate(CDate(ReportFilters(1)), 0, False)
         SSQL = SSQL & " order  by dated"
         Dim ADORec As New Recordset
-        ADORec = SqlConnectionclass.RunSqlQueryReturn(SSQL, 1)
+        ADORec = QueryExecutor.RunSqlQueryReturn(SSQL, 1)
         Entries = 1
         Do While Not ADORec.EOF
             ' Leaving here skips the progress bar cleanup at the end. The early exit at the top of
@@ -114,7 +114,7 @@ Partial Public Class VATReportModule
                     SFields(FieldCnt) = Format(CDate(ADORec.Fields("dated").Value), "dd-MM-yyyy")
                 End If
                 FieldCnt = FieldCnt + 1
-                SFields(FieldCnt) = VchFunctions.Vchtype2LongName(ADORec.Fields("vchtype").Value)
+                SFields(FieldCnt) = MasterData.Vchtype2LongName(ADORec.Fields("vchtype").Value)
                 FieldCnt = FieldCnt + 1
                 SFields(FieldCnt) = Trim(ADORec.Fields("vchno").Value)
                 FieldCnt = FieldCnt + 1
@@ -226,7 +226,7 @@ Partial Public Class VATReportModule
         SSQL = SSQL & " and dated >= " & SQLConvertDate(CDate(ReportFilters(0)), 0, False) & "  and dated <= " & SQLConvertDate(CDate(ReportFilters(1)), 0, False)
         SSQL = SSQL & " order  by dated"
         Dim ADORec As New Recordset
-        ADORec = SqlConnectionclass.RunSqlQueryReturn(SSQL, 1)
+        ADORec = QueryExecutor.RunSqlQueryReturn(SSQL, 1)
         Entries = 1
         Do While Not ADORec.EOF
             If AppGlobals.reportAbort = True Then Exit Sub
@@ -261,7 +261,7 @@ Partial Public Class VATReportModule
                     SFields(FieldCnt) = Format(CDate(ADORec.Fields("dated").Value), "dd-MM-yyyy")
                 End If
                 FieldCnt = FieldCnt + 1
-                SFields(FieldCnt) = VchFunctions.Vchtype2LongName(ADORec.Fields("vchtype").Value)
+                SFields(FieldCnt) = MasterData.Vchtype2LongName(ADORec.Fields("vchtype").Value)
                 FieldCnt = FieldCnt + 1
                 SFields(FieldCnt) = Trim(ADORec.Fields("vchno").Value)
                 FieldCnt = FieldCnt + 1

@@ -57,7 +57,7 @@ Partial Public Class VATReportModule
 
         ' Opening balance is the master's v12 plus every tran2 v8 dated before the start date.
         ' UNION ALL keeps equal amounts that a plain UNION would merge.
-        qr = "select sum(v12) as op from (select v12 from master1 where code=" & MasterSvc.MasterName2Code(ReportFilters(0), 2) & " union all select v8 from tran2 where mastercode1=" & MasterSvc.MasterName2Code(ReportFilters(0), 2) & " "
+        qr = "select sum(v12) as op from (select v12 from master1 where code=" & MasterData.MasterName2Code(ReportFilters(0), 2) & " union all select v8 from tran2 where mastercode1=" & MasterData.MasterName2Code(ReportFilters(0), 2) & " "
 
 
         qr = qr & " and dated < " & TDate2DateField(CDate(ReportFilters(1)), 0, False)
@@ -65,7 +65,7 @@ Partial Public Class VATReportModule
         qr = qr & "   ) as v"
 
         Dim rs_op As New ADODB.Recordset
-        rs_op = QueryRunner.RunSqlQueryReturn(qr, 1)
+        rs_op = QueryExecutor.RunSqlQueryReturn(qr, 1)
 
         qr = "select *,(select name from master1 where code=dracc ) as dracc1 ,(select name from master1 where code=cracc ) as cracc1"
         qr = qr & " from (select dated,vchno,T1,vchcode,vchtype,SeriesCode,v1,(select name from master1 where code=tran1.v1) as pname,amount as v8,"
@@ -79,9 +79,9 @@ Partial Public Class VATReportModule
 
         ' dracc is the first ledger line, by srno, with positive v8 other than this party. cracc
         ' below is the same with negative v8. Either is NULL when no such line exists.
-        qr = qr & " ,(select top 1 t2.mastercode1 from tran2 as t2 where t2.trantype=0 and  t2.vchcode=tran1.vchcode and t2.mastercode1<>" & MasterSvc.MasterName2Code(ReportFilters(0), 2) & " and t2.v8>0 order by srno ) as dracc"
-        qr = qr & " ,(select top 1 t2.mastercode1 from tran2 as t2 where t2.trantype=0 and t2.vchcode=tran1.vchcode and t2.mastercode1<>" & MasterSvc.MasterName2Code(ReportFilters(0), 2) & " and t2.v8<0 order by srno ) as cracc"
-        qr = qr & " from tran1 where v1 =" & MasterSvc.MasterName2Code(ReportFilters(0), 2)
+        qr = qr & " ,(select top 1 t2.mastercode1 from tran2 as t2 where t2.trantype=0 and  t2.vchcode=tran1.vchcode and t2.mastercode1<>" & MasterData.MasterName2Code(ReportFilters(0), 2) & " and t2.v8>0 order by srno ) as dracc"
+        qr = qr & " ,(select top 1 t2.mastercode1 from tran2 as t2 where t2.trantype=0 and t2.vchcode=tran1.vchcode and t2.mastercode1<>" & MasterData.MasterName2Code(ReportFilters(0), 2) & " and t2.v8<0 order by srno ) as cracc"
+        qr = qr & " from tran1 where v1 =" & MasterData.MasterName2Code(ReportFilters(0), 2)
 
         qr = qr & "  and  dated >= " & TDate2DateField(ReportFilters(1), 0, False)
         qr = qr & " and dated <=  " & TDate2DateField(ReportFilters(2), 0, False)
@@ -90,7 +90,7 @@ Partial Public Class VATReportModule
 
 
         Dim rs_tran As New ADODB.Recordset
-        rs_tran = QueryRunner.RunSqlQueryReturn(qr, 1)
+        rs_tran = QueryExecutor.RunSqlQueryReturn(qr, 1)
 
         Dim rptArray(10) As String
         Dim DrAmt As Double = 0, CrAmt As Double = 0
@@ -122,11 +122,11 @@ Partial Public Class VATReportModule
         End If
 
         ' Closing balance adds only trantype=0 movements inside the range to the opening figure.
-        qr = " select sum(v8) as cl from tran2 where trantype=0 and mastercode1=" & MasterSvc.MasterName2Code(ReportFilters(0), 2) & "  "
+        qr = " select sum(v8) as cl from tran2 where trantype=0 and mastercode1=" & MasterData.MasterName2Code(ReportFilters(0), 2) & "  "
         qr = qr & "   and  dated >= " & TDate2DateField(ReportFilters(1), 0, False) & " and dated <=  " & TDate2DateField(ReportFilters(2), 0, False) & " "
 
         rs_op.Close()
-        rs_op = QueryRunner.RunSqlQueryReturn(qr, 1)
+        rs_op = QueryExecutor.RunSqlQueryReturn(qr, 1)
         If IsDBNull(rs_op.Fields("cl").Value) = False Then OPBal = OPBal + rs_op.Fields("cl").Value
         If OPBal < 0 Then
             Lbl_Footer2.Text = " Closing Bal : " & FormatAmount(OPBal * (-1), 2) & " Dr"
@@ -192,7 +192,7 @@ Partial Public Class VATReportModule
             End If
             m = 0
             rptArray(m) = Format(rs_tran.Fields("dated").Value, "dd-MM-yyyy") : m = m + 1
-            rptArray(m) = MasterSvc.Vchtype2ShortName(rs_tran.Fields("VchType").Value) : m = m + 1
+            rptArray(m) = MasterData.Vchtype2ShortName(rs_tran.Fields("VchType").Value) : m = m + 1
             rptArray(m) = Trim(rs_tran.Fields("vchNo").Value) : m = m + 1
 
 

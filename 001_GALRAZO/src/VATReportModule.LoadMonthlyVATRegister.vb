@@ -136,7 +136,7 @@ Partial Public Class VATReportModule
         LQuery = LQuery & "  group by dated,vchcode,ExemptType,CPEnable,STPTRegion,vchtype order by dated,vchcode"
 
         VATRegisterMast = New ADODB.Recordset
-        VATRegisterMast = DBQuery.RunSqlQueryReturn(LQuery, 1)
+        VATRegisterMast = QueryExecutor.RunSqlQueryReturn(LQuery, 1)
         VCounter = 1
 
         TRn = 0

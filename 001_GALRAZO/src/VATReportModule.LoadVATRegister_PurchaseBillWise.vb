@@ -233,7 +233,7 @@ Partial Public Class VATReportModule
             DispArr(Cnt) = Trim(rs.Fields("billno").Value)
             Cnt += 1
             If ReportFilters(2) = "Y" Then
-                DispArr(Cnt) = VoucherHelper.Vchtype2ShortName(rs.Fields("vchtype").Value)
+                DispArr(Cnt) = MasterData.Vchtype2ShortName(rs.Fields("vchtype").Value)
                 Cnt += 1
             End If
             DispArr(Cnt) = rs.Fields("PartyName").Value

@@ -137,7 +137,7 @@ Partial Public Class VATReportModule
             SqlString = SqlString & " order by dated,vchcode,vchno"
         End If
         Dim rsBillwise_a As New ADODB.Recordset
-        rsBillwise_a = SqlExecutor.RunSqlQueryReturn(SqlString, 1)
+        rsBillwise_a = QueryExecutor.RunSqlQueryReturn(SqlString, 1)
         ProgressIndex = 1
         Dim diffexempted As Double = 0
         Dim diffexempted2 As Double = 0
@@ -271,7 +271,7 @@ Partial Public Class VATReportModule
 
                 ' The quantity sign is flipped like the amounts. Its footer total is always
                 ' rounded to 2 places, whatever QtyDecimal is set to.
-                ArrListStr(Col) = (FormatQuantity((rsBillwise_a("Qty").value * -1), InventoryConfig.QtyDecimal))
+                ArrListStr(Col) = (FormatQuantity((rsBillwise_a("Qty").value * -1), InventorySettings.QtyDecimal))
                 ' An empty footer cell is seeded with 0 so that adding a number to it does not
                 ' start from an empty string.
                 If Len(Trim(Throw_Total_Footer(Col))) = 0 Then Throw_Total_Footer(Col) = 0

@@ -257,7 +257,7 @@ Partial Public Class VATReportModule
                 If ReportFilters(4) = "Y" Then
                     RowData(ColoumNo) = subRecordSet.Fields("ItemName").Value
                     ColoumNo = ColoumNo + 1
-                    RowData(ColoumNo) = Format_Amount(subRecordSet.Fields("qty").Value, QtySettings.QtyDecimal)
+                    RowData(ColoumNo) = Format_Amount(subRecordSet.Fields("qty").Value, InventorySettings.QtyDecimal)
                     ' Footer totals are strings, and a blank slot is set to 0 before the first
                     ' addition. Totals round to 2 places, while cells use the company currency
                     ' decimals.
@@ -270,26 +270,26 @@ Partial Public Class VATReportModule
                     ColoumNo = ColoumNo + 1
 
                 End If
-                RowData(ColoumNo) = Math_Round(NetPurAmount, CompanySettings.CurrencyDecimalPlace)
+                RowData(ColoumNo) = Math_Round(NetPurAmount, DefaultInfoSettings.CurrencyDecimalPlace)
                 If Len(Trim(Throw_Total_Footer(ColoumNo))) = 0 Then
                     Throw_Total_Footer(ColoumNo) = 0
                 End If
                 Throw_Total_Footer(ColoumNo) = Math_Round(Throw_Total_Footer(ColoumNo) + NetPurAmount, 2)
 
                 ColoumNo = ColoumNo + 1
-                RowData(ColoumNo) = Math_Round(NonVatPur, CompanySettings.CurrencyDecimalPlace)
+                RowData(ColoumNo) = Math_Round(NonVatPur, DefaultInfoSettings.CurrencyDecimalPlace)
                 If Len(Trim(Throw_Total_Footer(ColoumNo))) = 0 Then
                     Throw_Total_Footer(ColoumNo) = 0
                 End If
                 Throw_Total_Footer(ColoumNo) = Math_Round(Throw_Total_Footer(ColoumNo) + NonVatPur, 2)
                 ColoumNo = ColoumNo + 1
-                RowData(ColoumNo) = Math_Round(TaxPur, CompanySettings.CurrencyDecimalPlace)
+                RowData(ColoumNo) = Math_Round(TaxPur, DefaultInfoSettings.CurrencyDecimalPlace)
                 If Len(Trim(Throw_Total_Footer(ColoumNo))) = 0 Then
                     Throw_Total_Footer(ColoumNo) = 0
                 End If
                 Throw_Total_Footer(ColoumNo) = Math_Round(Throw_Total_Footer(ColoumNo) + TaxPur, 2)
                 ColoumNo = ColoumNo + 1
-                RowData(ColoumNo) = Math_Round(PurTaxRate, CompanySettings.CurrencyDecimalPlace)
+                RowData(ColoumNo) = Math_Round(PurTaxRate, DefaultInfoSettings.CurrencyDecimalPlace)
                 If Len(Trim(Throw_Total_Footer(ColoumNo))) = 0 Then
                     Throw_Total_Footer(ColoumNo) = 0
                 End If

@@ -55,7 +55,7 @@ Partial Public Class VATReportModule
             sSql += " from GSTSummary where VchType in (3,9)   and dated >= " & Format_Date(CDate(ReportFilters(0)), 0, False) & "   and dated <=  " & Format_Date(CDate(ReportFilters(1)), 0, False) & "     group by PartyCode"
 
             Dim Rs1 As ADODB.Recordset = New ADODB.Recordset
-            Rs1 = QueryExec.RunSqlQueryReturn(sSql, 1)
+            Rs1 = QueryExecutor.RunSqlQueryReturn(sSql, 1)
 
 
             Dim tsale As Double = 0
@@ -105,7 +105,7 @@ Partial Public Class VATReportModule
                 sSql += " where g1.PartyCode = GSTSummary.PartyCode and g1.VchType in (3,9) and g1.TaxCat = GSTSummary.TaxCat and g1.STPTCode = GSTSummary.STPTCode and g1.VchCode = GSTSummary.VchCode  )  as saleamt"
                 sSql = sSql & " from GSTSummary where VchType in (9,3) and PartyCode = " & Rs1.Fields("Partycode").Value & "  and dated >=  " & Format_Date(CDate(ReportFilters(0)), 0, False) & "   and dated <=  " & Format_Date(CDate(ReportFilters(1)), 0, False)
                 sSql += " group by TaxCat,STPTCode,PartyCode,VchType,VchCode "
-                Rs5 = QueryExec.RunSqlQueryReturn(sSql, 1)
+                Rs5 = QueryExecutor.RunSqlQueryReturn(sSql, 1)
                 Do While Rs5.EOF = False
                     If AppGlobals.reportAbort = True Then Exit Sub
                     SaleAmount = 0
@@ -132,7 +132,7 @@ Partial Public Class VATReportModule
                 sSql2 += "   ) as v"
 
                 Dim Rs2 As ADODB.Recordset = New ADODB.Recordset
-                Rs2 = QueryExec.RunSqlQueryReturn(sSql2, 1)
+                Rs2 = QueryExecutor.RunSqlQueryReturn(sSql2, 1)
                 Do While Rs2.EOF = False
                     If AppGlobals.reportAbort = True Then Exit Sub
                     totalOBelowSale = Rs2.Fields("opn").Value
@@ -146,7 +146,7 @@ Partial Public Class VATReportModule
                 sSql3 += "   ) as v"
 
                 Dim Rs3 As ADODB.Recordset = New ADODB.Recordset
-                Rs3 = QueryExec.RunSqlQueryReturn(sSql3, 1)
+                Rs3 = QueryExecutor.RunSqlQueryReturn(sSql3, 1)
                 Do While Rs3.EOF = False
                     If AppGlobals.reportAbort = True Then Exit Sub
                     totalCBelowSale = Rs3.Fields("opn").Value

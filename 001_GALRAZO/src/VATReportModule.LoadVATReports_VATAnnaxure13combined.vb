@@ -85,7 +85,7 @@ Partial Public Class VATReportModule
                                                  "   and dated <=  " & GetSqlDate8(CDate(ReportFilters(1)), 0, False) & _
                                                     "     group by PartyCode"
             Dim Rs As New ADODB.Recordset
-            Rs = QueryExec.RunSqlQueryReturn(sqlstr, 1)
+            Rs = QueryExecutor.RunSqlQueryReturn(sqlstr, 1)
             Dim opnbal As Double = 0, clsbal As Double = 0, puchamt As Double = 0
             Dim serpurchcap As Double = 0, serpurchot As Double = 0, goodpurchcap As Double = 0, goodpurchot As Double = 0, saletot As Double = 0
             Dim purchtot As Double = 0
@@ -139,7 +139,7 @@ Partial Public Class VATReportModule
                          "   and dated <=  " & GetSqlDate8(CDate(ReportFilters(1)), 0, False) & _
                             "" & _
                             " group by TaxCat,STPTCode,PartyCode,VchType,VchCode "
-                Rs1 = QueryExec.RunSqlQueryReturn(sqlstr, 1)
+                Rs1 = QueryExecutor.RunSqlQueryReturn(sqlstr, 1)
                 Dim saleamt10l As Double = 0, puchamt10lt As Double = 0
                 While Rs1.EOF = False
                     If AppGlobals.reportAbort = True Then Exit Sub
@@ -189,7 +189,7 @@ Partial Public Class VATReportModule
                 sqlstr = sqlstr & "   ) as v"
                 Dim Rs2 As New ADODB.Recordset
 
-                Rs2 = QueryExec.RunSqlQueryReturn(sqlstr, 1)
+                Rs2 = QueryExecutor.RunSqlQueryReturn(sqlstr, 1)
                 ' The aggregate returns a single row, so the loop just keeps its value.
                 While Rs2.EOF = False
                     If AppGlobals.reportAbort = True Then Exit Sub
@@ -203,7 +203,7 @@ Partial Public Class VATReportModule
                 sqlstr = sqlstr & "   ) as v"
                 Dim Rs3 As New ADODB.Recordset
 
-                Rs3 = QueryExec.RunSqlQueryReturn(sqlstr, 1)
+                Rs3 = QueryExecutor.RunSqlQueryReturn(sqlstr, 1)
                 While Rs3.EOF = False
                     If AppGlobals.reportAbort = True Then Exit Sub
                     clsbal = Rs3("opn").Value
@@ -235,7 +235,7 @@ Partial Public Class VATReportModule
                 If saletot > 100000 Or puchamt > 100000 Or opnbal > 100000 Or clsbal > 100000 Then glamt10l = True
                 If glamt10l = True Then
                     If IsDBNull(Rs("pan").Value) = False Then rowarray(0) = Rs("pan").Value
-                    rowarray(1) = MasterNames.MasterCode2Name(Rs("Partycode").Value)
+                    rowarray(1) = MasterData.MasterCode2Name(Rs("Partycode").Value)
                     rowarray(2) = FormatAmount(opnbal, 2)
                     ' A blank footer cell is seeded with 0 so CDbl can parse it. Each total is
                     ' kept as FormatAmount text and parsed again on every add, so FormatAmount

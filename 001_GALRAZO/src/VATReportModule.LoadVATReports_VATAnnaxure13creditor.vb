@@ -67,7 +67,7 @@ Partial Public Class VATReportModule
 
         Dim rs As New ADODB.Recordset
 
-        rs = cmd.RunSqlQueryReturn(sqlqry, 1)
+        rs = QueryExecutor.RunSqlQueryReturn(sqlqry, 1)
 
         Dim PurchasesOpeningValue As Double = 0
         Dim PurchasesVATAddTaxRCM As Double = 0
@@ -134,7 +134,7 @@ Partial Public Class VATReportModule
             SqlQuery = SqlQuery & " from GSTSummary where VchType in (2,10) and PartyCode = " & rs.Fields("Partycode").Value & "  and dated >=  " & SqlDate(CDate(ReportFilters(0)), 0, False) & "   and dated <=  " & SqlDate(CDate(ReportFilters(1)), 0, False)
             SqlQuery = SqlQuery & " group by TaxCat,STPTCode,PartyCode,VchType,VchCode "
 
-            rs1 = cmd.RunSqlQueryReturn(SqlQuery, 1)
+            rs1 = QueryExecutor.RunSqlQueryReturn(SqlQuery, 1)
 
             While rs1.EOF <> True
                 If AppGlobals.reportAbort = True Then Exit Sub
@@ -176,7 +176,7 @@ Partial Public Class VATReportModule
             SqlQuery = SqlQuery & "   ) as v"
 
             Dim rs11 As New ADODB.Recordset
-            rs11 = cmd.RunSqlQueryReturn(SqlQuery, 1)
+            rs11 = QueryExecutor.RunSqlQueryReturn(SqlQuery, 1)
             While rs11.EOF <> True
                 If AppGlobals.reportAbort = True Then Exit Sub
 
@@ -193,7 +193,7 @@ Partial Public Class VATReportModule
             SqlQuery = SqlQuery & "   ) as v"
 
             Dim rs12 As New ADODB.Recordset
-            rs12 = cmd.RunSqlQueryReturn(SqlQuery, 1)
+            rs12 = QueryExecutor.RunSqlQueryReturn(SqlQuery, 1)
             While rs12.EOF <> True
                 If AppGlobals.reportAbort = True Then Exit Sub
 
@@ -224,7 +224,7 @@ Partial Public Class VATReportModule
 
             If WrtDirectly = True Then
                 If IsDBNull(rs.Fields("pan").Value) = False Then SubItem(0) = rs.Fields("pan").Value
-                SubItem(1) = MasterFunc.MasterCode2Name(rs.Fields("Partycode").Value)
+                SubItem(1) = MasterData.MasterCode2Name(rs.Fields("Partycode").Value)
                 SubItem(2) = FormatAmount(PurchasesOpeningValue, 2)
                 ' A blank footer cell is seeded with 0 first. The footer holds formatted strings,
                 ' so each one is converted back to a number before adding.

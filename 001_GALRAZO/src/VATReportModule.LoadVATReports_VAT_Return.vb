@@ -125,7 +125,7 @@ Partial Public Class VATReportModule
         strSQL = strSQL & " group by vchtype,LocalInterstate,ZeroTaxType , taxrate " & _
                                    " order by vchtype"
         Dim rs As New ADODB.Recordset
-        rs = QueryExec.RunSqlQueryReturn(strSQL, 1)
+        rs = QueryExecutor.RunSqlQueryReturn(strSQL, 1)
 
         sno = 1
         Do While Not rs.EOF
@@ -365,8 +365,8 @@ Partial Public Class VATReportModule
             ' The carry-over is the sum of v8 over tran2 rows with trantype 0 for the "VAT"
             ' master, dated before the period starts. An empty result gives NULL, and LastMonth
             ' then stays "0".
-            Rs0 = QueryExec.RunSqlQueryReturn("select sum(v8) as lastmonth from tran2 where trantype=0 and mastercode1 = " & _
-                MasterServ.MasterName2Code("VAT", 2, 0) & _
+            Rs0 = QueryExecutor.RunSqlQueryReturn("select sum(v8) as lastmonth from tran2 where trantype=0 and mastercode1 = " & _
+                MasterData.MasterName2Code("VAT", 2, 0) & _
                 " and dated <" & ConvDateSQL(VATDate, 0, False), 1)
             If Not IsDBNull(Rs0.Fields("lastmonth").Value) Then
                 LastMonth = g_r(Rs0.Fields("lastmonth").Value, 2)
@@ -423,7 +423,7 @@ Partial Public Class VATReportModule
                 " and " & Dated & " group by vchtype " & _
                 " order by vchtype "
 
-        rs = QueryExec.RunSqlQueryReturn(strSQL, 1)
+        rs = QueryExecutor.RunSqlQueryReturn(strSQL, 1)
 
         PurchaseVoucher = 0
         CreditNote = 0

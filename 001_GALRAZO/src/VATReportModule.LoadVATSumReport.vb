@@ -168,7 +168,7 @@ Partial Public Class VATReportModule
         ' The header always shows Item(1) and Item(3), whichever filter mode is chosen.
         Lbl_Header4.Text = "From : " & ReportFilters.Item(1) & " To : " & ReportFilters.Item(3)
         Dim Rs As New ADODB.Recordset
-        Rs = objExecuteQuery.RunSqlQueryReturn(StrSql, 1)
+        Rs = QueryExecutor.RunSqlQueryReturn(StrSql, 1)
         ' reccnt is shared state that the progress bar reads. It restarts at 1 for each run.
         reccnt = 1
         Dim VAtPrevBalance As Double = 0
@@ -178,7 +178,7 @@ Partial Public Class VATReportModule
         StrSql1 = " Select top 1 BalAmt2 from TB_AccountLedger where mastercode1=1464 And Date< " & FormatDBValue(NepToEngDate(ReportFilters.Item(1)), 0, False) & " order by Date desc "
 
         Dim RS1 As New ADODB.Recordset
-        RS1 = objExecuteQuery.RunSqlQueryReturn(StrSql1, 1)
+        RS1 = QueryExecutor.RunSqlQueryReturn(StrSql1, 1)
         If RS1.RecordCount >= 1 Then
             If Not IsDBNull(RS1.Fields("BalAmt2").Value) Then
                 VAtPrevBalance = RS1.Fields("BalAmt2").Value

@@ -65,12 +65,12 @@ Partial Public Class VATReportModule
             If ReportFilters.Item(2) = "All" Then
                 TmpSql = TmpSql & " "
             ElseIf ReportFilters.Item(2) = "ONE" Then
-                TmpSql = TmpSql & " and STPTCode in (" & objMasterService.MasterName2Code(ReportFilters.Item(3), 14, 0) & ")"
+                TmpSql = TmpSql & " and STPTCode in (" & MasterData.MasterName2Code(ReportFilters.Item(3), 14, 0) & ")"
             End If
             ' Grouping gives one row per voucher, and total_amt is summed per voucher from Tran1.
             TmpSql = TmpSql & " group by VchCode,VchNo,Dated,SeriesCode,vchtype,PartyCode,STPTCode "
             Dim EXrs As ADODB.Recordset = New ADODB.Recordset
-            EXrs = objExecuteQuery.RunSqlQueryReturn(TmpSql, 1)
+            EXrs = QueryExecutor.RunSqlQueryReturn(TmpSql, 1)
             tmpcnt = 1
             While Not EXrs.EOF
 

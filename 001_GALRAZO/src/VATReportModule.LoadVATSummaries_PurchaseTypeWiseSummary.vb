@@ -75,7 +75,7 @@ Partial Public Class VATReportModule
 
         sql = sql & " group by STPTCode order by STPTCode  "
         Dim outRecordSet As New Recordset
-        outRecordSet = Cn.RunSqlQueryReturn(sql, 1)
+        outRecordSet = QueryExecutor.RunSqlQueryReturn(sql, 1)
 
         cnt = 1
         While Not outRecordSet.EOF
@@ -117,9 +117,9 @@ Partial Public Class VATReportModule
             count += 1
 
             If Not IsDBNull(outRecordSet.Fields("sale_amt").Value) Then
-                [Throw](CDbl(count)) = Format_Num(outRecordSet.Fields("sale_amt").Value, CompanySettings.CurrencyDecimalPlace)
-                WithTaxTotal = Format_Num(outRecordSet.Fields("sale_amt").Value, CompanySettings.CurrencyDecimalPlace)
-                WithOutTaxTotal = Format_Num(outRecordSet.Fields("sale_amt").Value * (-1), CompanySettings.CurrencyDecimalPlace)
+                [Throw](CDbl(count)) = Format_Num(outRecordSet.Fields("sale_amt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
+                WithTaxTotal = Format_Num(outRecordSet.Fields("sale_amt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
+                WithOutTaxTotal = Format_Num(outRecordSet.Fields("sale_amt").Value * (-1), DefaultInfoSettings.CurrencyDecimalPlace)
                 ' A blank footer slot is seeded with 0 before CDbl reads it. Footer sums are
                 ' always rounded to 2 places, whatever CurrencyDecimalPlace is.
                 If Len(Trim$(Throw_Total_Footer(CDbl(count)))) = 0 Then Throw_Total_Footer(CDbl(count)) = 0
@@ -128,9 +128,9 @@ Partial Public Class VATReportModule
 
             count += 1
             If Not IsDBNull(outRecordSet.Fields("tax_amt").Value) Then
-                [Throw](CDbl(count)) = Format_Num(outRecordSet.Fields("tax_amt").Value, CompanySettings.CurrencyDecimalPlace)
-                SalesTotal = Format_Num(outRecordSet.Fields("tax_amt").Value, CompanySettings.CurrencyDecimalPlace)
-                SalesTotal_1 = Format_Num(outRecordSet.Fields("tax_amt").Value * (-1), CompanySettings.CurrencyDecimalPlace)
+                [Throw](CDbl(count)) = Format_Num(outRecordSet.Fields("tax_amt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
+                SalesTotal = Format_Num(outRecordSet.Fields("tax_amt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
+                SalesTotal_1 = Format_Num(outRecordSet.Fields("tax_amt").Value * (-1), DefaultInfoSettings.CurrencyDecimalPlace)
                 If Len(Trim$(Throw_Total_Footer(CDbl(count)))) = 0 Then Throw_Total_Footer(CDbl(count)) = 0
                 Throw_Total_Footer(CDbl(count)) = Format_Num(CDbl(Throw_Total_Footer(CDbl(count))) + CDbl(outRecordSet.Fields("tax_amt").Value), 2)
             End If
@@ -139,19 +139,19 @@ Partial Public Class VATReportModule
 
             If Not IsDBNull(outRecordSet.Fields("salereturn_amt").Value) Then
                 ' Return amounts are shown negated, and the footer accumulates the negated value.
-                [Throw](CDbl(count)) = Format_Num(outRecordSet.Fields("salereturn_amt").Value * (-1), CompanySettings.CurrencyDecimalPlace)
+                [Throw](CDbl(count)) = Format_Num(outRecordSet.Fields("salereturn_amt").Value * (-1), DefaultInfoSettings.CurrencyDecimalPlace)
 
                 If Len(Trim$(Throw_Total_Footer(CDbl(count)))) = 0 Then Throw_Total_Footer(CDbl(count)) = 0
                 Throw_Total_Footer(CDbl(count)) = Format_Num(CDbl(Throw_Total_Footer(CDbl(count))) + CDbl(outRecordSet.Fields("salereturn_amt").Value * (-1)), 2)
-                SalesReturnTotalPurchase = Format_Num(outRecordSet.Fields("salereturn_amt").Value, CompanySettings.CurrencyDecimalPlace)
-                SalesReturnTotalPurchase_1 = Format_Num(outRecordSet.Fields("salereturn_amt").Value * (-1), CompanySettings.CurrencyDecimalPlace)
+                SalesReturnTotalPurchase = Format_Num(outRecordSet.Fields("salereturn_amt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
+                SalesReturnTotalPurchase_1 = Format_Num(outRecordSet.Fields("salereturn_amt").Value * (-1), DefaultInfoSettings.CurrencyDecimalPlace)
             End If
 
             count += 1
             If Not IsDBNull(outRecordSet.Fields("salereturntax_amt").Value) Then
-                [Throw](CDbl(count)) = Format_Num(outRecordSet.Fields("salereturntax_amt").Value * (-1), CompanySettings.CurrencyDecimalPlace)
-                SalesReturnTotalTax = Format_Num(outRecordSet.Fields("salereturntax_amt").Value, CompanySettings.CurrencyDecimalPlace)
-                SalesReturnTotalTax_1 = Format_Num(outRecordSet.Fields("salereturntax_amt").Value * (-1), CompanySettings.CurrencyDecimalPlace)
+                [Throw](CDbl(count)) = Format_Num(outRecordSet.Fields("salereturntax_amt").Value * (-1), DefaultInfoSettings.CurrencyDecimalPlace)
+                SalesReturnTotalTax = Format_Num(outRecordSet.Fields("salereturntax_amt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
+                SalesReturnTotalTax_1 = Format_Num(outRecordSet.Fields("salereturntax_amt").Value * (-1), DefaultInfoSettings.CurrencyDecimalPlace)
 
                 If Len(Trim$(Throw_Total_Footer(CDbl(count)))) = 0 Then Throw_Total_Footer(CDbl(count)) = 0
                 Throw_Total_Footer(CDbl(count)) = Format_Num(CDbl(Throw_Total_Footer(CDbl(count))) + CDbl(outRecordSet.Fields("salereturntax_amt").Value * (-1)), 2)
@@ -162,7 +162,7 @@ Partial Public Class VATReportModule
             ' This adds the unnegated return amount, not the negated figure shown in column 3. For
             ' example, a purchase of 1000 with a return of 200 gives 1200.
             ThrowTotal = WithTaxTotal + SalesReturnTotalPurchase
-            [Throw](CDbl(count)) = Format_Num(ThrowTotal, CompanySettings.CurrencyDecimalPlace)
+            [Throw](CDbl(count)) = Format_Num(ThrowTotal, DefaultInfoSettings.CurrencyDecimalPlace)
             If Len(Trim$(Throw_Total_Footer(CDbl(count)))) = 0 Then Throw_Total_Footer(CDbl(count)) = 0
             Throw_Total_Footer(CDbl(count)) = Format_Num(CDbl(Throw_Total_Footer(CDbl(count))) + ThrowTotal, 2)
 
@@ -171,7 +171,7 @@ Partial Public Class VATReportModule
 
             ' Net tax follows the same rule, using the unnegated return tax.
             TaxTotal = SalesTotal + SalesReturnTotalTax
-            [Throw](CDbl(count)) = Format_Num(TaxTotal, CompanySettings.CurrencyDecimalPlace)
+            [Throw](CDbl(count)) = Format_Num(TaxTotal, DefaultInfoSettings.CurrencyDecimalPlace)
 
             If Len(Trim$(Throw_Total_Footer(CDbl(count)))) = 0 Then Throw_Total_Footer(CDbl(count)) = 0
             Throw_Total_Footer(CDbl(count)) = Format_Num(CDbl(Throw_Total_Footer(CDbl(count))) + TaxTotal, 2)

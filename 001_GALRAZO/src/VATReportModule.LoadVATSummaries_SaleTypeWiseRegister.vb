@@ -84,7 +84,7 @@ Partial Public Class VATReportModule
             ElseIf (ReportFilters(2) = "ONE") Then
                 ' In ONE mode the selected type name is turned into its code before it is matched
                 ' on STPTCode.
-                SQLQuery = SQLQuery & " and STPTCode in (" & objMasterService.MasterName2Code(CStr(ReportFilters(3)), 13, 0) & ")"
+                SQLQuery = SQLQuery & " and STPTCode in (" & MasterData.MasterName2Code(CStr(ReportFilters(3)), 13, 0) & ")"
             End If
 
             ' Grouping by party and sale type as well gives one row per voucher for each party and

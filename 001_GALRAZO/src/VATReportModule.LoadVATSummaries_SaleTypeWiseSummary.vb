@@ -126,9 +126,9 @@ Partial Public Class VATReportModule
 
                 If IsDBNull(RSSql.Fields("sale_amt").Value) = False Then
                     ' Sales are shown and totalled negated. A stored -1000 shows as 1000.
-                    Itmmm(x) = ValueFormatDecPoint(RSSql.Fields("sale_amt").Value * -1, CompanySetting.CurrencyDecimalPlace)
-                    SaleAmount = CStr(ValueFormatDecPoint(RSSql.Fields("sale_amt").Value, CompanySetting.CurrencyDecimalPlace))
-                    SaleTax = CStr(ValueFormatDecPoint(RSSql.Fields("sale_amt").Value * -1, CompanySetting.CurrencyDecimalPlace))
+                    Itmmm(x) = ValueFormatDecPoint(RSSql.Fields("sale_amt").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
+                    SaleAmount = CStr(ValueFormatDecPoint(RSSql.Fields("sale_amt").Value, DefaultInfoSettings.CurrencyDecimalPlace))
+                    SaleTax = CStr(ValueFormatDecPoint(RSSql.Fields("sale_amt").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace))
                     ' Seeds a blank footer cell with 0, because CDbl on an empty string throws.
                     If Len(Trim(Throw_Total_Footer(x))) = 0 Then
                         Throw_Total_Footer(x) = 0
@@ -139,10 +139,10 @@ Partial Public Class VATReportModule
                 x = x + 1
 
                 If IsDBNull(RSSql.Fields("tax_amt").Value) = False Then
-                    Itmmm(x) = ValueFormatDecPoint(RSSql.Fields("tax_amt").Value * -1, CompanySetting.CurrencyDecimalPlace)
+                    Itmmm(x) = ValueFormatDecPoint(RSSql.Fields("tax_amt").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                     ' Keeps the stored sign for the net tax sum below.
-                    NettTaxAmt = CStr(ValueFormatDecPoint(RSSql.Fields("tax_amt").Value, CompanySetting.CurrencyDecimalPlace))
-                    SaleReturnTax = CStr(ValueFormatDecPoint(RSSql.Fields("tax_amt").Value * -1, CompanySetting.CurrencyDecimalPlace))
+                    NettTaxAmt = CStr(ValueFormatDecPoint(RSSql.Fields("tax_amt").Value, DefaultInfoSettings.CurrencyDecimalPlace))
+                    SaleReturnTax = CStr(ValueFormatDecPoint(RSSql.Fields("tax_amt").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace))
                     If Len(Trim(Throw_Total_Footer(x))) = 0 Then
                         Throw_Total_Footer(x) = 0
                     End If
@@ -152,20 +152,20 @@ Partial Public Class VATReportModule
                 x = x + 1
                 If IsDBNull(RSSql.Fields("salereturn_amt").Value) = False Then
                     ' Returns are shown and totalled with their stored sign, not negated.
-                    Itmmm(x) = ValueFormatDecPoint(RSSql.Fields("salereturn_amt").Value, CompanySetting.CurrencyDecimalPlace)
+                    Itmmm(x) = ValueFormatDecPoint(RSSql.Fields("salereturn_amt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(x))) = 0 Then
                         Throw_Total_Footer(x) = 0
                     End If
                     Throw_Total_Footer(x) = ValueFormatDecPoint(CDbl(Throw_Total_Footer(x)) + CDbl(RSSql.Fields("salereturn_amt").Value), 2)
-                    SaleReturn = CStr(ValueFormatDecPoint(RSSql.Fields("salereturn_amt").Value, CompanySetting.CurrencyDecimalPlace))
-                    NettSalesAmt = CStr(ValueFormatDecPoint(RSSql.Fields("salereturn_amt").Value * -1, CompanySetting.CurrencyDecimalPlace))
+                    SaleReturn = CStr(ValueFormatDecPoint(RSSql.Fields("salereturn_amt").Value, DefaultInfoSettings.CurrencyDecimalPlace))
+                    NettSalesAmt = CStr(ValueFormatDecPoint(RSSql.Fields("salereturn_amt").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace))
                 End If
                 x = x + 1
 
                 If IsDBNull(RSSql.Fields("salereturntax_amt").Value) = False Then
-                    Itmmm(x) = ValueFormatDecPoint(RSSql.Fields("salereturntax_amt").Value, CompanySetting.CurrencyDecimalPlace)
-                    ReturnTaxAmt = CStr(ValueFormatDecPoint(RSSql.Fields("salereturntax_amt").Value, CompanySetting.CurrencyDecimalPlace))
-                    NegReturnTaxAmt = CStr(ValueFormatDecPoint(RSSql.Fields("salereturntax_amt").Value * -1, CompanySetting.CurrencyDecimalPlace))
+                    Itmmm(x) = ValueFormatDecPoint(RSSql.Fields("salereturntax_amt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
+                    ReturnTaxAmt = CStr(ValueFormatDecPoint(RSSql.Fields("salereturntax_amt").Value, DefaultInfoSettings.CurrencyDecimalPlace))
+                    NegReturnTaxAmt = CStr(ValueFormatDecPoint(RSSql.Fields("salereturntax_amt").Value * -1, DefaultInfoSettings.CurrencyDecimalPlace))
                     If Len(Trim(Throw_Total_Footer(x))) = 0 Then
                         Throw_Total_Footer(x) = 0
                     End If
@@ -178,7 +178,7 @@ Partial Public Class VATReportModule
                 ' Both parts keep their stored sign, and the result is negated for display. For
                 ' example, sale_amt -1000 and salereturn_amt 200 give -800, shown as 800.
                 NettSales = SaleAmount + SaleReturn
-                Itmmm(x) = ValueFormatDecPoint(NettSales * -1, CompanySetting.CurrencyDecimalPlace)
+                Itmmm(x) = ValueFormatDecPoint(NettSales * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                 If Len(Trim(Throw_Total_Footer(x))) = 0 Then
                     Throw_Total_Footer(x) = 0
                 End If
@@ -189,7 +189,7 @@ Partial Public Class VATReportModule
                 ' Same sign rule as net sales. A sale tax of -180 and a return tax of 36 show as
                 ' 144.
                 TaxAmount = NettTaxAmt + ReturnTaxAmt
-                Itmmm(x) = ValueFormatDecPoint(TaxAmount * -1, CompanySetting.CurrencyDecimalPlace)
+                Itmmm(x) = ValueFormatDecPoint(TaxAmount * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                 If Len(Trim(Throw_Total_Footer(x))) = 0 Then
                     Throw_Total_Footer(x) = 0
                 End If

@@ -77,7 +77,7 @@ Partial Public Class VATReportModule
         ssql = ssql & "  select code,v12,(select sum(v8) from tran2 where mastercode1=master1.code and dated < " & Cdate_voucher(CDate(ReportFilters.Item(0)), 0, False) & ") as tranv"
         ssql = ssql & "  from master1 where ParentGrp =118 and mastertype=2 and v25=15) as m"
         Dim rsEntry As New ADODB.Recordset
-        rsEntry = Cn.RunSqlQueryReturn(ssql, 1)
+        rsEntry = QueryExecutor.RunSqlQueryReturn(ssql, 1)
         cnt = 1
         Dim gsto As Double
         gsto = 0
@@ -170,7 +170,7 @@ Partial Public Class VATReportModule
 
 
         rsEntry2 = New ADODB.Recordset
-        rsEntry2 = Cn.RunSqlQueryReturn(ssql2, 1)
+        rsEntry2 = QueryExecutor.RunSqlQueryReturn(ssql2, 1)
         cnt = 1
         Do While Not rsEntry2.EOF
             arr(0) = ""
@@ -313,7 +313,7 @@ Partial Public Class VATReportModule
         ssql3 = ssql3 & "   ) as v group by taxrate,Zero order by taxrate"
 
         rsEntry3 = New ADODB.Recordset
-        rsEntry3 = Cn.RunSqlQueryReturn(ssql3, 1)
+        rsEntry3 = QueryExecutor.RunSqlQueryReturn(ssql3, 1)
         cnt = 1
         Do While Not rsEntry3.EOF
             arr(0) = ""

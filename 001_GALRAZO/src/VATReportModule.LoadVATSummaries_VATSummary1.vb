@@ -158,7 +158,7 @@ Partial Public Class VATReportModule
                "select (select sum(taxamt) from GSTSummary as g where g.taxrate=GSTSummary.taxrate and dated >= " & funcDBDateString(CDate(ReportFilters(0)), 0, False) & " ) as OAmt from GSTSummary group by taxrate ) as v "
 
         RSSUM = New ADODB.Recordset
-        RSSUM = objExecuteQuery.RunSqlQueryReturn(Strsql, 1)
+        RSSUM = QueryExecutor.RunSqlQueryReturn(Strsql, 1)
         tmpcntr = 1
         Do While RSSUM.EOF = False
             ' Leaving here keeps the rows already added in the list and leaves the progress bar
@@ -206,7 +206,7 @@ Partial Public Class VATReportModule
         ' vchtype 2 feeds the purchase columns and 10 the return columns; VAT is igstamt + cgstamt
         ' + sgstamt.
         RSSUM = New ADODB.Recordset
-        RSSUM = objExecuteQuery.RunSqlQueryReturn(Strsql, 1)
+        RSSUM = QueryExecutor.RunSqlQueryReturn(Strsql, 1)
         tmpcntr = 1
         Do While RSSUM.EOF = False
             If AppGlobals.reportAbort = True Then Exit Sub
@@ -264,7 +264,7 @@ Partial Public Class VATReportModule
         ' and the three purchase loops after it neither check reportAbort nor move the progress
         ' bar.
         RSSUM = New ADODB.Recordset
-        RSSUM = objExecuteQuery.RunSqlQueryReturn(Strsql, 1)
+        RSSUM = QueryExecutor.RunSqlQueryReturn(Strsql, 1)
         tmpcntr = 1
         Do While RSSUM.EOF = False
             For I = 0 To 15
@@ -300,7 +300,7 @@ Partial Public Class VATReportModule
                 "  from GSTSummary where vchtype in(2,9,3,10) and taxrate in(13)  and dated >= " & funcDBDateString(CDate(ReportFilters(0)), 0, False) & "  and dated <= " & funcDBDateString(CDate(ReportFilters(1)), 0, False) & " group by taxrate"
 
         RSSUM = New ADODB.Recordset
-        RSSUM = objExecuteQuery.RunSqlQueryReturn(Strsql, 1)
+        RSSUM = QueryExecutor.RunSqlQueryReturn(Strsql, 1)
         tmpcntr = 1
         Do While RSSUM.EOF = False
             For I = 0 To 15
@@ -337,7 +337,7 @@ Partial Public Class VATReportModule
                 "  from GSTSummary where vchtype in(2,9,3,10) and taxrate in(12)  and dated >= " & funcDBDateString(CDate(ReportFilters(0)), 0, False) & "  and dated <= " & funcDBDateString(CDate(ReportFilters(1)), 0, False) & " group by taxrate"
 
         RSSUM = New ADODB.Recordset
-        RSSUM = objExecuteQuery.RunSqlQueryReturn(Strsql, 1)
+        RSSUM = QueryExecutor.RunSqlQueryReturn(Strsql, 1)
         tmpcntr = 1
         Do While RSSUM.EOF = False
             For I = 0 To 15
@@ -373,7 +373,7 @@ Partial Public Class VATReportModule
                 "  from GSTSummary where vchtype in(2,9,3,10) and taxrate in(18)  and dated >= " & funcDBDateString(CDate(ReportFilters(0)), 0, False) & "  and dated <= " & funcDBDateString(CDate(ReportFilters(1)), 0, False) & " group by taxrate"
 
         RSSUM = New ADODB.Recordset
-        RSSUM = objExecuteQuery.RunSqlQueryReturn(Strsql, 1)
+        RSSUM = QueryExecutor.RunSqlQueryReturn(Strsql, 1)
         tmpcntr = 1
         Do While RSSUM.EOF = False
             For I = 0 To 15
@@ -412,7 +412,7 @@ Partial Public Class VATReportModule
         ' This has the same single-row shape as the purchase queries, but vchtype 9 feeds the sale
         ' columns and 3 the sale-return columns.
         RSSUM = New ADODB.Recordset
-        RSSUM = objExecuteQuery.RunSqlQueryReturn(Strsql, 1)
+        RSSUM = QueryExecutor.RunSqlQueryReturn(Strsql, 1)
         tmpcntr = 1
         Do While RSSUM.EOF = False
             If AppGlobals.reportAbort = True Then Exit Sub
@@ -494,7 +494,7 @@ Partial Public Class VATReportModule
                 "  from GSTSummary where vchtype in(2,9,3,10) and taxrate in(0)  and dated >= " & funcDBDateString(CDate(ReportFilters(0)), 0, False) & "  and dated <= " & funcDBDateString(CDate(ReportFilters(1)), 0, False) & " group by taxrate"
 
         RSSUM = New ADODB.Recordset
-        RSSUM = objExecuteQuery.RunSqlQueryReturn(Strsql, 1)
+        RSSUM = QueryExecutor.RunSqlQueryReturn(Strsql, 1)
         tmpcntr = 1
         Do While RSSUM.EOF = False
             If AppGlobals.reportAbort = True Then Exit Sub
@@ -535,7 +535,7 @@ Partial Public Class VATReportModule
                 "  from GSTSummary where vchtype in(2,9,3,10) and taxrate in(13)  and dated >= " & funcDBDateString(CDate(ReportFilters(0)), 0, False) & "  and dated <= " & funcDBDateString(CDate(ReportFilters(1)), 0, False) & " group by taxrate"
 
         RSSUM = New ADODB.Recordset
-        RSSUM = objExecuteQuery.RunSqlQueryReturn(Strsql, 1)
+        RSSUM = QueryExecutor.RunSqlQueryReturn(Strsql, 1)
         tmpcntr = 1
         Do While RSSUM.EOF = False
             If AppGlobals.reportAbort = True Then Exit Sub
@@ -577,7 +577,7 @@ Partial Public Class VATReportModule
                 "  from GSTSummary where vchtype in(2,9,3,10) and taxrate in(12)  and dated >= " & funcDBDateString(CDate(ReportFilters(0)), 0, False) & "  and dated <= " & funcDBDateString(CDate(ReportFilters(1)), 0, False) & " group by taxrate"
 
         RSSUM = New ADODB.Recordset
-        RSSUM = objExecuteQuery.RunSqlQueryReturn(Strsql, 1)
+        RSSUM = QueryExecutor.RunSqlQueryReturn(Strsql, 1)
         tmpcntr = 1
         Do While RSSUM.EOF = False
             If AppGlobals.reportAbort = True Then Exit Sub
@@ -656,7 +656,7 @@ Partial Public Class VATReportModule
                 "  from GSTSummary where vchtype in(2,9,3,10) and taxrate in(18)  and dated >= " & funcDBDateString(CDate(ReportFilters(0)), 0, False) & "  and dated <= " & funcDBDateString(CDate(ReportFilters(1)), 0, False) & " group by taxrate"
 
         RSSUM = New ADODB.Recordset
-        RSSUM = objExecuteQuery.RunSqlQueryReturn(Strsql, 1)
+        RSSUM = QueryExecutor.RunSqlQueryReturn(Strsql, 1)
         tmpcntr = 1
         Do While RSSUM.EOF = False
             If AppGlobals.reportAbort = True Then Exit Sub

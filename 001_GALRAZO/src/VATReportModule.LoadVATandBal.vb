@@ -31,11 +31,11 @@ Partial Public Class VATReportModule
         Else
             Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
         End If
-        sql = "select sum(v12) as opn from (select v12 from master1 where code=" & objMasterService.MasterName2Code(ReportFilters(0), 2, 0) & " union all select v8 from tran2 where mastercode1=" & objMasterService.MasterName2Code(ReportFilters(0), 2, 0) & " "
+        sql = "select sum(v12) as opn from (select v12 from master1 where code=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " union all select v8 from tran2 where mastercode1=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " "
         ' A strict "<" keeps transactions dated on the From date out of the opening balance.
         sql = sql & " and dated < " & ConvDateToString(CDate(ReportFilters(1)), 0) & ") as v"
         Dim dtrBal As New ADODB.Recordset
-        dtrBal = objExecuteQuery.RunSqlQueryReturn(sql, 1)
+        dtrBal = QueryExecutor.RunSqlQueryReturn(sql, 1)
         AOpen = 0
         ' SUM yields a single row, and its value is NULL when nothing matches. In that case AOpen
         ' keeps its initial 0.
@@ -46,11 +46,11 @@ Partial Public Class VATReportModule
             dtrBal.MoveNext()
         Loop
 
-        sqlCls = "select sum(v12) as cls from (select v12 from master1 where code=" & objMasterService.MasterName2Code(ReportFilters(0), 2, 0) & " union all select v8 from tran2 where mastercode1=" & objMasterService.MasterName2Code(ReportFilters(0), 2, 0) & " "
+        sqlCls = "select sum(v12) as cls from (select v12 from master1 where code=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " union all select v8 from tran2 where mastercode1=" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " "
         ' "<=" puts transactions dated on the To date into the closing balance. A transaction on
         ' the From date therefore counts in the closing balance but not in the opening one.
         sqlCls = sqlCls & " and dated <= " & ConvDateToString(CDate(ReportFilters(2)), 0) & ") as v"
-        dtrBal = objExecuteQuery.RunSqlQueryReturn(sqlCls, 1)
+        dtrBal = QueryExecutor.RunSqlQueryReturn(sqlCls, 1)
         AClose = 0
         Do Until dtrBal.EOF
             If IsDBNull(dtrBal.Fields("cls").Value) = False Then
@@ -78,11 +78,11 @@ Partial Public Class VATReportModule
         sql4 = sql4 & " and dated >= " & ConvDateToString(CDate(ReportFilters(1)), 0) & "  and dated <= " & ConvDateToString(CDate(ReportFilters(2)), 0) & ""
         ' Only one party code is passed, so the GROUP BY returns at most one row. The loop below
         ' still accumulates in case more are returned.
-        sql4 = sql4 & " and partycode in (" & objMasterService.MasterName2Code(ReportFilters(0), 2, 0) & ")"
+        sql4 = sql4 & " and partycode in (" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ")"
         sql4 = sql4 & " group by partycode "
         Dim dtr3 As New Recordset
         Dim PartyName As String
-        dtr3 = objExecuteQuery.RunSqlQueryReturn(sql4, 1)
+        dtr3 = QueryExecutor.RunSqlQueryReturn(sql4, 1)
         tmpLen = 1
         While Not dtr3.EOF
             ' The caller must clear reportAbort before calling. This method leaves it True on both
@@ -123,9 +123,9 @@ Partial Public Class VATReportModule
         psql = psql & " sum(SGSTAmt) as vat,(select name from master1 as m where m.code=GSTSummary.partycode) as partyName,partycode   " & _
                 " from GSTSummary where vchtype=10  "
         psql = psql & " and dated >= " & ConvDateToString(CDate(ReportFilters(1)), 0) & "  and dated <= " & ConvDateToString(CDate(ReportFilters(2)), 0) & ""
-        psql = psql & " and partycode in (" & objMasterService.MasterName2Code(ReportFilters(0), 2, 0) & ")"
+        psql = psql & " and partycode in (" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ")"
         psql = psql & " group by partycode  "
-        dtr3 = objExecuteQuery.RunSqlQueryReturn(psql, 1)
+        dtr3 = QueryExecutor.RunSqlQueryReturn(psql, 1)
         tmpLen = 1
         While Not dtr3.EOF
             If AppGlobals.reportAbort Then Exit Sub
@@ -197,9 +197,9 @@ Partial Public Class VATReportModule
                     " and dated >= " & ConvDateToString(CDate(ReportFilters(1)), 0) & "  and dated <= " & ConvDateToString(CDate(ReportFilters(2)), 0) & " ) as nonTaxable, "
         ssql = ssql & " sum(SGSTAmt) as vat,(select name from master1 as m where m.code=GSTSummary.partycode) as partyName,partycode from GSTSummary where vchtype=9  "
         ssql = ssql & " and dated >= " & ConvDateToString(CDate(ReportFilters(1)), 0) & "  and dated <= " & ConvDateToString(CDate(ReportFilters(2)), 0) & ""
-        ssql = ssql & " and partycode in (" & objMasterService.MasterName2Code(ReportFilters(0), 2, 0) & ")"
+        ssql = ssql & " and partycode in (" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ")"
         ssql = ssql & " group by partycode "
-        dtr3 = objExecuteQuery.RunSqlQueryReturn(ssql, 1)
+        dtr3 = QueryExecutor.RunSqlQueryReturn(ssql, 1)
         tmpLen = 1
         While Not dtr3.EOF
             If AppGlobals.reportAbort Then Exit Sub
@@ -230,9 +230,9 @@ Partial Public Class VATReportModule
                     " and dated >= " & ConvDateToString(CDate(ReportFilters(1)), 0) & "  and dated <= " & ConvDateToString(CDate(ReportFilters(2)), 0) & ") as nonTaxable, "
         sRetSql = sRetSql & " sum(SGSTAmt) as vat,(select name from master1 as m where m.code=GSTSummary.partycode) as partyName,partycode   from GSTSummary where vchtype=3 "
         sRetSql = sRetSql & " and dated >= " & ConvDateToString(CDate(ReportFilters(1)), 0) & "  and dated <= " & ConvDateToString(CDate(ReportFilters(2)), 0) & ""
-        sRetSql = sRetSql & " and partycode in (" & objMasterService.MasterName2Code(ReportFilters(0), 2, 0) & ")"
+        sRetSql = sRetSql & " and partycode in (" & MasterData.MasterName2Code(ReportFilters(0), 2, 0) & ")"
         sRetSql = sRetSql & " group by partycode "
-        dtr3 = objExecuteQuery.RunSqlQueryReturn(sRetSql, 1)
+        dtr3 = QueryExecutor.RunSqlQueryReturn(sRetSql, 1)
         tmpLen = 1
         While Not dtr3.EOF
             If AppGlobals.reportAbort Then Exit Sub

@@ -81,7 +81,7 @@ Partial Public Class VATReportModule
 
 
         rs = New ADODB.Recordset
-        rs = cmd.RunSqlQueryReturn(tmpsql, 1)
+        rs = QueryExecutor.RunSqlQueryReturn(tmpsql, 1)
 
         RecCnt = 1
         While Not rs.EOF
@@ -130,7 +130,7 @@ Partial Public Class VATReportModule
             ColCnt = ColCnt + 1
 
             If IsDBNull(rs!sale_amt.Value) = False Then
-                MasterArr(ColCnt) = RoundWithTax(rs!sale_amt, CompCurrency.CurrencyDecimalPlace)
+                MasterArr(ColCnt) = RoundWithTax(rs!sale_amt, DefaultInfoSettings.CurrencyDecimalPlace)
                 SaleShareAmt = rs!sale_amt
                 ' An empty footer slot is treated as 0 before adding. Footer indexes match column
                 ' indexes. Totals are rounded to 2 places whatever the currency's decimal places.
@@ -142,7 +142,7 @@ Partial Public Class VATReportModule
 
 
             If IsDBNull(rs!tax_amt.Value) = False Then
-                MasterArr(ColCnt) = RoundWithTax(rs!tax_amt, CompCurrency.CurrencyDecimalPlace)
+                MasterArr(ColCnt) = RoundWithTax(rs!tax_amt, DefaultInfoSettings.CurrencyDecimalPlace)
                 TaxShareAmt = rs!tax_amt
                 If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = 0
                 Throw_Total_Footer(ColCnt) = RoundWithTax(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(rs!tax_amt), 2)
@@ -152,7 +152,7 @@ Partial Public Class VATReportModule
             If IsDBNull(rs!salereturn_amt.Value) = False Then
                 ' Returns are shown and totalled as negatives. A return sum of 200 shows as -200
                 ' and lowers the footer by 200.
-                MasterArr(ColCnt) = RoundWithTax(rs!salereturn_amt * -1, CompCurrency.CurrencyDecimalPlace)
+                MasterArr(ColCnt) = RoundWithTax(rs!salereturn_amt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                 If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = 0
                 Throw_Total_Footer(ColCnt) = RoundWithTax(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(rs!salereturn_amt * -1), 2)
                 SalereturnAmt = rs!salereturn_amt
@@ -160,7 +160,7 @@ Partial Public Class VATReportModule
             ColCnt = ColCnt + 1
 
             If IsDBNull(rs!salereturntax_amt.Value) = False Then
-                MasterArr(ColCnt) = RoundWithTax(rs!salereturntax_amt * -1, CompCurrency.CurrencyDecimalPlace)
+                MasterArr(ColCnt) = RoundWithTax(rs!salereturntax_amt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                 SalereturntaxAmt = rs!salereturntax_amt
                 If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = 0
                 Throw_Total_Footer(ColCnt) = RoundWithTax(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(rs!salereturntax_amt * -1), 2)
@@ -169,14 +169,14 @@ Partial Public Class VATReportModule
 
             'Calculation of Sale Total
             Dim SaleTotal As Double = SaleShareAmt + SalereturnAmt
-            MasterArr(ColCnt) = RoundWithTax(SaleTotal, CompCurrency.CurrencyDecimalPlace)
+            MasterArr(ColCnt) = RoundWithTax(SaleTotal, DefaultInfoSettings.CurrencyDecimalPlace)
             If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = 0
             Throw_Total_Footer(ColCnt) = RoundWithTax(CDbl(Throw_Total_Footer(ColCnt)) + SaleTotal, 2)
             ColCnt = ColCnt + 1
 
             'Calculation of Tax Total
             Dim TaxTotal As Double = TaxShareAmt + SalereturntaxAmt
-            MasterArr(ColCnt) = RoundWithTax(TaxTotal, CompCurrency.CurrencyDecimalPlace)
+            MasterArr(ColCnt) = RoundWithTax(TaxTotal, DefaultInfoSettings.CurrencyDecimalPlace)
             If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = 0
             Throw_Total_Footer(ColCnt) = RoundWithTax(CDbl(Throw_Total_Footer(ColCnt)) + TaxTotal, 2)
             ColCnt = ColCnt + 1
@@ -273,7 +273,7 @@ Partial Public Class VATReportModule
         tmpsql = tmpsql + "  group by VchCode,VchNo,Dated,SeriesCode,vchtype,PartyCode,STPTCode,itemCode order by dated "
 
         rs = New ADODB.Recordset
-        rs = cmd.RunSqlQueryReturn(tmpsql, 1)
+        rs = QueryExecutor.RunSqlQueryReturn(tmpsql, 1)
 
         RecCnt = 1
         While Not rs.EOF
@@ -312,14 +312,14 @@ Partial Public Class VATReportModule
             If IsDBNull(rs!sale_amt) = False Then
                 ' Sale sums are shown sign-flipped. A sum of -500 shows as 500 and adds 500 to the
                 ' footer.
-                MasterArr(ColCnt) = RoundWithTax(rs!sale_amt * -1, CompCurrency.CurrencyDecimalPlace)
+                MasterArr(ColCnt) = RoundWithTax(rs!sale_amt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                 If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = 0
                 Throw_Total_Footer(ColCnt) = RoundWithTax(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(rs!sale_amt * -1), 2)
             End If
             ColCnt = ColCnt + 1
 
             If IsDBNull(rs!taxamt) = False Then
-                MasterArr(ColCnt) = RoundWithTax(rs!taxamt * -1, CompCurrency.CurrencyDecimalPlace)
+                MasterArr(ColCnt) = RoundWithTax(rs!taxamt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                 If Len(Trim(Throw_Total_Footer(ColCnt))) = 0 Then Throw_Total_Footer(ColCnt) = 0
                 Throw_Total_Footer(ColCnt) = RoundWithTax(CDbl(Throw_Total_Footer(ColCnt)) + CDbl(rs!taxamt * -1), 2)
             End If

@@ -142,7 +142,7 @@ Partial Public Class VATReportModule
         ' the same date and VchNo, each with its own amounts.
         Query = Query & "  group by VchCode,VchNo,Dated,SeriesCode,vchtype,PartyCode,STPTCode,itemCode order by dated,vchno,vchcode "
         RS = New Recordset
-        RS = AppGlobals.Dbase.RunSqlQueryReturn(Query, 1)
+        RS = AppGlobals.QueryExecutor.RunSqlQueryReturn(Query, 1)
         tmp = 1
         Do While RS.EOF = False
             ' This sub never sets reportAbort back to False, so it must be False on entry for any
@@ -182,7 +182,7 @@ Partial Public Class VATReportModule
             I = I + 1
             ' A null sum leaves the cell blank and the footer total unchanged.
             If IsDBNull(RS.Fields("sale_amt").Value) = False Then
-                ITM(I) = FormatDecimal(CDbl(RS.Fields("sale_amt").Value), AppGlobals.CompanySetting.CurrencyDecimalPlace)
+                ITM(I) = FormatDecimal(CDbl(RS.Fields("sale_amt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                 ' Footer totals are kept as strings, and a blank slot counts as 0. Totals are
                 ' rounded to 2 places each step, while cells use the company decimal setting. For
                 ' example, a footer of 150.50 plus a row of 49.25 gives "199.75".
@@ -191,7 +191,7 @@ Partial Public Class VATReportModule
             End If
             I = I + 1
             If IsDBNull(RS.Fields("taxamt").Value) = False Then
-                ITM(I) = FormatDecimal(CDbl(RS.Fields("taxamt").Value), AppGlobals.CompanySetting.CurrencyDecimalPlace)
+                ITM(I) = FormatDecimal(CDbl(RS.Fields("taxamt").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                 If len(trim(Throw_Total_Footer(I))) = 0 Then Throw_Total_Footer(I) = 0
                 Throw_Total_Footer(I) = FormatDecimal(CDbl(Throw_Total_Footer(I)) + CDbl(RS.Fields("taxamt").Value), 2)
             End If

@@ -86,7 +86,7 @@ Partial Public Class VATReportModule
         ' VAT rows of one voucher are always added together, so they stay adjacent.
         Sql = Sql + " order by dated,vchno,vchcode "
         RS = New ADODB.Recordset
-        RS = gconn.RunSqlQueryReturn(Sql, 1)
+        RS = QueryExecutor.RunSqlQueryReturn(Sql, 1)
         pub_rptSrno = 1
 
         ' Besides skipping an empty result, this keeps the progress division off a zero count.
@@ -137,35 +137,35 @@ Partial Public Class VATReportModule
                     ' ReturnAmountWithCurrencyFormat with the company's decimal places before the
                     ' comparison below, so the difference is taken on those values rather than the
                     ' raw sums.
-                    VATAccAmt = ReturnAmountWithCurrencyFormat(RS.Fields("AccAmt").Value, Comp.CurrencyDecimalPlace)
+                    VATAccAmt = ReturnAmountWithCurrencyFormat(RS.Fields("AccAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
 
                 If Not IsDBNull(RS.Fields("IgstAccAmt").Value) Then
-                    IgstAccAmt = ReturnAmountWithCurrencyFormat(RS.Fields("IgstAccAmt").Value, Comp.CurrencyDecimalPlace)
+                    IgstAccAmt = ReturnAmountWithCurrencyFormat(RS.Fields("IgstAccAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
 
                 If Not IsDBNull(RS.Fields("CessAccAmt").Value) Then
-                    CessAccAmt = ReturnAmountWithCurrencyFormat(RS.Fields("CessAccAmt").Value, Comp.CurrencyDecimalPlace)
+                    CessAccAmt = ReturnAmountWithCurrencyFormat(RS.Fields("CessAccAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
                 If Not IsDBNull(RS.Fields("AcessAccAmt").Value) Then
-                    ACessAccAmt = ReturnAmountWithCurrencyFormat(RS.Fields("AcessAccAmt").Value, Comp.CurrencyDecimalPlace)
+                    ACessAccAmt = ReturnAmountWithCurrencyFormat(RS.Fields("AcessAccAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
 
                 '//---Item Tax Amt
                 If Not IsDBNull(RS.Fields("TaxAmt").Value) Then
                     ' A voucher with no gstsummary rows gets 0 on the invoice side, so it is
                     ' listed whenever its ledger total alone exceeds the tolerance.
-                    TTaxAmt = ReturnAmountWithCurrencyFormat(RS.Fields("TaxAmt").Value, Comp.CurrencyDecimalPlace)
+                    TTaxAmt = ReturnAmountWithCurrencyFormat(RS.Fields("TaxAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
                 If Not IsDBNull(RS.Fields("IgstAmt").Value) Then
-                    IGstAmt = ReturnAmountWithCurrencyFormat(RS.Fields("IgstAmt").Value, Comp.CurrencyDecimalPlace)
+                    IGstAmt = ReturnAmountWithCurrencyFormat(RS.Fields("IgstAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
 
                 If Not IsDBNull(RS.Fields("CessAmt").Value) Then
-                    CessAmt = ReturnAmountWithCurrencyFormat(RS.Fields("CessAmt").Value, Comp.CurrencyDecimalPlace)
+                    CessAmt = ReturnAmountWithCurrencyFormat(RS.Fields("CessAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
                 If Not IsDBNull(RS.Fields("ACessAmt").Value) Then
-                    ACessAmt = ReturnAmountWithCurrencyFormat(RS.Fields("ACessAmt").Value, Comp.CurrencyDecimalPlace)
+                    ACessAmt = ReturnAmountWithCurrencyFormat(RS.Fields("ACessAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
 
 
@@ -200,25 +200,25 @@ Partial Public Class VATReportModule
                     ' Every amount is shown without its sign, so a listed voucher whose totals
                     ' share a sign can show equal figures on both rows. AccAmt 180.00 and TaxAmt
                     ' 180.00 sum to 360.00 and are listed, yet both rows read 180.00.
-                    Cell_Data(4) = ReturnAmountWithCurrencyFormat(VATAccAmt, Comp.CurrencyDecimalPlace)
+                    Cell_Data(4) = ReturnAmountWithCurrencyFormat(VATAccAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                     If VATAccAmt < 0 Then
-                        Cell_Data(4) = ReturnAmountWithCurrencyFormat(VATAccAmt * -1, Comp.CurrencyDecimalPlace)
+                        Cell_Data(4) = ReturnAmountWithCurrencyFormat(VATAccAmt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                     End If
 
-                    Cell_Data(5) = ReturnAmountWithCurrencyFormat(IgstAccAmt, Comp.CurrencyDecimalPlace)
+                    Cell_Data(5) = ReturnAmountWithCurrencyFormat(IgstAccAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                     If IgstAccAmt < 0 Then
-                        Cell_Data(5) = ReturnAmountWithCurrencyFormat(IgstAccAmt * -1, Comp.CurrencyDecimalPlace)
+                        Cell_Data(5) = ReturnAmountWithCurrencyFormat(IgstAccAmt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                     End If
 
 
-                    Cell_Data(6) = ReturnAmountWithCurrencyFormat(CessAccAmt, Comp.CurrencyDecimalPlace)
+                    Cell_Data(6) = ReturnAmountWithCurrencyFormat(CessAccAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                     If CessAccAmt < 0 Then
-                        Cell_Data(6) = ReturnAmountWithCurrencyFormat(CessAccAmt * -1, Comp.CurrencyDecimalPlace)
+                        Cell_Data(6) = ReturnAmountWithCurrencyFormat(CessAccAmt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                     End If
 
-                    Cell_Data(7) = ReturnAmountWithCurrencyFormat(ACessAccAmt, Comp.CurrencyDecimalPlace)
+                    Cell_Data(7) = ReturnAmountWithCurrencyFormat(ACessAccAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                     If ACessAccAmt < 0 Then
-                        Cell_Data(7) = ReturnAmountWithCurrencyFormat(ACessAccAmt * -1, Comp.CurrencyDecimalPlace)
+                        Cell_Data(7) = ReturnAmountWithCurrencyFormat(ACessAccAmt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                     End If
 
                     lvitem = New ListViewItem(Cell_Data)
@@ -244,24 +244,24 @@ Partial Public Class VATReportModule
                     Cell_Data(1) = ""
                     Cell_Data(2) = ""
                     Cell_Data(3) = "VAT"
-                    Cell_Data(4) = ReturnAmountWithCurrencyFormat(TTaxAmt, Comp.CurrencyDecimalPlace)
+                    Cell_Data(4) = ReturnAmountWithCurrencyFormat(TTaxAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                     If TTaxAmt < 0 Then
-                        Cell_Data(4) = ReturnAmountWithCurrencyFormat(TTaxAmt * -1, Comp.CurrencyDecimalPlace)
+                        Cell_Data(4) = ReturnAmountWithCurrencyFormat(TTaxAmt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                     End If
 
-                    Cell_Data(5) = ReturnAmountWithCurrencyFormat(IGstAmt, Comp.CurrencyDecimalPlace)
+                    Cell_Data(5) = ReturnAmountWithCurrencyFormat(IGstAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                     If IGstAmt < 0 Then
-                        Cell_Data(5) = ReturnAmountWithCurrencyFormat(IGstAmt * -1, Comp.CurrencyDecimalPlace)
+                        Cell_Data(5) = ReturnAmountWithCurrencyFormat(IGstAmt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                     End If
 
-                    Cell_Data(6) = ReturnAmountWithCurrencyFormat(CessAmt, Comp.CurrencyDecimalPlace)
+                    Cell_Data(6) = ReturnAmountWithCurrencyFormat(CessAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                     If CessAmt < 0 Then
-                        Cell_Data(6) = ReturnAmountWithCurrencyFormat(CessAmt * -1, Comp.CurrencyDecimalPlace)
+                        Cell_Data(6) = ReturnAmountWithCurrencyFormat(CessAmt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                     End If
 
-                    Cell_Data(7) = ReturnAmountWithCurrencyFormat(ACessAmt, Comp.CurrencyDecimalPlace)
+                    Cell_Data(7) = ReturnAmountWithCurrencyFormat(ACessAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                     If ACessAmt < 0 Then
-                        Cell_Data(7) = ReturnAmountWithCurrencyFormat(ACessAmt * -1, Comp.CurrencyDecimalPlace)
+                        Cell_Data(7) = ReturnAmountWithCurrencyFormat(ACessAmt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                     End If
 
                     lvitem = New ListViewItem(Cell_Data)
@@ -351,7 +351,7 @@ Partial Public Class VATReportModule
         Sql = Sql + " and dated >= " & FormatDateTime(CDate(ReportFilters(0)), 0, False) & "  and dated <= " & FormatDateTime(CDate(ReportFilters(1)), 0, False)
         Sql = Sql + " order by dated,vchno,vchcode "
         RS = New ADODB.Recordset
-        RS = gconn.RunSqlQueryReturn(Sql, 1)
+        RS = QueryExecutor.RunSqlQueryReturn(Sql, 1)
 
         pub_rptSrno = 1
 
@@ -390,33 +390,33 @@ Partial Public Class VATReportModule
                 '//---Account
 
                 If Not IsDBNull(RS.Fields("AccAmt").Value) Then
-                    VATAccAmt = ReturnAmountWithCurrencyFormat(RS.Fields("AccAmt").Value, Comp.CurrencyDecimalPlace)
+                    VATAccAmt = ReturnAmountWithCurrencyFormat(RS.Fields("AccAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
 
                 If Not IsDBNull(RS.Fields("IgstAccAmt").Value) Then
-                    IgstAccAmt = ReturnAmountWithCurrencyFormat(RS.Fields("IgstAccAmt").Value, Comp.CurrencyDecimalPlace)
+                    IgstAccAmt = ReturnAmountWithCurrencyFormat(RS.Fields("IgstAccAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
 
                 If Not IsDBNull(RS.Fields("CessAccAmt").Value) Then
-                    CessAccAmt = ReturnAmountWithCurrencyFormat(RS.Fields("CessAccAmt").Value, Comp.CurrencyDecimalPlace)
+                    CessAccAmt = ReturnAmountWithCurrencyFormat(RS.Fields("CessAccAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
                 If Not IsDBNull(RS.Fields("AcessAccAmt").Value) Then
-                    ACessAccAmt = ReturnAmountWithCurrencyFormat(RS.Fields("AcessAccAmt").Value, Comp.CurrencyDecimalPlace)
+                    ACessAccAmt = ReturnAmountWithCurrencyFormat(RS.Fields("AcessAccAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
 
                 '//---Item Tax Amt
                 If Not IsDBNull(RS.Fields("TaxAmt").Value) Then
-                    TTaxAmt = ReturnAmountWithCurrencyFormat(RS.Fields("TaxAmt").Value, Comp.CurrencyDecimalPlace)
+                    TTaxAmt = ReturnAmountWithCurrencyFormat(RS.Fields("TaxAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
                 If Not IsDBNull(RS.Fields("IgstAmt").Value) Then
-                    IGstAmt = ReturnAmountWithCurrencyFormat(RS.Fields("IgstAmt").Value, Comp.CurrencyDecimalPlace)
+                    IGstAmt = ReturnAmountWithCurrencyFormat(RS.Fields("IgstAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
 
                 If Not IsDBNull(RS.Fields("CessAmt").Value) Then
-                    CessAmt = ReturnAmountWithCurrencyFormat(RS.Fields("CessAmt").Value, Comp.CurrencyDecimalPlace)
+                    CessAmt = ReturnAmountWithCurrencyFormat(RS.Fields("CessAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
                 If Not IsDBNull(RS.Fields("ACessAmt").Value) Then
-                    ACessAmt = ReturnAmountWithCurrencyFormat(RS.Fields("ACessAmt").Value, Comp.CurrencyDecimalPlace)
+                    ACessAmt = ReturnAmountWithCurrencyFormat(RS.Fields("ACessAmt").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                 End If
 
                 ' Same rule as the purchase report: ledger and invoice totals must cancel to
@@ -439,25 +439,25 @@ Partial Public Class VATReportModule
                     Cell_Data(1) = AppGlobals.Vchtype2ShortName(RS.Fields("vchtype").Value)
                     Cell_Data(2) = Trim(RS.Fields("vchno").Value)
                     Cell_Data(3) = "Account "
-                    Cell_Data(4) = ReturnAmountWithCurrencyFormat(VATAccAmt, Comp.CurrencyDecimalPlace)
+                    Cell_Data(4) = ReturnAmountWithCurrencyFormat(VATAccAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                     If VATAccAmt < 0 Then
-                        Cell_Data(4) = ReturnAmountWithCurrencyFormat(VATAccAmt * -1, Comp.CurrencyDecimalPlace)
+                        Cell_Data(4) = ReturnAmountWithCurrencyFormat(VATAccAmt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                     End If
 
-                    Cell_Data(5) = ReturnAmountWithCurrencyFormat(IgstAccAmt, Comp.CurrencyDecimalPlace)
+                    Cell_Data(5) = ReturnAmountWithCurrencyFormat(IgstAccAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                     If IgstAccAmt < 0 Then
-                        Cell_Data(5) = ReturnAmountWithCurrencyFormat(IgstAccAmt * -1, Comp.CurrencyDecimalPlace)
+                        Cell_Data(5) = ReturnAmountWithCurrencyFormat(IgstAccAmt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                     End If
 
 
-                    Cell_Data(6) = ReturnAmountWithCurrencyFormat(CessAccAmt, Comp.CurrencyDecimalPlace)
+                    Cell_Data(6) = ReturnAmountWithCurrencyFormat(CessAccAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                     If CessAccAmt < 0 Then
-                        Cell_Data(6) = ReturnAmountWithCurrencyFormat(CessAccAmt * -1, Comp.CurrencyDecimalPlace)
+                        Cell_Data(6) = ReturnAmountWithCurrencyFormat(CessAccAmt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                     End If
 
-                    Cell_Data(7) = ReturnAmountWithCurrencyFormat(ACessAccAmt, Comp.CurrencyDecimalPlace)
+                    Cell_Data(7) = ReturnAmountWithCurrencyFormat(ACessAccAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                     If ACessAccAmt < 0 Then
-                        Cell_Data(7) = ReturnAmountWithCurrencyFormat(ACessAccAmt * -1, Comp.CurrencyDecimalPlace)
+                        Cell_Data(7) = ReturnAmountWithCurrencyFormat(ACessAccAmt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                     End If
 
                     lvitem = New ListViewItem(Cell_Data)
@@ -479,24 +479,24 @@ Partial Public Class VATReportModule
                     Cell_Data(1) = ""
                     Cell_Data(2) = ""
                     Cell_Data(3) = "VAT"
-                    Cell_Data(4) = ReturnAmountWithCurrencyFormat(TTaxAmt, Comp.CurrencyDecimalPlace)
+                    Cell_Data(4) = ReturnAmountWithCurrencyFormat(TTaxAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                     If TTaxAmt < 0 Then
-                        Cell_Data(4) = ReturnAmountWithCurrencyFormat(TTaxAmt * -1, Comp.CurrencyDecimalPlace)
+                        Cell_Data(4) = ReturnAmountWithCurrencyFormat(TTaxAmt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                     End If
 
-                    Cell_Data(5) = ReturnAmountWithCurrencyFormat(IGstAmt, Comp.CurrencyDecimalPlace)
+                    Cell_Data(5) = ReturnAmountWithCurrencyFormat(IGstAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                     If IGstAmt < 0 Then
-                        Cell_Data(5) = ReturnAmountWithCurrencyFormat(IGstAmt * -1, Comp.CurrencyDecimalPlace)
+                        Cell_Data(5) = ReturnAmountWithCurrencyFormat(IGstAmt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                     End If
 
-                    Cell_Data(6) = ReturnAmountWithCurrencyFormat(CessAmt, Comp.CurrencyDecimalPlace)
+                    Cell_Data(6) = ReturnAmountWithCurrencyFormat(CessAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                     If CessAmt < 0 Then
-                        Cell_Data(6) = ReturnAmountWithCurrencyFormat(CessAmt * -1, Comp.CurrencyDecimalPlace)
+                        Cell_Data(6) = ReturnAmountWithCurrencyFormat(CessAmt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                     End If
 
-                    Cell_Data(7) = ReturnAmountWithCurrencyFormat(ACessAmt, Comp.CurrencyDecimalPlace)
+                    Cell_Data(7) = ReturnAmountWithCurrencyFormat(ACessAmt, DefaultInfoSettings.CurrencyDecimalPlace)
                     If ACessAmt < 0 Then
-                        Cell_Data(7) = ReturnAmountWithCurrencyFormat(ACessAmt * -1, Comp.CurrencyDecimalPlace)
+                        Cell_Data(7) = ReturnAmountWithCurrencyFormat(ACessAmt * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                     End If
 
                     lvitem = New ListViewItem(Cell_Data)

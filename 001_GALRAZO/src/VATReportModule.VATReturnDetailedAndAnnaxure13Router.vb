@@ -201,7 +201,7 @@ Partial Public Class VATReportModule
                         mline(0) = Format(CDate(Rs.Fields("dated").Value), "dd-MM-yyyy")
                     End If
                     mline(1) = Trim(Rs.Fields("vchno").Value)
-                    mline(2) = VchFunctions.Vchtype2ShortName(Rs.Fields("vchtype").Value)
+                    mline(2) = MasterData.Vchtype2ShortName(Rs.Fields("vchtype").Value)
                     mline(3) = Convert.ToString(Rs.Fields("pname").Value)
 
                 Else

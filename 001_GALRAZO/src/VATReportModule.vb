@@ -591,7 +591,7 @@ Partial Public Class VATReportModule
 
         tmpSQL &= " from GSTSummary where VchType in (2,9,10,3)  and PartyCode in (" & ReportFilters(0) & ")   and dated >= " & GetDateStr(CDate(ReportFilters(1)), 0, False) & "   and dated <=  " & GetDateStr(CDate(ReportFilters(2)), 0, False) & "     group by PartyCode"
         Dim rs As New ADODB.Recordset
-        rs = DbQuery.RunSqlQueryReturn(tmpSQL, 1)
+        rs = QueryExecutor.RunSqlQueryReturn(tmpSQL, 1)
 
         Dim PurchIGST As Double = 0
         Dim PurchUTGST As Double = 0
@@ -664,7 +664,7 @@ Partial Public Class VATReportModule
             tmpSQL &= " from GSTSummary where VchType in (2,9,10,3) and PartyCode = " & rs.Fields("Partycode").Value & "  and dated >=  " & GetDateStr(CDate(ReportFilters(1)), 0, False) & "   and dated <=  " & GetDateStr(CDate(ReportFilters(2)), 0, False)
             tmpSQL &= " group by TaxCat,STPTCode,PartyCode,VchType,VchCode "
 
-            rs2 = DbQuery.RunSqlQueryReturn(tmpSQL, 1)
+            rs2 = QueryExecutor.RunSqlQueryReturn(tmpSQL, 1)
 
             Do While rs2.EOF = False
                 If AppGlobals.reportAbort = True Then Exit Sub
@@ -724,7 +724,7 @@ Partial Public Class VATReportModule
             tmpopnSQL &= " and dated < " & GetDateStr(CDate(ReportFilters(1)), 0, False) & ""
             tmpopnSQL &= "   ) as v"
             Dim rsleopn As New ADODB.Recordset
-            rsleopn = DbQuery.RunSqlQueryReturn(tmpopnSQL, 1)
+            rsleopn = QueryExecutor.RunSqlQueryReturn(tmpopnSQL, 1)
             Do While rsleopn.EOF = False
                 If AppGlobals.reportAbort = True Then Exit Sub
                 Opn = rsleopn.Fields("opn").Value
@@ -735,7 +735,7 @@ Partial Public Class VATReportModule
             tmpopnSQL &= " and dated <= " & GetDateStr(CDate(ReportFilters(2)), 0, False) & ""
             tmpopnSQL &= "   ) as v"
             Dim rsleClosing As New ADODB.Recordset
-            rsleClosing = DbQuery.RunSqlQueryReturn(tmpopnSQL, 1)
+            rsleClosing = QueryExecutor.RunSqlQueryReturn(tmpopnSQL, 1)
             Do While rsleClosing.EOF = False
                 If AppGlobals.reportAbort = True Then Exit Sub
                 Closing = rsleClosing.Fields("opn").Value
@@ -756,7 +756,7 @@ Partial Public Class VATReportModule
 
             runn = 0
             recordfields(runn) = If(IsDBNull(rs.Fields("pan").Value), "", rs.Fields("pan").Value.ToString()) : runn = runn + 1
-            recordfields(runn) = Masters.MasterCode2Name(rs.Fields("Partycode").Value) : runn = runn + 1
+            recordfields(runn) = MasterData.MasterCode2Name(rs.Fields("Partycode").Value) : runn = runn + 1
             ' Footer cells hold formatted strings. A blank cell is seeded with 0, and each row
             ' re-parses the cell with CDbl and adds its own value.
             recordfields(runn) = FormatAmount(Opn, 2) : If Len(Trim(Throw_Total_Footer(runn))) = 0 Then Throw_Total_Footer(runn) = 0

@@ -145,7 +145,7 @@ Imports GALRAZO
             ReDim ArrForEachAccount(20)
             TmpItem = New ListViewItem
 
-            If AppSettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+            If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
                 TmpFromToFilter = "vchtype not in(26,27,30,31,32,36)"
             Else
                 TmpFromToFilter = "vchtype not in(26,27,30,31,32,39,36)"
@@ -171,7 +171,7 @@ Imports GALRAZO
 
             TmpSubQuery = ""
 
-            If AppSettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+            If InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
                 TmpSubQuery = "and t1.vchtype not in(12,13,26,27,30,31,32,36)"
             Else
                 TmpSubQuery = "and t1.vchtype not in(12,13,26,27,30,31,32,39,36)"
@@ -221,7 +221,7 @@ Imports GALRAZO
 
             TmpQueryWhere1 = TmpQueryWhere1 & " and t1.dated < " & FormatDate(TmpFromDtMastery) & " "
             TmpQueryWhere1 = TmpQueryWhere1 & " " & TmpSubQuery & "  group by  t1.mastercode1) as bal "
-            TmpQueryWhere1 = TmpQueryWhere1 & " ,code from master1  where mastertype=2  and code=" & Masters.MasterName2Code(ReportFilters(2), 2, 0) & ""
+            TmpQueryWhere1 = TmpQueryWhere1 & " ,code from master1  where mastertype=2  and code=" & MasterData.MasterName2Code(ReportFilters(2), 2, 0) & ""
             TmpQueryWhere1 = TmpQueryWhere1 & " and parentgrp not in (" & TmpParentGrp & ") "
 
             TmpQueryWhere1 = TmpQueryWhere1 & " union all select v12 as opening "
@@ -232,7 +232,7 @@ Imports GALRAZO
             TmpQueryWhere1 = TmpQueryWhere1 & " " & TmpSubQuery & "  group by  t1.mastercode1) as bal "
 
 
-            TmpQueryWhere1 = TmpQueryWhere1 & " ,code from master1  where mastertype=2  and code=" & Masters.MasterName2Code(ReportFilters(2), 2, 0) & " "
+            TmpQueryWhere1 = TmpQueryWhere1 & " ,code from master1  where mastertype=2  and code=" & MasterData.MasterName2Code(ReportFilters(2), 2, 0) & " "
             TmpQueryWhere1 = TmpQueryWhere1 & " and parentgrp  in (" & TmpBillWiseGrp & ") "
 
             TmpQueryWhere1 = TmpQueryWhere1 & " union all select v12 as opening "
@@ -242,7 +242,7 @@ Imports GALRAZO
             TmpQueryWhere1 = TmpQueryWhere1 & " " & TmpSubQuery & "  group by  t1.mastercode1) as bal "
 
 
-            TmpQueryWhere1 = TmpQueryWhere1 & " ,code from master1  where mastertype=2  and code=" & Masters.MasterName2Code(ReportFilters(2), 2, 0) & " "
+            TmpQueryWhere1 = TmpQueryWhere1 & " ,code from master1  where mastertype=2  and code=" & MasterData.MasterName2Code(ReportFilters(2), 2, 0) & " "
             TmpQueryWhere1 = TmpQueryWhere1 & " and parentgrp  in (" & TmpOtherGrp & "-1) "
 
             '//For direct/indirect incomes and sales accounts (both self balancing and normal)
@@ -257,10 +257,10 @@ Imports GALRAZO
             TmpQueryWhere1 = TmpQueryWhere1 & " ,(select top 1 amount from ClosingStockValuenew  where "
             TmpQueryWhere1 = TmpQueryWhere1 & "  dated < " & FormatDate(ReportState.Comp_BooksFrom_Roman) & "   "
             TmpQueryWhere1 = TmpQueryWhere1 & " and mastercode=master1.code  order by dated desc) as bal "
-            TmpQueryWhere1 = TmpQueryWhere1 & " ,code from master1  where mastertype=2  and code=" & Masters.MasterName2Code(ReportFilters(2), 2, 0) & " "
+            TmpQueryWhere1 = TmpQueryWhere1 & " ,code from master1  where mastertype=2  and code=" & MasterData.MasterName2Code(ReportFilters(2), 2, 0) & " "
             TmpQueryWhere1 = TmpQueryWhere1 & " and parentgrp  in (" & TmpBalancingGrp & "-1) "
             TmpQueryWhere1 = TmpQueryWhere1 & " ) as v  "
-            RsFORMatst2 = QueryExecutor2.RunSqlQueryReturn(TmpQueryWhere1, 1)
+            RsFORMatst2 = QueryExecutor.RunSqlQueryReturn(TmpQueryWhere1, 1)
 
             TmpOpening = 0
 
@@ -313,10 +313,10 @@ Imports GALRAZO
             TmpQueryWhere = " select code,name,v55 from master1 where mastertype = 2"
 
             If ReportFilters(0) = "ONE" Then
-                TmpQueryWhere = TmpQueryWhere & " and code = " & Masters.MasterName2Code(ReportFilters(2), 2, 0) & ""
+                TmpQueryWhere = TmpQueryWhere & " and code = " & MasterData.MasterName2Code(ReportFilters(2), 2, 0) & ""
 
             ElseIf ReportFilters(0) = "GROUP" Then
-                TmpQueryWhere = TmpQueryWhere & " and code in ( select code from master1 where parentgrp = " & Masters.MasterName2Code(ReportFilters(1), 1, 0) & ")"
+                TmpQueryWhere = TmpQueryWhere & " and code in ( select code from master1 where parentgrp = " & MasterData.MasterName2Code(ReportFilters(1), 1, 0) & ")"
 
             ElseIf ReportFilters(0) = "SELECTED" Then
                 ' TempSelectedAccount is placed into the IN list as is, so it must be a
@@ -326,7 +326,7 @@ Imports GALRAZO
 
             TmpQueryWhere = TmpQueryWhere & " order by name"
 
-            RSFORMAIN1 = QueryExecutor2.RunSqlQueryReturn(TmpQueryWhere, 1)
+            RSFORMAIN1 = QueryExecutor.RunSqlQueryReturn(TmpQueryWhere, 1)
 
             '//Array for Storing the Month Numbers in accounting year order
             TmpMonthArr = New Integer() {4, 5, 6, 7, 8, 9, 10, 11, 12, 1, 2, 3}
@@ -408,7 +408,7 @@ Imports GALRAZO
                 ' account.
                 TmpOldClBal = RSFORMAIN1.Fields("code").Value
                 '//This query is for fetching the data of the master1 table (v12 field) only
-                RsFORMAST1 = QueryExecutor2.RunSqlQueryReturn("SELECT V12 FROM MASTER1 WHERE CODE = " & TmpOldClBal, 1)
+                RsFORMAST1 = QueryExecutor.RunSqlQueryReturn("SELECT V12 FROM MASTER1 WHERE CODE = " & TmpOldClBal, 1)
                 If IsDBNull(RsFORMAST1.Fields(0).Value) = False Then
                     TmpMasterOpening = RsFORMAST1.Fields(0).Value
                 End If
@@ -488,7 +488,7 @@ Imports GALRAZO
                     TmpQueryWhere = TmpQueryWhere & "  and mastercode1 = " & TmpOldClBal
                     TmpQueryWhere = TmpQueryWhere & "  and  (  t3 not like  'PDC'  or  t3 is null ) group by mastercode1,v8,vchcode,srno  ) as v group by Mastercode1"
 
-                    RsFORMAST1 = QueryExecutor2.RunSqlQueryReturn(TmpQueryWhere, 1)
+                    RsFORMAST1 = QueryExecutor.RunSqlQueryReturn(TmpQueryWhere, 1)
 
                     If RsFORMAST1.RecordCount > 0 Then
                         TmpQryCloseAmt = 0
@@ -553,10 +553,10 @@ Imports GALRAZO
                         ' Positive balances show as Cr. Zero and negative balances show as Dr, so
                         ' zero shows as "0 Dr".
                         If TmpQOpening > 0 Then     '//'Assign the bal for next op bal
-                            ArrForEachAccount(NoDecPlaces) = FormatAmount2(TmpQOpening, CompanyInfo2.CurrencyDecimalPlace) & " Cr"
+                            ArrForEachAccount(NoDecPlaces) = FormatAmount2(TmpQOpening, DefaultInfoSettings.CurrencyDecimalPlace) & " Cr"
                             NoDecPlaces = NoDecPlaces + 1
                         Else
-                            ArrForEachAccount(NoDecPlaces) = FormatAmount2(TmpQOpening * -1, CompanyInfo2.CurrencyDecimalPlace) & " Dr"
+                            ArrForEachAccount(NoDecPlaces) = FormatAmount2(TmpQOpening * -1, DefaultInfoSettings.CurrencyDecimalPlace) & " Dr"
                             NoDecPlaces = NoDecPlaces + 1
                         End If
                     End If
@@ -571,7 +571,7 @@ Imports GALRAZO
 
                     ' dr1 is never negative, so the Else branch handles only zero.
                     If TmpMterTotDrbeg > 0 Then
-                        ArrForEachAccount(NoDecPlaces) = FormatAmount2(TmpMterTotDrbeg, CompanyInfo2.CurrencyDecimalPlace)
+                        ArrForEachAccount(NoDecPlaces) = FormatAmount2(TmpMterTotDrbeg, DefaultInfoSettings.CurrencyDecimalPlace)
 
                         ' Footer cells hold formatted text that is added to again. An empty cell
                         ' is set to 0 first, because adding a number to "" throws an
@@ -579,42 +579,42 @@ Imports GALRAZO
                         If Len(Trim(Throw_Total_Footer(NoDecPlaces))) = 0 Then
                             Throw_Total_Footer(NoDecPlaces) = 0
                         End If
-                        Throw_Total_Footer(NoDecPlaces) = FormatAmount2(Throw_Total_Footer(NoDecPlaces) + TmpMterTotDrbeg, CompanyInfo2.CurrencyDecimalPlace)
+                        Throw_Total_Footer(NoDecPlaces) = FormatAmount2(Throw_Total_Footer(NoDecPlaces) + TmpMterTotDrbeg, DefaultInfoSettings.CurrencyDecimalPlace)
                         NoDecPlaces = NoDecPlaces + 1
                     Else
-                        ArrForEachAccount(NoDecPlaces) = FormatAmount2(TmpMterTotDrbeg * -1, CompanyInfo2.CurrencyDecimalPlace)
+                        ArrForEachAccount(NoDecPlaces) = FormatAmount2(TmpMterTotDrbeg * -1, DefaultInfoSettings.CurrencyDecimalPlace)
 
                         If Len(Trim(Throw_Total_Footer(NoDecPlaces))) = 0 Then
                             Throw_Total_Footer(NoDecPlaces) = 0
                         End If
-                        Throw_Total_Footer(NoDecPlaces) = FormatAmount2(Throw_Total_Footer(NoDecPlaces) + TmpMterTotDrbeg * -1, CompanyInfo2.CurrencyDecimalPlace)
+                        Throw_Total_Footer(NoDecPlaces) = FormatAmount2(Throw_Total_Footer(NoDecPlaces) + TmpMterTotDrbeg * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                         NoDecPlaces = NoDecPlaces + 1
                     End If
 
                     If TmpMterTotCrbeg > 0 Then
-                        ArrForEachAccount(NoDecPlaces) = FormatAmount2(TmpMterTotCrbeg, CompanyInfo2.CurrencyDecimalPlace)
+                        ArrForEachAccount(NoDecPlaces) = FormatAmount2(TmpMterTotCrbeg, DefaultInfoSettings.CurrencyDecimalPlace)
 
                         If Len(Trim(Throw_Total_Footer(NoDecPlaces))) = 0 Then
                             Throw_Total_Footer(NoDecPlaces) = 0
                         End If
-                        Throw_Total_Footer(NoDecPlaces) = FormatAmount2(Throw_Total_Footer(NoDecPlaces) + TmpMterTotCrbeg, CompanyInfo2.CurrencyDecimalPlace)
+                        Throw_Total_Footer(NoDecPlaces) = FormatAmount2(Throw_Total_Footer(NoDecPlaces) + TmpMterTotCrbeg, DefaultInfoSettings.CurrencyDecimalPlace)
                         NoDecPlaces = NoDecPlaces + 1
                     Else
-                        ArrForEachAccount(NoDecPlaces) = FormatAmount2(TmpMterTotCrbeg * -1, CompanyInfo2.CurrencyDecimalPlace)
+                        ArrForEachAccount(NoDecPlaces) = FormatAmount2(TmpMterTotCrbeg * -1, DefaultInfoSettings.CurrencyDecimalPlace)
 
                         If Len(Trim(Throw_Total_Footer(NoDecPlaces))) = 0 Then
                             Throw_Total_Footer(NoDecPlaces) = 0
                         End If
-                        Throw_Total_Footer(NoDecPlaces) = FormatAmount2(Throw_Total_Footer(NoDecPlaces) + TmpMterTotCrbeg * -1, CompanyInfo2.CurrencyDecimalPlace)
+                        Throw_Total_Footer(NoDecPlaces) = FormatAmount2(Throw_Total_Footer(NoDecPlaces) + TmpMterTotCrbeg * -1, DefaultInfoSettings.CurrencyDecimalPlace)
                         NoDecPlaces = NoDecPlaces + 1
                     End If
 
 
                     If TmpRunningBal > 0 Then
-                        ArrForEachAccount(NoDecPlaces) = FormatAmount2(TmpRunningBal, CompanyInfo2.CurrencyDecimalPlace) & " Cr"
+                        ArrForEachAccount(NoDecPlaces) = FormatAmount2(TmpRunningBal, DefaultInfoSettings.CurrencyDecimalPlace) & " Cr"
                         NoDecPlaces = NoDecPlaces + 1
                     Else
-                        ArrForEachAccount(NoDecPlaces) = FormatAmount2(TmpRunningBal * -1, CompanyInfo2.CurrencyDecimalPlace) & " Dr"
+                        ArrForEachAccount(NoDecPlaces) = FormatAmount2(TmpRunningBal * -1, DefaultInfoSettings.CurrencyDecimalPlace) & " Dr"
                         NoDecPlaces = NoDecPlaces + 1
                     End If
 
@@ -645,8 +645,8 @@ Imports GALRAZO
                     ArrForEachAccount(0) = ""
                     ArrForEachAccount(1) = "Total"
                     ArrForEachAccount(2) = ""
-                    ArrForEachAccount(3) = FormatAmount2(TmpDebitAmount, CompanyInfo2.CurrencyDecimalPlace)
-                    ArrForEachAccount(4) = FormatAmount2(TmpCreditAmount, CompanyInfo2.CurrencyDecimalPlace)
+                    ArrForEachAccount(3) = FormatAmount2(TmpDebitAmount, DefaultInfoSettings.CurrencyDecimalPlace)
+                    ArrForEachAccount(4) = FormatAmount2(TmpCreditAmount, DefaultInfoSettings.CurrencyDecimalPlace)
                     ArrForEachAccount(5) = ""
 
                     TmpItem = New ListViewItem(ArrForEachAccount)

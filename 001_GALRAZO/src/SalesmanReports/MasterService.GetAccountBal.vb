@@ -23,9 +23,9 @@ Partial Public Class MasterService
         Dim qrystr As String = ""
         Dim AcccountBalType As Double
         Dim ismulticurrency As Boolean
-        ismulticurrency = AppGlobals.AccountConfig.MultiCurrency
+        ismulticurrency = AppGlobals.AccountSettings.MultiCurrency
         Dim AccountCurrentBalanceTillDate As Boolean
-        AccountCurrentBalanceTillDate = AppGlobals.AccountConfig.AccountCurrentBalanceTillDate
+        AccountCurrentBalanceTillDate = AppGlobals.AccountSettings.AccountCurrentBalanceTillDate
         Dim CountryName As String
         Dim TCSRequiredInBill As Boolean = AppGlobals.TdsTcsSettings.EnableTCS
         Dim TDSRequired As Boolean = AppGlobals.TdsTcsSettings.EnableTDS
@@ -34,7 +34,7 @@ Partial Public Class MasterService
         Dim IsPartyGst As Boolean = False
         Dim IsCashParty As Boolean = False
 
-        CountryName = MasterCode2Name(AppGlobals.CompanyInfo2.Country)
+        CountryName = MasterCode2Name(AppGlobals.DefaultInfoSettings.Country)
         Dim Old_Item_val As Double = 0
         '------------------Get old Item Value if total bill amount forgroup---------
         Dim rstate As New ADODB.Recordset
@@ -43,7 +43,7 @@ Partial Public Class MasterService
         ' Old_Item_val stays 0.
         If VchCode <> 0 Then
             qrystr = "select round(sum(v8),9) as TranAmt from tran2 where mastercode1=" & MasterCode & " and vchcode=" & VchCode & ""
-            rstate = AppGlobals.QueryExecutor2.RunSqlQueryReturn(qrystr, 1)
+            rstate = AppGlobals.QueryExecutor.RunSqlQueryReturn(qrystr, 1)
             If rstate.RecordCount > 0 Then
                 ' SUM over no matching rows gives NULL rather than no row, so this check is what
                 ' keeps Old_Item_val at 0 for a voucher that has no lines for this party.
@@ -56,7 +56,7 @@ Partial Public Class MasterService
         ' If the party row is missing, AcccountBalType stays 0 and IsCashParty stays False. The
         ' account is then treated as single-currency, non-cash, with an empty tax number.
         qrystr = "SELECT B6,t10,t12,defgrp FROM master1 where code= " & MasterCode & ""
-        rstate = AppGlobals.QueryExecutor2.RunSqlQueryReturn(qrystr, 1)
+        rstate = AppGlobals.QueryExecutor.RunSqlQueryReturn(qrystr, 1)
         If rstate.RecordCount > 0 Then
             If rstate("B6").Value = 0 Then
                 AcccountBalType = 0
@@ -125,7 +125,7 @@ Partial Public Class MasterService
                 qrystr = "   select top 1 date,sum(balamt2) as AccBalance from TB_AccountLedger where mastercode1=" & MasterCode & " and  [date] < " & SqlFormatter.FormatDate(Format(DateAdd(DateInterval.Year, 1, booksdate), "dd-MMM-yyyy"), 0, False) & " group by date  order by date desc"
             End If
         End If
-        rstate = AppGlobals.QueryExecutor2.RunSqlQueryReturn(qrystr, 1)
+        rstate = AppGlobals.QueryExecutor.RunSqlQueryReturn(qrystr, 1)
         If rstate.RecordCount > 0 Then
             If Not IsDBNull(rstate("AccBalance").Value) Then
                 ' Negative means Dr and positive means Cr in the text below. For example, a latest

@@ -73,7 +73,7 @@ Partial Public Class PrintFuntions
             ' If TMPSRNO is left at its default of 0, only a queue row whose SrNo is 0 can match.
             TmpStr = "select ItemCode from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Rs = New Recordset
-            Rs = QueryExecutor2.RunTmpSqlQueryReturn(TmpStr, 1)
+            Rs = QueryExecutor.RunTmpSqlQueryReturn(TmpStr, 1)
 
             ' If no queue row matches or its ItemCode is null, TmpITEMCODE stays 0. master1 is
             ' then queried for code 0, so the result is empty unless such a row exists.
@@ -127,7 +127,7 @@ Partial Public Class PrintFuntions
             TmpITEMCODE = 0
             TmpStr = "select ItemCode from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Rs = New Recordset
-            Rs = QueryExecutor2.RunTmpSqlQueryReturn(TmpStr, 1)
+            Rs = QueryExecutor.RunTmpSqlQueryReturn(TmpStr, 1)
 
             If Rs.RecordCount > 0 Then
                 If Not IsDBNull(Rs.Fields("ItemCode").Value) Then
@@ -171,7 +171,7 @@ Partial Public Class PrintFuntions
             TmpITEMCODE = 0
             TmpStr = "select ItemCode from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Rs = New Recordset
-            Rs = QueryExecutor2.RunTmpSqlQueryReturn(TmpStr, 1)
+            Rs = QueryExecutor.RunTmpSqlQueryReturn(TmpStr, 1)
 
             If Rs.RecordCount > 0 Then
                 If Not IsDBNull(Rs.Fields("ItemCode").Value) Then
@@ -213,7 +213,7 @@ Partial Public Class PrintFuntions
             TmpITEMCODE = 0
             TmpStr = "select ItemCode from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Rs = New Recordset
-            Rs = QueryExecutor2.RunTmpSqlQueryReturn(TmpStr, 1)
+            Rs = QueryExecutor.RunTmpSqlQueryReturn(TmpStr, 1)
 
             If Rs.RecordCount > 0 Then
                 If Not IsDBNull(Rs.Fields("ItemCode").Value) Then
@@ -254,7 +254,7 @@ Partial Public Class PrintFuntions
             TmpITEMCODE = 0
             TmpStr = "select ItemCode from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Rs = New Recordset
-            Rs = QueryExecutor2.RunTmpSqlQueryReturn(TmpStr, 1)
+            Rs = QueryExecutor.RunTmpSqlQueryReturn(TmpStr, 1)
 
             If Rs.RecordCount > 0 Then
                 If Not IsDBNull(Rs.Fields("ItemCode").Value) Then
@@ -295,7 +295,7 @@ Partial Public Class PrintFuntions
             TmpITEMCODE = 0
             TmpStr = "select ItemCode from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Rs = New Recordset
-            Rs = QueryExecutor2.RunTmpSqlQueryReturn(TmpStr, 1)
+            Rs = QueryExecutor.RunTmpSqlQueryReturn(TmpStr, 1)
 
             If Rs.RecordCount > 0 Then
                 If Not IsDBNull(Rs.Fields("ItemCode").Value) Then
@@ -336,7 +336,7 @@ Partial Public Class PrintFuntions
             TmpITEMCODE = 0
             TmpStr = "select ItemCode from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Rs = New Recordset
-            Rs = QueryExecutor2.RunTmpSqlQueryReturn(TmpStr, 1)
+            Rs = QueryExecutor.RunTmpSqlQueryReturn(TmpStr, 1)
 
             If Rs.RecordCount > 0 Then
                 If Not IsDBNull(Rs.Fields("ItemCode").Value) Then
@@ -377,7 +377,7 @@ Partial Public Class PrintFuntions
             TmpITEMCODE = 0
             TmpStr = "select ItemCode from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Rs = New Recordset
-            Rs = QueryExecutor2.RunTmpSqlQueryReturn(TmpStr, 1)
+            Rs = QueryExecutor.RunTmpSqlQueryReturn(TmpStr, 1)
 
             If Rs.RecordCount > 0 Then
                 If Not IsDBNull(Rs.Fields("ItemCode").Value) Then
@@ -418,7 +418,7 @@ Partial Public Class PrintFuntions
             TmpITEMCODE = 0
             TmpStr = "select ItemCode from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Rs = New Recordset
-            Rs = QueryExecutor2.RunTmpSqlQueryReturn(TmpStr, 1)
+            Rs = QueryExecutor.RunTmpSqlQueryReturn(TmpStr, 1)
 
             If Rs.RecordCount > 0 Then
                 If Not IsDBNull(Rs.Fields("ItemCode").Value) Then
@@ -462,7 +462,7 @@ Partial Public Class PrintFuntions
             TmpITEMCODE = 0
             TmpStr = "select ItemCode from BulkUBCPrint where SrNo=" & TMPSRNO & ""
             Rs = New Recordset
-            Rs = QueryExecutor2.RunTmpSqlQueryReturn(TmpStr, 1)
+            Rs = QueryExecutor.RunTmpSqlQueryReturn(TmpStr, 1)
 
             If Rs.RecordCount > 0 Then
                 If Not IsDBNull(Rs.Fields("ItemCode").Value) Then
