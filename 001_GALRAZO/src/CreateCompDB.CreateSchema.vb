@@ -177,7 +177,7 @@ Partial Public Class CreateCompDB
             ExecuteOnConnection(strSqlQuery, 1)
         End If
 
-        ' This statement runs through AppGlobals.QueryExecutor2 rather than ExecuteOnConnection,
+        ' This statement runs through AppGlobals.QueryExecutor rather than ExecuteOnConnection,
         ' so whatever ExecuteOnConnection does around a statement does not apply here.
         ' TB_CustomColumns declares no defaults, so omitted columns are NULL.
         AppGlobals.QueryExecutor.RunSqlQueryExecute("  Create Table TB_CustomColumns ([RepID] Varchar(40),[FormatName] Varchar(40),[C1] Varchar(40),[C2] Varchar(40),[C3] Varchar(40),[C4] Varchar(40),[C5] Varchar(40),[D1] Float,[D2] Float,[D3] Float,[D4] Float,[D5] Float,[D6] Float,[D7] Float,[D8] Float,[D9] Float,[D10] Float  )", 1, 0, "", False, False)
