@@ -193,10 +193,19 @@ Public Class TrialBalanceAndLedgerTests
         Assert.Equal("Shyam and Sons|700.00 Cr.|6,146.00|19,240.00|13,794.00 Cr.", RowOf(List, "Shyam and Sons"))
         Assert.Equal(3, List.Items.Count)
 
-        ' The older form signs the balances: debit below zero.
+        ' The older form signs the balances: debit below zero. The balance difference is the
+        ' signed closing; its total, 200 + 2378 Dr less 13794 Cr, is the group's 11216 Cr.
         List = Run("LoadDetailed_alpha_trial_old", 0, "GROUP", 1, "Local Debtors", 3, #6/1/2024#, 4, #6/30/2024#, 5, "name", 6, "ALL", 11, "Closing Balance", 12, "Y")
-        Assert.Equal("Ram Traders|-1,500.00|5,700.00|4,822.00|-2,378.00|", RowOf(List, "Ram Traders"))
-        Assert.Equal("12,846.00|24,862.00", Totals(2, 2))
+        Assert.Equal("Ram Traders|-1,500.00|5,700.00|4,822.00|-2,378.00|-2,378.00", RowOf(List, "Ram Traders"))
+        Assert.Equal("12,846.00|24,862.00|11,216.00|11,216.00", Totals(2, 4))
+        ' Split into Dr and Cr, each closing stands in its own column alone, whichever accounts
+        ' are listed (all three moved in June).
+        For Each Shown As String In {"ALL", "MOVED ONLY", "MOVED/CLOSING BAL"}
+            List = Run("LoadDetailed_alpha_trial_old", 0, "GROUP", 1, "Local Debtors", 3, #6/1/2024#, 4, #6/30/2024#, 5, "name", 6, Shown, 7, "Y", 11, "Closing Balance", 12, "Y")
+            Assert.Equal("Ram Traders|1,500.00||5,700.00|4,822.00|2,378.00||-2,378.00", RowOf(List, "Ram Traders"))
+            Assert.Equal("Shyam and Sons||700.00|6,146.00|19,240.00||13,794.00|13,794.00", RowOf(List, "Shyam and Sons"))
+            Assert.Equal("2,578.00|13,794.00|11,216.00", Totals(5, 3))
+        Next
     End Sub
 
     <Fact>
@@ -225,6 +234,9 @@ Public Class TrialBalanceAndLedgerTests
         Assert.Equal("Trial Balance (Grouped Detailed)", Labels("LableHading").Text)
         Assert.Equal("Sundry Debtors|800.00 Dr|12,846.00|24,862.00|11,216.00 Cr", RowOf(List, "Sundry Debtors"))
         Assert.Equal("Bank Accounts|10,000.00 Dr|0.00|20,500.00|10,500.00 Cr", RowOf(List, "Bank Accounts"))
+        ' Opened on a group, the accounts directly under it, each once.
+        List = Run("LoadDetailed_Grp_trial", 0, "Date-Wise", 2, #6/1/2024#, 4, #6/30/2024#, 5, "Only Primary Group", 7, "Local Debtors", "Kind", "Y")
+        Assert.Equal({"Hari Stores|Acc|0.00|1,000.00|800.00|200.00 Dr", "Ram Traders|Acc|1,500.00 Dr|5,700.00|4,822.00|2,378.00 Dr", "Shyam and Sons|Acc|700.00 Cr|6,146.00|19,240.00|13,794.00 Cr"}, Rows(List))
 
         List = Run("LoadDetailed_Grp_trial_old", 0, "Date-Wise", 2, #6/1/2024#, 4, #6/30/2024#, 5, "Only Primary Group", 6, "N")
         Assert.Equal("Sundry Debtors|800.00 Dr|12,846.00|24,862.00|11,216.00 Cr", RowOf(List, "Sundry Debtors"))
@@ -1013,6 +1025,43 @@ Public Class AssetSaleTests
             DatabaseHandles.CompanyConnection.Execute("UPDATE CompanyInfo SET CurrFormat = '##,##,##0.00'")
             AppGlobals.LoadCompanySettings()
         End Try
+    End Sub
+End Class
+
+''' <summary>
+''' TrialBalanceCompany of its own, plus journal J/8 adding 2000.25 of Machinery paid from City Bank
+''' on 20-Aug-2024, journal J/9 adding 3000 more on 15-Dec-2024, and sales vouchers SV/1 and SV/2
+''' selling 1000 and 500.50 of it for cash on 10-Nov-2024 and 15-Jan-2025.
+''' </summary>
+Public Class AssetSalesVoucherTests
+    Implements IClassFixture(Of TrialBalanceCompany), IDisposable
+
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly Runner As New ReportRunner(LabelsOnly:=True, Kind:="")
+
+    Public Sub New(ByVal Fixture As TrialBalanceCompany)
+        Dim Co As MastersFixture.MastersCompany = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+        If Not Co.Code.ContainsKey("SV/1") Then
+            Co.Code("J/8") = VoucherFixture.SaveAcc(Co, JOURNAL, "J/8", #8/20/2024#, {New Object() {Co.Code("Machinery"), -2000.25}, New Object() {Co.Code("City Bank"), 2000.25}}, Nothing)
+            Co.Code("J/9") = VoucherFixture.SaveAcc(Co, JOURNAL, "J/9", #12/15/2024#, {New Object() {Co.Code("Machinery"), -3000.0}, New Object() {Co.Code("City Bank"), 3000.0}}, Nothing)
+            Co.Code("SV/1") = VoucherFixture.SaveAcc(Co, SALE, "SV/1", #11/10/2024#, {New Object() {Co.Code("Cash"), -1000.0}, New Object() {Co.Code("Machinery"), 1000.0}}, Nothing)
+            Co.Code("SV/2") = VoucherFixture.SaveAcc(Co, SALE, "SV/2", #1/15/2025#, {New Object() {Co.Code("Cash"), -500.5}, New Object() {Co.Code("Machinery"), 500.5}}, Nothing)
+        End If
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub DepreciationChartSellsOnceAndKeepsThePaise()
+        ' First half (to day 180): 20000 of June and the 2000.25 of 20 August; second half: the
+        ' 3000 of 15 December. Both sales, 1500.50, come off the balance once (123499.75) and off
+        ' the full-rate part once: 15% of 120499.75 and 7.5% of 3000 give 18299.96.
+        Dim List As Windows.Forms.ListView = Runner.Run("AccRepModule", "loadDepreciationReport2", 1, #4/1/2024#, 2, #3/31/2025#, 3, "Depreciation", 4, "Not Reqd")
+        Assert.Equal("1|Machinery|1,00,000.00|22,000.25|3,000.00|1,500.50|1,23,499.75|15.00 %|18,299.96|1,05,199.79", Row(List, 0))
+        Assert.Equal("1,500.50", Runner.Footer(5))
     End Sub
 End Class
 

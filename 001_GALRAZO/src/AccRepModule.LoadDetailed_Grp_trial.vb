@@ -74,7 +74,7 @@ Partial Public Class AccRepModule
                 Selectgrp1 = " select m1.code,parentgrp,m1.mastertype, name from master1 as m1 " & _
                                             " left join master2 on  master2.code = m1.code where m1.mastertype " & Mastertypeflt & _
                                             "  and master2.v16 =0  and parentgrp = " & MasterData.MasterName2Code(ReportFilters(7), 1, 0) & _
-                                            "  order by mastertype,name"
+                                            "  order by m1.mastertype,name"
             Else
                 If ReportFilters(5) = "Only Primary Group" Then
                     ' Only top-level groups, which are those with parentgrp 0.

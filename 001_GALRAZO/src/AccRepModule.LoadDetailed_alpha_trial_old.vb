@@ -555,6 +555,9 @@ Partial Public Class AccRepModule
                             TempArr(ColCounter + 1) = NumberToWords.FormatAmount(ClosingBalance, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(ColCounter + 1))) = 0 Then Throw_Total_Footer(ColCounter + 1) = 0
                             Throw_Total_Footer(ColCounter + 1) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(ColCounter + 1)) + CDbl(ClosingBalance), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+                            ColCounter = ColCounter + 1
+                        Else
+                            ColCounter = ColCounter + 1
                         End If
                     Else
                         TempArr(ColCounter) = NumberToWords.FormatAmount(ClosingBalance, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
@@ -562,6 +565,9 @@ Partial Public Class AccRepModule
                         Throw_Total_Footer(ColCounter) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(ColCounter)) + CDbl(ClosingBalance), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     End If
 
+                    ' ColCounter sits on the last closing column, so one more step is the Balance
+                    ' Difference column, which takes the signed closing balance.
+                    ColCounter = ColCounter + 1
                     TempArr(ColCounter) = NumberToWords.FormatAmount(ClosingBalance, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(ColCounter))) = 0 Then Throw_Total_Footer(ColCounter) = 0
                     Throw_Total_Footer(ColCounter) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(ColCounter)) + CDbl(ClosingBalance), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
@@ -644,6 +650,9 @@ Partial Public Class AccRepModule
                                 TempArr(ColCounter + 1) = NumberToWords.FormatAmount(ClosingBalance, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(ColCounter + 1))) = 0 Then Throw_Total_Footer(ColCounter + 1) = 0
                                 Throw_Total_Footer(ColCounter + 1) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(ColCounter + 1)) + CDbl(ClosingBalance), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+                                ColCounter = ColCounter + 1
+                            Else
+                                ColCounter = ColCounter + 1
                             End If
                         Else
                             TempArr(ColCounter) = NumberToWords.FormatAmount(ClosingBalance, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
@@ -651,6 +660,7 @@ Partial Public Class AccRepModule
                             Throw_Total_Footer(ColCounter) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(ColCounter)) + CDbl(ClosingBalance), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         End If
 
+                        ColCounter = ColCounter + 1
                         TempArr(ColCounter) = NumberToWords.FormatAmount(ClosingBalance, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(ColCounter))) = 0 Then Throw_Total_Footer(ColCounter) = 0
                         Throw_Total_Footer(ColCounter) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(ColCounter)) + CDbl(ClosingBalance), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
@@ -685,7 +695,7 @@ Partial Public Class AccRepModule
                             If OpeingBalance < 0 Then
                                 TempArr(ColCounter) = NumberToWords.FormatAmount(OpeingBalance * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(ColCounter))) = 0 Then Throw_Total_Footer(ColCounter) = 0
-                                Throw_Total_Footer(ColCounter) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(ColCounter)) + CDbl(OpeingBalance * -1), 2)
+                                Throw_Total_Footer(ColCounter) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(ColCounter)) + CDbl(OpeingBalance * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 ColCounter = ColCounter + 1
                             ElseIf OpeingBalance > 0 Then
                                 TempArr(ColCounter + 1) = NumberToWords.FormatAmount(OpeingBalance, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
@@ -728,6 +738,9 @@ Partial Public Class AccRepModule
                                 TempArr(ColCounter + 1) = NumberToWords.FormatAmount(ClosingBalance, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(ColCounter + 1))) = 0 Then Throw_Total_Footer(ColCounter + 1) = 0
                                 Throw_Total_Footer(ColCounter + 1) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(ColCounter + 1)) + CDbl(ClosingBalance), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+                                ColCounter = ColCounter + 1
+                            Else
+                                ColCounter = ColCounter + 1
                             End If
                         Else
                             TempArr(ColCounter) = NumberToWords.FormatAmount(ClosingBalance, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
@@ -735,6 +748,7 @@ Partial Public Class AccRepModule
                             Throw_Total_Footer(ColCounter) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(ColCounter)) + CDbl(ClosingBalance), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         End If
 
+                        ColCounter = ColCounter + 1
                         TempArr(ColCounter) = NumberToWords.FormatAmount(ClosingBalance, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(ColCounter))) = 0 Then Throw_Total_Footer(ColCounter) = 0
                         Throw_Total_Footer(ColCounter) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(ColCounter)) + CDbl(ClosingBalance), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)

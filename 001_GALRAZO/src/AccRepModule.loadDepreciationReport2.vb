@@ -26,9 +26,8 @@ Partial Public Class AccRepModule
             Dim openingamt As Double
             Dim YearCnt As Integer
             Dim gorder2 As Date
-            ' These accumulators are Integer, so each sum is rounded to a whole number when it is
-            ' stored.
-            Dim totaddbefore180, totaddafter180 As Integer
+            ' These accumulators are Double, so each sum keeps its fraction.
+            Dim totaddbefore180, totaddafter180 As Double
 
             LableHading.Text = "Depreciation Chart as per IT Act"
 
@@ -116,12 +115,10 @@ Partial Public Class AccRepModule
                     ' ones count as second half.
                     YearCnt = DateDiff(DateInterval.Day, gorder2, CDate(RsVouchers.Fields("dated").Value))
 
-                    ' A later type-9 voucher replaces the earlier sales amount rather than adding
-                    ' to it.
+                    ' Each type-9 voucher adds to the sales amount and is no addition.
                     If RsVouchers.Fields("VchType").Value = 9 Then
-                        singleitem = RsVouchers.Fields("opb").Value
-                    End If
-                    If YearCnt <= 180 Then
+                        singleitem = singleitem + RsVouchers.Fields("opb").Value
+                    ElseIf YearCnt <= 180 Then
                         totaddbefore180 = totaddbefore180 + RsVouchers.Fields("opb").Value
                     Else
                         totaddafter180 = totaddafter180 + RsVouchers.Fields("opb").Value
@@ -153,7 +150,7 @@ Partial Public Class AccRepModule
                 Throw_Total_Footer(4) = NumberToWords.FormatAmount((Throw_Total_Footer(4) + (totaddafter180 * -1)), 2)
                 col_name(5) = NumberToWords.FormatAmount(singleitem, 2)
                 If Len(Trim(Throw_Total_Footer(5))) = 0 Then Throw_Total_Footer(5) = 0
-                Throw_Total_Footer(5) = NumberToWords.FormatAmount((Throw_Total_Footer(5) + (singleitem * -1)), 2)
+                Throw_Total_Footer(5) = NumberToWords.FormatAmount((Throw_Total_Footer(5) + singleitem), 2)
                 ' Balance is opening plus both additions minus sales, e.g. 1000 + 200 + 100 - 50 =
                 ' 1250.
                 tmpdep = ((rs.Fields("opb").Value * -1) + (totaddbefore180 * -1) + (totaddafter180 * -1) - singleitem)
@@ -166,9 +163,9 @@ Partial Public Class AccRepModule
                 ' sales, e.g. 1150 at 15% gives 172.5.
                 b = (((((rs.Fields("opb").Value * -1) + (totaddbefore180 * -1)) - singleitem) * (rs.Fields("v26").Value / 100)))
 
-                ' Rate v27 applies to second-half additions, less sales, e.g. 50 at 7.5% gives
-                ' 3.75, so b + k = 176.25.
-                k = (((((totaddafter180 * -1) - singleitem)) * rs.Fields("v27").Value) / 100)
+                ' Rate v27 applies to second-half additions, the sales being taken off above,
+                ' e.g. 100 at 7.5% gives 7.5, so b + k = 180.
+                k = (((totaddafter180 * -1) * rs.Fields("v27").Value) / 100)
 
                 ' Any other mode leaves the depreciation cell empty and its total unchanged.
                 If ReportFilters.Item(4) = "Not Reqd" Then
