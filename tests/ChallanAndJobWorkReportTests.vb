@@ -219,12 +219,14 @@ Public Class ChallanAndJobWorkReportTests
         List = Run("ChallanRepModule", "loadNonReturnableMaterialRcv", 0, "ALL", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Y", 8, "Y")
         Assert.Equal("22-06-2024|NGR/1|Shyam and Sons|||Trouser|Main Store|1|Pcs|800.00|800.00", Row(List, 0))
 
-        ' The summaries take every issue and receipt challan of the party and item.
+        ' The summaries take only the NRGP challans of the party and item, as their drill-down
+        ' does: NG/1 issued 1 Shirt at 450 to Ram Traders, NGR/1 received 1 Trouser at 800 from
+        ' Shyam and Sons; the parties' delivery notes, rent and job challans stay out.
         List = Run("ChallanRepModule", "LoadNRGPsummaryDeliver", 0, "ALL", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Y")
-        Assert.Equal("Ram Traders|Shirt|Pcs|11.00|4,350.00|1.00|100.00|10.00|", RowOf(List, "Ram Traders"))
-        Assert.Equal("Shyam and Sons|Trouser|Pcs|2.00|100.00|14.00|5,170.00||12.00", RowOf(List, "Shyam and Sons"))
+        Assert.Equal("Ram Traders|Shirt|Pcs|1.00|450.00|||1.00|", RowOf(List, "Ram Traders"))
+        Assert.Equal("Shyam and Sons|Trouser|Pcs|||1.00|800.00||1.00", RowOf(List, "Shyam and Sons"))
         List = Run("ChallanRepModule", "LoadNRGPsummaryIssue", 0, "ALL", 3, "--All Series--", 4, F, 5, T, 6, "Name")
-        Assert.Equal("Shyam and Sons|Trouser|Pcs|1.00|800.00|2.00|100.00|-1.00", Row(List, 0))
+        Assert.Equal("Shyam and Sons|Trouser|Pcs|1.00|800.00|||1.00", Row(List, 0))
         List = Run("ChallanRepModule", "loadNRGPSummary_onEnter", 1, "Shirt", 2, "Ram Traders", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Y")
         Assert.Equal("14-06-2024|NG/1|Ram Traders|Shirt|Main Store|Pcs|1.00|450.00|||1.00|", Row(List, 0))
     End Sub
@@ -1201,7 +1203,8 @@ End Class
 
 ''' <summary>
 ''' Challan reports on ChallanCompany: a company with six item parameters, the job worker's
-''' ledger from a date after his issue and return, and lines kept without a material centre.
+''' ledger from a date after his issue and return, lines kept without a material centre, rent
+''' reports of an account category or one party, and party-wise rent in by unit.
 ''' </summary>
 Public Class ChallanMendsTests
     Implements IClassFixture(Of ChallanCompany)
@@ -1224,6 +1227,47 @@ Public Class ChallanMendsTests
             Assert.Equal("11-06-2024|MRN/2|Shyam and Sons|Shirt|Main Store|||||||6.00|5.00|1.00|Pcs|2,700.00|2,700.00", Row(List, 0))
         Finally
             AppGlobals.InventorySettings = Inv
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub RentReportsOfAnAccountCategoryOrOnePartyListOnlyItsChallans()
+        ' Category Renters holds Ram Traders (RO/1 rents 2 Shirt at 100 out, RR/1 brings 1 back),
+        ' Lenders holds Shyam and Sons (RI/1 rents 5 Trouser at 50 in, RRI/1 sends 2 back); up to
+        ' 22-Jun, before the lines of 23-Jun.
+        Dim Co As MastersFixture.MastersCompany = Fixture.Co, T2 As Date = #6/22/2024#
+        For Each C As String() In {New String() {"Renters", "Ram Traders"}, New String() {"Lenders", "Shyam and Sons"}}
+            Assert.Equal("Saved", Co.Config.SetGeneralMaster(New MasterConfig.udtMasterGeneral With {.Name = C(0), .PrintName = C(0), .MasterType = MasterConfig.eMasterType.AccountCategory}, "Admin"))
+            DatabaseHandles.Connection2.Execute("INSERT INTO MasterCategory (MasterCode, SNo, CateCode) VALUES (" & Co.Code(C(1)) & ", 1, " & Co.Config.AfterSaveMasterCode & ")")
+        Next
+        Assert.Equal({"12-06-2024|RO/1|Ram Traders|Shirt|Main Store|2.00|1.00|1.00|Pcs|100.00|200.00"}, Rows(Runner.Run("ChallanRepModule", "loadDeliveryRentOut", 0, "CATEGORY", 2, "Renters", 3, "--All Series--", 4, F, 5, T2, 6, "Name", 7, "Y", 8, "Y", 9, "N")))
+        Assert.Equal("Account Category : Renters", Runner.Labels("Lbl_Header2").Text)
+        Assert.Empty(Rows(Runner.Run("ChallanRepModule", "loadDeliveryRentOut", 0, "CATEGORY", 2, "Lenders", 3, "--All Series--", 4, F, 5, T2, 6, "Name", 7, "Y", 8, "Y", 9, "N")))
+        Assert.Equal({"Ram Traders|1.00"}, Rows(Runner.Run("ChallanRepModule", "loadDeliveryRentOutParty", 0, "CATEGORY", 2, "Renters", 3, F, 4, T2, 5, "Name", 6, "N", 7, "N")))
+        Assert.Empty(Rows(Runner.Run("ChallanRepModule", "loadDeliveryRentOutParty", 0, "CATEGORY", 2, "Lenders", 3, F, 4, T2, 5, "Name", 6, "N", 7, "N")))
+        Assert.Equal({"13-06-2024|RI/1|Shyam and Sons|Trouser|Main Store|5.00|2.00|3.00|Pcs|50.00|250.00"}, Rows(Runner.Run("ChallanRepModule", "loadDeliveryRentIn", 0, "CATEGORY", 2, "Lenders", 3, "--All Series--", 4, F, 5, T2, 6, "Name", 7, "Y", 8, "Y", 9, "N")))
+        Assert.Empty(Rows(Runner.Run("ChallanRepModule", "loadDeliveryRentIn", 0, "CATEGORY", 2, "Renters", 3, "--All Series--", 4, F, 5, T2, 6, "Name", 7, "Y", 8, "Y", 9, "N")))
+        ' The party-wise rent in of a category or of one party.
+        Assert.Equal({"Shyam and Sons|3.00"}, Rows(Runner.Run("ChallanRepModule", "loadDeliveryRentInParty", 0, "CATEGORY", 2, "Lenders", 3, F, 4, T2, 5, "Name", 6, "N", 7, "N", 9, "All")))
+        Assert.Empty(Rows(Runner.Run("ChallanRepModule", "loadDeliveryRentInParty", 0, "CATEGORY", 2, "Renters", 3, F, 4, T2, 5, "Name", 6, "N", 7, "N", 9, "All")))
+        Assert.Equal({"Shyam and Sons|3.00"}, Rows(Runner.Run("ChallanRepModule", "loadDeliveryRentInParty", 0, "ONE", 2, "Shyam and Sons", 3, F, 4, T2, 5, "Name", 6, "N", 7, "N", 9, "All")))
+        Assert.Empty(Rows(Runner.Run("ChallanRepModule", "loadDeliveryRentInParty", 0, "ONE", 2, "Ram Traders", 3, F, 4, T2, 5, "Name", 6, "N", 7, "N", 9, "All")))
+    End Sub
+
+    <Fact>
+    Public Sub PartyWiseRentInShowsThePendingOfTheChosenUnit()
+        ' RI/1's 5 Trouser are 0.5 in the alternate and 20 in the sub quantity, RRI/1's 2 back are
+        ' 0.2 and 8: pending 3 Pcs, 0.3 and 12 Box (Trouser has no sub unit of its own, so the item
+        ' keeps its alternate unit, Box, as its sub unit too).
+        DatabaseHandles.Connection2.Execute("UPDATE VchItemRef SET AltQty = MainQty / 10, SubQty = MainQty * 4 WHERE RefCode = 51")
+        Try
+            Dim T2 As Date = #6/22/2024#
+            For Each U As String() In {New String() {"Main", "Shyam and Sons|Trouser|3.00|Pcs", "3.00"}, New String() {"Alternate", "Shyam and Sons|Trouser|0.30|Box", "0.30"}, New String() {"Sub", "Shyam and Sons|Trouser|12.00|Box", "12.00"}}
+                Assert.Equal({U(1)}, Rows(Runner.Run("ChallanRepModule", "loadDeliveryRentInParty", 0, "ALL", 3, F, 4, T2, 5, "Name", 6, "N", 7, "Y", 8, "N", 9, U(0))))
+                Assert.Equal(U(2), Runner.Footer(2))
+            Next
+        Finally
+            DatabaseHandles.Connection2.Execute("UPDATE VchItemRef SET AltQty = 0, SubQty = 0 WHERE RefCode = 51")
         End Try
     End Sub
 

@@ -1184,7 +1184,10 @@ Public Class JobNoUnitCompany
     End Sub
 End Class
 
-''' <summary>The job work statement (FG) and its drill-down of job JW-3 on JobNoUnitCompany.</summary>
+''' <summary>
+''' The job work statement (FG) and its drill-down of job JW-3 on JobNoUnitCompany, and the
+''' statement with twelve item parameters.
+''' </summary>
 Public Class JobNoUnitTests
     Inherits OutstandingReportBase
     Implements IClassFixture(Of JobNoUnitCompany)
@@ -1208,6 +1211,23 @@ Public Class JobNoUnitTests
         Assert.Equal("19-06-2024|JW-3||Ram Traders|Shirt||12.00|6.00|6.00|JW-3", RowOf(List, "19-06-2024"))
         List = Run("Loadjob_work_statementfg2", 0, "Ram Traders", 1, "Shirt", 2, "01-06-2024", 3, "30-06-2024", 4, "N", 5, "Y", 6, "Y", 7, "JW-3", 8, "N", 9, "Both", 10, "Both")
         Assert.Equal({"19-06-2024|DN/1 ; |Ram Traders|Shirt||12.00|0.00|0.00|JW-3", "20-06-2024|MR/1 ; |Ram Traders|Shirt||0.00|6.00|6.00|JW-3"}, Rows(List))
+    End Sub
+
+    <Fact>
+    Public Sub JobWithTwelveParametersListsEachLinesOwnValues()
+        ' With twelve parameters, JW-1's line (DN/1, line 1) has Navy as its twelfth and JW-3's
+        ' line (DN/1, line 2) has none: JW-3's row shows twelve blank parameters and its own figures.
+        DatabaseHandles.Connection2.Execute("UPDATE ParameterConfig SET NumberOfParameter = 12, P12 = 'Shade' WHERE ItemGrpCode = -1")
+        DatabaseHandles.Connection2.Execute("INSERT INTO FGParameterDetails (Vchcode, Vchtype, ItemSrno, Para12) SELECT VchCode, 11, 1, 'Navy' FROM Tran1 WHERE VchNo = 'DN/1'")
+        Try
+            Dim List As Windows.Forms.ListView = Run("Loadjob_work_statementfg", 0, "ALL", 3, "ALL", 6, F, 7, T, 9, "Y", 10, "Y", 11, "Y", 12, "N", 13, "Both")
+            Assert.Equal("P12(Shade)", List.Columns(16).Text)
+            Assert.Equal("Navy", List.Items(0).SubItems(16).Text)
+            Assert.Equal("19-06-2024|JW-3||Ram Traders|Shirt||||||||||||||1.00|0.50|0.50|JW-3", RowOf(List, "19-06-2024"))
+        Finally
+            DatabaseHandles.Connection2.Execute("DELETE FROM FGParameterDetails WHERE Para12 = 'Navy'")
+            DatabaseHandles.Connection2.Execute("UPDATE ParameterConfig SET NumberOfParameter = 0, P12 = NULL WHERE ItemGrpCode = -1")
+        End Try
     End Sub
 End Class
 

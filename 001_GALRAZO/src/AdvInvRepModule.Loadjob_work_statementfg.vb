@@ -286,6 +286,13 @@ Partial Public Class AdvInvRepModule
                 Sqlstring += "  (select para3 from FGParameterDetails as g where g.vchcode=TrackFinishGoods.vchcode and g.ItemSrno=TrackFinishGoods.srno and g.vchtype=TrackFinishGoods.vchtype) as parameter3,"
                 Sqlstring += "  (select para4 from FGParameterDetails as g where g.vchcode=TrackFinishGoods.vchcode and g.ItemSrno=TrackFinishGoods.srno and g.vchtype=TrackFinishGoods.vchtype) as parameter4,"
                 Sqlstring += "   (select para5 from FGParameterDetails as g where g.vchcode=TrackFinishGoods.vchcode and g.ItemSrno=TrackFinishGoods.srno and g.vchtype=TrackFinishGoods.vchtype) as parameter5,"
+                Sqlstring += "  (select para6 from FGParameterDetails as g where g.vchcode=TrackFinishGoods.vchcode and g.ItemSrno=TrackFinishGoods.srno and g.vchtype=TrackFinishGoods.vchtype) as parameter6,"
+                Sqlstring += "  (select para7 from FGParameterDetails as g where g.vchcode=TrackFinishGoods.vchcode and g.ItemSrno=TrackFinishGoods.srno and g.vchtype=TrackFinishGoods.vchtype) as parameter7,"
+                Sqlstring += "  (select para8 from FGParameterDetails as g where g.vchcode=TrackFinishGoods.vchcode and g.ItemSrno=TrackFinishGoods.srno and g.vchtype=TrackFinishGoods.vchtype) as parameter8,"
+                Sqlstring += "  (select para9 from FGParameterDetails as g where g.vchcode=TrackFinishGoods.vchcode and g.ItemSrno=TrackFinishGoods.srno and g.vchtype=TrackFinishGoods.vchtype) as parameter9,"
+                Sqlstring += "  (select para10 from FGParameterDetails as g where g.vchcode=TrackFinishGoods.vchcode and g.ItemSrno=TrackFinishGoods.srno and g.vchtype=TrackFinishGoods.vchtype) as parameter10,"
+                Sqlstring += "  (select para11 from FGParameterDetails as g where g.vchcode=TrackFinishGoods.vchcode and g.ItemSrno=TrackFinishGoods.srno and g.vchtype=TrackFinishGoods.vchtype) as parameter11,"
+                Sqlstring += "  (select para12 from FGParameterDetails as g where g.vchcode=TrackFinishGoods.vchcode and g.ItemSrno=TrackFinishGoods.srno and g.vchtype=TrackFinishGoods.vchtype) as parameter12,"
                 ' This layout does not display clear_qty; the cleared column comes from the
                 ' subtraction at 730.
                 Sqlstring += "  (select sum(t.v3) from TrackFinishGoods as t where t.vchtype=4 and t.method=2 and "
@@ -375,9 +382,8 @@ Partial Public Class AdvInvRepModule
                     PrgressBar.Value = (ReportRowNo / myRecordset.RecordCount) * 100
                     ReportRowNo = ReportRowNo + 1
 
-                    ' Only slots 0–15 are blanked per row. With many parameter columns, the unit,
-                    ' quantity and tracking slots sit above 15. Any of them a row leaves unset
-                    ' keeps the previous row's text.
+                    ' Slots 0–21, the widest layout, are blanked per row, so a value a row leaves
+                    ' unset shows blank rather than the previous row's text.
                     Fields(0) = ""
                     Fields(1) = ""
                     Fields(2) = ""
@@ -394,6 +400,12 @@ Partial Public Class AdvInvRepModule
                     Fields(13) = ""
                     Fields(14) = ""
                     Fields(15) = ""
+                    Fields(16) = ""
+                    Fields(17) = ""
+                    Fields(18) = ""
+                    Fields(19) = ""
+                    Fields(20) = ""
+                    Fields(21) = ""
 
 
                     j = 0

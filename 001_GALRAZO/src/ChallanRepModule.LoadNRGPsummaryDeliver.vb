@@ -63,11 +63,11 @@ Partial Public Class ChallanRepModule
 
             sql &= ",(select name from master1 as m where m.code=tran2.v4) as unit,v80 "
 
-            sql &= ",(select sum(v145) from tran2 as t  where  t.v80=tran2.v80 and t.mastercode1 = tran2.mastercode1 and t.vchtype = 11 and t.trantype = 1  and dated >= " & FormatDate(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & FormatDate(CDate(ReportFilters(5)), 0, False) & " ) as qty "
-            sql &= ",(select sum(v151) from tran2 as t  where  t.v80=tran2.v80 and t.mastercode1 = tran2.mastercode1 and t.vchtype = 11 and t.trantype = 1  and dated >= " & FormatDate(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & FormatDate(CDate(ReportFilters(5)), 0, False) & ") as amt "
+            sql &= ",(select sum(v145) from tran2 as t  where  t.v80=tran2.v80 and t.mastercode1 = tran2.mastercode1 and t.vchtype = 11 and t.trantype = 1 and t.vchcode in (select vchcode from tran1 where matissrectype = 5)  and dated >= " & FormatDate(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & FormatDate(CDate(ReportFilters(5)), 0, False) & " ) as qty "
+            sql &= ",(select sum(v151) from tran2 as t  where  t.v80=tran2.v80 and t.mastercode1 = tran2.mastercode1 and t.vchtype = 11 and t.trantype = 1 and t.vchcode in (select vchcode from tran1 where matissrectype = 5)  and dated >= " & FormatDate(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & FormatDate(CDate(ReportFilters(5)), 0, False) & ") as amt "
 
-            sql &= ",(select sum(v145) from tran2 as t  where  t.v80=tran2.v80 and t.mastercode1 = tran2.mastercode1 and t.vchtype = 4 and t.trantype = 1  and dated >= " & FormatDate(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & FormatDate(CDate(ReportFilters(5)), 0, False) & " ) as delqty "
-            sql &= ",(select sum(v151) from tran2 as t  where  t.v80=tran2.v80 and t.mastercode1 = tran2.mastercode1 and t.vchtype = 4 and t.trantype = 1  and dated >= " & FormatDate(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & FormatDate(CDate(ReportFilters(5)), 0, False) & ") as delamt "
+            sql &= ",(select sum(v145) from tran2 as t  where  t.v80=tran2.v80 and t.mastercode1 = tran2.mastercode1 and t.vchtype = 4 and t.trantype = 1 and t.vchcode in (select vchcode from tran1 where matissrectype = 5)  and dated >= " & FormatDate(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & FormatDate(CDate(ReportFilters(5)), 0, False) & " ) as delqty "
+            sql &= ",(select sum(v151) from tran2 as t  where  t.v80=tran2.v80 and t.mastercode1 = tran2.mastercode1 and t.vchtype = 4 and t.trantype = 1 and t.vchcode in (select vchcode from tran1 where matissrectype = 5)  and dated >= " & FormatDate(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & FormatDate(CDate(ReportFilters(5)), 0, False) & ") as delamt "
 
             sql &= " from tran2 where trantype=1 and vchcode in(select vchcode from tran1 as t where t.matissrectype=5 and t.vchtype in (4,11))"
 

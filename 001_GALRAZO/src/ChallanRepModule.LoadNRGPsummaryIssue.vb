@@ -36,9 +36,9 @@ Partial Public Class ChallanRepModule
         qsql = qsql & ",(select name from master1 as m where m.code=tran2.v4) as unit "
 
 
-        qsql = qsql & ",(select sum(v145) from tran2 as t  where  t.v80=tran2.v80 and t.mastercode1 = tran2.mastercode1 and t.vchtype = 11 and t.trantype = 1 "
+        qsql = qsql & ",(select sum(v145) from tran2 as t  where  t.v80=tran2.v80 and t.mastercode1 = tran2.mastercode1 and t.vchtype = 11 and t.trantype = 1 and t.vchcode in (select vchcode from tran1 where matissrectype = 5) "
         qsql = qsql & " and dated >= " & FormatDateForSqlLite(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & FormatDateForSqlLite(CDate(ReportFilters(5)), 0, False) & " ) as delqty "
-        qsql = qsql & ",(select sum(v151) from tran2 as t  where  t.v80=tran2.v80 and t.mastercode1 = tran2.mastercode1 and t.vchtype = 11 and t.trantype = 1 "
+        qsql = qsql & ",(select sum(v151) from tran2 as t  where  t.v80=tran2.v80 and t.mastercode1 = tran2.mastercode1 and t.vchtype = 11 and t.trantype = 1 and t.vchcode in (select vchcode from tran1 where matissrectype = 5) "
         qsql = qsql & " and dated >= " & FormatDateForSqlLite(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & FormatDateForSqlLite(CDate(ReportFilters(5)), 0, False) & ") as delamt "
         qsql = qsql & " from tran2 where trantype=1 and vchcode in(select vchcode from tran1 as t where t.matissrectype=5 and t.vchtype = 4)"
         If ReportFilters(0) = "ONE" Then : qsql = qsql & " and vchcode in (select vchcode from tran1 where vchtype = 4 and v1 in (" & mastg.MasterName2Code(ReportFilters(2), 2, 0) & ")" : qsql = qsql & ")"

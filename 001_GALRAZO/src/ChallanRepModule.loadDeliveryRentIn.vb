@@ -198,6 +198,8 @@ Partial Public Class ChallanRepModule
             ' TempSelectedAccount is inserted as written and must be a comma-separated list of
             ' account codes.
             DeliveryRentIn = DeliveryRentIn & " and partycode in (" & AppGlobals.TempSelectedAccount & ")"
+        ElseIf ReportFilters.Item(0) = "CATEGORY" Then
+            DeliveryRentIn = DeliveryRentIn & " and partycode in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters.Item(2), 101, 0) & ")"
         End If
 
         If ReportFilters.Item(3) = "--All Series--" Then

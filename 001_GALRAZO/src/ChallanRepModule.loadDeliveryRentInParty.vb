@@ -257,11 +257,21 @@ Partial Public Class ChallanRepModule
         LMcode = LMcode & " Left Join(SELECT ItemCode, RefCode, SUM(MainQty) As AdjQty FROM VchItemRef WHERE Method = 2 And VchType = 11    GROUP BY ItemCode, RefCode) as A ON A.ItemCode = VR.ItemCode And A.RefCode = VR.RefCode) "
         LMcode = LMcode & " Left Join(SELECT ItemCode, RefCode, SUM(AltQty) As A_AdjQty FROM VchItemRef WHERE Method = 2 And VchType = 11    GROUP BY ItemCode, RefCode) as AA ON AA.ItemCode = VR.ItemCode And AA.RefCode = VR.RefCode) "
         LMcode = LMcode & " Left Join(SELECT ItemCode, RefCode, SUM(SubQty) As S_AdjQty FROM VchItemRef WHERE Method = 2 And VchType = 11    GROUP BY ItemCode, RefCode) as SA ON SA.ItemCode = VR.ItemCode And SA.RefCode = VR.RefCode) "
-        ' Only rent-in lines (VchType 4, Method 1, RecType 66) dated between the two filter dates
-        ' are read, and BETWEEN includes both ends. The outer Pending<>0 test drops each line
-        ' whose main quantity is fully adjusted, before any grouping. Alternate and sub pending
-        ' are not tested here.
-        LMcode = LMcode & " WHERE VR.VchType = 4 And VR.Method = 1 And vr.RecType in(66)  And  dated between  " & SqlDateFormat(CDate(ReportFilters(3)), 0, False) & " and " & SqlDateFormat(CDate(ReportFilters(4)), 0, False) & " ) as v where Pending<>0 "
+        ' Only rent-in lines (VchType 4, Method 1, RecType 66) of the chosen parties dated between
+        ' the two filter dates are read, and BETWEEN includes both ends. The outer Pending<>0 test
+        ' drops each line whose main quantity is fully adjusted, before any grouping. Alternate
+        ' and sub pending are not tested here.
+        LMcode = LMcode & " WHERE VR.VchType = 4 And VR.Method = 1 And vr.RecType in(66)  And  dated between  " & SqlDateFormat(CDate(ReportFilters(3)), 0, False) & " and " & SqlDateFormat(CDate(ReportFilters(4)), 0, False)
+        If ReportFilters(0) = "GROUP" Then
+            LMcode = LMcode & " and partycode in (select code from master1 where mastertype=2 and parentgrp in (" & GetSelectedGroup(ReportFilters(1), False) & "-1))"
+        ElseIf ReportFilters(0) = "ONE" Then
+            LMcode = LMcode & " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(ReportFilters(2), "'", "''") & "' or alias='" & Replace(ReportFilters(2), "'", "''") & "') )"
+        ElseIf ReportFilters(0) = "SELECTED" Then
+            LMcode = LMcode & " and partycode in (" & AppGlobals.TempSelectedAccount & ")"
+        ElseIf ReportFilters(0) = "CATEGORY" Then
+            LMcode = LMcode & " and partycode in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters(2), 101, 0) & ")"
+        End If
+        LMcode = LMcode & " ) as v where Pending<>0 "
 
         ' The GROUP BY must list every non-aggregate column of the SELECT built above, so a column
         ' added to one must be added to the other. Para1 to Para12 are always grouped, so one
@@ -461,11 +471,15 @@ Partial Public Class ChallanRepModule
                     Cnt = Cnt + 1
                 End If
             Else
-                Tmpstr(Cnt) = GetQtyDeci(RsTmp.Fields("Pending1").Value, InventorySettings.QtyDecimal)
+                ' Main, Alternate or Sub shows the pending quantity of that unit alone.
+                Dim PendingField As String = "Pending1"
+                If Alter_Unit = True Then PendingField = "Alt_Pending1"
+                If Sub_Unit = True Then PendingField = "Sub_Pending1"
+                Tmpstr(Cnt) = GetQtyDeci(RsTmp.Fields(PendingField).Value, InventorySettings.QtyDecimal)
                 If Len(Trim(Throw_Total_Footer(Cnt))) = 0 Then
                     Throw_Total_Footer(Cnt) = 0
                 End If
-                Throw_Total_Footer(Cnt) = CurrencyDecimals(CDbl(Throw_Total_Footer(Cnt)) + CDbl(RsTmp.Fields("Pending1").Value), DefaultInfoSettings.CurrencyDecimalPlace)
+                Throw_Total_Footer(Cnt) = CurrencyDecimals(CDbl(Throw_Total_Footer(Cnt)) + CDbl(RsTmp.Fields(PendingField).Value), DefaultInfoSettings.CurrencyDecimalPlace)
                 Cnt = Cnt + 1
             End If
 
@@ -482,7 +496,10 @@ Partial Public Class ChallanRepModule
                         Cnt = Cnt + 1
                     End If
                 Else
-                    Tmpstr(Cnt) = RsTmp.Fields("unit_name").Value
+                    Dim UnitField As String = "unit_name"
+                    If Alter_Unit = True Then UnitField = "A_unit_name"
+                    If Sub_Unit = True Then UnitField = "S_unit_name"
+                    If IsDBNull(RsTmp.Fields(UnitField).Value) = False Then Tmpstr(Cnt) = RsTmp.Fields(UnitField).Value Else Tmpstr(Cnt) = ""
                     Cnt = Cnt + 1
                 End If
                 If ReportFilters(8) = "Y" Then

@@ -138,6 +138,8 @@ Partial Public Class ChallanRepModule
             ' TempSelectedAccount is inserted as is, so it must already be a comma-separated list
             ' of party codes.
             SqlQry = SqlQry & " and partycode in (" + AppGlobals.TempSelectedAccount + ")"
+        ElseIf ReportFilters.Item(0) = "CATEGORY" Then
+            SqlQry = SqlQry & " and partycode in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters.Item(2), 101, 0) & ")"
         End If
         If (ReportFilters.Item(3) = "--All Series--") Then
             SqlQry = SqlQry + ""

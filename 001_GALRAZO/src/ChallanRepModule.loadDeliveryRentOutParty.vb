@@ -184,6 +184,8 @@ Partial Public Class ChallanRepModule
 			' TempSelectedAccount is inserted as-is into an IN list, so it must hold at least one
 			' comma-separated party code.
 			Str1 = Str1 & " and partycode in (" & AppGlobals.TempSelectedAccount & ")"
+		ElseIf ReportFilters.Item(0) = "CATEGORY" Then
+			Str1 = Str1 & " and partycode in (select mastercode from mastercategory where catecode=" & MasterData.MasterName2Code(ReportFilters.Item(2), 101, 0) & ")"
 		End If
 		
 		' Rows with zero pending are dropped before grouping.
