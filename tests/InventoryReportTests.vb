@@ -238,6 +238,17 @@ Public Class InventoryReportTests
     End Sub
 
     <Fact>
+    Public Sub UnmovedItemsAreThoseNoStockVoucherMoved()
+        ' 20-Jun holds only the orders SO/1 and PO/1 of Shirt and Trouser, which move no stock:
+        ' both are unmoved, listed with their opening quantities.
+        Dim L = Run("InvRepModule", "loadUnmovedItems", 0, #6/20/2024#, 1, #6/20/2024#, 2, "ALL", 5, "ALL", 8, "Name")
+        Assert.Equal({"Shirt|10.00|Pcs", "Trouser|5.50|Pcs"}, Rows(L))
+        Assert.Equal("|15.50|", Totals(L))
+        ' 15-Jun holds the purchase P/1 of both.
+        Assert.Empty(Rows(Run("InvRepModule", "loadUnmovedItems", 0, #6/15/2024#, 1, #6/15/2024#, 2, "ALL", 5, "ALL", 8, "Name")))
+    End Sub
+
+    <Fact>
     Public Sub SummariesCountEachKindOfMovement()
         Dim L = Run("InvRepModule", "loadMonthlySummaryHorizontal", 0, "ALL", 3, "ALL", 6, "June", 7, "June", 8, "Name", 9, "Main")
         Assert.Equal({"Shirt|Main|Pcs|10.00|29.00|11.00|28.00", "Trouser|Main|Pcs|5.50|15.00|8.00|12.50"}, Rows(L))
@@ -772,5 +783,117 @@ Public Class StockJournalOptionalFieldsTests
         Finally
             DatabaseHandles.Connection2.Execute("DELETE FROM VchOtherInfo")
         End Try
+    End Sub
+End Class
+
+''' <summary>
+''' The delivery note and stock transfer registers and the negative stock report on
+''' CostedStockCompany plus, saved through InventryVoucherUDT: a sale S/5 (15-Jul: Shirt 40 at 600,
+''' Trouser 20 at 1000) that takes both items below zero; stock transfers into Shop of Shirt 3
+''' with no sending side (ST/5, 5-Aug) and of Shirt 2 from Main Store and Trouser 1 from the new
+''' store Godown (ST/6, 6-Aug); item Belt with no unit (opening 3 in Main Store at 100) and its
+''' transfer ST/7 (8-Aug: 1 from Main Store to Shop); a delivery note DN/2 (7-Aug: Shirt 1 at 600,
+''' Belt 1 at 150) of the delivery note series Gate Series, whose one optional field is Gate. The
+''' optional field values and the series are put in as the screens outside this project keep them.
+''' </summary>
+Public Class DeliveryTransferAndNegativeStockTests
+    Implements IClassFixture(Of CostedStockCompany)
+
+    Private ReadOnly Co As MastersFixture.MastersCompany
+    Private ReadOnly Runner As New ReportRunner()
+
+    Public Sub New(ByVal Fixture As CostedStockCompany)
+        Co = Fixture.Co
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+        AppGlobals.TempSelectedItem = "" : AppGlobals.TempSelectedMC = ""
+        If Co.Code.ContainsKey("S/5") Then Return
+        Dim Shirt As Long = Co.Code("Shirt"), Trouser As Long = Co.Code("Trouser")
+        Co.Code("S/5") = VoucherFixture.SaveInv(Co, SALE, "S/5", #7/15/2024#, Co.Code("Ram Traders"), Co.Code("GST Sale"), {New Object() {Shirt, 40.0, 600.0}, New Object() {Trouser, 20.0, 1000.0}}, Nothing)
+        Assert.Equal("Saved", Co.Config.SetMCMaster(New MasterConfig.udtMasterMC With {.Name = "Godown", .PrintName = "Godown", .Group = Co.Code("Stores")}, "Admin"))
+        Co.Code("Godown") = Co.Config.AfterSaveMasterCode
+        Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, STOCK_TRANSFER, "ST/5", #8/5/2024#, 0, 0, {New Object() {Shirt, 3.0, 450.0}}, Nothing, Co.Code("Shop"))
+        H.GridInfoConsumed = Nothing
+        Call New InventryVoucherUDT().SaveInvVoucher(H, STOCK_TRANSFER, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+        H = VoucherFixture.NewInvVoucher(Co, STOCK_TRANSFER, "ST/6", #8/6/2024#, 0, 0, {New Object() {Shirt, 2.0, 450.0}, New Object() {Trouser, 1.0, 800.0}}, Nothing, Co.Code("Shop"))
+        H.GridInfoConsumed(1).MatCentCode = Co.Code("Godown") : H.GridInfoConsumed(1).udtVchItemMCBinRef(0).MCCode = Co.Code("Godown")
+        Call New InventryVoucherUDT().SaveInvVoucher(H, STOCK_TRANSFER, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+        Dim Itm As MasterConfig.udtMasterItem = MastersFixture.GarmentItem(Co, "Belt", 3, 100.0)
+        Itm.MainUnit = 0 : Itm.AltUnit = 0 : Itm.MainOpnBal = 300
+        Itm.OpnItm = {New MasterConfig.udtMasterOpnItem With {.MC = Co.Code("Main Store"), .MainQty = 3, .Amt = 300}}
+        Assert.Equal("Saved", Co.Config.SetItemMaster(Itm, "Admin"))
+        Co.Code("Belt") = Co.Config.AfterSaveMasterCode
+        VoucherFixture.SaveInv(Co, STOCK_TRANSFER, "ST/7", #8/8/2024#, 0, 0, {New Object() {Co.Code("Belt"), 1.0, 100.0}}, Nothing, Co.Code("Shop"))
+        Dim Series As New MasterConfig.udtMasterGeneral
+        Series.Name = "Gate Series" : Series.PrintName = Series.Name : Series.MasterType = MasterConfig.eMasterType.Voucher_Type
+        Assert.Equal("Saved", Co.Config.SetGeneralMaster(Series, "Admin"))
+        Co.Code("Gate Series") = Co.Config.AfterSaveMasterCode
+        DatabaseHandles.Connection2.Execute("UPDATE Master1 SET V1 = " & MATERIAL_ISSUE & ", V14 = 1 WHERE Code = " & Co.Code("Gate Series"))
+        DatabaseHandles.Connection2.Execute("INSERT INTO MasterOptional (MasterCode, SrNo, Caption, Type, [Decimal], MaintainData, MasterTypeCode) VALUES (" & Co.Code("Gate Series") & ", 1, 'Gate', 0, 0, 0, 0)")
+        H = VoucherFixture.NewInvVoucher(Co, MATERIAL_ISSUE, "DN/2", #8/7/2024#, Co.Code("Ram Traders"), 0, {New Object() {Shirt, 1.0, 600.0}, New Object() {Co.Code("Belt"), 1.0, 150.0}}, Nothing)
+        H.SeriesCode = Co.Code("Gate Series") : H.GridInfo(1).MainUnit = 0 : H.GridInfo(1).PerUnitSelection = 0
+        Co.Code("DN/2") = New InventryVoucherUDT().SaveInvVoucher(H, MATERIAL_ISSUE, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+        For Each V As Object() In {New Object() {"DN/1", "Op1, Op20", "'Gate 2', 'Rack 7'"}, New Object() {"DN/2", "Op1", "'East'"}}
+            DatabaseHandles.Connection2.Execute("INSERT INTO VchOtherInfo (Vchcode, " & V(1) & ") VALUES (" & Co.Code(V(0)) & ", " & V(2) & ")")
+        Next
+    End Sub
+
+    Private Shared Function Blanks(ByVal Count As Integer) As String
+        Return New String("|"c, Count)
+    End Function
+
+    <Fact>
+    Public Sub DeliveryNoteRegisterKeepsEachCellUnderItsColumn()
+        ' DN/1: Shirt 2 and Trouser 1, its optional fields Gate 2 (Op1) and Rack 7 (Op20), shown
+        ' on each line under their columns; without prices there is no amount cell before them.
+        Dim Opt As String = "Gate 2" & Blanks(19) & "Rack 7"
+        Dim L = Runner.Run("InvRepModule", "loadInvRegStdStockDeliveryNoteRegister", 0, "ALL", 3, "ALL", 6, "ALL", 7, "--All Series--", 8, #6/1/2024#, 9, #6/30/2024#, 10, "Name", 11, "Y", 17, "Y", 19, "Main")
+        Assert.Equal(27, L.Columns.Count)
+        Assert.Equal({"18-06-2024|DN/1|Ram Traders|Shirt|Main Store|2.00|Pcs|" & Opt, "|||Trouser|Main Store|1.00|Pcs|" & Opt}, Rows(L))
+        ' All units with the company's alternate and sub units on, prices and amounts: 4 + location
+        ' + 3 units of quantity, unit and price + amount + 20 optional fields = 35 columns. The lines
+        ' carry no alternate or sub quantity or unit; the price of none is shown as 0.00.
+        Dim Inv As ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Try
+            AppGlobals.InventorySettings.AltUnit = True : AppGlobals.InventorySettings.SubUnit = True
+            L = Runner.Run("InvRepModule", "loadInvRegStdStockDeliveryNoteRegister", 0, "ALL", 3, "ALL", 6, "ALL", 7, "--All Series--", 8, #6/1/2024#, 9, #6/30/2024#, 10, "Name", 11, "Y", 12, "Y", 17, "Y", 19, "All")
+        Finally
+            AppGlobals.InventorySettings = Inv
+        End Try
+        Assert.Equal(35, L.Columns.Count)
+        Assert.Equal({"18-06-2024|DN/1|Ram Traders|Shirt|Main Store|2.00|Pcs|600.00|0.00||0.00|0.00||0.00|1,200.00|" & Opt,
+                      "|||Trouser|Main Store|1.00|Pcs|1,000.00|0.00||0.00|0.00||0.00|1,000.00|" & Opt}, Rows(L))
+        Assert.Equal("|||||3.00|||0.00|||0.00|||2,200.00|", String.Join("|", Runner.Footer.Take(16)))
+        ' One series: its own optional field, Gate, is the one column after the unit.
+        L = Runner.Run("InvRepModule", "loadInvRegStdStockDeliveryNoteRegister", 0, "ALL", 3, "ALL", 6, "ALL", 7, "Gate Series", 8, #8/1/2024#, 9, #8/31/2024#, 10, "Name", 17, "Y", 19, "Main")
+        Assert.Equal("Date|Vch No|Party Name|Item Details|Qty|Unit|Gate", Columns(L))
+        Assert.Equal({"07-08-2024|DN/2|Ram Traders|Shirt|1.00|Pcs|East", "|||Belt|1.00||East"}, Rows(L))
+    End Sub
+
+    <Fact>
+    Public Sub TransferRegisterShowsTheQuantityOfTheSideThereIs()
+        ' ST/5 has only its receiving side: 3 Shirt into Shop at 450. ST/6 sends Shirt from Main
+        ' Store, the store the register names, and Trouser from Godown: Trouser has no line in
+        ' Main Store and shows no quantity. Totals: 3 + 2 = 5 Shirt, 1,350 + 900 = 2,250.
+        Dim L = Runner.Run("InvRepModule", "loadInvRegStdStockTransferRegister", 0, "--All Series--", 1, #8/1/2024#, 2, #8/31/2024#, 3, "Name", 4, "Y", 5, "Y")
+        ' ST/7 moves Belt, which has no unit, to Shop.
+        Assert.Equal({"05-08-2024|ST/5|0 / Shop|Shirt|3.00|Pcs|450.00|1,350.00", "06-08-2024|ST/6|Main Store / Shop|Shirt|2.00|Pcs|450.00|900.00", "|||Trouser||Pcs||",
+                      "08-08-2024|ST/7|Main Store / Shop|Belt|1.00||100.00|100.00"}, Rows(L))
+        Assert.Equal("||||6.00|||2,350.00", String.Join("|", Runner.Footer.Take(L.Columns.Count)))
+    End Sub
+
+    <Fact>
+    Public Sub NegativeStockOfACategoryListsOnlyItsItems()
+        ' S/5 on 15-Jul: Shirt 28 - 40 = -12, Trouser 12.5 - 20 = -7.5.
+        Dim L = Runner.Run("InvRepModule", "loadCheckNegativeStock", 0, #7/1/2024#, 1, #7/31/2024#, 2, "ALL", 5, "ALL", 8, "Name", 9, "Main")
+        Assert.Equal({"Shirt|15-07-2024|-12.00|Pcs", "Trouser|15-07-2024|-7.50|Pcs"}, Rows(L))
+        ' Category Cotton holds Trouser alone.
+        If Not Co.Code.ContainsKey("Cotton") Then
+            Assert.Equal("Saved", Co.Config.SetGeneralMaster(New MasterConfig.udtMasterGeneral With {.Name = "Cotton", .PrintName = "Cotton", .MasterType = MasterConfig.eMasterType.ItemCategory}, "Admin"))
+            Co.Code("Cotton") = Co.Config.AfterSaveMasterCode
+            DatabaseHandles.Connection2.Execute("INSERT INTO MasterCategory (MasterCode, SNo, CateCode) VALUES (" & Co.Code("Trouser") & ", 1, " & Co.Code("Cotton") & ")")
+        End If
+        L = Runner.Run("InvRepModule", "loadCheckNegativeStock", 0, #7/1/2024#, 1, #7/31/2024#, 2, "CATEGORY", 4, "Cotton", 5, "ALL", 8, "Name", 9, "Main")
+        Assert.Equal({"Trouser|15-07-2024|-7.50|Pcs"}, Rows(L))
+        Assert.Equal("Item Category : Cotton", Runner.Labels("Lbl_Header4").Text)
     End Sub
 End Class

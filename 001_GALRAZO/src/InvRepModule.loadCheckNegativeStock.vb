@@ -176,6 +176,8 @@ Partial Public Class InvRepModule
             tmpStr = tmpStr & " and mastercode1 =" & f.MasterName2Code(ReportFilters.Item(4), 6, 0)
         ElseIf ReportFilters.Item(2) = "SELECTED" Then
             tmpStr = tmpStr & " and mastercode1 in (" & TempSelectedItem & " )"
+        ElseIf ReportFilters.Item(2) = "CATEGORY" Then
+            tmpStr = tmpStr & " and mastercode1 in (select mastercode from mastercategory where catecode = " & f.MasterName2Code(ReportFilters.Item(4), 121, 0) & ")"
         End If
 
         'MC Filter Part

@@ -171,7 +171,7 @@ Partial Public Class InvRepModule
                     Opf_Vch19Name = "Op19"
                     Opf_Vch20Name = "Op20"
                 Else
-                    StockValuationReport.udtOptionalWindowControl = AppGlobals.Configuration.LoadVoucherSeriesConfig(AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters.Item(5), 9), "OptionalWindow", 0)
+                    StockValuationReport.udtOptionalWindowControl = AppGlobals.Configuration.LoadVoucherSeriesConfig(AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters.Item(7), ECVochTypes.DeliveryNote), "OptionalWindow", 0)
                     If StockValuationReport.udtOptionalWindowControl.OptFld = 1 Then
                         Opf_Vch1 = True
                     ElseIf StockValuationReport.udtOptionalWindowControl.OptFld = 2 Then
@@ -530,7 +530,7 @@ Partial Public Class InvRepModule
         MastList.GridLines = True
         MastList.FullRowSelect = True
         StockValuationReport.SetColumnToList("InvRegStdStockDeliveryNoteRegister", MastList)
-        Dim itmArr(30) As String
+        Dim itmArr(40) As String
         Dim lvitm As ListViewItem
         Dim Orderbystring As String
 
@@ -752,7 +752,7 @@ Partial Public Class InvRepModule
                         End If
                         Throw_Total_Footer(Ctr) = NumberToWords.Rounding(CDbl(Throw_Total_Footer(Ctr)) + CDbl(Rs.Fields.Item("v145").Value), 2)
                         Ctr = Ctr + 1
-                        itmArr(Ctr) = Rs.Fields.Item("unit").Value
+                        If IsDBNull(Rs.Fields.Item("unit").Value) = False Then itmArr(Ctr) = Rs.Fields.Item("unit").Value
                         Ctr = Ctr + 1
                         If ReportFilters.Item(12) = "Y" Then
                             itmArr(Ctr) = NumberToWords.Rounding(Rs.Fields.Item("v151").Value / Rs.Fields.Item("v145").Value, 2)
@@ -765,7 +765,7 @@ Partial Public Class InvRepModule
                         End If
                         Throw_Total_Footer(Ctr) = NumberToWords.Rounding(CDbl(Throw_Total_Footer(Ctr)) + CDbl(Rs.Fields.Item("v145").Value * -1), 2)
                         Ctr = Ctr + 1
-                        itmArr(Ctr) = Rs.Fields.Item("unit").Value
+                        If IsDBNull(Rs.Fields.Item("unit").Value) = False Then itmArr(Ctr) = Rs.Fields.Item("unit").Value
                         Ctr = Ctr + 1
                         If ReportFilters.Item(12) = "Y" Then
                             itmArr(Ctr) = NumberToWords.Rounding(Rs.Fields.Item("v151").Value / (Rs.Fields.Item("v145").Value * -1), 2)
@@ -781,7 +781,7 @@ Partial Public Class InvRepModule
                         End If
                         Throw_Total_Footer(Ctr) = NumberToWords.Rounding(CDbl(Throw_Total_Footer(Ctr)) + CDbl(Rs.Fields.Item("v146").Value), 2)
                         Ctr = Ctr + 1
-                        itmArr(Ctr) = Rs.Fields.Item("aunit").Value
+                        If IsDBNull(Rs.Fields.Item("aunit").Value) = False Then itmArr(Ctr) = Rs.Fields.Item("aunit").Value
                         Ctr = Ctr + 1
                         If ReportFilters.Item(12) = "Y" Then
                             itmArr(Ctr) = NumberToWords.Rounding(Rs.Fields.Item("v151").Value / Rs.Fields.Item("v146").Value, 2)
@@ -794,7 +794,7 @@ Partial Public Class InvRepModule
                         End If
                         Throw_Total_Footer(Ctr) = NumberToWords.Rounding(CDbl(Throw_Total_Footer(Ctr)) + CDbl(Rs.Fields.Item("v146").Value * -1), 2)
                         Ctr = Ctr + 1
-                        itmArr(Ctr) = Rs.Fields.Item("aunit").Value
+                        If IsDBNull(Rs.Fields.Item("aunit").Value) = False Then itmArr(Ctr) = Rs.Fields.Item("aunit").Value
                         Ctr = Ctr + 1
                         If ReportFilters.Item(12) = "Y" Then
                             itmArr(Ctr) = NumberToWords.Rounding(Rs.Fields.Item("v151").Value / (Rs.Fields.Item("v146").Value * -1), 2)
@@ -810,7 +810,7 @@ Partial Public Class InvRepModule
                         End If
                         Throw_Total_Footer(Ctr) = NumberToWords.Rounding(CDbl(Throw_Total_Footer(Ctr)) + CDbl(Rs.Fields.Item("v147").Value), 2)
                         Ctr = Ctr + 1
-                        itmArr(Ctr) = Rs.Fields.Item("sunit").Value
+                        If IsDBNull(Rs.Fields.Item("sunit").Value) = False Then itmArr(Ctr) = Rs.Fields.Item("sunit").Value
                         Ctr = Ctr + 1
                         If ReportFilters.Item(12) = "Y" Then
                             itmArr(Ctr) = NumberToWords.Rounding(Rs.Fields.Item("v151").Value / Rs.Fields.Item("v147").Value, 2)
@@ -823,7 +823,7 @@ Partial Public Class InvRepModule
                         End If
                         Throw_Total_Footer(Ctr) = NumberToWords.Rounding(CDbl(Throw_Total_Footer(Ctr)) + CDbl(Rs.Fields.Item("v147").Value * -1), 2)
                         Ctr = Ctr + 1
-                        itmArr(Ctr) = Rs.Fields.Item("sunit").Value
+                        If IsDBNull(Rs.Fields.Item("sunit").Value) = False Then itmArr(Ctr) = Rs.Fields.Item("sunit").Value
                         Ctr = Ctr + 1
                         If ReportFilters.Item(12) = "Y" Then
                             itmArr(Ctr) = NumberToWords.Rounding(Rs.Fields.Item("v151").Value / (Rs.Fields.Item("v147").Value * -1), 2)
@@ -831,12 +831,14 @@ Partial Public Class InvRepModule
                         End If
                     End If
                 End If
-                itmArr(Ctr) = NumberToWords.Rounding(Rs.Fields.Item("v151").Value, 2)
-                If Len(Trim(Throw_Total_Footer(Ctr))) = 0 Then
-                    Throw_Total_Footer(Ctr) = 0
+                If ReportFilters.Item(12) = "Y" Then
+                    itmArr(Ctr) = NumberToWords.Rounding(Rs.Fields.Item("v151").Value, 2)
+                    If Len(Trim(Throw_Total_Footer(Ctr))) = 0 Then
+                        Throw_Total_Footer(Ctr) = 0
+                    End If
+                    Throw_Total_Footer(Ctr) = NumberToWords.Rounding(CDbl(Throw_Total_Footer(Ctr)) + CDbl(Rs.Fields.Item("v151").Value), 2)
+                    Ctr = Ctr + 1
                 End If
-                Throw_Total_Footer(Ctr) = NumberToWords.Rounding(CDbl(Throw_Total_Footer(Ctr)) + CDbl(Rs.Fields.Item("v151").Value), 2)
-                Ctr = Ctr + 1
 
                 If Opf_Vch1 = True Then
                     If IsDBNull(Rs.Fields.Item("opf1").Value) = False Then
@@ -969,44 +971,100 @@ Partial Public Class InvRepModule
                     itmArr(Ctr) = Rs.Fields.Item("mcname").Value
                     Ctr += 1
                 End If
-                If Rs.Fields.Item("v145").Value >= 0 Then
-                    itmArr(Ctr) = NumberToWords.Rounding(Rs.Fields.Item("v145").Value, 2)
-                    If Len(Trim(Throw_Total_Footer(Ctr))) = 0 Then
-                        Throw_Total_Footer(Ctr) = 0
-                    End If
-                    Throw_Total_Footer(Ctr) = NumberToWords.Rounding(CDbl(Throw_Total_Footer(Ctr)) + CDbl(Rs.Fields.Item("v145").Value), 2)
-                    Ctr = Ctr + 1
-                    itmArr(Ctr) = Rs.Fields.Item("unit").Value
-                    Ctr = Ctr + 1
-                    If ReportFilters.Item(12) = "Y" Then
-                        itmArr(Ctr) = NumberToWords.Rounding(Rs.Fields.Item("v151").Value / Rs.Fields.Item("v145").Value, 2)
-                        Ctr = Ctr + 1
-                        itmArr(Ctr) = NumberToWords.Rounding(Rs.Fields.Item("v151").Value, 2)
+                If ShowingMainUnit = True Then
+                    If Rs.Fields.Item("v145").Value >= 0 Then
+                        itmArr(Ctr) = NumberToWords.Rounding(Rs.Fields.Item("v145").Value, 2)
                         If Len(Trim(Throw_Total_Footer(Ctr))) = 0 Then
                             Throw_Total_Footer(Ctr) = 0
                         End If
-                        Throw_Total_Footer(Ctr) = NumberToWords.Rounding(CDbl(Throw_Total_Footer(Ctr)) + CDbl(Rs.Fields.Item("v151").Value), 2)
+                        Throw_Total_Footer(Ctr) = NumberToWords.Rounding(CDbl(Throw_Total_Footer(Ctr)) + CDbl(Rs.Fields.Item("v145").Value), 2)
                         Ctr = Ctr + 1
-                    End If
-                Else
-                    itmArr(Ctr) = NumberToWords.Rounding((Rs.Fields.Item("v145").Value * -1), 2)
-                    If Len(Trim(Throw_Total_Footer(Ctr))) = 0 Then
-                        Throw_Total_Footer(Ctr) = 0
-                    End If
-                    Throw_Total_Footer(Ctr) = NumberToWords.Rounding(CDbl(Throw_Total_Footer(Ctr)) + CDbl(Rs.Fields.Item("v145").Value * -1), 2)
-                    Ctr = Ctr + 1
-                    itmArr(Ctr) = Rs.Fields.Item("unit").Value
-                    Ctr = Ctr + 1
-                    If ReportFilters.Item(12) = "Y" Then
-                        itmArr(Ctr) = NumberToWords.Rounding(Rs.Fields.Item("v151").Value / (Rs.Fields.Item("v145").Value * -1), 2)
+                        If IsDBNull(Rs.Fields.Item("unit").Value) = False Then itmArr(Ctr) = Rs.Fields.Item("unit").Value
                         Ctr = Ctr + 1
-                        itmArr(Ctr) = NumberToWords.Rounding(Rs.Fields.Item("v151").Value, 2)
+                        If ReportFilters.Item(12) = "Y" Then
+                            itmArr(Ctr) = NumberToWords.Rounding(Rs.Fields.Item("v151").Value / Rs.Fields.Item("v145").Value, 2)
+                            Ctr = Ctr + 1
+                        End If
+                    Else
+                        itmArr(Ctr) = NumberToWords.Rounding((Rs.Fields.Item("v145").Value * -1), 2)
                         If Len(Trim(Throw_Total_Footer(Ctr))) = 0 Then
                             Throw_Total_Footer(Ctr) = 0
                         End If
-                        Throw_Total_Footer(Ctr) = NumberToWords.Rounding(CDbl(Throw_Total_Footer(Ctr)) + CDbl(Rs.Fields.Item("v151").Value), 2)
+                        Throw_Total_Footer(Ctr) = NumberToWords.Rounding(CDbl(Throw_Total_Footer(Ctr)) + CDbl(Rs.Fields.Item("v145").Value * -1), 2)
                         Ctr = Ctr + 1
+                        If IsDBNull(Rs.Fields.Item("unit").Value) = False Then itmArr(Ctr) = Rs.Fields.Item("unit").Value
+                        Ctr = Ctr + 1
+                        If ReportFilters.Item(12) = "Y" Then
+                            itmArr(Ctr) = NumberToWords.Rounding(Rs.Fields.Item("v151").Value / (Rs.Fields.Item("v145").Value * -1), 2)
+                            Ctr = Ctr + 1
+                        End If
                     End If
+                End If
+                If ShowingAltUnit = True Then
+                    If Rs.Fields.Item("v146").Value >= 0 Then
+                        itmArr(Ctr) = NumberToWords.Rounding(Rs.Fields.Item("v146").Value, 2)
+                        If Len(Trim(Throw_Total_Footer(Ctr))) = 0 Then
+                            Throw_Total_Footer(Ctr) = 0
+                        End If
+                        Throw_Total_Footer(Ctr) = NumberToWords.Rounding(CDbl(Throw_Total_Footer(Ctr)) + CDbl(Rs.Fields.Item("v146").Value), 2)
+                        Ctr = Ctr + 1
+                        If IsDBNull(Rs.Fields.Item("aunit").Value) = False Then itmArr(Ctr) = Rs.Fields.Item("aunit").Value
+                        Ctr = Ctr + 1
+                        If ReportFilters.Item(12) = "Y" Then
+                            itmArr(Ctr) = NumberToWords.Rounding(Rs.Fields.Item("v151").Value / Rs.Fields.Item("v146").Value, 2)
+                            Ctr = Ctr + 1
+                        End If
+                    Else
+                        itmArr(Ctr) = NumberToWords.Rounding((Rs.Fields.Item("v146").Value * -1), 2)
+                        If Len(Trim(Throw_Total_Footer(Ctr))) = 0 Then
+                            Throw_Total_Footer(Ctr) = 0
+                        End If
+                        Throw_Total_Footer(Ctr) = NumberToWords.Rounding(CDbl(Throw_Total_Footer(Ctr)) + CDbl(Rs.Fields.Item("v146").Value * -1), 2)
+                        Ctr = Ctr + 1
+                        If IsDBNull(Rs.Fields.Item("aunit").Value) = False Then itmArr(Ctr) = Rs.Fields.Item("aunit").Value
+                        Ctr = Ctr + 1
+                        If ReportFilters.Item(12) = "Y" Then
+                            itmArr(Ctr) = NumberToWords.Rounding(Rs.Fields.Item("v151").Value / (Rs.Fields.Item("v146").Value * -1), 2)
+                            Ctr = Ctr + 1
+                        End If
+                    End If
+                End If
+                If ShowingSubUnit = True Then
+                    If Rs.Fields.Item("v147").Value >= 0 Then
+                        itmArr(Ctr) = NumberToWords.Rounding(Rs.Fields.Item("v147").Value, 2)
+                        If Len(Trim(Throw_Total_Footer(Ctr))) = 0 Then
+                            Throw_Total_Footer(Ctr) = 0
+                        End If
+                        Throw_Total_Footer(Ctr) = NumberToWords.Rounding(CDbl(Throw_Total_Footer(Ctr)) + CDbl(Rs.Fields.Item("v147").Value), 2)
+                        Ctr = Ctr + 1
+                        If IsDBNull(Rs.Fields.Item("sunit").Value) = False Then itmArr(Ctr) = Rs.Fields.Item("sunit").Value
+                        Ctr = Ctr + 1
+                        If ReportFilters.Item(12) = "Y" Then
+                            itmArr(Ctr) = NumberToWords.Rounding(Rs.Fields.Item("v151").Value / Rs.Fields.Item("v147").Value, 2)
+                            Ctr = Ctr + 1
+                        End If
+                    Else
+                        itmArr(Ctr) = NumberToWords.Rounding((Rs.Fields.Item("v147").Value * -1), 2)
+                        If Len(Trim(Throw_Total_Footer(Ctr))) = 0 Then
+                            Throw_Total_Footer(Ctr) = 0
+                        End If
+                        Throw_Total_Footer(Ctr) = NumberToWords.Rounding(CDbl(Throw_Total_Footer(Ctr)) + CDbl(Rs.Fields.Item("v147").Value * -1), 2)
+                        Ctr = Ctr + 1
+                        If IsDBNull(Rs.Fields.Item("sunit").Value) = False Then itmArr(Ctr) = Rs.Fields.Item("sunit").Value
+                        Ctr = Ctr + 1
+                        If ReportFilters.Item(12) = "Y" Then
+                            itmArr(Ctr) = NumberToWords.Rounding(Rs.Fields.Item("v151").Value / (Rs.Fields.Item("v147").Value * -1), 2)
+                            Ctr = Ctr + 1
+                        End If
+                    End If
+                End If
+                If ReportFilters.Item(12) = "Y" Then
+                    itmArr(Ctr) = NumberToWords.Rounding(Rs.Fields.Item("v151").Value, 2)
+                    If Len(Trim(Throw_Total_Footer(Ctr))) = 0 Then
+                        Throw_Total_Footer(Ctr) = 0
+                    End If
+                    Throw_Total_Footer(Ctr) = NumberToWords.Rounding(CDbl(Throw_Total_Footer(Ctr)) + CDbl(Rs.Fields.Item("v151").Value), 2)
+                    Ctr = Ctr + 1
                 End If
                 If Opf_Vch1 = True Then
                     If IsDBNull(Rs.Fields.Item("opf1").Value) = False Then

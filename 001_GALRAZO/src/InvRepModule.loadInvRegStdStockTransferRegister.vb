@@ -520,9 +520,10 @@ Partial Public Class InvRepModule
             End If
             Dim strSQL As String
             ' There are three query forms. With cmc 0, only the gmc side is summed. With gmc 0,
-            ' only the cmc side is summed. Otherwise both sides are summed. The missing side is
-            ' selected as the literal 0, so that every form returns the same column names (GMC,
-            ' CMC, gqty, cqty, gamt, camt) for the row code to read.
+            ' only the cmc side is summed. Otherwise both sides are summed. Every form returns the
+            ' same column names (GMC, CMC, gqty, cqty, gamt, camt) for the row code to read: the
+            ' missing side's store is the literal 0, and so are its sums, except that with cmc 0
+            ' cqty and camt, which the row shows, repeat the gmc side's sums.
             If cmc = 0 Then
                 strSQL = " select SeriesCode ,dated ,vchcode , vchno ,mastercode1, "
                 ' ReportFilters(3) is placed into the SQL as a column name of master1. The caller
@@ -534,9 +535,9 @@ Partial Public Class InvRepModule
                 ' same voucher and item, posted against the gmc code, with srno below 1001 and
                 ' inside the report dates.
                 strSQL = strSQL & " (select sum(v145) from tran2 as t  where t.mastercode2=" & qs.Fields("gmc").Value & " and t.mastercode1=tran2.mastercode1 and t.vchcode=tran2.vchcode and  t.v145>0 and t.srno<1001 and t.trantype in (1,1001) and t.vchtype=" & 5 & " and t.dated >= " & DateToSqlString(CDate(ReportFilters(1)), 0, False) & "   and t.dated <=  " & DateToSqlString(CDate(ReportFilters(2)), 0, False) & " ) as gqty, "
-                strSQL = strSQL & " 0 as cqty, "
+                strSQL = strSQL & " (select sum(v145) from tran2 as t  where t.mastercode2=" & qs.Fields("gmc").Value & " and t.mastercode1=tran2.mastercode1 and t.vchcode=tran2.vchcode and  t.v145>0 and t.srno<1001 and t.trantype in (1,1001) and t.vchtype=" & 5 & " and t.dated >= " & DateToSqlString(CDate(ReportFilters(1)), 0, False) & "   and t.dated <=  " & DateToSqlString(CDate(ReportFilters(2)), 0, False) & " ) as cqty, "
                 strSQL = strSQL & " (select sum(v151) from tran2 as t  where t.mastercode2=" & qs.Fields("gmc").Value & " and t.mastercode1=tran2.mastercode1 and t.vchcode=tran2.vchcode and  t.v145>0 and t.srno<1001 and t.trantype in (1,1001) and t.vchtype=" & 5 & " and t.dated >= " & DateToSqlString(CDate(ReportFilters(1)), 0, False) & "   and t.dated <=  " & DateToSqlString(CDate(ReportFilters(2)), 0, False) & " ) as gamt, "
-                strSQL = strSQL & " 0 as camt "
+                strSQL = strSQL & " (select sum(v151) from tran2 as t  where t.mastercode2=" & qs.Fields("gmc").Value & " and t.mastercode1=tran2.mastercode1 and t.vchcode=tran2.vchcode and  t.v145>0 and t.srno<1001 and t.trantype in (1,1001) and t.vchtype=" & 5 & " and t.dated >= " & DateToSqlString(CDate(ReportFilters(1)), 0, False) & "   and t.dated <=  " & DateToSqlString(CDate(ReportFilters(2)), 0, False) & " ) as camt "
                 ' vchaproval is read only when slot 11 is "Y", to colour the row. It is matched on
                 ' both vchcode and seriescode.
                 strSQL = strSQL & ",(select v40 from tran1 where vchcode = tran2.vchcode and seriescode = tran2.seriescode) as vchaproval"
@@ -862,27 +863,33 @@ Partial Public Class InvRepModule
                 t(CountColumn) = qitem.Fields("itemName").Value
                 CountColumn = CountColumn + 1
                 ' The Quantity cell and its total come from cqty. The Amount cell and its total
-                ' come from camt.
-                t(CountColumn) = FormatQty(qitem.Fields("cqty").Value, InventorySettings.QtyDecimal)
-                ' Footer totals are kept as strings. A blank slot is seeded with 0 so that CDbl
-                ' can parse it. Each row then adds to it, and the sum is re-rounded to QtyDecimal
-                ' places. Example: rows with 3 and 4.5 leave a total of 7.5.
-                If Len(VB.Trim(Throw_Total_Footer(CountColumn))) = 0 Then Throw_Total_Footer(CountColumn) = 0
-                Throw_Total_Footer(CountColumn) = RoundToString(CDbl(Throw_Total_Footer(CountColumn)) + CDbl(qitem.Fields("cqty").Value), InventorySettings.QtyDecimal)
+                ' come from camt. A sum over no lines (the item has none on the side summed, as
+                ' when its lines are in another store than the one picked above) is NULL, and
+                ' leaves its cells blank and the totals as they were.
+                If Not VB.IsDBNull(qitem.Fields("cqty").Value) Then
+                    t(CountColumn) = FormatQty(qitem.Fields("cqty").Value, InventorySettings.QtyDecimal)
+                    ' Footer totals are kept as strings. A blank slot is seeded with 0 so that CDbl
+                    ' can parse it. Each row then adds to it, and the sum is re-rounded to QtyDecimal
+                    ' places. Example: rows with 3 and 4.5 leave a total of 7.5.
+                    If Len(VB.Trim(Throw_Total_Footer(CountColumn))) = 0 Then Throw_Total_Footer(CountColumn) = 0
+                    Throw_Total_Footer(CountColumn) = RoundToString(CDbl(Throw_Total_Footer(CountColumn)) + CDbl(qitem.Fields("cqty").Value), InventorySettings.QtyDecimal)
+                End If
                 CountColumn = CountColumn + 1
-                t(CountColumn) = qitem.Fields("unit").Value
+                If Not VB.IsDBNull(qitem.Fields("unit").Value) Then t(CountColumn) = qitem.Fields("unit").Value
                 CountColumn = CountColumn + 1
                 If ReportFilters(5) = "Y" Then
                     ' The price is worked out as amount divided by quantity, not read from
                     ' storage. Example: a camt of 250 over a cqty of 4 gives 62.5, which is then
                     ' rounded to 2 places.
-                    t(CountColumn) = RoundToString(qitem.Fields("camt").Value / qitem.Fields("cqty").Value, 2)
+                    If Not VB.IsDBNull(qitem.Fields("camt").Value) Then t(CountColumn) = RoundToString(qitem.Fields("camt").Value / qitem.Fields("cqty").Value, 2)
                     CountColumn = CountColumn + 1
-                    t(CountColumn) = RoundToString(qitem.Fields("camt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
-                    If Len(VB.Trim(Throw_Total_Footer(CountColumn))) = 0 Then Throw_Total_Footer(CountColumn) = 0
-                    ' The total is rounded to 2 places at every step, although the Amount cell
-                    ' above uses CurrencyDecimalPlace.
-                    Throw_Total_Footer(CountColumn) = RoundToString(CDbl(Throw_Total_Footer(CountColumn)) + CDbl(qitem.Fields("camt").Value), 2)
+                    If Not VB.IsDBNull(qitem.Fields("camt").Value) Then
+                        t(CountColumn) = RoundToString(qitem.Fields("camt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+                        If Len(VB.Trim(Throw_Total_Footer(CountColumn))) = 0 Then Throw_Total_Footer(CountColumn) = 0
+                        ' The total is rounded to 2 places at every step, although the Amount cell
+                        ' above uses CurrencyDecimalPlace.
+                        Throw_Total_Footer(CountColumn) = RoundToString(CDbl(Throw_Total_Footer(CountColumn)) + CDbl(qitem.Fields("camt").Value), 2)
+                    End If
                     CountColumn = CountColumn + 1
                 End If
                 ' The stored value is an option code, and it is shown by its name. A NULL value

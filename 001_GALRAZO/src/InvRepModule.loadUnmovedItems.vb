@@ -5,8 +5,8 @@ Imports System.Data.SQLite
 Partial Public Class InvRepModule
 
     ''' <summary>
-    ''' Lists items that have no tran2 row in the chosen date range, with their opening quantity and
-    ''' unit summed from MasterOpnItem, and optionally price and amount.
+    ''' Lists items that have no tran2 row of a voucher that moves stock in the chosen date range,
+    ''' with their opening quantity and unit summed from MasterOpnItem, and optionally price and amount.
     ''' </summary>
     Public Sub loadUnmovedItems(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         Const Me_Item As Integer = 6
@@ -130,12 +130,14 @@ Partial Public Class InvRepModule
             If AppGlobals.reportAbort = True Then GoTo exitnow
             ' For example, row 50 of 200 gives 25.
             PrgressBar.Value = (tmpLoopCnt / rst.RecordCount) * 100 : tmpLoopCnt += 1
-            ' Only whether a row exists matters. Any tran2 row for the item with a date within the
-            ' range, inclusive at both ends, and in the branch filter counts as movement, whatever
-            ' its voucher type.
+            ' Only whether a row exists matters. A tran2 row for the item with a date within the
+            ' range, inclusive at both ends, and in the branch filter counts as movement, unless
+            ' its voucher type is one SqlItemFilter leaves out (orders, quotations, indents, stock
+            ' taking, ...); sales and purchases, which that list also leaves out, count.
             ItVchSql = " select top 1 vchcode from tran2 where mastercode1 = " & rst.Fields("code").Value & " "
             ItVchSql = ItVchSql + " and dated>=" & ConvDateValForSQL(CDate(ReportFilters(0)), 0, False) & " and dated<=" & ConvDateValForSQL(CDate(ReportFilters(1)), 0, False) & ""
             ItVchSql = ItVchSql + BranchFilter
+            ItVchSql = ItVchSql + " and (" + SqlItemFilter + " or vchtype in (2,9)) "
             ItrstSet = New ADODB.Recordset
             ItrstSet = AppGlobals.RunSqlQueryReturn(ItVchSql, 1)
             Dim amt1 As Double = 0, qty1 As Double = 0, si As Integer = 0, chkflg As Boolean = False
