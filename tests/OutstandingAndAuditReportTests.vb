@@ -488,6 +488,9 @@ Public Class AuditAndApprovalTests
         List = Run("LoadMissingVoucherNos", 0, "Gate Pass In", 1, "--All Series--", 2, "GP/", 3, "", 4, F, 5, T)
         Assert.Equal({"Gate Pass|GP/3|Voucher No is Missing GP/3 Previous Vch Date : 09-06-2024"}, {Row(List, 0)})
         Assert.Equal(1, List.Items.Count)
+        ' To 7 June no gate pass is dated on or before the end, so the series has no last number:
+        ' counted from GP/1 to 1, nothing is missing.
+        Assert.Equal(0, Run("LoadMissingVoucherNos", 0, "Gate Pass In", 1, "--All Series--", 2, "GP/", 3, "", 4, F, 5, #6/7/2024#).Items.Count)
 
         List = Run("LoadBlankVoucherNos", 0, "Gate Pass In", 1, "--All Series--", 2, F, 3, T)
         Assert.Equal("Gate Pass|13-06-2024|Gopal Suppliers", Row(List, 0))
@@ -1346,5 +1349,80 @@ Public Class DuplicateContraTests
     Public Sub AVoucherWithoutASeriesIsListedWithABlankSeries()
         Dim List As Windows.Forms.ListView = Run("LoadDuplicateVoucherNos", 0, "Contra", 1, "--All Series--", 2, F, 3, T)
         Assert.Equal({"27-06-2024||1001|Cash|30.00|Used on : 27-06-2024", "28-06-2024||1001|Cash|20.00|Used on : 28-06-2024"}, Rows(List))
+    End Sub
+End Class
+
+''' <summary>
+''' The voucher number reports on internal challans and stock verification, on OutstandingCompany
+''' with internal challans out of 1 Shirt at 450 (504 with its 12% tax) from Main Store to Shop
+''' in series Stock Out: ICO/1 on 10-Jun and again on 12-Jun, ICO/3 on 14-Jun (cancelled) and one
+''' without a number on 16-Jun; internal challan in 1 on 20-Jun and again on 22-Jun (cancelled),
+''' of 1 Shirt at 450 from Shop, without series; and stock verification 2 (21-Jun).
+''' </summary>
+Public Class InternalChallanNumberTests
+    Inherits OutstandingReportBase
+    Implements IClassFixture(Of OutstandingCompany)
+    Private ReadOnly Co As MastersFixture.MastersCompany
+
+    Public Sub New(ByVal Fixture As OutstandingCompany)
+        Co = Fixture.Co
+        AppGlobals.CurrentEdition = 4
+    End Sub
+
+    Protected Overrides ReadOnly Property Cls As String
+        Get
+            Return "AuditApproveRepModule"
+        End Get
+    End Property
+
+    <Fact>
+    Public Sub InternalChallanAndStockVerificationNumbersAreChecked()
+        Dim Series As New MasterConfig.udtMasterGeneral
+        Series.Name = "Stock Out" : Series.PrintName = Series.Name : Series.MasterType = MasterConfig.eMasterType.Voucher_Type
+        Assert.Equal("Saved", Co.Config.SetGeneralMaster(Series, "Admin"))
+        Dim StockOut As Long = Co.Config.AfterSaveMasterCode
+        ' The voucher type of the series (V1), which the series screen outside this project keeps.
+        DatabaseHandles.Connection2.Execute("UPDATE Master1 SET V1 = " & INTERNAL_CHALLAN_OUT & " WHERE Code = " & StockOut)
+        Dim Shop As Long = Co.Code("Shop"), Shirt As Long = Co.Code("Shirt")
+        For Each C As Object() In {New Object() {"ICO/1", #6/10/2024#}, New Object() {"ICO/1", #6/12/2024#}, New Object() {"ICO/3", #6/14/2024#}, New Object() {"", #6/16/2024#}}
+            Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, INTERNAL_CHALLAN_OUT, C(0), C(1), Shop, 0, {New Object() {Shirt, 1.0, 450.0}}, Nothing)
+            H.SeriesCode = StockOut
+            Co.Code(C(0) & "@" & Format(C(1), "dd")) = New InventryVoucherUDT().SaveInvVoucher(H, INTERNAL_CHALLAN_OUT, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+        Next
+        VoucherFixture.SaveInv(Co, INTERNAL_CHALLAN_IN, "1", #6/20/2024#, Shop, 0, {New Object() {Shirt, 1.0, 450.0}}, Nothing)
+        Dim ICI As Long = VoucherFixture.SaveInv(Co, INTERNAL_CHALLAN_IN, "1", #6/22/2024#, Shop, 0, {New Object() {Shirt, 1.0, 450.0}}, Nothing)
+        VoucherFixture.SaveInv(Co, PSTK_VERIFICATION, "2", #6/21/2024#, 0, 0, {New Object() {Shirt, 1.0, 450.0}}, Nothing)
+
+        Dim List As Windows.Forms.ListView = Run("LoadDuplicateVoucherNos", 0, "Internal Challan Out (ICO)", 1, "--All Series--", 2, F, 3, T)
+        Assert.Equal({"10-06-2024|Stock Out|ICO/1|Shop|504.00|Used on : 10-06-2024", "12-06-2024|Stock Out|ICO/1|Shop|504.00|Used on : 12-06-2024"}, Rows(List))
+        List = Run("LoadDuplicateVoucherNos", 0, "Internal Challan Out (ICO)", 1, "Stock Out", 2, F, 3, T)
+        Assert.Equal({"10-06-2024|ICO/1|Shop|504.00|Used on : 10-06-2024", "12-06-2024|ICO/1|Shop|504.00|Used on : 12-06-2024"}, Rows(List))
+        List = Run("LoadDuplicateVoucherNos", 0, "Internal Challan In (ICI)", 1, "--All Series--", 2, F, 3, T)
+        Assert.Equal({"20-06-2024||1|Shop|504.00|Used on : 20-06-2024", "22-06-2024||1|Shop|504.00|Used on : 22-06-2024"}, Rows(List))
+
+        ' ICO/1 to ICO/3: ICO/2 is missing, after ICO/1 of 10-Jun.
+        List = Run("LoadMissingVoucherNos", 0, "Internal Challan Out (ICO)", 1, "--All Series--", 2, "ICO/", 3, "", 4, F, 5, T)
+        Assert.Equal({"Stock Out|ICO/2|Voucher No is Missing ICO/2 Previous Vch Date : 10-06-2024"}, Rows(List))
+        List = Run("LoadMissingVoucherNos", 0, "Internal Challan Out (ICO)", 1, "Stock Out", 2, "ICO/", 3, "", 4, F, 5, T)
+        Assert.Equal({"ICO/2|Voucher No is Missing ICO/2 Previous Vch Date : 10-06-2024"}, Rows(List))
+
+        List = Run("LoadBlankVoucherNos", 0, "Internal Challan Out (ICO)", 1, "--All Series--", 2, F, 3, T)
+        Assert.Equal({"Stock Out|16-06-2024|Shop"}, Rows(List))
+        Assert.Equal({"16-06-2024|Shop"}, Rows(Run("LoadBlankVoucherNos", 0, "Internal Challan Out (ICO)", 1, "Stock Out", 2, F, 3, T)))
+        Assert.Equal(0, Run("LoadBlankVoucherNos", 0, "Internal Challan In (ICI)", 1, "--All Series--", 2, F, 3, T).Items.Count)
+
+        ' One row for each voucher of the type in the range.
+        List = Run("LoadUnsequencedVoucherNos", 0, "Internal Challan In (ICI)", 1, "--All Series--", 4, F, 5, T)
+        Assert.Equal({"|20-06-2024|1|Due to Vch No. 1 on Date 20-06-2024", "|22-06-2024|1|Due to Vch No. 1 on Date 22-06-2024"}, Rows(List))
+        Assert.Equal({"|21-06-2024|2|Due to Vch No. 2 on Date 21-06-2024"}, Rows(Run("LoadUnsequencedVoucherNos", 0, "Stock Verification", 1, "--All Series--", 4, F, 5, T)))
+        Assert.Equal(4, Run("LoadUnsequencedVoucherNos", 0, "Internal Challan Out (ICO)", 1, "--All Series--", 4, F, 5, T).Items.Count)
+        Assert.Equal(4, Run("LoadUnsequencedVoucherNos", 0, "Internal Challan Out (ICO)", 1, "Stock Out", 4, F, 5, T).Items.Count)
+
+        ' ICO/3 and internal challan in 1 of 22-Jun cancelled, as the voucher screen outside this project
+        ' marks them.
+        DatabaseHandles.Connection2.Execute("UPDATE Tran1 SET Cancelled = 1 WHERE VchCode IN (" & Co.Code("ICO/3@14") & ", " & ICI & ")")
+        Assert.Equal({"14-06-2024|ICO/3|Stock Out|Shop|Main Store"}, Rows(Run("LoadCancelledVoucherNos", 0, "Internal Challan Out (ICO)", 1, "--All Series--", 2, F, 3, T)))
+        Assert.Equal({"14-06-2024|ICO/3|Shop|Main Store"}, Rows(Run("LoadCancelledVoucherNos", 0, "Internal Challan Out (ICO)", 1, "Stock Out", 2, F, 3, T)))
+        Assert.Equal({"22-06-2024|1||Shop|Main Store"}, Rows(Run("LoadCancelledVoucherNos", 0, "Internal Challan In (ICI)", 1, "--All Series--", 2, F, 3, T)))
     End Sub
 End Class

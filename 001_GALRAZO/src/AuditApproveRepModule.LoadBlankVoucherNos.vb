@@ -143,9 +143,9 @@ Partial Public Class AuditApproveRepModule
                 ElseIf ReportFilters.Item(0) = "Work Order" Then
                     sql = sql & " and vchtype=" & 30 & "  "
                 ElseIf ReportFilters.Item(0) = "Internal Challan Out (ICO)" Then
-                    sql = sql & " and vchtype=""  "
+                    sql = sql & " and vchtype=" & 40 & "  "
                 ElseIf ReportFilters.Item(0) = "Internal Challan In (ICI)" Then
-                    sql = sql & " and vchtype=""  "
+                    sql = sql & " and vchtype=" & 41 & "  "
                 ElseIf ReportFilters.Item(0) = "Job Card" Then
                     sql = sql & " and vchtype=" & 42 & "  "
                 End If
@@ -216,9 +216,9 @@ Partial Public Class AuditApproveRepModule
                 ElseIf ReportFilters.Item(0) = "Work Order" Then
                     sql = sql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(1), 30) & "  "
                 ElseIf ReportFilters.Item(0) = "Internal Challan Out (ICO)" Then
-                    sql = sql & " and vchtype=""  "
+                    sql = sql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(1), 40) & "  "
                 ElseIf ReportFilters.Item(0) = "Internal Challan In (ICI)" Then
-                    sql = sql & " and vchtype=""  "
+                    sql = sql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(1), 41) & "  "
                 ElseIf ReportFilters.Item(0) = "Job Card" Then
                     sql = sql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters.Item(1), 42) & "  "
                 End If

@@ -148,9 +148,9 @@ Partial Public Class AuditApproveRepModule
                 ElseIf ReportFilters(0) = "Work Order" Then
                     sSql = sSql & " and vchtype=" & VchType.WorkOrder & "  "
                 ElseIf ReportFilters(0) = "Internal Challan Out (ICO)" Then
-                    sSql = sSql & " and vchtype=""  " 'Challan Out
+                    sSql = sSql & " and vchtype=" & VchType.InternalChallanOut & "  " 'Challan Out
                 ElseIf ReportFilters(0) = "Internal Challan In (ICI)" Then
-                    sSql = sSql & " and vchtype=""  "
+                    sSql = sSql & " and vchtype=" & VchType.InterStockTransfer & "  "
                 ElseIf ReportFilters(0) = "Job Card" Then
                     sSql = sSql & " and vchtype=" & VchType.JobCard & "  "
                 End If
@@ -218,9 +218,9 @@ Partial Public Class AuditApproveRepModule
                 ElseIf ReportFilters(0) = "Work Order" Then
                     sSql = sSql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(1), VchType.WorkOrder) & "  "
                 ElseIf ReportFilters(0) = "Internal Challan Out (ICO)" Then
-                    sSql = sSql & " and vchtype=""  "
+                    sSql = sSql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(1), VchType.InternalChallanOut) & "  "
                 ElseIf ReportFilters(0) = "Internal Challan In (ICI)" Then
-                    sSql = sSql & " and vchtype=""  "
+                    sSql = sSql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(1), VchType.InterStockTransfer) & "  "
                 ElseIf ReportFilters(0) = "Job Card" Then
                     sSql = sSql & " and seriescode = " & MasterData.MasterSeriesName2Code(ReportFilters(1), VchType.JobCard) & "  "
                 End If

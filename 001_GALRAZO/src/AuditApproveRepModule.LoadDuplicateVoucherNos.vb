@@ -149,9 +149,9 @@ Partial Public Class AuditApproveRepModule
             ElseIf ReportFilters(0) = "Work Order" Then
                 sqlstring = sqlstring & " and vchtype=" & VchType.Work_Order & "  "
             ElseIf ReportFilters(0) = "Internal Challan Out (ICO)" Then
-                sqlstring = sqlstring & " and vchtype=""  "
+                sqlstring = sqlstring & " and vchtype=" & VchType.InternalChallanOut & "  "
             ElseIf ReportFilters(0) = "Internal Challan In (ICI)" Then
-                sqlstring = sqlstring & " and vchtype=""  "
+                sqlstring = sqlstring & " and vchtype=" & VchType.InterStockTransfer & "  "
             ElseIf ReportFilters(0) = "Job Card" Then
                 sqlstring = sqlstring & " and vchtype=" & VchType.Job_Worker_Challan_New & "  "
             End If
@@ -218,9 +218,9 @@ Partial Public Class AuditApproveRepModule
             ElseIf ReportFilters(0) = "Work Order" Then
                 sqlstring = sqlstring & " and seriescode = " & MasterSeriesName2Code(ReportFilters(1), VchType.Work_Order) & "" & "  "
             ElseIf ReportFilters(0) = "Internal Challan Out (ICO)" Then
-                sqlstring = sqlstring & " and vchtype=""  "
+                sqlstring = sqlstring & " and seriescode = " & MasterSeriesName2Code(ReportFilters(1), VchType.InternalChallanOut) & "" & "  "
             ElseIf ReportFilters(0) = "Internal Challan In (ICI)" Then
-                sqlstring = sqlstring & " and vchtype=""  "
+                sqlstring = sqlstring & " and seriescode = " & MasterSeriesName2Code(ReportFilters(1), VchType.InterStockTransfer) & "" & "  "
             ElseIf ReportFilters(0) = "Job Card" Then
                 sqlstring = sqlstring & " and seriescode = " & MasterSeriesName2Code(ReportFilters(1), VchType.Job_Worker_Challan_New) & "" & "  "
 
@@ -316,9 +316,9 @@ Partial Public Class AuditApproveRepModule
                 ElseIf ReportFilters(0) = "Work Order" Then
                     occurence_string = occurence_string & " vchtype=" & VchType.Work_Order & "  "
                 ElseIf ReportFilters(0) = "Internal Challan Out (ICO)" Then
-                    occurence_string = occurence_string & " vchtype=""  "
+                    occurence_string = occurence_string & " vchtype=" & VchType.InternalChallanOut & "  "
                 ElseIf ReportFilters(0) = "Internal Challan In (ICI)" Then
-                    occurence_string = occurence_string & " vchtype=""  "
+                    occurence_string = occurence_string & " vchtype=" & VchType.InterStockTransfer & "  "
                 ElseIf ReportFilters(0) = "Job Card" Then
                     occurence_string = occurence_string & " vchtype=" & VchType.Job_Worker_Challan_New & "  "
                 End If
@@ -385,9 +385,9 @@ Partial Public Class AuditApproveRepModule
                 ElseIf ReportFilters(0) = "Work Order" Then
                     occurence_string = occurence_string & " seriescode = " & MasterSeriesName2Code(ReportFilters(1), VchType.Work_Order) & "" & "  "
                 ElseIf ReportFilters(0) = "Internal Challan Out (ICO)" Then
-                    occurence_string = occurence_string & " vchtype=""  "
+                    occurence_string = occurence_string & " seriescode = " & MasterSeriesName2Code(ReportFilters(1), VchType.InternalChallanOut) & "" & "  "
                 ElseIf ReportFilters(0) = "Internal Challan In (ICI)" Then
-                    occurence_string = occurence_string & " vchtype=""  "
+                    occurence_string = occurence_string & " seriescode = " & MasterSeriesName2Code(ReportFilters(1), VchType.InterStockTransfer) & "" & "  "
                 ElseIf ReportFilters(0) = "Job Card" Then
                     occurence_string = occurence_string & " seriescode = " & MasterSeriesName2Code(ReportFilters(1), VchType.Job_Worker_Challan_New) & "" & "  "
                 End If

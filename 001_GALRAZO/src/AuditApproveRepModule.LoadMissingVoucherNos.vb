@@ -125,8 +125,8 @@ Partial Public Class AuditApproveRepModule
 
             reccnt = reccnt + 1
 
-            FromVchno = Rs2.Fields("Firstvch").Value
-            ToVchno = Rs2.Fields("Lastvch").Value
+            FromVchno = Rs2.Fields("Firstvch").Value & ""
+            ToVchno = Rs2.Fields("Lastvch").Value & ""
 
             If Trim(Repstr) <> "" Then
                 FromVchno = Trim(FromVchno.Replace(Repstr, ""))

@@ -121,7 +121,7 @@ Partial Public Class AuditApproveRepModule
                 ElseIf ReportFilters.Item(0) = "Unassemble" Then
                     tststr = tststr & " and vchtype=" & CStr(7) & "  "
                 ElseIf ReportFilters.Item(0) = "Stock Verification" Then
-                    tststr = tststr & " and vchtype=""  "
+                    tststr = tststr & " and vchtype=" & CStr(36) & "  "
                 ElseIf ReportFilters.Item(0) = "Packing List" Then
                     tststr = tststr & " and vchtype=" & CStr(35) & "  "
                 ElseIf ReportFilters.Item(0) = "Gate Pass In" Then
@@ -137,9 +137,9 @@ Partial Public Class AuditApproveRepModule
                 ElseIf ReportFilters.Item(0) = "Work Order" Then
                     tststr = tststr & " and vchtype=" & CStr(30) & "  "
                 ElseIf ReportFilters.Item(0) = "Internal Challan Out (ICO)" Then
-                    tststr = tststr & " and vchtype=""  "
+                    tststr = tststr & " and vchtype=" & CStr(40) & "  "
                 ElseIf ReportFilters.Item(0) = "Internal Challan In (ICI)" Then
-                    tststr = tststr & " and vchtype=""  "
+                    tststr = tststr & " and vchtype=" & CStr(41) & "  "
                 ElseIf ReportFilters.Item(0) = "Job Card" Then
                     tststr = tststr & " and vchtype=" & CStr(42) & "  "
                 End If
@@ -191,7 +191,7 @@ Partial Public Class AuditApproveRepModule
                 ElseIf ReportFilters.Item(0) = "Unassemble" Then
                     tststr = tststr & " and seriescode = " & MasterClass.MasterSeriesName2Code(ReportFilters.Item(1), 7) & "  "
                 ElseIf ReportFilters.Item(0) = "Stock Verification" Then
-                    tststr = tststr & " and vchtype=""  "
+                    tststr = tststr & " and seriescode = " & MasterClass.MasterSeriesName2Code(ReportFilters.Item(1), 36) & "  "
                 ElseIf ReportFilters.Item(0) = "Packing List" Then
                     tststr = tststr & " and seriescode = " & MasterClass.MasterSeriesName2Code(ReportFilters.Item(1), 35) & "  "
                 ElseIf ReportFilters.Item(0) = "Gate Pass In" Then
@@ -207,9 +207,9 @@ Partial Public Class AuditApproveRepModule
                 ElseIf ReportFilters.Item(0) = "Work Order" Then
                     tststr = tststr & " and seriescode = " & MasterClass.MasterSeriesName2Code(ReportFilters.Item(1), 30) & "  "
                 ElseIf ReportFilters.Item(0) = "Internal Challan Out (ICO)" Then
-                    tststr = tststr & " and vchtype=""  "
+                    tststr = tststr & " and seriescode = " & MasterClass.MasterSeriesName2Code(ReportFilters.Item(1), 40) & "  "
                 ElseIf ReportFilters.Item(0) = "Internal Challan In (ICI)" Then
-                    tststr = tststr & " and vchtype=""  "
+                    tststr = tststr & " and seriescode = " & MasterClass.MasterSeriesName2Code(ReportFilters.Item(1), 41) & "  "
                 ElseIf ReportFilters.Item(0) = "Job Card" Then
                     tststr = tststr & " and seriescode = " & MasterClass.MasterSeriesName2Code(ReportFilters.Item(1), 42) & "  "
                 End If

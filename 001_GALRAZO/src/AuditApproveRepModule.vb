@@ -318,6 +318,8 @@ Partial Public Class AuditApproveRepModule
             Case "QC Material Out" : Return VchType.QC_Material_OUT
             Case "Indent" : Return VchType.Indent
             Case "Work Order" : Return VchType.Work_Order
+            Case "Internal Challan Out (ICO)" : Return VchType.InternalChallanOut
+            Case "Internal Challan In (ICI)" : Return VchType.InterStockTransfer
             Case "Job Card" : Return VchType.Job_Worker_Challan_New
         End Select
         Return GetVoucherTypeCode(VoucherTypeName)
