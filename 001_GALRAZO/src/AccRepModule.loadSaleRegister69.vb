@@ -508,10 +508,10 @@ Partial Public Class AccRepModule
         MastList.FullRowSelect = True
         LoadUserColSetting("SalesRegister", MastList)
 
-        ' Holds 31 cells, indexes 0 to 30. Every row is built in this buffer and copied into a new
-        ' ListViewItem, so each row clears it first to avoid showing values left from the previous
-        ' row.
-        Dim ListViews(30) As String
+        ' Holds 49 cells, indexes 0 to 48: the widest layout has 29 cells before the 20 optional
+        ' fields. Every row is built in this buffer and copied into a new ListViewItem, so each row
+        ' clears it first to avoid showing values left from the previous row.
+        Dim ListViews(48) As String
         Dim cnt As Double
         Dim DataSetAcc As ADODB.Recordset
 
@@ -858,6 +858,7 @@ Partial Public Class AccRepModule
                 ListViews(28) = ""
                 ListViews(29) = ""
                 ListViews(30) = ""
+                For k As Integer = 31 To 48 : ListViews(k) = "" : Next
 
                 ' When TotalMoreThanTwoLedger is True, this row is a voucher's header row and
                 ' carries date, number, party, bill amount, tax and ledger cells. When False, the
@@ -986,6 +987,7 @@ Partial Public Class AccRepModule
                                 ListViews(28) = ""
                                 ListViews(29) = ""
                                 ListViews(30) = ""
+                                For k As Integer = 31 To 48 : ListViews(k) = "" : Next
                                 valReccnt = rst.Fields("noofop").Value
                                 ' The values op1 to opN are joined with " , " and placed in column
                                 ' 2 (Party Name) of the green row. When noofop is 0, the loop does
@@ -1677,6 +1679,7 @@ Partial Public Class AccRepModule
                     ListViews(28) = ""
                     ListViews(29) = ""
                     ListViews(30) = ""
+                    For k As Integer = 31 To 48 : ListViews(k) = "" : Next
                     valReccnt = rst.Fields("noofop").Value
                     ' Same joining rule as at 883: op1 to opN are joined with " , ", and only the
                     ' last vchotherinfo row's text remains.
