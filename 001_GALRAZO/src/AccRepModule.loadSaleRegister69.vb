@@ -1427,6 +1427,19 @@ Partial Public Class AccRepModule
                         End If
 
                     End If
+                Else
+                    ' A further line of the voucher leaves the tax cells blank but steps over as many
+                    ' as the voucher's first row writes (four for Pakistan; otherwise the taxable
+                    ' amount, each tax, cess and additional cess when on, and Other Amt), so the
+                    ' optional fields after them stay under their own columns.
+                    If ReportFilters.Item(11) = "Y" Then
+                        cnt = cnt + 4
+                        If ReportState.Comp_Country <> "Pakistan" Then
+                            If ReportState.Comp_Country = "India" Then cnt = cnt + 1
+                            If ReportState.Comp_EnableCess Or GstInfoSettings.EnableCess Then cnt = cnt + 1
+                            If ReportState.Comp_EnableACess Or GstInfoSettings.EnableAddCess Then cnt = cnt + 1
+                        End If
+                    End If
                 End If
                 If TotalMoreThanTwoLedger = True Then
                     ' These cells use the sales and tax ledger values computed at 802 for the
@@ -1466,6 +1479,8 @@ Partial Public Class AccRepModule
                             cnt = cnt + 1
                         End If
                     End If
+                ElseIf ReportFilters.Item(13) = "Y" Then
+                    cnt = cnt + 4
                 End If
 
                 ' Entry user and time come from the first matching CheckList row, where method is
@@ -1481,7 +1496,7 @@ Partial Public Class AccRepModule
                         End If
                         cnt = cnt + 1
                     End If
-                Else
+                ElseIf ReportFilters.Item(24) = "Y" Then
                     cnt = cnt + 2
                 End If
                 If BlnOpOne Then
