@@ -750,7 +750,7 @@ Partial Public Class AccRepModule
                                 ColCount1 += 1
                                 ' Both branches advance the index, so a null party name leaves the
                                 ' cell blank without shifting the later columns.
-                                If Not IsDBNull(rsTran!pname) Then
+                                If Not IsDBNull(rsTran!pname.Value) Then
                                     p(ColCount1) = rsTran!pname
                                     ColCount1 += 1
                                 Else
@@ -789,7 +789,7 @@ Partial Public Class AccRepModule
                             End If
 
                             If ReportFilters(11) = "Y" Then
-                                If Not IsDBNull(rsTran!Iname) Then
+                                If Not IsDBNull(rsTran!Iname.Value) Then
                                     p(ColCount1) = rsTran!Iname
                                     ColCount1 += 1
                                 Else
@@ -864,7 +864,7 @@ Partial Public Class AccRepModule
                             End If
 
 
-                            If Not IsDBNull(rsTran!amount) Then
+                            If Not IsDBNull(rsTran!amount.Value) Then
                                 InsertTotalAmount = rsTran!amount
                             End If
 
@@ -872,7 +872,7 @@ Partial Public Class AccRepModule
                             ' null leaves the holder at 0.
                             If ReportFilters(9) = "ALL" Then
                                 If SM1 = True Then
-                                    If Not IsDBNull(rsItemName!s1commamt) Then
+                                    If Not IsDBNull(rsItemName!s1commamt.Value) Then
                                         ' The FormatAmount text is converted back to a Double on
                                         ' assignment, so its output must be numeric text.
                                         SMCommAmount = NumberToWords.FormatAmount(rsItemName!s1commamt, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
@@ -880,32 +880,32 @@ Partial Public Class AccRepModule
                                 End If
 
                                 If SM2 = True Then
-                                    If Not IsDBNull(rsItemName!s2commamt) Then
+                                    If Not IsDBNull(rsItemName!s2commamt.Value) Then
                                         SMPurchaseAmount = NumberToWords.FormatAmount(rsItemName!s2commamt, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                     End If
                                 End If
 
                                 If SM3 = True Then
-                                    If Not IsDBNull(rsItemName!s3commamt) Then
+                                    If Not IsDBNull(rsItemName!s3commamt.Value) Then
                                         SMSale = NumberToWords.FormatAmount(rsItemName!s3commamt, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                     End If
                                 End If
                             Else
                                 If ReportFilters(9) = "SaleMan 1" Then
                                     If SM1 = True Then
-                                        If Not IsDBNull(rsItemName!s1commamt) Then
+                                        If Not IsDBNull(rsItemName!s1commamt.Value) Then
                                             SMCommAmount = NumberToWords.FormatAmount(rsItemName!s1commamt, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                         End If
                                     End If
                                 ElseIf ReportFilters(9) = "SaleMan 2" Then
                                     If SM2 = True Then
-                                        If Not IsDBNull(rsItemName!s2commamt) Then
+                                        If Not IsDBNull(rsItemName!s2commamt.Value) Then
                                             SMPurchaseAmount = NumberToWords.FormatAmount(rsItemName!s2commamt, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                         End If
                                     End If
                                 ElseIf ReportFilters(9) = "SaleMan 3" Then
                                     If SM3 = True Then
-                                        If Not IsDBNull(rsItemName!s3commamt) Then
+                                        If Not IsDBNull(rsItemName!s3commamt.Value) Then
                                             SMSale = NumberToWords.FormatAmount(rsItemName!s3commamt, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                         End If
                                     End If
@@ -915,36 +915,36 @@ Partial Public Class AccRepModule
                             ' A null basis leaves the "0" set by the reset above.
                             If ReportFilters(9) = "ALL" Then
                                 If SM1 = True Then
-                                    If Not IsDBNull(rsItemName!v90) Then
+                                    If Not IsDBNull(rsItemName!v90.Value) Then
                                         SMSaleAmount = rsItemName!v90
                                     End If
                                 End If
                                 If SM2 = True Then
-                                    If Not IsDBNull(rsItemName!v91) Then
+                                    If Not IsDBNull(rsItemName!v91.Value) Then
                                         SMPurItemName = rsItemName!v91
                                     End If
                                 End If
                                 If SM3 = True Then
-                                    If Not IsDBNull(rsItemName!v92) Then
+                                    If Not IsDBNull(rsItemName!v92.Value) Then
                                         SMPartyName = rsItemName!v92
                                     End If
                                 End If
                             Else
                                 If ReportFilters(9) = "SaleMan 1" Then
                                     If SM1 = True Then
-                                        If Not IsDBNull(rsItemName!v90) Then
+                                        If Not IsDBNull(rsItemName!v90.Value) Then
                                             SMSaleAmount = rsItemName!v90
                                         End If
                                     End If
                                 ElseIf ReportFilters(9) = "SaleMan 2" Then
                                     If SM2 = True Then
-                                        If Not IsDBNull(rsItemName!v91) Then
+                                        If Not IsDBNull(rsItemName!v91.Value) Then
                                             SMPurItemName = rsItemName!v91
                                         End If
                                     End If
                                 ElseIf ReportFilters(9) = "SaleMan 3" Then
                                     If SM3 = True Then
-                                        If Not IsDBNull(rsItemName!v92) Then
+                                        If Not IsDBNull(rsItemName!v92.Value) Then
                                             SMPartyName = rsItemName!v92
                                         End If
                                     End If
@@ -955,7 +955,7 @@ Partial Public Class AccRepModule
                                 ' SMCheck 1 has no repeat key, so every row shows salesperson 1 in
                                 ' full and adds to the footer.
                                 If SMCheck = 1 Then
-                                    If Not IsDBNull(rsItemName!s1name) Then
+                                    If Not IsDBNull(rsItemName!s1name.Value) Then
                                         p(ColCount) = rsItemName!s1name
                                     End If
                                     ColCount += 1
@@ -992,7 +992,7 @@ Partial Public Class AccRepModule
                                     ' its amounts are not added to the footer again. The vchcode
                                     ' part of the key ties it to the current voucher.
                                     If Not CheckCode1 = rsTran!vchcode & rsItemName!v84 Then
-                                        If Not IsDBNull(rsItemName!s1name) Then
+                                        If Not IsDBNull(rsItemName!s1name.Value) Then
                                             p(ColCount) = rsItemName!s1name
                                         End If
                                         ColCount += 1
@@ -1045,7 +1045,7 @@ Partial Public Class AccRepModule
                                     ' Same repeat check as for salesperson 1, keyed on vchcode and
                                     ' v85.
                                     If Not CheckCode2 = rsTran!vchcode & rsItemName!v85 Then
-                                        If Not IsDBNull(rsItemName!s2name) Then
+                                        If Not IsDBNull(rsItemName!s2name.Value) Then
                                             p(ColCount) = rsItemName!s2name
                                         End If
                                         ColCount += 1
@@ -1085,7 +1085,7 @@ Partial Public Class AccRepModule
                                     CheckCode2 = (SMItemName & rsTran!vchcode & rsItemName!v85)
                                 ElseIf SMCheck = 3 Then
                                     If Not CheckCode1 = rsTran!vchcode & rsItemName!v84 Then
-                                        If Not IsDBNull(rsItemName!s1name) Then
+                                        If Not IsDBNull(rsItemName!s1name.Value) Then
                                             p(ColCount) = rsItemName!s1name
                                         End If
                                         ColCount += 1
@@ -1126,7 +1126,7 @@ Partial Public Class AccRepModule
                                     CheckCode1 = (SMItemName & rsTran!vchcode & rsItemName!v84)
 
                                     If Not CheckCode2 = rsTran!vchcode & rsItemName!v85 Then
-                                        If Not IsDBNull(rsItemName!s2name) Then
+                                        If Not IsDBNull(rsItemName!s2name.Value) Then
                                             p(ColCount) = rsItemName!s2name
                                         End If
                                         ColCount += 1
@@ -1167,7 +1167,7 @@ Partial Public Class AccRepModule
 
                                     ' Same repeat check, keyed on vchcode and v86.
                                     If Not CheckCode3 = rsTran!vchcode & rsItemName!v86 Then
-                                        If Not IsDBNull(rsItemName!s3name) Then
+                                        If Not IsDBNull(rsItemName!s3name.Value) Then
                                             p(ColCount) = rsItemName!s3name
                                         End If
                                         ColCount += 1
@@ -1210,7 +1210,7 @@ Partial Public Class AccRepModule
                                 ' A single-salesperson choice has no repeat check. Every row
                                 ' prints all four cells and adds them to the footer.
                                 If ReportFilters(9) = "SaleMan 1" Then
-                                    If Not IsDBNull(rsItemName!s1name) Then
+                                    If Not IsDBNull(rsItemName!s1name.Value) Then
                                         p(ColCount) = rsItemName!s1name
                                     End If
                                     ColCount += 1
@@ -1239,7 +1239,7 @@ Partial Public Class AccRepModule
                                     End If
 
                                 ElseIf ReportFilters(9) = "SaleMan 2" Then
-                                    If Not IsDBNull(rsItemName!s2name) Then
+                                    If Not IsDBNull(rsItemName!s2name.Value) Then
                                         p(ColCount) = rsItemName!s2name
                                     End If
                                     ColCount += 1
@@ -1268,7 +1268,7 @@ Partial Public Class AccRepModule
                                     End If
 
                                 ElseIf ReportFilters(9) = "SaleMan 3" Then
-                                    If Not IsDBNull(rsItemName!s3name) Then
+                                    If Not IsDBNull(rsItemName!s3name.Value) Then
                                         p(ColCount) = rsItemName!s3name
                                     End If
                                     ColCount += 1
