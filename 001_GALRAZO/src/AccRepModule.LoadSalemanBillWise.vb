@@ -394,10 +394,11 @@ Partial Public Class AccRepModule
             If rsTran.RecordCount > 0 Then
                 Do While Not rsTran.EOF
                     ' This is checked once per voucher, before that voucher's rows. On True the
-                    ' method returns at once: rows already added stay in the list, and the steps
-                    ' after the loop (footer totals, hiding the progress bar) do not run. The flag
-                    ' must be False when a load starts, or the first voucher exits.
-                    If StockValuationReport.ReportOptions.reportAbort Then Exit Sub
+                    ' list is let paint again and the method returns: rows already added stay in
+                    ' the list, and the steps after the loop (footer totals, hiding the progress
+                    ' bar) do not run. The flag must be False when a load starts, or the first
+                    ' voucher exits.
+                    If StockValuationReport.ReportOptions.reportAbort Then MastList.EndUpdate() : Exit Sub
 
                     ' The counter starts at 1, so each voucher shows its own share before it is
                     ' processed. For example, the 3rd of 8 vouchers gives 37.5, and CInt rounds
