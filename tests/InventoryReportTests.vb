@@ -282,6 +282,22 @@ Public Class InventoryReportTests
     Public Sub BatchReportsFollowBatchB1()
         Dim L = Run("BatchRepModule", "loadItemBatchNoStk1", 0, T, 1, "ALL", 6, "Y")
         Assert.Equal({"Shirt|15.00|B-1|15.00"}, Rows(L))
+        ' Without the main quantity columns (filter 6) the batch is listed as long as it holds stock:
+        ' with its alternate quantities (Shirt has no alternate unit: 0.00), or with no quantity at
+        ' all; B-2, its 3 received on P/1 all sold on S/1, is left out as with them.
+        DatabaseHandles.Connection2.Execute("INSERT INTO BatchDetails (Vchcode, Vchtype, VchNo, Dated, MfgDated, ExpDated, BatchNo, MasterCode1, MasterCode2, ItemSrno, Srno, MainQty, MainPrice, V3, PostApprovalStatus) VALUES (" &
+                                            Co.Code("P/1") & ", " & PURCHASE & ", 'P/1', #15-Jun-2024#, #01-May-2024#, #30-Apr-2025#, 'B-2', " & Co.Code("Main Store") & ", " & Co.Code("Shirt") & ", 1, 2, 3, 450, 1350, 1)")
+        DatabaseHandles.Connection2.Execute("INSERT INTO BatchDetails (Vchcode, Vchtype, VchNo, Dated, MfgDated, ExpDated, BatchNo, MasterCode1, MasterCode2, ItemSrno, Srno, MainQty, MainPrice, V3, PostApprovalStatus) VALUES (" &
+                                            Co.Code("S/1") & ", " & SALE & ", 'S/1', #16-Jun-2024#, #01-May-2024#, #30-Apr-2025#, 'B-2', " & Co.Code("Main Store") & ", " & Co.Code("Shirt") & ", 1, 2, -3, 600, -1800, 1)")
+        Try
+            Assert.Equal({"Shirt|15.00|B-1|15.00"}, Rows(Run("BatchRepModule", "loadItemBatchNoStk1", 0, T, 1, "ALL", 6, "Y")))
+            L = Run("BatchRepModule", "loadItemBatchNoStk1", 0, T, 1, "ALL", 7, "Y")
+            Assert.Equal("Item Name|Total Alt. Qty|Batch No|Batch Alt. Qty", Columns(L))
+            Assert.Equal({"Shirt|0.00|B-1|0.00"}, Rows(L))
+            Assert.Equal({"Shirt|B-1"}, Rows(Run("BatchRepModule", "loadItemBatchNoStk1", 0, T, 1, "ALL")))
+        Finally
+            DatabaseHandles.Connection2.Execute("DELETE FROM BatchDetails WHERE BatchNo = 'B-2'")
+        End Try
         L = Run("BatchRepModule", "loadBatchRefDtl", 0, F, 1, T, 2, "Y", 3, "Shirt", 5, "B-1")
         Assert.Equal({"15-06-2024|P/1||Shyam and Sons|20.00", "16-06-2024|S/1||Ram Traders|15.00"}, Rows(L))
         Assert.StartsWith("Closing Bal. : 15.00 (Pcs)", Labels("Lbl_Footer2").Text)

@@ -206,18 +206,16 @@ Partial Public Class BatchRepModule
                 ' In these subqueries the bare vchcode before the tran1 not in resolves to the
                 ' subquery's own BatchDetails alias, not to b2. So the exclusion tests each summed
                 ' entry.
-                If ReportFilters.Item(6) = "Y" Then
-                    'Main Qty
-                    QryStr = QryStr & "(select sum(mainqty) from BatchDetails as s1 where s1." & VchTypeFilter & _
-                                        " and s1.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8)" & _
-                                        " and t.vchtype in(9,2))" & _
-                                        " and s1.mastercode2=b2.mastercode2 and s1.MasterCode1= " & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s1.BinCode=b2.BinCode and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
-                    ' The cutoff is inclusive, so entries dated on the report date itself are
-                    ' counted. The same DateToDbFormat literal goes into every subquery and into
-                    ' the outer filter, so all figures share one cutoff.
-                    QryStr = QryStr & " and s1.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
-                    QryStr = QryStr & ") as tqty,"
-                End If
+                'Main Qty
+                QryStr = QryStr & "(select sum(mainqty) from BatchDetails as s1 where s1." & VchTypeFilter & _
+                                    " and s1.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8)" & _
+                                    " and t.vchtype in(9,2))" & _
+                                    " and s1.mastercode2=b2.mastercode2 and s1.MasterCode1= " & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s1.BinCode=b2.BinCode and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
+                ' The cutoff is inclusive, so entries dated on the report date itself are
+                ' counted. The same DateToDbFormat literal goes into every subquery and into
+                ' the outer filter, so all figures share one cutoff.
+                QryStr = QryStr & " and s1.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
+                QryStr = QryStr & ") as tqty,"
                 If ReportFilters.Item(7) = "Y" Then
                     'Alt Qty
                     QryStr = QryStr & "(select sum(altqty) from BatchDetails as s2 where s2." & VchTypeFilter & _
@@ -246,15 +244,13 @@ Partial Public Class BatchRepModule
             ElseIf ReportFilters.Item(4) = "N" And ReportFilters.Item(14) = "Y" Then
                 ' Without the MasterCode1 filter but with bins, totals cover the item in the row's
                 ' bin across every MasterCode1.
-                If ReportFilters.Item(6) = "Y" Then
-                    'Main Qty
-                    QryStr = QryStr & "(select sum(mainqty) from BatchDetails as s1 where s1." & VchTypeFilter & _
-                                        " and s1.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8)" & _
-                                        " and t.vchtype in(9,2))" & _
-                                        " and s1.mastercode2=b2.mastercode2 and s1.BinCode=b2.BinCode and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
-                    QryStr = QryStr & " and s1.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
-                    QryStr = QryStr & ") as tqty,"
-                End If
+                'Main Qty
+                QryStr = QryStr & "(select sum(mainqty) from BatchDetails as s1 where s1." & VchTypeFilter & _
+                                    " and s1.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8)" & _
+                                    " and t.vchtype in(9,2))" & _
+                                    " and s1.mastercode2=b2.mastercode2 and s1.BinCode=b2.BinCode and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
+                QryStr = QryStr & " and s1.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
+                QryStr = QryStr & ") as tqty,"
                 If ReportFilters.Item(7) = "Y" Then
                     'Alt Qty
                     QryStr = QryStr & "(select sum(altqty) from BatchDetails as s2 where s2." & VchTypeFilter & _
@@ -283,14 +279,12 @@ Partial Public Class BatchRepModule
             ElseIf ReportFilters.Item(4) = "Y" And ReportFilters.Item(14) = "N" Then
                 ' With the MasterCode1 filter and no bins, totals cover the item in the chosen
                 ' MasterCode1 across all bins and batches.
-                If ReportFilters.Item(6) = "Y" Then
-                    'Main Qty
-                    QryStr = QryStr & "(select sum(mainqty) from BatchDetails as s1 where s1." & VchTypeFilter & _
-                                        " and s1.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2))" & _
-                                        " and s1.mastercode2=b2.mastercode2 and s1.MasterCode1= " & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & "  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
-                    QryStr = QryStr & " and s1.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
-                    QryStr = QryStr & ") as tqty,"
-                End If
+                'Main Qty
+                QryStr = QryStr & "(select sum(mainqty) from BatchDetails as s1 where s1." & VchTypeFilter & _
+                                    " and s1.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2))" & _
+                                    " and s1.mastercode2=b2.mastercode2 and s1.MasterCode1= " & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & "  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
+                QryStr = QryStr & " and s1.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
+                QryStr = QryStr & ") as tqty,"
                 If ReportFilters.Item(7) = "Y" Then
                     'Alt Qty
                     QryStr = QryStr & "(select sum(altqty) from BatchDetails as s2 where s2." & VchTypeFilter & _
@@ -319,15 +313,13 @@ Partial Public Class BatchRepModule
             Else
                 ' In every other case, including flag values other than "Y" and "N", totals follow
                 ' the row's own MasterCode1.
-                If ReportFilters.Item(6) = "Y" Then
-                    'Main Qty
-                    QryStr = QryStr & "(select sum(mainqty) from BatchDetails as s1 where s1." & VchTypeFilter & _
-                                        " and s1.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8)" & _
-                                        " and t.vchtype in(9,2))" & _
-                                        " and s1.mastercode2=b2.mastercode2 and s1.mastercode1=b2.mastercode1  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
-                    QryStr = QryStr & " and s1.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
-                    QryStr = QryStr & ") as tqty,"
-                End If
+                'Main Qty
+                QryStr = QryStr & "(select sum(mainqty) from BatchDetails as s1 where s1." & VchTypeFilter & _
+                                    " and s1.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8)" & _
+                                    " and t.vchtype in(9,2))" & _
+                                    " and s1.mastercode2=b2.mastercode2 and s1.mastercode1=b2.mastercode1  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
+                QryStr = QryStr & " and s1.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
+                QryStr = QryStr & ") as tqty,"
                 If ReportFilters.Item(7) = "Y" Then
                     'Alt Qty
                     QryStr = QryStr & "(select sum(altqty) from BatchDetails as s2 where s2." & VchTypeFilter & _
@@ -361,15 +353,13 @@ Partial Public Class BatchRepModule
             If ReportFilters.Item(4) = "Y" And ReportFilters.Item(14) = "Y" Then
                 If ReportFilters.Item(15) = "Y" Then
                     'Add Group By Supplier
-                    If ReportFilters.Item(6) = "Y" Then
-                        'Main Qty
-                        QryStr = QryStr & ",(select sum(mainqty) from BatchDetails as s4 where s4." & VchTypeFilter & _
-                                            " and s4.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8)" & _
-                                            " and t.vchtype in(9,2))" & _
-                                            " and s4.mastercode2=b2.mastercode2 and s4.SupplierName=b2.SupplierName and s4.mastercode1=" & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s4.BinCode=b2.BinCode and s4.batchno=b2.batchno  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
-                        QryStr = QryStr & " and s4.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
-                        QryStr = QryStr & ") as m1"
-                    End If
+                    'Main Qty
+                    QryStr = QryStr & ",(select sum(mainqty) from BatchDetails as s4 where s4." & VchTypeFilter & _
+                                        " and s4.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8)" & _
+                                        " and t.vchtype in(9,2))" & _
+                                        " and s4.mastercode2=b2.mastercode2 and s4.SupplierName=b2.SupplierName and s4.mastercode1=" & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s4.BinCode=b2.BinCode and s4.batchno=b2.batchno  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
+                    QryStr = QryStr & " and s4.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
+                    QryStr = QryStr & ") as m1"
 
                     ' amt sums v5 and is selected only when items 6 and 11 are both "Y". The row
                     ' code reads amt under the same pair of flags.
@@ -395,15 +385,13 @@ Partial Public Class BatchRepModule
                         QryStr = QryStr & ") as sq1"
                     End If
                 Else
-                    If ReportFilters.Item(6) = "Y" Then
-                        'Main Qty
-                        QryStr = QryStr & ",(select sum(mainqty) from BatchDetails as s4 where s4." & VchTypeFilter & _
-                                            " and s4.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8)" & _
-                                            " and t.vchtype in(9,2))" & _
-                                            " and s4.mastercode2=b2.mastercode2 and s4.mastercode1=" & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s4.BinCode=b2.BinCode and s4.batchno=b2.batchno  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
-                        QryStr = QryStr & " and s4.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
-                        QryStr = QryStr & ") as m1"
-                    End If
+                    'Main Qty
+                    QryStr = QryStr & ",(select sum(mainqty) from BatchDetails as s4 where s4." & VchTypeFilter & _
+                                        " and s4.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8)" & _
+                                        " and t.vchtype in(9,2))" & _
+                                        " and s4.mastercode2=b2.mastercode2 and s4.mastercode1=" & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s4.BinCode=b2.BinCode and s4.batchno=b2.batchno  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
+                    QryStr = QryStr & " and s4.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
+                    QryStr = QryStr & ") as m1"
 
                     If ReportFilters.Item(6) = "Y" And ReportFilters.Item(11) = "Y" Then
                         'Amt
@@ -430,15 +418,13 @@ Partial Public Class BatchRepModule
             ElseIf ReportFilters.Item(4) = "N" And ReportFilters.Item(14) = "Y" Then
                 If ReportFilters.Item(15) = "Y" Then
                     'Add Group By Supplier
-                    If ReportFilters.Item(6) = "Y" Then
-                        'Main Qty
-                        QryStr = QryStr & ",(select sum(mainqty) from BatchDetails as s4 where s4." & VchTypeFilter & _
-                                            " and s4.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8)" & _
-                                            " and t.vchtype in(9,2))" & _
-                                            " and s4.mastercode2=b2.mastercode2 and s4.SupplierName=b2.SupplierName and s4.BinCode=b2.BinCode and s4.batchno=b2.batchno and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
-                        QryStr = QryStr & " and s4.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
-                        QryStr = QryStr & ") as m1"
-                    End If
+                    'Main Qty
+                    QryStr = QryStr & ",(select sum(mainqty) from BatchDetails as s4 where s4." & VchTypeFilter & _
+                                        " and s4.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8)" & _
+                                        " and t.vchtype in(9,2))" & _
+                                        " and s4.mastercode2=b2.mastercode2 and s4.SupplierName=b2.SupplierName and s4.BinCode=b2.BinCode and s4.batchno=b2.batchno and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
+                    QryStr = QryStr & " and s4.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
+                    QryStr = QryStr & ") as m1"
 
                     If ReportFilters.Item(6) = "Y" And ReportFilters.Item(11) = "Y" Then
                         'Amt
@@ -462,15 +448,13 @@ Partial Public Class BatchRepModule
                         QryStr = QryStr & " ) as sq1"
                     End If
                 Else
-                    If ReportFilters.Item(6) = "Y" Then
-                        'Main Qty
-                        QryStr = QryStr & ",(select sum(mainqty) from BatchDetails as s4 where s4." & VchTypeFilter & _
-                                            " and s4.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8)" & _
-                                            " and t.vchtype in(9,2))" & _
-                                            " and s4.mastercode2=b2.mastercode2 and s4.BinCode=b2.BinCode and s4.batchno=b2.batchno  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
-                        QryStr = QryStr & " and s4.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
-                        QryStr = QryStr & ") as m1"
-                    End If
+                    'Main Qty
+                    QryStr = QryStr & ",(select sum(mainqty) from BatchDetails as s4 where s4." & VchTypeFilter & _
+                                        " and s4.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8)" & _
+                                        " and t.vchtype in(9,2))" & _
+                                        " and s4.mastercode2=b2.mastercode2 and s4.BinCode=b2.BinCode and s4.batchno=b2.batchno  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
+                    QryStr = QryStr & " and s4.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
+                    QryStr = QryStr & ") as m1"
 
                     If ReportFilters.Item(6) = "Y" And ReportFilters.Item(11) = "Y" Then
                         'Amt
@@ -497,15 +481,13 @@ Partial Public Class BatchRepModule
             ElseIf ReportFilters.Item(4) = "Y" And ReportFilters.Item(14) = "N" Then
                 If ReportFilters.Item(15) = "Y" Then
                     'Add Group By Supplier
-                    If ReportFilters.Item(6) = "Y" Then
-                        'Main Qty
-                        QryStr = QryStr & ",(select sum(mainqty) from BatchDetails as s4 where s4." & VchTypeFilter & _
-                                            " and s4.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8)" & _
-                                            " and t.vchtype in(9,2))" & _
-                                            " and s4.mastercode2=b2.mastercode2 and s4.SupplierName=b2.SupplierName and s4.mastercode1=" & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s4.batchno=b2.batchno  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
-                        QryStr = QryStr & " and s4.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
-                        QryStr = QryStr & " ) as m1"
-                    End If
+                    'Main Qty
+                    QryStr = QryStr & ",(select sum(mainqty) from BatchDetails as s4 where s4." & VchTypeFilter & _
+                                        " and s4.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8)" & _
+                                        " and t.vchtype in(9,2))" & _
+                                        " and s4.mastercode2=b2.mastercode2 and s4.SupplierName=b2.SupplierName and s4.mastercode1=" & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s4.batchno=b2.batchno  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
+                    QryStr = QryStr & " and s4.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
+                    QryStr = QryStr & " ) as m1"
 
                     If ReportFilters.Item(6) = "Y" And ReportFilters.Item(11) = "Y" Then
                         'Amt
@@ -529,15 +511,13 @@ Partial Public Class BatchRepModule
                         QryStr = QryStr & ") as sq1"
                     End If
                 Else
-                    If ReportFilters.Item(6) = "Y" Then
-                        'Main Qty
-                        QryStr = QryStr & ",(select sum(mainqty) from BatchDetails as s4 where s4." & VchTypeFilter & _
-                                            " and s4.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8)" & _
-                                            " and t.vchtype in(9,2))" & _
-                                            " and s4.mastercode2=b2.mastercode2 and s4.mastercode1=" & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s4.batchno=b2.batchno  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
-                        QryStr = QryStr & " and s4.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
-                        QryStr = QryStr & ") as m1"
-                    End If
+                    'Main Qty
+                    QryStr = QryStr & ",(select sum(mainqty) from BatchDetails as s4 where s4." & VchTypeFilter & _
+                                        " and s4.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8)" & _
+                                        " and t.vchtype in(9,2))" & _
+                                        " and s4.mastercode2=b2.mastercode2 and s4.mastercode1=" & MasterData.MasterName2Code(ReportFilters.Item(5), 11, 0) & " and s4.batchno=b2.batchno  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
+                    QryStr = QryStr & " and s4.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
+                    QryStr = QryStr & ") as m1"
                     If ReportFilters.Item(6) = "Y" And ReportFilters.Item(11) = "Y" Then
                         'Amt
                         QryStr = QryStr & ",(select sum(v5) from BatchDetails as s7 where s7." & VchTypeFilter & _
@@ -563,15 +543,13 @@ Partial Public Class BatchRepModule
             Else
                 If ReportFilters.Item(15) = "Y" Then
                     'Add Group By Supplier
-                    If ReportFilters.Item(6) = "Y" Then
-                        'Main Qty
-                        QryStr = QryStr & ",(select sum(mainqty) from BatchDetails as s4 where s4." & VchTypeFilter & _
-                                            " and s4.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8)" & _
-                                            " and t.vchtype in(9,2))" & _
-                                            " and s4.mastercode2=b2.mastercode2 and s4.mastercode1=b2.mastercode1 and s4.SupplierName=b2.SupplierName and s4.batchno=b2.batchno  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
-                        QryStr = QryStr & " and s4.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
-                        QryStr = QryStr & ") as m1"
-                    End If
+                    'Main Qty
+                    QryStr = QryStr & ",(select sum(mainqty) from BatchDetails as s4 where s4." & VchTypeFilter & _
+                                        " and s4.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8)" & _
+                                        " and t.vchtype in(9,2))" & _
+                                        " and s4.mastercode2=b2.mastercode2 and s4.mastercode1=b2.mastercode1 and s4.SupplierName=b2.SupplierName and s4.batchno=b2.batchno  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
+                    QryStr = QryStr & " and s4.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
+                    QryStr = QryStr & ") as m1"
 
                     If ReportFilters.Item(6) = "Y" And ReportFilters.Item(11) = "Y" Then
                         'Amt
@@ -595,15 +573,13 @@ Partial Public Class BatchRepModule
                         QryStr = QryStr & ") as sq1"
                     End If
                 Else
-                    If ReportFilters.Item(6) = "Y" Then
-                        'Main Qty
-                        QryStr = QryStr & ",(select sum(mainqty) from BatchDetails as s4 where s4." & VchTypeFilter & _
-                                            " and s4.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8)" & _
-                                            " and t.vchtype in(9,2))" & _
-                                            " and s4.mastercode2=b2.mastercode2 and s4.mastercode1=b2.mastercode1  and s4.batchno=b2.batchno  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
-                        QryStr = QryStr & " and s4.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
-                        QryStr = QryStr & ") as m1"
-                    End If
+                    'Main Qty
+                    QryStr = QryStr & ",(select sum(mainqty) from BatchDetails as s4 where s4." & VchTypeFilter & _
+                                        " and s4.vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8)" & _
+                                        " and t.vchtype in(9,2))" & _
+                                        " and s4.mastercode2=b2.mastercode2 and s4.mastercode1=b2.mastercode1  and s4.batchno=b2.batchno  and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
+                    QryStr = QryStr & " and s4.dated <=" & DateToDbFormat(CDate(ReportFilters.Item(0)), 0, False) & ""
+                    QryStr = QryStr & ") as m1"
                     If ReportFilters.Item(6) = "Y" And ReportFilters.Item(11) = "Y" Then
                         'Amt
                         QryStr = QryStr & ",(select sum(v5) from BatchDetails as s7 where s7." & VchTypeFilter & _
@@ -749,7 +725,7 @@ Partial Public Class BatchRepModule
                 ' A row is listed only when both the total tqty and the batch figure m1 are
                 ' non-zero. A batch whose own main quantity nets to zero is hidden even if the
                 ' item still holds stock, and the reverse also holds. Both fields are selected
-                ' only when ReportFilters item 6 is "Y", and this test reads them on every row.
+                ' whatever ReportFilters item 6 says, because this test reads them on every row.
                 If RsItmLoc.Fields("tqty").Value <> 0 And RsItmLoc.Fields("m1").Value <> 0 Then
 
                     ' Store2 holds the previous listed row's item. When it differs, this row opens
