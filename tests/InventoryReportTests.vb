@@ -273,6 +273,15 @@ Public Class InventoryReportTests
         Assert.Equal({"||Trouser|12.50|Pcs|", "19-06-2024|ST/1|Trouser|2.00||11", "18-06-2024|MR/1|Shyam and Sons|3.00||12", "15-06-2024|P/1|Shyam and Sons|7.50||15"}, Rows(L).Skip(6).ToArray())
         L = Run("BatchRepModule", "LoadBatchAgeing", 0, "ALL", 3, "ALL", 6, "ALL", 7, F, 8, T, 9, T, 11, "Name")
         Assert.Equal({"Shirt|Main Store|B-1|15.00|Pcs|15.00|15.00|0.00|0.00|0.00|0.00|0.00"}, Rows(L))
+        ' By manufacturing date (1-May-2024, so 60 days old on 30 June): each row names the batch's
+        ' location under its own column, the item above it unless one item is asked for.
+        L = Run("BatchRepModule", "LoadBatchAgeing", 0, "ALL", 3, "ALL", 6, "Batch Manufacturing Date", 7, #4/1/2024#, 8, T, 9, T, 11, "Name")
+        Assert.Equal("Item Details|Location|Batch No|Total Qty|Unit|Pending|(0-30) Days|(31-60) Days|(61-90) Days|(91-120) Days|(121-150) Days|>=151Days", Columns(L))
+        Assert.Equal({"Shirt|Main Store|B-1|15.00|Pcs|15.00|0.00|15.00|0.00|0.00|0.00|0.00"}, Rows(L))
+        Assert.Equal("|||15.00||15.00|0.00|15.00|0.00|0.00|0.00|0.00", Totals(L))
+        L = Run("BatchRepModule", "LoadBatchAgeing", 0, "ONE", 2, "Shirt", 3, "ALL", 6, "Batch Manufacturing Date", 7, #4/1/2024#, 8, T, 9, T, 11, "Name")
+        Assert.Equal("Location|Batch No|Total Qty|Unit|Pending|(0-30) Days|(31-60) Days|(61-90) Days|(91-120) Days|(121-150) Days|>=151Days", Columns(L))
+        Assert.Equal({"Main Store|B-1|15.00|Pcs|15.00|0.00|15.00|0.00|0.00|0.00|0.00"}, Rows(L))
         ' Serial ageing: a row for each day a serial's running quantity is not nil (T-1 came and went).
         L = Run("SerialNoRepModule", "LoadSerialAgeing", 0, "ALL", 3, "ALL", 6, F, 7, T, 8, T, 10, "Name")
         Assert.Equal({"Trouser|T-1|15-06-2024|1.00|Pcs|1.00|0.00|0.00|0.00|0.00|0.00", "|T-2|15-06-2024|1.00|Pcs|1.00|0.00|0.00|0.00|0.00|0.00"}, Rows(L))

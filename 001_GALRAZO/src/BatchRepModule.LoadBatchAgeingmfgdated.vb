@@ -73,12 +73,13 @@ Partial Public Class BatchRepModule
 
         ReDim HelpStr(25)
         ' With a single item chosen there is no Item Details column. The item name goes into the
-        ' header instead, and each row starts with the MC name. The columns added here must stay
-        ' in the same order as the cells written for each row.
+        ' header instead, and each row starts with the MC name under Location. The columns added
+        ' here must stay in the same order as the cells written for each row.
         If ReportFilters(0) = "ONE" Then
         Else
             MastList.Columns.Add("Item Details", 330, HorizontalAlignment.Left)
         End If
+        MastList.Columns.Add("Location", 150, HorizontalAlignment.Left)
         MastList.Columns.Add("Batch No", 100, HorizontalAlignment.Left)
         MastList.Columns.Add("Total Qty", 100, HorizontalAlignment.Right)
         If ReportFilters(10) = "Y" Then
