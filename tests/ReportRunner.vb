@@ -27,7 +27,8 @@ Public Class ReportRunner
     ''' <summary>
     ''' Runs report Proc of class Cls. Filters are index, value pairs; a String key instead gives:
     ''' "Columns" the columns to add to the list first (as a window does before some reports),
-    ''' "Kind" the master type of a grouped report (NewMasterType), any other the value of that
+    ''' "Kind" the master type of a grouped report (NewMasterType), "Stop" a stop asked for before
+    ''' the load starts, any other the value of that
     ''' parameter by name. Returns the filled list.
     ''' </summary>
     Public Function Run(ByVal Cls As String, ByVal Proc As String, ByVal ParamArray Filters() As Object) As Windows.Forms.ListView
@@ -72,8 +73,12 @@ Public Class ReportRunner
                     Args(i) = Labels(Ps(i).Name)
             End Select
         Next
-        AppGlobals.reportAbort = False
-        M.Invoke(Activator.CreateInstance(Reports), Args)
+        AppGlobals.reportAbort = Named.ContainsKey("Stop")
+        Try
+            M.Invoke(Activator.CreateInstance(Reports), Args)
+        Finally
+            AppGlobals.reportAbort = False
+        End Try
         Dim FI As Integer = Array.FindIndex(Ps, Function(P) P.Name = "Throw_Total_Footer")
         If FI >= 0 Then Footer = Args(FI)
         Return List

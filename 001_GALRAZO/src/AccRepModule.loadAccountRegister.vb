@@ -1167,7 +1167,7 @@ Partial Public Class AccRepModule
                 ' Nothing in this method sets reportAbort back to False. The caller must clear it
                 ' before calling, or the loop stops on its first row. Both exit paths leave it
                 ' True.
-                If ReportState.reportAbort = True Then Exit Sub
+                If ReportState.reportAbort = True Then MastList.EndUpdate() : Exit Sub
                 ' ProgressCounter starts at 1, so the last row sets the bar to exactly 100.
                 ' Example: with 250 rows, row 125 sets 50.
                 PrgressBar.Value = (ProgressCounter / RsReport.RecordCount * 100)
