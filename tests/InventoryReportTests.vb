@@ -898,9 +898,9 @@ Public Class DeliveryTransferAndNegativeStockTests
     Public Sub TransferRegisterShowsTheQuantityOfTheSideThereIs()
         ' ST/5 has only its receiving side: 3 Shirt into Shop at 450. ST/6 sends Shirt from Main
         ' Store, the store the register names, and Trouser from Godown: Trouser has no line in
-        ' Main Store and shows no quantity. Totals: 3 + 2 = 5 Shirt, 1,350 + 900 = 2,250.
+        ' Main Store and shows no quantity. ST/7 moves Belt, which has no unit, to Shop. Totals:
+        ' 3 + 2 + 1 = 6, 1,350 + 900 + 100 = 2,350.
         Dim L = Runner.Run("InvRepModule", "loadInvRegStdStockTransferRegister", 0, "--All Series--", 1, #8/1/2024#, 2, #8/31/2024#, 3, "Name", 4, "Y", 5, "Y")
-        ' ST/7 moves Belt, which has no unit, to Shop.
         Assert.Equal({"05-08-2024|ST/5|0 / Shop|Shirt|3.00|Pcs|450.00|1,350.00", "06-08-2024|ST/6|Main Store / Shop|Shirt|2.00|Pcs|450.00|900.00", "|||Trouser||Pcs||",
                       "08-08-2024|ST/7|Main Store / Shop|Belt|1.00||100.00|100.00"}, Rows(L))
         Assert.Equal("||||6.00|||2,350.00", String.Join("|", Runner.Footer.Take(L.Columns.Count)))
