@@ -275,6 +275,8 @@ Public Class MixReportStockSaleAndAuditTests
         ' The parameter-wise statement lines up the same cells under its columns.
         L = Run("loadSalesOrderParameter", 0, "ALL", 3, "ALL", 6, "ALL", 9, "ALL", 12, "--All Series--", 13, F, 14, T, 15, "Name", 16, "Name", 17, "Main", 18, "Y", 21, "Both", 22, "Y")
         Assert.Equal(SalesOrders, Rows(L))
+        ' Open orders only: SO/1 is a fixed order.
+        Assert.Empty(Rows(Run("loadSalesOrderParameter", 0, "ALL", 3, "ALL", 6, "ALL", 9, "ALL", 12, "--All Series--", 13, F, 14, T, 15, "Name", 16, "Name", 17, "Main", 21, "Open Order", 22, "Y")))
         ' Open orders only: both are fixed orders.
         Assert.Empty(Rows(Run("loadPurcOrder", 0, "ALL", 3, "ALL", 6, "ALL", 9, "ALL", 12, "--All Series--", 13, F, 14, T, 15, "Name", 16, "Name", 17, "Main", 21, "Open Order")))
     End Sub

@@ -522,9 +522,9 @@ Partial Public Class MixReport
         StrTemp = StrTemp & " (select top 1 name from master1 as m where m.code in (select v1 from master1 as m where m.code=VchItemRef.itemcode and m.mastertype=6))as munit,"
         StrTemp = StrTemp & " (select top 1 name from master1 as m where m.code in (select v4 from master1 as m where m.code=VchItemRef.itemcode and m.mastertype=6))as aunit,"
         StrTemp = StrTemp & " (select top 1 name from master1 as m where m.code in (select v8 from master1 as m where m.code=VchItemRef.itemcode and m.mastertype=6))as sunit"
-        ' Only method 1 rows become report rows. The vchtype and rectype values are fixed in this
-        ' text.
-        StrTemp = StrTemp & " from VchItemRef where vchtype=12 and rectype in (3,5) and method=1"
+        ' Only method 1 rows become report rows. The vchtype is fixed in this text; the rectype
+        ' condition is the order type filter (ReportFilters item 21) built above.
+        StrTemp = StrTemp & " from VchItemRef where vchtype=12 and " & StrTempSql & " and method=1"
         ' Both date bounds are inclusive. ReportFilters items 13 and 14 must convert with CDate,
         ' or this line throws before any query runs.
         StrTemp = StrTemp & " and dated >= " & aDate(CDate(ReportFilters.Item(13)), 0, False) & "  and dated <= " & aDate(CDate(ReportFilters.Item(14)), 0, False) & " "
