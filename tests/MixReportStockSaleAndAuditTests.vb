@@ -287,6 +287,18 @@ Public Class MixReportStockSaleAndAuditTests
         Assert.Equal("Item Name|Location|Total Main Qty|Total Amt.|Batch No|Batch Main Qty|Amount", Columns(L))
         Assert.StartsWith("Shirt|Main Store|15.00|", Row(L, 0))
         Assert.Contains("|B-1|15.00|", Row(L, 0))
+        ' With one description column, a batch entry whose Desc1 is NULL shows it blank.
+        Dim Inv As ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        DatabaseHandles.Connection2.Execute("UPDATE BatchDetails SET Desc1 = NULL WHERE BatchNo = 'B-1'")
+        Try
+            AppGlobals.InventorySettings.udtInvBatchDet.NoOfDescription = 1
+            L = Run("loadItemBatchNoStk", 0, T, 1, "ALL", 5, "ALL", 4, "Y", 17, "Y")
+            Assert.Equal("Item Name|Location|Total Main Qty|Batch No|Batch Main Qty|Desc1", Columns(L))
+            Assert.Equal("Shirt|Main Store|15.00|B-1|15.00|", Row(L, 0))
+        Finally
+            AppGlobals.InventorySettings = Inv
+            DatabaseHandles.Connection2.Execute("UPDATE BatchDetails SET Desc1 = '' WHERE BatchNo = 'B-1'")
+        End Try
         L = Run("loadBatchExp1", 2, "ALL", 5, "Name", 6, #6/30/2025#, 7, "Y", 8, "B-1")
         Assert.Equal({"Shyam and Sons|P/1||15-06-2024|20.00|0.00|0.00|0.00|01-05-2024|30-04-2025", "Ram Traders|S/1||16-06-2024|0.00|0.00|5.00|0.00|01-05-2024|30-04-2025"}, Rows(L))
         Assert.Empty(Rows(Run("loadBatchExp1", 2, "ALL", 5, "Name", 6, #6/30/2025#, 7, "Y", 8, "B-9")))
