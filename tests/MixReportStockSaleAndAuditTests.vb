@@ -744,8 +744,10 @@ End Class
 Public Class WorkOrderAdjustmentReportTests
     Implements IClassFixture(Of MixReportCompany)
     Private ReadOnly R As New ReportRunner()
+    Private ReadOnly Co As MastersFixture.MastersCompany
 
     Public Sub New(ByVal Fixture As MixReportCompany)
+        Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
 
@@ -759,6 +761,26 @@ Public Class WorkOrderAdjustmentReportTests
             Assert.Equal({"19-06-2024|SJ/1||Pcs|Output Goods|||2.00|-2.00"}, Rows(L))
         Finally
             DatabaseHandles.Connection2.Execute("DELETE FROM ParameterConfig WHERE ItemGrpCode = -1")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub EachAdjustmentShowsItsOwnQuantity()
+        ' SJ/2 (20-Jun, voucher 9103, as the job work screen writes its reference) makes 1 more of
+        ' WO/1's 6 Shirt: SJ/1 adjusts 2 and SJ/2 1, 3 in all; 3 still pending.
+        DatabaseHandles.Connection2.Execute("INSERT INTO ParameterConfig (ItemGrpCode, NumberOfParameter) VALUES (-1, 0)")
+        AccountingVoucherUDT.RunParamQuery("INSERT INTO VchItemRef (RefCode, RecType, Method, VchCode, VchNo, VchType, PartyCode, ItemCode, MCCode, ItemSrNo, SrNo, Dated, DueDate, RefNo, MainQty, Amount, PostApprovalStatus, V4, V5, V6, T1, T3) VALUES (5, 41, 2, 9103, 'SJ/2', ?, ?, ?, ?, 1, 1, ?, ?, 'SJ/2', -1, -500, 1, ?, 0, 1, 'TR-1', '')",
+            New Object() {STOCK_JOURNAL, Co.Code("Ram Traders"), Co.Code("Shirt"), Co.Code("Main Store"), #6/20/2024#, #6/30/2024#, Co.Code("Stitching")})
+        Try
+            Dim L = R.Run("MixReport", "loadWorkOrderReportAdjdet", 0, "Shirt", 1, 5, 2, "Date-Wise", 4, #6/1/2024#, 6, #6/30/2024#, 7, "Name", 8, "Main", 9, "Date", 10, "Output Goods", 11, "Y", 12, "N", 13, "Stitching")
+            Assert.Equal({"2.00", "1.00"}, Rows(L).Select(Function(Row) Row.Split("|"c)(7)).ToArray())
+            Assert.Equal("3.00", R.Footer(7))
+            L = R.Run("MixReport", "loadWorkOrderReportAdjdet", 0, "Shirt", 1, 5, 2, "Date-Wise", 4, #6/1/2024#, 6, #6/30/2024#, 7, "Name", 8, "Main", 9, "Date", 10, "Output Goods", 11, "N", 12, "N", 13, "Stitching")
+            Assert.Equal({"18-06-2024|WO/1||Pcs|Output Goods|6.00||", "19-06-2024|SJ/1||Pcs|Output Goods||2.00|3.00", "20-06-2024|SJ/2||Pcs|Output Goods||1.00|3.00"}, Rows(L))
+            Assert.Equal("3.00", R.Footer(6))
+        Finally
+            DatabaseHandles.Connection2.Execute("DELETE FROM ParameterConfig WHERE ItemGrpCode = -1")
+            DatabaseHandles.Connection2.Execute("DELETE FROM VchItemRef WHERE VchCode = 9103")
         End Try
     End Sub
 End Class

@@ -223,13 +223,13 @@ Partial Public Class MixReport
                          ") and v.rectype=" & 41 & selstring & " and v.v4=vchitemref.v4 and v.refcode=" & _
                          ReportFilters(1) & " and v.method=1)as qty"
                         TmpStr = TmpStr & " ,(select sum(Mainqty)*-1 from vchitemref as v where v.itemcode in (" & gDataBaseMaster.MasterName2Code(CStr(ReportFilters(0)), 6, 0) & _
-                         ") and v.rectype=" & 41 & selstring & " and v.v4=vchitemref.v4 and v.refcode=" & _
+                         ") and v.rectype=" & 41 & selstring & " and v.v4=vchitemref.v4 and v.vchcode=vchitemref.vchcode and v.refcode=" & _
                          ReportFilters(1) & " and v.method=2)as aqty"
                         TmpStr = TmpStr & " ,(select sum(Mainqty) from vchitemref as v where v.itemcode in (" & gDataBaseMaster.MasterName2Code(CStr(ReportFilters(0)), 6, 0) & _
                      ") and v.rectype=" & 41 & selstring & " and v.v4=vchitemref.v4 and v.refcode=" & _
                      ReportFilters(1) & ")as pqty"
                         TmpStr = TmpStr & " ,(select sum(v1) from vchitemref as v where v.itemcode in (" & gDataBaseMaster.MasterName2Code(CStr(ReportFilters(0)), 6, 0) & _
-                     ") and v.rectype=" & 41 & selstring & " and v.v4=vchitemref.v4 and v.refcode=" & _
+                     ") and v.rectype=" & 41 & selstring & " and v.v4=vchitemref.v4 and v.vchcode=vchitemref.vchcode and v.refcode=" & _
                      ReportFilters(1) & ")as wqty,"
                         TmpStr = TmpStr & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code in (" & _
                                gDataBaseMaster.MasterName2Code(CStr(ReportFilters(0)), 6, 0) & "))) as unit "
@@ -241,13 +241,13 @@ Partial Public Class MixReport
                       ReportFilters(1) & " and v.method=1)as qty"
 
                         TmpStr = TmpStr & " ,(select sum(Altqty)*-1 from vchitemref as v where v.itemcode in (" & gDataBaseMaster.MasterName2Code(CStr(ReportFilters(0)), 6, 0) & _
-                      ") and v.rectype=" & 41 & selstring & " and v.v4=vchitemref.v4 and v.refcode=" & _
+                      ") and v.rectype=" & 41 & selstring & " and v.v4=vchitemref.v4 and v.vchcode=vchitemref.vchcode and v.refcode=" & _
                       ReportFilters(1) & " and v.method=2)as aqty"
                         TmpStr = TmpStr & " ,(select sum(Altqty) from vchitemref as v where v.itemcode in (" & gDataBaseMaster.MasterName2Code(CStr(ReportFilters(0)), 6, 0) & _
                       ") and v.rectype=" & 41 & selstring & " and v.v4=vchitemref.v4 and v.refcode=" & _
                       ReportFilters(1) & ")as pqty"
                         TmpStr = TmpStr & " ,(select sum(v1) from vchitemref as v where v.itemcode in (" & gDataBaseMaster.MasterName2Code(CStr(ReportFilters(0)), 6, 0) & _
-                                    ") and v.rectype=" & 41 & selstring & " and v.v4=vchitemref.v4 and v.refcode=" & _
+                                    ") and v.rectype=" & 41 & selstring & " and v.v4=vchitemref.v4 and v.vchcode=vchitemref.vchcode and v.refcode=" & _
                                     ReportFilters(1) & ")as wqty,"
                         TmpStr = TmpStr & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code in (" & _
                                      gDataBaseMaster.MasterName2Code(CStr(ReportFilters(0)), 6, 0) & "))) as unit "
@@ -259,13 +259,13 @@ Partial Public Class MixReport
                      ReportFilters(1) & " and v.method=1)as qty"
 
                         TmpStr = TmpStr & " ,(select sum(Subqty)*-1 from vchitemref as v where v.itemcode in (" & gDataBaseMaster.MasterName2Code(CStr(ReportFilters(0)), 6, 0) & _
-                                 ") and v.rectype=" & 41 & selstring & " and v.v4=vchitemref.v4 and v.refcode=" & _
+                                 ") and v.rectype=" & 41 & selstring & " and v.v4=vchitemref.v4 and v.vchcode=vchitemref.vchcode and v.refcode=" & _
                                  ReportFilters(1) & " and v.method=2)as aqty"
                         TmpStr = TmpStr & " ,(select sum(Subqty) from vchitemref as v where v.itemcode in (" & gDataBaseMaster.MasterName2Code(CStr(ReportFilters(0)), 6, 0) & _
                                  ") and v.rectype=" & 41 & selstring & " and v.v4=vchitemref.v4 and v.refcode=" & _
                                  ReportFilters(1) & ")as pqty"
                         TmpStr = TmpStr & " ,(select sum(v1) from vchitemref as v where v.itemcode in (" & gDataBaseMaster.MasterName2Code(CStr(ReportFilters(0)), 6, 0) & _
-                                                   ") and v.rectype=" & 41 & selstring & " and v.v4=vchitemref.v4 and v.refcode=" & _
+                                                   ") and v.rectype=" & 41 & selstring & " and v.v4=vchitemref.v4 and v.vchcode=vchitemref.vchcode and v.refcode=" & _
                                                    ReportFilters(1) & ")as wqty,"
                         TmpStr = TmpStr & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code in (" & _
                                  gDataBaseMaster.MasterName2Code(CStr(ReportFilters(0)), 6, 0) & "))) as unit "
@@ -665,14 +665,14 @@ Partial Public Class MixReport
                 If ReportFilters(8) = "Main" Then
                     TmpStr = TmpStr & " ,0 as qty"
                     TmpStr = TmpStr & " ,(select sum(Mainqty)*-1 from vchitemref as v where v.itemcode in (" & gDataBaseMaster.MasterName2Code(CStr(ReportFilters(0)), 6, 0) & _
-                                    ") and v.rectype=" & 41 & selstring & " and v.v4=vchitemref.v4 and v.refcode=" & _
+                                    ") and v.rectype=" & 41 & selstring & " and v.v4=vchitemref.v4 and v.vchcode=vchitemref.vchcode and v.refcode=" & _
                                     ReportFilters(1) & " and v.method=2)as aqty"
 
                     TmpStr = TmpStr & " ,(select sum(Mainqty) from vchitemref as v where v.itemcode in (" & gDataBaseMaster.MasterName2Code(CStr(ReportFilters(0)), 6, 0) & _
                                    ") and v.rectype=" & 41 & selstring & " and v.v4=vchitemref.v4 and v.refcode=" & _
                                    ReportFilters(1) & ")as pqty"
                     TmpStr = TmpStr & " ,(select sum(v1) from vchitemref as v where v.itemcode in (" & gDataBaseMaster.MasterName2Code(CStr(ReportFilters(0)), 6, 0) & _
-                                  ") and v.rectype=" & 41 & selstring & " and v.v4=vchitemref.v4 and v.refcode=" & _
+                                  ") and v.rectype=" & 41 & selstring & " and v.v4=vchitemref.v4 and v.vchcode=vchitemref.vchcode and v.refcode=" & _
                                   ReportFilters(1) & ")as wqty,"
                     TmpStr = TmpStr & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code in (" & _
                            gDataBaseMaster.MasterName2Code(CStr(ReportFilters(0)), 6, 0) & "))) as unit "
@@ -681,14 +681,14 @@ Partial Public Class MixReport
                     TmpStr = TmpStr & " ,0 as qty"
 
                     TmpStr = TmpStr & " ,(select sum(Altqty)*-1 from vchitemref as v where v.itemcode in (" & gDataBaseMaster.MasterName2Code(CStr(ReportFilters(0)), 6, 0) & _
-                                    ") and v.rectype=" & 41 & selstring & " and v.v4=vchitemref.v4 and v.refcode=" & _
+                                    ") and v.rectype=" & 41 & selstring & " and v.v4=vchitemref.v4 and v.vchcode=vchitemref.vchcode and v.refcode=" & _
                                     ReportFilters(1) & " and v.method=2)as aqty"
 
                     TmpStr = TmpStr & " ,(select sum(Altqty) from vchitemref as v where v.itemcode in (" & gDataBaseMaster.MasterName2Code(CStr(ReportFilters(0)), 6, 0) & _
                                    ") and v.rectype=" & 41 & selstring & " and v.v4=vchitemref.v4 and v.refcode=" & _
                                    ReportFilters(1) & ")as pqty"
                     TmpStr = TmpStr & " ,(select sum(v1) from vchitemref as v where v.itemcode in (" & gDataBaseMaster.MasterName2Code(CStr(ReportFilters(0)), 6, 0) & _
-                                  ") and v.rectype=" & 41 & selstring & " and v.v4=vchitemref.v4 and v.refcode=" & _
+                                  ") and v.rectype=" & 41 & selstring & " and v.v4=vchitemref.v4 and v.vchcode=vchitemref.vchcode and v.refcode=" & _
                                   ReportFilters(1) & ")as wqty,"
                     TmpStr = TmpStr & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code in (" & _
                            gDataBaseMaster.MasterName2Code(CStr(ReportFilters(0)), 6, 0) & "))) as unit "
@@ -696,14 +696,14 @@ Partial Public Class MixReport
                 ElseIf ReportFilters(8) = "Sub" Then
                     TmpStr = TmpStr & " ,0 as qty"
                     TmpStr = TmpStr & " ,(select sum(Subqty)*-1 from vchitemref as v where v.itemcode in (" & gDataBaseMaster.MasterName2Code(CStr(ReportFilters(0)), 6, 0) & _
-                                    ") and v.rectype=" & 41 & selstring & " and v.v4=vchitemref.v4 and v.refcode=" & _
+                                    ") and v.rectype=" & 41 & selstring & " and v.v4=vchitemref.v4 and v.vchcode=vchitemref.vchcode and v.refcode=" & _
                                     ReportFilters(1) & " and v.method=2)as aqty"
 
                     TmpStr = TmpStr & " ,(select sum(Subqty) from vchitemref as v where v.itemcode in (" & gDataBaseMaster.MasterName2Code(CStr(ReportFilters(0)), 6, 0) & _
                                    ") and v.rectype=" & 41 & selstring & " and v.v4=vchitemref.v4 and v.refcode=" & _
                                    ReportFilters(1) & ")as pqty"
                     TmpStr = TmpStr & " ,(select sum(v1) from vchitemref as v where v.itemcode in (" & gDataBaseMaster.MasterName2Code(CStr(ReportFilters(0)), 6, 0) & _
-                                  ") and v.rectype=" & 41 & selstring & " and v.v4=vchitemref.v4 and v.refcode=" & _
+                                  ") and v.rectype=" & 41 & selstring & " and v.v4=vchitemref.v4 and v.vchcode=vchitemref.vchcode and v.refcode=" & _
                                   ReportFilters(1) & ")as wqty,"
                     TmpStr = TmpStr & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code in (" & _
                            gDataBaseMaster.MasterName2Code(CStr(ReportFilters(0)), 6, 0) & "))) as unit "
