@@ -153,6 +153,9 @@ Public Class MixReportRegisterLedgerAndGstTests
         L = Run("loadItemWiseGrpDateRangeSaleAnalysis", 0, "N", 2, F, 3, T, 4, "Name", 5, "Y", 6, "Y", 7, "Y", 8, "Y", 9, "Sales And Sales Return")
         Assert.StartsWith("Garments|Unit|9.00|1.00|8.00|6,400.00|600.00|", Row(L, 0))
         Assert.EndsWith("|-696.00|2|1", Row(L, 0))
+        ' By centre: all of it went out of Main Store, none of it (nor its GST) out of Shop.
+        Assert.EndsWith("|-696.00|2|1", Row(Run("loadItemWiseGrpDateRangeSaleAnalysis", 0, "Y", 1, "Main Store", 2, F, 3, T, 4, "Name", 5, "Y", 6, "Y", 7, "Y", 8, "Y", 9, "Sales And Sales Return"), 0))
+        Assert.Equal("Garments|Unit|0.00|0.00|0.00|0.00|0.00|0.00|0.00|0.00|0|0", Row(Run("loadItemWiseGrpDateRangeSaleAnalysis", 0, "Y", 1, "Shop", 2, F, 3, T, 4, "Name", 5, "Y", 6, "Y", 7, "Y", 8, "Y", 9, "Sales And Sales Return"), 0))
         L = Run("loadPartyWiseGrpDateRangeSaleAnalysis", 0, "N", 2, F, 3, T, 4, "Y", 5, "Y", 6, "Y", 7, "Sales And Sales Return")
         Assert.StartsWith("Local Debtors|Unit|9.00|1.00|8.00|", Row(L, 0))
         L = Run("loadSalesItemGroupWiseStandardDateRange2", 0, "N", 2, F, 3, T, 6, "Y", 7, "N", 8, "Y", 9, "Nett Sale", 10, "Y", 12, "Garments")
