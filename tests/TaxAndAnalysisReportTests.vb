@@ -782,6 +782,22 @@ Public Class PenAndInkTaxAndOrderTests
     End Sub
 
     <Fact>
+    Public Sub IGSTInputSummaryTakesTheClaimedMonthWithItsYear()
+        ' P/4 (3-Jul, 1200 at IGST 5%, 60), its input tax claimed in March 2025 (the ITC screen
+        ' outside this project writes the claim): within April to March.
+        DatabaseHandles.Connection2.Execute("UPDATE GSTSummary SET ITCClaimedMonth = 3, ITCClaimedYear = 2025 WHERE VchNo = 'P/4'")
+        Try
+            Dim L As Windows.Forms.ListView = R.Run("MixReport", "loadIGSTSummary2", 0, #4/1/2024#, 1, #3/31/2025#, 2, "5", 5, "InputGstSummary", 7, "V", 8, "Y")
+            Assert.Equal({"03-07-2024|Purc|P/4|Gita Mills|1,200.00|60.00"}, Rows(L))
+            ' Claimed in July 2025, it is not July 2024's.
+            DatabaseHandles.Connection2.Execute("UPDATE GSTSummary SET ITCClaimedMonth = 7 WHERE VchNo = 'P/4'")
+            Assert.Empty(Rows(R.Run("MixReport", "loadIGSTSummary2", 0, #7/1/2024#, 1, #7/31/2024#, 2, "5", 5, "InputGstSummary", 7, "V", 8, "Y")))
+        Finally
+            DatabaseHandles.Connection2.Execute("UPDATE GSTSummary SET ITCClaimedMonth = 0, ITCClaimedYear = 0 WHERE VchNo = 'P/4'")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub IndentAndOrderStatementsReadEachFilterFromItsOwnSlot()
         ' The indent lines by parameter: to-date in 7, unit in 8, amount in 9, parameters from 10.
         For Each P As String In {"loadIndentwiseStatementReportParadet", "loadIndentwiseStatementReportPurReqParadet"}

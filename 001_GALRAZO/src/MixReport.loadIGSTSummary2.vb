@@ -92,14 +92,14 @@ Partial Public Class MixReport
 
             ' For input reports with filter 8 set to "Y", this replaces the date filter built
             ' above, so the choice made by filter 7 no longer applies. A voucher is kept if it is
-            ' dated in range and its ITCClaimedMonth is 0 or inside the month span. It is also
-            ' kept if its ITCClaimedMonth alone is inside that span, whatever its date. Only month
-            ' numbers are compared, not years.
+            ' dated in range and its ITCClaimedMonth is 0 or its claimed month is inside the month
+            ' span. It is also kept if its claimed month alone is inside that span, whatever its
+            ' date. Month and year are compared together (year * 100 + month), so April to March holds.
             If ReportFilters(5) = "InputGstSummary" Or ReportFilters(5) = "DRCRInputGstSummary" Then
                 If ReportFilters(8) = "Y" Then
                     TransYear = " and ((dated >=  " & FormatDate(CDate(ReportFilters(0)), 0, False) & "  and  dated <=  " & FormatDate(CDate(ReportFilters(1)), 0, False) & _
-                                " and (ITCClaimedMonth =0 or( ITCClaimedMonth between " & VB.Month(ReportFilters(0)) & " and " & Month(ReportFilters(1)) & _
-                                ") ) )or (ITCClaimedMonth >= " & VB.Month(ReportFilters(0)) & " and ITCClaimedMonth <= " & VB.Month(ReportFilters(1)) & "))"
+                                " and (ITCClaimedMonth =0 or( ITCClaimedYear * 100 + ITCClaimedMonth between " & VB.Year(ReportFilters(0)) * 100 + VB.Month(ReportFilters(0)) & " and " & VB.Year(ReportFilters(1)) * 100 + VB.Month(ReportFilters(1)) & _
+                                ") ) )or (ITCClaimedYear * 100 + ITCClaimedMonth >= " & VB.Year(ReportFilters(0)) * 100 + VB.Month(ReportFilters(0)) & " and ITCClaimedYear * 100 + ITCClaimedMonth <= " & VB.Year(ReportFilters(1)) * 100 + VB.Month(ReportFilters(1)) & "))"
                 End If
             End If
             ' The header date format follows the company date type, the same rule used for the
