@@ -825,6 +825,10 @@ Public Class OpeningsAndStockFiltersTests
         ' Trouser in 10 + 5 - 1 (P/1, P/2, PR/1), out 2 (S/1).
         Dim L = R.Run("MixReport", "loadStockStatusDetailes2", 0, "ALL", 3, "ALL", 6, #6/1/2024#, 7, #6/30/2024#, 8, "Name", 9, "MOVED ONLY", 10, "N", 11, "N", 12, "N", 16, "Main")
         Assert.Equal({"Shirt|Pcs|0.00|20.00|6.00|14.00", "Trouser|Pcs|0.00|14.00|2.00|12.00"}, Rows(L))
+        ' In all units with prices each figure stands under its heading: Shirt's 20 in at 450 (P/1).
+        L = R.Run("MixReport", "loadStockStatusDetailes2", 0, "ALL", 3, "ALL", 6, #6/1/2024#, 7, #6/30/2024#, 8, "Name", 9, "MOVED ONLY", 10, "N", 11, "Y", 12, "N", 16, "All")
+        Dim Heads As String() = Columns(L).Split("|"c), Shirt As String() = RowOf(L, "Shirt").Split("|"c)
+        Assert.Equal({"20.00", "450.00", "9,000.00", "9,000.00", "6.00", "14.00"}, {"Qty. In(Main)", "Price(Main)", "Amt. In(Main)", "Amt. In(Sub)", "Qty. Out(Main)", "Cl. Qty(Main)"}.Select(Function(H) Shirt(Array.IndexOf(Heads, H, Array.IndexOf(Heads, "Qty. In(Main)")))).ToArray())
     End Sub
 End Class
 

@@ -150,7 +150,7 @@ Partial Public Class MixReport
             MastList.GridLines = True
             MastList.FullRowSelect = True
             Call ItemListFontSettings("ClosingStockAlphabeticalDetailed", MastList)
-            ReDim value(30)
+            ReDim value(40)
 
 
             Dim qstring = ""
@@ -707,6 +707,11 @@ Partial Public Class MixReport
 
                                 value(sno) = FormatNo(opMAmt, 2)
                                 sno = sno + 1
+                                ' The same amount stands under the alternate and sub unit headings.
+                                value(sno) = value(sno - 1) : Throw_Total_Footer(sno) = Throw_Total_Footer(sno - 1)
+                                sno = sno + 1
+                                value(sno) = value(sno - 2) : Throw_Total_Footer(sno) = Throw_Total_Footer(sno - 2)
+                                sno = sno + 1
                             End If
                             Dim AMPRatio, AMPRatio1, AMPRatio2, SMSRatio, SMSRatio1, SMSRatio2 As Double
                             If PrvCLStk <> 0 Then
@@ -793,6 +798,11 @@ Partial Public Class MixReport
                                 End If
                                 Throw_Total_Footer(sno) = FormatNo(CDbl(Throw_Total_Footer(sno)) + PrvCLAmt2, 2)
                                 sno = sno + 1
+                                ' The same amount stands under the alternate and sub unit headings.
+                                value(sno) = value(sno - 1) : Throw_Total_Footer(sno) = Throw_Total_Footer(sno - 1)
+                                sno = sno + 1
+                                value(sno) = value(sno - 2) : Throw_Total_Footer(sno) = Throw_Total_Footer(sno - 2)
+                                sno = sno + 1
                             End If
 
                             'sales qty
@@ -830,6 +840,11 @@ Partial Public Class MixReport
                                     Throw_Total_Footer(sno) = 0
                                 End If
                                 Throw_Total_Footer(sno) = FormatNo(CDbl(Throw_Total_Footer(sno)) + TransSAmt, 2)
+                                sno = sno + 1
+                                ' The same amount stands under the alternate and sub unit headings.
+                                value(sno) = value(sno - 1) : Throw_Total_Footer(sno) = Throw_Total_Footer(sno - 1)
+                                sno = sno + 1
+                                value(sno) = value(sno - 2) : Throw_Total_Footer(sno) = Throw_Total_Footer(sno - 2)
                                 sno = sno + 1
                             End If
 
@@ -890,6 +905,11 @@ Partial Public Class MixReport
                                     Throw_Total_Footer(sno) = 0
                                 End If
                                 Throw_Total_Footer(sno) = FormatNo(CDbl(Throw_Total_Footer(sno)) + ItmCostTotVal, 2)
+                                sno = sno + 1
+                                ' The same amount stands under the alternate and sub unit headings.
+                                value(sno) = value(sno - 1) : Throw_Total_Footer(sno) = Throw_Total_Footer(sno - 1)
+                                sno = sno + 1
+                                value(sno) = value(sno - 2) : Throw_Total_Footer(sno) = Throw_Total_Footer(sno - 2)
                                 sno = sno + 1
                             End If
 
