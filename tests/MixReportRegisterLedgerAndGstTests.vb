@@ -764,6 +764,29 @@ Public Class GroupOpeningStockValueTests
     End Sub
 End Class
 
+''' <summary>The stock activity of an item sold below its cost, on MixReportCompany with one more sale.</summary>
+Public Class StockActivityLossTests
+    Implements IClassFixture(Of MixReportCompany)
+
+    Private ReadOnly Fx As MixReportCompany
+    Private ReadOnly R As New ReportRunner()
+
+    Public Sub New(ByVal Fixture As MixReportCompany)
+        Fx = Fixture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
+    End Sub
+
+    <Fact>
+    Public Sub ALossShowsAsANegativeProfit()
+        ' S/9 sells 1 Trouser at 500 on 1-Jul; by then 17.5 Trouser are worth 13750 (5.5 at 800,
+        ' 10 at 800 from P/1, 2 sold and 1 sent back at 800, 5 at 750 from P/2), 785.71 each.
+        VoucherFixture.SaveInv(Fx.Co, SALE, "S/9", #7/1/2024#, Fx.Co.Code("Ram Traders"), Fx.Co.Code("GST Sale"), {New Object() {Fx.Co.Code("Trouser"), 1.0, 500.0}}, Nothing)
+        Dim L = R.Run("MixReport", "loadStockActivity", 0, #7/1/2024#, 1, #7/31/2024#, 2, "Y")
+        Assert.EndsWith("|500.00|785.71|-285.71", RowOf(L, "Trouser"))
+        Assert.Equal("-285.71", R.Footer(16))
+    End Sub
+End Class
+
 ''' <summary>
 ''' A bank opening without a second account, the group closing stock of one centre, before a
 ''' bundle and of an item without stock, and the stock status of moved items only, on MixReportCompany.

@@ -204,16 +204,14 @@ Partial Public Class MixReport
             ' Sale value comes from GSTSummary taxamt, not tran2, and is taken as a magnitude.
             SaleValue = ValueInDecimal(SQAmt + SRAmt, 2)
             If SaleValue < 0 Then SaleValue = ValueInDecimal(SaleValue * -1, 2)
-            ' For example, a sale value of 480 against a cost of 360 gives 120. The magnitude is
-            ' shown and totaled below, so the sign of this result does not reach the grid or the
-            ' footer.
+            ' For example, a sale value of 480 against a cost of 360 gives 120. A cost above the
+            ' sale value gives a loss, which is shown and totaled below as a negative profit.
             ProfitAmt = ValueInDecimal(SaleValue - CostValue, 2)
 
             ' The order of SearchText indices must match the column order added above. The footer
             ' is totaled by the same index, so inserting or moving a column shifts both.
             SearchText(i) = rsTrain.Fields("itemname").Value : i = i + 1
-            ' From here on, each value is shown and totaled as its magnitude. The grid and footer
-            ' never show negatives.
+            ' From here on, each value but the profit is shown and totaled as its magnitude.
             If OpeningQty < 0 Then OpeningQty = OpeningQty * -1
             SearchText(i) = ValueInDecimal(OpeningQty, 2)
             ' Footer slots are strings. A blank slot is seeded with 0 so that CDbl can add to it.
@@ -281,7 +279,6 @@ Partial Public Class MixReport
             SearchText(i) = ValueInDecimal(CostValue, 2)
             If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
             Throw_Total_Footer(i) = ValueInDecimal(CDbl(Throw_Total_Footer(i)) + CostValue, 2) : i = i + 1
-            If ProfitAmt < 0 Then ProfitAmt = ProfitAmt * -1
             SearchText(i) = ValueInDecimal(ProfitAmt, 2)
             If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
             Throw_Total_Footer(i) = ValueInDecimal(CDbl(Throw_Total_Footer(i)) + ProfitAmt, 2) : i = i + 1
