@@ -273,6 +273,15 @@ Public Class PendingQuotationIndentAndReturnableTests
                       "Ram Traders|SO/1|20-06-2024|Trouser|10|0|0|8000||||||10|0|0|Pcs|8000"}, Rows(P))
         Dim E = Run("loadSalesOrderWO", 0, "ALL", 3, "ALL", 6, "ALL", 9, "ALL", 12, "01-05-2024", 13, "31-05-2024", 14, "Name", 15, "Main", 16, "Y")
         Assert.Empty(Rows(E))
+        ' One MC with bins on and the bin filter under that MC, in every unit.
+        Dim Inv As ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Try
+            AppGlobals.InventorySettings.EnableBin = True
+            E = Run("loadSalesOrderWO", 0, "ALL", 3, "ALL", 6, "ONE", 8, "Main Store", 9, "Under MC", 10, "Main Store", 12, F, 13, T, 14, "Name", 15, "All", 16, "N")
+        Finally
+            AppGlobals.InventorySettings = Inv
+        End Try
+        Assert.Equal({"20-06-2024|SO/1|Ram Traders|Shirt|20.00|Pcs|0.00|Box|0.00|Box", "|||Trouser|10.00|Pcs|0.00|Box|0.00|Box"}, Rows(E))
     End Sub
 
     ''' <summary>
