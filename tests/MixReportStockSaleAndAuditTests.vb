@@ -490,6 +490,10 @@ Public Class MixReportStockSaleAndAuditTests
         Assert.Equal({"Account|Gita Stores|Local Debtors|0.00|Verified|Admin|21-06-2024 09:30"}, Rows(Run("loadMasterApproval", 1, "To Be Approved")))
         Assert.Equal({"Account|Hari Mills|Sundry Creditors|0.00|UnVerified|Admin|21-06-2024 09:45"}, Rows(Run("loadMasterApproval", 1, "To Be Verified")))
         Assert.Empty(Rows(Run("loadMasterApproval", 1, "Approved")))
+        ' Masters whose approval is not required have no approval record: listed without creator and time.
+        Dim L = Rows(Run("loadMasterApproval", 1, "Approval Not Required"))
+        Assert.Contains("Account|Ram Traders|Local Debtors|1,500.00 Dr|Not Required||", L)
+        Assert.Contains("Item|Shirt|Garments|0.00|Not Required||", L)
     End Sub
 
     <Fact>

@@ -276,7 +276,7 @@ Partial Public Class MixReport
                             MastList.Items.Add(liitm)
                             rsRep2.MoveNext()
                         Loop
-                    ElseIf rsRep2.RecordCount > 0 Then
+                    Else
                         rowstr(0) = "" : rowstr(1) = "" : rowstr(2) = "" : rowstr(3) = "" : rowstr(4) = "" : rowstr(5) = ""
                         rowstr(6) = "" : rowstr(7) = "" : rowstr(8) = "" : rowstr(9) = "" : rowstr(10) = ""
                         If rsRep.Fields("mastertype").Value = 2 Then
@@ -301,8 +301,10 @@ Partial Public Class MixReport
                             rowstr(4) = "Not Required"
                         End If
 
-                        rowstr(5) = rsRep2.Fields("addedby").Value
-                        rowstr(6) = rsRep2.Fields("addedtime").Value
+                        If rsRep2.RecordCount > 0 Then
+                            rowstr(5) = rsRep2.Fields("addedby").Value
+                            rowstr(6) = rsRep2.Fields("addedtime").Value
+                        End If
 
                         liitm = New ListViewItem(rowstr)
                         liitm.Tag = rsRep.Fields("code").Value & ";"
