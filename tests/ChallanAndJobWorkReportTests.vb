@@ -715,18 +715,36 @@ End Class
 Public Class ProductionReportTests
     Implements IClassFixture(Of ChallanCompany), IDisposable
 
+    Private ReadOnly Fixture As ChallanCompany
     Private ReadOnly Co As MastersFixture.MastersCompany
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
     Private ReadOnly Runner As New ReportRunner()
 
     Public Sub New(ByVal Fixture As ChallanCompany)
+        Me.Fixture = Fixture
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub OneWorkOrderReportInAllUnitsNamesEachUnit()
+        ' WO/2 of 15-Jul-2024, numbered as the program numbers it (right-aligned in 20), orders 4
+        ' Shirt in Stitching, none made yet: all 4 pending, counted in the main unit.
+        Dim No As String = "WO/2".PadLeft(20)
+        Fixture.Challan(WORK_ORDER, No, #7/15/2024#, Co.Code("Ram Traders"), 0, {New Object() {Co.Code("Shirt"), 4.0, 500.0}})
+        Fixture.Ref(112, 41, 1, No, Co.Code("Shirt"), 4, 2000, 0, 1)
+        DatabaseHandles.Connection2.Execute("UPDATE VchItemRef SET V4 = " & Co.Code("Stitching") & " WHERE RefCode = 112")
+        ' Main, alternate and sub unit Pcs, Box, Box (an item without a sub unit keeps its alternate
+        ' unit there); the parameter (none given) and the work area follow.
+        For Each Para As String In {"N", "Y"}
+            Dim List As Windows.Forms.ListView = Runner.Run("MixReport", "loadOneWorkOrderReport", 0, "ALL", 3, "", 4, "WO/2", 5, #7/15/2024#, 7, "All", 8, "Dated", 9, "Output Goods", 10, Para, 11, "N", 13, "Y", 14, "N")
+            Assert.Equal({"WO/2|Shirt|Pcs|Box|Box|" & If(Para = "Y", "|", "") & "Open Area|4.00||4.00|Output Goods"}, Rows(List))
+        Next
     End Sub
 
     <Fact>

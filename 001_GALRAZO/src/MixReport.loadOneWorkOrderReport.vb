@@ -75,8 +75,7 @@ Partial Public Class MixReport
                 Do While Not rs_Para.EOF
                     MastList.Columns.Add("Work Order", 100, HorizontalAlignment.Left)
                     MastList.Columns.Add("Item Detail", 100, HorizontalAlignment.Left)
-                    ' Rows put the unit at index 2 and the next field at index 3. So the cells
-                    ' line up with the headers only when a single unit column is added. With
+                    ' Rows fill each unit column with that unit of the item, by its header. With
                     ' "Both", if both AltUnit and SubUnit are on, "Main Unit" is added twice.
                     If ReportFilters(7) = "All" Then
                         MastList.Columns.Add("Main Unit", 100, HorizontalAlignment.Left)
@@ -186,8 +185,8 @@ Partial Public Class MixReport
                     Dim pqtySql_222 As String
 
                     ' qty1 is the quantity of the V1 line and recqty1 is the quantity of the V2
-                    ' line paired with it. Only Main, Alternate and Sub set these select parts and
-                    ' the unit lookup. The unit name comes from the item's v1, v4 or v8 code. pqty
+                    ' line paired with it. All and Both count in the main unit and name all three
+                    ' units. The unit name comes from the item's v1, v4 or v8 code. pqty
                     ' is qty plus aqty. If no V2 row matched, aqty is Null, the length test fails
                     ' and pqty falls back to qty. Example: qty 100 and aqty -30 give pqty 70.
                     If ReportFilters(7) = "Main" Then
@@ -199,6 +198,9 @@ Partial Public Class MixReport
                     ElseIf ReportFilters(7) = "Sub" Then
                         T5Sql222 = ",V1.SubQty as qty1,V2.SubQty as recqty1"
                         pqtySql_222 = " ,sum(qty1) as qty  ,Sum(recqty1) as aqty ,iIF(len(aqty)<>0,(qty+aqty),qty) as pqty,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as unit"
+                    ElseIf ReportFilters(7) = "All" Or ReportFilters(7) = "Both" Then
+                        T5Sql222 = ",V1.MainQty as qty1,V2.MainQty as recqty1"
+                        pqtySql_222 = " ,sum(qty1) as qty  ,Sum(recqty1) as aqty ,iIF(len(Sum(recqty1))<>0,(sum(qty1)+Sum(recqty1)),sum(qty1)) as pqty,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as unit,(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=v.itemcode and m.mastertype=6))as aunit,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
                     End If
                     Dim sql_222, sql22111 As String
                     Dim swhere_222, where_222 As String
@@ -534,8 +536,11 @@ Partial Public Class MixReport
                                 ' Iname and unit come from subqueries in the select. They are the
                                 ' same for every row of one item.
                                 MasterCols(1) = rs23111.Fields("Iname").Value
-                                MasterCols(2) = rs23111.Fields("unit").Value
-                                TColumn = 3
+                                TColumn = 2
+                                Do While Array.IndexOf({"Unit", "Main Unit", "Alt. Unit", "Sub Unit"}, MastList.Columns(TColumn).Text) >= 0
+                                    MasterCols(TColumn) = rs23111.Fields(If(MastList.Columns(TColumn).Text = "Alt. Unit", "aunit", If(MastList.Columns(TColumn).Text = "Sub Unit", "sunit", "unit"))).Value & ""
+                                    TColumn = TColumn + 1
+                                Loop
                                 ' These branches must stay in step with the header branches.
                                 ' TColumn ends at the first column after the parameters.
                                 If gCompInfo.udtInvParameterDet.NumberofParameter = 1 Then
@@ -766,7 +771,7 @@ Partial Public Class MixReport
                 rs.Close()
                 ClearReportLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
                 ' The column order must match the parameter path minus the parameter columns. The
-                ' row fill relies on the unit at index 2 and the work area at index 3.
+                ' row fill finds the unit columns by their headers; the work area follows them.
                 MastList.Columns.Add("Work Order", 100, HorizontalAlignment.Left)
                 MastList.Columns.Add("Item Detail", 100, HorizontalAlignment.Left)
                 If ReportFilters(7) = "All" Then
@@ -841,8 +846,7 @@ Partial Public Class MixReport
                 Dim T5Sql111, sql8222 As String
                 Dim pqtySql_111 As String
 
-                ' Same quantity and unit select parts as the parameter path. Only Main, Alternate
-                ' and Sub set them.
+                ' Same quantity and unit select parts as the parameter path.
                 If ReportFilters(7) = "Main" Then
                     T5Sql111 = ",V1.MainQty as qty1,V2.MainQty as recqty1"
                     pqtySql_111 = " ,sum(qty1) as qty  ,Sum(recqty1) as aqty ,iIF(len(aqty)<>0,(qty+aqty),qty) as pqty,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as unit"
@@ -853,6 +857,9 @@ Partial Public Class MixReport
                 ElseIf ReportFilters(7) = "Sub" Then
                     T5Sql111 = ",V1.SubQty as qty1,V2.SubQty as recqty1"
                     pqtySql_111 = " ,sum(qty1) as qty  ,Sum(recqty1) as aqty ,iIF(len(aqty)<>0,(qty+aqty),qty) as pqty,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as unit"
+                ElseIf ReportFilters(7) = "All" Or ReportFilters(7) = "Both" Then
+                    T5Sql111 = ",V1.MainQty as qty1,V2.MainQty as recqty1"
+                    pqtySql_111 = " ,sum(qty1) as qty  ,Sum(recqty1) as aqty ,iIF(len(Sum(recqty1))<>0,(sum(qty1)+Sum(recqty1)),sum(qty1)) as pqty,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as unit,(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=v.itemcode and m.mastertype=6))as aunit,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
                 End If
                 Dim sql_111, sql22111 As String
                 Dim swhere_111, where_111 As String
@@ -1145,20 +1152,22 @@ Partial Public Class MixReport
                             End If
                             Lastvchno = WorkOrderDetailReportRS111.Fields("vchcode").Value
                             MasterCols(1) = WorkOrderDetailReportRS111.Fields("Iname").Value
-                            MasterCols(2) = WorkOrderDetailReportRS111.Fields("unit").Value
-                            ' With no parameter columns, the work area, when shown, is always at
-                            ' index 3, and process columns start at 4. Otherwise they start at 3.
+                            TColumn = 2
+                            Do While Array.IndexOf({"Unit", "Main Unit", "Alt. Unit", "Sub Unit"}, MastList.Columns(TColumn).Text) >= 0
+                                MasterCols(TColumn) = WorkOrderDetailReportRS111.Fields(If(MastList.Columns(TColumn).Text = "Alt. Unit", "aunit", If(MastList.Columns(TColumn).Text = "Sub Unit", "sunit", "unit"))).Value & ""
+                                TColumn = TColumn + 1
+                            Loop
+                            ' With no parameter columns, the work area, when shown, follows the unit
+                            ' columns, and the process columns follow it.
                             If ReportFilters(13) = "Y" Then
                                 If WorkOrderDetailReportRS111.Fields("v5").Value = 1 Then
-                                    MasterCols(3) = "In-house"
+                                    MasterCols(TColumn) = "In-house"
                                 ElseIf WorkOrderDetailReportRS111.Fields("v5").Value = 2 Then
-                                    MasterCols(3) = "Out-House"
+                                    MasterCols(TColumn) = "Out-House"
                                 Else
-                                    MasterCols(3) = "Open Area"
+                                    MasterCols(TColumn) = "Open Area"
                                 End If
-                                TColumn = 4
-                            Else
-                                TColumn = 3
+                                TColumn = TColumn + 1
                             End If
                             Dim TEnd As Integer = TColumn
                             ' Header text matching works as in the parameter path. The trailing
