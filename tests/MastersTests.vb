@@ -276,6 +276,15 @@ Public Class MastersTests
         Assert.Equal(7, MS.MasterParaName2Code("R", 1, 0, -1))
     End Sub
 
+    <Fact>
+    Public Sub AnAccountsGstDetailsBringBackItsReverseCharge()
+        ' Reverse charge (B8) has no save of its own here, so it is set as the program keeps it.
+        DatabaseHandles.Connection2.Execute("UPDATE Master1 SET B8 = -1 WHERE Code = " & Co.Code("Ram Traders"))
+        Dim RCM As Boolean, ITC As String = "", HSN As String = "", TaxCat As Long, IGST As Double, CGST As Double, SGST As Double
+        MS.IsGStApplicableDET("Ram Traders", RCM, ITC, HSN, TaxCat, IGST, CGST, SGST)
+        Assert.True(RCM)
+    End Sub
+
     ''' <summary>Runs one master list as a report window does and returns its list.</summary>
     Private Function RunList(ByVal ListName As String, ByVal ParamArray Filters() As String) As Windows.Forms.ListView
         Dim Args() As Object = {New Windows.Forms.Label, New Windows.Forms.ProgressBar, New Windows.Forms.ListView, New ArrayList(Filters), New String(10) {},

@@ -217,7 +217,7 @@ Partial Public Class MasterService
     ''' Fills the account's GST details through the ByRef arguments and returns its B7 flag; the
     ''' first account with the given name is used.
     ''' </summary>
-    Public Function IsGStApplicableDET(ByVal ActName As String, ByVal RCmApplicable As Boolean, ByRef ITC As String, ByRef HSN As String, ByRef TaxCat As Long, ByRef IGSt As Double, ByRef CGST As Double, ByRef SGST As Double) As Boolean
+    Public Function IsGStApplicableDET(ByVal ActName As String, ByRef RCmApplicable As Boolean, ByRef ITC As String, ByRef HSN As String, ByRef TaxCat As Long, ByRef IGSt As Double, ByRef CGST As Double, ByRef SGST As Double) As Boolean
         Dim strSql As String
         Dim rsAct As ADODB.Recordset
         Dim rsTemp As ADODB.Recordset
