@@ -755,6 +755,12 @@ Public Class MismatchedVouchersCompany
         Dim J3 As Long = VoucherFixture.SaveAcc(Co, JOURNAL, "J/3", #5/20/2024#, {New Object() {Purchases, -300.0}, New Object() {Cash, 200.0}, New Object() {Co.Code("Sales"), 100.0}}, Nothing)
         DatabaseHandles.Connection2.Execute("UPDATE Tran2 SET V2 = 150, V3 = 150, V7 = 150, V8 = 150 WHERE TranType = 0 AND VchCode = " & J2 & " AND Mastercode1 = " & Cash)
         DatabaseHandles.Connection2.Execute("UPDATE Tran2 SET Mastercode1 = 999999 WHERE TranType = 0 AND VchCode = " & J3 & " AND Mastercode1 = " & Cash)
+        ' S/203, the last voucher: freight of 30 + 10 (V1 + V2) to Cash, whose posting names no account.
+        Save("Freight", Config.SetBillSundryMaster(New MasterConfig.udtMasterBillSundry With {.Name = "Freight", .PrintName = "Freight", .SubTotalHeading = "Total", .SaleAffectAccounting = True, .SaleSpcAccHere = True, .SaleAccHeadPost = Co.Code("Sales")}, "Admin"))
+        Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, SALE, "S/203", #6/28/2024#, Cash, Co.Code("Local Sale"), {}, {New Object() {Co.Code("Freight"), 40.0}})
+        H.GridBSInfo(0).V1 = 30 : H.GridBSInfo(0).V2 = 10
+        Dim S203 As Long = New InventryVoucherUDT().SaveInvVoucher(H, SALE, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+        DatabaseHandles.Connection2.Execute("UPDATE Tran2 SET Mastercode1 = 999999 WHERE TranType = 0 AND VchCode = " & S203 & " AND Mastercode1 = " & Cash)
     End Sub
 
     Private Sub Save(ByVal Name As String, ByVal Ack As String)
@@ -795,13 +801,16 @@ Public Class BillsSummaryAndMismatchTests
     <Fact>
     Public Sub MismatchListingShowsOnlyTheVouchersThatDoNotBalanceOrLackAnAccount()
         ' S/201, R/201, J/1 and S/202 balance and are left out. J/2: 200 debit against 150 credit.
-        ' J/3 balances but its second line names no account: all its lines, that one blank.
+        ' J/3 balances but its second line names no account: all its lines, that one blank. S/203,
+        ' the last, likewise with its first line, and its freight line shows V1 + V2 as the others do.
         Dim List As Windows.Forms.ListView = R.Run("MisRepModule", "Load_MisMatchAccVch_FullVoucher", 0, April, 1, T, 2, "Name", 3, "Y", 4, "Y", 5, "Y", 6, "Y",
                                                    "Columns", {"Date", "Series", "Vch No.", "Account", "Debit", "Credit", "Short"})
         Assert.Equal("From : 01-04-2024 To : 30-06-2024", Label("Lbl_Header2"))
         Assert.Equal({"15-05-2024||J/2|Purchases|200.00||", "|||Cash||150.00|", "|||Voucher J/2|||",
-                      "20-05-2024||J/3|Purchases|300.00||", "||| ||200.00|", "|||Sales||100.00|", "|||Voucher J/3|||"}, Rows(List))
-        Assert.Equal("500.00|450.00", Footer(4, 5))
+                      "20-05-2024||J/3|Purchases|300.00||", "||| ||200.00|", "|||Sales||100.00|", "|||Voucher J/3|||",
+                      "28-06-2024||S/203| |40.00||", "|||Sales||40.00|", "|||Voucher S/203|||", "|||Freight  =  40.00|||",
+                      "|||New Ref. :S/203     Amt. 40.00 Dr.     Due Date : 28-06-2024|||"}, Rows(List))
+        Assert.Equal("540.00|490.00", Footer(4, 5))
     End Sub
 End Class
 

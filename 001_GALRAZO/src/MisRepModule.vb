@@ -123,6 +123,7 @@ Public Class MisRepModule
                     If IsDBNull(Billrs.Fields("Account").Value) = True AndAlso Format(CDate(Billrs.Fields("dated").Value), "dd-MMM-yyyy") <> Format(CDate("1/4/1900"), "dd-MMM-yyyy") Then
 
                         If Billrs.Fields("vchcode").Value <> vchcode Then
+                            vchcode = Billrs.Fields("vchcode").Value
                             GoTo recordCorrect
 RePeatVerifyRec:
                             ' MovePrevious needs a recordset that can scroll backwards. A
@@ -495,9 +496,7 @@ EndofTheLoop:
                     Else
                         If Billrs.Fields("trantype").Value = 2 Then
                             If Billrs.Fields("v7").Value = 0 Then
-                                ' For v7 = 0 this prints v1 - v2, while the in-loop branch at 175
-                                ' prints v1 + v2.
-                                Section_Info(3) = Billrs.Fields("ItemName").Value & "  =  " & FormatAmount(Billrs.Fields("v1").Value + (Billrs.Fields("v2").Value * (-1)), 2)
+                                Section_Info(3) = Billrs.Fields("ItemName").Value & "  =  " & FormatAmount(Billrs.Fields("v1").Value + Billrs.Fields("v2").Value, 2)
                             Else
                                 If Billrs.Fields("v7").Value <> 0 Then
                                     If Billrs.Fields("v1").Value + Billrs.Fields("v2").Value > 0 Then
