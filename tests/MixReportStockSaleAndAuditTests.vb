@@ -299,6 +299,13 @@ Public Class MixReportStockSaleAndAuditTests
             AppGlobals.InventorySettings = Inv
             DatabaseHandles.Connection2.Execute("UPDATE BatchDetails SET Desc1 = '' WHERE BatchNo = 'B-1'")
         End Try
+        ' The same with stock valued first in, first out (costing method 0).
+        DatabaseHandles.Connection2.Execute("UPDATE Configuration2 SET V1 = 0 WHERE MasterCode = 6 AND MasterType = 6")
+        Try
+            Assert.Contains("|B-1|15.00|", Row(Run("loadItemBatchNoStk", 0, T, 1, "ALL", 5, "ALL", 4, "Y", 12, "Y"), 0))
+        Finally
+            DatabaseHandles.Connection2.Execute("UPDATE Configuration2 SET V1 = 3 WHERE MasterCode = 6 AND MasterType = 6")
+        End Try
         L = Run("loadBatchExp1", 2, "ALL", 5, "Name", 6, #6/30/2025#, 7, "Y", 8, "B-1")
         Assert.Equal({"Shyam and Sons|P/1||15-06-2024|20.00|0.00|0.00|0.00|01-05-2024|30-04-2025", "Ram Traders|S/1||16-06-2024|0.00|0.00|5.00|0.00|01-05-2024|30-04-2025"}, Rows(L))
         Assert.Empty(Rows(Run("loadBatchExp1", 2, "ALL", 5, "Name", 6, #6/30/2025#, 7, "Y", 8, "B-9")))

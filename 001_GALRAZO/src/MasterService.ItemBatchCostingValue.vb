@@ -171,7 +171,7 @@ Partial Public Class MasterService
             End If
 
         ElseIf Llocms = 0 Then
-            strStatement = " select MainQty,AltQty,SubQty,v5,vchcode from batchdetails where mastercode2=" & ItemCode & " and vchtype in (2,0) and vchdate <= " & SqlFormatter.FormatDateLiteral(Dated, 0, False) & ""
+            strStatement = " select MainQty,AltQty,SubQty,v5,vchcode from batchdetails where mastercode2=" & ItemCode & " and vchtype in (2,0) and dated <= " & SqlFormatter.FormatDateLiteral(Dated, 0, False) & ""
             strStatement = strStatement & " and mastercode1=" & MCCode & " and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (" & 9 & "," & 2 & ")) "
             If Len(Trim(BatchNo)) > 0 Then
                 strStatement = strStatement & " and batchno='" & BatchNo & "' "
