@@ -769,6 +769,17 @@ Public Class BinAndGroupStockTests
     End Sub
 
     <Fact>
+    Public Sub BinsWithoutStockListedTooTakeABinOfAlternateQuantityOnly()
+        ' Rack B holds 5 Box of Shirt and no main quantity. Filter 7 lists the bins that hold
+        ' nothing too, so it lists Rack B and its Shirt, by their alternate quantity.
+        DatabaseHandles.Connection2.Execute("INSERT INTO Master1 (Code, Name, PrintName, MasterType, ParentGrp) VALUES (99002, 'Rack B', 'Rack B', 130, 0)")
+        AccountingVoucherUDT.RunParamQuery("INSERT INTO MasterBinItem (VchCode, VchType, VchNo, Dated, MasterCode, MasterCode1, MasterCode2, V1, V2, V3, V6) VALUES (?, 2, 'P/1', #15-Jun-2024#, ?, ?, 99002, 0, 5, 0, 0)",
+            New Object() {Co.Code("P/1"), Co.Code("Shirt"), Co.Code("Main Store")})
+        Dim L = Runner.Run("InvRepModule", "loadBinWiseItemWise", 0, #6/30/2024#, 1, "ALL", 4, "ONE", 6, "Rack B", 7, "Y", 10, "Y", 13, "Y")
+        Assert.Equal({"Rack B|Box|5.00", "Shirt|Box|5.00"}, Rows(L))
+    End Sub
+
+    <Fact>
     Public Sub GroupStockFooterPriceIsTheTotalAmountOverTheTotalQuantity()
         ' Garments 40.50 for 23,705.42; General none. 23,705.42 / 40.50 = 585.32.
         Dim L = Runner.Run("InvRepModule", "loadStock_Status_Grouped", 0, "ALL", 2, "ALL", 5, #6/30/2024#, 6, "Name", 7, "Y", "Reptype", 0)

@@ -337,10 +337,11 @@ Partial Public Class InvRepModule
                 ' the same order in which the columns were added above.
                 mRow = 1
                 If WriteItemOpn Then
-                    ' This branch writes a row only when its main quantity is nonzero, so the main
-                    ' price below never divides by zero. A row whose main quantity is zero writes
-                    ' nothing here, even if its alternate or sub quantity is not zero.
-                    If rsCust.Fields("Mqty").Value <> 0 Then
+                    ' Without filter 7 this branch writes a row only when its main quantity is
+                    ' nonzero, so the main price below never divides by zero. With filter 7 every
+                    ' row reaching here holds some quantity and is written, even one whose main
+                    ' quantity is zero but its alternate or sub quantity is not.
+                    If rsCust.Fields("Mqty").Value <> 0 Or ReportFilters.Item(7) = "Y" Then
                         If IsDBNull(rsCust.Fields("BinName").Value) Then
                             TmpArr(0) = ""
                         Else
@@ -476,8 +477,9 @@ Partial Public Class InvRepModule
                                 ' date and the bin. Its result fills the Value column of the item
                                 ' row and is divided by each quantity to give the price columns.
                                 PreviousOpnPrice = MasterData.ItemBinCosting(rsItem.Fields("mastercode").Value, rsCust.Fields("mastercode1").Value, ReportFilters.Item(0), 0, rsCust.Fields("mastercode2").Value, 0)
-                                ' This branch skips item rows whose main quantity is zero.
-                                If rsItem.Fields("IMqty").Value <> 0 Then
+                                ' Without filter 7 this branch skips item rows whose main
+                                ' quantity is zero.
+                                If rsItem.Fields("IMqty").Value <> 0 Or ReportFilters.Item(7) = "Y" Then
                                     TmpArr(mRow) = rsItem.Fields("IName").Value
                                     mRow = mRow + 1
                                     ' The item row leaves the location column blank so its later
@@ -658,8 +660,8 @@ Partial Public Class InvRepModule
                             TmpArr(13) = ""
                             mRow = 0
                             PreviousOpnPrice = MasterData.ItemBinCosting(rsItem.Fields("mastercode").Value, rsCust.Fields("mastercode1").Value, ReportFilters.Item(0), 0, rsCust.Fields("mastercode2").Value, 0)
-                            ' Unlike the branch above, this loop writes every item returned,
-                            ' including those with zero main quantity.
+                            ' As the branch above does with filter 7, this loop writes every
+                            ' item returned, including those with zero main quantity.
                             TmpArr(mRow) = rsItem.Fields("IName").Value
                             mRow = mRow + 1
                             If ReportFilters.Item(8) = "Y" Then
