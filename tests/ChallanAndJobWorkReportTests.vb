@@ -666,6 +666,27 @@ Public Class JobWorkStatementTests
     End Sub
 
     <Fact>
+    Public Sub PendingFGOutDetailShowsSixParametersOnEveryRow()
+        ' Garments set up with six parameters; JW/2's Shirt line (FG-1 2, FG-2 3) carries all six.
+        DatabaseHandles.Connection2.Execute("INSERT INTO ParameterConfig (ItemGrpCode, NumberOfParameter, P1, P2, P3, P4, P5, P6) VALUES (" & Co.Code("Garments") & ", 6, 'Colour', 'Size', 'Fit', 'Cloth', 'Collar', 'Sleeve')")
+        AccountingVoucherUDT.RunParamQuery("INSERT INTO FGParameterDetails (Vchcode, Vchtype, ItemCode, ItemSrno, Srno, Para1, Para2, Para3, Para4, Para5, Para6) SELECT VchCode, VchType, ?, 1, 1, 'Blue', 'M', 'Slim', 'Cotton', 'Round', 'Half' FROM Tran1 WHERE VchNo = 'JW/2'", New Object() {Co.Code("Shirt")})
+        For Each R As Object() In {New Object() {"FG-1", 2}, New Object() {"FG-2", 3}}
+            AccountingVoucherUDT.RunParamQuery("INSERT INTO TrackFinishGoods (Srno, VchCode, JobId, Method, RecType, Dated, DueDated, VchType, PartyCode, ItemCode, V1) SELECT 1, VchCode, ?, 1, 11, Dated, Dated, VchType, ?, ?, ? FROM Tran1 WHERE VchNo = 'JW/2'",
+                New Object() {R(0), Co.Code("Shyam and Sons"), Co.Code("Shirt"), R(1)})
+        Next
+        Try
+            Dim List As Windows.Forms.ListView = Runner.Run("JobWorkRepModule", "loadPendingfinishgoodsoutItemwise", 0, "ONE", 2, "Shirt", 3, "ALL", 6, F, 7, T, 8, "Name", 9, "Main", 10, "Dated", 11, "Y")
+            Assert.Equal("Ref. No.|Date|Party|P1(Colour)|P2(Size)|P3(Fit)|P4(Cloth)|P5(Collar)|P6(Sleeve)|Total Qty.|Unit|Pending Qty.|Due Date", Columns(List))
+            Assert.Equal({"FG-1|19-06-2024|Shyam and Sons|Blue|M|Slim|Cotton|Round|Half|2.00|Pcs|2.00|19-06-2024",
+                          "FG-2|19-06-2024|Shyam and Sons|Blue|M|Slim|Cotton|Round|Half|3.00|Pcs|3.00|19-06-2024"}, Rows(List))
+        Finally
+            Untrack()
+            DatabaseHandles.Connection2.Execute("DELETE FROM FGParameterDetails WHERE Para6 = 'Half'")
+            DatabaseHandles.Connection2.Execute("DELETE FROM ParameterConfig WHERE P6 = 'Sleeve'")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub JobWorkOutStatementListsAnIssueWithNoDueDate()
         DatabaseHandles.Connection2.Execute("UPDATE VchJobDetails SET DueDated = NULL WHERE VchNo = 'JW/2'")
         Try

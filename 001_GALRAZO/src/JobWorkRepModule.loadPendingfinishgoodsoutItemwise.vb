@@ -185,7 +185,7 @@ Partial Public Class JobWorkRepModule
                     fstr1 = " and v.dated>=" & GetSQLDateTimeValue(CDate(ReportFilters(6)), 0, False) & "  and v.dated<=" & GetSQLDateTimeValue(CDate(ReportFilters(7)), 0, False) & ""
                 End If
             Else
-                fstr2 = ", (select para1 from FGParameterDetails as g where g.vchcode=TrackFinishGoods.vchcode and g.ItemSrno=TrackFinishGoods.srno and g.vchtype=TrackFinishGoods.vchtype) as par1,(select para2 from FGParameterDetails as g where g.vchcode=TrackFinishGoods.vchcode and g.ItemSrno=TrackFinishGoods.srno and g.vchtype=TrackFinishGoods.vchtype) as par2,(select para3 from FGParameterDetails as g where g.vchcode=TrackFinishGoods.vchcode and g.ItemSrno=TrackFinishGoods.srno and g.vchtype=TrackFinishGoods.vchtype) as par3,(select para4 from FGParameterDetails as g where g.vchcode=TrackFinishGoods.vchcode and g.ItemSrno=TrackFinishGoods.srno and g.vchtype=TrackFinishGoods.vchtype) as par4,(select para5 from FGParameterDetails as g where g.vchcode=TrackFinishGoods.vchcode and g.ItemSrno=TrackFinishGoods.srno and g.vchtype=TrackFinishGoods.vchtype) as par5"
+                fstr2 = ", (select para1 from FGParameterDetails as g where g.vchcode=TrackFinishGoods.vchcode and g.ItemSrno=TrackFinishGoods.srno and g.vchtype=TrackFinishGoods.vchtype) as par1,(select para2 from FGParameterDetails as g where g.vchcode=TrackFinishGoods.vchcode and g.ItemSrno=TrackFinishGoods.srno and g.vchtype=TrackFinishGoods.vchtype) as par2,(select para3 from FGParameterDetails as g where g.vchcode=TrackFinishGoods.vchcode and g.ItemSrno=TrackFinishGoods.srno and g.vchtype=TrackFinishGoods.vchtype) as par3,(select para4 from FGParameterDetails as g where g.vchcode=TrackFinishGoods.vchcode and g.ItemSrno=TrackFinishGoods.srno and g.vchtype=TrackFinishGoods.vchtype) as par4,(select para5 from FGParameterDetails as g where g.vchcode=TrackFinishGoods.vchcode and g.ItemSrno=TrackFinishGoods.srno and g.vchtype=TrackFinishGoods.vchtype) as par5,(select para6 from FGParameterDetails as g where g.vchcode=TrackFinishGoods.vchcode and g.ItemSrno=TrackFinishGoods.srno and g.vchtype=TrackFinishGoods.vchtype) as par6,(select para7 from FGParameterDetails as g where g.vchcode=TrackFinishGoods.vchcode and g.ItemSrno=TrackFinishGoods.srno and g.vchtype=TrackFinishGoods.vchtype) as par7,(select para8 from FGParameterDetails as g where g.vchcode=TrackFinishGoods.vchcode and g.ItemSrno=TrackFinishGoods.srno and g.vchtype=TrackFinishGoods.vchtype) as par8,(select para9 from FGParameterDetails as g where g.vchcode=TrackFinishGoods.vchcode and g.ItemSrno=TrackFinishGoods.srno and g.vchtype=TrackFinishGoods.vchtype) as par9,(select para10 from FGParameterDetails as g where g.vchcode=TrackFinishGoods.vchcode and g.ItemSrno=TrackFinishGoods.srno and g.vchtype=TrackFinishGoods.vchtype) as par10,(select para11 from FGParameterDetails as g where g.vchcode=TrackFinishGoods.vchcode and g.ItemSrno=TrackFinishGoods.srno and g.vchtype=TrackFinishGoods.vchtype) as par11,(select para12 from FGParameterDetails as g where g.vchcode=TrackFinishGoods.vchcode and g.ItemSrno=TrackFinishGoods.srno and g.vchtype=TrackFinishGoods.vchtype) as par12"
                 fstr3 = ", (select para1 from FGParameterDetails as g where g.vchcode=TrackFinishGoods.vchcode and g.ItemSrno=TrackFinishGoods.srno and g.vchtype=TrackFinishGoods.vchtype) as par1,(select para2 from FGParameterDetails as g where g.vchcode=TrackFinishGoods.vchcode and g.ItemSrno=TrackFinishGoods.srno and g.vchtype=TrackFinishGoods.vchtype) as par2,(select para3 from FGParameterDetails as g where g.vchcode=TrackFinishGoods.vchcode and g.ItemSrno=TrackFinishGoods.srno and g.vchtype=TrackFinishGoods.vchtype) as par3,(select para4 from FGParameterDetails as g where g.vchcode=TrackFinishGoods.vchcode and g.ItemSrno=TrackFinishGoods.srno and g.vchtype=TrackFinishGoods.vchtype) as par4,(select para5 from FGParameterDetails as g where g.vchcode=TrackFinishGoods.vchcode and g.ItemSrno=TrackFinishGoods.srno and g.vchtype=TrackFinishGoods.vchtype) as par5"
                 If ReportFilters(10) = "Due" Then
                     fstr = " and ip.duedated>=" & GetSQLDateTimeValue(CDate(ReportFilters(6)), 0, False) & "  and ip.duedated<=" & GetSQLDateTimeValue(CDate(ReportFilters(7)), 0, False) & " and ip.par1=trackfinishgoods.par1 and ip.par2=trackfinishgoods.par2 and ip.par3=trackfinishgoods.par3 and ip.par4=trackfinishgoods.par4 and ip.par5=trackfinishgoods.par5"
@@ -951,6 +951,11 @@ Partial Public Class JobWorkRepModule
                                     lLen += 1
                                     If Not IsDBNull(RcdReader.Fields("par5").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par5").Value)
                                     lLen += 1
+                                ElseIf tparaConfig.SrNo >= 6 Then
+                                    For P As Integer = 1 To tparaConfig.SrNo
+                                        If Not IsDBNull(RcdReader.Fields("par" & P).Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par" & P).Value)
+                                        lLen += 1
+                                    Next
                                 End If
                             End If
                             If ReportFilters(9) = "All" Then
@@ -1058,6 +1063,11 @@ Partial Public Class JobWorkRepModule
                                     lLen += 1
                                     If Not IsDBNull(RcdReader.Fields("par5").Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par5").Value)
                                     lLen += 1
+                                ElseIf tparaConfig.SrNo >= 6 Then
+                                    For P As Integer = 1 To tparaConfig.SrNo
+                                        If Not IsDBNull(RcdReader.Fields("par" & P).Value) Then ArrItem(lLen) = MasterData.MasterParameterCode2Name(RcdReader.Fields("par" & P).Value)
+                                        lLen += 1
+                                    Next
                                 End If
                             End If
                             If ReportFilters(9) = "All" Then
