@@ -262,6 +262,26 @@ Public Class InventoryReportTests
     End Sub
 
     <Fact>
+    Public Sub ItemWiseDiscountOfAPartyCategoryOrOfSelectedPartiesListsOnlyTheirLines()
+        ' Category Regulars holds Ram Traders alone, as does the selection of parties: of the
+        ' month's lines, DN/1's and SR/1's.
+        Assert.Equal("Saved", Co.Config.SetGeneralMaster(New MasterConfig.udtMasterGeneral With {.Name = "Regulars", .PrintName = "Regulars", .MasterType = MasterConfig.eMasterType.AccountCategory}, "Admin"))
+        DatabaseHandles.Connection2.Execute("INSERT INTO MasterCategory (MasterCode, SNo, CateCode) VALUES (" & Co.Code("Ram Traders") & ", 1, " & Co.Config.AfterSaveMasterCode & ")")
+        Dim Ram As String() = {"18-06-2024|DN/1|Ram Traders|Shirt|2.00|0+0+0+0+0|0.00%|1,200.00|0.00", "|||Trouser|1.00|0+0+0+0+0|0.00%|1,000.00|0.00",
+                               "17-06-2024|SR/1|Ram Traders|Shirt|1.00|0+0+0+0+0|0.00%|600.00|0.00"}
+        Assert.Equal(Ram, Rows(Run("InvRepModule", "loadItemWiseDiscount", 0, F, 1, T, 2, "ALL", 5, "CATEGORY", 7, "Regulars", 8, "Name")))
+        Assert.Equal("Party Category : Regulars", Labels("Lbl_Header5").Text)
+        Dim Before As String = AppGlobals.TempSelectedAccount
+        AppGlobals.TempSelectedAccount = CStr(Co.Code("Ram Traders"))
+        Try
+            Assert.Equal(Ram, Rows(Run("InvRepModule", "loadItemWiseDiscount", 0, F, 1, T, 2, "ALL", 5, "SELECTED", 8, "Name")))
+            Assert.Equal("Party Selected : " & Co.Code("Ram Traders"), Labels("Lbl_Header5").Text)
+        Finally
+            AppGlobals.TempSelectedAccount = Before
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AgeingReportsBucketTheStockByDays()
         ' The slabs a report window sets: 0-12 and 13-30 days.
         AppGlobals.NoOfSlab = 2 : AppGlobals.StartSlab1 = 0 : AppGlobals.EndSlab1 = 12 : AppGlobals.StartSlab2 = 13 : AppGlobals.EndSlab2 = 30

@@ -61,7 +61,7 @@ Partial Public Class InvRepModule
             ElseIf ReportFilters.Item(5) = "ALL" Then
                 Lbl_Header5.Text = "All Parties"
             ElseIf ReportFilters.Item(5) = "SELECTED" Then
-                Lbl_Header5.Text = "Party Selected : " & AppGlobals.TempSelectedItem
+                Lbl_Header5.Text = "Party Selected : " & AppGlobals.TempSelectedAccount
             ElseIf ReportFilters.Item(5) = "CATEGORY" Then
                 Lbl_Header5.Text = "Party Category : " & ReportFilters.Item(7)
             End If
@@ -116,7 +116,9 @@ Partial Public Class InvRepModule
                 ' unrestricted by party.
                 tmp3qry = tmp3qry & ""
             ElseIf ReportFilters.Item(5) = "SELECTED" Then
-                tmp3qry = tmp3qry & "  and m1.vchcode in (select vchcode from tran1 as t where t.v1 in (" & AppGlobals.TempSelectedMC & " )) "
+                tmp3qry = tmp3qry & "  and m1.vchcode in (select vchcode from tran1 as t where t.v1 in (" & AppGlobals.TempSelectedAccount & " )) "
+            ElseIf ReportFilters.Item(5) = "CATEGORY" Then
+                tmp3qry = tmp3qry & "  and m1.vchcode in (select vchcode from tran1 as t where t.v1 in (select mastercode from mastercategory where catecode = " & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(7)), 101, 0) & ")) "
             End If
 
             If ReportFilters.Item(2) = "ONE" Then
