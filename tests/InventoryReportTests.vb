@@ -282,6 +282,13 @@ Public Class InventoryReportTests
     End Sub
 
     <Fact>
+    Public Sub FIFOAgeingByAlternateUnitNamesTheAlternateUnit()
+        ' Shirt and Trouser count in Box as their alternate unit, and hold none of it.
+        AppGlobals.NoOfSlab = 0
+        Assert.Equal({"Shirt|0.00|Box", "Trouser|0.00|Box"}, Rows(Run("InvRepModule", "LoadStockAgeingFIFOBasis", 0, "ALL", 3, "ALL", 6, T, 8, "Name", 9, "Alternate")))
+    End Sub
+
+    <Fact>
     Public Sub AgeingReportsBucketTheStockByDays()
         ' The slabs a report window sets: 0-12 and 13-30 days.
         AppGlobals.NoOfSlab = 2 : AppGlobals.StartSlab1 = 0 : AppGlobals.EndSlab1 = 12 : AppGlobals.StartSlab2 = 13 : AppGlobals.EndSlab2 = 30

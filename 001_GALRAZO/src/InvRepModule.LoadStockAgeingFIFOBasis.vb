@@ -408,7 +408,7 @@ Partial Public Class InvRepModule
                     K = K + 1
                 End If
 
-                strArr(K) = rsstk.Fields("mainunit").Value
+                strArr(K) = rsstk.Fields(If(VarAlternateVal = "Y", "altunit", If(VarSubUnitVal = "Y", "subunit", "mainunit"))).Value & ""
                 K = K + 1
 
                 If NoOfSlab = 1 Then
