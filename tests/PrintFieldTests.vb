@@ -324,6 +324,14 @@ Public Class PrintFieldTests
         Dim S1 As Long = V("S/1")
         Assert.Equal({" ", " ", " ", " "}, {P.Unit_Total_Alt(S1, 2), P.Alt_Unit_Total(S1, 2), P.Sub_Unit_Total(S1, 2), P.Unit_Total_Sub(S1, 2)})
     End Sub
+
+    <Fact>
+    Public Sub AnItemsMinimumPriceInEachUnit()
+        ' Nothing in the program writes an item's minimum prices: Shirt's 550 a Pcs, 5000 a Box and 25000 a sub unit.
+        DatabaseHandles.Connection2.Execute("UPDATE Master1 SET V28 = 550, V29 = 5000, V30 = 25000 WHERE Code = " & Co.Code("Shirt"))
+        Dim S1 As Long = V("S/1")
+        Assert.Equal({"550.00", "5,000.00", "25,000.00"}, {P.Item_Min_Price_Main_Unit(S1, 1), P.Item_Min_Price_Alt_Unit(S1, 1), P.Item_Min_Price_Sub_Unit(S1, 1)})
+    End Sub
 End Class
 
 ''' <summary>

@@ -30,8 +30,8 @@ Partial Public Class PrintFuntions
         Item_Min_Price_Sub_Unit = ""
         Dim TSQL As String
         Dim Act_Name As String
-        TSQL = "SELECT V28 FROM MASTER1 WHERE CODE IN (SELECT MASTERCODE1 FROM TRAN2 WHERE TRANTYPE=1 AND SRNO = " & TMPSRNO & " AND VCHCODE= " & TMPVCHCODE & " )"
-        If TMPSRNO < 0 Then TSQL = "SELECT V28 FROM MASTER1 WHERE CODE = " & TMPVCHCODE & "  " ''After Tax Calucations (Freight,packing etc)
+        TSQL = "SELECT V30 FROM MASTER1 WHERE CODE IN (SELECT MASTERCODE1 FROM TRAN2 WHERE TRANTYPE=1 AND SRNO = " & TMPSRNO & " AND VCHCODE= " & TMPVCHCODE & " )"
+        If TMPSRNO < 0 Then TSQL = "SELECT V30 FROM MASTER1 WHERE CODE = " & TMPVCHCODE & "  " ''After Tax Calucations (Freight,packing etc)
         If Recordset2.State = 1 Then Recordset2.Close()
         Recordset2.Open(TSQL, Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         Act_Name = ""
@@ -43,8 +43,8 @@ Partial Public Class PrintFuntions
         Item_Min_Price_Alt_Unit = ""
         Dim TSQL As String
         Dim Act_Name As String
-        TSQL = "SELECT V28 FROM MASTER1 WHERE CODE IN (SELECT MASTERCODE1 FROM TRAN2 WHERE TRANTYPE=1 AND SRNO = " & TMPSRNO & " AND VCHCODE= " & TMPVCHCODE & " )"
-        If TMPSRNO < 0 Then TSQL = "SELECT V28 FROM MASTER1 WHERE CODE = " & TMPVCHCODE & "  " ''After Tax Calucations (Freight,packing etc)
+        TSQL = "SELECT V29 FROM MASTER1 WHERE CODE IN (SELECT MASTERCODE1 FROM TRAN2 WHERE TRANTYPE=1 AND SRNO = " & TMPSRNO & " AND VCHCODE= " & TMPVCHCODE & " )"
+        If TMPSRNO < 0 Then TSQL = "SELECT V29 FROM MASTER1 WHERE CODE = " & TMPVCHCODE & "  " ''After Tax Calucations (Freight,packing etc)
         If Recordset2.State = 1 Then Recordset2.Close()
         Recordset2.Open(TSQL, Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         Act_Name = ""
