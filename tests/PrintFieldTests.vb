@@ -332,6 +332,15 @@ Public Class PrintFieldTests
         Dim S1 As Long = V("S/1")
         Assert.Equal({"550.00", "5,000.00", "25,000.00"}, {P.Item_Min_Price_Main_Unit(S1, 1), P.Item_Min_Price_Alt_Unit(S1, 1), P.Item_Min_Price_Sub_Unit(S1, 1)})
     End Sub
+
+    <Fact>
+    Public Sub APackedItemsSubUnit()
+        ' The packing screen outside this project writes packed rows: packing list 901's line 1
+        ' holds as its fourth packed item 2 Shirts, counted as 1 Box in the sub unit.
+        DatabaseHandles.Connection2.Execute("INSERT INTO Tran2 (vchcode, VchType, Dated, VchNo, TranType, SrNo, Mastercode1, V1, V4, V8, V10, V153) VALUES (901, 35, #15-Jun-2024#, 'PL/9', 8, 4, " &
+            Co.Code("Shirt") & ", 2, " & Co.Code("Pcs") & ", 1, " & Co.Code("Box") & ", 1)")
+        Assert.Equal({"Shirt", "Pcs", "Box"}, {P.Packed_ItemName_4(901, 1), P.Packed_MainUnit_4(901, 1), P.Packed_SubUnit_4(901, 1)})
+    End Sub
 End Class
 
 ''' <summary>

@@ -205,7 +205,7 @@ Partial Public Class PrintFuntions
     Function Packed_SubUnit_4(ByVal TMPVCHCODE As Long, ByVal ItemSrno As Long) As String
         Dim SubUnit As String = ""
         Dim Q1 As String
-        Q1 = "SELECT NAME FROM MASTER1 WHERE CODE IN (select mastercode1 from tran2 where vchcode=" & TMPVCHCODE & " and srno=4 and v153=" & ItemSrno & " and trantype=8)"
+        Q1 = "SELECT NAME FROM MASTER1 WHERE CODE IN (select V10 from tran2 where vchcode=" & TMPVCHCODE & " and srno=4 and v153=" & ItemSrno & " and trantype=8)"
         If DatabaseHandles.CacheRecordset.State = ADODB.ObjectStateEnum.adStateOpen Then DatabaseHandles.CacheRecordset.Close()
         DatabaseHandles.CacheRecordset.Open(Q1, DatabaseHandles.CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         Packed_SubUnit_4 = ""
