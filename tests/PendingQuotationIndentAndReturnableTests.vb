@@ -411,6 +411,15 @@ Public Class PendingQuotationIndentAndReturnableTests
                 ' Taken in to give back: MR/6 took 6 Shirt at 450 from Shyam and Sons (refcode 15), DN/6 sent 2 back.
                 L = Run("loadReturnableMaterialRcvParadet", 0, "Shyam and Sons", 1, "Shirt", 2, "ALL", 4, "Main Store", 5, F, 6, T, 7, "Y", 8, "15")
                 Assert.Equal({"22-06-2024|30-06-2024|MR/6||Shirt|Pcs|6.00||450.00|2,700.00", "27-06-2024|30-06-2024|DN/6||Shirt|Pcs||2.00|450.00|900.00"}, Rows(L))
+                ' A second MR/6 line of 3 Red Shirt (1,350): parameter 1 "Red" lists that line alone, not DN/6's return.
+                AddRedLine(15, 3, 1350)
+                Try
+                    L = Run("loadReturnableMaterialRcvParadet", 0, "Shyam and Sons", 1, "Shirt", 2, "ALL", 4, "Main Store", 5, F, 6, T, 7, "Y", 8, "15", 9, "Red")
+                    Assert.Equal({"22-06-2024|30-06-2024|MR/6||Shirt|Pcs|3.00||450.00|1,350.00"}, Rows(L))
+                    Assert.Equal("||||||3.00|||1,350.00", Totals(L))
+                Finally
+                    DatabaseHandles.Connection2.Execute("DELETE FROM VchItemRef WHERE Para1 = 'Red'")
+                End Try
             End Sub)
         L = Run("loadReturnableMaterialRcvdet", 0, "Shyam and Sons", 1, "Shirt", 2, "ALL", 4, "Main Store", 5, F, 6, T, 7, "Y", 8, "15")
         Assert.Equal({"22-06-2024|30-06-2024|MR/6||Shirt|Pcs|6.00||450.00|2,700.00", "27-06-2024|30-06-2024|DN/6||Shirt|Pcs||2.00|450.00|900.00"}, Rows(L))
@@ -539,6 +548,12 @@ Public Class PendingQuotationIndentAndReturnableTests
         Finally
             DatabaseHandles.Connection2.Execute("DELETE FROM ParameterConfig")
         End Try
+    End Sub
+
+    ''' <summary>A second line (item line 2) of reference RefCode's first voucher, Qty Shirt for Amount, parameter 1 "Red".</summary>
+    Private Sub AddRedLine(ByVal RefCode As Long, ByVal Qty As Double, ByVal Amount As Double)
+        AccountingVoucherUDT.RunParamQuery("INSERT INTO VchItemRef (RefCode, RecType, Method, VchCode, VchNo, VchType, PartyCode, ItemCode, MCCode, BinCode, ItemSrNo, SrNo, Dated, DueDate, RefNo, MainQty, Amount, PostApprovalStatus, Para1) SELECT RefCode, RecType, Method, VchCode, VchNo, VchType, PartyCode, ItemCode, MCCode, BinCode, 2, SrNo, Dated, DueDate, RefNo, ?, ?, PostApprovalStatus, 'Red' FROM VchItemRef WHERE RefCode = ? AND Method = 1",
+            New Object() {Qty, Amount, RefCode})
     End Sub
 
     ''' <summary>The footer's cells up to the list's last column, joined by "|".</summary>

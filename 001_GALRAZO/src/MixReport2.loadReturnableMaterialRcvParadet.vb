@@ -160,6 +160,7 @@ Partial Public Class MixReport2
                         If ParaCode = 0 Then sp = sp & " and para5 = '" & ReportFilters(13) & "'" Else sp = sp & " and para5 = '@#@#@#" & ParaCode & "'"
                     End If
                 End If
+                Qry = Qry & sp
                 If ReportFilters(2) = "ALL" Then
                 Else
                     Qry = Qry & " and mccode =" & SM.MasterName2Code(ReportFilters(4), 11, 0) & " "
@@ -239,6 +240,7 @@ Partial Public Class MixReport2
                         If ParaCode = 0 Then sp = sp & " and para5 = '" & ReportFilters(13) & "'" Else sp = sp & " and para5 = '@#@#@#" & ParaCode & "'"
                     End If
                 End If
+                Qry = Qry & sp
                 If ReportFilters(2) = "ALL" Then
                 Else
                     Qry = Qry & " and mccode =" & SM.MasterName2Code(ReportFilters(4), 11, 0) & " "
