@@ -346,6 +346,14 @@ Public Class PendingQuotationIndentAndReturnableTests
 
         L = Run("loadPendingIndentReportParadet", 0, "Main Store", 1, "Shirt", 2, "", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Main", 8, "Y", 14, "6")
         Assert.Equal({"12-06-2024|IN/1||Shirt|Pcs|8.00|450.00|||3,600.00", "20-06-2024|PO/1||Shirt|Pcs|||3.00|450.00|1,350.00"}, Rows(L))
+        ' A second IN/1 line of 2 Red Shirt (900): parameter 1 "Red" lists that line alone, not the plain one nor PO/1.
+        AddRedLine(6, 2, 900)
+        Try
+            L = Run("loadPendingIndentReportParadet", 0, "Main Store", 1, "Shirt", 2, "", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Main", 8, "Y", 9, "Red", 14, "6")
+            Assert.Equal({"12-06-2024|IN/1||Shirt|Pcs|2.00|450.00|||900.00"}, Rows(L))
+        Finally
+            DatabaseHandles.Connection2.Execute("DELETE FROM VchItemRef WHERE Para1 = 'Red'")
+        End Try
 
         ' The lines to produce (rectype 39) and to purchase (rectype 38).
         L = Run("loadPendingIndentReportPrdOrddet", 0, "Main Store", 1, "Shirt", 2, "", 3, "--All Series--", 4, F, 5, T, 6, "Name", 7, "Main", 8, "Y")

@@ -240,6 +240,7 @@ Partial Public Class MixReport2
 
             End If
 
+            sql1 = sql1 & mySeriesName
             sql1 = sql1 & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,partycode,para1,para2,para3,para4,para5"
             sql1 = sql1 & " union all "
             sql1 = sql1 & " select dated,vchno,vchtype,refcode,refno,duedate," & _
@@ -300,6 +301,7 @@ Partial Public Class MixReport2
             sql1 = sql1 & "  from vchitemref where method=2 and refcode=" & CStr(refCodeValue) & " and itemcode = " & MasterData.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and rectype = " & 37 & " "
             sql1 = sql1 & "  and dated>=" & FormatDateSQLServer(CDate(ReportFilters.Item(4)), 0, False)
             sql1 = sql1 & " and dated<=" & FormatDateSQLServer(CDate(ReportFilters.Item(5)), 0, False) & " "
+            sql1 = sql1 & mySeriesName
             sql1 = sql1 & " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,partycode,para1,para2,para3,para4,para5"
 
             rs1 = New ADODB.Recordset
