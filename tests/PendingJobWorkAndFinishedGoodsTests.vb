@@ -192,6 +192,9 @@ Public Class PendingJobWorkAndFinishedGoodsTests
         Dim F As Object() = {0, "Ram Traders", 1, "Shirt", 5, "Name", 6, "Main", 7, "Y", 8, "L", 9, "Blue", 13, "Dated", 14, "Finished"}
         Assert.Equal({"20-06-2024|Ram Traders|SO/1/|L|Blue|15.00||6,750.00|", "21-06-2024|Ram Traders|S/1/|L|Blue||6.00|2,700.00|"},
                      Run("loadJobWorkInParaStatementOrderdet", F.Concat({2, "11"}).ToArray()))
+        ' From 21-Jun the order SO/1 (20-Jun) falls outside: S/1's 6 adjusted still loads, with no order to price it.
+        Assert.Equal({"21-06-2024|Ram Traders|S/1/|L|Blue||6.00|0.00|"}, Run("loadJobWorkInParaStatementOrderdet", F.Concat({2, "11", 3, "21-06-2024"}).ToArray()))
+        Assert.Equal({"21-06-2024|Ram Traders|S/1/|L|Blue||||6.00|0.00|0.00|0.00|"}, Run("loadJobWorkInParaStatementOrderdet", F.Concat({2, "11", 3, "21-06-2024", 6, "All"}).ToArray()))
         Assert.Equal({"20-06-2024|Ram Traders|SO/1/|L|Blue|9.00||4,050.00|"}, Run("loadJobWorkOutParaStatementOrderdet", F.Concat({2, "12"}).ToArray()))
         For Each Parties As Object() In {New Object() {0, "ALL"}, New Object() {0, "GROUP", 1, "Local Debtors"}}
             Assert.Equal({"DN/1|18-06-2024||Shirt|2.00|S/2|22-06-2024||Shirt|1.00"}, Run("loadJobChargesChallansSaleSStatement", Parties))

@@ -400,8 +400,8 @@ Partial Public Class MixReport2
                             ' total amount divided by its total main ordered quantity, times this
                             ' voucher's main adjusted quantity. Example: amt 500, tmqty1 100,
                             ' mqty1 -20 gives 5 x -20 = -100, which the Amount column later shows
-                            ' as 100.
-                            tmpAmount = (rs1.Fields("amt").Value / rs1.Fields("tmqty1").Value) * rs1.Fields("mqty1").Value
+                            ' as 100. With no order line in the range (tmqty1 null) the amount is 0.
+                            If IsDBNull(rs1.Fields("tmqty1").Value) = True Then tmpAmount = 0 Else tmpAmount = (rs1.Fields("amt").Value / rs1.Fields("tmqty1").Value) * rs1.Fields("mqty1").Value
                         End If
                         If IsDBNull(rs1.Fields("aqty1").Value) = True Then
                             rowdetail(k) = ""
@@ -433,8 +433,9 @@ Partial Public Class MixReport2
                             k = k + 1
                             ' Same rate rule for a single unit. amt / tqty1 is the amount per
                             ' ordered unit, and it is multiplied by this voucher's adjusted
-                            ' quantity qty1, so the sign of the result follows qty1.
-                            tmpAmount = ((rs1.Fields("amt").Value / rs1.Fields("tqty1").Value) * rs1.Fields("qty1").Value)
+                            ' quantity qty1, so the sign of the result follows qty1. With no order
+                            ' line in the range (tqty1 null) the amount is 0.
+                            If IsDBNull(rs1.Fields("tqty1").Value) = True Then tmpAmount = 0 Else tmpAmount = ((rs1.Fields("amt").Value / rs1.Fields("tqty1").Value) * rs1.Fields("qty1").Value)
                         End If
                     End If
                 Else
