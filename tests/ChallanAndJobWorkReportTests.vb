@@ -395,6 +395,12 @@ Public Class ChallanAndJobWorkReportTests
         Assert.Equal("15-06-2024|WO/1||", Row(Run("ProdRepModule", "loadProcessWisePendency", 0, F, 1, T, 2, "N", 4, "N", 6, "N", 8, "N", 10, "N", 12, "N"), 0))
         Assert.Equal("15-06-2024|WO/1||", Row(Run("ProdRepModule", "loadProcessWisePendencyInOut", 0, F, 1, T), 0))
         Assert.Equal("Process Wise Pendency In/Out", Labels("LableHading").Text)
+        ' WO/3 of 2-Jul, 2 Shirt by bill of material Shirt Kit (which produces Shirt): the item to produce is Shirt, not the bill's name.
+        Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, WORK_ORDER, "WO/3", #7/2/2024#, Co.Code("Ram Traders"), 0, {New Object() {Co.Code("Shirt"), 2.0, 500.0}}, Nothing)
+        H.BOMCode = Co.Code("Shirt Kit") : H.BOMQty = 2 : H.BomUnitCode = Co.Code("Pcs")
+        AccountingVoucherUDT.RunParamQuery("INSERT INTO VchItemRef (RefCode, RecType, Method, VchCode, VchNo, VchType, ItemCode, SrNo, ItemSrNo, Dated, DueDate, MainQty) VALUES (113, 41, 1, ?, 'WO/3', ?, ?, 1, 1, #7/2/2024#, #7/2/2024#, 2)",
+            New Object() {New InventryVoucherUDT().SaveInvVoucher(H, WORK_ORDER, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True), WORK_ORDER, Co.Code("Shirt")})
+        Assert.Equal("02-07-2024|WO/3|Shirt Kit|Shirt", Row(Run("ProdRepModule", "loadProcessWisePendencyInOut", 0, #7/1/2024#, 1, #7/31/2024#), 0))
         List = Run("ProdRepModule", "loadTrackingnoParameterwiseStatement", 0, "ALL", 3, "ALL", 6, F, 7, T, 8, "Name", 9, "All", 24, "Detailed")
         Assert.StartsWith("Stitching|||Shirt|||Pcs|6.00||2.00|4.00|", Row(List, 0))
     End Sub

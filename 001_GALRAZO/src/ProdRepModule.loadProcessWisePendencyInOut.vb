@@ -153,7 +153,8 @@ Partial Public Class ProdRepModule
         ' Both tran1 aliases join on vchcode only, so a voucher with 3 tran1 lines gives 3 × 3 = 9
         ' rows. DISTINCT removes only rows identical in every selected column.
         sqlstr = sqlstr & " LEFT JOIN  tran1 AS t1_2 ON t1_2.vchcode = v.vchcode ) "
-        sqlstr = sqlstr & " LEFT JOIN  master1 AS m1_3 ON m1_3.code = t1_2.v35 "
+        ' The item to produce is the master whose code is in v1 of the process BOM (m1_1).
+        sqlstr = sqlstr & " LEFT JOIN  master1 AS m1_3 ON m1_3.code = m1_1.v1 "
         ' fltstr starts with a space and each clause begins with " and ", so it can be appended
         ' directly after the fixed conditions.
         sqlstr = sqlstr & " WHERE  v.vchtype = 30   AND v.method = 1 " & fltstr
