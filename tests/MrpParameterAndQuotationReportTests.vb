@@ -363,6 +363,22 @@ Public Class MrpParameterAndQuotationReportTests
         L = Run("MixReport3", "loadOnEnterAccBatchEntry", 0, F, 1, T, 2, "Shirt", 3, "Main", 4, "Main Store", 5, Co.Code("P/1"))
         Assert.Equal({"15-06-2024||P/1|Shyam and Sons|Shirt|20.00||B-1|20.00"}, Rows(L))
         Assert.Empty(Rows(Run("MixReport3", "loadOnEnterAccBatchEntry", 0, F, 1, T, 2, "Shirt", 3, "Main", 4, "Main Store", 5, Co.Code("S/1"))))
+        ' In sub units: P/9 (1-Oct) brings 24 Socks (Textiles; Pcs, 2 Box of 12, 4 Pair of 6) in batch B-9.
+        Dim U As New MasterConfig.udtMasterUnit
+        U.Name = "Pair" : U.PrintName = U.Name
+        Assert.Equal("Saved", Co.Config.SetUnitMaster(U, "Admin"))
+        Dim Socks As New MasterConfig.udtMasterItem
+        Socks.Name = "Socks" : Socks.PrintName = Socks.Name : Socks.UnderGrp = Co.Code("Textiles") : Socks.TaxCategory = Co.Code("GST 12%") : Socks.MaintainStk = True
+        Socks.MainUnit = Co.Code("Pcs") : Socks.AltUnit = Co.Code("Box") : Socks.AltConFact = 12 : Socks.SubUnit = Co.Config.AfterSaveMasterCode : Socks.SubConFact = 6
+        Assert.Equal("Saved", Co.Config.SetItemMaster(Socks, "Admin"))
+        Co.Code("Socks") = Co.Config.AfterSaveMasterCode
+        Dim H = VoucherFixture.NewInvVoucher(Co, PURCHASE, "P/9", #10/1/2024#, Co.Code("Shyam and Sons"), Co.Code("GST Purchase"), {New Object() {Co.Code("Socks"), 24.0, 50.0}}, Nothing)
+        H.GridInfo(0).AltQty = 2 : H.GridInfo(0).SubQty = 4 : H.GridInfo(0).udtVchItemMCBinRef(0).AltQty = 2 : H.GridInfo(0).udtVchItemMCBinRef(0).SubQty = 4
+        Dim P9 As Long = New InventryVoucherUDT().SaveInvVoucher(H, PURCHASE, Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+        AccountingVoucherUDT.RunParamQuery("INSERT INTO BatchDetails (Vchcode, Vchtype, VchNo, Dated, BatchNo, MasterCode1, MasterCode2, ItemSrno, Srno, MainQty, AltQty, SubQty, MainPrice, V3) VALUES (?, ?, 'P/9', ?, 'B-9', ?, ?, 1, 1, 24, 2, 4, 50, 1200)",
+            New Object() {P9, PURCHASE, #10/1/2024#, Co.Code("Main Store"), Co.Code("Socks")})
+        L = Run("MixReport3", "loadOnEnterAccBatchEntry", 0, #10/1/2024#, 1, #10/31/2024#, 2, "Socks", 3, "Sub", 4, "Main Store", 5, P9)
+        Assert.Equal({"01-10-2024||P/9|Shyam and Sons|Socks|4.00||B-9|4.00"}, Rows(L))
     End Sub
 
     <Fact>

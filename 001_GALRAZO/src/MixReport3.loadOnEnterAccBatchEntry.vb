@@ -112,7 +112,7 @@ Partial Public Class MixReport3
                 query = query & " (select v146 from tran2 as b where  b." & VchTypeFilter & " and b.vchcode=" & Val(ReportFilters.Item(5)) & " and b.mastercode1=" & MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0) & ") as Itemqty,"
             ElseIf ReportFilters.Item(3) = "Sub" Then
                 query = query & " subqty as batchqty,"
-                query = query & " (select v146 from tran2 as b where  b." & VchTypeFilter & " and b.vchcode=" & Val(ReportFilters.Item(5)) & " and b.mastercode1=" & MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0) & ") as Itemqty,"
+                query = query & " (select v147 from tran2 as b where  b." & VchTypeFilter & " and b.vchcode=" & Val(ReportFilters.Item(5)) & " and b.mastercode1=" & MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0) & ") as Itemqty,"
             End If
 
             query = query & " (select v151 from tran2 as b where  b." & VchTypeFilter & " and b.vchcode=" & Val(ReportFilters.Item(5)) & " and b.mastercode1=" & MasterData.MasterName2Code(ReportFilters.Item(2), 6, 0) & ") as itemamt,v3 as batchamt" & _
