@@ -674,6 +674,14 @@ Public Class OnAccountBatchTests
         ' In 2.5; out 1.5, totalled as its cell shows it; difference 2.5 - 1.5 = 1.
         Assert.Equal("|||||2.50|1.50|1.00", String.Join("|", Runner.Footer.Take(L.Columns.Count)))
     End Sub
+
+    <Fact>
+    Public Sub OpeningBatchShowsTheItemsOpeningStock()
+        ' Batch B-0 holds Shirt's opening 10 in Main Store (the item master screen, outside this project, keeps it).
+        AccountingVoucherUDT.RunParamQuery("INSERT INTO BatchDetails (Vchcode, Vchtype, VchNo, Dated, BatchNo, MasterCode1, MasterCode2, ItemSrno, Srno, MainQty, MainPrice, V3) VALUES (0, 0, '', #01-Apr-2024#, 'B-0', ?, ?, 1, 1, 10, 450, 4500)", New Object() {Co.Code("Main Store"), Co.Code("Shirt")})
+        Dim L = Runner.Run("MixReport3", "loadOnEnterAccBatchEntry", 0, #4/1/2024#, 1, #4/30/2024#, 2, "Shirt", 3, "Main", 4, "Main Store", 5, 0)
+        Assert.Equal({"01-04-2024|Opng|||Shirt|10.00||B-0|10.00"}, Rows(L))
+    End Sub
 End Class
 
 ''' <summary>Item wise bin wise stock (InvRepModule.loadItemWiseBinWise) on CostedStockCompany.</summary>

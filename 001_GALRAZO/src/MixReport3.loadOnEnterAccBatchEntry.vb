@@ -165,7 +165,7 @@ Partial Public Class MixReport3
                 End If
                 LvItems(1) = MasterData.Vchtype2ShortName(RS.Fields("VchType").Value)
                 LvItems(2) = Trim(RS.Fields("VchNo").Value)
-                LvItems(3) = RS.Fields("party").Value
+                If Not IsDBNull(RS.Fields("party").Value) Then LvItems(3) = RS.Fields("party").Value
                 LvItems(4) = RS.Fields("Iname").Value
 
                 ' A positive item quantity goes to Qty In and a negative one to Qty Out as its
