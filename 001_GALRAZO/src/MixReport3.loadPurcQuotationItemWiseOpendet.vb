@@ -164,7 +164,7 @@ Partial Public Class MixReport3
         ' Grouping by the voucher fields gives one row per voucher even when the voucher has
         ' several item lines. Quantities and amounts come from the correlated subqueries, so the
         ' grouping does not multiply them.
-        qry = qry & " group by dated,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype order by dated,refno,method"
+        qry = qry & " group by dated,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype"
 
         ' UNION ALL pairs columns by position. Any column added to one half needs a counterpart in
         ' the same place in the other: the leading voucher fields, series, Iname and pname, then
