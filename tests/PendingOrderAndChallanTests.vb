@@ -367,6 +367,37 @@ Public Class PendingOrderAndChallanTests
     End Sub
 
     ''' <summary>
+    ''' Job work out and in of item category Ethnic (Kurta alone) with parameters: Kurta's group Kurtas
+    ''' keeps its own parameter setting (P1 Colour); DN/7 (19-Jun, a job work issue) sends 2 Red Kurta
+    ''' at 500 to Ram Traders, MR/7 (19-Jun, a job work receipt) takes in 3 Red Kurta at 400 from Shyam
+    ''' and Sons (each line's party and amount as the voucher screen keeps them). Each list takes the
+    ''' group's Colour column: 2 at 500 for 1,000 out, 3 at 400 for 1,200 in.
+    ''' </summary>
+    <Fact>
+    Public Sub JobWorkOutAndInByCategoryTakeTheGroupsParameters()
+        Assert.Equal("Saved", Co.Config.SetGeneralMaster(New MasterConfig.udtMasterGeneral With {.Name = "Ethnic", .PrintName = "Ethnic", .MasterType = MasterConfig.eMasterType.ItemCategory}, "Admin"))
+        DatabaseHandles.Connection2.Execute("INSERT INTO MasterCategory (MasterCode, SNo, CateCode) VALUES (" & Co.Code("Kurta") & ", 1, " & Co.Config.AfterSaveMasterCode & ")")
+        For Each V As Object() In {New Object() {MATERIAL_ISSUE, "DN/7", "Ram Traders", 2.0, 500.0, 11}, New Object() {MATERIAL_RECEIPT, "MR/7", "Shyam and Sons", 3.0, 400.0, 10}}
+            Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, V(0), V(1), #6/19/2024#, Co.Code(V(2)), 0, {New Object() {Co.Code("Kurta"), V(3), V(4)}}, Nothing)
+            H.GridInfo(0).udtVchItemMCBinRef(0).udtItmParameterRef = {New NewMasterService.udtItmParameterDetails With {.Para1 = "Red", .MainQty = V(3), .V5 = V(3) * V(4), .MasterCode2 = Co.Code(V(2))}}
+            Dim Vch As Long = New InventryVoucherUDT().SaveInvVoucher(H, V(0), Nothing, 0, "", #4/1/2024#, False, False, #4/1/2024#, True)
+            DatabaseHandles.Connection2.Execute("UPDATE Tran1 SET MatIssRecType = " & V(5) & ", Type = 0 WHERE VchCode = " & Vch)
+        Next
+        Dim Inv As ConfigurationInfo.udtInventoryConfiguration = AppGlobals.InventorySettings
+        Try
+            AppGlobals.InventorySettings.ParameterDetails = True
+            Dim L = Run("loadJobworkout", 0, "CATEGORY", 2, "Ethnic", 3, "--All Series--", 4, F, 5, T, 7, "Y", 8, "Y", 9, "Y")
+            Assert.Equal("Date|Vch No|Type|Party Name|Item Details|P1(Colour)|Qty. |Unit|Price|Amount", Columns(L))
+            Assert.Equal({"19-06-2024|DN/7||Ram Traders|Kurta|Red|2.00|Pcs|500.00|1,000.00"}, Rows(L))
+            L = Run("loadJobworkin", 0, "CATEGORY", 2, "Ethnic", 3, "--All Series--", 4, F, 5, T, 7, "Y", 8, "Y", 9, "Y")
+            Assert.Equal("Date|Vch No|Type|Party Name|Item Details|P1(Colour)|Qty. |Unit|Price|Amount", Columns(L))
+            Assert.Equal({"19-06-2024|MR/7||Shyam and Sons|Kurta|Red|3.00|Pcs|400.00|1,200.00"}, Rows(L))
+        Finally
+            AppGlobals.InventorySettings = Inv
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' Open order adjustments: PO/1's open line (refcode 3, rectype 21) of 20 Shirt for 9,000 with
     ''' P/1 adjusting 2, and SO/1's (refcode 1, rectype 5) with S/1 adjusting 3; each row's amount
     ''' is its quantity at the order's price (450), with its stored sign. A May range shows nothing.

@@ -297,7 +297,7 @@ Partial Public Class MixReport2
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy")
             End If
-            ' Loaded only for ONE and GROUP. The ParameterConfigType checks below read it.
+            ' Loaded for ONE, GROUP and CATEGORY. The ParameterConfigType checks below read it.
             Dim bhas As MasterConfig.udtMasterItemGrp
             Dim ParameterSetupQuery As String
             Dim rc As ADODB.Recordset
@@ -307,6 +307,12 @@ Partial Public Class MixReport2
                     bhas = masConfig.LoadItemGrpMaster(objMastService.MasterCode2ParGrpCode(objMastService.MasterName2Code(ReportFilters(2), 6)))
                 ElseIf ReportFilters(0) = "GROUP" Then
                     bhas = masConfig.LoadItemGrpMaster(objMastService.MasterName2Code(ReportFilters(1), 5))
+                ElseIf ReportFilters(0) = "CATEGORY" Then
+                    ' A category has no group of its own: the group of its items is loaded, one
+                    ' keeping its own configuration before one using the common one.
+                    rc = AccountingVoucherUDT.RunParamQuery("select m.parentgrp from master1 as m, master1 as g where g.code=m.parentgrp and m.code in (select mastercode from mastercategory where catecode = ?) order by g.v21 desc", New Object() {objMastService.MasterName2Code(ReportFilters(2), 121)})
+                    If Not rc.EOF Then bhas = masConfig.LoadItemGrpMaster(rc.Fields("parentgrp").Value)
+                    rc.Close()
                 End If
                 ' Configuration rows with itemgrpcode -1 are used for ALL and SELECTED, and
                 ' whenever the loaded group's ParameterConfigType is 0. Otherwise the query takes

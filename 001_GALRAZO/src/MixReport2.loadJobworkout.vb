@@ -277,6 +277,12 @@ Partial Public Class MixReport2
                         udtMasterItemGrp = I_MasterConfig.LoadItemGrpMaster(I_MasterService.MasterCode2ParGrpCode(I_MasterService.MasterName2Code(ReportFilters(2), 6, 0)))
                     ElseIf ReportFilters(0) = "GROUP" Then
                         udtMasterItemGrp = I_MasterConfig.LoadItemGrpMaster(I_MasterService.MasterName2Code(ReportFilters(1), 5, 0))
+                    ElseIf ReportFilters(0) = "CATEGORY" Then
+                        ' A category has no group of its own: the group of its items is loaded, one
+                        ' keeping its own configuration before one using the common one.
+                        RsTemp = AccountingVoucherUDT.RunParamQuery("select m.parentgrp from master1 as m, master1 as g where g.code=m.parentgrp and m.code in (select mastercode from mastercategory where catecode = ?) order by g.v21 desc", New Object() {I_MasterService.MasterName2Code(ReportFilters(2), 121, 0)})
+                        If Not RsTemp.EOF Then udtMasterItemGrp = I_MasterConfig.LoadItemGrpMaster(RsTemp.Fields("parentgrp").Value)
+                        RsTemp.Close()
                     End If
                     ' ALL and SELECTED always use the configuration stored under itemgrpcode -1.
                     ' The other modes fall back to it when ParameterConfigType is 0.
