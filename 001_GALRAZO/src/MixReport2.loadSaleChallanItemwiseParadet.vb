@@ -319,7 +319,7 @@ Partial Public Class MixReport2
 
             ' Rows with identical key columns collapse into one group, and each group becomes one
             ' list row.
-            sql1 = sql1 & " group by dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,para1,para2,para3,para4,para5,vchcode,vchno,vchtype order by dated,vchcode,itemsrno,srno,refcode"
+            sql1 = sql1 & " group by dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,para1,para2,para3,para4,para5,vchcode,vchno,vchtype"
 
             ' UNION ALL keeps every row from both halves, including duplicates across them.
             sql1 = sql1 & " union all "
