@@ -261,6 +261,15 @@ Public Class OutstandingTests
         Assert.Equal("J/3||14-06-2024|14-06-2024|150.00|150.00||150.00||", Row(List, 1))
         Assert.Equal("1,270.00|870.00||870.00", Footer(4, 7))
 
+        ' For the bills of one series (branch) alone: P/2 of Purchase Bills, 720 left after PY/2.
+        AppGlobals.ReportBranchName = "Purchase Bills" : AppGlobals.ReportBranchGroup = "ONE"
+        Try
+            Assert.Equal({"Gopal Suppliers|||720.00|0.00|720.00|0.00|0.00", "|P/2|10-06-2024|||720.00||", "|||||||"}, Rows(Run("LoadAgeingPayable", 0, "ALL", 3, "B", 4, F, 5, T, 6, T, 7, "name", 8, "N", 9, "N", 10, "Y")))
+            Assert.Equal({"P/2||10-06-2024|10-06-2024|1,120.00|720.00||720.00||"}, Rows(Run("LoadAgeingPayable", 0, "ONE", 2, "Gopal Suppliers", 3, "D", 4, F, 5, T, 6, T)))
+        Finally
+            AppGlobals.ReportBranchName = "ALL"
+        End Try
+
         ' Opened from an account row, with the row's filters (name, basis, from, to, as on).
         List = Run("LoadOnEnterAgeingPayable", 0, "Gopal Suppliers", 1, "B", 2, "01-06-2024", 3, "30-06-2024", 4, "30-06-2024", 5, "name", 6, "Y")
         Assert.Equal("P/2||10-06-2024|10-06-2024|1,120.00|720.00| |720.00| | ", Row(List, 0))

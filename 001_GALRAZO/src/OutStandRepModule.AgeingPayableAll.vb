@@ -39,9 +39,9 @@ Partial Public Class OutStandRepModule
         Dim Where3 As String = ""
         If Not ReportBranchName = "ALL" Then
             If ReportBranchGroup = "ONE" Then
-                Where3 = Where3 & " and seriescode in (" & MultiSeriesField(ReportBranchName, False) & " ) "
+                Where3 = Where3 & " and vchcode in (select vchcode from tran1 where seriescode in (" & MultiSeriesField(ReportBranchName, False) & " )) "
             ElseIf ReportBranchGroup = "GROUP" Then
-                Where3 = Where3 & " and seriescode in (" & MultiSeriesField(ReportBranchName, True) & " ) "
+                Where3 = Where3 & " and vchcode in (select vchcode from tran1 where seriescode in (" & MultiSeriesField(ReportBranchName, True) & " )) "
             End If
         End If
         Dim ListArray(10) As String
@@ -172,7 +172,7 @@ Partial Public Class OutStandRepModule
             End If
             Where1 = Where1 & " ) as Pending "
 
-            Where1 = Where1 & " from masteropening where mastercode = " & rsMaster.Fields("code").Value & " and method in('new ref.','Adj. Ref.','Append Ref.','Advance') and CreditAmount>0 "
+            Where1 = Where1 & " from masteropening where mastercode = " & rsMaster.Fields("code").Value & " and method in('new ref.','Adj. Ref.','Append Ref.','Advance') and CreditAmount>0 " & Where3
 
             If ReportFilters.Item(9) = "N" Then
                 Where1 = Where1 & " and (vchcode in (select m.vchcode from tran1 as m where m.v21=0) or vchcode=0) "
@@ -370,7 +370,7 @@ Partial Public Class OutStandRepModule
                     Dim DefaultDate1 As Date
                     qrypro1 = "select mastercode,vchcode,vchtype,refno,dated,duedate,creditamount,(select name from master1 as m where m.code=masteropening.mastercode) as name,(select seriescode from tran1 where vchcode=masteropening.vchcode) as seri"
                     qrypro2 = ",(select sum(m.amount*-1) from masteropening as m where m.refno=masteropening.refno and m.mastercode=masteropening.mastercode and m.refcode=masteropening.refcode) as pending"
-                    qrypro3 = " from masteropening where CreditAmount>0 and method in('new ref.','Adj. Ref.','Append Ref.','Advance') and mastercode=" & rsMaster.Fields("code").Value & " "
+                    qrypro3 = " from masteropening where CreditAmount>0 and method in('new ref.','Adj. Ref.','Append Ref.','Advance') and mastercode=" & rsMaster.Fields("code").Value & " " & Where3
                     Where2 = qrypro1 & qrypro2 & qrypro3 & "  and dated >= " & DateDelimit(CDate(ReportFilters.Item(4)), 0, False) & " and dated <= " & DateDelimit(CDate(ReportFilters.Item(5)), 0, False) & "" & ""
                     If ReportFilters.Item(9) = "N" Then Where2 = Where2 & " and (vchcode in (select m.vchcode from tran1 as m where m.v21=0) or vchcode=0) "
                     If ReportFilters.Item(3) = "D" Then Where2 = Where2 & " and duedate <= " & DateDelimit(CDate(ReportFilters.Item(6)), 0, False) & "  "

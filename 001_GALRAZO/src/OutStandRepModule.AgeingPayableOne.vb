@@ -41,9 +41,9 @@ Partial Public Class OutStandRepModule
         Dim BranchFilter As String = ""
         If AppGlobals.ReportBranchName <> "ALL" Then
             If AppGlobals.ReportBranchGroup = "ONE" Then
-                BranchFilter = BranchFilter + " and seriescode in (" & QuoteEnc_In(AppGlobals.ReportBranchName, False) & " ) "
+                BranchFilter = BranchFilter + " and vchcode in (select vchcode from tran1 where seriescode in (" & QuoteEnc_In(AppGlobals.ReportBranchName, False) & " )) "
             ElseIf AppGlobals.ReportBranchGroup = "GROUP" Then
-                BranchFilter = BranchFilter + " and seriescode in (" & QuoteEnc_In(AppGlobals.ReportBranchName, True) & " ) "
+                BranchFilter = BranchFilter + " and vchcode in (select vchcode from tran1 where seriescode in (" & QuoteEnc_In(AppGlobals.ReportBranchName, True) & " )) "
             End If
         End If
 
@@ -131,7 +131,7 @@ Partial Public Class OutStandRepModule
         ISql = ISql & ",(select sum(m.amount*-1) from masteropening as m where m.refno=masteropening.refno and m.mastercode=masteropening.mastercode and m.refcode=masteropening.refcode) as pending"
         ' creditamount>0 keeps only credit-side entries. The account is matched by the code looked
         ' up from its name, not by the name itself.
-        ISql = ISql & " from masteropening where creditamount>0 and method in('new ref.','Adj. Ref.','Append Ref.','Advance') and mastercode=" & cSVR.MasterName2Code(ReportFilters.Item(2), 2, 0) & " " _
+        ISql = ISql & " from masteropening where creditamount>0 and method in('new ref.','Adj. Ref.','Append Ref.','Advance') and mastercode=" & cSVR.MasterName2Code(ReportFilters.Item(2), 2, 0) & " " & BranchFilter _
             & "  and dated >= " & GetSQLDate(CDate(ReportFilters.Item(4)), 0, False) & " and dated <= " & GetSQLDate(CDate(ReportFilters.Item(5)), 0, False) & ""
         ' Basis "D" ages from the due date and drops bills not yet due by the as-on date. Any
         ' other basis keeps every bill in the date range.
