@@ -784,6 +784,11 @@ Public Class StockActivityLossTests
         Dim L = R.Run("MixReport", "loadStockActivity", 0, #7/1/2024#, 1, #7/31/2024#, 2, "Y")
         Assert.EndsWith("|500.00|785.71|-285.71", RowOf(L, "Trouser"))
         Assert.Equal("-285.71", R.Footer(16))
+        ' The other form costs it at the opening rate alone: (4400 + 8000 + 3750 - 800) / 19.5
+        ' less the 2 sold leaves 17.5 worth 13775.64, 787.18 each.
+        L = R.Run("MixReport", "loadStockActivity_123565", 0, #7/1/2024#, 1, #7/31/2024#, 2, "Y")
+        Assert.EndsWith("|500.00|787.18|-287.18", RowOf(L, "Trouser"))
+        Assert.Equal("-287.18", R.Footer(16))
     End Sub
 End Class
 

@@ -266,14 +266,14 @@ Partial Public Class MixReport
                 INAmt1 = OpValue1 + INAmt - INPRAmt - OUTAmt1
                 OUTSAmt1 = OUTAmt + INPAmt
                 If OUTSAmt1 < 0 Then OUTSAmt1 = OUTSAmt1 * -1
-                ' Profit is sale value less cost value. It can be negative here, and the column
-                ' shows its magnitude.
+                ' Profit is sale value less cost value. A cost above the sale value gives a loss,
+                ' which is shown and totalled below as a negative profit.
                 OUTSRAmt1 = OUTSAmt1 - OUTAmt1
                 ProdLine(v) = UrRec.Fields("itemname").Value
                 v = v + 1
-                ' From here each figure is made non-negative only for display and the footer. The
-                ' balances and values above already used the signed numbers, so these conversions
-                ' must stay after them.
+                ' From here each figure but the profit is made non-negative only for display and
+                ' the footer. The balances and values above already used the signed numbers, so
+                ' these conversions must stay after them.
                 If OpQty1 < 0 Then OpQty1 = OpQty1 * -1 '_____________________OpQty1
                 ProdLine(v) = FormatDecimal(OpQty1, 2)
                 ' CDbl("") throws, so an empty footer slot is seeded with 0 before the first
@@ -353,7 +353,6 @@ Partial Public Class MixReport
                 Throw_Total_Footer(v) = FormatDecimal(CDbl(Throw_Total_Footer(v)) + OUTAmt1, 2)
                 v = v + 1
                 ''-------------------------------------------------------------profit amt
-                If OUTSRAmt1 < 0 Then OUTSRAmt1 = OUTSRAmt1 * -1
                 ProdLine(v) = FormatDecimal(OUTSRAmt1, 2)
                 If Len(Trim(Throw_Total_Footer(v))) = 0 Then Throw_Total_Footer(v) = 0
                 Throw_Total_Footer(v) = FormatDecimal(CDbl(Throw_Total_Footer(v)) + OUTSRAmt1, 2)
