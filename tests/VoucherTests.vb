@@ -400,6 +400,17 @@ Public Class VoucherTests
     End Sub
 
     <Fact>
+    Public Sub AChallanKeepsItsOwnPriceAndJobWorkIsCostedFromStock()
+        Dim Shirt As Long = Co.Code("Shirt"), Store As Long = Co.Code("Main Store")
+        VoucherFixture.SaveInv(Co, PURCHASE, "P/5", VoucherFixture.JunDate, Co.Code("Shyam and Sons"), Co.Code("GST Purchase"), {New Object() {Shirt, 10.0, 500.0}}, Nothing)
+        ' A sales or purchase challan keeps the 450 given; an issue for job work is costed from stock,
+        ' the 10 bought at 500.
+        Assert.Equal(450.0, Co.Config.ItemCosting_Main(Shirt, Store, VoucherFixture.JunDate, 0, 0, 450.0, MATERIAL_ISSUE, "Sales Challan"))
+        Assert.Equal(450.0, Co.Config.ItemCosting_Main(Shirt, Store, VoucherFixture.JunDate, 0, 0, 450.0, MATERIAL_RECEIPT, "Purchase Challan"))
+        Assert.Equal(500.0, Co.Config.ItemCosting_Main(Shirt, Store, VoucherFixture.JunDate, 0, 0, 450.0, MATERIAL_ISSUE, "Issued for Job Work"))
+    End Sub
+
+    <Fact>
     Public Sub SaleLinesCarryWhatThePrintAndTheRegistersRead()
         Dim Acc As New MasterConfig.udtMasterAcc
         Acc.Name = "Hari Stores" : Acc.PrintName = Acc.Name : Acc.UnderGrp = Co.Code("Local Debtors")

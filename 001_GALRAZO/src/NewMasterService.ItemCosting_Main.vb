@@ -10,10 +10,11 @@ Partial Public Class NewMasterService
     Function ItemCosting_Main(ByVal ItemCode As Long, ByVal MCCode As Long, ByVal Dated As Date, ByVal qty As Double, Optional ByVal vchcode As Double = 0, Optional ByVal Price As Double = 0, Optional ByVal vchtype As Long = 0, Optional ByVal Mode As String = "", Optional ByVal txtype2 As String = "") As Double
         ItemCosting_Main = 0
         ' Voucher types not listed here return Price unchanged and unformatted. Only the listed
-        ' types and type 0 go on to a valuation.
+        ' types and type 0 go on to a valuation; challans (11, 4) in their four challan modes keep
+        ' Price too, as LoadItemInfo_Vch_ole prices them.
         If vchtype = 5 Or vchtype = 8 Or vchtype = 6 Or vchtype = 31 Or vchtype = 40 Then
         ElseIf vchtype = 11 Or vchtype = 4 Then
-            If Mode = "Purchase Challan" And Mode = "Sales Challan" And Mode = "Purchase Return Challan" And Mode <> "Sales Return Challan" Then
+            If Mode = "Purchase Challan" Or Mode = "Sales Challan" Or Mode = "Purchase Return Challan" Or Mode = "Sales Return Challan" Then
                 ItemCosting_Main = Price
                 Exit Function
             End If
