@@ -96,6 +96,14 @@ Public Class ConfigurationTests
         Vs = Config.LoadVoucherSeriesConfig(270, "", 2023)
         Assert.Equal("S/", Vs.Prefix)
         Assert.Equal(1L, Vs.StartingNo)
+
+        ' The OleDb form reads the same rows, on the year file as the program opens it, past an
+        ' unused setting left NULL (which no writer here leaves) and the blank T98 and T99.
+        Assert.True(AppGlobals.Company.ActiveDatase(DatabaseHandles.CompanyConnection.ConnectionString, DatabaseHandles.Connection2.ConnectionString, "Acc_Model"))
+        Year("UPDATE Master1 SET V3 = NULL WHERE Code = 270")
+        Vs = New NewMasterService().LoadVoucherSeriesConfig_ole(270, "OptionalWindow", 2023)
+        Assert.Equal({"Sales", "S/", "9", "1", "2", "Cheque", "Line 4"}, {Vs.Name, Vs.Prefix, CStr(Vs.SeriesID), CStr(Vs.StartingNo), CStr(Vs.OptFld), Vs.udtConfigEnaSettle.CaptionCheque, Vs.udtMasterConfigDesFld.AFields(3).Caption})
+        Assert.Equal(100L, New NewMasterService().LoadVoucherSeriesConfig_ole(270, "", 2024).StartingNo)
     End Sub
 
     <Fact>
