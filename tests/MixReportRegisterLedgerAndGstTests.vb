@@ -444,12 +444,17 @@ Public Class BillAdjustmentTests
     End Sub
 End Class
 
-''' <summary>Group-wise sale analysis of a day with only a sale return, on MixReportCompany.</summary>
+''' <summary>
+''' Group-wise sale analysis of a day with only a sale return, and of a books year with a sale of
+''' the next year, on MixReportCompany.
+''' </summary>
 Public Class NettSalesTests
     Implements IClassFixture(Of MixReportCompany)
     Private ReadOnly R As New ReportRunner(Count:=40, LabelsOnly:=True)
+    Private ReadOnly Fx As MixReportCompany
 
     Public Sub New(ByVal Fixture As MixReportCompany)
+        Fx = Fixture
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
 
@@ -461,6 +466,16 @@ Public Class NettSalesTests
         Assert.Equal("-1.00", R.Footer(4))
         L = R.Run("MixReport", "loadPartyWiseGrpDateRangeSaleAnalysis", 0, "N", 2, #6/17/2024#, 3, #6/17/2024#, 4, "Y", 5, "N", 6, "Y", 7, "Nett Sale")
         Assert.Equal({"Local Debtors|Unit|-1.00"}, Rows(L).Select(Function(X) String.Join("|", X.Split("|"c).Take(3))).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub AQuarterHoldsOnlyTheBooksYearsSales()
+        ' Gita Stores bought 2 Shirt at 700 on 22-Jun-2024 (S/2) and buys 1 more on 20-Jun-2025,
+        ' a June of the next year: the first quarter from April 2024 holds only the 2 and their
+        ' 1400 (which the quantity layout shows negated, as it shows a sale's amount).
+        VoucherFixture.SaveInv(Fx.Co, SALE, "S/25", #6/20/2025#, Fx.Co.Code("Gita Stores"), Fx.Co.Code("GST Sale"), {New Object() {Fx.Co.Code("Shirt"), 1.0, 700.0}}, Nothing)
+        Dim L = R.Run("MixReport", "LoadonclickPartywiseGrpQtrSaleAnalysis", 0, "Local Debtors", 1, "N", 3, "Y", 4, "Y")
+        Assert.Equal("Gita Stores|2.00|-1,400.00|||||||2.00|-1,400.00", RowOf(L, "Gita Stores"))
     End Sub
 End Class
 

@@ -158,11 +158,11 @@ Partial Public Class MixReport
                     End If
                     TmCmd = TmCmd & ",sum(tran2.v145) as netqty ,sum(tran2.v3) as netamt "
                     TmCmd = TmCmd & " FROM Tran2   LEFT JOIN Tran1  ON tran2.vchcode= tran1.vchcode "
-                    ' The query has no date range and groups by month number alone. Sales from
-                    ' every year that fall in the same calendar month are therefore summed into
-                    ' one row, and then into one quarter.
+                    ' The query keeps to the twelve months Qtrt lists, so each month number it
+                    ' groups by stands for one month of the books year, not that month of every
+                    ' year.
                     TmCmd = TmCmd & " where tran2.trantype=1 and tran1.v1 in (" & TmpRecordset.Fields("code").Value & ") and " _
-                        & "tran1.vchtype in (9,3) group by month(tran2.dated)  "
+                        & "tran1.vchtype in (9,3) and tran2.dated >= ? and tran2.dated < ? group by month(tran2.dated)  "
 
                 Else
                     TmCmd = "SELECT  "
@@ -176,11 +176,11 @@ Partial Public Class MixReport
                     ' The second master's name from ReportFilters(2) is converted to its code, and
                     ' that code is spliced into the SQL text.
                     TmCmd = TmCmd & " where tran2.trantype=1 and tran1.v1 in (" & TmpRecordset.Fields("code").Value & ") and tran1.v2 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ") and " _
-                        & "tran1.vchtype in (9,3) group by month(tran2.dated)  "
+                        & "tran1.vchtype in (9,3) and tran2.dated >= ? and tran2.dated < ? group by month(tran2.dated)  "
                 End If
                 Dim tmprs_ As Recordset
                 tmprs_ = New Recordset
-                tmprs_ = QueryExecutor.RunSqlQueryReturn(TmCmd, 1)
+                tmprs_ = AccountingVoucherUDT.RunParamQuery(TmCmd, New Object() {mdt, DateAdd(DateInterval.Month, 12, mdt)})
                 ' Twelve consecutive months have twelve distinct month numbers, so each month row
                 ' matches exactly one Qtrt entry. It is added to one quarter and to the year
                 ' totals. A month value outside 1 to 12 matches nothing and is dropped.
