@@ -445,8 +445,8 @@ Public Class BillAdjustmentTests
 End Class
 
 ''' <summary>
-''' Group-wise sale analysis of a day with only a sale return, and of a books year with a sale of
-''' the next year, on MixReportCompany.
+''' Group-wise sale analysis of a day with only a sale return, and the month and quarter analyses
+''' of a books year with a sale of the next year, on MixReportCompany.
 ''' </summary>
 Public Class NettSalesTests
     Implements IClassFixture(Of MixReportCompany)
@@ -469,13 +469,17 @@ Public Class NettSalesTests
     End Sub
 
     <Fact>
-    Public Sub AQuarterHoldsOnlyTheBooksYearsSales()
+    Public Sub AMonthOrQuarterHoldsOnlyTheBooksYearsVouchers()
         ' Gita Stores bought 2 Shirt at 700 on 22-Jun-2024 (S/2) and buys 1 more on 20-Jun-2025,
         ' a June of the next year: the first quarter from April 2024 holds only the 2 and their
         ' 1400 (which the quantity layout shows negated, as it shows a sale's amount).
         VoucherFixture.SaveInv(Fx.Co, SALE, "S/25", #6/20/2025#, Fx.Co.Code("Gita Stores"), Fx.Co.Code("GST Sale"), {New Object() {Fx.Co.Code("Shirt"), 1.0, 700.0}}, Nothing)
         Dim L = R.Run("MixReport", "LoadonclickPartywiseGrpQtrSaleAnalysis", 0, "Local Debtors", 1, "N", 3, "Y", 4, "Y")
         Assert.Equal("Gita Stores|2.00|-1,400.00|||||||2.00|-1,400.00", RowOf(L, "Gita Stores"))
+        ' Local Debtors in June 2024: 5 + 2 + 2 sold for 3000 + 1400 + 2000, 1 Shirt back for 600,
+        ' which the amount adds as the voucher gives it (tran2.v3 keeps the caller's sign).
+        L = R.Run("MixReport", "PartywiseGrpQtrSaleAnalysis", 0, "N", 2, "Y", 3, "Y")
+        Assert.Equal("Local Debtors|8.00|-7,000.00|||||||8.00|-7,000.00", RowOf(L, "Local Debtors"))
     End Sub
 End Class
 

@@ -223,11 +223,11 @@ Partial Public Class MixReport
                 End If
                 SSQL1 = SSQL1 & ",sum(tran2.v145) as netqty ,sum(tran2.v3) as netamt "
                 SSQL1 = SSQL1 & " FROM Tran2   LEFT JOIN Tran1  ON tran2.vchcode= tran1.vchcode "
-                ' The query has no date condition and groups by calendar month only, so a month
-                ' row sums that month across every year held in Tran2. The Tran1 conditions in
-                ' WHERE drop Tran2 rows with no matching Tran1 row, so the LEFT JOIN acts as an
-                ' inner join here.
-                SSQL1 = SSQL1 & " where tran2.trantype=1 and tran1.v1 in (" & tAcgroup & ") and tran1.vchtype in (9,3) group by month(tran2.dated)  "
+                ' The query keeps to the twelve months Months lists, so each month row it groups
+                ' by stands for one month of the books year, not that month of every year. The
+                ' Tran1 conditions in WHERE drop Tran2 rows with no matching Tran1 row, so the
+                ' LEFT JOIN acts as an inner join here.
+                SSQL1 = SSQL1 & " where tran2.trantype=1 and tran1.v1 in (" & tAcgroup & ") and tran1.vchtype in (9,3) and tran2.dated >= ? and tran2.dated < ? group by month(tran2.dated)  "
             Else
                 SSQL1 = "SELECT  "
                 If Acc_Model = "Acc_Model" Then
@@ -239,11 +239,11 @@ Partial Public Class MixReport
                 SSQL1 = SSQL1 & " FROM Tran2   LEFT JOIN Tran1  ON tran2.vchcode= tran1.vchcode "
                 ' The party name is turned into a code by MasterName2Code, and the result is
                 ' placed into the SQL text as returned.
-                SSQL1 = SSQL1 & " where tran2.trantype=1 and tran1.v1 in (" & tAcgroup & ") and tran1.v2 in (" & MasterData.MasterName2Code(CStr(ReportFilters(1)), 11, 0) & ") and tran1.vchtype in (9,3) group by month(tran2.dated)  "
+                SSQL1 = SSQL1 & " where tran2.trantype=1 and tran1.v1 in (" & tAcgroup & ") and tran1.v2 in (" & MasterData.MasterName2Code(CStr(ReportFilters(1)), 11, 0) & ") and tran1.vchtype in (9,3) and tran2.dated >= ? and tran2.dated < ? group by month(tran2.dated)  "
 
             End If
             GetRecordSet1 = New ADODB.Recordset
-            GetRecordSet1 = QueryExecutor.RunSqlQueryReturn(SSQL1, 1)
+            GetRecordSet1 = AccountingVoucherUDT.RunParamQuery(SSQL1, New Object() {dtTmp, DateAdd(DateInterval.Month, 12, dtTmp)})
             ' Each returned month number is compared with all twelve Months entries. A month
             ' occurs once in Months(0..11), so each row is added once: to the quarter given by its
             ' position (0–2 first, 3–5 second, 6–8 third, 9–11 fourth) and to the year totals.
