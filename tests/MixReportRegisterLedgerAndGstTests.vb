@@ -480,6 +480,8 @@ Public Class NettSalesTests
         ' which the amount adds as the voucher gives it (tran2.v3 keeps the caller's sign).
         L = R.Run("MixReport", "PartywiseGrpQtrSaleAnalysis", 0, "N", 2, "Y", 3, "Y")
         Assert.Equal("Local Debtors|8.00|-7,000.00|||||||8.00|-7,000.00", RowOf(L, "Local Debtors"))
+        L = R.Run("MixReport", "PartywiseGrpMonthSaleAnalysis", 0, "N", 2, "Y", 3, "Y")
+        Assert.Equal("Local Debtors|||||8.00|-7,000.00" & New String("|"c, 18) & "|8.00|-7,000.00", RowOf(L, "Local Debtors"))
     End Sub
 End Class
 

@@ -272,10 +272,10 @@ Partial Public Class MixReport
 					End If
 					recordstring &= ",sum(tran2.v145) as netqty ,sum(tran2.v3) as netamt "
 					recordstring &= " FROM Tran2   LEFT JOIN Tran1  ON tran2.vchcode= tran1.vchcode "
-					' Grouping is by calendar month number only, with no year. Each result row
-					' feeds whichever column has the same month number, so rows of the same month
-					' in different years are summed together.
-					recordstring &= " where tran2.trantype=1 and tran1.v1 in (" & monthcodeincome & ") and tran1.vchtype in (9,3) group by month(tran2.dated)  "
+					' Grouping is by calendar month number, within the twelve months from FromDate.
+					' Each result row feeds whichever column has the same month number, so it holds
+					' that month of the books year only.
+					recordstring &= " where tran2.trantype=1 and tran1.v1 in (" & monthcodeincome & ") and tran1.vchtype in (9,3) and tran2.dated >= ? and tran2.dated < ? group by month(tran2.dated)  "
 
 				Else
 					recordstring = "SELECT  "
@@ -288,10 +288,10 @@ Partial Public Class MixReport
 					recordstring &= " FROM Tran2   LEFT JOIN Tran1  ON tran2.vchcode= tran1.vchcode "
 					' Same query as above, narrowed to the party named in ReportFilters(1), whose
 					' code is spliced into a second IN list.
-					recordstring &= " where tran2.trantype=1 and tran1.v1 in (" & monthcodeincome & ") and tran1.v2 in (" & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & ") and tran1.vchtype in (9,3) group by month(tran2.dated)  "
+					recordstring &= " where tran2.trantype=1 and tran1.v1 in (" & monthcodeincome & ") and tran1.v2 in (" & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & ") and tran1.vchtype in (9,3) and tran2.dated >= ? and tran2.dated < ? group by month(tran2.dated)  "
 				End If
 				mqrs = New ADODB.Recordset
-				mqrs = global_manager.RunSqlQueryReturn(recordstring, 1)
+				mqrs = AccountingVoucherUDT.RunParamQuery(recordstring, New Object() {FromDate, DateAdd(DateInterval.Month, 12, FromDate)})
 				Do While Not mqrs.EOF
 					' Headmonthn holds twelve distinct month numbers, so a result row matches at
 					' most one of these tests. tot_qty and tot_amt add the signed raw values, so
