@@ -446,7 +446,7 @@ End Class
 
 ''' <summary>
 ''' Group-wise sale analysis of a day with only a sale return, and the month and quarter analyses
-''' of a books year with a sale of the next year, on MixReportCompany.
+''' of a books year with a sale and a purchase of the next year, on MixReportCompany.
 ''' </summary>
 Public Class NettSalesTests
     Implements IClassFixture(Of MixReportCompany)
@@ -482,6 +482,10 @@ Public Class NettSalesTests
         Assert.Equal("Local Debtors|8.00|-7,000.00|||||||8.00|-7,000.00", RowOf(L, "Local Debtors"))
         L = R.Run("MixReport", "PartywiseGrpMonthSaleAnalysis", 0, "N", 2, "Y", 3, "Y")
         Assert.Equal("Local Debtors|||||8.00|-7,000.00" & New String("|"c, 18) & "|8.00|-7,000.00", RowOf(L, "Local Debtors"))
+        ' Hari Mills sold 5 Trouser at 750 on 24-Jun-2024 (P/2) and 1 more on 24-Jun-2025.
+        VoucherFixture.SaveInv(Fx.Co, PURCHASE, "P/25", #6/24/2025#, Fx.Co.Code("Hari Mills"), Fx.Co.Code("GST Purchase"), {New Object() {Fx.Co.Code("Trouser"), 1.0, 750.0}}, Nothing)
+        L = R.Run("MixReport", "loadPurchasePartyGroupWiseStandardQuarterly2", 0, "N", 3, "Y", 4, "Sundry Creditors")
+        Assert.Equal("Hari Mills|5.00|3,750.00|||||||5.00|3,750.00", RowOf(L, "Hari Mills"))
     End Sub
 End Class
 

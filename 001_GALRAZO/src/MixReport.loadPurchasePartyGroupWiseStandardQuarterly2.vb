@@ -145,7 +145,8 @@ Partial Public Class MixReport
                 End If
 
 
-                ' The per-party query sums purchase rows by calendar month. Under Acc_Model the
+                ' The per-party query sums purchase rows by calendar month of the twelve months
+                ' from BookStartsFrom, so a month holds the books year's only. Under Acc_Model the
                 ' month column is left unnamed, so it is read by position as Fields(0) in both
                 ' forms. The outer filter v.qty<>0 drops months whose net quantity is zero, so
                 ' their amount is not counted either.
@@ -157,7 +158,7 @@ Partial Public Class MixReport
                 End If
                 rs = rs & ", sum(v151) as amt, sum(v145) as qty, (select name from master1 as m where m.code in (" & CLng(Sourcerecord.Fields("code").Value) & "))as party,"
                 rs = rs & "(select code from master1 as m where m.code in (" & CLng(Sourcerecord.Fields("code").Value) & "))as partycode "
-                rs = rs & "from tran2 where vchtype in (2,10) and v150=" & CLng(Sourcerecord.Fields("code").Value) & " and trantype=1 "
+                rs = rs & "from tran2 where vchtype in (2,10) and v150=" & CLng(Sourcerecord.Fields("code").Value) & " and trantype=1 and tran2.dated >= ? and tran2.dated < ? "
                 ' The cost-centre filter matches mastercode2 against the codes found for the name
                 ' in item 1.
                 If ReportFilters.Item(0) = "Y" Then
@@ -168,7 +169,7 @@ Partial Public Class MixReport
                 End If
                 rs = rs & " group by month(tran2.dated)) as v where v.qty<>0"
                 If LedgLed.State = ADODB.ObjectStateEnum.adStateOpen Then LedgLed.Close()
-                LedgLed = QueryExecutor.RunSqlQueryReturn(rs, 1)
+                LedgLed = AccountingVoucherUDT.RunParamQuery(rs, New Object() {BookStartsFrom, DateAdd(DateInterval.Month, 12, BookStartsFrom)})
 
                 Dim month As String = ""
                 ' mcode is set to the sentinel here, then to the current code below before the
