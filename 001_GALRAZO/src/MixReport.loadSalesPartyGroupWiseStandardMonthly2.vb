@@ -150,14 +150,15 @@ Partial Public Class MixReport
                 If ReportFilters(0) = "Y" Then
                     PartySaleTransSQL = PartySaleTransSQL & "  and mastercode2 in (" & gAcMast1.MasterName2Code(ReportFilters(1), 11, 0) & ")"
                 End If
-                ' Rows are grouped by month number alone, with no year in the grouping. Months
+                ' Rows are kept to the twelve months of the books year from FiscalStart_Date, so
+                ' each month number they are grouped by stands for one month of that year. Months
                 ' whose net quantity is zero are dropped, so their amount is not shown or totalled
                 ' even in amount-only mode.
-                PartySaleTransSQL = PartySaleTransSQL & " group by " & "month(tran2.dated)) as v where v.qty<>0"
+                PartySaleTransSQL = PartySaleTransSQL & " and tran2.dated >= ? and tran2.dated < ? group by " & "month(tran2.dated)) as v where v.qty<>0"
 
                 Dim PartySaleTrans As New ADODB.Recordset
 
-                PartySaleTrans = gdbdefault.RunSqlQueryReturn(PartySaleTransSQL, 1)
+                PartySaleTrans = AccountingVoucherUDT.RunParamQuery(PartySaleTransSQL, New Object() {FiscalStart_Date, DateAdd(DateInterval.Month, 12, FiscalStart_Date)})
 
                 Dim tAmt As Double : Dim totAmt As Double
                 Dim MonthTo_Check As String = ""
