@@ -128,11 +128,12 @@ Partial Public Class MixReport
                 If ReportFilters(0) = "Y" Then
                     TmpSales = TmpSales & "  and mastercode2 in (" & MasterData.MasterName2Code(CStr(ReportFilters(1)), 11, 0) & ")"
                 End If
-                ' Months whose summed quantity is zero are dropped, so their amounts never reach
-                ' any column or footer.
-                TmpSales = TmpSales & " group by month(tran2.dated)) as v where v.qty<>0"
+                ' Only the twelve months of the books year from tmpdate are summed. Months whose
+                ' summed quantity is zero are dropped, so their amounts never reach any column or
+                ' footer.
+                TmpSales = TmpSales & " and tran2.dated >= ? and tran2.dated < ? group by month(tran2.dated)) as v where v.qty<>0"
 
-                rstTrans = QueryExecutor.RunSqlQueryReturn(TmpSales, 1)
+                rstTrans = AccountingVoucherUDT.RunParamQuery(TmpSales, New Object() {tmpdate, DateAdd(DateInterval.Month, 12, tmpdate)})
 
                 TmpQry = ""
 
@@ -162,9 +163,9 @@ Partial Public Class MixReport
                             RowData(0) = rstMast.Fields("name").Value
                         End If
 
-                        ' Months are matched by month number only, with no year. A month's sales
-                        ' fall into the quarter given by its position after Comp_BooksFrom.
-                        ' Example: books from April puts 7, 8 and 9 in Q2.
+                        ' Months are matched by month number, each one month of the books year.
+                        ' A month's sales fall into the quarter given by its position after
+                        ' Comp_BooksFrom. Example: books from April puts 7, 8 and 9 in Q2.
                         If rstTrans.Fields(0).Value = v2(0) Or rstTrans.Fields(0).Value = v2(1) Or rstTrans.Fields(0).Value = v2(2) Then
                             Sales3 = Sales3 + rstTrans.Fields("qty").Value
                             Sales1 = Sales1 + rstTrans.Fields("amt").Value
