@@ -47,7 +47,8 @@ Partial Public Class MixReport
             Dim totalmonth(12) As Object
             Dim totalmonthno(12) As Object
 
-            ' Only the month of this date is used, to order the twelve slots.
+            ' The month of this date orders the twelve slots, and the queries keep to the twelve
+            ' months from it.
             Dim aDatefrom As Date = Comp_BooksFrom
 
             Dim _groupcode As String
@@ -340,10 +341,10 @@ Partial Public Class MixReport
                     ' tran1.vchtype. So tran2 rows without a matching tran1 row drop out of
                     ' the sums.
                     RepotStrQuery &= " FROM Tran2   LEFT JOIN Tran1  ON tran2.vchcode= tran1.vchcode "
-                    ' Grouping is by month number alone, so rows from the same calendar month
-                    ' of different years are summed into one row. The party code is placed
-                    ' directly into the SQL text.
-                    RepotStrQuery &= " where tran2.trantype=1 and tran1.v1 in (" & rs.Fields("code").Value & ") and tran1.vchtype in (9,3) group by month(tran2.dated)  "
+                    ' Only the twelve months from aDatefrom are summed, so each month number
+                    ' grouped by stands for one month of the books year. The party code is
+                    ' placed directly into the SQL text.
+                    RepotStrQuery &= " where tran2.trantype=1 and tran1.v1 in (" & rs.Fields("code").Value & ") and tran1.vchtype in (9,3) and tran2.dated >= ? and tran2.dated < ? group by month(tran2.dated)  "
 
                 Else
                     RepotStrQuery = "SELECT  "
@@ -357,14 +358,14 @@ Partial Public Class MixReport
                     ' Same query, plus a match of tran1.v2 against the code of the master
                     ' named in ReportFilters(2), looked up with MasterName2Code type 11. The
                     ' lookup runs again for every party.
-                    RepotStrQuery &= " where tran2.trantype=1 and tran1.v1 in (" & rs.Fields("code").Value & ") and tran1.v2 in (" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ") and tran1.vchtype in (9,3) group by month(tran2.dated)  "
+                    RepotStrQuery &= " where tran2.trantype=1 and tran1.v1 in (" & rs.Fields("code").Value & ") and tran1.v2 in (" & MasterData.MasterName2Code(ReportFilters(2), 11, 0) & ") and tran1.vchtype in (9,3) and tran2.dated >= ? and tran2.dated < ? group by month(tran2.dated)  "
 
                 End If
 
                 ' One query runs per party, so a group with n parties costs n+1 database round
                 ' trips.
                 Dim tmp As New ADODB.Recordset
-                tmp = QueryExecutor.RunSqlQueryReturn(RepotStrQuery, 1)
+                tmp = AccountingVoucherUDT.RunParamQuery(RepotStrQuery, New Object() {aDatefrom, DateAdd(DateInterval.Month, 12, aDatefrom)})
 
                 ' The query groups by month, so each month number appears at most once in tmp.
                 ' That is why each MF pair is assigned rather than added. TotalQ and TotalA
