@@ -141,12 +141,12 @@ Partial Public Class MixReport
                 If ReportFilters(0) = "Y" Then
                     CNT = CNT & "  and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & ")"
                 End If
-                ' Grouping is by calendar month alone, so the same month of different years falls
-                ' into one row and one column. Months whose quantity sums to 0 are dropped, and
-                ' their amount is dropped with them.
-                CNT = CNT & " group by month(tran2.dated)) as v where v.qty<>0"
+                ' Only the twelve months of the books year from mcode are grouped, so each calendar
+                ' month stands for one month of that year. Months whose quantity sums to 0 are
+                ' dropped, and their amount is dropped with them.
+                CNT = CNT & " and tran2.dated >= ? and tran2.dated < ? group by month(tran2.dated)) as v where v.qty<>0"
                 Dim RSetCNT As New ADODB.Recordset
-                RSetCNT = QueryExecutor.RunSqlQueryReturn(CNT, 1)
+                RSetCNT = AccountingVoucherUDT.RunParamQuery(CNT, New Object() {mcode, DateAdd(DateInterval.Month, 12, mcode)})
                 Dim Compare1 As String = ""
                 ' This value marks that no party has been read yet. A party whose code equals it
                 ' would be treated the same way.
