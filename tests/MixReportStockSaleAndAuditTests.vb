@@ -975,7 +975,10 @@ Public Class SaleAnalysisPlainLinesTests
     End Sub
 End Class
 
-''' <summary>A party of Local Debtors, Ravi, that buys a Shirt in May and one in June and sends 5 back in June, on MixReportCompany.</summary>
+''' <summary>
+''' A party of Local Debtors, Ravi, that buys a Shirt in May and one in June and sends 5 back in June,
+''' and a sale and a purchase of the next year's June, on MixReportCompany.
+''' </summary>
 Public Class PartyReturningMoreTests
     Implements IClassFixture(Of MixReportCompany)
     Private ReadOnly R As New ReportRunner(Count:=40, LabelsOnly:=True)
@@ -1000,6 +1003,27 @@ Public Class PartyReturningMoreTests
         ' One row for Ravi in the first quarter: 1 sold in May, 4 back in June.
         L = R.Run("MixReport", "loadSalesPartyGroupWiseStandardQuarterly2", 0, "N", 3, "Y", 4, "Local Debtors")
         Assert.Equal({"Ram Traders|6.00|5,600.00|||||||6.00|5,600.00", "Gita Stores|2.00|1,400.00|||||||2.00|1,400.00", "Ravi|-3.00|3,500.00|||||||-3.00|3,500.00"}, Rows(L))
+    End Sub
+
+    <Fact>
+    Public Sub AMonthHoldsOnlyTheBooksYearsSalesAndPurchases()
+        ' On 20-Jun-2025, a June of the next year, Gita Stores buys 1 more Shirt at 700 (S/26) and
+        ' Hari Mills sells 1 more Trouser at 750 (P/26): June of the books year from April 2024
+        ' keeps only S/2's 2 Shirt for 1400 and P/2's 5 Trouser for 3750.
+        VoucherFixture.SaveInv(Co, SALE, "S/26", #6/20/2025#, Co.Code("Gita Stores"), Co.Code("GST Sale"), {New Object() {Co.Code("Shirt"), 1.0, 700.0}}, Nothing)
+        VoucherFixture.SaveInv(Co, PURCHASE, "P/26", #6/20/2025#, Co.Code("Hari Mills"), Co.Code("GST Purchase"), {New Object() {Co.Code("Trouser"), 1.0, 750.0}}, Nothing)
+        DatabaseHandles.Connection2.Execute("UPDATE Tran2 SET V150 = V80 WHERE TranType = 1")
+        ' A row: the name, twelve quantity and amount pairs from April (June the third), the totals.
+        Dim June As String = "|||||{0}|{1}" & New String("|"c, 19) & "{0}|{1}"
+        Dim L = R.Run("MixReport", "loadSalesPartyGroupWiseStandardMonthly2", 0, "N", 3, "Y", 4, "Local Debtors")
+        Assert.Equal("Gita Stores" & String.Format(June, "2.00", "1,400.00"), RowOf(L, "Gita Stores"))
+        L = R.Run("MixReport", "loadSalesPartyGroupWiseStandardQuarterly2", 0, "N", 3, "Y", 4, "Local Debtors")
+        Assert.Equal("Gita Stores|2.00|1,400.00|||||||2.00|1,400.00", RowOf(L, "Gita Stores"))
+        ' The quantity layout shows a sale's amount negated.
+        L = R.Run("MixReport", "LoadonclickPartywiseGrpMonthSaleAnalysis", 0, "Local Debtors", 1, "N", 3, "Y", 4, "Y")
+        Assert.Equal("Gita Stores" & String.Format(June, "2.00", "-1,400.00"), RowOf(L, "Gita Stores"))
+        L = R.Run("MixReport", "loadPurchasePartyGroupWiseStandardMonthly2", 0, "N", 3, "Y", 4, "Sundry Creditors")
+        Assert.Equal("Hari Mills" & String.Format(June, "5.00", "3,750.00"), RowOf(L, "Hari Mills"))
     End Sub
 End Class
 
