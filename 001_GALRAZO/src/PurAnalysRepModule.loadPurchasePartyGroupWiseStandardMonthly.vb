@@ -176,11 +176,13 @@ Partial Public Class PurAnalysRepModule
                     If ReportFilters(0) = "Y" Then
                         query = query & "  and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & ")"
                     End If
-                    ' The outer filter drops any month whose summed quantity is zero. A month with
-                    ' an amount but zero quantity therefore never reaches the grid or the totals.
-                    query = query & "group by month(tran2.dated)) as v where v.qty<>0"
+                    ' Only the twelve months from bk_from are summed, so each month number stands
+                    ' for one month of the books year, not that month of every year the file
+                    ' holds. The outer filter drops any month whose summed quantity is zero. A month
+                    ' with an amount but zero quantity therefore never reaches the grid or the totals.
+                    query = query & " and tran2.dated >= ? and tran2.dated < ? group by month(tran2.dated)) as v where v.qty<>0"
                     Dim recSet As New ADODB.Recordset
-                    recSet = QueryExecutor.RunSqlQueryReturn(query, 1)
+                    recSet = AccountingVoucherUDT.RunParamQuery(query, New Object() {bk_from, DateAdd(DateInterval.Month, 12, bk_from)})
                     Dim oldacc As String = ""
                     ' 999999999999999999 fits in a Long and serves as the marker for "no row
                     ' started yet".
