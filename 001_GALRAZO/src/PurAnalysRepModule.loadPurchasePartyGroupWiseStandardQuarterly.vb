@@ -213,8 +213,8 @@ Partial Public Class PurAnalysRepModule
                         End If
                         ' The outer filter drops months whose summed quantity is zero. Their
                         ' amounts are dropped with them, even in the amount-only layout.
-                        sqlstr = sqlstr & " group by month(tran2.dated)) as v where v.qty<>0"
-                        rs = QueryExecutor.RunSqlQueryReturn(sqlstr, 1)
+                        sqlstr = sqlstr & " and tran2.dated >= ? and tran2.dated < ? group by month(tran2.dated)) as v where v.qty<>0"
+                        rs = AccountingVoucherUDT.RunParamQuery(sqlstr, New Object() {mdate, DateAdd(DateInterval.Month, 12, mdate)})
                         ' The sentinel marks that an account query has run, so the reset test at
                         ' the top of the group loop treats the next group as new.
                         LedgerCode = 999999999999999999
@@ -225,8 +225,8 @@ Partial Public Class PurAnalysRepModule
                                     Exit Sub
                                 End If
 
-                                ' The query groups by calendar month alone, so the same month from
-                                ' different years lands in the same quarter. Month numbers that
+                                ' The query keeps to the twelve months from mdate, so each month
+                                ' number stands for one month of the books year. Month numbers that
                                 ' match none of the twelve entries are ignored.
                                 If rs.Fields(0).Value = quaters(0) Or rs.Fields(0).Value = quaters(1) Or rs.Fields(0).Value = quaters(2) Then
                                     Q1_QTY = Q1_QTY + rs.Fields("qty").Value
