@@ -51,8 +51,8 @@ Partial Public Class SaleAnalysRepModule
             ' counted from the books' start month. With books from 1 April this gives Apr, May,
             ' Jun ... Mar, and MonthNumber holds 4, 5, ... 12, 1, 2, 3.
             MonthCaption(i) = Mid(MonthName(Month(DateAdd(DateInterval.Month, i, StartYear)), False), 1, 3)
-            ' Only the calendar month number is stored, and no year is compared later, so vouchers
-            ' from any year with a matching month land in the same column.
+            ' Only the calendar month number is stored. The voucher query keeps to these twelve
+            ' months, so each number stands for one month of the books year.
             MonthNumber(i) = Month(DateAdd(DateInterval.Month, i, StartYear))
             i += 1
         Loop
@@ -217,12 +217,13 @@ Partial Public Class SaleAnalysRepModule
                     If ReportFilters(0) = "Y" Then 'Groupwise
                         sstr = sstr & "  and v1 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(1), 11, 0) & ")"
                     End If
-                    ' Grouping by vchcode yields one row per voucher. month(dated) and vchtype are
-                    ' in the key so they can be selected alongside the correlated sums.
-                    sstr = sstr & "  group by month(dated),vchcode,vchtype"
+                    ' Only vouchers of the twelve months from StartYear are read. Grouping by
+                    ' vchcode yields one row per voucher. month(dated) and vchtype are in the key so
+                    ' they can be selected alongside the correlated sums.
+                    sstr = sstr & "  and dated >= ? and dated < ? group by month(dated),vchcode,vchtype"
                     Dim rsrcs As ADODB.Recordset
                     rsrcs = New ADODB.Recordset
-                    rsrcs = AppGlobals.QueryExecutor.RunSqlQueryReturn(sstr, 1)
+                    rsrcs = AccountingVoucherUDT.RunParamQuery(sstr, New Object() {StartYear, DateAdd(DateInterval.Month, 12, StartYear)})
 
                     Dim Stitle_Str As String = ""
                     ' The sentinel marks that no row has been started for this group yet. It
