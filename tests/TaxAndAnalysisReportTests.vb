@@ -1017,6 +1017,67 @@ Public Class SaleAnalysesPricesTests
 End Class
 
 ''' <summary>
+''' TaxReportsCompany plus a June of the next books year, in the same year file (as the Tally import
+''' writes every voucher there): S/3 of 16-Jun-2025 to Ram Traders, 1 Shirt at 600, and P/3 of
+''' 15-Jun-2025 from Shyam and Sons, 1 Shirt at 450.
+''' </summary>
+Public Class NextYearJuneCompany
+    Inherits TaxReportsCompany
+
+    Public Sub New()
+        VoucherFixture.SaveInv(Co, SALE, "S/3", #6/16/2025#, Co.Code("Ram Traders"), Co.Code("GST Sale"), {New Object() {Co.Code("Shirt"), 1.0, 600.0}}, Nothing)
+        VoucherFixture.SaveInv(Co, PURCHASE, "P/3", #6/15/2025#, Co.Code("Shyam and Sons"), Co.Code("GST Purchase"), {New Object() {Co.Code("Shirt"), 1.0, 450.0}}, Nothing)
+    End Sub
+End Class
+
+''' <summary>Party group analyses by month and by quarter on NextYearJuneCompany: June 2025 is not the books year's June.</summary>
+Public Class PartyGroupAnalysesOfTheBooksYearTests
+    Implements IClassFixture(Of NextYearJuneCompany), IDisposable
+    Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly R As New ReportRunner()
+
+    Public Sub New(ByVal Fixture As NextYearJuneCompany)
+        Dim C As New Globalization.CultureInfo("en-IN")
+        C.DateTimeFormat.ShortDatePattern = "dd-MMM-yyyy"
+        Threading.Thread.CurrentThread.CurrentCulture = C
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = Culture
+    End Sub
+
+    <Fact>
+    Public Sub MonthlySalesHoldOnlyTheBooksYearsJune()
+        ' June 2024: 7 sold for 5000 less 1 returned for 600; S/3 would make it 7 for 5000.
+        Dim L As Windows.Forms.ListView = R.Run("SaleAnalysRepModule", "loadSalesPartyGroupWiseStandardMonthly1", 0, "N", 3, "Y", 4, "ALL")
+        Assert.Equal("Local Debtors|||||6.00|4,400.00" & New String("|"c, 19) & "6.00|4,400.00", RowOf(L, "Local Debtors"))
+    End Sub
+
+    <Fact>
+    Public Sub QuarterlySalesHoldOnlyTheBooksYearsJune()
+        ' The amounts with GST: S/1's 3360 + 2240 less SR/1's 672; S/3 would add to them.
+        Dim L As Windows.Forms.ListView = R.Run("SaleAnalysRepModule", "loadSalesPartyGroupWiseStandardQuarterly", 0, "N", 3, "Y", 4, "ALL")
+        Dim Cells() As String = RowOf(L, "Local Debtors").Split("|"c)
+        Assert.Equal({"4,928.00", "4,928.00"}, {Cells(2), Cells(10)})
+    End Sub
+
+    <Fact>
+    Public Sub MonthlyPurchasesHoldOnlyTheBooksYearsJune()
+        ' June 2024: 30 bought less 1 returned; P/3 would make it 30.
+        Dim L As Windows.Forms.ListView = R.Run("PurAnalysRepModule", "loadPurchasePartyGroupWiseStandardMonthly", 0, "N", 3, "Y", 4, "ALL")
+        Dim Cells() As String = RowOf(L, "Local Debtors").Split("|"c)
+        Assert.Equal({"29.00", "29.00"}, {Cells(5), Cells(25)})
+    End Sub
+
+    <Fact>
+    Public Sub QuarterlyPurchasesHoldOnlyTheBooksYearsJune()
+        Dim L As Windows.Forms.ListView = R.Run("PurAnalysRepModule", "loadPurchasePartyGroupWiseStandardQuarterly", 0, "N", 3, "Y", 4, "ALL")
+        Dim Cells() As String = RowOf(L, "Local Debtors").Split("|"c)
+        Assert.Equal({"29.00", "29.00"}, {Cells(1), Cells(9)})
+    End Sub
+End Class
+
+''' <summary>
 ''' TaxReportsCompany plus July 2024 receipts with TCS at 0.1%: Ram Traders R/11 3-Jul 30,00,000,
 ''' R/12 10-Jul 25,00,000, R/13 20-Jul 10,00,000; Shyam and Sons R/14 5-Jul 10,00,000, R/15
 ''' 15-Jul 20,00,000.

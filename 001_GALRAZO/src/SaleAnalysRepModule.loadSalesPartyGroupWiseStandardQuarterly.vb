@@ -175,8 +175,8 @@ Partial Public Class SaleAnalysRepModule
                     End If
 
 
-                    Sql += "  ,(select sum(actualamt) from GSTSummary  as g where g.partycode=tran2.v80 and v80=" & adorstwo.Fields("code").Value & ") as amt,"
-                    Sql += "  (select sum(v145) from tran2 as t where t.v80=tran2.v80 and v80=" & adorstwo.Fields("code").Value & ")as qty, "
+                    Sql += "  ,(select sum(actualamt) from GSTSummary  as g where g.partycode=tran2.v80 and v80=" & adorstwo.Fields("code").Value & " and g.dated >= ? and g.dated < ?) as amt,"
+                    Sql += "  (select sum(v145) from tran2 as t where t.v80=tran2.v80 and v80=" & adorstwo.Fields("code").Value & " and t.dated >= ? and t.dated < ?)as qty, "
                     Sql += "  (select name from master1 as m where m.code=tran2.v80 and  v80=" & adorstwo.Fields("code").Value & ")as party,"
                     Sql += "   v80 as partycode from tran2 where vchtype in (9,3) and trantype=1 and  v80=" & adorstwo.Fields("code").Value & ""
 
@@ -186,11 +186,11 @@ Partial Public Class SaleAnalysRepModule
                         Sql += "  and mastercode2 in (" & MasterData.MasterName2Code(ReportFilters(1), 11, 0) & ")"
                     End If
 
-                    ' Rows are grouped by month number only, so the same month from different
-                    ' years falls into one row and one quarter.
-                    Sql += "   group by month(dated),v80"
+                    ' Rows are grouped by month number, of the twelve months from MinDate only
+                    ' (as are the sums above), so each month is one month of the books year.
+                    Sql += "   and dated >= ? and dated < ? group by month(dated),v80"
 
-                    adorst = QueryExecutor.RunSqlQueryReturn(Sql, 1)
+                    adorst = AccountingVoucherUDT.RunParamQuery(Sql, New Object() {MinDate, DateAdd(DateInterval.Month, 12, MinDate), MinDate, DateAdd(DateInterval.Month, 12, MinDate), MinDate, DateAdd(DateInterval.Month, 12, MinDate)})
 
                     GroupName = ""
 
