@@ -297,6 +297,10 @@ Public Class TaxAndAnalysisReportTests
             Assert.Equal("Standard - Monthly", Labels("LableHading").Text)
             Assert.Equal("Shirt|Pcs|||||||20.00|450.00|9,000.00", String.Join("|", Row(List, 0).Split("|"c).Take(11)))
         Next
+        ' From June, past the books' first month: June's purchases under June, its first heading.
+        Dim June As Windows.Forms.ListView = Run("PurAnalysRepModule", "loadPurchaseItemWiseStandardMonthly", 0, "ALL", 3, "ALL", 6, "ALL", 9, "June", 10, "June", 11, "Name", 12, "Main", 13, "Y", 14, "Y", 15, "Item Basic Amount")
+        Assert.Equal("Item Name|Main Unit|June Qty.| Price| Amount|Total Qty|Total Amt", Heads(June))
+        Assert.Equal("Shirt|Pcs|20.00|450.00|9,000.00|20.00|9,000.00", Row(June, 0))
         Dim Quarters As Windows.Forms.ListView = Run("PurAnalysRepModule", "loadPurchaseItemWiseStandardQuarterly", 0, "ALL", 3, "ALL", 6, "ALL", 9, "Name", 10, "Main", 11, "Y", 12, "Item Basic Amount")
         Assert.Equal("Shirt|Pcs|20.00|9,000.00|||||||20.00|9,000.00", Row(Quarters, 0))
         Assert.StartsWith("Trouser|Pcs|9.00|", Row(Quarters, 1))

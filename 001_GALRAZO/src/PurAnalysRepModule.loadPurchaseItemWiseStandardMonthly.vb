@@ -36,7 +36,7 @@ Partial Public Class PurAnalysRepModule
         Dim TotalColIndex As Integer
         Dim ColNo As Integer
 
-        CompStD = Comp_BooksFrom
+        CompStD = MonthNameToDate(ReportFilters(9))
         i = 0
         k = 0
         selectionFilter = ""
