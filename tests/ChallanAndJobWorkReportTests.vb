@@ -388,6 +388,12 @@ Public Class ChallanAndJobWorkReportTests
         List = Run("ProdRepModule", "loadWorkOrderReport", 0, "ALL", 3, "--All Series--", 4, "Date-Wise", 6, F, 8, T, 10, "Main", 11, "Dated", 12, "Output Goods", 13, "N", 14, "N", 16, "N", 17, "N")
         Assert.Equal("Work Order|Item Detail|Unit|Stitching|Adj. Qty|Pending. Qty|Type", String.Join("|", List.Columns.Cast(Of Windows.Forms.ColumnHeader).Select(Function(C) C.Text)))
         Assert.Equal("WO/1|Shirt|Pcs|6.00|2.00|4.00|Output Goods", Row(List, 0))
+        ' In All units it counts in the main unit and names the item's main, alternate and sub unit
+        ' (Pcs, Box, Box) under their own columns; the parameter and the work area follow them.
+        For Each Para As String In {"N", "Y"}
+            List = Run("ProdRepModule", "loadWorkOrderReport", 0, "ALL", 3, "--All Series--", 4, "Date-Wise", 6, F, 8, T, 10, "All", 11, "Dated", 12, "Output Goods", 13, Para, 14, "N", 16, "Y", 17, "N")
+            Assert.Equal("WO/1|Shirt|Pcs|Box|Box|" & If(Para = "Y", "|", "") & "Open Area|6.00|2.00|4.00|Output Goods", Row(List, 0))
+        Next
 
         List = Run("ProdRepModule", "loadWorkOrderNoWiseStatement", 0, "--All Series--", 1, "WO/1", 2, "ALL", 5, "N", 6, "N", 7, "N", 8, "N")
         Assert.Equal("Date : 15-06-2024", Labels("Lbl_Header2").Text)

@@ -478,7 +478,8 @@ Partial Public Class ProdRepModule
                         ' and aqty -30, Adj. Qty shows 30 and Pending. Qty shows 70. With no
                         ' received rows, Adj. Qty is blank and Pending. Qty shows 100. The unit
                         ' name is looked up through field v1, v4 or v8 of the item's master1 row
-                        ' of mastertype 6, for Main, Alternate or Sub.
+                        ' of mastertype 6, for Main, Alternate or Sub. All and Both count in the
+                        ' main unit and name all three units.
                         CalQty = " ,sum(qty1) as qty  ,Sum(recqty1) as aqty ,iIF(len(Sum(recqty1))<>0,(sum(qty1)+Sum(recqty1)),sum(qty1)) as pqty,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as unit"
                     ElseIf ReportFilters(10) = "Alternate" Then
                         recqtyQueryry = ",V1.AltQty as qty1,(select sum(AltQty) from vchitemref as t where t.refcode=V1.refcode and t.method=2" & Query6cond & ") as recqty1"
@@ -486,6 +487,9 @@ Partial Public Class ProdRepModule
                     ElseIf ReportFilters(10) = "Sub" Then
                         recqtyQueryry = ",V1.SubQty as qty1,(select sum(SubQty) from vchitemref as t where t.refcode=V1.refcode and t.method=2" & Query6cond & ") as recqty1"
                         CalQty = " ,sum(qty1) as qty  ,Sum(recqty1) as aqty ,iIF(len(Sum(recqty1))<>0,(sum(qty1)+Sum(recqty1)),sum(qty1)) as pqty,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as unit"
+                    ElseIf ReportFilters(10) = "All" Or ReportFilters(10) = "Both" Then
+                        recqtyQueryry = ",V1.MainQty as qty1,(select sum(MainQty) from vchitemref as t where t.refcode=V1.refcode and t.method=2" & Query6cond & ") as recqty1"
+                        CalQty = " ,sum(qty1) as qty  ,Sum(recqty1) as aqty ,iIF(len(Sum(recqty1))<>0,(sum(qty1)+Sum(recqty1)),sum(qty1)) as pqty,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as unit,(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=v.itemcode and m.mastertype=6))as aunit,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
                     End If
 
                     itmGrp = New ListViewItem
@@ -610,11 +614,15 @@ Partial Public Class ProdRepModule
                                 End If
                                 LastVchCode = rsworkorder.Fields("vchcode").Value
                                 ColItems(1) = rsworkorder.Fields("Iname").Value
-                                ColItems(2) = rsworkorder.Fields("unit").Value
-                                ' Parameter cells start at index 3, right after Work Order, Item
-                                ' Detail and Unit. CountRec1 then points at the next free cell,
-                                ' which is Workarea or the first process column.
-                                CountRec1 = 3
+                                ' Each unit column gets that unit of the item, by its header.
+                                ' Parameter cells follow, right after Work Order, Item Detail and
+                                ' the units. CountRec1 then points at the next free cell, which
+                                ' is Workarea or the first process column.
+                                CountRec1 = 2
+                                Do While Array.IndexOf({"Unit", "Main Unit", "Alt. Unit", "Sub Unit"}, MastList.Columns(CountRec1).Text) >= 0
+                                    ColItems(CountRec1) = rsworkorder.Fields(If(MastList.Columns(CountRec1).Text = "Alt. Unit", "aunit", If(MastList.Columns(CountRec1).Text = "Sub Unit", "sunit", "unit"))).Value & ""
+                                    CountRec1 = CountRec1 + 1
+                                Loop
 
                                 If bc.udtInvParameterDet.NumberofParameter = 1 Then
                                     ColItems(CountRec1) = ObjMasterService.MasterParameterCode2Name(rsworkorder.Fields("para1").Value)
@@ -1165,6 +1173,9 @@ Partial Public Class ProdRepModule
                 ElseIf ReportFilters(10) = "Sub" Then
                     recqtyQueryry = ",V1.SubQty as qty1,(select sum(SubQty) from vchitemref as t where t.refcode=V1.refcode and t.method=2" & Query6cond & ") as recqty1"
                     CalQty = " ,sum(qty1) as qty  ,Sum(recqty1) as aqty ,iIF(len(Sum(recqty1))<>0,(Sum(qty1)+Sum(recqty1)),Sum(qty1)) as pqty,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as unit"
+                ElseIf ReportFilters(10) = "All" Or ReportFilters(10) = "Both" Then
+                    recqtyQueryry = ",V1.MainQty as qty1,(select sum(MainQty) from vchitemref as t where t.refcode=V1.refcode and t.method=2" & Query6cond & ") as recqty1"
+                    CalQty = " ,sum(qty1) as qty  ,Sum(recqty1) as aqty ,iIF(len(Sum(recqty1))<>0,(Sum(qty1)+Sum(recqty1)),Sum(qty1)) as pqty,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as unit,(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=v.itemcode and m.mastertype=6))as aunit,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
                 End If
 
                 itmGrp = New ListViewItem
@@ -1265,20 +1276,22 @@ Partial Public Class ProdRepModule
                             End If
                             LastVchCode = rsworkorder_MonthWise.Fields("vchcode").Value
                             ColItems1(1) = rsworkorder_MonthWise.Fields("Iname").Value
-                            ColItems1(2) = rsworkorder_MonthWise.Fields("unit").Value
-                            ' Without parameter columns the Workarea cell is index 3 and process
-                            ' cells start at 4. Without Workarea they start at 3.
+                            CountRec1 = 2
+                            Do While Array.IndexOf({"Unit", "Main Unit", "Alt. Unit", "Sub Unit"}, MastList.Columns(CountRec1).Text) >= 0
+                                ColItems1(CountRec1) = rsworkorder_MonthWise.Fields(If(MastList.Columns(CountRec1).Text = "Alt. Unit", "aunit", If(MastList.Columns(CountRec1).Text = "Sub Unit", "sunit", "unit"))).Value & ""
+                                CountRec1 = CountRec1 + 1
+                            Loop
+                            ' Without parameter columns the Workarea cell follows the unit
+                            ' columns and the process cells follow it.
                             If ReportFilters(16) = "Y" Then
                                 If rsworkorder_MonthWise.Fields("v5").Value = 1 Then
-                                    ColItems1(3) = "In-house"
+                                    ColItems1(CountRec1) = "In-house"
                                 ElseIf rsworkorder_MonthWise.Fields("v5").Value = 2 Then
-                                    ColItems1(3) = "Out-House"
+                                    ColItems1(CountRec1) = "Out-House"
                                 Else
-                                    ColItems1(3) = "Open Area"
+                                    ColItems1(CountRec1) = "Open Area"
                                 End If
-                                CountRec1 = 4
-                            Else
-                                CountRec1 = 3
+                                CountRec1 = CountRec1 + 1
                             End If
 
                             ' As in the parameter layout, only the column whose header equals the
