@@ -292,8 +292,9 @@ Partial Public Class ProdRepModule
                             MastList.Items.Add(lvitm)
 
 
-                            ' Received lines use the same query with method=2. They are added
-                            ' after the issued row and shown in red.
+                            ' Received lines use the same query with method=2, limited to the
+                            ' refcode of this issued row. They are added after it and shown in
+                            ' red.
                             Dim sql3 As String = " select refcode,refno,dated,mainqty,altqty,subqty,duedate,vchtype,vchcode,srno,t4,"
                             sql3 += "  (select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,"
                             sql3 += " (select name from master1 as m where m.code=vchitemref.itemcode) as itemname,"
@@ -308,10 +309,11 @@ Partial Public Class ProdRepModule
                             sql3 += "  (select top 1 para5 from ItemParameterDetails as i where i.vchcode=vchitemref.vchcode) as parameter5 "
                             sql3 += "   from vchitemref where method=2 and vchcode in (select vchcode from tran1 as t where JCrdVchcode = " & Val(ReportFilters(2)) & " and JCrdRequire <>0)"
                             sql3 += " and dated >= " & GetSelDtQS(ReportFilters(0)) & "  and dated <= " & GetSelDtQS(ReportFilters(1)) & "" & ""
+                            sql3 += " and refcode = ?"
                             sql3 += " order by dated,vchcode  "
 
                             Dim deptrs3 As New ADODB.Recordset
-                            deptrs3 = objExecuteQuery.RunSqlQueryReturn(sql3, 1)
+                            deptrs3 = AccountingVoucherUDT.RunParamQuery(sql3, New Object() {deptrs2.Fields("refcode").Value})
                             reccnt = 1
                             Do While Not deptrs3.EOF
                                 If AppGlobals.reportAbort = True Then
@@ -551,8 +553,8 @@ Partial Public Class ProdRepModule
                         lvitm.Tag = deptrs.Fields("vchcode").Value & ";" & deptrs.Fields("vchtype").Value & ";" & deptrs.Fields("series").Value & ";"
                         MastList.Items.Add(lvitm)
 
-                        ' Received rows in this layout have the same shape and the same red
-                        ' marking as in the parameter branch.
+                        ' Received rows in this layout have the same shape, the same refcode
+                        ' limit and the same red marking as in the parameter branch.
                         Dim Sql3 As String = " select refcode,refno,dated,mainqty,altqty,subqty,duedate,vchtype,vchcode,srno,t4,"
                         Sql3 += "  (select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,"
                         Sql3 += " (select name from master1 as m where m.code=vchitemref.itemcode) as itemname,"
@@ -567,10 +569,11 @@ Partial Public Class ProdRepModule
                         Sql3 += "  (select top 1 para5 from ItemParameterDetails as i where i.vchcode=vchitemref.vchcode) as parameter5 "
                         Sql3 += "   from vchitemref where method=2 and vchcode in (select vchcode from tran1 as t where JCrdVchcode = " & Val(ReportFilters(2)) & " and JCrdRequire <>0)"
                         Sql3 += " and dated >= " & GetSelDtQS(ReportFilters(0)) & "  and dated <= " & GetSelDtQS(ReportFilters(1)) & "" & ""
+                        Sql3 += " and refcode = ?"
                         Sql3 += " order by dated,vchcode  "
 
                         Dim deptrs3 As New ADODB.Recordset
-                        deptrs3 = objExecuteQuery.RunSqlQueryReturn(Sql3, 1)
+                        deptrs3 = AccountingVoucherUDT.RunParamQuery(Sql3, New Object() {deptrs.Fields("refcode").Value})
                         reccnt = 1
                         Do While Not deptrs3.EOF
                             If AppGlobals.reportAbort = True Then
