@@ -376,6 +376,23 @@ Public Class ChallanAndJobWorkReportTests
         ' With the item parameters, their columns come after the item.
         List = Run("ProdRepModule", "LoadPending_job_charges_statement", 0, "ALL", 3, F, 4, T, 5, "Name", 6, "Main", 7, "Y", 8, "ALL", 11, "Dated", 12, "Y")
         Assert.Equal("21-06-2024|JCP/1||Shyam and Sons|Trouser|||3.00|1.00|2.00|Pcs|120.00|R102", Row(List, 0))
+        ' One account, or an account category (Job Workers, put in for this case, holds Shyam and
+        ' Sons), named as the heading names it: the challan of Shyam and Sons, none of Ram Traders.
+        Assert.Equal("Saved", Co.Config.SetGeneralMaster(New MasterConfig.udtMasterGeneral With {.Name = "Job Workers", .PrintName = "Job Workers", .MasterType = MasterConfig.eMasterType.AccountCategory}, "Admin"))
+        Dim Category As Long = Co.Config.AfterSaveMasterCode
+        DatabaseHandles.Connection2.Execute("INSERT INTO MasterCategory (MasterCode, SNo, CateCode) VALUES (" & Co.Code("Shyam and Sons") & ", 1, " & Category & ")")
+        Try
+            For Each Para As String In {"N", "Y"}
+                For Each Scope As String() In {New String() {"ONE", "Shyam and Sons", "Account Name : Shyam and Sons"}, New String() {"CATEGORY", "Job Workers", "Account Category : Job Workers"}}
+                    List = Run("ProdRepModule", "LoadPending_job_charges_statement", 0, Scope(0), 2, Scope(1), 3, F, 4, T, 5, "Name", 6, "Main", 7, "Y", 8, "ALL", 11, "Dated", 12, Para)
+                    Assert.Equal(Scope(2), Labels("Lbl_Header4").Text)
+                    Assert.Equal({"21-06-2024|JCP/1||Shyam and Sons|Trouser|" & If(Para = "Y", "||", "") & "3.00|1.00|2.00|Pcs|120.00|R102"}, Rows(List))
+                Next
+                Assert.Empty(Rows(Run("ProdRepModule", "LoadPending_job_charges_statement", 0, "ONE", 2, "Ram Traders", 3, F, 4, T, 5, "Name", 6, "Main", 7, "Y", 8, "ALL", 11, "Dated", 12, Para)))
+            Next
+        Finally
+            DatabaseHandles.Connection2.Execute("DELETE FROM MasterCategory WHERE CateCode = " & Category)
+        End Try
     End Sub
 
     <Fact>

@@ -193,11 +193,11 @@ Partial Public Class ProdRepModule
                     ElseIf ReportFilters.Item(0) = "GROUP" Then
                         strsql = strsql & "  and partycode in (select code from master1 where mastertype=2  and parentgrp in (" & CH_identical(ReportFilters.Item(1), False) + "-1))"
                     ElseIf ReportFilters.Item(0) = "ONE" Then
-                        strsql = strsql & "  and partycode in (select code from master1 where  mastertype=2   and (name='" & Replace(CStr(ReportFilters.Item(1)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters.Item(1)), "'", "''") & "') )"
+                        strsql = strsql & "  and partycode in (select code from master1 where  mastertype=2   and (name='" & Replace(CStr(ReportFilters.Item(2)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters.Item(2)), "'", "''") & "') )"
                     ElseIf ReportFilters.Item(0) = "SELECTED" Then
                         strsql = strsql & "  and partycode in (" & TempSelectedAccount & ")"
                     ElseIf ReportFilters.Item(0) = "CATEGORY" Then
-                        strsql = strsql & "  and partycode in(select mastercode from mastercategory where catecode in (" & GlobalObjects.ObjMasterService.MasterName2Code(ReportFilters.Item(1), 101, 0) & "))"
+                        strsql = strsql & "  and partycode in(select mastercode from mastercategory where catecode in (" & GlobalObjects.ObjMasterService.MasterName2Code(ReportFilters.Item(2), 101, 0) & "))"
                     End If
 
 
@@ -516,11 +516,11 @@ Partial Public Class ProdRepModule
                 ElseIf ReportFilters.Item(0) = "GROUP" Then
                     strsql = strsql & "  and partycode in (select code from master1 where mastertype=2  and parentgrp in (" & CH_identical(ReportFilters.Item(1), False) + "-1))"
                 ElseIf ReportFilters.Item(0) = "ONE" Then
-                    strsql = strsql & "  and partycode in (select code from master1 where  mastertype=2   and (name='" & Replace(CStr(ReportFilters.Item(1)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters.Item(1)), "'", "''") & "') )"
+                    strsql = strsql & "  and partycode in (select code from master1 where  mastertype=2   and (name='" & Replace(CStr(ReportFilters.Item(2)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters.Item(2)), "'", "''") & "') )"
                 ElseIf ReportFilters.Item(0) = "SELECTED" Then
                     strsql = strsql & "  and partycode in (" & TempSelectedAccount & ")"
                 ElseIf ReportFilters.Item(0) = "CATEGORY" Then
-                    strsql = strsql & "  and partycode in(select mastercode from mastercategory where catecode in (" & GlobalObjects.ObjMasterService.MasterName2Code(ReportFilters.Item(1), 101, 0) & "))"
+                    strsql = strsql & "  and partycode in(select mastercode from mastercategory where catecode in (" & GlobalObjects.ObjMasterService.MasterName2Code(ReportFilters.Item(2), 101, 0) & "))"
                 End If
 
 
