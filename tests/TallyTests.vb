@@ -168,6 +168,25 @@ Public Class TallyTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub DownInATypeBoxWithItsListClosedLeavesTheType()
+        SaveSalePurchaseTypes()
+        Using F As New FrmSTPT
+            F.Show()
+            ' Down in the inter-state sale box, its list closed on Central Sale with Local Sale
+            ' below it, goes on to the next box; then Save.
+            Dim Box As TextBox = F.txtSTC.TextBox1
+            Box.Focus()
+            For Each Name As String In {"OnKeyDown", "OnKeyUp"}
+                Box.GetType().GetMethod(Name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Box, {New KeyEventArgs(Keys.Down)})
+            Next
+            Assert.Equal("Central Sale", F.txtSTC.TextControl)
+            F.CmdSave.Focus()
+            F.CmdSave.PerformClick()
+        End Using
+        Assert.Equal("Central Sale", Run(MyAtConn, "SELECT C2 FROM DollarTBConfig WHERE RecType = 3").Fields("C2").Value)
+    End Sub
+
     ''' <summary>The import screen on a file, the kinds Tick ticks, run over April 2024.</summary>
     Private Function ImportVouchers(ByVal A As Answerer, ByVal File As String, ByVal Tick As Action(Of FrmImportVouchers)) As FrmImportVouchers
         Dim F As New FrmImportVouchers

@@ -36,6 +36,7 @@ Partial Class KPListDefault
         Me.ListBox1.Name = "ListBox1"
         Me.ListBox1.Size = New System.Drawing.Size(204, 98)
         Me.ListBox1.TabIndex = 3
+        Me.ListBox1.Visible = False
         '
         'TextBox1
         '

@@ -1249,10 +1249,10 @@ LabError:
             Exit Sub
         End If
 
-        ' Down advances the selection whether or not the list is shown, starting at 0 when nothing
-        ' is selected, and stops at the last item. The text follows only while the list is visible
-        ' and LoadListOnly is on.
-        If e.KeyCode = Keys.Down Then
+        ' Down advances the selection while the list is shown, starting at 0 when nothing is
+        ' selected, and stops at the last item. The text follows only while LoadListOnly is on.
+        ' With the list closed it goes to the next field.
+        If e.KeyCode = Keys.Down And ListBox1.Visible = True Then
             If ListBox1.SelectedIndex < ListBox1.Items.Count - 1 Then
                 ListBox1.SelectedIndex = ListBox1.SelectedIndex + 1
                 If ListBox1.Visible = True And LoadListOnly = True Then
