@@ -314,6 +314,25 @@ Public Class ChallanAndJobWorkReportTests
         Assert.Equal("08-06-2024|SQ/1|Ram Traders|Shirt|||Pcs|10.00|4.00|6.00|500.00|5000||||", Row(List, 0))
         Assert.Equal("||||||||||||20-06-2024||4.00|2,000.00", Row(List, 1))
 
+        ' With several branches, the branch chosen keeps the quotations of its series: SQ/1 put in
+        ' series North Quotes stays, the order SO/1 of no series under it drops out; a branch of
+        ' no series of its own lists nothing.
+        Dim North As New MasterConfig.udtMasterGeneral
+        North.Name = "North Quotes" : North.PrintName = North.Name : North.MasterType = MasterConfig.eMasterType.Voucher_Type
+        Assert.Equal("Saved", Co.Config.SetGeneralMaster(North, "Admin"))
+        Dim Multi As Boolean = AppGlobals.InventorySettings.EnableMultiBranch
+        AppGlobals.InventorySettings.EnableMultiBranch = True : AppGlobals.ReportBranchGroup = "ONE"
+        DatabaseHandles.Connection2.Execute("UPDATE Tran1 SET SeriesCode = " & Co.Config.AfterSaveMasterCode & " WHERE VchNo = 'SQ/1'")
+        Try
+            AppGlobals.ReportBranchName = "North Quotes"
+            Assert.Equal({"08-06-2024|SQ/1|Ram Traders|Shirt|Pcs|10.00|4.00|6.00|500.00|5000||||"}, Rows(Run("QuotationRepModule", "loadSalesQuotation", Filters)))
+            AppGlobals.ReportBranchName = "South Quotes"
+            Assert.Empty(Rows(Run("QuotationRepModule", "loadSalesQuotation", Filters)))
+        Finally
+            DatabaseHandles.Connection2.Execute("UPDATE Tran1 SET SeriesCode = 0 WHERE VchNo = 'SQ/1'")
+            AppGlobals.InventorySettings.EnableMultiBranch = Multi : AppGlobals.ReportBranchName = "ALL"
+        End Try
+
         List = Run("QuotationRepModule", "loadPurchaseQuotation", Filters)
         Assert.Equal("09-06-2024|PQ/1|Shyam and Sons|Trouser|Pcs|8.00|5.00|3.00|700.00|5600||||", Row(List, 0))
         ' The order that took 5 Trouser, on the row below.

@@ -45,9 +45,9 @@ Partial Public Class QuotationRepModule
         If EnableMultiBranch = True Then
             If ReportBranchName <> "ALL" Then
                 If ReportBranchGroup = "ONE" Then
-                    TempBranchFilter = " and branchcode = " & MasterName2Code(ReportBranchName, 24)
+                    TempBranchFilter = " and vchcode in (select vchcode from tran1 where seriescode in (" & BranchSeriesCodes(ReportBranchName, False) & " )) "
                 ElseIf ReportBranchGroup = "GROUP" Then
-                    TempBranchFilter = " and branchcode = " & MasterName2Code(ReportBranchName, 23)
+                    TempBranchFilter = " and vchcode in (select vchcode from tran1 where seriescode in (" & BranchSeriesCodes(ReportBranchName, True) & " )) "
                 End If
             End If
         End If
