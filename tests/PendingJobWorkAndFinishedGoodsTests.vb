@@ -196,6 +196,17 @@ Public Class PendingJobWorkAndFinishedGoodsTests
         Assert.Equal({"21-06-2024|Ram Traders|S/1/|L|Blue||6.00|0.00|"}, Run("loadJobWorkInParaStatementOrderdet", F.Concat({2, "11", 3, "21-06-2024"}).ToArray()))
         Assert.Equal({"21-06-2024|Ram Traders|S/1/|L|Blue||||6.00|0.00|0.00|0.00|"}, Run("loadJobWorkInParaStatementOrderdet", F.Concat({2, "11", 3, "21-06-2024", 6, "All"}).ToArray()))
         Assert.Equal({"20-06-2024|Ram Traders|SO/1/|L|Blue|9.00||4,050.00|"}, Run("loadJobWorkOutParaStatementOrderdet", F.Concat({2, "12"}).ToArray()))
+        ' S/1 (21-Jun) adjusting 3 of JO-2 as well: over June at 4,050 / 9 = 450 each (1,350); from
+        ' 21-Jun, with the order SO/1 outside, it still loads, with no order to price it.
+        DatabaseHandles.Connection2.Execute("INSERT INTO VchItemRef (RefCode, RecType, Method, VchCode, VchNo, VchType, PartyCode, ItemCode, MCCode, ItemSrNo, SrNo, Dated, DueDate, RefNo, MainQty, AltQty, SubQty, Amount, MarkupPrice, Para1, Para2, Para3, Para4, Para5, PostApprovalStatus) " &
+            "SELECT 12, 20, Method, VchCode, VchNo, VchType, PartyCode, ItemCode, MCCode, ItemSrNo, SrNo, Dated, DueDate, 'JO-2', -3, AltQty, SubQty, -1350, -1350, Para1, Para2, Para3, Para4, Para5, PostApprovalStatus FROM VchItemRef WHERE RefCode = 11 AND Method = 2")
+        Try
+            Assert.Equal({"20-06-2024|Ram Traders|SO/1/|L|Blue|9.00||4,050.00|", "21-06-2024|Ram Traders|S/1/|L|Blue||3.00|1,350.00|"}, Run("loadJobWorkOutParaStatementOrderdet", F.Concat({2, "12"}).ToArray()))
+            Assert.Equal({"21-06-2024|Ram Traders|S/1/|L|Blue||3.00|0.00|"}, Run("loadJobWorkOutParaStatementOrderdet", F.Concat({2, "12", 3, "21-06-2024"}).ToArray()))
+            Assert.Equal({"21-06-2024|Ram Traders|S/1/|L|Blue||||3.00|0.00|0.00|0.00|"}, Run("loadJobWorkOutParaStatementOrderdet", F.Concat({2, "12", 3, "21-06-2024", 6, "All"}).ToArray()))
+        Finally
+            DatabaseHandles.Connection2.Execute("DELETE FROM VchItemRef WHERE RefCode = 12 AND Method = 2")
+        End Try
         For Each Parties As Object() In {New Object() {0, "ALL"}, New Object() {0, "GROUP", 1, "Local Debtors"}}
             Assert.Equal({"DN/1|18-06-2024||Shirt|2.00|S/2|22-06-2024||Shirt|1.00"}, Run("loadJobChargesChallansSaleSStatement", Parties))
         Next

@@ -408,8 +408,8 @@ Partial Public Class MixReport2
                                 [Throw](Fldno) = ""
                                 Fldno = Fldno + 1
                                 ' When mqty1 is DBNull, Amt1 becomes the rate per unit
-                                ' (amt/tmqty1), not rate times quantity. This and the line below
-                                ' need tmqty1 to be non-null and non-zero.
+                                ' (amt/tmqty1), not rate times quantity. This line needs tmqty1
+                                ' to be non-null and non-zero, the one below non-zero.
                                 Amt1 = Rsship.Fields("amt").Value / Rsship.Fields("tmqty1").Value
                             Else
                                 [Throw](Fldno) = FormatNum(Rsship.Fields("mqty1").Value * -1, 2)
@@ -420,8 +420,9 @@ Partial Public Class MixReport2
                                 Fldno = Fldno + 1
                                 ' Amount for an adjustment is the rate times the quantity.
                                 ' Example: amt 5000, tmqty1 100, mqty1 -20 gives 5000/100*-20 =
-                                ' -1000, shown as 1000.
-                                Amt1 = (Rsship.Fields("amt").Value / Rsship.Fields("tmqty1").Value) * Rsship.Fields("mqty1").Value
+                                ' -1000, shown as 1000. With no order line in the range (tmqty1 null)
+                                ' the amount is 0.
+                                If IsDBNull(Rsship.Fields("tmqty1").Value) Then Amt1 = 0 Else Amt1 = (Rsship.Fields("amt").Value / Rsship.Fields("tmqty1").Value) * Rsship.Fields("mqty1").Value
                             End If
 
                             If IsDBNull(Rsship.Fields("aqty1").Value) Then
@@ -459,7 +460,8 @@ Partial Public Class MixReport2
                                 End If
                                 Throw_Total_Footer(Fldno) = FormatNum(CDbl(Throw_Total_Footer(Fldno)) + (CDbl(Rsship.Fields("qty1").Value * -1)), 2)
                                 Fldno = Fldno + 1
-                                Amt1 = (Rsship.Fields("amt").Value / Rsship.Fields("tqty1").Value) * Rsship.Fields("qty1").Value
+                                ' With no order line in the range (tqty1 null) the amount is 0.
+                                If IsDBNull(Rsship.Fields("tqty1").Value) Then Amt1 = 0 Else Amt1 = (Rsship.Fields("amt").Value / Rsship.Fields("tqty1").Value) * Rsship.Fields("qty1").Value
                             End If
                         End If
                     Else
