@@ -264,6 +264,9 @@ Public Class PendingOrderAndChallanTests
 
         L = Run("loadDeliveryNoteStatementParadet", 0, "Ram Traders", 1, "Kurta", 2, "", 4, "25", 5, "01-05-2024", 6, "31-05-2024", 7, "name", 8, "Main", 9, "Y")
         Assert.Empty(Rows(L))
+        ' On 16-Jun alone the challan DN/1 (18-Jun) falls outside: S/1's 1 adjusted still loads, with no challan line to price it.
+        Assert.Equal({"16-06-2024|Ram Traders|S/1/|Red|1.00|0.00|"}, Rows(Run("loadDeliveryNoteStatementParadet", 0, "Ram Traders", 1, "Kurta", 2, "", 4, "25", 5, "16-06-2024", 6, "16-06-2024", 7, "name", 8, "Main", 9, "Y")))
+        Assert.Equal({"16-06-2024|Ram Traders|S/1/|Red|1.00|0.00|0.00|0.00|"}, Rows(Run("loadDeliveryNoteStatementParadet", 0, "Ram Traders", 1, "Kurta", 2, "", 4, "25", 5, "16-06-2024", 6, "16-06-2024", 7, "name", 8, "All", 9, "Y")))
         Assert.Empty(Rows(Run("loadDeliveryNoteStatementParadet", 0, "Ram Traders", 1, "Kurta", 2, "", 4, "25", 5, F, 6, T, 7, "name", 8, "Main", 9, "Y", 10, "Blue")))
         Assert.Empty(Rows(Run("loadMaterialReceiptNoteStatementParadet", 0, "Shyam and Sons", 1, "Kurta", 2, "", 4, "26", 5, F, 6, T, 7, "name", 8, "Main", 9, "Y", 10, "Blue")))
     End Sub

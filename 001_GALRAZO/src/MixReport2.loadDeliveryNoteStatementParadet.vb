@@ -405,13 +405,15 @@ Partial Public Class MixReport2
                     If Len(Trim(Throw_Total_Footer(n))) = 0 Then Throw_Total_Footer(n) = 0
                     Throw_Total_Footer(n) = FormatDecimal(Throw_Total_Footer(n) + CDbl(StockRs.Fields("sqty1").Value * -1), 2)
                     n = n + 1
-                    AdjVal = ((StockRs.Fields("amt").Value / StockRs.Fields("tmqty1").Value) * StockRs.Fields("mqty1").Value)
+                    ' With no challan line in the range (tmqty1 null) the amount is 0.
+                    If IsDBNull(StockRs.Fields("tmqty1").Value) Then AdjVal = 0 Else AdjVal = ((StockRs.Fields("amt").Value / StockRs.Fields("tmqty1").Value) * StockRs.Fields("mqty1").Value)
                 Else
                     If IsDBNull(StockRs.Fields("qty1").Value) = False Then
                         StrArr(n) = FormatDecimal(StockRs.Fields("qty1").Value * -1, 2)
                         If Len(Trim(Throw_Total_Footer(n))) = 0 Then Throw_Total_Footer(n) = 0
                         Throw_Total_Footer(n) = FormatDecimal(Throw_Total_Footer(n) + CDbl(StockRs.Fields("qty1").Value * -1), 2)
-                        AdjVal = ((StockRs.Fields("amt").Value / StockRs.Fields("tqty1").Value) * StockRs.Fields("qty1").Value)
+                        ' With no challan line in the range (tqty1 null) the amount is 0.
+                        If IsDBNull(StockRs.Fields("tqty1").Value) Then AdjVal = 0 Else AdjVal = ((StockRs.Fields("amt").Value / StockRs.Fields("tqty1").Value) * StockRs.Fields("qty1").Value)
                     End If
                     n = n + 1
                 End If
