@@ -294,6 +294,8 @@ Partial Public Class SaleAnalysRepModule
                         If Not IsDBNull(RSet.Fields("gstin").Value) Then tmpstr(1) = RSet.Fields("gstin").Value
                     End If
                 End If
+                ' The footer adds what this voucher brings, not the party's running sums.
+                Dim SignedAmt As Double = If(ReportFilters.Item(14) = "Y" And RSet.Fields("qty").Value < 0, RSet.Fields("amt").Value * -1, RSet.Fields("amt").Value)
                 ' MonthNo covers twelve consecutive months, so every month number from 1 to 12
                 ' matches exactly one slot and each record lands in exactly one branch.
                 If RSet.Fields(0).Value = MonthNo(0) Then
@@ -303,7 +305,7 @@ Partial Public Class SaleAnalysRepModule
                         ' failing on an empty string. The same guard comes before every footer
                         ' update below.
                         If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                        Throw_Total_Footer(1) = ConvDoubleToStr(CDbl(Throw_Total_Footer(1)) + CDbl(JAN_amt), 2)
+                        Throw_Total_Footer(1) = ConvDoubleToStr(CDbl(Throw_Total_Footer(1)) + CDbl(RSet.Fields("amt").Value * -1), 2)
                     ElseIf ReportFilters.Item(13) = "N" And ReportFilters.Item(14) = "Y" Then
                         JAN_Qty = JAN_Qty + RSet.Fields("qty").Value : LastRowQty = LastRowQty + RSet.Fields("qty").Value
                         ' In a single-line If, every colon-separated statement before Else belongs
@@ -313,88 +315,88 @@ Partial Public Class SaleAnalysRepModule
                         ' both. The same reading applies to every month's copy of this line.
                         If RSet.Fields("qty").Value < 0 Then JAN_amt = JAN_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value * -1) Else JAN_amt = JAN_amt + (RSet.Fields("amt").Value) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value)
                         tmpstr(1) = ConvDoubleToStr(JAN_Qty, 2) : If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                        Throw_Total_Footer(1) = ConvDoubleToStr(CDbl(Throw_Total_Footer(1)) + CDbl(JAN_Qty), 2)
+                        Throw_Total_Footer(1) = ConvDoubleToStr(CDbl(Throw_Total_Footer(1)) + CDbl(RSet.Fields("qty").Value), 2)
                         tmpstr(2) = ConvDoubleToStr(JAN_amt, 2) : If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                        Throw_Total_Footer(2) = ConvDoubleToStr(CDbl(Throw_Total_Footer(2)) + CDbl(JAN_amt), 2)
+                        Throw_Total_Footer(2) = ConvDoubleToStr(CDbl(Throw_Total_Footer(2)) + SignedAmt, 2)
                     ElseIf ReportFilters.Item(13) = "Y" And ReportFilters.Item(14) = "N" Then
                         JAN_amt = JAN_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + RSet.Fields("amt").Value
                         tmpstr(2) = ConvDoubleToStr(JAN_amt, 2) : If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                        Throw_Total_Footer(2) = ConvDoubleToStr(CDbl(Throw_Total_Footer(2)) + CDbl(JAN_amt), 2)
+                        Throw_Total_Footer(2) = ConvDoubleToStr(CDbl(Throw_Total_Footer(2)) + CDbl(RSet.Fields("amt").Value * -1), 2)
                     ElseIf ReportFilters.Item(13) = "Y" And ReportFilters.Item(14) = "Y" Then
                         JAN_Qty = JAN_Qty + RSet.Fields("qty").Value : LastRowQty = LastRowQty + RSet.Fields("qty").Value
                         If RSet.Fields("qty").Value < 0 Then JAN_amt = JAN_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value * -1) Else JAN_amt = JAN_amt + (RSet.Fields("amt").Value) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value)
                         tmpstr(2) = ConvDoubleToStr(JAN_Qty, 2) : If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                        Throw_Total_Footer(2) = ConvDoubleToStr(CDbl(Throw_Total_Footer(2)) + CDbl(JAN_Qty), 2)
+                        Throw_Total_Footer(2) = ConvDoubleToStr(CDbl(Throw_Total_Footer(2)) + CDbl(RSet.Fields("qty").Value), 2)
                         tmpstr(3) = ConvDoubleToStr(JAN_amt, 2) : If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                        Throw_Total_Footer(3) = ConvDoubleToStr(CDbl(Throw_Total_Footer(3)) + CDbl(JAN_amt), 2)
+                        Throw_Total_Footer(3) = ConvDoubleToStr(CDbl(Throw_Total_Footer(3)) + SignedAmt, 2)
                     End If
                 ElseIf RSet.Fields(0).Value = MonthNo(1) Then
                     If ReportFilters.Item(13) = "N" And ReportFilters.Item(14) = "N" Then
                         FEB_amt = FEB_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + RSet.Fields("amt").Value : tmpstr(2) = ConvDoubleToStr(FEB_amt, 2)
                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                        Throw_Total_Footer(2) = ConvDoubleToStr(CDbl(Throw_Total_Footer(2)) + CDbl(FEB_amt), 2)
+                        Throw_Total_Footer(2) = ConvDoubleToStr(CDbl(Throw_Total_Footer(2)) + CDbl(RSet.Fields("amt").Value * -1), 2)
                     ElseIf ReportFilters.Item(13) = "N" And ReportFilters.Item(14) = "Y" Then
                         FEB_Qty = FEB_Qty + RSet.Fields("qty").Value : LastRowQty = LastRowQty + RSet.Fields("qty").Value
                         If RSet.Fields("qty").Value < 0 Then FEB_amt = FEB_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value * -1) Else FEB_amt = FEB_amt + (RSet.Fields("amt").Value) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value)
                         tmpstr(3) = ConvDoubleToStr(FEB_Qty, 2) : If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                        Throw_Total_Footer(3) = ConvDoubleToStr(CDbl(Throw_Total_Footer(3)) + CDbl(FEB_Qty), 2)
+                        Throw_Total_Footer(3) = ConvDoubleToStr(CDbl(Throw_Total_Footer(3)) + CDbl(RSet.Fields("qty").Value), 2)
                         tmpstr(4) = ConvDoubleToStr(FEB_amt, 2) : If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
-                        Throw_Total_Footer(4) = ConvDoubleToStr(CDbl(Throw_Total_Footer(4)) + CDbl(FEB_amt), 2)
+                        Throw_Total_Footer(4) = ConvDoubleToStr(CDbl(Throw_Total_Footer(4)) + SignedAmt, 2)
                     ElseIf ReportFilters.Item(13) = "Y" And ReportFilters.Item(14) = "N" Then
                         FEB_amt = FEB_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + RSet.Fields("amt").Value
                         tmpstr(3) = ConvDoubleToStr(FEB_amt, 2) : If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                        Throw_Total_Footer(3) = ConvDoubleToStr(CDbl(Throw_Total_Footer(3)) + CDbl(FEB_amt), 2)
+                        Throw_Total_Footer(3) = ConvDoubleToStr(CDbl(Throw_Total_Footer(3)) + CDbl(RSet.Fields("amt").Value * -1), 2)
                     ElseIf ReportFilters.Item(13) = "Y" And ReportFilters.Item(14) = "Y" Then
                         FEB_Qty = FEB_Qty + RSet.Fields("qty").Value : LastRowQty = LastRowQty + RSet.Fields("qty").Value
                         If RSet.Fields("qty").Value < 0 Then FEB_amt = FEB_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value * -1) Else FEB_amt = FEB_amt + (RSet.Fields("amt").Value) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value)
                         tmpstr(4) = ConvDoubleToStr(FEB_Qty, 2) : If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
-                        Throw_Total_Footer(4) = ConvDoubleToStr(CDbl(Throw_Total_Footer(4)) + CDbl(FEB_Qty), 2)
+                        Throw_Total_Footer(4) = ConvDoubleToStr(CDbl(Throw_Total_Footer(4)) + CDbl(RSet.Fields("qty").Value), 2)
                         tmpstr(5) = ConvDoubleToStr(FEB_amt, 2) : If Len(Trim(Throw_Total_Footer(5))) = 0 Then Throw_Total_Footer(5) = 0
-                        Throw_Total_Footer(5) = ConvDoubleToStr(CDbl(Throw_Total_Footer(5)) + CDbl(FEB_amt), 2)
+                        Throw_Total_Footer(5) = ConvDoubleToStr(CDbl(Throw_Total_Footer(5)) + SignedAmt, 2)
                     End If
                 ElseIf RSet.Fields(0).Value = MonthNo(2) Then
                     If ReportFilters.Item(13) = "N" And ReportFilters.Item(14) = "N" Then
                         MAR_amt = MAR_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + RSet.Fields("amt").Value : tmpstr(3) = ConvDoubleToStr(MAR_amt, 2)
                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                        Throw_Total_Footer(3) = ConvDoubleToStr(CDbl(Throw_Total_Footer(3)) + CDbl(MAR_amt), 2)
+                        Throw_Total_Footer(3) = ConvDoubleToStr(CDbl(Throw_Total_Footer(3)) + CDbl(RSet.Fields("amt").Value * -1), 2)
                     ElseIf ReportFilters.Item(13) = "N" And ReportFilters.Item(14) = "Y" Then
                         MAR_Qty = MAR_Qty + RSet.Fields("qty").Value : LastRowQty = LastRowQty + RSet.Fields("qty").Value
                         If RSet.Fields("qty").Value < 0 Then MAR_amt = MAR_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value * -1) Else MAR_amt = MAR_amt + (RSet.Fields("amt").Value) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value)
                         tmpstr(5) = ConvDoubleToStr(MAR_Qty, 2) : If Len(Trim(Throw_Total_Footer(5))) = 0 Then Throw_Total_Footer(5) = 0
-                        Throw_Total_Footer(5) = ConvDoubleToStr(CDbl(Throw_Total_Footer(5)) + CDbl(MAR_Qty), 2)
+                        Throw_Total_Footer(5) = ConvDoubleToStr(CDbl(Throw_Total_Footer(5)) + CDbl(RSet.Fields("qty").Value), 2)
                         tmpstr(6) = ConvDoubleToStr(MAR_amt, 2)
                         If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
-                        Throw_Total_Footer(6) = ConvDoubleToStr(CDbl(Throw_Total_Footer(6)) + CDbl(MAR_amt), 2)
+                        Throw_Total_Footer(6) = ConvDoubleToStr(CDbl(Throw_Total_Footer(6)) + SignedAmt, 2)
                     ElseIf ReportFilters.Item(13) = "Y" And ReportFilters.Item(14) = "N" Then
                         MAR_amt = MAR_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + RSet.Fields("amt").Value
                         tmpstr(4) = ConvDoubleToStr(MAR_amt, 2) : If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
-                        Throw_Total_Footer(4) = ConvDoubleToStr(CDbl(Throw_Total_Footer(4)) + CDbl(MAR_amt), 2)
+                        Throw_Total_Footer(4) = ConvDoubleToStr(CDbl(Throw_Total_Footer(4)) + CDbl(RSet.Fields("amt").Value * -1), 2)
                     ElseIf ReportFilters.Item(13) = "Y" And ReportFilters.Item(14) = "Y" Then
                         MAR_Qty = MAR_Qty + RSet.Fields("qty").Value : LastRowQty = LastRowQty + RSet.Fields("qty").Value
                         If RSet.Fields("qty").Value < 0 Then MAR_amt = MAR_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value * -1) Else MAR_amt = MAR_amt + (RSet.Fields("amt").Value) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value)
                         tmpstr(6) = ConvDoubleToStr(MAR_Qty, 2) : If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
-                        Throw_Total_Footer(6) = ConvDoubleToStr(CDbl(Throw_Total_Footer(6)) + CDbl(MAR_Qty), 2)
+                        Throw_Total_Footer(6) = ConvDoubleToStr(CDbl(Throw_Total_Footer(6)) + CDbl(RSet.Fields("qty").Value), 2)
                         tmpstr(7) = ConvDoubleToStr(MAR_amt, 2)
                         If Len(Trim(Throw_Total_Footer(7))) = 0 Then Throw_Total_Footer(7) = 0
-                        Throw_Total_Footer(7) = ConvDoubleToStr(CDbl(Throw_Total_Footer(7)) + CDbl(MAR_amt), 2)
+                        Throw_Total_Footer(7) = ConvDoubleToStr(CDbl(Throw_Total_Footer(7)) + SignedAmt, 2)
                     End If
                 ElseIf RSet.Fields(0).Value = MonthNo(3) Then
                     If ReportFilters.Item(13) = "N" And ReportFilters.Item(14) = "N" Then
                         APR_amt = APR_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + RSet.Fields("amt").Value : tmpstr(4) = ConvDoubleToStr(APR_amt, 2)
                         If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
-                        Throw_Total_Footer(4) = ConvDoubleToStr(CDbl(Throw_Total_Footer(4)) + CDbl(APR_amt), 2)
+                        Throw_Total_Footer(4) = ConvDoubleToStr(CDbl(Throw_Total_Footer(4)) + CDbl(RSet.Fields("amt").Value * -1), 2)
                     ElseIf ReportFilters.Item(13) = "N" And ReportFilters.Item(14) = "Y" Then
                         APR_Qty = APR_Qty + RSet.Fields("qty").Value : LastRowQty = LastRowQty + RSet.Fields("qty").Value
                         If RSet.Fields("qty").Value < 0 Then APR_amt = APR_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value * -1) Else APR_amt = APR_amt + (RSet.Fields("amt").Value) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value)
                         tmpstr(7) = ConvDoubleToStr(APR_Qty, 2) : If Len(Trim(Throw_Total_Footer(7))) = 0 Then Throw_Total_Footer(7) = 0
-                        Throw_Total_Footer(7) = ConvDoubleToStr(CDbl(Throw_Total_Footer(7)) + CDbl(APR_Qty), 2)
+                        Throw_Total_Footer(7) = ConvDoubleToStr(CDbl(Throw_Total_Footer(7)) + CDbl(RSet.Fields("qty").Value), 2)
                         tmpstr(8) = ConvDoubleToStr(APR_amt, 2)
                         If Len(Trim(Throw_Total_Footer(8))) = 0 Then Throw_Total_Footer(8) = 0
-                        Throw_Total_Footer(8) = ConvDoubleToStr(CDbl(Throw_Total_Footer(8)) + CDbl(APR_amt), 2)
+                        Throw_Total_Footer(8) = ConvDoubleToStr(CDbl(Throw_Total_Footer(8)) + SignedAmt, 2)
                     ElseIf ReportFilters.Item(13) = "Y" And ReportFilters.Item(14) = "N" Then
                         APR_amt = APR_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + RSet.Fields("amt").Value
                         tmpstr(5) = ConvDoubleToStr(APR_amt, 2) : If Len(Trim(Throw_Total_Footer(5))) = 0 Then Throw_Total_Footer(5) = 0
-                        Throw_Total_Footer(5) = ConvDoubleToStr(CDbl(Throw_Total_Footer(5)) + CDbl(APR_amt), 2)
+                        Throw_Total_Footer(5) = ConvDoubleToStr(CDbl(Throw_Total_Footer(5)) + CDbl(RSet.Fields("amt").Value * -1), 2)
                     ElseIf ReportFilters.Item(13) = "Y" And ReportFilters.Item(14) = "Y" Then
                         ' In this combination a null qty skips the record for this slot entirely,
                         ' so its amount is not counted either.
@@ -402,219 +404,219 @@ Partial Public Class SaleAnalysRepModule
                             APR_Qty = APR_Qty + RSet.Fields("qty").Value : LastRowQty = LastRowQty + RSet.Fields("qty").Value
                             If RSet.Fields("qty").Value < 0 Then APR_amt = APR_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value * -1) Else APR_amt = APR_amt + (RSet.Fields("amt").Value) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value)
                             tmpstr(8) = ConvDoubleToStr(APR_Qty, 2) : If Len(Trim(Throw_Total_Footer(8))) = 0 Then Throw_Total_Footer(8) = 0
-                            Throw_Total_Footer(8) = ConvDoubleToStr(CDbl(Throw_Total_Footer(8)) + CDbl(APR_Qty), 2)
+                            Throw_Total_Footer(8) = ConvDoubleToStr(CDbl(Throw_Total_Footer(8)) + CDbl(RSet.Fields("qty").Value), 2)
                             tmpstr(9) = ConvDoubleToStr(APR_amt, 2)
                             If Len(Trim(Throw_Total_Footer(9))) = 0 Then Throw_Total_Footer(9) = 0
-                            Throw_Total_Footer(9) = ConvDoubleToStr(CDbl(Throw_Total_Footer(9)) + CDbl(APR_amt), 2)
+                            Throw_Total_Footer(9) = ConvDoubleToStr(CDbl(Throw_Total_Footer(9)) + SignedAmt, 2)
                         End If
                     End If
                 ElseIf RSet.Fields(0).Value = MonthNo(4) Then
                     If ReportFilters.Item(13) = "N" And ReportFilters.Item(14) = "N" Then
                         MAY_amt = MAY_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + RSet.Fields("amt").Value : tmpstr(5) = ConvDoubleToStr(MAY_amt, 2)
                         If Len(Trim(Throw_Total_Footer(5))) = 0 Then Throw_Total_Footer(5) = 0
-                        Throw_Total_Footer(5) = ConvDoubleToStr(CDbl(Throw_Total_Footer(5)) + CDbl(MAY_amt), 2)
+                        Throw_Total_Footer(5) = ConvDoubleToStr(CDbl(Throw_Total_Footer(5)) + CDbl(RSet.Fields("amt").Value * -1), 2)
                     ElseIf ReportFilters.Item(13) = "N" And ReportFilters.Item(14) = "Y" Then
                         MAY_Qty = MAY_Qty + RSet.Fields("qty").Value : LastRowQty = LastRowQty + RSet.Fields("qty").Value
                         If RSet.Fields("qty").Value < 0 Then MAY_amt = MAY_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value * -1) Else MAY_amt = MAY_amt + (RSet.Fields("amt").Value) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value)
                         tmpstr(9) = ConvDoubleToStr(MAY_Qty, 2) : If Len(Trim(Throw_Total_Footer(9))) = 0 Then Throw_Total_Footer(9) = 0
-                        Throw_Total_Footer(9) = ConvDoubleToStr(CDbl(Throw_Total_Footer(9)) + CDbl(MAY_Qty), 2)
+                        Throw_Total_Footer(9) = ConvDoubleToStr(CDbl(Throw_Total_Footer(9)) + CDbl(RSet.Fields("qty").Value), 2)
                         tmpstr(10) = ConvDoubleToStr(MAY_amt, 2)
                         If Len(Trim(Throw_Total_Footer(10))) = 0 Then Throw_Total_Footer(10) = 0
-                        Throw_Total_Footer(10) = ConvDoubleToStr(CDbl(Throw_Total_Footer(10)) + CDbl(MAY_amt), 2)
+                        Throw_Total_Footer(10) = ConvDoubleToStr(CDbl(Throw_Total_Footer(10)) + SignedAmt, 2)
                     ElseIf ReportFilters.Item(13) = "Y" And ReportFilters.Item(14) = "N" Then
                         MAY_amt = MAY_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + RSet.Fields("amt").Value
                         tmpstr(6) = ConvDoubleToStr(MAY_amt, 2) : If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
-                        Throw_Total_Footer(6) = ConvDoubleToStr(CDbl(Throw_Total_Footer(6)) + CDbl(MAY_amt), 2)
+                        Throw_Total_Footer(6) = ConvDoubleToStr(CDbl(Throw_Total_Footer(6)) + CDbl(RSet.Fields("amt").Value * -1), 2)
                     ElseIf ReportFilters.Item(13) = "Y" And ReportFilters.Item(14) = "Y" Then
                         MAY_Qty = MAY_Qty + RSet.Fields("qty").Value : LastRowQty = LastRowQty + RSet.Fields("qty").Value
                         If RSet.Fields("qty").Value < 0 Then MAY_amt = MAY_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value * -1) Else MAY_amt = MAY_amt + (RSet.Fields("amt").Value) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value)
                         tmpstr(10) = ConvDoubleToStr(MAY_Qty, 2) : If Len(Trim(Throw_Total_Footer(10))) = 0 Then Throw_Total_Footer(10) = 0
-                        Throw_Total_Footer(10) = ConvDoubleToStr(CDbl(Throw_Total_Footer(10)) + CDbl(MAY_Qty), 2)
+                        Throw_Total_Footer(10) = ConvDoubleToStr(CDbl(Throw_Total_Footer(10)) + CDbl(RSet.Fields("qty").Value), 2)
                         tmpstr(11) = ConvDoubleToStr(MAY_amt, 2)
                         If Len(Trim(Throw_Total_Footer(11))) = 0 Then Throw_Total_Footer(11) = 0
-                        Throw_Total_Footer(11) = ConvDoubleToStr(CDbl(Throw_Total_Footer(11)) + CDbl(MAY_amt), 2)
+                        Throw_Total_Footer(11) = ConvDoubleToStr(CDbl(Throw_Total_Footer(11)) + SignedAmt, 2)
                     End If
                 ElseIf RSet.Fields(0).Value = MonthNo(5) Then
                     If ReportFilters.Item(13) = "N" And ReportFilters.Item(14) = "N" Then
                         JUN_amt = JUN_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + RSet.Fields("amt").Value : tmpstr(6) = ConvDoubleToStr(JUN_amt, 2)
                         If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
-                        Throw_Total_Footer(6) = ConvDoubleToStr(CDbl(Throw_Total_Footer(6)) + CDbl(JUN_amt), 2)
+                        Throw_Total_Footer(6) = ConvDoubleToStr(CDbl(Throw_Total_Footer(6)) + CDbl(RSet.Fields("amt").Value * -1), 2)
                     ElseIf ReportFilters.Item(13) = "N" And ReportFilters.Item(14) = "Y" Then
                         JUN_Qty = JUN_Qty + RSet.Fields("qty").Value : LastRowQty = LastRowQty + RSet.Fields("qty").Value
                         If RSet.Fields("qty").Value < 0 Then JUN_amt = JUN_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value * -1) Else JUN_amt = JUN_amt + (RSet.Fields("amt").Value) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value)
                         tmpstr(11) = ConvDoubleToStr(JUN_Qty, 2) : If Len(Trim(Throw_Total_Footer(11))) = 0 Then Throw_Total_Footer(11) = 0
-                        Throw_Total_Footer(11) = ConvDoubleToStr(CDbl(Throw_Total_Footer(11)) + CDbl(JUN_Qty), 2)
+                        Throw_Total_Footer(11) = ConvDoubleToStr(CDbl(Throw_Total_Footer(11)) + CDbl(RSet.Fields("qty").Value), 2)
                         tmpstr(12) = ConvDoubleToStr(JUN_amt, 2)
                         If Len(Trim(Throw_Total_Footer(12))) = 0 Then Throw_Total_Footer(12) = 0
-                        Throw_Total_Footer(12) = ConvDoubleToStr(CDbl(Throw_Total_Footer(12)) + CDbl(JUN_amt), 2)
+                        Throw_Total_Footer(12) = ConvDoubleToStr(CDbl(Throw_Total_Footer(12)) + SignedAmt, 2)
                     ElseIf ReportFilters.Item(13) = "Y" And ReportFilters.Item(14) = "N" Then
                         JUN_amt = JUN_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + RSet.Fields("amt").Value
                         tmpstr(7) = ConvDoubleToStr(JUN_amt, 2) : If Len(Trim(Throw_Total_Footer(7))) = 0 Then Throw_Total_Footer(7) = 0
-                        Throw_Total_Footer(7) = ConvDoubleToStr(CDbl(Throw_Total_Footer(7)) + CDbl(JUN_amt), 2)
+                        Throw_Total_Footer(7) = ConvDoubleToStr(CDbl(Throw_Total_Footer(7)) + CDbl(RSet.Fields("amt").Value * -1), 2)
                     ElseIf ReportFilters.Item(13) = "Y" And ReportFilters.Item(14) = "Y" Then
                         JUN_Qty = JUN_Qty + RSet.Fields("qty").Value : LastRowQty = LastRowQty + RSet.Fields("qty").Value
                         If RSet.Fields("qty").Value < 0 Then JUN_amt = JUN_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value * -1) Else JUN_amt = JUN_amt + (RSet.Fields("amt").Value) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value)
                         tmpstr(12) = ConvDoubleToStr(JUN_Qty, 2) : If Len(Trim(Throw_Total_Footer(12))) = 0 Then Throw_Total_Footer(12) = 0
-                        Throw_Total_Footer(12) = ConvDoubleToStr(CDbl(Throw_Total_Footer(12)) + CDbl(JUN_Qty), 2)
+                        Throw_Total_Footer(12) = ConvDoubleToStr(CDbl(Throw_Total_Footer(12)) + CDbl(RSet.Fields("qty").Value), 2)
                         tmpstr(13) = ConvDoubleToStr(JUN_amt, 2)
                         If Len(Trim(Throw_Total_Footer(13))) = 0 Then Throw_Total_Footer(13) = 0
-                        Throw_Total_Footer(13) = ConvDoubleToStr(CDbl(Throw_Total_Footer(13)) + CDbl(JUN_amt), 2)
+                        Throw_Total_Footer(13) = ConvDoubleToStr(CDbl(Throw_Total_Footer(13)) + SignedAmt, 2)
                     End If
                 ElseIf RSet.Fields(0).Value = MonthNo(6) Then
                     If ReportFilters.Item(13) = "N" And ReportFilters.Item(14) = "N" Then
                         JUL_Amt = JUL_Amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + RSet.Fields("amt").Value : tmpstr(7) = ConvDoubleToStr(JUL_Amt, 2)
                         If Len(Trim(Throw_Total_Footer(7))) = 0 Then Throw_Total_Footer(7) = 0
-                        Throw_Total_Footer(7) = ConvDoubleToStr(CDbl(Throw_Total_Footer(7)) + CDbl(JUL_Amt), 2)
+                        Throw_Total_Footer(7) = ConvDoubleToStr(CDbl(Throw_Total_Footer(7)) + CDbl(RSet.Fields("amt").Value * -1), 2)
                     ElseIf ReportFilters.Item(13) = "N" And ReportFilters.Item(14) = "Y" Then
                         JUL_Qty = JUL_Qty + RSet.Fields("qty").Value : LastRowQty = LastRowQty + RSet.Fields("qty").Value
                         If RSet.Fields("qty").Value < 0 Then JUL_Amt = JUL_Amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value * -1) Else JUL_Amt = JUL_Amt + (RSet.Fields("amt").Value) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value)
                         tmpstr(13) = ConvDoubleToStr(JUL_Qty, 2) : If Len(Trim(Throw_Total_Footer(13))) = 0 Then Throw_Total_Footer(13) = 0
-                        Throw_Total_Footer(13) = ConvDoubleToStr(CDbl(Throw_Total_Footer(13)) + CDbl(JUL_Qty), 2)
+                        Throw_Total_Footer(13) = ConvDoubleToStr(CDbl(Throw_Total_Footer(13)) + CDbl(RSet.Fields("qty").Value), 2)
                         tmpstr(14) = ConvDoubleToStr(JUL_Amt, 2)
                         If Len(Trim(Throw_Total_Footer(14))) = 0 Then Throw_Total_Footer(14) = 0
-                        Throw_Total_Footer(14) = ConvDoubleToStr(CDbl(Throw_Total_Footer(14)) + CDbl(JUL_Amt), 2)
+                        Throw_Total_Footer(14) = ConvDoubleToStr(CDbl(Throw_Total_Footer(14)) + SignedAmt, 2)
                     ElseIf ReportFilters.Item(13) = "Y" And ReportFilters.Item(14) = "N" Then
                         JUL_Amt = JUL_Amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + RSet.Fields("amt").Value : tmpstr(8) = ConvDoubleToStr(JUL_Amt, 2)
                         If Len(Trim(Throw_Total_Footer(8))) = 0 Then Throw_Total_Footer(8) = 0
-                        Throw_Total_Footer(8) = ConvDoubleToStr(CDbl(Throw_Total_Footer(8)) + CDbl(JUL_Amt), 2)
+                        Throw_Total_Footer(8) = ConvDoubleToStr(CDbl(Throw_Total_Footer(8)) + CDbl(RSet.Fields("amt").Value * -1), 2)
                     ElseIf ReportFilters.Item(13) = "Y" And ReportFilters.Item(14) = "Y" Then
                         JUL_Qty = JUL_Qty + RSet.Fields("qty").Value : LastRowQty = LastRowQty + RSet.Fields("qty").Value
                         If RSet.Fields("qty").Value < 0 Then JUL_Amt = JUL_Amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value * -1) Else JUL_Amt = JUL_Amt + (RSet.Fields("amt").Value) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value)
                         tmpstr(14) = ConvDoubleToStr(JUL_Qty, 2) : If Len(Trim(Throw_Total_Footer(14))) = 0 Then Throw_Total_Footer(14) = 0
-                        Throw_Total_Footer(14) = ConvDoubleToStr(CDbl(Throw_Total_Footer(14)) + CDbl(JUL_Qty), 2)
+                        Throw_Total_Footer(14) = ConvDoubleToStr(CDbl(Throw_Total_Footer(14)) + CDbl(RSet.Fields("qty").Value), 2)
                         tmpstr(15) = ConvDoubleToStr(JUL_Amt, 2)
                         If Len(Trim(Throw_Total_Footer(15))) = 0 Then Throw_Total_Footer(15) = 0
-                        Throw_Total_Footer(15) = ConvDoubleToStr(CDbl(Throw_Total_Footer(15)) + CDbl(JUL_Amt), 2)
+                        Throw_Total_Footer(15) = ConvDoubleToStr(CDbl(Throw_Total_Footer(15)) + SignedAmt, 2)
                     End If
                 ElseIf RSet.Fields(0).Value = MonthNo(7) Then
                     If ReportFilters.Item(13) = "N" And ReportFilters.Item(14) = "N" Then
                         AUG_amt = AUG_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + RSet.Fields("amt").Value : tmpstr(8) = ConvDoubleToStr(AUG_amt, 2)
                         If Len(Trim(Throw_Total_Footer(8))) = 0 Then Throw_Total_Footer(8) = 0
-                        Throw_Total_Footer(8) = ConvDoubleToStr(CDbl(Throw_Total_Footer(8)) + CDbl(AUG_amt), 2)
+                        Throw_Total_Footer(8) = ConvDoubleToStr(CDbl(Throw_Total_Footer(8)) + CDbl(RSet.Fields("amt").Value * -1), 2)
                     ElseIf ReportFilters.Item(13) = "N" And ReportFilters.Item(14) = "Y" Then
                         AUG_Qty = AUG_Qty + RSet.Fields("qty").Value : LastRowQty = LastRowQty + RSet.Fields("qty").Value
                         If RSet.Fields("qty").Value < 0 Then AUG_amt = AUG_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value * -1) Else AUG_amt = AUG_amt + (RSet.Fields("amt").Value) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value)
                         tmpstr(15) = ConvDoubleToStr(AUG_Qty, 2) : If Len(Trim(Throw_Total_Footer(15))) = 0 Then Throw_Total_Footer(15) = 0
-                        Throw_Total_Footer(15) = ConvDoubleToStr(CDbl(Throw_Total_Footer(15)) + CDbl(AUG_Qty), 2)
+                        Throw_Total_Footer(15) = ConvDoubleToStr(CDbl(Throw_Total_Footer(15)) + CDbl(RSet.Fields("qty").Value), 2)
                         tmpstr(16) = ConvDoubleToStr(AUG_amt, 2)
                         If Len(Trim(Throw_Total_Footer(16))) = 0 Then Throw_Total_Footer(16) = 0
-                        Throw_Total_Footer(16) = ConvDoubleToStr(CDbl(Throw_Total_Footer(16)) + CDbl(AUG_amt), 2)
+                        Throw_Total_Footer(16) = ConvDoubleToStr(CDbl(Throw_Total_Footer(16)) + SignedAmt, 2)
                     ElseIf ReportFilters.Item(13) = "Y" And ReportFilters.Item(14) = "N" Then
                         AUG_amt = AUG_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + RSet.Fields("amt").Value : tmpstr(9) = ConvDoubleToStr(AUG_amt, 2)
                         If Len(Trim(Throw_Total_Footer(9))) = 0 Then Throw_Total_Footer(9) = 0
-                        Throw_Total_Footer(9) = ConvDoubleToStr(CDbl(Throw_Total_Footer(9)) + CDbl(AUG_amt), 2)
+                        Throw_Total_Footer(9) = ConvDoubleToStr(CDbl(Throw_Total_Footer(9)) + CDbl(RSet.Fields("amt").Value * -1), 2)
                     ElseIf ReportFilters.Item(13) = "Y" And ReportFilters.Item(14) = "Y" Then
                         AUG_Qty = AUG_Qty + RSet.Fields("qty").Value : LastRowQty = LastRowQty + RSet.Fields("qty").Value
                         If RSet.Fields("qty").Value < 0 Then AUG_amt = AUG_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value * -1) Else AUG_amt = AUG_amt + (RSet.Fields("amt").Value) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value)
                         tmpstr(16) = ConvDoubleToStr(AUG_Qty, 2) : If Len(Trim(Throw_Total_Footer(16))) = 0 Then Throw_Total_Footer(16) = 0
-                        Throw_Total_Footer(16) = ConvDoubleToStr(CDbl(Throw_Total_Footer(16)) + CDbl(AUG_Qty), 2)
+                        Throw_Total_Footer(16) = ConvDoubleToStr(CDbl(Throw_Total_Footer(16)) + CDbl(RSet.Fields("qty").Value), 2)
                         tmpstr(17) = ConvDoubleToStr(AUG_amt, 2)
                         If Len(Trim(Throw_Total_Footer(17))) = 0 Then Throw_Total_Footer(17) = 0
-                        Throw_Total_Footer(17) = ConvDoubleToStr(CDbl(Throw_Total_Footer(17)) + CDbl(AUG_amt), 2)
+                        Throw_Total_Footer(17) = ConvDoubleToStr(CDbl(Throw_Total_Footer(17)) + SignedAmt, 2)
                     End If
                 ElseIf RSet.Fields(0).Value = MonthNo(8) Then
                     If ReportFilters.Item(13) = "N" And ReportFilters.Item(14) = "N" Then
                         SEP_amt = SEP_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + RSet.Fields("amt").Value : tmpstr(9) = ConvDoubleToStr(SEP_amt, 2)
                         If Len(Trim(Throw_Total_Footer(9))) = 0 Then Throw_Total_Footer(9) = 0
-                        Throw_Total_Footer(9) = ConvDoubleToStr(CDbl(Throw_Total_Footer(9)) + CDbl(SEP_amt), 2)
+                        Throw_Total_Footer(9) = ConvDoubleToStr(CDbl(Throw_Total_Footer(9)) + CDbl(RSet.Fields("amt").Value * -1), 2)
                     ElseIf ReportFilters.Item(13) = "N" And ReportFilters.Item(14) = "Y" Then
                         SEP_Qty = SEP_Qty + RSet.Fields("qty").Value : LastRowQty = LastRowQty + RSet.Fields("qty").Value
                         If RSet.Fields("qty").Value < 0 Then SEP_amt = SEP_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value * -1) Else SEP_amt = SEP_amt + (RSet.Fields("amt").Value) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value)
                         tmpstr(17) = ConvDoubleToStr(SEP_Qty, 2) : If Len(Trim(Throw_Total_Footer(17))) = 0 Then Throw_Total_Footer(17) = 0
-                        Throw_Total_Footer(17) = ConvDoubleToStr(CDbl(Throw_Total_Footer(17)) + CDbl(SEP_Qty), 2)
+                        Throw_Total_Footer(17) = ConvDoubleToStr(CDbl(Throw_Total_Footer(17)) + CDbl(RSet.Fields("qty").Value), 2)
                         tmpstr(18) = ConvDoubleToStr(SEP_amt, 2)
                         If Len(Trim(Throw_Total_Footer(18))) = 0 Then Throw_Total_Footer(18) = 0
-                        Throw_Total_Footer(18) = ConvDoubleToStr(CDbl(Throw_Total_Footer(18)) + CDbl(SEP_amt), 2)
+                        Throw_Total_Footer(18) = ConvDoubleToStr(CDbl(Throw_Total_Footer(18)) + SignedAmt, 2)
                     ElseIf ReportFilters.Item(13) = "Y" And ReportFilters.Item(14) = "N" Then
                         SEP_amt = SEP_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + RSet.Fields("amt").Value : tmpstr(10) = ConvDoubleToStr(SEP_amt, 2)
                         If Len(Trim(Throw_Total_Footer(10))) = 0 Then Throw_Total_Footer(10) = 0
-                        Throw_Total_Footer(10) = ConvDoubleToStr(CDbl(Throw_Total_Footer(10)) + CDbl(SEP_amt), 2)
+                        Throw_Total_Footer(10) = ConvDoubleToStr(CDbl(Throw_Total_Footer(10)) + CDbl(RSet.Fields("amt").Value * -1), 2)
                     ElseIf ReportFilters.Item(13) = "Y" And ReportFilters.Item(14) = "Y" Then
                         SEP_Qty = SEP_Qty + RSet.Fields("qty").Value : LastRowQty = LastRowQty + RSet.Fields("qty").Value
                         If RSet.Fields("qty").Value < 0 Then SEP_amt = SEP_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value * -1) Else SEP_amt = SEP_amt + (RSet.Fields("amt").Value) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value)
                         tmpstr(18) = ConvDoubleToStr(SEP_Qty, 2) : If Len(Trim(Throw_Total_Footer(18))) = 0 Then Throw_Total_Footer(18) = 0
-                        Throw_Total_Footer(18) = ConvDoubleToStr(CDbl(Throw_Total_Footer(18)) + CDbl(SEP_Qty), 2)
+                        Throw_Total_Footer(18) = ConvDoubleToStr(CDbl(Throw_Total_Footer(18)) + CDbl(RSet.Fields("qty").Value), 2)
                         tmpstr(19) = ConvDoubleToStr(SEP_amt, 2)
                         If Len(Trim(Throw_Total_Footer(19))) = 0 Then Throw_Total_Footer(19) = 0
-                        Throw_Total_Footer(19) = ConvDoubleToStr(CDbl(Throw_Total_Footer(19)) + CDbl(SEP_amt), 2)
+                        Throw_Total_Footer(19) = ConvDoubleToStr(CDbl(Throw_Total_Footer(19)) + SignedAmt, 2)
                     End If
                 ElseIf RSet.Fields(0).Value = MonthNo(9) Then
                     If ReportFilters.Item(13) = "N" And ReportFilters.Item(14) = "N" Then
                         OCT_amt = OCT_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + RSet.Fields("amt").Value : tmpstr(10) = ConvDoubleToStr(OCT_amt, 2)
                         If Len(Trim(Throw_Total_Footer(10))) = 0 Then Throw_Total_Footer(10) = 0
-                        Throw_Total_Footer(10) = ConvDoubleToStr(CDbl(Throw_Total_Footer(10)) + CDbl(OCT_amt), 2)
+                        Throw_Total_Footer(10) = ConvDoubleToStr(CDbl(Throw_Total_Footer(10)) + CDbl(RSet.Fields("amt").Value * -1), 2)
                     ElseIf ReportFilters.Item(13) = "N" And ReportFilters.Item(14) = "Y" Then
                         OCT_Qty = OCT_Qty + RSet.Fields("qty").Value : LastRowQty = LastRowQty + RSet.Fields("qty").Value
                         If RSet.Fields("qty").Value < 0 Then OCT_amt = OCT_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value * -1) Else OCT_amt = OCT_amt + (RSet.Fields("amt").Value) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value)
                         tmpstr(19) = ConvDoubleToStr(OCT_Qty, 2) : If Len(Trim(Throw_Total_Footer(19))) = 0 Then Throw_Total_Footer(19) = 0
-                        Throw_Total_Footer(19) = ConvDoubleToStr(CDbl(Throw_Total_Footer(19)) + CDbl(OCT_Qty), 2)
+                        Throw_Total_Footer(19) = ConvDoubleToStr(CDbl(Throw_Total_Footer(19)) + CDbl(RSet.Fields("qty").Value), 2)
                         tmpstr(20) = ConvDoubleToStr(OCT_amt, 2)
                         If Len(Trim(Throw_Total_Footer(20))) = 0 Then Throw_Total_Footer(20) = 0
-                        Throw_Total_Footer(20) = ConvDoubleToStr(CDbl(Throw_Total_Footer(20)) + CDbl(OCT_amt), 2)
+                        Throw_Total_Footer(20) = ConvDoubleToStr(CDbl(Throw_Total_Footer(20)) + SignedAmt, 2)
                     ElseIf ReportFilters.Item(13) = "Y" And ReportFilters.Item(14) = "N" Then
                         OCT_amt = OCT_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + RSet.Fields("amt").Value : tmpstr(11) = ConvDoubleToStr(OCT_amt, 2)
                         If Len(Trim(Throw_Total_Footer(11))) = 0 Then Throw_Total_Footer(11) = 0
-                        Throw_Total_Footer(11) = ConvDoubleToStr(CDbl(Throw_Total_Footer(11)) + CDbl(OCT_amt), 2)
+                        Throw_Total_Footer(11) = ConvDoubleToStr(CDbl(Throw_Total_Footer(11)) + CDbl(RSet.Fields("amt").Value * -1), 2)
                     ElseIf ReportFilters.Item(13) = "Y" And ReportFilters.Item(14) = "Y" Then
                         OCT_Qty = OCT_Qty + RSet.Fields("qty").Value : LastRowQty = LastRowQty + RSet.Fields("qty").Value
                         If RSet.Fields("qty").Value < 0 Then OCT_amt = OCT_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value * -1) Else OCT_amt = OCT_amt + (RSet.Fields("amt").Value) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value)
                         tmpstr(20) = ConvDoubleToStr(OCT_Qty, 2) : If Len(Trim(Throw_Total_Footer(20))) = 0 Then Throw_Total_Footer(20) = 0
-                        Throw_Total_Footer(20) = ConvDoubleToStr(CDbl(Throw_Total_Footer(20)) + CDbl(OCT_Qty), 2)
+                        Throw_Total_Footer(20) = ConvDoubleToStr(CDbl(Throw_Total_Footer(20)) + CDbl(RSet.Fields("qty").Value), 2)
                         tmpstr(21) = ConvDoubleToStr(OCT_amt, 2)
                         If Len(Trim(Throw_Total_Footer(21))) = 0 Then Throw_Total_Footer(21) = 0
-                        Throw_Total_Footer(21) = ConvDoubleToStr(CDbl(Throw_Total_Footer(21)) + CDbl(OCT_amt), 2)
+                        Throw_Total_Footer(21) = ConvDoubleToStr(CDbl(Throw_Total_Footer(21)) + SignedAmt, 2)
                     End If
                 ElseIf RSet.Fields(0).Value = MonthNo(10) Then
                     If ReportFilters.Item(13) = "N" And ReportFilters.Item(14) = "N" Then
                         NOV_amt = NOV_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + RSet.Fields("amt").Value : tmpstr(11) = ConvDoubleToStr(NOV_amt, 2)
                         If Len(Trim(Throw_Total_Footer(11))) = 0 Then Throw_Total_Footer(11) = 0
-                        Throw_Total_Footer(11) = ConvDoubleToStr(CDbl(Throw_Total_Footer(11)) + CDbl(NOV_amt), 2)
+                        Throw_Total_Footer(11) = ConvDoubleToStr(CDbl(Throw_Total_Footer(11)) + CDbl(RSet.Fields("amt").Value * -1), 2)
                     ElseIf ReportFilters.Item(13) = "N" And ReportFilters.Item(14) = "Y" Then
                         NOV_Qty = NOV_Qty + RSet.Fields("qty").Value : LastRowQty = LastRowQty + RSet.Fields("qty").Value
                         If RSet.Fields("qty").Value < 0 Then NOV_amt = NOV_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value * -1) Else NOV_amt = NOV_amt + (RSet.Fields("amt").Value) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value)
                         tmpstr(21) = ConvDoubleToStr(NOV_Qty, 2) : If Len(Trim(Throw_Total_Footer(21))) = 0 Then Throw_Total_Footer(21) = 0
-                        Throw_Total_Footer(21) = ConvDoubleToStr(CDbl(Throw_Total_Footer(21)) + CDbl(NOV_Qty), 2)
+                        Throw_Total_Footer(21) = ConvDoubleToStr(CDbl(Throw_Total_Footer(21)) + CDbl(RSet.Fields("qty").Value), 2)
                         tmpstr(22) = ConvDoubleToStr(NOV_amt, 2)
                         If Len(Trim(Throw_Total_Footer(22))) = 0 Then Throw_Total_Footer(22) = 0
-                        Throw_Total_Footer(22) = ConvDoubleToStr(CDbl(Throw_Total_Footer(22)) + CDbl(NOV_amt), 2)
+                        Throw_Total_Footer(22) = ConvDoubleToStr(CDbl(Throw_Total_Footer(22)) + SignedAmt, 2)
                     ElseIf ReportFilters.Item(13) = "Y" And ReportFilters.Item(14) = "N" Then
                         NOV_amt = NOV_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + RSet.Fields("amt").Value : tmpstr(12) = ConvDoubleToStr(NOV_amt, 2)
                         If Len(Trim(Throw_Total_Footer(12))) = 0 Then Throw_Total_Footer(12) = 0
-                        Throw_Total_Footer(12) = ConvDoubleToStr(CDbl(Throw_Total_Footer(12)) + CDbl(NOV_amt), 2)
+                        Throw_Total_Footer(12) = ConvDoubleToStr(CDbl(Throw_Total_Footer(12)) + CDbl(RSet.Fields("amt").Value * -1), 2)
                     ElseIf ReportFilters.Item(13) = "Y" And ReportFilters.Item(14) = "Y" Then
                         NOV_Qty = NOV_Qty + RSet.Fields("qty").Value : LastRowQty = LastRowQty + RSet.Fields("qty").Value
                         If RSet.Fields("qty").Value < 0 Then NOV_amt = NOV_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value * -1) Else NOV_amt = NOV_amt + (RSet.Fields("amt").Value) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value)
                         tmpstr(22) = ConvDoubleToStr(NOV_Qty, 2) : If Len(Trim(Throw_Total_Footer(22))) = 0 Then Throw_Total_Footer(22) = 0
-                        Throw_Total_Footer(22) = ConvDoubleToStr(CDbl(Throw_Total_Footer(22)) + CDbl(NOV_Qty), 2)
+                        Throw_Total_Footer(22) = ConvDoubleToStr(CDbl(Throw_Total_Footer(22)) + CDbl(RSet.Fields("qty").Value), 2)
                         tmpstr(23) = ConvDoubleToStr(NOV_amt, 2)
                         If Len(Trim(Throw_Total_Footer(23))) = 0 Then Throw_Total_Footer(23) = 0
-                        Throw_Total_Footer(23) = ConvDoubleToStr(CDbl(Throw_Total_Footer(23)) + CDbl(NOV_amt), 2)
+                        Throw_Total_Footer(23) = ConvDoubleToStr(CDbl(Throw_Total_Footer(23)) + SignedAmt, 2)
                     End If
                 ElseIf RSet.Fields(0).Value = MonthNo(11) Then
                     If ReportFilters.Item(13) = "N" And ReportFilters.Item(14) = "N" Then
                         DEC_amt = DEC_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + RSet.Fields("amt").Value : tmpstr(12) = ConvDoubleToStr(DEC_amt, 2)
                         If Len(Trim(Throw_Total_Footer(12))) = 0 Then Throw_Total_Footer(12) = 0
-                        Throw_Total_Footer(12) = ConvDoubleToStr(CDbl(Throw_Total_Footer(12)) + CDbl(DEC_amt), 2)
+                        Throw_Total_Footer(12) = ConvDoubleToStr(CDbl(Throw_Total_Footer(12)) + CDbl(RSet.Fields("amt").Value * -1), 2)
                     ElseIf ReportFilters.Item(13) = "N" And ReportFilters.Item(14) = "Y" Then
                         DEC_Qty = DEC_Qty + RSet.Fields("qty").Value : LastRowQty = LastRowQty + RSet.Fields("qty").Value
                         If RSet.Fields("qty").Value < 0 Then DEC_amt = DEC_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value * -1) Else DEC_amt = DEC_amt + (RSet.Fields("amt").Value) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value)
                         tmpstr(23) = ConvDoubleToStr(DEC_Qty, 2) : If Len(Trim(Throw_Total_Footer(23))) = 0 Then Throw_Total_Footer(23) = 0
-                        Throw_Total_Footer(23) = ConvDoubleToStr(CDbl(Throw_Total_Footer(23)) + CDbl(DEC_Qty), 2)
+                        Throw_Total_Footer(23) = ConvDoubleToStr(CDbl(Throw_Total_Footer(23)) + CDbl(RSet.Fields("qty").Value), 2)
                         tmpstr(24) = ConvDoubleToStr(DEC_amt, 2)
                         If Len(Trim(Throw_Total_Footer(24))) = 0 Then Throw_Total_Footer(24) = 0
-                        Throw_Total_Footer(24) = ConvDoubleToStr(CDbl(Throw_Total_Footer(24)) + CDbl(DEC_amt), 2)
+                        Throw_Total_Footer(24) = ConvDoubleToStr(CDbl(Throw_Total_Footer(24)) + SignedAmt, 2)
                     ElseIf ReportFilters.Item(13) = "Y" And ReportFilters.Item(14) = "N" Then
                         DEC_amt = DEC_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + RSet.Fields("amt").Value : tmpstr(13) = ConvDoubleToStr(DEC_amt, 2)
                         If Len(Trim(Throw_Total_Footer(13))) = 0 Then Throw_Total_Footer(13) = 0
-                        Throw_Total_Footer(13) = ConvDoubleToStr(CDbl(Throw_Total_Footer(13)) + CDbl(DEC_amt), 2)
+                        Throw_Total_Footer(13) = ConvDoubleToStr(CDbl(Throw_Total_Footer(13)) + CDbl(RSet.Fields("amt").Value * -1), 2)
                     ElseIf ReportFilters.Item(13) = "Y" And ReportFilters.Item(14) = "Y" Then
                         DEC_Qty = DEC_Qty + RSet.Fields("qty").Value : LastRowQty = LastRowQty + RSet.Fields("qty").Value
                         If RSet.Fields("qty").Value < 0 Then DEC_amt = DEC_amt + (RSet.Fields("amt").Value * -1) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value * -1) Else DEC_amt = DEC_amt + (RSet.Fields("amt").Value) : LastRowAmt = LastRowAmt + (RSet.Fields("amt").Value)
                         tmpstr(24) = ConvDoubleToStr(DEC_Qty, 2) : If Len(Trim(Throw_Total_Footer(24))) = 0 Then Throw_Total_Footer(24) = 0
-                        Throw_Total_Footer(24) = ConvDoubleToStr(CDbl(Throw_Total_Footer(24)) + CDbl(DEC_Qty), 2)
+                        Throw_Total_Footer(24) = ConvDoubleToStr(CDbl(Throw_Total_Footer(24)) + CDbl(RSet.Fields("qty").Value), 2)
                         tmpstr(25) = ConvDoubleToStr(DEC_amt, 2)
                         If Len(Trim(Throw_Total_Footer(25))) = 0 Then Throw_Total_Footer(25) = 0
-                        Throw_Total_Footer(25) = ConvDoubleToStr(CDbl(Throw_Total_Footer(25)) + CDbl(DEC_amt), 2)
+                        Throw_Total_Footer(25) = ConvDoubleToStr(CDbl(Throw_Total_Footer(25)) + SignedAmt, 2)
                     End If
                 End If
                 ' The row total cells are rewritten after every record, so at any point they hold
@@ -622,21 +624,21 @@ Partial Public Class SaleAnalysRepModule
                 If ReportFilters.Item(13) = "N" And ReportFilters.Item(14) = "N" Then
                     tmpstr(13) = ConvDoubleToStr(LastRowAmt, 2)
                     If Len(Trim(Throw_Total_Footer(13))) = 0 Then Throw_Total_Footer(13) = 0
-                    Throw_Total_Footer(13) = ConvDoubleToStr(CDbl(Throw_Total_Footer(13)) + CDbl(LastRowAmt), 2)
+                    Throw_Total_Footer(13) = ConvDoubleToStr(CDbl(Throw_Total_Footer(13)) + SignedAmt, 2)
                 ElseIf ReportFilters.Item(13) = "N" And ReportFilters.Item(14) = "Y" Then
                     tmpstr(25) = ConvDoubleToStr(LastRowQty, 2) : If Len(Trim(Throw_Total_Footer(25))) = 0 Then Throw_Total_Footer(25) = 0
-                    Throw_Total_Footer(25) = ConvDoubleToStr(CDbl(Throw_Total_Footer(25)) + CDbl(LastRowQty), 2)
+                    Throw_Total_Footer(25) = ConvDoubleToStr(CDbl(Throw_Total_Footer(25)) + CDbl(RSet.Fields("qty").Value), 2)
                     tmpstr(26) = ConvDoubleToStr(LastRowAmt, 2) : If Len(Trim(Throw_Total_Footer(26))) = 0 Then Throw_Total_Footer(26) = 0
-                    Throw_Total_Footer(26) = ConvDoubleToStr(CDbl(Throw_Total_Footer(26)) + CDbl(LastRowAmt), 2)
+                    Throw_Total_Footer(26) = ConvDoubleToStr(CDbl(Throw_Total_Footer(26)) + SignedAmt, 2)
                 ElseIf ReportFilters.Item(13) = "Y" And ReportFilters.Item(14) = "N" Then
                     tmpstr(14) = ConvDoubleToStr(LastRowAmt, 2)
                     If Len(Trim(Throw_Total_Footer(14))) = 0 Then Throw_Total_Footer(14) = 0
-                    Throw_Total_Footer(14) = ConvDoubleToStr(CDbl(Throw_Total_Footer(14)) + CDbl(LastRowAmt), 2)
+                    Throw_Total_Footer(14) = ConvDoubleToStr(CDbl(Throw_Total_Footer(14)) + SignedAmt, 2)
                 ElseIf ReportFilters.Item(13) = "Y" And ReportFilters.Item(14) = "Y" Then
                     tmpstr(26) = ConvDoubleToStr(LastRowQty, 2) : If Len(Trim(Throw_Total_Footer(26))) = 0 Then Throw_Total_Footer(26) = 0
-                    Throw_Total_Footer(26) = ConvDoubleToStr(CDbl(Throw_Total_Footer(26)) + CDbl(LastRowQty), 2)
+                    Throw_Total_Footer(26) = ConvDoubleToStr(CDbl(Throw_Total_Footer(26)) + CDbl(RSet.Fields("qty").Value), 2)
                     tmpstr(27) = ConvDoubleToStr(LastRowAmt, 2) : If Len(Trim(Throw_Total_Footer(27))) = 0 Then Throw_Total_Footer(27) = 0
-                    Throw_Total_Footer(27) = ConvDoubleToStr(CDbl(Throw_Total_Footer(27)) + CDbl(LastRowAmt), 2)
+                    Throw_Total_Footer(27) = ConvDoubleToStr(CDbl(Throw_Total_Footer(27)) + SignedAmt, 2)
                 End If
 
                 ' A fresh item is built from tmpstr on every record, so the one added at the next
