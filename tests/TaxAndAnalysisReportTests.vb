@@ -233,6 +233,16 @@ Public Class TaxAndAnalysisReportTests
         Assert.Equal("Party Wise Sales (Quarterly)", Labels("LableHading").Text)
         Assert.StartsWith("Ram Traders|07AAACR1234A1Z5|6.00|", Row(List, 0))
         Assert.Equal(0, Run("SaleAnalysRepModule", "loadSale_Analysis_PartyWise_Quater", 0, "ONE", 2, "Shyam and Sons", 3, "ALL", 6, "ALL", 9, "Name", 10, "Main", 11, "Y", 12, "Y").Items.Count)
+        ' A July sale to Ram Traders without item lines has no amount: the second quarter stays blank.
+        Dim S3 As Long = VoucherFixture.SaveInv(Co, SALE, "S/3", #7/10/2024#, Co.Code("Ram Traders"), Co.Code("GST Sale"), {}, Nothing)
+        Try
+            List = Run("SaleAnalysRepModule", "loadSale_Analysis_PartyWise_Quater", 0, "ALL", 3, "ALL", 6, "ALL", 9, "Name", 10, "Main", 11, "Y", 12, "Y")
+            Assert.Equal({"", ""}, {List.Items(0).SubItems(4).Text, List.Items(0).SubItems(5).Text})
+        Finally
+            For Each Tbl As String In {"Tran2", "MasterOpening", "BillSettlement", "VchTransport", "Tran1"}
+                DatabaseHandles.Connection2.Execute("DELETE FROM " & Tbl & " WHERE VchCode = " & S3)
+            Next
+        End Try
 
         List = Run("SaleAnalysRepModule", "loadPartyWise_ItemWise", 0, "ALL", 3, "ALL", 6, "ALL", 9, F, 10, T, 11, "Y", 12, "N", 13, "N", 15, "Item Cost Amount")
         Assert.Equal("Party Name|Item Name|Qty|Unit|Price|Amount", Heads(List))

@@ -455,6 +455,7 @@ Partial Public Class SaleAnalysRepModule
                     End If
                 End If
 
+                TmpTotal1 = 0
                 If Not IsDBNull(Rs1.Fields("amt").Value) Then
                     TmpTotal1 = (Rs1.Fields("amt").Value)
                 End If
