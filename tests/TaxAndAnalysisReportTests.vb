@@ -146,6 +146,12 @@ Public Class TaxAndAnalysisReportTests
         ' One sale voucher and one return: 7 - 1 pieces for 5000 - 600.
         Assert.StartsWith("Garments|Units|6.00|4,400.00|733.33|", RowOf(List, "Garments"))
         Assert.EndsWith("|1.00|1.00", RowOf(List, "Garments"))
+        ' Listing only the groups that sold gives the same row: 12% GST, 600 on the sale and 72 on its return, above zero as their amounts.
+        Dim AllGroups As String = RowOf(List, "Garments")
+        List = Run("SaleAnalysRepModule", "loadSalesItemGroupWiseStandardDateRange1", 0, "Y", 1, "Main Store", 2, F, 3, T, 4, "Y", 5, "Name", 6, "Y", 7, "N", 8, "Y", 9, "Nett Sale", 10, "Y")
+        Assert.Equal("Garments|Units|6.00|4,400.00|733.33|600.00|72.00|1.00|1.00", AllGroups)
+        Assert.Equal(AllGroups, RowOf(List, "Garments"))
+        Assert.Equal("600.00|72.00", Foot(5, 2))
 
         List = Run("SaleAnalysRepModule", "loadSalesItemGroupWiseStandardMonthly", 0, "Y", 1, "Main Store", 2, "ALL", 3, "Garments", 4, "N", 5, "N")
         Assert.Equal("Garments|||6.00||||||||||6.00", RowOf(List, "Garments"))

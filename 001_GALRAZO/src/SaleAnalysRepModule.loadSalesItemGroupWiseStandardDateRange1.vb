@@ -442,12 +442,12 @@ Partial Public Class SaleAnalysRepModule
                             Throw_Total_Footer(i) = FormatDecimal(Throw_Total_Footer(i) + (vgst * -1), 2)
                             '---------------
                             i = i + 1
-                            arr(i) = FormatDecimal(rgst * -1, 2)
+                            arr(i) = FormatDecimal(rgst, 2)
                             '----Grand Total
                             If Len(Trim(Throw_Total_Footer(i))) = 0 Then
                                 Throw_Total_Footer(i) = 0
                             End If
-                            Throw_Total_Footer(i) = FormatDecimal(Throw_Total_Footer(i) + (rgst * -1), 2)
+                            Throw_Total_Footer(i) = FormatDecimal(Throw_Total_Footer(i) + rgst, 2)
                             '---------------
                             i = i + 1
                         ElseIf ReportFilters(9) = "Sales And Sales Return" Then
@@ -459,12 +459,12 @@ Partial Public Class SaleAnalysRepModule
                             Throw_Total_Footer(i) = FormatDecimal(Throw_Total_Footer(i) + (vgst * -1), 2)
                             '---------------
                             i = i + 1
-                            arr(i) = FormatDecimal(rgst * -1, 2)
+                            arr(i) = FormatDecimal(rgst, 2)
                             '----Grand Total
                             If Len(Trim(Throw_Total_Footer(i))) = 0 Then
                                 Throw_Total_Footer(i) = 0
                             End If
-                            Throw_Total_Footer(i) = FormatDecimal(Throw_Total_Footer(i) + (rgst * -1), 2)
+                            Throw_Total_Footer(i) = FormatDecimal(Throw_Total_Footer(i) + rgst, 2)
                             '---------------
                             i = i + 1
                         ElseIf ReportFilters(9) = "Sales Only" Then
@@ -477,12 +477,12 @@ Partial Public Class SaleAnalysRepModule
                             '---------------
                             i = i + 1
                         ElseIf ReportFilters(9) = "Sales Return Only" Then
-                            arr(i) = FormatDecimal(rgst * -1, 2)
+                            arr(i) = FormatDecimal(rgst, 2)
                             '----Grand Total
                             If Len(Trim(Throw_Total_Footer(i))) = 0 Then
                                 Throw_Total_Footer(i) = 0
                             End If
-                            Throw_Total_Footer(i) = FormatDecimal(Throw_Total_Footer(i) + (rgst * -1), 2)
+                            Throw_Total_Footer(i) = FormatDecimal(Throw_Total_Footer(i) + rgst, 2)
                             '---------------
                             i = i + 1
                         End If
@@ -669,12 +669,12 @@ Partial Public Class SaleAnalysRepModule
                         End If
                         If ReportFilters(8) = "Y" Then
                             If ReportFilters(9) = "Nett Sale" Then
-                                arr(i) = FormatDecimal(vgst, 2)
+                                arr(i) = FormatDecimal(vgst * -1, 2)
                                 '----Grand Total
                                 If Len(Trim(Throw_Total_Footer(i))) = 0 Then
                                     Throw_Total_Footer(i) = 0
                                 End If
-                                Throw_Total_Footer(i) = FormatDecimal(Throw_Total_Footer(i) + vgst, 2)
+                                Throw_Total_Footer(i) = FormatDecimal(Throw_Total_Footer(i) + (vgst * -1), 2)
                                 '---------------
                                 i = i + 1
                                 arr(i) = FormatDecimal(rgst, 2)
@@ -686,12 +686,12 @@ Partial Public Class SaleAnalysRepModule
                                 '---------------
                                 i = i + 1
                             ElseIf ReportFilters(9) = "Sales And Sales Return" Then
-                                arr(i) = FormatDecimal(vgst, 2)
+                                arr(i) = FormatDecimal(vgst * -1, 2)
                                 '----Grand Total
                                 If Len(Trim(Throw_Total_Footer(i))) = 0 Then
                                     Throw_Total_Footer(i) = 0
                                 End If
-                                Throw_Total_Footer(i) = FormatDecimal(Throw_Total_Footer(i) + vgst, 2)
+                                Throw_Total_Footer(i) = FormatDecimal(Throw_Total_Footer(i) + (vgst * -1), 2)
                                 '---------------
                                 i = i + 1
                                 arr(i) = FormatDecimal(rgst, 2)
@@ -703,12 +703,12 @@ Partial Public Class SaleAnalysRepModule
                                 '---------------
                                 i = i + 1
                             ElseIf ReportFilters(9) = "Sales Only" Then
-                                arr(i) = FormatDecimal(vgst, 2)
+                                arr(i) = FormatDecimal(vgst * -1, 2)
                                 '----Grand Total
                                 If Len(Trim(Throw_Total_Footer(i))) = 0 Then
                                     Throw_Total_Footer(i) = 0
                                 End If
-                                Throw_Total_Footer(i) = FormatDecimal(Throw_Total_Footer(i) + vgst, 2)
+                                Throw_Total_Footer(i) = FormatDecimal(Throw_Total_Footer(i) + (vgst * -1), 2)
                                 '---------------
                                 i = i + 1
                             ElseIf ReportFilters(9) = "Sales Return Only" Then
