@@ -132,6 +132,17 @@ Public Class TaxAndAnalysisReportTests
         ' The sale and its return are two vouchers of June: the footer counts each once.
         Assert.Equal("6.00|4,400.00", Foot(5, 2))
         Assert.Equal("6.00|4,400.00", Foot(25, 2))
+        ' A July sale to Ram Traders without item lines has no quantity or amount: the report still runs, June as it was.
+        Dim S3 As Long = VoucherFixture.SaveInv(Co, SALE, "S/3", #7/10/2024#, Co.Code("Ram Traders"), Co.Code("GST Sale"), {}, Nothing)
+        Try
+            List = Run("SaleAnalysRepModule", "loadSale_Analysis_PartyWise_Month11", 0, "ALL", 3, "ALL", 6, "ALL", 9, #4/1/2024#, 10, #3/31/2025#, 11, "Name", 12, "Main", 13, "N", 14, "Y")
+            Assert.StartsWith("Ram Traders|||||6.00|4,400.00|", Row(List, 0))
+            Assert.EndsWith("|6.00|4,400.00", Row(List, 0))
+        Finally
+            For Each Tbl As String In {"Tran2", "MasterOpening", "BillSettlement", "VchTransport", "Tran1"}
+                DatabaseHandles.Connection2.Execute("DELETE FROM " & Tbl & " WHERE VchCode = " & S3)
+            Next
+        End Try
 
         List = Run("SaleAnalysRepModule", "loadSale_Analysis_ItemWise_Quaterly", 0, "ALL", 3, "ALL", 6, "ALL", 9, "Name", 10, "Main", 11, "Y", 12, "Item Basic Amount")
         Assert.Equal("Shirt|Pcs|4.00|2,400.00|0|0|0|0|0|0|4.00|2,400.00", Row(List, 0))

@@ -294,6 +294,8 @@ Partial Public Class SaleAnalysRepModule
                         If Not IsDBNull(RSet.Fields("gstin").Value) Then tmpstr(1) = RSet.Fields("gstin").Value
                     End If
                 End If
+                ' A voucher without item lines has no quantity or amount, and adds nothing.
+                If Not IsDBNull(RSet.Fields("amt").Value) Then
                 ' The footer adds what this voucher brings, not the party's running sums.
                 Dim SignedAmt As Double = If(ReportFilters.Item(14) = "Y" And RSet.Fields("qty").Value < 0, RSet.Fields("amt").Value * -1, RSet.Fields("amt").Value)
                 ' MonthNo covers twelve consecutive months, so every month number from 1 to 12
@@ -619,7 +621,7 @@ Partial Public Class SaleAnalysRepModule
                         Throw_Total_Footer(25) = ConvDoubleToStr(CDbl(Throw_Total_Footer(25)) + SignedAmt, 2)
                     End If
                 End If
-                ' The row total cells are rewritten after every record, so at any point they hold
+                ' The row total cells are rewritten after every record with an amount, so they hold
                 ' the running sums for the current party.
                 If ReportFilters.Item(13) = "N" And ReportFilters.Item(14) = "N" Then
                     tmpstr(13) = ConvDoubleToStr(LastRowAmt, 2)
@@ -639,6 +641,7 @@ Partial Public Class SaleAnalysRepModule
                     Throw_Total_Footer(26) = ConvDoubleToStr(CDbl(Throw_Total_Footer(26)) + CDbl(RSet.Fields("qty").Value), 2)
                     tmpstr(27) = ConvDoubleToStr(LastRowAmt, 2) : If Len(Trim(Throw_Total_Footer(27))) = 0 Then Throw_Total_Footer(27) = 0
                     Throw_Total_Footer(27) = ConvDoubleToStr(CDbl(Throw_Total_Footer(27)) + SignedAmt, 2)
+                End If
                 End If
 
                 ' A fresh item is built from tmpstr on every record, so the one added at the next
