@@ -821,7 +821,7 @@ Public Class ProductionReportTests
         ' Entries made against job card reference 131 (the link and the item references are kept by
         ' screens outside this project, so they are put in here): issues JI/1 (2-Jul, 4 Shirt,
         ' reference 131, tracking T-131) and JI/2 (3-Jul, 2 Trouser, reference 132, T-132), and
-        ' receipt JRC/1 (5-Jul, 3 Shirt back against 131). The Main Qty. total is 4 - 3 + 2 = 3.
+        ' receipt JRC/1 (5-Jul, 3 Shirt back against 131), each in its item's unit. The Main Qty. total is 4 - 3 + 2 = 3.
         Fixture.Challan(MATERIAL_ISSUE, "JI/1", #7/2/2024#, Co.Code("Shyam and Sons"), 3, {New Object() {Co.Code("Shirt"), 4.0, 450.0}})
         Fixture.Challan(MATERIAL_ISSUE, "JI/2", #7/3/2024#, Co.Code("Shyam and Sons"), 3, {New Object() {Co.Code("Trouser"), 2.0, 800.0}})
         Fixture.Challan(MATERIAL_RECEIPT, "JRC/1", #7/5/2024#, Co.Code("Shyam and Sons"), 3, {New Object() {Co.Code("Shirt"), 3.0, 450.0}})
@@ -834,7 +834,7 @@ Public Class ProductionReportTests
         For Each Para As String In {"N", "Y"}
             Dim P As String = If(Para = "Y", "||", "")
             Dim List As Windows.Forms.ListView = Runner.Run("ProdRepModule", "LoadOpenJobCardDetailed3", 0, #7/1/2024#, 1, #7/31/2024#, 2, 131, 3, Para, 4, "Main")
-            Assert.Equal({"02-07-2024|R131||Shirt|" & P & "4.00||T-131|02-07-2024", "05-07-2024|R131||Shirt|" & P & "-3.00||T-131|05-07-2024", "03-07-2024|R132||Trouser|" & P & "2.00||T-132|03-07-2024"}, Rows(List))
+            Assert.Equal({"02-07-2024|R131||Shirt|" & P & "4.00|Pcs|T-131|02-07-2024", "05-07-2024|R131||Shirt|" & P & "-3.00|Pcs|T-131|05-07-2024", "03-07-2024|R132||Trouser|" & P & "2.00|Pcs|T-132|03-07-2024"}, Rows(List))
             Assert.Equal("3.00", Runner.Footer(If(Para = "Y", 6, 4)))
         Next
     End Sub
